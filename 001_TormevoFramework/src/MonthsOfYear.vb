@@ -1,0 +1,19 @@
+''' <summary>
+''' Values equal calendar month numbers, so casting January gives 1.
+''' </summary>
+Public Enum MonthsOfYear
+
+    January = 1
+    February = 2
+    March = 3
+    April = 4
+    May = 5
+    June = 6
+    July = 7
+    August = 8
+    September = 9
+    October = 10
+    November = 11
+    December = 12
+
+End Enum

@@ -1,0 +1,3 @@
+Public Class CalendarInitialContextTest
+    Inherits CalendarInitialContextBase
+End Class

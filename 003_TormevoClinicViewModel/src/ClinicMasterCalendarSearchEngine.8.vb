@@ -1,0 +1,4 @@
+Partial Public Class ClinicMasterCalendarSearchEngine
+    Inherits MasterCalendarSearchEngine
+
+End Class

@@ -1,0 +1,10 @@
+Namespace Events
+    ''' <summary>
+    ''' None is last, so its value is 2, not 0; an unset field reads as PatientServices.
+    ''' </summary>
+    Public Enum NavigationBarTypeEnum
+        PatientServices
+        VendorManagement
+        None
+    End Enum
+End Namespace

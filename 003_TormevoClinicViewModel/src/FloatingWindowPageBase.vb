@@ -1,0 +1,6 @@
+Imports Tormevo.ViewModel.Interfaces
+Imports System.Windows
+
+Public Class FloatingWindowPageBase
+
+End Class

@@ -1,0 +1,15 @@
+#Region "InstrumentType Enumeration"
+''' <summary>
+''' The StringValue text, not the member name, is the stored code. Members have implicit values
+''' 0 to 6, so inserting one shifts every later value.
+''' </summary>
+Public Enum InstrumentType
+    <EnumExtensions.StringValueAttribute("WICFI")> FoodInstrument              ' WICFI
+    <EnumExtensions.StringValueAttribute("CVVFI")> CashValueVoucher            ' CVVFI
+    <EnumExtensions.StringValueAttribute("MFI")> ManualFoodInstrument          ' MFI
+    <EnumExtensions.StringValueAttribute("MCVV")> ManualCashValueVoucher       ' MCVV
+    <EnumExtensions.StringValueAttribute("FMFI")> FarmersMarket                ' FMFI
+    <EnumExtensions.StringValueAttribute("FPFI")> ForcePay                     ' FPFI
+    <EnumExtensions.StringValueAttribute("Unknown")> Unknown                   ' Unknown - new
+End Enum
+#End Region

@@ -1,0 +1,10 @@
+Imports Tormevo.Framework.ViewModel.Current
+Imports Microsoft.Practices.Composite.Presentation.Events
+Imports Microsoft.Practices.Composite.Events
+
+''' <summary>
+''' Program level SubTotal changed composite presentation event
+''' </summary>
+Public Class ProgramLevelSubTotalChangedEvent
+  Inherits CompositePresentationEvent(Of Object)
+End Class
