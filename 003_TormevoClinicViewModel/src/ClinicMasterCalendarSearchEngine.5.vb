@@ -6,7 +6,6 @@ Imports Tormevo.Framework
 Imports System.Runtime.CompilerServices
 
 Partial Public Class ClinicMasterCalendarSearchEngine
-    Inherits C.MasterCalendarSearchEngine
 
 
     ''' <summary>

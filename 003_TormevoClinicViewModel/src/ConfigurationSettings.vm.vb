@@ -42,14 +42,6 @@ Partial Public Class ConfigurationSettings
 #End Region  'MODEL: Variables that contain data from the database
 
 #Region "Properties"
-    ''' <summary>
-    ''' These are auto-properties. Assigning them neither marks the page dirty nor raises
-    ''' PropertyChanged, unlike the settings below.
-    ''' </summary>
-    Public Property SelectedSigPadType As String
-
-    Public Property CustomSpellCheckDictionaryPaths As String
-
     Public Property NonDiscriminationLink As String
         Get
             Return m_NonDiscriminationLink

@@ -3,7 +3,6 @@ Imports Tormevo.Framework.ViewModels
 
 #Region " Class ConfigurationVM "
 Partial Public Class ConfigurationVM
-    Inherits Framework.ViewModels.ViewModelBase
 
 #Region " Properties "
     ''' <summary>

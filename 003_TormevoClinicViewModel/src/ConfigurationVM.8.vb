@@ -7,7 +7,6 @@ Imports Tormevo.Framework.Extensions
 Imports Tormevo.ViewModel
 
 Partial Public Class ConfigurationVM
-    Inherits Tormevo.ViewModel.ViewModelBase
 
     ''' <summary>
     ''' Every list here is built on its first read and stored in a shared field. Later reads return

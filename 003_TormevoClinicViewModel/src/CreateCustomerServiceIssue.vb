@@ -3400,6 +3400,8 @@ Public Class CreateCustomerServiceIssue
 
 End Class
 
+' Repeat of CustomerServiceIssueVM (CustomerServiceIssueVM.vb holds the one copy, a superset of these properties); left out of the build.
+#If False Then
 ' Data holder for simplying WCF services
 Public Class CustomerServiceIssueVM
     ''' <summary>
@@ -3456,3 +3458,4 @@ Public Class CustomerServiceIssueVM
     Public Property IssueReportedAboutLocalAgencyID As Nullable(Of Integer)
     Public Property IssueReportedAboutClinicID As Nullable(Of Integer)
 End Class
+#End If

@@ -12,9 +12,6 @@ Partial Public Class PrepareFamilyFoodInstruments
 
 #Region "Class Members"
 
-    Public Property VoidPrintingFoodInstrumentsConfirmationVM As VoidPrintingFoodInstrumentsConfirmation
-    Public Property HideNoBenefitsPopup As Boolean
-    Public Property FoodIssuanceReturnObjects As List(Of FoodIssuanceReturnObject)
 #End Region
 
 #Region "Class Properties"

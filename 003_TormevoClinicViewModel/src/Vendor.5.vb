@@ -17,19 +17,6 @@ Partial Public Class Vendor
 #Region "Properties"
 
     ''' <summary>
-    ''' indicates whether a SNAP ID is required for this vendor
-    ''' </summary>
-    ''' <value></value>
-    ''' <remarks></remarks>
-    Public Property IsSnapIDRequired As Boolean
-
-    ''' <summary>
-    ''' Display text such as "100%". It is set only when m_VendorStatus is above zero; otherwise it
-    ''' keeps its earlier value.
-    ''' </summary>
-    Public Property TotalPercentOwned As String
-
-    ''' <summary>
     ''' Copies the loaded vendor, its operation record, its hours and the authorization being
     ''' modified into the bindable properties. All of those, the lookup lists, the collections and
     ''' the seven day objects must already exist, or this throws a NullReferenceException.
@@ -390,174 +377,32 @@ Partial Public Class Vendor
 
 #Region " Display Object "
 
-    ''' <summary>
-    ''' Vendor.VendorAuthorization Property Required True
-    ''' </summary>
-    Public Property VendorAuthorization As Model.VendorAuthorization
-
-
-    ''' <summary>
-    ''' Vendor.ID Property Required True
-    ''' </summary>
-    Public Property ID As System.Int32
-
-    ''' <summary>
-    ''' Vendor.Name Property Required True
-    ''' </summary>
-    Public Property Name As System.String
-
-    ''' <summary>
-    ''' Vendor.SNAPID Property Required True
-    ''' </summary>
-    Public Property SNAPID As System.String
 
     ''' <summary>
     ''' Vendor.FedIDRequired Property Required False
     ''' </summary>
     Public Property FedIDRequired As System.Boolean
 
-    ''' <summary>
-    ''' Vendor.FederalTaxID Property Required True
-    ''' </summary>
-    Public Property FederalTaxID As System.String
-
-    ''' <summary>
-    ''' Vendor.StateTaxID Property Required True
-    ''' </summary>
-    Public Property StateTaxID As System.String
-
-    ''' <summary>
-    ''' Vendor.FoodPermitNumber Property Required True
-    ''' </summary>
-    Public Property FoodPermitNumber As System.String
-
-    ''' <summary>
-    ''' Vendor.FormulaSuppliers Property Required True
-    ''' </summary>
-    Public Property FormulaSuppliers As ObservableCollection(Of FormulaSupplierVM)
-
-    ''' <summary>
-    ''' SelectedFormulaSupplier Property Required True
-    ''' </summary>
-    Public Property SelectedFormulaSupplier As FormulaSupplierVM
-    ''' <summary>
-    ''' Vendor.FormulaSupplier Property Required True
-    ''' </summary>
-    Public Property SelectedFormulaSupplierID As System.Nullable(Of System.Int32)
-
-    ''' <summary>
-    ''' Vendor.GrocerySuppliers Property Required True
-    ''' </summary>
-    Public Property GrocerySuppliers As ObservableCollection(Of GrocerySupplierVM)
-
-    ''' <summary>
-    ''' SelectedGrocerySupplier Property Required True
-    ''' </summary>
-    Public Property SelectedGrocerySupplier As GrocerySupplierVM
-    ''' <summary>
-    ''' Vendor.GrocerySupplier Property Required True
-    ''' </summary>
-    Public Property SelectedGrocerySupplierID As System.Nullable(Of System.Int32)
-
 #Region " Address Information "
-
-    ''' <summary>
-    ''' Vendor.IsMailingAddressDifferent Property Required True
-    ''' </summary>
-    Public Property IsMailingAddressDifferent As System.Boolean
-
-    ''' <summary>
-    ''' Vendor.PhysicalAddress Property Required True
-    ''' </summary>
-    Public Property PhysicalAddressVM As AddressControlVM
-
-    ''' <summary>
-    ''' Vendor.MailingAddress Property Required True
-    ''' </summary>
-    Public Property MailingAddress As AddressControlVM
 
 
 #End Region
 
 #Region " Vendor Phone Information "
 
-    ''' <summary>
-    ''' Vendor.Phone Property Required True
-    ''' </summary>
-    Public Property Phone As System.String
-    ''' <summary>
-    ''' Vendor.PhoneID Property Required True
-    ''' </summary>
-    Public Property PhoneID As System.Int32
 #End Region
 
 #Region "Lookup Properties"
 
-    ''' <summary>
-    ''' Vendor.LocalAgencies Property Required True
-    ''' </summary>
-    Public Property LocalAgencies As List(Of Model.LocalAgency)
-
 #End Region
 #Region " Contacts "
 
-    ''' <summary>
-    ''' Vendor.VendorContacts Property Required True
-    ''' </summary>
-    Public Property VendorContacts As ObservableCollection(Of VendorContactPerson)
 #End Region
 #Region " Owners "
 
-    Public Property VendorOwners As ObservableCollection(Of VendorOwner)
-
-    ''' <summary>
-    ''' VendorOwner.IsUnderCorporateOwnership Property Required True
-    ''' </summary>
-    Public Property IsUnderCorporateOwnership As Boolean
-
-    ''' <summary>
-    ''' Vendor.InActiveVendorOwners Property Required True
-    ''' </summary>
-    Public Property InActiveVendorOwners As ObservableCollection(Of VendorOwner)
-
-    ''' <summary>
-    ''' Vendor.Owners Parent Property Required True
-    ''' </summary>
-    Public Property SelectedVendorParent As System.Nullable(Of System.Int32)
-
-    ''' <summary>
-    ''' Vendor.Owners . Property Required True
-    ''' </summary>
-    Public Property IsOwnershipTypeEnabled As Boolean
-
-    ''' <summary>
-    ''' Vendor.Owners LocalAgency Property Required True
-    ''' </summary>
-    Public Property SelectedLocalAgency As LocalAgency
-    ''' <summary>
-    ''' Vendor.Owners. Property Required True
-    ''' </summary>
-    Public Property VendorParentVisible As Boolean
 #End Region
 
 #Region " Operations "
-
-    Public Property VendorOperations As VendorOperations
-
-    ''' <summary>
-    ''' Vendor.Operations.StoreType Property Required True
-    ''' </summary>
-    Public Property StoreType As Lookup.VendorStoreType
-
-    ''' <summary>
-    ''' Vendor.Operations.OwnershipType Property Required True
-    ''' </summary>
-    Public Property OwnershipType As Lookup.VendorOwnershipType
-
-    ''' <summary>
-    ''' VendorSortField
-    ''' </summary>
-    Public Property VendorSortField As System.String
 
     ''' <summary>
     ''' Store.HoursOfOperation Property Required True
