@@ -313,7 +313,7 @@ Public Class CalendarEvent
     ''' Can modify event only if its date is greater than Today.
     ''' </summary>
     ''' <returns>False if Date is in past else true</returns>
-    Public Overridable ReadOnly Property CanModifyEvent As Boolean
+    Public Overridable ReadOnly Property CanModifyEvent As Boolean Implements ICalendarEvent.CanModifyEvent
         Get
             ' Only dates are compared, not times. An event that started at 08:00 today still
             ' counts as modifiable at 15:00, while one that started yesterday at 23:59 does not.
@@ -323,6 +323,15 @@ Public Class CalendarEvent
                 'events on past date cann't be modified
                 Return False
             End If
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True when the event started on a day before today.
+    ''' </summary>
+    Public ReadOnly Property IsPastDayEvent As Boolean Implements ICalendarEvent.IsPastDayEvent
+        Get
+            Return Me.StartTime.Date < TormevoDate.Today.Date
         End Get
     End Property
 

@@ -81,7 +81,7 @@ Public Class CalendarSlotTypeDefault
         End Set
     End Property
 
-    Public Property IsConflictingTimeslot As Boolean
+    Public Property IsConflictingTimeslot As Boolean Implements ICalendarSlotType.IsConflictingTimeslot
         Get
             Return m_IsConflictingTimeslot
         End Get

@@ -535,6 +535,7 @@ End Class
 
 Public Class BlockedTime
     Implements IDuration
+    Implements ICalendarSlot
     Implements ICloneable
 
     Private m_StartTime As DateTime

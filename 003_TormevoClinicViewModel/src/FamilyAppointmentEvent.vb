@@ -62,7 +62,7 @@ Public Class FamilyAppointmentEvent
     ''' <value>
     ''' The attendees.
     ''' </value>
-    Public Overloads Property Attendees As IList(Of CalendarContact)
+    Public Overloads Property Attendees As IList(Of CalendarContact) Implements ICalendarEvent.Attendees
         Get
             ' Returns a new list each time, so adding to or removing from the result changes
             ' nothing. Changes must go through the setter. A contact found on two appointments
@@ -97,7 +97,7 @@ Public Class FamilyAppointmentEvent
     ''' <value>
     ''' The description.
     ''' </value>
-    Public Overloads Property Description As String
+    Public Overloads Property Description As String Implements ICalendarEvent.Description
         Get
             Return m_Description
         End Get
@@ -343,6 +343,35 @@ Public Class FamilyAppointmentEvent
     ''' Defaults so SlotType is never Nothing unless it is set that way.
     ''' </summary>
     Private m_SlotType As ICalendarSlotType = New CalendarSlotTypeDefault
+
+    ''' <summary>
+    ''' Status of the family event as a whole; the appointments keep their own.
+    ''' </summary>
+    Public Property Status As CalendarEventStatus Implements ICalendarEvent.Status
+        Get
+            Return m_Status
+        End Get
+        Set(value As CalendarEventStatus)
+            m_Status = value
+            RaisePropertyChanged("Status")
+        End Set
+    End Property
+    Private m_Status As CalendarEventStatus
+
+    ''' <summary>
+    ''' True when any of the appointments conflicts; setting it marks every appointment.
+    ''' </summary>
+    Public Property IsConflictingEvent As Boolean Implements ICalendarEvent.IsConflictingEvent
+        Get
+            Return Appointments.Any(Function(_A) _A.IsConflictingEvent)
+        End Get
+        Set(value As Boolean)
+            For Each _A In Appointments
+                _A.IsConflictingEvent = value
+            Next
+            RaisePropertyChanged("IsConflictingEvent")
+        End Set
+    End Property
 
     Public ReadOnly Property IsPastDayEvent As Boolean Implements ICalendarEvent.IsPastDayEvent
         Get

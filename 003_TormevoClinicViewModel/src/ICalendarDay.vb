@@ -1,0 +1,15 @@
+''' <summary>
+''' One day of a calendar: its time slots, the events scheduled on it and the times blocked on it.
+''' </summary>
+Public Interface ICalendarDay
+    Property [Date] As DateTime
+    Property Description As String
+    Property Group As CalendarGroup
+    Property ParentID As String
+    Property IsBlockedDay As Boolean
+    Property IsHoliday As Boolean
+    Property IsHidden As Boolean
+    Property TimeSlots As IList(Of TimeSlot)
+    Property ScheduledEvents As IList(Of ICalendarEvent)
+    Property BlockedTimes As IList(Of BlockedTime)
+End Interface
