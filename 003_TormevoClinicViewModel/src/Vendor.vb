@@ -279,6 +279,11 @@ Partial Public Class Vendor
         End Set
     End Property
 
+    ''' <summary>
+    ''' Lets the vendor shell leave out the vendor header for this screen; this class never sets it.
+    ''' </summary>
+    Public Property DoNotShowVendorHeader As Boolean Implements IOverrideShowVendorHeader.DoNotShowVendorHeader
+
     Public ReadOnly Property IsNew As Boolean
         Get
             Return m_IsNew
