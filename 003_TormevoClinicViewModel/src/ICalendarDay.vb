@@ -2,6 +2,8 @@
 ''' One day of a calendar: its time slots, the events scheduled on it and the times blocked on it.
 ''' </summary>
 Public Interface ICalendarDay
+    Inherits ICloneable
+
     Property [Date] As DateTime
     Property Description As String
     Property Group As CalendarGroup

@@ -1,8 +1,10 @@
 ''' <summary>
 ''' An event shown on a scheduling calendar: an appointment, a class, a meeting or a group of a
-''' family's appointments (FamilyAppointmentEvent).
+''' family's appointments (FamilyAppointmentEvent). Events are cloned when copied between days.
 ''' </summary>
 Public Interface ICalendarEvent
+    Inherits ICloneable
+
     Property ID As Integer
     Property StartTime As DateTime
     Property EndTime As DateTime

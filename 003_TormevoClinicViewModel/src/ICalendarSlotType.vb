@@ -3,6 +3,8 @@
 ''' which panels (events, availability) it affects.
 ''' </summary>
 Public Interface ICalendarSlotType
+    Inherits ICloneable
+
     Property PrecedenceID As Integer
     Property Name As String
     Property DisplayText As String
