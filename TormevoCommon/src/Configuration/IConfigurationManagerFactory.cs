@@ -1,0 +1,7 @@
+namespace Tormevo.Common.Configuration
+{
+    public interface IConfigurationManagerFactory
+    {
+        IConfigurationManager Build();
+    }
+}
