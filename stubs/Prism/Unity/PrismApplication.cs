@@ -1,0 +1,43 @@
+// Stands for Prism.Unity.PrismApplication (Prism.Unity.Wpf): on start-up it builds the Unity
+// container, registers Prism's own services, lets the application register its types, sets
+// CommonServiceLocator's ServiceLocator.Current, then creates and shows the shell.
+using System.Windows;
+using CommonServiceLocator;
+using Prism.Events;
+using Prism.Ioc;
+using Unity;
+
+namespace Prism.Unity
+{
+    public abstract class PrismApplication : Application
+    {
+        /// <summary>The application's container, there once start-up has begun.</summary>
+        public IUnityContainer Container { get; private set; }
+
+        protected override void OnStartup(StartupEventArgs e)
+        {
+            base.OnStartup(e);
+
+            Container = new UnityContainer();
+            var registry = new UnityContainerRegistry(Container);
+            Container.RegisterInstance<IContainerRegistry>(registry);
+            registry.RegisterSingleton<IEventAggregator, EventAggregator>();
+
+            RegisterTypes(registry);
+
+            var locator = new UnityServiceLocator(Container);
+            ServiceLocator.SetLocatorProvider(() => locator);
+
+            var shell = CreateShell();
+            if (shell != null)
+            {
+                MainWindow = shell;
+                shell.Show();
+            }
+        }
+
+        protected abstract void RegisterTypes(IContainerRegistry containerRegistry);
+
+        protected abstract Window CreateShell();
+    }
+}
