@@ -58,6 +58,7 @@ namespace Tormevo.Clinic.App.Tests
     {
         private readonly ServiceHost host;
         private readonly AppDomain domain;
+        private readonly string configFile = Path.GetTempFileName();
 
         public VersionServiceHost()
         {
@@ -71,7 +72,6 @@ namespace Tormevo.Clinic.App.Tests
             host.AddServiceEndpoint(typeof(IVersionService), new BasicHttpBinding(), "");
             host.Open();
 
-            var configFile = Path.GetTempFileName();
             File.WriteAllText(configFile, File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
                 .Replace("http://127.0.0.1:1/VersioningService", address));
             domain = AppDomain.CreateDomain("facade", null, new AppDomainSetup
@@ -88,6 +88,7 @@ namespace Tormevo.Clinic.App.Tests
         {
             AppDomain.Unload(domain);
             host.Close();
+            File.Delete(configFile);
         }
     }
 

@@ -5,7 +5,6 @@ using Tormevo.Clinic.App.Logging;
 using Tormevo.Clinic.App.Messaging;
 using Tormevo.Clinic.App.Messaging.Messages;
 using Tormevo.Clinic.App.ViewModels.Startup;
-using Tormevo.Common.Localization;
 using Xunit;
 
 namespace Tormevo.Clinic.App.Tests
@@ -15,14 +14,14 @@ namespace Tormevo.Clinic.App.Tests
         [Fact]
         public void Status_messages_set_the_status_and_the_sign_in_buttons()
         {
-            // The view model listens on the UI thread, so the aggregator is made under a context
-            // that runs posts at once.
+            // The view model listens on the UI thread, so the aggregator is made under a context;
+            // the plain one runs what is posted on the thread pool.
             var previous = SynchronizationContext.Current;
             SynchronizationContext.SetSynchronizationContext(new SynchronizationContext());
             IMessagingService messenger;
             try { messenger = new PrismEventAggregatorMessagingService(new EventAggregator(), new AppLoggerFactory()); }
             finally { SynchronizationContext.SetSynchronizationContext(previous); }
-            var viewModel = new StartupViewModel(null, null, new LocalizationProvider(null, null), messenger, new AppLoggerFactory());
+            var viewModel = new StartupViewModel(null, null, null, messenger, new AppLoggerFactory());
 
             var statusSeen = new ManualResetEventSlim();
             messenger.Register<ApplicationInitializationStatusMessage>(m => statusSeen.Set(), MessageThread.Ui, true);

@@ -11,21 +11,17 @@ namespace Prism.Unity
 {
     public abstract class PrismApplication : Application
     {
-        /// <summary>The application's container, there once start-up has begun.</summary>
-        public IUnityContainer Container { get; private set; }
-
         protected override void OnStartup(StartupEventArgs e)
         {
             base.OnStartup(e);
 
-            Container = new UnityContainer();
-            var registry = new UnityContainerRegistry(Container);
-            Container.RegisterInstance<IContainerRegistry>(registry);
+            var container = new UnityContainer();
+            var registry = new UnityContainerRegistry(container);
             registry.RegisterSingleton<IEventAggregator, EventAggregator>();
 
             RegisterTypes(registry);
 
-            var locator = new UnityServiceLocator(Container);
+            var locator = new UnityServiceLocator(container);
             ServiceLocator.SetLocatorProvider(() => locator);
 
             var shell = CreateShell();

@@ -6,34 +6,34 @@ namespace Prism.Unity
 {
     public class UnityContainerRegistry : IContainerRegistry
     {
+        private readonly IUnityContainer container;
+
         public UnityContainerRegistry(IUnityContainer container)
         {
-            Instance = container;
+            this.container = container;
         }
-
-        public IUnityContainer Instance { get; }
 
         public IContainerRegistry RegisterSingleton<TFrom, TTo>() where TTo : TFrom
         {
-            Instance.RegisterSingleton<TFrom, TTo>();
+            container.RegisterSingleton<TFrom, TTo>();
             return this;
         }
 
         public IContainerRegistry Register<TFrom, TTo>() where TTo : TFrom
         {
-            Instance.RegisterType<TFrom, TTo>();
+            container.RegisterType<TFrom, TTo>();
             return this;
         }
 
         public IContainerRegistry Register<T>()
         {
-            Instance.RegisterType<T>();
+            container.RegisterType<T>();
             return this;
         }
 
         public IContainerRegistry RegisterInstance<TInterface>(TInterface instance)
         {
-            Instance.RegisterInstance(instance);
+            container.RegisterInstance(instance);
             return this;
         }
     }
