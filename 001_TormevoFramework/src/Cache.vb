@@ -598,7 +598,7 @@ Public Class Cache
 			Using fsIsolatedStorageStream = New System.IO.IsolatedStorage.IsolatedStorageFileStream(sFileName, IO.FileMode.Open, IsolatedStore)
 				' An empty file is treated as a miss.
 				If fsIsolatedStorageStream.Length <> 0 Then
-					Using XmlReader As Xml.XmlDictionaryReader = Xml.XmlDictionaryReader.CreateBinaryReader(fsIsolatedStorageStream, XmlDictionaryReaderQuotas.Max)
+					Using XmlReader As XmlDictionaryReader = XmlDictionaryReader.CreateBinaryReader(fsIsolatedStorageStream, XmlDictionaryReaderQuotas.Max)
 						' The concrete type is passed as a known type because Item is declared
 						' as ICacheableWithID, which the serializer cannot instantiate.
 						Dim ObjectSerializer As New DataContractSerializer(GetType(CachedItemWithID), {T})
@@ -626,7 +626,7 @@ Public Class Cache
 			If IsIsolatedStorageDataStillTheSameVersion() Then
 				Using fsIsolatedStorageStream = New System.IO.IsolatedStorage.IsolatedStorageFileStream(sFileName, IO.FileMode.Open, IsolatedStore)
 					If fsIsolatedStorageStream.Length <> 0 Then
-						Using XmlReader As Xml.XmlDictionaryReader = Xml.XmlDictionaryReader.CreateBinaryReader(fsIsolatedStorageStream, XmlDictionaryReaderQuotas.Max)
+						Using XmlReader As XmlDictionaryReader = XmlDictionaryReader.CreateBinaryReader(fsIsolatedStorageStream, XmlDictionaryReaderQuotas.Max)
 							Dim ObjectSerializer As New DataContractSerializer(GetType(CachedListItemWithID), {T})
 							Try
 								Dim CachedItem As CachedListItemWithID = ObjectSerializer.ReadObject(XmlReader)

@@ -578,7 +578,7 @@ Public NotInheritable Class File
         'Declares needed variables
         Dim ReturnCollection As New List(Of T)
         Dim ObjectType As Type = GetType(T)
-        Dim Properties As New List(Of Reflection.PropertyInfo)
+        Dim Properties As New List(Of System.Reflection.PropertyInfo)
         Dim RowIndex As Integer
 
         'Creates the PropertyInfo objects based on the names of Properties passed via the PropertyNames ParamArray.
@@ -586,7 +586,7 @@ Public NotInheritable Class File
             For Each PropertyName As String In PropertyNames
                 ' GetProperty returns Nothing for a name T does not have. That Nothing is still
                 ' added so that later names stay aligned with their column positions.
-                Dim PropInfo As Reflection.PropertyInfo = ObjectType.GetProperty(PropertyName, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.GetProperty)
+                Dim PropInfo As System.Reflection.PropertyInfo = ObjectType.GetProperty(PropertyName, System.Reflection.BindingFlags.IgnoreCase Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.GetProperty)
                 Properties.Add(PropInfo)
             Next
         End If
@@ -620,7 +620,7 @@ Public NotInheritable Class File
                     ' Extra fields are ignored, and properties without a field keep their default
                     ' values.
                     For ColumnIndex As Integer = 0 To Math.Min(CurrentLine.Count, Properties.Count) - 1
-                        Dim CurrentProp As Reflection.PropertyInfo = Properties.Item(ColumnIndex)
+                        Dim CurrentProp As System.Reflection.PropertyInfo = Properties.Item(ColumnIndex)
 
                         ' The raw field string is passed to SetValue with no conversion, so each
                         ' named property must accept a String.
@@ -688,7 +688,7 @@ Public NotInheritable Class File
         Loop
 
         'Creates the file and returns a string containing it's full path (including) file name.
-        FileIO.FileSystem.WriteAllText(strFilePath, String.Empty, False, Encoding.ASCII)
+        FileIO.FileSystem.WriteAllText(strFilePath, String.Empty, False, System.Text.Encoding.ASCII)
 
         Return strFilePath
     End Function
@@ -730,7 +730,7 @@ Public NotInheritable Class File
         Loop
 
         'Creates the file and returns a string containing it's full path (including) file name.
-        FileIO.FileSystem.WriteAllText(strFilePath, String.Empty, False, Encoding.ASCII)
+        FileIO.FileSystem.WriteAllText(strFilePath, String.Empty, False, System.Text.Encoding.ASCII)
 
         Return strFilePath
     End Function

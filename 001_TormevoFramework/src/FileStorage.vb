@@ -259,7 +259,7 @@ Public Class FileStorage
     ''' The same string is checked as a disk path, then as a path relative to the isolated store.
     ''' </summary>
     Public Shared Function LocalFileExists(ByVal FilePath As String) As Boolean
-        If File.Exists(FilePath) Then
+        If IO.File.Exists(FilePath) Then
             Return True
         Else
             Dim ISOFle As IsolatedStorageFile = GetIsolatedStorageFile()
@@ -279,9 +279,9 @@ Public Class FileStorage
     ''' </summary>
     Public Shared Function ReadLocalFile(ByVal FilePath As String) As Byte()
 
-        If File.Exists(FilePath) Then
+        If IO.File.Exists(FilePath) Then
             Try
-                Return File.ReadAllBytes(FilePath)
+                Return IO.File.ReadAllBytes(FilePath)
             Catch
                 Return Nothing
             End Try
@@ -312,9 +312,9 @@ Public Class FileStorage
     ''' </summary>
     Public Shared Function DeleteLocalFile(ByVal filePath As String) As Boolean
 
-        If File.Exists(filePath) Then
+        If IO.File.Exists(filePath) Then
             Try
-                File.Delete(filePath)
+                IO.File.Delete(filePath)
                 Return True
             Catch
                 Return False
@@ -340,7 +340,7 @@ Public Class FileStorage
     ''' </summary>
     Public Shared Function CopyToLocalFile(ByVal sourceFilePath As String, ByVal outputFilePath As String) As Boolean
         DeleteLocalFile(outputFilePath)
-        Using fle = File.Open(outputFilePath, FileMode.OpenOrCreate, FileAccess.Write)
+        Using fle = IO.File.Open(outputFilePath, FileMode.OpenOrCreate, FileAccess.Write)
             Dim data() As Byte = ReadLocalFile(sourceFilePath)
             If data IsNot Nothing AndAlso data.Any Then
                 fle.Write(data, 0, data.Length)

@@ -5,7 +5,7 @@
 ''' </summary>
 Public Class LineItemValidationCollection
     Public Property LineNumber As Integer
-    Private Property Errors As SortedList(Of Integer, Text.StringBuilder)
+    Private Property Errors As SortedList(Of Integer, System.Text.StringBuilder)
     Private Property UniqueItems As SortedList(Of String, Object)
 
 #Region "Validation"
@@ -28,12 +28,12 @@ Public Class LineItemValidationCollection
     End Function
 
     Public Sub AddValidationError(Message As String)
-        Errors = If(Errors, New SortedList(Of Integer, Text.StringBuilder))
+        Errors = If(Errors, New SortedList(Of Integer, System.Text.StringBuilder))
         ' Errors is keyed by LineNumber, so the caller must set LineNumber before validating
         ' each line. Several messages for one line share one StringBuilder, each ending in a
         ' new line.
         If Not Errors.ContainsKey(LineNumber) Then
-            Errors.Add(LineNumber, New Text.StringBuilder)
+            Errors.Add(LineNumber, New System.Text.StringBuilder)
         End If
         Errors.Item(LineNumber).AppendLine(Message)
     End Sub
@@ -68,9 +68,9 @@ Public Class LineItemValidationCollection
     End Function
 
     Public Function GetMessage() As String
-        Dim message As New Text.StringBuilder
+        Dim message As New System.Text.StringBuilder
         If HasErrors() Then
-            For Each LineItem As KeyValuePair(Of Integer, Text.StringBuilder) In Errors
+            For Each LineItem As KeyValuePair(Of Integer, System.Text.StringBuilder) In Errors
                 message.Append(String.Format("Line {0}: ", LineItem.Key))
                 message.Append(LineItem.Value)
             Next

@@ -80,7 +80,7 @@ Public Module ExtensionMethods
     ''' Removes all instances of an array of strings from a given string. Non case-sensitive
     ''' </summary>
     <Extension()> _
-    Public Function Remove(ByVal StringValue As String, ByVal StringValuesToRemove() As String) As String
+    Public Function Remove(ByVal StringValue As String, ByVal ParamArray StringValuesToRemove() As String) As String
         If StringValue Is Nothing Then Return String.Empty
 
         Dim ReturnValue As String = StringValue

@@ -84,7 +84,7 @@ Partial Public Class WrappedThreadSafeObservableCollection(Of T)
     ''' </summary>
     ''' <param name="collection">The objects that should be wrapped in ObjectWrapper</param>
     Public Sub New(collection As IEnumerable(Of T))
-        Me.New(collection.ToList())
+        MyBase.New(collection.Select(Function(i) New ObjectWrapper(Of T)(i)).ToList())
     End Sub
 #End Region
 #Region "Methods"

@@ -75,7 +75,7 @@ Partial Public Class ObservableCollectonSummary(Of T)
     ' Belated initialization as I don't want to solely rely upon Clear being called.
     Protected Overrides Sub Initialized()
         MyBase.Initialized()
-        For Each item In Items
+        For Each item As ThreadSafeObservableCollection(Of T) In Items
             AddHandler item.CollectionChanged, AddressOf OnCollectionItemChanged
         Next
         AddHandler PropertyChanged, AddressOf OnPropertyItemChanged

@@ -47,6 +47,15 @@ Public Class ReentrancyManager(Of T)
         End Get
     End Property
 
+    ''' <summary>
+    ''' Whether the monitor for Key is blocked, as IsBlocked(Key) reads it.
+    ''' </summary>
+    Default Public ReadOnly Property Item(Key As T) As Boolean
+        Get
+            Return IsBlocked(Key)
+        End Get
+    End Property
+
 #End Region
 
     ''' <summary>

@@ -44,7 +44,7 @@ Public Class TraceDebug
     ''' </summary>
     ''' <param name="value">THe string value to write to the file</param>
     Public Shared Sub Write(value As String)
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         If Not IO.File.Exists(FilePath) Then
             Using sw As IO.FileStream = IO.File.Create(FilePath)
             End Using
@@ -63,7 +63,7 @@ Public Class TraceDebug
     ''' </summary>
     ''' <param name="Values">A series of items separated with new line delimeters</param>
     Public Shared Sub WriteCS(ParamArray Values As Object())
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         For Each Value In Values
             sb.Append(Value.ToString)
             sb.Append(",")
@@ -75,7 +75,7 @@ Public Class TraceDebug
     ''' </summary>
     ''' <param name="Values">A series of items separated with new line delimeters along with new line separators on both sides to make lines stand out</param>
     Public Shared Sub WriteLS(ParamArray Values As Object())
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<-------------------------->")
         For Each Value In Values
             sb.Append(Value.ToString)
@@ -88,7 +88,7 @@ Public Class TraceDebug
     ''' </summary>
     ''' <param name="Values">A series of items separated with new line delimeters along with new line separators on both sides to make lines stand out</param>
     Public Shared Sub Write(ParamArray Values As DebugItem())
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<-------------------------->")
         For Each Value In Values
             sb.Append(Value.ToString)

@@ -691,7 +691,7 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
     Public Sub CancelEdit() Implements IEditableCollectionView.CancelEdit
         Dim Target = Items.Where(Function(_Item) _Item.IsEditing OrElse Not _Item.IsInitialized)
         Dim IndexToRemove As Integer = -1
-        For Each Item In Target
+        For Each Item As W In Target
             If Not Item.IsInitialized Then
                 IndexToRemove = IndexOf(Item)
             Else
@@ -718,7 +718,7 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
         Dim Target = Items.Where(Function(_Item) _Item.IsEditing OrElse Not _Item.IsInitialized)
 
 
-        For Each Item In Target
+        For Each Item As W In Target
             'CommitEdit Handles New Items as Well as EditingItems
             If Not Item.IsInitialized Then
                 CommitAdd()
