@@ -20,7 +20,7 @@ Imports System.Security.Principal
 
 Partial Public Class ApplyTemplates
 	Inherits CalendarViewModelBase(Of ClinicCalendarTaskContext)
-	Implements ISavable
+	' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
 
 
 #Region "Calendar View"

@@ -299,7 +299,7 @@ Public Class CalendarDay
     ''' <remarks>
     ''' The available time slots are time slots that can be assigned events.
     ''' </remarks>
-    Public Overridable ReadOnly Property AvailableTimeSlots As IEnumerable(Of TimeSlot)
+    Public Overridable ReadOnly Property AvailableTimeSlots As IEnumerable(Of TimeSlot) Implements ICalendarDay.AvailableTimeSlots
         Get
             ' This lazy filter is re-evaluated on each enumeration. TimeSlots must not be Nothing
             ' and every slot needs a SlotType, or enumeration throws.
@@ -307,7 +307,7 @@ Public Class CalendarDay
         End Get
     End Property
 
-    Public ReadOnly Property HasAvailableTimeSlots As Boolean
+    Public ReadOnly Property HasAvailableTimeSlots As Boolean Implements ICalendarDay.HasAvailableTimeSlots
         Get
             Return AvailableTimeSlots.Count > 0
         End Get
@@ -376,7 +376,7 @@ Public Class CalendarDay
     ''' A collection of calendar event subtypes that have a time slot on this day in the current view.
     ''' </remarks>
     <DoNotCheckModified()>
-    Public Overridable ReadOnly Property EventSubTypes As IEnumerable(Of CalendarEventSubType)
+    Public Overridable ReadOnly Property EventSubTypes As IEnumerable(Of CalendarEventSubType) Implements ICalendarDay.EventSubTypes
         Get
             ' A CalendarEventSubType instance serves as the equality comparer, so duplicates are
             ' decided by that comparer and not by reference.

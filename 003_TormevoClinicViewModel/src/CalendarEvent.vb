@@ -338,7 +338,7 @@ Public Class CalendarEvent
     ''' <summary>
     ''' ID of the comments thread.
     ''' </summary>
-    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
+    Public Property CommentThreadID As Integer?
         Get
             Return m_CommentThreadID
         End Get

@@ -14,4 +14,10 @@ Public Interface ICalendarDay
     Property TimeSlots As IList(Of TimeSlot)
     Property ScheduledEvents As IList(Of ICalendarEvent)
     Property BlockedTimes As IList(Of BlockedTime)
+    ''' <summary>
+    ''' The time slots that events can still be booked into.
+    ''' </summary>
+    ReadOnly Property AvailableTimeSlots As IEnumerable(Of TimeSlot)
+    ReadOnly Property HasAvailableTimeSlots As Boolean
+    ReadOnly Property EventSubTypes As IEnumerable(Of CalendarEventSubType)
 End Interface

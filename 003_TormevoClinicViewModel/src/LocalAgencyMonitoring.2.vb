@@ -3,7 +3,6 @@ Imports Microsoft.Practices.Composite.Presentation.Events
 
 Partial Public Class LocalAgencyMonitoring
     Inherits ViewModelBase
-    Implements ISavable
 
     ''' <summary>
     ''' These delegates take no arguments, so handlers receive no sender or new value and must

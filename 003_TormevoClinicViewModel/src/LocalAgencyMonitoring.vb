@@ -8,7 +8,7 @@ Imports Microsoft.Practices.Composite.Presentation.Events
 
 Partial Public Class LocalAgencyMonitoring
     Inherits ViewModelBase
-    Implements ISavable
+    ' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
 
 #Region "Member Variables"
     Private m_MonitoringToScan As Tormevo.Model.ClinicMonitoring = New Tormevo.Model.ClinicMonitoring

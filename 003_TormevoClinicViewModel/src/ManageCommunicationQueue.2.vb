@@ -19,7 +19,6 @@ Imports System.Net.Mail
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
-    Implements ISavable
 
 
 #Region " Private Methods "

@@ -10,7 +10,6 @@ Imports Tormevo.Model
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
-    Implements ISavable
 
 #Region "Family Communication List View-level Children Class"
 

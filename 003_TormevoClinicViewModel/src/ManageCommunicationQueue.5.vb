@@ -5,7 +5,6 @@ Imports Microsoft.Practices.Composite.Presentation.Events
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
-    Implements ISavable
 
     Public Delegate Sub SelectedFilteredMassParticipantCommunicationsChangedEventHandler()
 

@@ -13,7 +13,7 @@ Imports Tormevo.Common.WebServices
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
-    Implements ISavable
+    ' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
 
 #Region "Private Functions"
     ''' <summary>

@@ -52,7 +52,7 @@ Public MustInherit Class NotifyPropertyChangedBase
     ''' <summary>
     ''' With no handlers attached, RaiseEvent does nothing.
     ''' </summary>
-    Public Sub OnPropertyChanged(ByVal args As System.ComponentModel.PropertyChangedEventArgs)
+    Public Sub OnPropertyChanged(ByVal args As System.ComponentModel.PropertyChangedEventArgs) Implements INotifyPropertyChangedRecursive.OnPropertyChanged
         RaiseEvent PropertyChanged(Me, args)
     End Sub
 

@@ -9,7 +9,7 @@ Imports Tormevo.Framework.Interfaces
 
 Partial Public Class PrescribeFood
 	Inherits ViewModelBase
-	Implements ISavable
+	' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
 
 #Region " Special Types "
 

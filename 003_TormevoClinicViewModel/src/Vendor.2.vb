@@ -397,6 +397,17 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
         Return Not IsSaving
     End Function
 
+    ''' <summary>
+    ''' ISavable: saves through the same path as the Save button.
+    ''' </summary>
+    Public Function Save() As Boolean Implements ISavable.Save
+        Return OnSave(Nothing)
+    End Function
+
+    Public Function Validate() As Boolean Implements ISavable.Validate
+        Return ValidateCheck()
+    End Function
+
     Private Sub OnThreadedSave(Paramater As Object)
         CopyValues()
         ' Every write inside this scope commits together. An exception before Complete() rolls the
