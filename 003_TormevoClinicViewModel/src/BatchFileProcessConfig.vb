@@ -268,36 +268,36 @@ Public Class BatchFileProcessConfig
     ''' <summary>
     ''' Chooses the saved connection by batch group. Groups not listed here use FileShareInput.
     ''' </summary>
-    Public Sub New(ByVal batchGroup As Lookup.BatchGroups)
+    Public Sub New(ByVal batchGroup As Model.Lookup.BatchGroups)
         IsTestButtonVisible = False
 
         Select Case batchGroup
-            Case Lookup.BatchGroups.EMRBilling, Lookup.BatchGroups.ENMBilling, Lookup.BatchGroups.ENMForms,
-                 Lookup.BatchGroups.PatientExport
+            Case Model.Lookup.BatchGroups.EMRBilling, Model.Lookup.BatchGroups.ENMBilling, Model.Lookup.BatchGroups.ENMForms,
+                 Model.Lookup.BatchGroups.PatientExport
                 setConfig(Lookup.FtpConfigTypes.FileShareInput)
-            Case Lookup.BatchGroups.ENMAccounting, Lookup.BatchGroups.Lawson, Lookup.BatchGroups.PaymentList, Lookup.BatchGroups.PPP, Lookup.BatchGroups.ACH,
-                 Lookup.BatchGroups.DraftZeroTransmittalStatement, Lookup.BatchGroups.ENMZeroTransmittalStatement, Lookup.BatchGroups.PPOTransmittalStatement,
-                 Lookup.BatchGroups.Akido, Lookup.BatchGroups.EasterSeals, Lookup.BatchGroups.InsuranceRefund
+            Case Model.Lookup.BatchGroups.ENMAccounting, Model.Lookup.BatchGroups.Lawson, Model.Lookup.BatchGroups.PaymentList, Model.Lookup.BatchGroups.PPP, Model.Lookup.BatchGroups.ACH,
+                 Model.Lookup.BatchGroups.DraftZeroTransmittalStatement, Model.Lookup.BatchGroups.ENMZeroTransmittalStatement, Model.Lookup.BatchGroups.PPOTransmittalStatement,
+                 Model.Lookup.BatchGroups.Akido, Model.Lookup.BatchGroups.EasterSeals, Model.Lookup.BatchGroups.InsuranceRefund
                 setConfig(Lookup.FtpConfigTypes.FileShareOutput)
-            Case Lookup.BatchGroups.EasterSealsInvoice, Lookup.BatchGroups.NovitasRobohonInvoice, Lookup.BatchGroups.NovitasRobohonAcknowledgement
+            Case Model.Lookup.BatchGroups.EasterSealsInvoice, Model.Lookup.BatchGroups.NovitasRobohonInvoice, Model.Lookup.BatchGroups.NovitasRobohonAcknowledgement
                 setConfig(Lookup.FtpConfigTypes.FileShareOutput)
-            Case Lookup.BatchGroups.Novitas, Lookup.BatchGroups.NovitasCDA
+            Case Model.Lookup.BatchGroups.Novitas, Model.Lookup.BatchGroups.NovitasCDA
                 setConfig(Lookup.FtpConfigTypes.NovitasFTP)
-            Case Lookup.BatchGroups.EMRZeroAmountStatement
+            Case Model.Lookup.BatchGroups.EMRZeroAmountStatement
                 setConfig(Lookup.FtpConfigTypes.EMRZeroAmountStatement)
-            Case Lookup.BatchGroups.Emmitt
+            Case Model.Lookup.BatchGroups.Emmitt
                 setConfig(Lookup.FtpConfigTypes.EmittRoboson)
-            Case Lookup.BatchGroups.AMBCFirstData
+            Case Model.Lookup.BatchGroups.AMBCFirstData
                 setConfig(Lookup.FtpConfigTypes.AMBCFirstDataOutput)
-            Case Lookup.BatchGroups.MDPDFPP
+            Case Model.Lookup.BatchGroups.MDPDFPP
                 setConfig(Lookup.FtpConfigTypes.MDPDFPPOutput)
-            Case Lookup.BatchGroups.OptumHealthEDI
+            Case Model.Lookup.BatchGroups.OptumHealthEDI
                 setConfig(Lookup.FtpConfigTypes.OptumEDIOutput)
-            Case Lookup.BatchGroups.MedimpactEDI, Lookup.BatchGroups.MedimpactEDIResponse
+            Case Model.Lookup.BatchGroups.MedimpactEDI, Model.Lookup.BatchGroups.MedimpactEDIResponse
                 setConfig(Lookup.FtpConfigTypes.MedImpactEDI)
-            Case Lookup.BatchGroups.AvelisEDI
+            Case Model.Lookup.BatchGroups.AvelisEDI
                 setConfig(Lookup.FtpConfigTypes.Avelis)
-            Case Lookup.BatchGroups.FormulaImport
+            Case Model.Lookup.BatchGroups.FormulaImport
                 ' A positive supplier ID looks up that supplier's config. Otherwise, and when
                 ' nothing is found, the LeaderDrugsOutput type is used.
                 If FormulaSupplierID > 0 Then
@@ -313,7 +313,7 @@ Public Class BatchFileProcessConfig
                 End If
 
 
-            Case Lookup.BatchGroups.NovitasSFTPCDA
+            Case Model.Lookup.BatchGroups.NovitasSFTPCDA
                 setConfig(Lookup.FtpConfigTypes.NovitasSFTP)
             Case Else
                 setConfig(Lookup.FtpConfigTypes.FileShareInput)

@@ -104,7 +104,7 @@ Public Class BatchProcessDetail
 	Public ReadOnly Property EditSettingsButtonVisible As Boolean
 		Get
 			' Both file-process kinds can edit settings, except WicImmediateUpload.
-			Return (m_BatchType = BatchType.FileProcess Or m_BatchType = BatchType.TwoWayFileProcess) And m_BatchGroup <> Lookup.BatchGroups.WicImmediateUpload
+			Return (m_BatchType = BatchType.FileProcess Or m_BatchType = BatchType.TwoWayFileProcess) And m_BatchGroup <> Model.Lookup.BatchGroups.WicImmediateUpload
 		End Get
 	End Property
 
@@ -147,7 +147,7 @@ Public Class BatchProcessDetail
 
 	Public ReadOnly Property ViewRebateFileButtonVisible As Boolean
 		Get
-			Return m_BatchGroup = Lookup.BatchGroups.RebateFile
+			Return m_BatchGroup = Model.Lookup.BatchGroups.RebateFile
 		End Get
 	End Property
 
@@ -318,57 +318,57 @@ Public Class BatchProcessDetail
 
 				Select Case m_BatchGroup
 
-					Case Lookup.BatchGroups.CreateMaroFile
+					Case Model.Lookup.BatchGroups.CreateMaroFile
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Tormevo"
 						FileProcessDetailVM.EndLocationText = "MARO"
 
-					Case Lookup.BatchGroups.MaroMergeResponse
+					Case Model.Lookup.BatchGroups.MaroMergeResponse
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "MARO"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.LIResults
+					Case Model.Lookup.BatchGroups.LIResults
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Environmental Health Lab"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.CreateImmediateFile, Lookup.BatchGroups.CreateScheduledFile, Lookup.BatchGroups.CreateReissueFile, Lookup.BatchGroups.CreateVoidFile
+					Case Model.Lookup.BatchGroups.CreateImmediateFile, Model.Lookup.BatchGroups.CreateScheduledFile, Model.Lookup.BatchGroups.CreateReissueFile, Model.Lookup.BatchGroups.CreateVoidFile
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Tormevo"
 						FileProcessDetailVM.EndLocationText = "WIC Bank"
 
-					Case Lookup.BatchGroups.WicImmediateUpload
+					Case Model.Lookup.BatchGroups.WicImmediateUpload
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "WIC Bank"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.CAPMasterCardStatement, Lookup.BatchGroups.CAPMasterCardStatementReissue
+					Case Model.Lookup.BatchGroups.CAPMasterCardStatement, Model.Lookup.BatchGroups.CAPMasterCardStatementReissue
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Tormevo"
 						FileProcessDetailVM.EndLocationText = "WIC Bank"
 
-					Case Lookup.BatchGroups.CAPMasterCardActivity
+					Case Model.Lookup.BatchGroups.CAPMasterCardActivity
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "WIC Bank"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.Pelnofen
+					Case Model.Lookup.BatchGroups.Pelnofen
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Tormevo FTP Site"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.BankCardReplenishmentRequest, Lookup.BatchGroups.CardReplenishmentRequest, Lookup.BatchGroups.CardProductReplenishmentRequest, Lookup.BatchGroups.CardProductReturnReplenishmentRequest, Lookup.BatchGroups.TraditionalReturn, Lookup.BatchGroups.Certification, Lookup.BatchGroups.Redemption
+					Case Model.Lookup.BatchGroups.BankCardReplenishmentRequest, Model.Lookup.BatchGroups.CardReplenishmentRequest, Model.Lookup.BatchGroups.CardProductReplenishmentRequest, Model.Lookup.BatchGroups.CardProductReturnReplenishmentRequest, Model.Lookup.BatchGroups.TraditionalReturn, Model.Lookup.BatchGroups.Certification, Model.Lookup.BatchGroups.Redemption
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "MIS/Tormevo"
 						FileProcessDetailVM.EndLocationText = "EBT/FTP Server"
 
-					Case Lookup.BatchGroups.BankCardReplenishmentConfirmation, Lookup.BatchGroups.VendorStatement, Lookup.BatchGroups.EmployeeFileConfirmation
+					Case Model.Lookup.BatchGroups.BankCardReplenishmentConfirmation, Model.Lookup.BatchGroups.VendorStatement, Model.Lookup.BatchGroups.EmployeeFileConfirmation
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.EndLocationText = "MIS/Tormevo"
 						FileProcessDetailVM.StartLocationText = "EBT/FTP Server"
 
-					Case Lookup.BatchGroups.OperationalActivity
+					Case Model.Lookup.BatchGroups.OperationalActivity
 
 						' The picture is built only when EBT processing of the vendor
 						' operational file is not suppressed. Otherwise this group shows no
@@ -379,91 +379,91 @@ Public Class BatchProcessDetail
 							FileProcessDetailVM.StartLocationText = "EBT/FTP Server"
 						End If
 
-					Case Lookup.BatchGroups.RebateInvoice
+					Case Model.Lookup.BatchGroups.RebateInvoice
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "State FTP Server"
 						FileProcessDetailVM.EndLocationText = "MIS/Tormevo"
 
-					Case Lookup.BatchGroups.RebateFile
+					Case Model.Lookup.BatchGroups.RebateFile
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "MIS/Tormevo"
 						FileProcessDetailVM.EndLocationText = "State FTP Server/Formula Supplier"
 
-					Case Lookup.BatchGroups.NAPProcess
+					Case Model.Lookup.BatchGroups.NAPProcess
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "PointInSight"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.ProductInventory
+					Case Model.Lookup.BatchGroups.ProductInventory
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "MCHProductInventory"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.WIRMAidtoCounties
+					Case Model.Lookup.BatchGroups.WIRMAidtoCounties
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "WIRM(Aid to Counties)"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
-					Case Lookup.BatchGroups.VaCredentialing
+					Case Model.Lookup.BatchGroups.VaCredentialing
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.CreateAndSendFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "Tormevo"
 						FileProcessDetailVM.EndLocationText = "VA FTP Server"
 
-					Case Lookup.BatchGroups.VaCredentialingResponse
+					Case Model.Lookup.BatchGroups.VaCredentialingResponse
 						FileProcessDetailVM = New FileProcessDetail(m_BatchProcessGroup, FileProcessDetail.FileProcessType.ReceiveAndProcessFile) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						FileProcessDetailVM.StartLocationText = "VA FTP Server"
 						FileProcessDetailVM.EndLocationText = "Tormevo"
 
 						'Calculation Process
-					Case Lookup.BatchGroups.CreateEBTRedeemAdjustment
+					Case Model.Lookup.BatchGroups.CreateEBTRedeemAdjustment
 
-					Case Lookup.BatchGroups.DailyFinancial
+					Case Model.Lookup.BatchGroups.DailyFinancial
 
-					Case Lookup.BatchGroups.PosttoArbor
+					Case Model.Lookup.BatchGroups.PosttoArbor
 
-					Case Lookup.BatchGroups.DailyFinancialDetail
+					Case Model.Lookup.BatchGroups.DailyFinancialDetail
 
-					Case Lookup.BatchGroups.ArborSIMRecon
+					Case Model.Lookup.BatchGroups.ArborSIMRecon
 
-					Case Lookup.BatchGroups.CashReconciliation
+					Case Model.Lookup.BatchGroups.CashReconciliation
 
-					Case Lookup.BatchGroups.FINFinalizeBalance
+					Case Model.Lookup.BatchGroups.FINFinalizeBalance
 
-					Case Lookup.BatchGroups.FINSubmitCheck
+					Case Model.Lookup.BatchGroups.FINSubmitCheck
 
-					Case Lookup.BatchGroups.FINApprove
+					Case Model.Lookup.BatchGroups.FINApprove
 
-					Case Lookup.BatchGroups.DistributeCheck
+					Case Model.Lookup.BatchGroups.DistributeCheck
 
-					Case Lookup.BatchGroups.FINPurge
+					Case Model.Lookup.BatchGroups.FINPurge
 
-					Case Lookup.BatchGroups.VendorCreditMemo
+					Case Model.Lookup.BatchGroups.VendorCreditMemo
 
-					Case Lookup.BatchGroups.AutomatedPayments
+					Case Model.Lookup.BatchGroups.AutomatedPayments
 
-					Case Lookup.BatchGroups.FCPayablesReconciliation
+					Case Model.Lookup.BatchGroups.FCPayablesReconciliation
 
-					Case Lookup.BatchGroups.SubmitCheck
+					Case Model.Lookup.BatchGroups.SubmitCheck
 
-					Case Lookup.BatchGroups.MaroStatements
+					Case Model.Lookup.BatchGroups.MaroStatements
 
-					Case Lookup.BatchGroups.MaroCheckDistributions
+					Case Model.Lookup.BatchGroups.MaroCheckDistributions
 
-					Case Lookup.BatchGroups.DailyFinancialDetailNoEBT
+					Case Model.Lookup.BatchGroups.DailyFinancialDetailNoEBT
 
-					Case Lookup.BatchGroups.OverpaymentRecapture
+					Case Model.Lookup.BatchGroups.OverpaymentRecapture
 
-					Case Lookup.BatchGroups.PosttoArborNoEBT
+					Case Model.Lookup.BatchGroups.PosttoArborNoEBT
 
-					Case Lookup.BatchGroups.ArborSIMReconNoEBT
+					Case Model.Lookup.BatchGroups.ArborSIMReconNoEBT
 
-					Case Lookup.BatchGroups.CertificationIssuance
+					Case Model.Lookup.BatchGroups.CertificationIssuance
 
-					Case Lookup.BatchGroups.CentralFileScannerAuth
+					Case Model.Lookup.BatchGroups.CentralFileScannerAuth
 
-					Case Lookup.BatchGroups.CentralFileScannerSummary
+					Case Model.Lookup.BatchGroups.CentralFileScannerSummary
 
-					Case Lookup.BatchGroups.CentralFileScannerDetail
+					Case Model.Lookup.BatchGroups.CentralFileScannerDetail
 
 				End Select
 
@@ -476,7 +476,7 @@ Public Class BatchProcessDetail
 
 				Select Case m_BatchGroup
 
-					Case Lookup.BatchGroups.UploadMarketingFile
+					Case Model.Lookup.BatchGroups.UploadMarketingFile
 						SingleProcessDetailVM = New SingleProcessDetail(m_BatchProcessGroup, True) With {.ProcessDescriptionText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 
 					Case Else
@@ -489,7 +489,7 @@ Public Class BatchProcessDetail
 					' OverpaymentRecapture also appears as an empty file-process case above.
 					' Which picture it gets depends on the batch type passed to the
 					' constructor.
-					Case Lookup.BatchGroups.OverpaymentRecapture
+					Case Model.Lookup.BatchGroups.OverpaymentRecapture
 						TwoWayFileProcessDetailVM = New TwoWayFileProcessDetail(m_BatchProcessGroup) With {.FileDisplayText = Lookup.BatchGroup.GetName(m_BatchGroup)}
 						TwoWayFileProcessDetailVM.StartLocationText = "Tormevo"
 						TwoWayFileProcessDetailVM.EndLocationText = "CAP Warehouse"
@@ -567,12 +567,12 @@ Public Class BatchProcessDetail
 		End If
 
 		' Certification runs are refused while disconnected. All other groups skip this check.
-		If m_BatchGroup = Lookup.BatchGroups.Certification And Not Tormevo.ProxyService.DisconnectedParameters.Online Then
+		If m_BatchGroup = Model.Lookup.BatchGroups.Certification And Not Tormevo.ProxyService.DisconnectedParameters.Online Then
 			ShowMessageBox("You must be in a connected environment to access the online EBT system.", "Unable To Start Process", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
 			Return
 		End If
 
-		If m_BatchGroup = Lookup.BatchGroups.RebateFile Then
+		If m_BatchGroup = Model.Lookup.BatchGroups.RebateFile Then
 
 			' The null check must come before the FTP lookup, which dereferences
 			' SelectedManufacturer.ID.
@@ -600,7 +600,7 @@ Public Class BatchProcessDetail
 	Private Sub OnScheduleProcess(ByVal o As Object)
 		Dim Task As Tormevo.Model.AutomatedProcessingTask
 
-		If m_BatchGroup = Lookup.BatchGroups.RebateFile Then
+		If m_BatchGroup = Model.Lookup.BatchGroups.RebateFile Then
 
 			If SelectedManufacturer Is Nothing Then
 				ShowMessageBox("Please select a manufacturer.", "Unable To Schedule Process", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
@@ -619,7 +619,7 @@ Public Class BatchProcessDetail
 			If Task Is Nothing Then
 				Task = New AutomatedProcessingTask With
 				{.AutomatedProcessingTypeID = CInt(Lookup.AutomatedProcessingTypes.FormulaSupplierRebateFiles),
-				 .ctBatchGroupID = Lookup.BatchGroups.RebateFile}
+				 .ctBatchGroupID = Model.Lookup.BatchGroups.RebateFile}
 			End If
 		Else
 			' Other groups must already have a task; none is created here, and the user only
@@ -647,7 +647,7 @@ Public Class BatchProcessDetail
 
 	Private Sub OnConfigureProcess(ByVal o As Object)
 
-		If m_BatchGroup <> Lookup.BatchGroups.RebateFile Then
+		If m_BatchGroup <> Model.Lookup.BatchGroups.RebateFile Then
 			' Non-rebate groups are configured by batch group. Rebate groups are configured by
 			' the chosen supplier's FTP config.
 			FileProcessConfigVM = New BatchFileProcessConfig(m_BatchGroup) With {.AppPermissionCode = 40025}
@@ -675,7 +675,7 @@ Public Class BatchProcessDetail
 	End Sub
 
 	Private Sub OnSaveFtpConfig()
-		If m_BatchGroup = Lookup.BatchGroups.RebateFile Then
+		If m_BatchGroup = Model.Lookup.BatchGroups.RebateFile Then
 			' Relies on SelectedManufacturer still being set when the save completes.
 			FormulaSupplierToFtpConfig.InsertOrUpdateFormulaSupplierToFtpConfig(FileProcessConfigVM.FtpConfigModel, SelectedManufacturer.ID)
 		End If

@@ -25,8 +25,8 @@ Partial Public Class MedicaidBillingProcessFlow
     ''' </summary>
     Private Sub Initialize()
         MessageBoxVM = New MessageBoxVM
-        MedicaidClaimsConnectorVM = New ProcessConnector(Lookup.BatchGroups.Medicaid_820_835_Claims_Proc, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.Medicaid_820_835_Claims_Proc), Me) With {.MessageBoxVM = MessageBoxVM, .DirectionToBend = ProcessConnector.BendDirection.Up, .DirectionToPoint = ProcessConnector.ConnectorDirection.Right}
-        MedicaidAdviceConnectorVM = New ProcessConnector(Lookup.BatchGroups.Medicaid_Adv_820_835_Proc, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.Medicaid_Adv_820_835_Proc), Me) With {.MessageBoxVM = MessageBoxVM, .DirectionToBend = ProcessConnector.BendDirection.Down, .DirectionToPoint = ProcessConnector.ConnectorDirection.Left}
+        MedicaidClaimsConnectorVM = New ProcessConnector(Model.Lookup.BatchGroups.Medicaid_820_835_Claims_Proc, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.Medicaid_820_835_Claims_Proc), Me) With {.MessageBoxVM = MessageBoxVM, .DirectionToBend = ProcessConnector.BendDirection.Up, .DirectionToPoint = ProcessConnector.ConnectorDirection.Right}
+        MedicaidAdviceConnectorVM = New ProcessConnector(Model.Lookup.BatchGroups.Medicaid_Adv_820_835_Proc, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.Medicaid_Adv_820_835_Proc), Me) With {.MessageBoxVM = MessageBoxVM, .DirectionToBend = ProcessConnector.BendDirection.Down, .DirectionToPoint = ProcessConnector.ConnectorDirection.Left}
 
         AddHandler MedicaidClaimsConnectorVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler MedicaidAdviceConnectorVM.OnScheduleTask, AddressOf OnScheduleProcess
@@ -52,7 +52,7 @@ Partial Public Class MedicaidBillingProcessFlow
     ''' A Nothing reloader falls back to Reinitialize. The restart runs asynchronously, and the
     ''' reloader is passed as the callback.
     ''' </summary>
-    Public Sub RestartProcess(ByVal group As Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
+    Public Sub RestartProcess(ByVal group As Model.Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
         If reloader Is Nothing Then
             reloader = AddressOf Reinitialize
         End If

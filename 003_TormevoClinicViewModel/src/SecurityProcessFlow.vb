@@ -28,7 +28,7 @@ Public Class SecurityProcessFlow
     ''' Every picture shares the given message box. Its schedule requests go to
     ''' OnScheduleProcess.
     ''' </summary>
-    Private Function CreateCalcPictureVM(ByVal restartableProcId As Lookup.BatchGroups, ByVal msgBox As MessageBoxVM) As ProcessCalcPicture
+    Private Function CreateCalcPictureVM(ByVal restartableProcId As Model.Lookup.BatchGroups, ByVal msgBox As MessageBoxVM) As ProcessCalcPicture
         Dim vm As New ProcessCalcPicture(restartableProcId, m_BatchProcessGroup.GetBatchProcessGroup(restartableProcId), Me) With {.MessageBoxVM = msgBox}
         AddHandler vm.OnScheduleTask, AddressOf OnScheduleProcess
         Return vm
@@ -38,10 +38,10 @@ Public Class SecurityProcessFlow
     ''' The Virginia customer service job shows only when the base rule allows it and IsVirginia
     ''' is set. Other groups keep the base result.
     ''' </summary>
-    Public Overrides Function IsRestartableProcessVisible(restartableProcId As Lookup.BatchGroups) As Boolean
+    Public Overrides Function IsRestartableProcessVisible(restartableProcId As Model.Lookup.BatchGroups) As Boolean
         Dim blnVisible As Boolean = MyBase.IsRestartableProcessVisible(restartableProcId)
 
-        If blnVisible AndAlso restartableProcId = Lookup.BatchGroups.Virginia_CustomerServiceIssue Then
+        If blnVisible AndAlso restartableProcId = Model.Lookup.BatchGroups.Virginia_CustomerServiceIssue Then
             blnVisible = IsVirginia
         End If
 
@@ -56,23 +56,23 @@ Public Class SecurityProcessFlow
         ' need this to determine if we should show certain state specific buttons
         IsVirginia = (From a In DataServicesFactory.GetCommonDataservice.GetStateAgencies()).Take(1).SingleOrDefault.StateID = 14
 
-        DisqualifySanctionedIndividualsVM = CreateCalcPictureVM(Lookup.BatchGroups.DisqualifySanctionedIndividuals, MessageBoxVM)
-        ExpiredUserAccountsBatchProcessVM = CreateCalcPictureVM(Lookup.BatchGroups.ExpiredUserAccounts, MessageBoxVM)
-        FamilyWorkFlowBatchProcessVM = CreateCalcPictureVM(Lookup.BatchGroups.FamilyWorkFlow, MessageBoxVM)
-        InventoryMaintenanceVM = CreateCalcPictureVM(Lookup.BatchGroups.InventoryMaintenance, MessageBoxVM)
-        MchInventoryProductUpdateVM = CreateCalcPictureVM(Lookup.BatchGroups.MCH_InventoryProduct_Update, MessageBoxVM)
-        RequalifySanctionedIndividualsVM = CreateCalcPictureVM(Lookup.BatchGroups.RequalifySanctionedIndividual, MessageBoxVM)
-        StaffAndCertifictionReportsBatchProcessVM = CreateCalcPictureVM(Lookup.BatchGroups.StaffAndCertificateReports, MessageBoxVM)
-        MasterCalendarCleanupVM = CreateCalcPictureVM(Lookup.BatchGroups.MasterCalendarCleanup, MessageBoxVM)
+        DisqualifySanctionedIndividualsVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.DisqualifySanctionedIndividuals, MessageBoxVM)
+        ExpiredUserAccountsBatchProcessVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.ExpiredUserAccounts, MessageBoxVM)
+        FamilyWorkFlowBatchProcessVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.FamilyWorkFlow, MessageBoxVM)
+        InventoryMaintenanceVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.InventoryMaintenance, MessageBoxVM)
+        MchInventoryProductUpdateVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.MCH_InventoryProduct_Update, MessageBoxVM)
+        RequalifySanctionedIndividualsVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.RequalifySanctionedIndividual, MessageBoxVM)
+        StaffAndCertifictionReportsBatchProcessVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.StaffAndCertificateReports, MessageBoxVM)
+        MasterCalendarCleanupVM = CreateCalcPictureVM(Model.Lookup.BatchGroups.MasterCalendarCleanup, MessageBoxVM)
 
         ' This connector points both ways and shows the settings button. Its schedule requests
         ' go to the shared handler.
-        PerformCapOrderFtpTransferVM = New ProcessConnector(Lookup.BatchGroups.VC_PerformCapOrderFtpTransfer, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.VC_PerformCapOrderFtpTransfer), Me) With {.Height = 5, .Width = 400, .DirectionToBend = ProcessConnector.BendDirection.Down, .MessageBoxVM = MessageBoxVM, .DirectionToPoint = ProcessConnector.ConnectorDirection.Both, .EditSettingsButtonVisible = True}
+        PerformCapOrderFtpTransferVM = New ProcessConnector(Model.Lookup.BatchGroups.VC_PerformCapOrderFtpTransfer, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.VC_PerformCapOrderFtpTransfer), Me) With {.Height = 5, .Width = 400, .DirectionToBend = ProcessConnector.BendDirection.Down, .MessageBoxVM = MessageBoxVM, .DirectionToPoint = ProcessConnector.ConnectorDirection.Both, .EditSettingsButtonVisible = True}
         AddHandler PerformCapOrderFtpTransferVM.OnScheduleTask, AddressOf OnScheduleProcess
 
         ' Unlike the connector above, this one hides the settings button and no OnScheduleTask
         ' handler is attached.
-        VirginiaCustomerServiceIssueVM = New ProcessConnector(Lookup.BatchGroups.Virginia_CustomerServiceIssue, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.Virginia_CustomerServiceIssue), Me) With {.BendAmount = 0, .Width = 400, .Height = 5, .DirectionToBend = ProcessConnector.BendDirection.Down, .DirectionToPoint = ProcessConnector.ConnectorDirection.Left, .EditSettingsButtonVisible = False, .MessageBoxVM = MessageBoxVM}
+        VirginiaCustomerServiceIssueVM = New ProcessConnector(Model.Lookup.BatchGroups.Virginia_CustomerServiceIssue, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.Virginia_CustomerServiceIssue), Me) With {.BendAmount = 0, .Width = 400, .Height = 5, .DirectionToBend = ProcessConnector.BendDirection.Down, .DirectionToPoint = ProcessConnector.ConnectorDirection.Left, .EditSettingsButtonVisible = False, .MessageBoxVM = MessageBoxVM}
     End Sub
 
     ''' <summary>
@@ -84,11 +84,11 @@ Public Class SecurityProcessFlow
     End Sub
 
     ''' <summary>
-    ''' The command parameter must convert to Lookup.BatchGroups. The detail view is opened for
+    ''' The command parameter must convert to Model.Lookup.BatchGroups. The detail view is opened for
     ''' that single group under this screen's SystemProcessId.
     ''' </summary>
     Private Sub OnCalcProcessNavigate(ByVal o As Object)
-        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = "BatchProcessDetail", .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Lookup.BatchGroups), SystemProcessId)})
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = "BatchProcessDetail", .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Model.Lookup.BatchGroups), SystemProcessId)})
     End Sub
 
     ''' <summary>
@@ -106,7 +106,7 @@ Public Class SecurityProcessFlow
     ''' If no reloader is given, Reinitialize is used. The restart runs through
     ''' StartAsynchronousTasksWithCallBack, with the reloader as its callback.
     ''' </summary>
-    Public Sub RestartProcess(ByVal group As Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
+    Public Sub RestartProcess(ByVal group As Model.Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
         If reloader Is Nothing Then
             reloader = AddressOf Reinitialize
         End If

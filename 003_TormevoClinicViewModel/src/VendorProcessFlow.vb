@@ -37,11 +37,11 @@ Public Class VendorProcessFlow
 
         ' Every picture shares the MessageBoxVM created above, which Initialize replaces on
         ' each call.
-        HighRiskUpdatePictureVM = New ProcessCalcPicture(Lookup.BatchGroups.HighRiskUpdate, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.HighRiskUpdate), Me) With {.MessageBoxVM = MessageBoxVM}
-        ReminderAlertGenerationPictureVM = New ProcessCalcPicture(Lookup.BatchGroups.ReminderAlertGeneration, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.ReminderAlertGeneration), Me) With {.MessageBoxVM = MessageBoxVM}
-        MonitoringVisitRoutineNotificationVM = New ProcessCalcPicture(Lookup.BatchGroups.MonitoringVisitRoutineNotification, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.MonitoringVisitRoutineNotification), Me) With {.MessageBoxVM = MessageBoxVM}
-        VendorStatusUpdateVM = New ProcessCalcPicture(Lookup.BatchGroups.VendorStatusUpdate, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.VendorStatusUpdate), Me) With {.MessageBoxVM = MessageBoxVM}
-        VendorSystemAlertVM = New ProcessCalcPicture(Lookup.BatchGroups.VendorSystemAlert, m_BatchProcessGroup.GetBatchProcessGroup(Lookup.BatchGroups.VendorSystemAlert), Me) With {.MessageBoxVM = MessageBoxVM}
+        HighRiskUpdatePictureVM = New ProcessCalcPicture(Model.Lookup.BatchGroups.HighRiskUpdate, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.HighRiskUpdate), Me) With {.MessageBoxVM = MessageBoxVM}
+        ReminderAlertGenerationPictureVM = New ProcessCalcPicture(Model.Lookup.BatchGroups.ReminderAlertGeneration, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.ReminderAlertGeneration), Me) With {.MessageBoxVM = MessageBoxVM}
+        MonitoringVisitRoutineNotificationVM = New ProcessCalcPicture(Model.Lookup.BatchGroups.MonitoringVisitRoutineNotification, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.MonitoringVisitRoutineNotification), Me) With {.MessageBoxVM = MessageBoxVM}
+        VendorStatusUpdateVM = New ProcessCalcPicture(Model.Lookup.BatchGroups.VendorStatusUpdate, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.VendorStatusUpdate), Me) With {.MessageBoxVM = MessageBoxVM}
+        VendorSystemAlertVM = New ProcessCalcPicture(Model.Lookup.BatchGroups.VendorSystemAlert, m_BatchProcessGroup.GetBatchProcessGroup(Model.Lookup.BatchGroups.VendorSystemAlert), Me) With {.MessageBoxVM = MessageBoxVM}
 
         ' All five pictures send schedule requests to the same handler. Each Initialize call
         ' creates new pictures, so these handlers attach to the new instances.
@@ -69,7 +69,7 @@ Public Class VendorProcessFlow
     End Property
 
     ''' <summary>
-    ''' The command parameter must be a Lookup.BatchGroups value, or the CType below throws.
+    ''' The command parameter must be a Model.Lookup.BatchGroups value, or the CType below throws.
     ''' </summary>
     Private Shared Sub OnDrillDown(ByVal o As Object)
         'Publish the File Process Event on the appropiate event handler. The Shell's Navigation
@@ -79,7 +79,7 @@ Public Class VendorProcessFlow
         'Define and initialize the navigation payload state object.
         Dim state As New Events.NavMgrNavigationPayload With {
                                                               .View = "BatchProcessDetail",
-                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
+                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Model.Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
                                                               }
 
         'Publish the event and state to the Navigation Manager.
@@ -97,7 +97,7 @@ Public Class VendorProcessFlow
         'Define and initialize the navigation payload state object.
         Dim state As New Events.NavMgrNavigationPayload With {
                                                               .View = "BatchProcessDetail",
-                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.FileProcess, CType(o, Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
+                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.FileProcess, CType(o, Model.Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
                                                               }
 
         'Publish the event and state to the Navigation Manager.
@@ -148,7 +148,7 @@ Public Class VendorProcessFlow
         ev.Publish(Nothing)
     End Sub
 
-    Public Sub RestartProcess(ByVal group As Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
+    Public Sub RestartProcess(ByVal group As Model.Lookup.BatchGroups, ByVal reloader As ReinitializeProcessFlowDelegate) Implements IProcessFlow.RestartProcess
         ' Without a caller-supplied reloader, this flow rebuilds itself through Reinitialize.
         If reloader Is Nothing Then
             reloader = New ReinitializeProcessFlowDelegate(AddressOf Reinitialize)
