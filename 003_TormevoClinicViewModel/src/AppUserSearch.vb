@@ -34,8 +34,8 @@ Public Class AppUserSearch
 
     Private m_SelectedLocalAgency As LocalAgency
 
-    Private m_Clinics As ObservableCollection(Of Clinic) = New ObservableCollection(Of Clinic)
-    Private m_SelectedClinic As Clinic
+    Private m_Clinics As ObservableCollection(Of Model.Clinic) = New ObservableCollection(Of Clinic)
+    Private m_SelectedClinic As Model.Clinic
 
     Private m_IsCustomerServiceIssue As Boolean
 
@@ -73,7 +73,7 @@ Public Class AppUserSearch
 
     Private Shared m_StateAgencyNames As List(Of StateAgency)
     Private Shared m_LocalAgencyNamesAndAlternateIds As List(Of LocalAgency)
-    Private Shared m_ClinicNamesAndAlternateIds As List(Of Clinic)
+    Private Shared m_ClinicNamesAndAlternateIds As List(Of Model.Clinic)
 
     Private m_IsCancelVisible As Boolean = False
     Private m_IsUserEditable As Boolean = True
@@ -84,7 +84,7 @@ Public Class AppUserSearch
     Private m_ClinicsEnabled As Boolean = False
     Private m_SelectAllClinics As Boolean
     Private m_SelectedLocals As IList(Of LocalAgency) = New ThreadSafeObservableCollection(Of LocalAgency)()
-    Private m_SelectedClinics As IList(Of Clinic) = New ThreadSafeObservableCollection(Of Clinic)()
+    Private m_SelectedClinics As IList(Of Model.Clinic) = New ThreadSafeObservableCollection(Of Clinic)()
 
 #End Region
 
@@ -462,7 +462,7 @@ Public Class AppUserSearch
         End Get
     End Property
 
-    Public Shared ReadOnly Property ClinicNamesAndAlternateIds As List(Of Clinic)
+    Public Shared ReadOnly Property ClinicNamesAndAlternateIds As List(Of Model.Clinic)
         Get
             If Not (m_ClinicNamesAndAlternateIds) Is Nothing Then Return m_ClinicNamesAndAlternateIds
             m_ClinicNamesAndAlternateIds = StateAgency.GetAllStateAgencyLocalAgencyClinicNamesAndAlternateIds().Item3
@@ -615,7 +615,7 @@ Public Class AppUserSearch
 
 #End Region
 
-    Public Property Clinics As IList(Of Clinic)
+    Public Property Clinics As IList(Of Model.Clinic)
         Get
             Dim LocalAgencyIDs As List(Of Integer) = SelectedLocals.Select(Function(x) x.ID).ToList
             ' Reads the shared field directly rather than the lazy property, so it depends on the
@@ -630,7 +630,7 @@ Public Class AppUserSearch
             End If
 
         End Get
-        Set(ByVal value As IList(Of Clinic))
+        Set(ByVal value As IList(Of Model.Clinic))
             ' The value is ignored. Clinics is always derived from SelectedLocals, and this only
             ' raises the notification.
             RaisePropertyChanged("Clinics")
@@ -668,11 +668,11 @@ Public Class AppUserSearch
         End Set
     End Property
 
-    Public Property SelectedClinics As IList(Of Clinic)
+    Public Property SelectedClinics As IList(Of Model.Clinic)
         Get
             Return m_SelectedClinics
         End Get
-        Set(ByVal value As IList(Of Clinic))
+        Set(ByVal value As IList(Of Model.Clinic))
             m_SelectedClinics = value
             RaisePropertyChanged("SelectedClinics")
         End Set

@@ -14,7 +14,7 @@ Partial Public Class ConfigurationVM
     Inherits ViewModelBase
 
 #Region "Declarations - Feedback, Persisted Data"
-    Private Shared m_Configuration As Configuration = Configuration.Current
+    Private Shared m_Configuration As Model.Configuration = Model.Configuration.Current
 #End Region
 
 #Region "Public Methods"

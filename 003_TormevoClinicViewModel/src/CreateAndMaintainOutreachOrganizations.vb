@@ -862,7 +862,7 @@ Public Class CreateAndMaintainOutreachOrganizations
         Return AllLocalAgencies
     End Function
 
-    Private Function ConvertToClinicVM(ByVal Clinics As List(Of Clinic)) As List(Of ClinicVM)
+    Private Function ConvertToClinicVM(ByVal Clinics As List(Of Model.Clinic)) As List(Of ClinicVM)
         Dim AllClinics As New List(Of ClinicVM)
         For Each Clinic In Clinics
             Dim _ClinicVM As New ClinicVM With {.Clinic = Clinic}

@@ -719,7 +719,7 @@ Public Class CustomerServiceIssueAssignmentPopup
         Next
         Return ListResult
     End Function
-    Private Function ConvertToClinicVM(Clinics As IList(Of Clinic)) As List(Of ClinicVM)
+    Private Function ConvertToClinicVM(Clinics As IList(Of Model.Clinic)) As List(Of ClinicVM)
         Dim ListResult As New List(Of ClinicVM)
         For Each Clinic In Clinics
             Dim lClinicVM As New ClinicVM

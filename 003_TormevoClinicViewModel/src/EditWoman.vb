@@ -166,7 +166,7 @@ Public Class EditWoman
 
 #Region " Public properties, Selected Option lists "
 
-    Public ReadOnly Property Configuration() As Configuration
+    Public ReadOnly Property Configuration() As Model.Configuration
         Get
             Return Configuration.Current
 

@@ -25,7 +25,7 @@ Public Class InstrumentHelper
             instruments As List(Of FoodInstrument),
             WICID As String,
             GroupID As Integer,
-            clinic As Clinic,
+            clinic As Model.Clinic,
             cvvFieldExclusionList As List(Of String),
             fiFieldExclusionList As List(Of String),
             mfiFieldExclusionList As List(Of String),
@@ -193,13 +193,13 @@ Public Class InstrumentHelper
     ''' </summary>
     Public Shared Function CreateInstrumentsForFarmersMarketFoodInstruments(
             instruments As List(Of FarmersMarketFoodInstrument),
-            clinic As Clinic) As List(Of Instrument)
+            clinic As Model.Clinic) As List(Of Instrument)
         Return New List(Of Instrument)()
     End Function
 
     Private Shared Sub AddCommonFields(foodInstrument As FoodInstrument,
                                    WICID As String,
-                                   clinic As Clinic,
+                                   clinic As Model.Clinic,
                                    ByRef fields As Dictionary(Of String, String),
                                    checkDateFormat As String)
 
@@ -223,7 +223,7 @@ Public Class InstrumentHelper
     ''' exists.
     ''' </summary>
     Private Shared Function GetAgencyName(
-            clinicItem As Clinic) As String
+            clinicItem As Model.Clinic) As String
 
         Dim result As String = String.Empty
         If clinicItem.LocalAgency IsNot Nothing Then
@@ -241,7 +241,7 @@ Public Class InstrumentHelper
     ''' attached or found by ID.
     ''' </summary>
     Private Shared Function GetProgramSite(
-        clinicItem As Clinic) As String
+        clinicItem As Model.Clinic) As String
 
         Dim result As String = String.Empty
         If clinicItem.LocalAgency IsNot Nothing Then

@@ -62,7 +62,7 @@ Public Class MaintainCustomerServiceIssue
     Private m_SelectedReportedAboutWICStaff As AppUserVM
     Private m_SelectedReportedAboutVendor As Vendor
     Private m_AllLocalAgencies As IList(Of LocalAgency)
-    Private m_AllClinics As IList(Of Clinic)
+    Private m_AllClinics As IList(Of Model.Clinic)
     Private m_AllRoles As IList(Of AppRole)
 
     Private m_TotalRecordCount As Integer
@@ -562,7 +562,7 @@ Public Class MaintainCustomerServiceIssue
         Return localAgencyVMs
     End Function
 
-    Private Function ConvertToClinicVM(Clinics As IList(Of Clinic)) As List(Of ClinicVM)
+    Private Function ConvertToClinicVM(Clinics As IList(Of Model.Clinic)) As List(Of ClinicVM)
         Dim clinicVMs As New List(Of ClinicVM)
         For Each item In Clinics
             Dim itemVM As New ClinicVM

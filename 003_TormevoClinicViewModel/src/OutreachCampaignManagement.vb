@@ -800,7 +800,7 @@ Public Class OutreachCampaignManagement
 
         Return LocalList
     End Function
-    Private Function ConvertToClinicVM(Clinics As List(Of Clinic)) As List(Of ClinicVM)
+    Private Function ConvertToClinicVM(Clinics As List(Of Model.Clinic)) As List(Of ClinicVM)
         Dim ClinicVMList As New List(Of ClinicVM)
         Dim ClinicVMInstance As ClinicVM
 

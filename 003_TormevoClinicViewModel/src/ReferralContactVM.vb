@@ -82,7 +82,7 @@ Public Class ReferralContactVM
         End Set
     End Property
 
-    Public ReadOnly Property Clinic As Clinic
+    Public ReadOnly Property Clinic As Model.Clinic
         Get
             Return Clinic.Current
         End Get

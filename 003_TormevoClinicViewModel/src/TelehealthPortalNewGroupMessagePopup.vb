@@ -403,7 +403,7 @@ Public Class TelehealthPortalNewGroupMessagePopup
         Return output
     End Function
 
-    Private Function ConvertToClinicVM(ByVal Clinics As IList(Of Clinic)) As List(Of ClinicVM)
+    Private Function ConvertToClinicVM(ByVal Clinics As IList(Of Model.Clinic)) As List(Of ClinicVM)
 
         Dim output As New List(Of ClinicVM)
         For Each item As Clinic In Clinics

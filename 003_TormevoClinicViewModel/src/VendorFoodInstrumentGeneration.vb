@@ -51,7 +51,7 @@ Public Class VendorFoodInstrumentGeneration
     Private m_PageTitle As String = "Compliance Buy"
     Private m_Header As String
     Private m_Printed As Boolean = False
-    Private m_MockParticipantClinic As Clinic
+    Private m_MockParticipantClinic As Model.Clinic
     Private m_IssueNewIDCard As IssueNewIDCardForMockParticipantVM
     Private m_EBTErrorCode As String = "0000"
     'scase 18264
@@ -1245,7 +1245,7 @@ Public Class VendorFoodInstrumentGeneration
             RaisePropertyChanged("IsIssueIdentityCardVisible")
         End Set
     End Property
-    Public ReadOnly Property GetMockParticipantClinic As Clinic
+    Public ReadOnly Property GetMockParticipantClinic As Model.Clinic
         Get
             Return m_MockParticipantClinic
         End Get

@@ -431,16 +431,16 @@ Public Class WaitListDefinition
     End Property
     Private m_WaitListConfigurationVM As WaitListConfiguration
 
-    Public Property Clinics As IEnumerable(Of Clinic)
+    Public Property Clinics As IEnumerable(Of Model.Clinic)
         Get
             Return m_Clinics
         End Get
-        Private Set(ByVal value As IEnumerable(Of Clinic))
+        Private Set(ByVal value As IEnumerable(Of Model.Clinic))
             m_Clinics = value
             RaisePropertyChanged("Clinics")
         End Set
     End Property
-    Private m_Clinics As IEnumerable(Of Clinic)
+    Private m_Clinics As IEnumerable(Of Model.Clinic)
 
     Public Property SelectedClinicID As Integer?
         Get
