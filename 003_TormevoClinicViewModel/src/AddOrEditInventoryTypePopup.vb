@@ -448,7 +448,7 @@ Public Class AddOrEditInventoryTypePopup
             ShowPopup = False
         End If
     End Sub
-    Private Sub CancelConfirmation(ByVal e As Framework.MessageBoxButtonPressedEventArgs)
+    Private Sub CancelConfirmation(ByVal e As MessageBoxButtonPressedEventArgs)
         ' Clears errors, hides the summary and resets the dirty flag before closing, so
         ' nothing from this edit remains when the popup closes.
         If e.Result = MessageBoxResult.No Then

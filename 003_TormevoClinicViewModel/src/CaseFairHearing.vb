@@ -519,7 +519,7 @@ Public Class CaseFairHearing
         End If
 
     End Sub
-    Private Sub OnSendNotification(ByVal Param As Messaging.MessageBoxButtonPressedEventArgs)
+    Private Sub OnSendNotification(ByVal Param As MessageBoxButtonPressedEventArgs)
         Dim selected As MessageBoxResult = Param.Result
         If selected = MessageBoxResult.Yes Then
             Dim CommToQueue As New Model.CommunicationQueue

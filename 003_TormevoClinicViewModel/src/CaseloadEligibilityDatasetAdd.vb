@@ -233,7 +233,7 @@ Public Class CaseloadEligibilityDatasetAdd
 
         ' A Nothing or empty message means the details are valid.
         If Not String.IsNullOrEmpty(errorMessage) Then
-            Me.AddValidationError("PotentialEligibleDetails", errorMessage.ToString(), Tormevo.Framework.MessageType.Erratum)
+            Me.AddValidationError("PotentialEligibleDetails", errorMessage.ToString(), MessageType.Erratum)
             Me.IsValidationErrorSummaryVisible = True
         Else
             Me.IsValidationErrorSummaryVisible = False
@@ -251,7 +251,7 @@ Public Class CaseloadEligibilityDatasetAdd
                            MessageBoxButton.YesNo, MessageBoxImage.Question, detail, AddressOf OnDeleteConfirmation, False, False)
         End If
     End Sub
-    Private Sub OnDeleteConfirmation(ByVal e As Framework.MessageBoxButtonPressedEventArgs)
+    Private Sub OnDeleteConfirmation(ByVal e As MessageBoxButtonPressedEventArgs)
         ' Removes only on Yes with a parameter present. No leaves the list unchanged, and an
         ' item no longer in the list is ignored by Remove.
         If e.Result = Windows.MessageBoxResult.Yes And e.PassedParameter IsNot Nothing Then

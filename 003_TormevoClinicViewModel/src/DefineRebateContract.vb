@@ -339,7 +339,7 @@ Public Class DefineRebateContract
     ''' <summary>
     ''' Address control errors are appended so the page's error summary includes them.
     ''' </summary>
-    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, Framework.MessageType))
+    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, MessageType))
         Get
             Return MyBase.ValidationErrors.Concat(m_MailingAddressVM.ValidationErrors)
         End Get
@@ -872,32 +872,32 @@ Public Class DefineRebateContract
 
             Case "ContractStartDate"
                 If Not ContractStartDate.HasValue Then
-                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.InValidContractStartDate, Framework.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.InValidContractStartDate, MessageType.Erratum)
                 End If
             Case "ContractEndDate"
                 If Not ContractEndDate.HasValue Then
-                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.InValidContractEndDate, Framework.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.InValidContractEndDate, MessageType.Erratum)
                 Else
                     If ContractStartDate.HasValue Then
                         ' The end date must be strictly after the start date, so equal dates
                         ' fail. The rule is skipped while the start date is empty, because
                         ' that error is reported on the start date.
                         If Not ContractEndDate.Value > ContractStartDate.Value Then
-                            AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.ContractEndDate, Framework.MessageType.Erratum)
+                            AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.ContractEndDate, MessageType.Erratum)
                         End If
                     End If
                 End If
             Case "Description"
                 If String.IsNullOrWhiteSpace(Description) Then
-                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.Description, Framework.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.Description, MessageType.Erratum)
                 End If
             Case "SelectedManufacturer"
                 If SelectedManufacturer Is Nothing Then
-                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.Manufacturer, Framework.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.Manufacturer, MessageType.Erratum)
                 End If
             Case "ContractID"
                 If String.IsNullOrEmpty(ContractID) Then
-                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.ContractId, Framework.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.DefineRebateContract.ValidationErrorMessages.ContractId, MessageType.Erratum)
                 End If
 
         End Select

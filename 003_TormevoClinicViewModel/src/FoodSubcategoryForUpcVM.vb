@@ -1,6 +1,5 @@
 Imports Tormevo.Framework.BE
 Imports Tormevo.Model
-Imports Tormevo.Framework.ThreadSafeObservableCollection
 
 ''' <summary>
 ''' Read-only wrapper over a FoodSubcategory. Every property reads straight through to the

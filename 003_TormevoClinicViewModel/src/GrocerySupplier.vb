@@ -471,7 +471,7 @@ Public Class GrocerySupplier
     ''' Address errors are merged in so IsValid and the error summary account for both view
     ''' models.
     ''' </summary>
-    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, Framework.MessageType))
+    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, MessageType))
         Get
             Dim errors_ As IEnumerable(Of Tuple(Of String, MessageType)) = MyBase.ValidationErrors
             errors_ = errors_.Concat(m_Address.ValidationErrors)

@@ -1,4 +1,3 @@
-Imports Tormevo.Framework.ThreadSafeObservableCollection
 Imports Tormevo.Model
 Imports Tormevo.Model.Lookup
 

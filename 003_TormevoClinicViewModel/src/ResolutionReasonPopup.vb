@@ -157,7 +157,7 @@ Public Class ResolutionReasonPopup
         m_CustomerServiceIssue.ShowMessageBox("Are you sure you want to Cancel resolving the issue?", "Cancel?", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf OnMessageBoxClosed, False)
     End Sub
 
-    Private Sub OnMessageBoxClosed(e As Tormevo.Clinic.ViewModel.Messages.MessageBoxButtonPressedEventArgs)
+    Private Sub OnMessageBoxClosed(e As MessageBoxButtonPressedEventArgs)
 
         ' Only an explicit Yes hides the popup. No other result closes it, and cancelling never
         ' raises SaveButtonClicked.
