@@ -9,7 +9,7 @@ Imports Tormevo.Model.Lookup
 ''' Provides specific item detail information for breast pump issuance.
 ''' </remarks>
 Public Class BreastPumpIssuanceItemVM
-    Inherits Framework.ViewModels.ViewModelBase
+    Inherits ViewModelBase
 
 #Region " Data Members"
     ''' <summary>

@@ -11,7 +11,7 @@ Imports Tormevo.Model.Lookup
 ''' Summary description for BreastPumpIssuanceQuestionAnswerControlVM.
 ''' </summary>
 Public Class BreastPumpIssuanceQuestionAnswerControlVM
-    Inherits Framework.ViewModels.ViewModelBase
+    Inherits ViewModelBase
 
 #Region " Data Members "
     ''' <summary>

@@ -30,7 +30,7 @@ Public Class CalendarSearchEngineTest
     ''' the event IDs differ: the first call numbers its two events 1 and 2, and a second call
     ''' numbers them 3 and 4.
     ''' </summary>
-    Public Overrides Function Search(ByVal Criteria As CalendarSearchCriteriaBase) As Tormevo.Model.SummaryDaySummary
+    Public Overrides Function Search(ByVal Criteria As CalendarSearchCriteriaBase) As SummaryDaySummary
         ' All sample dates fall on the 12th to the 25th of the current month. Every month has
         ' those days, so the Date constructor cannot throw here, and the dates carry no time
         ' part.

@@ -10,7 +10,7 @@ Imports System.Windows.Input
 ''' constructor used decides the mode, and cancel returns to the details screen that was passed in.
 ''' </summary>
 Public Class ClinicWICStaffSearch
-    Inherits Tormevo.Model.ViewModelBase
+    Inherits ViewModelBase
 
 
 #Region "Properties"
@@ -36,7 +36,7 @@ Public Class ClinicWICStaffSearch
         End Set
     End Property
 
-    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, Tormevo.Model.MessageType))
+    Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, MessageType))
         Get
             Dim ValErrors = MyBase.ValidationErrors
             ' The search panel's own errors are included, so the summary also lists problems in

@@ -10,7 +10,7 @@ Imports System.Printing
 ''' given; none checks or changes the value.
 ''' </summary>
 Public Class Demo
-    Inherits Tormevo.Framework.ViewModels.ViewModelBase
+    Inherits ViewModelBase
 
     Private m_ChartTitle As String
     Private m_ChartNote As String

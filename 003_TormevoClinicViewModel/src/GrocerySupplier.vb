@@ -6,7 +6,7 @@ Imports Tormevo.Common
 Imports System.Windows.Input
 
 Public Class GrocerySupplier
-    Inherits Tormevo.Framework.ViewModels.ViewModelBase
+    Inherits ViewModelBase
 
     ''' <summary>
     ''' Raised only in popup mode, after a successful save, with the saved model.

@@ -41,7 +41,7 @@ Partial Public Class PrepareFoodInstruments
                     ' fewer, including empty ones from a leading, trailing or doubled '#', are
                     ' skipped.
                     If (Err.Length > 5) Then
-                        Me.AddValidationError("PrepareFamilyFoodInstruments", Err, Model.MessageType.Erratum)
+                        Me.AddValidationError("PrepareFamilyFoodInstruments", Err, MessageType.Erratum)
                     End If
                 Next Err
                 Me.ShowValidationErrorSummaryPopup = True

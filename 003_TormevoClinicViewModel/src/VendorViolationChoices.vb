@@ -509,7 +509,7 @@ Public Class VendorViolationChoices
             If SelectedViolations Is Nothing OrElse SelectedViolations.Count = 0 Then
                 ' The field name comes from UIFields.ToString, so renaming the enum member
                 ' changes the validation key.
-                AddValidationError(PropertyName.ToString, StringTable.VendorViolation.ValidationErrorMessages.RequiredViolationsForAssessment, Tormevo.Model.MessageType.Erratum)
+                AddValidationError(PropertyName.ToString, StringTable.VendorViolation.ValidationErrorMessages.RequiredViolationsForAssessment, MessageType.Erratum)
             End If
 
         End If
