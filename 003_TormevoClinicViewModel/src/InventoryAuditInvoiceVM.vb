@@ -5,11 +5,11 @@ Imports Tormevo.Model
 ''' supplier or a grocery supplier, never both, and SetSupplier keeps that rule.
 ''' </summary>
 Public Class InventoryAuditInvoiceVM
-  Inherits AuditedViewModelBase(Of InventoryAuditInvoice)
+  Inherits AuditedViewModelBase(Of Model.InventoryAuditInvoice)
 
 #Region "Constructors"
 
-  Public Sub New(InventoryAuditInvoice As InventoryAuditInvoice,
+  Public Sub New(InventoryAuditInvoice As Model.InventoryAuditInvoice,
                  InventoryAuditDetail As InventoryAuditDetailVM)
     MyBase.New(InventoryAuditInvoice)
     ParentVM = InventoryAuditDetail
