@@ -1,0 +1,296 @@
+Imports System.Threading.Tasks
+Imports Tormevo.Clinic.ViewModel.Events
+Imports Tormevo.Model
+
+''' <summary>
+''' Navigation between the pages of the application. It keeps the pages (NavPage) the user may
+''' open, the history of visited pages for back and forward, and the pages left with unsaved edits.
+''' Navigate asks to save a dirty page (through ISavable) before it leaves it, then publishes
+''' NavigateEvent so the shell shows the new view. The vendor and participant services managers
+''' derive from it and build their own menus from the pages of their module (m_ModuleName).
+''' </summary>
+Public Class NavigationManager
+    Inherits NotifyPropertyChangedBase
+
+#Region "Shared state"
+    ''' <summary>
+    ''' Every page of the application, loaded once per sign-in (see ClearSharedCache).
+    ''' </summary>
+    Protected Shared m_AllNavPages As List(Of NavPage)
+    ''' <summary>
+    ''' The pages of m_AllNavPages the signed-in user has access to.
+    ''' </summary>
+    Protected Shared m_AllAvailNavPages As List(Of NavPage)
+    Private Shared m_NavPageIDDictionary As Dictionary(Of Integer, NavPage)
+
+    Private Shared ReadOnly m_History As New List(Of NavigationObject)
+    Private Shared m_HistoryIndex As Integer = -1
+    Private Shared ReadOnly m_DirtyPages As New List(Of NavigationObject)
+    ''' <summary>
+    ''' A navigation held back while the user answers the save-changes question.
+    ''' </summary>
+    Private Shared m_PendingNavigation As Action
+
+    Private Shared ReadOnly m_SyncLock As New Object
+    Private Shared m_Current As NavigationManager
+
+    ''' <summary>
+    ''' The manager of the pages outside the participant and vendor modules.
+    ''' </summary>
+    Public Shared ReadOnly Property Current As NavigationManager
+        Get
+            SyncLock m_SyncLock
+                If m_Current Is Nothing Then
+                    m_Current = New NavigationManager
+                    m_Current.Initialize()
+                End If
+            End SyncLock
+            Return m_Current
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Set when the user was signed out for inactivity; the login screen reads and clears it.
+    ''' </summary>
+    Public Shared Property SystemTimeOutOccured As Boolean
+
+    Public Shared ReadOnly Property CurrentPage As NavigationObject
+        Get
+            SyncLock m_SyncLock
+                If m_HistoryIndex < 0 Then Return Nothing
+                Return m_History(m_HistoryIndex)
+            End SyncLock
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CurrentViewModel As ViewModelBase
+        Get
+            Dim Page = CurrentPage
+            Return If(Page Is Nothing, Nothing, Page.ViewModel)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Pages left with unsaved edits (the user chose not to save them yet).
+    ''' </summary>
+    Public Shared ReadOnly Property DirtyPages As List(Of NavigationObject)
+        Get
+            Return m_DirtyPages
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property NavPageIDDictionary As Dictionary(Of Integer, NavPage)
+        Get
+            LoadNavPages()
+            Return m_NavPageIDDictionary
+        End Get
+    End Property
+
+    Public Shared Sub ClearAllDirtyPages()
+        SyncLock m_SyncLock
+            m_DirtyPages.Clear()
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Forgets the pages and history of the signed-in user, so the next user starts afresh.
+    ''' </summary>
+    Public Shared Sub ClearSharedCache()
+        SyncLock m_SyncLock
+            m_AllNavPages = Nothing
+            m_AllAvailNavPages = Nothing
+            m_NavPageIDDictionary = Nothing
+            m_History.Clear()
+            m_HistoryIndex = -1
+            m_DirtyPages.Clear()
+            m_PendingNavigation = Nothing
+        End SyncLock
+    End Sub
+
+    Private Shared Sub LoadNavPages()
+        SyncLock m_SyncLock
+            If m_AllNavPages IsNot Nothing Then Return
+            m_AllNavPages = NavPage.GetNavPages().ToList()
+            ' A page is available when one of the user's permissions points at it.
+            Dim PermittedPageIDs = New HashSet(Of Integer)(AppUser.AppUserPermissions.Where(Function(_A) _A.NavPageID.HasValue).Select(Function(_A) _A.NavPageID.Value))
+            m_AllAvailNavPages = m_AllNavPages.Where(Function(_P) PermittedPageIDs.Contains(_P.ID)).ToList()
+            m_NavPageIDDictionary = m_AllNavPages.ToDictionary(Function(_P) _P.ID)
+        End SyncLock
+    End Sub
+#End Region
+
+#Region "Module state"
+    ''' <summary>
+    ''' NavModule.Name of the pages this manager builds its menus from; Nothing for all pages.
+    ''' </summary>
+    Protected m_ModuleName As String
+    ''' <summary>
+    ''' Set by a navigation that should return to the page it came from once it is done.
+    ''' </summary>
+    Protected m_NavigateForwardToPreviousPage As Boolean
+    Private m_ModuleNavPageDictionary As Dictionary(Of String, NavPage)
+
+    Protected Sub New()
+    End Sub
+
+    Protected Overridable Sub Initialize()
+        LoadNavPages()
+    End Sub
+
+    Public Overridable Property TopMenuItems As List(Of NavMenuItem)
+    Public Overridable Property LeftNavPanelMenuItems As List(Of NavMenuItem)
+    ''' <summary>
+    ''' Whether each page of the fixed menus (by NavPage ID) may be opened by the user.
+    ''' </summary>
+    Public Overridable Property StaticMenuItems As Dictionary(Of Integer, Boolean)
+
+    ''' <summary>
+    ''' The pages of this manager's module that the user may open, by view name.
+    ''' </summary>
+    Public ReadOnly Property ModuleNavPageDictionary As Dictionary(Of String, NavPage)
+        Get
+            If m_ModuleNavPageDictionary Is Nothing Then
+                LoadNavPages()
+                m_ModuleNavPageDictionary = New Dictionary(Of String, NavPage)
+                For Each _Page In m_AllAvailNavPages.Where(Function(_P) m_ModuleName Is Nothing OrElse (_P.NavModuleID.HasValue AndAlso _P.NavModule.Name = m_ModuleName))
+                    m_ModuleNavPageDictionary(_Page.View) = _Page
+                Next
+            End If
+            Return m_ModuleNavPageDictionary
+        End Get
+    End Property
+
+    Protected Overridable Sub PopulateLeftNavPanelMenuItems()
+        LeftNavPanelMenuItems = ModuleNavPageDictionary.Values.Where(Function(_P) Not _P.ParentID.HasValue).OrderBy(Function(_P) _P.DisplayOrder).Select(Function(_P) New NavMenuItem With {.NavPage = _P}).ToList()
+    End Sub
+
+    Public Sub UpdateStaticMenuItemsAccessibility()
+        LoadNavPages()
+        StaticMenuItems = m_AllNavPages.ToDictionary(Function(_P) _P.ID, Function(_P) m_AllAvailNavPages.Contains(_P))
+    End Sub
+
+    ''' <summary>
+    ''' View of the page visited before the current one, or Nothing.
+    ''' </summary>
+    Public ReadOnly Property PreviousView As String
+        Get
+            SyncLock m_SyncLock
+                If m_HistoryIndex < 1 Then Return Nothing
+                Return m_History(m_HistoryIndex - 1).View
+            End SyncLock
+        End Get
+    End Property
+
+    Public Function GetMostRecentlyUsedViewModelForViewOfType(View As String) As ViewModelBase
+        SyncLock m_SyncLock
+            For i = m_HistoryIndex To 0 Step -1
+                If m_History(i).View = View Then Return m_History(i).ViewModel
+            Next
+        End SyncLock
+        Return Nothing
+    End Function
+#End Region
+
+#Region "Navigation"
+    ''' <summary>
+    ''' Shows View (with ViewModel as its data context, when given). A dirty current page is
+    ''' first offered for saving unless IgnoreDirtyPageMessage; OnNavigated runs once the new page
+    ''' is current.
+    ''' </summary>
+    Public Sub Navigate(View As String, Optional ViewModel As ViewModelBase = Nothing, Optional ContextObject As ModelBase = Nothing,
+                        Optional AddToHistory As Boolean = True, Optional OnNavigated As Action = Nothing, Optional Shell As Shells? = Nothing,
+                        Optional IgnoreDirtyPageMessage As Boolean = False)
+        Dim DoNavigate As Action = Sub() ShowPage(New NavigationObject With {.View = View, .ViewModel = ViewModel, .ContextObject = ContextObject, .InTime = TormevoDateTime.Now},
+                                                  AddToHistory, OnNavigated, Shell)
+        If IgnoreDirtyPageMessage OrElse Not ShowSaveChangesWarning(DoNavigate) Then DoNavigate()
+    End Sub
+
+    Public Sub NavigateBack(Optional ViewModel As ViewModelBase = Nothing)
+        Dim Target As NavigationObject
+        SyncLock m_SyncLock
+            If m_HistoryIndex < 1 Then Return
+            Target = m_History(m_HistoryIndex - 1)
+        End SyncLock
+        Dim DoNavigate As Action = Sub()
+                                       SyncLock m_SyncLock
+                                           m_HistoryIndex -= 1
+                                       End SyncLock
+                                       ShowPage(Target, False, Nothing, Nothing)
+                                   End Sub
+        If Not ShowSaveChangesWarning(DoNavigate) Then DoNavigate()
+    End Sub
+
+    Public Sub NavigateForward()
+        Dim Target As NavigationObject
+        SyncLock m_SyncLock
+            If m_HistoryIndex >= m_History.Count - 1 Then Return
+            Target = m_History(m_HistoryIndex + 1)
+        End SyncLock
+        Dim DoNavigate As Action = Sub()
+                                       SyncLock m_SyncLock
+                                           m_HistoryIndex += 1
+                                       End SyncLock
+                                       ShowPage(Target, False, Nothing, Nothing)
+                                   End Sub
+        If Not ShowSaveChangesWarning(DoNavigate) Then DoNavigate()
+    End Sub
+
+    ''' <summary>
+    ''' Carries out the navigation held back by the save-changes question.
+    ''' </summary>
+    Public Sub ResumeNavigate()
+        Dim Pending As Action
+        SyncLock m_SyncLock
+            Pending = m_PendingNavigation
+            m_PendingNavigation = Nothing
+        End SyncLock
+        If Pending IsNot Nothing Then Pending()
+    End Sub
+
+    ''' <summary>
+    ''' Asks whether to save a dirty current page. Yes saves it through ISavable (and holds the
+    ''' navigation when the save fails), No keeps it among DirtyPages, Cancel stays on the page.
+    ''' Returns True when Navigation must not run now.
+    ''' </summary>
+    Protected Function ShowSaveChangesWarning(Navigation As Action) As Boolean
+        Dim Page = CurrentPage
+        If Page Is Nothing OrElse Page.ViewModel Is Nothing OrElse Not Page.ViewModel.PageIsDirty Then Return False
+        Select Case MessageBoxHelper.AskToSaveChanges()
+            Case MessageBoxResult.Yes
+                Dim Savable = TryCast(Page.ViewModel, ISavable)
+                If Savable IsNot Nothing AndAlso Savable.Validate() AndAlso Savable.Save() Then Return False
+                SyncLock m_SyncLock
+                    m_PendingNavigation = Navigation
+                End SyncLock
+                Return True
+            Case MessageBoxResult.No
+                SyncLock m_SyncLock
+                    If Not m_DirtyPages.Any(Function(_D) _D.IsSameAs(Page)) Then m_DirtyPages.Add(Page)
+                End SyncLock
+                Return False
+            Case Else
+                Return True
+        End Select
+    End Function
+
+    Private Sub ShowPage(Page As NavigationObject, AddToHistory As Boolean, OnNavigated As Action, Shell As Shells?)
+        SyncLock m_SyncLock
+            Dim Leaving = CurrentPage
+            If Leaving IsNot Nothing Then Leaving.OutTime = TormevoDateTime.Now
+            If AddToHistory Then
+                ' A new page drops the pages that were ahead of the current one.
+                If m_HistoryIndex < m_History.Count - 1 Then m_History.RemoveRange(m_HistoryIndex + 1, m_History.Count - m_HistoryIndex - 1)
+                m_History.Add(Page)
+                m_HistoryIndex = m_History.Count - 1
+            End If
+        End SyncLock
+        EventAggregatorservice.EventService.GetEvent(Of NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
+        If OnNavigated IsNot Nothing Then OnNavigated()
+    End Sub
+
+    Protected Sub StartAsynchronousTasksOnNonUIThread(Work As Action)
+        Task.Factory.StartNew(Work)
+    End Sub
+#End Region
+
+End Class
