@@ -10,10 +10,6 @@ Public Interface ICalendarSummary
     ''' </summary>
     Sub ClearResources(ByRef ResourceDayList As IList(Of IResourceDay))
     Sub ClearResourcesWithChildren()
-    Function HasSelectedNode() As Boolean
-    Sub SelectTopNode()
-    Sub RaisePropertyChanged()
-    Sub RaisePropertyChanged(ParamArray PropertyNames() As String)
 
     Property ID As Guid
     ReadOnly Property ResourceDaysWithAllChildren As IList(Of IResourceDay)

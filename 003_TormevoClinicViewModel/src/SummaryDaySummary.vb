@@ -456,7 +456,7 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
         AddHandler m_nodeList.CollectionChanged, AddressOf OnNodeColectionChanged
     End Sub
 
-    Public Function HasSelectedNode() As Boolean Implements ICalendarSummary.HasSelectedNode
+    Public Function HasSelectedNode() As Boolean
         ' Returns on the first shown node. The NodeList notification is raised only when no
         ' node is shown.
         If Me.NodeList.Count > 0 Then
@@ -470,7 +470,7 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
         Return False
     End Function
 
-    Public Sub SelectTopNode() Implements ICalendarSummary.SelectTopNode
+    Public Sub SelectTopNode()
         'First de-select any selected node.
         If Me.NodeList.Count > 0 Then
             ' Every node is deselected first. Then each node of type Summary is shown, not
@@ -497,11 +497,11 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
 #End Region
 
 #Region "Helpers"
-    Public Overloads Sub RaisePropertyChanged() Implements ICalendarSummary.RaisePropertyChanged
+    Public Overloads Sub RaisePropertyChanged()
         MyBase.RaisePropertyChanged()
     End Sub
 
-    Public Overloads Sub RaisePropertyChanged(ParamArray PropertyNames() As String) Implements ICalendarSummary.RaisePropertyChanged
+    Public Overloads Sub RaisePropertyChanged(ParamArray PropertyNames() As String)
         MyBase.RaisePropertyChanged(PropertyNames)
     End Sub
 
