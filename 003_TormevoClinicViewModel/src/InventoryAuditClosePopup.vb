@@ -1,0 +1,19 @@
+''' <summary>
+''' Popup that closes an inventory audit; PopupClosed passes where to go next.
+''' </summary>
+Public Class InventoryAuditClosePopup
+    Inherits ViewModelBase
+
+    Public Event PopupClosed(ByVal navigateTo As Object)
+
+    Private m_ShowPopup As Boolean
+    Public Property ShowPopup As Boolean
+        Get
+            Return m_ShowPopup
+        End Get
+        Set(value As Boolean)
+            m_ShowPopup = value
+            RaisePropertyChanged("ShowPopup")
+        End Set
+    End Property
+End Class
