@@ -1,0 +1,6 @@
+''' <summary>
+''' A nutrition education topic with the contacts it was taught in.
+''' </summary>
+Public Class NutritionEducationTopicVM
+    Inherits ViewModelBase
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' The social contacts of an application, as shown in the family eco-social summary.
+''' </summary>
+Public Class SocialContactHistoryVM
+    Inherits ViewModelBase
+End Class

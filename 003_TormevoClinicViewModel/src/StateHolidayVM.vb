@@ -1,0 +1,6 @@
+''' <summary>
+''' One holiday of the state, local agency or clinic calendar.
+''' </summary>
+Public Class StateHolidayVM
+    Inherits ViewModelBase
+End Class
