@@ -1,0 +1,13 @@
+Namespace Tormevo.Model.His
+    ''' <summary>
+    ''' mailaddress record, as the view models read it.
+    ''' </summary>
+    Public Class mailaddress
+        Public Property street1 As String
+        Public Property street2 As String
+        Public Property city As String
+        Public Property state As Tormevo.Model.Lookup.State
+        Public Property zipcode As Tormevo.Model.ZipCode
+        Public Property datecaptured As String
+    End Class
+End Namespace

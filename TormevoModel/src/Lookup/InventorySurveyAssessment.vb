@@ -1,0 +1,8 @@
+Namespace Tormevo.Model.Lookup
+    ''' <summary>
+    ''' Inventory Survey Assessment lookup value, as the view models read it.
+    ''' </summary>
+    Public Class InventorySurveyAssessment
+        Inherits LookupBase
+    End Class
+End Namespace

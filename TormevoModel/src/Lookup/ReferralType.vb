@@ -1,0 +1,8 @@
+Namespace Tormevo.Model.Lookup
+    ''' <summary>
+    ''' Referral Type lookup value, as the view models read it.
+    ''' </summary>
+    Public Class ReferralType
+        Inherits LookupBase
+    End Class
+End Namespace

@@ -1,0 +1,12 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Holiday record, as the view models read it.
+    ''' </summary>
+    Public Class Holiday
+        Public Property HolidayDate As Date
+        Public Property ClinicID As Integer
+        Public Property LocalAgencyID As Integer
+        Public Property StateAgencyID As Integer
+        Public Property Name As String
+    End Class
+End Namespace

@@ -1,0 +1,20 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Income Contact record, as the view models read it.
+    ''' </summary>
+    Public Class IncomeContact
+        Public Property AdjunctDetails As String
+        Public Property FamilyCount As Integer
+        Public Property IsAdjunctEligible As Boolean?
+        Public Property IsIncomeEligible As Boolean?
+        Public Property lkZeroIncomeReasonID As Integer?
+        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property ContactDate As Date
+        Public Property TotalIncome As Decimal?
+        Public Property TotalIncomeFrequency As Lookup.TotalIncomeFrequency
+        Public Property IsFamilyEligible As Boolean
+        Public Property FamilyIncomeProofVerified As String
+        Public Property IncomeEligibleAmount As Decimal
+        Public Property ContactStaffAppUser As AppUser
+    End Class
+End Namespace

@@ -1,0 +1,16 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Inventory Audit Invoice record, as the view models read it.
+    ''' </summary>
+    Public Class InventoryAuditInvoice
+        Inherits ModelBase
+
+        Public Property CommentThreadID As Integer?
+        Public Property DateReceived As Date
+        Public Property FormulaSupplierID As Integer
+        Public Property GrocerySupplierID As Integer
+        Public Property InventoryAuditDetailID As Integer
+        Public Property QuantityReceived As String
+        Public Property WholeSalerName As String
+    End Class
+End Namespace

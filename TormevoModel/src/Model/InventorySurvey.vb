@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Inventory Survey record, as the view models read it.
+    ''' </summary>
+    Public Class InventorySurvey
+        Inherits ModelBase
+
+        Public Property OpenedDate As Date
+        Public Property CompletedDate As Date
+        Public Property InventorySurveyAssessment As Lookup.InventorySurveyAssessment
+        Public Property SurveyStatus As String
+        Public Property CompletedByAppUserID As Integer?
+    End Class
+End Namespace

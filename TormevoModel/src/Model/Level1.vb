@@ -1,0 +1,7 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Level1 record, as the view models read it.
+    ''' </summary>
+    Public Class Level1
+    End Class
+End Namespace

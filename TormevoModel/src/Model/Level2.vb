@@ -1,0 +1,7 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Level2 record, as the view models read it.
+    ''' </summary>
+    Public Class Level2
+    End Class
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Level3 record, as the view models read it.
+    ''' </summary>
+    Public Class Level3
+    End Class
+End Namespace

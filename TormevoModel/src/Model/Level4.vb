@@ -1,0 +1,7 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Level4 record, as the view models read it.
+    ''' </summary>
+    Public Class Level4
+    End Class
+End Namespace

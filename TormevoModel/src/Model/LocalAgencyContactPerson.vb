@@ -1,0 +1,13 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Local Agency Contact Person record, as the view models read it.
+    ''' </summary>
+    Public Class LocalAgencyContactPerson
+        Public Property Person As Person
+        Public Property PrimaryTelephone As String
+        Public Property PrimaryTelephoneID As Integer
+        Public Property Title As String
+        Public Property Telephones As String
+        Public Property PersonID As Integer
+    End Class
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Manual Template record, as the view models read it.
+    ''' </summary>
+    Public Class ManualTemplate
+        Inherits ModelBase
+
+        Public Property FoodClassificationID As Integer?
+        Public Property Name As String
+    End Class
+End Namespace

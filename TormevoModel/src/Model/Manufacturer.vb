@@ -1,0 +1,16 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Manufacturer record, as the view models read it.
+    ''' </summary>
+    Public Class Manufacturer
+        Inherits ModelBase
+
+        Public Property Address2 As Address
+        Public Property Address1 As Address
+        Public Property Name As String
+        Public Property City As String
+        Public Property State As Lookup.State
+        Public Property Zip As String
+        Public Property ctManufacturerTypeID As Integer
+    End Class
+End Namespace

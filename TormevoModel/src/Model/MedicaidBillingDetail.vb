@@ -1,0 +1,26 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Medicaid Billing Detail record, as the view models read it.
+    ''' </summary>
+    Public Class MedicaidBillingDetail
+        Inherits ModelBase
+
+        Public Property Status As String
+        Public Property OriginalStatus As String
+        Public Property ctMedicaidBillingDetailStatusID As Integer
+        Public Property IndividualID As Integer
+        Public Property ParticipationMonth As ParticipationMonth
+        Public Property BilledDate As Date
+        Public Property RedemptionDate As Date
+        Public Property Procedure As String
+        Public Property Icd9 As String
+        Public Property IndividualName As String
+        Public Property QuantityIssued As String
+        Public Property QuantityRedeemed As String
+        Public Property RedemptionAmount As Decimal
+        Public Property MedicaidCode As String
+        Public Property RequestedAmount As Decimal
+        Public Property PaidAmount As Decimal
+        Public Property MedicaidResponseCode As String
+    End Class
+End Namespace

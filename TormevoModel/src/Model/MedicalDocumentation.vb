@@ -1,0 +1,18 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Medical Documentation record, as the view models read it.
+    ''' </summary>
+    Public Class MedicalDocumentation
+        Inherits ModelBase
+
+        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property EffectiveDate As Date
+        Public Property ExpirationDate As Date
+        Public Property MedicalReason As String
+        Public Property ActivityId As Integer
+        Public Property ActivityDescription As String
+        Public Property IndividualName As String
+        Public Property WICStaffNameModified As String
+        Public Property MedicalDocumentationDetails As String
+    End Class
+End Namespace

@@ -1,0 +1,22 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Monitoring Visit record, as the view models read it.
+    ''' </summary>
+    Public Class MonitoringVisit
+        Inherits ModelBase
+
+        Public Property CommentThreadID As Integer?
+        Public Property MonitoringVisitAssessment As Lookup.MonitoringVisitAssessment
+        Public Property CompletedDate As Date
+        Public Property CompletedByAppUserID As Integer?
+        Public Property ctMonitoringVisitAssessmentID As Integer
+        Public Property VendorID As Integer
+        Public Property DateOfVisit As Date
+        Public Property lkMonitoringVisitStatusID As Integer
+        Public Property lkMonitoringVisitTypeID As Integer
+        Public Property ClosedByAppUserID As Integer
+        Public Property ReopenedByAppUserID As Integer
+        Public Property ReopenedDate As Date
+        Public Property MonitoringVisitType As Lookup.MonitoringVisitType
+    End Class
+End Namespace

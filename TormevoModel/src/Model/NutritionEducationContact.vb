@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Nutrition Education Contact record, as the view models read it.
+    ''' </summary>
+    Public Class NutritionEducationContact
+        Public Property Individual As Individual
+        Public Property NutritionEducationContactRefusals As List(Of NutritionEducationContactRefusal)
+        Public Property IndividualID As Integer
+        Public Property ContactStaffAppUser As AppUser
+        Public Property ContactDate As Date
+        Public Property WasNutritionEducationOffered As Boolean
+        Public Property IsHighRisk As Boolean
+        Public Property NutritionEducationContactDetails As List(Of NutritionEducationContactDetail)
+    End Class
+End Namespace

@@ -1,0 +1,19 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Nutrition Education Topic record, as the view models read it.
+    ''' </summary>
+    Public Class NutritionEducationTopic
+        Inherits ModelBase
+
+        Public Property NutritionEducationTopicCategories As List(Of NutritionEducationTopicCategory)
+        Public Property Subject As String
+        Public Property IsFamilyTopic As Boolean
+        Public Property NutritionEducationTopicMethods As List(Of NutritionEducationTopicMethod)
+        Public Property NutritionEducationTopicProviders As List(Of NutritionEducationTopicProvider)
+        Public Property Description As String
+        Public Property IsActive As Boolean
+        Public Property Type As String
+        Public Property NutritionEducationTypeID As Integer
+        Public Property Clinic As Clinic
+    End Class
+End Namespace

@@ -1,0 +1,13 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Nutrition Education Topic Provider record, as the view models read it.
+    ''' </summary>
+    Public Class NutritionEducationTopicProvider
+        Inherits ModelBase
+
+        Public Property Provider As String
+        Public Property ExternalCode As String
+        Public Property NutritionEducationTopic As NutritionEducationTopic
+        Public Property IsIntegrated As Boolean
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Nutritional Education Provider record, as the view models read it.
+    ''' </summary>
+    Public Class NutritionalEducationProvider
+        Inherits ModelBase
+
+        Public Property IsIntegrated As Boolean
+        Public Property Name As String
+        Public Property Description As String
+        Public Property WebsiteURL As String
+        Public Property IsActive As Boolean
+    End Class
+End Namespace

@@ -1,0 +1,25 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Organization record, as the view models read it.
+    ''' </summary>
+    Public Class Organization
+        Inherits ModelBase
+
+        Public Property PhysicalAddress As Address
+        Public Property MailingAddress As Address
+        Public Property ContactPerson As String
+        Public Property Name As String
+        Public Property ContactPersonID As Integer
+        Public Property PhysicalAddressID As Integer
+        Public Property MailingAddressID As Integer
+        Public Property ReferralType As Lookup.ReferralType
+        Public Property TelephoneNumber As String
+        Public Property WebsiteURL As String
+        Public Property Comments As List(Of Comment)
+        Public Property IsEligible As Boolean
+        Public Property OnOrganizationSelectionChanged As String
+        Public Property HoursOfOperations As String
+        Public Property IsActive As Boolean
+        Public Property Miles As String
+    End Class
+End Namespace

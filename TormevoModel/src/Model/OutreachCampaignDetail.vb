@@ -1,0 +1,7 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Outreach Campaign Detail record, as the view models read it.
+    ''' </summary>
+    Public Class OutreachCampaignDetail
+    End Class
+End Namespace

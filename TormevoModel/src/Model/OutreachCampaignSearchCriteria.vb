@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Outreach Campaign Search Criteria record, as the view models read it.
+    ''' </summary>
+    Public Class OutreachCampaignSearchCriteria
+        Inherits ModelBase
+
+        Public Property StartDate As Date?
+        Public Property LocalAgencyIDs As String
+        Public Property ClinicIDs As String
+        Public Property StateAgencyID As Integer?
+        Public Property Name As String
+        Public Property Description As String
+    End Class
+End Namespace

@@ -1,0 +1,12 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Past Nutrition Education Class Search Criteria record, as the view models read it.
+    ''' </summary>
+    Public Class PastNutritionEducationClassSearchCriteria
+        Public Property StartDate As Date
+        Public Property EndDate As Date
+        Public Property ClinicID As Integer
+        Public Property AppointmentStatusIDs As String
+        Public Property FamilyID As Integer
+    End Class
+End Namespace

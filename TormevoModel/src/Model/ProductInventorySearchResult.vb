@@ -1,0 +1,20 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Product Inventory Search Result record, as the view models read it.
+    ''' </summary>
+    Public Class ProductInventorySearchResult
+        Inherits ModelBase
+
+        Public Property ItemSearchResults As String
+        Public Property ProductProductTypeIsSerialized As String
+        Public Property ProductProductTypeName As String
+        Public Property ProductName As String
+        Public Property WarehouseID As Integer
+        Public Property QuantityOnHand As String
+        Public Property QuantityOnOrder As Integer
+        Public Property ReorderPoint As String
+        Public Property QuantityReserved As String
+        Public Property ProductID As Integer
+        Public Property LocationName As String
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Returned Formula Issued Food Instrument record, as the view models read it.
+    ''' </summary>
+    Public Class ReturnedFormulaIssuedFoodInstrument
+        Public Property FoodInstrument As FoodInstrument
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Returned Formula Void Food Instrument record, as the view models read it.
+    ''' </summary>
+    Public Class ReturnedFormulaVoidFoodInstrument
+        Public Property FoodInstrument As FoodInstrument
+    End Class
+End Namespace

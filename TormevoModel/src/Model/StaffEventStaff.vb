@@ -1,0 +1,9 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Staff Event Staff record, as the view models read it.
+    ''' </summary>
+    Public Class StaffEventStaff
+        Public Property WICStaff As WICStaff
+        Public Property WICStaffID As Integer
+    End Class
+End Namespace

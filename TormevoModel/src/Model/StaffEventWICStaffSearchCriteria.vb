@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Staff Event WICStaff Search Criteria record, as the view models read it.
+    ''' </summary>
+    Public Class StaffEventWICStaffSearchCriteria
+        Public Property ClinicIDs As String
+        Public Property LocalAgencyIDs As String
+        Public Property LocationContext As LocationContext
+        Public Property StaffFirstName As String
+        Public Property IsFirstNameExact As Boolean
+        Public Property StaffLastName As String
+        Public Property IsLastNameExact As Boolean
+        Public Property SateAgencyID As Integer
+    End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Template Applied record, as the view models read it.
+    ''' </summary>
+    Public Class TemplateApplied
+        Inherits ModelBase
+
+        Public Property TemplateTypeID As Integer
+        Public Property AppliedDateTime As Date
+        Public Property FromDate As Date
+        Public Property AppliedTemplateName As String
+        Public Property ApplyOptionData As String
+        Public Property TemplateAppliedDates As List(Of TemplateAppliedDate)
+    End Class
+End Namespace

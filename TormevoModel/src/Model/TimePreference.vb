@@ -1,0 +1,12 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Time Preference record, as the view models read it.
+    ''' </summary>
+    Public Class TimePreference
+        Inherits ModelBase
+
+        Public Property TimeValue As String
+        Public Property Clinic As Clinic
+        Public Property WicId As String
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Upc Nutrition Assessment Answer record, as the view models read it.
+    ''' </summary>
+    Public Class UpcNutritionAssessmentAnswer
+        Public Property UpcNutritionAssessmentQuestionID As Integer
+    End Class
+End Namespace

@@ -1,0 +1,19 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Appeal Hearing record, as the view models read it.
+    ''' </summary>
+    Public Class VendorAppealHearing
+        Inherits ModelBase
+
+        Public Property HearingReason As Lookup.HearingReason
+        Public Property HearingType As Lookup.HearingType
+        Public Property HearingOutcome As Lookup.HearingOutcome
+        Public Property RequestedDate As Date
+        Public Property ScheduledDate As Date
+        Public Property CommentThreadID As Integer?
+        Public Property OfficerLastName As String
+        Public Property OfficerFirstName As String
+        Public Property OfficerID As String
+        Public Property Location As String
+    End Class
+End Namespace

@@ -1,0 +1,16 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Authorization Step record, as the view models read it.
+    ''' </summary>
+    Public Class VendorAuthorizationStep
+        Public Property SystemDefinedVendorAuthorizationStepID As Integer
+        Public Property Comment As String
+        Public Property CompletedDatetime As Date?
+        Public Property UserDefinedVendorAuthorizationStep As Lookup.UserDefinedVendorAuthorizationStep
+        Public Property CompletedByAppUserID As Integer
+        Public Property VendorAuthorizationID As Integer
+        Public Property SystemDefinedVendorAuthorizationStep As Lookup.SystemDefinedVendorAuthorizationStep
+        Public Property VendorAuthorizationStepID As Integer
+        Public Property IsFinished As Boolean
+    End Class
+End Namespace

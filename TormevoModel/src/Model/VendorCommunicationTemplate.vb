@@ -1,0 +1,12 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Communication Template record, as the view models read it.
+    ''' </summary>
+    Public Class VendorCommunicationTemplate
+        Inherits ModelBase
+
+        Public Property Location As String
+        Public Property Name As String
+        Public Property PrintOnly As String
+    End Class
+End Namespace

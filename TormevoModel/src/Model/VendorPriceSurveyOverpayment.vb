@@ -1,0 +1,32 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Price Survey Overpayment record, as the view models read it.
+    ''' </summary>
+    Public Class VendorPriceSurveyOverpayment
+        Inherits ModelBase
+
+        Public Property Vendor As Vendor
+        Public Property Communication As String
+        Public Property FoodInstrumentOverpaymentList As String
+        Public Property Email As String
+        Public Property Print As String
+        Public Property Overpayment As String
+        Public Property ParentEmailAddress As String
+        Public Property ContactEmailAddress As String
+        Public Property ctCommunicationPreferenceID As Integer
+        Public Property MailingAddress2 As Address
+        Public Property ParentAddress2 As Address
+        Public Property WicID As String
+        Public Property Parent As String
+        Public Property Name As String
+        Public Property StatusDisplay As String
+        Public Property MailingAddress1 As Address
+        Public Property MailingCity As String
+        Public Property MailingStateAbbreviation As String
+        Public Property MailingZipCode As ZipCode
+        Public Property ParentAddress1 As Address
+        Public Property ParentCity As String
+        Public Property ParentMailingStateAbbreviation As String
+        Public Property ParentZipCode As ZipCode
+    End Class
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Risk Analysis FIType record, as the view models read it.
+    ''' </summary>
+    Public Class VendorRiskAnalysisFIType
+        Inherits ModelBase
+
+        Public Property Details As String
+    End Class
+End Namespace

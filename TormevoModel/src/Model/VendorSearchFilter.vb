@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Search Filter record, as the view models read it.
+    ''' </summary>
+    Public Class VendorSearchFilter
+        Public Property Probationable As String
+        Public Property StartRow As String
+        Public Property RecordsPerPage As String
+        Public Property SortFields As String
+    End Class
+End Namespace

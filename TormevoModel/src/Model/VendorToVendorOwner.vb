@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor To Vendor Owner record, as the view models read it.
+    ''' </summary>
+    Public Class VendorToVendorOwner
+        Public Property VendorOwner As VendorOwner
+        Public Property IsActive As Boolean
+        Public Property PercentOwned As String
+    End Class
+End Namespace

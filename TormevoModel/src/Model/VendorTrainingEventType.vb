@@ -1,0 +1,24 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Training Event Type record, as the view models read it.
+    ''' </summary>
+    Public Class VendorTrainingEventType
+        Inherits ModelBase
+
+        Public Property DisplayOrder As Integer
+        Public Property ClinicID As Integer
+        Public Property IncreamentalDuration As String
+        Public Property DefaultTime As DateTime
+        Public Property MinimumTime As DateTime
+        Public Property MaximumTime As DateTime
+        Public Property ProviderStartTime As DateTime
+        Public Property ProviderEndTime As DateTime
+        Public Property Name As String
+        Public Property IsAvailableOpenAccess As Boolean
+        Public Property IsAvailableOnline As Boolean
+        Public Property IsOverbookingAllowed As Boolean
+        Public Property IsNonWic As Boolean
+        Public Property IsSystemDefined As Boolean
+        Public Property IsNutritionEducationSubType As Boolean
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Vendor Violation record, as the view models read it.
+    ''' </summary>
+    Public Class VendorViolation
+        Inherits ModelBase
+
+        Public Property ViolationID As Integer
+        Public Property AssessmentSummary As String
+        Public Property OverrideReason As String
+        Public Property Violation As Violation
+        Public Property StaffEventID As Integer
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Woman Medical Health Condition record, as the view models read it.
+    ''' </summary>
+    Public Class WomanMedicalHealthCondition
+        Public Property HealthCondition As Lookup.HealthCondition
+    End Class
+End Namespace

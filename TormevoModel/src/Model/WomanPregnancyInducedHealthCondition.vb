@@ -1,0 +1,8 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' Woman Pregnancy Induced Health Condition record, as the view models read it.
+    ''' </summary>
+    Public Class WomanPregnancyInducedHealthCondition
+        Public Property HealthCondition As Lookup.HealthCondition
+    End Class
+End Namespace
