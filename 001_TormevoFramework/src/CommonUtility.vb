@@ -7,18 +7,18 @@ Public NotInheritable Class CommonUtility
     End Sub
 
     ''' <summary>
-    ''' Encrypts Content with Key (TripleDES) and escapes the Base64 text so it can travel in a
+    ''' Encrypts Content with Key (Rijndael) and escapes the Base64 text so it can travel in a
     ''' query string or a credential.
     ''' </summary>
     Public Shared Function GetEncryptedQueryString(Content As String, Key As String) As String
-        Return Uri.EscapeDataString(Encryption.TripleDES.Encrypt(Content, Key))
+        Return Uri.EscapeDataString(Encryption.Rijndael.Encrypt(Content, Key))
     End Function
 
     ''' <summary>
     ''' Reverses GetEncryptedQueryString. A wrong key throws DecryptionException.
     ''' </summary>
     Public Shared Function GetDecryptedQueryString(EncryptedContent As String, Key As String) As String
-        Return Encryption.TripleDES.Decrypt(Uri.UnescapeDataString(EncryptedContent), Key)
+        Return Encryption.Rijndael.Decrypt(Uri.UnescapeDataString(EncryptedContent), Key)
     End Function
 
     ''' <summary>

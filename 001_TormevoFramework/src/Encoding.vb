@@ -115,7 +115,7 @@ Public NotInheritable Class Encoding
     ''' <param name="Value">The value to decode.</param>
     ''' <returns>The XML decoded value.</returns>
     Public Shared Function XMLDecode(ByVal Value As String) As String
-        Return Value.Replace("&amp;", "&").Replace("&apos;", "'").Replace("&quot;", """").Replace("&lt;", "<").Replace("&gt;", ">")
+        Return Value.Replace("&apos;", "'").Replace("&quot;", """").Replace("&lt;", "<").Replace("&gt;", ">").Replace("&amp;", "&")
     End Function
 #End Region
 

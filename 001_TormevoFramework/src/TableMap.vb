@@ -29,7 +29,7 @@ Public Class TableMap
 
     Public Sub AddMappingRulesForMultipleColumnsInASingleRow(ByVal identifierMappingFunction As Func(Of Integer, String), ByVal startingIdentifier As Integer, ByVal startingOrder As Integer, ByVal row As Integer, ByVal startingColumn As Integer, ByVal columnCount As Integer)
         Dim order = startingOrder
-        For columnOffset As Integer = 0 To columnCount - 1
+        For Each columnOffset As Integer In Enumerable.Range(0, columnCount)
             order += 1
 
             Dim identifier = identifierMappingFunction(startingIdentifier + columnOffset)
@@ -39,7 +39,7 @@ Public Class TableMap
 
     Public Sub AddMappingRulesForCalculatedRow(ByVal identifierMappingFunction As Func(Of Integer, String), ByVal startingIdentifier As Integer, ByVal startingOrder As Integer, ByVal startingColumn As Integer, ByVal columnCount As Integer, ByVal calculation As Func(Of Data.DataTable, Integer, String))
         Dim order = startingOrder
-        For columnOffset As Integer = 0 To columnCount - 1
+        For Each columnOffset As Integer In Enumerable.Range(0, columnCount)
             order += 1
 
             Dim identifier = identifierMappingFunction(startingIdentifier + columnOffset)
