@@ -290,7 +290,7 @@ Public Class FileBuilder
         aDecimalValue = CDec(aDecimalValue * CDbl(10) ^ aDecimalPlaces)
         aDecimalValue = Math.Round(aDecimalValue)
         aDecimalValue = CDec(aDecimalValue / (CDbl(10) ^ aDecimalPlaces))
-        aStringValue = aDecimalValue.ToString
+        aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         ' With IncludeDecimal set to false the point is dropped, so the figure carries implied
         ' decimals: 12.35 is written as 1235. Only "." is removed, and ToString here follows the
@@ -357,7 +357,7 @@ Public Class FileBuilder
         aDecimalValue = CSng(aDecimalValue * CDbl(10) ^ aDecimalPlaces)
         aDecimalValue = CSng(Math.Round(aDecimalValue))
         aDecimalValue = CSng(aDecimalValue / (CDbl(10) ^ aDecimalPlaces))
-        aStringValue = aDecimalValue.ToString
+        aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then
             If aColumn.Attributes("IncludeDecimal").Value.ToString.ToLower = "false" Then
@@ -420,7 +420,7 @@ Public Class FileBuilder
         aDecimalValue = Value * CDbl(10) ^ aDecimalPlaces
         aDecimalValue = CDbl(Math.Round(aDecimalValue))
         aDecimalValue = CDbl(aDecimalValue / (CDbl(10) ^ aDecimalPlaces))
-        aStringValue = aDecimalValue.ToString
+        aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then
             If aColumn.Attributes("IncludeDecimal").Value.ToString.ToLower = "false" Then
