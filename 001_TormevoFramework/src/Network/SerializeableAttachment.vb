@@ -41,7 +41,7 @@ Public Class SerializeableAttachment
 
     Public Function GetAttachment() As Attachment
         Dim a As Attachment = New Attachment(New MemoryStream(Me.Content), Me.ContentType.GetContentType())
-        a.ContentId = Me.ContentId
+        If Me.ContentId IsNot Nothing Then a.ContentId = Me.ContentId
         a.Name = Me.Name
         a.TransferEncoding = Me.TransferEncoding
         Return a
