@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property ReportsToAppPermission As AppPermission
         Public Property ReportNotes As String
         Public Property Description As String
-        Public Property ReportType As String
+        Public Property ReportType As ReportType
         Public Property HasPermission As Boolean
     End Class
 End Namespace

@@ -1,4 +1,4 @@
-Namespace Tormevo.Model
+Namespace Tormevo.Model.Lookup
     ''' <summary>
     ''' PotentialEligibleTypeEnum values the view models compare against.
     ''' </summary>
