@@ -7,7 +7,6 @@ Namespace Tormevo.Model
 
         Public Property GeographicAreaDefinitions As List(Of GeographicAreaDefinition)
         Public Property IsActive As Boolean
-        Public Property Slots As String
         Public Property Name As String
         Public Property Abbreviation As String
         Public Property GeographicAreaUnitID As Integer

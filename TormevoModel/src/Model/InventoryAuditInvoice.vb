@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property FormulaSupplierID As Integer
         Public Property GrocerySupplierID As Integer
         Public Property InventoryAuditDetailID As Integer
-        Public Property QuantityReceived As String
+        Public Property QuantityReceived As Integer
         Public Property WholeSalerName As String
     End Class
 End Namespace

@@ -15,8 +15,8 @@ Namespace Tormevo.Model
         Public Property Procedure As String
         Public Property Icd9 As String
         Public Property IndividualName As String
-        Public Property QuantityIssued As String
-        Public Property QuantityRedeemed As String
+        Public Property QuantityIssued As Integer
+        Public Property QuantityRedeemed As Integer
         Public Property RedemptionAmount As Decimal
         Public Property MedicaidCode As String
         Public Property RequestedAmount As Decimal

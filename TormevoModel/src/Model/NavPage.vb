@@ -12,7 +12,6 @@ Namespace Tormevo.Model
         Public Property DisplayOrder As Integer
         Public Property AllowDisconnected As Boolean
         Public Property NavModule As Lookup.NavModule
-        Public Property SelectionChanged As String
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String

@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property AppointmentSlotTypeID As Integer?
         Public Property PreferredTime As DateTime
         Public Property SelectedDays As Integer
-        Public Property IncludeOverbookingSlots As String
+        Public Property IncludeOverbookingSlots As Boolean
         Public Property ParticipantID As String
         Public Property WicID As String
         Public Property FirstName As String
@@ -20,9 +20,9 @@ Namespace Tormevo.Model
         Public Property IsLastNameExact As Boolean
         Public Property DateOfBirth As Date
         Public Property GenericWICStaffID As Integer
-        Public Property EducationTopicIDs As String
+        Public Property EducationTopicIDs As List(Of Integer)
         Public Property HighRisk As String
-        Public Property RequiredSpecialNeedIDs As String
+        Public Property RequiredSpecialNeedIDs As List(Of Integer)
         Public Property NotFetchClosedClass As String
         Public Property GenericStaffID As Integer
         Public Property AppointmentTypeSearchFilters As String

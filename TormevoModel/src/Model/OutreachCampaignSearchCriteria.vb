@@ -6,8 +6,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property StartDate As Date?
-        Public Property LocalAgencyIDs As String
-        Public Property ClinicIDs As String
+        Public Property LocalAgencyIDs As List(Of Integer)
+        Public Property ClinicIDs As List(Of Integer)
         Public Property StateAgencyID As Integer?
         Public Property Name As String
         Public Property Description As String

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class PastAppointmentSearchCriteria
         Public Property StartDate As Date
         Public Property EndDate As Date
-        Public Property AppointmentStatusIDs As String
+        Public Property AppointmentStatusIDs As List(Of Integer)
         Public Property ClinicID As Integer
         Public Property FamilyID As Integer
     End Class

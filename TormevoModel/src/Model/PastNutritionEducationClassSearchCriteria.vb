@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property EndDate As Date
         Public Property ClinicID As Integer
-        Public Property AppointmentStatusIDs As String
+        Public Property AppointmentStatusIDs As List(Of Integer)
         Public Property FamilyID As Integer
     End Class
 End Namespace

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Potential Eligible Detail Filter record, as the view models read it.
     ''' </summary>
     Public Class PotentialEligibleDetailFilter
-        Public Property ExcludedIDs As String
+        Public Property ExcludedIDs As List(Of Integer)
         Public Property ZipCode As ZipCode
         Public Property PotentialEligibleID As Integer
         Public Property WicCategoryID As Integer

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Price Survey Search record, as the view models read it.
     ''' </summary>
     Public Class PriceSurveySearch
-        Public Property LocalAgencyIds As String
+        Public Property LocalAgencyIds As List(Of Integer)
         Public Property VendorID As Integer
         Public Property VendorWicId As String
         Public Property EffectiveDateFrom As String

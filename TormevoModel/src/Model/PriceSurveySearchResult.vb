@@ -23,6 +23,6 @@ Namespace Tormevo.Model
         Public Property DaysSinceLastFoodBasketAnalysis As String
         Public Property VendorStoreTypeId As Integer
         Public Property VendorStoreTypeName As String
-        Public Property IsVendorSubmittedDisplay As Boolean
+        Public Property IsVendorSubmittedDisplay As String
     End Class
 End Namespace

@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property Notes As String
         Public Property MCHItemID As Integer
         Public Property Active As Boolean
-        Public Property ReorderPoint As String
+        Public Property ReorderPoint As Integer
         Public Property LeadTime As DateTime
         Public Property ProductTypeID As Integer
         Public Property Name As String

@@ -8,8 +8,8 @@ Namespace Tormevo.Model
         Public Property Warehouse As Warehouse
         Public Property Product As Product
         Public Property WarehouseID As Integer
-        Public Property QuantityOnHand As String
-        Public Property QuantityReserved As String
+        Public Property QuantityOnHand As Integer
+        Public Property QuantityReserved As Integer
         Public Property ProductID As Integer
     End Class
 End Namespace

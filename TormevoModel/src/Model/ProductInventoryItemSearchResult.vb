@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property InventoryStatusQuantity As Integer
         Public Property IsProductItemChecked As Boolean
         Public Property ProductIssuanceID As Integer
-        Public Property ItemQuantityIssued As String
+        Public Property ItemQuantityIssued As Integer
         Public Property ExpectedReturnDate As Date
         Public Property ProductID As Integer
         Public Property InventoryStatusName As String

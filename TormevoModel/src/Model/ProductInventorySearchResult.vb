@@ -10,10 +10,10 @@ Namespace Tormevo.Model
         Public Property ProductProductTypeName As String
         Public Property ProductName As String
         Public Property WarehouseID As Integer
-        Public Property QuantityOnHand As String
+        Public Property QuantityOnHand As Integer
         Public Property QuantityOnOrder As Integer
-        Public Property ReorderPoint As String
-        Public Property QuantityReserved As String
+        Public Property ReorderPoint As Integer
+        Public Property QuantityReserved As Integer
         Public Property ProductID As Integer
         Public Property LocationName As String
     End Class

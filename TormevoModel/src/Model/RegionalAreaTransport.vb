@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class RegionalAreaTransport
         Inherits ModelBase
 
-        Public Property ClinicIDs As String
+        Public Property ClinicIDs As List(Of Integer)
         Public Property Name As String
         Public Property DisplayName As String
         Public Property TelephoneNumber As String

@@ -12,6 +12,5 @@ Namespace Tormevo.Model
         Public Property Description As String
         Public Property CompletionDate As Date
         Public Property AppUserID As Integer
-        Public Property ModelEducation As String
     End Class
 End Namespace

@@ -3,8 +3,8 @@ Namespace Tormevo.Model
     ''' Staff Event WICStaff Search Criteria record, as the view models read it.
     ''' </summary>
     Public Class StaffEventWICStaffSearchCriteria
-        Public Property ClinicIDs As String
-        Public Property LocalAgencyIDs As String
+        Public Property ClinicIDs As List(Of Integer)
+        Public Property LocalAgencyIDs As List(Of Integer)
         Public Property LocationContext As LocationContext
         Public Property StaffFirstName As String
         Public Property IsFirstNameExact As Boolean

@@ -3,7 +3,6 @@ Namespace Tormevo.Model
     ''' Summary Day Summary record, as the view models read it.
     ''' </summary>
     Public Class SummaryDaySummary
-        Public Property CollectionChanged As String
         Public Property Items As List(Of Item)
         Public Property AppointmentAvailabilitySearchCriteria As AppointmentAvailabilitySearchCriteria
         Public Property NutritionEducationClassSearchCriteria As NutritionEducationClassSearchCriteria

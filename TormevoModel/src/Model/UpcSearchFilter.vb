@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property FoodSubCategoryID As Integer
         Public Property ManufacturerID As Integer
         Public Property PricingTierID As Integer
-        Public Property StartRow As String
+        Public Property StartRow As Integer
         Public Property TakeRecordCount As Integer
         Public Property SortFields As String
     End Class

@@ -12,7 +12,6 @@ Namespace Tormevo.Model
         Public Property ReauthorizationVendorAuthorization As VendorAuthorization
         Public Property ApplicationId As Integer
         Public Property CurrentPhysicalAddress As Address
-        Public Property CurrentVendorChangedEvent As String
         Public Property VendorContactPersons As List(Of VendorContactPerson)
         Public Property VendorSNAPId As Integer
         Public Property LocalAgencyID As Integer

@@ -14,12 +14,6 @@ Namespace Tormevo.Model
         Public Property LastName As String
         Public Property EmailAddress As String
         Public Property CancelButtonPressed As String
-        Public Property TempFirstName As String
-        Public Property TempLastName As String
-        Public Property TempTitle As String
-        Public Property TempEmailAddress As String
-        Public Property TempPhone As String
-        Public Property TempIsPrimary As String
         Public Property IsCorporate As Boolean
         Public Property PersonID As Integer
         Public Property PhoneID As Integer

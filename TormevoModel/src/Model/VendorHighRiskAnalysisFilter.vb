@@ -6,12 +6,12 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property EndDate As Date
         Public Property StateID As Integer
-        Public Property PeerGroupIDs As String
-        Public Property GeographicAreaIDs As String
-        Public Property StoreTypeIDs As String
-        Public Property FormulaSupplierIDs As String
+        Public Property PeerGroupIDs As List(Of Integer)
+        Public Property GeographicAreaIDs As List(Of Integer)
+        Public Property StoreTypeIDs As List(Of Integer)
+        Public Property FormulaSupplierIDs As List(Of Integer)
         Public Property Settings As String
-        Public Property FoodInstrumentTypeIDs As String
-        Public Property ExcludeVendorStatusIDs As String
+        Public Property FoodInstrumentTypeIDs As List(Of Integer)
+        Public Property ExcludeVendorStatusIDs As List(Of Integer)
     End Class
 End Namespace

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property Person As Person
         Public Property Phone As Phone
         Public Property Address As Address
-        Public Property PercentOwned As String
+        Public Property PercentOwned As Decimal
         Public Property IsActive As Boolean
         Public Property PersonID As Integer
         Public Property PhoneID As Integer

@@ -9,18 +9,18 @@ Namespace Tormevo.Model
         Public Property RandomlySelectedThreshold As Decimal
         Public Property LowVarianceInPriceName As String
         Public Property LowVarianceComparedToMaximumName As String
-        Public Property HighPercentAtSamePriceName As String
+        Public Property HighPercentAtSamePriceName As Decimal
         Public Property HighVarianceInFormulaPriceName As String
         Public Property HighAveragePriceInPeerGroupName As String
         Public Property HighAveragePriceComparedToMARName As String
         Public Property RedeemedPriceHigherThanListPriceName As String
-        Public Property HighPercentOfHighPricedchecksName As String
+        Public Property HighPercentOfHighPricedchecksName As Decimal
         Public Property HighVolumeOfWICBusinessName As String
         Public Property LowVolumeOfWICBusinessName As String
         Public Property VolumeOfWICBusinessName As String
         Public Property InappropiateVolumeChangeName As String
         Public Property HighIncreaseInVolumeOverTimeName As String
-        Public Property HighPercentOfGeographicAreaWICBusinessName As String
+        Public Property HighPercentOfGeographicAreaWICBusinessName As Decimal
         Public Property HighWICToTotalSalesRatioName As String
         Public Property HighWICToSNAPRatioName As String
         Public Property HighWICPlusSNAPToTotalSalesRatioName As String
@@ -29,7 +29,7 @@ Namespace Tormevo.Model
         Public Property TotalSalesOutsideServiceAreaName As Decimal
         Public Property HighHealthRiskRedemptionName As String
         Public Property ConsecutiveCheckNumbersName As String
-        Public Property HighPercentOfManualFoodInstrumentsName As String
+        Public Property HighPercentOfManualFoodInstrumentsName As Decimal
         Public Property ExcessiveNumberOfCheckErrorsName As String
         Public Property VendorWithSanctionsName As String
         Public Property RecordedInvestigationsName As String

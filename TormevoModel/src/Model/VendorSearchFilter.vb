@@ -4,8 +4,8 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class VendorSearchFilter
         Public Property Probationable As String
-        Public Property StartRow As String
-        Public Property RecordsPerPage As String
+        Public Property StartRow As Integer
+        Public Property RecordsPerPage As Integer
         Public Property SortFields As String
     End Class
 End Namespace

@@ -5,6 +5,6 @@ Namespace Tormevo.Model
     Public Class VendorToVendorOwner
         Public Property VendorOwner As VendorOwner
         Public Property IsActive As Boolean
-        Public Property PercentOwned As String
+        Public Property PercentOwned As Decimal
     End Class
 End Namespace

@@ -19,6 +19,5 @@ Namespace Tormevo.Model
         Public Property AgeInYear As Integer
         Public Property AgeInMonth As Integer
         Public Property AgeInDay As String
-        Public Property TreeNode As String
     End Class
 End Namespace
