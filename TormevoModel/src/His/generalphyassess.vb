@@ -4,8 +4,8 @@ Namespace Tormevo.Model.His
     ''' </summary>
     Public Class generalphyassess
         Public Property assessmentdate As String
-        Public Property height As Tormevo.Model.Length
-        Public Property weight As Tormevo.Model.Weight
+        Public Property height As String
+        Public Property weight As String
         Public Property diastolicbp As String
         Public Property systolicp As String
         Public Property assessmentdatebp As String

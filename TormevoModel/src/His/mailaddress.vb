@@ -6,8 +6,8 @@ Namespace Tormevo.Model.His
         Public Property street1 As String
         Public Property street2 As String
         Public Property city As String
-        Public Property state As Tormevo.Model.Lookup.State
-        Public Property zipcode As Tormevo.Model.ZipCode
+        Public Property state As String
+        Public Property zipcode As String
         Public Property datecaptured As String
     End Class
 End Namespace

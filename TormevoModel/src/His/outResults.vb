@@ -1,9 +1,18 @@
 Namespace Tormevo.Model.His
     ''' <summary>
-    ''' out Results record, as the view models read it.
+    ''' One result of the health information system look-up: its status and the person's
+    ''' addresses, assessments, lab results and appointments.
     ''' </summary>
     Public Class outResults
-        Public Property demographics As String
-        Public Property appointmentsxtimes As String
+        Public Property status As status()
+        Public Property homeaddress As homeaddress()
+        Public Property mailaddress As mailaddress()
+        Public Property generalphyassess As generalphyassess()
+        Public Property statelabtstrslts As statelabtstrslts()
+        Public Property inhouselabtstrslts As inhouselabtstrslts()
+        ' demographics and appointmentsxtimes are model developer A's types (A-F); typed as
+        ' Object until they exist.
+        Public Property demographics As Object
+        Public Property appointmentsxtimes As Object()
     End Class
 End Namespace
