@@ -10,5 +10,8 @@ Namespace Tormevo.Model
         Public Property OverrideReason As String
         Public Property Violation As Violation
         Public Property StaffEventID As Integer
+        Public Property VendorID As Integer
+        Public Property IsAssessed As Boolean
+        Public Property OverrideByUserId As Integer
     End Class
 End Namespace
