@@ -1,0 +1,11 @@
+Namespace Tormevo.Model.Lookup
+
+    ''' <summary>
+    ''' Application status lookup item.
+    ''' </summary>
+    Public Class ApplicationStatus
+        Inherits LookupBase
+
+    End Class
+
+End Namespace

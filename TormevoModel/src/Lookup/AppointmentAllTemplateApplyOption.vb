@@ -1,0 +1,11 @@
+Namespace Tormevo.Model.Lookup
+
+    ''' <summary>
+    ''' Appointment all template apply option lookup item.
+    ''' </summary>
+    Public Class AppointmentAllTemplateApplyOption
+        Inherits LookupBase
+
+    End Class
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Tormevo.Model.Lookup
+
+    ''' <summary>
+    ''' Customer service issue type lookup item.
+    ''' </summary>
+    Public Class CustomerServiceIssueType
+        Inherits LookupBase
+
+    End Class
+
+End Namespace

@@ -1,0 +1,75 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' The appointment and template vocabulary the scheduling screens share. Types declared here
+    ''' are also reachable as Tormevo.Model.X, since a module's members belong to its namespace.
+    ''' </summary>
+    Public Module AppointmentModule
+
+        ''' <summary>
+        ''' How long a template runs. The template lists compare it with AppointmentTemplateDurationTypeID.
+        ''' </summary>
+        Public Enum AppointmentTemplateDurationType
+            Undefined = 0
+            Day = 1
+            Week = 2
+            Session = 3
+            Shift = 4
+            SingleDayTemplates = Day
+            WeekTemplates = Week
+        End Enum
+
+        ''' <summary>
+        ''' The kinds of template kept by the template screens.
+        ''' </summary>
+        Public Enum TemplateType
+            HoursOfOperation = 1
+            ClinicHoursTemplate = 2
+            NumberBased = 3
+            NumberBasedAppointmentTemplates = 4
+            ResourceBased = 5
+            ResourceBasedAppointmentTemplates = 6
+            Asset = 7
+            AssetType = 8
+            NEClass = 9
+        End Enum
+
+        ''' <summary>
+        ''' Where a nutrition education class stands.
+        ''' </summary>
+        Public Enum NutritionEducationClassMode
+            Opened = 1
+            PartiallyConducted = 2
+            Complete = 3
+            Canceled = 4
+            NoShow = 5
+        End Enum
+
+        ''' <summary>
+        ''' A participant's attendance at a nutrition education class.
+        ''' </summary>
+        Public Enum NutritionEducationStatus
+            NotYetEntered = 1
+            Attend = 2
+            Attended = 3
+            Missed = 4
+            Reschedule = 5
+            PostponedCancelled = 6
+            PreviousSession = 7
+            CompletedAttended = 8
+            CompletedBrochure = 9
+        End Enum
+
+        ''' <summary>
+        ''' One row of a template list.
+        ''' </summary>
+        Public Class AppointmentTemplateListItem
+            Public Property ID As Integer
+            Public Property Name As String
+            Public Property AppointmentTemplateDurationTypeID As Integer
+            Public Property IsEnabled As Boolean
+        End Class
+
+    End Module
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Assessment question record, as the view models read it.
+    ''' </summary>
+    Public Class AssessmentQuestion
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Breast feeding contact complication record, as the view models read it.
+    ''' </summary>
+    Public Class BreastFeedingContactComplication
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

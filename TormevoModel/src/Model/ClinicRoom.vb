@@ -1,0 +1,18 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' A room of a clinic with the appointments it holds, for the clinic dashboard.
+    ''' </summary>
+    Public Class ClinicRoom
+        Inherits ModelBase
+
+        ''' <summary>
+        ''' One appointment booked in the room.
+        ''' </summary>
+        Public Class ClinicRoomDetail
+            Public Property AppointmentTime As Date
+        End Class
+
+    End Class
+
+End Namespace

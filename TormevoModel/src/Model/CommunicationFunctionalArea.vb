@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Communication functional area record, as the view models read it.
+    ''' </summary>
+    Public Class CommunicationFunctionalArea
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Delayed signature farmers market participation record, as the view models read it.
+    ''' </summary>
+    Public Class DelayedSignatureFarmersMarketParticipation
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

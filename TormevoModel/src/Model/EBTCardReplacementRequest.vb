@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' EBT card replacement request: request passed between the view models and the data services.
+    ''' </summary>
+    Public Class EBTCardReplacementRequest
+
+    End Class
+
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' EBT unlock PIN request: request passed between the view models and the data services.
+    ''' </summary>
+    Public Class EBTUnlockPINRequest
+
+    End Class
+
+End Namespace

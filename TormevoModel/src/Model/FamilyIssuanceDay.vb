@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Family issuance day record, as the view models read it.
+    ''' </summary>
+    Public Class FamilyIssuanceDay
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

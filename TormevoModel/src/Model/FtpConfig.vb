@@ -1,0 +1,11 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Ftp config record, as the view models read it.
+    ''' </summary>
+    Public Class FtpConfig
+        Inherits ModelBase
+
+    End Class
+
+End Namespace

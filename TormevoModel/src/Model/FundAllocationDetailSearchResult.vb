@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Fund allocation detail search result: result passed between the view models and the data services.
+    ''' </summary>
+    Public Class FundAllocationDetailSearchResult
+
+    End Class
+
+End Namespace
