@@ -1,9 +1,13 @@
 Namespace Tormevo.Model
 
     ''' <summary>
-    ''' EBT request response pair: result passed between the view models and the data services.
+    ''' One request sent to the EBT processor with the response it got back; the issuance screens
+    ''' show the failed ones.
     ''' </summary>
-    Public Class EBTRequestResponsePair
+    Public Class EBTRequestResponsePair(Of T)
+
+        Public Property Request As T
+        Public Property Response As EBTResponseMessage
 
     End Class
 
