@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class AdjunctProof
         Inherits LookupBase
 
+        Public Property AdjunctProgramID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class AlgorithmPlaceholder
         Inherits LookupBase
 
+        Public Property ctAlgorithmDomainID As Integer
+
     End Class
 
 End Namespace

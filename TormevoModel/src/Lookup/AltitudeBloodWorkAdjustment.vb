@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class AltitudeBloodWorkAdjustment
         Inherits LookupBase
 
+        Public Property Description As String
+
     End Class
 
 End Namespace

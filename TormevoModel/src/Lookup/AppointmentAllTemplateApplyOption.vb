@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class AppointmentAllTemplateApplyOption
         Inherits LookupBase
 
+        Public Property AppointmentTemplateDurationTypeID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class AppointmentRescheduleReason
         Inherits LookupBase
 
+        Public Property IsClinic As Boolean
+
     End Class
 
 End Namespace

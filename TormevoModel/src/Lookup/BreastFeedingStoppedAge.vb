@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class BreastFeedingStoppedAge
         Inherits LookupBase
 
+        Public Property BreastFeedingStoppedAgeInWeeks As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,19 @@ Namespace Tormevo.Model.Lookup
     Public Class CheckPosition
         Inherits LookupBase
 
+        Public Property Description As String
+        Public Property FontSize As Integer?
+        Public Property IsFixedWidth As Boolean
+        Public Property MaxLength As Length
+        Public Property Pitch As Object
+        Public Property [Type] As String
+        Public Property Value As Decimal
+        Public Property ctFontID As Integer?
+        Public Property ctFontStyleID As Integer?
+        Public Property ctFontWeightID As Integer?
+        Public Property xPosition As String
+        Public Property yPosition As String
+
     End Class
 
 End Namespace

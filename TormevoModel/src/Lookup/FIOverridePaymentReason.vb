@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class FIOverridePaymentReason
         Inherits LookupBase
 
+        Public Property SelectVendor As Vendor
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class AdjunctProgram
         Inherits ModelBase
 
+        Public Property IsMedicaid As Boolean
+        Public Property ProgramName As String
+
     End Class
 
 End Namespace

@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class Age
 
+        Public Property AgeInMonths As Integer
+        Public Property FoodAgeInMonths As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class Algorithm
         Inherits ModelBase
 
+        Public Property AlgorithmDisplay As String
+        Public Property AlgorithmStack As AlgorithmStack
+        Public Property CommentThreadID As Integer?
+        Public Property Name As String
+        Public Property ctAlgorithmDomainID As Integer
+
     End Class
 
 End Namespace

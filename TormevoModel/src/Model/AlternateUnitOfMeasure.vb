@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class AlternateUnitOfMeasure
         Inherits ModelBase
 
+        Public Property AlternateUnitOfMeasureDesc As String
+        Public Property ConversionFactor As Decimal
+        Public Property IsActive As Boolean
+        Public Property ctUnitOfMeasureID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class AppPermission
         Inherits ModelBase
 
+        Public Property AppPermissionCode As String
+        Public Property AppPermissionParentID As Integer
+        Public Property AppPermissionTypeID As Integer
+        Public Property Description As String
+        Public Property NavModuleID As Integer?
+        Public Property NavPageID As Integer?
+
     End Class
 
 End Namespace

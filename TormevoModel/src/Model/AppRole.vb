@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class AppRole
         Inherits ModelBase
 
+        Public Property IsActive As Boolean
+        Public Property IsStateRole As Boolean
+        Public Property Name As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class AppRoletoStaffTrainingType
         Inherits ModelBase
 
+        Public Property AppRoleID As Integer
+        Public Property StaffTrainingTypeID As Integer
+
     End Class
 
 End Namespace

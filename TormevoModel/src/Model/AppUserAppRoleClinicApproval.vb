@@ -6,6 +6,16 @@ Namespace Tormevo.Model
     Public Class AppUserAppRoleClinicApproval
         Inherits ModelBase
 
+        Public Property AppRole As AppRole
+        Public Property AppRoleID As Integer
+        Public Property AppUser As AppUser
+        Public Property AppUserID As Integer
+        Public Property ClinicID As Integer
+        Public Property FTE As String
+        Public Property IsDenied As Boolean
+        Public Property LocalAgencyID As Integer
+        Public Property StateAgencyID As Integer
+
     End Class
 
 End Namespace

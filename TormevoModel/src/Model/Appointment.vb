@@ -6,6 +6,39 @@ Namespace Tormevo.Model
     Public Class Appointment
         Inherits ModelBase
 
+        Public Property AppointmentMadeType As AppointmentMadeType
+        Public Property AppointmentMadeTypeID As Integer
+        Public Property AppointmentRescheduleReason As Lookup.AppointmentRescheduleReason
+        Public Property AppointmentRescheduleReasonID As Integer
+        Public Property AppointmentStatus As AppointmentStatus
+        Public Property AppointmentStatusID As Integer
+        Public Property AppointmentType As AppointmentType
+        Public Property AppointmentTypeID As Integer
+        Public Property Assets As List(Of Asset)
+        Public Property CalendarResourceFamilyDetails As Object
+        Public Property CalendarResourceIndividualDetails As Object
+        Public Property ClinicID As Integer
+        Public Property CommentThreadID As Integer?
+        Public Property EndDate As Date
+        Public Property FamilyID As Integer
+        Public Property GenericStaffRole As GenericStaffRole
+        Public Property GenericStaffRoleID As Integer?
+        Public Property Individual As Individual
+        Public Property IndividualID As Integer
+        Public Property IsCancelled As Boolean
+        Public Property IsHighRisk As Boolean
+        Public Property IsRescheduledByOrRequestedByParticipant As Boolean
+        Public Property IsWalkIn As Boolean
+        Public Property LanguageSpokenID As Integer
+        Public Property LastModifiedByAppUser As AppUser
+        Public Property MasterCalendarSlotID As Integer?
+        Public Property ScheduledDate As Date
+        Public Property ScheduledEndTime As Date
+        Public Property ScheduledStartTime As Date
+        Public Property StartDate As Date
+        Public Property WICStaff As WICStaff
+        Public Property WICStaffID As Integer?
+
     End Class
 
 End Namespace

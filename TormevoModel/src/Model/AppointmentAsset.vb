@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class AppointmentAsset
         Inherits ModelBase
 
+        Public Property Appointment As Appointment
+        Public Property Asset As Asset
+        Public Property AssetID As Integer
+        Public Property MasterCalendarDayAssetID As Integer
+
     End Class
 
 End Namespace

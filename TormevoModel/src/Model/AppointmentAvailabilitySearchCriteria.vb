@@ -5,6 +5,21 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class AppointmentAvailabilitySearchCriteria
 
+        Public Property AppointmentTypeSearchFilters As List(Of AppointmentTypeSearchFilter)
+        Public Property AvailableEventSubTypes As String
+        Public Property ClinicID As Integer
+        Public Property DaysOfWeek As List(Of Object)
+        Public Property EndDate As Date?
+        Public Property GenericStaffID As Integer
+        Public Property Groups As String
+        Public Property IncludeOverbookingSlots As Boolean
+        Public Property LanguageSpokenID As Integer
+        Public Property PreferredTime As Date
+        Public Property Resources As List(Of Object)
+        Public Property SelectedDays As Integer
+        Public Property StartDate As Date?
+        Public Property WICStaffID As Integer
+
     End Class
 
 End Namespace

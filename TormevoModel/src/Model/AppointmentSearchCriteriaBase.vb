@@ -5,6 +5,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class AppointmentSearchCriteriaBase
 
+        Public Property ClinicID As Integer
+        Public Property EndDate As Date
+        Public Property StartDate As Date
+
     End Class
 
 End Namespace

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class AppointmentSlotTemplateTimeSlotLanguage
         Inherits ModelBase
 
+        Public Property LanguageSpoken As Lookup.LanguageSpoken
+        Public Property TimeSlot As TimeSlot
+        Public Property lkLanguageSpokenID As Integer
+
     End Class
 
 End Namespace

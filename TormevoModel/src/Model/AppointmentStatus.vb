@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class AppointmentStatus
         Inherits ModelBase
 
+        Public Property DisplayOrder As Integer
+        Public Property Name As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class AppointmentTemplateBase
         Inherits ModelBase
 
+        Public Property AppointmentTemplateDurationType As Lookup.AppointmentTemplateDurationType
+        Public Property Clinic As Clinic
+        Public Property Description As String
+        Public Property IsEnabled As Boolean
+        Public Property Name As String
+
     End Class
 
 End Namespace

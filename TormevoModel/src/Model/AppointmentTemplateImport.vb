@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class AppointmentTemplateImport
         Inherits ModelBase
 
+        Public Property AppointmentTemplateImportAppointmentTypes As List(Of AppointmentTemplateImportAppointmentType)
+        Public Property AppointmentTemplateImportTemplates As List(Of AppointmentTemplateImportTemplate)
+        Public Property DestinationClinic As Clinic
+        Public Property SourceClinic As Clinic
+
     End Class
 
 End Namespace

@@ -6,6 +6,24 @@ Namespace Tormevo.Model
     Public Class AppointmentType
         Inherits ModelBase
 
+        Public Property AppointmentTypeModel As String
+        Public Property AppointmentTypeWicCategories As List(Of AppointmentTypeWicCategory)
+        Public Property ClinicID As Integer
+        Public Property DefaultTime As Date
+        Public Property DisplayOrder As Integer
+        Public Property IncreamentalDuration As String
+        Public Property IsAvailableOnline As Boolean
+        Public Property IsAvailableOpenAccess As Boolean
+        Public Property IsEnabled As Boolean
+        Public Property IsNonWic As Boolean
+        Public Property IsNutritionEducationSubType As Boolean
+        Public Property IsOverbookingAllowed As Boolean
+        Public Property IsSystemDefined As Boolean
+        Public Property MaximumTime As Date
+        Public Property MinimumTime As Date
+        Public Property Name As String
+        Public Property ctApptTypeID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class AppointmentTypeWicCategory
         Inherits ModelBase
 
+        Public Property AppointmentTypeID As Integer
+        Public Property ctWICCategoryID As Integer
+
     End Class
 
 End Namespace

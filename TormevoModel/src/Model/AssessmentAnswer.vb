@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class AssessmentAnswer
         Inherits ModelBase
 
+        Public Property AssessmentQuestion As AssessmentQuestion
+        Public Property AssessmentQuestionAnswer As AssessmentQuestionAnswer
+        Public Property AssessmentQuestionAnswerID As Integer
+        Public Property AssessmentQuestionID As Integer
+        Public Property FreeFormAnswerText As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class AssessmentQuestion
         Inherits ModelBase
 
+        Public Property QuestionText As String
+
     End Class
 
 End Namespace

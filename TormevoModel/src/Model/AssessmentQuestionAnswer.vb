@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class AssessmentQuestionAnswer
         Inherits ModelBase
 
+        Public Property AnswerText As String
+        Public Property IsFreeForm As Boolean
+        Public Property ShowChildrenOnResponse As Boolean
+
     End Class
 
 End Namespace

@@ -6,6 +6,15 @@ Namespace Tormevo.Model
     Public Class Asset
         Inherits ModelBase
 
+        Public Property ClinicID As Integer
+        Public Property Description As String
+        Public Property EndDate As Date?
+        Public Property IsLocation As Boolean
+        Public Property LocalAgencyID As Integer
+        Public Property Name As String
+        Public Property StartDate As Date
+        Public Property StateAgencyID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,16 @@ Namespace Tormevo.Model
     Public Class AssetTemplate
         Inherits ModelBase
 
+        Public Property AppointmentTemplateDurationType As Lookup.AppointmentTemplateDurationType
+        Public Property AppointmentTemplateDurationTypeID As Integer
+        Public Property AssetTemplateAssets As List(Of AssetTemplateAsset)
+        Public Property ClinicID As Integer
+        Public Property CommentThreadID As Integer?
+        Public Property Description As String
+        Public Property IsEnabled As Boolean
+        Public Property Name As String
+        Public Property TimeSlots As List(Of TimeSlot)
+
     End Class
 
 End Namespace

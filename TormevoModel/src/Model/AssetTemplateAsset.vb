@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class AssetTemplateAsset
         Inherits ModelBase
 
+        Public Property Asset As Asset
+        Public Property AssetID As Integer
+        Public Property AssetTemplate As AssetTemplate
+        Public Property AssetTemplateID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class AssetTemplateTimeSlot
         Inherits ModelBase
 
+        Public Property AssetTemplateID As Integer
+        Public Property DBTimeSlot As TimeSlot
+        Public Property DayOfWeek As String
+        Public Property EndTime As Date
+        Public Property StartTime As Date
+
     End Class
 
 End Namespace

@@ -5,6 +5,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class AuditDetails
 
+        Public Property LastModifiedByAppUserID As Integer
+        Public Property LastModifiedByUser As String
+        Public Property LastModifiedDate As Date
+
     End Class
 
 End Namespace

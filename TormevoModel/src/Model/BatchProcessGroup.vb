@@ -12,6 +12,14 @@ Namespace Tormevo.Model
         Public Class BatchProcessHistoryItem
         End Class
 
+        Public Property BatchProcessHistoryItems As List(Of BatchProcessHistoryItem)
+        Public Property BatchProcessLogs As List(Of BatchProcessLog)
+        Public Property ExecutedOnSchedule As String
+        Public Property FullDuration As Object
+        Public Property IsCurrentlyRunning As Boolean
+        Public Property IsSuccessful As Boolean
+        Public Property Name As String
+
     End Class
 
 End Namespace

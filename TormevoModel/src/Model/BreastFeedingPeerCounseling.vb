@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class BreastFeedingPeerCounseling
         Inherits ModelBase
 
+        Public Property ContactDate As Date?
+        Public Property ContactType As Object
+        Public Property Instruction As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class BreastPumpIssuanceAnswer
         Inherits ModelBase
 
+        Public Property BreastPumpIssuanceQuestionAnswer As BreastPumpIssuanceQuestionAnswer
+        Public Property FreeFormAnswerText As String
+
     End Class
 
 End Namespace

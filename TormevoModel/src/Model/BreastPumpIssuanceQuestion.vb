@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class BreastPumpIssuanceQuestion
         Inherits ModelBase
 
+        Public Property BreastPumpIssuanceQuestionAnswers As List(Of BreastPumpIssuanceQuestionAnswer)
+        Public Property DefaultNextBreastPumpIssuanceQuestionID As Integer
+        Public Property IsActive As Boolean
+        Public Property QuestionText As String
+        Public Property QuestionType As Lookup.QuestionType
+        Public Property QuestionTypeID As Integer
+        Public Property SortOrder As Integer
+
     End Class
 
 End Namespace

@@ -5,6 +5,16 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class CallListCriteria
 
+        Public Property AgeInDay As Object
+        Public Property AgeInMonth As Integer?
+        Public Property AgeInYear As Integer?
+        Public Property ClinicID As Integer?
+        Public Property EffectiveDate As Date
+        Public Property ID As Integer
+        Public Property IsActive As Boolean
+        Public Property LocalAgencyID As Integer?
+        Public Property StateAgencyID As Integer?
+
     End Class
 
 End Namespace

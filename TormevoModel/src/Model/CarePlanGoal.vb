@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class CarePlanGoal
         Inherits ModelBase
 
+        Public Property CanApplyToFamily As Boolean
+        Public Property DisplayOrder As Integer
+        Public Property Family As Family
+        Public Property FamilyID As Integer?
+        Public Property IsActive As Boolean
+        Public Property Name As String
+        Public Property WicCategories As List(Of WicCategory)
+
     End Class
 
 End Namespace

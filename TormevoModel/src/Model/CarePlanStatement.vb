@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class CarePlanStatement
         Inherits ModelBase
 
+        Public Property EnteredBy As String
+        Public Property FamilyID As Integer
+        Public Property IndividualID As Integer
+        Public Property StatementDate As Date
+        Public Property SummaryStatement As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class CaseInvestigation
         Inherits ModelBase
 
+        Public Property CaseFileID As Integer
+        Public Property CivilRightsIndicator As Boolean
+        Public Property CommentThreadID As Integer?
+        Public Property ctCaseInvestigationReasonID As Integer
+
     End Class
 
 End Namespace

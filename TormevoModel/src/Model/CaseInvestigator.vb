@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class CaseInvestigator
         Inherits ModelBase
 
+        Public Property AppUserID As Integer
+        Public Property CaseInvestigationID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class CaseSanction
         Inherits ModelBase
 
+        Public Property CaseFileID As Integer
+        Public Property ClaimDueDate As Date
+        Public Property EstTermDate As Date
+        Public Property NotificationDate As Date
+        Public Property TotalClaimAmount As Decimal
+        Public Property ctSanctionTermID As Integer
+        Public Property ctSanctionTypeID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class CaseloadStateAgency
         Inherits ModelBase
 
+        Public Property CaseloadAmount As Decimal
+        Public Property CommentThreadID As Integer?
+        Public Property FiscalYearID As Integer
+        Public Property StateAgencyID As Integer
+        Public Property Version As Integer
+
     End Class
 
 End Namespace

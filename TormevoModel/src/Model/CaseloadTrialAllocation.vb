@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class CaseloadTrialAllocation
         Inherits ModelBase
 
+        Public Property IsStateAllocation As Boolean
+        Public Property LocalAgencyID As Integer
+        Public Property StateAgencyID As Integer
+        Public Property TrialAllocationName As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class CertificationDetail
         Inherits ModelBase
 
+        Public Property EndDate As Date
+        Public Property IsExtended As Boolean
+        Public Property IsHighRisk As Boolean
+        Public Property PriorityLevelID As Integer
+        Public Property StartDate As Date
+        Public Property WICCategoryID As Integer
+
     End Class
 
 End Namespace

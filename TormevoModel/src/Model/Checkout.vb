@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class Checkout
         Inherits ModelBase
 
+        Public Property ClinicCheckouts As List(Of Object)
+        Public Property MachineName As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class ChildScannedDocument
         Inherits ModelBase
 
+        Public Property DateTimeScanned As String
+        Public Property FileType As String
+        Public Property LocalFilePath As String
+        Public Property ScannedBy As String
+        Public Property ScannedDocumentID As Integer
+        Public Property Title As String
+
     End Class
 
 End Namespace

@@ -5,6 +5,12 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class ClinicAppointmentSummary
 
+        Public Property Appointments As List(Of Appointment)
+        Public Property ClinicID As Integer
+        Public Property ClinicName As String
+        Public Property Completed As String
+        Public Property InProgress As String
+
     End Class
 
 End Namespace

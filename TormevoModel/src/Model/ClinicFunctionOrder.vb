@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class ClinicFunctionOrder
         Inherits ModelBase
 
+        Public Property ClinicID As Integer
+        Public Property DisplayOrder As Integer
+        Public Property NavPage As NavPage
+        Public Property NavPageID As Integer
+        Public Property StateAgencyID As Integer
+
     End Class
 
 End Namespace

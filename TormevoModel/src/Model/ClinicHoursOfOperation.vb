@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ClinicHoursOfOperation
         Inherits ModelBase
 
+        Public Property CalendarDate As Date
+        Public Property OperatingHours As List(Of Object)
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ClinicHoursTemplateTimeSlot
         Inherits ModelBase
 
+        Public Property EndTime As Date
+        Public Property StartTime As Date
+
     End Class
 
 End Namespace

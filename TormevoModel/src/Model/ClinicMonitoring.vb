@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ClinicMonitoring
         Inherits ModelBase
 
+        Public Property ScheduledEndDate As Date?
+        Public Property ScheduledStartDate As Date?
+
     End Class
 
 End Namespace

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class ClinicMonitoringTask
         Inherits ModelBase
 
+        Public Property Description As String
+        Public Property IsActive As Boolean
+        Public Property Name As Object
+
     End Class
 
 End Namespace

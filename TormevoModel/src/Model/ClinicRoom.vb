@@ -13,6 +13,9 @@ Namespace Tormevo.Model
             Public Property AppointmentTime As Date
         End Class
 
+        Public Property ClinicRoomDetails As List(Of Object)
+        Public Property ClinicRoomName As String
+
     End Class
 
 End Namespace

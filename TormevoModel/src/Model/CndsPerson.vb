@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class CndsPerson
         Inherits ModelBase
 
+        Public Property IndividualId As Integer
+        Public Property ParticipantId As Integer
+
     End Class
 
 End Namespace

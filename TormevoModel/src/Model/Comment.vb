@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class Comment
         Inherits ModelBase
 
+        Public Property CommentDate As Date
+        Public Property CommentThreadID As Integer
+        Public Property CommentTrackingID As Integer
+        Public Property Content As String
+        Public Property IsActive As Boolean
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class CommentThread
         Inherits ModelBase
 
+        Public Property Comments As List(Of Comment)
+        Public Property DisplayComment As Comment
+
     End Class
 
 End Namespace

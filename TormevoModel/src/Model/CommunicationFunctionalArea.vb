@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class CommunicationFunctionalArea
         Inherits ModelBase
 
+        Public Property Name As String
+
     End Class
 
 End Namespace

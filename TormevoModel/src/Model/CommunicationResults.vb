@@ -5,6 +5,13 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class CommunicationResults
 
+        Public Property AutoDialerResponse As String
+        Public Property AutoDialerResponseDate As Date?
+        Public Property CommunicationResult As String
+        Public Property CommunicationSentDate As Date
+        Public Property Content As String
+        Public Property SentTo As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class CommunicationTemplate
         Inherits ModelBase
 
+        Public Property CommunicationTypeID As Integer
+        Public Property Subject As String
+
     End Class
 
 End Namespace

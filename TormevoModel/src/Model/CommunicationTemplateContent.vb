@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class CommunicationTemplateContent
         Inherits ModelBase
 
+        Public Property CommunicationTemplateID As Integer
+        Public Property Content As String
+        Public Property lkLanguageReadID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class CommunicationTemplateFields
         Inherits ModelBase
 
+        Public Property Name As String
+        Public Property ctNavModuleID As Integer
+
     End Class
 
 End Namespace

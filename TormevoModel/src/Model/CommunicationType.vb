@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class CommunicationType
         Inherits ModelBase
 
+        Public Property AppointmentTypeID As Integer
+        Public Property ClinicID As Integer?
+        Public Property CommunicationFunctionalAreaID As Integer
+        Public Property Name As String
+        Public Property TemplateManagerID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class ComplianceBuyDetail
         Inherits ModelBase
 
+        Public Property ComplianceBuyFoodInstrumentDetails As List(Of ComplianceBuyFoodInstrumentDetail)
+        Public Property FoodInstrument As FoodInstrument
+        Public Property FoodInstrumentID As Integer?
+        Public Property ReceiptTotalAmount As Decimal
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class ComplianceBuyEBTRedemptionTransaction
         Inherits ModelBase
 
+        Public Property ComplianceBuyEBTRedemptionTransactionDetails As List(Of ComplianceBuyEBTRedemptionTransactionDetail)
+        Public Property EBTRedemptionTransaction As EBTRedemptionTransaction
+        Public Property EBTRedemptionTransactionID As Integer?
+        Public Property ReceiptTotalAmount As Decimal
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class ComplianceBuyEBTRedemptionTransactionDetail
         Inherits ModelBase
 
+        Public Property EBTRedemptionTransactionDetail As EBTRedemptionTransactionDetail
+        Public Property EBTRedemptionTransactionDetailID As Integer?
+        Public Property ItemCost As Decimal?
+        Public Property ReceiptQuantity As Integer?
+
     End Class
 
 End Namespace

@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class ComplianceBuyFoodInstrumentDetail
         Inherits ModelBase
 
+        Public Property ConversionFactor As Decimal
+        Public Property FoodInstrumentDetail As FoodInstrumentDetail
+        Public Property FoodInstrumentDetailID As Integer
+        Public Property ItemCost As Decimal?
+        Public Property MaximumQuantity As Integer
+        Public Property ReceiptQuantity As Integer?
+        Public Property UnitOfMeasure As Lookup.UnitOfMeasure
+
     End Class
 
 End Namespace

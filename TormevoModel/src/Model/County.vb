@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class County
         Inherits ModelBase
 
+        Public Property CountyName As Object
+        Public Property FIPSCode As String
+        Public Property State As Lookup.State
+
     End Class
 
 End Namespace

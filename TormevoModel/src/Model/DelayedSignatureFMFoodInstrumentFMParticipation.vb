@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class DelayedSignatureFMFoodInstrumentFMParticipation
         Inherits ModelBase
 
+        Public Property DelayedSignatureFarmersMarketParticipation As DelayedSignatureFarmersMarketParticipation
+        Public Property FarmersMarketFoodInstrument As FarmersMarketFoodInstrument
+        Public Property FarmersMarketFoodInstrumentID As Integer
+
     End Class
 
 End Namespace

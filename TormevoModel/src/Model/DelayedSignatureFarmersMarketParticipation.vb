@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class DelayedSignatureFarmersMarketParticipation
         Inherits ModelBase
 
+        Public Property FarmersMarketParticipationToFarmersMarketFoodInstruments As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class DelayedSignatureFoodInstrumentParticipation
         Inherits ModelBase
 
+        Public Property DelayedSignatureParticipation As DelayedSignatureParticipation
+        Public Property FoodInstrument As FoodInstrument
+        Public Property FoodInstrumentID As Integer
+        Public Property FoodInstrumentParticipation As Object
+
     End Class
 
 End Namespace

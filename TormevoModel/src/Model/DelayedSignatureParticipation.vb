@@ -6,6 +6,22 @@ Namespace Tormevo.Model
     Public Class DelayedSignatureParticipation
         Inherits ModelBase
 
+        Public Property ClinicID As Integer
+        Public Property DelayedSignatureIndividual As Individual
+        Public Property FamilyCountyID As Integer
+        Public Property FoodClassificationID As Integer
+        Public Property IndividualID As Integer
+        Public Property IsDeleted As Boolean
+        Public Property IsDisregarded As Boolean
+        Public Property IsFoster As Boolean
+        Public Property IsMedicaid As Boolean
+        Public Property IsMigrant As Boolean
+        Public Property IsMilitary As Boolean
+        Public Property OperationalParticipationMonthID As Integer
+        Public Property ParticipationMonthID As Integer
+        Public Property ParticipationToFoodInstruments As List(Of DelayedSignatureFoodInstrumentParticipation)
+        Public Property ctPriorityLevelID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class DetailViolation
         Inherits ModelBase
 
+        Public Property ActionDate As Date
+        Public Property Actions As String
+        Public Property Overturned As String
+        Public Property Violation As Violation
+
     End Class
 
 End Namespace

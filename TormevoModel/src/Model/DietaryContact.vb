@@ -6,6 +6,17 @@ Namespace Tormevo.Model
     Public Class DietaryContact
         Inherits ModelBase
 
+        Public Property AssessmentAnswers As List(Of AssessmentAnswer)
+        Public Property CommentThreadID As Integer?
+        Public Property ContactDate As Date
+        Public Property ContactStaffAppUser As AppUser
+        Public Property ContactStaffAppUserID As Integer
+        Public Property InappropriateNutritionPractices As List(Of DietaryContactInappropriateNutritionPractice)
+        Public Property Individual As Individual
+        Public Property IndividualID As Integer
+        Public Property IsLockedAfterCertification As Boolean
+        Public Property ScannedDocuments As List(Of ScannedDocument)
+
     End Class
 
 End Namespace

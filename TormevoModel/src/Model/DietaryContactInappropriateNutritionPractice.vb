@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class DietaryContactInappropriateNutritionPractice
         Inherits ModelBase
 
+        Public Property DietaryContactID As Integer
+        Public Property InappropriateNutritionPractice As Lookup.InappropriateNutritionPractice
+        Public Property InappropriateNutritionPracticesID As Integer
+
     End Class
 
 End Namespace

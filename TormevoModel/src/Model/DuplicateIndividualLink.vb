@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class DuplicateIndividualLink
         Inherits ModelBase
 
+        Public Property DuplicateIndividual As Individual
+        Public Property DuplicateIndividualID As Integer
+        Public Property IsUnlinked As Boolean
+
     End Class
 
 End Namespace

@@ -5,6 +5,12 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTBenefitReconciliationExceptionHelperClass
 
+        Public Property EBTBenefitActivity As Object
+        Public Property EBTBenefitReconciliationException As Lookup.EBTBenefitReconciliationException
+        Public Property FamilyID As Integer
+        Public Property ParentGurardianName As String
+        Public Property SerialNumber As String
+
     End Class
 
 End Namespace

@@ -5,6 +5,8 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTCardReplacementRequest
 
+        Public Property FamilyIdentifier As String
+
     End Class
 
 End Namespace

@@ -5,6 +5,12 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTRedemptionDiscrepancySearchObject
 
+        Public Property Description As String
+        Public Property FamilyWicID As Integer
+        Public Property ID As Integer
+        Public Property MockParticipantID As Integer?
+        Public Property RedemptionTransaction As Object
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class EBTRedemptionOverride
         Inherits ModelBase
 
+        Public Property EBTRedemptionTransactionDetailID As Integer
+
     End Class
 
 End Namespace

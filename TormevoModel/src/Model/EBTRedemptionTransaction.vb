@@ -6,6 +6,40 @@ Namespace Tormevo.Model
     Public Class EBTRedemptionTransaction
         Inherits ModelBase
 
+        Public Property AcquiringInstitutionId As Integer
+        Public Property DiscountAmount As Decimal
+        Public Property EBTCardInventoryItemID As Integer
+        Public Property EBTRedemptionTransactionDetails As List(Of EBTRedemptionTransactionDetail)
+        Public Property EBTTransactionDateTime As Date
+        Public Property EBTUniqueTransactionID As Integer
+        Public Property FamilyID As Integer?
+        Public Property FamilyWicID As Integer
+        Public Property FirstUseDate As Date?
+        Public Property ForwardingInstitutionId As Integer
+        Public Property IndividualID As Integer
+        Public Property IsDebit As Boolean
+        Public Property IsReconciled As Boolean
+        Public Property LastUseDate As Date?
+        Public Property MockParticipantID As Integer
+        Public Property PaidAmount As Decimal
+        Public Property PaidDate As Date
+        Public Property ParticipationMonth As ParticipationMonth
+        Public Property ParticipationMonthID As Integer
+        Public Property PeerGroupID As Integer
+        Public Property PeerGroupName As String
+        Public Property ReceivingInstitutionId As Integer
+        Public Property RequestedAmount As Decimal
+        Public Property StateAgencyID As Integer
+        Public Property TotalNTEAdjustment As String
+        Public Property VendorCardTerminalId As Integer
+        Public Property VendorID As Integer
+        Public Property VendorTransactionDateTime As Date
+        Public Property VendorWicId As Integer
+        Public Property VendorWicIdForDisplay As String
+        Public Property Vendorname As String
+        Public Property ctEBTRedemptionTransactionTypeID As Integer
+        Public Property lkEBTRejectionReasonID As Integer
+
     End Class
 
 End Namespace

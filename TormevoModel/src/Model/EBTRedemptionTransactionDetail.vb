@@ -6,6 +6,17 @@ Namespace Tormevo.Model
     Public Class EBTRedemptionTransactionDetail
         Inherits ModelBase
 
+        Public Property BenefitFoodSubcategory As FoodSubcategory
+        Public Property BenefitFoodSubcategoryID As Integer
+        Public Property BenefitUnitDescription As String
+        Public Property EBTRedemptionTransactionID As Integer
+        Public Property PaidAmount As Decimal
+        Public Property PaidQuantity As Integer
+        Public Property RequestedPurchaseAmount As Decimal
+        Public Property UPCCode As String
+        Public Property UPCDescription As String
+        Public Property UPCID As Integer
+
     End Class
 
 End Namespace

@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTResponseMessage
 
+        Public Property ErrorCode As String
+        Public Property IsSuccess As Boolean
+
     End Class
 
 End Namespace

@@ -5,6 +5,13 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTTransactionByVendorSearchCriteria
 
+        Public Property EndDate As Date
+        Public Property SortFields As String
+        Public Property StartDate As Date
+        Public Property StartRow As String
+        Public Property TakeRecordCount As Integer
+        Public Property VendorID As Integer?
+
     End Class
 
 End Namespace

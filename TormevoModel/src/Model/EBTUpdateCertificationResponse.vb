@@ -5,6 +5,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTUpdateCertificationResponse
 
+        Public Property IsAdjustBenefitPairsSuccessfullyCommunicated As Boolean
+        Public Property IsEBAUpdateSuccessfullyCommunicated As Boolean
+        Public Property IsSuccessfullyCommunicated As Boolean
+
     End Class
 
 End Namespace

@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTUpdateEBARequest
 
+        Public Property FamilyIdentifier As String
+        Public Property HouseholdStatusID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class EBTVoidDetail
         Inherits ModelBase
 
+        Public Property FoodSubcategoryID As Integer
+        Public Property Quantity As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class EBTVoidTransaction
         Inherits ModelBase
 
+        Public Property EBTVoid As Object
+        Public Property FoodInstrument As FoodInstrument
+        Public Property SerialNumber As Object
+
     End Class
 
 End Namespace

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class FamilyAssessmentContact
         Inherits ModelBase
 
+        Public Property ContactDate As Date
+        Public Property ContactStaffAppUser As AppUser
+        Public Property Family As Family
+
     End Class
 
 End Namespace

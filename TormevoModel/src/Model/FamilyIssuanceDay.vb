@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class FamilyIssuanceDay
         Inherits ModelBase
 
+        Public Property IssuanceDay As String
+
     End Class
 
 End Namespace

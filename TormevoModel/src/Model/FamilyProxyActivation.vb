@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class FamilyProxyActivation
         Inherits ModelBase
 
+        Public Property ActiveDate As Date?
+        Public Property FamilyID As Integer
+        Public Property InactiveDate As Date?
+        Public Property IsActive As Boolean
+        Public Property IsProxy1 As Boolean
+        Public Property Proxy As Proxy
+        Public Property ReasonInactivated As Lookup.ReasonInactivated
+
     End Class
 
 End Namespace

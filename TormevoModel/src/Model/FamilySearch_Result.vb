@@ -5,6 +5,20 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FamilySearch_Result
 
+        Public Property CanNavigateToChildOrInfant As Boolean
+        Public Property CanNavigateToFamilyFolder As Boolean
+        Public Property CanNavigateToWoman As Boolean
+        Public Property Family As Family
+        Public Property FamilyID As Integer
+        Public Property FirstName As String
+        Public Property ID As Integer
+        Public Property IsOnlineApplicant As Boolean
+        Public Property LastName As String
+        Public Property MiddleName As String
+        Public Property Role As Object
+        Public Property WicCategory As WicCategory
+        Public Property WicID As Integer
+
     End Class
 
 End Namespace

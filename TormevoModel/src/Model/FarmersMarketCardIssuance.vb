@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class FarmersMarketCardIssuance
         Inherits ModelBase
 
+        Public Property CardHolderName As String
+        Public Property InventoryTransaction As Object
+        Public Property ParentGuardianCareTaker As ParentGuardianCareTaker
+        Public Property ParentGuardianCareTakerID As Integer?
+        Public Property Proxy As Proxy
+
     End Class
 
 End Namespace

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class FarmersMarketCategoryEligibility
         Inherits ModelBase
 
+        Public Property FarmersMarketAgeCategory As String
+        Public Property MaximumBenefit As String
+        Public Property WICCategory As Lookup.WICCategory
+
     End Class
 
 End Namespace

@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FarmersMarketFIAndParticipation
 
+        Public Property FMFoodInstruments As List(Of FarmersMarketFoodInstrument)
+        Public Property Participation As Object
+
     End Class
 
 End Namespace

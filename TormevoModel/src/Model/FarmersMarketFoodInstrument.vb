@@ -6,6 +6,18 @@ Namespace Tormevo.Model
     Public Class FarmersMarketFoodInstrument
         Inherits ModelBase
 
+        Public Property ClinicID As Integer
+        Public Property ExpirationDate As Date?
+        Public Property FICreationStatusID As Integer
+        Public Property Family As Family
+        Public Property FamilyID As Integer?
+        Public Property FarmersMarketFoodInstrumentParticipations As String
+        Public Property FirstUseDate As Date?
+        Public Property IndividualID As Integer
+        Public Property LastUseDate As Date?
+        Public Property ObligationAmount As Decimal?
+        Public Property SerialNumber As Object
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class FarmersMarketLocationEligibility
         Inherits ModelBase
 
+        Public Property Clinic As Clinic
+        Public Property ClinicID As Integer
+        Public Property FarmersMarketSeason As FarmersMarketSeason
+        Public Property LocalAgency As LocalAgency
+        Public Property LocalAgencyID As Integer
+
     End Class
 
 End Namespace

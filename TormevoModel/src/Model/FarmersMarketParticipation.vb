@@ -6,6 +6,19 @@ Namespace Tormevo.Model
     Public Class FarmersMarketParticipation
         Inherits ModelBase
 
+        Public Property ClinicID As Integer
+        Public Property FamilyCountyID As Integer
+        Public Property FarmersMarketRedemptionPeriodID As Integer
+        Public Property FoodClassificationID As Integer
+        Public Property IndividualID As Integer
+        Public Property IsDeleted As Boolean
+        Public Property IsFoster As Boolean
+        Public Property IsMedicaid As Boolean
+        Public Property IsMigrant As Boolean
+        Public Property IsMilitary As Boolean
+        Public Property ParticipationToFarmersMarketFoodInstruments As List(Of FarmersMarketFoodInstrument)
+        Public Property PriorityLevelID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class FarmersMarketSeason
         Inherits ModelBase
 
+        Public Property FarmersMarketRedemptionPeriods As List(Of FarmersMarketRedemptionPeriod)
+        Public Property MaximumFundingLevel As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class FiscalYear
         Inherits ModelBase
 
+        Public Property Description As String
+        Public Property EndDate As Date
+        Public Property StartDate As Date
+        Public Property YearTypeID As Integer
+
     End Class
 
 End Namespace

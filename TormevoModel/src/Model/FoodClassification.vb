@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class FoodClassification
         Inherits ModelBase
 
+        Public Property IsFoodPackageVII As Boolean
+        Public Property IsOnePointFive As Boolean
+        Public Property ctFoodAgeCategoryID As Integer
+        Public Property ctFormulaGivenAmountID As Integer
+        Public Property ctWicCategoryID As Integer
+
     End Class
 
 End Namespace

@@ -5,6 +5,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FoodCostReport
 
+        Public Property ClinicID As Integer
+        Public Property FoodCost As Decimal?
+        Public Property ParticipantCount As Integer
+
     End Class
 
 End Namespace

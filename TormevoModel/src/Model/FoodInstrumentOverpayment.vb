@@ -6,6 +6,14 @@ Namespace Tormevo.Model
     Public Class FoodInstrumentOverpayment
         Inherits ModelBase
 
+        Public Property AmountOverPS As String
+        Public Property CommunicationSent As String
+        Public Property EmailSent As String
+        Public Property IsSelected As Boolean
+        Public Property PaidDate As Date?
+        Public Property PresentmentAmount As Decimal?
+        Public Property PropertyChanged As String
+
     End Class
 
 End Namespace

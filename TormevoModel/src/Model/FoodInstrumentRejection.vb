@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class FoodInstrumentRejection
         Inherits ModelBase
 
+        Public Property RejectedDate As Date
+        Public Property lkFIRejectedReasonID As Integer
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class FoodInstrumentVoid
         Inherits ModelBase
 
+        Public Property FIVoidReason As Lookup.FIVoidReason
+
     End Class
 
 End Namespace

@@ -5,6 +5,11 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FoodInstrumentsPreview
 
+        Public Property AppPermissionCode As Integer
+        Public Property FoodInstrumentIssuanceSummaryList As String
+        Public Property IsExpanded As Boolean
+        Public Property ShowPopup As Boolean
+
     End Class
 
 End Namespace

@@ -5,6 +5,11 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FoodIssuanceReturnObject
 
+        Public Property ConcurrentOperationDetected As String
+        Public Property EBTResponses As String
+        Public Property IsSuccessfullyCommunicated As Boolean
+        Public Property IsUnrecoverableFailure As Boolean
+
     End Class
 
 End Namespace

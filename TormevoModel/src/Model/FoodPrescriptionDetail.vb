@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class FoodPrescriptionDetail
         Inherits ModelBase
 
+        Public Property FoodSubcategory As FoodSubcategory
+        Public Property FoodSubcategoryID As Integer
+        Public Property IsHalfQuantitySelected As Boolean
+        Public Property Quantity As Integer
+        Public Property ctAlternateFundingSouceID As Integer?
+
     End Class
 
 End Namespace

@@ -5,6 +5,11 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FoodPrescriptionHelperClass
 
+        Public Property Description As String
+        Public Property Quantity As Integer
+        Public Property UOM As String
+        Public Property UOMName As String
+
     End Class
 
 End Namespace

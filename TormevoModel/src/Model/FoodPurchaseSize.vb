@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class FoodPurchaseSize
         Inherits ModelBase
 
+        Public Property ConversionFactor As Decimal
+        Public Property Name As String
+
     End Class
 
 End Namespace

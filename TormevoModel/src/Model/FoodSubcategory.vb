@@ -6,6 +6,37 @@ Namespace Tormevo.Model
     Public Class FoodSubcategory
         Inherits ModelBase
 
+        Public Property AlternateSubcategory As Object
+        Public Property BabyFoodSubstitutionRate As Decimal
+        Public Property CanAlter As Boolean
+        Public Property CanChooseOptional As Boolean
+        Public Property CanProrate As Boolean
+        Public Property CanRoundUp As Boolean
+        Public Property CanSubstituteForBabyFood As Boolean
+        Public Property CanSubstituteForCash As Boolean
+        Public Property CanSubstituteForEgg As Boolean
+        Public Property CanSubstituteForMilk As Boolean
+        Public Property CashSubstitutionRate As Decimal
+        Public Property ChooseOptionalSubcategory As Object
+        Public Property Description As String
+        Public Property DescriptionWithOptionalFoodSubcategory As String
+        Public Property DisplayOrder As Integer
+        Public Property EggSubstitutionRate As Decimal
+        Public Property ExcludeFromFamilyAggregation As String
+        Public Property FoodCategory As FoodCategory
+        Public Property FoodCategoryID As Integer
+        Public Property FoodDistributionRule As Lookup.FoodDistributionRule
+        Public Property FoodDistributionRuleMaximumQuantityPerFI As String
+        Public Property IsExcessFrontLoaded As Boolean
+        Public Property MaximumQuantityPerFI As String
+        Public Property MilkSubstitutionRate As Decimal
+        Public Property MinimumProratedQuantity As Integer
+        Public Property ProrationType As String
+        Public Property ReconstitutedFluidOunces As String
+        Public Property ShortenedDescription As String
+        Public Property SubcategoryCode As String
+        Public Property UnitOfMeasure As Lookup.UnitOfMeasure
+
     End Class
 
 End Namespace

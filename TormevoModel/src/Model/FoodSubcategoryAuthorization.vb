@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class FoodSubcategoryAuthorization
         Inherits ModelBase
 
+        Public Property EndDate As Date?
+        Public Property FoodSubcategoryID As Integer
+        Public Property ReconstitutedFluidOunces As Object
+        Public Property StartDate As Date
+
     End Class
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class ForecastComponentFoodBasket
         Inherits ModelBase
 
+        Public Property EndDate As Date
+        Public Property ForecastComponent As Object
+        Public Property Name As String
+        Public Property StartDate As Date
+
     End Class
 
 End Namespace

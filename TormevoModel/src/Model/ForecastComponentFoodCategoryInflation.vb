@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class ForecastComponentFoodCategoryInflation
         Inherits ModelBase
 
+        Public Property DurationInMonths As Integer
+        Public Property FoodCategoryID As Integer
+        Public Property ForecastComponentFoodCostInflationID As Integer
+        Public Property InflationRate As Decimal
+
     End Class
 
 End Namespace

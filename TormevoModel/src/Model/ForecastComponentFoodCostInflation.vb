@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class ForecastComponentFoodCostInflation
         Inherits ModelBase
 
+        Public Property DurationInMonths As Integer
+        Public Property ForecastComponentFoodCategoryInflations As List(Of ForecastComponentFoodCategoryInflation)
+        Public Property OverallInflationRate As Decimal
+
     End Class
 
 End Namespace

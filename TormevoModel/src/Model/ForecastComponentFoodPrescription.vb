@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class ForecastComponentFoodPrescription
         Inherits ModelBase
 
+        Public Property AdjustedPrice As Decimal
+        Public Property CurrentPrice As Decimal
+        Public Property FoodClassificationID As Integer
+        Public Property FoodClassificationName As String
+        Public Property ForecastComponentFoodBasketID As Integer
+        Public Property ParticipationPercent As Decimal
+
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ForecastComponentFoodPrescriptionDetail
         Inherits ModelBase
 
+        Public Property FoodSubcategoryID As Integer
+        Public Property Quantity As Integer
+
     End Class
 
 End Namespace

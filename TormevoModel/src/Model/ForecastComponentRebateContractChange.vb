@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ForecastComponentRebateContractChange
         Inherits ModelBase
 
+        Public Property ForecastComponent As Object
+        Public Property ForecastComponentID As Integer
+
     End Class
 
 End Namespace

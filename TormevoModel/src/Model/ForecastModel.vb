@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ForecastModel
         Inherits ModelBase
 
+        Public Property Is798Model As String
+        Public Property Name As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,12 @@ Namespace Tormevo.Model
     Public Class FormulaSupplier
         Inherits ModelBase
 
+        Public Property Fax As Object
+        Public Property IsActive As Boolean
+        Public Property IsAddressRequired As Boolean
+        Public Property Name As String
+        Public Property OfficeEmailAddress As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class FormulaWarehouseIssuance
         Inherits ModelBase
 
+        Public Property AppPermissionCode As Integer
+        Public Property Formulas As List(Of Object)
+        Public Property IssuanceSummary As List(Of Object)
+        Public Property OnFormulaIssuedQuantityChanged As String
+        Public Property PageIsDirty As String
+        Public Property ValidationErrors As String
+
     End Class
 
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class FtpConfig
         Inherits ModelBase
 
+        Public Property FtpConfigTypeID As Integer
+
     End Class
 
 End Namespace

@@ -5,6 +5,11 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FunctionalStatistics
 
+        Public Property AggregateTime As Date
+        Public Property AverageFunctionTime As Date?
+        Public Property FunctionFrequency As String
+        Public Property FunctionName As String
+
     End Class
 
 End Namespace

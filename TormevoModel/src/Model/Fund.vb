@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class Fund
         Inherits ModelBase
 
+        Public Property Name As String
+
     End Class
 
 End Namespace

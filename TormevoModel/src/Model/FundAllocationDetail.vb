@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class FundAllocationDetail
         Inherits ModelBase
 
+        Public Property AllocationAmount As Decimal?
+        Public Property FundAllocationID As Integer
+        Public Property LocalAgency As LocalAgency
+        Public Property LocalAgencyID As Integer
+
     End Class
 
 End Namespace

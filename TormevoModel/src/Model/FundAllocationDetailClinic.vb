@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class FundAllocationDetailClinic
         Inherits ModelBase
 
+        Public Property AllocationAmount As Decimal?
+        Public Property ClinicID As Integer
+        Public Property FundAllocationID As Integer
+
     End Class
 
 End Namespace

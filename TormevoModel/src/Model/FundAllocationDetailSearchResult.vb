@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FundAllocationDetailSearchResult
 
+        Public Property LastModifiedByAppUserID As Integer
+        Public Property LastModifiedDate As Date
+
     End Class
 
 End Namespace
