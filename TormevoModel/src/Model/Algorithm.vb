@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property AlgorithmDisplay As String
-        Public Property AlgorithmStack As AlgorithmStack
+        Public Property AlgorithmStack As List(Of AlgorithmStack)
         Public Property CommentThreadID As Integer?
         Public Property Name As String
         Public Property ctAlgorithmDomainID As Integer

@@ -15,12 +15,12 @@ Namespace Tormevo.Model
         Public Property BloodworkContactID As Integer
         Public Property DietaryContact As DietaryContact
         Public Property DietaryContactID As Integer
-        Public Property IdentificationProof As String
+        Public Property IdentificationProof As Lookup.IdentityDocument
         Public Property ImmunizationContact As ImmunizationContact
         Public Property ImmunizationContactID As Integer
         Public Property InEligibilityDeterminationDate As Date?
         Public Property InEligibilityDeterminedByAppUserID As Integer
-        Public Property InEligibilityReason As String
+        Public Property InEligibilityReason As Lookup.ApplicationInEligibilityReason
         Public Property Individual As Individual
         Public Property IndividualID As Integer
         Public Property IsAnthroContactWithinValidPeriod As Boolean

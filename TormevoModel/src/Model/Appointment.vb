@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property AppointmentStatusID As Integer
         Public Property AppointmentType As AppointmentType
         Public Property AppointmentTypeID As Integer
-        Public Property Assets As List(Of Asset)
+        Public Property Assets As List(Of AppointmentAsset)
         Public Property CalendarResourceFamilyDetails As Object
         Public Property CalendarResourceIndividualDetails As Object
         Public Property ClinicID As Integer
@@ -33,8 +33,8 @@ Namespace Tormevo.Model
         Public Property LastModifiedByAppUser As AppUser
         Public Property MasterCalendarSlotID As Integer?
         Public Property ScheduledDate As Date
-        Public Property ScheduledEndTime As Date
-        Public Property ScheduledStartTime As Date
+        Public Property ScheduledEndTime As TimeSpan
+        Public Property ScheduledStartTime As TimeSpan
         Public Property StartDate As Date
         Public Property WICStaff As WICStaff
         Public Property WICStaffID As Integer?

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property Groups As String
         Public Property IncludeOverbookingSlots As Boolean
         Public Property LanguageSpokenID As Integer
-        Public Property PreferredTime As Date
+        Public Property PreferredTime As TimeSlot
         Public Property Resources As List(Of Object)
         Public Property SelectedDays As Integer
         Public Property StartDate As Date?

@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property DayOfWeek As String
         Public Property EndTime As Date?
         Public Property IsOverbookingSlot As Boolean
-        Public Property Languages As String
+        Public Property Languages As List(Of AppointmentSlotTemplateTimeSlotLanguage)
         Public Property NumberOfConcurrencySlots As Object
         Public Property NumberOfConcurrentSlots As Object
         Public Property NumberOfOpenAccessSlots As Object

@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property LanguageSpoken As Lookup.LanguageSpoken
-        Public Property TimeSlot As TimeSlot
+        Public Property TimeSlot As AppointmentSlotTemplateTimeSlot
         Public Property lkLanguageSpokenID As Integer
 
     End Class

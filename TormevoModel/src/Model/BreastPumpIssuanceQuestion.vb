@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class BreastPumpIssuanceQuestion
         Inherits ModelBase
 
-        Public Property BreastPumpIssuanceQuestionAnswers As List(Of BreastPumpIssuanceQuestionAnswer)
+        Public Property BreastPumpIssuanceQuestionAnswers As ObservableCollection(Of BreastPumpIssuanceQuestionAnswer)
         Public Property DefaultNextBreastPumpIssuanceQuestionID As Integer
         Public Property IsActive As Boolean
         Public Property QuestionText As String

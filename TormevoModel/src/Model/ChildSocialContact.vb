@@ -6,8 +6,8 @@ Namespace Tormevo.Model
     Public Class ChildSocialContact
         Inherits ModelBase
 
-        Public Property Child As Child
-        Public Property DidMotherUseAlcoholDrugAbuseDuringRecentPregnancy As Pregnancy
+        Public Property Child As Individual
+        Public Property DidMotherUseAlcoholDrugAbuseDuringRecentPregnancy As Boolean?
         Public Property IsDyadEstablished As Boolean
         Public Property IsMaternalIntellectualDisability As Boolean
         Public Property IsParticipantAbused As Boolean

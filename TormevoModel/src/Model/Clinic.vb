@@ -19,14 +19,14 @@ Namespace Tormevo.Model
         Public Property CurrentPhysicalAddress As Address
         Public Property DefaultHoursOfOperation As List(Of ClinicDefaultHoursOfOperation)
         Public Property DisplayName As String
-        Public Property FoodBenefitIssuanceAppointmentType As String
+        Public Property FoodBenefitIssuanceAppointmentType As AppointmentType
         Public Property IsCheckedOut As Boolean
         Public Property LocalAgency As LocalAgency
         Public Property LocalAgencyID As Integer
         Public Property ReferralRadiusInMiles As String
         Public Property Telephone As Object
         Public Property WICStaffs As List(Of WICStaff)
-        Public Property WorkingDays As List(Of Object)
+        Public Property WorkingDays As List(Of DayOfWeek)
 
     End Class
 

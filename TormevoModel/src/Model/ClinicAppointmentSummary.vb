@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class ClinicAppointmentSummary
 
-        Public Property Appointments As List(Of Appointment)
+        Public Property Appointments As Integer
         Public Property ClinicID As Integer
         Public Property ClinicName As String
         Public Property Completed As String

@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Comments As List(Of Comment)
-        Public Property DisplayComment As Comment
+        Public Property DisplayComment As String
 
     End Class
 

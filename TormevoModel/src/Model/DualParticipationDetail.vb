@@ -8,7 +8,7 @@ Namespace Tormevo.Model
 
         Public Property AuthorizedRepresentativeCityStateZip As String
         Public Property AuthorizedRepresentativeName As String
-        Public Property AuthorizedRepresentativeStreetAddress As Address
+        Public Property AuthorizedRepresentativeStreetAddress As String
         Public Property BirthWeightCalculated As Object
         Public Property CertificationEndDate As Date?
         Public Property CertificationStartDate As Date?

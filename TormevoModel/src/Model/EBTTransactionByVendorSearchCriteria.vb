@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class EBTTransactionByVendorSearchCriteria
 
         Public Property EndDate As Date
-        Public Property SortFields As String
+        Public Property SortFields As List(Of SortDescription)
         Public Property StartDate As Date
         Public Property StartRow As String
         Public Property TakeRecordCount As Integer

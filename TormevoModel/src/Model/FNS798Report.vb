@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         ''' </summary>
         Public Const ReportFolder As String = "FNS798"
 
-        Public Property Comment As Comment
+        Public Property Comment As String
         Public Property Description As String
         Public Property Filename As String
         Public Property ForecastModel As ForecastModel

@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property Description As String
         Public Property Quantity As Integer
-        Public Property UOM As String
+        Public Property UOM As Lookup.UnitOfMeasure
         Public Property UOMName As String
 
     End Class

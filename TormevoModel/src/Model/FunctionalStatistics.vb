@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FunctionalStatistics
 
-        Public Property AggregateTime As Date
+        Public Property AggregateTime As Integer
         Public Property AverageFunctionTime As Date?
         Public Property FunctionFrequency As String
         Public Property FunctionName As String
