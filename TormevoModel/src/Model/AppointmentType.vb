@@ -6,7 +6,6 @@ Namespace Tormevo.Model
     Public Class AppointmentType
         Inherits ModelBase
 
-        Public Property AppointmentTypeModel As String
         Public Property AppointmentTypeWicCategories As List(Of AppointmentTypeWicCategory)
         Public Property ClinicID As Integer
         Public Property DefaultTime As Date

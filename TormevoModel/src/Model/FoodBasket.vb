@@ -7,10 +7,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property EndDate As Date?
-        Public Property EventAggregatorservice As Object
         Public Property IsActive As Boolean
         Public Property Name As Object
-        Public Property RaisePropertyChanged As String
         Public Property StartDate As Date
 
     End Class

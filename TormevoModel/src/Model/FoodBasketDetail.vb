@@ -6,13 +6,11 @@ Namespace Tormevo.Model
     Public Class FoodBasketDetail
         Inherits ModelBase
 
-        Public Property AppPermissionCode As Integer
         Public Property FoodBasketID As Integer
         Public Property FoodSubcategoryID As Integer
         Public Property IsGeneric As Boolean
         Public Property Quantity As Integer
         Public Property RequiredRedemptionCount As Integer
-        Public Property ShowPopup As Boolean
         Public Property Size As Integer
 
     End Class

@@ -12,7 +12,6 @@ Namespace Tormevo.Model
         Public Property IsSelected As Boolean
         Public Property PaidDate As Date?
         Public Property PresentmentAmount As Decimal?
-        Public Property PropertyChanged As String
 
     End Class
 

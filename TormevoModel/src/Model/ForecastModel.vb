@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class ForecastModel
         Inherits ModelBase
 
-        Public Property Is798Model As String
+        Public Property Is798Model As Boolean
         Public Property Name As String
 
     End Class
