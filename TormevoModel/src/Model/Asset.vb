@@ -1,0 +1,20 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Asset record, as the view models read it.
+    ''' </summary>
+    Public Class Asset
+        Inherits ModelBase
+
+        Public Property ClinicID As Integer
+        Public Property Description As String
+        Public Property EndDate As Date?
+        Public Property IsLocation As Boolean
+        Public Property LocalAgencyID As Integer
+        Public Property Name As String
+        Public Property StartDate As Date
+        Public Property StateAgencyID As Integer
+
+    End Class
+
+End Namespace

@@ -1,0 +1,19 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Case sanction record, as the view models read it.
+    ''' </summary>
+    Public Class CaseSanction
+        Inherits ModelBase
+
+        Public Property CaseFileID As Integer
+        Public Property ClaimDueDate As Date
+        Public Property EstTermDate As Date
+        Public Property NotificationDate As Date
+        Public Property TotalClaimAmount As Decimal
+        Public Property ctSanctionTermID As Integer
+        Public Property ctSanctionTypeID As Integer
+
+    End Class
+
+End Namespace
