@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Farmers market season record, as the view models read it.
+    ''' </summary>
+    Public Class FarmersMarketSeason
+        Inherits ModelBase
+
+        Public Property FarmersMarketRedemptionPeriods As List(Of FarmersMarketRedemptionPeriod)
+        Public Property MaximumFundingLevel As Integer
+
+    End Class
+
+End Namespace

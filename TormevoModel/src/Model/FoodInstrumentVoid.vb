@@ -1,0 +1,13 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Food instrument void record, as the view models read it.
+    ''' </summary>
+    Public Class FoodInstrumentVoid
+        Inherits ModelBase
+
+        Public Property FIVoidReason As Lookup.FIVoidReason
+
+    End Class
+
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Forecast component rebate contract change record, as the view models read it.
+    ''' </summary>
+    Public Class ForecastComponentRebateContractChange
+        Inherits ModelBase
+
+        Public Property ForecastComponent As Object
+        Public Property ForecastComponentID As Integer
+
+    End Class
+
+End Namespace
