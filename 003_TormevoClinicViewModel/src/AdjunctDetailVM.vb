@@ -10,7 +10,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
     Private m_AdjunctDetail As AdjunctDetail
     Private m_AdjunctProofDocument As AdjunctProof
     Private m_IsVerifyVisible As Boolean
-    Private m_WicCategory As WicCategory
+    Private m_WicCategory As Lookup.WicCategory
 
 #Region " Properties - Single "
 
@@ -127,7 +127,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
         End Set
     End Property
 
-    Public ReadOnly Property WicCategory() As WicCategory
+    Public ReadOnly Property WicCategory() As Lookup.WicCategory
         Get
             Return Me.m_WicCategory
         End Get
@@ -160,7 +160,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
         ' record and sets PageIsDirty.
         Me.AdjunctProofDocument = If(Me.m_AdjunctDetail.AdjunctProof Is Nothing, Nothing, New AdjunctProof(Me.m_AdjunctDetail.AdjunctProof))
         ' Built once here; WicCategory has no setter.
-        Me.m_WicCategory = New WicCategory(Me.m_AdjunctDetail.WICCategory)
+        Me.m_WicCategory = New Lookup.WicCategory(Me.m_AdjunctDetail.WICCategory)
     End Sub
 
 End Class

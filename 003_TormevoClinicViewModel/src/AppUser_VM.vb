@@ -20,7 +20,7 @@ Public Class AppUser_VM
     Private m_DefaultStateAgency As StateAgencyVM
     Private m_DefaultLocalAgency As LocalAgencyVM
     Private m_DefaultClinic As ClinicVM
-    Private m_WICTask As WICTask
+    Private m_WICTask As ReferanceItems.WICTask
 
 #End Region
 
@@ -67,7 +67,7 @@ Public Class AppUser_VM
         DefaultClinic = New ClinicVM(m_ModelAppUser.DefaultClinic)
 
         ' The model's task list is wrapped in one WICTask object exposed as WICTasks.
-        WICTasks = New WICTask(m_ModelAppUser.WICTasks)
+        WICTasks = New ReferanceItems.WICTask(m_ModelAppUser.WICTasks)
 
     End Sub
 

@@ -8,7 +8,7 @@ Imports Tormevo.Model
 Public Class CertificationDetail
     Inherits ViewModelBase
     Private m_CertificationDetail As Tormevo.Model.CertificationDetail
-    Private m_WICCategory As WicCategory
+    Private m_WICCategory As Lookup.WicCategory
     Private m_PriorityLevel As PriorityLevel
 
 #Region "New"
@@ -72,7 +72,7 @@ Public Class CertificationDetail
         End Set
     End Property
 
-    Public Property WICCategory As WicCategory
+    Public Property WICCategory As Lookup.WicCategory
         Get
             If m_WICCategory Is Nothing Then
                 ' Looked up once from ConfigurationVM.WicCategories on first read, then cached
@@ -82,7 +82,7 @@ Public Class CertificationDetail
             End If
             Return m_WICCategory
         End Get
-        Set(value As WicCategory)
+        Set(value As Lookup.WicCategory)
             m_WICCategory = value
             ' Setting Nothing clears the cache but keeps WICCategoryID. The next read then
             ' looks the category up again from that ID.

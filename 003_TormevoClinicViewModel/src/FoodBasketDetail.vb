@@ -13,13 +13,13 @@ Public Class FoodBasketDetail
     Private m_ShowPopup As Boolean
 
     Private m_FoodCategories As List(Of FoodCategory) = New List(Of FoodCategory)
-    Private m_FoodSubcategories As List(Of FoodSubcategory) = New List(Of FoodSubcategory)
+    Private m_FoodSubcategories As List(Of Model.FoodSubcategory) = New List(Of Model.FoodSubcategory)
 
     Private m_SelectedFoodCategoryItem As FoodCategory
-    Private m_SelectedFoodSubCategoryItem As FoodSubcategory
+    Private m_SelectedFoodSubCategoryItem As Model.FoodSubcategory
     Private m_UnitofMeasure As String
     Private m_CategoryFocus As Boolean = False
-    Private m_AllFoodSubCategories As List(Of FoodSubcategory)
+    Private m_AllFoodSubCategories As List(Of Model.FoodSubcategory)
     Private m_Quantity As String
     Private m_RequiredRedemptionCount As String
     Private m_Size As String
@@ -120,11 +120,11 @@ Public Class FoodBasketDetail
 
 #Region "Food Category/Subcategory Drop-downs"
 
-    Public Property AllFoodSubCategories() As List(Of FoodSubcategory)
+    Public Property AllFoodSubCategories() As List(Of Model.FoodSubcategory)
         Get
             Return m_AllFoodSubCategories
         End Get
-        Set(ByVal value As List(Of FoodSubcategory))
+        Set(ByVal value As List(Of Model.FoodSubcategory))
             m_AllFoodSubCategories = value
         End Set
     End Property
@@ -175,21 +175,21 @@ Public Class FoodBasketDetail
         End Set
     End Property
 
-    Public Property FoodSubcategories() As List(Of FoodSubcategory)
+    Public Property FoodSubcategories() As List(Of Model.FoodSubcategory)
         Get
             Return m_FoodSubcategories
         End Get
-        Set(ByVal value As List(Of FoodSubcategory))
+        Set(ByVal value As List(Of Model.FoodSubcategory))
             m_FoodSubcategories = value
             RaisePropertyChanged("FoodSubcategories")
         End Set
     End Property
 
-    Public Property SelectedFoodSubCategoryItem() As FoodSubcategory
+    Public Property SelectedFoodSubCategoryItem() As Model.FoodSubcategory
         Get
             Return m_SelectedFoodSubCategoryItem
         End Get
-        Set(ByVal value As FoodSubcategory)
+        Set(ByVal value As Model.FoodSubcategory)
             m_SelectedFoodSubCategoryItem = value
             If value IsNot Nothing Then
                 Validate("SelectedFoodSubCategoryItem")

@@ -19,7 +19,7 @@ Public Class ManageDuplicateAppointments : Inherits ViewModelBase
 
     Private m_DuplicateAppointments As List(Of DuplicateAppointment)
 
-    Private m_SelectedAppointmentCancelReason As AppointmentCancelReason
+    Private m_SelectedAppointmentCancelReason As Lookup.AppointmentCancelReason
     Private m_ShowPopup As Boolean
 
     ''' <summary>
@@ -54,11 +54,11 @@ Public Class ManageDuplicateAppointments : Inherits ViewModelBase
     End Property
 
 
-    Public Property SelectedAppointmentCancelReason As AppointmentCancelReason
+    Public Property SelectedAppointmentCancelReason As Lookup.AppointmentCancelReason
         Get
             Return m_SelectedAppointmentCancelReason
         End Get
-        Set(ByVal value As AppointmentCancelReason)
+        Set(ByVal value As Lookup.AppointmentCancelReason)
             m_SelectedAppointmentCancelReason = value
 
             ' Only a non-null reason clears the error, so selecting nothing keeps an existing
@@ -104,7 +104,7 @@ Public Class ManageDuplicateAppointments : Inherits ViewModelBase
         End Get
     End Property
 
-    Public ReadOnly Property AppointmentCancelReasons() As IList(Of AppointmentCancelReason)
+    Public ReadOnly Property AppointmentCancelReasons() As IList(Of Lookup.AppointmentCancelReason)
         Get
             ' Only active clinic reasons are offered. A new list is built on each read.
             Return ConfigurationVM.AppointmentCancelReasons.Where(Function(_CR) _CR.AppointmentCancelReasonModel.IsClinic AndAlso _CR.AppointmentCancelReasonModel.IsActive).ToList

@@ -152,7 +152,7 @@ Public Class RiskContactHistoryItemVM
 #Region "Fields Parent Model object date and Quantity"
     Private m_CertificationStartDate As Date
     Private m_CertificationEndDate As Date
-    Private m_CertificationWICCategory As WicCategory
+    Private m_CertificationWICCategory As Lookup.WicCategory
 #End Region
 
 #Region "Fields Child Detail View Model"

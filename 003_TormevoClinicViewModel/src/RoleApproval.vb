@@ -57,7 +57,7 @@ Public Class RoleApproval
         HelpLink = Model.Help.Approve_Roles
     End Sub
 
-    Public Sub New(Task As WICTask)
+    Public Sub New(Task As Model.WICTask)
         MessageBoxVM = New MessageBoxVM
         HelpLink = Model.Help.Approve_Roles
         AddHandler m_RoleApprovalDenialVM.ItemsDenied, AddressOf OnItemsDenied

@@ -359,7 +359,7 @@ Public Class WaitListDefinition
             RaisePropertyChanged("SelectedPriorityLevel")
         End Set
     End Property
-    Public ReadOnly Property WICCategories As IEnumerable(Of WICCategory)
+    Public ReadOnly Property WICCategories As IEnumerable(Of Model.Lookup.WICCategory)
         Get
             Return Configuration.Current.WICCategories.OrderByDescending(Function(o) o.DisplayOrder)
         End Get
