@@ -16,61 +16,61 @@ Public Class FNS798DataForm
     ''' Order sets the element order in the submission XML, not the declaration order. Steps of 10
     ''' leave room for a new field without renumbering.
     ''' </summary>
-    <FormRendering("submissionId", 10)>
+    <Framework.FormRendering("submissionId", 10)>
     Public Property SubmissionId As String
 
     ''' <summary>
     ''' Every property with a FormRendering attribute must be set before generating XML. A property
     ''' left as Nothing throws when its value is written.
     ''' </summary>
-    <FormRendering("submissionTimestamp", 20)>
+    <Framework.FormRendering("submissionTimestamp", 20)>
     Public Property SubmissionTimestamp As String
 
-    <FormRendering("form", 30)>
+    <Framework.FormRendering("form", 30)>
     Public Property Form As String
 
-    <FormRendering("formVersion", 40)>
+    <Framework.FormRendering("formVersion", 40)>
     Public Property FormVersion As String
 
-    <FormRendering("program", 50)>
+    <Framework.FormRendering("program", 50)>
     Public Property Program As String
 
-    <FormRendering("distributionAgency", 60)>
+    <Framework.FormRendering("distributionAgency", 60)>
     Public Property DistributionAgency As String
 
-    <FormRendering("onCYMonth", 70)>
+    <Framework.FormRendering("onCYMonth", 70)>
     Public Property OnCalendarYearMonth As String
 
-    <FormRendering("forCYMonth", 80)>
+    <Framework.FormRendering("forCYMonth", 80)>
     Public Property ForCalendarYearMonth As String
 
-    <FormRendering("submissionType", 90)>
+    <Framework.FormRendering("submissionType", 90)>
     Public Property SubmissionType As String
 
-    <FormRendering("revision", 100)>
+    <Framework.FormRendering("revision", 100)>
     Public Property Revision As String
 
-    <FormRendering("lastUpdateUser", 110)>
+    <Framework.FormRendering("lastUpdateUser", 110)>
     Public Property LastUpdateUser As String
 
-    <FormRendering("journalId", 120)>
+    <Framework.FormRendering("journalId", 120)>
     Public Property JournalId As String
 
-    <FormRendering("status", 130)>
+    <Framework.FormRendering("status", 130)>
     Public Property Status As String
 
-    <FormRendering("updatedSinceLastLoad", 140)>
+    <Framework.FormRendering("updatedSinceLastLoad", 140)>
     Public Property UpdatedSinceLastLoad As String
 
     ''' <summary>
     ''' DataPoints has no FormRendering attribute, so it is left out of the header. Its entries
     ''' become formCell elements, in list order.
     ''' </summary>
-    Dim m_dataPoints As List(Of DataPoint) = New List(Of DataPoint)()
+    Dim m_dataPoints As List(Of Framework.DataPoint) = New List(Of Framework.DataPoint)()
     ''' <summary>
     ''' This is the list of all of the children data points
     ''' </summary>
-    Public ReadOnly Property DataPoints As List(Of DataPoint)
+    Public ReadOnly Property DataPoints As List(Of Framework.DataPoint)
         Get
             ' The same list instance is returned each time. Callers fill the form by adding to it
             ' directly.

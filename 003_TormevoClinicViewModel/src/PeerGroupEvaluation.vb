@@ -24,12 +24,12 @@ Public Class PeerGroupEvaluation
     ''' <summary>
     ''' This starting instance is replaced by StandardList after the first evaluation run.
     ''' </summary>
-    Private m_VendorEvaluations As New Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Private m_VendorEvaluations As New ObservableCollection(Of MassPeerGroupEvalItem)
     Private m_SaveEnabled As Boolean = False
-    Private m_StandardList As New Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
-    Private m_ApplicantList As New Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
-    Private m_OverrideList As New Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
-    Private m_NotUpdateableList As New Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Private m_StandardList As New ObservableCollection(Of MassPeerGroupEvalItem)
+    Private m_ApplicantList As New ObservableCollection(Of MassPeerGroupEvalItem)
+    Private m_OverrideList As New ObservableCollection(Of MassPeerGroupEvalItem)
+    Private m_NotUpdateableList As New ObservableCollection(Of MassPeerGroupEvalItem)
 
     Public Property SelectedEvaluation As MassPeerGroupEvalItem
         Get
@@ -96,21 +96,21 @@ Public Class PeerGroupEvaluation
     Private m_IsPageLoading As Boolean
     Private m_Dispatcher As Dispatcher
 
-    Public Property VendorEvaluations As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Public Property VendorEvaluations As ObservableCollection(Of MassPeerGroupEvalItem)
         Get
             Return m_VendorEvaluations
         End Get
-        Set(ByVal value As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem))
+        Set(ByVal value As ObservableCollection(Of MassPeerGroupEvalItem))
             m_VendorEvaluations = value
             RaisePropertyChanged("VendorEvaluations")
         End Set
     End Property
 
-    Public Property StandardList As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Public Property StandardList As ObservableCollection(Of MassPeerGroupEvalItem)
         Get
             Return m_StandardList
         End Get
-        Set(ByVal value As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem))
+        Set(ByVal value As ObservableCollection(Of MassPeerGroupEvalItem))
             m_StandardList = value
             ' The displayed set is built from these lists, so replacing one also signals
             ' VendorEvaluations.
@@ -118,31 +118,31 @@ Public Class PeerGroupEvaluation
         End Set
     End Property
 
-    Public Property ApplicantList As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Public Property ApplicantList As ObservableCollection(Of MassPeerGroupEvalItem)
         Get
             Return m_ApplicantList
         End Get
-        Set(ByVal value As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem))
+        Set(ByVal value As ObservableCollection(Of MassPeerGroupEvalItem))
             m_ApplicantList = value
             RaisePropertyChanged("ApplicantList", "VendorEvaluations")
         End Set
     End Property
 
-    Public Property OverrideList As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Public Property OverrideList As ObservableCollection(Of MassPeerGroupEvalItem)
         Get
             Return m_OverrideList
         End Get
-        Set(ByVal value As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem))
+        Set(ByVal value As ObservableCollection(Of MassPeerGroupEvalItem))
             m_OverrideList = value
             RaisePropertyChanged("OverrideList", "VendorEvaluations")
         End Set
     End Property
 
-    Public Property NotUpdateableList As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem)
+    Public Property NotUpdateableList As ObservableCollection(Of MassPeerGroupEvalItem)
         Get
             Return m_NotUpdateableList
         End Get
-        Set(ByVal value As Collections.ObjectModel.ObservableCollection(Of MassPeerGroupEvalItem))
+        Set(ByVal value As ObservableCollection(Of MassPeerGroupEvalItem))
             m_NotUpdateableList = value
             RaisePropertyChanged("NotUpdateableList", "VendorEvaluations")
         End Set
