@@ -6,6 +6,6 @@ Public Class AssessingViolations
     Public Property ViolationTriggeringEvent As Model.IViolationTriggeringEvent
     Public Property TotalSuggestedDisqualificationMonths As Integer
     Public Property TotalSuggestedSanctionPointDisqualificationDays As Integer
-    Public Property DisqualificationViolations As List(Of VendorViolation)
+    Public Property DisqualificationViolations As List(Of Model.VendorViolation)
     Public Property InvestigationID As Integer
 End Class

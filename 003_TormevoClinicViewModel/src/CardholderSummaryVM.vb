@@ -6,7 +6,7 @@ Public Class CardHolderSummaryVM
 
 #Region "Member Variables"
 
-  Private _cardHolder As CardholderSummary
+  Private _cardHolder As Model.CardholderSummary
 
 #End Region
 
@@ -15,7 +15,7 @@ Public Class CardHolderSummaryVM
   ''' <summary>
   ''' The same summary object is exposed both as ViewSelectedDAO and as CardholderSummary.
   ''' </summary>
-  Public Sub New(sender As Object, _cardholder As CardholderSummary)
+  Public Sub New(sender As Object, _cardholder As Model.CardholderSummary)
     ViewSelectedDAO = _cardholder
     CardholderSummary = _cardholder
 
@@ -38,11 +38,11 @@ Public Class CardHolderSummaryVM
   ''' <value>The CardHolder.</value>
   ''' <returns>The CardHolder.</returns>
 
-  Public Property CardholderSummary() As CardholderSummary
+  Public Property CardholderSummary() As Model.CardholderSummary
     Get
       Return _cardHolder
     End Get
-    Set(ByVal value As CardholderSummary)
+    Set(ByVal value As Model.CardholderSummary)
       _cardHolder = value
     End Set
   End Property

@@ -4,9 +4,9 @@
 ''' </summary>
 Public Class FarmersMarketSearchResultVM
 
-    Private m_SearchResult As FarmersMarketSearch_Result
+    Private m_SearchResult As Model.FarmersMarketSearch_Result
 
-    Public Sub New(SearchResult As FarmersMarketSearch_Result)
+    Public Sub New(SearchResult As Model.FarmersMarketSearch_Result)
         m_SearchResult = SearchResult
     End Sub
 

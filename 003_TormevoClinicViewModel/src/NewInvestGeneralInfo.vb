@@ -13,7 +13,7 @@ Public Class InvestigationSummeryDetail
     ''' Becomes True once a comment is added. It stays False when there are none.
     ''' </summary>
     Public Property CommentsVisibile As Boolean = False
-    Public Property DetailViolations As New List(Of DetailViolation)
+    Public Property DetailViolations As New List(Of Model.DetailViolation)
 End Class
 ''' <summary>
 ''' View model for the close-investigation dialog. It lists the investigation's activities and saves
