@@ -1,0 +1,6 @@
+''' <summary>
+''' The participation of individuals in a nutrition education class being created.
+''' </summary>
+Public Class NutritionPartcipation
+    Inherits ViewModelBase
+End Class
