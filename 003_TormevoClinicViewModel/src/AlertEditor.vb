@@ -15,12 +15,12 @@ Public Class AlertEditor
     Private m_IsIndividualAlert As Boolean
     Private m_IsVendorAlert As Boolean
     Private m_ShowPopup As Boolean
-    Private m_AlertTemplates As List(Of Lookup.AlertTemplate)
+    Private m_AlertTemplates As List(Of Model.Lookup.AlertTemplate)
     Private m_AlertTitle As String
     Private m_AlertText As String
     Private m_StartDate As Date?
     Private m_EndDate As Date?
-    Private m_SelectedAlertTemplate As Lookup.AlertTemplate
+    Private m_SelectedAlertTemplate As Model.Lookup.AlertTemplate
     Private m_SelectedAlertTemplateIndex As Integer
     Private m_IsDismissVisible As Boolean
     Private _IsReadOnlyTest As Boolean = False
@@ -291,7 +291,7 @@ Public Class AlertEditor
     ''' A null template is ignored. The template's Text and Title must not be Nothing, because Trim
     ''' is called on them.
     ''' </summary>
-    Private Sub PopulateAlertText(ByVal alertTemplate As Lookup.AlertTemplate)
+    Private Sub PopulateAlertText(ByVal alertTemplate As Model.Lookup.AlertTemplate)
         If Not alertTemplate Is Nothing Then
             AlertText = alertTemplate.Text
             AlertTitle = alertTemplate.Title

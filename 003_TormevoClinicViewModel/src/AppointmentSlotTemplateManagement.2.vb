@@ -459,7 +459,7 @@ Partial Public Class AppointmentSlotTemplateManagement
         Me.m_IsNewTemplate = True 'assume new template unless flag is set in overridden constructor
 
 
-        If m_AppointmentTemplateType = AppointmentModule.TemplateType.NumberBased Then
+        If m_AppointmentTemplateType = Model.AppointmentModule.TemplateType.NumberBased Then
             ' Only number-based templates change the page ID; other types keep whatever value was
             ' already set.
             Me.m_PageID = 30006
@@ -470,12 +470,12 @@ Partial Public Class AppointmentSlotTemplateManagement
         ' The duration type follows the managing screen's IsDayTemplate flag. Each new template
         ' starts enabled, tied to the current clinic and able to handle high risk.
         If m_ManageAppointmentSlotTemplates.IsDayTemplate Then
-            _appointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.Day
+            _appointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.Day
         Else
-            _appointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.Week
+            _appointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.Week
         End If
         'create new template and set the IsEnabled flag to true
-        m_AppointmentSlotTemplate = New Tormevo.Model.AppointmentSlotTemplate With {.IsNumberTemplate = If(m_AppointmentTemplateType = AppointmentModule.TemplateType.NumberBased, True, False), .IsEnabled = True, .AppointmentTemplateDurationTypeID = _appointmentTemplateDurationType, .Clinic = Tormevo.Model.Clinic.Current, .CanHandleHighRisk = True}
+        m_AppointmentSlotTemplate = New Tormevo.Model.AppointmentSlotTemplate With {.IsNumberTemplate = If(m_AppointmentTemplateType = Model.AppointmentModule.TemplateType.NumberBased, True, False), .IsEnabled = True, .AppointmentTemplateDurationTypeID = _appointmentTemplateDurationType, .Clinic = Tormevo.Model.Clinic.Current, .CanHandleHighRisk = True}
 
         'Required for creating new appointment slots within the view
         InitializeAppointmentLanguages()
@@ -524,12 +524,12 @@ Partial Public Class AppointmentSlotTemplateManagement
 
         Dim _durationTypeString As String = String.Empty
         If m_ManageAppointmentSlotTemplates.IsDayTemplate Then
-            _durationTypeString = AppointmentModule.AppointmentTemplateDurationType.Day.ToString
+            _durationTypeString = Model.AppointmentModule.AppointmentTemplateDurationType.Day.ToString
         Else
-            _durationTypeString = AppointmentModule.AppointmentTemplateDurationType.Week.ToString
+            _durationTypeString = Model.AppointmentModule.AppointmentTemplateDurationType.Week.ToString
         End If
 
-        If m_AppointmentTemplateType = AppointmentModule.TemplateType.ResourceBased Then
+        If m_AppointmentTemplateType = Model.AppointmentModule.TemplateType.ResourceBased Then
             m_SelectedTemplateTitle = "Resource Based - " + _durationTypeString + " Template"
         Else
             m_SelectedTemplateTitle = "Number Based - " + _durationTypeString + " Template"

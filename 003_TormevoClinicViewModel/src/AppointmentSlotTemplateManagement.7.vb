@@ -17,7 +17,7 @@ Public Class ResourceBasedAppointmentTemplate
     Inherits AppointmentSlotTemplateManagement
 
     Public Sub New()
-        MyBase.New(AppointmentModule.TemplateType.ResourceBasedAppointmentTemplates)
+        MyBase.New(Model.AppointmentModule.TemplateType.ResourceBasedAppointmentTemplates)
         HelpLink = Help.Resourcebased_Appointment_Templates
     End Sub
 End Class
@@ -27,7 +27,7 @@ Public Class NumberBasedAppointmentTemplate
     Public Sub New()
         ' Template type and help topic must change together, since each variant points to its own
         ' topic.
-        MyBase.New(AppointmentModule.TemplateType.NumberBasedAppointmentTemplates)
+        MyBase.New(Model.AppointmentModule.TemplateType.NumberBasedAppointmentTemplates)
         HelpLink = Help.Numberbased_Appointment_Templates
     End Sub
 End Class

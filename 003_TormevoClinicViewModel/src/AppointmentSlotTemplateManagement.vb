@@ -17,7 +17,7 @@ Partial Public Class AppointmentSlotTemplateManagement
 
 #Region "Constructors"
 
-    Public Sub New(ByVal TemplateOption As AppointmentModule.TemplateType)
+    Public Sub New(ByVal TemplateOption As Model.AppointmentModule.TemplateType)
         m_AppointmentTemplateType = TemplateOption
         ' The appointment types are shown in DisplayOrder, and each one is wrapped so it can
         ' be selected independently.
@@ -190,7 +190,7 @@ Partial Public Class AppointmentSlotTemplateManagement
     ''' <summary>
     ''' Gets The AppointmentTemplateDurationType.
     ''' </summary>
-    Public ReadOnly Property AppointmentTemplateDurationType As AppointmentModule.AppointmentTemplateDurationType
+    Public ReadOnly Property AppointmentTemplateDurationType As Model.AppointmentModule.AppointmentTemplateDurationType
         Get
             Return m_AppointmentSlotTemplate.AppointmentTemplateDurationType
         End Get

@@ -244,7 +244,7 @@ Public Class BatchFileProcessConfig
     ''' </summary>
     Public Sub New()
         IsTestButtonVisible = False
-        m_Config = Model.FtpConfig.GetFtpConfig(Lookup.FtpConfigTypes.FileShareInput)
+        m_Config = Model.FtpConfig.GetFtpConfig(Model.Lookup.FtpConfigTypes.FileShareInput)
     End Sub
 
     Public Sub New(ByVal Config As Model.FtpConfig)
@@ -252,7 +252,7 @@ Public Class BatchFileProcessConfig
         m_Config = Config
     End Sub
 
-    Private Sub setConfig(ByVal requestedType As Lookup.FtpConfigTypes, Optional ByVal defaultType As Lookup.FtpConfigTypes = Nothing)
+    Private Sub setConfig(ByVal requestedType As Model.Lookup.FtpConfigTypes, Optional ByVal defaultType As Model.Lookup.FtpConfigTypes = Nothing)
         ' For an enum parameter, Nothing is the zero value. An omitted or zero defaultType
         ' falls back to the requested type.
         If defaultType = Nothing Then defaultType = requestedType
@@ -274,29 +274,29 @@ Public Class BatchFileProcessConfig
         Select Case batchGroup
             Case Model.Lookup.BatchGroups.EMRBilling, Model.Lookup.BatchGroups.ENMBilling, Model.Lookup.BatchGroups.ENMForms,
                  Model.Lookup.BatchGroups.PatientExport
-                setConfig(Lookup.FtpConfigTypes.FileShareInput)
+                setConfig(Model.Lookup.FtpConfigTypes.FileShareInput)
             Case Model.Lookup.BatchGroups.ENMAccounting, Model.Lookup.BatchGroups.Lawson, Model.Lookup.BatchGroups.PaymentList, Model.Lookup.BatchGroups.PPP, Model.Lookup.BatchGroups.ACH,
                  Model.Lookup.BatchGroups.DraftZeroTransmittalStatement, Model.Lookup.BatchGroups.ENMZeroTransmittalStatement, Model.Lookup.BatchGroups.PPOTransmittalStatement,
                  Model.Lookup.BatchGroups.Akido, Model.Lookup.BatchGroups.EasterSeals, Model.Lookup.BatchGroups.InsuranceRefund
-                setConfig(Lookup.FtpConfigTypes.FileShareOutput)
+                setConfig(Model.Lookup.FtpConfigTypes.FileShareOutput)
             Case Model.Lookup.BatchGroups.EasterSealsInvoice, Model.Lookup.BatchGroups.NovitasRobohonInvoice, Model.Lookup.BatchGroups.NovitasRobohonAcknowledgement
-                setConfig(Lookup.FtpConfigTypes.FileShareOutput)
+                setConfig(Model.Lookup.FtpConfigTypes.FileShareOutput)
             Case Model.Lookup.BatchGroups.Novitas, Model.Lookup.BatchGroups.NovitasCDA
-                setConfig(Lookup.FtpConfigTypes.NovitasFTP)
+                setConfig(Model.Lookup.FtpConfigTypes.NovitasFTP)
             Case Model.Lookup.BatchGroups.EMRZeroAmountStatement
-                setConfig(Lookup.FtpConfigTypes.EMRZeroAmountStatement)
+                setConfig(Model.Lookup.FtpConfigTypes.EMRZeroAmountStatement)
             Case Model.Lookup.BatchGroups.Emmitt
-                setConfig(Lookup.FtpConfigTypes.EmittRoboson)
+                setConfig(Model.Lookup.FtpConfigTypes.EmittRoboson)
             Case Model.Lookup.BatchGroups.AMBCFirstData
-                setConfig(Lookup.FtpConfigTypes.AMBCFirstDataOutput)
+                setConfig(Model.Lookup.FtpConfigTypes.AMBCFirstDataOutput)
             Case Model.Lookup.BatchGroups.MDPDFPP
-                setConfig(Lookup.FtpConfigTypes.MDPDFPPOutput)
+                setConfig(Model.Lookup.FtpConfigTypes.MDPDFPPOutput)
             Case Model.Lookup.BatchGroups.OptumHealthEDI
-                setConfig(Lookup.FtpConfigTypes.OptumEDIOutput)
+                setConfig(Model.Lookup.FtpConfigTypes.OptumEDIOutput)
             Case Model.Lookup.BatchGroups.MedimpactEDI, Model.Lookup.BatchGroups.MedimpactEDIResponse
-                setConfig(Lookup.FtpConfigTypes.MedImpactEDI)
+                setConfig(Model.Lookup.FtpConfigTypes.MedImpactEDI)
             Case Model.Lookup.BatchGroups.AvelisEDI
-                setConfig(Lookup.FtpConfigTypes.Avelis)
+                setConfig(Model.Lookup.FtpConfigTypes.Avelis)
             Case Model.Lookup.BatchGroups.FormulaImport
                 ' A positive supplier ID looks up that supplier's config. Otherwise, and when
                 ' nothing is found, the LeaderDrugsOutput type is used.
@@ -304,19 +304,19 @@ Public Class BatchFileProcessConfig
                     m_Config = Model.FtpConfig.GetFtpConfigByFormulaSupplierID(FormulaSupplierID)
                     If IsNothing(m_Config) Then
                         m_Config = New Model.FtpConfig
-                        m_Config.FtpConfigTypeID = Lookup.FtpConfigTypes.LeaderDrugsOutput
+                        m_Config.FtpConfigTypeID = Model.Lookup.FtpConfigTypes.LeaderDrugsOutput
 
                     End If
 
                 Else
-                    setConfig(Lookup.FtpConfigTypes.LeaderDrugsOutput)
+                    setConfig(Model.Lookup.FtpConfigTypes.LeaderDrugsOutput)
                 End If
 
 
             Case Model.Lookup.BatchGroups.NovitasSFTPCDA
-                setConfig(Lookup.FtpConfigTypes.NovitasSFTP)
+                setConfig(Model.Lookup.FtpConfigTypes.NovitasSFTP)
             Case Else
-                setConfig(Lookup.FtpConfigTypes.FileShareInput)
+                setConfig(Model.Lookup.FtpConfigTypes.FileShareInput)
         End Select
 
 
@@ -325,7 +325,7 @@ Public Class BatchFileProcessConfig
     ''' <summary>
     ''' Same fallback as setConfig. A new config has the requested type when none is saved.
     ''' </summary>
-    Private Function GetFTPConfig(CT As Lookup.FtpConfigTypes) As Model.FtpConfig
+    Private Function GetFTPConfig(CT As Model.Lookup.FtpConfigTypes) As Model.FtpConfig
 
 
 

@@ -14,4 +14,12 @@ Public Class ClinicStatisticsCaseloadToStaffRatioCharts
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
+
+    ''' <summary>
+    ''' The caseload to staff ratio of one role.
+    ''' </summary>
+    Public Class CaseloadToStaffByRole
+        Public Property RoleName As String
+        Public Property CaseloadToStaff As Decimal
+    End Class
 End Class

@@ -20,7 +20,7 @@ Public Class CommunicationPopup
     Private m_EmailAvailable As Boolean
     Private m_WICStaffMember As AppUser
     Private m_Family As Family
-    Private m_TemplateType As Lookup.VendorCommunicationTemplateType
+    Private m_TemplateType As Model.Lookup.VendorCommunicationTemplateType
     Private m_SelectedTemplate As VendorCommunicationTemplate
     Private m_TemplateEmailOK As Boolean
     Private m_EmailOK As Boolean
@@ -140,11 +140,11 @@ Public Class CommunicationPopup
             RaisePropertyChanged("Family")
         End Set
     End Property
-    Public Property TemplateType() As Lookup.VendorCommunicationTemplateType
+    Public Property TemplateType() As Model.Lookup.VendorCommunicationTemplateType
         Get
             Return m_TemplateType
         End Get
-        Set(ByVal value As Lookup.VendorCommunicationTemplateType)
+        Set(ByVal value As Model.Lookup.VendorCommunicationTemplateType)
             m_TemplateType = value
             RaisePropertyChanged("TemplateType")
         End Set

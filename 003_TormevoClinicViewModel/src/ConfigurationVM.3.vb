@@ -76,7 +76,7 @@ Partial Public Class ConfigurationVM
             Return m_BloodworkDeferredReasons
         End Get
     End Property
-    Public Shared ReadOnly Property HeightWeightDeferredReasons As IList(Of Model.Lookup.HeightWeightDeferredReason)
+    Public Shared ReadOnly Property HeightWeightDeferredReasons As IList(Of HeightWeightDeferredReason)
         Get
             m_HeightWeightDeferredReasons = m_Configuration.HeightWeightDeferredReasons.Select(Function(_WCM) New HeightWeightDeferredReason(_WCM)).ToList()
             Return m_HeightWeightDeferredReasons

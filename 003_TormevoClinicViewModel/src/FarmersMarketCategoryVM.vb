@@ -5,7 +5,7 @@ Public Class FarmersMarketCategoryVM
 
     Private m_NumberOfChecks As Integer
     Private m_WICCCategory As Lookup.WICCategory
-    Private m_FarmersMarketAgeCategory As Lookup.FarmersMarketAgeCategory
+    Private m_FarmersMarketAgeCategory As Model.Lookup.FarmersMarketAgeCategory
     Private m_FarmersMarketCategory As FarmersMarketCategoryEligibility
     Private m_MaximumBenefit As Decimal?
     Public Sub New(ByVal farmersMarketCategory As FarmersMarketCategoryEligibility,
@@ -63,11 +63,11 @@ Public Class FarmersMarketCategoryVM
         End Set
     End Property
 
-    Public Property FarmersMarketAgeCategory As Lookup.FarmersMarketAgeCategory
+    Public Property FarmersMarketAgeCategory As Model.Lookup.FarmersMarketAgeCategory
         Get
             Return m_FarmersMarketAgeCategory
         End Get
-        Set(value As Lookup.FarmersMarketAgeCategory)
+        Set(value As Model.Lookup.FarmersMarketAgeCategory)
             m_FarmersMarketAgeCategory = value
         End Set
     End Property

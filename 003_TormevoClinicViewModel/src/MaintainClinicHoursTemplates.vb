@@ -104,7 +104,7 @@ Public Class MaintainClinicHoursTemplates
             ' day templates ask each slot in the grid.
             If (IsNavigateBackInProgress OrElse m_AreTimeSlotsModified) Then
                 Return True
-            ElseIf (Me.CurrentTemplateType <> AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates) Then
+            ElseIf (Me.CurrentTemplateType <> Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates) Then
                 Return m_AreWeekTimeSlotsDirty
             Else
                 Return (Me.ClinicHoursTemplateTimeSlots.Any(Function(TimeSlot) TimeSlot.PageIsDirty))
@@ -296,11 +296,11 @@ Public Class MaintainClinicHoursTemplates
         End Set
     End Property
 
-    Public Property AppointmentTemplateDurationType As AppointmentModule.AppointmentTemplateDurationType
+    Public Property AppointmentTemplateDurationType As Model.AppointmentModule.AppointmentTemplateDurationType
         Get
             Return Me.SelectedTemplate.AppointmentTemplateDurationType
         End Get
-        Set(ByVal value As AppointmentModule.AppointmentTemplateDurationType)
+        Set(ByVal value As Model.AppointmentModule.AppointmentTemplateDurationType)
             Me.SelectedTemplate.AppointmentTemplateDurationType = value
         End Set
     End Property
@@ -323,7 +323,7 @@ Public Class MaintainClinicHoursTemplates
             ' The first read creates a blank day template. InitNewClinicHoursTemplate also
             ' switches CurrentTemplateType and the header to day templates as a side effect.
             If (m_SelectedTemplate Is Nothing) Then
-                m_SelectedTemplate = Me.InitNewClinicHoursTemplate(AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates)
+                m_SelectedTemplate = Me.InitNewClinicHoursTemplate(Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates)
             End If
 
             Return m_SelectedTemplate
@@ -346,7 +346,7 @@ Public Class MaintainClinicHoursTemplates
                 ' Audit history is fetched only for saved templates (ID not 0), and the add
                 ' button is shown only for them.
                 If Not (m_SelectedTemplate.ID = 0) Then
-                    Me.AuditDetailsVM = New AuditDetails(AppointmentModule.GetTemplateAuditDetails(Me.SelectedTemplate.ID, AppointmentModule.TemplateType.ClinicHoursTemplate))
+                    Me.AuditDetailsVM = New AuditDetails(AppointmentModule.GetTemplateAuditDetails(Me.SelectedTemplate.ID, Model.AppointmentModule.TemplateType.ClinicHoursTemplate))
                     Me.IsAddButtonVisible = True
                 Else
                     Me.IsAddButtonVisible = False
@@ -358,11 +358,11 @@ Public Class MaintainClinicHoursTemplates
         End Set
     End Property
 
-    Public Property CurrentTemplateType As AppointmentModule.AppointmentTemplateDurationType
+    Public Property CurrentTemplateType As Model.AppointmentModule.AppointmentTemplateDurationType
         Get
             Return Me.m_CurrentTemplateType
         End Get
-        Private Set(ByVal value As AppointmentModule.AppointmentTemplateDurationType)
+        Private Set(ByVal value As Model.AppointmentModule.AppointmentTemplateDurationType)
             Me.m_CurrentTemplateType = value
             ' The view reads the integer form SelectedTemplateType, so that is the name
             ' raised.
@@ -443,7 +443,7 @@ Public Class MaintainClinicHoursTemplates
         MyBase.New()
 
         Me.ClinicVM = New ClinicVM(Model.Clinic.Current)
-        Me.m_ManageTemplateList = New ManageTemplateList(AppointmentModule.TemplateType.ClinicHoursTemplate)
+        Me.m_ManageTemplateList = New ManageTemplateList(Model.AppointmentModule.TemplateType.ClinicHoursTemplate)
         ' Default hours are captured once, at construction, from Clinic.Current.
         Me.m_DefaultTimeSlots = Me.ClinicVM.Clinic.DefaultHoursOfOperation.Select(Function(_TimeSlot) New ClinicDefaultHoursOfOperationVM(_TimeSlot)).ToList
 
@@ -513,7 +513,7 @@ Public Class MaintainClinicHoursTemplates
             ClearAllValidationErrors()
             Me.IsValidationErrorSummaryVisible = False
             Me.ClinicHoursTemplateTimeSlots.Clear()
-            Me.SelectedTemplate = Me.InitNewClinicHoursTemplate(AppointmentModule.AppointmentTemplateDurationType.Undefined)
+            Me.SelectedTemplate = Me.InitNewClinicHoursTemplate(Model.AppointmentModule.AppointmentTemplateDurationType.Undefined)
             m_ManageTemplateList.SelectedTemplate = Nothing
             Me.IsAnyWeekDaySelected = False
         Else
@@ -533,7 +533,7 @@ Public Class MaintainClinicHoursTemplates
                 Me.SelectedTemplateListItem = Me.m_ManageTemplateList.SelectedTemplate
                 Me.SelectedTemplate = AppointmentModule.GetClinicHoursTemplateByID(Me.SelectedTemplateListItem.ID)
             Else
-                Me.SelectedTemplate = InitNewClinicHoursTemplate(AppointmentModule.AppointmentTemplateDurationType.Undefined)
+                Me.SelectedTemplate = InitNewClinicHoursTemplate(Model.AppointmentModule.AppointmentTemplateDurationType.Undefined)
             End If
         Else
             If Not Me.IsInternalSelectedTemplateChanged Then
@@ -570,7 +570,7 @@ Public Class MaintainClinicHoursTemplates
                         Me.IsInternalSelectedTemplateChanged = False
                         Me.IsInternalTemplateExpansionChanged = True
                         ' The section matching the edited template's type is expanded again.
-                        If Me.AppointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
+                        If Me.AppointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
                             m_ManageTemplateList.IsDayTemplate = True
                         Else
                             m_ManageTemplateList.IsWeekTemplate = True
@@ -595,7 +595,7 @@ Public Class MaintainClinicHoursTemplates
                     m_ManageTemplateList.SelectedTemplate = Me.SelectedTemplateListItem
                     Me.IsInternalSelectedTemplateChanged = False
                     Me.IsInternalTemplateExpansionChanged = True
-                    If Me.AppointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
+                    If Me.AppointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
                         m_ManageTemplateList.IsDayTemplate = True
                     Else
                         m_ManageTemplateList.IsWeekTemplate = True
@@ -622,7 +622,7 @@ Public Class MaintainClinicHoursTemplates
                         m_ManageTemplateList.SelectedTemplate = Me.SelectedTemplateListItem
                         Me.IsInternalSelectedTemplateChanged = False
                         Me.IsInternalTemplateExpansionChanged = True
-                        If Me.AppointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
+                        If Me.AppointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
                             m_ManageTemplateList.IsDayTemplate = True
                         Else
                             m_ManageTemplateList.IsWeekTemplate = True
@@ -647,7 +647,7 @@ Public Class MaintainClinicHoursTemplates
                     m_ManageTemplateList.SelectedTemplate = Me.SelectedTemplateListItem
                     Me.IsInternalSelectedTemplateChanged = False
                     Me.IsInternalTemplateExpansionChanged = True
-                    If Me.AppointmentTemplateDurationType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
+                    If Me.AppointmentTemplateDurationType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates Then
                         m_ManageTemplateList.IsDayTemplate = True
                     Else
                         m_ManageTemplateList.IsWeekTemplate = True
@@ -675,7 +675,7 @@ Public Class MaintainClinicHoursTemplates
     Private Sub UpdateClinicHoursTemplateWithTimeslots()
 
         Select Case Me.CurrentTemplateType
-            Case AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates
+            Case Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates
                 ' The model list is rebuilt from the grid on every save, so slots removed from
                 ' the grid are gone from the model too.
                 Me.SelectedTemplate.ClinicHoursTemplateTimeSlots.Clear()
@@ -691,7 +691,7 @@ Public Class MaintainClinicHoursTemplates
                     Me.DayTemplateDetails.DayTimeSlotDetail.TimeSlots.Clear()
                     Me.DayTemplateDetails.DayTimeSlotDetail.TimeSlots.AddRange(Me.ClinicHoursTemplateTimeSlots.ToList())
                 End If
-            Case AppointmentModule.AppointmentTemplateDurationType.WeekTemplates
+            Case Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates
 
                 Me.SelectedTemplate.ClinicHoursTemplateTimeSlots.Clear()
                 ' Week slots are flattened day by day in list order, Monday to Sunday, and
@@ -750,8 +750,8 @@ Public Class MaintainClinicHoursTemplates
 
         ' When the saved template is disabled and the list for its type is not showing all
         ' templates, OnAdd clears the list selection.
-        If Not Me.IsEnabled AndAlso ((Me.CurrentTemplateType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates AndAlso Not Me.m_ManageTemplateList.ShowAllDayTemplates) _
-         OrElse (Me.CurrentTemplateType = AppointmentModule.AppointmentTemplateDurationType.WeekTemplates AndAlso Not Me.m_ManageTemplateList.ShowAllWeekTemplates)) Then
+        If Not Me.IsEnabled AndAlso ((Me.CurrentTemplateType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates AndAlso Not Me.m_ManageTemplateList.ShowAllDayTemplates) _
+         OrElse (Me.CurrentTemplateType = Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates AndAlso Not Me.m_ManageTemplateList.ShowAllWeekTemplates)) Then
             Me.OnAdd(Nothing)
         End If
     End Sub
@@ -768,7 +768,7 @@ Public Class MaintainClinicHoursTemplates
         End If
 
         Select Case Me.CurrentTemplateType
-            Case AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates
+            Case Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates
                 Dim daytimeSlotDetails As New DayTimeSlotDetial(timeSlots)
                 AddHandler daytimeSlotDetails.OnSelectedDayChanged, AddressOf OnCurrentDayChanged
                 Me.DayTemplateDetails = New DayTemplateDetails(daytimeSlotDetails)
@@ -776,7 +776,7 @@ Public Class MaintainClinicHoursTemplates
                 ' notification, if raised, reaches OnCurrentDayChanged and fills the grid.
                 daytimeSlotDetails.IsSelected = True
                 MyBase.RaisePropertyChanged("DayTemplateDetails")
-            Case AppointmentModule.AppointmentTemplateDurationType.WeekTemplates
+            Case Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates
 
                 Dim mondaySlots As List(Of ClinicHoursTemplateTimeSlotVM) = (From _TS As ClinicHoursTemplateTimeSlotVM In timeSlots Where _TS.DayOfWeek = DayOfWeek.Monday Select _TS).ToList()
                 Dim tuesdaySlots As List(Of ClinicHoursTemplateTimeSlotVM) = (From _TS As ClinicHoursTemplateTimeSlotVM In timeSlots Where _TS.DayOfWeek = DayOfWeek.Tuesday Select _TS).ToList()
@@ -1008,7 +1008,7 @@ Public Class MaintainClinicHoursTemplates
 
         ' Undefined means the type is taken from the expanded list section.
         ' GetCurrentTemplateType also updates the header and CurrentTemplateType.
-        If _TemplateType = AppointmentModule.AppointmentTemplateDurationType.Undefined Then
+        If _TemplateType = Model.AppointmentModule.AppointmentTemplateDurationType.Undefined Then
             Dim clinicHrTemplate As New ClinicHoursTemplate()
             clinicHrTemplate.AppointmentTemplateDurationTypeID = Me.GetCurrentTemplateType
             clinicHrTemplate.IsEnabled = True
@@ -1028,12 +1028,12 @@ Public Class MaintainClinicHoursTemplates
     End Function
 
     Private Function GetCurrentTemplateType() As Integer
-        Dim templateType As Integer = CType(AppointmentModule.AppointmentTemplateDurationType.Undefined, Integer)
+        Dim templateType As Integer = CType(Model.AppointmentModule.AppointmentTemplateDurationType.Undefined, Integer)
         ' Day is checked before week. With neither expanded, the type stays Undefined.
         If m_ManageTemplateList.IsDayTemplate Then
-            templateType = CType(AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates, Integer)
+            templateType = CType(Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates, Integer)
         ElseIf m_ManageTemplateList.IsWeekTemplate Then
-            templateType = CType(AppointmentModule.AppointmentTemplateDurationType.WeekTemplates, Integer)
+            templateType = CType(Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates, Integer)
         End If
 
         Me.UpdateHeaderInfo(templateType)
@@ -1043,16 +1043,16 @@ Public Class MaintainClinicHoursTemplates
 
     Private Sub UpdateHeaderInfo(ByVal _TemplateType As Integer)
         Select Case _TemplateType
-            Case CInt(AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates)
+            Case CInt(Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates)
                 Me.DifHeaderName = StringTable.Appointment.Templates.ClinicHoursTemplate.InformationMessages.DayHeaderName
-            Case CInt(AppointmentModule.AppointmentTemplateDurationType.WeekTemplates)
+            Case CInt(Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates)
                 Me.DifHeaderName = StringTable.Appointment.Templates.ClinicHoursTemplate.InformationMessages.WeekHeaderName
         End Select
-        Me.CurrentTemplateType = CType(_TemplateType, AppointmentModule.AppointmentTemplateDurationType)
+        Me.CurrentTemplateType = CType(_TemplateType, Model.AppointmentModule.AppointmentTemplateDurationType)
 
 
         ' The button panel is only ever enabled here; Undefined leaves it as it was.
-        If Me.CurrentTemplateType <> AppointmentModule.AppointmentTemplateDurationType.Undefined Then
+        If Me.CurrentTemplateType <> Model.AppointmentModule.AppointmentTemplateDurationType.Undefined Then
             Me.IsButtonPanelEnabled = True
         End If
     End Sub
@@ -1065,12 +1065,12 @@ Public Class MaintainClinicHoursTemplates
         ' empty day, which clears it, but saving needs at least one day with slots.
         If (Me.ClinicHoursTemplateTimeSlots.Count = 0) Then
 
-            If (Me.CurrentTemplateType = AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates) Then
+            If (Me.CurrentTemplateType = Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates) Then
                 MyBase.AddValidationError("ClinicHoursTemplateTimeSlots", StringTable.Appointment.Templates.ClinicHoursTemplate.ValidationErrorMessages.EmptyClinicHoursTemplateTimeSlots, MessageType.Erratum)
                 MyBase.RaisePropertyChanged("ClinicHoursTemplateTimeSlots")
                 OkToSubmit = False
 
-            ElseIf (Me.CurrentTemplateType = AppointmentModule.AppointmentTemplateDurationType.WeekTemplates) Then
+            ElseIf (Me.CurrentTemplateType = Model.AppointmentModule.AppointmentTemplateDurationType.WeekTemplates) Then
                 If (OnApply) Then
                     OkToSubmit = True
                 Else

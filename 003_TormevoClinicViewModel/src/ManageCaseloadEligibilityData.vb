@@ -19,10 +19,10 @@ Public Class ManageCaseloadEligibilityData
     End Sub
 #End Region
 #Region "Fields"
-    Private m_DataLevels As List(Of Lookup.PotentialEligibleType)
+    Private m_DataLevels As List(Of Model.Lookup.PotentialEligibleType)
     Private m_EligibleDataList As ObservableCollection(Of PotentialEligibleData) = New ObservableCollection(Of PotentialEligibleData)
     Private m_SelectedEligibleDataList As PotentialEligibleData
-    Private m_SelectedDataLevel As Lookup.PotentialEligibleType
+    Private m_SelectedDataLevel As Model.Lookup.PotentialEligibleType
     Private m_StartDate As Date?
     Private m_EndDate As Date?
     Private m_CompareHistoricalCaseloadDataVM As CompareHistoricalCaseloadData
@@ -87,21 +87,21 @@ Public Class ManageCaseloadEligibilityData
             RaisePropertyChanged("SelectedEligibleDataList")
         End Set
     End Property
-    Public Property DataLevels As List(Of Lookup.PotentialEligibleType)
+    Public Property DataLevels As List(Of Model.Lookup.PotentialEligibleType)
         Get
             Return m_DataLevels
         End Get
-        Set(value As List(Of Lookup.PotentialEligibleType))
+        Set(value As List(Of Model.Lookup.PotentialEligibleType))
             m_DataLevels = value
             RaisePropertyChanged("DataLevels")
         End Set
 
     End Property
-    Public Property SelectedDataLevel As Lookup.PotentialEligibleType
+    Public Property SelectedDataLevel As Model.Lookup.PotentialEligibleType
         Get
             Return m_SelectedDataLevel
         End Get
-        Set(value As Lookup.PotentialEligibleType)
+        Set(value As Model.Lookup.PotentialEligibleType)
             m_SelectedDataLevel = value
             ' Changing the data level clears the selection, which also resets CompareData to
             ' False.
@@ -287,7 +287,7 @@ Public Class ManageCaseloadEligibilityData
             Get
                 ' Single throws unless exactly one lookup entry matches the type ID. The lookup is
                 ' searched again on every read.
-                Return (From x As Lookup.PotentialEligibleType In Configuration.Current.PotentialEligibleType Where x.ID = m_PotentialEligibleData.PotentialEligibleTypeID).Single().Name
+                Return (From x As Model.Lookup.PotentialEligibleType In Configuration.Current.PotentialEligibleType Where x.ID = m_PotentialEligibleData.PotentialEligibleTypeID).Single().Name
             End Get
         End Property
         Public ReadOnly Property TrackingDate As Date

@@ -103,12 +103,12 @@ Public Class PregnancyOutcomeVM
             m_ChildID = value
         End Set
     End Property
-    Private m_PregnancyBirthResult As Lookup.PregnancyBirthResult
-    Public Property PregnancyBirthResult() As Lookup.PregnancyBirthResult
+    Private m_PregnancyBirthResult As Model.Lookup.PregnancyBirthResult
+    Public Property PregnancyBirthResult() As Model.Lookup.PregnancyBirthResult
         Get
             Return m_PregnancyBirthResult
         End Get
-        Set(value As Lookup.PregnancyBirthResult)
+        Set(value As Model.Lookup.PregnancyBirthResult)
             m_PregnancyBirthResult = value
         End Set
     End Property

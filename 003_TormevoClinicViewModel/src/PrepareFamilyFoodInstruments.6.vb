@@ -44,7 +44,7 @@ Partial Public Class PrepareFamilyFoodInstruments
 
     End Sub
 
-    Private Function CreateDistributedFoodInstruments(ByVal DistributedFoodInstruments As IList(Of FoodInstrumentIssuancePreviewHelper), ByVal FICreationStatus As Lookup.FICreationStatusEnum) As List(Of FoodInstrument)
+    Private Function CreateDistributedFoodInstruments(ByVal DistributedFoodInstruments As IList(Of FoodInstrumentIssuancePreviewHelper), ByVal FICreationStatus As Model.Lookup.FICreationStatusEnum) As List(Of FoodInstrument)
         Dim list As New List(Of FoodInstrument)
         For Each previewHelper As FoodInstrumentIssuancePreviewHelper In DistributedFoodInstruments
             ' Helpers with no aggregation items produce no instrument, so the result can be

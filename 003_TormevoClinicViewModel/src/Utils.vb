@@ -262,10 +262,10 @@ Public Class ImportTemplateItems
             Dim TemplateDuration As String = String.Empty
             ' Only Session and Shift produce a name. Any other duration type returns an empty
             ' string.
-            If m_AppointmentTemplateListItem.AppointmentTemplateDurationTypeID = AppointmentModule.AppointmentTemplateDurationType.Session Then
-                TemplateDuration = AppointmentModule.AppointmentTemplateDurationType.Session.ToString()
-            ElseIf m_AppointmentTemplateListItem.AppointmentTemplateDurationTypeID = AppointmentModule.AppointmentTemplateDurationType.Shift Then
-                TemplateDuration = AppointmentModule.AppointmentTemplateDurationType.Shift.ToString()
+            If m_AppointmentTemplateListItem.AppointmentTemplateDurationTypeID = Model.AppointmentModule.AppointmentTemplateDurationType.Session Then
+                TemplateDuration = Model.AppointmentModule.AppointmentTemplateDurationType.Session.ToString()
+            ElseIf m_AppointmentTemplateListItem.AppointmentTemplateDurationTypeID = Model.AppointmentModule.AppointmentTemplateDurationType.Shift Then
+                TemplateDuration = Model.AppointmentModule.AppointmentTemplateDurationType.Shift.ToString()
             End If
             Return TemplateDuration
         End Get
@@ -275,7 +275,7 @@ Public Class ImportTemplateItems
         m_AppointmentTemplateListItem = AppointmentTemplateList
         m_TemplateType = TypeOfTemplate
         'SV-2952
-        If (m_TemplateType.Equals(AppointmentModule.TemplateType.NEClass.StringValue())) Then
+        If (m_TemplateType.Equals(Model.AppointmentModule.TemplateType.NEClass.StringValue())) Then
             m_IsNEClassTemplate = True
         End If
     End Sub

@@ -297,7 +297,7 @@ Public Class VoidandPrintFoodInstruments
                     ' They are limited to the Created status and the current clinic. This line
                     ' reads _Family.ID, so a family must come from the navigation manager or
                     ' from a selected instrument.
-                    m_DelayedSignatureParticipations = DelayedSignatureParticipation.GetDelayedSignatureParticipationsbyFamilyIdandCreationStatus(_Family.ID, Lookup.FICreationStatusEnum.Created, Tormevo.Model.Clinic.Current.ID)
+                    m_DelayedSignatureParticipations = DelayedSignatureParticipation.GetDelayedSignatureParticipationsbyFamilyIdandCreationStatus(_Family.ID, Model.Lookup.FICreationStatusEnum.Created, Tormevo.Model.Clinic.Current.ID)
                 End If
 
                 ' Copy the participations from the old food instruments to the new food instruments
@@ -390,7 +390,7 @@ Public Class VoidandPrintFoodInstruments
         ' voided the loop below does not run, so the list is never read while it is Nothing.
         If m_DelayedSignatureFarmersMarketParticipations Is Nothing AndAlso m_VoidedFarmersmarketFoodInstruments.Any Then
             Dim _FamilyID As Integer = m_VoidedFarmersmarketFoodInstruments.First().FamilyID
-            m_DelayedSignatureFarmersMarketParticipations = DelayedSignatureFarmersMarketParticipation.GetDelayedSignatureFarmersMarketParticipationsByFamilyIDAndStatus(_FamilyID, Lookup.FICreationStatusEnum.Created)
+            m_DelayedSignatureFarmersMarketParticipations = DelayedSignatureFarmersMarketParticipation.GetDelayedSignatureFarmersMarketParticipationsByFamilyIDAndStatus(_FamilyID, Model.Lookup.FICreationStatusEnum.Created)
         End If
 
         ' Copy the participations from the old food instruments to the new food instruments

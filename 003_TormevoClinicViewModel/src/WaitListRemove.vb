@@ -13,13 +13,13 @@ Public Class WaitListRemove
     Private m_Name As String
     Private m_ScreenName As String
     Private m_ShowPopup As Boolean
-    Private m_RemovalReasons As ReadOnlyCollection(Of Lookup.WaitListRemovalReason)
-    Private m_SelectedRemovalReason As Lookup.WaitListRemovalReason
+    Private m_RemovalReasons As ReadOnlyCollection(Of Model.Lookup.WaitListRemovalReason)
+    Private m_SelectedRemovalReason As Model.Lookup.WaitListRemovalReason
 
     ''' <summary>
     ''' Raised only after validation passes, so the reason is never Nothing.
     ''' </summary>
-    Public Event Remove(ID As Integer, reason As Lookup.WaitListRemovalReason)
+    Public Event Remove(ID As Integer, reason As Model.Lookup.WaitListRemovalReason)
     Private Property ID As Integer
 
     Public ReadOnly Property Name() As String
@@ -28,17 +28,17 @@ Public Class WaitListRemove
         End Get
     End Property
 
-    Public ReadOnly Property RemovalReasons() As ReadOnlyCollection(Of Lookup.WaitListRemovalReason)
+    Public ReadOnly Property RemovalReasons() As ReadOnlyCollection(Of Model.Lookup.WaitListRemovalReason)
         Get
             Return m_RemovalReasons
         End Get
     End Property
 
-    Public Property SelectedRemovalReason() As Lookup.WaitListRemovalReason
+    Public Property SelectedRemovalReason() As Model.Lookup.WaitListRemovalReason
         Get
             Return m_SelectedRemovalReason
         End Get
-        Set(value As Lookup.WaitListRemovalReason)
+        Set(value As Model.Lookup.WaitListRemovalReason)
             m_SelectedRemovalReason = value
             Validate("SelectedRemovalReason")
             RaisePropertyChanged("SelectedRemovalReason")
@@ -72,7 +72,7 @@ Public Class WaitListRemove
         End If
         ' Only active reasons are offered, in DisplayOrder. The list is read once, when the popup
         ' is created.
-        m_RemovalReasons = New ReadOnlyCollection(Of Lookup.WaitListRemovalReason)((From _Reason In Tormevo.Model.Configuration.Current.WaitListRemovalReasons
+        m_RemovalReasons = New ReadOnlyCollection(Of Model.Lookup.WaitListRemovalReason)((From _Reason In Tormevo.Model.Configuration.Current.WaitListRemovalReasons
                                                             Where _Reason.IsActive
                                                             Order By _Reason.DisplayOrder).ToList())
     End Sub
