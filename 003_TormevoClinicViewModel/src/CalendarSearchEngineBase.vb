@@ -9,7 +9,7 @@ Public MustInherit Class CalendarSearchEngineBase
     ''' A Prism event whose payload is typed only as Object.
     ''' </summary>
     Class SearchCompleted
-        Inherits Events.CompositePresentationEvent(Of System.Object)
+        Inherits Microsoft.Practices.Composite.Presentation.Events.CompositePresentationEvent(Of System.Object)
     End Class
 
 #End Region '"Events"

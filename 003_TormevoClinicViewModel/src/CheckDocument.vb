@@ -558,7 +558,7 @@ Public Class CheckDocument
         ' position is relative to the top of slot 0. Example: slot 2 with a CheckHeight of
         ' 2100 adds 4200 to every Y.
         Dim YPositionChange As Integer = (CheckNum * m_CheckHeight)
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         ' Point is a structure, so comparing it with Nothing tests for (0, 0). A field prints
         ' only when it is configured with a non-zero coordinate; a position configured as
         ' exactly (0, 0) is treated as absent. The same holds for every position test in this
@@ -1128,7 +1128,7 @@ Public Class CheckDocument
         Dim YPositionChange As Integer = (CheckNum * m_CheckHeight)
 
 
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         If m_PosPayExactAmount <> Nothing Then
             pt.Y = m_PosPayExactAmount.Y + YPositionChange
             pt.X = m_PosPayExactAmount.X
@@ -1147,7 +1147,7 @@ Public Class CheckDocument
     ''' </summary>
     Private Sub PrintCheckItem(CheckOnPage As Integer, ItemOnCheck As Integer, Qty As String, UOM As String, Description As String, sb As StringBuilder, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont)
 
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         Dim YPositionChange As Integer
         Select Case printFontSize
             Case PrintFontSize.SmallFont16
@@ -1181,7 +1181,7 @@ Public Class CheckDocument
     ''' </summary>
     Private Sub PrintCheckItem(CheckOnPage As Integer, ItemOnCheck As Integer, sb As StringBuilder, freeFormText As String)
 
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         Dim YPositionChange As Integer
         YPositionChange = (CheckOnPage * m_CheckHeight + (ItemOnCheck * m_PosCheckItemOffset.Y))
 
@@ -1387,7 +1387,7 @@ Public Class CheckDocument
     Private Sub PrintCheckOnFixedPage(CheckNum As Integer, Check As Check, ByRef fixedPage As FixedPage)
 
         Dim YPositionChange As Integer = (CheckNum * m_CheckHeight)
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         If m_PosHStateHeading <> Nothing Then
 
             pt.Y = m_PosHStateHeading.Y + YPositionChange
@@ -1999,7 +1999,7 @@ Public Class CheckDocument
     ''' </summary>
     Private Function PrintCheckItemForFixedPage(CheckOnPage As Integer, ItemOnCheck As Integer, freeFormText As String) As System.Windows.FrameworkElement
 
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         Dim YPositionChange As Integer
         YPositionChange = (CheckOnPage * m_CheckHeight + (ItemOnCheck * m_PosCheckItemOffset.Y))
 
@@ -2014,7 +2014,7 @@ Public Class CheckDocument
     ''' Unlike PrintCheckItem, a long quantity is not moved left here.
     ''' </summary>
     Private Sub PrintCheckItemForFixedPage(CheckOnPage As Integer, ItemOnCheck As Integer, Qty As String, UOM As String, Description As String, ByRef fPage As FixedPage, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont)
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         Dim YPositionChange As Integer
         Select Case printFontSize
             Case PrintFontSize.SmallFont16
@@ -2047,7 +2047,7 @@ Public Class CheckDocument
 
         Dim YPositionChange As Integer = (CheckNum * m_CheckHeight)
 
-        Dim pt As New Drawing.Point
+        Dim pt As New System.Drawing.Point
         For CheckItemCount As Integer = 0 To 6
             pt.Y = m_PosCheckItemVoidText.Y + YPositionChange + (CheckItemCount * m_PosCheckItemOffset.Y)
             pt.X = m_PosCheckItemVoidText.X

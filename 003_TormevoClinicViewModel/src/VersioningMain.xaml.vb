@@ -1138,8 +1138,8 @@ Partial Public Class VersioningMain
 
 #Region "IIs Maintenance Helper Functions"
     Public Function GetSiteByName(SiteName As String) As String
-        Dim Site As DirectoryServices.DirectoryEntry = GetDirectoryEntry("IIS://" & m_IIsHostName & "/W3SVC")
-        For Each SiteEntry As DirectoryServices.DirectoryEntry In Site.Children
+        Dim Site As System.DirectoryServices.DirectoryEntry = GetDirectoryEntry("IIS://" & m_IIsHostName & "/W3SVC")
+        For Each SiteEntry As System.DirectoryServices.DirectoryEntry In Site.Children
             If SiteEntry.SchemaClassName = "IIsWebServer" Then
                 If SiteEntry.Properties("ServerComment").Value.ToString.Equals(SiteName, StringComparison.OrdinalIgnoreCase) Then
                     Return SiteEntry.Name
@@ -1149,8 +1149,8 @@ Partial Public Class VersioningMain
         Return Nothing
     End Function
 
-    Public Function GetDirectoryEntry(Path As String) As DirectoryServices.DirectoryEntry
-        Return New DirectoryServices.DirectoryEntry(Path)
+    Public Function GetDirectoryEntry(Path As String) As System.DirectoryServices.DirectoryEntry
+        Return New System.DirectoryServices.DirectoryEntry(Path)
     End Function
 
     Public Function InvokeIIsSite(State As eStatesIIs) As Boolean
