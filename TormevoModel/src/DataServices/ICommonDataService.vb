@@ -1,0 +1,24 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Services shared by every module: state agencies, checked-out clinics, server checks and
+    ''' uploaded files.
+    ''' </summary>
+    <ServiceContract()>
+    Public Interface ICommonDataService
+
+        ''' <summary>The IDs of the checked-out clinics, comma-separated.</summary>
+        <OperationContract()>
+        Function GetAllCheckoutedClinicIDs() As String
+
+        ''' <summary>True when the server can open a connection to Server:Port within Timeout milliseconds.</summary>
+        <OperationContract()>
+        Function IsServerAvailable(Server As String, Port As Integer, Timeout As Integer) As Boolean
+
+        ''' <summary>Reads an uploaded text file into FileStream; on failure returns False with ErrorDescription set.</summary>
+        <OperationContract()>
+        Function ReadAllTextUpload(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,16 @@
+Namespace Tormevo.ProxyService
+
+    ''' <summary>
+    ''' Client side of the care plan data service: each call goes to the service over m_Svc.
+    ''' </summary>
+    Public Class CarePlanDataServiceWrapper
+        Inherits DataServiceWrapperBase(Of Model.ICarePlanDataService)
+        Implements Model.ICarePlanDataService
+
+        Public Sub New()
+            MyBase.New("CarePlanService")
+        End Sub
+
+    End Class
+
+End Namespace

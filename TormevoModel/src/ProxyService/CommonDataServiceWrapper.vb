@@ -1,0 +1,28 @@
+Namespace Tormevo.ProxyService
+
+    ''' <summary>
+    ''' Client side of the common data service: each call goes to the service over m_Svc.
+    ''' </summary>
+    Public Class CommonDataServiceWrapper
+        Inherits DataServiceWrapperBase(Of Model.ICommonDataService)
+        Implements Model.ICommonDataService
+
+        Public Sub New()
+            MyBase.New("CommonService")
+        End Sub
+
+        Public Function GetAllCheckoutedClinicIDs() As String Implements Model.ICommonDataService.GetAllCheckoutedClinicIDs
+            Return Service.GetAllCheckoutedClinicIDs()
+        End Function
+
+        Public Function IsServerAvailable(Server As String, Port As Integer, Timeout As Integer) As Boolean Implements Model.ICommonDataService.IsServerAvailable
+            Return Service.IsServerAvailable(Server, Port, Timeout)
+        End Function
+
+        Public Function ReadAllTextUpload(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements Model.ICommonDataService.ReadAllTextUpload
+            Return Service.ReadAllTextUpload(FileName, FileStream, ErrorDescription)
+        End Function
+
+    End Class
+
+End Namespace

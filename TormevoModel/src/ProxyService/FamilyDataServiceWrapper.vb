@@ -1,0 +1,24 @@
+Namespace Tormevo.ProxyService
+
+    ''' <summary>
+    ''' Client side of the family data service: each call goes to the service over m_Svc.
+    ''' </summary>
+    Public Class FamilyDataServiceWrapper
+        Inherits DataServiceWrapperBase(Of Model.IFamilyDataService)
+        Implements Model.IFamilyDataService
+
+        Public Sub New()
+            MyBase.New("FamilyService")
+        End Sub
+
+        Public Function DataEncode(Value As String) As String Implements Model.IFamilyDataSvc.DataEncode
+            Return Service.DataEncode(Value)
+        End Function
+
+        Public Function GetIndividualIDByParticipantID(ParticipantID As String) As Integer? Implements Model.IFamilyDataService.GetIndividualIDByParticipantID
+            Return Service.GetIndividualIDByParticipantID(ParticipantID)
+        End Function
+
+    End Class
+
+End Namespace

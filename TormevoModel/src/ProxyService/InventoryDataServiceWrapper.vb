@@ -1,0 +1,16 @@
+Namespace Tormevo.ProxyService
+
+    ''' <summary>
+    ''' Client side of the inventory data service: each call goes to the service over m_Svc.
+    ''' </summary>
+    Public Class InventoryDataServiceWrapper
+        Inherits DataServiceWrapperBase(Of Model.IInventoryDataService)
+        Implements Model.IInventoryDataService
+
+        Public Sub New()
+            MyBase.New("InventoryService")
+        End Sub
+
+    End Class
+
+End Namespace
