@@ -1,0 +1,32 @@
+''' <summary>
+''' Stand-in for the common service: checked-out clinics from the store, a TCP check of a server,
+''' and uploaded text files read from the UploadedDirectory folder.
+''' </summary>
+Public Class CommonService
+    Implements ICommonDataService
+
+    Public Function GetAllCheckoutedClinicIDs() As String Implements ICommonDataService.GetAllCheckoutedClinicIDs
+        Return String.Join(",", CheckOuts.Keys.OrderBy(Function(id) id))
+    End Function
+
+    Public Function IsServerAvailable(Server As String, Port As Integer, Timeout As Integer) As Boolean Implements ICommonDataService.IsServerAvailable
+        Using client As New Net.Sockets.TcpClient()
+            Try
+                Return client.ConnectAsync(Server, Port).Wait(Timeout)
+            Catch ex As AggregateException
+                Return False
+            End Try
+        End Using
+    End Function
+
+    Public Function ReadAllTextUpload(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements ICommonDataService.ReadAllTextUpload
+        Dim upload As String = Path.Combine(If(ConfigurationManager.AppSettings("UploadedDirectory"), ""), Path.GetFileName(FileName))
+        If Not File.Exists(upload) Then
+            ErrorDescription = "Uploaded file not found: " & FileName
+            Return False
+        End If
+        FileStream = File.ReadAllText(upload)
+        Return True
+    End Function
+
+End Class

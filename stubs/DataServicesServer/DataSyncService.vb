@@ -1,0 +1,16 @@
+''' <summary>
+''' Stand-in for the data-sync service: answers the check-outs kept in the store.
+''' </summary>
+Public Class DataSyncService
+    Implements IDataSyncDataService
+
+    Public Sub CanConnect() Implements IDataSyncDataService.CanConnect
+    End Sub
+
+    Public Function GetCheckOutInfo(ClinicID As Integer) As Tormevo.Framework.DataSyncCheckOutInfo Implements IDataSyncDataService.GetCheckOutInfo
+        Dim info As Tormevo.Framework.DataSyncCheckOutInfo = Nothing
+        CheckOuts.TryGetValue(ClinicID, info)
+        Return info
+    End Function
+
+End Class

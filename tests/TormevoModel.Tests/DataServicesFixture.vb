@@ -1,0 +1,60 @@
+''' <summary>
+''' Starts the data-services stand-in (Tormevo.DataServicesServer.exe) on a free loopback port. The
+''' client side runs in an application domain of its own whose settings point at it (Mono reads
+''' the settings once, so the running domain's can't be changed).
+''' </summary>
+Public Class DataServicesFixture
+    Implements IDisposable
+
+    Private ReadOnly m_Server As Process
+    Private ReadOnly m_ClientDomain As AppDomain
+    Private ReadOnly m_ClientConfig As String
+    Public ReadOnly Client As DataServicesClient
+    Public ReadOnly ServerExe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Tormevo.DataServicesServer.exe")
+
+    Public Sub New()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim address As String = "http://localhost:" & port & "/TormevoServices/"
+
+        Dim onMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+        m_Server = Process.Start(New ProcessStartInfo(If(onMono, "mono", ServerExe), If(onMono, """" & ServerExe & """ ", "") & address) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        m_Server.StandardOutput.ReadLine() ' "Data services listening at ..." once the services are open
+
+        Dim settings = XDocument.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        settings...<add>.Single(Function(a) a.@key = "DataServicesAddress").@value = address
+        m_ClientConfig = IO.Path.Combine(IO.Path.GetTempPath(), "Tormevo.Model.Tests." & port & ".config")
+        settings.Save(m_ClientConfig)
+        m_ClientDomain = AppDomain.CreateDomain("DataServicesClient", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = m_ClientConfig})
+        Client = CType(m_ClientDomain.CreateInstanceAndUnwrap(GetType(DataServicesClient).Assembly.FullName, GetType(DataServicesClient).FullName), DataServicesClient)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AppDomain.Unload(m_ClientDomain)
+        IO.File.Delete(m_ClientConfig)
+        m_Server.Kill()
+        m_Server.Dispose()
+    End Sub
+
+End Class
+
+''' <summary>The data-service calls of the tests, made in the client's domain.</summary>
+Public Class DataServicesClient
+    Inherits MarshalByRefObject
+
+    Public Function GetStateApplicationVersion() As String
+        Return DataServicesFactory.GetVersioningDataservice().GetStateApplicationVersion()
+    End Function
+
+    Public Function UploadWordTemplate(Content As Byte(), FileName As String) As Boolean
+        Return DataServicesFactory.GetDocumentGenerationDataService().UploadWordTemplate(Content, FileName)
+    End Function
+
+    Public Function DownloadWordTemplate(FileName As String) As Byte()
+        Return DataServicesFactory.GetDocumentGenerationDataService().DownloadWordTemplate(FileName)
+    End Function
+
+End Class

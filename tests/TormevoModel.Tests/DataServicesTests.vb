@@ -1,0 +1,41 @@
+Public Class DataServicesTests
+    Implements IClassFixture(Of DataServicesFixture)
+
+    Private ReadOnly m_Server As DataServicesFixture
+    Private ReadOnly m_Client As DataServicesClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Server = Fixture
+        m_Client = Fixture.Client
+    End Sub
+
+    <Fact>
+    Public Sub VersionCheckAnswersTheServersStateApplicationVersion()
+        Dim serverSettings = ConfigurationManager.OpenExeConfiguration(m_Server.ServerExe).AppSettings.Settings
+        Assert.Equal(serverSettings("StateApplicationVersion").Value, m_Client.GetStateApplicationVersion())
+    End Sub
+
+    <Fact>
+    Public Sub UploadedTemplateIsDownloadedAgain()
+        Dim template As Byte() = {80, 75, 3, 4, 0, 255}
+
+        Assert.True(m_Client.UploadWordTemplate(template, "Welcome.docx"))
+
+        Assert.Equal(template, m_Client.DownloadWordTemplate("Welcome.docx"))
+        Assert.Null(m_Client.DownloadWordTemplate("Missing.docx"))
+    End Sub
+
+    <Fact>
+    Public Sub OfflineClientTalksToItsOfflineServer()
+        Try
+            DisconnectedParameters.OfflineServerName = "offline-hub"
+            DisconnectedParameters.Online = False
+            Assert.Equal("offline-hub", ProxyServicesManager.ServicesAddress.Host)
+            DisconnectedParameters.Online = True
+            Assert.Equal("localhost", ProxyServicesManager.ServicesAddress.Host)
+        Finally
+            DisconnectedParameters.OfflineServerName = Nothing
+        End Try
+    End Sub
+
+End Class
