@@ -1,0 +1,13 @@
+Namespace Tormevo.Model.Lookup
+
+    ''' <summary>
+    ''' Algorithm placeholder lookup item.
+    ''' </summary>
+    Public Class AlgorithmPlaceholder
+        Inherits LookupBase
+
+        Public Property ctAlgorithmDomainID As Integer
+
+    End Class
+
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Checkout record, as the view models read it.
+    ''' </summary>
+    Public Class Checkout
+        Inherits ModelBase
+
+        Public Property ClinicCheckouts As List(Of Object)
+        Public Property MachineName As String
+
+    End Class
+
+End Namespace

@@ -1,0 +1,17 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Food classification record, as the view models read it.
+    ''' </summary>
+    Public Class FoodClassification
+        Inherits ModelBase
+
+        Public Property IsFoodPackageVII As Boolean
+        Public Property IsOnePointFive As Boolean
+        Public Property ctFoodAgeCategoryID As Integer
+        Public Property ctFormulaGivenAmountID As Integer
+        Public Property ctWicCategoryID As Integer
+
+    End Class
+
+End Namespace

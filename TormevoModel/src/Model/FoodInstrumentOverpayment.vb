@@ -1,0 +1,18 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Food instrument overpayment record, as the view models read it.
+    ''' </summary>
+    Public Class FoodInstrumentOverpayment
+        Inherits ModelBase
+
+        Public Property AmountOverPS As String
+        Public Property CommunicationSent As String
+        Public Property EmailSent As String
+        Public Property IsSelected As Boolean
+        Public Property PaidDate As Date?
+        Public Property PresentmentAmount As Decimal?
+
+    End Class
+
+End Namespace

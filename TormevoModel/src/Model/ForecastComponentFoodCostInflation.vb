@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Forecast component food cost inflation record, as the view models read it.
+    ''' </summary>
+    Public Class ForecastComponentFoodCostInflation
+        Inherits ModelBase
+
+        Public Property DurationInMonths As Integer
+        Public Property ForecastComponentFoodCategoryInflations As List(Of ForecastComponentFoodCategoryInflation)
+        Public Property OverallInflationRate As Decimal
+
+    End Class
+
+End Namespace
