@@ -1194,7 +1194,7 @@ Public Class CheckDocument
     ''' followed by the same trailing sequence in both branches. State code 37 selects the font
     ''' by its attributes; other states select it by a numeric font ID.
     ''' </summary>
-    Private Sub AppendMicr(position As Drawing.Point, value As String, sb As StringBuilder)
+    Private Sub AppendMicr(position As System.Drawing.Point, value As String, sb As StringBuilder)
         If SystemConfiguration.Current.StateFipsCode = 37 Then
             sb.Append("" & ChrW(27) & "*p" & position.X & "x" & position.Y & "Y" & ChrW(27) & "(0Q" & ChrW(27) & "(s1p12v0s0b0T" & ChrW(27) & "&k" & "15H" & " " & value & ChrW(27) & "(3@")
         Else
@@ -1225,7 +1225,7 @@ Public Class CheckDocument
     ''' characters per inch, so a larger number prints narrower text. The number before b is the
     ''' stroke weight: 3 is bold, 0 medium, and negative values are lighter.
     ''' </summary>
-    Private Sub AppendString(position As Drawing.Point, value As String, sb As StringBuilder, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont)
+    Private Sub AppendString(position As System.Drawing.Point, value As String, sb As StringBuilder, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont)
         Select Case printFontSize
             Case PrintFontSize.NormalFont
                 value = ChrW(27) & "(s4099t0b12H" & value
@@ -1922,7 +1922,7 @@ Public Class CheckDocument
     ''' inch. The position is set through FixedPage attached properties, so it takes effect only
     ''' once the block is added to a FixedPage.
     ''' </summary>
-    Private Function GetPrintCheckTextControl(position As Drawing.Point, value As String, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont) As System.Windows.FrameworkElement
+    Private Function GetPrintCheckTextControl(position As System.Drawing.Point, value As String, Optional printFontSize As PrintFontSize = PrintFontSize.NormalFont) As System.Windows.FrameworkElement
         Dim tb As System.Windows.Controls.TextBlock = New System.Windows.Controls.TextBlock
         tb.Text = value
         Select Case printFontSize

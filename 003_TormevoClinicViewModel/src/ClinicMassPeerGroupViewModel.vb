@@ -6,7 +6,7 @@ Imports Microsoft.Practices.Composite.Presentation
 ''' Published with Nothing, so subscribers learn only that some row was picked, not which one or
 ''' which group.
 ''' </summary>
-Public Class MassPeerGroupEvalItemSelectedPeerGroupRecordEvent : Inherits Events.CompositePresentationEvent(Of Object)
+Public Class MassPeerGroupEvalItemSelectedPeerGroupRecordEvent : Inherits Microsoft.Practices.Composite.Presentation.Events.CompositePresentationEvent(Of Object)
 
 End Class
 
