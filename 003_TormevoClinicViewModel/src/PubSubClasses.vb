@@ -11,7 +11,7 @@ Imports Tormevo.Common.Business
 ''' Prism event-aggregator event that carries a PendingManualFI.
 ''' </summary>
 Public Class PendingManualFoodInstrumentUpdateEvent
-    Inherits CompositePresentationEvent(Of PendingManualFI)
+    Inherits CompositePresentationEvent(Of Model.PendingManualFI)
 End Class
 
 ''' <summary>
@@ -19,5 +19,5 @@ End Class
 ''' PendingManualFI.
 ''' </summary>
 Public Class DyadParticipantDetailsUpdateEvent
-    Inherits CompositePresentationEvent(Of PendingManualFI)
+    Inherits CompositePresentationEvent(Of Model.PendingManualFI)
 End Class
