@@ -13,5 +13,5 @@ Public Interface ITormevoFile
     Property ServerFilePath As String
     Property LocalFilePath As String
     Property PDFFilePath As String
-    Property FileType As TormevoFileType
+    Property FileType As Model.TormevoFileType
 End Interface
