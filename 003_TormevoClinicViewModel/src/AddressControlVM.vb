@@ -1,6 +1,3 @@
-Imports System.Windows.Input
-Imports Tormevo.Model
-
 ''' <summary>
 ''' View model of the address control: edits one Model.Address (street, city, state, zip code,
 ''' county, coordinates), validates it while IsValidationActive, and raises
@@ -136,11 +133,11 @@ Public Class AddressControlVM
         End Set
     End Property
 
-    Public Property County As County
+    Public Property County As Model.County
         Get
             Return m_Address.County
         End Get
-        Set(value As County)
+        Set(value As Model.County)
             m_Address.County = value
             PageIsDirty = True
             RaisePropertyChanged("County")

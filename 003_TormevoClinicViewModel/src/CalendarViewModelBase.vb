@@ -1,7 +1,3 @@
-Imports System.Collections.Specialized
-Imports System.Windows.Input
-Imports Tormevo.Framework
-
 ''' <summary>
 ''' Base of the calendar screens (clinic master calendar, staff events, vendor training, apply
 ''' templates). It holds the active task context, whose result set carries the search engine,
@@ -19,13 +15,13 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
     ''' The date a screen wants selected once the next search completes.
     ''' </summary>
     Protected m_DesiredSelectedDate As Date?
-    Protected m_NodeList As ThreadSafeObservableCollection(Of Node)
-    Protected m_CalendarDays As ThreadSafeObservableCollection(Of IResourceDay)
+    Protected m_NodeList As Framework.ThreadSafeObservableCollection(Of Node)
+    Protected m_CalendarDays As Framework.ThreadSafeObservableCollection(Of IResourceDay)
     Private m_DisplayTime As TimeSpan
     Private m_IsSearchPanelExpanded As Boolean
-    Private WithEvents m_SelectedEvents As New ThreadSafeObservableCollection(Of ICalendarEvent)
-    Private m_SelectedAvailableEvents As New ThreadSafeObservableCollection(Of ICalendarEvent)
-    Private m_DesiredSelectedEvents As ThreadSafeObservableCollection(Of ICalendarEvent)
+    Private WithEvents m_SelectedEvents As New Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
+    Private m_SelectedAvailableEvents As New Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
+    Private m_DesiredSelectedEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
 #End Region
 
 #Region "Constructors"
@@ -211,13 +207,13 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
         End Set
     End Property
 
-    Public ReadOnly Property SelectedEvents As ThreadSafeObservableCollection(Of ICalendarEvent)
+    Public ReadOnly Property SelectedEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
         Get
             Return m_SelectedEvents
         End Get
     End Property
 
-    Public ReadOnly Property SelectedAvailableEvents As ThreadSafeObservableCollection(Of ICalendarEvent)
+    Public ReadOnly Property SelectedAvailableEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
         Get
             Return m_SelectedAvailableEvents
         End Get
@@ -226,20 +222,20 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
     ''' <summary>
     ''' Events a screen wants selected once the next search completes.
     ''' </summary>
-    Public Property DesiredSelectedEvents As ThreadSafeObservableCollection(Of ICalendarEvent)
+    Public Property DesiredSelectedEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
         Get
             Return m_DesiredSelectedEvents
         End Get
-        Set(value As ThreadSafeObservableCollection(Of ICalendarEvent))
+        Set(value As Framework.ThreadSafeObservableCollection(Of ICalendarEvent))
             m_DesiredSelectedEvents = value
         End Set
     End Property
 
-    Public Property NodeList As ThreadSafeObservableCollection(Of Node)
+    Public Property NodeList As Framework.ThreadSafeObservableCollection(Of Node)
         Get
             Return m_NodeList
         End Get
-        Set(value As ThreadSafeObservableCollection(Of Node))
+        Set(value As Framework.ThreadSafeObservableCollection(Of Node))
             m_NodeList = value
             RaisePropertyChanged("NodeList")
             RaiseEvent NodeListChanged()
@@ -248,11 +244,11 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
 
     Public Event NodeListChanged()
 
-    Private Sub SelectedEvents_CollectionChanged(Sender As Object, e As NotifyCollectionChangedEventArgs) Handles m_SelectedEvents.CollectionChanged
+    Private Sub SelectedEvents_CollectionChanged(Sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs) Handles m_SelectedEvents.CollectionChanged
         OnSelectedEventsCollectionChanged(Sender, e)
     End Sub
 
-    Protected Overridable Sub OnSelectedEventsCollectionChanged(Sender As Object, e As NotifyCollectionChangedEventArgs)
+    Protected Overridable Sub OnSelectedEventsCollectionChanged(Sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
         RaisePropertyChanged("SelectedEvents")
     End Sub
 #End Region

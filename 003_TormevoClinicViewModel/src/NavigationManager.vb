@@ -1,9 +1,5 @@
-Imports System.Threading.Tasks
-Imports Tormevo.Clinic.ViewModel.Events
-Imports Tormevo.Model
-
 ''' <summary>
-''' Navigation between the pages of the application. It keeps the pages (NavPage) the user may
+''' Navigation between the pages of the application. It keeps the pages (Model.NavPage) the user may
 ''' open, the history of visited pages for back and forward, and the pages left with unsaved edits.
 ''' Navigate asks to save a dirty page (through ISavable) before it leaves it, then publishes
 ''' NavigateEvent so the shell shows the new view. The vendor and participant services managers
@@ -16,12 +12,12 @@ Public Class NavigationManager
     ''' <summary>
     ''' Every page of the application, loaded once per sign-in (see ClearSharedCache).
     ''' </summary>
-    Protected Shared m_AllNavPages As List(Of NavPage)
+    Protected Shared m_AllNavPages As List(Of Model.NavPage)
     ''' <summary>
     ''' The pages of m_AllNavPages the signed-in user has access to.
     ''' </summary>
-    Protected Shared m_AllAvailNavPages As List(Of NavPage)
-    Private Shared m_NavPageIDDictionary As Dictionary(Of Integer, NavPage)
+    Protected Shared m_AllAvailNavPages As List(Of Model.NavPage)
+    Private Shared m_NavPageIDDictionary As Dictionary(Of Integer, Model.NavPage)
 
     Private Shared ReadOnly m_History As New List(Of NavigationObject)
     Private Shared m_HistoryIndex As Integer = -1
@@ -79,7 +75,7 @@ Public Class NavigationManager
         End Get
     End Property
 
-    Public Shared ReadOnly Property NavPageIDDictionary As Dictionary(Of Integer, NavPage)
+    Public Shared ReadOnly Property NavPageIDDictionary As Dictionary(Of Integer, Model.NavPage)
         Get
             LoadNavPages()
             Return m_NavPageIDDictionary
@@ -110,9 +106,9 @@ Public Class NavigationManager
     Private Shared Sub LoadNavPages()
         SyncLock m_SyncLock
             If m_AllNavPages IsNot Nothing Then Return
-            m_AllNavPages = NavPage.GetNavPages().ToList()
+            m_AllNavPages = Model.NavPage.GetNavPages().ToList()
             ' A page is available when one of the user's permissions points at it.
-            Dim PermittedPageIDs = New HashSet(Of Integer)(AppUser.AppUserPermissions.Where(Function(_A) _A.NavPageID.HasValue).Select(Function(_A) _A.NavPageID.Value))
+            Dim PermittedPageIDs = New HashSet(Of Integer)(Model.AppUser.AppUserPermissions.Where(Function(_A) _A.NavPageID.HasValue).Select(Function(_A) _A.NavPageID.Value))
             m_AllAvailNavPages = m_AllNavPages.Where(Function(_P) PermittedPageIDs.Contains(_P.ID)).ToList()
             m_NavPageIDDictionary = m_AllNavPages.ToDictionary(Function(_P) _P.ID)
         End SyncLock
@@ -128,7 +124,7 @@ Public Class NavigationManager
     ''' Set by a navigation that should return to the page it came from once it is done.
     ''' </summary>
     Protected m_NavigateForwardToPreviousPage As Boolean
-    Private m_ModuleNavPageDictionary As Dictionary(Of String, NavPage)
+    Private m_ModuleNavPageDictionary As Dictionary(Of String, Model.NavPage)
 
     Protected Sub New()
     End Sub
@@ -140,18 +136,18 @@ Public Class NavigationManager
     Public Overridable Property TopMenuItems As List(Of NavMenuItem)
     Public Overridable Property LeftNavPanelMenuItems As List(Of NavMenuItem)
     ''' <summary>
-    ''' Whether each page of the fixed menus (by NavPage ID) may be opened by the user.
+    ''' Whether each page of the fixed menus (by Model.NavPage ID) may be opened by the user.
     ''' </summary>
     Public Overridable Property StaticMenuItems As Dictionary(Of Integer, Boolean)
 
     ''' <summary>
     ''' The pages of this manager's module that the user may open, by view name.
     ''' </summary>
-    Public ReadOnly Property ModuleNavPageDictionary As Dictionary(Of String, NavPage)
+    Public ReadOnly Property ModuleNavPageDictionary As Dictionary(Of String, Model.NavPage)
         Get
             If m_ModuleNavPageDictionary Is Nothing Then
                 LoadNavPages()
-                m_ModuleNavPageDictionary = New Dictionary(Of String, NavPage)
+                m_ModuleNavPageDictionary = New Dictionary(Of String, Model.NavPage)
                 For Each _Page In m_AllAvailNavPages.Where(Function(_P) m_ModuleName Is Nothing OrElse (_P.NavModuleID.HasValue AndAlso _P.NavModule.Name = m_ModuleName))
                     m_ModuleNavPageDictionary(_Page.View) = _Page
                 Next
@@ -197,10 +193,10 @@ Public Class NavigationManager
     ''' first offered for saving unless IgnoreDirtyPageMessage; OnNavigated runs once the new page
     ''' is current.
     ''' </summary>
-    Public Sub Navigate(View As String, Optional ViewModel As ViewModelBase = Nothing, Optional ContextObject As ModelBase = Nothing,
+    Public Sub Navigate(View As String, Optional ViewModel As ViewModelBase = Nothing, Optional ContextObject As Model.ModelBase = Nothing,
                         Optional AddToHistory As Boolean = True, Optional OnNavigated As Action = Nothing, Optional Shell As Shells? = Nothing,
                         Optional IgnoreDirtyPageMessage As Boolean = False)
-        Dim DoNavigate As Action = Sub() ShowPage(New NavigationObject With {.View = View, .ViewModel = ViewModel, .ContextObject = ContextObject, .InTime = TormevoDateTime.Now},
+        Dim DoNavigate As Action = Sub() ShowPage(New NavigationObject With {.View = View, .ViewModel = ViewModel, .ContextObject = ContextObject, .InTime = Model.TormevoDateTime.Now},
                                                   AddToHistory, OnNavigated, Shell)
         If IgnoreDirtyPageMessage OrElse Not ShowSaveChangesWarning(DoNavigate) Then DoNavigate()
     End Sub
@@ -276,7 +272,7 @@ Public Class NavigationManager
     Private Sub ShowPage(Page As NavigationObject, AddToHistory As Boolean, OnNavigated As Action, Shell As Shells?)
         SyncLock m_SyncLock
             Dim Leaving = CurrentPage
-            If Leaving IsNot Nothing Then Leaving.OutTime = TormevoDateTime.Now
+            If Leaving IsNot Nothing Then Leaving.OutTime = Model.TormevoDateTime.Now
             If AddToHistory Then
                 ' A new page drops the pages that were ahead of the current one.
                 If m_HistoryIndex < m_History.Count - 1 Then m_History.RemoveRange(m_HistoryIndex + 1, m_History.Count - m_HistoryIndex - 1)
@@ -284,12 +280,12 @@ Public Class NavigationManager
                 m_HistoryIndex = m_History.Count - 1
             End If
         End SyncLock
-        EventAggregatorservice.EventService.GetEvent(Of NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
         If OnNavigated IsNot Nothing Then OnNavigated()
     End Sub
 
     Protected Sub StartAsynchronousTasksOnNonUIThread(Work As Action)
-        Task.Factory.StartNew(Work)
+        System.Threading.Tasks.Task.Factory.StartNew(Work)
     End Sub
 #End Region
 
