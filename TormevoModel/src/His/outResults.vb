@@ -10,9 +10,7 @@ Namespace Tormevo.Model.His
         Public Property generalphyassess As generalphyassess()
         Public Property statelabtstrslts As statelabtstrslts()
         Public Property inhouselabtstrslts As inhouselabtstrslts()
-        ' demographics and appointmentsxtimes are model developer A's types (A-F); typed as
-        ' Object until they exist.
-        Public Property demographics As Object
-        Public Property appointmentsxtimes As Object()
+        Public Property demographics As demographics
+        Public Property appointmentsxtimes As appointmentsxtimes()
     End Class
 End Namespace

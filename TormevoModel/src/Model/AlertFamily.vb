@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class AlertFamily
         Inherits ModelBase
 
-        Public Property AlertTemplate As Object
+        Public Property AlertTemplate As Lookup.AlertTemplate
         Public Property AlertTemplateID As Integer
         Public Property EndDate As Date?
         Public Property FamilyID As Integer

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class FarmersMarketCategoryEligibility
         Inherits ModelBase
 
-        Public Property FarmersMarketAgeCategory As String
+        Public Property FarmersMarketAgeCategory As Lookup.FarmersMarketAgeCategory
         Public Property MaximumBenefit As String
         Public Property WICCategory As Lookup.WICCategory
 

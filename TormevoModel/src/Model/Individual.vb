@@ -8,10 +8,10 @@ Namespace Tormevo.Model
         Public Property Family As Family
         Public Property Application As Application
         Public Property FullName As String
-        Public Property IsFosterChild As Child
-        Public Property IsWoman As Woman
+        Public Property IsFosterChild As Boolean
+        Public Property IsWoman As Boolean
         Public Property DateOfBirth As Date
-        Public Property IsChild As Child
+        Public Property IsChild As Boolean
         Public Property LastName As String
         Public Property FirstName As String
         Public Property ParticipantID As String

@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property OpenedDate As Date
         Public Property ctInvestigationAssessmentID As Integer
         Public Property MonitoringVisits As List(Of MonitoringVisit)
-        Public Property InventoryAudits As String
+        Public Property InventoryAudits As List(Of InventoryAudit)
         Public Property ComplianceBuys As String
         Public Property VendorID As Integer
         Public Property lkInvestigationStatusID As Integer

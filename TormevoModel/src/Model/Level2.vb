@@ -3,5 +3,6 @@ Namespace Tormevo.Model
     ''' Level2 record, as the view models read it.
     ''' </summary>
     Public Class Level2
+        Inherits Level
     End Class
 End Namespace

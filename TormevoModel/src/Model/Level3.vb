@@ -3,5 +3,6 @@ Namespace Tormevo.Model
     ''' Level3 record, as the view models read it.
     ''' </summary>
     Public Class Level3
+        Inherits Level
     End Class
 End Namespace

@@ -17,7 +17,7 @@ Namespace Tormevo.Model
         Public Property WebsiteURL As String
         Public Property Comments As List(Of Comment)
         Public Property IsEligible As Boolean
-        Public Property HoursOfOperations As String
+        Public Property HoursOfOperations As List(Of HoursOfOperation)
         Public Property IsActive As Boolean
         Public Property Miles As String
     End Class

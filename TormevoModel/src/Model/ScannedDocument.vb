@@ -12,6 +12,6 @@ Namespace Tormevo.Model
         Public Property DateTimeScanned As Date
         Public Property ScannedBy As String
         Public Property Comment As String
-        Public Property FileType As String
+        Public Property FileType As TormevoFileType
     End Class
 End Namespace

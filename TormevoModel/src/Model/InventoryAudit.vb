@@ -1,0 +1,14 @@
+Namespace Tormevo.Model
+    ''' <summary>
+    ''' An inventory audit of a vendor, one of the actions of an investigation, with the reports
+    ''' generated for it.
+    ''' </summary>
+    Public Class InventoryAudit
+        Inherits ModelBase
+
+        Public Property InventoryAuditAssessment As Lookup.InventoryAuditAssessment
+        Public Property CompletedDate As Date
+        Public Property CompletedByAppUserID As Integer?
+        Public Property InventoryAuditReports As List(Of InventoryAuditReport)
+    End Class
+End Namespace
