@@ -19,6 +19,13 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReadAllTextUpload(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
 
+        <OperationContract()>
+        Function GetStateAgencies() As List(Of StateAgency)
+
+        ''' <summary>The messages sent with the Phalcon request of that message control ID.</summary>
+        <OperationContract()>
+        Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
+
     End Interface
 
 End Namespace

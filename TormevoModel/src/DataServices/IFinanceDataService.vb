@@ -14,6 +14,17 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFNS798Report(ParticipationMonthID As Integer, FileName As String) As Byte()
 
+        ''' <summary>The local agencies' rows of the named caseload trial allocation of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetCaseloadTrialLocalAgency(FiscalYearID As Integer, AllocationName As String) As List(Of CaseloadTrialLocalAgency)
+
+        ''' <summary>The clinics' rows of the named caseload trial allocation of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetCaseloadTrialClinic(FiscalYearID As Integer, AllocationName As String) As List(Of CaseloadTrialClinic)
+
+        <OperationContract()>
+        Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
+
     End Interface
 
 End Namespace

@@ -3,9 +3,12 @@ Namespace Tormevo.Model
     ''' <summary>
     ''' Inventory, outreach organizations and their sites.
     ''' </summary>
-    ''' <remarks>The operations the view models call all carry model entities; they join as the entities do.</remarks>
     <ServiceContract()>
     Public Interface IInventoryDataService
+
+        ''' <summary>The physical address of the outreach organization site; Nothing when none.</summary>
+        <OperationContract()>
+        Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
     End Interface
 

@@ -18,6 +18,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetIPAddress() As String
 
+        ''' <summary>The user of that user name; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetUserByUserName(UserName As String) As AppUser
+
+        ''' <summary>Saves the person and the new user who is that person.</summary>
+        <OperationContract()>
+        Sub SaveNewUser(AppUser As AppUser, Person As Person)
+
+        ''' <summary>The navigation page of that view; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetNavPageByView(View As String) As NavPage
+
+        <OperationContract()>
+        Sub AddOrUpdateLoginHistory(LoginHistory As LoginHistory)
+
     End Interface
 
 End Namespace

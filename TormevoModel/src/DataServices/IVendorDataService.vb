@@ -10,6 +10,55 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetInventoryAuditReportContentById(ID As Integer) As Byte()
 
+        <OperationContract()>
+        Function GetVendor(ID As Integer) As Vendor
+
+        ''' <summary>The vendors whose WIC ID is VendorWicId or, with UseLike, contains it.</summary>
+        <OperationContract()>
+        Function SearchVendorByID(VendorWicId As String, UseLike As Boolean) As List(Of Vendor)
+
+        <OperationContract()>
+        Function GetVendorParentAll() As List(Of VendorParent)
+
+        <OperationContract()>
+        Function GetAllRepresentatives() As List(Of VendorRepresentative)
+
+        ''' <summary>Creates or updates the vendor in the EBT system.</summary>
+        <OperationContract()>
+        Sub CreateOrUpdateVendorInEBT(Request As EBTUpdateVendorRequest)
+
+        <OperationContract()>
+        Function GetAllFoodBaskets() As List(Of FoodBasket)
+
+        <OperationContract()>
+        Function GetAllFoodBasketDetailsByFoodBasket(FoodBasketID As Integer) As List(Of FoodBasketDetail)
+
+        <OperationContract()>
+        Function GetInvestigation(ID As Integer) As Investigation
+
+        <OperationContract()>
+        Function GetVendorViolationsByInvestigation(InvestigationID As Integer) As List(Of VendorViolation)
+
+        <OperationContract()>
+        Function GetAllFormulaSuppliers() As List(Of FormulaSupplier)
+
+        <OperationContract()>
+        Function GetAllGrocerySuppliers() As List(Of GrocerySupplier)
+
+        <OperationContract()>
+        Function GetAllGeographicArea() As List(Of GeographicArea)
+
+        ''' <summary>The vendor's WIC IDs; only those made from FromDate through ToDate when they are given.</summary>
+        <OperationContract()>
+        Function GetVendorWicIdHistory(VendorID As Integer, FromDate As Date?, ToDate As Date?) As List(Of VendorWICIdHistory)
+
+        ''' <summary>The history row of that WIC ID; Nothing when no vendor had it.</summary>
+        <OperationContract()>
+        Function GetVendorWicIdHistoryByWicID(WicID As String) As VendorWICIdHistory
+
+        <OperationContract()>
+        Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
+
     End Interface
 
 End Namespace

@@ -11,6 +11,10 @@ Namespace Tormevo.ProxyService
             MyBase.New("CarePlanService")
         End Sub
 
+        Public Function GetNutritionEducationTopics() As List(Of Model.NutritionEducationTopic) Implements Model.ICarePlanDataService.GetNutritionEducationTopics
+            Return Service.GetNutritionEducationTopics()
+        End Function
+
     End Class
 
 End Namespace

@@ -19,6 +19,26 @@ Namespace Tormevo.ProxyService
             Return Service.ProcessParticipantAndProgramCharacteristicsStudyFTP()
         End Function
 
+        Public Function GetRiskCodes() As List(Of Model.RiskCode) Implements Model.ICertificationDataService.GetRiskCodes
+            Return Service.GetRiskCodes()
+        End Function
+
+        Public Function GetRiskFactors() As List(Of Model.RiskFactor) Implements Model.ICertificationDataService.GetRiskFactors
+            Return Service.GetRiskFactors()
+        End Function
+
+        Public Function GetSignaturebyId(ID As Integer) As Model.Signature Implements Model.ICertificationDataService.GetSignaturebyId
+            Return Service.GetSignaturebyId(ID)
+        End Function
+
+        Public Function GetTemporaryCertificationsByClinicID(ClinicID As Integer, ByRef BloodworkDueDetails As List(Of Model.BloodworkDueDetail)) As List(Of Model.Certification) Implements Model.ICertificationDataService.GetTemporaryCertificationsByClinicID
+            Return Service.GetTemporaryCertificationsByClinicID(ClinicID, BloodworkDueDetails)
+        End Function
+
+        Public Function UpdateDataItem(Request As Model.UpdateDataItemRequest) As Model.UpdateDataItemResponse Implements Model.ICertificationDataService.UpdateDataItem
+            Return Service.UpdateDataItem(Request)
+        End Function
+
     End Class
 
 End Namespace

@@ -23,6 +23,14 @@ Namespace Tormevo.ProxyService
             Return Service.ReadAllTextUpload(FileName, FileStream, ErrorDescription)
         End Function
 
+        Public Function GetStateAgencies() As List(Of Model.StateAgency) Implements Model.ICommonDataService.GetStateAgencies
+            Return Service.GetStateAgencies()
+        End Function
+
+        Public Function GetPhalconMessages(MessageControlID As String) As List(Of Model.PhalconMessage) Implements Model.ICommonDataService.GetPhalconMessages
+            Return Service.GetPhalconMessages(MessageControlID)
+        End Function
+
     End Class
 
 End Namespace

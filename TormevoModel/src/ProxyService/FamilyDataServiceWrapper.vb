@@ -19,6 +19,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetIndividualIDByParticipantID(ParticipantID)
         End Function
 
+        Public Function GetMultipleFamilies(FamilyIDs As List(Of Integer)) As List(Of Model.Family) Implements Model.IFamilyDataService.GetMultipleFamilies
+            Return Service.GetMultipleFamilies(FamilyIDs)
+        End Function
+
+        Public Sub SaveCndsTxHistory(Record As Model.CndsTransactionHistory) Implements Model.IFamilyDataService.SaveCndsTxHistory
+            Service.SaveCndsTxHistory(Record)
+        End Sub
+
     End Class
 
 End Namespace

@@ -19,6 +19,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetFNS798Report(ParticipationMonthID, FileName)
         End Function
 
+        Public Function GetCaseloadTrialLocalAgency(FiscalYearID As Integer, AllocationName As String) As List(Of Model.CaseloadTrialLocalAgency) Implements Model.IFinanceDataService.GetCaseloadTrialLocalAgency
+            Return Service.GetCaseloadTrialLocalAgency(FiscalYearID, AllocationName)
+        End Function
+
+        Public Function GetCaseloadTrialClinic(FiscalYearID As Integer, AllocationName As String) As List(Of Model.CaseloadTrialClinic) Implements Model.IFinanceDataService.GetCaseloadTrialClinic
+            Return Service.GetCaseloadTrialClinic(FiscalYearID, AllocationName)
+        End Function
+
+        Public Function GetStateAgencyInvoiceTransactions() As List(Of Model.StateAgencyInvoice) Implements Model.IFinanceDataService.GetStateAgencyInvoiceTransactions
+            Return Service.GetStateAgencyInvoiceTransactions()
+        End Function
+
     End Class
 
 End Namespace

@@ -11,6 +11,10 @@ Namespace Tormevo.ProxyService
             MyBase.New("InventoryService")
         End Sub
 
+        Public Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Model.Address Implements Model.IInventoryDataService.GetOutreachOrganizationSitePhysicalAddress
+            Return Service.GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID)
+        End Function
+
     End Class
 
 End Namespace

@@ -23,6 +23,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetIPAddress()
         End Function
 
+        Public Function GetUserByUserName(UserName As String) As Model.AppUser Implements Model.ILoginDataService.GetUserByUserName
+            Return Service.GetUserByUserName(UserName)
+        End Function
+
+        Public Sub SaveNewUser(AppUser As Model.AppUser, Person As Model.Person) Implements Model.ILoginDataService.SaveNewUser
+            Service.SaveNewUser(AppUser, Person)
+        End Sub
+
+        Public Function GetNavPageByView(View As String) As Model.NavPage Implements Model.ILoginDataService.GetNavPageByView
+            Return Service.GetNavPageByView(View)
+        End Function
+
+        Public Sub AddOrUpdateLoginHistory(LoginHistory As Model.LoginHistory) Implements Model.ILoginDataService.AddOrUpdateLoginHistory
+            Service.AddOrUpdateLoginHistory(LoginHistory)
+        End Sub
+
     End Class
 
 End Namespace

@@ -23,6 +23,30 @@ Namespace Tormevo.ProxyService
             Return Service.GetDatabaseConnectionInfo()
         End Function
 
+        Public Function GetAllAppPermissionsAndSystemTasks() As List(Of Model.AppPermission) Implements Model.ISecurityDataService.GetAllAppPermissionsAndSystemTasks
+            Return Service.GetAllAppPermissionsAndSystemTasks()
+        End Function
+
+        Public Function GetAllAppUserAppRoleClinicByAppUserID(AppUserID As Integer) As List(Of Model.AppUserAppRoleClinic) Implements Model.ISecurityDataService.GetAllAppUserAppRoleClinicByAppUserID
+            Return Service.GetAllAppUserAppRoleClinicByAppUserID(AppUserID)
+        End Function
+
+        Public Function GetSecurityQuestion(UserName As String) As Model.SecurityQuestion Implements Model.ISecurityDataService.GetSecurityQuestion
+            Return Service.GetSecurityQuestion(UserName)
+        End Function
+
+        Public Function GetSecurityQuestions(AppUserTypeID As Integer) As List(Of Model.SecurityQuestion) Implements Model.ISecurityDataService.GetSecurityQuestions
+            Return Service.GetSecurityQuestions(AppUserTypeID)
+        End Function
+
+        Public Function GetUserByUserName(UserName As String) As Model.AppUser Implements Model.ISecurityDataService.GetUserByUserName
+            Return Service.GetUserByUserName(UserName)
+        End Function
+
+        Public Function GetUser(ID As Integer) As Model.AppUser Implements Model.ISecurityDataService.GetUser
+            Return Service.GetUser(ID)
+        End Function
+
     End Class
 
 End Namespace

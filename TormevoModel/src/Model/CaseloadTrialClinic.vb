@@ -1,0 +1,18 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' A clinic's amounts in a named caseload trial allocation of a fiscal year.
+    ''' </summary>
+    Public Class CaseloadTrialClinic
+        Inherits ModelBase
+
+        Public Property FiscalYearID As Integer
+        Public Property AllocationName As String
+        Public Property Version As String
+        Public Property ClinicID As Integer
+        Public Property AllocationAmount As Decimal?
+        Public Property CalculatedAllocationAmount As Decimal?
+
+    End Class
+
+End Namespace
