@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Stand-in for the certification service's PC study steps: making the data file is recorded in the
-''' store, and sending succeeds only while a made file is still unsent.
+''' store, and sending succeeds only while a made file is still unsent. Risk codes and factors,
+''' signatures and certifications are kept in the store, and data corrections change them there.
 ''' </summary>
 Public Class CertificationService
     Implements ICertificationDataService
@@ -14,6 +15,51 @@ Public Class CertificationService
             If StudyFiles.TryUpdate(made, True, False) Then Return True
         Next
         Return False
+    End Function
+
+    Public Function GetRiskCodes() As List(Of RiskCode) Implements ICertificationDataService.GetRiskCodes
+        Return Table(Of RiskCode).All()
+    End Function
+
+    Public Function GetRiskFactors() As List(Of RiskFactor) Implements ICertificationDataService.GetRiskFactors
+        Return Table(Of RiskFactor).All()
+    End Function
+
+    Public Function GetSignaturebyId(ID As Integer) As Signature Implements ICertificationDataService.GetSignaturebyId
+        Return Table(Of Signature).Find(ID)
+    End Function
+
+    Public Function GetTemporaryCertificationsByClinicID(ClinicID As Integer, ByRef BloodworkDueDetails As List(Of BloodworkDueDetail)) As List(Of Certification) Implements ICertificationDataService.GetTemporaryCertificationsByClinicID
+        Dim families As New HashSet(Of Integer)(Table(Of Family).Where(Function(f) f.ClinicID = ClinicID).Select(Function(f) f.ID))
+        Dim certifications = Table(Of Certification).Where(Function(c) c.TemporaryEndDate.HasValue AndAlso c.Individual IsNot Nothing AndAlso families.Contains(c.Individual.FamilyID))
+        Dim certificationIDs As New HashSet(Of Integer)(certifications.Select(Function(c) c.ID))
+        BloodworkDueDetails = Table(Of BloodworkDueDetail).Where(Function(d) certificationIDs.Contains(d.CertificationID))
+        Return certifications
+    End Function
+
+    ''' <summary>
+    ''' Changes a certification's end date or an individual's date of birth, or deletes a pregnancy;
+    ''' the other corrections change members the model does not have yet.
+    ''' </summary>
+    Public Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse Implements ICertificationDataService.UpdateDataItem
+        Dim alert = CType(Request.SystemAlertID, SystemAlert)
+        Select Case alert
+            Case SystemAlert.UpdateCertificationEndDate
+                Return Apply(Of Certification)(Request.CertificationID, Sub(c) c.EndDate = Request.Date1Value, "Certification end date changed to " & Request.Date1Value.ToShortDateString() & ".")
+            Case SystemAlert.UpdateCustomerDOB
+                Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".")
+            Case SystemAlert.UpdatePregnancyHistory
+                Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) Table(Of Pregnancy).Remove(p.ID), "Pregnancy deleted.")
+            Case Else
+                Throw Lacks("member that " & alert.ToString() & " changes")
+        End Select
+    End Function
+
+    ''' <summary>Makes the change to the stored record of that ID; fails when there is none.</summary>
+    Private Shared Function Apply(Of T As ModelBase)(ID As Integer, Change As Action(Of T), Done As String) As UpdateDataItemResponse
+        Dim row As T = Table(Of T).Find(ID)
+        If row IsNot Nothing Then Change(row)
+        Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
 End Class

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Stand-in for the common service: checked-out clinics from the store, a TCP check of a server,
-''' and uploaded text files read from the UploadedDirectory folder.
+''' uploaded text files read from the UploadedDirectory folder, and state agencies and Phalcon
+''' messages kept in the store.
 ''' </summary>
 Public Class CommonService
     Implements ICommonDataService
@@ -27,6 +28,14 @@ Public Class CommonService
         End If
         FileStream = File.ReadAllText(upload)
         Return True
+    End Function
+
+    Public Function GetStateAgencies() As List(Of StateAgency) Implements ICommonDataService.GetStateAgencies
+        Return Table(Of StateAgency).All()
+    End Function
+
+    Public Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage) Implements ICommonDataService.GetPhalconMessages
+        Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
 End Class

@@ -14,7 +14,6 @@ Public Class DataServicesHost
         Dim workers, completionPorts As Integer
         Threading.ThreadPool.GetMinThreads(workers, completionPorts)
         Threading.ThreadPool.SetMinThreads(Math.Max(workers, 64), completionPorts)
-        ' The food, care plan and inventory contracts have no operations yet, so nothing hosts them.
         Open(GetType(VersioningService), GetType(IVersioningDataService), BaseAddress)
         Open(GetType(DataSyncService), GetType(IDataSyncDataService), BaseAddress)
         Open(GetType(LoginService), GetType(ILoginDataService), BaseAddress)
@@ -26,6 +25,9 @@ Public Class DataServicesHost
         Open(GetType(FamilyService), GetType(IFamilyDataService), BaseAddress)
         Open(GetType(VendorService), GetType(IVendorDataService), BaseAddress)
         Open(GetType(DocumentGenerationService), GetType(IDocumentGenerationDataService), BaseAddress)
+        Open(GetType(FoodService), GetType(IFoodDataService), BaseAddress)
+        Open(GetType(CarePlanService), GetType(ICarePlanDataService), BaseAddress)
+        Open(GetType(InventoryService), GetType(IInventoryDataService), BaseAddress)
     End Sub
 
     Private Sub Open(Service As Type, Contract As Type, BaseAddress As Uri)

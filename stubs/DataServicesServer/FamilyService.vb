@@ -1,5 +1,6 @@
 ''' <summary>
-''' Stand-in for the family service: participants' individual IDs kept in the store; DataEncode
+''' Stand-in for the family service: participants' individual IDs, families and CNDS transaction
+''' history kept in the store; DataEncode
 ''' answers the value Base64-encoded (UTF-8).
 ''' </summary>
 Public Class FamilyService
@@ -14,5 +15,13 @@ Public Class FamilyService
         If IndividualIDs.TryGetValue(ParticipantID, id) Then Return id
         Return Nothing
     End Function
+
+    Public Function GetMultipleFamilies(FamilyIDs As List(Of Integer)) As List(Of Family) Implements IFamilyDataService.GetMultipleFamilies
+        Return Table(Of Family).Where(Function(f) FamilyIDs.Contains(f.ID))
+    End Function
+
+    Public Sub SaveCndsTxHistory(Record As CndsTransactionHistory) Implements IFamilyDataService.SaveCndsTxHistory
+        Table(Of CndsTransactionHistory).Save(Record)
+    End Sub
 
 End Class

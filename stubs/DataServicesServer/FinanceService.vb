@@ -1,6 +1,6 @@
 ''' <summary>
-''' Stand-in for the finance service: caseload trial allocation names and FNS-798 report files kept
-''' in the store.
+''' Stand-in for the finance service: caseload trial allocation names and rows, state agency invoices
+''' and FNS-798 report files kept in the store.
 ''' </summary>
 Public Class FinanceService
     Implements IFinanceDataService
@@ -15,6 +15,18 @@ Public Class FinanceService
         Dim report As Byte() = Nothing
         Fns798Reports.TryGetValue(Tuple.Create(ParticipationMonthID, FileName), report)
         Return report
+    End Function
+
+    Public Function GetCaseloadTrialLocalAgency(FiscalYearID As Integer, AllocationName As String) As List(Of CaseloadTrialLocalAgency) Implements IFinanceDataService.GetCaseloadTrialLocalAgency
+        Return Table(Of CaseloadTrialLocalAgency).Where(Function(t) t.FiscalYearID = FiscalYearID AndAlso String.Equals(t.AllocationName, AllocationName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Public Function GetCaseloadTrialClinic(FiscalYearID As Integer, AllocationName As String) As List(Of CaseloadTrialClinic) Implements IFinanceDataService.GetCaseloadTrialClinic
+        Return Table(Of CaseloadTrialClinic).Where(Function(t) t.FiscalYearID = FiscalYearID AndAlso String.Equals(t.AllocationName, AllocationName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Public Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice) Implements IFinanceDataService.GetStateAgencyInvoiceTransactions
+        Return Table(Of StateAgencyInvoice).All()
     End Function
 
 End Class

@@ -14,7 +14,7 @@ Friend Module Store
     Friend ReadOnly StudyFiles As New ConcurrentDictionary(Of Date, Boolean)
 
     ''' <summary>Users' calendar criteria by (AppUserID, ClinicID).</summary>
-    Friend ReadOnly CalendarCriteria As New ConcurrentDictionary(Of Tuple(Of Integer, Integer), Object)
+    Friend ReadOnly CalendarCriteria As New ConcurrentDictionary(Of Tuple(Of Integer, Integer), AppUserCalendarCriteria)
 
     ''' <summary>Caseload trial allocation names by (StateAgencyID, IsStateAgency, AgencyID).</summary>
     Friend ReadOnly CaseloadTrialAllocationNames As New ConcurrentDictionary(Of Tuple(Of Integer, Boolean, Integer), List(Of String))
@@ -31,4 +31,72 @@ Friend Module Store
     ''' <summary>Word templates by file name.</summary>
     Friend ReadOnly WordTemplates As New ConcurrentDictionary(Of String, Byte())(StringComparer.OrdinalIgnoreCase)
 
+    ''' <summary>Physical addresses of outreach organization sites by site ID.</summary>
+    Friend ReadOnly SitePhysicalAddresses As New ConcurrentDictionary(Of Integer, Address)
+
+    ''' <summary>EBT accounts (EBAs) by family identifier.</summary>
+    Friend ReadOnly EBTAccounts As New ConcurrentDictionary(Of String, EBTUpdateEBARequest)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>When the current EBT card of each account was issued, by family identifier.</summary>
+    Friend ReadOnly EBTCards As New ConcurrentDictionary(Of String, Date)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The vendors created or updated in the EBT system, and when.</summary>
+    Friend ReadOnly EBTVendors As New ConcurrentDictionary(Of Integer, Date)
+
+    ''' <summary>Each family's current formula benefits, by family ID.</summary>
+    Friend ReadOnly FormulaBenefits As New ConcurrentDictionary(Of Integer, List(Of FoodIssuanceAggregation))
+
+    ''' <summary>The stored user of that user name (in any case); Nothing when there is none.</summary>
+    Friend Function UserNamed(UserName As String) As AppUser
+        Return Table(Of AppUser).Where(Function(u) String.Equals(u.UserName, UserName, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+    End Function
+
+    ''' <summary>
+    ''' The fault of an operation the stand-in can't answer because the model's entity lacks what the
+    ''' operation is asked by (e.g. "Participation.IndividualID").
+    ''' </summary>
+    Friend Function Lacks(Members As String) As FaultException
+        Return New FaultException("The data-services stand-in can't answer this yet: the model has no " & Members & ".")
+    End Function
+
 End Module
+
+''' <summary>
+''' The saved records of one entity type, by ID, for the life of the process.
+''' </summary>
+Friend NotInheritable Class Table(Of T As ModelBase)
+
+    Private Shared ReadOnly s_Rows As New ConcurrentDictionary(Of Integer, T)
+    Private Shared s_LastID As Integer
+
+    ''' <summary>Keeps the record under its ID, giving a new one (ID 0) the next free ID; returns the ID.</summary>
+    Friend Shared Function Save(Row As T) As Integer
+        SyncLock s_Rows
+            If Row.ID = 0 Then Row.ID = s_LastID + 1
+            s_LastID = Math.Max(s_LastID, Row.ID)
+            s_Rows(Row.ID) = Row
+        End SyncLock
+        Return Row.ID
+    End Function
+
+    ''' <summary>The record of that ID; Nothing when there is none.</summary>
+    Friend Shared Function Find(ID As Integer) As T
+        Dim row As T = Nothing
+        s_Rows.TryGetValue(ID, row)
+        Return row
+    End Function
+
+    ''' <summary>The records that match, in ID order.</summary>
+    Friend Shared Function Where(Predicate As Func(Of T, Boolean)) As List(Of T)
+        Return s_Rows.Values.Where(Predicate).OrderBy(Function(r) r.ID).ToList()
+    End Function
+
+    Friend Shared Function All() As List(Of T)
+        Return Where(Function(r) True)
+    End Function
+
+    Friend Shared Function Remove(ID As Integer) As Boolean
+        Return s_Rows.TryRemove(ID, Nothing)
+    End Function
+
+End Class
