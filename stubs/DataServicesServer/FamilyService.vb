@@ -1,7 +1,6 @@
 ''' <summary>
 ''' Stand-in for the family service: participants' individual IDs, families and CNDS transaction
-''' history kept in the store; DataEncode
-''' answers the value Base64-encoded (UTF-8).
+''' history kept in the store; DataEncode answers the value Base64-encoded (UTF-8).
 ''' </summary>
 Public Class FamilyService
     Implements IFamilyDataService
