@@ -57,4 +57,12 @@ Public Class DataServicesClient
         Return DataServicesFactory.GetDocumentGenerationDataService().DownloadWordTemplate(FileName)
     End Function
 
+    Public Function AddOrUpdateUpc(Code As String, FoodSubcategoryID As Integer, PackageTypeID As Integer?) As Integer
+        Return DataServicesFactory.GetFoodDataService().AddOrUpdateUpc(New UPC With {.Code = Code, .FoodSubcategoryID = FoodSubcategoryID, .lkPackageTypeID = PackageTypeID})
+    End Function
+
+    Public Function GetUpcCodesBySubcategoryID(FoodSubcategoryID As Integer, PackageTypesOnly As Boolean) As String()
+        Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
+    End Function
+
 End Class

@@ -26,6 +26,17 @@ Public Class DataServicesTests
     End Sub
 
     <Fact>
+    Public Sub SavedUpcsAreFoundByTheirSubcategoryAndPackageTypesAlone()
+        Dim packageTypeID As Integer = m_Client.AddOrUpdateUpc("0412300", 41, 3)
+        m_Client.AddOrUpdateUpc("041000012345", 41, Nothing)
+        m_Client.AddOrUpdateUpc("0412400", 42, 3)
+
+        Assert.True(packageTypeID > 0)
+        Assert.Equal({"0412300", "041000012345"}, m_Client.GetUpcCodesBySubcategoryID(41, False))
+        Assert.Equal({"0412300"}, m_Client.GetUpcCodesBySubcategoryID(41, True))
+    End Sub
+
+    <Fact>
     Public Sub OfflineClientTalksToItsOfflineServer()
         Try
             DisconnectedParameters.OfflineServerName = "offline-hub"
