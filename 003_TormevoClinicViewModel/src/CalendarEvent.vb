@@ -313,7 +313,7 @@ Public Class CalendarEvent
     ''' Can modify event only if its date is greater than Today.
     ''' </summary>
     ''' <returns>False if Date is in past else true</returns>
-    Public Overridable ReadOnly Property CanModifyEvent As Boolean
+    Public Overridable ReadOnly Property CanModifyEvent As Boolean Implements ICalendarEvent.CanModifyEvent
         Get
             ' Only dates are compared, not times. An event that started at 08:00 today still
             ' counts as modifiable at 15:00, while one that started yesterday at 23:59 does not.
@@ -327,9 +327,18 @@ Public Class CalendarEvent
     End Property
 
     ''' <summary>
+    ''' True when the event started on a day before today.
+    ''' </summary>
+    Public ReadOnly Property IsPastDayEvent As Boolean Implements ICalendarEvent.IsPastDayEvent
+        Get
+            Return Me.StartTime.Date < TormevoDate.Today.Date
+        End Get
+    End Property
+
+    ''' <summary>
     ''' ID of the comments thread.
     ''' </summary>
-    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
+    Public Property CommentThreadID As Integer?
         Get
             Return m_CommentThreadID
         End Get
