@@ -1,8 +1,11 @@
 Namespace Tormevo.Model
+
     ''' <summary>
-    ''' A telehealth appointment type; an appointment type stores its ID as ctApptTypeID.
+    ''' Telehealth appointment type (code table row); an appointment type keeps its ID as ctApptTypeID.
     ''' </summary>
     Public Class ctApptType
-        Inherits Lookup.LookupBase
+        Inherits ModelBase
+
     End Class
+
 End Namespace
