@@ -38,4 +38,24 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b1
+    Public Function GetSystemConfiguration() As SystemConfiguration Implements ICommonDataService.GetSystemConfiguration
+        Return If(Table(Of SystemConfiguration).All().FirstOrDefault(), New SystemConfiguration())
+    End Function
+
+    Public Function SaveSystemConfiguration(Configuration As SystemConfiguration) As SystemConfiguration Implements ICommonDataService.SaveSystemConfiguration
+        Configuration.LastUpdatedDate = Date.Now
+        Table(Of SystemConfiguration).Save(Configuration)
+        Return Configuration
+    End Function
+
+    ''' <summary>The lookup lists; with no code tables kept here, every list is empty.</summary>
+    Public Function GetConfiguration() As Configuration Implements ICommonDataService.GetConfiguration
+        Dim config As New Configuration()
+        For Each p In GetType(Configuration).GetProperties().Where(Function(x) x.CanWrite AndAlso x.PropertyType.IsGenericType)
+            p.SetValue(config, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments())))
+        Next
+        Return config
+    End Function
+
 End Class

@@ -26,6 +26,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' b1
+        ''' <summary>The system-wide settings; a new, empty set when none were saved yet.</summary>
+        <OperationContract()>
+        Function GetSystemConfiguration() As SystemConfiguration
+
+        ''' <summary>Stores the system-wide settings and returns them as kept.</summary>
+        <OperationContract()>
+        Function SaveSystemConfiguration(Configuration As SystemConfiguration) As SystemConfiguration
+
+        ''' <summary>The lookup lists the screens fill their choices from.</summary>
+        <OperationContract()>
+        Function GetConfiguration() As Configuration
+
     End Interface
 
 End Namespace

@@ -31,6 +31,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b1
+        Public Function GetSystemConfiguration() As Model.SystemConfiguration Implements Model.ICommonDataService.GetSystemConfiguration
+            Return Service.GetSystemConfiguration()
+        End Function
+
+        Public Function SaveSystemConfiguration(Configuration As Model.SystemConfiguration) As Model.SystemConfiguration Implements Model.ICommonDataService.SaveSystemConfiguration
+            Return Service.SaveSystemConfiguration(Configuration)
+        End Function
+
+        Public Function GetConfiguration() As Model.Configuration Implements Model.ICommonDataService.GetConfiguration
+            Return Service.GetConfiguration()
+        End Function
+
     End Class
 
 End Namespace
