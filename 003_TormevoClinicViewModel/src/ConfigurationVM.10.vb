@@ -33,13 +33,13 @@ Partial Public Class ConfigurationVM
     ''' <summary>
     ''' A list of Risk Factor Assignment Types 
     ''' </summary>
-    Public Shared ReadOnly Property RiskFactorAssignmentTypes As IList(Of RiskFactorAssignmentType)
+    Public Shared ReadOnly Property RiskFactorAssignmentTypes As IList(Of Lookup.RiskFactorAssignmentType)
         Get
             ' Built once on first read from the configuration held at that moment; every later
             ' read returns this same list.
             If m_RiskFactorAssignmentTypes Is Nothing Then
                 Dim list = m_Configuration.RiskFactorAssignmentTypes
-                m_RiskFactorAssignmentTypes = list.Select(Function(_RFAT) New RiskFactorAssignmentType(_RFAT)).ToList
+                m_RiskFactorAssignmentTypes = list.Select(Function(_RFAT) New Lookup.RiskFactorAssignmentType(_RFAT)).ToList
             End If
             Return m_RiskFactorAssignmentTypes
         End Get

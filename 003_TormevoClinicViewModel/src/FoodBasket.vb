@@ -264,7 +264,7 @@ Public Class FoodBasket
         m_ShowAll = True
 
         LoadFoodBasketList()
-        Me.HelpLink = Tormevo.Model.Help.Define_Food_Baskets
+        Me.HelpLink = Help.Define_Food_Baskets
 
     End Sub
     ''' <summary>

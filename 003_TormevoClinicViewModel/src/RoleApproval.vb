@@ -54,12 +54,12 @@ Public Class RoleApproval
         ' finishes.
         AddHandler m_RoleApprovalDenialVM.ItemsDenied, AddressOf OnItemsDenied
         ListenforErrorChanges = True
-        HelpLink = Model.Help.Approve_Roles
+        HelpLink = Help.Approve_Roles
     End Sub
 
     Public Sub New(Task As Model.WICTask)
         MessageBoxVM = New MessageBoxVM
-        HelpLink = Model.Help.Approve_Roles
+        HelpLink = Help.Approve_Roles
         AddHandler m_RoleApprovalDenialVM.ItemsDenied, AddressOf OnItemsDenied
         ListenforErrorChanges = True
 

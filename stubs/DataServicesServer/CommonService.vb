@@ -50,12 +50,50 @@ Public Class CommonService
     End Function
 
     ''' <summary>The lookup lists; with no code tables kept here, every list is empty.</summary>
-    Public Function GetConfiguration() As Configuration Implements ICommonDataService.GetConfiguration
-        Dim config As New Configuration()
-        For Each p In GetType(Configuration).GetProperties().Where(Function(x) x.CanWrite AndAlso x.PropertyType.IsGenericType)
+    Public Function GetConfiguration() As Tormevo.Model.Configuration Implements ICommonDataService.GetConfiguration
+        Dim config As New Tormevo.Model.Configuration()
+        For Each p In GetType(Tormevo.Model.Configuration).GetProperties().Where(Function(x) x.CanWrite AndAlso x.PropertyType.IsGenericType)
             p.SetValue(config, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments())))
         Next
         Return config
     End Function
+
+    Public Function GetClinic(ClinicID As Integer) As Clinic Implements ICommonDataService.GetClinic
+        Return Table(Of Clinic).Find(ClinicID)
+    End Function
+
+    Public Function GetClinics() As List(Of Clinic) Implements ICommonDataService.GetClinics
+        Return Table(Of Clinic).All()
+    End Function
+
+    Public Function GetLocalAgencies() As List(Of LocalAgency) Implements ICommonDataService.GetLocalAgencies
+        Return Table(Of LocalAgency).All()
+    End Function
+
+    Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser) Implements ICommonDataService.GetActiveAppUsersByClinicID
+        Dim userIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.ClinicID = ClinicID).Select(Function(r) r.AppUserID).ToList()
+        Return Table(Of AppUser).Where(Function(u) u.IsActive AndAlso userIDs.Contains(u.ID))
+    End Function
+
+    Public Function SaveWICStaff(Staff As WICStaff) As WICStaff Implements ICommonDataService.SaveWICStaff
+        Table(Of WICStaff).Save(Staff)
+        Return Staff
+    End Function
+
+    Public Sub DeleteWICStaff(WICStaffID As Integer) Implements ICommonDataService.DeleteWICStaff
+        Table(Of WICStaff).Remove(WICStaffID)
+    End Sub
+
+    ''' <summary>The mail goes to the outbox kept in the store: no mail relay stands behind this server.</summary>
+    Public Function SendMail(Message As Tormevo.Framework.Network.SerializeableMailMessage) As Boolean Implements ICommonDataService.SendMail
+        Outbox.Enqueue(Message)
+        Return True
+    End Function
+
+    Public Sub AutodialFamilies(StateAgencyID As Integer, FamilyIDs As List(Of Integer)) Implements ICommonDataService.AutodialFamilies
+        For Each familyID In FamilyIDs
+            DialQueue.Enqueue(Tuple.Create(StateAgencyID, familyID))
+        Next
+    End Sub
 
 End Class

@@ -39,6 +39,35 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetConfiguration() As Configuration
 
+        ''' <summary>The clinic of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetClinic(ClinicID As Integer) As Clinic
+
+        <OperationContract()>
+        Function GetClinics() As List(Of Clinic)
+
+        <OperationContract()>
+        Function GetLocalAgencies() As List(Of LocalAgency)
+
+        ''' <summary>The active users holding a role in that clinic.</summary>
+        <OperationContract()>
+        Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser)
+
+        ''' <summary>Stores the WIC staff record and returns it as kept (with its ID).</summary>
+        <OperationContract()>
+        Function SaveWICStaff(Staff As WICStaff) As WICStaff
+
+        <OperationContract()>
+        Sub DeleteWICStaff(WICStaffID As Integer)
+
+        ''' <summary>Sends the message through the mail relay; False when it could not be sent.</summary>
+        <OperationContract()>
+        Function SendMail(Message As Tormevo.Framework.Network.SerializeableMailMessage) As Boolean
+
+        ''' <summary>Queues the families for the state agency's automated dialer.</summary>
+        <OperationContract()>
+        Sub AutodialFamilies(StateAgencyID As Integer, FamilyIDs As List(Of Integer))
+
     End Interface
 
 End Namespace

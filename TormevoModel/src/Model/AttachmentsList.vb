@@ -4,6 +4,8 @@ Namespace Tormevo.Model
     ''' Attachments list: data passed between the view models and the data services.
     ''' </summary>
     Public Class AttachmentsList
+        Public Property Name As String
+        Public Property Content As Byte()
 
     End Class
 

@@ -102,8 +102,8 @@ Namespace Tormevo.Model
         Public Property FMType_Farmer As Boolean
         Public Property FMType_Market As Boolean
         Public Property FMType_RoadsideStand As Boolean
-        Public Property FoodBasketAnalysisMaximumDaysToAnalyze As Integer
-        Public Property FoodBasketAnalysisMinimumDaysRequired As Integer
+        Public Property FoodBasketAnalysisMaximumDaysToAnalyze As Integer?
+        Public Property FoodBasketAnalysisMinimumDaysRequired As Integer?
         Public Property FoodExceptionPercentage As Decimal
         Public Property FoodStandardPercentage As Decimal
         Public Property FoodThreshold As Decimal
@@ -199,8 +199,8 @@ Namespace Tormevo.Model
         Public Property NumberActiveVendorSurveyForAssessment As Integer
         Public Property NumberOfDaysPriorToFDTS As Integer
         Public Property NumberOfDaysToAppeal As Integer
-        Public Property NumberOfDaysToReopenAMonitoringVisit As Integer
-        Public Property NumberOfDaysToReopenAnInventorySurvey As Integer
+        Public Property NumberOfDaysToReopenAMonitoringVisit As Integer?
+        Public Property NumberOfDaysToReopenAnInventorySurvey As Integer?
         Public Property NutritionEducationFileName As String
         Public Property OnlineNutritionEducationLink As String
         Public Property OverPayDaysDue As Integer
@@ -278,7 +278,7 @@ Namespace Tormevo.Model
         Public Property VendorAnnualTrainingDueDays As Integer
         Public Property VendorContractEndDate As Date?
         Public Property VendorDisqualificationDaysEndingThreshold As Integer?
-        Public Property VendorExpirationYearInterval As Integer?
+        Public Property VendorExpirationYearInterval As Integer
         Public Property VendorGuidanceLink As String
         Public Property VendorMandatoryTrainingDueDays As Integer
         Public Property VendorOpenInvestigationMaximumDays As Integer

@@ -44,6 +44,38 @@ Namespace Tormevo.ProxyService
             Return Service.GetConfiguration()
         End Function
 
+        Public Function GetClinic(ClinicID As Integer) As Model.Clinic Implements Model.ICommonDataService.GetClinic
+            Return Service.GetClinic(ClinicID)
+        End Function
+
+        Public Function GetClinics() As List(Of Model.Clinic) Implements Model.ICommonDataService.GetClinics
+            Return Service.GetClinics()
+        End Function
+
+        Public Function GetLocalAgencies() As List(Of Model.LocalAgency) Implements Model.ICommonDataService.GetLocalAgencies
+            Return Service.GetLocalAgencies()
+        End Function
+
+        Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of Model.AppUser) Implements Model.ICommonDataService.GetActiveAppUsersByClinicID
+            Return Service.GetActiveAppUsersByClinicID(ClinicID)
+        End Function
+
+        Public Function SaveWICStaff(Staff As Model.WICStaff) As Model.WICStaff Implements Model.ICommonDataService.SaveWICStaff
+            Return Service.SaveWICStaff(Staff)
+        End Function
+
+        Public Sub DeleteWICStaff(WICStaffID As Integer) Implements Model.ICommonDataService.DeleteWICStaff
+            Service.DeleteWICStaff(WICStaffID)
+        End Sub
+
+        Public Function SendMail(Message As Tormevo.Framework.Network.SerializeableMailMessage) As Boolean Implements Model.ICommonDataService.SendMail
+            Return Service.SendMail(Message)
+        End Function
+
+        Public Sub AutodialFamilies(StateAgencyID As Integer, FamilyIDs As List(Of Integer)) Implements Model.ICommonDataService.AutodialFamilies
+            Service.AutodialFamilies(StateAgencyID, FamilyIDs)
+        End Sub
+
     End Class
 
 End Namespace

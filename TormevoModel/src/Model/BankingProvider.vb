@@ -1,0 +1,10 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Who settles food instrument redemptions (SystemConfiguration.BankingProvider).
+    ''' </summary>
+    Public Enum BankingProvider
+        Tormevo = 1
+    End Enum
+
+End Namespace
