@@ -23,4 +23,23 @@ Public Class FamilyService
         Table(Of CndsTransactionHistory).Save(Record)
     End Sub
 
+' b1
+    Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual) Implements IFamilyDataService.GetSanctionedIndividuals
+        Dim rows = Table(Of SanctionedIndividual).Where(Function(s) s.CaseSanctionID = CaseSanctionID)
+        For Each row In rows
+            Dim person = Table(Of Individual).Find(row.IndividualID)
+            row.IndividualName = If(person IsNot Nothing, person.FullName, Nothing)
+        Next
+        Return rows
+    End Function
+
+    Public Sub SaveSanctionedIndividuals(IndividualIDs As List(Of Integer), CaseSanctionID As Integer) Implements IFamilyDataService.SaveSanctionedIndividuals
+        For Each row In Table(Of SanctionedIndividual).Where(Function(s) s.CaseSanctionID = CaseSanctionID)
+            Table(Of SanctionedIndividual).Remove(row.ID)
+        Next
+        For Each individualID In IndividualIDs
+            Table(Of SanctionedIndividual).Save(New SanctionedIndividual With {.CaseSanctionID = CaseSanctionID, .IndividualID = individualID})
+        Next
+    End Sub
+
 End Class

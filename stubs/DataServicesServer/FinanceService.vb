@@ -29,4 +29,18 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
+' b1
+    Public Function GetFirstLevelDescription(IsExpense As Boolean) As LevelDescription Implements IFinanceDataService.GetFirstLevelDescription
+        Return Table(Of LevelDescription).Where(Function(d) d.IsExpense = IsExpense).FirstOrDefault()
+    End Function
+
+    Public Function SaveCaseloadTrialStateAgency(Allocation As CaseloadTrialStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadTrialStateAgency
+        Return Table(Of CaseloadTrialStateAgency).Save(Allocation)
+    End Function
+
+    Public Function GetCaseloadTrialStateAgency(StateAgencyID As Integer, FiscalYearID As Integer, AllocationName As String) As CaseloadTrialStateAgency Implements IFinanceDataService.GetCaseloadTrialStateAgency
+        Return Table(Of CaseloadTrialStateAgency).Where(Function(t) t.StateAgencyID = StateAgencyID AndAlso t.FiscalYearID = FiscalYearID AndAlso
+                                                        String.Equals(t.TrialAllocationName, AllocationName, StringComparison.OrdinalIgnoreCase)).LastOrDefault()
+    End Function
+
 End Class

@@ -18,6 +18,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveCndsTxHistory(Record As CndsTransactionHistory)
 
+        ' b1
+        ''' <summary>The individuals a case sanction applies to, with their names.</summary>
+        <OperationContract()>
+        Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual)
+
+        ''' <summary>Replaces the individuals a case sanction applies to.</summary>
+        <OperationContract()>
+        Sub SaveSanctionedIndividuals(IndividualIDs As List(Of Integer), CaseSanctionID As Integer)
+
     End Interface
 
 End Namespace

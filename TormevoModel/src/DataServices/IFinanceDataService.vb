@@ -25,6 +25,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
+        ' b1
+        ''' <summary>The first chart-of-accounts level headings kept for expense (True) or revenue (False) codes.</summary>
+        <OperationContract()>
+        Function GetFirstLevelDescription(IsExpense As Boolean) As LevelDescription
+
+        ''' <summary>Stores the state agency row of a caseload trial allocation; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveCaseloadTrialStateAgency(Allocation As CaseloadTrialStateAgency) As Integer
+
+        ''' <summary>The latest saved state agency row of the named trial; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCaseloadTrialStateAgency(StateAgencyID As Integer, FiscalYearID As Integer, AllocationName As String) As CaseloadTrialStateAgency
+
     End Interface
 
 End Namespace

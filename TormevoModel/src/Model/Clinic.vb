@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property CheckedOutDate As Date?
         Public Property Checkoutable As Boolean
         Public Property ClinicName As String
-        Public Property Configuration As Object
+        Public Property Configuration As ClinicConfiguration
         Public Property CurrentMailingAddress As Address
         Public Property CurrentPhysicalAddress As Address
         Public Property DefaultHoursOfOperation As List(Of ClinicDefaultHoursOfOperation)

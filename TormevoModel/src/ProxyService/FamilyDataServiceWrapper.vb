@@ -27,6 +27,15 @@ Namespace Tormevo.ProxyService
             Service.SaveCndsTxHistory(Record)
         End Sub
 
+        ' b1
+        Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of Model.SanctionedIndividual) Implements Model.IFamilyDataService.GetSanctionedIndividuals
+            Return Service.GetSanctionedIndividuals(CaseSanctionID)
+        End Function
+
+        Public Sub SaveSanctionedIndividuals(IndividualIDs As List(Of Integer), CaseSanctionID As Integer) Implements Model.IFamilyDataService.SaveSanctionedIndividuals
+            Service.SaveSanctionedIndividuals(IndividualIDs, CaseSanctionID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -31,6 +31,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
+        ' b1
+        Public Function GetFirstLevelDescription(IsExpense As Boolean) As Model.LevelDescription Implements Model.IFinanceDataService.GetFirstLevelDescription
+            Return Service.GetFirstLevelDescription(IsExpense)
+        End Function
+
+        Public Function SaveCaseloadTrialStateAgency(Allocation As Model.CaseloadTrialStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadTrialStateAgency
+            Return Service.SaveCaseloadTrialStateAgency(Allocation)
+        End Function
+
+        Public Function GetCaseloadTrialStateAgency(StateAgencyID As Integer, FiscalYearID As Integer, AllocationName As String) As Model.CaseloadTrialStateAgency Implements Model.IFinanceDataService.GetCaseloadTrialStateAgency
+            Return Service.GetCaseloadTrialStateAgency(StateAgencyID, FiscalYearID, AllocationName)
+        End Function
+
     End Class
 
 End Namespace
