@@ -252,7 +252,7 @@ Public Class CaseloadAllocation
 
   Private Sub NewCalculation()
     EventAggregatorservice.EventService.GetEvent(Of Events.ParticipantServicesNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = "CalculationManager",
-                                                                                                                                               .ViewModel = New CalculationManager(Lookup.AlgorithmDomain.Domain.CaseloadCalculation)})
+                                                                                                                                               .ViewModel = New CalculationManager(Model.Lookup.AlgorithmDomain.Domain.CaseloadCalculation)})
   End Sub
 
   Private Sub EditCalculation()
@@ -261,7 +261,7 @@ Public Class CaseloadAllocation
       Return
     End If
     EventAggregatorservice.EventService.GetEvent(Of Events.ParticipantServicesNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = "CalculationManager",
-                                                                                                                                               .ViewModel = New CalculationManager(Lookup.AlgorithmDomain.Domain.CaseloadCalculation,
+                                                                                                                                               .ViewModel = New CalculationManager(Model.Lookup.AlgorithmDomain.Domain.CaseloadCalculation,
                                                                                                                                                                                    SelectedCalculationID)})
 
 
@@ -432,7 +432,7 @@ Public Class CaseloadAllocation
 
   Private m_FundSelectorVM As FundSelector
   Private m_RetrieveTrialAllocationPopup As RetrieveTrialAllocation
-  Private m_Calculations As Dictionary(Of Integer, String) = Model.Algorithm.GetNamesByAlgorithmDomainIDIncludeCustom(Lookup.AlgorithmDomain.Domain.CaseloadCalculation)
+  Private m_Calculations As Dictionary(Of Integer, String) = Model.Algorithm.GetNamesByAlgorithmDomainIDIncludeCustom(Model.Lookup.AlgorithmDomain.Domain.CaseloadCalculation)
   Private m_SelectedCalculationID As Integer
   Private m_SelectedCalculationFormula As String = "N/A"
   Private m_SelectedAllocationYear As AllocationYear = AllocationYear.Previous

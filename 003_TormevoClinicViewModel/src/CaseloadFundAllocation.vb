@@ -17,7 +17,7 @@ Partial Public Class CaseloadFundAllocation
         FormulaCache = New Dictionary(Of Integer, String)
         m_AllocationItems = New List(Of AllocationItem)
         m_RegionalAreaAllocationItems = New List(Of AllocationItem)
-        m_Calculations = Algorithm.GetNamesByAlgorithmDomainIDIncludeCustom(Lookup.AlgorithmDomain.Domain.ClinicAssignment)
+        m_Calculations = Algorithm.GetNamesByAlgorithmDomainIDIncludeCustom(Model.Lookup.AlgorithmDomain.Domain.ClinicAssignment)
         m_SelectedCalculationFormula = "N/A"
 
         FundSelectorVM = New FundSelector(50074) With {.FundSelectionVisible = False}
@@ -265,7 +265,7 @@ Partial Public Class CaseloadFundAllocation
     Private Sub NewCalculation()
         Dim payload = New NavMgrNavigationPayload
         payload.View = "CalculationManager"
-        payload.ViewModel = New CalculationManager(Lookup.AlgorithmDomain.Domain.ClinicAssignment)
+        payload.ViewModel = New CalculationManager(Model.Lookup.AlgorithmDomain.Domain.ClinicAssignment)
         EventAggregatorService.EventService.GetEvent(Of ParticipantServicesNavigateEvent).Publish(payload)
     End Sub
 
@@ -274,7 +274,7 @@ Partial Public Class CaseloadFundAllocation
         If SelectedCalculationID <= 0 Then Return
         Dim payload = New NavMgrNavigationPayload
         payload.View = "CalculationManager"
-        payload.ViewModel = New CalculationManager(Lookup.AlgorithmDomain.Domain.ClinicAssignment, SelectedCalculationID)
+        payload.ViewModel = New CalculationManager(Model.Lookup.AlgorithmDomain.Domain.ClinicAssignment, SelectedCalculationID)
         EventAggregatorService.EventService.GetEvent(Of ParticipantServicesNavigateEvent).Publish(payload)
 
     End Sub

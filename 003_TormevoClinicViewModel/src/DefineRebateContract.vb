@@ -361,7 +361,7 @@ Public Class DefineRebateContract
         Get
             ' The calculation names are loaded once and cached for the life of the view model.
             If m_RebateCalculations Is Nothing Then
-                m_RebateCalculations = Algorithm.GetNamesByAlgorithmDomainID(Lookup.AlgorithmDomain.Domain.Rebate)
+                m_RebateCalculations = Algorithm.GetNamesByAlgorithmDomainID(Model.Lookup.AlgorithmDomain.Domain.Rebate)
             End If
             Return m_RebateCalculations
         End Get

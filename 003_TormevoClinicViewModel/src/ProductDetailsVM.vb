@@ -62,7 +62,7 @@ Public Class ProductDetailsVM : Implements INotifyPropertyChanged
     ''' </summary>
     Public ReadOnly Property RebateCalculations As List(Of Algorithm)
         Get
-            Return Algorithm.GetAlgorithmsByAlgorithmDomainID(Lookup.AlgorithmDomain.Domain.FORECAST_COMPONENT_REBATE)
+            Return Algorithm.GetAlgorithmsByAlgorithmDomainID(Model.Lookup.AlgorithmDomain.Domain.FORECAST_COMPONENT_REBATE)
         End Get
     End Property
 

@@ -42,4 +42,12 @@ Public Class FamilyService
         Next
     End Sub
 
+    Public Function GetAlertsForFamily(FamilyID As Integer) As List(Of AlertFamily) Implements IFamilyDataService.GetAlertsForFamily
+        Return Table(Of AlertFamily).Where(Function(a) a.FamilyID = FamilyID)
+    End Function
+
+    Public Function SaveAlertFamily(Alert As AlertFamily) As Integer Implements IFamilyDataService.SaveAlertFamily
+        Return Table(Of AlertFamily).Save(Alert)
+    End Function
+
 End Class

@@ -43,4 +43,21 @@ Public Class FinanceService
                                                         String.Equals(t.TrialAllocationName, AllocationName, StringComparison.OrdinalIgnoreCase)).LastOrDefault()
     End Function
 
+    Public Function GetAlgorithm(ID As Integer) As Algorithm Implements IFinanceDataService.GetAlgorithm
+        Return Table(Of Algorithm).Find(ID)
+    End Function
+
+    Public Function GetAlgorithmsByAlgorithmDomainID(DomainID As Integer, IncludeCustom As Boolean) As List(Of Algorithm) Implements IFinanceDataService.GetAlgorithmsByAlgorithmDomainID
+        ' No built-in calculations are kept here: with or without them the list is the stored one.
+        Return Table(Of Algorithm).Where(Function(a) a.ctAlgorithmDomainID = DomainID)
+    End Function
+
+    Public Function SaveAlgorithm(Algorithm As Algorithm) As Integer Implements IFinanceDataService.SaveAlgorithm
+        Return Table(Of Algorithm).Save(Algorithm)
+    End Function
+
+    Public Sub DeleteAlgorithm(ID As Integer) Implements IFinanceDataService.DeleteAlgorithm
+        Table(Of Algorithm).Remove(ID)
+    End Sub
+
 End Class

@@ -103,4 +103,13 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+' b1
+    Public Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor) Implements IVendorDataService.GetAlertsForVendor
+        Return Table(Of AlertVendor).Where(Function(a) a.VendorID = VendorID)
+    End Function
+
+    Public Function SaveAlertVendor(Alert As AlertVendor) As Integer Implements IVendorDataService.SaveAlertVendor
+        Return Table(Of AlertVendor).Save(Alert)
+    End Function
+
 End Class

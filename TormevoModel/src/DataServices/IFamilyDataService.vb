@@ -27,6 +27,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveSanctionedIndividuals(IndividualIDs As List(Of Integer), CaseSanctionID As Integer)
 
+        ''' <summary>Every alert of the family.</summary>
+        <OperationContract()>
+        Function GetAlertsForFamily(FamilyID As Integer) As List(Of AlertFamily)
+
+        ''' <summary>Stores the family alert; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAlertFamily(Alert As AlertFamily) As Integer
+
     End Interface
 
 End Namespace

@@ -38,6 +38,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCaseloadTrialStateAgency(StateAgencyID As Integer, FiscalYearID As Integer, AllocationName As String) As CaseloadTrialStateAgency
 
+        ''' <summary>The algorithm of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetAlgorithm(ID As Integer) As Algorithm
+
+        ''' <summary>The algorithms of the domain, with its built-in (custom) calculations when IncludeCustom.</summary>
+        <OperationContract()>
+        Function GetAlgorithmsByAlgorithmDomainID(DomainID As Integer, IncludeCustom As Boolean) As List(Of Algorithm)
+
+        ''' <summary>Stores the algorithm; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAlgorithm(Algorithm As Algorithm) As Integer
+
+        <OperationContract()>
+        Sub DeleteAlgorithm(ID As Integer)
+
     End Interface
 
 End Namespace

@@ -59,6 +59,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+        ' b1
+        ''' <summary>Every alert of the vendor.</summary>
+        <OperationContract()>
+        Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor)
+
+        ''' <summary>Stores the vendor alert; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAlertVendor(Alert As AlertVendor) As Integer
+
     End Interface
 
 End Namespace

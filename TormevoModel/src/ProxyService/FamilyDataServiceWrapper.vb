@@ -36,6 +36,14 @@ Namespace Tormevo.ProxyService
             Service.SaveSanctionedIndividuals(IndividualIDs, CaseSanctionID)
         End Sub
 
+        Public Function GetAlertsForFamily(FamilyID As Integer) As List(Of Model.AlertFamily) Implements Model.IFamilyDataService.GetAlertsForFamily
+            Return Service.GetAlertsForFamily(FamilyID)
+        End Function
+
+        Public Function SaveAlertFamily(Alert As Model.AlertFamily) As Integer Implements Model.IFamilyDataService.SaveAlertFamily
+            Return Service.SaveAlertFamily(Alert)
+        End Function
+
     End Class
 
 End Namespace

@@ -44,6 +44,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetCaseloadTrialStateAgency(StateAgencyID, FiscalYearID, AllocationName)
         End Function
 
+        Public Function GetAlgorithm(ID As Integer) As Model.Algorithm Implements Model.IFinanceDataService.GetAlgorithm
+            Return Service.GetAlgorithm(ID)
+        End Function
+
+        Public Function GetAlgorithmsByAlgorithmDomainID(DomainID As Integer, IncludeCustom As Boolean) As List(Of Model.Algorithm) Implements Model.IFinanceDataService.GetAlgorithmsByAlgorithmDomainID
+            Return Service.GetAlgorithmsByAlgorithmDomainID(DomainID, IncludeCustom)
+        End Function
+
+        Public Function SaveAlgorithm(Algorithm As Model.Algorithm) As Integer Implements Model.IFinanceDataService.SaveAlgorithm
+            Return Service.SaveAlgorithm(Algorithm)
+        End Function
+
+        Public Sub DeleteAlgorithm(ID As Integer) Implements Model.IFinanceDataService.DeleteAlgorithm
+            Service.DeleteAlgorithm(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -75,6 +75,15 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' b1
+        Public Function GetAlertsForVendor(VendorID As Integer) As List(Of Model.AlertVendor) Implements Model.IVendorDataService.GetAlertsForVendor
+            Return Service.GetAlertsForVendor(VendorID)
+        End Function
+
+        Public Function SaveAlertVendor(Alert As Model.AlertVendor) As Integer Implements Model.IVendorDataService.SaveAlertVendor
+            Return Service.SaveAlertVendor(Alert)
+        End Function
+
     End Class
 
 End Namespace
