@@ -62,4 +62,25 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+' b1
+    Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact) Implements ICertificationDataService.GetBreastPumpIssuanceContacts
+        Return Table(Of BreastPumpIssuanceContact).Where(Function(c) c.IndividualID = IndividualID)
+    End Function
+
+    Public Function SaveBreastPumpIssuanceContact(Contact As BreastPumpIssuanceContact) As Integer Implements ICertificationDataService.SaveBreastPumpIssuanceContact
+        Return Table(Of BreastPumpIssuanceContact).Save(Contact)
+    End Function
+
+    Public Function GetBreastPumpIssuanceQuestions() As List(Of BreastPumpIssuanceQuestion) Implements ICertificationDataService.GetBreastPumpIssuanceQuestions
+        Return Table(Of BreastPumpIssuanceQuestion).All()
+    End Function
+
+    Public Function GetActiveCertificationDetails(IndividualID As Integer) As CertificationDetail Implements ICertificationDataService.GetActiveCertificationDetails
+        Dim cert = Table(Of Certification).Where(Function(c) c.Individual IsNot Nothing AndAlso c.Individual.ID = IndividualID AndAlso
+                                                      c.StartDate <= Date.Today AndAlso c.EndDate >= Date.Today).LastOrDefault()
+        If cert Is Nothing Then Return Nothing
+        Return New CertificationDetail With {.ID = cert.ID, .StartDate = cert.StartDate, .EndDate = cert.EndDate, .IsHighRisk = cert.IsHighRisk,
+                                             .PriorityLevelID = cert.ctPriorityLevelID, .WICCategoryID = cert.ctWICCategoryID}
+    End Function
+
 End Class

@@ -96,4 +96,12 @@ Public Class CommonService
         Next
     End Sub
 
+    Public Function GetAutomatedProcessingTasks() As List(Of AutomatedProcessingTask) Implements ICommonDataService.GetAutomatedProcessingTasks
+        Return Table(Of AutomatedProcessingTask).All()
+    End Function
+
+    Public Function SaveAutomatedProcessingTask(Task As AutomatedProcessingTask) As Integer Implements ICommonDataService.SaveAutomatedProcessingTask
+        Return Table(Of AutomatedProcessingTask).Save(Task)
+    End Function
+
 End Class

@@ -36,6 +36,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+        ' b1
+        ''' <summary>The breast pumps issued to the individual.</summary>
+        <OperationContract()>
+        Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact)
+
+        ''' <summary>Stores the breast pump issuance; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveBreastPumpIssuanceContact(Contact As BreastPumpIssuanceContact) As Integer
+
+        ''' <summary>Every breast pump issuance question.</summary>
+        <OperationContract()>
+        Function GetBreastPumpIssuanceQuestions() As List(Of BreastPumpIssuanceQuestion)
+
+        ''' <summary>The individual's certification in force today; Nothing when none is.</summary>
+        <OperationContract()>
+        Function GetActiveCertificationDetails(IndividualID As Integer) As CertificationDetail
+
     End Interface
 
 End Namespace

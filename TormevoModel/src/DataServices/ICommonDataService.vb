@@ -68,6 +68,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub AutodialFamilies(StateAgencyID As Integer, FamilyIDs As List(Of Integer))
 
+        ''' <summary>The scheduled batch tasks.</summary>
+        <OperationContract()>
+        Function GetAutomatedProcessingTasks() As List(Of AutomatedProcessingTask)
+
+        ''' <summary>Stores the scheduled batch task; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAutomatedProcessingTask(Task As AutomatedProcessingTask) As Integer
+
     End Interface
 
 End Namespace

@@ -39,6 +39,23 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b1
+        Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of Model.BreastPumpIssuanceContact) Implements Model.ICertificationDataService.GetBreastPumpIssuanceContacts
+            Return Service.GetBreastPumpIssuanceContacts(IndividualID)
+        End Function
+
+        Public Function SaveBreastPumpIssuanceContact(Contact As Model.BreastPumpIssuanceContact) As Integer Implements Model.ICertificationDataService.SaveBreastPumpIssuanceContact
+            Return Service.SaveBreastPumpIssuanceContact(Contact)
+        End Function
+
+        Public Function GetBreastPumpIssuanceQuestions() As List(Of Model.BreastPumpIssuanceQuestion) Implements Model.ICertificationDataService.GetBreastPumpIssuanceQuestions
+            Return Service.GetBreastPumpIssuanceQuestions()
+        End Function
+
+        Public Function GetActiveCertificationDetails(IndividualID As Integer) As Model.CertificationDetail Implements Model.ICertificationDataService.GetActiveCertificationDetails
+            Return Service.GetActiveCertificationDetails(IndividualID)
+        End Function
+
     End Class
 
 End Namespace

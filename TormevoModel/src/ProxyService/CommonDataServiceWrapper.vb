@@ -76,6 +76,14 @@ Namespace Tormevo.ProxyService
             Service.AutodialFamilies(StateAgencyID, FamilyIDs)
         End Sub
 
+        Public Function GetAutomatedProcessingTasks() As List(Of Model.AutomatedProcessingTask) Implements Model.ICommonDataService.GetAutomatedProcessingTasks
+            Return Service.GetAutomatedProcessingTasks()
+        End Function
+
+        Public Function SaveAutomatedProcessingTask(Task As Model.AutomatedProcessingTask) As Integer Implements Model.ICommonDataService.SaveAutomatedProcessingTask
+            Return Service.SaveAutomatedProcessingTask(Task)
+        End Function
+
     End Class
 
 End Namespace
