@@ -83,4 +83,12 @@ Public Class CertificationService
                                              .PriorityLevelID = cert.ctPriorityLevelID, .WICCategoryID = cert.ctWICCategoryID}
     End Function
 
+    Public Function SaveApplication(Application As Application) As Application Implements ICertificationDataService.SaveApplication
+        If Application.DietaryContact IsNot Nothing Then Application.DietaryContactID = Table(Of DietaryContact).Save(Application.DietaryContact)
+        If Application.RiskContact IsNot Nothing Then Application.RiskContactID = Table(Of RiskContact).Save(Application.RiskContact)
+        If Application.AnthropometricContact IsNot Nothing Then Application.AnthropometricContactID = Table(Of AnthropometricContact).Save(Application.AnthropometricContact)
+        Table(Of Application).Save(Application)
+        Return Application
+    End Function
+
 End Class

@@ -53,6 +53,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetActiveCertificationDetails(IndividualID As Integer) As CertificationDetail
 
+        ''' <summary>Stores the application and the contacts attached to it (giving new ones their IDs); returns it as kept.</summary>
+        <OperationContract()>
+        Function SaveApplication(Application As Application) As Application
+
     End Interface
 
 End Namespace

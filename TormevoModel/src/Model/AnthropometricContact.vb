@@ -1,9 +1,11 @@
 Namespace Tormevo.Model
 
     ''' <summary>
-    ''' Calculations shared by the anthropometric (height and weight) contacts.
+    ''' A height and weight contact; the base of the woman's.
     ''' </summary>
+    <KnownType(GetType(WomanAnthropometricContact))>
     Public Class AnthropometricContact
+        Inherits ModelBase
 
         ''' <summary>
         ''' Body mass index to one decimal: 703 x pounds / inches² when measured in standard units,

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class Application
         Inherits ModelBase
 
-        Public Property AnthropometricContact As String
+        Public Property AnthropometricContact As AnthropometricContact
         Public Property AnthropometricContactID As Integer
         Public Property ApplicationDate As Date
         Public Property ApplicationStatus As Lookup.ApplicationStatus
@@ -16,6 +16,7 @@ Namespace Tormevo.Model
         Public Property DietaryContact As DietaryContact
         Public Property DietaryContactID As Integer
         Public Property IdentificationProof As Lookup.IdentityDocument
+        Public Property IdentityDocumentID As Integer?
         Public Property ImmunizationContact As ImmunizationContact
         Public Property ImmunizationContactID As Integer
         Public Property InEligibilityDeterminationDate As Date?
@@ -30,13 +31,71 @@ Namespace Tormevo.Model
         Public Property LeadTestContactID As Integer
         Public Property Pregnancy As Pregnancy
         Public Property PregnancyID As Integer?
+        Public Property PregnancyOutcome As PregnancyOutcome
+        Public Property PregnancyOutcomeID As Integer?
         Public Property ReferralContactID As Integer
-        Public Property RiskContact As String
+        Public Property RiskContact As RiskContact
         Public Property RiskContactID As Integer
         Public Property SocialContact As SocialContact
         Public Property SocialContactID As Integer?
         Public Property WICCategory As Lookup.WICCategory
         Public Property WICCategoryID As Integer
+
+
+        ''' <summary>Stores the application with the contacts attached to it, taking the IDs the server gave them.</summary>
+        Private Sub Save()
+            Dim saved As Application = DataServicesFactory.GetCertificationDataService().SaveApplication(Me)
+            ID = saved.ID
+            DietaryContactID = saved.DietaryContactID
+            RiskContactID = saved.RiskContactID
+            AnthropometricContactID = saved.AnthropometricContactID
+            If DietaryContact IsNot Nothing Then DietaryContact.ID = DietaryContactID
+            If RiskContact IsNot Nothing Then RiskContact.ID = RiskContactID
+            If AnthropometricContact IsNot Nothing Then AnthropometricContact.ID = AnthropometricContactID
+        End Sub
+
+        ''' <summary>Records the ineligibility determined now (reason and user set by the caller).</summary>
+        Public Sub UpdateApplicationAsInEligible()
+            InEligibilityDeterminationDate = TormevoDateTime.Now
+            Save()
+        End Sub
+
+        ''' <summary>Stores the application the caller marked expired.</summary>
+        Public Sub UpdateApplicationAsExpired()
+            Save()
+        End Sub
+
+        ''' <summary>Stores the application after the individual's WIC category changed.</summary>
+        Public Sub UpdateApplicationWithWICCategoryChangeProcess()
+            Save()
+        End Sub
+
+        ''' <summary>Stores the identity document chosen for the application.</summary>
+        Public Sub UpdateIdentityDocumentforApplication()
+            Save()
+        End Sub
+
+        Public Sub AddOrUpdateDietaryContact(Contact As DietaryContact)
+            DietaryContact = Contact
+            Save()
+        End Sub
+
+        Public Sub AddOrUpdateImmunizationContact(Contact As ImmunizationContact)
+            ImmunizationContact = Contact
+            Save()
+        End Sub
+
+        ''' <summary>Attaches the risk contact and stores the application; True once stored.</summary>
+        Public Function AddOrUpdateRiskContact(Contact As RiskContact) As Boolean
+            RiskContact = Contact
+            Save()
+            Return ID > 0
+        End Function
+
+        Public Sub AddOrUpdateAnthropometricContact(Contact As AnthropometricContact)
+            AnthropometricContact = Contact
+            Save()
+        End Sub
 
     End Class
 

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Woman Anthropometric Contact record, as the view models read it.
     ''' </summary>
     Public Class WomanAnthropometricContact
-        Inherits ModelBase
+        Inherits AnthropometricContact
 
         Public Property MeasurementDate As Date?
         Public Property Height As Length

@@ -56,6 +56,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetActiveCertificationDetails(IndividualID)
         End Function
 
+        Public Function SaveApplication(Application As Model.Application) As Model.Application Implements Model.ICertificationDataService.SaveApplication
+            Return Service.SaveApplication(Application)
+        End Function
+
     End Class
 
 End Namespace
