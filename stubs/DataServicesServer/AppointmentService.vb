@@ -48,4 +48,20 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
+' b1
+    Public Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of NavPagesByAppointmentType) Implements IAppointmentDataService.GetNavPagesByAppointmentType
+        Dim used = Table(Of NavPagesByAppointmentType).Where(Function(l) l.AppointmentTypeID = AppointmentTypeID).Select(Function(l) l.NavPageID).ToList()
+        Return Table(Of NavPage).All().Select(Function(p) New NavPagesByAppointmentType With {
+            .AppointmentTypeID = AppointmentTypeID, .NavPageID = p.ID, .NavPageName = p.LinkText, .Selected = used.Contains(p.ID)}).ToList()
+    End Function
+
+    Public Sub SaveNavPagesByAppointmentType(AppointmentTypeID As Integer, NavPageIDs As List(Of Integer)) Implements IAppointmentDataService.SaveNavPagesByAppointmentType
+        For Each link In Table(Of NavPagesByAppointmentType).Where(Function(l) l.AppointmentTypeID = AppointmentTypeID)
+            Table(Of NavPagesByAppointmentType).Remove(link.ID)
+        Next
+        For Each navPageID In NavPageIDs
+            Table(Of NavPagesByAppointmentType).Save(New NavPagesByAppointmentType With {.AppointmentTypeID = AppointmentTypeID, .NavPageID = navPageID, .Selected = True})
+        Next
+    End Sub
+
 End Class

@@ -91,4 +91,15 @@ Public Class CertificationService
         Return Application
     End Function
 
+    Public Function GetStudyAssessmentAnswers() As List(Of AssessmentAnswer) Implements ICertificationDataService.GetStudyAssessmentAnswers
+        Return StudyAnswers.Values.OrderBy(Function(a) a.AssessmentQuestionID).ToList()
+    End Function
+
+    Public Function SaveStudyAssessmentAnswers(Answers As List(Of AssessmentAnswer)) As Boolean Implements ICertificationDataService.SaveStudyAssessmentAnswers
+        For Each answer In Answers
+            StudyAnswers(answer.AssessmentQuestionID) = answer
+        Next
+        Return True
+    End Function
+
 End Class

@@ -66,6 +66,9 @@ Friend Module Store
     ''' <summary>Families queued for the automated dialer: (StateAgencyID, FamilyID).</summary>
     Friend ReadOnly DialQueue As New ConcurrentQueue(Of Tuple(Of Integer, Integer))
 
+    ''' <summary>The PC study worksheet answers by question ID.</summary>
+    Friend ReadOnly StudyAnswers As New ConcurrentDictionary(Of Integer, AssessmentAnswer)
+
 End Module
 
 ''' <summary>

@@ -44,6 +44,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICStaffByID(ID As Integer) As WICStaff
 
+        ' b1
+        ''' <summary>Every navigation page, marked Selected when the appointment type uses it.</summary>
+        <OperationContract()>
+        Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of NavPagesByAppointmentType)
+
+        ''' <summary>Replaces the appointment type's navigation pages.</summary>
+        <OperationContract()>
+        Sub SaveNavPagesByAppointmentType(AppointmentTypeID As Integer, NavPageIDs As List(Of Integer))
+
     End Interface
 
 End Namespace

@@ -57,6 +57,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveApplication(Application As Application) As Application
 
+        ''' <summary>The saved answers of the PC study worksheet.</summary>
+        <OperationContract()>
+        Function GetStudyAssessmentAnswers() As List(Of AssessmentAnswer)
+
+        ''' <summary>Saves the PC study worksheet answers, one per question.</summary>
+        <OperationContract()>
+        Function SaveStudyAssessmentAnswers(Answers As List(Of AssessmentAnswer)) As Boolean
+
     End Interface
 
 End Namespace

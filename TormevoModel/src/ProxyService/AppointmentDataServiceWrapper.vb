@@ -51,6 +51,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICStaffByID(ID)
         End Function
 
+        ' b1
+        Public Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of Model.NavPagesByAppointmentType) Implements Model.IAppointmentDataService.GetNavPagesByAppointmentType
+            Return Service.GetNavPagesByAppointmentType(AppointmentTypeID)
+        End Function
+
+        Public Sub SaveNavPagesByAppointmentType(AppointmentTypeID As Integer, NavPageIDs As List(Of Integer)) Implements Model.IAppointmentDataService.SaveNavPagesByAppointmentType
+            Service.SaveNavPagesByAppointmentType(AppointmentTypeID, NavPageIDs)
+        End Sub
+
     End Class
 
 End Namespace

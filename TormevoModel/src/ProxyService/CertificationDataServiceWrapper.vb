@@ -60,6 +60,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveApplication(Application)
         End Function
 
+        Public Function GetStudyAssessmentAnswers() As List(Of Model.AssessmentAnswer) Implements Model.ICertificationDataService.GetStudyAssessmentAnswers
+            Return Service.GetStudyAssessmentAnswers()
+        End Function
+
+        Public Function SaveStudyAssessmentAnswers(Answers As List(Of Model.AssessmentAnswer)) As Boolean Implements Model.ICertificationDataService.SaveStudyAssessmentAnswers
+            Return Service.SaveStudyAssessmentAnswers(Answers)
+        End Function
+
     End Class
 
 End Namespace
