@@ -112,4 +112,9 @@ Public Class VendorService
         Return Table(Of AlertVendor).Save(Alert)
     End Function
 
+    Public Function GetNteStats(UPCID As Integer, PeerGroupID As Integer, AsOf As Date) As NTEStats Implements IVendorDataService.GetNteStats
+        Return Table(Of NTEStats).Where(Function(s) s.UPCID = UPCID AndAlso s.PeerGroupID = PeerGroupID AndAlso s.EffectiveDate <= AsOf) _
+                                 .OrderBy(Function(s) s.EffectiveDate).LastOrDefault()
+    End Function
+
 End Class

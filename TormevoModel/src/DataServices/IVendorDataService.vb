@@ -68,6 +68,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertVendor(Alert As AlertVendor) As Integer
 
+        ''' <summary>The product's not-to-exceed statistics in the peer group in force at AsOf; Nothing when none are.</summary>
+        <OperationContract()>
+        Function GetNteStats(UPCID As Integer, PeerGroupID As Integer, AsOf As Date) As NTEStats
+
     End Interface
 
 End Namespace

@@ -15,6 +15,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID)
         End Function
 
+        ' b1
+        Public Function GetProductItemIssuance(ID As Integer) As Model.ProductItemIssuance Implements Model.IInventoryDataService.GetProductItemIssuance
+            Return Service.GetProductItemIssuance(ID)
+        End Function
+
+        Public Function GetProductItemIssuancesForFamily(FamilyID As Integer) As List(Of Model.ProductItemIssuance) Implements Model.IInventoryDataService.GetProductItemIssuancesForFamily
+            Return Service.GetProductItemIssuancesForFamily(FamilyID)
+        End Function
+
+        Public Function GetItemsCurrentlyIssued(FamilyID As Integer) As List(Of Model.ProductInventoryItemSearchResult) Implements Model.IInventoryDataService.GetItemsCurrentlyIssued
+            Return Service.GetItemsCurrentlyIssued(FamilyID)
+        End Function
+
     End Class
 
 End Namespace

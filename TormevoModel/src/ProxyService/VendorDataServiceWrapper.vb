@@ -84,6 +84,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertVendor(Alert)
         End Function
 
+        Public Function GetNteStats(UPCID As Integer, PeerGroupID As Integer, AsOf As Date) As Model.NTEStats Implements Model.IVendorDataService.GetNteStats
+            Return Service.GetNteStats(UPCID, PeerGroupID, AsOf)
+        End Function
+
     End Class
 
 End Namespace
