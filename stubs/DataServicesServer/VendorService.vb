@@ -117,4 +117,27 @@ Public Class VendorService
                                  .OrderBy(Function(s) s.EffectiveDate).LastOrDefault()
     End Function
 
+    Public Function GetAvailableComplianceBuyEBTTransactions(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyEBTRedemptionTransaction) Implements IVendorDataService.GetAvailableComplianceBuyEBTTransactions
+        Dim used = Table(Of ComplianceBuyEBTRedemptionTransaction).All().Select(Function(c) c.EBTRedemptionTransactionID).ToList()
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.VendorID = VendorID AndAlso t.MockParticipantID = MockParticipantID AndAlso Not used.Contains(t.ID) AndAlso
+                                                           (Not StartDate.HasValue OrElse t.EBTTransactionDateTime >= StartDate.Value) AndAlso
+                                                           (Not EndDate.HasValue OrElse t.EBTTransactionDateTime < EndDate.Value.Date.AddDays(1))) _
+            .Select(Function(t) New ComplianceBuyEBTRedemptionTransaction With {.EBTRedemptionTransaction = t, .EBTRedemptionTransactionID = t.ID, .ReceiptTotalAmount = t.PaidAmount}).ToList()
+    End Function
+
+    Public Function GetAvailableComplianceBuyFoodInstruments(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyDetail) Implements IVendorDataService.GetAvailableComplianceBuyFoodInstruments
+        Dim mock = Table(Of MockParticipant).Find(MockParticipantID)
+        If mock Is Nothing Then Return New List(Of ComplianceBuyDetail)
+        Dim used = Table(Of ComplianceBuyDetail).All().Select(Function(c) c.FoodInstrumentID).ToList()
+        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID = VendorID AndAlso f.FamilyID = mock.FamilyID AndAlso Not used.Contains(f.ID) AndAlso
+                                                  (Not StartDate.HasValue OrElse f.FirstUseDate >= StartDate.Value) AndAlso
+                                                  (Not EndDate.HasValue OrElse f.FirstUseDate <= EndDate.Value)) _
+            .Select(Function(f) New ComplianceBuyDetail With {.FoodInstrument = f, .FoodInstrumentID = f.ID}).ToList()
+    End Function
+
+    Public Function GetAvailableMockParticipants(VendorID As Integer, WithFoodInstruments As Boolean, WithEBTTransactions As Boolean, StartDate As Date?, EndDate As Date?) As List(Of MockParticipant) Implements IVendorDataService.GetAvailableMockParticipants
+        Return Table(Of MockParticipant).Where(Function(m) (WithFoodInstruments AndAlso GetAvailableComplianceBuyFoodInstruments(VendorID, m.ID, StartDate, EndDate).Any()) OrElse
+                                                  (WithEBTTransactions AndAlso GetAvailableComplianceBuyEBTTransactions(VendorID, m.ID, StartDate, EndDate).Any()))
+    End Function
+
 End Class

@@ -72,6 +72,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetNteStats(UPCID As Integer, PeerGroupID As Integer, AsOf As Date) As NTEStats
 
+        ''' <summary>The mock participant's EBT transactions at the vendor, between the dates when given, not yet in a compliance buy.</summary>
+        <OperationContract()>
+        Function GetAvailableComplianceBuyEBTTransactions(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyEBTRedemptionTransaction)
+
+        ''' <summary>The mock participant's food instruments used at the vendor, between the dates when given, not yet in a compliance buy.</summary>
+        <OperationContract()>
+        Function GetAvailableComplianceBuyFoodInstruments(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyDetail)
+
+        ''' <summary>The mock participants with food instruments or EBT transactions (as asked) at the vendor not yet in a compliance buy.</summary>
+        <OperationContract()>
+        Function GetAvailableMockParticipants(VendorID As Integer, WithFoodInstruments As Boolean, WithEBTTransactions As Boolean, StartDate As Date?, EndDate As Date?) As List(Of MockParticipant)
+
     End Interface
 
 End Namespace

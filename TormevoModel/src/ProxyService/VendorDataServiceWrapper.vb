@@ -88,6 +88,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetNteStats(UPCID, PeerGroupID, AsOf)
         End Function
 
+        Public Function GetAvailableComplianceBuyEBTTransactions(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.ComplianceBuyEBTRedemptionTransaction) Implements Model.IVendorDataService.GetAvailableComplianceBuyEBTTransactions
+            Return Service.GetAvailableComplianceBuyEBTTransactions(VendorID, MockParticipantID, StartDate, EndDate)
+        End Function
+
+        Public Function GetAvailableComplianceBuyFoodInstruments(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.ComplianceBuyDetail) Implements Model.IVendorDataService.GetAvailableComplianceBuyFoodInstruments
+            Return Service.GetAvailableComplianceBuyFoodInstruments(VendorID, MockParticipantID, StartDate, EndDate)
+        End Function
+
+        Public Function GetAvailableMockParticipants(VendorID As Integer, WithFoodInstruments As Boolean, WithEBTTransactions As Boolean, StartDate As Date?, EndDate As Date?) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetAvailableMockParticipants
+            Return Service.GetAvailableMockParticipants(VendorID, WithFoodInstruments, WithEBTTransactions, StartDate, EndDate)
+        End Function
+
     End Class
 
 End Namespace

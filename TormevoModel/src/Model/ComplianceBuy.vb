@@ -1,0 +1,36 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' A compliance buy: an investigator shops at a vendor as a fictional (mock) participant, with
+    ''' food instruments or an EBT card, and the purchases are reviewed against what was redeemed.
+    ''' </summary>
+    Public Class ComplianceBuy
+        Inherits ModelBase
+
+        ''' <summary>
+        ''' The mock participants with food instruments (WithFoodInstruments) or EBT transactions
+        ''' (WithEBTTransactions) at the vendor not yet in a compliance buy, used between the dates
+        ''' when given.
+        ''' </summary>
+        Public Shared Function GetAvailableMockParticipants(VendorID As Integer, WithFoodInstruments As Boolean, WithEBTTransactions As Boolean, StartDate As Date?, EndDate As Date?) As List(Of MockParticipant)
+            Return DataServicesFactory.GetVendorDataservice().GetAvailableMockParticipants(VendorID, WithFoodInstruments, WithEBTTransactions, StartDate, EndDate)
+        End Function
+
+        ''' <summary>The mock participant's EBT transactions at the vendor not yet in a compliance buy.</summary>
+        Public Shared Function GetAvailableEBTRedemptionTransactions(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyEBTRedemptionTransaction)
+            Return DataServicesFactory.GetVendorDataservice().GetAvailableComplianceBuyEBTTransactions(VendorID, MockParticipantID, StartDate, EndDate)
+        End Function
+
+        ''' <summary>The mock participant's food instruments used at the vendor and not yet in a compliance buy.</summary>
+        Public Shared Function GetAvailableFoodInstruments(VendorID As Integer, MockParticipantID As Integer, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuyDetail)
+            Return DataServicesFactory.GetVendorDataservice().GetAvailableComplianceBuyFoodInstruments(VendorID, MockParticipantID, StartDate, EndDate)
+        End Function
+
+        ''' <summary>The user (investigator) of that ID.</summary>
+        Public Shared Function GetPersonByID(AppUserID As Integer) As AppUser
+            Return DataServicesFactory.GetSecurityDataservice().GetUser(AppUserID)
+        End Function
+
+    End Class
+
+End Namespace
