@@ -140,4 +140,23 @@ Public Class VendorService
                                                   (WithEBTTransactions AndAlso GetAvailableComplianceBuyEBTTransactions(VendorID, m.ID, StartDate, EndDate).Any()))
     End Function
 
+    Public Function GetEBTRedemptionDiscrepancies(IncludeDismissed As Boolean, Filter As EBTRedemptionDiscrepancySearchObject) As List(Of EBTRedemptionDiscrepancySearchObject) Implements IVendorDataService.GetEBTRedemptionDiscrepancies
+        Return Table(Of RedemptionDiscrepancy).Where(Function(d) IncludeDismissed OrElse Not d.IsDismissed).Select(Function(d)
+            Dim transaction = Table(Of EBTRedemptionTransaction).Find(d.EBTRedemptionTransactionID)
+            Return New EBTRedemptionDiscrepancySearchObject With {.ID = d.ID, .Description = d.Description, .RedemptionTransaction = transaction,
+                .FamilyWicID = If(transaction IsNot Nothing, transaction.FamilyWicID, 0),
+                .MockParticipantID = If(transaction IsNot Nothing AndAlso transaction.MockParticipantID > 0, transaction.MockParticipantID, CType(Nothing, Integer?))}
+        End Function).Where(Function(r) Filter Is Nothing OrElse
+            ((Filter.FamilyWicID = 0 OrElse r.FamilyWicID = Filter.FamilyWicID) AndAlso
+             (Not Filter.MockParticipantID.HasValue OrElse r.MockParticipantID.Equals(Filter.MockParticipantID)) AndAlso
+             (String.IsNullOrEmpty(Filter.Description) OrElse (r.Description IsNot Nothing AndAlso r.Description.IndexOf(Filter.Description, StringComparison.OrdinalIgnoreCase) >= 0)))).ToList()
+    End Function
+
+    Public Function DismissEBTRedemptionDiscrepancies(IDs As List(Of Integer)) As Boolean Implements IVendorDataService.DismissEBTRedemptionDiscrepancies
+        For Each discrepancy In Table(Of RedemptionDiscrepancy).Where(Function(d) IDs.Contains(d.ID))
+            discrepancy.IsDismissed = True
+        Next
+        Return True
+    End Function
+
 End Class

@@ -84,6 +84,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAvailableMockParticipants(VendorID As Integer, WithFoodInstruments As Boolean, WithEBTTransactions As Boolean, StartDate As Date?, EndDate As Date?) As List(Of MockParticipant)
 
+        ''' <summary>The redemption discrepancies matching the filter (family WIC ID, mock participant, description), with their transactions.</summary>
+        <OperationContract()>
+        Function GetEBTRedemptionDiscrepancies(IncludeDismissed As Boolean, Filter As EBTRedemptionDiscrepancySearchObject) As List(Of EBTRedemptionDiscrepancySearchObject)
+
+        ''' <summary>Marks the redemption discrepancies dismissed.</summary>
+        <OperationContract()>
+        Function DismissEBTRedemptionDiscrepancies(IDs As List(Of Integer)) As Boolean
+
     End Interface
 
 End Namespace

@@ -100,6 +100,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetAvailableMockParticipants(VendorID, WithFoodInstruments, WithEBTTransactions, StartDate, EndDate)
         End Function
 
+        Public Function GetEBTRedemptionDiscrepancies(IncludeDismissed As Boolean, Filter As Model.EBTRedemptionDiscrepancySearchObject) As List(Of Model.EBTRedemptionDiscrepancySearchObject) Implements Model.IVendorDataService.GetEBTRedemptionDiscrepancies
+            Return Service.GetEBTRedemptionDiscrepancies(IncludeDismissed, Filter)
+        End Function
+
+        Public Function DismissEBTRedemptionDiscrepancies(IDs As List(Of Integer)) As Boolean Implements Model.IVendorDataService.DismissEBTRedemptionDiscrepancies
+            Return Service.DismissEBTRedemptionDiscrepancies(IDs)
+        End Function
+
     End Class
 
 End Namespace
