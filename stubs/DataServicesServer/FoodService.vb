@@ -134,4 +134,21 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
+' b1
+    Public Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of EBTActivityHistory) Implements IFoodDataService.GetEBTActivityHistory
+        Return Table(Of EBTActivityHistory).Where(Function(h) (FamilyID.HasValue AndAlso h.FamilyID = FamilyID.Value) OrElse
+                                                      (IndividualID.HasValue AndAlso h.IndividualID.Equals(IndividualID)))
+    End Function
+
+    Public Function ReprocessEBTFailure(FailureLogID As Integer, MessageTypeID As Integer) As String Implements IFoodDataService.ReprocessEBTFailure
+        ' The stand-in EBT system accepts every message sent again.
+        Dim failed = Table(Of EBTActivityHistory).Where(Function(h) h.FailureLogID = FailureLogID AndAlso h.messageTypeID = MessageTypeID)
+        If failed.Count = 0 Then Return Nothing
+        For Each row In failed
+            row.Result = True
+            row.DateTime = Date.Now
+        Next
+        Return "0000"
+    End Function
+
 End Class

@@ -97,6 +97,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceCurrentEBTFormulaBenefits(ServerID As Integer, FamilyID As Integer, ClinicID As Integer, IssuanceDay As Date, LastIssuanceDay As Date, NewFormula As List(Of FoodIssuanceAggregation), CurrentFormula As List(Of FoodIssuanceAggregation), Participations As List(Of Participation)) As FoodIssuanceReturnObject
 
+        ' b1
+        ''' <summary>The EBT messages sent for the family, or for the (foster child) individual.</summary>
+        <OperationContract()>
+        Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of EBTActivityHistory)
+
+        ''' <summary>Sends a failed EBT message again; the response code, or Nothing when the message is not in the failure log.</summary>
+        <OperationContract()>
+        Function ReprocessEBTFailure(FailureLogID As Integer, MessageTypeID As Integer) As String
+
     End Interface
 
 End Namespace

@@ -111,6 +111,15 @@ Namespace Tormevo.ProxyService
             Return Service.ReplaceCurrentEBTFormulaBenefits(ServerID, FamilyID, ClinicID, IssuanceDay, LastIssuanceDay, NewFormula, CurrentFormula, Participations)
         End Function
 
+        ' b1
+        Public Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of Model.EBTActivityHistory) Implements Model.IFoodDataService.GetEBTActivityHistory
+            Return Service.GetEBTActivityHistory(FamilyID, IndividualID)
+        End Function
+
+        Public Function ReprocessEBTFailure(FailureLogID As Integer, MessageTypeID As Integer) As String Implements Model.IFoodDataService.ReprocessEBTFailure
+            Return Service.ReprocessEBTFailure(FailureLogID, MessageTypeID)
+        End Function
+
     End Class
 
 End Namespace
