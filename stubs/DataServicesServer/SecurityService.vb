@@ -43,4 +43,51 @@ Public Class SecurityService
         Return Table(Of AppUser).Find(ID)
     End Function
 
+    ' b2: users, sign-in and permissions
+    ''' <summary>The saved rules; until some are saved, three attempts, a 30-minute wait and time-out, 90-day passwords of 8 to 20 characters.</summary>
+    Public Function GetSecurityConfiguration() As SecurityConfiguration Implements ISecurityDataService.GetSecurityConfiguration
+        Return If(Table(Of SecurityConfiguration).All().FirstOrDefault(), New SecurityConfiguration With {
+            .MaximumFailedAttempts = 3, .ReattemptWaitPeriodInMinutes = 30, .TimeoutPeriodInMinutes = 30, .PasswordExpiryInDays = 90,
+            .PasswordMinimumCharacters = 8, .PasswordMaximumCharacters = 20, .PasswordMinimumNumeric = 1, .PasswordMinimumUppercase = 1})
+    End Function
+
+    Public Function SaveAppUser(AppUser As AppUser) As Integer Implements ISecurityDataService.SaveAppUser
+        Return Table(Of AppUser).Save(AppUser)
+    End Function
+
+    Public Function GetUserByGUID(GUID As String, EmailAddress As String) As AppUser Implements ISecurityDataService.GetUserByGUID
+        Dim users = Table(Of AppUser).All()
+        Return If(users.FirstOrDefault(Function(u) Not String.IsNullOrEmpty(GUID) AndAlso String.Equals(u.GUID, GUID, StringComparison.OrdinalIgnoreCase)),
+                  users.FirstOrDefault(Function(u) Not String.IsNullOrEmpty(EmailAddress) AndAlso String.Equals(If(u.EmailAddress, u.Person?.EmailAddress), EmailAddress, StringComparison.OrdinalIgnoreCase)))
+    End Function
+
+    ''' <summary>Names match exactly or by their start; the "only" flags are "True"/"False"; type IDs are comma-separated.</summary>
+    Public Function GetUsersByCriteria(Filter As AppUserSearchFilter) As List(Of AppUser) Implements ISecurityDataService.GetUsersByCriteria
+        Dim matches = Function(value As String, wanted As String, exact As Boolean) String.IsNullOrEmpty(wanted) OrElse
+            If(exact, String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase), If(value, "").StartsWith(wanted, StringComparison.OrdinalIgnoreCase))
+        Dim flag = Function(value As String) String.Equals(value, Boolean.TrueString, StringComparison.OrdinalIgnoreCase)
+        Dim userID As Integer = CInt(Val(Filter.UserID))
+        Dim typeIDs = If(Filter.ManageableAppUserTypeIDs, "").Split(","c).Where(Function(t) t.Trim() <> "").Select(Function(t) CInt(t)).ToList()
+        Dim roleUserIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.AppRoleID = Filter.SelectedAppRoleID).Select(Function(r) r.AppUserID).ToList()
+        Return Table(Of AppUser).Where(Function(u) matches(u.FirstName, Filter.FirstName, Filter.IsFirstNameExact) AndAlso
+            matches(u.LastName, Filter.LastName, Filter.IsLastNameExact) AndAlso
+            (userID = 0 OrElse u.ID = userID) AndAlso
+            (Not flag(Filter.ActiveUsersOnly) OrElse u.IsActive) AndAlso
+            (Not flag(Filter.ArchivedUsersOnly) OrElse u.IsArchived) AndAlso
+            (Not flag(Filter.LockedUsersOnly) OrElse u.IsAccountLocked) AndAlso
+            (typeIDs.Count = 0 OrElse typeIDs.Contains(u.AppUserTypeID)) AndAlso
+            (Filter.SelectedAppRoleID = 0 OrElse roleUserIDs.Contains(u.ID)))
+    End Function
+
+    Public Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of AppRole) Implements ISecurityDataService.GetAppUserRolesForUser
+        Dim roleIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.AppUserID = AppUserID).Select(Function(r) r.AppRoleID).ToList()
+        Return Table(Of AppRole).Where(Function(r) roleIDs.Contains(r.ID))
+    End Function
+
+    Public Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of AppPermission) Implements ISecurityDataService.GetAppPermissionsByAppUserID
+        Return GetAppUserRolesForUser(AppUserID).Where(Function(r) r.IsActive AndAlso r.AppPermissions IsNot Nothing).
+            SelectMany(Function(r) r.AppPermissions).GroupBy(Function(p) p.Code).
+            Select(Function(g) g.OrderByDescending(Function(p) p.AccessLevel).First()).ToList()
+    End Function
+
 End Class

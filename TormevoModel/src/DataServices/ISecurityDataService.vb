@@ -37,6 +37,31 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetUser(ID As Integer) As AppUser
 
+
+        ' b2: users, sign-in and permissions
+        ''' <summary>The security rules (lock-out, time-out, password rules).</summary>
+        <OperationContract()>
+        Function GetSecurityConfiguration() As SecurityConfiguration
+
+        ''' <summary>Saves the user (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAppUser(AppUser As AppUser) As Integer
+
+        ''' <summary>The user of that GUID, else the one of that e-mail address; Nothing when none.</summary>
+        <OperationContract()>
+        Function GetUserByGUID(GUID As String, EmailAddress As String) As AppUser
+
+        <OperationContract()>
+        Function GetUsersByCriteria(Filter As AppUserSearchFilter) As List(Of AppUser)
+
+        ''' <summary>The roles the user holds anywhere, each with its permissions.</summary>
+        <OperationContract()>
+        Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of AppRole)
+
+        ''' <summary>The permissions of the active roles the user holds, each at the highest access level granted.</summary>
+        <OperationContract()>
+        Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of AppPermission)
+
     End Interface
 
 End Namespace

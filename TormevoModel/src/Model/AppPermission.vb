@@ -13,6 +13,12 @@ Namespace Tormevo.Model
         Public Property NavModuleID As Integer?
         Public Property NavPageID As Integer?
 
+        ''' <summary>The permission's number, the one SecurityManager and the screens check.</summary>
+        Public Property Code As Integer
+        ''' <summary>What a role grants: 1 view, 2 update.</summary>
+        Public Property AccessLevel As Integer
+        Public Property AllowLockedFieldOverride As Boolean
+
     End Class
 
 End Namespace

@@ -9,6 +9,8 @@ Namespace Tormevo.Model
         Public Property IsActive As Boolean
         Public Property IsStateRole As Boolean
         Public Property Name As String
+        ''' <summary>What the role grants, each with its access level.</summary>
+        Public Property AppPermissions As List(Of AppPermission)
 
     End Class
 

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' <summary>
     ''' App user record, as the view models read it.
     ''' </summary>
-    Public Class AppUser
+    Partial Public Class AppUser
         Inherits ModelBase
 
         ''' <summary>

@@ -47,6 +47,31 @@ Namespace Tormevo.ProxyService
             Return Service.GetUser(ID)
         End Function
 
+        ' b2: users, sign-in and permissions
+        Public Function GetSecurityConfiguration() As Model.SecurityConfiguration Implements Model.ISecurityDataService.GetSecurityConfiguration
+            Return Service.GetSecurityConfiguration()
+        End Function
+
+        Public Function SaveAppUser(AppUser As Model.AppUser) As Integer Implements Model.ISecurityDataService.SaveAppUser
+            Return Service.SaveAppUser(AppUser)
+        End Function
+
+        Public Function GetUserByGUID(GUID As String, EmailAddress As String) As Model.AppUser Implements Model.ISecurityDataService.GetUserByGUID
+            Return Service.GetUserByGUID(GUID, EmailAddress)
+        End Function
+
+        Public Function GetUsersByCriteria(Filter As Model.AppUserSearchFilter) As List(Of Model.AppUser) Implements Model.ISecurityDataService.GetUsersByCriteria
+            Return Service.GetUsersByCriteria(Filter)
+        End Function
+
+        Public Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of Model.AppRole) Implements Model.ISecurityDataService.GetAppUserRolesForUser
+            Return Service.GetAppUserRolesForUser(AppUserID)
+        End Function
+
+        Public Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of Model.AppPermission) Implements Model.ISecurityDataService.GetAppPermissionsByAppUserID
+            Return Service.GetAppPermissionsByAppUserID(AppUserID)
+        End Function
+
     End Class
 
 End Namespace
