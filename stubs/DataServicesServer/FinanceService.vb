@@ -29,4 +29,13 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
+    ' b2: fiscal years
+    Public Function GetFiscalYears() As List(Of FiscalYear) Implements IFinanceDataService.GetFiscalYears
+        Return Table(Of FiscalYear).All()
+    End Function
+
+    Public Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer Implements IFinanceDataService.SaveFiscalYear
+        Return Table(Of FiscalYear).Save(FiscalYear)
+    End Function
+
 End Class

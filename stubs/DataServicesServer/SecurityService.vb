@@ -86,8 +86,35 @@ Public Class SecurityService
 
     Public Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of AppPermission) Implements ISecurityDataService.GetAppPermissionsByAppUserID
         Return GetAppUserRolesForUser(AppUserID).Where(Function(r) r.IsActive AndAlso r.AppPermissions IsNot Nothing).
-            SelectMany(Function(r) r.AppPermissions).GroupBy(Function(p) p.Code).
+            SelectMany(Function(r) r.AppPermissions).GroupBy(Function(p) p.PermissionCode).
             Select(Function(g) g.OrderByDescending(Function(p) p.AccessLevel).First()).ToList()
     End Function
+
+    Public Function GetAllAppRoles() As List(Of AppRole) Implements ISecurityDataService.GetAllAppRoles
+        Return Table(Of AppRole).All()
+    End Function
+
+    Public Function DeleteAppRole(AppRoleID As Integer) As Boolean Implements ISecurityDataService.DeleteAppRole
+        If Table(Of AppUserAppRoleClinic).Where(Function(a) a.AppRoleID = AppRoleID).Any() Then Return False
+        Return Table(Of AppRole).Remove(AppRoleID)
+    End Function
+
+    Public Function GetNavPages() As List(Of NavPage) Implements ISecurityDataService.GetNavPages
+        Return Table(Of NavPage).All()
+    End Function
+
+    Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinic) Implements ISecurityDataService.GetAppUserAppRoleClinicsByLocation
+        If ClinicID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) a.ClinicID = ClinicID.Value)
+        If LocalAgencyID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso a.LocalAgencyID = LocalAgencyID.Value)
+        Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso Not a.LocalAgencyID.HasValue AndAlso a.StateAgencyID = StateAgencyID.GetValueOrDefault())
+    End Function
+
+    Public Function SaveAppUserAppRoleClinics(AppUserAppRoleClinics As List(Of AppUserAppRoleClinic)) As List(Of Integer) Implements ISecurityDataService.SaveAppUserAppRoleClinics
+        Return AppUserAppRoleClinics.Select(Function(a) Table(Of AppUserAppRoleClinic).Save(a)).ToList()
+    End Function
+
+    Public Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer)) Implements ISecurityDataService.DeleteAppUserAppRoleClinics
+        AppUserAppRoleClinicIDs.ForEach(Sub(id) Table(Of AppUserAppRoleClinic).Remove(id))
+    End Sub
 
 End Class

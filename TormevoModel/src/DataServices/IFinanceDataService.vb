@@ -25,6 +25,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
+
+        ' b2: fiscal years
+        <OperationContract()>
+        Function GetFiscalYears() As List(Of FiscalYear)
+
+        ''' <summary>Saves the fiscal year (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer
+
     End Interface
 
 End Namespace

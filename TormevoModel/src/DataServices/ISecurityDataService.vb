@@ -62,6 +62,27 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of AppPermission)
 
+        <OperationContract()>
+        Function GetAllAppRoles() As List(Of AppRole)
+
+        ''' <summary>Deletes the role unless someone still holds it; True when deleted.</summary>
+        <OperationContract()>
+        Function DeleteAppRole(AppRoleID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetNavPages() As List(Of NavPage)
+
+        ''' <summary>The role assignments made at that state agency, local agency or clinic (the one given).</summary>
+        <OperationContract()>
+        Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinic)
+
+        ''' <summary>Saves the role assignments; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveAppUserAppRoleClinics(AppUserAppRoleClinics As List(Of AppUserAppRoleClinic)) As List(Of Integer)
+
+        <OperationContract()>
+        Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer))
+
     End Interface
 
 End Namespace

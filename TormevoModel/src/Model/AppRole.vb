@@ -12,6 +12,15 @@ Namespace Tormevo.Model
         ''' <summary>What the role grants, each with its access level.</summary>
         Public Property AppPermissions As List(Of AppPermission)
 
+        Public Shared Function GetAllAppRoles() As List(Of AppRole)
+            Return DataServicesFactory.GetSecurityDataservice().GetAllAppRoles()
+        End Function
+
+        ''' <summary>Deletes the role; False when the server refused (the role is still assigned).</summary>
+        Public Function DeleteAppRole() As Boolean
+            Return DataServicesFactory.GetSecurityDataservice().DeleteAppRole(ID)
+        End Function
+
     End Class
 
 End Namespace

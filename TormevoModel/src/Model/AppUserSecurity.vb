@@ -473,11 +473,11 @@ Namespace Tormevo.Model
 
         ''' <summary>The signed-in user's access level for that permission: 0 none, 1 view, 2 update.</summary>
         Public Shared Function GetAccessLevelByAppPermissionCode(PermissionCode As Integer) As Integer
-            Return AppUserPermissions.Where(Function(p) p.Code = PermissionCode).Select(Function(p) p.AccessLevel).DefaultIfEmpty(0).Max()
+            Return AppUserPermissions.Where(Function(p) p.PermissionCode = PermissionCode).Select(Function(p) p.AccessLevel).DefaultIfEmpty(0).Max()
         End Function
 
         Public Shared Function GetAllowLockedFieldOverrideByAppPermissionCode(PermissionCode As Integer) As Boolean
-            Return AppUserPermissions.Any(Function(p) p.Code = PermissionCode AndAlso p.AllowLockedFieldOverride)
+            Return AppUserPermissions.Any(Function(p) p.PermissionCode = PermissionCode AndAlso p.AllowLockedFieldOverride)
         End Function
 
         ''' <summary>The clinics where the user holds a role that grants that permission.</summary>
@@ -501,7 +501,7 @@ Namespace Tormevo.Model
         ''' <summary>The user's locations reached through the role assignments whose role grants that permission.</summary>
         Private Shared Function LocationsWithPermission(AppUserID As Integer, PermissionCode As Integer) As Tuple(Of List(Of Clinic), List(Of LocalAgency), List(Of StateAgency))
             Dim svc As ISecurityDataService = DataServicesFactory.GetSecurityDataservice()
-            Dim roleIDs = svc.GetAppUserRolesForUser(AppUserID).Where(Function(r) r.AppPermissions IsNot Nothing AndAlso r.AppPermissions.Any(Function(p) p.Code = PermissionCode)).Select(Function(r) r.ID).ToList()
+            Dim roleIDs = svc.GetAppUserRolesForUser(AppUserID).Where(Function(r) r.AppPermissions IsNot Nothing AndAlso r.AppPermissions.Any(Function(p) p.PermissionCode = PermissionCode)).Select(Function(r) r.ID).ToList()
             Dim rows = svc.GetAllAppUserAppRoleClinicByAppUserID(AppUserID).Where(Function(r) roleIDs.Contains(r.AppRoleID)).ToList()
             Dim locations = GetLoggedInUserLocations(AppUserID, True)
             Dim clinics = locations.Item1.Where(Function(c) rows.Any(Function(r) r.ClinicID = c.ID OrElse (Not r.ClinicID.HasValue AndAlso (r.LocalAgencyID = c.LocalAgencyID OrElse (Not r.LocalAgencyID.HasValue AndAlso r.StateAgencyID = c.LocalAgency?.StateAgencyID))))).ToList()

@@ -11,6 +11,57 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property YearTypeID As Integer
 
+        ''' <summary>Every fiscal year of every type.</summary>
+        Public Shared Function GetAllFiscalYears() As List(Of FiscalYear)
+            Return DataServicesFactory.GetFinanceDataService().GetFiscalYears()
+        End Function
+
+        ''' <summary>The fiscal years of that type; Federal counts as FFY and State as SFY.</summary>
+        Public Shared Function GetFiscalYears(YearType As YearTypeEnum) As List(Of FiscalYear)
+            Dim typeID As Integer = CInt(If(YearType = YearTypeEnum.Federal, YearTypeEnum.FFY, If(YearType = YearTypeEnum.State, YearTypeEnum.SFY, YearType)))
+            Return GetAllFiscalYears().Where(Function(y) y.YearTypeID = typeID).OrderBy(Function(y) y.StartDate).ToList()
+        End Function
+
+        Public Shared Function GetFederal() As List(Of FiscalYear)
+            Return GetFiscalYears(YearTypeEnum.FFY)
+        End Function
+
+        Public Shared Function GetState() As List(Of FiscalYear)
+            Return GetFiscalYears(YearTypeEnum.SFY)
+        End Function
+
+        Public Shared Function GetByID(ID As Integer) As FiscalYear
+            Return GetAllFiscalYears().FirstOrDefault(Function(y) y.ID = ID)
+        End Function
+
+        ''' <summary>The fiscal year of that type the date falls in; Nothing when none.</summary>
+        Public Shared Function GetByDate(Day As Date, YearType As YearTypeEnum) As FiscalYear
+            Return GetFiscalYears(YearType).FirstOrDefault(Function(y) y.StartDate.Date <= Day.Date AndAlso Day.Date <= y.EndDate.Date)
+        End Function
+
+        Public Shared Function GetCurrent(YearType As YearTypeEnum) As FiscalYear
+            Return GetByDate(Date.Today, YearType)
+        End Function
+
+        ''' <summary>The fiscal year of that type that ends in that calendar year.</summary>
+        Public Shared Function GetFiscalYear(EndYear As Integer, YearType As YearTypeEnum) As FiscalYear
+            Return GetFiscalYears(YearType).FirstOrDefault(Function(y) y.EndDate.Year = EndYear)
+        End Function
+
+        Public Shared Function GetPriorFiscalYear(EndYear As Integer, YearType As YearTypeEnum) As FiscalYear
+            Return GetFiscalYear(EndYear - 1, YearType)
+        End Function
+
+        ''' <summary>The latest fiscal year of that type saved so far; Nothing when none.</summary>
+        Public Shared Function GetFinalFiscalYearThatHasBeenSaved(YearType As YearTypeEnum) As FiscalYear
+            Return GetFiscalYears(YearType).LastOrDefault()
+        End Function
+
+        Public Shared Function SaveOrUpdateFiscalYear(FiscalYear As FiscalYear) As Integer
+            FiscalYear.ID = DataServicesFactory.GetFinanceDataService().SaveFiscalYear(FiscalYear)
+            Return FiscalYear.ID
+        End Function
+
     End Class
 
 End Namespace

@@ -18,5 +18,28 @@ Namespace Tormevo.Model
         Public Property EmailAddress As String
         Public Property IsCorporate As Boolean
         Public Property FinanceBillingCode As String
+
+        ''' <summary>What an appointment count of GetAppointmentsCountByCustomDateRange counts.</summary>
+        Public Enum AppointmentPurposes
+            Appointment
+            CancelNoShow
+        End Enum
+
+        ''' <summary>Every local agency, as the state agencies hold them.</summary>
+        Public Shared Function GetAllLocalAgencies() As List(Of LocalAgency)
+            Return DataServicesFactory.GetCommonDataservice().GetStateAgencies().SelectMany(Function(s) If(s.LocalAgencies, New List(Of LocalAgency))).ToList()
+        End Function
+
+        Public Shared Function GetLocalAgency(ID As Integer) As LocalAgency
+            Return GetAllLocalAgencies().FirstOrDefault(Function(l) l.ID = ID)
+        End Function
+
+        Public Shared Function GetLocalAgencyByName(Name As String) As LocalAgency
+            Return GetAllLocalAgencies().FirstOrDefault(Function(l) String.Equals(l.LocalAgencyName, Name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Public Shared Function GetLocalAgenciesByStateAgencyID(StateAgencyID As Integer) As List(Of LocalAgency)
+            Return GetAllLocalAgencies().Where(Function(l) l.StateAgencyID = StateAgencyID).ToList()
+        End Function
     End Class
 End Namespace

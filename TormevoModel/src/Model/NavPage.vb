@@ -15,5 +15,18 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
+        Public Property Icon As String
+
+        ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
+        Public ReadOnly Property LinkTextWithAccessKey As String
+            Get
+                If String.IsNullOrEmpty(LinkText) OrElse LinkText.Contains("_") Then Return LinkText
+                Return "_" & LinkText
+            End Get
+        End Property
+
+        Public Shared Function GetNavPages() As List(Of NavPage)
+            Return DataServicesFactory.GetSecurityDataservice().GetNavPages()
+        End Function
     End Class
 End Namespace

@@ -31,6 +31,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
+        ' b2: fiscal years
+        Public Function GetFiscalYears() As List(Of Model.FiscalYear) Implements Model.IFinanceDataService.GetFiscalYears
+            Return Service.GetFiscalYears()
+        End Function
+
+        Public Function SaveFiscalYear(FiscalYear As Model.FiscalYear) As Integer Implements Model.IFinanceDataService.SaveFiscalYear
+            Return Service.SaveFiscalYear(FiscalYear)
+        End Function
+
     End Class
 
 End Namespace

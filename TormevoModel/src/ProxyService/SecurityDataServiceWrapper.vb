@@ -72,6 +72,30 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppPermissionsByAppUserID(AppUserID)
         End Function
 
+        Public Function GetAllAppRoles() As List(Of Model.AppRole) Implements Model.ISecurityDataService.GetAllAppRoles
+            Return Service.GetAllAppRoles()
+        End Function
+
+        Public Function DeleteAppRole(AppRoleID As Integer) As Boolean Implements Model.ISecurityDataService.DeleteAppRole
+            Return Service.DeleteAppRole(AppRoleID)
+        End Function
+
+        Public Function GetNavPages() As List(Of Model.NavPage) Implements Model.ISecurityDataService.GetNavPages
+            Return Service.GetNavPages()
+        End Function
+
+        Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.AppUserAppRoleClinic) Implements Model.ISecurityDataService.GetAppUserAppRoleClinicsByLocation
+            Return Service.GetAppUserAppRoleClinicsByLocation(StateAgencyID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function SaveAppUserAppRoleClinics(AppUserAppRoleClinics As List(Of Model.AppUserAppRoleClinic)) As List(Of Integer) Implements Model.ISecurityDataService.SaveAppUserAppRoleClinics
+            Return Service.SaveAppUserAppRoleClinics(AppUserAppRoleClinics)
+        End Function
+
+        Public Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer)) Implements Model.ISecurityDataService.DeleteAppUserAppRoleClinics
+            Service.DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs)
+        End Sub
+
     End Class
 
 End Namespace
