@@ -1050,7 +1050,7 @@ Public Class ComplianceBuyRedeemedItemVM
 
 #End Region
 
-    Private Sub CopyValuesFrom(ByVal model As ComplianceBuyDetail)
+    Private Sub CopyValuesFrom(ByVal model As Model.ComplianceBuyDetail)
         ' A Nothing record leaves every property at its current value.
         If model Is Nothing Then Return
 
@@ -1072,7 +1072,7 @@ Public Class ComplianceBuyRedeemedItemVM
         CopyValuesFrom(model.ComplianceBuyFoodInstrumentDetails)
     End Sub
 
-    Private Sub CopyValuesTo(ByVal model As ComplianceBuyDetail)
+    Private Sub CopyValuesTo(ByVal model As Model.ComplianceBuyDetail)
         If model Is Nothing Then Return
 
         ' An unset ID is written as 0.

@@ -14,5 +14,11 @@ Namespace Lookup
                 Return CType(Me.m_LookupBase, Tormevo.Model.Lookup.CustomValueCollectionItem)
             End Get
         End Property
+
+        Public ReadOnly Property Value As Object
+            Get
+                Return CustomValueCollectionItemModel.Value
+            End Get
+        End Property
     End Class
 End Namespace

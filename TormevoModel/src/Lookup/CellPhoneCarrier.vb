@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class CellPhoneCarrier
         Inherits LookupBase
 
+        Public Property SMSGateway As String
+
     End Class
 
 End Namespace

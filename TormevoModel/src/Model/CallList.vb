@@ -32,6 +32,7 @@ Namespace Tormevo.Model
         Public Property RemovalReason As Object
         Public Property WicCategory As WicCategory
         Public Property lkWaitListRemovalReasonID As Integer?
+        Public Property Address As Address
 
     End Class
 

@@ -14,6 +14,8 @@ Namespace Tormevo.Model
         Public Property IsActive As Boolean
         Public Property LocalAgencyID As Integer?
         Public Property StateAgencyID As Integer?
+        Public Property PriorityLevelID As Integer?
+        Public Property WICCategoryID As Integer
 
     End Class
 

@@ -5,6 +5,16 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class CardholderSummary
 
+        Public Property ApSearchAddress As String
+        Public Property ApSearchCardDeactReasonsVoluntary As Boolean
+        Public Property ApSearchCardStatus As String
+        Public Property ApSearchDOB As Date?
+        Public Property ApSearchDOBDay As Integer
+        Public Property ApSearchDOBMonth As Integer
+        Public Property ApSearchDOBYear As Integer
+        Public Property ApSearchStatus As String
+        Public Property ApSearchTermReasonCode As String
+
     End Class
 
 End Namespace

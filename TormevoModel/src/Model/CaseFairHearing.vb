@@ -6,6 +6,13 @@ Namespace Tormevo.Model
     Public Class CaseFairHearing
         Inherits ModelBase
 
+        Public Property CaseFileID As Integer
+        Public Property CommentThreadID As Integer?
+        Public Property HearingDate As Date
+        Public Property Location As String
+        Public Property RulingOfficer As String
+        Public Property lkSanctionStatusID As Integer?
+
     End Class
 
 End Namespace

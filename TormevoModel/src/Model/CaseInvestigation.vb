@@ -10,6 +10,7 @@ Namespace Tormevo.Model
         Public Property CivilRightsIndicator As Boolean
         Public Property CommentThreadID As Integer?
         Public Property ctCaseInvestigationReasonID As Integer
+        Public Property CaseInvestigationReason As Lookup.CaseInvestigationReason
 
     End Class
 

@@ -13,6 +13,7 @@ Namespace Tormevo.Model
         Public Property TotalClaimAmount As Decimal
         Public Property ctSanctionTermID As Integer
         Public Property ctSanctionTypeID As Integer
+        Public Property CommentThreadID As Integer?
 
     End Class
 

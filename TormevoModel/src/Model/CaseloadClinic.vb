@@ -20,6 +20,7 @@ Namespace Tormevo.Model
         Public Property PublishReminderDate As Date
         Public Property UnderThresholdPercent As Decimal
         Public Property Version As String
+        Public Property CalculatedCaseloadAmount As Integer?
 
     End Class
 

@@ -12,6 +12,18 @@ Namespace Tormevo.Model
         Public Property ClinicID As Integer
         Public Property AllocationAmount As Decimal?
         Public Property CalculatedAllocationAmount As Decimal?
+        Public Property CalculatedCaseloadAmount As Integer?
+        Public Property CaseloadAmount As Decimal
+        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As String
+        Public Property CurrentYearMonthlyParticipation As Object
+        Public Property FiscalYear As FiscalYear
+        Public Property IsPublished As Boolean
+        Public Property OverThresholdPercent As Decimal
+        Public Property PriorYearCaseload As String
+        Public Property PriorYearParticipation As String
+        Public Property PublishReminderDate As Date
+        Public Property TrialAllocationName As String
+        Public Property UnderThresholdPercent As Decimal
 
     End Class
 

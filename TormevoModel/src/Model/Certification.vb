@@ -19,6 +19,9 @@ Namespace Tormevo.Model
         Public Property WicCategory As WicCategory
         Public Property ctPriorityLevelID As Integer
         Public Property ctWICCategoryID As Integer
+        Public Property IndividualID As Integer
+        Public Property IsOnWaitList As Boolean
+        Public Property UpdatedEndDate As Date?
 
     End Class
 

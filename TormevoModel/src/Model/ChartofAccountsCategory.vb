@@ -1,11 +1,11 @@
 Namespace Tormevo.Model
 
     ''' <summary>
-    ''' Chartof accounts category record, as the view models read it.
+    ''' Which side of the chart of accounts an entry goes to.
     ''' </summary>
-    Public Class ChartofAccountsCategory
-        Inherits ModelBase
-
-    End Class
+    Public Enum ChartofAccountsCategory
+        Revenue = 1
+        Expense = 2
+    End Enum
 
 End Namespace

@@ -8,6 +8,9 @@ Namespace Tormevo.Model
 
         Public Property ClinicCheckouts As List(Of Object)
         Public Property MachineName As String
+        Public Property CheckOutDate As Date
+        Public Property CheckInDate As Date?
+        Public Property CheckInByAppUserID As Integer?
 
     End Class
 

@@ -12,6 +12,15 @@ Namespace Tormevo.Model
         Public Property PregnancyOutcome As PregnancyOutcome
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property WicCategory As WicCategory
+        Public Property CanBeAutoDYADLinked As Boolean
+
+        ''' <summary>The first name followed by the middle initial, e.g. "Ann M".</summary>
+        Public ReadOnly Property FirstNameMiddleInitial As String
+            Get
+                If String.IsNullOrEmpty(MiddleName) Then Return FirstName
+                Return FirstName & " " & MiddleName.Substring(0, 1)
+            End Get
+        End Property
 
     End Class
 

@@ -8,6 +8,16 @@ Namespace Tormevo.Model
 
         Public Property IndividualId As Integer
         Public Property ParticipantId As Integer
+        Public Property FirstName As String
+        Public Property LastName As String
+        Public Property MiddleInitial As String
+        Public Property NameSuffix As String
+        Public Property DateOfBirth As Date
+        Public Property SexCode As String
+        Public Property PrimarySSN As String
+        Public Property RaceCodes As String
+        Public Property Ethnicity As String
+        Public Property EthnicityName As String
 
     End Class
 

@@ -11,6 +11,8 @@ Namespace Tormevo.Model
         Public Property CommentTrackingID As Integer
         Public Property Content As String
         Public Property IsActive As Boolean
+        Public Property CreatedByAppUser As AppUser
+        Public Property PlainText As String
 
     End Class
 

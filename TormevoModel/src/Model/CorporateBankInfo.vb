@@ -6,6 +6,11 @@ Namespace Tormevo.Model
     Public Class CorporateBankInfo
         Inherits ModelBase
 
+        Public Property VendorParentID As Integer
+        Public Property BankName As String
+        Public Property BankRoutingNumber As String
+        Public Property BankAccountNumber As String
+
     End Class
 
 End Namespace

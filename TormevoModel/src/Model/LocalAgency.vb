@@ -23,6 +23,7 @@ Namespace Tormevo.Model
         Public Enum AppointmentPurposes
             Appointment
             CancelNoShow
+            Medical
         End Enum
 
         ''' <summary>Every local agency, as the state agencies hold them.</summary>

@@ -18,11 +18,16 @@ Namespace Tormevo.Model
         Public Property Icon As String
 
         ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
-        Public ReadOnly Property LinkTextWithAccessKey As String
+        Private m_LinkTextWithAccessKey As String
+
+        Public Property LinkTextWithAccessKey As String
             Get
-                If String.IsNullOrEmpty(LinkText) OrElse LinkText.Contains("_") Then Return LinkText
+                If m_LinkTextWithAccessKey IsNot Nothing OrElse String.IsNullOrEmpty(LinkText) OrElse LinkText.Contains("_") Then Return If(m_LinkTextWithAccessKey, LinkText)
                 Return "_" & LinkText
             End Get
+            Set(value As String)
+                m_LinkTextWithAccessKey = value
+            End Set
         End Property
 
         Public Shared Function GetNavPages() As List(Of NavPage)
