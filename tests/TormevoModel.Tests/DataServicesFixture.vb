@@ -65,4 +65,23 @@ Public Class DataServicesClient
         Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
     End Function
 
+
+    ' b2: sign-in and fiscal years
+    ''' <summary>Saves an active user whose password is stored the way sign-in checks it; returns the ID.</summary>
+    Public Function SaveUser(UserName As String, Password As String) As Integer
+        Return DataServicesFactory.GetSecurityDataservice().SaveAppUser(New AppUser With {.UserName = UserName, .Password = AppUser.HashPassword(UserName, Password), .IsActive = True, .StartDate = Date.Today})
+    End Function
+
+    ''' <summary>Signs in; answers the outcome and the failed attempts counted, e.g. "InvalidPassword 1".</summary>
+    Public Function Authenticate(UserName As String, Password As String) As String
+        Dim result As AppUser.ReturnCode, status As AssociatedLocationStatus, needsInternalLogin As Boolean, errorMessage As String = Nothing
+        Dim user As AppUser = AppUser.AuthenticateUser(UserName, Password, result, status, needsInternalLogin, errorMessage)
+        Return result.ToString() & If(user Is Nothing, "", " " & user.FailedAttempts) & If(AppUser.LoggedInUser Is user AndAlso user IsNot Nothing, " signed in", "")
+    End Function
+
+    Public Function CurrentFiscalYear(YearType As YearTypeEnum, Description As String, Saved As YearTypeEnum) As String
+        FiscalYear.SaveOrUpdateFiscalYear(New FiscalYear With {.Description = Description, .YearTypeID = Saved, .StartDate = Date.Today.AddMonths(-6), .EndDate = Date.Today.AddMonths(6)})
+        Return FiscalYear.GetCurrent(YearType)?.Description
+    End Function
+
 End Class

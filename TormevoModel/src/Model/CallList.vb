@@ -32,7 +32,7 @@ Namespace Tormevo.Model
         Public Property RemovalReason As Object
         Public Property WicCategory As WicCategory
         Public Property lkWaitListRemovalReasonID As Integer?
-        Public Property Address As Address
+        Public Property Address As String
 
     End Class
 

@@ -9,9 +9,9 @@ Namespace Tormevo.Model
         Public Property ApSearchCardDeactReasonsVoluntary As Boolean
         Public Property ApSearchCardStatus As String
         Public Property ApSearchDOB As Date?
-        Public Property ApSearchDOBDay As Integer
-        Public Property ApSearchDOBMonth As Integer
-        Public Property ApSearchDOBYear As Integer
+        Public Property ApSearchDOBDay As Integer?
+        Public Property ApSearchDOBMonth As Integer?
+        Public Property ApSearchDOBYear As Integer?
         Public Property ApSearchStatus As String
         Public Property ApSearchTermReasonCode As String
 

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
 
         Public Property CertificationSignatureID As Integer?
         Public Property EndDate As Date
-        Public Property IncomeContact As String
+        Public Property IncomeContact As IncomeContact
         Public Property Individual As Individual
         Public Property IsHighRisk As Boolean
         Public Property MissingDocuments As String

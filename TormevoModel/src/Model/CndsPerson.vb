@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property LastName As String
         Public Property MiddleInitial As String
         Public Property NameSuffix As String
-        Public Property DateOfBirth As Date
+        Public Property DateOfBirth As Date?
         Public Property SexCode As String
         Public Property PrimarySSN As String
         Public Property RaceCodes As String
