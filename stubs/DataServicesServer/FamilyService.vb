@@ -23,4 +23,46 @@ Public Class FamilyService
         Table(Of CndsTransactionHistory).Save(Record)
     End Sub
 
+    ' b5
+
+    Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
+        Return Table(Of Family).Find(FamilyID)
+    End Function
+
+    Public Function SaveFamily(Family As Family) As Integer Implements IFamilyDataService.SaveFamily
+        Return Table(Of Family).Save(Family)
+    End Function
+
+    Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
+        Return Table(Of Individual).Find(IndividualID)
+    End Function
+
+    Public Function GetIndividuals(FamilyID As Integer) As List(Of Individual) Implements IFamilyDataService.GetIndividuals
+        Return Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID)
+    End Function
+
+    Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread)) Implements IFamilyDataService.GetParticipantComments
+        Throw Lacks("link from a CommentThread to its participant and ParticipantCommentType")
+    End Function
+
+    Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker Implements IFamilyDataService.GetParentGuardianCareTaker
+        Throw Lacks("ParentGuardianCareTaker.ID")
+    End Function
+
+    Public Function GetProxy(ProxyID As Integer) As Proxy Implements IFamilyDataService.GetProxy
+        Return Table(Of Proxy).Find(ProxyID)
+    End Function
+
+    Public Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Appointment) Implements IFamilyDataService.GetScheduledAppointmentsForFamily
+        Return Table(Of Appointment).Where(Function(a) a.FamilyID = FamilyID AndAlso Not a.IsCancelled AndAlso a.StartDate >= Date.Today)
+    End Function
+
+    Public Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Application) Implements IFamilyDataService.GetApplicationsByIndividualID
+        Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID)
+    End Function
+
+    Public Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact) Implements IFamilyDataService.GetDietaryContactsByIndividualID
+        Return Table(Of DietaryContact).Where(Function(d) d.IndividualID = IndividualID)
+    End Function
+
 End Class

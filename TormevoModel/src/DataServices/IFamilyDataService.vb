@@ -18,6 +18,43 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveCndsTxHistory(Record As CndsTransactionHistory)
 
+
+        ' b5: families, individuals and their comments, guardians and proxies.
+
+        <OperationContract()>
+        Function GetFamily(FamilyID As Integer) As Family
+
+        ''' <summary>Saves the family (its ID 0 when new); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFamily(Family As Family) As Integer
+
+        <OperationContract()>
+        Function GetIndividual(IndividualID As Integer) As Individual
+
+        ''' <summary>The individuals of the family, living and deceased.</summary>
+        <OperationContract()>
+        Function GetIndividuals(FamilyID As Integer) As List(Of Individual)
+
+        ''' <summary>The comment threads of that type on the participant (and its family), keyed by the type.</summary>
+        <OperationContract()>
+        Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread))
+
+        <OperationContract()>
+        Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker
+
+        <OperationContract()>
+        Function GetProxy(ProxyID As Integer) As Proxy
+
+        ''' <summary>The family's appointments from today on that are not cancelled.</summary>
+        <OperationContract()>
+        Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Appointment)
+
+        <OperationContract()>
+        Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Application)
+
+        <OperationContract()>
+        Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact)
+
     End Interface
 
 End Namespace

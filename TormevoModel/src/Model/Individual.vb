@@ -21,7 +21,7 @@ Namespace Tormevo.Model
         Public Property ActiveCertification As Certification
         Public Property IsCertified As Boolean
         Public Property IndividualRaces As String
-        Public Property WicStatus As String
+        Public Property WicStatus As WicStatus
         Public Property SSN As String
         Public Property DietaryAgeCategory As String
         Public Property SpecialNeed As Lookup.SpecialNeed
@@ -35,5 +35,61 @@ Namespace Tormevo.Model
         Public Property FosterCareEntryDate As Date
         Public Property ProofOfFosterCare As Lookup.ProofOfFosterCare
         Public Property ActiveCertificationDetails As String
+        Public Property DeceasedDate As Date?
+        Public Property FarmersMarketEBANumber As String
+        Public Property FosterIncomeContact As IncomeContact
+        ''' <summary>Whether the individual has ever been certified.</summary>
+        Public Property IsEverCertified As Boolean
+
+        ''' <summary>"First Middle Last", leaving out the parts that are empty.</summary>
+        Public Shared Function FormatName(FirstName As String, MiddleName As String, LastName As String) As String
+            Return String.Join(" ", {FirstName, MiddleName, LastName}.Where(Function(part) Not String.IsNullOrWhiteSpace(part)).Select(Function(part) part.Trim()))
+        End Function
+
+        Public Shared Function GetIndividualFullName(IndividualID As Integer) As String
+            Dim found As Individual = Family.GetIndividual(IndividualID)
+            Return If(found Is Nothing, Nothing, FormatName(found.FirstName, found.MiddleName, found.LastName))
+        End Function
+
+        ''' <summary>The individual ID of that participant ID; 0 when there is none.</summary>
+        Public Shared Function GetIDByParticipantID(ParticipantID As String) As Integer
+            Return If(DataServicesFactory.GetFamilyDataservice().GetIndividualIDByParticipantID(ParticipantID), 0)
+        End Function
+
+        ''' <summary>The WIC category of a woman or child; a plain individual has none and throws.</summary>
+        Public Function GetWICCategory() As WicCategory
+            If TypeOf Me Is Woman Then Return DirectCast(Me, Woman).WicCategory
+            If TypeOf Me Is Child Then Return DirectCast(Me, Child).WicCategory
+            Throw New InvalidOperationException("Only a woman or a child has a WIC category.")
+        End Function
+
+        Public Function GetWICCategoryName() As String
+            Return GetWICCategoryName(GetWICCategory().ToString())
+        End Function
+
+        ''' <summary>The display name of a WicCategory name, e.g. "NonNursingPostpartum" gives "Non Nursing Postpartum".</summary>
+        Public Shared Function GetWICCategoryName(Category As String) As String
+            Return DisplayName(Category)
+        End Function
+
+        ''' <summary>The display name of a WicStatus name, e.g. "Not_participating" gives "Not participating".</summary>
+        Public Shared Function GetWICStatusName(Status As String) As String
+            Return DisplayName(Status)
+        End Function
+
+        Private Shared Function DisplayName(Name As String) As String
+            If String.IsNullOrEmpty(Name) Then Return Name
+            Return Text.RegularExpressions.Regex.Replace(Name.Replace("_", " "), "(?<=[a-z])(?=[A-Z])", " ")
+        End Function
+
+        Public Function GetApplications() As List(Of Application)
+            Return DataServicesFactory.GetFamilyDataservice().GetApplicationsByIndividualID(ID)
+        End Function
+
+        ''' <summary>The individual's dietary contacts, newest first.</summary>
+        Public Function GetDietaryContactHistry() As List(Of DietaryContact)
+            Return DataServicesFactory.GetFamilyDataservice().GetDietaryContactsByIndividualID(ID).OrderByDescending(Function(d) d.CreatedDate).ToList()
+        End Function
+
     End Class
 End Namespace

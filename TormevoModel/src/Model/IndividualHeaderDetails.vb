@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Individual Header Details record, as the view models read it.
     ''' </summary>
     Public Class IndividualHeaderDetails
-        Public Property Status As String
+        Public Property Status As WicStatus
         Public Property NextFoodIssuanceDate As Date?
         Public Property CertificationPeriod As Integer
         Public Property FoodIssuanceStatus As String

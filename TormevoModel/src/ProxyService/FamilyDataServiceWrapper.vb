@@ -27,6 +27,48 @@ Namespace Tormevo.ProxyService
             Service.SaveCndsTxHistory(Record)
         End Sub
 
+        ' b5
+
+        Public Function GetFamily(FamilyID As Integer) As Model.Family Implements Model.IFamilyDataService.GetFamily
+            Return Service.GetFamily(FamilyID)
+        End Function
+
+        Public Function SaveFamily(Family As Model.Family) As Integer Implements Model.IFamilyDataService.SaveFamily
+            Return Service.SaveFamily(Family)
+        End Function
+
+        Public Function GetIndividual(IndividualID As Integer) As Model.Individual Implements Model.IFamilyDataService.GetIndividual
+            Return Service.GetIndividual(IndividualID)
+        End Function
+
+        Public Function GetIndividuals(FamilyID As Integer) As List(Of Model.Individual) Implements Model.IFamilyDataService.GetIndividuals
+            Return Service.GetIndividuals(FamilyID)
+        End Function
+
+        Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As Model.ParticipantCommentType) As Dictionary(Of Model.ParticipantCommentType, List(Of Model.CommentThread)) Implements Model.IFamilyDataService.GetParticipantComments
+            Return Service.GetParticipantComments(FamilyID, IndividualID, IsFosterChild, IsChild, CommentType)
+        End Function
+
+        Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As Model.ParentGuardianCareTaker Implements Model.IFamilyDataService.GetParentGuardianCareTaker
+            Return Service.GetParentGuardianCareTaker(ParentGuardianCareTakerID)
+        End Function
+
+        Public Function GetProxy(ProxyID As Integer) As Model.Proxy Implements Model.IFamilyDataService.GetProxy
+            Return Service.GetProxy(ProxyID)
+        End Function
+
+        Public Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Model.Appointment) Implements Model.IFamilyDataService.GetScheduledAppointmentsForFamily
+            Return Service.GetScheduledAppointmentsForFamily(FamilyID)
+        End Function
+
+        Public Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Model.Application) Implements Model.IFamilyDataService.GetApplicationsByIndividualID
+            Return Service.GetApplicationsByIndividualID(IndividualID)
+        End Function
+
+        Public Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of Model.DietaryContact) Implements Model.IFamilyDataService.GetDietaryContactsByIndividualID
+            Return Service.GetDietaryContactsByIndividualID(IndividualID)
+        End Function
+
     End Class
 
 End Namespace

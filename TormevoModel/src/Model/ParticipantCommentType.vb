@@ -1,0 +1,18 @@
+Namespace Tormevo.Model
+
+    ''' <summary>The screen area a participant comment belongs to.</summary>
+    Public Enum ParticipantCommentType
+        Demographics
+        FamilyAssessment
+        Income
+        Health
+        Anthro
+        EcoSocial
+        Dietary
+        CertificationSummary
+        ReferralProgram
+        NutritionEducation
+        Breastpump
+    End Enum
+
+End Namespace
