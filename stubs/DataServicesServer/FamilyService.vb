@@ -65,4 +65,33 @@ Public Class FamilyService
         Return Table(Of DietaryContact).Where(Function(d) d.IndividualID = IndividualID)
     End Function
 
+    Public Function SaveDietaryContact(Contact As DietaryContact) As Integer Implements IFamilyDataService.SaveDietaryContact
+        Table(Of DietaryContact).Save(Contact)
+        Return 1
+    End Function
+
+    Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAssessmentQuestions
+        Throw Lacks("AssessmentQuestion's WIC category and dietary age category")
+    End Function
+
+    Public Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAllActiveAssessmentQuestions
+        Return Table(Of AssessmentQuestion).All()
+    End Function
+
+    Public Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Participation) Implements IFamilyDataService.GetParticipationsByFoodInstrumentID
+        Throw Lacks("link from a Participation to its food instruments")
+    End Function
+
+    Public Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer Implements IFamilyDataService.GetParticipationCountByStateAgencyAndMonth
+        Throw Lacks("link from a Participation to its clinic's state agency")
+    End Function
+
+    Public Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer Implements IFamilyDataService.GetParticipationCountByStateMonthFoodClassifications
+        Throw Lacks("Participation.FoodClassificationID and the link to its clinic's state agency")
+    End Function
+
+    Public Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth Implements IFamilyDataService.GetParticipationMonth
+        Return Table(Of ParticipationMonth).Find(ParticipationMonthID)
+    End Function
+
 End Class

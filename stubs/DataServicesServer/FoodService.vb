@@ -33,7 +33,7 @@ Public Class FoodService
     End Function
 
     Public Function GetParticipationsByIndividualID(IndividualID As Integer) As List(Of Participation) Implements IFoodDataService.GetParticipationsByIndividualID
-        Throw Lacks("Participation.ID and IndividualID")
+        Return Table(Of Participation).Where(Function(p) p.IndividualID = IndividualID)
     End Function
 
     Public Function GetManualTemplate(ID As Integer) As ManualTemplate Implements IFoodDataService.GetManualTemplate

@@ -55,6 +55,29 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact)
 
+        ''' <summary>Saves the dietary contact with its answers and practices (ID 0 when new); returns the rows saved.</summary>
+        <OperationContract()>
+        Function SaveDietaryContact(Contact As DietaryContact) As Integer
+
+        ''' <summary>The active assessment questions asked of that WIC category and dietary age category.</summary>
+        <OperationContract()>
+        Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Participation)
+
+        <OperationContract()>
+        Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer
+
+        <OperationContract()>
+        Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer
+
+        <OperationContract()>
+        Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth
+
     End Interface
 
 End Namespace

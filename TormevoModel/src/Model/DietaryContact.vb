@@ -17,6 +17,29 @@ Namespace Tormevo.Model
         Public Property IsLockedAfterCertification As Boolean
         Public Property ScannedDocuments As List(Of ScannedDocument)
 
+        Public Sub AddAssessmentAnswer(Answer As AssessmentAnswer)
+            If AssessmentAnswers Is Nothing Then AssessmentAnswers = New List(Of AssessmentAnswer)
+            AssessmentAnswers.Add(Answer)
+        End Sub
+
+        Public Sub AddInappropriateNutritionPractice(Practice As DietaryContactInappropriateNutritionPractice)
+            If InappropriateNutritionPractices Is Nothing Then InappropriateNutritionPractices = New List(Of DietaryContactInappropriateNutritionPractice)
+            InappropriateNutritionPractices.Add(Practice)
+        End Sub
+
+        ''' <summary>Saves the contact with its assessment answers; returns the rows saved.</summary>
+        Public Function AddorUpdateDietaryContactWithAssessmentAnswers() As Integer
+            Return DataServicesFactory.GetFamilyDataservice().SaveDietaryContact(Me)
+        End Function
+
+        Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion)
+            Return DataServicesFactory.GetFamilyDataservice().GetAssessmentQuestions(Category, DietaryAgeCategoryID)
+        End Function
+
+        Public Shared Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion)
+            Return DataServicesFactory.GetFamilyDataservice().GetAllActiveAssessmentQuestions()
+        End Function
+
     End Class
 
 End Namespace

@@ -69,6 +69,34 @@ Namespace Tormevo.ProxyService
             Return Service.GetDietaryContactsByIndividualID(IndividualID)
         End Function
 
+        Public Function SaveDietaryContact(Contact As Model.DietaryContact) As Integer Implements Model.IFamilyDataService.SaveDietaryContact
+            Return Service.SaveDietaryContact(Contact)
+        End Function
+
+        Public Function GetAssessmentQuestions(Category As Model.WicCategory, DietaryAgeCategoryID As Integer) As List(Of Model.AssessmentQuestion) Implements Model.IFamilyDataService.GetAssessmentQuestions
+            Return Service.GetAssessmentQuestions(Category, DietaryAgeCategoryID)
+        End Function
+
+        Public Function GetAllActiveAssessmentQuestions() As List(Of Model.AssessmentQuestion) Implements Model.IFamilyDataService.GetAllActiveAssessmentQuestions
+            Return Service.GetAllActiveAssessmentQuestions()
+        End Function
+
+        Public Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Model.Participation) Implements Model.IFamilyDataService.GetParticipationsByFoodInstrumentID
+            Return Service.GetParticipationsByFoodInstrumentID(FoodInstrumentID)
+        End Function
+
+        Public Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer Implements Model.IFamilyDataService.GetParticipationCountByStateAgencyAndMonth
+            Return Service.GetParticipationCountByStateAgencyAndMonth(StateAgencyID, Month, Year)
+        End Function
+
+        Public Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer Implements Model.IFamilyDataService.GetParticipationCountByStateMonthFoodClassifications
+            Return Service.GetParticipationCountByStateMonthFoodClassifications(StateAgencyID, ParticipationMonthID, FoodClassificationIDs)
+        End Function
+
+        Public Function GetParticipationMonth(ParticipationMonthID As Integer) As Model.ParticipationMonth Implements Model.IFamilyDataService.GetParticipationMonth
+            Return Service.GetParticipationMonth(ParticipationMonthID)
+        End Function
+
     End Class
 
 End Namespace
