@@ -94,4 +94,55 @@ Public Class FamilyService
         Return Table(Of ParticipationMonth).Find(ParticipationMonthID)
     End Function
 
+    Public Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of ZipCode) Implements IFamilyDataService.GetZipCodesByStateIDs
+        Return Table(Of ZipCode).Where(Function(z) StateIDs.Contains(z.StateID))
+    End Function
+
+    Public Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of ZipCode) Implements IFamilyDataService.GetZipCodesByCodes
+        Return Table(Of ZipCode).Where(Function(z) Codes.Contains(z.Code))
+    End Function
+
+    Public Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType) Implements IFamilyDataService.GetRiskFactorAssignmentTypes
+        Throw Lacks("store of lookup rows (Lookup.RiskFactorAssignmentType)")
+    End Function
+
+    Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements IFamilyDataService.UpdateRiskCodeAndRiskAssignmentType
+        Dim code As RiskCode = Table(Of RiskCode).Find(RiskCodeID)
+        If code Is Nothing Then Return False
+        code.IsHighRisk = IsHighRisk
+        code.IsActive = IsActive
+        For Each factor In Table(Of RiskFactor).Where(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.ID = RiskCodeID)
+            factor.RiskFactorAssignmentTypeID = RiskFactorAssignmentTypeID
+            factor.RiskCode = code
+        Next
+        Return True
+    End Function
+
+    Public Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Organization) Implements IFamilyDataService.GetListOfReferredOrganization
+        Throw Lacks("Organization position, county, zip code, programs and search type")
+    End Function
+
+    Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact) Implements IFamilyDataService.GetReferralContactsByIndividualIDs
+        Return Table(Of ReferralContact).Where(Function(r) IndividualIDs.Contains(r.IndividualID))
+    End Function
+
+    Public Function SaveReferralContacts(Contacts As List(Of ReferralContact)) As Boolean Implements IFamilyDataService.SaveReferralContacts
+        For Each contact In Contacts
+            Table(Of ReferralContact).Save(contact)
+            For Each detail In If(contact.ReferralContactDetails, New List(Of ReferralContactDetail))
+                detail.ReferralContactID = contact.ID
+                Table(Of ReferralContactDetail).Save(detail)
+            Next
+        Next
+        Return True
+    End Function
+
+    Public Function SaveReferralContactDetail(Detail As ReferralContactDetail) As Integer Implements IFamilyDataService.SaveReferralContactDetail
+        Return Table(Of ReferralContactDetail).Save(Detail)
+    End Function
+
+    Public Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer) Implements IFamilyDataService.DeleteReferralContactDetail
+        Table(Of ReferralContactDetail).Remove(ReferralContactDetailID)
+    End Sub
+
 End Class

@@ -78,6 +78,34 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth
 
+        <OperationContract()>
+        Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of ZipCode)
+
+        <OperationContract()>
+        Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of ZipCode)
+
+        <OperationContract()>
+        Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType)
+
+        <OperationContract()>
+        Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Organization)
+
+        <OperationContract()>
+        Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact)
+
+        <OperationContract()>
+        Function SaveReferralContacts(Contacts As List(Of ReferralContact)) As Boolean
+
+        ''' <summary>Saves the detail (ID 0 when new); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveReferralContactDetail(Detail As ReferralContactDetail) As Integer
+
+        <OperationContract()>
+        Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer)
+
     End Interface
 
 End Namespace

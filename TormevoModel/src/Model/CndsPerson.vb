@@ -8,6 +8,17 @@ Namespace Tormevo.Model
 
         Public Property IndividualId As Integer
         Public Property ParticipantId As Integer
+        Public Property FirstName As String
+        Public Property MiddleInitial As String
+        Public Property LastName As String
+        Public Property NameSuffix As String
+        Public Property DateOfBirth As Date?
+        Public Property SexCode As String
+        ''' <summary>One character per race, e.g. "25".</summary>
+        Public Property RaceCodes As String
+        Public Property Ethnicity As String
+        Public Property EthnicityName As String
+        Public Property PrimarySSN As String
 
     End Class
 

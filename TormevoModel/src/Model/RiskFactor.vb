@@ -6,6 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property RiskFactorAssignmentTypeID As Integer
+        Public Property RiskFactorAssignmentType As Lookup.RiskFactorAssignmentType
         Public Property RiskCode As RiskCode
         Public Property PriorityLevel As Lookup.PriorityLevel
     End Class

@@ -97,6 +97,42 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipationMonth(ParticipationMonthID)
         End Function
 
+        Public Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of Model.ZipCode) Implements Model.IFamilyDataService.GetZipCodesByStateIDs
+            Return Service.GetZipCodesByStateIDs(StateIDs)
+        End Function
+
+        Public Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of Model.ZipCode) Implements Model.IFamilyDataService.GetZipCodesByCodes
+            Return Service.GetZipCodesByCodes(Codes)
+        End Function
+
+        Public Function GetRiskFactorAssignmentTypes() As List(Of Model.Lookup.RiskFactorAssignmentType) Implements Model.IFamilyDataService.GetRiskFactorAssignmentTypes
+            Return Service.GetRiskFactorAssignmentTypes()
+        End Function
+
+        Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements Model.IFamilyDataService.UpdateRiskCodeAndRiskAssignmentType
+            Return Service.UpdateRiskCodeAndRiskAssignmentType(RiskCodeID, IsHighRisk, IsActive, RiskFactorAssignmentTypeID)
+        End Function
+
+        Public Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Model.Organization) Implements Model.IFamilyDataService.GetListOfReferredOrganization
+            Return Service.GetListOfReferredOrganization(Latitude, Longitude, ClinicLatitude, ClinicLongitude, ProgramID, Miles, SearchType, CountyID, ZipCode)
+        End Function
+
+        Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of Model.ReferralContact) Implements Model.IFamilyDataService.GetReferralContactsByIndividualIDs
+            Return Service.GetReferralContactsByIndividualIDs(IndividualIDs)
+        End Function
+
+        Public Function SaveReferralContacts(Contacts As List(Of Model.ReferralContact)) As Boolean Implements Model.IFamilyDataService.SaveReferralContacts
+            Return Service.SaveReferralContacts(Contacts)
+        End Function
+
+        Public Function SaveReferralContactDetail(Detail As Model.ReferralContactDetail) As Integer Implements Model.IFamilyDataService.SaveReferralContactDetail
+            Return Service.SaveReferralContactDetail(Detail)
+        End Function
+
+        Public Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer) Implements Model.IFamilyDataService.DeleteReferralContactDetail
+            Service.DeleteReferralContactDetail(ReferralContactDetailID)
+        End Sub
+
     End Class
 
 End Namespace
