@@ -20,6 +20,8 @@ Namespace Tormevo.Model
         Public Property ctPriorityLevelID As Integer
         Public Property ctWICCategoryID As Integer
 
+        Public Property IndividualID As Integer
+        Public Property IsOnWaitList As Boolean
     End Class
 
 End Namespace

@@ -13,6 +13,7 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property WICCategoryID As Integer
 
+        Public Property UpdatedEndDate As Date?
     End Class
 
 End Namespace

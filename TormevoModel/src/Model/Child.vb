@@ -13,6 +13,12 @@ Namespace Tormevo.Model
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property WicCategory As WicCategory
 
+
+        ''' <summary>The child of that individual ID; Nothing when it is no child.</summary>
+        Public Shared Function LoadChild(IndividualID As Integer) As Child
+            Return TryCast(Family.GetIndividual(IndividualID), Child)
+        End Function
+
     End Class
 
 End Namespace

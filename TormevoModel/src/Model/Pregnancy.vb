@@ -25,5 +25,10 @@ Namespace Tormevo.Model
         Public Property PregnancyOutcomes As List(Of PregnancyOutcome)
         Public Property PregnancyLaborMedications As String
         Public Property LMP As String
+        Public Property MedicalHomeID As Integer?
+        Public Property OnlineApplicantStatus As Lookup.OnlineApplicantStatus
+        Public Property OnlineApplicantStatusID As Integer?
+        Public Property CurrentWeeksInGestation As Integer
+        Public Property WeightAtDelivery As Weight
     End Class
 End Namespace

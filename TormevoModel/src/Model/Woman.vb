@@ -20,5 +20,12 @@ Namespace Tormevo.Model
         Public Property IsImmunizationConsent As Boolean
         Public Property IsIncarceratedStatus As Boolean
         Public Property WicCategoryData As String
+        Public Property EmploymentStatusID As Integer?
+        Public Property Pregnancies As List(Of Pregnancy)
+
+        ''' <summary>The woman of that individual ID; Nothing when it is no woman.</summary>
+        Public Shared Function LoadWoman(IndividualID As Integer) As Woman
+            Return TryCast(Family.GetIndividual(IndividualID), Woman)
+        End Function
     End Class
 End Namespace
