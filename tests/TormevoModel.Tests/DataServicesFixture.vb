@@ -65,4 +65,17 @@ Public Class DataServicesClient
         Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
     End Function
 
+    ' b5
+
+    ''' <summary>Saves a new family through the model (as a guardian update does); returns its ID.</summary>
+    Public Function SaveFamily(WicId As Integer) As Integer
+        Dim family As New Family With {.WicId = WicId}
+        family.UpdateParentGuardian1()
+        Return family.ID
+    End Function
+
+    Public Function GetWicID(FamilyID As Integer) As String
+        Return Family.GetWicID(FamilyID)
+    End Function
+
 End Class

@@ -49,4 +49,14 @@ Public Class DataServicesTests
         End Try
     End Sub
 
+
+    <Fact>
+    Public Sub SavedFamilyIsFoundByItsID()
+        Dim familyID As Integer = m_Client.SaveFamily(40712)
+
+        Assert.True(familyID > 0)
+        Assert.Equal("40712", m_Client.GetWicID(familyID))
+        Assert.Null(m_Client.GetWicID(familyID + 1000))
+    End Sub
+
 End Class
