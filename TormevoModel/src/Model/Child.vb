@@ -22,6 +22,11 @@ Namespace Tormevo.Model
             End Get
         End Property
 
+        ''' <summary>The child of that individual ID; Nothing when it is no child.</summary>
+        Public Shared Function LoadChild(IndividualID As Integer) As Child
+            Return TryCast(Family.GetIndividual(IndividualID), Child)
+        End Function
+
     End Class
 
 End Namespace
