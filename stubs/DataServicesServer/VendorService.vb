@@ -103,4 +103,47 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+    ' b2: case files
+    Public Function SaveCaseFile(CaseFile As CaseFile) As CaseFile Implements IVendorDataService.SaveCaseFile
+        If CaseFile.CaseFileNumber = 0 Then CaseFile.CaseFileNumber = Table(Of CaseFile).All().Select(Function(c) c.CaseFileNumber).DefaultIfEmpty(0).Max() + 1
+        Table(Of CaseFile).Save(CaseFile)
+        Return CaseFile
+    End Function
+
+    Public Function GetCaseFile(ID As Integer) As CaseFile Implements IVendorDataService.GetCaseFile
+        Dim caseFile As CaseFile = Table(Of CaseFile).Find(ID)
+        If caseFile Is Nothing Then Return Nothing
+        caseFile.CaseInvestigations = Table(Of CaseInvestigation).Where(Function(i) i.CaseFileID = ID)
+        caseFile.CaseSanctions = Table(Of CaseSanction).Where(Function(s) s.CaseFileID = ID)
+        Return caseFile
+    End Function
+
+    Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile) Implements IVendorDataService.GetCaseFiles
+        Dim opened = Function(c As CaseFile)
+                         Dim day As Date
+                         Return Date.TryParse(c.DateOpened, day) AndAlso day.Date = OpenedOn.Value.Date
+                     End Function
+        Return Table(Of CaseFile).Where(Function(c) (Not CaseFileNumber.HasValue OrElse c.CaseFileNumber = CaseFileNumber.Value) AndAlso
+            (Not OpenedOn.HasValue OrElse opened(c)) AndAlso
+            (Not IsClosed.HasValue OrElse IsClosed.Value = Not String.IsNullOrEmpty(c.DateClosed)) AndAlso
+            (Not WICID.HasValue OrElse c.WICID = WICID.Value) AndAlso
+            (Not AppUserID.HasValue OrElse c.AppUserID = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
+    End Function
+
+    Public Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer Implements IVendorDataService.SaveCaseInvestigation
+        Return Table(Of CaseInvestigation).Save(CaseInvestigation)
+    End Function
+
+    Public Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer Implements IVendorDataService.SaveCaseSanction
+        Return Table(Of CaseSanction).Save(CaseSanction)
+    End Function
+
+    Public Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer Implements IVendorDataService.SaveCaseFairHearing
+        Return Table(Of CaseFairHearing).Save(CaseFairHearing)
+    End Function
+
+    Public Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator) Implements IVendorDataService.GetCaseInvestigators
+        Return Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID)
+    End Function
+
 End Class

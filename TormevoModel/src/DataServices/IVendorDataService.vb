@@ -59,6 +59,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+
+        ' b2: case files
+        ''' <summary>Saves the case file, numbering a new one after the highest number; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveCaseFile(CaseFile As CaseFile) As CaseFile
+
+        ''' <summary>The case file with its investigations and sanctions; Nothing when none.</summary>
+        <OperationContract()>
+        Function GetCaseFile(ID As Integer) As CaseFile
+
+        ''' <summary>The case files matching every filter given (Nothing filters nothing).</summary>
+        <OperationContract()>
+        Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile)
+
+        <OperationContract()>
+        Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer
+
+        <OperationContract()>
+        Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer
+
+        <OperationContract()>
+        Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer
+
+        <OperationContract()>
+        Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator)
+
     End Interface
 
 End Namespace

@@ -13,6 +13,10 @@ Namespace Tormevo.Model
         Public Property RulingOfficer As String
         Public Property lkSanctionStatusID As Integer?
 
+        Public Shared Function Save(CaseFairHearing As CaseFairHearing) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseFairHearing(CaseFairHearing)
+        End Function
+
     End Class
 
 End Namespace

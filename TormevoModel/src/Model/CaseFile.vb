@@ -12,6 +12,27 @@ Namespace Tormevo.Model
         Public Property DateClosed As String
         Public Property DateOpened As String
         Public Property WICID As Integer
+        Public Property CaseSanctions As List(Of CaseSanction)
+
+        ''' <summary>Opens a new case file today for that WIC ID, by the signed-in user; returns it numbered.</summary>
+        Public Shared Function CreateCaseFile(WICID As Integer) As CaseFile
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseFile(New CaseFile With {.WICID = WICID, .DateOpened = Date.Today.ToShortDateString(), .AppUserID = AppUser.LoggedInUserID})
+        End Function
+
+        Public Shared Function GetCaseFile(ID As Integer) As CaseFile
+            Return DataServicesFactory.GetVendorDataservice().GetCaseFile(ID)
+        End Function
+
+        ''' <summary>
+        ''' The case files of that number, opening day, status ("Active" or "Closed"), WIC ID and staff
+        ''' member; an empty number, status or WIC ID and a staff ID of 0 filter nothing.
+        ''' </summary>
+        Public Shared Function GetCaseFiles(CaseFileNumber As String, OpenedOn As Date?, Status As String, WICID As String, AppUserID As Integer?) As List(Of CaseFile)
+            Dim number, wic As Integer
+            Dim isClosed As Boolean? = If(String.IsNullOrEmpty(Status), Nothing, New Boolean?(String.Equals(Status, "Closed", StringComparison.OrdinalIgnoreCase)))
+            Return DataServicesFactory.GetVendorDataservice().GetCaseFiles(If(Integer.TryParse(CaseFileNumber, number), number, New Integer?()), OpenedOn, isClosed,
+                If(Integer.TryParse(WICID, wic), wic, New Integer?()), If(AppUserID.GetValueOrDefault() = 0, Nothing, AppUserID))
+        End Function
 
     End Class
 

@@ -12,6 +12,14 @@ Namespace Tormevo.Model
         Public Property ctCaseInvestigationReasonID As Integer
         Public Property CaseInvestigationReason As Lookup.CaseInvestigationReason
 
+        Public Shared Function Save(CaseInvestigation As CaseInvestigation) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseInvestigation(CaseInvestigation)
+        End Function
+
+        Public Shared Function GetInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator)
+            Return DataServicesFactory.GetVendorDataservice().GetCaseInvestigators(CaseInvestigationID)
+        End Function
+
     End Class
 
 End Namespace

@@ -15,6 +15,10 @@ Namespace Tormevo.Model
         Public Property ctSanctionTypeID As Integer
         Public Property CommentThreadID As Integer?
 
+        Public Shared Function Save(CaseSanction As CaseSanction) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseSanction(CaseSanction)
+        End Function
+
     End Class
 
 End Namespace

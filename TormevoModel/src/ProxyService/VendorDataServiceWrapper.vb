@@ -75,6 +75,35 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' b2: case files
+        Public Function SaveCaseFile(CaseFile As Model.CaseFile) As Model.CaseFile Implements Model.IVendorDataService.SaveCaseFile
+            Return Service.SaveCaseFile(CaseFile)
+        End Function
+
+        Public Function GetCaseFile(ID As Integer) As Model.CaseFile Implements Model.IVendorDataService.GetCaseFile
+            Return Service.GetCaseFile(ID)
+        End Function
+
+        Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of Model.CaseFile) Implements Model.IVendorDataService.GetCaseFiles
+            Return Service.GetCaseFiles(CaseFileNumber, OpenedOn, IsClosed, WICID, AppUserID)
+        End Function
+
+        Public Function SaveCaseInvestigation(CaseInvestigation As Model.CaseInvestigation) As Integer Implements Model.IVendorDataService.SaveCaseInvestigation
+            Return Service.SaveCaseInvestigation(CaseInvestigation)
+        End Function
+
+        Public Function SaveCaseSanction(CaseSanction As Model.CaseSanction) As Integer Implements Model.IVendorDataService.SaveCaseSanction
+            Return Service.SaveCaseSanction(CaseSanction)
+        End Function
+
+        Public Function SaveCaseFairHearing(CaseFairHearing As Model.CaseFairHearing) As Integer Implements Model.IVendorDataService.SaveCaseFairHearing
+            Return Service.SaveCaseFairHearing(CaseFairHearing)
+        End Function
+
+        Public Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of Model.CaseInvestigator) Implements Model.IVendorDataService.GetCaseInvestigators
+            Return Service.GetCaseInvestigators(CaseInvestigationID)
+        End Function
+
     End Class
 
 End Namespace
