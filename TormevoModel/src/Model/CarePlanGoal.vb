@@ -14,6 +14,23 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property WicCategories As List(Of WicCategory)
 
+        Public Shared Function GetCarePlanGoal(ID As Integer) As CarePlanGoal
+            Return DataServicesFactory.GetCarePlanDataService().GetCarePlanGoal(ID)
+        End Function
+
+        Public Shared Function GetCarePlanGoalsByFamily(FamilyID As Integer) As List(Of CarePlanGoal)
+            Return DataServicesFactory.GetCarePlanDataService().GetCarePlanGoalsByFamily(FamilyID)
+        End Function
+
+        ''' <summary>Saves the goal; returns its ID.</summary>
+        Public Function Save() As Integer
+            Return DataServicesFactory.GetCarePlanDataService().SaveCarePlanGoal(Me)
+        End Function
+
+        Public Sub Delete()
+            DataServicesFactory.GetCarePlanDataService().DeleteCarePlanGoal(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -15,6 +15,35 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationTopics()
         End Function
 
+        ' b2: care plan goals and their assignments
+        Public Function GetCarePlanGoal(ID As Integer) As Model.CarePlanGoal Implements Model.ICarePlanDataService.GetCarePlanGoal
+            Return Service.GetCarePlanGoal(ID)
+        End Function
+
+        Public Function GetCarePlanGoalsByFamily(FamilyID As Integer) As List(Of Model.CarePlanGoal) Implements Model.ICarePlanDataService.GetCarePlanGoalsByFamily
+            Return Service.GetCarePlanGoalsByFamily(FamilyID)
+        End Function
+
+        Public Function SaveCarePlanGoal(CarePlanGoal As Model.CarePlanGoal) As Integer Implements Model.ICarePlanDataService.SaveCarePlanGoal
+            Return Service.SaveCarePlanGoal(CarePlanGoal)
+        End Function
+
+        Public Sub DeleteCarePlanGoal(ID As Integer) Implements Model.ICarePlanDataService.DeleteCarePlanGoal
+            Service.DeleteCarePlanGoal(ID)
+        End Sub
+
+        Public Function GetCarePlanGoalsAssigned(FamilyID As Integer?, IndividualID As Integer?) As List(Of Model.CarePlanGoalAssigned) Implements Model.ICarePlanDataService.GetCarePlanGoalsAssigned
+            Return Service.GetCarePlanGoalsAssigned(FamilyID, IndividualID)
+        End Function
+
+        Public Function SaveCarePlanGoalsAssigned(Assigned As List(Of Model.CarePlanGoalAssigned)) As List(Of Integer) Implements Model.ICarePlanDataService.SaveCarePlanGoalsAssigned
+            Return Service.SaveCarePlanGoalsAssigned(Assigned)
+        End Function
+
+        Public Sub DeleteCarePlanGoalAssigned(ID As Integer) Implements Model.ICarePlanDataService.DeleteCarePlanGoalAssigned
+            Service.DeleteCarePlanGoalAssigned(ID)
+        End Sub
+
     End Class
 
 End Namespace
