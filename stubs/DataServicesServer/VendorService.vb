@@ -115,17 +115,14 @@ Public Class VendorService
         If caseFile Is Nothing Then Return Nothing
         caseFile.CaseInvestigations = Table(Of CaseInvestigation).Where(Function(i) i.CaseFileID = ID)
         caseFile.CaseSanctions = Table(Of CaseSanction).Where(Function(s) s.CaseFileID = ID)
+        If caseFile.AppUserID.HasValue Then caseFile.AppUser = Table(Of AppUser).Find(caseFile.AppUserID.Value)
         Return caseFile
     End Function
 
     Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile) Implements IVendorDataService.GetCaseFiles
-        Dim opened = Function(c As CaseFile)
-                         Dim day As Date
-                         Return Date.TryParse(c.DateOpened, day) AndAlso day.Date = OpenedOn.Value.Date
-                     End Function
         Return Table(Of CaseFile).Where(Function(c) (Not CaseFileNumber.HasValue OrElse c.CaseFileNumber = CaseFileNumber.Value) AndAlso
-            (Not OpenedOn.HasValue OrElse opened(c)) AndAlso
-            (Not IsClosed.HasValue OrElse IsClosed.Value = Not String.IsNullOrEmpty(c.DateClosed)) AndAlso
+            (Not OpenedOn.HasValue OrElse c.DateOpened.Date = OpenedOn.Value.Date) AndAlso
+            (Not IsClosed.HasValue OrElse IsClosed.Value = c.DateClosed.HasValue) AndAlso
             (Not WICID.HasValue OrElse c.WICID = WICID.Value) AndAlso
             (Not AppUserID.HasValue OrElse c.AppUserID = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
     End Function

@@ -7,16 +7,17 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property AppUserID As Integer?
+        Public Property AppUser As AppUser
         Public Property CaseFileNumber As Integer
         Public Property CaseInvestigations As List(Of CaseInvestigation)
-        Public Property DateClosed As String
-        Public Property DateOpened As String
+        Public Property DateClosed As Date?
+        Public Property DateOpened As Date
         Public Property WICID As Integer
         Public Property CaseSanctions As List(Of CaseSanction)
 
         ''' <summary>Opens a new case file today for that WIC ID, by the signed-in user; returns it numbered.</summary>
         Public Shared Function CreateCaseFile(WICID As Integer) As CaseFile
-            Return DataServicesFactory.GetVendorDataservice().SaveCaseFile(New CaseFile With {.WICID = WICID, .DateOpened = Date.Today.ToShortDateString(), .AppUserID = AppUser.LoggedInUserID})
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseFile(New CaseFile With {.WICID = WICID, .DateOpened = Date.Today, .AppUserID = AppUser.LoggedInUserID})
         End Function
 
         Public Shared Function GetCaseFile(ID As Integer) As CaseFile
