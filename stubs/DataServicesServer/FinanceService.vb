@@ -38,4 +38,33 @@ Public Class FinanceService
         Return Table(Of FiscalYear).Save(FiscalYear)
     End Function
 
+    ' b2: caseload allocations
+    Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency) Implements IFinanceDataService.GetCaseloadStateAgencies
+        Return Table(Of CaseloadStateAgency).Where(Function(c) c.FiscalYearID = FiscalYearID)
+    End Function
+
+    Public Function SaveCaseloadStateAgency(Caseload As CaseloadStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadStateAgency
+        Return Table(Of CaseloadStateAgency).Save(Caseload)
+    End Function
+
+    Public Function GetCaseloadLocalAgencies(FiscalYearID As Integer) As List(Of CaseloadLocalAgency) Implements IFinanceDataService.GetCaseloadLocalAgencies
+        Return Table(Of CaseloadLocalAgency).Where(Function(c) c.FiscalYearID = FiscalYearID)
+    End Function
+
+    Public Function SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency)) As List(Of Integer) Implements IFinanceDataService.SaveCaseloadLocalAgencies
+        Return Caseloads.Select(Function(c) Table(Of CaseloadLocalAgency).Save(c)).ToList()
+    End Function
+
+    Public Function GetCaseloadClinics(FiscalYearID As Integer) As List(Of CaseloadClinic) Implements IFinanceDataService.GetCaseloadClinics
+        Return Table(Of CaseloadClinic).Where(Function(c) c.FiscalYearID = FiscalYearID)
+    End Function
+
+    Public Function SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic)) As List(Of Integer) Implements IFinanceDataService.SaveCaseloadClinics
+        Return Caseloads.Select(Function(c) Table(Of CaseloadClinic).Save(c)).ToList()
+    End Function
+
+    Public Function SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency)) As List(Of Integer) Implements IFinanceDataService.SaveCaseloadTrialLocalAgencies
+        Return Caseloads.Select(Function(c) Table(Of CaseloadTrialLocalAgency).Save(c)).ToList()
+    End Function
+
 End Class

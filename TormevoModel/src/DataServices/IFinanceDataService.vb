@@ -34,6 +34,29 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer
 
+        ' b2: caseload allocations
+        <OperationContract()>
+        Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency)
+
+        <OperationContract()>
+        Function SaveCaseloadStateAgency(Caseload As CaseloadStateAgency) As Integer
+
+        <OperationContract()>
+        Function GetCaseloadLocalAgencies(FiscalYearID As Integer) As List(Of CaseloadLocalAgency)
+
+        ''' <summary>Saves the allocations; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency)) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetCaseloadClinics(FiscalYearID As Integer) As List(Of CaseloadClinic)
+
+        <OperationContract()>
+        Function SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic)) As List(Of Integer)
+
+        <OperationContract()>
+        Function SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency)) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -17,7 +17,7 @@ Namespace Tormevo.Model
         Public Property OverThresholdPercent As Decimal
         Public Property PriorYearCaseload As String
         Public Property PriorYearParticipation As String
-        Public Property PublishReminderDate As Date
+        Public Property PublishReminderDate As Date?
         Public Property UnderThresholdPercent As Decimal
         Public Property Version As String
         Public Property CalculatedCaseloadAmount As Integer?

@@ -12,8 +12,6 @@ Namespace Tormevo.Model
         Public Property ClinicID As Integer
         Public Property AllocationAmount As Decimal?
         Public Property CalculatedAllocationAmount As Decimal?
-        Public Property CalculatedCaseloadAmount As Integer?
-        Public Property CaseloadAmount As Decimal
         Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As String
         Public Property CurrentYearMonthlyParticipation As Object
         Public Property FiscalYear As FiscalYear
@@ -21,9 +19,36 @@ Namespace Tormevo.Model
         Public Property OverThresholdPercent As Decimal
         Public Property PriorYearCaseload As String
         Public Property PriorYearParticipation As String
-        Public Property PublishReminderDate As Date
-        Public Property TrialAllocationName As String
+        Public Property PublishReminderDate As Date?
         Public Property UnderThresholdPercent As Decimal
+
+        ' The allocation screen's names for the trial's name and amounts.
+        Public Property TrialAllocationName As String
+            Get
+                Return AllocationName
+            End Get
+            Set(value As String)
+                AllocationName = value
+            End Set
+        End Property
+
+        Public Property CaseloadAmount As Decimal
+            Get
+                Return AllocationAmount.GetValueOrDefault()
+            End Get
+            Set(value As Decimal)
+                AllocationAmount = value
+            End Set
+        End Property
+
+        Public Property CalculatedCaseloadAmount As Integer?
+            Get
+                Return If(CalculatedAllocationAmount.HasValue, CInt(CalculatedAllocationAmount.Value), New Integer?())
+            End Get
+            Set(value As Integer?)
+                CalculatedAllocationAmount = value
+            End Set
+        End Property
 
     End Class
 

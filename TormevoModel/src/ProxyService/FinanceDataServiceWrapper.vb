@@ -40,6 +40,35 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFiscalYear(FiscalYear)
         End Function
 
+        ' b2: caseload allocations
+        Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of Model.CaseloadStateAgency) Implements Model.IFinanceDataService.GetCaseloadStateAgencies
+            Return Service.GetCaseloadStateAgencies(FiscalYearID)
+        End Function
+
+        Public Function SaveCaseloadStateAgency(Caseload As Model.CaseloadStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadStateAgency
+            Return Service.SaveCaseloadStateAgency(Caseload)
+        End Function
+
+        Public Function GetCaseloadLocalAgencies(FiscalYearID As Integer) As List(Of Model.CaseloadLocalAgency) Implements Model.IFinanceDataService.GetCaseloadLocalAgencies
+            Return Service.GetCaseloadLocalAgencies(FiscalYearID)
+        End Function
+
+        Public Function SaveCaseloadLocalAgencies(Caseloads As List(Of Model.CaseloadLocalAgency)) As List(Of Integer) Implements Model.IFinanceDataService.SaveCaseloadLocalAgencies
+            Return Service.SaveCaseloadLocalAgencies(Caseloads)
+        End Function
+
+        Public Function GetCaseloadClinics(FiscalYearID As Integer) As List(Of Model.CaseloadClinic) Implements Model.IFinanceDataService.GetCaseloadClinics
+            Return Service.GetCaseloadClinics(FiscalYearID)
+        End Function
+
+        Public Function SaveCaseloadClinics(Caseloads As List(Of Model.CaseloadClinic)) As List(Of Integer) Implements Model.IFinanceDataService.SaveCaseloadClinics
+            Return Service.SaveCaseloadClinics(Caseloads)
+        End Function
+
+        Public Function SaveCaseloadTrialLocalAgencies(Caseloads As List(Of Model.CaseloadTrialLocalAgency)) As List(Of Integer) Implements Model.IFinanceDataService.SaveCaseloadTrialLocalAgencies
+            Return Service.SaveCaseloadTrialLocalAgencies(Caseloads)
+        End Function
+
     End Class
 
 End Namespace
