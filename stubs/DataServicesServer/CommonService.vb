@@ -38,4 +38,17 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b2: call list criteria and counties
+    Public Function GetCallListCriterias() As List(Of CallListCriteria) Implements ICommonDataService.GetCallListCriterias
+        Return Table(Of CallListCriteria).All()
+    End Function
+
+    Public Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer Implements ICommonDataService.SaveCallListCriteria
+        Return Table(Of CallListCriteria).Save(Criteria)
+    End Function
+
+    Public Function GetCounties() As List(Of County) Implements ICommonDataService.GetCounties
+        Return Table(Of County).All()
+    End Function
+
 End Class

@@ -13,4 +13,13 @@ Public Class DataSyncService
         Return info
     End Function
 
+    ' b2: forced check-in
+    Public Function GetCheckouts() As List(Of Checkout) Implements IDataSyncDataService.GetCheckouts
+        Return Table(Of Checkout).Where(Function(c) Not c.CheckInDate.HasValue)
+    End Function
+
+    Public Sub SaveCheckouts(Checkouts As List(Of Checkout)) Implements IDataSyncDataService.SaveCheckouts
+        Checkouts.ForEach(Sub(c) Table(Of Checkout).Save(c))
+    End Sub
+
 End Class

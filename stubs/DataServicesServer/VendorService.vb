@@ -143,4 +143,8 @@ Public Class VendorService
         Return Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID)
     End Function
 
+    Public Sub DeleteCorporateBankInfo(ID As Integer) Implements IVendorDataService.DeleteCorporateBankInfo
+        Table(Of CorporateBankInfo).Remove(ID)
+    End Sub
+
 End Class

@@ -26,6 +26,17 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+
+        ' b2: call list criteria and counties
+        <OperationContract()>
+        Function GetCallListCriterias() As List(Of CallListCriteria)
+
+        <OperationContract()>
+        Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer
+
+        <OperationContract()>
+        Function GetCounties() As List(Of County)
+
     End Interface
 
 End Namespace

@@ -14,6 +14,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCheckOutInfo(ClinicID As Integer) As Tormevo.Framework.DataSyncCheckOutInfo
 
+
+        ' b2: forced check-in
+        ''' <summary>The clinic check-outs not yet checked in.</summary>
+        <OperationContract()>
+        Function GetCheckouts() As List(Of Checkout)
+
+        <OperationContract()>
+        Sub SaveCheckouts(Checkouts As List(Of Checkout))
+
     End Interface
 
 End Namespace

@@ -85,6 +85,9 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator)
 
+        <OperationContract()>
+        Sub DeleteCorporateBankInfo(ID As Integer)
+
     End Interface
 
 End Namespace

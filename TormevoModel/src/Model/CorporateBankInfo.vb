@@ -11,6 +11,10 @@ Namespace Tormevo.Model
         Public Property BankRoutingNumber As String
         Public Property BankAccountNumber As String
 
+        Public Shared Sub DeleteCorporateBankInfo(ID As Integer)
+            DataServicesFactory.GetVendorDataservice().DeleteCorporateBankInfo(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -31,6 +31,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b2: call list criteria and counties
+        Public Function GetCallListCriterias() As List(Of Model.CallListCriteria) Implements Model.ICommonDataService.GetCallListCriterias
+            Return Service.GetCallListCriterias()
+        End Function
+
+        Public Function SaveCallListCriteria(Criteria As Model.CallListCriteria) As Integer Implements Model.ICommonDataService.SaveCallListCriteria
+            Return Service.SaveCallListCriteria(Criteria)
+        End Function
+
+        Public Function GetCounties() As List(Of Model.County) Implements Model.ICommonDataService.GetCounties
+            Return Service.GetCounties()
+        End Function
+
     End Class
 
 End Namespace

@@ -19,6 +19,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetCheckOutInfo(ClinicID)
         End Function
 
+        ' b2: forced check-in
+        Public Function GetCheckouts() As List(Of Model.Checkout) Implements Model.IDataSyncDataService.GetCheckouts
+            Return Service.GetCheckouts()
+        End Function
+
+        Public Sub SaveCheckouts(Checkouts As List(Of Model.Checkout)) Implements Model.IDataSyncDataService.SaveCheckouts
+            Service.SaveCheckouts(Checkouts)
+        End Sub
+
     End Class
 
 End Namespace

@@ -104,6 +104,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCaseInvestigators(CaseInvestigationID)
         End Function
 
+        Public Sub DeleteCorporateBankInfo(ID As Integer) Implements Model.IVendorDataService.DeleteCorporateBankInfo
+            Service.DeleteCorporateBankInfo(ID)
+        End Sub
+
     End Class
 
 End Namespace
