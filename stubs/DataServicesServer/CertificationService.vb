@@ -62,4 +62,25 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+    ' b2: certifications and their terminations
+    Public Function GetCertification(ID As Integer) As Certification Implements ICertificationDataService.GetCertification
+        Return Table(Of Certification).Find(ID)
+    End Function
+
+    Public Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Certification) Implements ICertificationDataService.GetCertificationsByIndividualID
+        Return Table(Of Certification).Where(Function(c) c.IndividualID = IndividualID)
+    End Function
+
+    Public Function SaveCertification(Certification As Certification) As Integer Implements ICertificationDataService.SaveCertification
+        Return Table(Of Certification).Save(Certification)
+    End Function
+
+    Public Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination Implements ICertificationDataService.GetCertificationTermination
+        Return Table(Of CertificationTermination).Where(Function(t) t.CertificationID = CertificationID).LastOrDefault()
+    End Function
+
+    Public Function SaveCertificationTermination(Termination As CertificationTermination) As Integer Implements ICertificationDataService.SaveCertificationTermination
+        Return Table(Of CertificationTermination).Save(Termination)
+    End Function
+
 End Class

@@ -36,6 +36,24 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+
+        ' b2: certifications and their terminations
+        <OperationContract()>
+        Function GetCertification(ID As Integer) As Certification
+
+        <OperationContract()>
+        Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Certification)
+
+        <OperationContract()>
+        Function SaveCertification(Certification As Certification) As Integer
+
+        ''' <summary>The termination of that certification; Nothing when it was not ended early.</summary>
+        <OperationContract()>
+        Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination
+
+        <OperationContract()>
+        Function SaveCertificationTermination(Termination As CertificationTermination) As Integer
+
     End Interface
 
 End Namespace

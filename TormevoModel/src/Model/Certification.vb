@@ -23,6 +23,25 @@ Namespace Tormevo.Model
         Public Property IsOnWaitList As Boolean
         Public Property UpdatedEndDate As Date?
 
+        ''' <summary>The individual's certifications of that category; with AsOf, only those running on that day.</summary>
+        Public Shared Function GetCertificationsByIndividual(IndividualID As Integer, Category As WicCategory, AsOf As Date?) As List(Of Certification)
+            Return DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(IndividualID).
+                Where(Function(c) c.ctWICCategoryID = CInt(Category) AndAlso (Not AsOf.HasValue OrElse (c.StartDate.Date <= AsOf.Value.Date AndAlso AsOf.Value.Date <= c.EndDate.Date))).ToList()
+        End Function
+
+        ''' <summary>Ends the certification today (used when a new one of another category starts).</summary>
+        Public Shared Sub EndCurrentCertification(CertificationID As Integer)
+            Dim svc As ICertificationDataService = DataServicesFactory.GetCertificationDataService()
+            Dim certification As Certification = svc.GetCertification(CertificationID)
+            If certification Is Nothing Then Return
+            certification.EndDate = Date.Today
+            svc.SaveCertification(certification)
+        End Sub
+
+        Public Shared Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination
+            Return DataServicesFactory.GetCertificationDataService().GetCertificationTermination(CertificationID)
+        End Function
+
     End Class
 
 End Namespace

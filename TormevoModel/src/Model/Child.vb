@@ -22,6 +22,21 @@ Namespace Tormevo.Model
             End Get
         End Property
 
+        ''' <summary>Makes the child the outcome of that pregnancy (saved with the family).</summary>
+        Public Sub LinkPregnancyOutcome(Outcome As PregnancyOutcome)
+            Outcome.Child = Me
+            Outcome.ChildID = ID
+            PregnancyOutcome = Outcome
+        End Sub
+
+        Public Sub UnlinkPregnancyOutcome(Outcome As PregnancyOutcome)
+            If Outcome.ChildID = ID Then
+                Outcome.Child = Nothing
+                Outcome.ChildID = 0
+            End If
+            If PregnancyOutcome Is Outcome Then PregnancyOutcome = Nothing
+        End Sub
+
         ''' <summary>The child of that individual ID; Nothing when it is no child.</summary>
         Public Shared Function LoadChild(IndividualID As Integer) As Child
             Return TryCast(Family.GetIndividual(IndividualID), Child)

@@ -39,6 +39,27 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b2: certifications and their terminations
+        Public Function GetCertification(ID As Integer) As Model.Certification Implements Model.ICertificationDataService.GetCertification
+            Return Service.GetCertification(ID)
+        End Function
+
+        Public Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Model.Certification) Implements Model.ICertificationDataService.GetCertificationsByIndividualID
+            Return Service.GetCertificationsByIndividualID(IndividualID)
+        End Function
+
+        Public Function SaveCertification(Certification As Model.Certification) As Integer Implements Model.ICertificationDataService.SaveCertification
+            Return Service.SaveCertification(Certification)
+        End Function
+
+        Public Function GetCertificationTermination(CertificationID As Integer) As Model.CertificationTermination Implements Model.ICertificationDataService.GetCertificationTermination
+            Return Service.GetCertificationTermination(CertificationID)
+        End Function
+
+        Public Function SaveCertificationTermination(Termination As Model.CertificationTermination) As Integer Implements Model.ICertificationDataService.SaveCertificationTermination
+            Return Service.SaveCertificationTermination(Termination)
+        End Function
+
     End Class
 
 End Namespace
