@@ -21,6 +21,7 @@ Namespace Tormevo.Model
         Public Property ctWICCategoryID As Integer
         Public Property IndividualID As Integer
         Public Property IsOnWaitList As Boolean
+        Public Property IsActive As Boolean
         Public Property UpdatedEndDate As Date?
 
         ''' <summary>The individual's certifications of that category; with AsOf, only those running on that day.</summary>

@@ -11,6 +11,8 @@ Namespace Tormevo.Model
         Public Property TerminatedByAppUserID As Integer
         Public Property TerminationReasonID As Integer
         Public Property TerminationReason As Lookup.CertificationTerminationReason
+        ''' <summary>Set when the certification was reinstated after the termination.</summary>
+        Public Property ReinstationDate As Date?
 
         ''' <summary>Saves the termination; returns its ID.</summary>
         Public Function AddOrUpdateCertificationTermination() As Integer
