@@ -83,4 +83,14 @@ Public Class CertificationService
         Return Table(Of CertificationTermination).Save(Termination)
     End Function
 
+    ' b2: ID card issuances
+    Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance) Implements ICertificationDataService.GetCardIssuances
+        If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardIssuance).Where(Function(c) c.FamilyID = FamilyID.GetValueOrDefault() AndAlso Not c.FosterIndividualID.HasValue)
+    End Function
+
+    Public Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer Implements ICertificationDataService.SaveCardIssuance
+        Return Table(Of CardIssuance).Save(CardIssuance)
+    End Function
+
 End Class

@@ -54,6 +54,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCertificationTermination(Termination As CertificationTermination) As Integer
 
+
+        ' b2: ID card issuances
+        ''' <summary>The ID cards issued to the family (FosterIndividualID Nothing) or to that foster child.</summary>
+        <OperationContract()>
+        Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance)
+
+        <OperationContract()>
+        Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer
+
     End Interface
 
 End Namespace

@@ -16,6 +16,53 @@ Namespace Tormevo.Model
         Public Property ParentGuardianCareTakerID As Integer?
         Public Property Proxy As Proxy
         Public Property ProxyID As Integer?
+        Public Property CardNumber As String
+        Public Property ClinicID As Integer
+        Public Property IssueDate As Date
+
+        Public Function GetCardIssuances(FamilyID As Integer) As List(Of CardIssuance)
+            Return DataServicesFactory.GetCertificationDataService().GetCardIssuances(FamilyID, Nothing)
+        End Function
+
+        Public Function GetFosterCardIssuances(FosterIndividualID As Integer) As List(Of CardIssuance)
+            Return DataServicesFactory.GetCertificationDataService().GetCardIssuances(Nothing, FosterIndividualID)
+        End Function
+
+        ''' <summary>Issues the ID card of that number to the family (or the foster child) at the clinic, today; returns it saved.</summary>
+        Public Function IssueIDCard(CardNumber As String, FamilyID As Integer, ClinicID As Integer, FosterIndividual As Individual, IsFoster As Boolean) As CardIssuance
+            Me.CardNumber = CardNumber
+            Me.FamilyID = FamilyID
+            Me.ClinicID = ClinicID
+            Me.IssueDate = Date.Today
+            If IsFoster Then
+                Me.FosterIndividual = FosterIndividual
+                FosterIndividualID = FosterIndividual.ID
+            End If
+            ID = DataServicesFactory.GetCertificationDataService().SaveCardIssuance(Me)
+            Return Me
+        End Function
+
+        ''' <summary>A card may be issued to a family only while one of its members is certified.</summary>
+        Public Shared Function CheckCertification(FamilyID As Integer) As Boolean
+            Return Family.GetIndividuals(FamilyID).Any(Function(i) i.IsCertified)
+        End Function
+
+        ''' <summary>A foster child gets a card only while a certification of the child runs today.</summary>
+        Public Shared Function CheckFosterChildCertification(IndividualID As Integer) As Boolean
+            Return DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(IndividualID).Any(Function(c) c.StartDate.Date <= Date.Today AndAlso Date.Today <= c.EndDate.Date)
+        End Function
+
+        ''' <summary>True when the card number's last digit is its Luhn (mod 10) check digit.</summary>
+        Public Shared Function IsValidLuhnCheckDigit(CardNumber As String) As Boolean
+            If String.IsNullOrEmpty(CardNumber) OrElse Not CardNumber.All(AddressOf Char.IsDigit) Then Return False
+            Dim sum As Integer = 0
+            For i As Integer = 0 To CardNumber.Length - 1
+                Dim digit As Integer = AscW(CardNumber(CardNumber.Length - 1 - i)) - AscW("0"c)
+                If i Mod 2 = 1 Then digit = If(digit * 2 > 9, digit * 2 - 9, digit * 2)
+                sum += digit
+            Next
+            Return sum Mod 10 = 0
+        End Function
 
     End Class
 

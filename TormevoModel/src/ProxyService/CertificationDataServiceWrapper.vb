@@ -60,6 +60,15 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCertificationTermination(Termination)
         End Function
 
+        ' b2: ID card issuances
+        Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of Model.CardIssuance) Implements Model.ICertificationDataService.GetCardIssuances
+            Return Service.GetCardIssuances(FamilyID, FosterIndividualID)
+        End Function
+
+        Public Function SaveCardIssuance(CardIssuance As Model.CardIssuance) As Integer Implements Model.ICertificationDataService.SaveCardIssuance
+            Return Service.SaveCardIssuance(CardIssuance)
+        End Function
+
     End Class
 
 End Namespace
