@@ -67,4 +67,12 @@ Public Class FinanceService
         Return Caseloads.Select(Function(c) Table(Of CaseloadTrialLocalAgency).Save(c)).ToList()
     End Function
 
+    Public Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadTrialStateAgency) Implements IFinanceDataService.GetCaseloadTrialStateAgencies
+        Return Table(Of CaseloadTrialStateAgency).Where(Function(t) t.FiscalYearID = FiscalYearID AndAlso String.Equals(t.TrialAllocationName, TrialAllocationName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Public Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadTrialStateAgency
+        Return Table(Of CaseloadTrialStateAgency).Save(Trial)
+    End Function
+
 End Class

@@ -57,6 +57,12 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency)) As List(Of Integer)
 
+        <OperationContract()>
+        Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadTrialStateAgency)
+
+        <OperationContract()>
+        Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer
+
     End Interface
 
 End Namespace

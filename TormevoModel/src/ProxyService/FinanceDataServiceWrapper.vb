@@ -69,6 +69,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCaseloadTrialLocalAgencies(Caseloads)
         End Function
 
+        Public Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of Model.CaseloadTrialStateAgency) Implements Model.IFinanceDataService.GetCaseloadTrialStateAgencies
+            Return Service.GetCaseloadTrialStateAgencies(FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Function SaveCaseloadTrialStateAgency(Trial As Model.CaseloadTrialStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadTrialStateAgency
+            Return Service.SaveCaseloadTrialStateAgency(Trial)
+        End Function
+
     End Class
 
 End Namespace
