@@ -18,6 +18,12 @@ Namespace Tormevo.Model
         ''' <summary>What a role grants: 1 view, 2 update.</summary>
         Public Property AccessLevel As Integer
         Public Property AllowLockedFieldOverride As Boolean
+        Public Property ctNavModuleID As Integer
+
+        ' Every permission, system tasks included.
+        Public Function GetAllAppPermissions() As List(Of AppPermission)
+            Return DataServicesFactory.GetSecurityDataservice().GetAllAppPermissionsAndSystemTasks()
+        End Function
 
         ' Named permission codes (numbered as in SecurityCodes.vb).
         Public Const ManageEducation As Integer = 900701

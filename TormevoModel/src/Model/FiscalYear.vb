@@ -57,6 +57,12 @@ Namespace Tormevo.Model
             Return GetFiscalYears(YearType).LastOrDefault()
         End Function
 
+        ''' <summary>The fiscal year of that type in which the participation month starts.</summary>
+        Public Shared Function GetFiscalYearByParticipationMonth(ParticipationMonthID As Integer, YearType As YearTypeEnum) As FiscalYear
+            Dim month As ParticipationMonth = ParticipationMonth.GetParticipationMonth(ParticipationMonthID)
+            Return If(month Is Nothing, Nothing, GetByDate(month.StartDate, YearType))
+        End Function
+
         Public Shared Function SaveOrUpdateFiscalYear(FiscalYear As FiscalYear) As Integer
             FiscalYear.ID = DataServicesFactory.GetFinanceDataService().SaveFiscalYear(FiscalYear)
             Return FiscalYear.ID
