@@ -93,4 +93,13 @@ Public Class CertificationService
         Return Table(Of CardIssuance).Save(CardIssuance)
     End Function
 
+    Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation) Implements ICertificationDataService.GetCardDeactivations
+        If FosterIndividualID.HasValue Then Return Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso d.CardIssuance.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardDeactivation).Where(Function(d) d.FamilyID = FamilyID.GetValueOrDefault() AndAlso (d.CardIssuance Is Nothing OrElse Not d.CardIssuance.FosterIndividualID.HasValue))
+    End Function
+
+    Public Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer Implements ICertificationDataService.SaveCardDeactivation
+        Return Table(Of CardDeactivation).Save(CardDeactivation)
+    End Function
+
 End Class

@@ -51,4 +51,16 @@ Public Class CommonService
         Return Table(Of County).All()
     End Function
 
+    Public Function SaveCommentThread(CommentThread As CommentThread) As Integer Implements ICommonDataService.SaveCommentThread
+        Return Table(Of CommentThread).Save(CommentThread)
+    End Function
+
+    Public Function SaveComments(Comments As List(Of Comment)) As List(Of Integer) Implements ICommonDataService.SaveComments
+        Return Comments.Select(Function(c) Table(Of Comment).Save(c)).ToList()
+    End Function
+
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements ICommonDataService.GetComments
+        Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
+    End Function
+
 End Class

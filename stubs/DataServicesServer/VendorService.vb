@@ -147,4 +147,12 @@ Public Class VendorService
         Table(Of CorporateBankInfo).Remove(ID)
     End Sub
 
+    Public Function SaveCaseInvestigator(CaseInvestigator As CaseInvestigator) As Integer Implements IVendorDataService.SaveCaseInvestigator
+        Return Table(Of CaseInvestigator).Save(CaseInvestigator)
+    End Function
+
+    Public Sub DeleteCaseInvestigators(CaseInvestigationID As Integer) Implements IVendorDataService.DeleteCaseInvestigators
+        Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID).ForEach(Sub(i) Table(Of CaseInvestigator).Remove(i.ID))
+    End Sub
+
 End Class

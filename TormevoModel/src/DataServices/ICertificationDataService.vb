@@ -63,6 +63,12 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer
 
+        <OperationContract()>
+        Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation)
+
+        <OperationContract()>
+        Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer
+
     End Interface
 
 End Namespace

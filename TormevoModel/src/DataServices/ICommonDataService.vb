@@ -37,6 +37,16 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCounties() As List(Of County)
 
+        <OperationContract()>
+        Function SaveCommentThread(CommentThread As CommentThread) As Integer
+
+        ''' <summary>Saves the comments; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveComments(Comments As List(Of Comment)) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
     End Interface
 
 End Namespace

@@ -88,6 +88,13 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteCorporateBankInfo(ID As Integer)
 
+        <OperationContract()>
+        Function SaveCaseInvestigator(CaseInvestigator As CaseInvestigator) As Integer
+
+        ''' <summary>Removes every investigator of the investigation.</summary>
+        <OperationContract()>
+        Sub DeleteCaseInvestigators(CaseInvestigationID As Integer)
+
     End Interface
 
 End Namespace

@@ -9,12 +9,26 @@ Namespace Tormevo.Model
         Public Property CardHolderName As String
         Public Property CardIssuance As CardIssuance
         Public Property CardNumberAsReturnedByEBTSystem As String
-        Public Property DeactivateIDCard As String
         Public Property DeactivateReason As Lookup.DeactivateReason
         Public Property Family As Family
         Public Property FamilyID As Integer
         Public Property InventoryTransaction As Object
         Public Property lkDeactivateReasonID As Integer
+
+        Public Function GetIDCardDeactivationsByFamily(FamilyID As Integer) As List(Of CardDeactivation)
+            Return DataServicesFactory.GetCertificationDataService().GetCardDeactivations(FamilyID, Nothing)
+        End Function
+
+        Public Function GetIDCardDeactivationsByFosterIndividualID(FosterIndividualID As Integer) As List(Of CardDeactivation)
+            Return DataServicesFactory.GetCertificationDataService().GetCardDeactivations(Nothing, FosterIndividualID)
+        End Function
+
+        ''' <summary>Deactivates the issued ID card (of the family, or of the foster child); returns the deactivation saved.</summary>
+        Public Function DeactivateIDCard(CardIssuance As CardIssuance, IsFoster As Boolean, FosterIndividual As Individual) As CardDeactivation
+            Dim deactivation As New CardDeactivation With {.CardIssuance = CardIssuance, .FamilyID = CardIssuance.FamilyID, .CardHolderName = If(IsFoster AndAlso FosterIndividual IsNot Nothing, FosterIndividual.FullName, CardIssuance.CardHolderName)}
+            deactivation.ID = DataServicesFactory.GetCertificationDataService().SaveCardDeactivation(deactivation)
+            Return deactivation
+        End Function
 
     End Class
 

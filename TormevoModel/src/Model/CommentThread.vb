@@ -9,6 +9,23 @@ Namespace Tormevo.Model
         Public Property Comments As List(Of Comment)
         Public Property DisplayComment As String
 
+        ''' <summary>Saves the thread; returns its ID (0 when it was not saved).</summary>
+        Public Function AddOrUpdateCommentThread() As Integer
+            ID = DataServicesFactory.GetCommonDataservice().SaveCommentThread(Me)
+            Return ID
+        End Function
+
+        ''' <summary>Saves the comments into this thread; with Reload, Comments is read back from the server.</summary>
+        Public Function AddOrUpdateComments(CommentsToSave As List(Of Comment), Reload As Boolean) As Boolean
+            CommentsToSave.ForEach(Sub(c) c.CommentThreadID = ID)
+            Dim ids As List(Of Integer) = DataServicesFactory.GetCommonDataservice().SaveComments(CommentsToSave)
+            For i As Integer = 0 To CommentsToSave.Count - 1
+                CommentsToSave(i).ID = ids(i)
+            Next
+            If Reload Then Comments = DataServicesFactory.GetCommonDataservice().GetComments(ID)
+            Return True
+        End Function
+
     End Class
 
 End Namespace

@@ -69,6 +69,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCardIssuance(CardIssuance)
         End Function
 
+        Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of Model.CardDeactivation) Implements Model.ICertificationDataService.GetCardDeactivations
+            Return Service.GetCardDeactivations(FamilyID, FosterIndividualID)
+        End Function
+
+        Public Function SaveCardDeactivation(CardDeactivation As Model.CardDeactivation) As Integer Implements Model.ICertificationDataService.SaveCardDeactivation
+            Return Service.SaveCardDeactivation(CardDeactivation)
+        End Function
+
     End Class
 
 End Namespace

@@ -44,6 +44,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetCounties()
         End Function
 
+        Public Function SaveCommentThread(CommentThread As Model.CommentThread) As Integer Implements Model.ICommonDataService.SaveCommentThread
+            Return Service.SaveCommentThread(CommentThread)
+        End Function
+
+        Public Function SaveComments(Comments As List(Of Model.Comment)) As List(Of Integer) Implements Model.ICommonDataService.SaveComments
+            Return Service.SaveComments(Comments)
+        End Function
+
+        Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.ICommonDataService.GetComments
+            Return Service.GetComments(CommentThreadID)
+        End Function
+
     End Class
 
 End Namespace

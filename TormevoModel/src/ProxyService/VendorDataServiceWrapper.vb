@@ -108,6 +108,14 @@ Namespace Tormevo.ProxyService
             Service.DeleteCorporateBankInfo(ID)
         End Sub
 
+        Public Function SaveCaseInvestigator(CaseInvestigator As Model.CaseInvestigator) As Integer Implements Model.IVendorDataService.SaveCaseInvestigator
+            Return Service.SaveCaseInvestigator(CaseInvestigator)
+        End Function
+
+        Public Sub DeleteCaseInvestigators(CaseInvestigationID As Integer) Implements Model.IVendorDataService.DeleteCaseInvestigators
+            Service.DeleteCaseInvestigators(CaseInvestigationID)
+        End Sub
+
     End Class
 
 End Namespace
