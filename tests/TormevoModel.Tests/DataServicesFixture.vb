@@ -84,6 +84,16 @@ Public Class DataServicesClient
         Return FiscalYear.GetCurrent(YearType)?.Description
     End Function
 
+    ''' <summary>Opens two case files for the WIC ID and closes the first; answers "active numbers | closed numbers".</summary>
+    Public Function OpenTwoCaseFilesAndCloseOne(WICID As Integer) As String
+        Dim first As CaseFile = CaseFile.CreateCaseFile(WICID)
+        Dim second As CaseFile = CaseFile.CreateCaseFile(WICID)
+        first.DateClosed = Date.Today
+        DataServicesFactory.GetVendorDataservice().SaveCaseFile(first)
+        Dim numbers = Function(status As String) String.Join(",", CaseFile.GetCaseFiles("", Nothing, status, WICID.ToString(), 0).Select(Function(c) c.CaseFileNumber - first.CaseFileNumber))
+        Return numbers("Active") & "|" & numbers("Closed")
+    End Function
+
     ' b5
 
     ''' <summary>Saves a new family through the model (as a guardian update does); returns its ID.</summary>

@@ -32,4 +32,9 @@ Public Class SignInTests
         Assert.Equal("FFY now", m_Client.CurrentFiscalYear(YearTypeEnum.Federal, "FFY now", YearTypeEnum.FFY))
     End Sub
 
+    <Fact>
+    Public Sub CaseFilesAreNumberedInTurnAndFoundByStatus()
+        Assert.Equal("1|0", m_Client.OpenTwoCaseFilesAndCloseOne(4711))
+    End Sub
+
 End Class
