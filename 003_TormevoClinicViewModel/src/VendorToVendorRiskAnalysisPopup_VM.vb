@@ -392,11 +392,11 @@ Public Class VendorToVendorRiskAnalysisPopup
     Me.VendorID = VendorID
     ' If the analysis is not found, every value keeps its default: the dates are Nothing, the
     ' flags are False, and the total and rows are Nothing.
-    Dim RiskAnalysis = VendorRiskAnalysis.GetVendorRiskAnalysisByID(VendorRiskAnalysisID)
+    Dim RiskAnalysis = Model.VendorRiskAnalysis.GetVendorRiskAnalysisByID(VendorRiskAnalysisID)
     If RiskAnalysis IsNot Nothing Then
       StartDate = RiskAnalysis.StartDate
       EndDate = RiskAnalysis.EndDate
-      Dim RiskSetting = VendorRiskAnalysis.GetRiskSettings(RiskAnalysis.VendorRiskAnalysisSettingsID, RiskCodeFormat)
+      Dim RiskSetting = Model.VendorRiskAnalysis.GetRiskSettings(RiskAnalysis.VendorRiskAnalysisSettingsID, RiskCodeFormat)
       If RiskSetting IsNot Nothing Then
         ' The colon is added only in popup mode. The inline label takes the bare setting name.
         TotalRiskName = RiskSetting.TotalHighRiskAssessmentName & If(IsPopup, ":", String.Empty)
@@ -404,7 +404,7 @@ Public Class VendorToVendorRiskAnalysisPopup
       End If
       ' This is the store's own record within the analysis. The flags and
       ' VendorToVendorRiskAnalysisID are set only when it exists, otherwise the ID stays 0.
-      Dim VendorToVendorRiskAnalysis = VendorRiskAnalysis.GetVendorToVendorRiskAnalysisByRiskAnalysisID(VendorRiskAnalysisID, VendorID)
+      Dim VendorToVendorRiskAnalysis = Model.VendorRiskAnalysis.GetVendorToVendorRiskAnalysisByRiskAnalysisID(VendorRiskAnalysisID, VendorID)
       If VendorToVendorRiskAnalysis IsNot Nothing Then
         VendorToVendorRiskAnalysisID = VendorToVendorRiskAnalysis.ID
         HighRisk = VendorToVendorRiskAnalysis.HighRiskFlag

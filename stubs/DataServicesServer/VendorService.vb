@@ -103,4 +103,87 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+    ' --- b3 ---
+    Public Function GetVendorBySNAPID(SNAPID As String) As Vendor Implements IVendorDataService.GetVendorBySNAPID
+        Return Table(Of Vendor).Where(Function(v) v.VendorSNAPId = SNAPID).FirstOrDefault()
+    End Function
+
+    Public Function GetVendorLocalAgencies() As List(Of LocalAgency) Implements IVendorDataService.GetVendorLocalAgencies
+        Return Table(Of LocalAgency).All()
+    End Function
+
+    Public Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult) Implements IVendorDataService.SearchVendors
+        Return FindVendors(Filter).Skip(Math.Max(Filter.StartRow - 1, 0)).Take(If(Filter.RecordsPerPage > 0, Filter.RecordsPerPage, Integer.MaxValue)).ToList()
+    End Function
+
+    Public Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer Implements IVendorDataService.GetSearchVendorCount
+        Return FindVendors(Filter).Count
+    End Function
+
+    Public Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?) Implements IVendorDataService.UpdateVendorCommentThreadID
+        Dim v = Table(Of Vendor).Find(VendorID)
+        If v Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        v.CommentThreadID = CommentThreadID
+    End Sub
+
+    Public Function FindDuplicateVendors(PhysicalAddress As Address, VendorID As Integer) As List(Of Vendor) Implements IVendorDataService.FindDuplicateVendors
+        If PhysicalAddress Is Nothing Then Return New List(Of Vendor)
+        Return Table(Of Vendor).Where(Function(v) v.ID <> VendorID AndAlso v.CurrentPhysicalAddress IsNot Nothing AndAlso
+                                                  String.Equals(v.CurrentPhysicalAddress.StreetAddress1, PhysicalAddress.StreetAddress1, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                  v.CurrentPhysicalAddress.ZipCode = PhysicalAddress.ZipCode)
+    End Function
+
+    Public Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation) Implements IVendorDataService.GetHoursOfOperation
+        Return Table(Of HoursOfOperation).Where(Function(h) h.VendorOperationID = VendorOperationID)
+    End Function
+
+    Public Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean) Implements IVendorDataService.SetVendorHighRisk
+        Dim v = Table(Of Vendor).Find(VendorID)
+        If v Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        v.IsHighRisk = IsHighRisk
+    End Sub
+
+    Public Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer Implements IVendorDataService.SaveVendor
+        If Vendor.CurrentVendorOperation IsNot Nothing Then Table(Of VendorOperation).Save(Vendor.CurrentVendorOperation)
+        If Vendor.VendorOwners IsNot Nothing Then Vendor.VendorOwners.ForEach(Sub(o) Table(Of VendorOwner).Save(o))
+        If HoursOfOperations IsNot Nothing AndAlso Vendor.CurrentVendorOperation IsNot Nothing Then
+            For Each h In HoursOfOperations
+                h.VendorOperationID = Vendor.CurrentVendorOperation.ID
+                Table(Of HoursOfOperation).Save(h)
+            Next
+        End If
+        Return Table(Of Vendor).Save(Vendor)
+    End Function
+
+    Public Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer Implements IVendorDataService.SaveVendorRiskAnalysisSetting
+        Return Table(Of VendorRiskAnalysisSetting).Save(Setting)
+    End Function
+
+    Public Function GetVendorRiskAnalysisSetting(ID As Integer?) As VendorRiskAnalysisSetting Implements IVendorDataService.GetVendorRiskAnalysisSetting
+        Return If(ID.HasValue, Table(Of VendorRiskAnalysisSetting).Find(ID.Value), Table(Of VendorRiskAnalysisSetting).All().LastOrDefault())
+    End Function
+
+    Public Function GetVendorRiskAnalysis(ID As Integer) As VendorRiskAnalysis Implements IVendorDataService.GetVendorRiskAnalysis
+        Return Table(Of VendorRiskAnalysis).Find(ID)
+    End Function
+
+    Public Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis Implements IVendorDataService.GetVendorToVendorRiskAnalysis
+        Return Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = VendorID).FirstOrDefault()
+    End Function
+
+    ''' <summary>The vendors the search filter finds (StartRow counts from 1), by name.</summary>
+    Private Shared Function FindVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+        Dim f = Filter
+        Return (From v In Table(Of Vendor).All()
+                Where (String.IsNullOrEmpty(f.VendorName) OrElse (v.Name IsNot Nothing AndAlso v.Name.IndexOf(f.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
+                      (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
+                      (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
+                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID)) AndAlso
+                      (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
+                      (Not f.HighRisk OrElse v.IsHighRisk)
+                Order By v.Name
+                Select New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .WicID = v.WicId, .Name = v.Name, .LocalAgencyID = v.LocalAgencyID, .Parent = v.VendorParent?.Name,
+                                                    .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress, .SNAPID = v.VendorSNAPId}).ToList()
+    End Function
+
 End Class

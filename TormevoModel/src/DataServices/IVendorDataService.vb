@@ -59,6 +59,46 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+        ' --- b3 ---
+        <OperationContract()>
+        Function GetVendorBySNAPID(SNAPID As String) As Vendor
+
+        <OperationContract()>
+        Function GetVendorLocalAgencies() As List(Of LocalAgency)
+
+        <OperationContract()>
+        Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+
+        <OperationContract()>
+        Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer
+
+        <OperationContract()>
+        Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?)
+
+        <OperationContract()>
+        Function FindDuplicateVendors(PhysicalAddress As Address, VendorID As Integer) As List(Of Vendor)
+
+        <OperationContract()>
+        Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation)
+
+        <OperationContract()>
+        Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean)
+
+        <OperationContract()>
+        Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer
+
+        <OperationContract()>
+        Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysisSetting(ID As Integer?) As VendorRiskAnalysisSetting
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysis(ID As Integer) As VendorRiskAnalysis
+
+        <OperationContract()>
+        Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis
+
     End Interface
 
 End Namespace

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property ApplicationId As Integer
         Public Property CurrentPhysicalAddress As Address
         Public Property VendorContactPersons As List(Of VendorContactPerson)
-        Public Property VendorSNAPId As Integer
+        Public Property VendorSNAPId As String
         Public Property LocalAgencyID As Integer
         Public Property IsReAuthorizing As Boolean
         Public Property IsCorporate As Boolean
@@ -28,5 +28,115 @@ Namespace Tormevo.Model
         Public Property VendorStoreType As Lookup.VendorStoreType
         Public Property StoreTypeId As Integer
         Public Property OwnershipTypeId As Integer
+        Public Property VendorParentID As Integer?
+        Public Property VendorStoreTypeID As Integer
+        Public Property VendorOwnershipTypeID As Integer
+        Public Property VendorSortField As String
+        Public Property StateTaxId As String
+        Public Property FederalTaxId As String
+        Public Property FoodPermitNumber As String
+        Public Property Probationable As Boolean
+        Public Property FirstProbationSent As Boolean
+        Public Property SecondProbationSent As Boolean
+        Public Property IsMailingAddressDifferent As Boolean
+        Public Property MailingAddressID As Integer?
+        Public Property Phone As Phone
+        Public Property FaxNumber As Phone
+        Public Property LocalAgency As LocalAgency
+        Public Property VendorOwners As List(Of VendorOwner)
+        Public Property PhysicalAddressHistory As List(Of Address)
+        ''' <summary>Bit 1: communications go to the corporate parent rather than the store.</summary>
+        Public Property ctCommunicationPreferenceID As Integer?
+        Public Property StatusDisplay As String
+        ''' <summary>Name of the corporate parent.</summary>
+        Public Property Parent As String
+        Public Property ContactEmailAddress As String
+        Public Property ParentEmailAddress As String
+        Public Property MailingAddress1 As String
+        Public Property MailingAddress2 As String
+        Public Property MailingCity As String
+        Public Property MailingStateAbbreviation As String
+        Public Property MailingZipCode As String
+        Public Property ParentAddress1 As String
+        Public Property ParentAddress2 As String
+        Public Property ParentCity As String
+        Public Property ParentMailingStateAbbreviation As String
+        Public Property ParentZipCode As String
+
+        Public Shared Function GetVendor(ID As Integer) As Vendor
+            Return DataServicesFactory.GetVendorDataservice().GetVendor(ID)
+        End Function
+
+        ''' <summary>The vendor whose current WIC ID is WicID; Nothing when there is none.</summary>
+        Public Shared Function GetVendorByWicID(WicID As String) As Vendor
+            Return DataServicesFactory.GetVendorDataservice().SearchVendorByID(WicID, False).FirstOrDefault()
+        End Function
+
+        Public Shared Function GetVendorBySNAPID(SNAPID As String) As Vendor
+            Return DataServicesFactory.GetVendorDataservice().GetVendorBySNAPID(SNAPID)
+        End Function
+
+        ''' <summary>The vendor's latest WIC ID history row made from FromDate through ToDate (any date when not given).</summary>
+        Public Shared Function GetVendorWIC(VendorID As Integer, Optional FromDate As Date? = Nothing, Optional ToDate As Date? = Nothing) As VendorWICIdHistory
+            Return DataServicesFactory.GetVendorDataservice().GetVendorWicIdHistory(VendorID, FromDate, ToDate).LastOrDefault()
+        End Function
+
+        Public Shared Function GetVendorOwners(VendorID As Integer) As List(Of VendorOwner)
+            Dim v = GetVendor(VendorID)
+            Return If(v?.VendorOwners, New List(Of VendorOwner))
+        End Function
+
+        Public Shared Function GetLocalAgencies() As List(Of LocalAgency)
+            Return DataServicesFactory.GetVendorDataservice().GetVendorLocalAgencies()
+        End Function
+
+        Public Shared Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchVendors(Filter)
+        End Function
+
+        ''' <summary>How many vendors the filter finds, all pages together.</summary>
+        Public Shared Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetSearchVendorCount(Filter)
+        End Function
+
+        Public Shared Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?)
+            DataServicesFactory.GetVendorDataservice().UpdateVendorCommentThreadID(VendorID, CommentThreadID)
+        End Sub
+
+        ''' <summary>True when another vendor already has this vendor's SNAP ID.</summary>
+        Public Function SNAPIDCheck() As Boolean
+            Dim other = GetVendorBySNAPID(VendorSNAPId)
+            Return other IsNot Nothing AndAlso other.ID <> ID
+        End Function
+
+        ''' <summary>The other vendors at the same street address and ZIP code.</summary>
+        Public Function FindDuplicateVendors(PhysicalAddress As Address) As List(Of Vendor)
+            Return DataServicesFactory.GetVendorDataservice().FindDuplicateVendors(PhysicalAddress, ID)
+        End Function
+
+        Public Function GetVendorPhysicalAddress(VendorID As Integer) As Address
+            Return GetVendor(VendorID)?.CurrentPhysicalAddress
+        End Function
+
+        Public Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation)
+            Return DataServicesFactory.GetVendorDataservice().GetHoursOfOperation(VendorOperationID)
+        End Function
+
+        Public Sub ResetHighRisk()
+            IsHighRisk = False
+            DataServicesFactory.GetVendorDataservice().SetVendorHighRisk(ID, False)
+        End Sub
+
+        ''' <summary>
+        ''' Saves the vendor with its operation, hours and owners; a new vendor (ID 0) gets its ID.
+        ''' </summary>
+        Public Sub Save(VendorStatus As Integer, PhysicalAddress As Address, Operation As VendorOperation, HoursOfOperations As List(Of HoursOfOperation),
+                        Owners As List(Of VendorOwner), VendorToVendorOwners As List(Of VendorToVendorOwner), OperationToStates As List(Of VendorOperationToState),
+                        SlotOverrideRequired As Boolean, SlotOverrideAuthorized As Boolean, AssessmentAnswers As List(Of AssessmentAnswer))
+            CurrentPhysicalAddress = PhysicalAddress
+            VendorOwners = Owners
+            CurrentVendorOperation = Operation
+            ID = DataServicesFactory.GetVendorDataservice().SaveVendor(Me, HoursOfOperations)
+        End Sub
     End Class
 End Namespace

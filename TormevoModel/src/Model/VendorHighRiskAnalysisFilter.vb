@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property GeographicAreaIDs As List(Of Integer)
         Public Property StoreTypeIDs As List(Of Integer)
         Public Property FormulaSupplierIDs As List(Of Integer)
-        Public Property Settings As String
+        Public Property Settings As VendorRiskAnalysisSetting
         Public Property FoodInstrumentTypeIDs As List(Of Integer)
         Public Property ExcludeVendorStatusIDs As List(Of Integer)
     End Class

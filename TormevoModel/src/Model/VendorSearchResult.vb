@@ -26,5 +26,11 @@ Namespace Tormevo.Model
         Public Property EventID As Integer
         Public Property Attended As Boolean
         Public Property Registered As Boolean
+        Public Property Address1 As String
+        Public Property City As String
+        Public Property StateName As String
+        Public Property ZipCode As String
+        Public Property GeographicAreaID As Integer?
+        Public Property SNAPID As String
     End Class
 End Namespace

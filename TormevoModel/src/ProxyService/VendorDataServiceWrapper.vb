@@ -75,6 +75,59 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' --- b3 ---
+        Public Function GetVendorBySNAPID(SNAPID As String) As Model.Vendor Implements Model.IVendorDataService.GetVendorBySNAPID
+            Return Service.GetVendorBySNAPID(SNAPID)
+        End Function
+
+        Public Function GetVendorLocalAgencies() As List(Of Model.LocalAgency) Implements Model.IVendorDataService.GetVendorLocalAgencies
+            Return Service.GetVendorLocalAgencies()
+        End Function
+
+        Public Function SearchVendors(Filter As Model.VendorSearchFilter) As List(Of Model.VendorSearchResult) Implements Model.IVendorDataService.SearchVendors
+            Return Service.SearchVendors(Filter)
+        End Function
+
+        Public Function GetSearchVendorCount(Filter As Model.VendorSearchFilter) As Integer Implements Model.IVendorDataService.GetSearchVendorCount
+            Return Service.GetSearchVendorCount(Filter)
+        End Function
+
+        Public Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?) Implements Model.IVendorDataService.UpdateVendorCommentThreadID
+            Service.UpdateVendorCommentThreadID(VendorID, CommentThreadID)
+        End Sub
+
+        Public Function FindDuplicateVendors(PhysicalAddress As Model.Address, VendorID As Integer) As List(Of Model.Vendor) Implements Model.IVendorDataService.FindDuplicateVendors
+            Return Service.FindDuplicateVendors(PhysicalAddress, VendorID)
+        End Function
+
+        Public Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of Model.HoursOfOperation) Implements Model.IVendorDataService.GetHoursOfOperation
+            Return Service.GetHoursOfOperation(VendorOperationID)
+        End Function
+
+        Public Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean) Implements Model.IVendorDataService.SetVendorHighRisk
+            Service.SetVendorHighRisk(VendorID, IsHighRisk)
+        End Sub
+
+        Public Function SaveVendor(Vendor As Model.Vendor, HoursOfOperations As List(Of Model.HoursOfOperation)) As Integer Implements Model.IVendorDataService.SaveVendor
+            Return Service.SaveVendor(Vendor, HoursOfOperations)
+        End Function
+
+        Public Function SaveVendorRiskAnalysisSetting(Setting As Model.VendorRiskAnalysisSetting) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysisSetting
+            Return Service.SaveVendorRiskAnalysisSetting(Setting)
+        End Function
+
+        Public Function GetVendorRiskAnalysisSetting(ID As Integer?) As Model.VendorRiskAnalysisSetting Implements Model.IVendorDataService.GetVendorRiskAnalysisSetting
+            Return Service.GetVendorRiskAnalysisSetting(ID)
+        End Function
+
+        Public Function GetVendorRiskAnalysis(ID As Integer) As Model.VendorRiskAnalysis Implements Model.IVendorDataService.GetVendorRiskAnalysis
+            Return Service.GetVendorRiskAnalysis(ID)
+        End Function
+
+        Public Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As Model.VendorToVendorRiskAnalysis Implements Model.IVendorDataService.GetVendorToVendorRiskAnalysis
+            Return Service.GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID, VendorID)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,98 @@
+''' <summary>
+''' The vendor shell: the vendor open in Vendor Management (kept from CurrentVendorChangedEvent),
+''' the state the vendor screens hand on to each other, and their redirects, which go through
+''' VendorNavigationManager as VendorServicesNavigateEvent.
+''' </summary>
+Public NotInheritable Class VendorShell
+
+    Private Sub New()
+    End Sub
+
+    Shared Sub New()
+        EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Subscribe(Sub(v) CurrentVendor = v, True)
+    End Sub
+
+    Public Shared Property CurrentVendor As Model.Vendor
+
+    ''' <summary>Set by a screen whose outcome the vendor is to be told of; the navigation bar then offers the communication.</summary>
+    Public Shared Property NotifyVendor As Boolean
+
+    ''' <summary>The violations being assessed, handed to VendorViolationChoices.</summary>
+    Public Shared Property AssessingViolations As AssessingViolations
+
+    Public Shared Property WorkingWICTask As Model.WICTask
+
+    Public Shared ReadOnly Property HasPeerGroupAssignment As Boolean
+        Get
+            Return CurrentVendor IsNot Nothing AndAlso Model.Vendor.GetCurrentPeerGroupAssignment(CurrentVendor.ID) IsNot Nothing
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CanNavigateToVendorCommunication As Boolean
+        Get
+            Return CurrentVendor IsNot Nothing
+        End Get
+    End Property
+
+    Public Shared Sub ShowNoPeerGroupAssignmentMessage()
+        EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(New StatusMessageEventArgs(StringTable.PriceSurvey.InformationalMessages.NoPeerGroupsSetup, StatusMessageTypeEnum.Informational))
+    End Sub
+
+    Private Shared Sub Navigate(View As String, Optional ViewModel As Object = Nothing)
+        EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = View, .ViewModel = ViewModel})
+    End Sub
+
+    ''' <summary>Opens the folder of the vendor of that ID, or of the current vendor when none is given.</summary>
+    Public Shared Sub RedirectToFolder(Optional VendorID As Integer? = Nothing)
+        If VendorID.HasValue Then
+            EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Publish(Model.Vendor.GetVendor(VendorID.Value))
+        End If
+        Navigate("VendorFolder")
+    End Sub
+
+    ''' <summary>Reloads the current vendor, so the header and folder show what was just saved.</summary>
+    Public Shared Sub RefreshVendor()
+        If CurrentVendor Is Nothing Then Return
+        EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Publish(Model.Vendor.GetVendor(CurrentVendor.ID))
+    End Sub
+
+    ''' <summary>Clears the current vendor's high-risk flag and reloads it.</summary>
+    Public Shared Sub ResetHighRisk()
+        If CurrentVendor Is Nothing Then Return
+        CurrentVendor.ResetHighRisk()
+        RefreshVendor()
+    End Sub
+
+    Public Shared Sub NavigateBack(Parameter As Object)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)().Publish(Parameter)
+    End Sub
+
+    Public Shared Sub RedirectToInvestigation(InvestigationID As Integer?)
+        Navigate("VendorInvestigation", If(InvestigationID.HasValue, New VendorInvestigation(Model.Investigation.GetInvestigation(InvestigationID.Value)), Nothing))
+    End Sub
+
+    ''' <summary>Starts assessing violations for the investigation, triggered by Base.</summary>
+    Public Shared Sub RedirectToViolationAssessment(InvestigationID As Integer?, Base As Model.IViolationTriggeringEvent)
+        AssessingViolations = New AssessingViolations With {.ViolationTriggeringEvent = Base}
+        Navigate("VendorViolationChoices", New VendorViolationChoices(False))
+    End Sub
+
+    Public Shared Sub RedirectToVendorTrainingEventDetails(Meeting As Object)
+        Navigate("VendorTrainingEventDetails", Meeting)
+    End Sub
+
+    Public Shared Sub RedirectToFoodBasketAnalysis(FoodBasketAnalysisID As Integer?)
+        Navigate("FoodBasketAnalysis", FoodBasketAnalysisID)
+    End Sub
+
+    ''' <summary>Opens the food basket analyses; False when the current vendor has no peer group assignment to analyse.</summary>
+    Public Shared Function RedirectToFoodBasketAnalyses() As Boolean
+        If Not HasPeerGroupAssignment Then
+            ShowNoPeerGroupAssignmentMessage()
+            Return False
+        End If
+        Navigate("FoodBasketAnalyses", New FoodBasketAnalyses())
+        Return True
+    End Function
+
+End Class
