@@ -1111,7 +1111,7 @@ Public Class CreateCustomerServiceIssue
                 Dim contactPhone As Phone = Nothing
                 ' The flagged primary contact person wins. Owners are consulted only when no
                 ' contact person is flagged primary.
-                Dim primaryContactPerson As VendorContactPerson = (From _Item In m_SelectedReportedByVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
+                Dim primaryContactPerson As Model.VendorContactPerson = (From _Item In m_SelectedReportedByVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
                 If (primaryContactPerson Is Nothing) Then
                     Dim vendorOwners As List(Of VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedByVendor.ID)
                     If (vendorOwners IsNot Nothing) Then
@@ -1364,7 +1364,7 @@ Public Class CreateCustomerServiceIssue
                 Dim contactPhone As Phone = Nothing
                 ' The contact rules match the reporter version, but this returns Nothing
                 ' rather than empty.
-                Dim primaryContactPerson As VendorContactPerson = (From _Item In m_SelectedReportedAboutVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
+                Dim primaryContactPerson As Model.VendorContactPerson = (From _Item In m_SelectedReportedAboutVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
                 If (primaryContactPerson Is Nothing) Then
                     Dim vendorOwners As List(Of VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedAboutVendor.ID)
                     If (vendorOwners IsNot Nothing) Then

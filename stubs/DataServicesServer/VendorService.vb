@@ -186,4 +186,48 @@ Public Class VendorService
                                                     .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress, .SNAPID = v.VendorSNAPId}).ToList()
     End Function
 
+    Public Function SaveVendorOperation(Operation As VendorOperation) As Integer Implements IVendorDataService.SaveVendorOperation
+        Return Table(Of VendorOperation).Save(Operation)
+    End Function
+
+    Public Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent) Implements IVendorDataService.GetVendorEvents
+        Return Table(Of VendorEvent).Where(Function(e) e.VendorID = VendorID AndAlso e.EventType = EventType AndAlso
+                                                       (Not StartDate.HasValue OrElse e.EventDate >= StartDate.Value) AndAlso
+                                                       (Not EndDate.HasValue OrElse e.EventDate <= EndDate.Value))
+    End Function
+
+    Public Function GetVendorParent(ID As Integer) As VendorParent Implements IVendorDataService.GetVendorParent
+        Return Table(Of VendorParent).Find(ID)
+    End Function
+
+    Public Sub DeleteUnapprovedAndUnassociatedVendorParents() Implements IVendorDataService.DeleteUnapprovedAndUnassociatedVendorParents
+        For Each p In Table(Of VendorParent).Where(Function(vp) Not vp.IsApproved AndAlso Not Table(Of Vendor).All().Any(Function(v) v.VendorParentID = vp.ID))
+            Table(Of VendorParent).Remove(p.ID)
+        Next
+    End Sub
+
+    Public Function SaveVendorParent(Parent As VendorParent) As VendorParent Implements IVendorDataService.SaveVendorParent
+        If Parent.VendorContactPersons IsNot Nothing Then Parent.VendorContactPersons.ForEach(Sub(c) Table(Of VendorContactPerson).Save(c))
+        Table(Of VendorParent).Save(Parent)
+        If Parent.VendorParentOwners IsNot Nothing Then
+            For Each o In Parent.VendorParentOwners
+                o.VendorParentID = Parent.ID
+                Table(Of VendorParentOwner).Save(o)
+            Next
+        End If
+        Return Parent
+    End Function
+
+    Public Sub DeleteVendorContactPerson(ID As Integer) Implements IVendorDataService.DeleteVendorContactPerson
+        Table(Of VendorContactPerson).Remove(ID)
+    End Sub
+
+    Public Sub DeleteVendorParentOwner(ID As Integer) Implements IVendorDataService.DeleteVendorParentOwner
+        Table(Of VendorParentOwner).Remove(ID)
+    End Sub
+
+    Public Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer Implements IVendorDataService.SaveVendorParentOwner
+        Return Table(Of VendorParentOwner).Save(Owner)
+    End Function
+
 End Class

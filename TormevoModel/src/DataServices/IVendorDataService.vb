@@ -99,6 +99,30 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis
 
+        <OperationContract()>
+        Function SaveVendorOperation(Operation As VendorOperation) As Integer
+
+        <OperationContract()>
+        Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+
+        <OperationContract()>
+        Function GetVendorParent(ID As Integer) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteUnapprovedAndUnassociatedVendorParents()
+
+        <OperationContract()>
+        Function SaveVendorParent(Parent As VendorParent) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteVendorContactPerson(ID As Integer)
+
+        <OperationContract()>
+        Sub DeleteVendorParentOwner(ID As Integer)
+
+        <OperationContract()>
+        Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer
+
     End Interface
 
 End Namespace

@@ -138,5 +138,10 @@ Namespace Tormevo.Model
             CurrentVendorOperation = Operation
             ID = DataServicesFactory.GetVendorDataservice().SaveVendor(Me, HoursOfOperations)
         End Sub
+
+        ''' <summary>The vendor's events of that type dated from StartDate through EndDate (either end open when not given).</summary>
+        Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+            Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
+        End Function
     End Class
 End Namespace

@@ -18,5 +18,9 @@ Namespace Tormevo.Model
         Public Property PersonID As Integer
         Public Property PhoneID As Integer
         Public Property VendorID As Integer
+        ''' <summary>True until the contact is first saved.</summary>
+        Public Property IsNew As Boolean
+        ''' <summary>Tells unsaved contacts apart while they have no ID.</summary>
+        Public Property TempIDForNew As Guid
     End Class
 End Namespace

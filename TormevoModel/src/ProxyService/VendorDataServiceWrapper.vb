@@ -128,6 +128,38 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID, VendorID)
         End Function
 
+        Public Function SaveVendorOperation(Operation As Model.VendorOperation) As Integer Implements Model.IVendorDataService.SaveVendorOperation
+            Return Service.SaveVendorOperation(Operation)
+        End Function
+
+        Public Function GetVendorEvents(VendorID As Integer, EventType As Model.VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of Model.VendorEvent) Implements Model.IVendorDataService.GetVendorEvents
+            Return Service.GetVendorEvents(VendorID, EventType, StartDate, EndDate)
+        End Function
+
+        Public Function GetVendorParent(ID As Integer) As Model.VendorParent Implements Model.IVendorDataService.GetVendorParent
+            Return Service.GetVendorParent(ID)
+        End Function
+
+        Public Sub DeleteUnapprovedAndUnassociatedVendorParents() Implements Model.IVendorDataService.DeleteUnapprovedAndUnassociatedVendorParents
+            Service.DeleteUnapprovedAndUnassociatedVendorParents()
+        End Sub
+
+        Public Function SaveVendorParent(Parent As Model.VendorParent) As Model.VendorParent Implements Model.IVendorDataService.SaveVendorParent
+            Return Service.SaveVendorParent(Parent)
+        End Function
+
+        Public Sub DeleteVendorContactPerson(ID As Integer) Implements Model.IVendorDataService.DeleteVendorContactPerson
+            Service.DeleteVendorContactPerson(ID)
+        End Sub
+
+        Public Sub DeleteVendorParentOwner(ID As Integer) Implements Model.IVendorDataService.DeleteVendorParentOwner
+            Service.DeleteVendorParentOwner(ID)
+        End Sub
+
+        Public Function SaveVendorParentOwner(Owner As Model.VendorParentOwner) As Integer Implements Model.IVendorDataService.SaveVendorParentOwner
+            Return Service.SaveVendorParentOwner(Owner)
+        End Function
+
     End Class
 
 End Namespace
