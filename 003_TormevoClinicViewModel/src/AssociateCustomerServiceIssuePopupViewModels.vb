@@ -295,7 +295,7 @@ Public Class AssociateCustomerServiceIssuePopup
                                     End If
                                 End If
                             ElseIf reportedBy.VendorID.HasValue Then
-                                Dim reportedByVendor = Vendor.GetVendor(reportedBy.VendorID.Value)
+                                Dim reportedByVendor = Model.Vendor.GetVendor(reportedBy.VendorID.Value)
                                 If Not reportedByVendor Is Nothing Then
                                     ' A vendor whose current authorization status ID is 1 is shown
                                     ' by WicId. Any other status shows its ApplicationId under the
@@ -334,7 +334,7 @@ Public Class AssociateCustomerServiceIssuePopup
                                     End If
                                 End If
                             ElseIf complainee.VendorID.HasValue Then
-                                Dim complaineeVendor = Vendor.GetVendor(complainee.VendorID.Value)
+                                Dim complaineeVendor = Model.Vendor.GetVendor(complainee.VendorID.Value)
                                 If Not complaineeVendor Is Nothing Then
                                     If complaineeVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1 Then
                                         customerServiceIssueVM.IssueReportedAbout = String.Format("Vendor ID: {0};  {1}", complaineeVendor.WicId, complaineeVendor.Name)

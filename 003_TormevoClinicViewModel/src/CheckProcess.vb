@@ -233,9 +233,9 @@ Public Class CheckProcess
         ' Vendor data is looked up only when VendorID has a value. Otherwise the name and id
         ' stay empty and the address stays Nothing.
         If (Not FoodInstrument.VendorID Is Nothing) Then
-            Dim selectedVendor As Vendor = Vendor.GetVendor(FoodInstrument.VendorID.Value)
+            Dim selectedVendor As Model.Vendor = Model.Vendor.GetVendor(FoodInstrument.VendorID.Value)
             vendorName = selectedVendor.Name
-            vendorId = Vendor.GetVendorWIC(FoodInstrument.VendorID.Value, Nothing, Nothing).VendorWICId
+            vendorId = Model.Vendor.GetVendorWIC(FoodInstrument.VendorID.Value, Nothing, Nothing).VendorWICId
             vendorAddress = selectedVendor.GetVendorPhysicalAddress(FoodInstrument.VendorID.Value)
         End If
 

@@ -13,7 +13,7 @@ Public Class DietaryContactContent
 #Region " Properties"
     Private m_INPS As List(Of INP)
     Private m_QuestionFlowDocumentReader As QuestionFlowDocumentReader
-    Private m_DietaryContact As DietaryContact
+    Private m_DietaryContact As Model.DietaryContact
     Private m_IsWoman As Boolean
     Private m_Woman As Woman
     Private m_Application As Tormevo.Model.Application
@@ -30,7 +30,7 @@ Public Class DietaryContactContent
 
 #End Region
 
-    Sub New(ByVal DietaryContact As DietaryContact, Optional ByVal ScanningDialogsVM As ScanningDialogsControlVM = Nothing)
+    Sub New(ByVal DietaryContact As Model.DietaryContact, Optional ByVal ScanningDialogsVM As ScanningDialogsControlVM = Nothing)
         Dim lWic As WicCategory
         Dim lChild As Child
 

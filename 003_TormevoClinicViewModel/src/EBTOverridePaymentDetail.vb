@@ -252,7 +252,7 @@ Public Class EBTOverridePaymentDetail
     Public ReadOnly Property VendorWICID As String
         Get
             ' The vendor WIC record is looked up again on every read.
-            Dim VendorWic = Vendor.GetVendorWIC(m_EBTRedemptionTransaction.VendorID, Nothing, Nothing)
+            Dim VendorWic = Model.Vendor.GetVendorWIC(m_EBTRedemptionTransaction.VendorID, Nothing, Nothing)
             If (VendorWic IsNot Nothing) Then
                 Return VendorWic.VendorWICId
             Else

@@ -12,7 +12,7 @@ Public Class FoodInstrumentHelperVM
 #Region " Private Data Members "
     Private m_FoodInstrument As FoodInstrument
     Private m_IsSelected As Boolean
-    Private m_Vendor As Vendor
+    Private m_Vendor As Model.Vendor
     Private m_VoidedDate As DateTime?
     Private m_VoidReason As String
     Private m_FIVoid As FoodInstrumentVoid
@@ -225,7 +225,7 @@ Public Class FoodInstrumentHelperVM
         End Set
     End Property
 
-    Public ReadOnly Property Vendor() As Vendor
+    Public ReadOnly Property Vendor() As Model.Vendor
         Get
             If m_FoodInstrument.VendorID.HasValue Then
                 ' Fetched once per helper. Setting VendorID afterwards does not reload it, so

@@ -218,7 +218,7 @@ Public Class FoodItemInformationOverrideTool
 
     Public ReadOnly Property VendorWICID As String
         Get
-            Dim _vendorwic As VendorWICIdHistory = Vendor.GetVendorWIC(m_EBTRedemptionTransaction.VendorID, Nothing, Nothing)
+            Dim _vendorwic As VendorWICIdHistory = Model.Vendor.GetVendorWIC(m_EBTRedemptionTransaction.VendorID, Nothing, Nothing)
             If _vendorwic IsNot Nothing Then
                 Return _vendorwic.VendorWICId
             End If

@@ -313,7 +313,7 @@ End Sub
         Dim quests As List(Of AssessmentQuestion) = New List(Of AssessmentQuestion)
         ' Only questions of type 3 belong to this survey. SortOrder fixes their order both on
         ' screen and in the exported worksheet.
-        quests = DietaryContact.GetAllActiveAssessmentQuestions().Where(Function(_questions) _questions.ctAssessmentQuestionTypeID = 3).OrderBy(Function(_questions) _questions.SortOrder).ToList()
+        quests = Model.DietaryContact.GetAllActiveAssessmentQuestions().Where(Function(_questions) _questions.ctAssessmentQuestionTypeID = 3).OrderBy(Function(_questions) _questions.SortOrder).ToList()
 
         If quests IsNot Nothing AndAlso quests.Count > 0 Then
             Dim answers As New List(Of AssessmentAnswer)()

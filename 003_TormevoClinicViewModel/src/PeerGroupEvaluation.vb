@@ -358,7 +358,7 @@ Public Class PeerGroupEvaluation
         ' LoadVendorStats reflect the active settings only after a run.
         m_GroupCriteriaSetting = m_GroupCriteriaSetting.GetActiveSettings
 
-        m_VendorEvaluationsModel = Vendor.GetMassPeerGroupEvalList()
+        m_VendorEvaluationsModel = Model.Vendor.GetMassPeerGroupEvalList()
 
         m_VendorEvaluationsModel = (m_VendorEvaluationsModel.OrderBy(Function(m) m.VendorName)).ToList
 
@@ -579,7 +579,7 @@ Public Class PeerGroupEvaluation
 
         ' The whole model list is sent, including rows the user never saw. Its selection flags
         ' are only as current as the CopyValuesToModel call above.
-        Dim _Success As Boolean = Vendor.MassPeerGroupUpdate(VendorEvaluationsModel)
+        Dim _Success As Boolean = Model.Vendor.MassPeerGroupUpdate(VendorEvaluationsModel)
 
         ' gather the evaluations that were updated
         Dim _updatedevals As List(Of Tormevo.Model.MassPeerGroupEvalItem) = VendorEvaluationsModel.Where(Function(_item) _item.SelectedSuggested Or _item.SelectedNextBest).ToList
@@ -647,13 +647,13 @@ Public Class PeerGroupEvaluation
     Private Sub LoadVendorStats()
         m_VendorItems.Clear()
         m_VendorItems2.Clear()
-        Dim _vendor As New Vendor
+        Dim _vendor As New Model.Vendor
 
         ' The lists are cleared before this check so that deselecting leaves no stale criteria
         ' on screen.
         If SelectedEvaluation Is Nothing Then Exit Sub
 
-        _vendor = Vendor.GetVendor(SelectedEvaluation.VendorID)
+        _vendor = Model.Vendor.GetVendor(SelectedEvaluation.VendorID)
 
         Dim _vendorOper = _vendor.CurrentVendorOperation
 

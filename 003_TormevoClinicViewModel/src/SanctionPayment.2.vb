@@ -527,7 +527,7 @@ Public Class SanctionPayment
     Public ReadOnly Property VendorWICId As String
       Get
         'Vendor Model
-        Return If(Sanction.VendorID.HasValue, Vendor.GetVendorWIC(Sanction.VendorID.Value, Nothing, Nothing).VendorWICId, String.Empty)
+        Return If(Sanction.VendorID.HasValue, Model.Vendor.GetVendorWIC(Sanction.VendorID.Value, Nothing, Nothing).VendorWICId, String.Empty)
       End Get
     End Property
 

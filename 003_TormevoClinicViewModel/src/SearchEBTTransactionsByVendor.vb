@@ -362,7 +362,7 @@ Public Class SearchEBTTransactionsByVendor
     Private Sub OnVendorSearchCommand(ByVal e As Object)
         Dim searchText = m_VendorID
         Dim useLike As Boolean = False
-        Dim foundVendorList As List(Of Vendor) = Nothing
+        Dim foundVendorList As List(Of Model.Vendor) = Nothing
 
         If searchText.IsNullOrEmpty() Then
             ShowVendorSearchPopup()
@@ -392,8 +392,8 @@ Public Class SearchEBTTransactionsByVendor
     End Sub
 
     Private Function FindVendorWithID(vendorWicId As String,
-                              useLike As Boolean) As List(Of Vendor)
-        Dim foundVendorList As List(Of Vendor) = Nothing
+                              useLike As Boolean) As List(Of Model.Vendor)
+        Dim foundVendorList As List(Of Model.Vendor) = Nothing
         foundVendorList = Tormevo.Model.DataServicesFactory.GetVendorDataservice().SearchVendorByID(vendorWicId, useLike)
         Return foundVendorList
     End Function
@@ -462,7 +462,7 @@ Public Class SearchEBTTransactionsByVendor
     Private Function GetVendorIDByVendorWICID() As Integer
         Dim searchText = VendorID
         Dim useLike As Boolean = False
-        Dim foundVendorList As List(Of Vendor) = Nothing
+        Dim foundVendorList As List(Of Model.Vendor) = Nothing
 
         If Not String.IsNullOrEmpty(VendorID) Then
             If Not IsNumeric(searchText.Chars(0)) Then

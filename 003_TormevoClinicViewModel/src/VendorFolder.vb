@@ -20,7 +20,7 @@ Public Class VendorFolder
     ''' Starts as an empty Vendor rather than Nothing, so members that read m_SelectedVendor.ID
     ''' before Initialize assigns the current vendor do not throw.
     ''' </summary>
-    Private m_SelectedVendor As New Vendor
+    Private m_SelectedVendor As New Model.Vendor
 
     Private m_VendorEvents As ObservableCollection(Of VendorEvent)
     Private m_SelectedVendorEvent As VendorEvent
@@ -506,7 +506,7 @@ Public Class VendorFolder
     End Sub
 
     Private Sub CountUniqueParticipants()
-        UniqueParticipantsServed = Vendor.GetUniqueParticipantsServed(m_SelectedVendor.ID).ToString()
+        UniqueParticipantsServed = Model.Vendor.GetUniqueParticipantsServed(m_SelectedVendor.ID).ToString()
     End Sub
 
     Private Sub DoneCountingUniqueParticipants()
@@ -775,10 +775,10 @@ Public Class VendorFolder
         End If
 
 
-        Dim l_CurrentVendor As Vendor = New Vendor
+        Dim l_CurrentVendor As Model.Vendor = New Model.Vendor
         ' The vendor is fetched again after reauthorization begins and is published as the current
         ' vendor before navigating, so the change goes out ahead of the authorization screen.
-        l_CurrentVendor = Vendor.GetVendor(VendorShell.CurrentVendor.ID)
+        l_CurrentVendor = Model.Vendor.GetVendor(VendorShell.CurrentVendor.ID)
         EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.Vendor.CurrentVendorChangedEvent).Publish(l_CurrentVendor)
         EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent).Publish("VendorAuthorization")
     End Sub
@@ -832,7 +832,7 @@ Public Class VendorFolder
         If l_Step = "Pending" Then
             EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent).Publish("VendorAuthorization")
         Else
-            Dim l_Vendor As Vendor = Vendor.GetVendor(VendorShell.CurrentVendor.ID)
+            Dim l_Vendor As Model.Vendor = Model.Vendor.GetVendor(VendorShell.CurrentVendor.ID)
 
             Dim l_VendorAuthorization As VendorAuthorization = VendorAuthorization.GetVendorAuthorization(VendorAuthorizationID)
             Dim l_VendorAuthorizationSteps As List(Of VendorAuthorizationStep) = VendorAuthorization.GetVendorAuthorizationSteps(VendorAuthorizationID)
@@ -911,7 +911,7 @@ Public Class VendorFolder
         'Call Model to set vendor CommentThreadID
         If l_CommentThreadSaveSuccess Then
             m_SelectedVendor.CommentThreadID = ThreadedCommentsVM.CommentThreadID
-            Vendor.UpdateVendorCommentThreadID(m_SelectedVendor.ID, m_SelectedVendor.CommentThreadID)
+            Model.Vendor.UpdateVendorCommentThreadID(m_SelectedVendor.ID, m_SelectedVendor.CommentThreadID)
         End If
 
     End Sub

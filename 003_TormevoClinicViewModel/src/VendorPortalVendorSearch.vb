@@ -52,12 +52,12 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         End Set
     End Property
 
-    Private m_Vendor As Vendor
-    Public Property Vendor() As Vendor
+    Private m_Vendor As Model.Vendor
+    Public Property Vendor() As Model.Vendor
         Get
             Return m_Vendor
         End Get
-        Set(value As Vendor)
+        Set(value As Model.Vendor)
             ' This setter raises no PropertyChanged, so bindings on Vendor do not refresh when it
             ' changes.
             m_Vendor = value
@@ -434,11 +434,11 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
             SNAPID = String.Empty
             ' Every uppercase "V" is removed, not just a leading one, and lowercase "v" is kept;
             ' for example "V1234" is looked up as "1234".
-            m_Vendor = Vendor.GetVendorByWicID(WicID.Replace("V", ""))
+            m_Vendor = Model.Vendor.GetVendorByWicID(WicID.Replace("V", ""))
             m_VendorParent = Nothing
         ElseIf Not String.IsNullOrEmpty(SNAPID) Then
             WicID = String.Empty
-            m_Vendor = Vendor.GetVendorBySNAPID(SNAPID)
+            m_Vendor = Model.Vendor.GetVendorBySNAPID(SNAPID)
             m_VendorParent = Nothing
         Else
             m_Vendor = Nothing

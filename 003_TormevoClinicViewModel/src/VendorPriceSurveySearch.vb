@@ -478,10 +478,10 @@ Public Class VendorPriceSurveySearch
     ''' Opens the price survey specified by the selected search result
     ''' </summary>
     Private Sub OnOpenPriceSurvey(ByVal value As Object)
-        Dim selectedVendor As New Vendor()
+        Dim selectedVendor As New Model.Vendor()
         ' SelectedPriceSurveyResult must be set before this command runs. CanExecute only checks
         ' access, not whether a row is selected.
-        selectedVendor = Vendor.GetVendor(SelectedPriceSurveyResult.VendorID)
+        selectedVendor = Model.Vendor.GetVendor(SelectedPriceSurveyResult.VendorID)
         ' The current-vendor event is published before the survey opens, so the opened screen sees
         ' this survey's vendor as current.
         EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent).Publish(selectedVendor)
@@ -492,8 +492,8 @@ Public Class VendorPriceSurveySearch
         ' GetValueOrDefault turns a missing analysis ID into 0. A row without a food basket
         ' analysis therefore makes this command do nothing.
         If SelectedPriceSurveyResult.FoodBasketAnalysisID.GetValueOrDefault > 0 Then
-            Dim selectedVendor As New Vendor()
-            selectedVendor = Vendor.GetVendor(SelectedPriceSurveyResult.VendorID)
+            Dim selectedVendor As New Model.Vendor()
+            selectedVendor = Model.Vendor.GetVendor(SelectedPriceSurveyResult.VendorID)
             ' As with opening a survey, the vendor is made current before redirecting to the
             ' analysis.
             EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent).Publish(selectedVendor)

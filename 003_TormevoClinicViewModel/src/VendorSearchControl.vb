@@ -777,7 +777,7 @@ Private Property HideUnassignedLocalAgencies As Boolean?
        filter.RecordsPerPage = recordCount
        filter.SortFields = sortFields
 
-       Dim searchResults As List(Of Tormevo.Model.VendorSearchResult) = Vendor.SearchVendors(filter)
+       Dim searchResults As List(Of Tormevo.Model.VendorSearchResult) = Model.Vendor.SearchVendors(filter)
 
        ' Looked up again on every page fetch, so it reflects the user's access at that moment.
        Dim currentUserLocalAgencies As List(Of Integer) = AppUser.LoggedInUser.GetVendorAvailableLocalAgencyIDs(SecurityManager.HasAccess(SecurityItems.LocalAgency))
@@ -796,7 +796,7 @@ Private Property HideUnassignedLocalAgencies As Boolean?
 
    Private Function GetRecordCount(ByVal filter As VendorSearchFilter) As Integer
        ' Every count also updates TotalRecordCount and raises its change notification.
-       TotalRecordCount = Vendor.GetSearchVendorCount(filter)
+       TotalRecordCount = Model.Vendor.GetSearchVendorCount(filter)
        Return TotalRecordCount
 
    End Function

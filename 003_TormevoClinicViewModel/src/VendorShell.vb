@@ -35,7 +35,7 @@ Public NotInheritable Class VendorShell
     End Property
 
     Public Shared Sub ShowNoPeerGroupAssignmentMessage()
-        EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(New StatusMessageEventArgs(StringTable.PriceSurvey.InformationalMessages.NoPeerGroupsSetup, StatusMessageTypeEnum.Informational))
+        EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(New Events.StatusMessageEventArgs(StringTable.PriceSurvey.InformationalMessages.NoPeerGroupsSetup, StatusMessageTypeEnum.Informational))
     End Sub
 
     Private Shared Sub Navigate(View As String, Optional ViewModel As Object = Nothing)
@@ -67,8 +67,9 @@ Public NotInheritable Class VendorShell
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)().Publish(Parameter)
     End Sub
 
+    ''' <summary>Opens the vendor investigation screen; the ID goes as its view model until 003 has a VendorInvestigation view model.</summary>
     Public Shared Sub RedirectToInvestigation(InvestigationID As Integer?)
-        Navigate("VendorInvestigation", If(InvestigationID.HasValue, New VendorInvestigation(Model.Investigation.GetInvestigation(InvestigationID.Value)), Nothing))
+        Navigate("VendorInvestigation", InvestigationID)
     End Sub
 
     ''' <summary>Starts assessing violations for the investigation, triggered by Base.</summary>

@@ -62,4 +62,25 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+    ' --- b3 ---
+    Public Function SaveDietaryContact(Contact As DietaryContact) As Integer Implements ICertificationDataService.SaveDietaryContact
+        Dim id = Table(Of DietaryContact).Save(Contact)
+        If Contact.AssessmentAnswers IsNot Nothing Then Contact.AssessmentAnswers.ForEach(Sub(a) Table(Of AssessmentAnswer).Save(a))
+        If Contact.InappropriateNutritionPractices IsNot Nothing Then
+            For Each p In Contact.InappropriateNutritionPractices
+                p.DietaryContactID = id
+                Table(Of DietaryContactInappropriateNutritionPractice).Save(p)
+            Next
+        End If
+        Return id
+    End Function
+
+    Public Function GetAssessmentQuestions(WicCategoryCode As String, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion) Implements ICertificationDataService.GetAssessmentQuestions
+        Throw Lacks("WIC and dietary age categories on AssessmentQuestion")
+    End Function
+
+    Public Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion) Implements ICertificationDataService.GetAllActiveAssessmentQuestions
+        Return Table(Of AssessmentQuestion).All()
+    End Function
+
 End Class

@@ -36,6 +36,16 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+        ' --- b3 ---
+        <OperationContract()>
+        Function SaveDietaryContact(Contact As DietaryContact) As Integer
+
+        <OperationContract()>
+        Function GetAssessmentQuestions(WicCategoryCode As String, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion)
+
     End Interface
 
 End Namespace

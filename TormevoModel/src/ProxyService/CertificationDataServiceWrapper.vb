@@ -39,6 +39,19 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' --- b3 ---
+        Public Function SaveDietaryContact(Contact As Model.DietaryContact) As Integer Implements Model.ICertificationDataService.SaveDietaryContact
+            Return Service.SaveDietaryContact(Contact)
+        End Function
+
+        Public Function GetAssessmentQuestions(WicCategoryCode As String, DietaryAgeCategoryID As Integer) As List(Of Model.AssessmentQuestion) Implements Model.ICertificationDataService.GetAssessmentQuestions
+            Return Service.GetAssessmentQuestions(WicCategoryCode, DietaryAgeCategoryID)
+        End Function
+
+        Public Function GetAllActiveAssessmentQuestions() As List(Of Model.AssessmentQuestion) Implements Model.ICertificationDataService.GetAllActiveAssessmentQuestions
+            Return Service.GetAllActiveAssessmentQuestions()
+        End Function
+
     End Class
 
 End Namespace
