@@ -22,7 +22,7 @@ Partial Public Class Vendor
     Private m_SNAPID As String
     Private m_FederalTaxID As String
     Private m_StateTaxID As String
-    Private m_VendorParents As List(Of VendorParent)
+    Private m_VendorParents As List(Of Model.VendorParent)
     Private m_IsMailingAddressDifferent As Boolean
     Private m_VendorSortField As String
     Private m_TempPhysicalAddressVM As Address
@@ -115,7 +115,7 @@ Partial Public Class Vendor
     Private m_IsOtherFormula As Visibility
     Private m_IsOtherGrocerySource As Visibility
     Private m_IsUnderCorporateOwnership As Boolean
-    Private m_VendorParent As VendorParent
+    Private m_VendorParent As Model.VendorParent
     Private m_IsOwnershipTypeEnabled As Boolean
     Private m_CorporateOwners As ObservableCollection(Of VendorParentOwner)
     Private m_QuestionList As QuestionFlowDocumentReader
@@ -446,7 +446,7 @@ Partial Public Class Vendor
         End Set
     End Property
 
-    Public ReadOnly Property VendorParentsFiltered As List(Of VendorParent)
+    Public ReadOnly Property VendorParentsFiltered As List(Of Model.VendorParent)
         Get
             ' A new list is built on every read, holding only approved parents. VendorParents
             ' must be assigned before this is read.
@@ -454,11 +454,11 @@ Partial Public Class Vendor
         End Get
     End Property
 
-    Public Property VendorParents() As List(Of VendorParent)
+    Public Property VendorParents() As List(Of Model.VendorParent)
         Get
             Return m_VendorParents
         End Get
-        Set(value As List(Of VendorParent))
+        Set(value As List(Of Model.VendorParent))
             m_VendorParents = value
         End Set
     End Property
@@ -865,11 +865,11 @@ Partial Public Class Vendor
         End Get
     End Property
 
-    Public Property VendorParent As VendorParent
+    Public Property VendorParent As Model.VendorParent
         Get
             Return m_VendorParent
         End Get
-        Set(value As VendorParent)
+        Set(value As Model.VendorParent)
             ' This is a reference comparison. Assigning the same instance is a no-op. A
             ' different instance with the same ID still runs the full update and marks the
             ' page dirty.

@@ -83,10 +83,10 @@ Public Class VendorExistingCorporationsPopup
   ''' </summary>
   Public Sub New(ByRef VendorParentID As Integer)
     VendorParentMatches = New List(Of VendorParentItem)
-    Dim ExistingParentMatches As List(Of VendorParent) = VendorParent.GetVendorParentExistingMatches(VendorParentID).ToList()
+    Dim ExistingParentMatches As List(Of Model.VendorParent) = Model.VendorParent.GetVendorParentExistingMatches(VendorParentID).ToList()
     If ExistingParentMatches.Any() Then
       For Each _Item In ExistingParentMatches
-        Dim _Parent As VendorParent = _Item 'keeps compiler from complaining that you can't use VendorParent as Byref in a foreach loop
+        Dim _Parent As Model.VendorParent = _Item 'keeps compiler from complaining that you can't use VendorParent as Byref in a foreach loop
         VendorParentMatches.Add(New VendorParentItem(_Parent))
       Next
     End If
@@ -146,9 +146,9 @@ End Class
 ''' formatted addresses for display.
 ''' </summary>
 Public Class VendorParentItem
-  Inherits VendorParent
+  Inherits Model.VendorParent
 
-  Public Sub New(ByRef vp As VendorParent)
+  Public Sub New(ByRef vp As Model.VendorParent)
     Me.ID = vp.ID
     Me.Name = vp.Name
     Me.OfficePhone = vp.OfficePhone

@@ -25,7 +25,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
     Public Sub New()
         Me.HelpLink = Help.Manage_Vendor_Portal_Users
 
-        VendorParents = VendorParent.GetvendorParentAll.OrderBy(Function(x) x.Name).ToList
+        VendorParents = Model.VendorParent.GetvendorParentAll.OrderBy(Function(x) x.Name).ToList
     End Sub
 #End Region
 
@@ -63,7 +63,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
             m_Vendor = value
         End Set
     End Property
-    Private m_VendorParent As VendorParent
+    Private m_VendorParent As Model.VendorParent
 
     Private m_VendorName As String
     Public Property VendorName() As String
@@ -169,23 +169,23 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         End Set
     End Property
 
-    Private m_VendorParents As IList(Of VendorParent)
-    Public Property VendorParents() As IList(Of VendorParent)
+    Private m_VendorParents As IList(Of Model.VendorParent)
+    Public Property VendorParents() As IList(Of Model.VendorParent)
         Get
             Return m_VendorParents
         End Get
-        Set(value As IList(Of VendorParent))
+        Set(value As IList(Of Model.VendorParent))
             m_VendorParents = value
             RaisePropertyChanged("VendorParents")
         End Set
     End Property
 
-    Private m_SelectedVendorParent As VendorParent
-    Public Property SelectedVendorParent() As VendorParent
+    Private m_SelectedVendorParent As Model.VendorParent
+    Public Property SelectedVendorParent() As Model.VendorParent
         Get
             Return m_SelectedVendorParent
         End Get
-        Set(value As VendorParent)
+        Set(value As Model.VendorParent)
             m_SelectedVendorParent = value
             RaisePropertyChanged("SelectedVendorParent")
         End Set
@@ -387,7 +387,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         SelectedVendorParent = Nothing
         VendorParents.Clear()
         ' Reset reloads the full parent list; unlike the constructor, it does not sort it by name.
-        VendorParents = VendorParent.GetvendorParentAll.ToList
+        VendorParents = Model.VendorParent.GetvendorParentAll.ToList
         IsNotVendorParentSearch = True
         SNAPID = String.Empty
         WicID = String.Empty
@@ -428,7 +428,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         If Not SelectedVendorParent Is Nothing Then
             SNAPID = String.Empty
             WicID = String.Empty
-            m_VendorParent = VendorParent.GetVendorParent(Me.SelectedVendorParent.ID)
+            m_VendorParent = Model.VendorParent.GetVendorParent(Me.SelectedVendorParent.ID)
             m_Vendor = Nothing
         ElseIf Not String.IsNullOrEmpty(WicID) Then
             SNAPID = String.Empty

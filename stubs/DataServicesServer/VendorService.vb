@@ -230,4 +230,31 @@ Public Class VendorService
         Return Table(Of VendorParentOwner).Save(Owner)
     End Function
 
+    Public Function GetVendorAuthorization(ID As Integer) As VendorAuthorization Implements IVendorDataService.GetVendorAuthorization
+        Return Table(Of VendorAuthorization).Find(ID)
+    End Function
+
+    Public Sub SaveVendorAuthorization(Authorization As VendorAuthorization) Implements IVendorDataService.SaveVendorAuthorization
+        Table(Of VendorAuthorization).Save(Authorization)
+    End Sub
+
+    Public Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep Implements IVendorDataService.GetVendorAuthorizationStep
+        Return Table(Of VendorAuthorization).All().Where(Function(a) a.VendorAuthorizationSteps IsNot Nothing).SelectMany(Function(a) a.VendorAuthorizationSteps).FirstOrDefault(Function(s) s.VendorAuthorizationStepID = VendorAuthorizationStepID)
+    End Function
+
+    Public Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion) Implements IVendorDataService.GetVendorAssessmentQuestions
+        Throw Lacks("question type on AssessmentQuestion")
+    End Function
+
+    Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep Implements IVendorDataService.FinishSystemVendorAuthorizationStep
+        Dim auth = Table(Of VendorAuthorization).Find(VendorAuthorizationID)
+        If auth Is Nothing Then Throw New FaultException("No vendor authorization " & VendorAuthorizationID & ".")
+        Dim [step] = auth.VendorAuthorizationSteps?.FirstOrDefault(Function(s) s.SystemDefinedVendorAuthorizationStepID = SystemStep AndAlso Not s.IsFinished)
+        If [step] Is Nothing Then Return Nothing
+        [step].IsFinished = True
+        [step].CompletedDatetime = Date.Now
+        [step].Comment = Comment
+        Return [step]
+    End Function
+
 End Class

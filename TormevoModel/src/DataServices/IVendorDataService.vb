@@ -123,6 +123,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer
 
+        <OperationContract()>
+        Function GetVendorAuthorization(ID As Integer) As VendorAuthorization
+
+        <OperationContract()>
+        Sub SaveVendorAuthorization(Authorization As VendorAuthorization)
+
+        <OperationContract()>
+        Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep
+
+        <OperationContract()>
+        Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep
+
     End Interface
 
 End Namespace

@@ -160,6 +160,26 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorParentOwner(Owner)
         End Function
 
+        Public Function GetVendorAuthorization(ID As Integer) As Model.VendorAuthorization Implements Model.IVendorDataService.GetVendorAuthorization
+            Return Service.GetVendorAuthorization(ID)
+        End Function
+
+        Public Sub SaveVendorAuthorization(Authorization As Model.VendorAuthorization) Implements Model.IVendorDataService.SaveVendorAuthorization
+            Service.SaveVendorAuthorization(Authorization)
+        End Sub
+
+        Public Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As Model.VendorAuthorizationStep Implements Model.IVendorDataService.GetVendorAuthorizationStep
+            Return Service.GetVendorAuthorizationStep(VendorAuthorizationStepID)
+        End Function
+
+        Public Function GetVendorAssessmentQuestions() As List(Of Model.AssessmentQuestion) Implements Model.IVendorDataService.GetVendorAssessmentQuestions
+            Return Service.GetVendorAssessmentQuestions()
+        End Function
+
+        Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As Model.VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As Model.VendorAuthorizationStep Implements Model.IVendorDataService.FinishSystemVendorAuthorizationStep
+            Return Service.FinishSystemVendorAuthorizationStep(VendorAuthorizationID, SystemStep, Comment)
+        End Function
+
     End Class
 
 End Namespace
