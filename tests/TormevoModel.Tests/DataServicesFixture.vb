@@ -65,4 +65,12 @@ Public Class DataServicesClient
         Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
     End Function
 
+    ''' <summary>Saves risk settings of that name and reads the current ones back: (name, first code, last code).</summary>
+    Public Function SaveAndReadRiskSettings(Name As String, CodeFormat As String) As String()
+        Dim setting As New VendorRiskAnalysisSetting With {.NewVendorName = Name}
+        setting.Save()
+        Dim current = VendorRiskAnalysis.GetRiskSettings(Nothing, CodeFormat)
+        Return {current.NewVendorName, current.LowVarianceInPriceCode, current.TotalHighRiskAssessmentCode}
+    End Function
+
 End Class

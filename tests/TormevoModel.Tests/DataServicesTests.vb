@@ -49,4 +49,9 @@ Public Class DataServicesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SavedRiskSettingsAreCurrentWithNumberedCodes()
+        Assert.Equal({"New store", "TIP: 1", "TIP: 35"}, m_Client.SaveAndReadRiskSettings("New store", "TIP: {0}"))
+    End Sub
+
 End Class
