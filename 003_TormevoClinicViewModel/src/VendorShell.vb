@@ -35,7 +35,7 @@ Public NotInheritable Class VendorShell
     End Property
 
     Public Shared Sub ShowNoPeerGroupAssignmentMessage()
-        EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(New Events.StatusMessageEventArgs(StringTable.PriceSurvey.InformationalMessages.NoPeerGroupsSetup, StatusMessageTypeEnum.Informational))
+        EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(New Events.StatusMessageEventArgs(StringTable.PriceSurvey.InformationalMessages.NoPeerGroupsSetup, Events.StatusMessageTypeEnum.Informational))
     End Sub
 
     Private Shared Sub Navigate(View As String, Optional ViewModel As Object = Nothing)
