@@ -65,7 +65,6 @@ Public Class DataServicesClient
         Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
     End Function
 
-    ' b5
 
     ''' <summary>Saves a new family through the model (as a guardian update does); returns its ID.</summary>
     Public Function SaveFamily(WicId As Integer) As Integer
@@ -76,6 +75,14 @@ Public Class DataServicesClient
 
     Public Function GetWicID(FamilyID As Integer) As String
         Return Family.GetWicID(FamilyID)
+    End Function
+
+    ''' <summary>Saves risk settings of that name and reads the current ones back: (name, first code, last code).</summary>
+    Public Function SaveAndReadRiskSettings(Name As String, CodeFormat As String) As String()
+        Dim setting As New VendorRiskAnalysisSetting With {.NewVendorName = Name}
+        setting.Save()
+        Dim current = VendorRiskAnalysis.GetRiskSettings(Nothing, CodeFormat)
+        Return {current.NewVendorName, current.LowVarianceInPriceCode, current.TotalHighRiskAssessmentCode}
     End Function
 
 End Class

@@ -59,4 +59,9 @@ Public Class DataServicesTests
         Assert.Null(m_Client.GetWicID(familyID + 1000))
     End Sub
 
+    <Fact>
+    Public Sub SavedRiskSettingsAreCurrentWithNumberedCodes()
+        Assert.Equal({"New store", "TIP: 1", "TIP: 35"}, m_Client.SaveAndReadRiskSettings("New store", "TIP: {0}"))
+    End Sub
+
 End Class

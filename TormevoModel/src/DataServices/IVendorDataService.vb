@@ -59,6 +59,85 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+        ' --- b3 ---
+        <OperationContract()>
+        Function GetVendorBySNAPID(SNAPID As String) As Vendor
+
+        <OperationContract()>
+        Function GetVendorLocalAgencies() As List(Of LocalAgency)
+
+        <OperationContract()>
+        Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+
+        <OperationContract()>
+        Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer
+
+        <OperationContract()>
+        Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?)
+
+        <OperationContract()>
+        Function FindDuplicateVendors(PhysicalAddress As Address, VendorID As Integer) As List(Of Vendor)
+
+        <OperationContract()>
+        Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation)
+
+        <OperationContract()>
+        Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean)
+
+        <OperationContract()>
+        Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer
+
+        <OperationContract()>
+        Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysisSetting(ID As Integer?) As VendorRiskAnalysisSetting
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysis(ID As Integer) As VendorRiskAnalysis
+
+        <OperationContract()>
+        Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis
+
+        <OperationContract()>
+        Function SaveVendorOperation(Operation As VendorOperation) As Integer
+
+        <OperationContract()>
+        Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+
+        <OperationContract()>
+        Function GetVendorParent(ID As Integer) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteUnapprovedAndUnassociatedVendorParents()
+
+        <OperationContract()>
+        Function SaveVendorParent(Parent As VendorParent) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteVendorContactPerson(ID As Integer)
+
+        <OperationContract()>
+        Sub DeleteVendorParentOwner(ID As Integer)
+
+        <OperationContract()>
+        Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer
+
+        <OperationContract()>
+        Function GetVendorAuthorization(ID As Integer) As VendorAuthorization
+
+        <OperationContract()>
+        Sub SaveVendorAuthorization(Authorization As VendorAuthorization)
+
+        <OperationContract()>
+        Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep
+
+        <OperationContract()>
+        Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep
+
     End Interface
 
 End Namespace
