@@ -38,4 +38,27 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' --- b8 ---
+    Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements ICommonDataService.RestartBatchProcessGroup
+        For Each g In Table(Of BatchProcessGroup).Where(Function(x) x.BatchGroupID = BatchGroupID)
+            g.ProcessStartDateTime = Date.Now
+            g.ProcessEndDateTime = Nothing
+            g.IsCurrentlyRunning = True
+        Next
+    End Sub
+
+    Public Function GetFtpConfig(FtpConfigTypeID As Integer) As FtpConfig Implements ICommonDataService.GetFtpConfig
+        Return Table(Of FtpConfig).Where(Function(c) c.FtpConfigTypeID = FtpConfigTypeID AndAlso Not c.FormulaSupplierID.HasValue).FirstOrDefault()
+    End Function
+
+    Public Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig Implements ICommonDataService.GetFtpConfigByFormulaSupplierID
+        Return Table(Of FtpConfig).Where(Function(c) c.FormulaSupplierID = FormulaSupplierID).FirstOrDefault()
+    End Function
+
+    Public Function SaveFtpConfig(Config As FtpConfig) As Integer Implements ICommonDataService.SaveFtpConfig
+        If Not String.IsNullOrEmpty(Config.Password) Then Config.PasswordE = Text.Encoding.UTF8.GetBytes(Config.Password)
+        Return Table(Of FtpConfig).Save(Config)
+    End Function
+
+    ' --- end b8 ---
 End Class

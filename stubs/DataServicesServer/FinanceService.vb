@@ -29,4 +29,45 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
+    ' --- b8 ---
+    Public Function GetLevelInfoByID(ID As Integer) As LevelInfo Implements IFinanceDataService.GetLevelInfoByID
+        Return Table(Of LevelInfo).Find(ID)
+    End Function
+
+    Public Function GetLevelInfos(FiscalYearID As Integer) As List(Of LevelInfo) Implements IFinanceDataService.GetLevelInfos
+        Return Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID)
+    End Function
+
+    Public Function GetCurrentStateLevelInfos() As List(Of LevelInfo) Implements IFinanceDataService.GetCurrentStateLevelInfos
+        Dim years = Table(Of FiscalYear).Where(Function(y) y.YearTypeID = YearTypeEnum.SFY AndAlso y.StartDate <= Date.Today AndAlso Date.Today <= y.EndDate).Select(Function(y) y.ID).ToList()
+        Return Table(Of LevelInfo).Where(Function(l) years.Contains(l.FiscalYearID))
+    End Function
+
+    Public Function GetPreviousStateFiscalYearsWithLevelInfo() As List(Of FiscalYear) Implements IFinanceDataService.GetPreviousStateFiscalYearsWithLevelInfo
+        Dim used = Table(Of LevelInfo).All().Select(Function(l) l.FiscalYearID).ToList()
+        Return Table(Of FiscalYear).Where(Function(y) y.YearTypeID = YearTypeEnum.SFY AndAlso y.EndDate < Date.Today AndAlso used.Contains(y.ID)).OrderByDescending(Function(y) y.StartDate).ToList()
+    End Function
+
+    Public Function SaveLevelInfo(Info As LevelInfo) As Integer Implements IFinanceDataService.SaveLevelInfo
+        Return Table(Of LevelInfo).Save(Info)
+    End Function
+
+    Public Function DeleteLevelInfo(ID As Integer) As Boolean Implements IFinanceDataService.DeleteLevelInfo
+        Return Table(Of LevelInfo).Remove(ID)
+    End Function
+
+    Public Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean Implements IFinanceDataService.ReplaceLevelCode
+        Dim rows = Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID AndAlso l.GetLevelID(Level) = ExistingCodeID AndAlso If(l.IsExpense, IsExpense, IsRevenue))
+        For Each l In rows
+            Select Case Level
+                Case 1 : l.Level1ID = ReplaceCodeID
+                Case 2 : l.Level2ID = ReplaceCodeID
+                Case 3 : l.Level3ID = ReplaceCodeID
+                Case Else : l.Level4ID = ReplaceCodeID
+            End Select
+        Next
+        Return rows.Count > 0
+    End Function
+
+    ' --- end b8 ---
 End Class

@@ -26,6 +26,24 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' --- b8 ---
+        ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
+        <OperationContract()>
+        Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer)
+
+        ''' <summary>The transfer settings of that type; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfig(FtpConfigTypeID As Integer) As FtpConfig
+
+        ''' <summary>The manufacturer's rebate-file transfer settings; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig
+
+        ''' <summary>Keeps the settings (a typed password also goes to PasswordE); returns their ID.</summary>
+        <OperationContract()>
+        Function SaveFtpConfig(Config As FtpConfig) As Integer
+
+        ' --- end b8 ---
     End Interface
 
 End Namespace

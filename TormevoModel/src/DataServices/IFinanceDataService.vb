@@ -25,6 +25,33 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
+        ' --- b8 ---
+        <OperationContract()>
+        Function GetLevelInfoByID(ID As Integer) As LevelInfo
+
+        ''' <summary>The chart of accounts rows of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetLevelInfos(FiscalYearID As Integer) As List(Of LevelInfo)
+
+        ''' <summary>The chart of accounts rows of the state fiscal year that holds today.</summary>
+        <OperationContract()>
+        Function GetCurrentStateLevelInfos() As List(Of LevelInfo)
+
+        ''' <summary>The state fiscal years ended before today that have chart of accounts rows, latest first.</summary>
+        <OperationContract()>
+        Function GetPreviousStateFiscalYearsWithLevelInfo() As List(Of FiscalYear)
+
+        <OperationContract()>
+        Function SaveLevelInfo(Info As LevelInfo) As Integer
+
+        <OperationContract()>
+        Function DeleteLevelInfo(ID As Integer) As Boolean
+
+        ''' <summary>Puts ReplaceCodeID in place of ExistingCodeID at that level (1-4) on the year's expense and/or revenue rows; False when no row changed.</summary>
+        <OperationContract()>
+        Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean
+
+        ' --- end b8 ---
     End Interface
 
 End Namespace

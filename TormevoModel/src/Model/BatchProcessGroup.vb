@@ -19,6 +19,41 @@ Namespace Tormevo.Model
         Public Property IsCurrentlyRunning As Boolean
         Public Property IsSuccessful As Boolean
         Public Property Name As String
+        Public Property BatchGroupID As Integer?
+        Public Property SystemProcessID As Integer?
+        Public Property ProcessStartDateTime As Date?
+        Public Property ProcessEndDateTime As Date?
+        ''' <summary>The groups under this one: an overview holds flow groups, a flow holds batch groups.</summary>
+        Public Property ProcessGroups As List(Of BatchProcessGroup)
+
+        ''' <summary>The manufacturer whose rebate files the next restart processes.</summary>
+        Public Shared Property FormulaSupplier As FormulaSupplier
+
+        Public Function GetBatchProcessGroup(BatchGroupID As Integer) As BatchProcessGroup
+            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.BatchGroupID = BatchGroupID)
+        End Function
+
+        Public Function GetFlowProcessGroup(SystemProcessID As Integer) As BatchProcessGroup
+            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.SystemProcessID = SystemProcessID)
+        End Function
+
+        ''' <summary>The last log written for the step (the step is the log's batch process); Nothing when it never ran.</summary>
+        Public Function GetLatestBatchProcessLogByStep(BatchProcessStepID As Integer) As BatchProcessLog
+            Return StepLogs(BatchProcessStepID).LastOrDefault()
+        End Function
+
+        Public Function GetLatestBatchProcessLogByStepWhichIsNewerThan(BatchProcessStepID As Integer, NewerThan As Date) As BatchProcessLog
+            Return StepLogs(BatchProcessStepID).LastOrDefault(Function(l) l.CreatedDate > NewerThan)
+        End Function
+
+        Private Function StepLogs(BatchProcessStepID As Integer) As IEnumerable(Of BatchProcessLog)
+            Return If(BatchProcessLogs, New List(Of BatchProcessLog)).Where(Function(l) l.BatchProcessID = BatchProcessStepID).OrderBy(Function(l) l.CreatedDate)
+        End Function
+
+        ''' <summary>Runs the group's batch processes again (for rebate files, those of FormulaSupplier).</summary>
+        Public Shared Sub RestartProcess(BatchGroupID As Integer)
+            DataServicesFactory.GetCommonDataservice().RestartBatchProcessGroup(BatchGroupID, If(FormulaSupplier Is Nothing, 0, FormulaSupplier.ID))
+        End Sub
 
     End Class
 

@@ -31,6 +31,24 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' --- b8 ---
+        Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup
+            Service.RestartBatchProcessGroup(BatchGroupID, FormulaSupplierID)
+        End Sub
+
+        Public Function GetFtpConfig(FtpConfigTypeID As Integer) As Model.FtpConfig Implements Model.ICommonDataService.GetFtpConfig
+            Return Service.GetFtpConfig(FtpConfigTypeID)
+        End Function
+
+        Public Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As Model.FtpConfig Implements Model.ICommonDataService.GetFtpConfigByFormulaSupplierID
+            Return Service.GetFtpConfigByFormulaSupplierID(FormulaSupplierID)
+        End Function
+
+        Public Function SaveFtpConfig(Config As Model.FtpConfig) As Integer Implements Model.ICommonDataService.SaveFtpConfig
+            Return Service.SaveFtpConfig(Config)
+        End Function
+
+        ' --- end b8 ---
     End Class
 
 End Namespace

@@ -31,6 +31,36 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
+        ' --- b8 ---
+        Public Function GetLevelInfoByID(ID As Integer) As Model.LevelInfo Implements Model.IFinanceDataService.GetLevelInfoByID
+            Return Service.GetLevelInfoByID(ID)
+        End Function
+
+        Public Function GetLevelInfos(FiscalYearID As Integer) As List(Of Model.LevelInfo) Implements Model.IFinanceDataService.GetLevelInfos
+            Return Service.GetLevelInfos(FiscalYearID)
+        End Function
+
+        Public Function GetCurrentStateLevelInfos() As List(Of Model.LevelInfo) Implements Model.IFinanceDataService.GetCurrentStateLevelInfos
+            Return Service.GetCurrentStateLevelInfos()
+        End Function
+
+        Public Function GetPreviousStateFiscalYearsWithLevelInfo() As List(Of Model.FiscalYear) Implements Model.IFinanceDataService.GetPreviousStateFiscalYearsWithLevelInfo
+            Return Service.GetPreviousStateFiscalYearsWithLevelInfo()
+        End Function
+
+        Public Function SaveLevelInfo(Info As Model.LevelInfo) As Integer Implements Model.IFinanceDataService.SaveLevelInfo
+            Return Service.SaveLevelInfo(Info)
+        End Function
+
+        Public Function DeleteLevelInfo(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteLevelInfo
+            Return Service.DeleteLevelInfo(ID)
+        End Function
+
+        Public Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean Implements Model.IFinanceDataService.ReplaceLevelCode
+            Return Service.ReplaceLevelCode(FiscalYearID, Level, ExistingCodeID, ReplaceCodeID, IsExpense, IsRevenue)
+        End Function
+
+        ' --- end b8 ---
     End Class
 
 End Namespace
