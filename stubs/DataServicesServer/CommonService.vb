@@ -38,9 +38,18 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+
+    Private Shared Function MatchingIssues(c As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
+        Return Table(Of CustomerServiceIssue).Where(Function(i) (Not c.IssueID.HasValue OrElse i.ID = c.IssueID.Value) AndAlso (c.ShowConfidentialIssues OrElse Not i.IsConfidential) AndAlso
+            (Not c.IssueCreationStartDate.HasValue OrElse i.IssueCreatedDate >= c.IssueCreationStartDate.Value) AndAlso (Not c.IssueCreationEndDate.HasValue OrElse i.IssueCreatedDate <= c.IssueCreationEndDate.Value) AndAlso
+            (Not c.IncidentStartDate.HasValue OrElse i.IncidentDate >= c.IncidentStartDate.Value) AndAlso (Not c.IncidentEndDate.HasValue OrElse i.IncidentDate <= c.IncidentEndDate.Value) AndAlso
+            (Not c.TargetResolutionStartDate.HasValue OrElse i.TargetResolutionDate.GetValueOrDefault() >= c.TargetResolutionStartDate.Value) AndAlso (Not c.TargetResolutionEndDate.HasValue OrElse i.TargetResolutionDate.GetValueOrDefault() <= c.TargetResolutionEndDate.Value) AndAlso
+            (Not c.ResolutionDate.HasValue OrElse i.ResolutionDate.GetValueOrDefault() = c.ResolutionDate.Value) AndAlso (Not c.ResolutionReasonID.HasValue OrElse i.lkCustomerServiceIssueResolutionTypeID.GetValueOrDefault() = c.ResolutionReasonID.Value) AndAlso
+            (Not c.IssueTypeID.HasValue OrElse i.lkCustomerServiceIssueTypeID = c.IssueTypeID.Value) AndAlso (Not c.IssueStatusID.HasValue OrElse i.ctCustomerServiceIssueStatusID = c.IssueStatusID.Value))
+    End Function
     ' --- b8 ---
     Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements ICommonDataService.RestartBatchProcessGroup
-        For Each g In Table(Of BatchProcessGroup).Where(Function(x) x.BatchGroupID = BatchGroupID)
+        For Each g In Table(Of BatchProcessGroup).Where(Function(x) x.BatchGroupID.GetValueOrDefault() = BatchGroupID)
             g.ProcessStartDateTime = Date.Now
             g.ProcessEndDateTime = Nothing
             g.IsCurrentlyRunning = True
@@ -52,12 +61,51 @@ Public Class CommonService
     End Function
 
     Public Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig Implements ICommonDataService.GetFtpConfigByFormulaSupplierID
-        Return Table(Of FtpConfig).Where(Function(c) c.FormulaSupplierID = FormulaSupplierID).FirstOrDefault()
+        Return Table(Of FtpConfig).Where(Function(c) c.FormulaSupplierID.GetValueOrDefault() = FormulaSupplierID).FirstOrDefault()
     End Function
 
     Public Function SaveFtpConfig(Config As FtpConfig) As Integer Implements ICommonDataService.SaveFtpConfig
         If Not String.IsNullOrEmpty(Config.Password) Then Config.PasswordE = Text.Encoding.UTF8.GetBytes(Config.Password)
         Return Table(Of FtpConfig).Save(Config)
+    End Function
+
+    Public Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue Implements ICommonDataService.GetCustomerServiceIssueByID
+        Return Table(Of CustomerServiceIssue).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue Implements ICommonDataService.InsertOrUpdateCustomerServiceIssue
+        If Issue.ID = 0 AndAlso Issue.IssueCreatedDate = Date.MinValue Then Issue.IssueCreatedDate = Date.Today
+        Table(Of CustomerServiceIssue).Save(Issue)
+        Return Issue
+    End Function
+
+    Public Function SearchCustomerServiceIssues(Criteria As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue) Implements ICommonDataService.SearchCustomerServiceIssues
+        Dim rows = MatchingIssues(Criteria).Skip(Math.Max(Criteria.StartRecord - 1, 0))
+        Return If(Criteria.RecordsPerPage > 0, rows.Take(Criteria.RecordsPerPage), rows).ToList()
+    End Function
+
+    Public Function GetCustomerServiceIssueCount(Criteria As CustomerServiceIssueSearchCriteria) As Integer Implements ICommonDataService.GetCustomerServiceIssueCount
+        Return MatchingIssues(Criteria).Count
+    End Function
+
+    Public Function GetAppUserByID(AppUserID As Integer) As AppUser Implements ICommonDataService.GetAppUserByID
+        Return Table(Of AppUser).Find(AppUserID)
+    End Function
+
+    Public Function GetVendorOnlyByWicID(WicID As String) As Vendor Implements ICommonDataService.GetVendorOnlyByWicID
+        Return Table(Of Vendor).Where(Function(v) v.WicId = WicID).FirstOrDefault()
+    End Function
+
+    Public Function GetAppRoles() As List(Of AppRole) Implements ICommonDataService.GetAppRoles
+        Return Table(Of AppRole).All()
+    End Function
+
+    Public Function GetLocalAgencies() As List(Of LocalAgency) Implements ICommonDataService.GetLocalAgencies
+        Return Table(Of LocalAgency).All()
+    End Function
+
+    Public Function GetAllClinics() As List(Of Clinic) Implements ICommonDataService.GetAllClinics
+        Return Table(Of Clinic).All()
     End Function
 
     ' --- end b8 ---

@@ -57,7 +57,7 @@ Public Class FinanceService
     End Function
 
     Public Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean Implements IFinanceDataService.ReplaceLevelCode
-        Dim rows = Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID AndAlso l.GetLevelID(Level) = ExistingCodeID AndAlso If(l.IsExpense, IsExpense, IsRevenue))
+        Dim rows = Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID AndAlso l.GetLevelID(Level).GetValueOrDefault() = ExistingCodeID AndAlso If(l.IsExpense, IsExpense, IsRevenue))
         For Each l In rows
             Select Case Level
                 Case 1 : l.Level1ID = ReplaceCodeID
@@ -67,6 +67,40 @@ Public Class FinanceService
             End Select
         Next
         Return rows.Count > 0
+    End Function
+
+    Public Function SaveStateAccountingTransaction(Transaction As StateAccountingTransaction) As Integer Implements IFinanceDataService.SaveStateAccountingTransaction
+        Return Table(Of StateAccountingTransaction).Save(Transaction)
+    End Function
+
+    Public Function GetStateAccountingTransactionByID(ID As Integer) As StateAccountingTransaction Implements IFinanceDataService.GetStateAccountingTransactionByID
+        Return Table(Of StateAccountingTransaction).Find(ID)
+    End Function
+
+    Public Function GetStateAccountingTransactionsByAccountingString(AccountingString As String) As List(Of StateAccountingTransaction) Implements IFinanceDataService.GetStateAccountingTransactionsByAccountingString
+        Return Table(Of StateAccountingTransaction).Where(Function(t) t.AccountingString = AccountingString)
+    End Function
+
+    Public Function GetExpenditureDetails(AgencyID As Integer, IsLocalAgency As Boolean, FundID As Integer, StartDate As Date, EndDate As Date) As List(Of StateAccountingTransaction) Implements IFinanceDataService.GetExpenditureDetails
+        Dim rows = Table(Of StateAccountingTransaction).Where(Function(t) If(IsLocalAgency, t.LocalAgencyID, t.StateAgencyID).GetValueOrDefault() = AgencyID AndAlso t.FundID.GetValueOrDefault() = FundID AndAlso t.TransactionDateTime >= StartDate AndAlso t.TransactionDateTime <= EndDate)
+        rows.ForEach(Sub(t) t.Levelinfo = Table(Of LevelInfo).Find(t.LevelInfoID))
+        Return rows
+    End Function
+
+    Public Function SaveStateAccountingPreTransaction(PreTransaction As StateAccountingPreTransaction) As Integer Implements IFinanceDataService.SaveStateAccountingPreTransaction
+        Return Table(Of StateAccountingPreTransaction).Save(PreTransaction)
+    End Function
+
+    Public Function DeleteStateAccountingPreTransaction(ID As Integer) As Boolean Implements IFinanceDataService.DeleteStateAccountingPreTransaction
+        Return Table(Of StateAccountingPreTransaction).Remove(ID)
+    End Function
+
+    Public Function GetStateAccountingPreTransactionByID(ID As Integer) As StateAccountingPreTransaction Implements IFinanceDataService.GetStateAccountingPreTransactionByID
+        Return Table(Of StateAccountingPreTransaction).Find(ID)
+    End Function
+
+    Public Function GetStateAccountingPreTransactionsInRange(StartDate As Date, EndDate As Date) As List(Of StateAccountingPreTransaction) Implements IFinanceDataService.GetStateAccountingPreTransactionsInRange
+        Return Table(Of StateAccountingPreTransaction).Where(Function(t) t.StartDate >= StartDate AndAlso t.StartDate <= EndDate)
     End Function
 
     ' --- end b8 ---

@@ -43,6 +43,35 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFtpConfig(Config As FtpConfig) As Integer
 
+        <OperationContract()>
+        Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue
+
+        ''' <summary>Keeps the issue (a new one is stamped with today as its creation date); returns it as kept.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue
+
+        ''' <summary>The issues that match the criteria's issue fields, paged by StartRecord (from 1) and RecordsPerPage (0: all). The reporter and subject criteria are not matched: the issue's parties are not kept.</summary>
+        <OperationContract()>
+        Function SearchCustomerServiceIssues(Criteria As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
+
+        <OperationContract()>
+        Function GetCustomerServiceIssueCount(Criteria As CustomerServiceIssueSearchCriteria) As Integer
+
+        <OperationContract()>
+        Function GetAppUserByID(AppUserID As Integer) As AppUser
+
+        <OperationContract()>
+        Function GetVendorOnlyByWicID(WicID As String) As Vendor
+
+        <OperationContract()>
+        Function GetAppRoles() As List(Of AppRole)
+
+        <OperationContract()>
+        Function GetLocalAgencies() As List(Of LocalAgency)
+
+        <OperationContract()>
+        Function GetAllClinics() As List(Of Clinic)
+
         ' --- end b8 ---
     End Interface
 

@@ -51,6 +51,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean
 
+        <OperationContract()>
+        Function SaveStateAccountingTransaction(Transaction As StateAccountingTransaction) As Integer
+
+        <OperationContract()>
+        Function GetStateAccountingTransactionByID(ID As Integer) As StateAccountingTransaction
+
+        <OperationContract()>
+        Function GetStateAccountingTransactionsByAccountingString(AccountingString As String) As List(Of StateAccountingTransaction)
+
+        ''' <summary>The agency's transactions of the fund dated in the period, each with its chart of accounts row.</summary>
+        <OperationContract()>
+        Function GetExpenditureDetails(AgencyID As Integer, IsLocalAgency As Boolean, FundID As Integer, StartDate As Date, EndDate As Date) As List(Of StateAccountingTransaction)
+
+        <OperationContract()>
+        Function SaveStateAccountingPreTransaction(PreTransaction As StateAccountingPreTransaction) As Integer
+
+        <OperationContract()>
+        Function DeleteStateAccountingPreTransaction(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetStateAccountingPreTransactionByID(ID As Integer) As StateAccountingPreTransaction
+
+        ''' <summary>The pre-transactions whose start date is in the period.</summary>
+        <OperationContract()>
+        Function GetStateAccountingPreTransactionsInRange(StartDate As Date, EndDate As Date) As List(Of StateAccountingPreTransaction)
+
         ' --- end b8 ---
     End Interface
 

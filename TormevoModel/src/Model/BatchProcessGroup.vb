@@ -30,11 +30,11 @@ Namespace Tormevo.Model
         Public Shared Property FormulaSupplier As FormulaSupplier
 
         Public Function GetBatchProcessGroup(BatchGroupID As Integer) As BatchProcessGroup
-            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.BatchGroupID = BatchGroupID)
+            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.BatchGroupID.GetValueOrDefault() = BatchGroupID)
         End Function
 
         Public Function GetFlowProcessGroup(SystemProcessID As Integer) As BatchProcessGroup
-            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.SystemProcessID = SystemProcessID)
+            Return If(ProcessGroups, New List(Of BatchProcessGroup)).FirstOrDefault(Function(g) g.SystemProcessID.GetValueOrDefault() = SystemProcessID)
         End Function
 
         ''' <summary>The last log written for the step (the step is the log's batch process); Nothing when it never ran.</summary>

@@ -55,11 +55,11 @@ Namespace Tormevo.Model
 
         ''' <summary>The current state fiscal year's chart rows that use the code at that level (a LevelInfoLevels value).</summary>
         Public Shared Function GetLevelInfosbyLevelIDforCurrentFiscalYear(Level As Integer, LevelID As Integer) As List(Of LevelInfo)
-            Return DataServicesFactory.GetFinanceDataService().GetCurrentStateLevelInfos().Where(Function(l) l.GetLevelID(Level) = LevelID).ToList()
+            Return DataServicesFactory.GetFinanceDataService().GetCurrentStateLevelInfos().Where(Function(l) l.GetLevelID(Level).GetValueOrDefault() = LevelID).ToList()
         End Function
 
         Public Shared Function GetLevelInfoCountByLevelID(FiscalYearID As Integer, Level As Integer, LevelID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Integer
-            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) l.GetLevelID(Level) = LevelID AndAlso If(l.IsExpense, IsExpense, IsRevenue)).Count()
+            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) l.GetLevelID(Level).GetValueOrDefault() = LevelID AndAlso If(l.IsExpense, IsExpense, IsRevenue)).Count()
         End Function
 
         ''' <summary>Puts the replacement code in place of the existing one at that level on the year's expense and/or revenue rows.</summary>

@@ -48,6 +48,42 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFtpConfig(Config)
         End Function
 
+        Public Function GetCustomerServiceIssueByID(ID As Integer) As Model.CustomerServiceIssue Implements Model.ICommonDataService.GetCustomerServiceIssueByID
+            Return Service.GetCustomerServiceIssueByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateCustomerServiceIssue(Issue As Model.CustomerServiceIssue) As Model.CustomerServiceIssue Implements Model.ICommonDataService.InsertOrUpdateCustomerServiceIssue
+            Return Service.InsertOrUpdateCustomerServiceIssue(Issue)
+        End Function
+
+        Public Function SearchCustomerServiceIssues(Criteria As Model.CustomerServiceIssueSearchCriteria) As List(Of Model.CustomerServiceIssue) Implements Model.ICommonDataService.SearchCustomerServiceIssues
+            Return Service.SearchCustomerServiceIssues(Criteria)
+        End Function
+
+        Public Function GetCustomerServiceIssueCount(Criteria As Model.CustomerServiceIssueSearchCriteria) As Integer Implements Model.ICommonDataService.GetCustomerServiceIssueCount
+            Return Service.GetCustomerServiceIssueCount(Criteria)
+        End Function
+
+        Public Function GetAppUserByID(AppUserID As Integer) As Model.AppUser Implements Model.ICommonDataService.GetAppUserByID
+            Return Service.GetAppUserByID(AppUserID)
+        End Function
+
+        Public Function GetVendorOnlyByWicID(WicID As String) As Model.Vendor Implements Model.ICommonDataService.GetVendorOnlyByWicID
+            Return Service.GetVendorOnlyByWicID(WicID)
+        End Function
+
+        Public Function GetAppRoles() As List(Of Model.AppRole) Implements Model.ICommonDataService.GetAppRoles
+            Return Service.GetAppRoles()
+        End Function
+
+        Public Function GetLocalAgencies() As List(Of Model.LocalAgency) Implements Model.ICommonDataService.GetLocalAgencies
+            Return Service.GetLocalAgencies()
+        End Function
+
+        Public Function GetAllClinics() As List(Of Model.Clinic) Implements Model.ICommonDataService.GetAllClinics
+            Return Service.GetAllClinics()
+        End Function
+
         ' --- end b8 ---
     End Class
 

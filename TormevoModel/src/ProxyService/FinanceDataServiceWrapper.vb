@@ -60,6 +60,38 @@ Namespace Tormevo.ProxyService
             Return Service.ReplaceLevelCode(FiscalYearID, Level, ExistingCodeID, ReplaceCodeID, IsExpense, IsRevenue)
         End Function
 
+        Public Function SaveStateAccountingTransaction(Transaction As Model.StateAccountingTransaction) As Integer Implements Model.IFinanceDataService.SaveStateAccountingTransaction
+            Return Service.SaveStateAccountingTransaction(Transaction)
+        End Function
+
+        Public Function GetStateAccountingTransactionByID(ID As Integer) As Model.StateAccountingTransaction Implements Model.IFinanceDataService.GetStateAccountingTransactionByID
+            Return Service.GetStateAccountingTransactionByID(ID)
+        End Function
+
+        Public Function GetStateAccountingTransactionsByAccountingString(AccountingString As String) As List(Of Model.StateAccountingTransaction) Implements Model.IFinanceDataService.GetStateAccountingTransactionsByAccountingString
+            Return Service.GetStateAccountingTransactionsByAccountingString(AccountingString)
+        End Function
+
+        Public Function GetExpenditureDetails(AgencyID As Integer, IsLocalAgency As Boolean, FundID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.StateAccountingTransaction) Implements Model.IFinanceDataService.GetExpenditureDetails
+            Return Service.GetExpenditureDetails(AgencyID, IsLocalAgency, FundID, StartDate, EndDate)
+        End Function
+
+        Public Function SaveStateAccountingPreTransaction(PreTransaction As Model.StateAccountingPreTransaction) As Integer Implements Model.IFinanceDataService.SaveStateAccountingPreTransaction
+            Return Service.SaveStateAccountingPreTransaction(PreTransaction)
+        End Function
+
+        Public Function DeleteStateAccountingPreTransaction(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteStateAccountingPreTransaction
+            Return Service.DeleteStateAccountingPreTransaction(ID)
+        End Function
+
+        Public Function GetStateAccountingPreTransactionByID(ID As Integer) As Model.StateAccountingPreTransaction Implements Model.IFinanceDataService.GetStateAccountingPreTransactionByID
+            Return Service.GetStateAccountingPreTransactionByID(ID)
+        End Function
+
+        Public Function GetStateAccountingPreTransactionsInRange(StartDate As Date, EndDate As Date) As List(Of Model.StateAccountingPreTransaction) Implements Model.IFinanceDataService.GetStateAccountingPreTransactionsInRange
+            Return Service.GetStateAccountingPreTransactionsInRange(StartDate, EndDate)
+        End Function
+
         ' --- end b8 ---
     End Class
 
