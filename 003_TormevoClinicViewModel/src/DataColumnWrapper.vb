@@ -62,7 +62,7 @@ Public Class DataColumnWrapper
             m_SelectedForeignRecord = value
             RaisePropertyChanged("SelectedForeignRecord")
             If wasSet Then
-                m_ColumnValue = If(value Is Nothing, DBNull.Value, value(ReferenceTable.IDColumnName))
+                m_ColumnValue = If(value Is Nothing, DBNull.Value, value(Model.ReferenceTable.IDColumnName))
                 RaiseEvent ForeignRecordChanged(Me, New PropertyChangedEventArgs("ColumnValue"))
             End If
         End Set

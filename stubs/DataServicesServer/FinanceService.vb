@@ -103,5 +103,105 @@ Public Class FinanceService
         Return Table(Of StateAccountingPreTransaction).Where(Function(t) t.StartDate >= StartDate AndAlso t.StartDate <= EndDate)
     End Function
 
+    Public Function GetCaseloadLocalAgencies(StateAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadLocalAgency) Implements IFinanceDataService.GetCaseloadLocalAgencies
+        Dim priorID = PriorFiscalYearID(FiscalYearID)
+        Dim rows As New List(Of CaseloadLocalAgency)
+        For Each agency In Table(Of LocalAgency).Where(Function(a) StateAgencyID = 0 OrElse a.StateAgencyID = StateAgencyID)
+            Dim row As CaseloadLocalAgency
+            If String.IsNullOrEmpty(TrialAllocationName) Then
+                row = Table(Of CaseloadLocalAgency).Where(Function(c) c.LocalAgencyID = agency.ID AndAlso c.FiscalYearID = FiscalYearID).FirstOrDefault()
+            Else
+                Dim t = Table(Of CaseloadTrialLocalAgency).Where(Function(c) c.LocalAgencyID = agency.ID AndAlso c.FiscalYearID = FiscalYearID AndAlso c.AllocationName = TrialAllocationName).FirstOrDefault()
+                row = If(t Is Nothing, Nothing, New CaseloadLocalAgency With {.ID = t.ID, .CaseloadAmount = t.CaseloadAmount, .CalculatedCaseloadAmount = t.CalculatedCaseloadAmount, .IsPublished = t.IsPublished,
+                    .PublishReminderDate = t.PublishReminderDate, .OverThresholdPercent = t.OverThresholdPercent, .UnderThresholdPercent = t.UnderThresholdPercent, .Version = t.Version})
+            End If
+            If row Is Nothing Then
+                If StateAgencyID = 0 Then Continue For
+                row = New CaseloadLocalAgency
+            End If
+            row.LocalAgencyID = agency.ID
+            row.LocalAgency = agency
+            row.FiscalYearID = FiscalYearID
+            Dim prior = Table(Of CaseloadLocalAgency).Where(Function(c) c.LocalAgencyID = agency.ID AndAlso c.FiscalYearID = priorID).FirstOrDefault()
+            If prior IsNot Nothing Then row.PriorYearCaseload = prior.CaseloadAmount.ToString()
+            rows.Add(row)
+        Next
+        Return rows
+    End Function
+
+    Public Function GetCaseloadClinics(StateAgencyID As Integer, LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadClinic) Implements IFinanceDataService.GetCaseloadClinics
+        Dim priorID = PriorFiscalYearID(FiscalYearID)
+        Dim agencies = Table(Of LocalAgency).Where(Function(a) a.StateAgencyID = StateAgencyID).Select(Function(a) a.ID).ToList()
+        Dim rows As New List(Of CaseloadClinic)
+        For Each clinic In Table(Of Clinic).Where(Function(c) If(LocalAgencyID > 0, c.LocalAgencyID = LocalAgencyID, agencies.Contains(c.LocalAgencyID)))
+            Dim row As CaseloadClinic
+            If String.IsNullOrEmpty(TrialAllocationName) Then
+                row = Table(Of CaseloadClinic).Where(Function(c) c.ClinicID = clinic.ID AndAlso c.FiscalYearID = FiscalYearID).FirstOrDefault()
+            Else
+                Dim t = Table(Of CaseloadTrialClinic).Where(Function(c) c.ClinicID = clinic.ID AndAlso c.FiscalYearID = FiscalYearID AndAlso c.AllocationName = TrialAllocationName).FirstOrDefault()
+                row = If(t Is Nothing, Nothing, New CaseloadClinic With {.ID = t.ID, .CaseloadAmount = t.CaseloadAmount, .CalculatedCaseloadAmount = t.CalculatedCaseloadAmount, .IsPublished = t.IsPublished,
+                    .PublishReminderDate = t.PublishReminderDate, .OverThresholdPercent = t.OverThresholdPercent, .UnderThresholdPercent = t.UnderThresholdPercent, .Version = t.Version})
+            End If
+            If row Is Nothing Then row = New CaseloadClinic
+            row.ClinicID = clinic.ID
+            row.Clinic = clinic
+            row.FiscalYearID = FiscalYearID
+            Dim prior = Table(Of CaseloadClinic).Where(Function(c) c.ClinicID = clinic.ID AndAlso c.FiscalYearID = priorID).FirstOrDefault()
+            If prior IsNot Nothing Then row.PriorYearCaseload = prior.CaseloadAmount.ToString()
+            rows.Add(row)
+        Next
+        Return rows
+    End Function
+
+    Public Function GetClinicCaseloadExcludingLocalAgency(LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As Decimal Implements IFinanceDataService.GetClinicCaseloadExcludingLocalAgency
+        Dim agency = Table(Of LocalAgency).Find(LocalAgencyID)
+        If agency Is Nothing Then Return 0
+        Return GetCaseloadClinics(agency.StateAgencyID, 0, FiscalYearID, TrialAllocationName).Where(Function(c) c.Clinic.LocalAgencyID <> LocalAgencyID).Sum(Function(c) c.CaseloadAmount)
+    End Function
+
+    Public Sub SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency)) Implements IFinanceDataService.SaveCaseloadLocalAgencies
+        Caseloads.ForEach(Sub(c) Table(Of CaseloadLocalAgency).Save(c))
+    End Sub
+
+    Public Sub SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic), UpdateLocalAgencyCaseload As Boolean) Implements IFinanceDataService.SaveCaseloadClinics
+        Caseloads.ForEach(Sub(c) Table(Of CaseloadClinic).Save(c))
+        If Not UpdateLocalAgencyCaseload Then Return
+        For Each c In Caseloads
+            Dim clinic = Table(Of Clinic).Find(c.ClinicID)
+            If clinic Is Nothing Then Continue For
+            Dim clinicIDs = Table(Of Clinic).Where(Function(x) x.LocalAgencyID = clinic.LocalAgencyID).Select(Function(x) x.ID).ToList()
+            Dim row = Table(Of CaseloadLocalAgency).Where(Function(x) x.LocalAgencyID = clinic.LocalAgencyID AndAlso x.FiscalYearID = c.FiscalYearID).FirstOrDefault()
+            If row Is Nothing Then row = New CaseloadLocalAgency With {.LocalAgencyID = clinic.LocalAgencyID, .FiscalYearID = c.FiscalYearID}
+            row.CaseloadAmount = Table(Of CaseloadClinic).Where(Function(x) clinicIDs.Contains(x.ClinicID) AndAlso x.FiscalYearID = c.FiscalYearID).Sum(Function(x) x.CaseloadAmount)
+            Table(Of CaseloadLocalAgency).Save(row)
+        Next
+    End Sub
+
+    Public Sub SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency)) Implements IFinanceDataService.SaveCaseloadTrialLocalAgencies
+        Caseloads.ForEach(Sub(c) Table(Of CaseloadTrialLocalAgency).Save(c))
+    End Sub
+
+    Public Sub SaveCaseloadTrialClinics(Caseloads As List(Of CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean) Implements IFinanceDataService.SaveCaseloadTrialClinics
+        Caseloads.ForEach(Sub(c) Table(Of CaseloadTrialClinic).Save(c))
+        If Not UpdateLocalAgencyCaseload Then Return
+        For Each c In Caseloads
+            Dim clinic = Table(Of Clinic).Find(c.ClinicID)
+            If clinic Is Nothing Then Continue For
+            Dim clinicIDs = Table(Of Clinic).Where(Function(x) x.LocalAgencyID = clinic.LocalAgencyID).Select(Function(x) x.ID).ToList()
+            Dim row = Table(Of CaseloadTrialLocalAgency).Where(Function(x) x.LocalAgencyID = clinic.LocalAgencyID AndAlso x.FiscalYearID = c.FiscalYearID AndAlso x.AllocationName = c.AllocationName).FirstOrDefault()
+            If row Is Nothing Then row = New CaseloadTrialLocalAgency With {.LocalAgencyID = clinic.LocalAgencyID, .FiscalYearID = c.FiscalYearID, .AllocationName = c.AllocationName, .Version = c.Version}
+            row.CaseloadAmount = Table(Of CaseloadTrialClinic).Where(Function(x) clinicIDs.Contains(x.ClinicID) AndAlso x.FiscalYearID = c.FiscalYearID AndAlso x.AllocationName = c.AllocationName).Sum(Function(x) x.CaseloadAmount)
+            Table(Of CaseloadTrialLocalAgency).Save(row)
+        Next
+    End Sub
+
     ' --- end b8 ---
+    ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
+    Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer
+        Dim fy = Table(Of FiscalYear).Find(FiscalYearID)
+        If fy Is Nothing Then Return 0
+        Dim prior = Table(Of FiscalYear).Where(Function(y) y.YearTypeID = fy.YearTypeID AndAlso y.EndDate < fy.StartDate).OrderByDescending(Function(y) y.EndDate).FirstOrDefault()
+        Return If(prior Is Nothing, 0, prior.ID)
+    End Function
+
 End Class

@@ -77,6 +77,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAccountingPreTransactionsInRange(StartDate As Date, EndDate As Date) As List(Of StateAccountingPreTransaction)
 
+        ''' <summary>A row per local agency of the state agency (0: the saved rows of every agency) for the fiscal year, from the named trial allocation when one is given, with last year's caseload.</summary>
+        <OperationContract()>
+        Function GetCaseloadLocalAgencies(StateAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadLocalAgency)
+
+        ''' <summary>A row per clinic of the local agency (when LocalAgencyID > 0) or of the state agency for the fiscal year, from the named trial allocation when one is given, with last year's caseload.</summary>
+        <OperationContract()>
+        Function GetCaseloadClinics(StateAgencyID As Integer, LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadClinic)
+
+        ''' <summary>The caseload given to the clinics of the local agency's state agency outside that local agency.</summary>
+        <OperationContract()>
+        Function GetClinicCaseloadExcludingLocalAgency(LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As Decimal
+
+        <OperationContract()>
+        Sub SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency))
+
+        ''' <summary>Keeps the clinics' caseloads; with UpdateLocalAgencyCaseload, each of their local agencies' caseload becomes the sum of its clinics'.</summary>
+        <OperationContract()>
+        Sub SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic), UpdateLocalAgencyCaseload As Boolean)
+
+        <OperationContract()>
+        Sub SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency))
+
+        ''' <summary>Keeps the trial rows; with UpdateLocalAgencyCaseload, each of their local agencies' trial caseload becomes the sum of its clinics'.</summary>
+        <OperationContract()>
+        Sub SaveCaseloadTrialClinics(Caseloads As List(Of CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean)
+
         ' --- end b8 ---
     End Interface
 

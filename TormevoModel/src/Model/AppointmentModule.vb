@@ -32,6 +32,23 @@ Namespace Tormevo.Model
             Asset = 7
             AssetType = 8
             NEClass = 9
+            ' The names below carry the text the template import and history lists show and compare.
+            <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = 10
+            <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = 11
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource")> Resource = 12
+            <Tormevo.Framework.Attributes.StringEnumValue("Nutrition Education Class")> NutritionEducationClass = 13
+            <Tormevo.Framework.Attributes.StringEnumValue("Days Template")> DaysTemplate = 14
+            <Tormevo.Framework.Attributes.StringEnumValue("Numbers Template")> NumbersTemplate = 15
+            <Tormevo.Framework.Attributes.StringEnumValue("Asset Template")> AssetTemplate = 16
+            <Tormevo.Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperationTemplate = 17
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Employee Template")> NonEmployeeTemplate = 18
+            <Tormevo.Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplate = 19
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplate = 20
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Working Date")> NonWorkingDate = 21
+            <Tormevo.Framework.Attributes.StringEnumValue("Holiday")> Holiday = 22
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Standard Clinic Hours")> NonStandardClinicHours = 23
+            <Tormevo.Framework.Attributes.StringEnumValue("Working Resource")> WorkingResource = 24
+            <Tormevo.Framework.Attributes.StringEnumValue("Working Order")> WorkingOrder = 25
         End Enum
 
         ''' <summary>

@@ -17,7 +17,22 @@ Namespace Tormevo.Model
         Public Property OverThresholdPercent As Decimal
         Public Property PriorYearCaseload As String
         Public Property PriorYearParticipation As String
-        Public Property PublishReminderDate As Date
+        Public Property PublishReminderDate As Date?
+        Public Property CalculatedCaseloadAmount As Decimal?
+
+        ''' <summary>The local agency's assigned caseload for the fiscal year (0 when none).</summary>
+        Public Shared Function GetCaseloadAssignment(LocalAgencyID As Integer, FiscalYearID As Integer) As Decimal
+            Return DataServicesFactory.GetFinanceDataService().GetCaseloadLocalAgencies(0, FiscalYearID, Nothing).Where(Function(c) c.LocalAgencyID = LocalAgencyID).Sum(Function(c) c.CaseloadAmount)
+        End Function
+
+        ''' <summary>A row per local agency of the state agency, from the named trial allocation when one is given, with last year's caseload and participation.</summary>
+        Public Shared Function GetByStateAgencyIDWithPriorYearData(StateAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadLocalAgency)
+            Return DataServicesFactory.GetFinanceDataService().GetCaseloadLocalAgencies(StateAgencyID, FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Shared Sub SaveList(Caseloads As List(Of CaseloadLocalAgency))
+            DataServicesFactory.GetFinanceDataService().SaveCaseloadLocalAgencies(Caseloads)
+        End Sub
         Public Property UnderThresholdPercent As Decimal
         Public Property Version As String
 

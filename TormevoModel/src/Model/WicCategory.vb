@@ -13,5 +13,16 @@ Namespace Tormevo.Model
         Infant
         Child
         Child_Participant
+        BirthInfant
+        Child1
+        Child1_4
+        Child5
+        ' Other names the screens use for the categories above.
+        BreastFeedingCategory = Breastfeeding
+        InfantCategory = Infant
+        PostPartumCategory = Postpartum
+        PostPartumWomen = Postpartum
+        Postpregnant = Postpartum
+        PostPartumNonBreastfeeding = NonBreastfeeding
     End Enum
 End Namespace

@@ -92,6 +92,34 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAccountingPreTransactionsInRange(StartDate, EndDate)
         End Function
 
+        Public Function GetCaseloadLocalAgencies(StateAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of Model.CaseloadLocalAgency) Implements Model.IFinanceDataService.GetCaseloadLocalAgencies
+            Return Service.GetCaseloadLocalAgencies(StateAgencyID, FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Function GetCaseloadClinics(StateAgencyID As Integer, LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of Model.CaseloadClinic) Implements Model.IFinanceDataService.GetCaseloadClinics
+            Return Service.GetCaseloadClinics(StateAgencyID, LocalAgencyID, FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Function GetClinicCaseloadExcludingLocalAgency(LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As Decimal Implements Model.IFinanceDataService.GetClinicCaseloadExcludingLocalAgency
+            Return Service.GetClinicCaseloadExcludingLocalAgency(LocalAgencyID, FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Sub SaveCaseloadLocalAgencies(Caseloads As List(Of Model.CaseloadLocalAgency)) Implements Model.IFinanceDataService.SaveCaseloadLocalAgencies
+            Service.SaveCaseloadLocalAgencies(Caseloads)
+        End Sub
+
+        Public Sub SaveCaseloadClinics(Caseloads As List(Of Model.CaseloadClinic), UpdateLocalAgencyCaseload As Boolean) Implements Model.IFinanceDataService.SaveCaseloadClinics
+            Service.SaveCaseloadClinics(Caseloads, UpdateLocalAgencyCaseload)
+        End Sub
+
+        Public Sub SaveCaseloadTrialLocalAgencies(Caseloads As List(Of Model.CaseloadTrialLocalAgency)) Implements Model.IFinanceDataService.SaveCaseloadTrialLocalAgencies
+            Service.SaveCaseloadTrialLocalAgencies(Caseloads)
+        End Sub
+
+        Public Sub SaveCaseloadTrialClinics(Caseloads As List(Of Model.CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean) Implements Model.IFinanceDataService.SaveCaseloadTrialClinics
+            Service.SaveCaseloadTrialClinics(Caseloads, UpdateLocalAgencyCaseload)
+        End Sub
+
         ' --- end b8 ---
     End Class
 
