@@ -18,7 +18,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
     Private Sub GetAppointmentData(ByRef CalendarData As SummaryDaySummary)
         Dim AppointmentData As New Model.AppointmentSearchCriteriaBase
-        Dim SchedApptCriteria As New ScheduledAppointmentSearchCriteria
+        Dim SchedApptCriteria As New Model.ScheduledAppointmentSearchCriteria
         Dim PastAppointments As New List(Of Model.Appointment)
         Dim PastApptDays As New List(Of Model.MasterCalendarDay)
 

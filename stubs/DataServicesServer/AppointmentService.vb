@@ -48,4 +48,10 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
+    ' --- b8 ---
+    Public Function GetStaffEventByID(ID As Integer) As StaffEvent Implements IAppointmentDataService.GetStaffEventByID
+        Return Table(Of StaffEvent).Find(ID)
+    End Function
+
+    ' --- end b8 ---
 End Class

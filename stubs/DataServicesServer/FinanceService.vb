@@ -29,6 +29,14 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
+    ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
+    Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer
+        Dim fy = Table(Of FiscalYear).Find(FiscalYearID)
+        If fy Is Nothing Then Return 0
+        Dim prior = Table(Of FiscalYear).Where(Function(y) y.YearTypeID = fy.YearTypeID AndAlso y.EndDate < fy.StartDate).OrderByDescending(Function(y) y.EndDate).FirstOrDefault()
+        Return If(prior Is Nothing, 0, prior.ID)
+    End Function
+
     ' --- b8 ---
     Public Function GetLevelInfoByID(ID As Integer) As LevelInfo Implements IFinanceDataService.GetLevelInfoByID
         Return Table(Of LevelInfo).Find(ID)
@@ -196,12 +204,4 @@ Public Class FinanceService
     End Sub
 
     ' --- end b8 ---
-    ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
-    Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer
-        Dim fy = Table(Of FiscalYear).Find(FiscalYearID)
-        If fy Is Nothing Then Return 0
-        Dim prior = Table(Of FiscalYear).Where(Function(y) y.YearTypeID = fy.YearTypeID AndAlso y.EndDate < fy.StartDate).OrderByDescending(Function(y) y.EndDate).FirstOrDefault()
-        Return If(prior Is Nothing, 0, prior.ID)
-    End Function
-
 End Class

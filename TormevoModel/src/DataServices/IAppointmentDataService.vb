@@ -44,6 +44,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICStaffByID(ID As Integer) As WICStaff
 
+        ' --- b8 ---
+        <OperationContract()>
+        Function GetStaffEventByID(ID As Integer) As StaffEvent
+
+        ' --- end b8 ---
     End Interface
 
 End Namespace

@@ -25,5 +25,34 @@ Namespace Tormevo.Model
         Public Property ctTrainingEventType As Lookup.TrainingEventType
         Public Property ctTrainingEventTypeID As Integer?
         Public Property StaffTrainingTypeID As Integer
+        Public Property IsActive As Boolean
+        Public Property StaffEventStatusID As Integer?
+        Public Property StaffEventStatus As Lookup.StaffEventStatus
+
+        ''' <summary>When the event starts and ends: its scheduled date at the scheduled times.</summary>
+        Public ReadOnly Property StartTime As Date
+            Get
+                Return ScheduledDate.Date.Add(ScheduledStartTime)
+            End Get
+        End Property
+
+        Public ReadOnly Property EndTime As Date
+            Get
+                Return ScheduledDate.Date.Add(ScheduledEndTime)
+            End Get
+        End Property
+
+        ''' <summary>The training event with its attendees, representatives and scanned documents.</summary>
+        Public Shared Function GetTrainingEvent(ID As Integer) As StaffEvent
+            Return DataServicesFactory.GetAppointmentDataService().GetStaffEventByID(ID)
+        End Function
+
+        Public Shared Function GetTrainingEvent2(ID As Integer) As StaffEvent
+            Return GetTrainingEvent(ID)
+        End Function
+
+        Public Function GetTrainingEventScannedDocuments(ID As Integer) As StaffEvent
+            Return GetTrainingEvent(ID)
+        End Function
     End Class
 End Namespace

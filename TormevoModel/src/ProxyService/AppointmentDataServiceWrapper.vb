@@ -51,6 +51,12 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICStaffByID(ID)
         End Function
 
+        ' --- b8 ---
+        Public Function GetStaffEventByID(ID As Integer) As Model.StaffEvent Implements Model.IAppointmentDataService.GetStaffEventByID
+            Return Service.GetStaffEventByID(ID)
+        End Function
+
+        ' --- end b8 ---
     End Class
 
 End Namespace
