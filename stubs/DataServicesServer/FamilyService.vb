@@ -23,4 +23,51 @@ Public Class FamilyService
         Table(Of CndsTransactionHistory).Save(Record)
     End Sub
 
+    ' --- b8 ---
+    Public Function SaveTelehealthCommMessage(Message As TelehealthCommMessage) As Integer Implements IFamilyDataService.SaveTelehealthCommMessage
+        Return Table(Of TelehealthCommMessage).Save(Message)
+    End Function
+
+    Public Function GetTelehealthCommMessages(FamilyID As Integer) As List(Of TelehealthCommMessage) Implements IFamilyDataService.GetTelehealthCommMessages
+        Return Table(Of TelehealthCommMessage).Where(Function(m) m.FamilyID = FamilyID)
+    End Function
+
+    Public Function SaveTelehealthCommDocument(Document As TelehealthCommDocument) As Integer Implements IFamilyDataService.SaveTelehealthCommDocument
+        Return Table(Of TelehealthCommDocument).Save(Document)
+    End Function
+
+    Public Function GetTelehealthCommDocuments(FamilyID As Integer) As List(Of TelehealthCommDocument) Implements IFamilyDataService.GetTelehealthCommDocuments
+        Return Table(Of TelehealthCommDocument).Where(Function(d) d.FamilyID = FamilyID)
+    End Function
+
+    Public Function SaveTelehealthDocumentContent(Content As TelehealthDocumentContent) As Integer Implements IFamilyDataService.SaveTelehealthDocumentContent
+        Return Table(Of TelehealthDocumentContent).Save(Content)
+    End Function
+
+    Public Function GetTelehealthDocumentContent(ID As Integer) As TelehealthDocumentContent Implements IFamilyDataService.GetTelehealthDocumentContent
+        Return Table(Of TelehealthDocumentContent).Find(ID)
+    End Function
+
+    Public Function SaveTelehealthMeetingLink(Link As TelehealthMeetingLink) As Integer Implements IFamilyDataService.SaveTelehealthMeetingLink
+        Return Table(Of TelehealthMeetingLink).Save(Link)
+    End Function
+
+    Public Function GetTelehealthMeetingLinks(AppointmentID As Integer) As List(Of TelehealthMeetingLink) Implements IFamilyDataService.GetTelehealthMeetingLinks
+        Return Table(Of TelehealthMeetingLink).Where(Function(l) l.AppointmentID = AppointmentID)
+    End Function
+
+    Public Function GetTelehealthPortalData(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthPortalData) Implements IFamilyDataService.GetTelehealthPortalData
+        Return Table(Of TelehealthPortalData).Where(Function(d) d.TelehealthDataTypeID = TelehealthDataTypeID AndAlso If(FamilyID > 0, d.FamilyID.GetValueOrDefault() = FamilyID, d.IndividualID.GetValueOrDefault() = IndividualID))
+    End Function
+
+    Public Function GetTelehealthDocumentResults(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthDocumentResult) Implements IFamilyDataService.GetTelehealthDocumentResults
+        Return Table(Of TelehealthDocumentResult).Where(Function(d) d.TelehealthDataTypeID = TelehealthDataTypeID AndAlso If(FamilyID > 0, d.FamilyID.GetValueOrDefault() = FamilyID, d.IndividualID.GetValueOrDefault() = IndividualID))
+    End Function
+
+    Public Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte() Implements IFamilyDataService.GetTelehealthPortalDocument
+        Dim doc = Table(Of TelehealthDocumentResult).Where(Function(d) d.TelehealthDocumentID = TelehealthDocumentID).FirstOrDefault()
+        Return If(doc Is Nothing, Nothing, doc.Content)
+    End Function
+
+    ' --- end b8 ---
 End Class

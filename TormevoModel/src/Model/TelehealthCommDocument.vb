@@ -21,6 +21,19 @@ Namespace Tormevo.Model
         Public Property DeletedDate As Date?
         Public Property IsDeleted As Boolean
         Public Property FirstOpenedByTormevoUserID As Integer
-        Public Property FromClient As String
+        Public Property FromClient As Boolean
+        Public Property Description As String
+        Public Property DeletedByTormevoUserID As Integer?
+
+        ''' <summary>Saves the document; True when it was kept.</summary>
+        Public Function Save() As Boolean
+            ID = DataServicesFactory.GetFamilyDataservice().SaveTelehealthCommDocument(Me)
+            Return ID > 0
+        End Function
+
+        ''' <summary>Writes the record's fields back as they are (opened, important, deleted).</summary>
+        Public Sub Update()
+            Save()
+        End Sub
     End Class
 End Namespace

@@ -27,6 +27,52 @@ Namespace Tormevo.ProxyService
             Service.SaveCndsTxHistory(Record)
         End Sub
 
+        ' --- b8 ---
+        Public Function SaveTelehealthCommMessage(Message As Model.TelehealthCommMessage) As Integer Implements Model.IFamilyDataService.SaveTelehealthCommMessage
+            Return Service.SaveTelehealthCommMessage(Message)
+        End Function
+
+        Public Function GetTelehealthCommMessages(FamilyID As Integer) As List(Of Model.TelehealthCommMessage) Implements Model.IFamilyDataService.GetTelehealthCommMessages
+            Return Service.GetTelehealthCommMessages(FamilyID)
+        End Function
+
+        Public Function SaveTelehealthCommDocument(Document As Model.TelehealthCommDocument) As Integer Implements Model.IFamilyDataService.SaveTelehealthCommDocument
+            Return Service.SaveTelehealthCommDocument(Document)
+        End Function
+
+        Public Function GetTelehealthCommDocuments(FamilyID As Integer) As List(Of Model.TelehealthCommDocument) Implements Model.IFamilyDataService.GetTelehealthCommDocuments
+            Return Service.GetTelehealthCommDocuments(FamilyID)
+        End Function
+
+        Public Function SaveTelehealthDocumentContent(Content As Model.TelehealthDocumentContent) As Integer Implements Model.IFamilyDataService.SaveTelehealthDocumentContent
+            Return Service.SaveTelehealthDocumentContent(Content)
+        End Function
+
+        Public Function GetTelehealthDocumentContent(ID As Integer) As Model.TelehealthDocumentContent Implements Model.IFamilyDataService.GetTelehealthDocumentContent
+            Return Service.GetTelehealthDocumentContent(ID)
+        End Function
+
+        Public Function SaveTelehealthMeetingLink(Link As Model.TelehealthMeetingLink) As Integer Implements Model.IFamilyDataService.SaveTelehealthMeetingLink
+            Return Service.SaveTelehealthMeetingLink(Link)
+        End Function
+
+        Public Function GetTelehealthMeetingLinks(AppointmentID As Integer) As List(Of Model.TelehealthMeetingLink) Implements Model.IFamilyDataService.GetTelehealthMeetingLinks
+            Return Service.GetTelehealthMeetingLinks(AppointmentID)
+        End Function
+
+        Public Function GetTelehealthPortalData(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of Model.TelehealthPortalData) Implements Model.IFamilyDataService.GetTelehealthPortalData
+            Return Service.GetTelehealthPortalData(FamilyID, IndividualID, TelehealthDataTypeID)
+        End Function
+
+        Public Function GetTelehealthDocumentResults(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of Model.TelehealthDocumentResult) Implements Model.IFamilyDataService.GetTelehealthDocumentResults
+            Return Service.GetTelehealthDocumentResults(FamilyID, IndividualID, TelehealthDataTypeID)
+        End Function
+
+        Public Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte() Implements Model.IFamilyDataService.GetTelehealthPortalDocument
+            Return Service.GetTelehealthPortalDocument(TelehealthDocumentID)
+        End Function
+
+        ' --- end b8 ---
     End Class
 
 End Namespace
