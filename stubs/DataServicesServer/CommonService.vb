@@ -108,5 +108,9 @@ Public Class CommonService
         Return Table(Of Clinic).All()
     End Function
 
+    Public Function GetWICElementRanges() As List(Of WICElementRangeValidation) Implements ICommonDataService.GetWICElementRanges
+        Return Table(Of WICElementRangeValidation).All()
+    End Function
+
     ' --- end b8 ---
 End Class

@@ -72,6 +72,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllClinics() As List(Of Clinic)
 
+        ''' <summary>The configured plausible and absolute ranges of the WIC elements.</summary>
+        <OperationContract()>
+        Function GetWICElementRanges() As List(Of WICElementRangeValidation)
+
         ' --- end b8 ---
     End Interface
 

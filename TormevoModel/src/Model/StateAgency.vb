@@ -12,6 +12,11 @@ Namespace Tormevo.Model
         ''' <summary>The title and logo the shell shows for the agency; empty for the defaults.</summary>
         Public Property SystemTitle As String
         Public Property LogoPath As String
+        Public ReadOnly Property DisplayName As String
+            Get
+                Return StateAgencyName
+            End Get
+        End Property
 
         Public Shared Function GetStateAgencyByID(ID As Integer) As StateAgency
             Return DataServicesFactory.GetCommonDataservice().GetStateAgencies().FirstOrDefault(Function(a) a.ID = ID)

@@ -84,6 +84,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllClinics()
         End Function
 
+        Public Function GetWICElementRanges() As List(Of Model.WICElementRangeValidation) Implements Model.ICommonDataService.GetWICElementRanges
+            Return Service.GetWICElementRanges()
+        End Function
+
         ' --- end b8 ---
     End Class
 
