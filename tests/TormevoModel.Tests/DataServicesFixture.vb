@@ -39,6 +39,11 @@ Public Class DataServicesFixture
         m_Server.Dispose()
     End Sub
 
+    ''' <summary>Another set of test calls, made in the client's domain.</summary>
+    Public Function CreateClient(Of T As MarshalByRefObject)() As T
+        Return CType(m_ClientDomain.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
+    End Function
+
 End Class
 
 ''' <summary>The data-service calls of the tests, made in the client's domain.</summary>
