@@ -26,6 +26,57 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' --- b8 ---
+        ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
+        <OperationContract()>
+        Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer)
+
+        ''' <summary>The transfer settings of that type; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfig(FtpConfigTypeID As Integer) As FtpConfig
+
+        ''' <summary>The manufacturer's rebate-file transfer settings; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig
+
+        ''' <summary>Keeps the settings (a typed password also goes to PasswordE); returns their ID.</summary>
+        <OperationContract()>
+        Function SaveFtpConfig(Config As FtpConfig) As Integer
+
+        <OperationContract()>
+        Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue
+
+        ''' <summary>Keeps the issue (a new one is stamped with today as its creation date); returns it as kept.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue
+
+        ''' <summary>The issues that match the criteria's issue fields, paged by StartRecord (from 1) and RecordsPerPage (0: all). The reporter and subject criteria are not matched: the issue's parties are not kept.</summary>
+        <OperationContract()>
+        Function SearchCustomerServiceIssues(Criteria As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
+
+        <OperationContract()>
+        Function GetCustomerServiceIssueCount(Criteria As CustomerServiceIssueSearchCriteria) As Integer
+
+        <OperationContract()>
+        Function GetAppUserByID(AppUserID As Integer) As AppUser
+
+        <OperationContract()>
+        Function GetVendorOnlyByWicID(WicID As String) As Vendor
+
+        <OperationContract()>
+        Function GetAppRoles() As List(Of AppRole)
+
+        <OperationContract()>
+        Function GetLocalAgencies() As List(Of LocalAgency)
+
+        <OperationContract()>
+        Function GetAllClinics() As List(Of Clinic)
+
+        ''' <summary>The configured plausible and absolute ranges of the WIC elements.</summary>
+        <OperationContract()>
+        Function GetWICElementRanges() As List(Of WICElementRangeValidation)
+
+        ' --- end b8 ---
     End Interface
 
 End Namespace
