@@ -275,4 +275,5 @@ Public Class EBTRedemptionDiscrepancies
 #End Region
 
 
+        Public Property EventAggregatorService As Object
 End Class

@@ -3,4 +3,13 @@
 ''' issue date, the names printed on it, and the food issuance aggregated for it.
 ''' </summary>
 Public Class FoodInstrumentIssuancePreviewHelper
+        Public Property FDTU As Object
+
+        Public Property LDTU As Object
+
+        Public Property FoodIssuanceAggregationList As List(Of FoodIssuanceAggregationHelper)
+
+        Public Property FirstName As String
+
+        Public Property LastName As String
 End Class

@@ -3,4 +3,7 @@
 ''' </summary>
 Public Class FormulaWarehouseIssuance
     Inherits ViewModelBase
+        Public Property OnFormulaIssuedQuantityChanged As Object
+
+        Public Property Formulas As List(Of FormulaWarehouseIssuance.WarehouseFormulaSelectionHelper)
 End Class

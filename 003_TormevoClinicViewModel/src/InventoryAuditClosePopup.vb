@@ -16,4 +16,11 @@ Public Class InventoryAuditClosePopup
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
+        Public Property CompletedDate As Date
+
+        Public Property SelectedInventoryAuditAssessment As Object
+
+        Public Property CommentThreadID As Integer
+
+        Public Property SelectedReportDocument As Object
 End Class

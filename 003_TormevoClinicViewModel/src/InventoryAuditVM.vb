@@ -4,4 +4,7 @@
 ''' </summary>
 Public Class InventoryAuditVM
     Inherits AuditedViewModelBase(Of Model.InventoryAudit)
+        Public Property FormulaSuppliers As List(Of Object)
+
+        Public Property GrocerySuppliers As List(Of Object)
 End Class

@@ -14,4 +14,7 @@ Public Class ManageAppointments
     Public Event ShowFamilySearch(ByVal Value As Object)
     Public Event ShowNewFamily(ByVal Value As Object)
     Public Event FamilySelected(ByVal Family As Model.Family)
+        Public Property AvailabilitySearch As Object
+
+        Public Property CancelFutureAppointmentsVM As Object
 End Class

@@ -506,4 +506,5 @@ Public Class MessageBoxButtonPressedEventArgs
         m_Result = result
         m_PassedParameter = passedParam
     End Sub
+        Public Property ButtonPressed As Object
 End Class

@@ -1093,4 +1093,5 @@ Public Class NutritionEducationTopicMaintanace
 
         End If
     End Sub
+        Public Property EventAggregatorservice As Object
 End Class

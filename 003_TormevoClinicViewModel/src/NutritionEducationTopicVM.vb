@@ -3,4 +3,5 @@
 ''' </summary>
 Public Class NutritionEducationTopicVM
     Inherits ViewModelBase
+        Public Property NutritionEducationContactV As Object
 End Class

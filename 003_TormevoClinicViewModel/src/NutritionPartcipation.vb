@@ -3,4 +3,5 @@
 ''' </summary>
 Public Class NutritionPartcipation
     Inherits ViewModelBase
+        Public Property IndividualClassItem As Object
 End Class

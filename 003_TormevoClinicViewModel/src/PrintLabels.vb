@@ -664,6 +664,9 @@ Public Class MailingLabel
 	Public Property ContactFirstName As String
 	Public Property ContactLastName As String
 
+        Public Property ParentGuardian1 As Object
+
+        Public Property PhysicalAddress As Object
 End Class
 
 #End Region

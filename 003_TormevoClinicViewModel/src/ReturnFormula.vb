@@ -663,4 +663,77 @@ Partial Public Class ReturnFormula
 
 #End Region
 
+        Public Property IsEBTEnabled As Boolean
+
+    Public Property SelectedFoodSubCategory As FoodSubCategoryWrapper
+        Get
+            Return m_SelectedFoodSubCategory
+        End Get
+        Set(value As FoodSubCategoryWrapper)
+            m_SelectedFoodSubCategory = value
+            RaisePropertyChanged("SelectedFoodSubCategory")
+        End Set
+    End Property
+
+        Public Property TotalCans As Decimal
+
+    Public Property SelectedFoodSubCategorytoReplace As FoodSubCategoryWrapper
+        Get
+            Return m_SelectedFoodSubCategorytoReplace
+        End Get
+        Set(value As FoodSubCategoryWrapper)
+            m_SelectedFoodSubCategorytoReplace = value
+            RaisePropertyChanged("SelectedFoodSubCategorytoReplace")
+        End Set
+    End Property
+
+        Public Property TotalReplacedCans As Decimal
+
+    Public Property ReplacedFICans As Decimal
+        Get
+            Return m_ReplacedFICans
+        End Get
+        Set(value As Decimal)
+            m_ReplacedFICans = value
+            RaisePropertyChanged("ReplacedFICans")
+        End Set
+    End Property
+
+        Public Property ShowTotalCans As Boolean
+
+    Public Property ReplacedInventoryCans As Integer
+        Get
+            Return m_ReplacedInventoryCans
+        End Get
+        Set(value As Integer)
+            m_ReplacedInventoryCans = value
+            RaisePropertyChanged("ReplacedInventoryCans")
+        End Set
+    End Property
+
+    Public Property ReplacedWarehouseCans As Integer
+        Get
+            Return m_ReplacedWarehouseCans
+        End Get
+        Set(value As Integer)
+            m_ReplacedWarehouseCans = value
+            RaisePropertyChanged("ReplacedWarehouseCans")
+        End Set
+    End Property
+
+    Public Property PrepareFamilyFoodInstruments As PrepareFamilyFoodInstruments
+        Get
+            Return m_PrepareFamilyFoodInstruments
+        End Get
+        Set(value As PrepareFamilyFoodInstruments)
+            m_PrepareFamilyFoodInstruments = value
+            RaisePropertyChanged("PrepareFamilyFoodInstruments")
+        End Set
+    End Property
+
+        Public Property SelectedFormulaWizard As Object
+
+        Public Property ReturnedChecksList As Object
+
+        Public Property ClinicInventoryWarehouse As Object
 End Class

@@ -446,4 +446,15 @@ Public Class MultiSelectAppointmentType
         RaisePropertyChanged("IsSelected")
     End Sub
 
+    Public Property AppointmentTypeModel As AppointmentType
+        Get
+            Return m_AppointmentTypeModel
+        End Get
+        Set(value As AppointmentType)
+            m_AppointmentTypeModel = value
+            RaisePropertyChanged("AppointmentTypeModel")
+        End Set
+    End Property
+
+        Public Property AppointmentTypeItem As Object
 End Class

@@ -48,4 +48,65 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay) Implements IAppointmentDataService.GetTemplateApplieds
+        Throw Lacks("MasterCalendarDay data behind GetTemplateApplieds")
+    End Function
+
+    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        Throw Lacks("MasterCalendarDay data behind CheckIfWeCanApplyTemplateOnSelectedDates")
+    End Function
+
+    Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
+        Throw Lacks("MasterCalendarDayClinicHour data behind GetMasterCalendarDayClinicHoursForSelectedDates")
+    End Function
+
+    Public Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic Implements IAppointmentDataService.GetNutritionEducationTopicByID
+        Return Table(Of NutritionEducationTopic).Find(CInt(ID))
+    End Function
+
+    Public Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic) Implements IAppointmentDataService.GetNutritionEducationTopics
+        Throw Lacks("NutritionEducationTopic data behind GetNutritionEducationTopics")
+    End Function
+
+    Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
+        Throw Lacks("NutritionEducationClass data behind SaveOrUpdateNutritionEducationClassAttendee")
+    End Function
+
+    Public Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass Implements IAppointmentDataService.UpdateNutritionEducationClass
+        Throw Lacks("NutritionEducationClass data behind UpdateNutritionEducationClass")
+    End Function
+
+    Public Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean Implements IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
+        Throw Lacks("NutritionEducationClass data behind IsNutritionEducationClassScheduledForFamily")
+    End Function
+
+    Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset))) Implements IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
+        Throw Lacks("MasterCalendarDayAsset data behind GetMasterCalendarDayAssetsForSelectedDates")
+    End Function
+
+    Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
+        Throw Lacks("MasterCalendarSlot data behind GetMasterCalendarSlotsForSelectedDates")
+    End Function
+
+    Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
+        Return Table(Of NutritionEducationContact).Find(CInt(NutritionEducationContactID))
+    End Function
+
+    Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
+        Throw Lacks("NutritionEducationContact data behind GetNutritionEducationContactByIndividualAndDate")
+    End Function
+
+    Public Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm) Implements IAppointmentDataService.GetAllNTEAlgorithms
+        Return Table(Of NTEAlgorithm).All()
+    End Function
+
+    Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer Implements IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
+        Throw Lacks("NutritionEducationContactDetail data behind SaveOrUpdateNutritionEducationContactDetail")
+    End Function
+
+    Public Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider) Implements IAppointmentDataService.GetNutritionEducationProviders
+        Throw Lacks("NutritionalEducationProvider data behind GetNutritionEducationProviders")
+    End Function
+
 End Class

@@ -62,4 +62,9 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
+        Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
+    End Function
+
 End Class

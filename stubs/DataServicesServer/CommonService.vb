@@ -38,4 +38,49 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
+        Throw Lacks("OutreachOrganizationToClinic data behind GetOutreachOrganizationToClinics")
+    End Function
+
+    Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
+        Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
+    End Function
+
+    Public Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization) Implements ICommonDataService.GetOutreachOrganizationTypes
+        Throw Lacks("OutreachOrganization data behind GetOutreachOrganizationTypes")
+    End Function
+
+    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements ICommonDataService.SearchOutreachOrganization
+        Throw Lacks("OutreachOrganization data behind SearchOutreachOrganization")
+    End Function
+
+    Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
+        Return Table(Of OutreachOrganizationSite).Find(CInt(ID))
+    End Function
+
+    Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
+        Throw Lacks("NavPage data behind GetNavPages")
+    End Function
+
+    Public Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup) Implements ICommonDataService.GetAllNavDashboardGroups
+        Return Table(Of NavDashboardGroup).All()
+    End Function
+
+    Public Function GetOrganization(OrganizationID As Integer) As Organization Implements ICommonDataService.GetOrganization
+        Return Table(Of Organization).Find(CInt(OrganizationID))
+    End Function
+
+    Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId
+        Throw Lacks("News data behind DeleteNewsbyId")
+    End Function
+
+    Public Function GetNewsbyId(NewsId As Integer) As Object Implements ICommonDataService.GetNewsbyId
+        Throw Lacks("News data behind GetNewsbyId")
+    End Function
+
+    Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
+        Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
+    End Function
+
 End Class

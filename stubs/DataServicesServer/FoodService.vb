@@ -134,4 +134,258 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product) Implements IFoodDataService.SearchProducts
+        Throw Lacks("Product data behind SearchProducts")
+    End Function
+
+    Public Function GetProducts(EBT As Object) As List(Of Product) Implements IFoodDataService.GetProducts
+        Throw Lacks("Product data behind GetProducts")
+    End Function
+
+    Public Function GetProduct(ProductID As Integer) As Product Implements IFoodDataService.GetProduct
+        Return Table(Of Product).Find(CInt(ProductID))
+    End Function
+
+    Public Function GetAllFoodCategories() As List(Of FoodCategory) Implements IFoodDataService.GetAllFoodCategories
+        Return Table(Of FoodCategory).All()
+    End Function
+
+    Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowablePerClassification
+        Throw Lacks("FoodCategory data behind GetAllAllowablePerClassification")
+    End Function
+
+    Public Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategory
+        Return Table(Of FoodSubcategory).Find(CInt(FoodSubcategoryID))
+    End Function
+
+    Public Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object Implements IFoodDataService.GetQuantityStringbyCategoryCode
+        Throw Lacks("FoodSubcategory data behind GetQuantityStringbyCategoryCode")
+    End Function
+
+    Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory) Implements IFoodDataService.GetAllFoodSubcategoriesAllowed
+        Throw Lacks("FoodSubcategory data behind GetAllFoodSubcategoriesAllowed")
+    End Function
+
+    Public Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategoriesActiveNow
+        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoriesActiveNow")
+    End Function
+
+    Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoryMaintenanceONLY")
+    End Function
+
+    Public Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategories
+        Throw Lacks("FoodSubcategory data behind GetFoodSubcategories")
+    End Function
+
+    Public Function RoundUp(FirstIssueDateTime As Date) As Object Implements IFoodDataService.RoundUp
+        Throw Lacks("FoodSubcategory data behind RoundUp")
+    End Function
+
+    Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory
+        Throw Lacks("FoodInstrument data behind GetOverrideHistory")
+    End Function
+
+    Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements IFoodDataService.UpdatePrintDates
+        Throw Lacks("FoodInstrument data behind UpdatePrintDates")
+    End Function
+
+    Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements IFoodDataService.GetFoodInstrumentBySerialNumber
+        Throw Lacks("FoodInstrument data behind GetFoodInstrumentBySerialNumber")
+    End Function
+
+    Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+        Throw Lacks("FoodInstrument data behind GetFoodInstrumentIssuanceByDateRangeAndClinicIDList")
+    End Function
+
+    Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+        Throw Lacks("FoodInstrument data behind GetIssuedOrPreviouslyIssuedFoodInstrumentCount")
+    End Function
+
+    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        Throw Lacks("FoodInstrument data behind IssueEBTFoodBenefitsByMockParticipantIdentifier")
+    End Function
+
+    Public Function CreateFINumberString(FoodInstruments As Object) As String Implements IFoodDataService.CreateFINumberString
+        Throw Lacks("FoodInstrument data behind CreateFINumberString")
+    End Function
+
+    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements IFoodDataService.IssueFoodInstruments
+        Throw Lacks("FoodInstrument data behind IssueFoodInstruments")
+    End Function
+
+    Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements IFoodDataService.CalculateTotalRedemptionAmount
+        Throw Lacks("EBTRedemptionTransaction data behind CalculateTotalRedemptionAmount")
+    End Function
+
+    Public Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction Implements IFoodDataService.GetEBTRedemptionTransactionByID
+        Return Table(Of EBTRedemptionTransaction).Find(CInt(EBTRedemptionTransactionID))
+    End Function
+
+    Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForClinicView")
+    End Function
+
+    Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForVendorView")
+    End Function
+
+    Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements IFoodDataService.GetAllEBTTransactionCountForVendorView
+        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionCountForVendorView")
+    End Function
+
+    Public Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail Implements IFoodDataService.GetEBTRedemptionTransactionDetail
+        Return Table(Of EBTRedemptionTransactionDetail).Find(CInt(EBTRedemptionTransactionDetailID))
+    End Function
+
+    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        Throw Lacks("Food data behind GetMaximumFoodQuantityBySubCategory")
+    End Function
+
+    Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
+        Throw Lacks("Food data behind UpdateFoodListByFoodCategory")
+    End Function
+
+    Public Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationIDMaintenanceONLY
+        Throw Lacks("Food data behind GetFoodsByFoodClassificationIDMaintenanceONLY")
+    End Function
+
+    Public Function GetFoodsForAllSubcategories() As List(Of Food) Implements IFoodDataService.GetFoodsForAllSubcategories
+        Throw Lacks("Food data behind GetFoodsForAllSubcategories")
+    End Function
+
+    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetFoodsByFoodClassificationID
+        Throw Lacks("Food data behind GetFoodsByFoodClassificationID")
+    End Function
+
+    Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+        Throw Lacks("Food data behind GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory")
+    End Function
+
+    Public Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food Implements IFoodDataService.GetFoodByFoodClassificationAndFoodSubcategory
+        Throw Lacks("Food data behind GetFoodByFoodClassificationAndFoodSubcategory")
+    End Function
+
+    Public Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsBySubcategoryMaintenanceONLY
+        Throw Lacks("Food data behind GetFoodsBySubcategoryMaintenanceONLY")
+    End Function
+
+    Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetDefaultFoodPrescription
+        Throw Lacks("Food data behind GetDefaultFoodPrescription")
+    End Function
+
+    Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowableFood
+        Throw Lacks("Food data behind GetAllAllowableFood")
+    End Function
+
+    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        Throw Lacks("FormulaIssued data behind GetIssuedFormulaFromInventoryOrWarehouse")
+    End Function
+
+    Public Function GetAllManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetAllManualTemplateTypes
+        Return Table(Of ManualTemplate).All()
+    End Function
+
+    Public Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFoodInstrumentIssuanceMembers
+        Throw Lacks("FoodInstrumentIssuance link to a family")
+    End Function
+
+    Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
+        Throw Lacks("FoodInstrumentIssuance link to a family")
+    End Function
+
+    Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay) Implements IFoodDataService.GetFamilyIssuanceDays
+        Throw Lacks("FamilyIssuanceDay.FamilyID")
+    End Function
+
+    Public Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFoodInstruments
+        Throw Lacks("FoodInstrument delayed-signature flag")
+    End Function
+
+    Public Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of FarmersMarketFoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFarmersMarketFoodInstruments
+        Throw Lacks("FarmersMarketFoodInstrument delayed-signature flag")
+    End Function
+
+    Public Function GetManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetManualTemplateTypes
+        Return Table(Of ManualTemplate).All()
+    End Function
+
+    Public Function GetStandardPackageTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetStandardPackageTypes
+        Throw Lacks("ManualTemplate standard-package flag")
+    End Function
+
+    Public Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
+        Throw Lacks("ProrationRule link to an issuance day")
+    End Function
+
+    Public Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail) Implements IFoodDataService.GetFoodInstrumentDetails
+        Return Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = FoodInstrumentID)
+    End Function
+
+    Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsExpired
+        Throw Lacks("FoodInstrument participation month")
+    End Function
+
+    Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsRedeemed
+        Throw Lacks("FoodInstrument participation month")
+    End Function
+
+    Public Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsVoided
+        Throw Lacks("FoodInstrument participation month")
+    End Function
+
+    Public Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.CalculateTotalFIRedemptionPaidAmount
+        Throw Lacks("FoodInstrument participation month")
+    End Function
+
+    Public Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As FarmersMarketSeason Implements IFoodDataService.DetermineIfClinicIsInAFarmersMarketSeason
+        Throw Lacks("FarmersMarketSeason dates by clinic")
+    End Function
+
+    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Throw Lacks("farmers' market state eligibility")
+    End Function
+
+    Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
+        Throw Lacks("FarmersMarketFoodInstrument amounts by agency")
+    End Function
+
+    Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
+        Throw Lacks("food instrument participation by family")
+    End Function
+
+    Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
+        Throw Lacks("farmers' market participation by family")
+    End Function
+
+    Public Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid Implements IFoodDataService.GetFoodInstrumentVoid
+        Throw Lacks("FoodInstrumentVoid.FoodInstrumentID")
+    End Function
+
+    Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+        Throw Lacks("FoodInstrument serial number and creation status")
+    End Function
+
+    Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.SaveOrUpdateFoodInstrumentsList
+        FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
+        Return True
+    End Function
+
+    Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+        Throw Lacks("FoodInstrument creation status")
+    End Function
+
+    Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements IFoodDataService.VoidSelectedFoodInstruments
+        Throw Lacks("FoodInstrument void status")
+    End Function
+
+    Public Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean Implements IFoodDataService.VoidSelectedFarmersMarketFoodInstruments
+        Throw Lacks("FarmersMarketFoodInstrument void status")
+    End Function
+
+    Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.DeterminePreviousEBTIssuanceFailures
+        Throw Lacks("EBT issuance results by food instrument")
+    End Function
+
 End Class

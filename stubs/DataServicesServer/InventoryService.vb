@@ -10,4 +10,29 @@ Public Class InventoryService
         Return address
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function GetAppUsersByRole(ID As Integer) As Object Implements IInventoryDataService.GetAppUsersByRole
+        Throw Lacks("InventorySurvey data behind GetAppUsersByRole")
+    End Function
+
+    Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction) Implements IInventoryDataService.GetInventoryTransactionByItemID
+        Throw Lacks("InventoryTransaction data behind GetInventoryTransactionByItemID")
+    End Function
+
+    Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Object Implements IInventoryDataService.GetCurrentlyReservedFamilyID
+        Throw Lacks("InventoryTransaction data behind GetCurrentlyReservedFamilyID")
+    End Function
+
+    Public Function GetInventoryTransaction(ID As Integer) As InventoryTransaction Implements IInventoryDataService.GetInventoryTransaction
+        Return Table(Of InventoryTransaction).Find(CInt(ID))
+    End Function
+
+    Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
+        Throw Lacks("InventoryTransferRequest data behind SearchInventoryTransferRequests")
+    End Function
+
+    Public Function GetAllMCHProductInventory() As Object Implements IInventoryDataService.GetAllMCHProductInventory
+        Throw Lacks("MCHProductInventory data behind GetAllMCHProductInventory")
+    End Function
+
 End Class

@@ -103,4 +103,57 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+    ' b6: food-benefit and M-O operations
+    Public Function GetComments() As List(Of Comment) Implements IVendorDataService.GetComments
+        Throw Lacks("MonitoringVisit data behind GetComments")
+    End Function
+
+    Public Function GetAssessedVendorViolations() As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolations
+        Throw Lacks("MonitoringVisit data behind GetAssessedVendorViolations")
+    End Function
+
+    Public Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit Implements IVendorDataService.GetMonitoringVisitByID
+        Return Table(Of MonitoringVisit).Find(CInt(ID))
+    End Function
+
+    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentageCalCulationDates")
+    End Function
+
+    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentagesbyCalculationDate")
+    End Function
+
+    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
+        Throw Lacks("ObligationRedemptionPercentage data behind CalculateProbableFoodInstrumentObligation")
+    End Function
+
+    Public Function GetAllManufacturers() As List(Of Manufacturer) Implements IVendorDataService.GetAllManufacturers
+        Return Table(Of Manufacturer).All()
+    End Function
+
+    Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements IVendorDataService.AddOrUpdateNteRule
+        Throw Lacks("NTERule data behind AddOrUpdateNteRule")
+    End Function
+
+    Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements IVendorDataService.CheckNTERuleName
+        Throw Lacks("NTERule data behind CheckNTERuleName")
+    End Function
+
+    Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements IVendorDataService.GetNteRule
+        Throw Lacks("NTERule data behind GetNteRule")
+    End Function
+
+    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
+        Throw Lacks("MockParticipant data behind GetMockParticipantsActiveCardDetails")
+    End Function
+
+    Public Function GetEducationalBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetEducationalBuyParticipants
+        Throw Lacks("MockParticipant data behind GetEducationalBuyParticipants")
+    End Function
+
+    Public Function GetComplianceBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetComplianceBuyParticipants
+        Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
+    End Function
+
 End Class

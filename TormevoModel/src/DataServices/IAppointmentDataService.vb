@@ -44,6 +44,52 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICStaffByID(ID As Integer) As WICStaff
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+
+        <OperationContract()>
+        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean
+
+        <OperationContract()>
+        Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
+
+        <OperationContract()>
+        Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
+
+        <OperationContract()>
+        Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic)
+
+        <OperationContract()>
+        Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
+
+        <OperationContract()>
+        Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass
+
+        <OperationContract()>
+        Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
+
+        <OperationContract()>
+        Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
+
+        <OperationContract()>
+        Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
+
+        <OperationContract()>
+        Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object
+
+        <OperationContract()>
+        Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm)
+
+        <OperationContract()>
+        Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer
+
+        <OperationContract()>
+        Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)
+
     End Interface
 
 End Namespace

@@ -36,6 +36,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
+
     End Interface
 
 End Namespace

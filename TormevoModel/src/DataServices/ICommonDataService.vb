@@ -26,6 +26,40 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic)
+
+        <OperationContract()>
+        Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
+
+        <OperationContract()>
+        Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization)
+
+        <OperationContract()>
+        Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object
+
+        <OperationContract()>
+        Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
+
+        <OperationContract()>
+        Function GetNavPages() As IList(Of NavPage)
+
+        <OperationContract()>
+        Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup)
+
+        <OperationContract()>
+        Function GetOrganization(OrganizationID As Integer) As Organization
+
+        <OperationContract()>
+        Function DeleteNewsbyId(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetNewsbyId(NewsId As Integer) As Object
+
+        <OperationContract()>
+        Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
+
     End Interface
 
 End Namespace

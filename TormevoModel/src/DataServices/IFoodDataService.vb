@@ -97,6 +97,221 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceCurrentEBTFormulaBenefits(ServerID As Integer, FamilyID As Integer, ClinicID As Integer, IssuanceDay As Date, LastIssuanceDay As Date, NewFormula As List(Of FoodIssuanceAggregation), CurrentFormula As List(Of FoodIssuanceAggregation), Participations As List(Of Participation)) As FoodIssuanceReturnObject
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product)
+
+        <OperationContract()>
+        Function GetProducts(EBT As Object) As List(Of Product)
+
+        <OperationContract()>
+        Function GetProduct(ProductID As Integer) As Product
+
+        <OperationContract()>
+        Function GetAllFoodCategories() As List(Of FoodCategory)
+
+        <OperationContract()>
+        Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
+
+        <OperationContract()>
+        Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
+
+        <OperationContract()>
+        Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object
+
+        <OperationContract()>
+        Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory)
+
+        <OperationContract()>
+        Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory)
+
+        <OperationContract()>
+        Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory)
+
+        <OperationContract()>
+        Function RoundUp(FirstIssueDateTime As Date) As Object
+
+        <OperationContract()>
+        Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
+
+        <OperationContract()>
+        Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean
+
+        <OperationContract()>
+        Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object
+
+        <OperationContract()>
+        Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object
+
+        <OperationContract()>
+        Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
+
+        <OperationContract()>
+        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+
+        <OperationContract()>
+        Function CreateFINumberString(FoodInstruments As Object) As String
+
+        <OperationContract()>
+        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean
+
+        <OperationContract()>
+        Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction
+
+        <OperationContract()>
+        Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory)
+
+        <OperationContract()>
+        Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
+
+        <OperationContract()>
+        Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
+
+        <OperationContract()>
+        Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+
+        <OperationContract()>
+        Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean
+
+        <OperationContract()>
+        Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food)
+
+        <OperationContract()>
+        Function GetFoodsForAllSubcategories() As List(Of Food)
+
+        <OperationContract()>
+        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+
+        <OperationContract()>
+        Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
+
+        <OperationContract()>
+        Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food
+
+        <OperationContract()>
+        Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food)
+
+        <OperationContract()>
+        Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object
+
+        <OperationContract()>
+        Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
+
+        <OperationContract()>
+        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object
+
+        <OperationContract()>
+        Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
+
+        ''' <summary>The family members who can be issued food instruments now.</summary>
+        <OperationContract()>
+        Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance)
+
+        ''' <summary>The family members who can be issued farmers' market benefits this season.</summary>
+        <OperationContract()>
+        Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance)
+
+        ''' <summary>The family's issuance days.</summary>
+        <OperationContract()>
+        Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay)
+
+        ''' <summary>The food instruments still waiting for a signature.</summary>
+        <OperationContract()>
+        Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument)
+
+        ''' <summary>The farmers' market food instruments still waiting for a signature.</summary>
+        <OperationContract()>
+        Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of FarmersMarketFoodInstrument)
+
+        ''' <summary>The manual food instrument templates.</summary>
+        <OperationContract()>
+        Function GetManualTemplateTypes() As List(Of ManualTemplate)
+
+        ''' <summary>The standard food packages.</summary>
+        <OperationContract()>
+        Function GetStandardPackageTypes() As List(Of ManualTemplate)
+
+        ''' <summary>The proration of the first month's benefits for the issuance day.</summary>
+        <OperationContract()>
+        Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule
+
+        ''' <summary>The food instrument's details.</summary>
+        <OperationContract()>
+        Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail)
+
+        ''' <summary>How many food instruments of the month expired unredeemed.</summary>
+        <OperationContract()>
+        Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+
+        ''' <summary>How many food instruments of the month were redeemed.</summary>
+        <OperationContract()>
+        Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+
+        ''' <summary>How many food instruments of the month were voided.</summary>
+        <OperationContract()>
+        Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+
+        ''' <summary>The amount paid for the month's redeemed food instruments.</summary>
+        <OperationContract()>
+        Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal
+
+        ''' <summary>The farmers' market season the clinic is in today; Nothing when none.</summary>
+        <OperationContract()>
+        Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As FarmersMarketSeason
+
+        ''' <summary>The state's farmers' market eligibility for this year.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+
+        ''' <summary>The farmers' market funds issued so far.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
+
+        ''' <summary>The family's current food instrument participations.</summary>
+        <OperationContract()>
+        Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object
+
+        ''' <summary>The family's current farmers' market participations.</summary>
+        <OperationContract()>
+        Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object
+
+        ''' <summary>The void record of the food instrument; Nothing when not voided.</summary>
+        <OperationContract()>
+        Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid
+
+        ''' <summary>The food instruments of the serial number range in the creation status.</summary>
+        <OperationContract()>
+        Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
+
+        ''' <summary>Saves the food instruments.</summary>
+        <OperationContract()>
+        Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean
+
+        ''' <summary>Sets the range's food instruments back to pending.</summary>
+        <OperationContract()>
+        Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean
+
+        ''' <summary>Voids the food instruments.</summary>
+        <OperationContract()>
+        Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean
+
+        ''' <summary>Voids the farmers' market food instruments.</summary>
+        <OperationContract()>
+        Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean
+
+        ''' <summary>Of the food instruments, those whose EBT issuance failed before.</summary>
+        <OperationContract()>
+        Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer)
+
     End Interface
 
 End Namespace

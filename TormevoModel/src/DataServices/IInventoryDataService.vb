@@ -10,6 +10,25 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetAppUsersByRole(ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
+
+        <OperationContract()>
+        Function GetCurrentlyReservedFamilyID(ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
+
+        <OperationContract()>
+        Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)
+
+        <OperationContract()>
+        Function GetAllMCHProductInventory() As Object
+
     End Interface
 
 End Namespace

@@ -59,6 +59,46 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetComments() As List(Of Comment)
+
+        <OperationContract()>
+        Function GetAssessedVendorViolations() As List(Of VendorViolation)
+
+        <OperationContract()>
+        Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+
+        <OperationContract()>
+        Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
+
+        <OperationContract()>
+        Function GetAllManufacturers() As List(Of Manufacturer)
+
+        <OperationContract()>
+        Function AddOrUpdateNteRule(NTERule As Object) As Integer
+
+        <OperationContract()>
+        Function CheckNTERuleName(RuleName As Object) As Boolean
+
+        <OperationContract()>
+        Function GetNteRule(NTERuleSetID As Integer) As Object
+
+        <OperationContract()>
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetEducationalBuyParticipants() As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetComplianceBuyParticipants() As List(Of MockParticipant)
+
     End Interface
 
 End Namespace

@@ -6,6 +6,13 @@ Namespace Tormevo.Model.Lookup
     Public Class EBTBenefitReconciliationException
         Inherits LookupBase
 
+            Public Property OutcomeDateTime As Date
+
+        Public Property lkEBTBenefitReconciliationExceptionOutcomeID As Integer?
+
+        Public Property FoodInstrument As Object
+
+        Public Property EBTVoidTransaction As Object
     End Class
 
 End Namespace

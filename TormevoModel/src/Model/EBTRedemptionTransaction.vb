@@ -40,6 +40,25 @@ Namespace Tormevo.Model
         Public Property ctEBTRedemptionTransactionTypeID As Integer
         Public Property lkEBTRejectionReasonID As Integer
 
+            Public Shared Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
+        End Function
+
+        Public Shared Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction
+            Return DataServicesFactory.GetFoodDataService().GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID)
+        End Function
+
+        Public Shared Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionDetailsForClinicView(StartDate, EndDate, ID)
+        End Function
+
+        Public Shared Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory)
+            Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionDetailsForVendorView(Filter)
+        End Function
+
+        Public Shared Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
+            Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionCountForVendorView(Filter)
+        End Function
     End Class
 
 End Namespace

@@ -8,6 +8,9 @@ Namespace Tormevo.Model
         Public Property ErrorCode As String
         Public Property IsSuccess As Boolean
 
+            Public Property IsFailure As Boolean
+
+        Public Property IsException As Boolean
     End Class
 
 End Namespace

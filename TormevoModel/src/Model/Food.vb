@@ -13,6 +13,49 @@ Namespace Tormevo.Model
         Public Property MaximumQuantity As Integer
         Public Property MedicalDocumentationQuantity As Integer
 
+            Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(ID, ID2)
+        End Function
+
+        Public Shared Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean
+            Return DataServicesFactory.GetFoodDataService().UpdateFoodListByFoodCategory(FoodClassificationID, ID, MaximumQuantity, Quantity)
+        End Function
+
+        Public Shared Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food)
+            Return DataServicesFactory.GetFoodDataService().GetFoodsByFoodClassificationIDMaintenanceONLY(ID)
+        End Function
+
+        Public Function GetFoodSubcategory() As FoodSubcategory
+            Return FoodSubcategory.GetFoodSubcategory(FoodSubcategoryID)
+        End Function
+
+        Public Shared Function GetFoodsForAllSubcategories() As List(Of Food)
+            Return DataServicesFactory.GetFoodDataService().GetFoodsForAllSubcategories()
+        End Function
+
+        Public Shared Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetFoodsByFoodClassificationID(FoodClassificationID)
+        End Function
+
+        Public Shared Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID, FoodCategoryID, MedicallyPrescribedSubcatIDs)
+        End Function
+
+        Public Shared Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food
+            Return DataServicesFactory.GetFoodDataService().GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID, FoodSubcategoryID)
+        End Function
+
+        Public Shared Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food)
+            Return DataServicesFactory.GetFoodDataService().GetFoodsBySubcategoryMaintenanceONLY(ID)
+        End Function
+
+        Public Shared Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetDefaultFoodPrescription(FoodClassificationID)
+        End Function
+
+        Public Shared Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetAllAllowableFood(FoodClassificationID)
+        End Function
     End Class
 
 End Namespace

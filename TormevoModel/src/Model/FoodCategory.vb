@@ -14,6 +14,19 @@ Namespace Tormevo.Model
         Public Property FoodSubcategories As List(Of FoodSubcategory)
         Public Property IsFormula As Boolean
 
+            Public Shared Function GetAllFoodCategories() As List(Of FoodCategory)
+            Return DataServicesFactory.GetFoodDataService().GetAllFoodCategories()
+        End Function
+
+        Public Property IsCashValue As Boolean
+
+        Public Shared Function GetFoodCategory(FoodCategoryID As Integer) As FoodCategory
+            Return DataServicesFactory.GetFoodDataService().GetFoodCategory(FoodCategoryID)
+        End Function
+
+        Public Shared Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetAllAllowablePerClassification(FoodClassificationID)
+        End Function
     End Class
 
 End Namespace

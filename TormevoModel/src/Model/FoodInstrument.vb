@@ -36,6 +36,39 @@ Namespace Tormevo.Model
         Public Property ctFICreationStatusID As Integer
         Public Property ctFIParticipationTypeID As Integer
 
+            Public Shared Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
+            Return DataServicesFactory.GetFoodDataService().GetOverrideHistory(ID)
+        End Function
+
+        Public Property IsExpired As Boolean
+
+        Public Shared Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean
+            Return DataServicesFactory.GetFoodDataService().UpdatePrintDates(FoodInstrumentsList)
+        End Function
+
+        Public Shared Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentBySerialNumber(SerialNumber)
+        End Function
+
+        Public Shared Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart, DateCounterEnd, ClinicIDList)
+        End Function
+
+        Public Shared Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
+        End Function
+
+        Public Shared Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+            Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
+        End Function
+
+        Public Shared Function CreateFINumberString(FoodInstruments As Object) As String
+            Return DataServicesFactory.GetFoodDataService().CreateFINumberString(FoodInstruments)
+        End Function
+
+        Public Shared Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Optional Online As Object = Nothing) As Boolean
+            Return DataServicesFactory.GetFoodDataService().IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
+        End Function
     End Class
 
 End Namespace

@@ -37,6 +37,45 @@ Namespace Tormevo.Model
         Public Property SubcategoryCode As String
         Public Property UnitOfMeasure As Lookup.UnitOfMeasure
 
+            Public Shared Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
+            Return DataServicesFactory.GetFoodDataService().GetFoodSubcategory(FoodSubcategoryID)
+        End Function
+
+        Public Property IsFruitAndVegetablesCashValue As Boolean
+
+        Public Property IsFormula As Boolean
+
+        Public Shared Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object
+            Return DataServicesFactory.GetFoodDataService().GetQuantityStringbyCategoryCode(DecimalQuantity, MvCurrentDate, IssueDateTime)
+        End Function
+
+        Public Shared Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().GetAllFoodSubcategoriesAllowed(ID)
+        End Function
+
+        Public Shared Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().GetFoodSubcategoriesActiveNow(ID)
+        End Function
+
+        Public Property IsMilk As Boolean
+
+        Public Shared Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetFoodSubcategoryMaintenanceONLY(ID)
+        End Function
+
+        Public Shared Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().GetFoodSubcategories(ID)
+        End Function
+
+        Public Property IsTofu As Boolean
+
+        Public Property IsEgg As Boolean
+
+        Public Property IsJuice As Boolean
+
+        Public Shared Function RoundUp(FirstIssueDateTime As Date) As Object
+            Return DataServicesFactory.GetFoodDataService().RoundUp(FirstIssueDateTime)
+        End Function
     End Class
 
 End Namespace

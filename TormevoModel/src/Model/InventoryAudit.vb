@@ -10,5 +10,14 @@ Namespace Tormevo.Model
         Public Property CompletedDate As Date
         Public Property CompletedByAppUserID As Integer?
         Public Property InventoryAuditReports As List(Of InventoryAuditReport)
+            Public Property IsEnabled As Boolean
+
+
+
+        Public Property SelectedInventoryAuditAssessment As Object
+
+        Public Property CommentThreadID As Integer
+
+        Public Property InvestigationID As Integer
     End Class
 End Namespace

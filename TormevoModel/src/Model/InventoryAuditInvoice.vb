@@ -12,5 +12,10 @@ Namespace Tormevo.Model
         Public Property InventoryAuditDetailID As Integer
         Public Property QuantityReceived As Integer
         Public Property WholeSalerName As String
+            Public Property ShallowCopy As Object
+
+        Public Property Date2 As Date?
+
+        Public Property Date1 As Date?
     End Class
 End Namespace

@@ -9,5 +9,18 @@ Namespace Tormevo.Model
         Public Property TransactionDatetime As Date?
         Public Property Item As Item
         Public Property ItemID As Integer
+            Public Shared Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
+            Return DataServicesFactory.GetInventoryDataService().GetInventoryTransactionByItemID(ItemID)
+        End Function
+
+        Public Property ctTransactionTypeID As Integer
+
+        Public Shared Function GetCurrentlyReservedFamilyID(ID As Integer) As Object
+            Return DataServicesFactory.GetInventoryDataService().GetCurrentlyReservedFamilyID(ID)
+        End Function
+
+        Public Shared Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
+            Return DataServicesFactory.GetInventoryDataService().GetInventoryTransaction(ID)
+        End Function
     End Class
 End Namespace

@@ -20,5 +20,13 @@ Namespace Tormevo.Model
         Public Property ctInventoryTransferRequestSubmitToTypeID As Integer
         Public Property FamilyName As String
         Public Property InventoryTransferRequestStatusName As String
+            Public Property ToWarehouseID As Integer
+
+
+        Public Shared Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)
+            Return DataServicesFactory.GetInventoryDataService().SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
+        End Function
+
+        Public Property FromWarehouse As Object
     End Class
 End Namespace

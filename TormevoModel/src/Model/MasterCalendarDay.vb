@@ -3,5 +3,18 @@ Namespace Tormevo.Model
     ''' Master Calendar Day record, as the view models read it.
     ''' </summary>
     Public Class MasterCalendarDay
+            Public Shared Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+            Return DataServicesFactory.GetAppointmentDataService().GetTemplateApplieds(CurrentClinicID)
+        End Function
+
+        Public Shared Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean
+            Return DataServicesFactory.GetAppointmentDataService().CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
+        End Function
+
+        Public Property Appointments As List(Of Object)
+
+        Public Property ScheduledDate As Date
+
+        Public Property IsWithinOpenAccessWindow As Boolean
     End Class
 End Namespace

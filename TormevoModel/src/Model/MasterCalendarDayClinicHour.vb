@@ -3,5 +3,12 @@ Namespace Tormevo.Model
     ''' Master Calendar Day Clinic Hour record, as the view models read it.
     ''' </summary>
     Public Class MasterCalendarDayClinicHour
+            Public Property StartTime As TimeSpan
+
+        Public Property EndTime As TimeSpan
+
+        Public Shared Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
+            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayClinicHoursForSelectedDates(ID, SelectedDates)
+        End Function
     End Class
 End Namespace

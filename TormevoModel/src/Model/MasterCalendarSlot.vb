@@ -19,5 +19,10 @@ Namespace Tormevo.Model
         Public Property AvailabilityBits As Long
         Public Property AppointmentTypes As List(Of AppointmentType)
         Public Property MasterCalendarDay As MasterCalendarDay
+            Public Property MasterCalendarDayID As Integer
+
+        Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
+            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
+        End Function
     End Class
 End Namespace

@@ -22,5 +22,20 @@ Namespace Tormevo.Model
         Public Property RequestedAmount As Decimal
         Public Property PaidAmount As Decimal
         Public Property MedicaidResponseCode As String
+            Public Shared Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+            Return DataServicesFactory.GetFinanceDataService().GetPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Shared Function GetRecordCount(Filter As Object) As Object
+            Return DataServicesFactory.GetFinanceDataService().GetRecordCount(Filter)
+        End Function
+
+        Public Shared Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+            Return DataServicesFactory.GetFinanceDataService().GetPreviews(PageSize, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Shared Function SaveStatuses(UpdatedDetails As Object) As Integer
+            Return DataServicesFactory.GetFinanceDataService().SaveStatuses(UpdatedDetails)
+        End Function
     End Class
 End Namespace

@@ -24,5 +24,16 @@ Namespace Tormevo.Model
         Public Property ReimbursementRequested As String
         Public Property ReimbursementUnresolved As String
         Public Property ReimbursementResolved As String
+            Public Shared Function GetFileDates() As List(Of MedicaidBillingFile)
+            Return DataServicesFactory.GetFinanceDataService().GetFileDates()
+        End Function
+
+        Public Shared Function GetByID(ID As Integer) As MedicaidBillingFile
+            Return DataServicesFactory.GetFinanceDataService().GetByID(ID)
+        End Function
+
+        Public Shared Function GetFiltered(Filter As Object) As Object
+            Return DataServicesFactory.GetFinanceDataService().GetFiltered(Filter)
+        End Function
     End Class
 End Namespace

@@ -35,5 +35,16 @@ Namespace Tormevo.Model
         Public Property ExpirationDate As Date
         Public Property FoodInstrumentTypeID As Integer
         Public Property IsExcludedFromNTE As Boolean
+            Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+            Return DataServicesFactory.GetVendorDataService().GetMockParticipantsActiveCardDetails(IsEducationalBuy)
+        End Function
+
+        Public Shared Function GetEducationalBuyParticipants() As List(Of MockParticipant)
+            Return DataServicesFactory.GetVendorDataService().GetEducationalBuyParticipants()
+        End Function
+
+        Public Shared Function GetComplianceBuyParticipants() As List(Of MockParticipant)
+            Return DataServicesFactory.GetVendorDataService().GetComplianceBuyParticipants()
+        End Function
     End Class
 End Namespace

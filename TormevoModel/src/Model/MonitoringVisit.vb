@@ -18,5 +18,17 @@ Namespace Tormevo.Model
         Public Property ReopenedByAppUserID As Integer
         Public Property ReopenedDate As Date
         Public Property MonitoringVisitType As Lookup.MonitoringVisitType
+
+        Public Shared Function GetComments() As List(Of Comment)
+            Return DataServicesFactory.GetVendorDataService().GetComments()
+        End Function
+
+        Public Shared Function GetAssessedVendorViolations() As List(Of VendorViolation)
+            Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations()
+        End Function
+
+        Public Shared Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
+            Return DataServicesFactory.GetVendorDataService().GetMonitoringVisitByID(ID)
+        End Function
     End Class
 End Namespace

@@ -19,5 +19,24 @@ Namespace Tormevo.Model
         Public Property ParticipationCount As Integer
         Public Property FoodIssuedCount As Integer
         Public Property FoodRedemptionAmountPaid As String
+            Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+            Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
+        End Function
+
+        Public Shared Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose)
+            Return DataServicesFactory.GetFinanceDataService().GetFoodBenefitDetails(EnrollmentOrExtensions, Lostorbconvert, PurchaseCategoryList, Month, StateAgencyID)
+        End Function
+
+        Public Shared Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose
+            Return DataServicesFactory.GetFinanceDataService().GetLastClosedMonth(GetStateAgencyID)
+        End Function
+
+        Public Shared Function GetAllClosedMonths(GetStateAgencyID As Integer) As List(Of MonthEndClose)
+            Return DataServicesFactory.GetFinanceDataService().GetAllClosedMonths(GetStateAgencyID)
+        End Function
+
+        Public Shared Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer)
+            Return DataServicesFactory.GetFinanceDataService().GetClosedParticipationMonthIDs(StateAgencyID)
+        End Function
     End Class
 End Namespace

@@ -6,5 +6,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Name As String
+            Public Shared Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm)
+            Return DataServicesFactory.GetAppointmentDataService().GetAllNTEAlgorithms()
+        End Function
     End Class
 End Namespace

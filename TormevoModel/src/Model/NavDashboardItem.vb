@@ -11,5 +11,8 @@ Namespace Tormevo.Model
         Public Property DisplayOrder As Integer
         Public Property Tooltip As String
         Public Property IsDeletable As Boolean
+            Public Property IsExternalCommand As Boolean
+
+        Public Property ExternalNavCommand As Object
     End Class
 End Namespace

@@ -15,5 +15,12 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
+            Public Shared Function GetNavPages() As IList(Of NavPage)
+            Return DataServicesFactory.GetCommonDataService().GetNavPages()
+        End Function
+
+        Public Property Icon As Object
+
+        Public Property LinkTextWithAccessKey As Object
     End Class
 End Namespace

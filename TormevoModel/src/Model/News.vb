@@ -14,5 +14,12 @@ Namespace Tormevo.Model
         Public Property StateID As Integer?
         Public Property ClinicID As Integer?
         Public Property LAID As Integer?
+            Public Shared Function DeleteNewsbyId(ID As Integer) As Boolean
+            Return DataServicesFactory.GetCommonDataService().DeleteNewsbyId(ID)
+        End Function
+
+        Public Shared Function GetNewsbyId(NewsId As Integer) As Object
+            Return DataServicesFactory.GetCommonDataService().GetNewsbyId(NewsId)
+        End Function
     End Class
 End Namespace

@@ -19,5 +19,28 @@ Namespace Tormevo.Model
         Public Property ActualCapacity As Integer
         Public Property MaximumCapacity As Integer
         Public Property TopicID As Integer
+            Public Shared Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
+            Return DataServicesFactory.GetAppointmentDataService().SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList)
+        End Function
+
+        Public Shared Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass
+            Return DataServicesFactory.GetAppointmentDataService().UpdateNutritionEducationClass(ID, ClassMode)
+        End Function
+
+        Public Property IsActive As Boolean
+
+        Public Property CalendarResourceClassFamilyDetails As List(Of Object)'CalendarResourceClassFamilyQuickInfo)
+
+        Public Property NutritionEducationClassAssets As List(Of Object)'NutritionEducationClassAsset)
+
+        Public Property ClassLocation As Object
+
+        Public Property StartTime As TimeSpan
+
+        Public Property EndTime As TimeSpan
+
+        Public Shared Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean
+            Return DataServicesFactory.GetAppointmentDataService().IsNutritionEducationClassScheduledForFamily(ID)
+        End Function
     End Class
 End Namespace

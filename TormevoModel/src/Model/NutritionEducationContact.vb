@@ -11,5 +11,12 @@ Namespace Tormevo.Model
         Public Property WasNutritionEducationOffered As Boolean
         Public Property IsHighRisk As Boolean
         Public Property NutritionEducationContactDetails As List(Of NutritionEducationContactDetail)
+            Public Shared Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
+            Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContact(NutritionEducationContactID)
+        End Function
+
+        Public Shared Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object
+            Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContactByIndividualAndDate(IndividualListIds, ContactDate, R)
+        End Function
     End Class
 End Namespace

@@ -15,5 +15,12 @@ Namespace Tormevo.Model
         Public Property Type As String
         Public Property NutritionEducationTypeID As Integer
         Public Property Clinic As Clinic
+            Public Shared Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
+            Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationTopicByID(ID)
+        End Function
+
+        Public Shared Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic)
+            Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationTopics()
+        End Function
     End Class
 End Namespace

@@ -20,5 +20,16 @@ Namespace Tormevo.Model
         Public Property OutreachOrganizationHoursOfOperations As List(Of OutreachOrganizationHoursOfOperation)
         Public Property Comments As List(Of Comment)
         Public Property MailingAddressID As Integer
+            Public Shared Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
+            Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationByID(OutreachOrganizationID)
+        End Function
+
+        Public Shared Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization)
+            Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationTypes()
+        End Function
+
+        Public Shared Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object
+            Return DataServicesFactory.GetCommonDataService().SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
+        End Function
     End Class
 End Namespace

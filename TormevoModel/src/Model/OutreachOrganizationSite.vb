@@ -17,5 +17,8 @@ Namespace Tormevo.Model
         Public Property TelephoneNumber As String
         Public Property FaxNumberID As Integer
         Public Property FaxNumber As Integer
+            Public Shared Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
+            Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationSiteByID(ID)
+        End Function
     End Class
 End Namespace

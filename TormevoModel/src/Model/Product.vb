@@ -17,5 +17,19 @@ Namespace Tormevo.Model
         Public Property ManufacturerID As Integer
         Public Property Manufacturer As Manufacturer
         Public Property CAPWarehouseID As Integer
+
+        Public Shared Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product)
+            Return DataServicesFactory.GetFoodDataService().SearchProducts(Arg0, Name, Producttypeidlist)
+        End Function
+
+        Public Shared Function GetProducts(EBT As Object) As List(Of Product)
+            Return DataServicesFactory.GetFoodDataService().GetProducts(EBT)
+        End Function
+
+        Public Shared Function GetProduct(ProductID As Integer) As Product
+            Return DataServicesFactory.GetFoodDataService().GetProduct(ProductID)
+        End Function
+
+        Public Property ManufacturerModel As Object
     End Class
 End Namespace

@@ -51,6 +51,67 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICStaffByID(ID)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.GetTemplateApplieds
+            Return Service.GetTemplateApplieds(CurrentClinicID)
+        End Function
+
+        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+            Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
+        End Function
+
+        Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayClinicHour))) Implements Model.IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
+            Return Service.GetMasterCalendarDayClinicHoursForSelectedDates(ID, SelectedDates)
+        End Function
+
+        Public Function GetNutritionEducationTopicByID(ID As Integer) As Model.NutritionEducationTopic Implements Model.IAppointmentDataService.GetNutritionEducationTopicByID
+            Return Service.GetNutritionEducationTopicByID(ID)
+        End Function
+
+        Public Function GetNutritionEducationTopics() As IList(Of Model.NutritionEducationTopic) Implements Model.IAppointmentDataService.GetNutritionEducationTopics
+            Return Service.GetNutritionEducationTopics()
+        End Function
+
+        Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
+            Return Service.SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList)
+        End Function
+
+        Public Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As Model.NutritionEducationClass Implements Model.IAppointmentDataService.UpdateNutritionEducationClass
+            Return Service.UpdateNutritionEducationClass(ID, ClassMode)
+        End Function
+
+        Public Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean Implements Model.IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
+            Return Service.IsNutritionEducationClassScheduledForFamily(ID)
+        End Function
+
+        Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayAsset))) Implements Model.IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
+            Return Service.GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
+        End Function
+
+        Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarSlot))) Implements Model.IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
+            Return Service.GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
+        End Function
+
+        Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As Model.NutritionEducationContact Implements Model.IAppointmentDataService.GetNutritionEducationContact
+            Return Service.GetNutritionEducationContact(NutritionEducationContactID)
+        End Function
+
+        Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements Model.IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
+            Return Service.GetNutritionEducationContactByIndividualAndDate(IndividualListIds, ContactDate, R)
+        End Function
+
+        Public Function GetAllNTEAlgorithms() As List(Of Model.NTEAlgorithm) Implements Model.IAppointmentDataService.GetAllNTEAlgorithms
+            Return Service.GetAllNTEAlgorithms()
+        End Function
+
+        Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
+            Return Service.SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail, ContactDetailID)
+        End Function
+
+        Public Function GetNutritionEducationProviders() As List(Of Model.NutritionalEducationProvider) Implements Model.IAppointmentDataService.GetNutritionEducationProviders
+            Return Service.GetNutritionEducationProviders()
+        End Function
+
     End Class
 
 End Namespace

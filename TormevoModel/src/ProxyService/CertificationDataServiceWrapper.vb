@@ -39,6 +39,11 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation
+            Return Service.GetMedicalDocumentation(ActivityId)
+        End Function
+
     End Class
 
 End Namespace

@@ -31,6 +31,51 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
+            Return Service.GetOutreachOrganizationToClinics(ID, Arg1, Arg2)
+        End Function
+
+        Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As Model.OutreachOrganization Implements Model.ICommonDataService.GetOutreachOrganizationByID
+            Return Service.GetOutreachOrganizationByID(OutreachOrganizationID)
+        End Function
+
+        Public Function GetOutreachOrganizationTypes() As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.GetOutreachOrganizationTypes
+            Return Service.GetOutreachOrganizationTypes()
+        End Function
+
+        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements Model.ICommonDataService.SearchOutreachOrganization
+            Return Service.SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
+        End Function
+
+        Public Function GetOutreachOrganizationSiteByID(ID As Integer) As Model.OutreachOrganizationSite Implements Model.ICommonDataService.GetOutreachOrganizationSiteByID
+            Return Service.GetOutreachOrganizationSiteByID(ID)
+        End Function
+
+        Public Function GetNavPages() As IList(Of Model.NavPage) Implements Model.ICommonDataService.GetNavPages
+            Return Service.GetNavPages()
+        End Function
+
+        Public Function GetAllNavDashboardGroups() As List(Of Model.NavDashboardGroup) Implements Model.ICommonDataService.GetAllNavDashboardGroups
+            Return Service.GetAllNavDashboardGroups()
+        End Function
+
+        Public Function GetOrganization(OrganizationID As Integer) As Model.Organization Implements Model.ICommonDataService.GetOrganization
+            Return Service.GetOrganization(OrganizationID)
+        End Function
+
+        Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements Model.ICommonDataService.DeleteNewsbyId
+            Return Service.DeleteNewsbyId(ID)
+        End Function
+
+        Public Function GetNewsbyId(NewsId As Integer) As Object Implements Model.ICommonDataService.GetNewsbyId
+            Return Service.GetNewsbyId(NewsId)
+        End Function
+
+        Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of Model.OutreachCampaign) Implements Model.ICommonDataService.SearchOutreachCampaigns
+            Return Service.SearchOutreachCampaigns(SearchCriteria)
+        End Function
+
     End Class
 
 End Namespace

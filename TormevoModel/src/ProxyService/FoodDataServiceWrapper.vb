@@ -111,6 +111,259 @@ Namespace Tormevo.ProxyService
             Return Service.ReplaceCurrentEBTFormulaBenefits(ServerID, FamilyID, ClinicID, IssuanceDay, LastIssuanceDay, NewFormula, CurrentFormula, Participations)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Model.Product) Implements Model.IFoodDataService.SearchProducts
+            Return Service.SearchProducts(Arg0, Name, Producttypeidlist)
+        End Function
+
+        Public Function GetProducts(EBT As Object) As List(Of Model.Product) Implements Model.IFoodDataService.GetProducts
+            Return Service.GetProducts(EBT)
+        End Function
+
+        Public Function GetProduct(ProductID As Integer) As Model.Product Implements Model.IFoodDataService.GetProduct
+            Return Service.GetProduct(ProductID)
+        End Function
+
+        Public Function GetAllFoodCategories() As List(Of Model.FoodCategory) Implements Model.IFoodDataService.GetAllFoodCategories
+            Return Service.GetAllFoodCategories()
+        End Function
+
+        Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowablePerClassification
+            Return Service.GetAllAllowablePerClassification(FoodClassificationID)
+        End Function
+
+        Public Function GetFoodSubcategory(FoodSubcategoryID As Integer) As Model.FoodSubcategory Implements Model.IFoodDataService.GetFoodSubcategory
+            Return Service.GetFoodSubcategory(FoodSubcategoryID)
+        End Function
+
+        Public Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object Implements Model.IFoodDataService.GetQuantityStringbyCategoryCode
+            Return Service.GetQuantityStringbyCategoryCode(DecimalQuantity, MvCurrentDate, IssueDateTime)
+        End Function
+
+        Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetAllFoodSubcategoriesAllowed
+            Return Service.GetAllFoodSubcategoriesAllowed(ID)
+        End Function
+
+        Public Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetFoodSubcategoriesActiveNow
+            Return Service.GetFoodSubcategoriesActiveNow(ID)
+        End Function
+
+        Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements Model.IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+            Return Service.GetFoodSubcategoryMaintenanceONLY(ID)
+        End Function
+
+        Public Function GetFoodSubcategories(ID As Integer) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetFoodSubcategories
+            Return Service.GetFoodSubcategories(ID)
+        End Function
+
+        Public Function RoundUp(FirstIssueDateTime As Date) As Object Implements Model.IFoodDataService.RoundUp
+            Return Service.RoundUp(FirstIssueDateTime)
+        End Function
+
+        Public Function GetOverrideHistory(ID As Integer) As List(Of Model.FoodInstrumentOverrideWithVendor) Implements Model.IFoodDataService.GetOverrideHistory
+            Return Service.GetOverrideHistory(ID)
+        End Function
+
+        Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements Model.IFoodDataService.UpdatePrintDates
+            Return Service.UpdatePrintDates(FoodInstrumentsList)
+        End Function
+
+        Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentBySerialNumber
+            Return Service.GetFoodInstrumentBySerialNumber(SerialNumber)
+        End Function
+
+        Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+            Return Service.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart, DateCounterEnd, ClinicIDList)
+        End Function
+
+        Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements Model.IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+            Return Service.GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
+        End Function
+
+        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+            Return Service.IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
+        End Function
+
+        Public Function CreateFINumberString(FoodInstruments As Object) As String Implements Model.IFoodDataService.CreateFINumberString
+            Return Service.CreateFINumberString(FoodInstruments)
+        End Function
+
+        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements Model.IFoodDataService.IssueFoodInstruments
+            Return Service.IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
+        End Function
+
+        Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
+            Return Service.CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
+        End Function
+
+        Public Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As Model.EBTRedemptionTransaction Implements Model.IFoodDataService.GetEBTRedemptionTransactionByID
+            Return Service.GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID)
+        End Function
+
+        Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+            Return Service.GetAllEBTTransactionDetailsForClinicView(StartDate, EndDate, ID)
+        End Function
+
+        Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+            Return Service.GetAllEBTTransactionDetailsForVendorView(Filter)
+        End Function
+
+        Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements Model.IFoodDataService.GetAllEBTTransactionCountForVendorView
+            Return Service.GetAllEBTTransactionCountForVendorView(Filter)
+        End Function
+
+        Public Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As Model.EBTRedemptionTransactionDetail Implements Model.IFoodDataService.GetEBTRedemptionTransactionDetail
+            Return Service.GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID)
+        End Function
+
+        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
+            Return Service.GetMaximumFoodQuantityBySubCategory(ID, ID2)
+        End Function
+
+        Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
+            Return Service.UpdateFoodListByFoodCategory(FoodClassificationID, ID, MaximumQuantity, Quantity)
+        End Function
+
+        Public Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsByFoodClassificationIDMaintenanceONLY
+            Return Service.GetFoodsByFoodClassificationIDMaintenanceONLY(ID)
+        End Function
+
+        Public Function GetFoodsForAllSubcategories() As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsForAllSubcategories
+            Return Service.GetFoodsForAllSubcategories()
+        End Function
+
+        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
+            Return Service.GetFoodsByFoodClassificationID(FoodClassificationID)
+        End Function
+
+        Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+            Return Service.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID, FoodCategoryID, MedicallyPrescribedSubcatIDs)
+        End Function
+
+        Public Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Model.Food Implements Model.IFoodDataService.GetFoodByFoodClassificationAndFoodSubcategory
+            Return Service.GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID, FoodSubcategoryID)
+        End Function
+
+        Public Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsBySubcategoryMaintenanceONLY
+            Return Service.GetFoodsBySubcategoryMaintenanceONLY(ID)
+        End Function
+
+        Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetDefaultFoodPrescription
+            Return Service.GetDefaultFoodPrescription(FoodClassificationID)
+        End Function
+
+        Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowableFood
+            Return Service.GetAllAllowableFood(FoodClassificationID)
+        End Function
+
+        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+            Return Service.GetIssuedFormulaFromInventoryOrWarehouse(ClinicID, LocalAgencyID, StateAgencyID, FamilyWICID, StartDate, EndDate, IsIncludeFormulaWareHouse)
+        End Function
+
+        Public Function GetAllManualTemplateTypes() As List(Of Model.ManualTemplate) Implements Model.IFoodDataService.GetAllManualTemplateTypes
+            Return Service.GetAllManualTemplateTypes()
+        End Function
+
+        Public Function GetEligibleFoodInstrumentIssuanceMembers(Family As Model.Family) As List(Of Model.FoodInstrumentIssuance) Implements Model.IFoodDataService.GetEligibleFoodInstrumentIssuanceMembers
+            Return Service.GetEligibleFoodInstrumentIssuanceMembers(Family)
+        End Function
+
+        Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Model.Family) As List(Of Model.FoodInstrumentIssuance) Implements Model.IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
+            Return Service.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family)
+        End Function
+
+        Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of Model.FamilyIssuanceDay) Implements Model.IFoodDataService.GetFamilyIssuanceDays
+            Return Service.GetFamilyIssuanceDays(FamilyID)
+        End Function
+
+        Public Function GetAllDelayedSignatureFoodInstruments() As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetAllDelayedSignatureFoodInstruments
+            Return Service.GetAllDelayedSignatureFoodInstruments()
+        End Function
+
+        Public Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of Model.FarmersMarketFoodInstrument) Implements Model.IFoodDataService.GetAllDelayedSignatureFarmersMarketFoodInstruments
+            Return Service.GetAllDelayedSignatureFarmersMarketFoodInstruments()
+        End Function
+
+        Public Function GetManualTemplateTypes() As List(Of Model.ManualTemplate) Implements Model.IFoodDataService.GetManualTemplateTypes
+            Return Service.GetManualTemplateTypes()
+        End Function
+
+        Public Function GetStandardPackageTypes() As List(Of Model.ManualTemplate) Implements Model.IFoodDataService.GetStandardPackageTypes
+            Return Service.GetStandardPackageTypes()
+        End Function
+
+        Public Function GetFirstMonthBenefitProration(IssuanceDay As Model.FamilyIssuanceDay) As Model.ProrationRule Implements Model.IFoodDataService.GetFirstMonthBenefitProration
+            Return Service.GetFirstMonthBenefitProration(IssuanceDay)
+        End Function
+
+        Public Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of Model.FoodInstrumentDetail) Implements Model.IFoodDataService.GetFoodInstrumentDetails
+            Return Service.GetFoodInstrumentDetails(FoodInstrumentID)
+        End Function
+
+        Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements Model.IFoodDataService.GetTotalFoodInstrumentsExpired
+            Return Service.GetTotalFoodInstrumentsExpired(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements Model.IFoodDataService.GetTotalFoodInstrumentsRedeemed
+            Return Service.GetTotalFoodInstrumentsRedeemed(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        Public Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements Model.IFoodDataService.GetTotalFoodInstrumentsVoided
+            Return Service.GetTotalFoodInstrumentsVoided(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        Public Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.CalculateTotalFIRedemptionPaidAmount
+            Return Service.CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        Public Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As Model.FarmersMarketSeason Implements Model.IFoodDataService.DetermineIfClinicIsInAFarmersMarketSeason
+            Return Service.DetermineIfClinicIsInAFarmersMarketSeason(ClinicID)
+        End Function
+
+        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+            Return Service.GetFarmersMarketStateEligibilityforCurrentYear()
+        End Function
+
+        Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.GetFarmersMarketFundsUsed
+            Return Service.GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
+        End Function
+
+        Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object Implements Model.IFoodDataService.GetCurrentFoodInstrumentParticipations
+            Return Service.GetCurrentFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object Implements Model.IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
+            Return Service.GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        Public Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As Model.FoodInstrumentVoid Implements Model.IFoodDataService.GetFoodInstrumentVoid
+            Return Service.GetFoodInstrumentVoid(FoodInstrumentID)
+        End Function
+
+        Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+            Return Service.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber, EndingSerialNumber, FICreationStatusID, IsOnline)
+        End Function
+
+        Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of Model.FoodInstrument)) As Boolean Implements Model.IFoodDataService.SaveOrUpdateFoodInstrumentsList
+            Return Service.SaveOrUpdateFoodInstrumentsList(FoodInstruments)
+        End Function
+
+        Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+            Return Service.UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
+        End Function
+
+        Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements Model.IFoodDataService.VoidSelectedFoodInstruments
+            Return Service.VoidSelectedFoodInstruments(ClinicID, FoodInstrumentIDs, VoidReason, VoidDate)
+        End Function
+
+        Public Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean Implements Model.IFoodDataService.VoidSelectedFarmersMarketFoodInstruments
+            Return Service.VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs, Criteria, VoidDate, PrintNew)
+        End Function
+
+        Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements Model.IFoodDataService.DeterminePreviousEBTIssuanceFailures
+            Return Service.DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs)
+        End Function
+
     End Class
 
 End Namespace

@@ -15,6 +15,31 @@ Namespace Tormevo.ProxyService
             Return Service.GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetAppUsersByRole(ID As Integer) As Object Implements Model.IInventoryDataService.GetAppUsersByRole
+            Return Service.GetAppUsersByRole(ID)
+        End Function
+
+        Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of Model.InventoryTransaction) Implements Model.IInventoryDataService.GetInventoryTransactionByItemID
+            Return Service.GetInventoryTransactionByItemID(ItemID)
+        End Function
+
+        Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Object Implements Model.IInventoryDataService.GetCurrentlyReservedFamilyID
+            Return Service.GetCurrentlyReservedFamilyID(ID)
+        End Function
+
+        Public Function GetInventoryTransaction(ID As Integer) As Model.InventoryTransaction Implements Model.IInventoryDataService.GetInventoryTransaction
+            Return Service.GetInventoryTransaction(ID)
+        End Function
+
+        Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of Model.InventoryTransferRequestResult) Implements Model.IInventoryDataService.SearchInventoryTransferRequests
+            Return Service.SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
+        End Function
+
+        Public Function GetAllMCHProductInventory() As Object Implements Model.IInventoryDataService.GetAllMCHProductInventory
+            Return Service.GetAllMCHProductInventory()
+        End Function
+
     End Class
 
 End Namespace

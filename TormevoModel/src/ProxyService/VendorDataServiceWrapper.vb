@@ -75,6 +75,59 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetComments() As List(Of Model.Comment) Implements Model.IVendorDataService.GetComments
+            Return Service.GetComments()
+        End Function
+
+        Public Function GetAssessedVendorViolations() As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolations
+            Return Service.GetAssessedVendorViolations()
+        End Function
+
+        Public Function GetMonitoringVisitByID(ID As Integer) As Model.MonitoringVisit Implements Model.IVendorDataService.GetMonitoringVisitByID
+            Return Service.GetMonitoringVisitByID(ID)
+        End Function
+
+        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+            Return Service.GetObligationRedemptionPercentageCalCulationDates()
+        End Function
+
+        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+            Return Service.GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
+        End Function
+
+        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
+            Return Service.CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
+        End Function
+
+        Public Function GetAllManufacturers() As List(Of Model.Manufacturer) Implements Model.IVendorDataService.GetAllManufacturers
+            Return Service.GetAllManufacturers()
+        End Function
+
+        Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements Model.IVendorDataService.AddOrUpdateNteRule
+            Return Service.AddOrUpdateNteRule(NTERule)
+        End Function
+
+        Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements Model.IVendorDataService.CheckNTERuleName
+            Return Service.CheckNTERuleName(RuleName)
+        End Function
+
+        Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements Model.IVendorDataService.GetNteRule
+            Return Service.GetNteRule(NTERuleSetID)
+        End Function
+
+        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
+            Return Service.GetMockParticipantsActiveCardDetails(IsEducationalBuy)
+        End Function
+
+        Public Function GetEducationalBuyParticipants() As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetEducationalBuyParticipants
+            Return Service.GetEducationalBuyParticipants()
+        End Function
+
+        Public Function GetComplianceBuyParticipants() As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetComplianceBuyParticipants
+            Return Service.GetComplianceBuyParticipants()
+        End Function
+
     End Class
 
 End Namespace

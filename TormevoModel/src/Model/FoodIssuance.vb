@@ -1,0 +1,143 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Food benefit issuance: who can be issued, the food instruments issued, voided and redeemed.
+    ''' </summary>
+    Public NotInheritable Class FoodIssuance
+
+        Private Sub New()
+        End Sub
+
+        ''' <summary>The family members who can be issued food instruments now.</summary>
+        Public Shared Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance)
+            Return DataServicesFactory.GetFoodDataService().GetEligibleFoodInstrumentIssuanceMembers(Family)
+        End Function
+
+        ''' <summary>The family members who can be issued farmers' market benefits this season.</summary>
+        Public Shared Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance)
+            Return DataServicesFactory.GetFoodDataService().GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family)
+        End Function
+
+        ''' <summary>The family's issuance days.</summary>
+        Public Shared Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay)
+            Return DataServicesFactory.GetFoodDataService().GetFamilyIssuanceDays(FamilyID)
+        End Function
+
+        ''' <summary>The food instruments still waiting for a signature.</summary>
+        Public Shared Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().GetAllDelayedSignatureFoodInstruments()
+        End Function
+
+        ''' <summary>The farmers' market food instruments still waiting for a signature.</summary>
+        Public Shared Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of FarmersMarketFoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().GetAllDelayedSignatureFarmersMarketFoodInstruments()
+        End Function
+
+        ''' <summary>The manual food instrument templates.</summary>
+        Public Shared Function GetManualTemplateTypes() As List(Of ManualTemplate)
+            Return DataServicesFactory.GetFoodDataService().GetManualTemplateTypes()
+        End Function
+
+        ''' <summary>The standard food packages.</summary>
+        Public Shared Function GetStandardPackageTypes() As List(Of ManualTemplate)
+            Return DataServicesFactory.GetFoodDataService().GetStandardPackageTypes()
+        End Function
+
+        ''' <summary>The proration of the first month's benefits for the issuance day.</summary>
+        Public Shared Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule
+            Return DataServicesFactory.GetFoodDataService().GetFirstMonthBenefitProration(IssuanceDay)
+        End Function
+
+        ''' <summary>The food instrument's details.</summary>
+        Public Shared Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail)
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentDetails(FoodInstrumentID)
+        End Function
+
+        ''' <summary>The product the food subcategory belongs to.</summary>
+        Public Shared Function GetProductbyFoodSubcategoryID(FoodSubcategoryID As Integer) As Product
+            Return DataServicesFactory.GetFoodDataService().GetProductbyFoodSubcategoryID(FoodSubcategoryID)
+        End Function
+
+        ''' <summary>How many food instruments of the month expired unredeemed.</summary>
+        Public Shared Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetTotalFoodInstrumentsExpired(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        ''' <summary>How many food instruments of the month were redeemed.</summary>
+        Public Shared Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetTotalFoodInstrumentsRedeemed(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        ''' <summary>How many food instruments of the month were voided.</summary>
+        Public Shared Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetTotalFoodInstrumentsVoided(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        ''' <summary>The amount paid for the month's redeemed food instruments.</summary>
+        Public Shared Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal
+            Return DataServicesFactory.GetFoodDataService().CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID, StateAgencyID)
+        End Function
+
+        ''' <summary>The farmers' market season the clinic is in today; Nothing when none.</summary>
+        Public Shared Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As FarmersMarketSeason
+            Return DataServicesFactory.GetFoodDataService().DetermineIfClinicIsInAFarmersMarketSeason(ClinicID)
+        End Function
+
+        ''' <summary>The state's farmers' market eligibility for this year.</summary>
+        Public Shared Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+            Return DataServicesFactory.GetFoodDataService().GetFarmersMarketStateEligibilityforCurrentYear()
+        End Function
+
+        ''' <summary>The farmers' market funds issued so far.</summary>
+        Public Shared Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
+            Return DataServicesFactory.GetFoodDataService().GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
+        End Function
+
+        ''' <summary>The family's current food instrument participations.</summary>
+        Public Shared Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetCurrentFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        ''' <summary>The family's current farmers' market participations.</summary>
+        Public Shared Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object
+            Return DataServicesFactory.GetFoodDataService().GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        ''' <summary>The void record of the food instrument; Nothing when not voided.</summary>
+        Public Shared Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentVoid(FoodInstrumentID)
+        End Function
+
+        ''' <summary>The food instruments of the serial number range in the creation status.</summary>
+        Public Shared Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber, EndingSerialNumber, FICreationStatusID, IsOnline)
+        End Function
+
+        ''' <summary>Saves the food instruments.</summary>
+        Public Shared Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean
+            Return DataServicesFactory.GetFoodDataService().SaveOrUpdateFoodInstrumentsList(FoodInstruments)
+        End Function
+
+        ''' <summary>Sets the range's food instruments back to pending.</summary>
+        Public Shared Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean
+            Return DataServicesFactory.GetFoodDataService().UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
+        End Function
+
+        ''' <summary>Voids the food instruments.</summary>
+        Public Shared Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean
+            Return DataServicesFactory.GetFoodDataService().VoidSelectedFoodInstruments(ClinicID, FoodInstrumentIDs, VoidReason, VoidDate)
+        End Function
+
+        ''' <summary>Voids the farmers' market food instruments.</summary>
+        Public Shared Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean
+            Return DataServicesFactory.GetFoodDataService().VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs, Criteria, VoidDate, PrintNew)
+        End Function
+
+        ''' <summary>Of the food instruments, those whose EBT issuance failed before.</summary>
+        Public Shared Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer)
+            Return DataServicesFactory.GetFoodDataService().DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs)
+        End Function
+
+    End Class
+
+End Namespace
