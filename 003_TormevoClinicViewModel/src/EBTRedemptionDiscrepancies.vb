@@ -275,5 +275,4 @@ Public Class EBTRedemptionDiscrepancies
 #End Region
 
 
-        Public Property EventAggregatorService As Object
 End Class

@@ -1093,5 +1093,4 @@ Public Class NutritionEducationTopicMaintanace
 
         End If
     End Sub
-        Public Property EventAggregatorservice As Object
 End Class
