@@ -500,4 +500,39 @@ Public Class Product
         End Set
     End Property
 
+    Public Property CAPWarehouseID As String
+        Get
+            Return m_ProductModel.CAPWarehouseID
+        End Get
+        Set(value As String)
+            m_ProductModel.CAPWarehouseID = value
+        End Set
+    End Property
+
+    ''' <summary>Copies every value of this product's model, the ID too, into the target's model.</summary>
+    Public Sub CopyTo(Target As Product)
+        For Each p In GetType(Tormevo.Model.Product).GetProperties()
+            If p.CanWrite AndAlso p.GetIndexParameters().Length = 0 Then p.SetValue(Target.Model, p.GetValue(m_ProductModel))
+        Next
+    End Sub
+
+    Public Sub Save()
+        m_ProductModel.Save()
+    End Sub
+
+    Public Shared Function GetProduct(ProductID As Integer) As Product
+        Dim found = Tormevo.Model.Product.GetProduct(ProductID)
+        Return If(found Is Nothing, Nothing, New Product(found))
+    End Function
+
+    Public Shared Function GetProducts(ProductTypeID As Integer) As List(Of Product)
+        Return Tormevo.Model.Product.GetProducts(ProductTypeID).Select(Function(p) New Product(p)).ToList()
+    End Function
+
+    ''' <summary>The products of the ID (when given), the name (when not empty) and the types (when given).</summary>
+    Public Shared Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product)
+        Return Tormevo.Model.Product.SearchProducts(ProductID, Name, ProductTypeIDs).Select(Function(p) New Product(p)).ToList()
+    End Function
+
+
 End Class

@@ -90,7 +90,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
-        Return Table(Of NutritionEducationContact).Find(CInt(NutritionEducationContactID))
+        Throw Lacks("NutritionEducationContact store (it is no ModelBase)")
     End Function
 
     Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate

@@ -135,12 +135,14 @@ Public Class FoodService
     End Function
 
     ' b6: food-benefit and M-O operations
-    Public Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product) Implements IFoodDataService.SearchProducts
-        Throw Lacks("Product data behind SearchProducts")
+    Public Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product) Implements IFoodDataService.SearchProducts
+        Return Table(Of Product).Where(Function(p) (Not ProductID.HasValue OrElse p.ID = ProductID.Value) AndAlso
+                                            (String.IsNullOrEmpty(Name) OrElse String.Equals(p.Name, Name, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                            (ProductTypeIDs Is Nothing OrElse ProductTypeIDs.Contains(p.ProductTypeID)))
     End Function
 
-    Public Function GetProducts(EBT As Object) As List(Of Product) Implements IFoodDataService.GetProducts
-        Throw Lacks("Product data behind GetProducts")
+    Public Function GetProducts(ProductTypeID As Integer) As List(Of Product) Implements IFoodDataService.GetProducts
+        Return Table(Of Product).Where(Function(p) p.ProductTypeID = ProductTypeID)
     End Function
 
     Public Function GetProduct(ProductID As Integer) As Product Implements IFoodDataService.GetProduct
@@ -159,10 +161,6 @@ Public Class FoodService
         Return Table(Of FoodSubcategory).Find(CInt(FoodSubcategoryID))
     End Function
 
-    Public Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object Implements IFoodDataService.GetQuantityStringbyCategoryCode
-        Throw Lacks("FoodSubcategory data behind GetQuantityStringbyCategoryCode")
-    End Function
-
     Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory) Implements IFoodDataService.GetAllFoodSubcategoriesAllowed
         Throw Lacks("FoodSubcategory data behind GetAllFoodSubcategoriesAllowed")
     End Function
@@ -177,10 +175,6 @@ Public Class FoodService
 
     Public Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategories
         Throw Lacks("FoodSubcategory data behind GetFoodSubcategories")
-    End Function
-
-    Public Function RoundUp(FirstIssueDateTime As Date) As Object Implements IFoodDataService.RoundUp
-        Throw Lacks("FoodSubcategory data behind RoundUp")
     End Function
 
     Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory
@@ -386,6 +380,24 @@ Public Class FoodService
 
     Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.DeterminePreviousEBTIssuanceFailures
         Throw Lacks("EBT issuance results by food instrument")
+    End Function
+
+    Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer Implements IFoodDataService.SaveFoodInstrument
+        Return Table(Of FoodInstrument).Save(FoodInstrument)
+    End Function
+
+    Public Function SaveFoodSubcategory(FoodSubcategory As FoodSubcategory) As Integer Implements IFoodDataService.SaveFoodSubcategory
+        Return Table(Of FoodSubcategory).Save(FoodSubcategory)
+    End Function
+
+    Public Function SearchFoodSubcategoriesByName(CategoryDescription As String, SubCategoryDescription As String) As List(Of FoodSubcategory) Implements IFoodDataService.SearchFoodSubcategoriesByName
+        Dim has = Function(text As String, part As String) String.IsNullOrEmpty(part) OrElse (text IsNot Nothing AndAlso text.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
+        Return Table(Of FoodSubcategory).Where(Function(s) has(s.Description, SubCategoryDescription) AndAlso
+                                                   has(If(Table(Of FoodCategory).Find(s.FoodCategoryID)?.Description, ""), CategoryDescription))
+    End Function
+
+    Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory) Implements IFoodDataService.GetActiveFoodSubcategories
+        Throw Lacks("FoodSubcategory active dates")
     End Function
 
 End Class

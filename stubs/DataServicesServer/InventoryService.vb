@@ -35,4 +35,8 @@ Public Class InventoryService
         Throw Lacks("MCHProductInventory data behind GetAllMCHProductInventory")
     End Function
 
+    Public Function SaveProduct(Product As Product) As Integer Implements IInventoryDataService.SaveProduct
+        Return Table(Of Product).Save(Product)
+    End Function
+
 End Class

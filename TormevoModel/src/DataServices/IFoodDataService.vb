@@ -99,10 +99,10 @@ Namespace Tormevo.Model
 
         ' b6: food-benefit and M-O operations
         <OperationContract()>
-        Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product)
+        Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product)
 
         <OperationContract()>
-        Function GetProducts(EBT As Object) As List(Of Product)
+        Function GetProducts(ProductTypeID As Integer) As List(Of Product)
 
         <OperationContract()>
         Function GetProduct(ProductID As Integer) As Product
@@ -117,9 +117,6 @@ Namespace Tormevo.Model
         Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
 
         <OperationContract()>
-        Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object
-
-        <OperationContract()>
         Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory)
 
         <OperationContract()>
@@ -130,9 +127,6 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory)
-
-        <OperationContract()>
-        Function RoundUp(FirstIssueDateTime As Date) As Object
 
         <OperationContract()>
         Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
@@ -311,6 +305,22 @@ Namespace Tormevo.Model
         ''' <summary>Of the food instruments, those whose EBT issuance failed before.</summary>
         <OperationContract()>
         Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer)
+
+        ''' <summary>Adds the food instrument, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer
+
+        ''' <summary>Adds the food subcategory, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodSubcategory(FoodSubcategory As FoodSubcategory) As Integer
+
+        ''' <summary>The subcategories whose descriptions, and whose categories' descriptions, contain the texts (any case).</summary>
+        <OperationContract()>
+        Function SearchFoodSubcategoriesByName(CategoryDescription As String, SubCategoryDescription As String) As List(Of FoodSubcategory)
+
+        ''' <summary>The food category's subcategories active on the date.</summary>
+        <OperationContract()>
+        Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory)
 
     End Interface
 

@@ -29,6 +29,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllMCHProductInventory() As Object
 
+        ''' <summary>Adds the product, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveProduct(Product As Product) As Integer
+
     End Interface
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model.Lookup
     Public Class EBTBenefitReconciliationException
         Inherits LookupBase
 
-            Public Property OutcomeDateTime As Date
+        Public Property OutcomeDateTime As Date
 
         Public Property lkEBTBenefitReconciliationExceptionOutcomeID As Integer?
 

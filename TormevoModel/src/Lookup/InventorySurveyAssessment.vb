@@ -4,6 +4,6 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class InventorySurveyAssessment
         Inherits LookupBase
-            Public Property IsPass As Boolean
+        Public Property IsPass As Boolean
     End Class
 End Namespace

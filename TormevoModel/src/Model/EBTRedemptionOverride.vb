@@ -8,7 +8,7 @@ Namespace Tormevo.Model
 
         Public Property EBTRedemptionTransactionDetailID As Integer
 
-            Public Property FIOverridePaymentReasonID As Integer
+        Public Property FIOverridePaymentReasonID As Integer
     End Class
 
 End Namespace

@@ -40,7 +40,7 @@ Namespace Tormevo.Model
         Public Property ctEBTRedemptionTransactionTypeID As Integer
         Public Property lkEBTRejectionReasonID As Integer
 
-            Public Shared Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+        Public Shared Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
             Return DataServicesFactory.GetFoodDataService().CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
         End Function
 

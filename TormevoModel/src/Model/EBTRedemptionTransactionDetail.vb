@@ -17,7 +17,7 @@ Namespace Tormevo.Model
         Public Property UPCDescription As String
         Public Property UPCID As Integer
 
-            Public Shared Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
+        Public Shared Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
             Return DataServicesFactory.GetFoodDataService().GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID)
         End Function
     End Class

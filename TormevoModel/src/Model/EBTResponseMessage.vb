@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property ErrorCode As String
         Public Property IsSuccess As Boolean
 
-            Public Property IsFailure As Boolean
+        Public Property IsFailure As Boolean
 
         Public Property IsException As Boolean
     End Class

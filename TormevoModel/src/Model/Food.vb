@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property MaximumQuantity As Integer
         Public Property MedicalDocumentationQuantity As Integer
 
-            Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+        Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
             Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(ID, ID2)
         End Function
 

@@ -9,12 +9,12 @@ Namespace Tormevo.Model
         Public Property ActiveFoodSubcategories As List(Of FoodSubcategory)
         Public Property ActualFoodSubCategories As List(Of Object)
         Public Property CategoryCode As String
-        Public Property Description As Object
+        Public Property Description As String
         Public Property DisplayOrder As Integer?
         Public Property FoodSubcategories As List(Of FoodSubcategory)
         Public Property IsFormula As Boolean
 
-            Public Shared Function GetAllFoodCategories() As List(Of FoodCategory)
+        Public Shared Function GetAllFoodCategories() As List(Of FoodCategory)
             Return DataServicesFactory.GetFoodDataService().GetAllFoodCategories()
         End Function
 
@@ -27,6 +27,12 @@ Namespace Tormevo.Model
         Public Shared Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
             Return DataServicesFactory.GetFoodDataService().GetAllAllowablePerClassification(FoodClassificationID)
         End Function
+
+        ''' <summary>The category's subcategories that can be prescribed on the date.</summary>
+        Public Function GetActiveFoodSubcategories(AsOfDate As Date) As IList(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().GetActiveFoodSubcategories(ID, AsOfDate)
+        End Function
+
     End Class
 
 End Namespace

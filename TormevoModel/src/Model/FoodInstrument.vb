@@ -36,7 +36,7 @@ Namespace Tormevo.Model
         Public Property ctFICreationStatusID As Integer
         Public Property ctFIParticipationTypeID As Integer
 
-            Public Shared Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
+        Public Shared Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
             Return DataServicesFactory.GetFoodDataService().GetOverrideHistory(ID)
         End Function
 
@@ -69,6 +69,21 @@ Namespace Tormevo.Model
         Public Shared Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Optional Online As Object = Nothing) As Boolean
             Return DataServicesFactory.GetFoodDataService().IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
         End Function
+        Public Property PrintDate As Date?
+        Public Property IssuedDate As Date?
+        Public Property PrintName As String
+        Public Property IssuedFormat As FoodInstrumentIssuedFormat
+
+        Public Sub SetFICreationStatus(FICreationStatusID As Integer)
+            ctFICreationStatusID = FICreationStatusID
+        End Sub
+
+        ''' <summary>Saves the food instrument on the server, with the serial number when one is given.</summary>
+        Public Sub Save(ServerID As Integer, Optional SerialNumber As Decimal? = Nothing)
+            If SerialNumber.HasValue Then Me.SerialNumber = CInt(SerialNumber.Value)
+            ID = DataServicesFactory.GetFoodDataService().SaveFoodInstrument(ServerID, Me)
+        End Sub
+
     End Class
 
 End Namespace

@@ -32,12 +32,12 @@ Namespace Tormevo.Model
         Public Property MilkSubstitutionRate As Decimal
         Public Property MinimumProratedQuantity As Integer
         Public Property ProrationType As String
-        Public Property ReconstitutedFluidOunces As String
+        Public Property ReconstitutedFluidOuncesPerCan As Decimal
         Public Property ShortenedDescription As String
         Public Property SubcategoryCode As String
         Public Property UnitOfMeasure As Lookup.UnitOfMeasure
 
-            Public Shared Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
+        Public Shared Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
             Return DataServicesFactory.GetFoodDataService().GetFoodSubcategory(FoodSubcategoryID)
         End Function
 
@@ -45,9 +45,6 @@ Namespace Tormevo.Model
 
         Public Property IsFormula As Boolean
 
-        Public Shared Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object
-            Return DataServicesFactory.GetFoodDataService().GetQuantityStringbyCategoryCode(DecimalQuantity, MvCurrentDate, IssueDateTime)
-        End Function
 
         Public Shared Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory)
             Return DataServicesFactory.GetFoodDataService().GetAllFoodSubcategoriesAllowed(ID)
@@ -73,9 +70,65 @@ Namespace Tormevo.Model
 
         Public Property IsJuice As Boolean
 
-        Public Shared Function RoundUp(FirstIssueDateTime As Date) As Object
-            Return DataServicesFactory.GetFoodDataService().RoundUp(FirstIssueDateTime)
+        Public Property IsInfantSpecialFormula As Boolean
+        Public Property IsWEMF As Boolean
+
+        ''' <summary>
+        ''' The reconstituted fluid ounces of one can for benefits first usable on FirstUseDate and issued at
+        ''' IssueDateTime; the model keeps one value per subcategory.
+        ''' </summary>
+        Public Function ReconstitutedFluidOunces(FirstUseDate As Date, IssueDateTime As Date) As Decimal
+            Return ReconstitutedFluidOuncesPerCan
         End Function
+
+        Public Function ConvertToOunces(Cans As Decimal, FirstUseDate As Date, IssueDateTime As Date) As Decimal
+            Return Cans * ReconstitutedFluidOunces(FirstUseDate, IssueDateTime)
+        End Function
+
+        ''' <summary>The cans that hold the ounces; 0 when the subcategory has no ounces per can.</summary>
+        Public Function ConvertToCans(Ounces As Decimal, FirstUseDate As Date, IssueDateTime As Date) As Decimal
+            Dim perCan = ReconstitutedFluidOunces(FirstUseDate, IssueDateTime)
+            Return If(perCan = 0, 0D, Ounces / perCan)
+        End Function
+
+        Public Shared Function RoundUp(Value As Decimal) As Integer
+            Return CInt(Math.Ceiling(Value))
+        End Function
+
+        ''' <summary>The quantity as shown: dollars and cents for cash values, otherwise up to two decimals.</summary>
+        Public Shared Function ConvertToString(IsCashValue As Boolean, Quantity As Decimal) As String
+            Return If(IsCashValue, Quantity.ToString("0.00"), Quantity.ToString("0.##"))
+        End Function
+
+        Public Function GetUnitOfMeasureByCategoryCode() As String
+            Return If(UnitOfMeasure Is Nothing, String.Empty, UnitOfMeasure.Name)
+        End Function
+
+        ''' <summary>A prescribed quantity with its unit; fruit and vegetable cash values are kept in cents.</summary>
+        Public Function GetQuantityStringbyCategoryCodeForPrescription(Quantity As Decimal) As String
+            If IsFruitAndVegetablesCashValue Then Return "$" & ConvertToString(True, Quantity / 100)
+            Return (ConvertToString(False, Quantity) & " " & GetUnitOfMeasureByCategoryCode()).Trim()
+        End Function
+
+        ''' <summary>An issued quantity with its unit; formula, issued in ounces, is shown in cans.</summary>
+        Public Function GetQuantityStringbyCategoryCode(Quantity As Decimal, FirstUseDate As Date, IssueDateTime As Date) As String
+            If IsFormula Then Return ConvertToString(False, ConvertToCans(Quantity, FirstUseDate, IssueDateTime)) & " Can(s)"
+            Return GetQuantityStringbyCategoryCodeForPrescription(Quantity)
+        End Function
+
+        Public Function GetAssociatedProduct() As Product
+            Return DataServicesFactory.GetFoodDataService().GetProductByFoodSubCategoryID(ID)
+        End Function
+
+        Public Sub SaveFoodSubcategory()
+            ID = DataServicesFactory.GetFoodDataService().SaveFoodSubcategory(Me)
+        End Sub
+
+        ''' <summary>The subcategories whose descriptions, and whose categories' descriptions, contain the texts.</summary>
+        Public Function SearchFoodByName(CategoryDescription As String, SubCategoryDescription As String) As List(Of FoodSubcategory)
+            Return DataServicesFactory.GetFoodDataService().SearchFoodSubcategoriesByName(CategoryDescription, SubCategoryDescription)
+        End Function
+
     End Class
 
 End Namespace

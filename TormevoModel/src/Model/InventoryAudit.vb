@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property CompletedDate As Date
         Public Property CompletedByAppUserID As Integer?
         Public Property InventoryAuditReports As List(Of InventoryAuditReport)
-            Public Property IsEnabled As Boolean
+        Public Property IsEnabled As Boolean
 
 
 

@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property InventoryAuditDetailID As Integer
         Public Property QuantityReceived As Integer
         Public Property WholeSalerName As String
-            Public Property ShallowCopy As Object
+        Public Property ShallowCopy As Object
 
         Public Property Date2 As Date?
 

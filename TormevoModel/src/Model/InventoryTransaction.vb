@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property TransactionDatetime As Date?
         Public Property Item As Item
         Public Property ItemID As Integer
-            Public Shared Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
+        Public Shared Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
             Return DataServicesFactory.GetInventoryDataService().GetInventoryTransactionByItemID(ItemID)
         End Function
 

@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Property ctInventoryTransferRequestSubmitToTypeID As Integer
         Public Property FamilyName As String
         Public Property InventoryTransferRequestStatusName As String
-            Public Property ToWarehouseID As Integer
+        Public Property ToWarehouseID As Integer
 
 
         Public Shared Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)

@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property FoodClassificationID As Integer?
         Public Property Name As String
-            Public Shared Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
+        Public Shared Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
             Return DataServicesFactory.GetFoodDataService().GetAllManualTemplateTypes()
         End Function
     End Class

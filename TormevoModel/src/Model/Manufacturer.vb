@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property State As Lookup.State
         Public Property Zip As String
         Public Property ctManufacturerTypeID As Integer
-            Public Shared Function GetAllManufacturers() As List(Of Manufacturer)
+        Public Shared Function GetAllManufacturers() As List(Of Manufacturer)
             Return DataServicesFactory.GetVendorDataService().GetAllManufacturers()
         End Function
     End Class

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Master Calendar Day record, as the view models read it.
     ''' </summary>
     Public Class MasterCalendarDay
-            Public Shared Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+        Public Shared Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
             Return DataServicesFactory.GetAppointmentDataService().GetTemplateApplieds(CurrentClinicID)
         End Function
 

@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property EndTime As TimeSpan
         Public Property Asset As Asset
         Public Property AssetID As Integer
-            Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
+        Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
         End Function
     End Class

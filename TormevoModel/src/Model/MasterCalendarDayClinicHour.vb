@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Master Calendar Day Clinic Hour record, as the view models read it.
     ''' </summary>
     Public Class MasterCalendarDayClinicHour
-            Public Property StartTime As TimeSpan
+        Public Property StartTime As TimeSpan
 
         Public Property EndTime As TimeSpan
 

@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property AvailabilityBits As Long
         Public Property AppointmentTypes As List(Of AppointmentType)
         Public Property MasterCalendarDay As MasterCalendarDay
-            Public Property MasterCalendarDayID As Integer
+        Public Property MasterCalendarDayID As Integer
 
         Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)

@@ -22,7 +22,7 @@ Namespace Tormevo.Model
         Public Property RequestedAmount As Decimal
         Public Property PaidAmount As Decimal
         Public Property MedicaidResponseCode As String
-            Public Shared Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+        Public Shared Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
             Return DataServicesFactory.GetFinanceDataService().GetPage(StartRecord, RecordCount, SortFields, Filter)
         End Function
 

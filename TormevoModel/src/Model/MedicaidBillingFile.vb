@@ -24,7 +24,7 @@ Namespace Tormevo.Model
         Public Property ReimbursementRequested As String
         Public Property ReimbursementUnresolved As String
         Public Property ReimbursementResolved As String
-            Public Shared Function GetFileDates() As List(Of MedicaidBillingFile)
+        Public Shared Function GetFileDates() As List(Of MedicaidBillingFile)
             Return DataServicesFactory.GetFinanceDataService().GetFileDates()
         End Function
 

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property IndividualName As String
         Public Property WICStaffNameModified As String
         Public Property MedicalDocumentationDetails As String
-            Public Shared Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
+        Public Shared Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
             Return DataServicesFactory.GetCertificationDataService().GetMedicalDocumentation(ActivityId)
         End Function
     End Class

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Medical Documentation Scanned Document record, as the view models read it.
     ''' </summary>
     Public Class MedicalDocumentationScannedDocument
-            Public Property Title As String
+        Public Property Title As String
 
         Public Property LocalFilePath As String
 

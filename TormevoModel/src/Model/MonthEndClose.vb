@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property ParticipationCount As Integer
         Public Property FoodIssuedCount As Integer
         Public Property FoodRedemptionAmountPaid As String
-            Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+        Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
             Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Name As String
-            Public Shared Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm)
+        Public Shared Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm)
             Return DataServicesFactory.GetAppointmentDataService().GetAllNTEAlgorithms()
         End Function
     End Class

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property NTEDataInputID As Integer
         Public Property SpanInDays As Integer
         Public Property AlertPercentageThreshold As Decimal
-            Public Shared Function AddOrUpdateNteRule(NTERule As Object) As Integer
+        Public Shared Function AddOrUpdateNteRule(NTERule As Object) As Integer
             Return DataServicesFactory.GetVendorDataService().AddOrUpdateNteRule(NTERule)
         End Function
 

@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property Title As String
         Public Property Icon As String
         Public Property DashboardTypeID As Integer
-            Public Shared Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup)
+        Public Shared Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup)
             Return DataServicesFactory.GetCommonDataService().GetAllNavDashboardGroups()
         End Function
     End Class

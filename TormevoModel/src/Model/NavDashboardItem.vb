@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property DisplayOrder As Integer
         Public Property Tooltip As String
         Public Property IsDeletable As Boolean
-            Public Property IsExternalCommand As Boolean
+        Public Property IsExternalCommand As Boolean
 
         Public Property ExternalNavCommand As Object
     End Class

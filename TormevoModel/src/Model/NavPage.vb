@@ -15,7 +15,7 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
-            Public Shared Function GetNavPages() As IList(Of NavPage)
+        Public Shared Function GetNavPages() As IList(Of NavPage)
             Return DataServicesFactory.GetCommonDataService().GetNavPages()
         End Function
 

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property StateID As Integer?
         Public Property ClinicID As Integer?
         Public Property LAID As Integer?
-            Public Shared Function DeleteNewsbyId(ID As Integer) As Boolean
+        Public Shared Function DeleteNewsbyId(ID As Integer) As Boolean
             Return DataServicesFactory.GetCommonDataService().DeleteNewsbyId(ID)
         End Function
 

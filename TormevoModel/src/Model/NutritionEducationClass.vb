@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property ActualCapacity As Integer
         Public Property MaximumCapacity As Integer
         Public Property TopicID As Integer
-            Public Shared Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
+        Public Shared Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
             Return DataServicesFactory.GetAppointmentDataService().SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList)
         End Function
 

@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property WasNutritionEducationOffered As Boolean
         Public Property IsHighRisk As Boolean
         Public Property NutritionEducationContactDetails As List(Of NutritionEducationContactDetail)
-            Public Shared Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
+        Public Shared Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContact(NutritionEducationContactID)
         End Function
 

@@ -15,7 +15,7 @@ Namespace Tormevo.Model
         Public Property Type As String
         Public Property NutritionEducationTypeID As Integer
         Public Property Clinic As Clinic
-            Public Shared Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
+        Public Shared Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationTopicByID(ID)
         End Function
 

@@ -9,6 +9,6 @@ Namespace Tormevo.Model
         Public Property ExternalCode As String
         Public Property NutritionEducationTopic As NutritionEducationTopic
         Public Property IsIntegrated As Boolean
-            Public Property NutritionalEducationProviderID As Integer
+        Public Property NutritionalEducationProviderID As Integer
     End Class
 End Namespace

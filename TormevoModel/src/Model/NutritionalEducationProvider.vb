@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property Description As String
         Public Property WebsiteURL As String
         Public Property IsActive As Boolean
-            Public Shared Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)
+        Public Shared Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationProviders()
         End Function
     End Class

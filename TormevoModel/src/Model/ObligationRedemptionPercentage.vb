@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class ObligationRedemptionPercentage
         Public Property RedemptionPercentage As Decimal
         Public Property FICreationStatus As Lookup.FICreationStatus
-            Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+        Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentageCalCulationDates()
         End Function
 

@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Property HoursOfOperations As List(Of HoursOfOperation)
         Public Property IsActive As Boolean
         Public Property Miles As String
-            Public Shared Function GetOrganization(OrganizationID As Integer) As Organization
+        Public Shared Function GetOrganization(OrganizationID As Integer) As Organization
             Return DataServicesFactory.GetCommonDataService().GetOrganization(OrganizationID)
         End Function
 

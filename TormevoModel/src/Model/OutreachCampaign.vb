@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Outreach Campaign record, as the view models read it.
     ''' </summary>
     Public Class OutreachCampaign
-            Public Shared Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
+        Public Shared Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
             Return DataServicesFactory.GetCommonDataService().SearchOutreachCampaigns(SearchCriteria)
         End Function
     End Class

@@ -3,6 +3,6 @@ Namespace Tormevo.Model
     ''' Outreach Campaign Detail record, as the view models read it.
     ''' </summary>
     Public Class OutreachCampaignDetail
-            Public Property MessageBoxVM As Object
+        Public Property MessageBoxVM As Object
     End Class
 End Namespace

@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Property OutreachOrganizationHoursOfOperations As List(Of OutreachOrganizationHoursOfOperation)
         Public Property Comments As List(Of Comment)
         Public Property MailingAddressID As Integer
-            Public Shared Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
+        Public Shared Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
             Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationByID(OutreachOrganizationID)
         End Function
 

@@ -17,7 +17,7 @@ Namespace Tormevo.Model
         Public Property TelephoneNumber As String
         Public Property FaxNumberID As Integer
         Public Property FaxNumber As Integer
-            Public Shared Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
+        Public Shared Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
             Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationSiteByID(ID)
         End Function
     End Class

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Outreach Organization To Clinic record, as the view models read it.
     ''' </summary>
     Public Class OutreachOrganizationToClinic
-            Public Property LocalAgencyID As Integer
+        Public Property LocalAgencyID As Integer
 
         Public Property StateAgencyID As Integer
 

@@ -16,20 +16,25 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property ManufacturerID As Integer
         Public Property Manufacturer As Manufacturer
-        Public Property CAPWarehouseID As Integer
+        Public Property CAPWarehouseID As String
 
-        Public Shared Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Product)
-            Return DataServicesFactory.GetFoodDataService().SearchProducts(Arg0, Name, Producttypeidlist)
+        Public Shared Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product)
+            Return DataServicesFactory.GetFoodDataService().SearchProducts(ProductID, Name, ProductTypeIDs)
         End Function
 
-        Public Shared Function GetProducts(EBT As Object) As List(Of Product)
-            Return DataServicesFactory.GetFoodDataService().GetProducts(EBT)
+        Public Shared Function GetProducts(ProductTypeID As Integer) As List(Of Product)
+            Return DataServicesFactory.GetFoodDataService().GetProducts(ProductTypeID)
         End Function
 
         Public Shared Function GetProduct(ProductID As Integer) As Product
             Return DataServicesFactory.GetFoodDataService().GetProduct(ProductID)
         End Function
 
-        Public Property ManufacturerModel As Object
+        Public Property ManufacturerModel As String
+
+        ''' <summary>Adds the product, or updates it when it has an ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetInventoryDataService().SaveProduct(Me)
+        End Sub
     End Class
 End Namespace

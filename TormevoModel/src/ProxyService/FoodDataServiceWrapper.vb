@@ -112,12 +112,12 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' b6: food-benefit and M-O operations
-        Public Function SearchProducts(Arg0 As Integer?, Name As String, Producttypeidlist As Integer?) As List(Of Model.Product) Implements Model.IFoodDataService.SearchProducts
-            Return Service.SearchProducts(Arg0, Name, Producttypeidlist)
+        Public Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Model.Product) Implements Model.IFoodDataService.SearchProducts
+            Return Service.SearchProducts(ProductID, Name, ProductTypeIDs)
         End Function
 
-        Public Function GetProducts(EBT As Object) As List(Of Model.Product) Implements Model.IFoodDataService.GetProducts
-            Return Service.GetProducts(EBT)
+        Public Function GetProducts(ProductTypeID As Integer) As List(Of Model.Product) Implements Model.IFoodDataService.GetProducts
+            Return Service.GetProducts(ProductTypeID)
         End Function
 
         Public Function GetProduct(ProductID As Integer) As Model.Product Implements Model.IFoodDataService.GetProduct
@@ -136,10 +136,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodSubcategory(FoodSubcategoryID)
         End Function
 
-        Public Function GetQuantityStringbyCategoryCode(DecimalQuantity As Object, MvCurrentDate As Date, IssueDateTime As Date) As Object Implements Model.IFoodDataService.GetQuantityStringbyCategoryCode
-            Return Service.GetQuantityStringbyCategoryCode(DecimalQuantity, MvCurrentDate, IssueDateTime)
-        End Function
-
         Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetAllFoodSubcategoriesAllowed
             Return Service.GetAllFoodSubcategoriesAllowed(ID)
         End Function
@@ -154,10 +150,6 @@ Namespace Tormevo.ProxyService
 
         Public Function GetFoodSubcategories(ID As Integer) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetFoodSubcategories
             Return Service.GetFoodSubcategories(ID)
-        End Function
-
-        Public Function RoundUp(FirstIssueDateTime As Date) As Object Implements Model.IFoodDataService.RoundUp
-            Return Service.RoundUp(FirstIssueDateTime)
         End Function
 
         Public Function GetOverrideHistory(ID As Integer) As List(Of Model.FoodInstrumentOverrideWithVendor) Implements Model.IFoodDataService.GetOverrideHistory
@@ -362,6 +354,22 @@ Namespace Tormevo.ProxyService
 
         Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements Model.IFoodDataService.DeterminePreviousEBTIssuanceFailures
             Return Service.DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs)
+        End Function
+
+        Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As Model.FoodInstrument) As Integer Implements Model.IFoodDataService.SaveFoodInstrument
+            Return Service.SaveFoodInstrument(ServerID, FoodInstrument)
+        End Function
+
+        Public Function SaveFoodSubcategory(FoodSubcategory As Model.FoodSubcategory) As Integer Implements Model.IFoodDataService.SaveFoodSubcategory
+            Return Service.SaveFoodSubcategory(FoodSubcategory)
+        End Function
+
+        Public Function SearchFoodSubcategoriesByName(CategoryDescription As String, SubCategoryDescription As String) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.SearchFoodSubcategoriesByName
+            Return Service.SearchFoodSubcategoriesByName(CategoryDescription, SubCategoryDescription)
+        End Function
+
+        Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetActiveFoodSubcategories
+            Return Service.GetActiveFoodSubcategories(FoodCategoryID, AsOfDate)
         End Function
 
     End Class

@@ -40,6 +40,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllMCHProductInventory()
         End Function
 
+        Public Function SaveProduct(Product As Model.Product) As Integer Implements Model.IInventoryDataService.SaveProduct
+            Return Service.SaveProduct(Product)
+        End Function
+
     End Class
 
 End Namespace
