@@ -39,5 +39,56 @@ Public Class FormulaWarehouseIssuance
         End Property
     End Class
 
+    Private ReadOnly m_Family As Model.Family
+    Private ReadOnly m_FormulaWizardSummary As FormulaWizardSummary
+    Private ReadOnly m_IssuanceSummary As New List(Of List(Of Tuple(Of Model.FoodSubcategory, Integer)))
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>One selection per prescribed formula, with a month selection for each prescribed month.</summary>
+    Public Sub New(Family As Model.Family, FormulaWizardSummary As FormulaWizardSummary, MonthlyFormulaPrescriptions As IList(Of FormulaWizardHelper))
+        MyBase.New()
+        m_Family = Family
+        m_FormulaWizardSummary = FormulaWizardSummary
+        Dim subcategories = MonthlyFormulaPrescriptions.SelectMany(Function(m) m.PrescribedFormulas).Select(Function(p) p.Item1).
+            GroupBy(Function(s) s.ID).Select(Function(g) g.First())
+        For Each subcategory In subcategories
+            Dim helper As New WarehouseFormulaSelectionHelper With {.FoodSubcategory = subcategory}
+            For Each prescription In MonthlyFormulaPrescriptions
+                Dim byMonth As New WarehouseFormulaSelectionByMonthHelper()
+                AddHandler byMonth.PropertyChanged, Sub(s, e) If e.PropertyName = "Requested" Then RecalculateSummary()
+                helper.MonthlyFormulaSelections.Add(byMonth)
+            Next
+            Formulas.Add(helper)
+        Next
+        RecalculateSummary()
+    End Sub
+
     Public Property Formulas As New List(Of WarehouseFormulaSelectionHelper)
+
+    ''' <summary>For each month, the formulas asked of the warehouse with their cans.</summary>
+    Public ReadOnly Property IssuanceSummary As List(Of List(Of Tuple(Of Model.FoodSubcategory, Integer)))
+        Get
+            Return m_IssuanceSummary
+        End Get
+    End Property
+
+    Public Sub RecalculateSummary()
+        m_IssuanceSummary.Clear()
+        Dim months = If(Formulas.Count = 0, 0, Formulas.Max(Function(f) f.MonthlyFormulaSelections.Count))
+        For i = 0 To months - 1
+            Dim index = i
+            m_IssuanceSummary.Add(Formulas.Where(Function(f) f.MonthlyFormulaSelections.Count > index AndAlso f.MonthlyFormulaSelections(index).Requested > 0).
+                Select(Function(f) Tuple.Create(f.FoodSubcategory, f.MonthlyFormulaSelections(index).Requested)).ToList())
+        Next
+        RaisePropertyChanged("IssuanceSummary")
+        RaiseEvent OnFormulaIssuedQuantityChanged()
+    End Sub
+
+    Public Sub RefreshDisplay()
+        RaisePropertyChanged("Formulas")
+        RaisePropertyChanged("IssuanceSummary")
+    End Sub
 End Class
