@@ -5,39 +5,119 @@ Public Class FamilyAggregationHelper
     Inherits ViewModelBase
 
     Public Event OnFamilyAggregationUpdate(ByVal KeepWizard As Boolean)
-        Public Property FoodIssuanceMembers As List(Of FoodInstrumentIssuanceHelper)
 
-        Public Property ExpiredMedicalDocumentationHeader As String
+    Private m_Participations As IList(Of Model.Participation)
+    Private m_DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation)
+    Private ReadOnly m_ParticipationMonths As IList(Of Model.ParticipationMonth)
+    Private ReadOnly m_FoodPrescriptions As List(Of Tuple(Of DateTime, Model.FoodPrescription))
+    Private m_IsAttended As Boolean
+    Private m_IsSelected As Boolean
 
-        Public Property ExpiredMedicalDocumentationMessage As String
+    Public Sub New()
+        MyBase.New()
+    End Sub
 
-        Public Property FosterChildName As String
+    Public Sub New(FoodIssuanceMembers As IList(Of Model.FoodInstrumentIssuance),
+                   PreparedFoodInstruments As IList(Of FoodInstrumentIssuancePreviewHelper),
+                   Participations As IList(Of Model.Participation),
+                   DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation),
+                   ParticipationMonths As IList(Of Model.ParticipationMonth),
+                   FoodPrescriptions As List(Of Tuple(Of DateTime, Model.FoodPrescription)))
+        MyBase.New()
+        Me.PreparedFoodInstruments = PreparedFoodInstruments.ToList()
+        m_Participations = Participations
+        m_DelayedSignatureParticipations = DelayedSignatureParticipations
+        m_ParticipationMonths = ParticipationMonths
+        m_FoodPrescriptions = FoodPrescriptions
+        EndIssuanceMonthIndex = Math.Max(0, Me.PreparedFoodInstruments.Count - 1)
+        Me.FoodIssuanceMembers = FoodIssuanceMembers.Select(Function(m) New FoodInstrumentIssuanceHelper(m, Participations, DelayedSignatureParticipations, PreparedFoodInstruments, ParticipationMonths, AllowFourthMonthOfIssuance)).ToList()
+    End Sub
 
-        Public Property FosterChildFirstName As String
+    Public Property FoodIssuanceMembers As List(Of FoodInstrumentIssuanceHelper)
+    Public Property PreparedFoodInstruments As List(Of FoodInstrumentIssuancePreviewHelper)
+    Public Property PreparedFoodInstrumentsAfterDistribution As Object
+    ''' <summary>Individual ID (key) to the ID of the parent or guardian it is issued with (value).</summary>
+    Public Property ParticipantRelationships As New Dictionary(Of Integer, Integer)
+    Public Property StartIssuanceMonthIndex As Integer
+    Public Property EndIssuanceMonthIndex As Integer
+    Public Property ExpiredMedicalDocumentationHeader As String
+    Public Property ExpiredMedicalDocumentationMessage As String
+    Public Property WarningOrRestrictionHeader As String
+    Public Property WarningOrRestrictionMessage As String
+    Public Property FosterChildName As String
+    Public Property FosterChildFirstName As String
+    Public Property IsFosterChild As Boolean
+    Public Property AllowFourthMonthOfIssuance As Boolean
+    Public Property ShowFourthMonthOfIssuance As Boolean
 
-        Public Property PreparedFoodInstruments As List(Of FoodInstrumentIssuancePreviewHelper)
+    ''' <summary>Attends (or not) every member who can attend, then refreshes the aggregation.</summary>
+    Public Property IsAttended As Boolean
+        Get
+            Return m_IsAttended
+        End Get
+        Set(value As Boolean)
+            For Each member In FoodIssuanceMembers.Where(Function(m) m.IsAttendedEnabled)
+                member.IsAttended = value
+            Next
+            SetIsAttended(value)
+            RaiseEvent OnFamilyAggregationUpdate(True)
+        End Set
+    End Property
 
-        Public Property StartIssuanceMonthIndex As Integer
+    ''' <summary>Sets IsAttended without touching the members.</summary>
+    Public Sub SetIsAttended(Value As Boolean)
+        m_IsAttended = Value
+        RaisePropertyChanged("IsAttended")
+    End Sub
 
-        Public Property EndIssuanceMonthIndex As Integer
+    Public ReadOnly Property IsSelected As Boolean
+        Get
+            Return m_IsSelected
+        End Get
+    End Property
 
-        Public Property IsAttended As Boolean
+    Public Sub SetIsSelected(Value As Boolean)
+        m_IsSelected = Value
+        For Each member In FoodIssuanceMembers
+            member.SetIsSelected(Value)
+        Next
+        RaisePropertyChanged("IsSelected")
+    End Sub
 
-        Public Property IsSelected As Boolean
+    Public Sub Update(Frequency As Lookup.IssuanceFrequency)
+        If Frequency Is Nothing Then Return
+        For Each member In FoodIssuanceMembers
+            member.IssuanceFrequency = Frequency
+        Next
+        UpdateFamilyIssuanceAggregation()
+    End Sub
 
-        Public Property PreparedFoodInstrumentsAfterDistribution As Object
+    Public Sub Update(Participations As IList(Of Model.Participation))
+        m_Participations = Participations
+        UpdateFamilyIssuanceAggregation()
+    End Sub
 
-        Public Property OnFormulaWizardUpdate As Object
+    Public Sub Update(DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation))
+        m_DelayedSignatureParticipations = DelayedSignatureParticipations
+        UpdateFamilyIssuanceAggregation()
+    End Sub
 
-        Public Property ParticipantRelationships As List(Of Object)
+    ''' <summary>Re-checks each member's eligibility and tells the screen to refresh.</summary>
+    Public Sub UpdateFamilyIssuanceAggregation()
+        For Each member In FoodIssuanceMembers
+            member.UpdateEligibility()
+        Next
+        RaiseEvent OnFamilyAggregationUpdate(False)
+    End Sub
 
-        Public Property ShowFourthMonthOfIssuance As Boolean
+    Public Sub OnFormulaWizardUpdate(Wizard As FormulaWizard)
+        RaiseEvent OnFamilyAggregationUpdate(True)
+    End Sub
 
-        Public Property AllowFourthMonthOfIssuance As Boolean
-
-        Public Property WarningOrRestrictionMessage As String
-
-        Public Property WarningOrRestrictionHeader As String
-
-        Public Property IsFosterChild As Boolean
+    ''' <summary>The members attended and eligible for the benefits of the month.</summary>
+    Public Function GetMonthlyFoodIssuanceMembers(MonthIndex As Integer) As IList(Of Model.FoodInstrumentIssuance)
+        Return FoodIssuanceMembers.Where(Function(m) m.IsAttended AndAlso m.IsSelected AndAlso
+                                             m.IsEligibleForIssuanceMonthBenefits.Count > MonthIndex AndAlso m.IsEligibleForIssuanceMonthBenefits(MonthIndex)).
+            Select(Function(m) m.FoodInstrumentIssuance).ToList()
+    End Function
 End Class
