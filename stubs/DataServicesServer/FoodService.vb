@@ -345,11 +345,11 @@ Public Class FoodService
         Throw Lacks("FarmersMarketFoodInstrument amounts by agency")
     End Function
 
-    Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
+    Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation) Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
         Throw Lacks("food instrument participation by family")
     End Function
 
-    Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
+    Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation) Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
         Throw Lacks("farmers' market participation by family")
     End Function
 
@@ -398,6 +398,14 @@ Public Class FoodService
 
     Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory) Implements IFoodDataService.GetActiveFoodSubcategories
         Throw Lacks("FoodSubcategory active dates")
+    End Function
+
+    Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
+        If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+        End If
+        FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
+        Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
 End Class

@@ -272,11 +272,11 @@ Namespace Tormevo.Model
 
         ''' <summary>The family's current food instrument participations.</summary>
         <OperationContract()>
-        Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object
+        Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation)
 
         ''' <summary>The family's current farmers' market participations.</summary>
         <OperationContract()>
-        Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object
+        Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation)
 
         ''' <summary>The void record of the food instrument; Nothing when not voided.</summary>
         <OperationContract()>
@@ -321,6 +321,10 @@ Namespace Tormevo.Model
         ''' <summary>The food category's subcategories active on the date.</summary>
         <OperationContract()>
         Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory)
+
+        ''' <summary>Issues the food instruments to the family's EBT account; a failure when there is no account.</summary>
+        <OperationContract()>
+        Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject
 
     End Interface
 

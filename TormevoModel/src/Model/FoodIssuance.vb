@@ -94,12 +94,12 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The family's current food instrument participations.</summary>
-        Public Shared Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object
+        Public Shared Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation)
             Return DataServicesFactory.GetFoodDataService().GetCurrentFoodInstrumentParticipations(FamilyID)
         End Function
 
         ''' <summary>The family's current farmers' market participations.</summary>
-        Public Shared Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object
+        Public Shared Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation)
             Return DataServicesFactory.GetFoodDataService().GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID)
         End Function
 
@@ -137,6 +137,40 @@ Namespace Tormevo.Model
         Public Shared Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer)
             Return DataServicesFactory.GetFoodDataService().DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs)
         End Function
+
+        ''' <summary>For each individual with delayed-signature food instruments, the individual and those food instruments.</summary>
+        Public Shared Function CreateFoodInstrumentsForEachFamilyAggregation(Individuals As IEnumerable(Of Individual), Participations As IEnumerable(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Tuple(Of Individual, List(Of FoodInstrument)))
+            Dim result As New List(Of Tuple(Of Individual, List(Of FoodInstrument)))
+            For Each individual In If(Individuals, Enumerable.Empty(Of Individual)())
+                Dim id = individual.ID
+                Dim foodInstruments = Participations.Where(Function(p) p.FoodInstrument IsNot Nothing AndAlso p.DelayedSignatureParticipation IsNot Nothing AndAlso p.DelayedSignatureParticipation.IndividualID = id).
+                    Select(Function(p) p.FoodInstrument).GroupBy(Function(fi) fi.ID).Select(Function(g) g.First()).ToList()
+                If foodInstruments.Count > 0 Then result.Add(Tuple.Create(individual, foodInstruments))
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Issues the individuals' food instruments to the family's EBT account, voiding first what an earlier failed issuance left.</summary>
+        Public Shared Function IssueEBTBenefitsFirstCleaningUpAnyPreviousVoidErrorsForTheGivenFIs(LocationID As Integer, FamilyWicID As String, IndividualFoodInstruments As List(Of Tuple(Of Individual, List(Of FoodInstrument))), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject
+            Dim foodInstruments = IndividualFoodInstruments.SelectMany(Function(t) t.Item2).ToList()
+            Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefits(LocationID, FamilyWicID, foodInstruments, IsOffline, RetryCount)
+        End Function
+
+        ''' <summary>
+        ''' Adds the prescribed formula (times the proration) to the aggregation of its subcategory, or as a new aggregation.
+        ''' </summary>
+        Public Shared Sub AddFormulaToFamilyIssuanceAggregations(Aggregations As List(Of FoodIssuanceAggregation), FirstUseDate As Date, IssueDateTime As Date, Detail As FoodPrescriptionDetail, IsOrOptionSelected As Boolean, Proration As Decimal)
+            Dim quantity = CInt(Math.Floor(Detail.Quantity * Proration))
+            Dim existing = Aggregations.FirstOrDefault(Function(a) TypeOf a.FoodSubCategory Is FoodSubcategory AndAlso CType(a.FoodSubCategory, FoodSubcategory).ID = Detail.FoodSubcategory.ID)
+            If existing IsNot Nothing Then
+                existing.Quantity += quantity
+            Else
+                Aggregations.Add(New FoodIssuanceAggregation With {.FoodSubCategory = Detail.FoodSubcategory, .Quantity = quantity, .IsOrOptionSelected = IsOrOptionSelected,
+                                 .FoodSubCategoryDescription = Detail.FoodSubcategory.Description,
+                                 .UoM = Detail.FoodSubcategory.GetUnitOfMeasureByCategoryCode(),
+                                 .QuantityString = Detail.FoodSubcategory.GetQuantityStringbyCategoryCode(quantity, FirstUseDate, IssueDateTime)})
+            End If
+        End Sub
 
     End Class
 

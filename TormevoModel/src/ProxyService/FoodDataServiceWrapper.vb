@@ -320,11 +320,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
         End Function
 
-        Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As Object Implements Model.IFoodDataService.GetCurrentFoodInstrumentParticipations
+        Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Model.Participation) Implements Model.IFoodDataService.GetCurrentFoodInstrumentParticipations
             Return Service.GetCurrentFoodInstrumentParticipations(FamilyID)
         End Function
 
-        Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As Object Implements Model.IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
+        Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of Model.FarmersMarketParticipation) Implements Model.IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
             Return Service.GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID)
         End Function
 
@@ -370,6 +370,10 @@ Namespace Tormevo.ProxyService
 
         Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetActiveFoodSubcategories
             Return Service.GetActiveFoodSubcategories(FoodCategoryID, AsOfDate)
+        End Function
+
+        Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of Model.FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As Model.FoodIssuanceReturnObject Implements Model.IFoodDataService.IssueEBTFoodBenefits
+            Return Service.IssueEBTFoodBenefits(LocationID, FamilyWicID, FoodInstruments, IsOffline, RetryCount)
         End Function
 
     End Class
