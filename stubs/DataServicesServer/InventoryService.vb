@@ -39,4 +39,12 @@ Public Class InventoryService
         Return Table(Of Product).Save(Product)
     End Function
 
+    Public Function GetInventoryAudit(InventoryAuditID As Integer) As InventoryAudit Implements IInventoryDataService.GetInventoryAudit
+        Return Table(Of InventoryAudit).Find(InventoryAuditID)
+    End Function
+
+    Public Function SaveInventoryAudit(InventoryAudit As InventoryAudit) As Integer Implements IInventoryDataService.SaveInventoryAudit
+        Return Table(Of InventoryAudit).Save(InventoryAudit)
+    End Function
+
 End Class

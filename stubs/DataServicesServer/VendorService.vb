@@ -104,12 +104,12 @@ Public Class VendorService
     End Function
 
     ' b6: food-benefit and M-O operations
-    Public Function GetComments() As List(Of Comment) Implements IVendorDataService.GetComments
-        Throw Lacks("MonitoringVisit data behind GetComments")
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements IVendorDataService.GetComments
+        Throw Lacks("Comment.CommentThreadID")
     End Function
 
-    Public Function GetAssessedVendorViolations() As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolations
-        Throw Lacks("MonitoringVisit data behind GetAssessedVendorViolations")
+    Public Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolations
+        Throw Lacks("VendorViolation link to an investigation action")
     End Function
 
     Public Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit Implements IVendorDataService.GetMonitoringVisitByID

@@ -33,6 +33,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveProduct(Product As Product) As Integer
 
+        ''' <summary>The inventory audit; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetInventoryAudit(InventoryAuditID As Integer) As InventoryAudit
+
+        ''' <summary>Adds the inventory audit, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveInventoryAudit(InventoryAudit As InventoryAudit) As Integer
+
     End Interface
 
 End Namespace

@@ -61,10 +61,10 @@ Namespace Tormevo.Model
 
         ' b6: food-benefit and M-O operations
         <OperationContract()>
-        Function GetComments() As List(Of Comment)
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
 
         <OperationContract()>
-        Function GetAssessedVendorViolations() As List(Of VendorViolation)
+        Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation)
 
         <OperationContract()>
         Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit

@@ -19,12 +19,14 @@ Namespace Tormevo.Model
         Public Property ReopenedDate As Date
         Public Property MonitoringVisitType As Lookup.MonitoringVisitType
 
-        Public Shared Function GetComments() As List(Of Comment)
-            Return DataServicesFactory.GetVendorDataService().GetComments()
+        ''' <summary>The comments of the visit's comment thread.</summary>
+        Public Function GetComments() As List(Of Comment)
+            Return DataServicesFactory.GetVendorDataService().GetComments(CommentThreadID.GetValueOrDefault())
         End Function
 
-        Public Shared Function GetAssessedVendorViolations() As List(Of VendorViolation)
-            Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations()
+        ''' <summary>The vendor violations assessed at the visit.</summary>
+        Public Function GetAssessedVendorViolations() As List(Of VendorViolation)
+            Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations(ID)
         End Function
 
         Public Shared Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit

@@ -44,6 +44,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveProduct(Product)
         End Function
 
+        Public Function GetInventoryAudit(InventoryAuditID As Integer) As Model.InventoryAudit Implements Model.IInventoryDataService.GetInventoryAudit
+            Return Service.GetInventoryAudit(InventoryAuditID)
+        End Function
+
+        Public Function SaveInventoryAudit(InventoryAudit As Model.InventoryAudit) As Integer Implements Model.IInventoryDataService.SaveInventoryAudit
+            Return Service.SaveInventoryAudit(InventoryAudit)
+        End Function
+
     End Class
 
 End Namespace

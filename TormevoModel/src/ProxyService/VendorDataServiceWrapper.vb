@@ -76,12 +76,12 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' b6: food-benefit and M-O operations
-        Public Function GetComments() As List(Of Model.Comment) Implements Model.IVendorDataService.GetComments
-            Return Service.GetComments()
+        Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.IVendorDataService.GetComments
+            Return Service.GetComments(CommentThreadID)
         End Function
 
-        Public Function GetAssessedVendorViolations() As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolations
-            Return Service.GetAssessedVendorViolations()
+        Public Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolations
+            Return Service.GetAssessedVendorViolations(InvestigationActionID)
         End Function
 
         Public Function GetMonitoringVisitByID(ID As Integer) As Model.MonitoringVisit Implements Model.IVendorDataService.GetMonitoringVisitByID
