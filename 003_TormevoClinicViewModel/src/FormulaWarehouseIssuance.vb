@@ -3,4 +3,92 @@
 ''' </summary>
 Public Class FormulaWarehouseIssuance
     Inherits ViewModelBase
+
+    Public Event OnFormulaIssuedQuantityChanged()
+
+    ''' <summary>One formula the warehouse can send, with the quantity asked for each month.</summary>
+    Public Class WarehouseFormulaSelectionHelper : Inherits ViewModelBase
+        Public Property FoodSubcategory As Model.FoodSubcategory
+        Public Property MonthlyFormulaSelections As New List(Of WarehouseFormulaSelectionByMonthHelper)
+    End Class
+
+    ''' <summary>The cans of one formula asked of the warehouse for one month.</summary>
+    Public Class WarehouseFormulaSelectionByMonthHelper : Inherits ViewModelBase
+        Private m_Requested As Integer
+
+        Public Property Requested As Integer
+            Get
+                Return m_Requested
+            End Get
+            Set(value As Integer)
+                m_Requested = value
+                RaisePropertyChanged("Requested")
+                RaisePropertyChanged("RequestedQuantityDisplayValue")
+            End Set
+        End Property
+
+        ''' <summary>Requested as the user types it; text that is not a whole number counts as 0.</summary>
+        Public Property RequestedQuantityDisplayValue As String
+            Get
+                Return m_Requested.ToString()
+            End Get
+            Set(value As String)
+                Dim parsed As Integer
+                Requested = If(Integer.TryParse(value, parsed), parsed, 0)
+            End Set
+        End Property
+    End Class
+
+    Private ReadOnly m_Family As Model.Family
+    Private ReadOnly m_FormulaWizardSummary As FormulaWizardSummary
+    Private ReadOnly m_IssuanceSummary As New List(Of List(Of Tuple(Of Model.FoodSubcategory, Integer)))
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>One selection per prescribed formula, with a month selection for each prescribed month.</summary>
+    Public Sub New(Family As Model.Family, FormulaWizardSummary As FormulaWizardSummary, MonthlyFormulaPrescriptions As IList(Of FormulaWizardHelper))
+        MyBase.New()
+        m_Family = Family
+        m_FormulaWizardSummary = FormulaWizardSummary
+        Dim subcategories = MonthlyFormulaPrescriptions.SelectMany(Function(m) m.PrescribedFormulas).Select(Function(p) p.Item1).
+            GroupBy(Function(s) s.ID).Select(Function(g) g.First())
+        For Each subcategory In subcategories
+            Dim helper As New WarehouseFormulaSelectionHelper With {.FoodSubcategory = subcategory}
+            For Each prescription In MonthlyFormulaPrescriptions
+                Dim byMonth As New WarehouseFormulaSelectionByMonthHelper()
+                AddHandler byMonth.PropertyChanged, Sub(s, e) If e.PropertyName = "Requested" Then RecalculateSummary()
+                helper.MonthlyFormulaSelections.Add(byMonth)
+            Next
+            Formulas.Add(helper)
+        Next
+        RecalculateSummary()
+    End Sub
+
+    Public Property Formulas As New List(Of WarehouseFormulaSelectionHelper)
+
+    ''' <summary>For each month, the formulas asked of the warehouse with their cans.</summary>
+    Public ReadOnly Property IssuanceSummary As List(Of List(Of Tuple(Of Model.FoodSubcategory, Integer)))
+        Get
+            Return m_IssuanceSummary
+        End Get
+    End Property
+
+    Public Sub RecalculateSummary()
+        m_IssuanceSummary.Clear()
+        Dim months = If(Formulas.Count = 0, 0, Formulas.Max(Function(f) f.MonthlyFormulaSelections.Count))
+        For i = 0 To months - 1
+            Dim index = i
+            m_IssuanceSummary.Add(Formulas.Where(Function(f) f.MonthlyFormulaSelections.Count > index AndAlso f.MonthlyFormulaSelections(index).Requested > 0).
+                Select(Function(f) Tuple.Create(f.FoodSubcategory, f.MonthlyFormulaSelections(index).Requested)).ToList())
+        Next
+        RaisePropertyChanged("IssuanceSummary")
+        RaiseEvent OnFormulaIssuedQuantityChanged()
+    End Sub
+
+    Public Sub RefreshDisplay()
+        RaisePropertyChanged("Formulas")
+        RaisePropertyChanged("IssuanceSummary")
+    End Sub
 End Class

@@ -137,6 +137,45 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
+        <OperationContract()>
+        Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation)
+
+        <OperationContract()>
+        Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+
+        <OperationContract()>
+        Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
+
+        <OperationContract()>
+        Function GetAllManufacturers() As List(Of Manufacturer)
+
+        <OperationContract()>
+        Function AddOrUpdateNteRule(NTERule As Object) As Integer
+
+        <OperationContract()>
+        Function CheckNTERuleName(RuleName As Object) As Boolean
+
+        <OperationContract()>
+        Function GetNteRule(NTERuleSetID As Integer) As Object
+
+        <OperationContract()>
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetEducationalBuyParticipants() As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetComplianceBuyParticipants() As List(Of MockParticipant)
 
     End Interface
 
