@@ -100,6 +100,10 @@ Public Class CertificationService
 
     Public Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer Implements ICertificationDataService.SaveCardDeactivation
         Return Table(Of CardDeactivation).Save(CardDeactivation)
+
+    ' b6: food-benefit and M-O operations
+    Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
+        Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
     End Function
 
 End Class

@@ -69,6 +69,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
+
     End Interface
 
 End Namespace

@@ -42,26 +42,130 @@ Namespace Tormevo.Model
         Function SaveCaseloadStateAgency(Caseload As CaseloadStateAgency) As Integer
 
         <OperationContract()>
-        Function GetCaseloadLocalAgencies(FiscalYearID As Integer) As List(Of CaseloadLocalAgency)
-
-        ''' <summary>Saves the allocations; returns their IDs in order.</summary>
-        <OperationContract()>
-        Function SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency)) As List(Of Integer)
-
-        <OperationContract()>
-        Function GetCaseloadClinics(FiscalYearID As Integer) As List(Of CaseloadClinic)
-
-        <OperationContract()>
-        Function SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic)) As List(Of Integer)
-
-        <OperationContract()>
-        Function SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency)) As List(Of Integer)
-
-        <OperationContract()>
         Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadTrialStateAgency)
 
         <OperationContract()>
         Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer
+
+        ' --- b8 ---
+        <OperationContract()>
+        Function GetLevelInfoByID(ID As Integer) As LevelInfo
+
+        ''' <summary>The chart of accounts rows of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetLevelInfos(FiscalYearID As Integer) As List(Of LevelInfo)
+
+        ''' <summary>The chart of accounts rows of the state fiscal year that holds today.</summary>
+        <OperationContract()>
+        Function GetCurrentStateLevelInfos() As List(Of LevelInfo)
+
+        ''' <summary>The state fiscal years ended before today that have chart of accounts rows, latest first.</summary>
+        <OperationContract()>
+        Function GetPreviousStateFiscalYearsWithLevelInfo() As List(Of FiscalYear)
+
+        <OperationContract()>
+        Function SaveLevelInfo(Info As LevelInfo) As Integer
+
+        <OperationContract()>
+        Function DeleteLevelInfo(ID As Integer) As Boolean
+
+        ''' <summary>Puts ReplaceCodeID in place of ExistingCodeID at that level (1-4) on the year's expense and/or revenue rows; False when no row changed.</summary>
+        <OperationContract()>
+        Function ReplaceLevelCode(FiscalYearID As Integer, Level As Integer, ExistingCodeID As Integer, ReplaceCodeID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Boolean
+
+        <OperationContract()>
+        Function SaveStateAccountingTransaction(Transaction As StateAccountingTransaction) As Integer
+
+        <OperationContract()>
+        Function GetStateAccountingTransactionByID(ID As Integer) As StateAccountingTransaction
+
+        <OperationContract()>
+        Function GetStateAccountingTransactionsByAccountingString(AccountingString As String) As List(Of StateAccountingTransaction)
+
+        ''' <summary>The agency's transactions of the fund dated in the period, each with its chart of accounts row.</summary>
+        <OperationContract()>
+        Function GetExpenditureDetails(AgencyID As Integer, IsLocalAgency As Boolean, FundID As Integer, StartDate As Date, EndDate As Date) As List(Of StateAccountingTransaction)
+
+        <OperationContract()>
+        Function SaveStateAccountingPreTransaction(PreTransaction As StateAccountingPreTransaction) As Integer
+
+        <OperationContract()>
+        Function DeleteStateAccountingPreTransaction(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetStateAccountingPreTransactionByID(ID As Integer) As StateAccountingPreTransaction
+
+        ''' <summary>The pre-transactions whose start date is in the period.</summary>
+        <OperationContract()>
+        Function GetStateAccountingPreTransactionsInRange(StartDate As Date, EndDate As Date) As List(Of StateAccountingPreTransaction)
+
+        ''' <summary>A row per local agency of the state agency (0: the saved rows of every agency) for the fiscal year, from the named trial allocation when one is given, with last year's caseload.</summary>
+        <OperationContract()>
+        Function GetCaseloadLocalAgencies(StateAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadLocalAgency)
+
+        ''' <summary>A row per clinic of the local agency (when LocalAgencyID > 0) or of the state agency for the fiscal year, from the named trial allocation when one is given, with last year's caseload.</summary>
+        <OperationContract()>
+        Function GetCaseloadClinics(StateAgencyID As Integer, LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadClinic)
+
+        ''' <summary>The caseload given to the clinics of the local agency's state agency outside that local agency.</summary>
+        <OperationContract()>
+        Function GetClinicCaseloadExcludingLocalAgency(LocalAgencyID As Integer, FiscalYearID As Integer, TrialAllocationName As String) As Decimal
+
+        <OperationContract()>
+        Sub SaveCaseloadLocalAgencies(Caseloads As List(Of CaseloadLocalAgency))
+
+        ''' <summary>Keeps the clinics' caseloads; with UpdateLocalAgencyCaseload, each of their local agencies' caseload becomes the sum of its clinics'.</summary>
+        <OperationContract()>
+        Sub SaveCaseloadClinics(Caseloads As List(Of CaseloadClinic), UpdateLocalAgencyCaseload As Boolean)
+
+        <OperationContract()>
+        Sub SaveCaseloadTrialLocalAgencies(Caseloads As List(Of CaseloadTrialLocalAgency))
+
+        ''' <summary>Keeps the trial rows; with UpdateLocalAgencyCaseload, each of their local agencies' trial caseload becomes the sum of its clinics'.</summary>
+        <OperationContract()>
+        Sub SaveCaseloadTrialClinics(Caseloads As List(Of CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean)
+
+        ' --- end b8 ---
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+
+        <OperationContract()>
+        Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose)
+
+        <OperationContract()>
+        Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose
+
+        <OperationContract()>
+        Function GetAllClosedMonths(GetStateAgencyID As Integer) As List(Of MonthEndClose)
+
+        <OperationContract()>
+        Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+
+        <OperationContract()>
+        Function GetRecordCount(Filter As Object) As Object
+
+        <OperationContract()>
+        Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+
+        <OperationContract()>
+        Function SaveStatuses(UpdatedDetails As Object) As Integer
+
+        <OperationContract()>
+        Function GetFileDates() As List(Of MedicaidBillingFile)
+
+        <OperationContract()>
+        Function GetByID(ID As Integer) As MedicaidBillingFile
+
+        <OperationContract()>
+        Function GetFiltered(Filter As Object) As Object
+
+        ''' <summary>The state agency's monthly WIC category totals of the months that start within the range.</summary>
+        <OperationContract()>
+        Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory)
 
     End Interface
 

@@ -95,6 +95,124 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteCaseInvestigators(CaseInvestigationID As Integer)
 
+        ' --- b3 ---
+        <OperationContract()>
+        Function GetVendorBySNAPID(SNAPID As String) As Vendor
+
+        <OperationContract()>
+        Function GetVendorLocalAgencies() As List(Of LocalAgency)
+
+        <OperationContract()>
+        Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+
+        <OperationContract()>
+        Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer
+
+        <OperationContract()>
+        Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?)
+
+        <OperationContract()>
+        Function FindDuplicateVendors(PhysicalAddress As Address, VendorID As Integer) As List(Of Vendor)
+
+        <OperationContract()>
+        Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation)
+
+        <OperationContract()>
+        Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean)
+
+        <OperationContract()>
+        Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer
+
+        <OperationContract()>
+        Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysisSetting(ID As Integer?) As VendorRiskAnalysisSetting
+
+        <OperationContract()>
+        Function GetVendorRiskAnalysis(ID As Integer) As VendorRiskAnalysis
+
+        <OperationContract()>
+        Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis
+
+        <OperationContract()>
+        Function SaveVendorOperation(Operation As VendorOperation) As Integer
+
+        <OperationContract()>
+        Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+
+        <OperationContract()>
+        Function GetVendorParent(ID As Integer) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteUnapprovedAndUnassociatedVendorParents()
+
+        <OperationContract()>
+        Function SaveVendorParent(Parent As VendorParent) As VendorParent
+
+        <OperationContract()>
+        Sub DeleteVendorContactPerson(ID As Integer)
+
+        <OperationContract()>
+        Sub DeleteVendorParentOwner(ID As Integer)
+
+        <OperationContract()>
+        Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer
+
+        <OperationContract()>
+        Function GetVendorAuthorization(ID As Integer) As VendorAuthorization
+
+        <OperationContract()>
+        Sub SaveVendorAuthorization(Authorization As VendorAuthorization)
+
+        <OperationContract()>
+        Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep
+
+        <OperationContract()>
+        Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
+        <OperationContract()>
+        Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation)
+
+        <OperationContract()>
+        Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+
+        <OperationContract()>
+        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+
+        <OperationContract()>
+        Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
+
+        <OperationContract()>
+        Function GetAllManufacturers() As List(Of Manufacturer)
+
+        <OperationContract()>
+        Function AddOrUpdateNteRule(NTERule As Object) As Integer
+
+        <OperationContract()>
+        Function CheckNTERuleName(RuleName As Object) As Boolean
+
+        <OperationContract()>
+        Function GetNteRule(NTERuleSetID As Integer) As Object
+
+        <OperationContract()>
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetEducationalBuyParticipants() As List(Of MockParticipant)
+
+        <OperationContract()>
+        Function GetComplianceBuyParticipants() As List(Of MockParticipant)
+
     End Interface
 
 End Namespace

@@ -15,6 +15,7 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
+<<<<<<< HEAD
         Public Property Icon As String
 
         ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
@@ -33,5 +34,14 @@ Namespace Tormevo.Model
         Public Shared Function GetNavPages() As List(Of NavPage)
             Return DataServicesFactory.GetSecurityDataservice().GetNavPages()
         End Function
+=======
+        Public Shared Function GetNavPages() As IList(Of NavPage)
+            Return DataServicesFactory.GetCommonDataService().GetNavPages()
+        End Function
+
+        Public Property Icon As Object
+
+        Public Property LinkTextWithAccessKey As Object
+>>>>>>> main
     End Class
 End Namespace

@@ -75,6 +75,10 @@ Namespace Tormevo.ProxyService
 
         Public Function SaveCardDeactivation(CardDeactivation As Model.CardDeactivation) As Integer Implements Model.ICertificationDataService.SaveCardDeactivation
             Return Service.SaveCardDeactivation(CardDeactivation)
+
+        ' b6: food-benefit and M-O operations
+        Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation
+            Return Service.GetMedicalDocumentation(ActivityId)
         End Function
 
     End Class

@@ -54,6 +54,108 @@ Namespace Tormevo.ProxyService
 
         Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.ICommonDataService.GetComments
             Return Service.GetComments(CommentThreadID)
+
+        ' --- b8 ---
+        Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup
+            Service.RestartBatchProcessGroup(BatchGroupID, FormulaSupplierID)
+        End Sub
+
+        Public Function GetFtpConfig(FtpConfigTypeID As Integer) As Model.FtpConfig Implements Model.ICommonDataService.GetFtpConfig
+            Return Service.GetFtpConfig(FtpConfigTypeID)
+        End Function
+
+        Public Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As Model.FtpConfig Implements Model.ICommonDataService.GetFtpConfigByFormulaSupplierID
+            Return Service.GetFtpConfigByFormulaSupplierID(FormulaSupplierID)
+        End Function
+
+        Public Function SaveFtpConfig(Config As Model.FtpConfig) As Integer Implements Model.ICommonDataService.SaveFtpConfig
+            Return Service.SaveFtpConfig(Config)
+        End Function
+
+        Public Function GetCustomerServiceIssueByID(ID As Integer) As Model.CustomerServiceIssue Implements Model.ICommonDataService.GetCustomerServiceIssueByID
+            Return Service.GetCustomerServiceIssueByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateCustomerServiceIssue(Issue As Model.CustomerServiceIssue) As Model.CustomerServiceIssue Implements Model.ICommonDataService.InsertOrUpdateCustomerServiceIssue
+            Return Service.InsertOrUpdateCustomerServiceIssue(Issue)
+        End Function
+
+        Public Function SearchCustomerServiceIssues(Criteria As Model.CustomerServiceIssueSearchCriteria) As List(Of Model.CustomerServiceIssue) Implements Model.ICommonDataService.SearchCustomerServiceIssues
+            Return Service.SearchCustomerServiceIssues(Criteria)
+        End Function
+
+        Public Function GetCustomerServiceIssueCount(Criteria As Model.CustomerServiceIssueSearchCriteria) As Integer Implements Model.ICommonDataService.GetCustomerServiceIssueCount
+            Return Service.GetCustomerServiceIssueCount(Criteria)
+        End Function
+
+        Public Function GetAppUserByID(AppUserID As Integer) As Model.AppUser Implements Model.ICommonDataService.GetAppUserByID
+            Return Service.GetAppUserByID(AppUserID)
+        End Function
+
+        Public Function GetVendorOnlyByWicID(WicID As String) As Model.Vendor Implements Model.ICommonDataService.GetVendorOnlyByWicID
+            Return Service.GetVendorOnlyByWicID(WicID)
+        End Function
+
+        Public Function GetAppRoles() As List(Of Model.AppRole) Implements Model.ICommonDataService.GetAppRoles
+            Return Service.GetAppRoles()
+        End Function
+
+        Public Function GetLocalAgencies() As List(Of Model.LocalAgency) Implements Model.ICommonDataService.GetLocalAgencies
+            Return Service.GetLocalAgencies()
+        End Function
+
+        Public Function GetAllClinics() As List(Of Model.Clinic) Implements Model.ICommonDataService.GetAllClinics
+            Return Service.GetAllClinics()
+        End Function
+
+        Public Function GetWICElementRanges() As List(Of Model.WICElementRangeValidation) Implements Model.ICommonDataService.GetWICElementRanges
+            Return Service.GetWICElementRanges()
+        End Function
+
+        ' --- end b8 ---
+        ' b6: food-benefit and M-O operations
+        Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
+            Return Service.GetOutreachOrganizationToClinics(ID, Arg1, Arg2)
+        End Function
+
+        Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As Model.OutreachOrganization Implements Model.ICommonDataService.GetOutreachOrganizationByID
+            Return Service.GetOutreachOrganizationByID(OutreachOrganizationID)
+        End Function
+
+        Public Function GetOutreachOrganizationTypes() As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.GetOutreachOrganizationTypes
+            Return Service.GetOutreachOrganizationTypes()
+        End Function
+
+        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements Model.ICommonDataService.SearchOutreachOrganization
+            Return Service.SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
+        End Function
+
+        Public Function GetOutreachOrganizationSiteByID(ID As Integer) As Model.OutreachOrganizationSite Implements Model.ICommonDataService.GetOutreachOrganizationSiteByID
+            Return Service.GetOutreachOrganizationSiteByID(ID)
+        End Function
+
+        Public Function GetNavPages() As IList(Of Model.NavPage) Implements Model.ICommonDataService.GetNavPages
+            Return Service.GetNavPages()
+        End Function
+
+        Public Function GetAllNavDashboardGroups() As List(Of Model.NavDashboardGroup) Implements Model.ICommonDataService.GetAllNavDashboardGroups
+            Return Service.GetAllNavDashboardGroups()
+        End Function
+
+        Public Function GetOrganization(OrganizationID As Integer) As Model.Organization Implements Model.ICommonDataService.GetOrganization
+            Return Service.GetOrganization(OrganizationID)
+        End Function
+
+        Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements Model.ICommonDataService.DeleteNewsbyId
+            Return Service.DeleteNewsbyId(ID)
+        End Function
+
+        Public Function GetNewsbyId(NewsId As Integer) As Object Implements Model.ICommonDataService.GetNewsbyId
+            Return Service.GetNewsbyId(NewsId)
+        End Function
+
+        Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of Model.OutreachCampaign) Implements Model.ICommonDataService.SearchOutreachCampaigns
+            Return Service.SearchOutreachCampaigns(SearchCriteria)
         End Function
 
     End Class

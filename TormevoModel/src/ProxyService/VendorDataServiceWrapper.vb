@@ -116,6 +116,164 @@ Namespace Tormevo.ProxyService
             Service.DeleteCaseInvestigators(CaseInvestigationID)
         End Sub
 
+        ' --- b3 ---
+        Public Function GetVendorBySNAPID(SNAPID As String) As Model.Vendor Implements Model.IVendorDataService.GetVendorBySNAPID
+            Return Service.GetVendorBySNAPID(SNAPID)
+        End Function
+
+        Public Function GetVendorLocalAgencies() As List(Of Model.LocalAgency) Implements Model.IVendorDataService.GetVendorLocalAgencies
+            Return Service.GetVendorLocalAgencies()
+        End Function
+
+        Public Function SearchVendors(Filter As Model.VendorSearchFilter) As List(Of Model.VendorSearchResult) Implements Model.IVendorDataService.SearchVendors
+            Return Service.SearchVendors(Filter)
+        End Function
+
+        Public Function GetSearchVendorCount(Filter As Model.VendorSearchFilter) As Integer Implements Model.IVendorDataService.GetSearchVendorCount
+            Return Service.GetSearchVendorCount(Filter)
+        End Function
+
+        Public Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?) Implements Model.IVendorDataService.UpdateVendorCommentThreadID
+            Service.UpdateVendorCommentThreadID(VendorID, CommentThreadID)
+        End Sub
+
+        Public Function FindDuplicateVendors(PhysicalAddress As Model.Address, VendorID As Integer) As List(Of Model.Vendor) Implements Model.IVendorDataService.FindDuplicateVendors
+            Return Service.FindDuplicateVendors(PhysicalAddress, VendorID)
+        End Function
+
+        Public Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of Model.HoursOfOperation) Implements Model.IVendorDataService.GetHoursOfOperation
+            Return Service.GetHoursOfOperation(VendorOperationID)
+        End Function
+
+        Public Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean) Implements Model.IVendorDataService.SetVendorHighRisk
+            Service.SetVendorHighRisk(VendorID, IsHighRisk)
+        End Sub
+
+        Public Function SaveVendor(Vendor As Model.Vendor, HoursOfOperations As List(Of Model.HoursOfOperation)) As Integer Implements Model.IVendorDataService.SaveVendor
+            Return Service.SaveVendor(Vendor, HoursOfOperations)
+        End Function
+
+        Public Function SaveVendorRiskAnalysisSetting(Setting As Model.VendorRiskAnalysisSetting) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysisSetting
+            Return Service.SaveVendorRiskAnalysisSetting(Setting)
+        End Function
+
+        Public Function GetVendorRiskAnalysisSetting(ID As Integer?) As Model.VendorRiskAnalysisSetting Implements Model.IVendorDataService.GetVendorRiskAnalysisSetting
+            Return Service.GetVendorRiskAnalysisSetting(ID)
+        End Function
+
+        Public Function GetVendorRiskAnalysis(ID As Integer) As Model.VendorRiskAnalysis Implements Model.IVendorDataService.GetVendorRiskAnalysis
+            Return Service.GetVendorRiskAnalysis(ID)
+        End Function
+
+        Public Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As Model.VendorToVendorRiskAnalysis Implements Model.IVendorDataService.GetVendorToVendorRiskAnalysis
+            Return Service.GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID, VendorID)
+        End Function
+
+        Public Function SaveVendorOperation(Operation As Model.VendorOperation) As Integer Implements Model.IVendorDataService.SaveVendorOperation
+            Return Service.SaveVendorOperation(Operation)
+        End Function
+
+        Public Function GetVendorEvents(VendorID As Integer, EventType As Model.VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of Model.VendorEvent) Implements Model.IVendorDataService.GetVendorEvents
+            Return Service.GetVendorEvents(VendorID, EventType, StartDate, EndDate)
+        End Function
+
+        Public Function GetVendorParent(ID As Integer) As Model.VendorParent Implements Model.IVendorDataService.GetVendorParent
+            Return Service.GetVendorParent(ID)
+        End Function
+
+        Public Sub DeleteUnapprovedAndUnassociatedVendorParents() Implements Model.IVendorDataService.DeleteUnapprovedAndUnassociatedVendorParents
+            Service.DeleteUnapprovedAndUnassociatedVendorParents()
+        End Sub
+
+        Public Function SaveVendorParent(Parent As Model.VendorParent) As Model.VendorParent Implements Model.IVendorDataService.SaveVendorParent
+            Return Service.SaveVendorParent(Parent)
+        End Function
+
+        Public Sub DeleteVendorContactPerson(ID As Integer) Implements Model.IVendorDataService.DeleteVendorContactPerson
+            Service.DeleteVendorContactPerson(ID)
+        End Sub
+
+        Public Sub DeleteVendorParentOwner(ID As Integer) Implements Model.IVendorDataService.DeleteVendorParentOwner
+            Service.DeleteVendorParentOwner(ID)
+        End Sub
+
+        Public Function SaveVendorParentOwner(Owner As Model.VendorParentOwner) As Integer Implements Model.IVendorDataService.SaveVendorParentOwner
+            Return Service.SaveVendorParentOwner(Owner)
+        End Function
+
+        Public Function GetVendorAuthorization(ID As Integer) As Model.VendorAuthorization Implements Model.IVendorDataService.GetVendorAuthorization
+            Return Service.GetVendorAuthorization(ID)
+        End Function
+
+        Public Sub SaveVendorAuthorization(Authorization As Model.VendorAuthorization) Implements Model.IVendorDataService.SaveVendorAuthorization
+            Service.SaveVendorAuthorization(Authorization)
+        End Sub
+
+        Public Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As Model.VendorAuthorizationStep Implements Model.IVendorDataService.GetVendorAuthorizationStep
+            Return Service.GetVendorAuthorizationStep(VendorAuthorizationStepID)
+        End Function
+
+        Public Function GetVendorAssessmentQuestions() As List(Of Model.AssessmentQuestion) Implements Model.IVendorDataService.GetVendorAssessmentQuestions
+            Return Service.GetVendorAssessmentQuestions()
+        End Function
+
+        Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As Model.VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As Model.VendorAuthorizationStep Implements Model.IVendorDataService.FinishSystemVendorAuthorizationStep
+            Return Service.FinishSystemVendorAuthorizationStep(VendorAuthorizationID, SystemStep, Comment)
+        End Function
+
+        ' b6: food-benefit and M-O operations
+        Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.IVendorDataService.GetComments
+            Return Service.GetComments(CommentThreadID)
+        End Function
+
+        Public Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolations
+            Return Service.GetAssessedVendorViolations(InvestigationActionID)
+        End Function
+
+        Public Function GetMonitoringVisitByID(ID As Integer) As Model.MonitoringVisit Implements Model.IVendorDataService.GetMonitoringVisitByID
+            Return Service.GetMonitoringVisitByID(ID)
+        End Function
+
+        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+            Return Service.GetObligationRedemptionPercentageCalCulationDates()
+        End Function
+
+        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+            Return Service.GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
+        End Function
+
+        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
+            Return Service.CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
+        End Function
+
+        Public Function GetAllManufacturers() As List(Of Model.Manufacturer) Implements Model.IVendorDataService.GetAllManufacturers
+            Return Service.GetAllManufacturers()
+        End Function
+
+        Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements Model.IVendorDataService.AddOrUpdateNteRule
+            Return Service.AddOrUpdateNteRule(NTERule)
+        End Function
+
+        Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements Model.IVendorDataService.CheckNTERuleName
+            Return Service.CheckNTERuleName(RuleName)
+        End Function
+
+        Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements Model.IVendorDataService.GetNteRule
+            Return Service.GetNteRule(NTERuleSetID)
+        End Function
+
+        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
+            Return Service.GetMockParticipantsActiveCardDetails(IsEducationalBuy)
+        End Function
+
+        Public Function GetEducationalBuyParticipants() As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetEducationalBuyParticipants
+            Return Service.GetEducationalBuyParticipants()
+        End Function
+
+        Public Function GetComplianceBuyParticipants() As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetComplianceBuyParticipants
+            Return Service.GetComplianceBuyParticipants()
+        End Function
+
     End Class
 
 End Namespace
