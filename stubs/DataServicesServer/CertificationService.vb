@@ -100,6 +100,7 @@ Public Class CertificationService
 
     Public Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer Implements ICertificationDataService.SaveCardDeactivation
         Return Table(Of CardDeactivation).Save(CardDeactivation)
+    End Function
 
     ' b6: food-benefit and M-O operations
     Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation

@@ -61,6 +61,7 @@ Public Class CommonService
 
     Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements ICommonDataService.GetComments
         Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
+    End Function
 
 
     Private Shared Function MatchingIssues(c As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)

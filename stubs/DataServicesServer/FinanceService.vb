@@ -53,6 +53,7 @@ Public Class FinanceService
 
     Public Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadTrialStateAgency
         Return Table(Of CaseloadTrialStateAgency).Save(Trial)
+    End Function
 
     ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
     Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer

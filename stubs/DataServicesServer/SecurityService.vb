@@ -99,10 +99,6 @@ Public Class SecurityService
         Return Table(Of AppRole).Remove(AppRoleID)
     End Function
 
-    Public Function GetNavPages() As List(Of NavPage) Implements ISecurityDataService.GetNavPages
-        Return Table(Of NavPage).All()
-    End Function
-
     Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinic) Implements ISecurityDataService.GetAppUserAppRoleClinicsByLocation
         If ClinicID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) a.ClinicID = ClinicID.Value)
         If LocalAgencyID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso a.LocalAgencyID = LocalAgencyID.Value)

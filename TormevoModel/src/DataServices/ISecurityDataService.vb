@@ -69,9 +69,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteAppRole(AppRoleID As Integer) As Boolean
 
-        <OperationContract()>
-        Function GetNavPages() As List(Of NavPage)
-
         ''' <summary>The role assignments made at that state agency, local agency or clinic (the one given).</summary>
         <OperationContract()>
         Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinic)

@@ -15,12 +15,11 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
-<<<<<<< HEAD
         Public Property Icon As String
 
-        ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
         Private m_LinkTextWithAccessKey As String
 
+        ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
         Public Property LinkTextWithAccessKey As String
             Get
                 If m_LinkTextWithAccessKey IsNot Nothing OrElse String.IsNullOrEmpty(LinkText) OrElse LinkText.Contains("_") Then Return If(m_LinkTextWithAccessKey, LinkText)
@@ -31,17 +30,8 @@ Namespace Tormevo.Model
             End Set
         End Property
 
-        Public Shared Function GetNavPages() As List(Of NavPage)
-            Return DataServicesFactory.GetSecurityDataservice().GetNavPages()
-        End Function
-=======
         Public Shared Function GetNavPages() As IList(Of NavPage)
             Return DataServicesFactory.GetCommonDataService().GetNavPages()
         End Function
-
-        Public Property Icon As Object
-
-        Public Property LinkTextWithAccessKey As Object
->>>>>>> main
     End Class
 End Namespace

@@ -75,6 +75,7 @@ Namespace Tormevo.ProxyService
 
         Public Function SaveCardDeactivation(CardDeactivation As Model.CardDeactivation) As Integer Implements Model.ICertificationDataService.SaveCardDeactivation
             Return Service.SaveCardDeactivation(CardDeactivation)
+        End Function
 
         ' b6: food-benefit and M-O operations
         Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation

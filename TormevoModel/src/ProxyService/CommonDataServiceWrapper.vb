@@ -54,6 +54,7 @@ Namespace Tormevo.ProxyService
 
         Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.ICommonDataService.GetComments
             Return Service.GetComments(CommentThreadID)
+        End Function
 
         ' --- b8 ---
         Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup

@@ -55,6 +55,7 @@ Namespace Tormevo.ProxyService
 
         Public Function SaveCaseloadTrialStateAgency(Trial As Model.CaseloadTrialStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadTrialStateAgency
             Return Service.SaveCaseloadTrialStateAgency(Trial)
+        End Function
 
         ' --- b8 ---
         Public Function GetLevelInfoByID(ID As Integer) As Model.LevelInfo Implements Model.IFinanceDataService.GetLevelInfoByID

@@ -80,10 +80,6 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteAppRole(AppRoleID)
         End Function
 
-        Public Function GetNavPages() As List(Of Model.NavPage) Implements Model.ISecurityDataService.GetNavPages
-            Return Service.GetNavPages()
-        End Function
-
         Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.AppUserAppRoleClinic) Implements Model.ISecurityDataService.GetAppUserAppRoleClinicsByLocation
             Return Service.GetAppUserAppRoleClinicsByLocation(StateAgencyID, LocalAgencyID, ClinicID)
         End Function
