@@ -55,6 +55,10 @@ Public Class FinanceService
         Return Table(Of CaseloadTrialStateAgency).Save(Trial)
     End Function
 
+    Public Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation) Implements IFinanceDataService.GetCaseloadTrialAllocations
+        Return Table(Of CaseloadTrialAllocation).Where(Function(t) t.StateAgencyID = StateAgencyID)
+    End Function
+
     ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
     Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer
         Dim fy = Table(Of FiscalYear).Find(FiscalYearID)

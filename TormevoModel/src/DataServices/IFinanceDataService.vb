@@ -47,6 +47,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer
 
+        ''' <summary>The trial allocations made for the state agency (its own and its local agencies').</summary>
+        <OperationContract()>
+        Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation)
+
         ' --- b8 ---
         <OperationContract()>
         Function GetLevelInfoByID(ID As Integer) As LevelInfo

@@ -11,6 +11,10 @@ Namespace Tormevo.Model
         Public Property StateAgencyID As Integer
         Public Property TrialAllocationName As String
 
+        Public Shared Function GetAllTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation)
+            Return DataServicesFactory.GetFinanceDataService().GetCaseloadTrialAllocations(StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace

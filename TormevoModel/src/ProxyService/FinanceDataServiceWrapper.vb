@@ -57,6 +57,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCaseloadTrialStateAgency(Trial)
         End Function
 
+        Public Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of Model.CaseloadTrialAllocation) Implements Model.IFinanceDataService.GetCaseloadTrialAllocations
+            Return Service.GetCaseloadTrialAllocations(StateAgencyID)
+        End Function
+
         ' --- b8 ---
         Public Function GetLevelInfoByID(ID As Integer) As Model.LevelInfo Implements Model.IFinanceDataService.GetLevelInfoByID
             Return Service.GetLevelInfoByID(ID)
