@@ -62,7 +62,52 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
-' b1
+    ' b2: certifications and their terminations
+    Public Function GetCertification(ID As Integer) As Certification Implements ICertificationDataService.GetCertification
+        Return Table(Of Certification).Find(ID)
+    End Function
+
+    Public Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Certification) Implements ICertificationDataService.GetCertificationsByIndividualID
+        Return Table(Of Certification).Where(Function(c) c.IndividualID = IndividualID)
+    End Function
+
+    Public Function SaveCertification(Certification As Certification) As Integer Implements ICertificationDataService.SaveCertification
+        Return Table(Of Certification).Save(Certification)
+    End Function
+
+    Public Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination Implements ICertificationDataService.GetCertificationTermination
+        Return Table(Of CertificationTermination).Where(Function(t) t.CertificationID = CertificationID).LastOrDefault()
+    End Function
+
+    Public Function SaveCertificationTermination(Termination As CertificationTermination) As Integer Implements ICertificationDataService.SaveCertificationTermination
+        Return Table(Of CertificationTermination).Save(Termination)
+    End Function
+
+    ' b2: ID card issuances
+    Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance) Implements ICertificationDataService.GetCardIssuances
+        If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardIssuance).Where(Function(c) c.FamilyID = FamilyID.GetValueOrDefault() AndAlso Not c.FosterIndividualID.HasValue)
+    End Function
+
+    Public Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer Implements ICertificationDataService.SaveCardIssuance
+        Return Table(Of CardIssuance).Save(CardIssuance)
+    End Function
+
+    Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation) Implements ICertificationDataService.GetCardDeactivations
+        If FosterIndividualID.HasValue Then Return Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso d.CardIssuance.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardDeactivation).Where(Function(d) d.FamilyID = FamilyID.GetValueOrDefault() AndAlso (d.CardIssuance Is Nothing OrElse Not d.CardIssuance.FosterIndividualID.HasValue))
+    End Function
+
+    Public Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer Implements ICertificationDataService.SaveCardDeactivation
+        Return Table(Of CardDeactivation).Save(CardDeactivation)
+    End Function
+
+    ' b6: food-benefit and M-O operations
+    Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
+        Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
+    End Function
+
+    ' b1
     Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact) Implements ICertificationDataService.GetBreastPumpIssuanceContacts
         Return Table(Of BreastPumpIssuanceContact).Where(Function(c) c.IndividualID = IndividualID)
     End Function

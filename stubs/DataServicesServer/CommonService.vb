@@ -38,6 +38,93 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b2: call list criteria and counties
+    Public Function GetCallListCriterias() As List(Of CallListCriteria) Implements ICommonDataService.GetCallListCriterias
+        Return Table(Of CallListCriteria).All()
+    End Function
+
+    Public Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer Implements ICommonDataService.SaveCallListCriteria
+        Return Table(Of CallListCriteria).Save(Criteria)
+    End Function
+
+    Public Function GetCounties() As List(Of County) Implements ICommonDataService.GetCounties
+        Return Table(Of County).All()
+    End Function
+
+    Public Function SaveCommentThread(CommentThread As CommentThread) As Integer Implements ICommonDataService.SaveCommentThread
+        Return Table(Of CommentThread).Save(CommentThread)
+    End Function
+
+    Public Function SaveComments(Comments As List(Of Comment)) As List(Of Integer) Implements ICommonDataService.SaveComments
+        Return Comments.Select(Function(c) Table(Of Comment).Save(c)).ToList()
+    End Function
+
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements ICommonDataService.GetComments
+        Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
+    End Function
+
+
+    Private Shared Function MatchingIssues(c As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
+        Return Table(Of CustomerServiceIssue).Where(Function(i) (Not c.IssueID.HasValue OrElse i.ID = c.IssueID.Value) AndAlso (c.ShowConfidentialIssues OrElse Not i.IsConfidential) AndAlso
+            (Not c.IssueCreationStartDate.HasValue OrElse i.IssueCreatedDate >= c.IssueCreationStartDate.Value) AndAlso (Not c.IssueCreationEndDate.HasValue OrElse i.IssueCreatedDate <= c.IssueCreationEndDate.Value) AndAlso
+            (Not c.IncidentStartDate.HasValue OrElse i.IncidentDate >= c.IncidentStartDate.Value) AndAlso (Not c.IncidentEndDate.HasValue OrElse i.IncidentDate <= c.IncidentEndDate.Value) AndAlso
+            (Not c.TargetResolutionStartDate.HasValue OrElse i.TargetResolutionDate.GetValueOrDefault() >= c.TargetResolutionStartDate.Value) AndAlso (Not c.TargetResolutionEndDate.HasValue OrElse i.TargetResolutionDate.GetValueOrDefault() <= c.TargetResolutionEndDate.Value) AndAlso
+            (Not c.ResolutionDate.HasValue OrElse i.ResolutionDate.GetValueOrDefault() = c.ResolutionDate.Value) AndAlso (Not c.ResolutionReasonID.HasValue OrElse i.lkCustomerServiceIssueResolutionTypeID.GetValueOrDefault() = c.ResolutionReasonID.Value) AndAlso
+            (Not c.IssueTypeID.HasValue OrElse i.lkCustomerServiceIssueTypeID = c.IssueTypeID.Value) AndAlso (Not c.IssueStatusID.HasValue OrElse i.ctCustomerServiceIssueStatusID = c.IssueStatusID.Value))
+    End Function
+    ' --- b8 ---
+    Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements ICommonDataService.RestartBatchProcessGroup
+        For Each g In Table(Of BatchProcessGroup).Where(Function(x) x.BatchGroupID.GetValueOrDefault() = BatchGroupID)
+            g.ProcessStartDateTime = Date.Now
+            g.ProcessEndDateTime = Nothing
+            g.IsCurrentlyRunning = True
+        Next
+    End Sub
+
+    Public Function GetFtpConfig(FtpConfigTypeID As Integer) As FtpConfig Implements ICommonDataService.GetFtpConfig
+        Return Table(Of FtpConfig).Where(Function(c) c.FtpConfigTypeID = FtpConfigTypeID AndAlso Not c.FormulaSupplierID.HasValue).FirstOrDefault()
+    End Function
+
+    Public Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig Implements ICommonDataService.GetFtpConfigByFormulaSupplierID
+        Return Table(Of FtpConfig).Where(Function(c) c.FormulaSupplierID.GetValueOrDefault() = FormulaSupplierID).FirstOrDefault()
+    End Function
+
+    Public Function SaveFtpConfig(Config As FtpConfig) As Integer Implements ICommonDataService.SaveFtpConfig
+        If Not String.IsNullOrEmpty(Config.Password) Then Config.PasswordE = Text.Encoding.UTF8.GetBytes(Config.Password)
+        Return Table(Of FtpConfig).Save(Config)
+    End Function
+
+    Public Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue Implements ICommonDataService.GetCustomerServiceIssueByID
+        Return Table(Of CustomerServiceIssue).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue Implements ICommonDataService.InsertOrUpdateCustomerServiceIssue
+        If Issue.ID = 0 AndAlso Issue.IssueCreatedDate = Date.MinValue Then Issue.IssueCreatedDate = Date.Today
+        Table(Of CustomerServiceIssue).Save(Issue)
+        Return Issue
+    End Function
+
+    Public Function SearchCustomerServiceIssues(Criteria As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue) Implements ICommonDataService.SearchCustomerServiceIssues
+        Dim rows = MatchingIssues(Criteria).Skip(Math.Max(Criteria.StartRecord - 1, 0))
+        Return If(Criteria.RecordsPerPage > 0, rows.Take(Criteria.RecordsPerPage), rows).ToList()
+    End Function
+
+    Public Function GetCustomerServiceIssueCount(Criteria As CustomerServiceIssueSearchCriteria) As Integer Implements ICommonDataService.GetCustomerServiceIssueCount
+        Return MatchingIssues(Criteria).Count
+    End Function
+
+    Public Function GetAppUserByID(AppUserID As Integer) As AppUser Implements ICommonDataService.GetAppUserByID
+        Return Table(Of AppUser).Find(AppUserID)
+    End Function
+
+    Public Function GetVendorOnlyByWicID(WicID As String) As Vendor Implements ICommonDataService.GetVendorOnlyByWicID
+        Return Table(Of Vendor).Where(Function(v) v.WicId = WicID).FirstOrDefault()
+    End Function
+
+    Public Function GetAppRoles() As List(Of AppRole) Implements ICommonDataService.GetAppRoles
+        Return Table(Of AppRole).All()
+    End Function
+
     ' b1
     Public Function GetSystemConfiguration() As SystemConfiguration Implements ICommonDataService.GetSystemConfiguration
         Return If(Table(Of SystemConfiguration).All().FirstOrDefault(), New SystemConfiguration())
@@ -68,6 +155,60 @@ Public Class CommonService
 
     Public Function GetLocalAgencies() As List(Of LocalAgency) Implements ICommonDataService.GetLocalAgencies
         Return Table(Of LocalAgency).All()
+    End Function
+
+    Public Function GetAllClinics() As List(Of Clinic) Implements ICommonDataService.GetAllClinics
+        Return Table(Of Clinic).All()
+    End Function
+
+    Public Function GetWICElementRanges() As List(Of WICElementRangeValidation) Implements ICommonDataService.GetWICElementRanges
+        Return Table(Of WICElementRangeValidation).All()
+    End Function
+
+    ' --- end b8 ---
+    ' b6: food-benefit and M-O operations
+    Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
+        Throw Lacks("OutreachOrganizationToClinic data behind GetOutreachOrganizationToClinics")
+    End Function
+
+    Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
+        Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
+    End Function
+
+    Public Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization) Implements ICommonDataService.GetOutreachOrganizationTypes
+        Throw Lacks("OutreachOrganization data behind GetOutreachOrganizationTypes")
+    End Function
+
+    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements ICommonDataService.SearchOutreachOrganization
+        Throw Lacks("OutreachOrganization data behind SearchOutreachOrganization")
+    End Function
+
+    Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
+        Return Table(Of OutreachOrganizationSite).Find(CInt(ID))
+    End Function
+
+    Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
+        Throw Lacks("NavPage data behind GetNavPages")
+    End Function
+
+    Public Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup) Implements ICommonDataService.GetAllNavDashboardGroups
+        Return Table(Of NavDashboardGroup).All()
+    End Function
+
+    Public Function GetOrganization(OrganizationID As Integer) As Organization Implements ICommonDataService.GetOrganization
+        Return Table(Of Organization).Find(CInt(OrganizationID))
+    End Function
+
+    Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId
+        Throw Lacks("News data behind DeleteNewsbyId")
+    End Function
+
+    Public Function GetNewsbyId(NewsId As Integer) As Object Implements ICommonDataService.GetNewsbyId
+        Throw Lacks("News data behind GetNewsbyId")
+    End Function
+
+    Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
+        Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
     End Function
 
     Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser) Implements ICommonDataService.GetActiveAppUsersByClinicID

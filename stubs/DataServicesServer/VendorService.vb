@@ -103,7 +103,266 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
-' b1
+    ' b2: case files
+    Public Function SaveCaseFile(CaseFile As CaseFile) As CaseFile Implements IVendorDataService.SaveCaseFile
+        If CaseFile.CaseFileNumber = 0 Then CaseFile.CaseFileNumber = Table(Of CaseFile).All().Select(Function(c) c.CaseFileNumber).DefaultIfEmpty(0).Max() + 1
+        Table(Of CaseFile).Save(CaseFile)
+        Return CaseFile
+    End Function
+
+    Public Function GetCaseFile(ID As Integer) As CaseFile Implements IVendorDataService.GetCaseFile
+        Dim caseFile As CaseFile = Table(Of CaseFile).Find(ID)
+        If caseFile Is Nothing Then Return Nothing
+        caseFile.CaseInvestigations = Table(Of CaseInvestigation).Where(Function(i) i.CaseFileID = ID)
+        caseFile.CaseSanctions = Table(Of CaseSanction).Where(Function(s) s.CaseFileID = ID)
+        If caseFile.AppUserID.HasValue Then caseFile.AppUser = Table(Of AppUser).Find(caseFile.AppUserID.Value)
+        Return caseFile
+    End Function
+
+    Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile) Implements IVendorDataService.GetCaseFiles
+        Return Table(Of CaseFile).Where(Function(c) (Not CaseFileNumber.HasValue OrElse c.CaseFileNumber = CaseFileNumber.Value) AndAlso
+            (Not OpenedOn.HasValue OrElse c.DateOpened.Date = OpenedOn.Value.Date) AndAlso
+            (Not IsClosed.HasValue OrElse IsClosed.Value = c.DateClosed.HasValue) AndAlso
+            (Not WICID.HasValue OrElse c.WICID = WICID.Value) AndAlso
+            (Not AppUserID.HasValue OrElse c.AppUserID = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
+    End Function
+
+    Public Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer Implements IVendorDataService.SaveCaseInvestigation
+        Return Table(Of CaseInvestigation).Save(CaseInvestigation)
+    End Function
+
+    Public Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer Implements IVendorDataService.SaveCaseSanction
+        Return Table(Of CaseSanction).Save(CaseSanction)
+    End Function
+
+    Public Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer Implements IVendorDataService.SaveCaseFairHearing
+        Return Table(Of CaseFairHearing).Save(CaseFairHearing)
+    End Function
+
+    Public Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator) Implements IVendorDataService.GetCaseInvestigators
+        Return Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID)
+    End Function
+
+    Public Sub DeleteCorporateBankInfo(ID As Integer) Implements IVendorDataService.DeleteCorporateBankInfo
+        Table(Of CorporateBankInfo).Remove(ID)
+    End Sub
+
+    Public Function SaveCaseInvestigator(CaseInvestigator As CaseInvestigator) As Integer Implements IVendorDataService.SaveCaseInvestigator
+        Return Table(Of CaseInvestigator).Save(CaseInvestigator)
+    End Function
+
+    Public Sub DeleteCaseInvestigators(CaseInvestigationID As Integer) Implements IVendorDataService.DeleteCaseInvestigators
+        Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID).ForEach(Sub(i) Table(Of CaseInvestigator).Remove(i.ID))
+    End Sub
+
+    ' --- b3 ---
+    Public Function GetVendorBySNAPID(SNAPID As String) As Vendor Implements IVendorDataService.GetVendorBySNAPID
+        Return Table(Of Vendor).Where(Function(v) v.VendorSNAPId = SNAPID).FirstOrDefault()
+    End Function
+
+    Public Function GetVendorLocalAgencies() As List(Of LocalAgency) Implements IVendorDataService.GetVendorLocalAgencies
+        Return Table(Of LocalAgency).All()
+    End Function
+
+    Public Function SearchVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult) Implements IVendorDataService.SearchVendors
+        Return FindVendors(Filter).Skip(Math.Max(Filter.StartRow - 1, 0)).Take(If(Filter.RecordsPerPage > 0, Filter.RecordsPerPage, Integer.MaxValue)).ToList()
+    End Function
+
+    Public Function GetSearchVendorCount(Filter As VendorSearchFilter) As Integer Implements IVendorDataService.GetSearchVendorCount
+        Return FindVendors(Filter).Count
+    End Function
+
+    Public Sub UpdateVendorCommentThreadID(VendorID As Integer, CommentThreadID As Integer?) Implements IVendorDataService.UpdateVendorCommentThreadID
+        Dim v = Table(Of Vendor).Find(VendorID)
+        If v Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        v.CommentThreadID = CommentThreadID
+    End Sub
+
+    Public Function FindDuplicateVendors(PhysicalAddress As Address, VendorID As Integer) As List(Of Vendor) Implements IVendorDataService.FindDuplicateVendors
+        If PhysicalAddress Is Nothing Then Return New List(Of Vendor)
+        Return Table(Of Vendor).Where(Function(v) v.ID <> VendorID AndAlso v.CurrentPhysicalAddress IsNot Nothing AndAlso
+                                                  String.Equals(v.CurrentPhysicalAddress.StreetAddress1, PhysicalAddress.StreetAddress1, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                  v.CurrentPhysicalAddress.ZipCode = PhysicalAddress.ZipCode)
+    End Function
+
+    Public Function GetHoursOfOperation(VendorOperationID As Integer) As List(Of HoursOfOperation) Implements IVendorDataService.GetHoursOfOperation
+        Return Table(Of HoursOfOperation).Where(Function(h) h.VendorOperationID = VendorOperationID)
+    End Function
+
+    Public Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean) Implements IVendorDataService.SetVendorHighRisk
+        Dim v = Table(Of Vendor).Find(VendorID)
+        If v Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        v.IsHighRisk = IsHighRisk
+    End Sub
+
+    Public Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer Implements IVendorDataService.SaveVendor
+        If Vendor.CurrentVendorOperation IsNot Nothing Then Table(Of VendorOperation).Save(Vendor.CurrentVendorOperation)
+        If Vendor.VendorOwners IsNot Nothing Then Vendor.VendorOwners.ForEach(Sub(o) Table(Of VendorOwner).Save(o))
+        If HoursOfOperations IsNot Nothing AndAlso Vendor.CurrentVendorOperation IsNot Nothing Then
+            For Each h In HoursOfOperations
+                h.VendorOperationID = Vendor.CurrentVendorOperation.ID
+                Table(Of HoursOfOperation).Save(h)
+            Next
+        End If
+        Return Table(Of Vendor).Save(Vendor)
+    End Function
+
+    Public Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer Implements IVendorDataService.SaveVendorRiskAnalysisSetting
+        Return Table(Of VendorRiskAnalysisSetting).Save(Setting)
+    End Function
+
+    Public Function GetVendorRiskAnalysisSetting(ID As Integer?) As VendorRiskAnalysisSetting Implements IVendorDataService.GetVendorRiskAnalysisSetting
+        Return If(ID.HasValue, Table(Of VendorRiskAnalysisSetting).Find(ID.Value), Table(Of VendorRiskAnalysisSetting).All().LastOrDefault())
+    End Function
+
+    Public Function GetVendorRiskAnalysis(ID As Integer) As VendorRiskAnalysis Implements IVendorDataService.GetVendorRiskAnalysis
+        Return Table(Of VendorRiskAnalysis).Find(ID)
+    End Function
+
+    Public Function GetVendorToVendorRiskAnalysis(VendorRiskAnalysisID As Integer, VendorID As Integer) As VendorToVendorRiskAnalysis Implements IVendorDataService.GetVendorToVendorRiskAnalysis
+        Return Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = VendorID).FirstOrDefault()
+    End Function
+
+    ''' <summary>The vendors the search filter finds (StartRow counts from 1), by name.</summary>
+    Private Shared Function FindVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
+        Dim f = Filter
+        Return (From v In Table(Of Vendor).All()
+                Where (String.IsNullOrEmpty(f.VendorName) OrElse (v.Name IsNot Nothing AndAlso v.Name.IndexOf(f.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
+                      (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
+                      (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
+                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID)) AndAlso
+                      (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
+                      (Not f.HighRisk OrElse v.IsHighRisk)
+                Order By v.Name
+                Select New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .WicID = v.WicId, .Name = v.Name, .LocalAgencyID = v.LocalAgencyID, .Parent = v.VendorParent?.Name,
+                                                    .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress, .SNAPID = v.VendorSNAPId}).ToList()
+    End Function
+
+    Public Function SaveVendorOperation(Operation As VendorOperation) As Integer Implements IVendorDataService.SaveVendorOperation
+        Return Table(Of VendorOperation).Save(Operation)
+    End Function
+
+    Public Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent) Implements IVendorDataService.GetVendorEvents
+        Return Table(Of VendorEvent).Where(Function(e) e.VendorID = VendorID AndAlso e.EventType = EventType AndAlso
+                                                       (Not StartDate.HasValue OrElse e.EventDate >= StartDate.Value) AndAlso
+                                                       (Not EndDate.HasValue OrElse e.EventDate <= EndDate.Value))
+    End Function
+
+    Public Function GetVendorParent(ID As Integer) As VendorParent Implements IVendorDataService.GetVendorParent
+        Return Table(Of VendorParent).Find(ID)
+    End Function
+
+    Public Sub DeleteUnapprovedAndUnassociatedVendorParents() Implements IVendorDataService.DeleteUnapprovedAndUnassociatedVendorParents
+        For Each p In Table(Of VendorParent).Where(Function(vp) Not vp.IsApproved AndAlso Not Table(Of Vendor).All().Any(Function(v) v.VendorParentID = vp.ID))
+            Table(Of VendorParent).Remove(p.ID)
+        Next
+    End Sub
+
+    Public Function SaveVendorParent(Parent As VendorParent) As VendorParent Implements IVendorDataService.SaveVendorParent
+        If Parent.VendorContactPersons IsNot Nothing Then Parent.VendorContactPersons.ForEach(Sub(c) Table(Of VendorContactPerson).Save(c))
+        Table(Of VendorParent).Save(Parent)
+        If Parent.VendorParentOwners IsNot Nothing Then
+            For Each o In Parent.VendorParentOwners
+                o.VendorParentID = Parent.ID
+                Table(Of VendorParentOwner).Save(o)
+            Next
+        End If
+        Return Parent
+    End Function
+
+    Public Sub DeleteVendorContactPerson(ID As Integer) Implements IVendorDataService.DeleteVendorContactPerson
+        Table(Of VendorContactPerson).Remove(ID)
+    End Sub
+
+    Public Sub DeleteVendorParentOwner(ID As Integer) Implements IVendorDataService.DeleteVendorParentOwner
+        Table(Of VendorParentOwner).Remove(ID)
+    End Sub
+
+    Public Function SaveVendorParentOwner(Owner As VendorParentOwner) As Integer Implements IVendorDataService.SaveVendorParentOwner
+        Return Table(Of VendorParentOwner).Save(Owner)
+    End Function
+
+    Public Function GetVendorAuthorization(ID As Integer) As VendorAuthorization Implements IVendorDataService.GetVendorAuthorization
+        Return Table(Of VendorAuthorization).Find(ID)
+    End Function
+
+    Public Sub SaveVendorAuthorization(Authorization As VendorAuthorization) Implements IVendorDataService.SaveVendorAuthorization
+        Table(Of VendorAuthorization).Save(Authorization)
+    End Sub
+
+    Public Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep Implements IVendorDataService.GetVendorAuthorizationStep
+        Return Table(Of VendorAuthorization).All().Where(Function(a) a.VendorAuthorizationSteps IsNot Nothing).SelectMany(Function(a) a.VendorAuthorizationSteps).FirstOrDefault(Function(s) s.VendorAuthorizationStepID = VendorAuthorizationStepID)
+    End Function
+
+    Public Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion) Implements IVendorDataService.GetVendorAssessmentQuestions
+        Throw Lacks("question type on AssessmentQuestion")
+    End Function
+
+    Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep Implements IVendorDataService.FinishSystemVendorAuthorizationStep
+        Dim auth = Table(Of VendorAuthorization).Find(VendorAuthorizationID)
+        If auth Is Nothing Then Throw New FaultException("No vendor authorization " & VendorAuthorizationID & ".")
+        Dim [step] = auth.VendorAuthorizationSteps?.FirstOrDefault(Function(s) s.SystemDefinedVendorAuthorizationStepID = SystemStep AndAlso Not s.IsFinished)
+        If [step] Is Nothing Then Return Nothing
+        [step].IsFinished = True
+        [step].CompletedDatetime = Date.Now
+        [step].Comment = Comment
+        Return [step]
+    End Function
+
+    ' b6: food-benefit and M-O operations
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements IVendorDataService.GetComments
+        Throw Lacks("Comment.CommentThreadID")
+    End Function
+
+    Public Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolations
+        Throw Lacks("VendorViolation link to an investigation action")
+    End Function
+
+    Public Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit Implements IVendorDataService.GetMonitoringVisitByID
+        Return Table(Of MonitoringVisit).Find(CInt(ID))
+    End Function
+
+    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentageCalCulationDates")
+    End Function
+
+    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentagesbyCalculationDate")
+    End Function
+
+    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
+        Throw Lacks("ObligationRedemptionPercentage data behind CalculateProbableFoodInstrumentObligation")
+    End Function
+
+    Public Function GetAllManufacturers() As List(Of Manufacturer) Implements IVendorDataService.GetAllManufacturers
+        Return Table(Of Manufacturer).All()
+    End Function
+
+    Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements IVendorDataService.AddOrUpdateNteRule
+        Throw Lacks("NTERule data behind AddOrUpdateNteRule")
+    End Function
+
+    Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements IVendorDataService.CheckNTERuleName
+        Throw Lacks("NTERule data behind CheckNTERuleName")
+    End Function
+
+    Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements IVendorDataService.GetNteRule
+        Throw Lacks("NTERule data behind GetNteRule")
+    End Function
+
+    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
+        Throw Lacks("MockParticipant data behind GetMockParticipantsActiveCardDetails")
+    End Function
+
+    Public Function GetEducationalBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetEducationalBuyParticipants
+        Throw Lacks("MockParticipant data behind GetEducationalBuyParticipants")
+    End Function
+
+    Public Function GetComplianceBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetComplianceBuyParticipants
+        Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
+    End Function
+
+    ' b1
     Public Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor) Implements IVendorDataService.GetAlertsForVendor
         Return Table(Of AlertVendor).Where(Function(a) a.VendorID = VendorID)
     End Function

@@ -26,6 +26,67 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+
+        ' b2: call list criteria and counties
+        <OperationContract()>
+        Function GetCallListCriterias() As List(Of CallListCriteria)
+
+        <OperationContract()>
+        Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer
+
+        <OperationContract()>
+        Function GetCounties() As List(Of County)
+
+        <OperationContract()>
+        Function SaveCommentThread(CommentThread As CommentThread) As Integer
+
+        ''' <summary>Saves the comments; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveComments(Comments As List(Of Comment)) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
+        ' --- b8 ---
+        ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
+        <OperationContract()>
+        Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer)
+
+        ''' <summary>The transfer settings of that type; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfig(FtpConfigTypeID As Integer) As FtpConfig
+
+        ''' <summary>The manufacturer's rebate-file transfer settings; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFtpConfigByFormulaSupplierID(FormulaSupplierID As Integer) As FtpConfig
+
+        ''' <summary>Keeps the settings (a typed password also goes to PasswordE); returns their ID.</summary>
+        <OperationContract()>
+        Function SaveFtpConfig(Config As FtpConfig) As Integer
+
+        <OperationContract()>
+        Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue
+
+        ''' <summary>Keeps the issue (a new one is stamped with today as its creation date); returns it as kept.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue
+
+        ''' <summary>The issues that match the criteria's issue fields, paged by StartRecord (from 1) and RecordsPerPage (0: all). The reporter and subject criteria are not matched: the issue's parties are not kept.</summary>
+        <OperationContract()>
+        Function SearchCustomerServiceIssues(Criteria As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
+
+        <OperationContract()>
+        Function GetCustomerServiceIssueCount(Criteria As CustomerServiceIssueSearchCriteria) As Integer
+
+        <OperationContract()>
+        Function GetAppUserByID(AppUserID As Integer) As AppUser
+
+        <OperationContract()>
+        Function GetVendorOnlyByWicID(WicID As String) As Vendor
+
+        <OperationContract()>
+        Function GetAppRoles() As List(Of AppRole)
+
         ' b1
         ''' <summary>The system-wide settings; a new, empty set when none were saved yet.</summary>
         <OperationContract()>
@@ -49,6 +110,47 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetLocalAgencies() As List(Of LocalAgency)
 
+        <OperationContract()>
+        Function GetAllClinics() As List(Of Clinic)
+
+        ''' <summary>The configured plausible and absolute ranges of the WIC elements.</summary>
+        <OperationContract()>
+        Function GetWICElementRanges() As List(Of WICElementRangeValidation)
+
+        ' --- end b8 ---
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic)
+
+        <OperationContract()>
+        Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
+
+        <OperationContract()>
+        Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization)
+
+        <OperationContract()>
+        Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object
+
+        <OperationContract()>
+        Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
+
+        <OperationContract()>
+        Function GetNavPages() As IList(Of NavPage)
+
+        <OperationContract()>
+        Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup)
+
+        <OperationContract()>
+        Function GetOrganization(OrganizationID As Integer) As Organization
+
+        <OperationContract()>
+        Function DeleteNewsbyId(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetNewsbyId(NewsId As Integer) As Object
+
+        <OperationContract()>
+        Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
         ''' <summary>The active users holding a role in that clinic.</summary>
         <OperationContract()>
         Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser)

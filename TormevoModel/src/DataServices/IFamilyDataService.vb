@@ -18,6 +18,133 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveCndsTxHistory(Record As CndsTransactionHistory)
 
+
+        ' b5: families, individuals and their comments, guardians and proxies.
+
+        <OperationContract()>
+        Function GetFamily(FamilyID As Integer) As Family
+
+        ''' <summary>Saves the family (its ID 0 when new); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFamily(Family As Family) As Integer
+
+        <OperationContract()>
+        Function GetIndividual(IndividualID As Integer) As Individual
+
+        ''' <summary>The individuals of the family, living and deceased.</summary>
+        <OperationContract()>
+        Function GetIndividuals(FamilyID As Integer) As List(Of Individual)
+
+        ''' <summary>The comment threads of that type on the participant (and its family), keyed by the type.</summary>
+        <OperationContract()>
+        Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread))
+
+        <OperationContract()>
+        Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker
+
+        <OperationContract()>
+        Function GetProxy(ProxyID As Integer) As Proxy
+
+        ''' <summary>The family's appointments from today on that are not cancelled.</summary>
+        <OperationContract()>
+        Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Appointment)
+
+        <OperationContract()>
+        Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Application)
+
+        <OperationContract()>
+        Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact)
+
+        ''' <summary>Saves the dietary contact with its answers and practices (ID 0 when new); returns the rows saved.</summary>
+        <OperationContract()>
+        Function SaveDietaryContact(Contact As DietaryContact) As Integer
+
+        ''' <summary>The active assessment questions asked of that WIC category and dietary age category.</summary>
+        <OperationContract()>
+        Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion)
+
+        <OperationContract()>
+        Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Participation)
+
+        <OperationContract()>
+        Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer
+
+        <OperationContract()>
+        Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer
+
+        <OperationContract()>
+        Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth
+
+        <OperationContract()>
+        Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of ZipCode)
+
+        <OperationContract()>
+        Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of ZipCode)
+
+        <OperationContract()>
+        Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType)
+
+        <OperationContract()>
+        Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Organization)
+
+        <OperationContract()>
+        Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact)
+
+        <OperationContract()>
+        Function SaveReferralContacts(Contacts As List(Of ReferralContact)) As Boolean
+
+        ''' <summary>Saves the detail (ID 0 when new); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveReferralContactDetail(Detail As ReferralContactDetail) As Integer
+
+        <OperationContract()>
+        Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer)
+
+        ' --- b8 ---
+        <OperationContract()>
+        Function SaveTelehealthCommMessage(Message As TelehealthCommMessage) As Integer
+
+        <OperationContract()>
+        Function GetTelehealthCommMessages(FamilyID As Integer) As List(Of TelehealthCommMessage)
+
+        <OperationContract()>
+        Function SaveTelehealthCommDocument(Document As TelehealthCommDocument) As Integer
+
+        <OperationContract()>
+        Function GetTelehealthCommDocuments(FamilyID As Integer) As List(Of TelehealthCommDocument)
+
+        <OperationContract()>
+        Function SaveTelehealthDocumentContent(Content As TelehealthDocumentContent) As Integer
+
+        <OperationContract()>
+        Function GetTelehealthDocumentContent(ID As Integer) As TelehealthDocumentContent
+
+        <OperationContract()>
+        Function SaveTelehealthMeetingLink(Link As TelehealthMeetingLink) As Integer
+
+        ''' <summary>The appointment's video meeting links, oldest first.</summary>
+        <OperationContract()>
+        Function GetTelehealthMeetingLinks(AppointmentID As Integer) As List(Of TelehealthMeetingLink)
+
+        ''' <summary>The portal data of that kind sent for the family (FamilyID > 0) or the member, oldest first.</summary>
+        <OperationContract()>
+        Function GetTelehealthPortalData(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthPortalData)
+
+        ''' <summary>The portal documents of that kind sent for the family (FamilyID > 0) or the member.</summary>
+        <OperationContract()>
+        Function GetTelehealthDocumentResults(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthDocumentResult)
+
+        <OperationContract()>
+        Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte()
+
+        ' --- end b8 ---
+
         ' b1
         ''' <summary>The individuals a case sanction applies to, with their names.</summary>
         <OperationContract()>

@@ -10,6 +10,37 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
+        ' b6: food-benefit and M-O operations
+        <OperationContract()>
+        Function GetAppUsersByRole(ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
+
+        <OperationContract()>
+        Function GetCurrentlyReservedFamilyID(ID As Integer) As Object
+
+        <OperationContract()>
+        Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
+
+        <OperationContract()>
+        Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)
+
+        <OperationContract()>
+        Function GetAllMCHProductInventory() As Object
+
+        ''' <summary>Adds the product, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveProduct(Product As Product) As Integer
+
+        ''' <summary>The inventory audit; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetInventoryAudit(InventoryAuditID As Integer) As InventoryAudit
+
+        ''' <summary>Adds the inventory audit, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveInventoryAudit(InventoryAudit As InventoryAudit) As Integer
+
         ' b1
         ''' <summary>The item issuance of that ID; Nothing when there is none.</summary>
         <OperationContract()>

@@ -10,6 +10,15 @@ Namespace Tormevo.Model
         Public Property CivilRightsIndicator As Boolean
         Public Property CommentThreadID As Integer?
         Public Property ctCaseInvestigationReasonID As Integer
+        Public Property CaseInvestigationReason As Lookup.CaseInvestigationReason
+
+        Public Shared Function Save(CaseInvestigation As CaseInvestigation) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseInvestigation(CaseInvestigation)
+        End Function
+
+        Public Shared Function GetInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator)
+            Return DataServicesFactory.GetVendorDataservice().GetCaseInvestigators(CaseInvestigationID)
+        End Function
 
     End Class
 

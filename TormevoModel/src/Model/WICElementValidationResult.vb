@@ -1,27 +1,28 @@
 Namespace Tormevo.Model
 
     ''' <summary>
-    ''' Where a measured WIC element value falls against its configured ranges: within, outside the
-    ''' plausible range (a warning), or outside the possible one (an error).
+    ''' Outcome of checking a WIC element's value against its configured ranges: the range results
+    ''' (OK ... Impossible), the age-range results (Impossible...Value) and the weight/height value
+    ''' results (Value_...).
     ''' </summary>
     Public Enum WICElementValidationResult
         OK
-        Value_OK
-        Value_OOR_OK
-        AboveRange
         BelowRange
-        IllegalAboveRange
-        IllegalBelowRange
+        AboveRange
         Implausible
-        Value_OOR_Implausible
+        IllegalBelowRange
+        IllegalAboveRange
         Impossible
         ImpossibleBelowMinValue
         ImpossibleBelowOrEqualMaxValue
         ImpossibleGreaterThanOrEqualMaxValue
-        Value_GreaterThanAbsoluteMaximum
+        Value_OK
+        Value_OOR_OK
+        Value_OOR_Implausible
+        Value_LessThanMinimum
         Value_GreaterThanMaximum
         Value_LessThanAbsoluteMinimum
-        Value_LessThanMinimum
+        Value_GreaterThanAbsoluteMaximum
     End Enum
 
 End Namespace

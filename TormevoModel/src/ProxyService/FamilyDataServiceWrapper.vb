@@ -27,6 +27,159 @@ Namespace Tormevo.ProxyService
             Service.SaveCndsTxHistory(Record)
         End Sub
 
+        ' b5
+
+        Public Function GetFamily(FamilyID As Integer) As Model.Family Implements Model.IFamilyDataService.GetFamily
+            Return Service.GetFamily(FamilyID)
+        End Function
+
+        Public Function SaveFamily(Family As Model.Family) As Integer Implements Model.IFamilyDataService.SaveFamily
+            Return Service.SaveFamily(Family)
+        End Function
+
+        Public Function GetIndividual(IndividualID As Integer) As Model.Individual Implements Model.IFamilyDataService.GetIndividual
+            Return Service.GetIndividual(IndividualID)
+        End Function
+
+        Public Function GetIndividuals(FamilyID As Integer) As List(Of Model.Individual) Implements Model.IFamilyDataService.GetIndividuals
+            Return Service.GetIndividuals(FamilyID)
+        End Function
+
+        Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As Model.ParticipantCommentType) As Dictionary(Of Model.ParticipantCommentType, List(Of Model.CommentThread)) Implements Model.IFamilyDataService.GetParticipantComments
+            Return Service.GetParticipantComments(FamilyID, IndividualID, IsFosterChild, IsChild, CommentType)
+        End Function
+
+        Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As Model.ParentGuardianCareTaker Implements Model.IFamilyDataService.GetParentGuardianCareTaker
+            Return Service.GetParentGuardianCareTaker(ParentGuardianCareTakerID)
+        End Function
+
+        Public Function GetProxy(ProxyID As Integer) As Model.Proxy Implements Model.IFamilyDataService.GetProxy
+            Return Service.GetProxy(ProxyID)
+        End Function
+
+        Public Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Model.Appointment) Implements Model.IFamilyDataService.GetScheduledAppointmentsForFamily
+            Return Service.GetScheduledAppointmentsForFamily(FamilyID)
+        End Function
+
+        Public Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Model.Application) Implements Model.IFamilyDataService.GetApplicationsByIndividualID
+            Return Service.GetApplicationsByIndividualID(IndividualID)
+        End Function
+
+        Public Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of Model.DietaryContact) Implements Model.IFamilyDataService.GetDietaryContactsByIndividualID
+            Return Service.GetDietaryContactsByIndividualID(IndividualID)
+        End Function
+
+        Public Function SaveDietaryContact(Contact As Model.DietaryContact) As Integer Implements Model.IFamilyDataService.SaveDietaryContact
+            Return Service.SaveDietaryContact(Contact)
+        End Function
+
+        Public Function GetAssessmentQuestions(Category As Model.WicCategory, DietaryAgeCategoryID As Integer) As List(Of Model.AssessmentQuestion) Implements Model.IFamilyDataService.GetAssessmentQuestions
+            Return Service.GetAssessmentQuestions(Category, DietaryAgeCategoryID)
+        End Function
+
+        Public Function GetAllActiveAssessmentQuestions() As List(Of Model.AssessmentQuestion) Implements Model.IFamilyDataService.GetAllActiveAssessmentQuestions
+            Return Service.GetAllActiveAssessmentQuestions()
+        End Function
+
+        Public Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Model.Participation) Implements Model.IFamilyDataService.GetParticipationsByFoodInstrumentID
+            Return Service.GetParticipationsByFoodInstrumentID(FoodInstrumentID)
+        End Function
+
+        Public Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer Implements Model.IFamilyDataService.GetParticipationCountByStateAgencyAndMonth
+            Return Service.GetParticipationCountByStateAgencyAndMonth(StateAgencyID, Month, Year)
+        End Function
+
+        Public Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer Implements Model.IFamilyDataService.GetParticipationCountByStateMonthFoodClassifications
+            Return Service.GetParticipationCountByStateMonthFoodClassifications(StateAgencyID, ParticipationMonthID, FoodClassificationIDs)
+        End Function
+
+        Public Function GetParticipationMonth(ParticipationMonthID As Integer) As Model.ParticipationMonth Implements Model.IFamilyDataService.GetParticipationMonth
+            Return Service.GetParticipationMonth(ParticipationMonthID)
+        End Function
+
+        Public Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of Model.ZipCode) Implements Model.IFamilyDataService.GetZipCodesByStateIDs
+            Return Service.GetZipCodesByStateIDs(StateIDs)
+        End Function
+
+        Public Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of Model.ZipCode) Implements Model.IFamilyDataService.GetZipCodesByCodes
+            Return Service.GetZipCodesByCodes(Codes)
+        End Function
+
+        Public Function GetRiskFactorAssignmentTypes() As List(Of Model.Lookup.RiskFactorAssignmentType) Implements Model.IFamilyDataService.GetRiskFactorAssignmentTypes
+            Return Service.GetRiskFactorAssignmentTypes()
+        End Function
+
+        Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements Model.IFamilyDataService.UpdateRiskCodeAndRiskAssignmentType
+            Return Service.UpdateRiskCodeAndRiskAssignmentType(RiskCodeID, IsHighRisk, IsActive, RiskFactorAssignmentTypeID)
+        End Function
+
+        Public Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Model.Organization) Implements Model.IFamilyDataService.GetListOfReferredOrganization
+            Return Service.GetListOfReferredOrganization(Latitude, Longitude, ClinicLatitude, ClinicLongitude, ProgramID, Miles, SearchType, CountyID, ZipCode)
+        End Function
+
+        Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of Model.ReferralContact) Implements Model.IFamilyDataService.GetReferralContactsByIndividualIDs
+            Return Service.GetReferralContactsByIndividualIDs(IndividualIDs)
+        End Function
+
+        Public Function SaveReferralContacts(Contacts As List(Of Model.ReferralContact)) As Boolean Implements Model.IFamilyDataService.SaveReferralContacts
+            Return Service.SaveReferralContacts(Contacts)
+        End Function
+
+        Public Function SaveReferralContactDetail(Detail As Model.ReferralContactDetail) As Integer Implements Model.IFamilyDataService.SaveReferralContactDetail
+            Return Service.SaveReferralContactDetail(Detail)
+        End Function
+
+        Public Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer) Implements Model.IFamilyDataService.DeleteReferralContactDetail
+            Service.DeleteReferralContactDetail(ReferralContactDetailID)
+        End Sub
+
+        ' --- b8 ---
+        Public Function SaveTelehealthCommMessage(Message As Model.TelehealthCommMessage) As Integer Implements Model.IFamilyDataService.SaveTelehealthCommMessage
+            Return Service.SaveTelehealthCommMessage(Message)
+        End Function
+
+        Public Function GetTelehealthCommMessages(FamilyID As Integer) As List(Of Model.TelehealthCommMessage) Implements Model.IFamilyDataService.GetTelehealthCommMessages
+            Return Service.GetTelehealthCommMessages(FamilyID)
+        End Function
+
+        Public Function SaveTelehealthCommDocument(Document As Model.TelehealthCommDocument) As Integer Implements Model.IFamilyDataService.SaveTelehealthCommDocument
+            Return Service.SaveTelehealthCommDocument(Document)
+        End Function
+
+        Public Function GetTelehealthCommDocuments(FamilyID As Integer) As List(Of Model.TelehealthCommDocument) Implements Model.IFamilyDataService.GetTelehealthCommDocuments
+            Return Service.GetTelehealthCommDocuments(FamilyID)
+        End Function
+
+        Public Function SaveTelehealthDocumentContent(Content As Model.TelehealthDocumentContent) As Integer Implements Model.IFamilyDataService.SaveTelehealthDocumentContent
+            Return Service.SaveTelehealthDocumentContent(Content)
+        End Function
+
+        Public Function GetTelehealthDocumentContent(ID As Integer) As Model.TelehealthDocumentContent Implements Model.IFamilyDataService.GetTelehealthDocumentContent
+            Return Service.GetTelehealthDocumentContent(ID)
+        End Function
+
+        Public Function SaveTelehealthMeetingLink(Link As Model.TelehealthMeetingLink) As Integer Implements Model.IFamilyDataService.SaveTelehealthMeetingLink
+            Return Service.SaveTelehealthMeetingLink(Link)
+        End Function
+
+        Public Function GetTelehealthMeetingLinks(AppointmentID As Integer) As List(Of Model.TelehealthMeetingLink) Implements Model.IFamilyDataService.GetTelehealthMeetingLinks
+            Return Service.GetTelehealthMeetingLinks(AppointmentID)
+        End Function
+
+        Public Function GetTelehealthPortalData(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of Model.TelehealthPortalData) Implements Model.IFamilyDataService.GetTelehealthPortalData
+            Return Service.GetTelehealthPortalData(FamilyID, IndividualID, TelehealthDataTypeID)
+        End Function
+
+        Public Function GetTelehealthDocumentResults(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of Model.TelehealthDocumentResult) Implements Model.IFamilyDataService.GetTelehealthDocumentResults
+            Return Service.GetTelehealthDocumentResults(FamilyID, IndividualID, TelehealthDataTypeID)
+        End Function
+
+        Public Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte() Implements Model.IFamilyDataService.GetTelehealthPortalDocument
+            Return Service.GetTelehealthPortalDocument(TelehealthDocumentID)
+        End Function
+
+        ' --- end b8 ---
+
         ' b1
         Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of Model.SanctionedIndividual) Implements Model.IFamilyDataService.GetSanctionedIndividuals
             Return Service.GetSanctionedIndividuals(CaseSanctionID)
