@@ -53,6 +53,13 @@ Public Class AssetTemplateTimeSlot
         End Set
     End Property
 
+    ''' <summary>The time slot record itself, as stored.</summary>
+    Public ReadOnly Property DBTimeSlot As Tormevo.Model.AssetTemplateTimeSlot
+        Get
+            Return m_AssetTemplateTimeSlot
+        End Get
+    End Property
+
     Public Property AssetTemplateID As Integer
         Get
             Return m_AssetTemplateTimeSlot.AssetTemplateID

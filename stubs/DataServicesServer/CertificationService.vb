@@ -147,4 +147,12 @@ Public Class CertificationService
         Return True
     End Function
 
+    Public Function GetBreastFeedingContacts(IndividualID As Integer, IsWoman As Boolean) As List(Of BreastFeedingContact) Implements ICertificationDataService.GetBreastFeedingContacts
+        Return Table(Of BreastFeedingContact).Where(Function(c) If(IsWoman, c.IndividualID = IndividualID, c.ChildID.Equals(IndividualID)))
+    End Function
+
+    Public Function GetAdjunctProgram(ID As Integer) As AdjunctProgram Implements ICertificationDataService.GetAdjunctProgram
+        Return Table(Of AdjunctProgram).Find(ID)
+    End Function
+
 End Class

@@ -20,6 +20,14 @@ Public Class AltitudeBloodWorkAdjustment
 		End Get
 	End Property
 
+
+	''' <summary>The configured adjustments (ConfigurationVM's list).</summary>
+	Public Shared ReadOnly Property AltitudeBloodWorkAdjustments() As IList(Of AltitudeBloodWorkAdjustment)
+		Get
+			Return ConfigurationVM.AltitudeBloodWorkAdjustments
+		End Get
+	End Property
+
 #End Region
 #Region " Constructors "
 

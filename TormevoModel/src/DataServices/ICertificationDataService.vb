@@ -102,6 +102,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveStudyAssessmentAnswers(Answers As List(Of AssessmentAnswer)) As Boolean
 
+        ''' <summary>The breastfeeding contacts of the woman (IsWoman), or those about the child.</summary>
+        <OperationContract()>
+        Function GetBreastFeedingContacts(IndividualID As Integer, IsWoman As Boolean) As List(Of BreastFeedingContact)
+
+        ''' <summary>The adjunct program of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetAdjunctProgram(ID As Integer) As AdjunctProgram
+
     End Interface
 
 End Namespace

@@ -5,6 +5,7 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class BreastFeedingComplication
         Inherits LookupBase
+        Public Property AppliesToWoman As Boolean
 
     End Class
 

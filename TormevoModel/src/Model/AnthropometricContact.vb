@@ -7,6 +7,14 @@ Namespace Tormevo.Model
     Public Class AnthropometricContact
         Inherits ModelBase
 
+        Public Property Height As Length
+        Public Property Weight As Weight
+
+        ''' <summary>This contact's body mass index (see GetBMI).</summary>
+        Public Function BMI(IsMeasurementStandard As Boolean) As Decimal
+            Return GetBMI(Height, Weight, IsMeasurementStandard)
+        End Function
+
         ''' <summary>
         ''' Body mass index to one decimal: 703 x pounds / inches² when measured in standard units,
         ''' kilograms / metres² in metric. 0 when the height or weight is missing.

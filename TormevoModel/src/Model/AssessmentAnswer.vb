@@ -10,6 +10,8 @@ Namespace Tormevo.Model
         Public Property AssessmentQuestionAnswer As AssessmentQuestionAnswer
         Public Property AssessmentQuestionAnswerID As Integer
         Public Property AssessmentQuestionID As Integer
+        Public Property DietaryContactID As Integer
+        Public Property FamilyAssessmentContactID As Integer?
         Public Property FreeFormAnswerText As String
 
     End Class

@@ -6,7 +6,9 @@ Namespace Tormevo.Model
     Public Class AssessmentQuestion
         Inherits ModelBase
 
+        Public Property ctAssessmentQuestionTypeID As Integer
         Public Property QuestionText As String
+        Public Property SortOrder As Integer
 
     End Class
 

@@ -5,6 +5,9 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class AuditDetails
 
+        Public Property CreatedByAppUserID As Integer
+        Public Property CreatedByUser As String
+        Public Property CreatedDate As Date
         Public Property LastModifiedByAppUserID As Integer
         Public Property LastModifiedByUser As String
         Public Property LastModifiedDate As Date

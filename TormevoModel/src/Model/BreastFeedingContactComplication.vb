@@ -5,6 +5,7 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class BreastFeedingContactComplication
         Inherits ModelBase
+        Public Property Complication As Lookup.BreastFeedingComplication
 
     End Class
 

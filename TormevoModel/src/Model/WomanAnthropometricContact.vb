@@ -6,8 +6,6 @@ Namespace Tormevo.Model
         Inherits AnthropometricContact
 
         Public Property MeasurementDate As Date?
-        Public Property Height As Length
-        Public Property Weight As Weight
         Public Property MeasurementCollectedByAppUserID As Integer?
         Public Property ContactStaffAppUser As AppUser
         Public Property ContactDate As Date

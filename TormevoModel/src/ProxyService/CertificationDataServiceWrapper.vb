@@ -111,6 +111,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveStudyAssessmentAnswers(Answers)
         End Function
 
+        Public Function GetBreastFeedingContacts(IndividualID As Integer, IsWoman As Boolean) As List(Of Model.BreastFeedingContact) Implements Model.ICertificationDataService.GetBreastFeedingContacts
+            Return Service.GetBreastFeedingContacts(IndividualID, IsWoman)
+        End Function
+
+        Public Function GetAdjunctProgram(ID As Integer) As Model.AdjunctProgram Implements Model.ICertificationDataService.GetAdjunctProgram
+            Return Service.GetAdjunctProgram(ID)
+        End Function
+
     End Class
 
 End Namespace
