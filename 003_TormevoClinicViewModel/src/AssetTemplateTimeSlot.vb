@@ -53,10 +53,10 @@ Public Class AssetTemplateTimeSlot
         End Set
     End Property
 
-    ''' <summary>The time slot record itself, as stored.</summary>
-    Public ReadOnly Property DBTimeSlot As Tormevo.Model.AssetTemplateTimeSlot
+    ''' <summary>The stored time slot behind this template slot.</summary>
+    Public ReadOnly Property DBTimeSlot As Tormevo.Model.TimeSlot
         Get
-            Return m_AssetTemplateTimeSlot
+            Return m_AssetTemplateTimeSlot.DBTimeSlot
         End Get
     End Property
 

@@ -645,7 +645,7 @@ Partial Public Class CaseloadFundAllocation
         Else
             FundAllocation = FundAllocation.GetLatestAllocationAllClinics(localAgencyID, NsaFundID, fiscalYearID)
         End If
-        For Each clinicID As Integer In Clinic.GetAllClinics(False).
+        For Each clinicID As Integer In Model.Clinic.GetAllClinics(False).
                                         Where(Function(o) o.LocalAgencyID = localAgencyID).
                                         OrderBy(Function(o) o.AlternateId).
                                         Select(Function(o) o.ID)
@@ -694,7 +694,7 @@ Partial Public Class CaseloadFundAllocation
         ' agency.
         Dim localAgencyIDs = LocalAgency.GetAllLocalAgencies().Where(Function(s) s.StateAgencyID = stateAgencyID).Select(Function(p) p.ID)
 
-        For Each clinicID As Integer In Clinic.GetAllClinics(False).
+        For Each clinicID As Integer In Model.Clinic.GetAllClinics(False).
                                         Where(Function(o) localAgencyIDs.Contains(o.LocalAgencyID)).
                                         OrderBy(Function(o) o.AlternateId).
                                         Select(Function(o) o.ID)
@@ -745,7 +745,7 @@ Partial Public Class CaseloadFundAllocation
                 Else
                     'This could be a problem if clinics change local agencies
                     'Build list of Local Agency associated with current clinics.
-                    Dim localAgencyList = Clinic.GetClinicsFromCache().
+                    Dim localAgencyList = Model.Clinic.GetClinicsFromCache().
                                            Where(Function(_C) RegionalAreaItem.ClinicIDs.Contains(_C.ID)).
                                            Select(Function(_C) _C.LocalAgencyID).ToList()
                     ' Get sum of items based on Local Agency IDs.
@@ -1112,7 +1112,7 @@ Partial Public Class CaseloadFundAllocation
                         If CaseloadAgency IsNot Nothing Then
                             ' A local agency takes the regional area of its first clinic
                             ' effective at the fiscal year start.
-                            Dim clincid As Integer = Clinic.GetFirstClinicIDByLocalAgencyFromCache(CaseloadAgency.LocalAgencyID)
+                            Dim clincid As Integer = Model.Clinic.GetFirstClinicIDByLocalAgencyFromCache(CaseloadAgency.LocalAgencyID)
                             If clincid > 0 Then
                                 Dim ra_C As RegionalAreaClinic = RegionalArea.GetEffectiveRegionalAreaForClinic(clincid, m_FiscalYearStartDate)
                                 If ra_C IsNot Nothing Then

@@ -680,7 +680,7 @@ Public Class CustomerServiceIssueAssignmentPopup
     ''' </summary>
     Public Sub SelectDefaultChoices()
         ' Use whatever the current clinic is, else use the first one.
-        Dim currentlySelectedClinic As Clinic = Clinic.Current
+        Dim currentlySelectedClinic As Clinic = Model.Clinic.Current
         If currentlySelectedClinic IsNot Nothing Then
             ' Wraps the current clinic in a new view model rather than taking the instance from
             ' the user's list.

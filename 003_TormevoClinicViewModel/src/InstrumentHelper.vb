@@ -229,7 +229,7 @@ Public Class InstrumentHelper
         If clinicItem.LocalAgency IsNot Nothing Then
             result = clinicItem.LocalAgency.LocalAgencyName
         Else
-            Dim val = Clinic.GetAllLocalAgencies.Where(Function(item) item.ID = clinicItem.LocalAgencyID).FirstOrDefault()
+            Dim val = Model.Clinic.GetAllLocalAgencies.Where(Function(item) item.ID = clinicItem.LocalAgencyID).FirstOrDefault()
             result = If(val IsNot Nothing, val.LocalAgencyName, String.Empty)
         End If
         Return result
@@ -247,7 +247,7 @@ Public Class InstrumentHelper
         If clinicItem.LocalAgency IsNot Nothing Then
             result = String.Format("{0}/{1}", clinicItem.LocalAgency.GetAlternateIDByPadLeftZero, clinicItem.GetClinicAlternateIDByTruncatingLocalAgencyAlternateID)
         Else
-            Dim localAgency = Clinic.GetAllLocalAgencies.Where(Function(item) item.ID = clinicItem.LocalAgencyID).FirstOrDefault()
+            Dim localAgency = Model.Clinic.GetAllLocalAgencies.Where(Function(item) item.ID = clinicItem.LocalAgencyID).FirstOrDefault()
             If localAgency IsNot Nothing Then
                 result = String.Format("{0}/{1}", localAgency.GetAlternateIDByPadLeftZero, clinicItem.GetClinicAlternateIDByTruncatingLocalAgencyAlternateID)
             End If

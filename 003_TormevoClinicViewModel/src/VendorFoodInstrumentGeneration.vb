@@ -390,7 +390,7 @@ Public Class VendorFoodInstrumentGeneration
                 ' The clinic is cached here because ShowEBTDetails and the print paths read
                 ' it. Clearing the selection leaves the last clinic in place, and
                 ' ShowEBTDetails stays false only because it checks the participant first.
-                m_MockParticipantClinic = Clinic.GetClinicByID(SelectedFictionalParticipant.ClinicID)
+                m_MockParticipantClinic = Model.Clinic.GetClinicByID(SelectedFictionalParticipant.ClinicID)
                 OnFictionalParticipantSelectionChanged()
             End If
             PageIsDirty = True
@@ -877,7 +877,7 @@ Public Class VendorFoodInstrumentGeneration
     ''' </summary>
     Private Function CreateEBTUpdateEBARequest(IsIssueCard As Boolean) As EBTUpdateEBARequest
         If IsIssueCard Then
-            Dim participantClinic As Clinic = Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+            Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
             Return New EBTUpdateEBARequest(participantClinic, SelectedFictionalParticipant)
         Else
@@ -886,13 +886,13 @@ Public Class VendorFoodInstrumentGeneration
     End Function
 
     Private Function CreateEBTCardIssuanceRequest() As EBTCardIssuanceRequest
-        Dim participantClinic As Clinic = Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+        Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
         Return New EBTCardIssuanceRequest(IssueNewIDCard.CardNumber, participantClinic, SelectedFictionalParticipant)
     End Function
     Private Function CreateEBTCardReplacementRequest() As EBTCardReplacementRequest
         Dim latestCardIssuance = CardIssuance.GetLatestMockParticipantCardIssuance(SelectedFictionalParticipant)
-        Dim participantClinic As Clinic = Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+        Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
         ' A replacement needs the latest card issuance ID and the deactivation reason chosen
         ' in the popup. latestCardIssuance is expected to exist because a replacement is

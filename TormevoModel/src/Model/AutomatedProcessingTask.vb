@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property IsMultithreadingUtilized As Boolean
         Public Property IsOnlyExecuteOnceADay As Boolean
         Public Property IsOnlyExecuteOnceAMonth As Boolean
-        Public Property IsRestartableProcessVisible As Boolean
+        Public Property IsRestartableProcessVisible As Boolean?
         Public Property LastExecutionDate As Date
         Public Property StartTime As Date
         Public Property SystemProcessID As Integer?

@@ -12,6 +12,7 @@ Namespace Tormevo.Model
         Public Shared Property Current As Clinic
 
         Public Property AlternateId As Integer
+        Public Property AltitudeBloodWorkAdjustmentID As Integer?
         Public Property AppointmentTypes As List(Of AppointmentType)
         Public Property CheckedOutDate As Date?
         Public Property Checkoutable As Boolean
@@ -170,6 +171,11 @@ Namespace Tormevo.Model
         Public Shared Sub AutodialProcess(StateAgencyID As Integer, FamilyIDs As List(Of Integer))
             DataServicesFactory.GetCommonDataservice().AutodialFamilies(StateAgencyID, FamilyIDs)
         End Sub
+
+        ''' <summary>The lowest ID among the local agency's clinics; 0 when it has none.</summary>
+        Public Shared Function GetFirstClinicIDByLocalAgencyFromCache(LocalAgencyID As Integer) As Integer
+            Return GetClinicsFromCache().Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).DefaultIfEmpty(0).Min()
+        End Function
 
     End Class
 
