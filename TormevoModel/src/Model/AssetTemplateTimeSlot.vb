@@ -9,8 +9,8 @@ Namespace Tormevo.Model
         Public Property AssetTemplateID As Integer
         Public Property DBTimeSlot As TimeSlot
         Public Property DayOfWeek As String
-        Public Property EndTime As Date
-        Public Property StartTime As Date
+        Public Property EndTime As TimeSpan
+        Public Property StartTime As TimeSpan
 
     End Class
 
