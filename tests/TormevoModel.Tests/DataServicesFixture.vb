@@ -46,6 +46,12 @@ Public Class DataServicesFixture
 
 End Class
 
+''' <summary>The test classes that call the stand-in share one server.</summary>
+<CollectionDefinition("DataServices")>
+Public Class DataServicesCollection
+    Implements ICollectionFixture(Of DataServicesFixture)
+End Class
+
 ''' <summary>The data-service calls of the tests, made in the client's domain.</summary>
 Public Class DataServicesClient
     Inherits MarshalByRefObject

@@ -1,5 +1,5 @@
+<Collection("DataServices")>
 Public Class DataServicesTests
-    Implements IClassFixture(Of DataServicesFixture)
 
     Private ReadOnly m_Server As DataServicesFixture
     Private ReadOnly m_Client As DataServicesClient

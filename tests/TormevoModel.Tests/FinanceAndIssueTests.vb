@@ -1,6 +1,6 @@
 ''' <summary>Chart of accounts code replacement and customer service issue search, through the model against the stand-in.</summary>
+<Collection("DataServices")>
 Public Class FinanceAndIssueTests
-    Implements IClassFixture(Of DataServicesFixture)
 
     Private ReadOnly m_Client As FinanceAndIssueClient
 
