@@ -48,4 +48,120 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole Implements IAppointmentDataService.GetGenericStaffRoleByID
+        Return Table(Of GenericStaffRole).Find(ID)
+    End Function
+
+    Public Function GetAppointmentByID(ID As Integer) As Appointment Implements IAppointmentDataService.GetAppointmentByID
+        Return Table(Of Appointment).Find(ID)
+    End Function
+
+    Public Function FindFutureFamilyAppointments(StartDate As Date, EndDate As Date, FamilyIDs As List(Of Integer)) As List(Of Appointment) Implements IAppointmentDataService.FindFutureFamilyAppointments
+        Return Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso FamilyIDs.Contains(a.FamilyID) AndAlso a.ScheduledDate.Date >= StartDate.Date AndAlso a.ScheduledDate.Date <= EndDate.Date)
+    End Function
+
+    Public Function ScheduledAppointmentSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of Appointment) Implements IAppointmentDataService.ScheduledAppointmentSearch
+        Return Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = Criteria.ClinicID AndAlso a.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso a.ScheduledDate.Date <= Criteria.EndDate.Date)
+    End Function
+
+    Public Function GetPastAppointments(Criteria As PastAppointmentSearchCriteria) As List(Of Appointment) Implements IAppointmentDataService.GetPastAppointments
+        Return Table(Of Appointment).Where(Function(a) (Criteria.ClinicID = 0 OrElse a.ClinicID = Criteria.ClinicID) AndAlso (Criteria.FamilyID = 0 OrElse a.FamilyID = Criteria.FamilyID) AndAlso
+                                               (Criteria.AppointmentStatusIDs Is Nothing OrElse Criteria.AppointmentStatusIDs.Count = 0 OrElse Criteria.AppointmentStatusIDs.Contains(a.AppointmentStatusID)) AndAlso
+                                               a.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso a.ScheduledDate.Date <= Criteria.EndDate.Date)
+    End Function
+
+    Public Sub CancelAppointments(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean) Implements IAppointmentDataService.CancelAppointments
+        For Each appointment In Table(Of Appointment).Where(Function(a) AppointmentIDs.Contains(a.ID))
+            appointment.IsCancelled = True
+        Next
+    End Sub
+
+    Public Function ScheduledNutritionEducationClassSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of NutritionEducationClass) Implements IAppointmentDataService.ScheduledNutritionEducationClassSearch
+        Return Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = Criteria.ClinicID AndAlso c.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso c.ScheduledDate.Date <= Criteria.EndDate.Date)
+    End Function
+
+    Public Function GetPastNutritionEducationClasses(Criteria As PastNutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass) Implements IAppointmentDataService.GetPastNutritionEducationClasses
+        Return Table(Of NutritionEducationClass).Where(Function(c) (Criteria.ClinicID = 0 OrElse c.ClinicID = Criteria.ClinicID) AndAlso
+                                                           c.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso c.ScheduledDate.Date <= Criteria.EndDate.Date AndAlso
+                                                           (Criteria.FamilyID = 0 OrElse (c.NutritionEducationClassAttendees IsNot Nothing AndAlso c.NutritionEducationClassAttendees.Any(Function(n) n.FamilyID = Criteria.FamilyID AndAlso
+                                                               (Criteria.AppointmentStatusIDs Is Nothing OrElse Criteria.AppointmentStatusIDs.Count = 0 OrElse Criteria.AppointmentStatusIDs.Contains(n.ctNutritionEducationStatusID))))))
+    End Function
+
+    Public Function ScheduledStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent) Implements IAppointmentDataService.ScheduledStaffEventSearch
+        Return Table(Of StaffEvent).Where(Function(s) s.ClinicID = Criteria.ClinicID AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date)
+    End Function
+
+    Public Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean Implements IAppointmentDataService.CancelStaffEvents
+        Return StaffEventIDs.Select(Function(id) Table(Of StaffEvent).Remove(id)).ToList().All(Function(removed) removed)
+    End Function
+
+    Public Function GetAllAssetsByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Asset) Implements IAppointmentDataService.GetAllAssetsByLocationID
+        Select Case Context
+            Case LocationContext.Clinic, LocationContext.ClinicLevelContext
+                Return Table(Of Asset).Where(Function(a) a.ClinicID = LocationID)
+            Case LocationContext.Local, LocationContext.LocalAgency, LocationContext.LocalAgencyLevelContext
+                Return Table(Of Asset).Where(Function(a) a.LocalAgencyID = LocationID)
+            Case Else
+                Return Table(Of Asset).Where(Function(a) a.StateAgencyID = LocationID)
+        End Select
+    End Function
+
+    Public Function GetAppointmentTypesByClinicID(ClinicID As Integer) As List(Of AppointmentType) Implements IAppointmentDataService.GetAppointmentTypesByClinicID
+        Return Table(Of AppointmentType).Where(Function(t) t.ClinicID = ClinicID)
+    End Function
+
+    Public Function GetAppointmentTypeByID(ID As Integer) As AppointmentType Implements IAppointmentDataService.GetAppointmentTypeByID
+        Return Table(Of AppointmentType).Find(ID)
+    End Function
+
+    Public Function GetTimePreferences() As List(Of TimePreference) Implements IAppointmentDataService.GetTimePreferences
+        Return Table(Of TimePreference).All()
+    End Function
+
+    Public Function GetClinicHoursTemplateByID(ID As Integer) As ClinicHoursTemplate Implements IAppointmentDataService.GetClinicHoursTemplateByID
+        Dim template As ClinicHoursTemplate = Table(Of ClinicHoursTemplate).Find(ID)
+        If template IsNot Nothing Then template.ClinicHoursTemplateTimeSlots = GetClinicHoursTemplateTimeSlots(ID)
+        Return template
+    End Function
+
+    Public Function GetClinicHoursTemplatesByClinicID(ClinicID As Integer) As List(Of ClinicHoursTemplate) Implements IAppointmentDataService.GetClinicHoursTemplatesByClinicID
+        Return Table(Of ClinicHoursTemplate).Where(Function(t) t.Clinic IsNot Nothing AndAlso t.Clinic.ID = ClinicID)
+    End Function
+
+    Public Function GetClinicHoursTemplateTimeSlots(ClinicHoursTemplateID As Integer) As List(Of ClinicHoursTemplateTimeSlot) Implements IAppointmentDataService.GetClinicHoursTemplateTimeSlots
+        Return Table(Of ClinicHoursTemplateTimeSlot).Where(Function(s) s.ClinicHoursTemplateID = ClinicHoursTemplateID)
+    End Function
+
+    Public Function AddOrUpdateClinicHoursTemplate(Template As ClinicHoursTemplate) As List(Of Integer) Implements IAppointmentDataService.AddOrUpdateClinicHoursTemplate
+        Dim slots As List(Of ClinicHoursTemplateTimeSlot) = If(Template.ClinicHoursTemplateTimeSlots, New List(Of ClinicHoursTemplateTimeSlot)())
+        Template.ClinicHoursTemplateTimeSlots = Nothing
+        Dim ids As New List(Of Integer) From {Table(Of ClinicHoursTemplate).Save(Template)}
+        For Each slot In slots
+            slot.ClinicHoursTemplateID = Template.ID
+            ids.Add(Table(Of ClinicHoursTemplateTimeSlot).Save(slot))
+        Next
+        For Each stale In GetClinicHoursTemplateTimeSlots(Template.ID).Where(Function(s) Not ids.Skip(1).Contains(s.ID))
+            Table(Of ClinicHoursTemplateTimeSlot).Remove(stale.ID)
+        Next
+        Return ids
+    End Function
+
+    Public Function GetAssetTemplateByID(ID As Integer) As AssetTemplate Implements IAppointmentDataService.GetAssetTemplateByID
+        Return Table(Of AssetTemplate).Find(ID)
+    End Function
+
+    Public Function GetAssetTemplatesByClinicID(ClinicID As Integer) As List(Of AssetTemplate) Implements IAppointmentDataService.GetAssetTemplatesByClinicID
+        Return Table(Of AssetTemplate).Where(Function(t) t.ClinicID = ClinicID)
+    End Function
+
+    Public Sub UpdateAppointmentCommentThreadID(AppointmentID As Integer, CommentThreadID As Integer) Implements IAppointmentDataService.UpdateAppointmentCommentThreadID
+        Dim appointment As Appointment = Table(Of Appointment).Find(AppointmentID)
+        If appointment IsNot Nothing Then appointment.CommentThreadID = CommentThreadID
+    End Sub
+
+    Public Function SaveAppointments(Appointments As List(Of Appointment)) As List(Of Integer) Implements IAppointmentDataService.SaveAppointments
+        Return Appointments.Select(Function(a) Table(Of Appointment).Save(a)).ToList()
+    End Function
+
 End Class

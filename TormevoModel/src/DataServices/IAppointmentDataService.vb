@@ -44,6 +44,88 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICStaffByID(ID As Integer) As WICStaff
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>The generic staff role of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole
+
+        <OperationContract()>
+        Function GetAppointmentByID(ID As Integer) As Appointment
+
+        ''' <summary>The families' appointments not cancelled, scheduled from StartDate to EndDate.</summary>
+        <OperationContract()>
+        Function FindFutureFamilyAppointments(StartDate As Date, EndDate As Date, FamilyIDs As List(Of Integer)) As List(Of Appointment)
+
+        ''' <summary>The clinic's appointments not cancelled, scheduled from Criteria.StartDate to Criteria.EndDate.</summary>
+        <OperationContract()>
+        Function ScheduledAppointmentSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of Appointment)
+
+        ''' <summary>Appointments from StartDate to EndDate of the clinic and family (0: any) with one of the statuses (none given: any).</summary>
+        <OperationContract()>
+        Function GetPastAppointments(Criteria As PastAppointmentSearchCriteria) As List(Of Appointment)
+
+        ''' <summary>Marks the appointments cancelled.</summary>
+        <OperationContract()>
+        Sub CancelAppointments(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean)
+
+        ''' <summary>The clinic's classes scheduled from Criteria.StartDate to Criteria.EndDate.</summary>
+        <OperationContract()>
+        Function ScheduledNutritionEducationClassSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of NutritionEducationClass)
+
+        ''' <summary>Classes from StartDate to EndDate of the clinic (0: any) that the family (0: any) attended with one of the statuses (none given: any).</summary>
+        <OperationContract()>
+        Function GetPastNutritionEducationClasses(Criteria As PastNutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+
+        ''' <summary>The clinic's staff events scheduled from Criteria.StartDate to Criteria.EndDate.</summary>
+        <OperationContract()>
+        Function ScheduledStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent)
+
+        ''' <summary>Cancels (drops) the staff events; False when one of them is not there.</summary>
+        <OperationContract()>
+        Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean
+
+        ''' <summary>The assets of the clinic, local agency or state agency, as Context says.</summary>
+        <OperationContract()>
+        Function GetAllAssetsByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Asset)
+
+        <OperationContract()>
+        Function GetAppointmentTypesByClinicID(ClinicID As Integer) As List(Of AppointmentType)
+
+        <OperationContract()>
+        Function GetAppointmentTypeByID(ID As Integer) As AppointmentType
+
+        <OperationContract()>
+        Function GetTimePreferences() As List(Of TimePreference)
+
+        ''' <summary>The template with its time slots; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetClinicHoursTemplateByID(ID As Integer) As ClinicHoursTemplate
+
+        ''' <summary>The clinic's clinic hours templates, without their time slots.</summary>
+        <OperationContract()>
+        Function GetClinicHoursTemplatesByClinicID(ClinicID As Integer) As List(Of ClinicHoursTemplate)
+
+        <OperationContract()>
+        Function GetClinicHoursTemplateTimeSlots(ClinicHoursTemplateID As Integer) As List(Of ClinicHoursTemplateTimeSlot)
+
+        ''' <summary>Saves the template and its time slots (dropping its slots not in the list); returns the template's ID, then the slots' IDs in list order.</summary>
+        <OperationContract()>
+        Function AddOrUpdateClinicHoursTemplate(Template As ClinicHoursTemplate) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetAssetTemplateByID(ID As Integer) As AssetTemplate
+
+        <OperationContract()>
+        Function GetAssetTemplatesByClinicID(ClinicID As Integer) As List(Of AssetTemplate)
+
+        ''' <summary>Links the comment thread to the appointment.</summary>
+        <OperationContract()>
+        Sub UpdateAppointmentCommentThreadID(AppointmentID As Integer, CommentThreadID As Integer)
+
+        ''' <summary>Saves the appointments; returns their IDs in list order.</summary>
+        <OperationContract()>
+        Function SaveAppointments(Appointments As List(Of Appointment)) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -18,6 +18,7 @@ Namespace Tormevo.Model
         Public Property CalendarResourceFamilyDetails As Object
         Public Property CalendarResourceIndividualDetails As Object
         Public Property ClinicID As Integer
+        Public Property CreatedByAppUser As AppUser
         Public Property CommentThreadID As Integer?
         Public Property EndDate As Date
         Public Property FamilyID As Integer
@@ -38,6 +39,12 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property WICStaff As WICStaff
         Public Property WICStaffID As Integer?
+
+        ''' <summary>Saves the family's walk-in appointments as walk-ins.</summary>
+        Public Shared Sub CheckInWalkInAppointments(Appointments As List(Of Appointment))
+            Appointments.ForEach(Sub(_A) _A.IsWalkIn = True)
+            DataServicesFactory.GetAppointmentDataService().SaveAppointments(Appointments)
+        End Sub
 
     End Class
 

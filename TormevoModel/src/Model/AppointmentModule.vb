@@ -23,15 +23,32 @@ Namespace Tormevo.Model
         ''' The kinds of template kept by the template screens.
         ''' </summary>
         Public Enum TemplateType
-            HoursOfOperation = 1
-            ClinicHoursTemplate = 2
-            NumberBased = 3
-            NumberBasedAppointmentTemplates = 4
-            ResourceBased = 5
-            ResourceBasedAppointmentTemplates = 6
-            Asset = 7
+            <Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperation = 1
+            <Framework.Attributes.StringEnumValue("Clinic Hours Template")> ClinicHoursTemplate = 2
+            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBased = 3
+            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplates = 4
+            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBased = 5
+            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplates = 6
+            <Framework.Attributes.StringEnumValue("Asset Template")> Asset = 7
             AssetType = 8
-            NEClass = 9
+            <Framework.Attributes.StringEnumValue("Non Employee Template")> NEClass = 9
+            <Framework.Attributes.StringEnumValue("Non Working Date")> NonWorkingDate = 10
+            <Framework.Attributes.StringEnumValue("Holiday")> Holiday = 11
+            <Framework.Attributes.StringEnumValue("Non Standard Clinic Hours")> NonStandardClinicHours = 12
+            <Framework.Attributes.StringEnumValue("Working Resource")> WorkingResource = 13
+            <Framework.Attributes.StringEnumValue("Working Order")> WorkingOrder = 14
+            ' The names the template screens use for the kinds above.
+            <Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperationTemplate = HoursOfOperation
+            <Framework.Attributes.StringEnumValue("Clinic Hours Template")> ClinicHours = ClinicHoursTemplate
+            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> Number = NumberBased
+            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumbersTemplate = NumberBased
+            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplate = NumberBasedAppointmentTemplates
+            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> Resource = ResourceBased
+            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> DaysTemplate = ResourceBased
+            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplate = ResourceBasedAppointmentTemplates
+            <Framework.Attributes.StringEnumValue("Asset Template")> AssetTemplate = Asset
+            <Framework.Attributes.StringEnumValue("Non Employee Template")> NutritionEducationClass = NEClass
+            <Framework.Attributes.StringEnumValue("Non Employee Template")> NonEmployeeTemplate = NEClass
         End Enum
 
         ''' <summary>

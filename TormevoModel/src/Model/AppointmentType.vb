@@ -8,9 +8,9 @@ Namespace Tormevo.Model
 
         Public Property AppointmentTypeWicCategories As List(Of AppointmentTypeWicCategory)
         Public Property ClinicID As Integer
-        Public Property DefaultTime As Date
+        Public Property DefaultTime As Integer
         Public Property DisplayOrder As Integer
-        Public Property IncreamentalDuration As String
+        Public Property IncreamentalDuration As Integer
         Public Property IsAvailableOnline As Boolean
         Public Property IsAvailableOpenAccess As Boolean
         Public Property IsEnabled As Boolean
@@ -18,8 +18,8 @@ Namespace Tormevo.Model
         Public Property IsNutritionEducationSubType As Boolean
         Public Property IsOverbookingAllowed As Boolean
         Public Property IsSystemDefined As Boolean
-        Public Property MaximumTime As Date
-        Public Property MinimumTime As Date
+        Public Property MaximumTime As Integer
+        Public Property MinimumTime As Integer
         Public Property Name As String
         Public Property ctApptTypeID As Integer
 

@@ -6,8 +6,15 @@ Namespace Tormevo.Model
     Public Class ClinicHoursTemplateTimeSlot
         Inherits ModelBase
 
-        Public Property EndTime As Date
-        Public Property StartTime As Date
+        Public Property ClinicHoursTemplateID As Integer
+        ''' <summary>The week day of a week template's slot; Nothing in a single-day template.</summary>
+        Public Property DayOfWeek As DayOfWeek?
+        Public Property EndTime As TimeSpan?
+        Public Property StartTime As TimeSpan?
+
+        Public Function ShallowCopy() As ClinicHoursTemplateTimeSlot
+            Return CType(MemberwiseClone(), ClinicHoursTemplateTimeSlot)
+        End Function
 
     End Class
 

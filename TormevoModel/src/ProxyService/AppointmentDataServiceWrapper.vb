@@ -51,6 +51,95 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICStaffByID(ID)
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function GetGenericStaffRoleByID(ID As Integer) As Model.GenericStaffRole Implements Model.IAppointmentDataService.GetGenericStaffRoleByID
+            Return Service.GetGenericStaffRoleByID(ID)
+        End Function
+
+        Public Function GetAppointmentByID(ID As Integer) As Model.Appointment Implements Model.IAppointmentDataService.GetAppointmentByID
+            Return Service.GetAppointmentByID(ID)
+        End Function
+
+        Public Function FindFutureFamilyAppointments(StartDate As Date, EndDate As Date, FamilyIDs As List(Of Integer)) As List(Of Model.Appointment) Implements Model.IAppointmentDataService.FindFutureFamilyAppointments
+            Return Service.FindFutureFamilyAppointments(StartDate, EndDate, FamilyIDs)
+        End Function
+
+        Public Function ScheduledAppointmentSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.Appointment) Implements Model.IAppointmentDataService.ScheduledAppointmentSearch
+            Return Service.ScheduledAppointmentSearch(Criteria)
+        End Function
+
+        Public Function GetPastAppointments(Criteria As Model.PastAppointmentSearchCriteria) As List(Of Model.Appointment) Implements Model.IAppointmentDataService.GetPastAppointments
+            Return Service.GetPastAppointments(Criteria)
+        End Function
+
+        Public Sub CancelAppointments(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean) Implements Model.IAppointmentDataService.CancelAppointments
+            Service.CancelAppointments(AppointmentIDs, AppointmentCancelReasonID, MarkCalendarSlotsAsAvailable)
+        End Sub
+
+        Public Function ScheduledNutritionEducationClassSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.NutritionEducationClass) Implements Model.IAppointmentDataService.ScheduledNutritionEducationClassSearch
+            Return Service.ScheduledNutritionEducationClassSearch(Criteria)
+        End Function
+
+        Public Function GetPastNutritionEducationClasses(Criteria As Model.PastNutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass) Implements Model.IAppointmentDataService.GetPastNutritionEducationClasses
+            Return Service.GetPastNutritionEducationClasses(Criteria)
+        End Function
+
+        Public Function ScheduledStaffEventSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.ScheduledStaffEventSearch
+            Return Service.ScheduledStaffEventSearch(Criteria)
+        End Function
+
+        Public Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean Implements Model.IAppointmentDataService.CancelStaffEvents
+            Return Service.CancelStaffEvents(StaffEventIDs)
+        End Function
+
+        Public Function GetAllAssetsByLocationID(LocationID As Integer, Context As Model.LocationContext) As List(Of Model.Asset) Implements Model.IAppointmentDataService.GetAllAssetsByLocationID
+            Return Service.GetAllAssetsByLocationID(LocationID, Context)
+        End Function
+
+        Public Function GetAppointmentTypesByClinicID(ClinicID As Integer) As List(Of Model.AppointmentType) Implements Model.IAppointmentDataService.GetAppointmentTypesByClinicID
+            Return Service.GetAppointmentTypesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetAppointmentTypeByID(ID As Integer) As Model.AppointmentType Implements Model.IAppointmentDataService.GetAppointmentTypeByID
+            Return Service.GetAppointmentTypeByID(ID)
+        End Function
+
+        Public Function GetTimePreferences() As List(Of Model.TimePreference) Implements Model.IAppointmentDataService.GetTimePreferences
+            Return Service.GetTimePreferences()
+        End Function
+
+        Public Function GetClinicHoursTemplateByID(ID As Integer) As Model.ClinicHoursTemplate Implements Model.IAppointmentDataService.GetClinicHoursTemplateByID
+            Return Service.GetClinicHoursTemplateByID(ID)
+        End Function
+
+        Public Function GetClinicHoursTemplatesByClinicID(ClinicID As Integer) As List(Of Model.ClinicHoursTemplate) Implements Model.IAppointmentDataService.GetClinicHoursTemplatesByClinicID
+            Return Service.GetClinicHoursTemplatesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetClinicHoursTemplateTimeSlots(ClinicHoursTemplateID As Integer) As List(Of Model.ClinicHoursTemplateTimeSlot) Implements Model.IAppointmentDataService.GetClinicHoursTemplateTimeSlots
+            Return Service.GetClinicHoursTemplateTimeSlots(ClinicHoursTemplateID)
+        End Function
+
+        Public Function AddOrUpdateClinicHoursTemplate(Template As Model.ClinicHoursTemplate) As List(Of Integer) Implements Model.IAppointmentDataService.AddOrUpdateClinicHoursTemplate
+            Return Service.AddOrUpdateClinicHoursTemplate(Template)
+        End Function
+
+        Public Function GetAssetTemplateByID(ID As Integer) As Model.AssetTemplate Implements Model.IAppointmentDataService.GetAssetTemplateByID
+            Return Service.GetAssetTemplateByID(ID)
+        End Function
+
+        Public Function GetAssetTemplatesByClinicID(ClinicID As Integer) As List(Of Model.AssetTemplate) Implements Model.IAppointmentDataService.GetAssetTemplatesByClinicID
+            Return Service.GetAssetTemplatesByClinicID(ClinicID)
+        End Function
+
+        Public Sub UpdateAppointmentCommentThreadID(AppointmentID As Integer, CommentThreadID As Integer) Implements Model.IAppointmentDataService.UpdateAppointmentCommentThreadID
+            Service.UpdateAppointmentCommentThreadID(AppointmentID, CommentThreadID)
+        End Sub
+
+        Public Function SaveAppointments(Appointments As List(Of Model.Appointment)) As List(Of Integer) Implements Model.IAppointmentDataService.SaveAppointments
+            Return Service.SaveAppointments(Appointments)
+        End Function
+
     End Class
 
 End Namespace

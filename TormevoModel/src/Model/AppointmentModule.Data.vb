@@ -1,0 +1,128 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' The appointment data the scheduling and template screens ask for, through the appointment data service.
+    ''' </summary>
+    Partial Public Module AppointmentModule
+
+        Private ReadOnly Property Service As IAppointmentDataService
+            Get
+                Return DataServicesFactory.GetAppointmentDataService()
+            End Get
+        End Property
+
+        Public Function GetWICStaff(ID As Integer) As WICStaff
+            Return Service.GetWICStaffByID(ID)
+        End Function
+
+        Public Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole
+            Return Service.GetGenericStaffRoleByID(ID)
+        End Function
+
+        Public Function GetGenericStaffRolesByClinicID(ClinicID As Integer) As List(Of GenericStaffRole)
+            Return Service.GetGenericStaffRolesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetListOfTimePreference() As List(Of TimePreference)
+            Return Service.GetTimePreferences()
+        End Function
+
+        Public Function GetAppointmentByID(ID As Integer) As Appointment
+            Return Service.GetAppointmentByID(ID)
+        End Function
+
+        Public Function GetAllAppointmentTypes(ClinicID As Integer) As List(Of AppointmentType)
+            Return Service.GetAppointmentTypesByClinicID(ClinicID)
+        End Function
+
+        Public Function FindFutureFamilyAppointments(StartDate As Date, EndDate As Date, FamilyIDs As List(Of Integer)) As List(Of Appointment)
+            Return Service.FindFutureFamilyAppointments(StartDate, EndDate, FamilyIDs)
+        End Function
+
+        ''' <summary>
+        ''' The family's appointments from StartDate to EndDate that repeat one being made: same
+        ''' individual (the key) and an appointment type named in the individual's list.
+        ''' </summary>
+        Public Function FindFutureDuplicateAppointments(StartDate As Date, EndDate As Date, FamilyID As Integer, DuplicateClientAppointments As Dictionary(Of Integer, List(Of String))) As List(Of Appointment)
+            Return FindFutureFamilyAppointments(StartDate, EndDate, New List(Of Integer) From {FamilyID}).
+                Where(Function(_A) _A.AppointmentType IsNot Nothing AndAlso DuplicateClientAppointments.ContainsKey(_A.IndividualID) AndAlso
+                                   DuplicateClientAppointments(_A.IndividualID).Contains(_A.AppointmentType.Name)).ToList()
+        End Function
+
+        Public Function ScheduledAppointmentSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of Appointment)
+            Return Service.ScheduledAppointmentSearch(Criteria)
+        End Function
+
+        Public Function GetPastAppointments(Criteria As PastAppointmentSearchCriteria) As List(Of Appointment)
+            Return Service.GetPastAppointments(Criteria)
+        End Function
+
+        Public Sub CancelAppointment(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean)
+            Service.CancelAppointments(AppointmentIDs, AppointmentCancelReasonID, MarkCalendarSlotsAsAvailable)
+        End Sub
+
+        Public Function ScheduledNutritionEducationClassSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of NutritionEducationClass)
+            Return Service.ScheduledNutritionEducationClassSearch(Criteria)
+        End Function
+
+        Public Function GetPastNutritionEducationClasses(Criteria As PastNutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+            Return Service.GetPastNutritionEducationClasses(Criteria)
+        End Function
+
+        Public Function ScheduledStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent)
+            Return Service.ScheduledStaffEventSearch(Criteria)
+        End Function
+
+        Public Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean
+            Return Service.CancelStaffEvents(StaffEventIDs)
+        End Function
+
+        Public Function GetAllAssetsByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Asset)
+            Return Service.GetAllAssetsByLocationID(LocationID, Context)
+        End Function
+
+        Public Function GetClinicHoursTemplateByID(ID As Integer) As ClinicHoursTemplate
+            Return Service.GetClinicHoursTemplateByID(ID)
+        End Function
+
+        Public Function GetAssetTemplateByID(ID As Integer) As AssetTemplate
+            Return Service.GetAssetTemplateByID(ID)
+        End Function
+
+        Public Function GetAllClinicHoursTemplatesList(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return Service.GetClinicHoursTemplatesByClinicID(ClinicID).Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
+        End Function
+
+        Public Function GetAllAssetTemplatesList(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return Service.GetAssetTemplatesByClinicID(ClinicID).Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
+        End Function
+
+        ''' <summary>Whether the clinic has a template of that kind with that name (in any case).</summary>
+        Public Function CheckIfTemplateNameIsAlreadyExists(Name As String, Type As TemplateType, ClinicID As Integer) As Boolean
+            Dim templates As List(Of AppointmentTemplateListItem)
+            Select Case Type
+                Case TemplateType.HoursOfOperation, TemplateType.ClinicHoursTemplate
+                    templates = GetAllClinicHoursTemplatesList(ClinicID)
+                Case TemplateType.Asset
+                    templates = GetAllAssetTemplatesList(ClinicID)
+                Case Else
+                    Throw New NotSupportedException("No template list is kept for " & Type.ToString() & ".")
+            End Select
+            Return templates.Any(Function(_T) String.Equals(_T.Name, Name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>The saved template whose audit stamps the template screens show.</summary>
+        Public Function GetTemplateAuditDetails(TemplateID As Integer, Type As TemplateType) As ModelBase
+            Select Case Type
+                Case TemplateType.HoursOfOperation, TemplateType.ClinicHoursTemplate
+                    Return GetClinicHoursTemplateByID(TemplateID)
+                Case TemplateType.Asset
+                    Return GetAssetTemplateByID(TemplateID)
+                Case Else
+                    Throw New NotSupportedException("No audit details are kept for " & Type.ToString() & " templates.")
+            End Select
+        End Function
+
+    End Module
+
+End Namespace
