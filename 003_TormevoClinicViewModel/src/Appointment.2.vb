@@ -81,12 +81,12 @@ Partial Public Class Appointment
 
     ''' <summary>Links the saved comment thread to the saved appointment.</summary>
     Public Sub AddOrUpdateCommentID(CommentThreadID As Integer)
-        DataServicesFactory.GetAppointmentDataService().UpdateAppointmentCommentThreadID(m_AppointmentModel.ID, CommentThreadID)
+        Model.DataServicesFactory.GetAppointmentDataService().UpdateAppointmentCommentThreadID(m_AppointmentModel.ID, CommentThreadID)
     End Sub
 
     ''' <summary>Only an appointment not cancelled and not yet past can be rescheduled.</summary>
     Public Function CanRescheduleAppointment(Param As Object) As Boolean
-        Return Not m_AppointmentModel.IsCancelled AndAlso m_AppointmentModel.ScheduledDate.Date >= TormevoDate.Today.Date
+        Return Not m_AppointmentModel.IsCancelled AndAlso m_AppointmentModel.ScheduledDate.Date >= Model.TormevoDate.Today.Date
     End Function
 
     Public Function CanCancelAppointment(Param As Object) As Boolean

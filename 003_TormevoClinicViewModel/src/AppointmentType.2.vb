@@ -34,12 +34,12 @@ Partial Public Class AppointmentType
     End Property
 
     Public Shared Function GetByClinic(ClinicID As Integer) As List(Of AppointmentType)
-        Return Model.AppointmentModule.GetAllAppointmentTypes(ClinicID).Select(Function(_AT) New AppointmentType(_AT)).ToList()
+        Return Tormevo.Model.AppointmentModule.GetAllAppointmentTypes(ClinicID).Select(Function(_AT) New AppointmentType(_AT)).ToList()
     End Function
 
     ''' <summary>The appointment type of that ID; Nothing when there is none.</summary>
     Public Shared Function GetAppointmentTypebyID(ID As Integer) As AppointmentType
-        Dim appointmentType As Model.AppointmentType = DataServicesFactory.GetAppointmentDataService().GetAppointmentTypeByID(ID)
+        Dim appointmentType As Tormevo.Model.AppointmentType = Tormevo.Model.DataServicesFactory.GetAppointmentDataService().GetAppointmentTypeByID(ID)
         Return If(appointmentType Is Nothing, Nothing, New AppointmentType(appointmentType))
     End Function
 

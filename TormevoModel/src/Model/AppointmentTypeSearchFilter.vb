@@ -7,7 +7,7 @@ Namespace Tormevo.Model
     Public Class AppointmentTypeSearchFilter
 
         Public Property AppointmentTypeID As Integer
-        Public Property ExpectedAppointmentTime As Date
+        Public Property ExpectedAppointmentTime As Integer
         Public Property IsHighRisk As Boolean
 
     End Class

@@ -1,0 +1,75 @@
+''' <summary>
+''' The scheduling screens' calls into the model's appointment data, and the nutrition education
+''' and appointment-type names they compare with.
+''' </summary>
+Partial Public Module AppointmentModule
+
+    ''' <summary>How a nutrition education topic can be delivered (MethodID; the name as StringValue).</summary>
+    Public Enum NutritionEducationMethod
+        <Tormevo.Framework.Attributes.StringEnumValue("Class")> [Class] = 1
+        <Tormevo.Framework.Attributes.StringEnumValue("Online")> Online = 2
+    End Enum
+
+    ''' <summary>Appointment types every clinic has; StringValue is the type's name.</summary>
+    Public Enum SystemDefiniedAppointmentType
+        <Tormevo.Framework.Attributes.StringEnumValue("Nutrition Education Individual")> NutritionEducationIndividual = 1
+    End Enum
+
+    Public Function ScheduledAppointmentSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.Appointment)
+        Return Model.AppointmentModule.ScheduledAppointmentSearch(Criteria)
+    End Function
+
+    Public Function ScheduledAppointmentSearch(Criteria As Model.ScheduledAppointmentSearchCriteria) As List(Of Model.Appointment)
+        Return Model.AppointmentModule.ScheduledAppointmentSearch(New Model.AppointmentSearchCriteriaBase With {.ClinicID = Criteria.ClinicID, .StartDate = Criteria.StartDate, .EndDate = Criteria.EndDate})
+    End Function
+
+    Public Function ScheduledNutritionEducationClassSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.NutritionEducationClass)
+        Return Model.AppointmentModule.ScheduledNutritionEducationClassSearch(Criteria)
+    End Function
+
+    Public Function ScheduledStaffEventSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.ScheduledStaffEventSearch(Criteria)
+    End Function
+
+    Public Function GetPastAppointments(Criteria As Model.PastAppointmentSearchCriteria) As List(Of Model.Appointment)
+        Return Model.AppointmentModule.GetPastAppointments(Criteria)
+    End Function
+
+    Public Function GetPastNutritionEducationClasses(Criteria As Model.PastNutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass)
+        Return Model.AppointmentModule.GetPastNutritionEducationClasses(Criteria)
+    End Function
+
+    Public Sub CancelAppointment(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean)
+        Model.AppointmentModule.CancelAppointment(AppointmentIDs, AppointmentCancelReasonID, MarkCalendarSlotsAsAvailable)
+    End Sub
+
+    Public Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean
+        Return Model.AppointmentModule.CancelStaffEvents(StaffEventIDs)
+    End Function
+
+    Public Function GetAllAssetsByLocationID(LocationID As Integer, Context As Model.LocationContext) As List(Of Model.Asset)
+        Return Model.AppointmentModule.GetAllAssetsByLocationID(LocationID, Context)
+    End Function
+
+    Public Function GetTemplateAuditDetails(TemplateID As Integer, Type As Model.AppointmentModule.TemplateType) As Model.ModelBase
+        Return Model.AppointmentModule.GetTemplateAuditDetails(TemplateID, Type)
+    End Function
+
+    Public Function GetClinicHoursTemplateByID(ID As Integer) As Model.ClinicHoursTemplate
+        Return Model.AppointmentModule.GetClinicHoursTemplateByID(ID)
+    End Function
+
+    Public Function GetAppointmentByID(ID As Integer) As Model.Appointment
+        Return Model.AppointmentModule.GetAppointmentByID(ID)
+    End Function
+
+    Public Function FindFutureDuplicateAppointments(StartDate As Date, EndDate As Date, FamilyID As Integer, DuplicateClientAppointments As Dictionary(Of Integer, List(Of String))) As List(Of Model.Appointment)
+        Return Model.AppointmentModule.FindFutureDuplicateAppointments(StartDate, EndDate, FamilyID, DuplicateClientAppointments)
+    End Function
+
+    ''' <summary>The clinic's appointment types, wrapped for the screens.</summary>
+    Public Function GetAllAppointmentTypes(ClinicID As Integer) As List(Of AppointmentType)
+        Return AppointmentType.GetByClinic(ClinicID)
+    End Function
+
+End Module
