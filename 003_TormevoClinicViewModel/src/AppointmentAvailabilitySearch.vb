@@ -15,7 +15,7 @@ Public Class AppointmentAvailabilitySearch
 #Region "Fields"
 
     Private m_ClinicMasterCalendar As ClinicMasterCalendarVM
-    Private m_AppointmentTypesFilterForFamily, m_AppointmentTypesFilter As ObjectModel.ObservableCollection(Of Model.AppointmentTypeSearchFilter)
+    Private m_AppointmentTypesFilterForFamily, m_AppointmentTypesFilter As ObjectModel.ObservableCollection(Of AppointmentTypeSearchFilter)
     Private m_Languages As List(Of Lookup.LanguageSpoken)
     Private m_TimePreferences As List(Of Model.TimePreference)
     Private m_Clinics As List(Of ClinicVM)
@@ -143,13 +143,13 @@ Public Class AppointmentAvailabilitySearch
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property AppointmentTypesFilterForFamily() As ObjectModel.ObservableCollection(Of Model.AppointmentTypeSearchFilter)
+    Public ReadOnly Property AppointmentTypesFilterForFamily() As ObjectModel.ObservableCollection(Of AppointmentTypeSearchFilter)
         Get
             Return m_AppointmentTypesFilterForFamily
         End Get
     End Property
 
-    Public ReadOnly Property AppointmentTypesFilter() As ObjectModel.ObservableCollection(Of Model.AppointmentTypeSearchFilter)
+    Public ReadOnly Property AppointmentTypesFilter() As ObjectModel.ObservableCollection(Of AppointmentTypeSearchFilter)
         Get
             Return m_AppointmentTypesFilter
         End Get
@@ -852,7 +852,7 @@ Public Class AppointmentAvailabilitySearch
         Next
     End Sub
 
-    Private Function ValidateAppointmentTypeSearchFilter(SearchFilter As Model.AppointmentTypeSearchFilter) As Boolean
+    Private Function ValidateAppointmentTypeSearchFilter(SearchFilter As AppointmentTypeSearchFilter) As Boolean
         Dim IsValid As Boolean = True
         'NumberOfAppointments - Nullable(Of Integer)
         'SelectedAppointmentType - AppointmentType
