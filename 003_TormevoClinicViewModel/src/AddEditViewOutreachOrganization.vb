@@ -398,7 +398,7 @@ Public Class AddEditViewOutreachOrganization
                     Dim contactPerson As New Model.OutreachOrganizationContactPerson
                     contactPerson.ID = contact.ID
                     contactPerson.IsPrimary = contact.IsPrimary
-                    contactPerson.Person = New Person With {.ID = contact.PersonID,
+                    contactPerson.Person = New Model.Person With {.ID = contact.PersonID,
                                                  .FirstName = contact.FirstName,
                                                  .LastName = contact.LastName,
                                                  .EmailAddress = contact.EmailAddress}
@@ -462,7 +462,7 @@ Public Class AddEditViewOutreachOrganization
                             Dim contactPerson As New Model.OutreachOrganizationContactPerson
                             contactPerson.ID = contact.ID
                             contactPerson.IsPrimary = contact.IsPrimary
-                            contactPerson.Person = New Person With {.ID = contact.ID,
+                            contactPerson.Person = New Model.Person With {.ID = contact.ID,
                                                          .FirstName = contact.FirstName,
                                                          .LastName = contact.LastName,
                                                          .EmailAddress = contact.EmailAddress}

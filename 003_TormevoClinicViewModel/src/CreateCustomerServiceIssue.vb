@@ -1107,7 +1107,7 @@ Public Class CreateCustomerServiceIssue
     Public ReadOnly Property ReportedByVendorPrimaryContactMethod As String
         Get
             If (m_SelectedReportedByVendor IsNot Nothing) Then
-                Dim contactPerson As Person = Nothing
+                Dim contactPerson As Model.Person = Nothing
                 Dim contactPhone As Phone = Nothing
                 ' The flagged primary contact person wins. Owners are consulted only when no
                 ' contact person is flagged primary.
@@ -1360,7 +1360,7 @@ Public Class CreateCustomerServiceIssue
     Public ReadOnly Property ReportedAboutVendorPrimaryContactMethod As String
         Get
             If (m_SelectedReportedAboutVendor IsNot Nothing) Then
-                Dim contactPerson As Person = Nothing
+                Dim contactPerson As Model.Person = Nothing
                 Dim contactPhone As Phone = Nothing
                 ' The contact rules match the reporter version, but this returns Nothing
                 ' rather than empty.

@@ -785,7 +785,7 @@ Public Class LoginVM
             .InternalAuthentication = True}
 
 
-        Dim newPerson As New Person() With {.FirstName = FirstName,
+        Dim newPerson As New Model.Person() With {.FirstName = FirstName,
                                          .LastName = LastName,
                                          .MiddleName = String.Empty,
                                          .Suffix = String.Empty,

@@ -62,4 +62,32 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType) Implements ICertificationDataService.GetRiskFactorAssignmentTypes
+        Return [Enum].GetValues(GetType(RiskFactorAssignmentType)).Cast(Of RiskFactorAssignmentType)().
+            Select(Function(t) New Lookup.RiskFactorAssignmentType With {.ID = CInt(t), .Name = t.ToString(), .DisplayOrder = CInt(t)}).ToList()
+    End Function
+
+    Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements ICertificationDataService.UpdateRiskCodeAndRiskAssignmentType
+        Dim code As RiskCode = Table(Of RiskCode).Find(RiskCodeID)
+        If code Is Nothing Then Return False
+        code.IsHighRisk = IsHighRisk
+        code.IsActive = IsActive
+        For Each factor In Table(Of RiskFactor).Where(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.ID = RiskCodeID)
+            factor.RiskCode = code
+            factor.RiskFactorAssignmentTypeID = RiskFactorAssignmentTypeID
+        Next
+        Return True
+    End Function
+
+    Public Function SaveRiskContact(Contact As RiskContact) As Integer Implements ICertificationDataService.SaveRiskContact
+        Dim id As Integer = Table(Of RiskContact).Save(Contact)
+        If Contact.RiskContactDetails IsNot Nothing Then Contact.RiskContactDetails.ForEach(Sub(d) Table(Of RiskContactDetail).Save(d))
+        Return id
+    End Function
+
+    Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact) Implements ICertificationDataService.GetRiskContactHistory
+        Return Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate).ToList()
+    End Function
+
 End Class

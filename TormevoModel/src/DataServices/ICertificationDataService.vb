@@ -36,6 +36,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>The ways a risk factor can be assigned.</summary>
+        <OperationContract()>
+        Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType)
+
+        ''' <summary>Updates the risk code's flags and the assignment type of its risk factors; False when there is no such code.</summary>
+        <OperationContract()>
+        Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean
+
+        ''' <summary>Saves the risk contact with its details; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRiskContact(Contact As RiskContact) As Integer
+
+        ''' <summary>The individual's risk contacts, oldest first.</summary>
+        <OperationContract()>
+        Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
+
     End Interface
 
 End Namespace

@@ -3,6 +3,7 @@ Namespace Tormevo.Model
     ''' Parent Guardian Care Taker record, as the view models read it.
     ''' </summary>
     Public Class ParentGuardianCareTaker
+        Inherits ModelBase
         Public Property DateOfBirth As Date?
         Public Property FirstName As String
         Public Property LastName As String
@@ -16,5 +17,18 @@ Namespace Tormevo.Model
         Public Property EducationLevel As Lookup.EducationLevel
         Public Property IsParticipant As Boolean
         Public Property IdentityDocumentID As Integer?
+
+        Public ReadOnly Property FullName As String
+            Get
+                Return FirstName & " " & LastName
+            End Get
+        End Property
+
+        ''' <summary>The first name and the middle initial ("Jane Q"), or the first name alone.</summary>
+        Public ReadOnly Property FirstNameMiddleInitial As String
+            Get
+                Return If(String.IsNullOrEmpty(MiddleName), FirstName, FirstName & " " & MiddleName.Substring(0, 1))
+            End Get
+        End Property
     End Class
 End Namespace

@@ -12,5 +12,25 @@ Namespace Tormevo.Model
         Public Property Individual As Individual
         Public Property CreatedByAppUser As AppUser
         Public Property LastModifiedByAppUser As AppUser
+        ''' <summary>True once a certification used the contact; its risks can no longer be changed.</summary>
+        Public Property IsLockedAfterCertification As Boolean
+
+        Public Sub AddRiskContactDetail(Detail As RiskContactDetail)
+            If RiskContactDetails Is Nothing Then RiskContactDetails = New List(Of RiskContactDetail)()
+            RiskContactDetails.Add(Detail)
+        End Sub
+
+        Public Sub RemoveRiskContactDetail(Detail As RiskContactDetail)
+            If RiskContactDetails IsNot Nothing Then RiskContactDetails.Remove(Detail)
+        End Sub
+
+        Public Sub SaveRiskContact()
+            ID = DataServicesFactory.GetCertificationDataService().SaveRiskContact(Me)
+        End Sub
+
+        ''' <summary>The individual's risk contacts, oldest first.</summary>
+        Public Shared Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
+            Return DataServicesFactory.GetCertificationDataService().GetRiskContactHistory(IndividualID)
+        End Function
     End Class
 End Namespace

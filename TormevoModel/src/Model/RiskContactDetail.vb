@@ -11,5 +11,6 @@ Namespace Tormevo.Model
         Public Property IsHighRisk As Boolean
         Public Property CreatedByAppUser As AppUser
         Public Property RiskContact As RiskContact
+        Public Property RiskFactorID As Integer
     End Class
 End Namespace

@@ -8,5 +8,6 @@ Namespace Tormevo.Model
         Public Property RiskFactorAssignmentTypeID As Integer
         Public Property RiskCode As RiskCode
         Public Property PriorityLevel As Lookup.PriorityLevel
+        Public Property RiskFactorAssignmentType As Lookup.RiskFactorAssignmentType
     End Class
 End Namespace

@@ -39,6 +39,23 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function GetRiskFactorAssignmentTypes() As List(Of Model.Lookup.RiskFactorAssignmentType) Implements Model.ICertificationDataService.GetRiskFactorAssignmentTypes
+            Return Service.GetRiskFactorAssignmentTypes()
+        End Function
+
+        Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements Model.ICertificationDataService.UpdateRiskCodeAndRiskAssignmentType
+            Return Service.UpdateRiskCodeAndRiskAssignmentType(RiskCodeID, IsHighRisk, IsActive, RiskFactorAssignmentTypeID)
+        End Function
+
+        Public Function SaveRiskContact(Contact As Model.RiskContact) As Integer Implements Model.ICertificationDataService.SaveRiskContact
+            Return Service.SaveRiskContact(Contact)
+        End Function
+
+        Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of Model.RiskContact) Implements Model.ICertificationDataService.GetRiskContactHistory
+            Return Service.GetRiskContactHistory(IndividualID)
+        End Function
+
     End Class
 
 End Namespace
