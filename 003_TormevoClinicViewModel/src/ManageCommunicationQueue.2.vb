@@ -726,7 +726,7 @@ Partial Public Class ManageCommunicationQueue
         Return _AutoDialerCallOutcome
     End Function
 
-    Private Function GetName(value As Model.Lookup.PreferredMethodOfContact) As String
+    Private Function GetName(value As PreferredMethodOfContact) As String
         ' First throws when value matches no configured preferred method of contact.
         Return Tormevo.Model.Configuration.Current.PreferredMethodsOfContact.Where(Function(p) p.ID = value).First.Name
     End Function
