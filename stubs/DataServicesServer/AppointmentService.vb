@@ -164,4 +164,40 @@ Public Class AppointmentService
         Return Appointments.Select(Function(a) Table(Of Appointment).Save(a)).ToList()
     End Function
 
+    Public Function GetNutritionEducationClass(ID As Integer) As NutritionEducationClass Implements IAppointmentDataService.GetNutritionEducationClass
+        Return Table(Of NutritionEducationClass).Find(ID)
+    End Function
+
+    Public Function SaveNutritionEducationClassAttendees(Attendees As List(Of NutritionEducationClassAttendee)) As Boolean Implements IAppointmentDataService.SaveNutritionEducationClassAttendees
+        For Each attendee In Attendees
+            Dim cls As NutritionEducationClass = Table(Of NutritionEducationClass).Find(attendee.NutritionEducationClassID)
+            If cls Is Nothing Then Return False
+            If cls.NutritionEducationClassAttendees Is Nothing Then cls.NutritionEducationClassAttendees = New List(Of NutritionEducationClassAttendee)()
+            Table(Of NutritionEducationClassAttendee).Save(attendee)
+            cls.NutritionEducationClassAttendees.RemoveAll(Function(a) a.ID = attendee.ID)
+            cls.NutritionEducationClassAttendees.Add(attendee)
+        Next
+        Return True
+    End Function
+
+    Public Function CancelNutritionEducationClassForFamily(FamilyID As Integer, IndividualID As Integer?, NutritionEducationClassID As Integer) As Boolean Implements IAppointmentDataService.CancelNutritionEducationClassForFamily
+        For Each cls In Table(Of NutritionEducationClass).Where(Function(c) If(NutritionEducationClassID = 0, c.ScheduledDate.Date >= Date.Today, c.ID = NutritionEducationClassID) AndAlso c.NutritionEducationClassAttendees IsNot Nothing)
+            For Each attendee In cls.NutritionEducationClassAttendees.Where(Function(a) a.FamilyID = FamilyID AndAlso (Not IndividualID.HasValue OrElse a.IndividualID = IndividualID.Value))
+                attendee.ctNutritionEducationStatusID = AppointmentModule.NutritionEducationClassAttendeeStatus.CancelledAttendee
+            Next
+        Next
+        Return True
+    End Function
+
+    Public Function UpdateNutritionEducationClassMode(NutritionEducationClassID As Integer, Mode As AppointmentModule.NutritionEducationClassMode) As NutritionEducationClass Implements IAppointmentDataService.UpdateNutritionEducationClassMode
+        Dim cls As NutritionEducationClass = Table(Of NutritionEducationClass).Find(NutritionEducationClassID)
+        If cls IsNot Nothing Then cls.ctNutritionEducationClassModeID = Mode
+        Return cls
+    End Function
+
+    Public Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean Implements IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
+        Return Table(Of NutritionEducationClass).Where(Function(c) c.ScheduledDate.Date >= Date.Today AndAlso c.NutritionEducationClassAttendees IsNot Nothing).
+            Any(Function(c) c.NutritionEducationClassAttendees.Any(Function(a) a.FamilyID = FamilyID AndAlso a.ctNutritionEducationStatusID <> AppointmentModule.NutritionEducationClassAttendeeStatus.CancelledAttendee))
+    End Function
+
 End Class

@@ -126,6 +126,25 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAppointments(Appointments As List(Of Appointment)) As List(Of Integer)
 
+        <OperationContract()>
+        Function GetNutritionEducationClass(ID As Integer) As NutritionEducationClass
+
+        ''' <summary>Adds or updates the attendees on their classes; False when one's class is not there.</summary>
+        <OperationContract()>
+        Function SaveNutritionEducationClassAttendees(Attendees As List(Of NutritionEducationClassAttendee)) As Boolean
+
+        ''' <summary>Marks the family's (or the individual's) attendance cancelled, in that class or (ID 0) in every class from today on.</summary>
+        <OperationContract()>
+        Function CancelNutritionEducationClassForFamily(FamilyID As Integer, IndividualID As Integer?, NutritionEducationClassID As Integer) As Boolean
+
+        ''' <summary>Sets where the class stands; returns the class, or Nothing when it is not there.</summary>
+        <OperationContract()>
+        Function UpdateNutritionEducationClassMode(NutritionEducationClassID As Integer, Mode As AppointmentModule.NutritionEducationClassMode) As NutritionEducationClass
+
+        ''' <summary>Whether a family member is booked, not cancelled, in a class from today on.</summary>
+        <OperationContract()>
+        Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean
+
     End Interface
 
 End Namespace

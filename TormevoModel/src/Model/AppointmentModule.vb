@@ -78,6 +78,13 @@ Namespace Tormevo.Model
         End Enum
 
         ''' <summary>
+        ''' The attendance statuses the class screens single out (ctNutritionEducationStatusID).
+        ''' </summary>
+        Public Enum NutritionEducationClassAttendeeStatus
+            CancelledAttendee = NutritionEducationStatus.PostponedCancelled
+        End Enum
+
+        ''' <summary>
         ''' One row of a template list.
         ''' </summary>
         Public Class AppointmentTemplateListItem

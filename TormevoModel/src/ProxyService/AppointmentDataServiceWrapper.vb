@@ -140,6 +140,26 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAppointments(Appointments)
         End Function
 
+        Public Function GetNutritionEducationClass(ID As Integer) As Model.NutritionEducationClass Implements Model.IAppointmentDataService.GetNutritionEducationClass
+            Return Service.GetNutritionEducationClass(ID)
+        End Function
+
+        Public Function SaveNutritionEducationClassAttendees(Attendees As List(Of Model.NutritionEducationClassAttendee)) As Boolean Implements Model.IAppointmentDataService.SaveNutritionEducationClassAttendees
+            Return Service.SaveNutritionEducationClassAttendees(Attendees)
+        End Function
+
+        Public Function CancelNutritionEducationClassForFamily(FamilyID As Integer, IndividualID As Integer?, NutritionEducationClassID As Integer) As Boolean Implements Model.IAppointmentDataService.CancelNutritionEducationClassForFamily
+            Return Service.CancelNutritionEducationClassForFamily(FamilyID, IndividualID, NutritionEducationClassID)
+        End Function
+
+        Public Function UpdateNutritionEducationClassMode(NutritionEducationClassID As Integer, Mode As Model.AppointmentModule.NutritionEducationClassMode) As Model.NutritionEducationClass Implements Model.IAppointmentDataService.UpdateNutritionEducationClassMode
+            Return Service.UpdateNutritionEducationClassMode(NutritionEducationClassID, Mode)
+        End Function
+
+        Public Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean Implements Model.IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
+            Return Service.IsNutritionEducationClassScheduledForFamily(FamilyID)
+        End Function
+
     End Class
 
 End Namespace

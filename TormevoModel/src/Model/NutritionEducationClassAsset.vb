@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' An asset booked for a nutrition education class.
+    ''' </summary>
+    Public Class NutritionEducationClassAsset
+        Inherits ModelBase
+
+        Public Property Asset As Asset
+        Public Property AssetID As Integer
+        Public Property NutritionEducationClassID As Integer
+
+    End Class
+
+End Namespace
