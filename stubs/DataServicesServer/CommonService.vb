@@ -38,4 +38,18 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer Implements ICommonDataService.AddOrUpdateToCommunicationQueue
+        Return Table(Of CommunicationQueue).Save(Queue)
+    End Function
+
+    Public Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean Implements ICommonDataService.AddOrUpdateToCommunicationQueueResults
+        SentCommunicationDocuments(Table(Of CommunicationQueue).Save(Queue)) = DocumentXaml
+        Return True
+    End Function
+
+    Public Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate Implements ICommonDataService.GetCommunicationTemplate
+        Return Table(Of CommunicationTemplate).Where(Function(t) t.CommunicationTypeID = CommunicationTypeID AndAlso t.ctCommunicationTemplateTypeID = TemplateTypeID).FirstOrDefault()
+    End Function
+
 End Class

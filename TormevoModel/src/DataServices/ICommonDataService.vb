@@ -26,6 +26,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>Queues (or updates) the communication; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer
+
+        ''' <summary>Saves the queued communication's outcome with the document that was sent.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean
+
+        ''' <summary>The template of the communication type for that way of sending (print, email, text...); Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate
+
     End Interface
 
 End Namespace

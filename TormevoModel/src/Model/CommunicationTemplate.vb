@@ -7,6 +7,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property CommunicationTypeID As Integer
+        ''' <summary>How the template is sent (PreferredMethodOfContact: print, email, text...).</summary>
+        Public Property ctCommunicationTemplateTypeID As Integer
         Public Property Subject As String
 
     End Class

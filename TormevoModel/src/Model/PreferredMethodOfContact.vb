@@ -8,8 +8,9 @@ Namespace Tormevo.Model
         Print = 1
         Email = 2
         Telephone = 3
-        SMSEmail = 4
-        EmailPrint = 5
+        EmailPrint = 4
+        ''' <summary>Text messages (sent through the phone carrier's SMS gateway).</summary>
+        SMSEmail = 5
     End Enum
 
 End Namespace

@@ -31,6 +31,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function AddOrUpdateToCommunicationQueue(Queue As Model.CommunicationQueue) As Integer Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueue
+            Return Service.AddOrUpdateToCommunicationQueue(Queue)
+        End Function
+
+        Public Function AddOrUpdateToCommunicationQueueResults(Queue As Model.CommunicationQueue, DocumentXaml As String) As Boolean Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueueResults
+            Return Service.AddOrUpdateToCommunicationQueueResults(Queue, DocumentXaml)
+        End Function
+
+        Public Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplate
+            Return Service.GetCommunicationTemplate(CommunicationTypeID, TemplateTypeID)
+        End Function
+
     End Class
 
 End Namespace
