@@ -72,4 +72,46 @@ Partial Public Module AppointmentModule
         Return AppointmentType.GetByClinic(ClinicID)
     End Function
 
+    Partial Public Class WICStaff
+
+        Public ReadOnly Property Name As String
+            Get
+                Return m_WICStaffModel.Name
+            End Get
+        End Property
+
+        ''' <summary>The staff member's person record; loaded by the screens that show the full name.</summary>
+        Public Property Person As Model.Person
+            Get
+                Return m_WICStaffModel.Person
+            End Get
+            Set(value As Model.Person)
+                m_WICStaffModel.Person = value
+            End Set
+        End Property
+
+    End Class
+
+    Partial Public Class GenericStaffRole
+
+        Public ReadOnly Property AppRole As Model.AppRole
+            Get
+                Return m_GenericStaffRoleModel.AppRole
+            End Get
+        End Property
+
+        Public ReadOnly Property AppRoleID As Integer
+            Get
+                Return m_GenericStaffRoleModel.AppRole.ID
+            End Get
+        End Property
+
+        Public ReadOnly Property SequenceNumber As Integer
+            Get
+                Return m_GenericStaffRoleModel.SequenceNumber
+            End Get
+        End Property
+
+    End Class
+
 End Module

@@ -10,10 +10,28 @@ Namespace Tormevo.Model
         ''' One appointment booked in the room.
         ''' </summary>
         Public Class ClinicRoomDetail
+            Public Property AppointmentID As Integer
+            Public Property AppointmentMadeTypeID As Integer
+            Public Property AppointmentMadeTypeName As String
             Public Property AppointmentTime As Date
+            Public Property AppointmentType As String
+            Public Property AppointmentTypeID As Integer
+            Public Property CheckInTime As Date?
+            Public Property FamilyID As Integer
+            Public Property IndividualID As Integer
+            Public Property IsOnlineApplicant As Boolean
+            Public Property IsWalkIn As Boolean
+            ''' <summary>The individual's name.</summary>
+            Public Property Name As String
+            ''' <summary>The page the family's visit goes to next.</summary>
+            Public Property NextNavPageID As Integer
+            Public Property OnlineApplicantStatusID As Integer?
+            Public Property ParentGuardian1Name As String
+            Public Property SpecialNeed As String
+            Public Property WicStaffName As String
         End Class
 
-        Public Property ClinicRoomDetails As List(Of Object)
+        Public Property ClinicRoomDetails As List(Of ClinicRoomDetail)
         Public Property ClinicRoomName As String
 
     End Class
