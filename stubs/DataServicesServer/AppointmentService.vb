@@ -200,4 +200,18 @@ Public Class AppointmentService
             Any(Function(c) c.NutritionEducationClassAttendees.Any(Function(a) a.FamilyID = FamilyID AndAlso a.ctNutritionEducationStatusID <> AppointmentModule.NutritionEducationClassAttendeeStatus.CancelledAttendee))
     End Function
 
+    Public Function GetClinicRoomsByClinicID(ClinicID As Integer) As List(Of ClinicRoom) Implements IAppointmentDataService.GetClinicRoomsByClinicID
+        Return Table(Of ClinicRoom).Where(Function(r) r.ClinicID = ClinicID)
+    End Function
+
+    Public Function GetClinicRoomByID(ID As Integer) As ClinicRoom Implements IAppointmentDataService.GetClinicRoomByID
+        Return Table(Of ClinicRoom).Find(ID)
+    End Function
+
+    Public Function GetClinicRoomsWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of ClinicRoom) Implements IAppointmentDataService.GetClinicRoomsWithDetails
+        Return Table(Of ClinicRoom).Where(Function(r) r.ClinicID = ClinicID).
+            Select(Function(r) New ClinicRoom With {.ID = r.ID, .ClinicID = r.ClinicID, .ClinicRoomName = r.ClinicRoomName,
+                       .ClinicRoomDetails = If(r.ClinicRoomDetails, New List(Of ClinicRoom.ClinicRoomDetail)()).Where(Function(d) d.AppointmentTime >= StartTime AndAlso d.AppointmentTime <= EndTime).ToList()}).ToList()
+    End Function
+
 End Class

@@ -145,6 +145,16 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean
 
+        <OperationContract()>
+        Function GetClinicRoomsByClinicID(ClinicID As Integer) As List(Of ClinicRoom)
+
+        <OperationContract()>
+        Function GetClinicRoomByID(ID As Integer) As ClinicRoom
+
+        ''' <summary>The clinic's rooms, each with the appointments it holds from StartTime to EndTime.</summary>
+        <OperationContract()>
+        Function GetClinicRoomsWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of ClinicRoom)
+
     End Interface
 
 End Namespace

@@ -31,9 +31,23 @@ Namespace Tormevo.Model
             Public Property WicStaffName As String
         End Class
 
+        Public Property ClinicID As Integer
         Public Property ClinicRoomDetails As List(Of ClinicRoomDetail)
         Public Property ClinicRoomName As String
 
+
+        Public Shared Function GetByClinicID(ClinicID As Integer) As List(Of ClinicRoom)
+            Return DataServicesFactory.GetAppointmentDataService().GetClinicRoomsByClinicID(ClinicID)
+        End Function
+
+        Public Shared Function GetClinicRoombyID(ID As Integer) As ClinicRoom
+            Return DataServicesFactory.GetAppointmentDataService().GetClinicRoomByID(ID)
+        End Function
+
+        ''' <summary>The clinic's rooms with the appointments each holds from StartTime to EndTime.</summary>
+        Public Shared Function GetByClinicIDWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of ClinicRoom)
+            Return DataServicesFactory.GetAppointmentDataService().GetClinicRoomsWithDetails(ClinicID, StartTime, EndTime)
+        End Function
     End Class
 
 End Namespace

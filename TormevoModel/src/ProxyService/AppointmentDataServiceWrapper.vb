@@ -160,6 +160,18 @@ Namespace Tormevo.ProxyService
             Return Service.IsNutritionEducationClassScheduledForFamily(FamilyID)
         End Function
 
+        Public Function GetClinicRoomsByClinicID(ClinicID As Integer) As List(Of Model.ClinicRoom) Implements Model.IAppointmentDataService.GetClinicRoomsByClinicID
+            Return Service.GetClinicRoomsByClinicID(ClinicID)
+        End Function
+
+        Public Function GetClinicRoomByID(ID As Integer) As Model.ClinicRoom Implements Model.IAppointmentDataService.GetClinicRoomByID
+            Return Service.GetClinicRoomByID(ID)
+        End Function
+
+        Public Function GetClinicRoomsWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of Model.ClinicRoom) Implements Model.IAppointmentDataService.GetClinicRoomsWithDetails
+            Return Service.GetClinicRoomsWithDetails(ClinicID, StartTime, EndTime)
+        End Function
+
     End Class
 
 End Namespace
