@@ -48,6 +48,73 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
+    ' --- b8 ---
+    Public Function GetStaffEventByID(ID As Integer) As StaffEvent Implements IAppointmentDataService.GetStaffEventByID
+        Return Table(Of StaffEvent).Find(ID)
+    End Function
+
+    ' --- end b8 ---
+    ' b6: food-benefit and M-O operations
+    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay) Implements IAppointmentDataService.GetTemplateApplieds
+        Throw Lacks("MasterCalendarDay data behind GetTemplateApplieds")
+    End Function
+
+    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        Throw Lacks("MasterCalendarDay data behind CheckIfWeCanApplyTemplateOnSelectedDates")
+    End Function
+
+    Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
+        Throw Lacks("MasterCalendarDayClinicHour data behind GetMasterCalendarDayClinicHoursForSelectedDates")
+    End Function
+
+    Public Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic Implements IAppointmentDataService.GetNutritionEducationTopicByID
+        Return Table(Of NutritionEducationTopic).Find(CInt(ID))
+    End Function
+
+    Public Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic) Implements IAppointmentDataService.GetNutritionEducationTopics
+        Throw Lacks("NutritionEducationTopic data behind GetNutritionEducationTopics")
+    End Function
+
+    Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
+        Throw Lacks("NutritionEducationClass data behind SaveOrUpdateNutritionEducationClassAttendee")
+    End Function
+
+    Public Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass Implements IAppointmentDataService.UpdateNutritionEducationClass
+        Throw Lacks("NutritionEducationClass data behind UpdateNutritionEducationClass")
+    End Function
+
+    Public Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean Implements IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
+        Throw Lacks("NutritionEducationClass data behind IsNutritionEducationClassScheduledForFamily")
+    End Function
+
+    Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset))) Implements IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
+        Throw Lacks("MasterCalendarDayAsset data behind GetMasterCalendarDayAssetsForSelectedDates")
+    End Function
+
+    Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
+        Throw Lacks("MasterCalendarSlot data behind GetMasterCalendarSlotsForSelectedDates")
+    End Function
+
+    Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
+        Throw Lacks("NutritionEducationContact store (it is no ModelBase)")
+    End Function
+
+    Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
+        Throw Lacks("NutritionEducationContact data behind GetNutritionEducationContactByIndividualAndDate")
+    End Function
+
+    Public Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm) Implements IAppointmentDataService.GetAllNTEAlgorithms
+        Return Table(Of NTEAlgorithm).All()
+    End Function
+
+    Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer Implements IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
+        Throw Lacks("NutritionEducationContactDetail data behind SaveOrUpdateNutritionEducationContactDetail")
+    End Function
+
+    Public Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider) Implements IAppointmentDataService.GetNutritionEducationProviders
+        Throw Lacks("NutritionalEducationProvider data behind GetNutritionEducationProviders")
+    End Function
+
     ' b7: appointments, clinic hours and calendar operations
     Public Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole Implements IAppointmentDataService.GetGenericStaffRoleByID
         Return Table(Of GenericStaffRole).Find(ID)
@@ -193,11 +260,6 @@ Public Class AppointmentService
         Dim cls As NutritionEducationClass = Table(Of NutritionEducationClass).Find(NutritionEducationClassID)
         If cls IsNot Nothing Then cls.ctNutritionEducationClassModeID = Mode
         Return cls
-    End Function
-
-    Public Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean Implements IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
-        Return Table(Of NutritionEducationClass).Where(Function(c) c.ScheduledDate.Date >= Date.Today AndAlso c.NutritionEducationClassAttendees IsNot Nothing).
-            Any(Function(c) c.NutritionEducationClassAttendees.Any(Function(a) a.FamilyID = FamilyID AndAlso a.ctNutritionEducationStatusID <> AppointmentModule.NutritionEducationClassAttendeeStatus.CancelledAttendee))
     End Function
 
     Public Function GetClinicRoomsByClinicID(ClinicID As Integer) As List(Of ClinicRoom) Implements IAppointmentDataService.GetClinicRoomsByClinicID

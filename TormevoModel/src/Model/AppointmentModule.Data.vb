@@ -101,9 +101,9 @@ Namespace Tormevo.Model
         Public Function CheckIfTemplateNameIsAlreadyExists(Name As String, Type As TemplateType, ClinicID As Integer) As Boolean
             Dim templates As List(Of AppointmentTemplateListItem)
             Select Case Type
-                Case TemplateType.HoursOfOperation, TemplateType.ClinicHoursTemplate
+                Case TemplateType.HoursOfOperation, TemplateType.HoursOfOperationTemplate, TemplateType.ClinicHoursTemplate, TemplateType.ClinicHours
                     templates = GetAllClinicHoursTemplatesList(ClinicID)
-                Case TemplateType.Asset
+                Case TemplateType.Asset, TemplateType.AssetTemplate
                     templates = GetAllAssetTemplatesList(ClinicID)
                 Case Else
                     Throw New NotSupportedException("No template list is kept for " & Type.ToString() & ".")
@@ -114,9 +114,9 @@ Namespace Tormevo.Model
         ''' <summary>The saved template whose audit stamps the template screens show.</summary>
         Public Function GetTemplateAuditDetails(TemplateID As Integer, Type As TemplateType) As ModelBase
             Select Case Type
-                Case TemplateType.HoursOfOperation, TemplateType.ClinicHoursTemplate
+                Case TemplateType.HoursOfOperation, TemplateType.HoursOfOperationTemplate, TemplateType.ClinicHoursTemplate, TemplateType.ClinicHours
                     Return GetClinicHoursTemplateByID(TemplateID)
-                Case TemplateType.Asset
+                Case TemplateType.Asset, TemplateType.AssetTemplate
                     Return GetAssetTemplateByID(TemplateID)
                 Case Else
                     Throw New NotSupportedException("No audit details are kept for " & Type.ToString() & " templates.")

@@ -23,32 +23,32 @@ Namespace Tormevo.Model
         ''' The kinds of template kept by the template screens.
         ''' </summary>
         Public Enum TemplateType
-            <Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperation = 1
-            <Framework.Attributes.StringEnumValue("Clinic Hours Template")> ClinicHoursTemplate = 2
-            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBased = 3
-            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplates = 4
-            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBased = 5
-            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplates = 6
-            <Framework.Attributes.StringEnumValue("Asset Template")> Asset = 7
+            HoursOfOperation = 1
+            ClinicHoursTemplate = 2
+            NumberBased = 3
+            NumberBasedAppointmentTemplates = 4
+            ResourceBased = 5
+            ResourceBasedAppointmentTemplates = 6
+            Asset = 7
             AssetType = 8
-            <Framework.Attributes.StringEnumValue("Non Employee Template")> NEClass = 9
-            <Framework.Attributes.StringEnumValue("Non Working Date")> NonWorkingDate = 10
-            <Framework.Attributes.StringEnumValue("Holiday")> Holiday = 11
-            <Framework.Attributes.StringEnumValue("Non Standard Clinic Hours")> NonStandardClinicHours = 12
-            <Framework.Attributes.StringEnumValue("Working Resource")> WorkingResource = 13
-            <Framework.Attributes.StringEnumValue("Working Order")> WorkingOrder = 14
-            ' The names the template screens use for the kinds above.
-            <Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperationTemplate = HoursOfOperation
-            <Framework.Attributes.StringEnumValue("Clinic Hours Template")> ClinicHours = ClinicHoursTemplate
-            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> Number = NumberBased
-            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumbersTemplate = NumberBased
-            <Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplate = NumberBasedAppointmentTemplates
-            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> Resource = ResourceBased
-            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> DaysTemplate = ResourceBased
-            <Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplate = ResourceBasedAppointmentTemplates
-            <Framework.Attributes.StringEnumValue("Asset Template")> AssetTemplate = Asset
-            <Framework.Attributes.StringEnumValue("Non Employee Template")> NutritionEducationClass = NEClass
-            <Framework.Attributes.StringEnumValue("Non Employee Template")> NonEmployeeTemplate = NEClass
+            NEClass = 9
+            ' The names below carry the text the template import and history lists show and compare.
+            <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = 10
+            <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = 11
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource")> Resource = 12
+            <Tormevo.Framework.Attributes.StringEnumValue("Nutrition Education Class")> NutritionEducationClass = 13
+            <Tormevo.Framework.Attributes.StringEnumValue("Days Template")> DaysTemplate = 14
+            <Tormevo.Framework.Attributes.StringEnumValue("Numbers Template")> NumbersTemplate = 15
+            <Tormevo.Framework.Attributes.StringEnumValue("Asset Template")> AssetTemplate = 16
+            <Tormevo.Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperationTemplate = 17
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Employee Template")> NonEmployeeTemplate = 18
+            <Tormevo.Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBasedAppointmentTemplate = 19
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource Based Appointment Template")> ResourceBasedAppointmentTemplate = 20
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Working Date")> NonWorkingDate = 21
+            <Tormevo.Framework.Attributes.StringEnumValue("Holiday")> Holiday = 22
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Standard Clinic Hours")> NonStandardClinicHours = 23
+            <Tormevo.Framework.Attributes.StringEnumValue("Working Resource")> WorkingResource = 24
+            <Tormevo.Framework.Attributes.StringEnumValue("Working Order")> WorkingOrder = 25
         End Enum
 
         ''' <summary>

@@ -18,5 +18,19 @@ Namespace Tormevo.Model
         Public Property ReopenedByAppUserID As Integer
         Public Property ReopenedDate As Date
         Public Property MonitoringVisitType As Lookup.MonitoringVisitType
+
+        ''' <summary>The comments of the visit's comment thread.</summary>
+        Public Function GetComments() As List(Of Comment)
+            Return DataServicesFactory.GetVendorDataService().GetComments(CommentThreadID.GetValueOrDefault())
+        End Function
+
+        ''' <summary>The vendor violations assessed at the visit.</summary>
+        Public Function GetAssessedVendorViolations() As List(Of VendorViolation)
+            Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations(ID)
+        End Function
+
+        Public Shared Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
+            Return DataServicesFactory.GetVendorDataService().GetMonitoringVisitByID(ID)
+        End Function
     End Class
 End Namespace

@@ -6,8 +6,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property RiskFactorAssignmentTypeID As Integer
+        Public Property RiskFactorAssignmentType As Lookup.RiskFactorAssignmentType
         Public Property RiskCode As RiskCode
         Public Property PriorityLevel As Lookup.PriorityLevel
-        Public Property RiskFactorAssignmentType As Lookup.RiskFactorAssignmentType
     End Class
 End Namespace

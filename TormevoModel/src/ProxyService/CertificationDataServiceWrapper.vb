@@ -39,15 +39,12 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b6: food-benefit and M-O operations
+        Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation
+            Return Service.GetMedicalDocumentation(ActivityId)
+        End Function
+
         ' b7: appointments, clinic hours and calendar operations
-        Public Function GetRiskFactorAssignmentTypes() As List(Of Model.Lookup.RiskFactorAssignmentType) Implements Model.ICertificationDataService.GetRiskFactorAssignmentTypes
-            Return Service.GetRiskFactorAssignmentTypes()
-        End Function
-
-        Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements Model.ICertificationDataService.UpdateRiskCodeAndRiskAssignmentType
-            Return Service.UpdateRiskCodeAndRiskAssignmentType(RiskCodeID, IsHighRisk, IsActive, RiskFactorAssignmentTypeID)
-        End Function
-
         Public Function SaveRiskContact(Contact As Model.RiskContact) As Integer Implements Model.ICertificationDataService.SaveRiskContact
             Return Service.SaveRiskContact(Contact)
         End Function
