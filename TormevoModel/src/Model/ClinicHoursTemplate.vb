@@ -16,6 +16,7 @@ Namespace Tormevo.Model
         Public Property Name As String
 
         Public Sub AddClinicHoursTemplateTimeSlots(TimeSlots As List(Of ClinicHoursTemplateTimeSlot))
+            If ClinicHoursTemplateTimeSlots Is Nothing Then ClinicHoursTemplateTimeSlots = New List(Of ClinicHoursTemplateTimeSlot)()
             ClinicHoursTemplateTimeSlots.AddRange(TimeSlots)
         End Sub
 

@@ -1,0 +1,85 @@
+Public Class AppointmentTests
+    Implements IClassFixture(Of DataServicesFixture)
+
+    Private ReadOnly m_Client As AppointmentClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of AppointmentClient)()
+    End Sub
+
+    <Fact>
+    Public Sub ClinicHoursTemplateKeepsTheSlotsOfItsLastSaveAndItsNameIsTaken()
+        Dim firstSave = m_Client.SaveClinicHoursTemplate(91, "Summer Hours", 2)
+        Dim secondSave = m_Client.SaveClinicHoursTemplate(91, "Summer Hours", 1, firstSave(0))
+
+        Assert.Equal(3, firstSave.Length)
+        Assert.Equal(firstSave(0), secondSave(0))
+        Assert.Equal(1, m_Client.SlotCount(firstSave(0)))
+        Assert.True(m_Client.TemplateNameExists("summer hours", 91))
+        Assert.False(m_Client.TemplateNameExists("summer hours", 92))
+    End Sub
+
+    <Fact>
+    Public Sub CancelledAppointmentsAreNoLongerFutureFamilyAppointments()
+        Dim ids = m_Client.CheckInWalkIns(77, Date.Today.AddDays(3), Date.Today.AddDays(4))
+
+        m_Client.Cancel(ids(0))
+
+        Assert.Equal({ids(1)}, m_Client.FutureAppointmentIDs(77))
+    End Sub
+
+    <Fact>
+    Public Sub CopyValuesToCopiesEveryQueueValueAndMiddleInitialIsOptional()
+        Dim target As New CommunicationQueue
+        Dim source As New CommunicationQueue With {.ID = 5, .FamilyID = 8, .AppointmentID = Nothing, .AutoDialerCallOutcome = "Printed"}
+        target.AppointmentID = 3
+        source.CopyValuesTo(target)
+        Assert.Equal({5, 8}, {target.ID, target.FamilyID.Value})
+        Assert.Null(target.AppointmentID)
+        Assert.Equal("Printed", target.AutoDialerCallOutcome)
+
+        Assert.Equal("Jane Q", New ParentGuardianCareTaker With {.FirstName = "Jane", .MiddleName = "Quinn"}.FirstNameMiddleInitial)
+        Assert.Equal("Jane", New ParentGuardianCareTaker With {.FirstName = "Jane"}.FirstNameMiddleInitial)
+    End Sub
+
+End Class
+
+''' <summary>The appointment calls of the tests, made in the client's domain.</summary>
+Public Class AppointmentClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>Saves a template with that many 9:00-10:00 slots; returns its ID, then the slots' IDs.</summary>
+    Public Function SaveClinicHoursTemplate(ClinicID As Integer, Name As String, SlotCount As Integer, Optional ID As Integer = 0) As Integer()
+        Dim template As New ClinicHoursTemplate With {.ID = ID, .Name = Name, .Clinic = New Clinic With {.ID = ClinicID}}
+        For i = 1 To SlotCount
+            template.ClinicHoursTemplateTimeSlots.Add(New ClinicHoursTemplateTimeSlot With {.StartTime = TimeSpan.FromHours(9), .EndTime = TimeSpan.FromHours(10)})
+        Next
+        Dim slotIDs As New List(Of Integer)
+        Dim templateID As Integer = template.AddOrUpdateClinicHoursTemplate(slotIDs)
+        Return {templateID}.Concat(slotIDs).ToArray()
+    End Function
+
+    Public Function SlotCount(TemplateID As Integer) As Integer
+        Return AppointmentModule.GetClinicHoursTemplateByID(TemplateID).LoadCurrentClinicHoursTemplateTimeSlots().Count
+    End Function
+
+    Public Function TemplateNameExists(Name As String, ClinicID As Integer) As Boolean
+        Return AppointmentModule.CheckIfTemplateNameIsAlreadyExists(Name, AppointmentModule.TemplateType.ClinicHours, ClinicID)
+    End Function
+
+    ''' <summary>Checks in a walk-in appointment of the family on each date; returns their IDs.</summary>
+    Public Function CheckInWalkIns(FamilyID As Integer, ParamArray Dates As Date()) As Integer()
+        Dim appointments = Dates.Select(Function(d) New Appointment With {.FamilyID = FamilyID, .ScheduledDate = d}).ToList()
+        Appointment.CheckInWalkInAppointments(appointments)
+        Return AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {FamilyID}).Select(Function(a) a.ID).ToArray()
+    End Function
+
+    Public Sub Cancel(AppointmentID As Integer)
+        AppointmentModule.CancelAppointment(New List(Of Integer) From {AppointmentID}, 1, True)
+    End Sub
+
+    Public Function FutureAppointmentIDs(FamilyID As Integer) As Integer()
+        Return AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {FamilyID}).Select(Function(a) a.ID).ToArray()
+    End Function
+
+End Class
