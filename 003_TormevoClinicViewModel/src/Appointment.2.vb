@@ -81,7 +81,7 @@ Partial Public Class Appointment
 
     ''' <summary>Links the saved comment thread to the saved appointment.</summary>
     Public Sub AddOrUpdateCommentID(CommentThreadID As Integer)
-        Model.DataServicesFactory.GetAppointmentDataService().UpdateAppointmentCommentThreadID(m_AppointmentModel.ID, CommentThreadID)
+        m_AppointmentModel.AddOrUpdateCommentID(CommentThreadID)
     End Sub
 
     ''' <summary>Only an appointment not cancelled and not yet past can be rescheduled.</summary>

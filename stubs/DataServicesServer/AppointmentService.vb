@@ -276,4 +276,16 @@ Public Class AppointmentService
                        .ClinicRoomDetails = If(r.ClinicRoomDetails, New List(Of ClinicRoom.ClinicRoomDetail)()).Where(Function(d) d.AppointmentTime >= StartTime AndAlso d.AppointmentTime <= EndTime).ToList()}).ToList()
     End Function
 
+    Public Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer) Implements IAppointmentDataService.AddOrUpdateAppointments
+        Dim conflicts As New List(Of Integer)
+        For Each appointment In Appointments
+            Dim candidate As Appointment = appointment
+            Dim overlaps As Boolean = Table(Of Appointment).Where(Function(a) a.ID <> candidate.ID AndAlso Not a.IsCancelled AndAlso a.ClinicID = candidate.ClinicID AndAlso
+                                                                       a.ScheduledDate.Date = candidate.ScheduledDate.Date AndAlso candidate.WICStaffID.HasValue AndAlso Nullable.Equals(a.WICStaffID, candidate.WICStaffID) AndAlso
+                                                                       a.ScheduledStartTime < candidate.ScheduledEndTime AndAlso candidate.ScheduledStartTime < a.ScheduledEndTime).Any()
+            If overlaps Then conflicts.Add(candidate.ID) Else Table(Of Appointment).Save(candidate)
+        Next
+        Return conflicts
+    End Function
+
 End Class

@@ -29,6 +29,13 @@ Public Class AppointmentTests
     End Sub
 
     <Fact>
+    Public Sub AppointmentOverlappingTheSameStaffMembersBookingIsNotSaved()
+        Assert.Empty(m_Client.Book(500, 9, 10))
+        Assert.Equal({501}, m_Client.Book(501, 9.5, 10.5))
+        Assert.Empty(m_Client.Book(502, 10, 11))
+    End Sub
+
+    <Fact>
     Public Sub CopyValuesToCopiesEveryQueueValueAndMiddleInitialIsOptional()
         Dim target As New CommunicationQueue
         Dim source As New CommunicationQueue With {.ID = 5, .FamilyID = 8, .AppointmentID = Nothing, .AutoDialerCallOutcome = "Printed"}
@@ -72,6 +79,13 @@ Public Class AppointmentClient
         Dim appointments = Dates.Select(Function(d) New Appointment With {.FamilyID = FamilyID, .ScheduledDate = d}).ToList()
         Appointment.CheckInWalkInAppointments(appointments)
         Return AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {FamilyID}).Select(Function(a) a.ID).ToArray()
+    End Function
+
+    ''' <summary>Books staff member 4 at clinic 60 tomorrow from the hour to the hour; returns the IDs left unsaved.</summary>
+    Public Function Book(ID As Integer, FromHour As Double, ToHour As Double) As Integer()
+        Dim appointment As New Appointment With {.ID = ID, .ClinicID = 60, .WICStaffID = 4, .ScheduledDate = Date.Today.AddDays(1),
+            .ScheduledStartTime = TimeSpan.FromHours(FromHour), .ScheduledEndTime = TimeSpan.FromHours(ToHour)}
+        Return AppointmentModule.AddOrUpdateAppointments(New List(Of Appointment) From {appointment}, True, True).ToArray()
     End Function
 
     Public Sub Cancel(AppointmentID As Integer)

@@ -202,6 +202,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetClinicRoomsWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of ClinicRoom)
 
+        ''' <summary>Saves the appointments that fit; returns the IDs of those that overlap another booked appointment of the same staff member on the same day, which are left unsaved.</summary>
+        <OperationContract()>
+        Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -40,6 +40,12 @@ Namespace Tormevo.Model
         Public Property WICStaff As WICStaff
         Public Property WICStaffID As Integer?
 
+        ''' <summary>Links the saved comment thread to this saved appointment.</summary>
+        Public Sub AddOrUpdateCommentID(CommentThreadID As Integer)
+            Me.CommentThreadID = CommentThreadID
+            DataServicesFactory.GetAppointmentDataService().UpdateAppointmentCommentThreadID(ID, CommentThreadID)
+        End Sub
+
         ''' <summary>Saves the family's walk-in appointments as walk-ins.</summary>
         Public Shared Sub CheckInWalkInAppointments(Appointments As List(Of Appointment))
             Appointments.ForEach(Sub(_A) _A.IsWalkIn = True)

@@ -57,6 +57,14 @@ Namespace Tormevo.Model
             Return Service.GetPastAppointments(Criteria)
         End Function
 
+        ''' <summary>
+        ''' Saves the appointments; returns the IDs of those left unsaved because they overlap another
+        ''' booked appointment of the same staff member.
+        ''' </summary>
+        Public Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer)
+            Return Service.AddOrUpdateAppointments(Appointments, MarkCalendarSlotsAsAvailable, MarkAssetSlotsAsAvailable)
+        End Function
+
         Public Sub CancelAppointment(AppointmentIDs As List(Of Integer), AppointmentCancelReasonID As Integer, MarkCalendarSlotsAsAvailable As Boolean)
             Service.CancelAppointments(AppointmentIDs, AppointmentCancelReasonID, MarkCalendarSlotsAsAvailable)
         End Sub

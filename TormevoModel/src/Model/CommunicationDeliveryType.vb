@@ -1,11 +1,12 @@
 Namespace Tormevo.Model
 
     ''' <summary>
-    ''' Communication delivery type record, as the view models read it.
+    ''' How a communication is delivered: by e-mail, by post, or printed to be handed over.
     ''' </summary>
-    Public Class CommunicationDeliveryType
-        Inherits ModelBase
-
-    End Class
+    Public Enum CommunicationDeliveryType
+        Email = 1
+        Mail = 2
+        Print = 3
+    End Enum
 
 End Namespace

@@ -235,6 +235,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetClinicRoomsWithDetails(ClinicID, StartTime, EndTime)
         End Function
 
+        Public Function AddOrUpdateAppointments(Appointments As List(Of Model.Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer) Implements Model.IAppointmentDataService.AddOrUpdateAppointments
+            Return Service.AddOrUpdateAppointments(Appointments, MarkCalendarSlotsAsAvailable, MarkAssetSlotsAsAvailable)
+        End Function
+
     End Class
 
 End Namespace
