@@ -172,4 +172,10 @@ Public Class CommonService
         Return Table(Of CommunicationTemplate).Where(Function(t) t.CommunicationTypeID = CommunicationTypeID AndAlso t.ctCommunicationTemplateTypeID = TemplateTypeID).FirstOrDefault()
     End Function
 
+    Public Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType) Implements ICommonDataService.GetPrintLabelTypes
+        SyncLock PrintLabelTypes
+            Return PrintLabelTypes.ToList()
+        End SyncLock
+    End Function
+
 End Class

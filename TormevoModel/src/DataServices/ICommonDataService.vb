@@ -124,6 +124,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate
 
+        ''' <summary>The label sheets labels can be printed on.</summary>
+        <OperationContract()>
+        Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType)
+
     End Interface
 
 End Namespace

@@ -147,6 +147,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCommunicationTemplate(CommunicationTypeID, TemplateTypeID)
         End Function
 
+        Public Function GetPrintLabelTypes() As List(Of Model.Lookup.PrintLabelType) Implements Model.ICommonDataService.GetPrintLabelTypes
+            Return Service.GetPrintLabelTypes()
+        End Function
+
     End Class
 
 End Namespace
