@@ -178,4 +178,8 @@ Public Class CommonService
         End SyncLock
     End Function
 
+    Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType) Implements ICommonDataService.GetCommunicationTypesByClinicID
+        Return Table(Of CommunicationType).Where(Function(t) Not t.ClinicID.HasValue OrElse t.ClinicID.Value = ClinicID)
+    End Function
+
 End Class

@@ -128,6 +128,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType)
 
+        ''' <summary>The clinic's own communication types and those kept for every clinic.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType)
+
     End Interface
 
 End Namespace

@@ -151,6 +151,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetPrintLabelTypes()
         End Function
 
+        Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of Model.CommunicationType) Implements Model.ICommonDataService.GetCommunicationTypesByClinicID
+            Return Service.GetCommunicationTypesByClinicID(ClinicID)
+        End Function
+
     End Class
 
 End Namespace
