@@ -310,4 +310,17 @@ Public Class VendorService
         Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup) Implements IVendorDataService.GetPeerGroups
+        Return Table(Of PeerGroup).Where(Function(g) IncludeInactive OrElse Not g.Inactive)
+    End Function
+
+    Public Function GetPeerGroup(ID As Integer) As PeerGroup Implements IVendorDataService.GetPeerGroup
+        Return Table(Of PeerGroup).Find(ID)
+    End Function
+
+    Public Function DeletePeerGroup(ID As Integer) As Boolean Implements IVendorDataService.DeletePeerGroup
+        Return Table(Of PeerGroup).Remove(ID)
+    End Function
+
 End Class

@@ -177,6 +177,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetComplianceBuyParticipants() As List(Of MockParticipant)
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>The vendor peer groups, the inactive ones too when asked.</summary>
+        <OperationContract()>
+        Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup)
+
+        <OperationContract()>
+        Function GetPeerGroup(ID As Integer) As PeerGroup
+
+        ''' <summary>False when there is no such peer group.</summary>
+        <OperationContract()>
+        Function DeletePeerGroup(ID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -7,5 +7,22 @@ Namespace Tormevo.Model
 
         Public Property Name As String
         Public Property Inactive As Boolean
+
+        ''' <summary>The active peer groups.</summary>
+        Public Shared Function GetAllPeerGroups() As List(Of PeerGroup)
+            Return DataServicesFactory.GetVendorDataservice().GetPeerGroups(False)
+        End Function
+
+        Public Shared Function GetAllPeerGroupsIncludingInactive() As List(Of PeerGroup)
+            Return DataServicesFactory.GetVendorDataservice().GetPeerGroups(True)
+        End Function
+
+        Public Shared Function GetPeerGroup(ID As Integer) As PeerGroup
+            Return DataServicesFactory.GetVendorDataservice().GetPeerGroup(ID)
+        End Function
+
+        Public Sub DeletePeerGroup(Group As PeerGroup)
+            DataServicesFactory.GetVendorDataservice().DeletePeerGroup(Group.ID)
+        End Sub
     End Class
 End Namespace

@@ -233,6 +233,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetComplianceBuyParticipants()
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of Model.PeerGroup) Implements Model.IVendorDataService.GetPeerGroups
+            Return Service.GetPeerGroups(IncludeInactive)
+        End Function
+
+        Public Function GetPeerGroup(ID As Integer) As Model.PeerGroup Implements Model.IVendorDataService.GetPeerGroup
+            Return Service.GetPeerGroup(ID)
+        End Function
+
+        Public Function DeletePeerGroup(ID As Integer) As Boolean Implements Model.IVendorDataService.DeletePeerGroup
+            Return Service.DeletePeerGroup(ID)
+        End Function
+
     End Class
 
 End Namespace
