@@ -38,6 +38,31 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b2: call list criteria and counties
+    Public Function GetCallListCriterias() As List(Of CallListCriteria) Implements ICommonDataService.GetCallListCriterias
+        Return Table(Of CallListCriteria).All()
+    End Function
+
+    Public Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer Implements ICommonDataService.SaveCallListCriteria
+        Return Table(Of CallListCriteria).Save(Criteria)
+    End Function
+
+    Public Function GetCounties() As List(Of County) Implements ICommonDataService.GetCounties
+        Return Table(Of County).All()
+    End Function
+
+    Public Function SaveCommentThread(CommentThread As CommentThread) As Integer Implements ICommonDataService.SaveCommentThread
+        Return Table(Of CommentThread).Save(CommentThread)
+    End Function
+
+    Public Function SaveComments(Comments As List(Of Comment)) As List(Of Integer) Implements ICommonDataService.SaveComments
+        Return Comments.Select(Function(c) Table(Of Comment).Save(c)).ToList()
+    End Function
+
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements ICommonDataService.GetComments
+        Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
+    End Function
+
 
     Private Shared Function MatchingIssues(c As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
         Return Table(Of CustomerServiceIssue).Where(Function(i) (Not c.IssueID.HasValue OrElse i.ID = c.IssueID.Value) AndAlso (c.ShowConfidentialIssues OrElse Not i.IsConfidential) AndAlso

@@ -36,6 +36,39 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
+
+        ' b2: certifications and their terminations
+        <OperationContract()>
+        Function GetCertification(ID As Integer) As Certification
+
+        <OperationContract()>
+        Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Certification)
+
+        <OperationContract()>
+        Function SaveCertification(Certification As Certification) As Integer
+
+        ''' <summary>The termination of that certification; Nothing when it was not ended early.</summary>
+        <OperationContract()>
+        Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination
+
+        <OperationContract()>
+        Function SaveCertificationTermination(Termination As CertificationTermination) As Integer
+
+
+        ' b2: ID card issuances
+        ''' <summary>The ID cards issued to the family (FosterIndividualID Nothing) or to that foster child.</summary>
+        <OperationContract()>
+        Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance)
+
+        <OperationContract()>
+        Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer
+
+        <OperationContract()>
+        Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation)
+
+        <OperationContract()>
+        Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer
+
         ' b6: food-benefit and M-O operations
         <OperationContract()>
         Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation

@@ -26,6 +26,27 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+
+        ' b2: call list criteria and counties
+        <OperationContract()>
+        Function GetCallListCriterias() As List(Of CallListCriteria)
+
+        <OperationContract()>
+        Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer
+
+        <OperationContract()>
+        Function GetCounties() As List(Of County)
+
+        <OperationContract()>
+        Function SaveCommentThread(CommentThread As CommentThread) As Integer
+
+        ''' <summary>Saves the comments; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveComments(Comments As List(Of Comment)) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
         ' --- b8 ---
         ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
         <OperationContract()>

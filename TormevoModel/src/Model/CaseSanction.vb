@@ -13,6 +13,11 @@ Namespace Tormevo.Model
         Public Property TotalClaimAmount As Decimal
         Public Property ctSanctionTermID As Integer
         Public Property ctSanctionTypeID As Integer
+        Public Property CommentThreadID As Integer?
+
+        Public Shared Function Save(CaseSanction As CaseSanction) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseSanction(CaseSanction)
+        End Function
 
     End Class
 

@@ -6,6 +6,15 @@ Namespace Tormevo.Model
     Public Class CorporateBankInfo
         Inherits ModelBase
 
+        Public Property VendorParentID As Integer
+        Public Property BankName As String
+        Public Property BankRoutingNumber As String
+        Public Property BankAccountNumber As String
+
+        Public Shared Sub DeleteCorporateBankInfo(ID As Integer)
+            DataServicesFactory.GetVendorDataservice().DeleteCorporateBankInfo(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -15,12 +15,23 @@ Namespace Tormevo.Model
         Public Property WICCategories As List(Of Lookup.WICCategory)
         Public Property View As String
         Public Property ViewModel As String
+        Public Property Icon As String
+
+        Private m_LinkTextWithAccessKey As String
+
+        ''' <summary>The link text with its access key marked (an underscore before the first letter), as WPF menus show it.</summary>
+        Public Property LinkTextWithAccessKey As String
+            Get
+                If m_LinkTextWithAccessKey IsNot Nothing OrElse String.IsNullOrEmpty(LinkText) OrElse LinkText.Contains("_") Then Return If(m_LinkTextWithAccessKey, LinkText)
+                Return "_" & LinkText
+            End Get
+            Set(value As String)
+                m_LinkTextWithAccessKey = value
+            End Set
+        End Property
+
         Public Shared Function GetNavPages() As IList(Of NavPage)
             Return DataServicesFactory.GetCommonDataService().GetNavPages()
         End Function
-
-        Public Property Icon As Object
-
-        Public Property LinkTextWithAccessKey As Object
     End Class
 End Namespace

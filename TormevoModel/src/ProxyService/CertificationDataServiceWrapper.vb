@@ -39,6 +39,44 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
+        ' b2: certifications and their terminations
+        Public Function GetCertification(ID As Integer) As Model.Certification Implements Model.ICertificationDataService.GetCertification
+            Return Service.GetCertification(ID)
+        End Function
+
+        Public Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Model.Certification) Implements Model.ICertificationDataService.GetCertificationsByIndividualID
+            Return Service.GetCertificationsByIndividualID(IndividualID)
+        End Function
+
+        Public Function SaveCertification(Certification As Model.Certification) As Integer Implements Model.ICertificationDataService.SaveCertification
+            Return Service.SaveCertification(Certification)
+        End Function
+
+        Public Function GetCertificationTermination(CertificationID As Integer) As Model.CertificationTermination Implements Model.ICertificationDataService.GetCertificationTermination
+            Return Service.GetCertificationTermination(CertificationID)
+        End Function
+
+        Public Function SaveCertificationTermination(Termination As Model.CertificationTermination) As Integer Implements Model.ICertificationDataService.SaveCertificationTermination
+            Return Service.SaveCertificationTermination(Termination)
+        End Function
+
+        ' b2: ID card issuances
+        Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of Model.CardIssuance) Implements Model.ICertificationDataService.GetCardIssuances
+            Return Service.GetCardIssuances(FamilyID, FosterIndividualID)
+        End Function
+
+        Public Function SaveCardIssuance(CardIssuance As Model.CardIssuance) As Integer Implements Model.ICertificationDataService.SaveCardIssuance
+            Return Service.SaveCardIssuance(CardIssuance)
+        End Function
+
+        Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of Model.CardDeactivation) Implements Model.ICertificationDataService.GetCardDeactivations
+            Return Service.GetCardDeactivations(FamilyID, FosterIndividualID)
+        End Function
+
+        Public Function SaveCardDeactivation(CardDeactivation As Model.CardDeactivation) As Integer Implements Model.ICertificationDataService.SaveCardDeactivation
+            Return Service.SaveCardDeactivation(CardDeactivation)
+        End Function
+
         ' b6: food-benefit and M-O operations
         Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation
             Return Service.GetMedicalDocumentation(ActivityId)

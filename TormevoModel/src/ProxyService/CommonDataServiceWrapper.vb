@@ -31,6 +31,31 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b2: call list criteria and counties
+        Public Function GetCallListCriterias() As List(Of Model.CallListCriteria) Implements Model.ICommonDataService.GetCallListCriterias
+            Return Service.GetCallListCriterias()
+        End Function
+
+        Public Function SaveCallListCriteria(Criteria As Model.CallListCriteria) As Integer Implements Model.ICommonDataService.SaveCallListCriteria
+            Return Service.SaveCallListCriteria(Criteria)
+        End Function
+
+        Public Function GetCounties() As List(Of Model.County) Implements Model.ICommonDataService.GetCounties
+            Return Service.GetCounties()
+        End Function
+
+        Public Function SaveCommentThread(CommentThread As Model.CommentThread) As Integer Implements Model.ICommonDataService.SaveCommentThread
+            Return Service.SaveCommentThread(CommentThread)
+        End Function
+
+        Public Function SaveComments(Comments As List(Of Model.Comment)) As List(Of Integer) Implements Model.ICommonDataService.SaveComments
+            Return Service.SaveComments(Comments)
+        End Function
+
+        Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.ICommonDataService.GetComments
+            Return Service.GetComments(CommentThreadID)
+        End Function
+
         ' --- b8 ---
         Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup
             Service.RestartBatchProcessGroup(BatchGroupID, FormulaSupplierID)
