@@ -207,4 +207,27 @@ Public Class CommonService
         Return Table(Of CommunicationType).Where(Function(t) Not t.ClinicID.HasValue OrElse t.ClinicID.Value = ClinicID)
     End Function
 
+    Public Function GetCommunicationTemplateByID(ID As Integer) As CommunicationTemplate Implements ICommonDataService.GetCommunicationTemplateByID
+        Return Table(Of CommunicationTemplate).Find(ID)
+    End Function
+
+    Public Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of CommunicationTemplate) Implements ICommonDataService.GetCommunicationTemplatesByTemplateEnumID
+        Return Table(Of CommunicationTemplate).Where(Function(t) t.TemplateEnumID = TemplateEnumID AndAlso t.CommunicationTypeID = CommunicationTypeID)
+    End Function
+
+    Public Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of CommunicationTemplateContent) Implements ICommonDataService.GetCommunicationTemplateContents
+        Return Table(Of CommunicationTemplateContent).Where(Function(c) c.CommunicationTemplateID = CommunicationTemplateID)
+    End Function
+
+    Public Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer Implements ICommonDataService.AddOrUpdateCommunicationTemplate
+        Dim id As Integer = Table(Of CommunicationTemplate).Save(Template)
+        Content.CommunicationTemplateID = id
+        If Content.ID = 0 Then
+            Dim existing = GetCommunicationTemplateContents(id).FirstOrDefault(Function(c) c.lkLanguageReadID = Content.lkLanguageReadID)
+            If existing IsNot Nothing Then Content.ID = existing.ID
+        End If
+        Table(Of CommunicationTemplateContent).Save(Content)
+        Return id
+    End Function
+
 End Class

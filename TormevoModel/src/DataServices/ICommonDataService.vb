@@ -153,6 +153,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType)
 
+        <OperationContract()>
+        Function GetCommunicationTemplateByID(ID As Integer) As CommunicationTemplate
+
+        ''' <summary>The templates of the communication type for that notice, at every level (state, local agency, clinic).</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of CommunicationTemplate)
+
+        ''' <summary>The template's text in each language.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of CommunicationTemplateContent)
+
+        ''' <summary>Saves the template and its text in one language (replacing the text it had in that language); returns the template's ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
+
     End Interface
 
 End Namespace

@@ -180,6 +180,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetCommunicationTypesByClinicID(ClinicID)
         End Function
 
+        Public Function GetCommunicationTemplateByID(ID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplateByID
+            Return Service.GetCommunicationTemplateByID(ID)
+        End Function
+
+        Public Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of Model.CommunicationTemplate) Implements Model.ICommonDataService.GetCommunicationTemplatesByTemplateEnumID
+            Return Service.GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID, CommunicationTypeID)
+        End Function
+
+        Public Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of Model.CommunicationTemplateContent) Implements Model.ICommonDataService.GetCommunicationTemplateContents
+            Return Service.GetCommunicationTemplateContents(CommunicationTemplateID)
+        End Function
+
+        Public Function AddOrUpdateCommunicationTemplate(Template As Model.CommunicationTemplate, Content As Model.CommunicationTemplateContent) As Integer Implements Model.ICommonDataService.AddOrUpdateCommunicationTemplate
+            Return Service.AddOrUpdateCommunicationTemplate(Template, Content)
+        End Function
+
     End Class
 
 End Namespace
