@@ -23,6 +23,14 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property ctApptTypeID As Integer
 
+
+        ''' <summary>Whether the type can be booked; the calendar calls an enabled type active.</summary>
+        Public ReadOnly Property IsActive As Boolean
+            Get
+                Return IsEnabled
+            End Get
+        End Property
+
     End Class
 
 End Namespace
