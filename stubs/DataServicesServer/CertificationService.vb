@@ -107,4 +107,15 @@ Public Class CertificationService
         Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function SaveRiskContact(Contact As RiskContact) As Integer Implements ICertificationDataService.SaveRiskContact
+        Dim id As Integer = Table(Of RiskContact).Save(Contact)
+        If Contact.RiskContactDetails IsNot Nothing Then Contact.RiskContactDetails.ForEach(Sub(d) Table(Of RiskContactDetail).Save(d))
+        Return id
+    End Function
+
+    Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact) Implements ICertificationDataService.GetRiskContactHistory
+        Return Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate).ToList()
+    End Function
+
 End Class

@@ -19,28 +19,52 @@ Namespace Tormevo.Model
         Public Property ActualCapacity As Integer
         Public Property MaximumCapacity As Integer
         Public Property TopicID As Integer
-        Public Shared Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
-            Return DataServicesFactory.GetAppointmentDataService().SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList)
-        End Function
-
-        Public Shared Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass
-            Return DataServicesFactory.GetAppointmentDataService().UpdateNutritionEducationClass(ID, ClassMode)
-        End Function
-
+        Public Property CalendarResourceClassFamilyDetails As List(Of CalendarResourceClassFamilyQuickInfo)
+        ''' <summary>Where the class is held: an asset kept as a location.</summary>
+        Public Property ClassLocation As Asset
         Public Property IsActive As Boolean
+        Public Property NutritionEducationClassAssets As List(Of NutritionEducationClassAsset)
 
-        Public Property CalendarResourceClassFamilyDetails As List(Of Object)'CalendarResourceClassFamilyQuickInfo)
+        Public ReadOnly Property StartTime As Date
+            Get
+                Return ScheduledDate.Date.Add(ScheduledStartTime)
+            End Get
+        End Property
 
-        Public Property NutritionEducationClassAssets As List(Of Object)'NutritionEducationClassAsset)
+        Public ReadOnly Property EndTime As Date
+            Get
+                Return ScheduledDate.Date.Add(ScheduledEndTime)
+            End Get
+        End Property
 
-        Public Property ClassLocation As Object
+        Private Shared ReadOnly Property Service As IAppointmentDataService
+            Get
+                Return DataServicesFactory.GetAppointmentDataService()
+            End Get
+        End Property
 
-        Public Property StartTime As TimeSpan
+        Public Shared Function GetNutritionEducationClass(ID As Integer) As NutritionEducationClass
+            Return Service.GetNutritionEducationClass(ID)
+        End Function
 
-        Public Property EndTime As TimeSpan
+        Public Shared Function SaveOrUpdateNutritionEducationClassAttendee(Attendees As List(Of NutritionEducationClassAttendee)) As Boolean
+            Return Service.SaveNutritionEducationClassAttendees(Attendees)
+        End Function
 
-        Public Shared Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean
-            Return DataServicesFactory.GetAppointmentDataService().IsNutritionEducationClassScheduledForFamily(ID)
+        ''' <summary>
+        ''' Cancels the family's (or only the individual's) attendance in the class, or with class ID 0
+        ''' in every class from today on.
+        ''' </summary>
+        Public Shared Function CancelNutritionEducationClassForFamily(FamilyID As Integer, IndividualID As Integer?, NutritionEducationClassID As Integer) As Boolean
+            Return Service.CancelNutritionEducationClassForFamily(FamilyID, IndividualID, NutritionEducationClassID)
+        End Function
+
+        Public Shared Function UpdateNutritionEducationClass(NutritionEducationClassID As Integer, Mode As AppointmentModule.NutritionEducationClassMode) As NutritionEducationClass
+            Return Service.UpdateNutritionEducationClassMode(NutritionEducationClassID, Mode)
+        End Function
+
+        Public Shared Function IsNutritionEducationClassScheduledForFamily(FamilyID As Integer) As Boolean
+            Return Service.IsNutritionEducationClassScheduledForFamily(FamilyID)
         End Function
     End Class
 End Namespace
