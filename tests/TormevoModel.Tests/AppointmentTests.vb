@@ -1,5 +1,5 @@
+<Collection("DataServices")>
 Public Class AppointmentTests
-    Implements IClassFixture(Of DataServicesFixture)
 
     Private ReadOnly m_Client As AppointmentClient
 
