@@ -362,6 +362,19 @@ Public Class VendorService
         Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
     End Function
 
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup) Implements IVendorDataService.GetPeerGroups
+        Return Table(Of PeerGroup).Where(Function(g) IncludeInactive OrElse Not g.Inactive)
+    End Function
+
+    Public Function GetPeerGroup(ID As Integer) As PeerGroup Implements IVendorDataService.GetPeerGroup
+        Return Table(Of PeerGroup).Find(ID)
+    End Function
+
+    Public Function DeletePeerGroup(ID As Integer) As Boolean Implements IVendorDataService.DeletePeerGroup
+        Return Table(Of PeerGroup).Remove(ID)
+    End Function
+
     ' b1
     Public Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor) Implements IVendorDataService.GetAlertsForVendor
         Return Table(Of AlertVendor).Where(Function(a) a.VendorID = VendorID)

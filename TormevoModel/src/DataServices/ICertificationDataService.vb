@@ -73,6 +73,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>Saves the risk contact with its details; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRiskContact(Contact As RiskContact) As Integer
+
+        ''' <summary>The individual's risk contacts, oldest first.</summary>
+        <OperationContract()>
+        Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
         ' b1
         ''' <summary>The breast pumps issued to the individual.</summary>
         <OperationContract()>

@@ -178,6 +178,42 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAutomatedProcessingTask(Task As AutomatedProcessingTask) As Integer
 
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>Queues (or updates) the communication; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer
+
+        ''' <summary>Saves the queued communication's outcome with the document that was sent.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean
+
+        ''' <summary>The template of the communication type for that way of sending (print, email, text...); Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate
+
+        ''' <summary>The label sheets labels can be printed on.</summary>
+        <OperationContract()>
+        Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType)
+
+        ''' <summary>The clinic's own communication types and those kept for every clinic.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType)
+
+        <OperationContract()>
+        Function GetCommunicationTemplateByID(ID As Integer) As CommunicationTemplate
+
+        ''' <summary>The templates of the communication type for that notice, at every level (state, local agency, clinic).</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of CommunicationTemplate)
+
+        ''' <summary>The template's text in each language.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of CommunicationTemplateContent)
+
+        ''' <summary>Saves the template and its text in one language (replacing the text it had in that language); returns the template's ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
+
     End Interface
 
 End Namespace

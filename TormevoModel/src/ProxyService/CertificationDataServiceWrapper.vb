@@ -82,6 +82,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetMedicalDocumentation(ActivityId)
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function SaveRiskContact(Contact As Model.RiskContact) As Integer Implements Model.ICertificationDataService.SaveRiskContact
+            Return Service.SaveRiskContact(Contact)
+        End Function
+
+        Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of Model.RiskContact) Implements Model.ICertificationDataService.GetRiskContactHistory
+            Return Service.GetRiskContactHistory(IndividualID)
+        End Function
+
         ' b1
         Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of Model.BreastPumpIssuanceContact) Implements Model.ICertificationDataService.GetBreastPumpIssuanceContacts
             Return Service.GetBreastPumpIssuanceContacts(IndividualID)

@@ -180,6 +180,43 @@ Namespace Tormevo.ProxyService
             Return Service.SearchOutreachCampaigns(SearchCriteria)
         End Function
 
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function AddOrUpdateToCommunicationQueue(Queue As Model.CommunicationQueue) As Integer Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueue
+            Return Service.AddOrUpdateToCommunicationQueue(Queue)
+        End Function
+
+        Public Function AddOrUpdateToCommunicationQueueResults(Queue As Model.CommunicationQueue, DocumentXaml As String) As Boolean Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueueResults
+            Return Service.AddOrUpdateToCommunicationQueueResults(Queue, DocumentXaml)
+        End Function
+
+        Public Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplate
+            Return Service.GetCommunicationTemplate(CommunicationTypeID, TemplateTypeID)
+        End Function
+
+        Public Function GetPrintLabelTypes() As List(Of Model.Lookup.PrintLabelType) Implements Model.ICommonDataService.GetPrintLabelTypes
+            Return Service.GetPrintLabelTypes()
+        End Function
+
+        Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of Model.CommunicationType) Implements Model.ICommonDataService.GetCommunicationTypesByClinicID
+            Return Service.GetCommunicationTypesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetCommunicationTemplateByID(ID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplateByID
+            Return Service.GetCommunicationTemplateByID(ID)
+        End Function
+
+        Public Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of Model.CommunicationTemplate) Implements Model.ICommonDataService.GetCommunicationTemplatesByTemplateEnumID
+            Return Service.GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID, CommunicationTypeID)
+        End Function
+
+        Public Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of Model.CommunicationTemplateContent) Implements Model.ICommonDataService.GetCommunicationTemplateContents
+            Return Service.GetCommunicationTemplateContents(CommunicationTemplateID)
+        End Function
+
+        Public Function AddOrUpdateCommunicationTemplate(Template As Model.CommunicationTemplate, Content As Model.CommunicationTemplateContent) As Integer Implements Model.ICommonDataService.AddOrUpdateCommunicationTemplate
+            Return Service.AddOrUpdateCommunicationTemplate(Template, Content)
+        End Function
+
         Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of Model.AppUser) Implements Model.ICommonDataService.GetActiveAppUsersByClinicID
             Return Service.GetActiveAppUsersByClinicID(ClinicID)
         End Function
