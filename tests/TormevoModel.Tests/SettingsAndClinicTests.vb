@@ -1,0 +1,119 @@
+<Collection("DataServices")>
+Public Class SettingsAndClinicTests
+
+    Private ReadOnly m_Client As SettingsClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of SettingsClient)()
+    End Sub
+
+    <Fact>
+    Public Sub SavedSystemConfigurationIsWhatTheServerAnswersNext()
+        Dim saved = m_Client.SaveSystemTitle("WIC of Tormevo")
+        Assert.Equal("WIC of Tormevo", saved.Item1)
+        Assert.True(saved.Item2)
+    End Sub
+
+    <Fact>
+    Public Sub AlgorithmsAreValidatedAndTheirNamesAreUniquePerDomain()
+        Dim message As String = Nothing
+        Assert.False(New Algorithm With {.Name = "Growth"}.Validate(message))
+        Assert.Equal("The calculation needs a formula.", message)
+        Dim id = m_Client.SaveAlgorithm("Growth", Lookup.AlgorithmDomain.Domain.Rebate, "A * 2")
+
+        Assert.True(m_Client.IsDuplicateName(" growth", Lookup.AlgorithmDomain.Domain.Rebate))
+        Assert.False(m_Client.IsDuplicateName("growth", Lookup.AlgorithmDomain.Domain.ClinicAssignment))
+        Assert.Equal("A * 2", m_Client.Formula(id))
+        Assert.Equal("N/A", m_Client.Formula(0))
+    End Sub
+
+    <Fact>
+    Public Sub SavingSanctionedIndividualsReplacesThoseSavedBefore()
+        Assert.Equal({2, 3}, m_Client.SaveSanctionedIndividuals(71, {1, 2}, {2, 3}))
+    End Sub
+
+    <Fact>
+    Public Sub DismissedOrInactiveVendorAlertsAreNotActive()
+        Assert.Equal({"Open"}, m_Client.ActiveAlertTitles(31, {"Open", "Dismissed", "Inactive"}))
+    End Sub
+
+    <Fact>
+    Public Sub BmiIsTakenInTheUnitsMeasuredAndIsZeroWithoutAHeight()
+        Dim weight As New Weight With {.TotalWeightInOunces = 2400, .TotalWeightInKiloGrams = 70}
+        Assert.Equal(25.0D, AnthropometricContact.GetBMI(New Length With {.TotalInches = 65}, weight, True))
+        Assert.Equal(22.9D, AnthropometricContact.GetBMI(New Length With {.TotalCentimeters = 175}, weight, False))
+        Assert.Equal(0D, AnthropometricContact.GetBMI(New Length, weight, False))
+    End Sub
+
+    <Fact>
+    Public Sub AgeCompletesAMonthOnTheDayOfBirthAndAnInfantYearSpansLeapDays()
+        Assert.Equal(0, New Age(#3/15/2023#, #4/14/2023#).AgeInMonths)
+        Assert.Equal(13, New Age(#3/15/2023#, #4/15/2024#).AgeInMonths)
+        Assert.Equal(366, Age.GetDaysInYearToDetermineInfantWicCategory(#3/1/2023#))
+        Assert.Equal(365, Age.GetDaysInYearToDetermineInfantWicCategory(#3/1/2022#))
+    End Sub
+
+    <Fact>
+    Public Sub CleanHealthConditionsAreCopiesOfThoseOfTheTypeAndCategory()
+        Dim original As New Lookup.HealthCondition With {.ID = 1, .HealthConditionTypeID = 1, .WicCategories = New List(Of WicCategory) From {WicCategory.Pregnant}}
+        Dim config As New Configuration With {.HealthConditions = New List(Of Lookup.HealthCondition) From {
+            original, New Lookup.HealthCondition With {.ID = 2, .HealthConditionTypeID = 2}, New Lookup.HealthCondition With {.ID = 3, .HealthConditionTypeID = 1}}}
+
+        Dim copies = config.GetCleanCopyOfHealthConditions(1, WicCategory.Pregnant)
+        copies(0).CommentThreadID = 9
+
+        Assert.Equal({1, 3}, copies.Select(Function(c) c.ID))
+        Assert.Equal({3}, config.GetCleanCopyOfHealthConditions(1, WicCategory.Child).Select(Function(c) c.ID))
+        Assert.Null(original.CommentThreadID)
+    End Sub
+
+    <Fact>
+    Public Sub ClinicAlternateIDLosesTheLeadingAgencyID()
+        Assert.Equal("03", New Clinic With {.AlternateId = 1203, .LocalAgency = New LocalAgency With {.AlternateId = "12"}}.GetClinicAlternateIDByTruncatingLocalAgencyAlternateID())
+        Assert.Equal("1203", New Clinic With {.AlternateId = 1203, .LocalAgency = New LocalAgency With {.AlternateId = "7"}}.GetClinicAlternateIDByTruncatingLocalAgencyAlternateID())
+    End Sub
+
+End Class
+
+''' <summary>The settings, algorithm, sanction and alert calls of the tests, made in the client's domain.</summary>
+Public Class SettingsClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>Saves the title on the current settings; returns the title the server then answers, and whether it stamped the save.</summary>
+    Public Function SaveSystemTitle(Title As String) As Tuple(Of String, Boolean)
+        SystemConfiguration.Current.SystemTitle = Title
+        SystemConfiguration.Current.Save()
+        Dim kept = DataServicesFactory.GetCommonDataservice().GetSystemConfiguration()
+        Return Tuple.Create(kept.SystemTitle, kept.LastUpdatedDate.HasValue)
+    End Function
+
+    Public Function SaveAlgorithm(Name As String, Domain As Lookup.AlgorithmDomain.Domain, Display As String) As Integer
+        Dim algorithm As New Algorithm With {.Name = Name, .ctAlgorithmDomainID = Domain, .AlgorithmDisplay = Display,
+            .AlgorithmStack = New List(Of AlgorithmStack) From {New AlgorithmStack With {.StackOrder = 1}}}
+        algorithm.Save()
+        Return algorithm.ID
+    End Function
+
+    Public Function IsDuplicateName(Name As String, Domain As Lookup.AlgorithmDomain.Domain) As Boolean
+        Return Algorithm.IsDuplicateName(Name, Domain)
+    End Function
+
+    Public Function Formula(ID As Integer) As String
+        Return Algorithm.GetFormula(ID)
+    End Function
+
+    Public Function SaveSanctionedIndividuals(CaseSanctionID As Integer, First As Integer(), Second As Integer()) As Integer()
+        SanctionedIndividual.SaveSanctionedIndividuals(First.ToList(), CaseSanctionID)
+        SanctionedIndividual.SaveSanctionedIndividuals(Second.ToList(), CaseSanctionID)
+        Return SanctionedIndividual.GetSanctionedIndividualIDs(CaseSanctionID).OrderBy(Function(i) i).ToArray()
+    End Function
+
+    ''' <summary>Saves an active alert per title ("Dismissed" dismissed, "Inactive" inactive); returns the active ones' titles.</summary>
+    Public Function ActiveAlertTitles(VendorID As Integer, Titles As String()) As String()
+        For Each title In Titles
+            Call New AlertVendor With {.VendorID = VendorID, .Title = title, .IsActive = title <> "Inactive", .IsDismissed = title = "Dismissed"}.Save()
+        Next
+        Return AlertVendor.GetActiveAlertsforVendor(VendorID).Select(Function(a) a.Title).ToArray()
+    End Function
+
+End Class
