@@ -304,4 +304,12 @@ Public Class AppointmentService
         Next
     End Sub
 
+    Public Function SaveAssetTemplate(Template As AssetTemplate) As Integer Implements IAppointmentDataService.SaveAssetTemplate
+        Return Table(Of AssetTemplate).Save(Template)
+    End Function
+
+    Public Function SaveAsset(Asset As Asset) As Integer Implements IAppointmentDataService.SaveAsset
+        Return Table(Of Asset).Save(Asset)
+    End Function
+
 End Class

@@ -166,4 +166,15 @@ Public Class CertificationService
         Return Table(Of AdjunctProgram).Find(ID)
     End Function
 
+    Public Sub SaveBreastPumpIssuanceQuestions(Questions As List(Of BreastPumpIssuanceQuestion), DeletedAnswerIDs As List(Of Integer)) Implements ICertificationDataService.SaveBreastPumpIssuanceQuestions
+        For Each question In Questions
+            If question.BreastPumpIssuanceQuestionAnswers IsNot Nothing Then
+                For Each answer In question.BreastPumpIssuanceQuestionAnswers.Where(Function(a) DeletedAnswerIDs.Contains(a.ID)).ToList()
+                    question.BreastPumpIssuanceQuestionAnswers.Remove(answer)
+                Next
+            End If
+            Table(Of BreastPumpIssuanceQuestion).Save(question)
+        Next
+    End Sub
+
 End Class

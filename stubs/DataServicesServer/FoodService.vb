@@ -425,4 +425,8 @@ Public Class FoodService
         Return "0000"
     End Function
 
+    Public Function SaveAlternateUnitOfMeasure(UnitOfMeasure As AlternateUnitOfMeasure) As Integer Implements IFoodDataService.SaveAlternateUnitOfMeasure
+        Return Table(Of AlternateUnitOfMeasure).Save(UnitOfMeasure)
+    End Function
+
 End Class

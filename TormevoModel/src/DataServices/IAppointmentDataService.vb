@@ -214,6 +214,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveNavPagesByAppointmentType(AppointmentTypeID As Integer, NavPageIDs As List(Of Integer))
 
+        ''' <summary>Stores the asset template; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAssetTemplate(Template As AssetTemplate) As Integer
+
+        ''' <summary>Stores the asset (room or equipment); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAsset(Asset As Asset) As Integer
+
     End Interface
 
 End Namespace

@@ -118,6 +118,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAdjunctProgram(ID As Integer) As AdjunctProgram
 
+        ''' <summary>Stores the breast pump issuance questions with their answers, less the deleted answers.</summary>
+        <OperationContract()>
+        Sub SaveBreastPumpIssuanceQuestions(Questions As List(Of BreastPumpIssuanceQuestion), DeletedAnswerIDs As List(Of Integer))
+
     End Interface
 
 End Namespace

@@ -335,6 +335,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReprocessEBTFailure(FailureLogID As Integer, MessageTypeID As Integer) As String
 
+        ''' <summary>Stores the alternate unit of measure; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAlternateUnitOfMeasure(UnitOfMeasure As AlternateUnitOfMeasure) As Integer
+
     End Interface
 
 End Namespace

@@ -11,6 +11,11 @@ Namespace Tormevo.Model
         Public Property IsActive As Boolean
         Public Property ctUnitOfMeasureID As Integer
 
+
+        Public Sub Save()
+            ID = DataServicesFactory.GetFoodDataService().SaveAlternateUnitOfMeasure(Me)
+        End Sub
+
     End Class
 
 End Namespace

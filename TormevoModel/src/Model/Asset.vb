@@ -15,6 +15,13 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property StateAgencyID As Integer
 
+
+        ''' <summary>Stores the asset; returns its ID.</summary>
+        Public Function SaveAssetDetails() As Integer
+            ID = DataServicesFactory.GetAppointmentDataService().SaveAsset(Me)
+            Return ID
+        End Function
+
     End Class
 
 End Namespace

@@ -16,6 +16,12 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property TimeSlots As List(Of TimeSlot)
 
+
+        ''' <summary>Stores the template with its time slots and assets.</summary>
+        Public Sub SaveAssetTemplate()
+            ID = DataServicesFactory.GetAppointmentDataService().SaveAssetTemplate(Me)
+        End Sub
+
     End Class
 
 End Namespace

@@ -14,6 +14,12 @@ Namespace Tormevo.Model
         Public Property QuestionTypeID As Integer
         Public Property SortOrder As Integer
 
+
+        ''' <summary>Stores the questions with their answers and deletes the answers removed from them.</summary>
+        Public Shared Sub AddOrUpdateAllBreastPumpIssuanceQuestions(Questions As List(Of BreastPumpIssuanceQuestion), DeletedAnswers As List(Of BreastPumpIssuanceQuestionAnswer))
+            DataServicesFactory.GetCertificationDataService().SaveBreastPumpIssuanceQuestions(Questions, DeletedAnswers.Select(Function(a) a.ID).ToList())
+        End Sub
+
     End Class
 
 End Namespace

@@ -248,6 +248,14 @@ Namespace Tormevo.ProxyService
             Service.SaveNavPagesByAppointmentType(AppointmentTypeID, NavPageIDs)
         End Sub
 
+        Public Function SaveAssetTemplate(Template As Model.AssetTemplate) As Integer Implements Model.IAppointmentDataService.SaveAssetTemplate
+            Return Service.SaveAssetTemplate(Template)
+        End Function
+
+        Public Function SaveAsset(Asset As Model.Asset) As Integer Implements Model.IAppointmentDataService.SaveAsset
+            Return Service.SaveAsset(Asset)
+        End Function
+
     End Class
 
 End Namespace

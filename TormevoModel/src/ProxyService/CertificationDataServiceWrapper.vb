@@ -128,6 +128,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAdjunctProgram(ID)
         End Function
 
+        Public Sub SaveBreastPumpIssuanceQuestions(Questions As List(Of Model.BreastPumpIssuanceQuestion), DeletedAnswerIDs As List(Of Integer)) Implements Model.ICertificationDataService.SaveBreastPumpIssuanceQuestions
+            Service.SaveBreastPumpIssuanceQuestions(Questions, DeletedAnswerIDs)
+        End Sub
+
     End Class
 
 End Namespace

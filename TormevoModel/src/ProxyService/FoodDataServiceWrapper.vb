@@ -385,6 +385,10 @@ Namespace Tormevo.ProxyService
             Return Service.ReprocessEBTFailure(FailureLogID, MessageTypeID)
         End Function
 
+        Public Function SaveAlternateUnitOfMeasure(UnitOfMeasure As Model.AlternateUnitOfMeasure) As Integer Implements Model.IFoodDataService.SaveAlternateUnitOfMeasure
+            Return Service.SaveAlternateUnitOfMeasure(UnitOfMeasure)
+        End Function
+
     End Class
 
 End Namespace
