@@ -292,4 +292,8 @@ Public Class CommonService
         Return Table(Of AutomatedProcessingTask).Save(Task)
     End Function
 
+    Public Function GetBatchProcessGroups() As List(Of BatchProcessGroup) Implements ICommonDataService.GetBatchProcessGroups
+        Return Table(Of BatchProcessGroup).All()
+    End Function
+
 End Class

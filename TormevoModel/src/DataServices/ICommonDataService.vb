@@ -214,6 +214,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
 
+        ''' <summary>The batch groups, each with its system process and the logs its batch processes wrote.</summary>
+        <OperationContract()>
+        Function GetBatchProcessGroups() As List(Of BatchProcessGroup)
+
     End Interface
 
 End Namespace

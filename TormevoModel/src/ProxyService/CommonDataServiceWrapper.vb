@@ -245,6 +245,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAutomatedProcessingTask(Task)
         End Function
 
+        Public Function GetBatchProcessGroups() As List(Of Model.BatchProcessGroup) Implements Model.ICommonDataService.GetBatchProcessGroups
+            Return Service.GetBatchProcessGroups()
+        End Function
+
     End Class
 
 End Namespace
