@@ -177,4 +177,8 @@ Public Class CertificationService
         Next
     End Sub
 
+    Public Function GetApplicationByIndividualID(IndividualID As Integer) As Application Implements ICertificationDataService.GetApplicationByIndividualID
+        Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID).LastOrDefault()
+    End Function
+
 End Class

@@ -122,6 +122,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBreastPumpIssuanceQuestions(Questions As List(Of BreastPumpIssuanceQuestion), DeletedAnswerIDs As List(Of Integer))
 
+        ''' <summary>The individual's latest application; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetApplicationByIndividualID(IndividualID As Integer) As Application
+
     End Interface
 
 End Namespace

@@ -132,6 +132,10 @@ Namespace Tormevo.ProxyService
             Service.SaveBreastPumpIssuanceQuestions(Questions, DeletedAnswerIDs)
         End Sub
 
+        Public Function GetApplicationByIndividualID(IndividualID As Integer) As Model.Application Implements Model.ICertificationDataService.GetApplicationByIndividualID
+            Return Service.GetApplicationByIndividualID(IndividualID)
+        End Function
+
     End Class
 
 End Namespace
