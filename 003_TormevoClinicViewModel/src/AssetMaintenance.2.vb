@@ -375,7 +375,7 @@ Public Class AssetVM
         Get
             ' Both bounds are inclusive. An asset starting today, or ending today, counts as
             ' enabled. An asset with no EndDate stays enabled from its StartDate onward.
-            If Asset.StartDate <= TormevoDate.Today.Date AndAlso (Asset.EndDate Is Nothing OrElse Asset.EndDate >= TormevoDate.Today.Date) Then
+            If Asset.StartDate <= Model.TormevoDate.Today.Date AndAlso (Asset.EndDate Is Nothing OrElse Asset.EndDate >= Model.TormevoDate.Today.Date) Then
                 Return StringTable.Appointment.AssetMaintenance.Status.EnabledStatus
             End If
             Return StringTable.Appointment.AssetMaintenance.Status.DisabledStatus
