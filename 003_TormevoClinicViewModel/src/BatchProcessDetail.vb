@@ -527,26 +527,26 @@ Public Class BatchProcessDetail
 		' Each process flow screen gets a freshly loaded flow group, so it shows the state
 		' after any restart made here.
 		Select Case m_SystemProcess
-			Case Lookup.SystemProcesses.Redemption
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "RedemptionProcessFlow", .ViewModel = New RedemptionProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.Redemption))})
+			Case Model.Lookup.SystemProcesses.Redemption
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "RedemptionProcessFlow", .ViewModel = New RedemptionProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.Redemption))})
 
-			Case Lookup.SystemProcesses.VendorManagement
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "VendorProcessFlow", .ViewModel = New VendorProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.VendorManagement))})
+			Case Model.Lookup.SystemProcesses.VendorManagement
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "VendorProcessFlow", .ViewModel = New VendorProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.VendorManagement))})
 
-			Case Lookup.SystemProcesses.Finance
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "FinanceProcessFlow", .ViewModel = New FinanceProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.Finance))})
+			Case Model.Lookup.SystemProcesses.Finance
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "FinanceProcessFlow", .ViewModel = New FinanceProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.Finance))})
 
-			Case Lookup.SystemProcesses.Clinic
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "ClinicProcessFlow", .ViewModel = New ClinicProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.Clinic))})
+			Case Model.Lookup.SystemProcesses.Clinic
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "ClinicProcessFlow", .ViewModel = New ClinicProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.Clinic))})
 
-			Case Lookup.SystemProcesses.EBT
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "EBTBatchProcess", .ViewModel = New EBTBatchProcess(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.EBT))})
+			Case Model.Lookup.SystemProcesses.EBT
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "EBTBatchProcess", .ViewModel = New EBTBatchProcess(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.EBT))})
 
-			Case Lookup.SystemProcesses.Security
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "SecurityProcessFlow", .ViewModel = New SecurityProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.Security))})
+			Case Model.Lookup.SystemProcesses.Security
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "SecurityProcessFlow", .ViewModel = New SecurityProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.Security))})
 
-			Case Lookup.SystemProcesses.MedicaidBilling
-				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "MedicaidBillingProcessFlow", .ViewModel = New MedicaidBillingProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.MedicaidBilling))})
+			Case Model.Lookup.SystemProcesses.MedicaidBilling
+				EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "MedicaidBillingProcessFlow", .ViewModel = New MedicaidBillingProcessFlow(New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.MedicaidBilling))})
 
 			Case Else
 				' CType from a String compiles only because NavMgrNavigationPayload defines a

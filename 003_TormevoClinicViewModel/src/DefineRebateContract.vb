@@ -496,7 +496,7 @@ Public Class DefineRebateContract
         ' When the supplier has no configuration yet, a new delivery-type configuration is
         ' edited.
         If FtpConfig Is Nothing Then
-            FtpConfig = New FtpConfig() With {.FtpConfigTypeID = Lookup.FtpConfigType.Type.FormulaSupplierDelivery}
+            FtpConfig = New FtpConfig() With {.FtpConfigTypeID = Model.Lookup.FtpConfigTypes.FormulaSupplierDelivery}
         End If
         FileProcessConfigVM = New BatchFileProcessConfig(FtpConfig) With {.AppPermissionCode = SecurityLegacy.SecuredModule.RebateContracts}
         ' The handler is attached while the popup is hidden, before it is shown.

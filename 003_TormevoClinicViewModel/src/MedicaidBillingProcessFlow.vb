@@ -10,7 +10,7 @@ Partial Public Class MedicaidBillingProcessFlow
     ''' m_BatchProcessGroup is assigned before Initialize, which reads it for both connectors.
     ''' </summary>
     Public Sub New(ByVal batchProcessGroup As BatchProcessGroup)
-        MyBase.SystemProcessId = Lookup.SystemProcesses.MedicaidBilling
+        MyBase.SystemProcessId = Model.Lookup.SystemProcesses.MedicaidBilling
         m_BatchProcessGroup = batchProcessGroup
         Initialize()
     End Sub
@@ -38,7 +38,7 @@ Partial Public Class MedicaidBillingProcessFlow
     ''' ones.
     ''' </summary>
     Private Sub Reinitialize()
-        m_BatchProcessGroup = (New BatchProcessGroupFactory()).GetBatchFlowProcessGroup(Lookup.SystemProcesses.MedicaidBilling)
+        m_BatchProcessGroup = (New BatchProcessGroupFactory()).GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.MedicaidBilling)
         Initialize()
         RaisePropertyChanged("MedicaidClaimsConnectorVM", "MedicaidAdviceConnectorVM")
     End Sub

@@ -270,6 +270,14 @@ Public Class NavigationManager
     End Function
 
     Private Sub ShowPage(Page As NavigationObject, AddToHistory As Boolean, OnNavigated As Action, Shell As Shells?)
+        RecordPage(Page, AddToHistory, True, Shell)
+        If OnNavigated IsNot Nothing Then OnNavigated()
+    End Sub
+
+    ''' <summary>
+    ''' Makes Page the current one (in the history when AddToHistory); Publish has the shell show it.
+    ''' </summary>
+    Protected Sub RecordPage(Page As NavigationObject, AddToHistory As Boolean, Publish As Boolean, Optional Shell As Shells? = Nothing)
         SyncLock m_SyncLock
             Dim Leaving = CurrentPage
             If Leaving IsNot Nothing Then Leaving.OutTime = Model.TormevoDateTime.Now
@@ -280,8 +288,7 @@ Public Class NavigationManager
                 m_HistoryIndex = m_History.Count - 1
             End If
         End SyncLock
-        EventAggregatorservice.EventService.GetEvent(Of Events.NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
-        If OnNavigated IsNot Nothing Then OnNavigated()
+        If Publish Then EventAggregatorservice.EventService.GetEvent(Of Events.NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
     End Sub
 
     Protected Sub StartAsynchronousTasksOnNonUIThread(Work As Action)

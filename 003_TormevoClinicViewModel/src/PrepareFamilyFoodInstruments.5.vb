@@ -207,7 +207,7 @@ Partial Public Class PrepareFamilyFoodInstruments
 
         If Not HideNoBenefitsPopup AndAlso m_PromptForSignature Then
             MessageBoxVM.Show(NoBenefitsMessage,
-                              Global.StringTable.Food.FoodInstrument.ValidationErrorMessages.NoEBTTransactionsToPrintTitle,
+                              StringTable.Food.FoodInstrument.ValidationErrorMessages.NoEBTTransactionsToPrintTitle,
                               MessageBoxButton.OK, MessageBoxImage.Exclamation, Nothing)
         End If
 

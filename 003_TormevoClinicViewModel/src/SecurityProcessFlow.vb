@@ -15,7 +15,7 @@ Public Class SecurityProcessFlow
     ''' every job.
     ''' </summary>
     Public Sub New(ByVal batchProcessGroup As BatchProcessGroup)
-        MyBase.SystemProcessId = Lookup.SystemProcesses.SecurityProcess
+        MyBase.SystemProcessId = Model.Lookup.SystemProcesses.SecurityProcess
         m_BatchProcessGroup = batchProcessGroup
         Initialize()
     End Sub

@@ -1,6 +1,11 @@
 ''' <summary>
-''' Map of one table of the FNS-798 report: which data fills which cell.
+''' Map of one table of the FNS-798 report: which data fills which cell. The rules themselves are
+''' kept by Tormevo.Framework.TableMap; this name lets the screens build it without importing 001.
 ''' </summary>
 Public Class TableMap
-    Inherits ViewModelBase
+    Inherits Tormevo.Framework.TableMap
+
+    Public Sub New(ByVal id As Integer)
+        MyBase.New(id)
+    End Sub
 End Class

@@ -402,7 +402,7 @@ Public Class VendorGeographicAreas
 
         If String.Equals(propertyName, "GeographicAreaUnit") Then
             If Not m_IsCounty AndAlso Not m_IsZipcode Then
-                AddValidationError("GeographicAreaUnit", Global.StringTable.VendorGeographicAreas.ValidationErrorMessages.GeographicAreaUnit, MessageType.Erratum)
+                AddValidationError("GeographicAreaUnit", StringTable.VendorGeographicAreas.ValidationErrorMessages.GeographicAreaUnit, MessageType.Erratum)
             End If
 
         End If

@@ -13,7 +13,7 @@ Public Class VendorProcessFlow
 #Region " Ctor"
 
     Public Sub New(ByVal batchProcessGroup As BatchProcessGroup)
-        SystemProcessId = Lookup.SystemProcesses.VendorProcessFlow
+        SystemProcessId = Model.Lookup.SystemProcesses.VendorProcessFlow
         m_BatchProcessGroup = batchProcessGroup
 
         ' Determine state to control pipe connecters in the view
@@ -79,7 +79,7 @@ Public Class VendorProcessFlow
         'Define and initialize the navigation payload state object.
         Dim state As New Events.NavMgrNavigationPayload With {
                                                               .View = "BatchProcessDetail",
-                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Model.Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
+                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.SingleProcess, CType(o, Model.Lookup.BatchGroups), Model.Lookup.SystemProcesses.VendorProcessFlow)
                                                               }
 
         'Publish the event and state to the Navigation Manager.
@@ -97,7 +97,7 @@ Public Class VendorProcessFlow
         'Define and initialize the navigation payload state object.
         Dim state As New Events.NavMgrNavigationPayload With {
                                                               .View = "BatchProcessDetail",
-                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.FileProcess, CType(o, Model.Lookup.BatchGroups), Lookup.SystemProcesses.VendorProcessFlow)
+                                                              .ViewModel = New BatchProcessDetail(BatchProcessDetail.BatchType.FileProcess, CType(o, Model.Lookup.BatchGroups), Model.Lookup.SystemProcesses.VendorProcessFlow)
                                                               }
 
         'Publish the event and state to the Navigation Manager.
@@ -131,7 +131,7 @@ Public Class VendorProcessFlow
     Private Sub Reinitialize()
         ' Reload the group before Initialize, because Initialize builds every picture from
         ' m_BatchProcessGroup and would otherwise show the pre-restart state.
-        m_BatchProcessGroup = New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Lookup.SystemProcesses.VendorProcessFlow)
+        m_BatchProcessGroup = New BatchProcessGroupFactory().GetBatchFlowProcessGroup(Model.Lookup.SystemProcesses.VendorProcessFlow)
         Initialize()
 
         ' Initialize replaced every picture object, so bindings must be told to re-read them.

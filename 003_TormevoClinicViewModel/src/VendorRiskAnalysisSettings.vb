@@ -1701,271 +1701,271 @@ Public Class VendorRiskAnalysisSettings
     Private Function ValidateCheck() As Boolean
         If LowVarianceInPriceActive Then
             If Not LowVarianceInPriceThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVarianceInPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVarianceInPriceName), MessageType.Erratum)
             End If
             If Not LowVarianceInPriceWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVarianceInPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVarianceInPriceName), MessageType.Erratum)
             End If
         End If
 
         If LowVarianceComparedToMaxPriceActive Then
             If Not LowVarianceComparedToMaxPriceThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVarianceComparedToMaximumName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVarianceComparedToMaximumName), MessageType.Erratum)
             End If
             If Not LowVarianceComparedToMaxPriceWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVarianceComparedToMaximumName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVarianceComparedToMaximumName), MessageType.Erratum)
             End If
         End If
 
         If HighPercentAtSamePriceActive Then
             If Not HighPercentAtSamePriceThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentAtSamePriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentAtSamePriceName), MessageType.Erratum)
             End If
             If Not HighPercentAtSamePriceWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentAtSamePriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentAtSamePriceName), MessageType.Erratum)
             End If
         End If
 
         If HighVarianceInFormulaPriceActive Then
             If Not HighVarianceInFormulaPriceThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighVarianceInFormulaPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighVarianceInFormulaPriceName), MessageType.Erratum)
             End If
             If Not HighVarianceInFormulaPriceWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighVarianceInFormulaPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighVarianceInFormulaPriceName), MessageType.Erratum)
             End If
         End If
 
         If HighAverageinPeerGroupActive Then
             If Not HighAverageinPeerGroupThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighAveragePriceInPeerGroupName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighAveragePriceInPeerGroupName), MessageType.Erratum)
             End If
             If Not HighAverageinPeerGroupWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighAveragePriceInPeerGroupName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighAveragePriceInPeerGroupName), MessageType.Erratum)
             End If
         End If
 
         If HighAverageComparedToMARActive Then
             If Not HighAverageComparedToMARThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighAveragePriceComparedToMARName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighAveragePriceComparedToMARName), MessageType.Erratum)
             End If
             If Not HighAverageComparedToMARWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighAveragePriceComparedToMARName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighAveragePriceComparedToMARName), MessageType.Erratum)
             End If
         End If
 
         If RedeemedPriceHigherThanListPriceActive Then
             If Not RedeemedPriceHigherThanListPriceThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.RedeemedPriceHigherThanListPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.RedeemedPriceHigherThanListPriceName), MessageType.Erratum)
             End If
             If Not RedeemedPriceHigherThanListPriceWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.RedeemedPriceHigherThanListPriceName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.RedeemedPriceHigherThanListPriceName), MessageType.Erratum)
             End If
         End If
 
         If HighPercentOfHighPricedChecksActive Then
             If Not HighPercentOfHighPricedChecksThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfHighPricedchecksName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfHighPricedchecksName), MessageType.Erratum)
             End If
             If Not HighPercentOfHighPricedChecksWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfHighPricedchecksName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfHighPricedchecksName), MessageType.Erratum)
             End If
         End If
 
         If HighVolumeOfWICBusinessActive Then
             If Not HighVolumeOfWICBusinessThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighVolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighVolumeOfWICBusinessName), MessageType.Erratum)
             End If
             If Not HighVolumeOfWICBusinessWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighVolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighVolumeOfWICBusinessName), MessageType.Erratum)
             End If
         End If
 
         If LowVolumeOfWICBusinessActive Then
             If Not LowVolumeOfWICBusinessThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.LowVolumeOfWICBusinessName), MessageType.Erratum)
             End If
             If Not LowVolumeOfWICBusinessWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.LowVolumeOfWICBusinessName), MessageType.Erratum)
             End If
         End If
 
         If VolumeOfWICBusinessActive Then
             If Not VolumeOfWICBusinessThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.VolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.VolumeOfWICBusinessName), MessageType.Erratum)
             End If
             If Not VolumeOfWICBusinessWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.VolumeOfWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.VolumeOfWICBusinessName), MessageType.Erratum)
             End If
         End If
 
         If InappropriateVolumeChangeActive Then
             If Not InappropriateVolumeChangeThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.InappropiateVolumeChangeName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.InappropiateVolumeChangeName), MessageType.Erratum)
             End If
             If Not InappropriateVolumeChangeWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.InappropiateVolumeChangeName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.InappropiateVolumeChangeName), MessageType.Erratum)
             End If
         End If
 
         If HighIncreaseInVolumeOverTimeActive Then
             If Not HighIncreaseInVolumeOverTimeThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighIncreaseInVolumeOverTimeName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighIncreaseInVolumeOverTimeName), MessageType.Erratum)
             End If
             If Not HighIncreaseInVolumeOverTimeWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighIncreaseInVolumeOverTimeName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighIncreaseInVolumeOverTimeName), MessageType.Erratum)
             End If
         End If
 
         If HighPercentOfGeographicAreasWICBusinessActive Then
             If Not HighPercentOfGeographicAreasWICBusinessThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfGeographicAreaWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfGeographicAreaWICBusinessName), MessageType.Erratum)
             End If
             If Not HighPercentOfGeographicAreasWICBusinessWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfGeographicAreaWICBusinessName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfGeographicAreaWICBusinessName), MessageType.Erratum)
             End If
         End If
 
         If HighWICToTotalSalesRatioActive Then
             If Not HighWICToTotalSalesRatioThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICToTotalSalesRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICToTotalSalesRatioName), MessageType.Erratum)
             End If
             If Not HighWICToTotalSalesRatioWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICToTotalSalesRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICToTotalSalesRatioName), MessageType.Erratum)
             End If
         End If
 
         If HighWICToSNAPRatioActive Then
             If Not HighWICToSNAPRatioThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICToSNAPRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICToSNAPRatioName), MessageType.Erratum)
             End If
             If Not HighWICToSNAPRatioWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICToSNAPRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICToSNAPRatioName), MessageType.Erratum)
             End If
         End If
 
         If HighWICPlusSNAPToTotalSalesRatioActive Then
             If Not HighWICPlusSNAPToTotalSalesRatioThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICPlusSNAPToTotalSalesRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighWICPlusSNAPToTotalSalesRatioName), MessageType.Erratum)
             End If
             If Not HighWICPlusSNAPToTotalSalesRatioWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICPlusSNAPToTotalSalesRatioName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighWICPlusSNAPToTotalSalesRatioName), MessageType.Erratum)
             End If
         End If
 
         If MultipleParticipantComplaintsActive Then
             If Not MultipleParticipantComplaintsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MultipleParticipantComplaintsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MultipleParticipantComplaintsName), MessageType.Erratum)
             End If
             If Not MultipleParticipantComplaintsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MultipleParticipantComplaintsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MultipleParticipantComplaintsName), MessageType.Erratum)
             End If
         End If
 
         If CountOfSalesOutsideServiceAreaActive Then
             If Not CountOfSalesOutsideServiceAreaThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.CountOfSalesOutsideServiceAreaName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.CountOfSalesOutsideServiceAreaName), MessageType.Erratum)
             End If
             If Not CountOfSalesOutsideServiceAreaWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.CountOfSalesOutsideServiceAreaName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.CountOfSalesOutsideServiceAreaName), MessageType.Erratum)
             End If
         End If
 
         If TotalSalesOutsideServiceAreaActive Then
             If Not TotalSalesOutsideServiceAreaThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.TotalSalesOutsideServiceAreaName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.TotalSalesOutsideServiceAreaName), MessageType.Erratum)
             End If
             If Not TotalSalesOutsideServiceAreaWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.TotalSalesOutsideServiceAreaName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.TotalSalesOutsideServiceAreaName), MessageType.Erratum)
             End If
         End If
 
         If HighHealthRiskRedemptionActive Then
             If Not HighHealthRiskRedemptionThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighHealthRiskRedemptionName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighHealthRiskRedemptionName), MessageType.Erratum)
             End If
             If Not HighHealthRiskRedemptionWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighHealthRiskRedemptionName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighHealthRiskRedemptionName), MessageType.Erratum)
             End If
         End If
 
         If ConsecutiveCheckNumbersActive Then
             If Not ConsecutiveCheckNumbersThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.ConsecutiveCheckNumbersName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.ConsecutiveCheckNumbersName), MessageType.Erratum)
             End If
             If Not ConsecutiveCheckNumbersWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.ConsecutiveCheckNumbersName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.ConsecutiveCheckNumbersName), MessageType.Erratum)
             End If
         End If
 
         If HighPercentOfManualFoodInstrumentsActive Then
             If Not HighPercentOfManualFoodInstrumentsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfManualFoodInstrumentsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighPercentOfManualFoodInstrumentsName), MessageType.Erratum)
             End If
             If Not HighPercentOfManualFoodInstrumentsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfManualFoodInstrumentsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighPercentOfManualFoodInstrumentsName), MessageType.Erratum)
             End If
         End If
 
         If ExcessiveNumberOfCheckErrosActive Then
             If Not ExcessiveNumberOfCheckErrosThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.ExcessiveNumberOfCheckErrorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.ExcessiveNumberOfCheckErrorsName), MessageType.Erratum)
             End If
             If Not ExcessiveNumberOfCheckErrosWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.ExcessiveNumberOfCheckErrorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.ExcessiveNumberOfCheckErrorsName), MessageType.Erratum)
             End If
         End If
 
         If VendorWithSanctionsActive Then
             If Not VendorWithSanctionsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.VendorWithSanctionsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.VendorWithSanctionsName), MessageType.Erratum)
             End If
             If Not VendorWithSanctionsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.VendorWithSanctionsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.VendorWithSanctionsName), MessageType.Erratum)
             End If
         End If
 
         If RecordedInvestigationsActive Then
             If Not RecordedInvestigationsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.RecordedInvestigationsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.RecordedInvestigationsName), MessageType.Erratum)
             End If
             If Not RecordedInvestigationsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.RecordedInvestigationsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.RecordedInvestigationsName), MessageType.Erratum)
             End If
         End If
 
         If AssociationsWithKnownViolatorsActive Then
             If Not AssociationsWithKnownViolatorsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.AssociationsWithKnownViolatorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.AssociationsWithKnownViolatorsName), MessageType.Erratum)
             End If
             If Not AssociationsWithKnownViolatorsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.AssociationsWithKnownViolatorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.AssociationsWithKnownViolatorsName), MessageType.Erratum)
             End If
         End If
 
         If OwnershipsWithKnownViolatorsActive Then
             If Not OwnershipsWithKnownViolatorsThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.OwnershipsWithKnownViolatorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.OwnershipsWithKnownViolatorsName), MessageType.Erratum)
             End If
             If Not OwnershipsWithKnownViolatorsWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.OwnershipsWithKnownViolatorsName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.OwnershipsWithKnownViolatorsName), MessageType.Erratum)
             End If
         End If
 
         If OccurencesWithInsufficientInventoryActive Then
             If Not OccurencesWithInsufficientInventoryThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.OccurencesWithInsufficientInventoryName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.OccurencesWithInsufficientInventoryName), MessageType.Erratum)
             End If
             If Not OccurencesWithInsufficientInventoryWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.OccurencesWithInsufficientInventoryName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.OccurencesWithInsufficientInventoryName), MessageType.Erratum)
             End If
         End If
 
         If NewVendorActive Then
             If Not NewVendorThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.NewVendorName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.NewVendorName), MessageType.Erratum)
             End If
             If Not NewVendorWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.NewVendorName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.NewVendorName), MessageType.Erratum)
             End If
         End If
 
@@ -1973,47 +1973,47 @@ Public Class VendorRiskAnalysisSettings
         If Not RandomlySelectedThreshold.HasValue Then
             ' The random-selection entries are required whether or not RandomlySelectedActive
             ' is set. Their messages use a fixed label instead of a name from SettingsModel.
-            AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, "Minimum Percent of Audits"), MessageType.Erratum)
+            AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, "Minimum Percent of Audits"), MessageType.Erratum)
         ElseIf Not (Decimal.Zero <= RandomlySelectedThreshold.Value AndAlso RandomlySelectedThreshold.Value <= 100) Then
-            AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdBetween, "Minimum Percent of Audits"), MessageType.Erratum)
+            AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdBetween, "Minimum Percent of Audits"), MessageType.Erratum)
         End If
         ' Because this weight mirrors TotalRiskScoreThreshold, a blank total risk score
         ' threshold produces this error and the one further down together.
         If Not RandomlySelectedWeight.HasValue Then
-            AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, "Minimum Percent of Audits"), MessageType.Erratum)
+            AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, "Minimum Percent of Audits"), MessageType.Erratum)
         End If
 
         If MonitorVisitIssuesActive Then
             If Not MonitorVisitIssuesThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MonitoringVisitIssuesName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MonitoringVisitIssuesName), MessageType.Erratum)
             End If
             If Not MonitorVisitIssuesWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MonitoringVisitIssuesName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MonitoringVisitIssuesName), MessageType.Erratum)
             End If
         End If
 
         If HighShelfPricesInPeerGroupActive Then
             If Not HighShelfPricesInPeerGroupThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighShelfPricesInPeerGroupName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.HighShelfPricesInPeerGroupName), MessageType.Erratum)
             End If
             If Not HighShelfPricesInPeerGroupWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighShelfPricesInPeerGroupName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.HighShelfPricesInPeerGroupName), MessageType.Erratum)
             End If
         End If
 
         If MissedTrainingActive Then
             If Not MissedTrainingThreshold.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MissedTrainingName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.MissedTrainingName), MessageType.Erratum)
             End If
             If Not MissedTrainingWeight.HasValue Then
-                AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MissedTrainingName), MessageType.Erratum)
+                AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingWeightRequired, SettingsModel.MissedTrainingName), MessageType.Erratum)
             End If
         End If
 
         ' Required regardless of any indicator flag. Leaving it blank also empties
         ' RandomlySelectedWeight, which triggers the weight error above as well.
         If Not TotalRiskScoreThreshold.HasValue Then
-            AddValidationError("RiskSettings", String.Format(Global.StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.TotalHighRiskAssessmentName), MessageType.Erratum)
+            AddValidationError("RiskSettings", String.Format(StringTable.Vendor.ValidationErrorMessages.RiskSettingThresholdRequired, SettingsModel.TotalHighRiskAssessmentName), MessageType.Erratum)
         End If
 
         ' This counts every entry in ValidationErrors, including any not added in this method.

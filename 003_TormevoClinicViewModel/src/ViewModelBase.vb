@@ -766,6 +766,10 @@ Public Class ViewModelBase
         EventService.GetEvent(Of SetContentPageIsDirtyEvent).Publish(value)
     End Sub
 
+    Protected Sub SetPageDirty(ByVal value As Boolean)
+        PageIsDirty = value
+    End Sub
+
 #End Region
 
 

@@ -16,5 +16,6 @@ Namespace Tormevo.Model.Lookup
         MedImpactEDI
         Avelis
         LeaderDrugsOutput
+        FormulaSupplierDelivery
     End Enum
 End Namespace
