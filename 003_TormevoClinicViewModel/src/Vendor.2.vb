@@ -334,9 +334,9 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
     Public Sub GetAllGrocerySupplier()
         GrocerySuppliers.Clear()
         GrocerySuppliers = New ObservableCollection(Of GrocerySupplierVM)
-        Dim GrocerySuppliersModel As List(Of GrocerySupplier) = GrocerySupplier.GetAllGrocerySuppliers().ToList()
-        Dim DefaultGrocerySupplier As GrocerySupplier = Nothing
-        For Each FGrocerySupplier As GrocerySupplier In GrocerySuppliersModel
+        Dim GrocerySuppliersModel As List(Of Model.GrocerySupplier) = Model.GrocerySupplier.GetAllGrocerySuppliers().ToList()
+        Dim DefaultGrocerySupplier As Model.GrocerySupplier = Nothing
+        For Each FGrocerySupplier As Model.GrocerySupplier In GrocerySuppliersModel
             Dim GrocerySupplierVM = New GrocerySupplierVM()
             GrocerySupplierVM.ID = FGrocerySupplier.ID
             GrocerySupplierVM.DisplayName = FGrocerySupplier.Name

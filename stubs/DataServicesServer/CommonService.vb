@@ -38,4 +38,31 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b4: stored files of scanned documents and signatures
+    ''' <summary>Files kept by file name (case-insensitive).</summary>
+    Private Shared ReadOnly StoredFiles As New System.Collections.Concurrent.ConcurrentDictionary(Of String, Byte())(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The IDs of each staff event's scanned documents.</summary>
+    Private Shared ReadOnly StaffEventDocuments As New System.Collections.Concurrent.ConcurrentDictionary(Of Integer, List(Of Integer))
+
+    Public Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean Implements ICommonDataService.SaveStoredFile
+        StoredFiles(FileName) = Content
+        Return True
+    End Function
+
+    Public Function GetStoredFile(FileName As String) As Byte() Implements ICommonDataService.GetStoredFile
+        Dim Content As Byte() = Nothing
+        StoredFiles.TryGetValue(FileName, Content)
+        Return Content
+    End Function
+
+    Public Function SaveStaffEventScannedDocuments(StaffEventID As Integer, Documents As List(Of ScannedDocument)) As Boolean Implements ICommonDataService.SaveStaffEventScannedDocuments
+        If Documents Is Nothing Then Return False
+        For Each d In Documents
+            Table(Of ScannedDocument).Save(d)
+        Next
+        StaffEventDocuments(StaffEventID) = Documents.Select(Function(d) d.ID).ToList()
+        Return True
+    End Function
+
 End Class

@@ -103,4 +103,24 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+    ' b4: formula and grocery suppliers
+
+    Public Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier Implements IVendorDataService.GetFormulaSupplierByID
+        Return Table(Of FormulaSupplier).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateFormulaSupplier(Supplier As FormulaSupplier) As FormulaSupplier Implements IVendorDataService.InsertOrUpdateFormulaSupplier
+        Table(Of FormulaSupplier).Save(Supplier)
+        Return Supplier
+    End Function
+
+    Public Function GetGrocerySupplierByID(ID As Integer) As GrocerySupplier Implements IVendorDataService.GetGrocerySupplierByID
+        Return Table(Of GrocerySupplier).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier Implements IVendorDataService.InsertOrUpdateGrocerySupplier
+        Table(Of GrocerySupplier).Save(Supplier)
+        Return Supplier
+    End Function
+
 End Class

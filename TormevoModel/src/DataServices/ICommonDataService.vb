@@ -26,6 +26,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+        ' b4: stored files of scanned documents and signatures
+        ''' <summary>Keeps the file under its name, replacing one of the same name.</summary>
+        <OperationContract()>
+        Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean
+
+        ''' <summary>The content of the file of that name; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetStoredFile(FileName As String) As Byte()
+
+        ''' <summary>Saves the documents and keeps them as the staff event's document list.</summary>
+        <OperationContract()>
+        Function SaveStaffEventScannedDocuments(StaffEventID As Integer, Documents As List(Of ScannedDocument)) As Boolean
+
     End Interface
 
 End Namespace

@@ -59,6 +59,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+        ' b4: formula and grocery suppliers
+        ''' <summary>The supplier of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier
+
+        ''' <summary>Saves the supplier (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateFormulaSupplier(Supplier As FormulaSupplier) As FormulaSupplier
+
+        ''' <summary>The supplier of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetGrocerySupplierByID(ID As Integer) As GrocerySupplier
+
+        ''' <summary>Saves the supplier (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier
+
     End Interface
 
 End Namespace

@@ -4,6 +4,7 @@ Namespace Tormevo.Model.Lookup
     ''' FICreationStatus code table). 1 is created but not yet issued.
     ''' </summary>
     Public Enum FICreationStatusEnum
+        Created = 1
         Issued = 2
     End Enum
 End Namespace

@@ -18,6 +18,10 @@ Namespace Tormevo.Model
         Public Property ObligationAmount As Decimal?
         Public Property SerialNumber As Object
 
+        Public Property IssuedDate As Date?
+        Public Property PrintDate As Date?
+        ''' <summary>The name printed on the booklet (the family's first parent or guardian).</summary>
+        Public Property PrintName As String
     End Class
 
 End Namespace

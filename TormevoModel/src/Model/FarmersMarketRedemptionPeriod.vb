@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     Public Class FarmersMarketRedemptionPeriod
         Inherits ModelBase
 
+        Public Property RedemptionPeriodStartDate As Date
+        Public Property RedemptionPeriodEndDate As Date
     End Class
 
 End Namespace

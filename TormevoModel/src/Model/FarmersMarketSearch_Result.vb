@@ -12,6 +12,12 @@ Namespace Tormevo.Model
         Public Property FarmerStamp As String
         Public Property FarmerStatus As String
 
+        Public Property MarketID As Integer
+        Public Property MarketStamp As String
+        Public Property MarketName As String
+        Public Property MarketStatus As Boolean
+        Public Property MarketContractBegin As Date
+        Public Property MarketContractEnd As Date
     End Class
 
 End Namespace

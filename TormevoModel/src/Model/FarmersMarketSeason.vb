@@ -9,6 +9,8 @@ Namespace Tormevo.Model
         Public Property FarmersMarketRedemptionPeriods As List(Of FarmersMarketRedemptionPeriod)
         Public Property MaximumFundingLevel As Integer
 
+        Public Property SeasonStartDate As Date
+        Public Property SeasonEndDate As Date
     End Class
 
 End Namespace

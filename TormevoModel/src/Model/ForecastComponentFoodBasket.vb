@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property EndDate As Date
-        Public Property ForecastComponent As Object
+        Public Property ForecastComponent As ForecastComponent
         Public Property Name As String
         Public Property StartDate As Date
 

@@ -10,6 +10,8 @@ Namespace Tormevo.Model
         Public Property ForecastComponentFoodCategoryInflations As List(Of ForecastComponentFoodCategoryInflation)
         Public Property OverallInflationRate As Decimal
 
+        Public Property ForecastComponent As ForecastComponent
+        Public Property ForecastComponentID As Integer
     End Class
 
 End Namespace

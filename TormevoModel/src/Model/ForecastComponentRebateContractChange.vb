@@ -6,9 +6,10 @@ Namespace Tormevo.Model
     Public Class ForecastComponentRebateContractChange
         Inherits ModelBase
 
-        Public Property ForecastComponent As Object
+        Public Property ForecastComponent As ForecastComponent
         Public Property ForecastComponentID As Integer
 
+        Public Property RebateContractID As Integer
     End Class
 
 End Namespace

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class ForecastComponentWaitList
         Inherits ModelBase
 
+        Public Property Name As String
+        Public Property ctForecastComponentTypeID As Integer
+        Public Property WaitListCriteriaID As Integer
     End Class
 
 End Namespace

@@ -11,6 +11,8 @@ Namespace Tormevo.Model
         Public Property LocalAgency As LocalAgency
         Public Property LocalAgencyID As Integer
 
+        ''' <summary>The amount the allocation formula gives the local agency (AllocationAmount is what was set).</summary>
+        Public Property CalculatedAllocationAmount As Decimal
     End Class
 
 End Namespace

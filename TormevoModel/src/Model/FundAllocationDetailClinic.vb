@@ -10,6 +10,8 @@ Namespace Tormevo.Model
         Public Property ClinicID As Integer
         Public Property FundAllocationID As Integer
 
+        ''' <summary>The amount the allocation formula gives the clinic (AllocationAmount is what was set).</summary>
+        Public Property CalculatedAllocationAmount As Decimal
     End Class
 
 End Namespace

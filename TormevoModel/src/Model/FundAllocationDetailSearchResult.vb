@@ -8,6 +8,8 @@ Namespace Tormevo.Model
         Public Property LastModifiedByAppUserID As Integer
         Public Property LastModifiedDate As Date
 
+        Public Property CreatedByAppUserID As Integer
+        Public Property CreatedDate As Date
     End Class
 
 End Namespace

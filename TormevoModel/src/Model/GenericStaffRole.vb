@@ -9,5 +9,14 @@ Namespace Tormevo.Model
         Public Property AppRole As AppRole
         Public Property IsActive As Boolean
         Public Property Clinic As Clinic
+        Public Property AppRoleID As Integer
+
+        ''' <summary>The role's name, followed by the sequence number when it is positive ("Nurse 2").</summary>
+        Public ReadOnly Property Name As String
+            Get
+                If AppRole Is Nothing Then Return Nothing
+                Return If(SequenceNumber > 0, AppRole.Name & " " & SequenceNumber, AppRole.Name)
+            End Get
+        End Property
     End Class
 End Namespace

@@ -5,5 +5,6 @@ Namespace Tormevo.Model
     Public Class GeographicAreaDefinition
         Public Property CountyID As Integer
         Public Property ZipCodeID As Integer
+        Public Property GeographicAreaID As Integer
     End Class
 End Namespace

@@ -31,6 +31,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b4: stored files of scanned documents and signatures
+        Public Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean Implements Model.ICommonDataService.SaveStoredFile
+            Return Service.SaveStoredFile(FileName, Content)
+        End Function
+
+        Public Function GetStoredFile(FileName As String) As Byte() Implements Model.ICommonDataService.GetStoredFile
+            Return Service.GetStoredFile(FileName)
+        End Function
+
+        Public Function SaveStaffEventScannedDocuments(StaffEventID As Integer, Documents As List(Of Model.ScannedDocument)) As Boolean Implements Model.ICommonDataService.SaveStaffEventScannedDocuments
+            Return Service.SaveStaffEventScannedDocuments(StaffEventID, Documents)
+        End Function
+
     End Class
 
 End Namespace

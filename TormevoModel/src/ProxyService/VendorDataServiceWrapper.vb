@@ -75,6 +75,24 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' b4: formula and grocery suppliers
+
+        Public Function GetFormulaSupplierByID(ID As Integer) As Model.FormulaSupplier Implements Model.IVendorDataService.GetFormulaSupplierByID
+            Return Service.GetFormulaSupplierByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateFormulaSupplier(Supplier As Model.FormulaSupplier) As Model.FormulaSupplier Implements Model.IVendorDataService.InsertOrUpdateFormulaSupplier
+            Return Service.InsertOrUpdateFormulaSupplier(Supplier)
+        End Function
+
+        Public Function GetGrocerySupplierByID(ID As Integer) As Model.GrocerySupplier Implements Model.IVendorDataService.GetGrocerySupplierByID
+            Return Service.GetGrocerySupplierByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateGrocerySupplier(Supplier As Model.GrocerySupplier) As Model.GrocerySupplier Implements Model.IVendorDataService.InsertOrUpdateGrocerySupplier
+            Return Service.InsertOrUpdateGrocerySupplier(Supplier)
+        End Function
+
     End Class
 
 End Namespace
