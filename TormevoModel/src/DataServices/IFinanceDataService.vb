@@ -25,6 +25,55 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
+        ' b4: funds and grants
+        <OperationContract()>
+        Function GetAllFunds() As List(Of Fund)
+
+        ''' <summary>The fund of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundByID(ID As Integer) As Fund
+
+        ''' <summary>The fund the chart-of-accounts line books to; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundByLevelInfoID(LevelInfoID As Integer) As Fund
+
+        ''' <summary>The fund the chart of accounts books the category to in the fiscal year (given, or the one AsOf falls in); 0 when none does.</summary>
+        <OperationContract()>
+        Function GetFundIDByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer, FiscalYearID As Integer?, AsOf As Date?) As Integer
+
+        ''' <summary>Every fund the chart of accounts books the category to.</summary>
+        <OperationContract()>
+        Function GetAllFundIDsByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer) As List(Of Integer)
+
+        ''' <summary>(grant title, amount) of what each of the state agency's grants put into the fund for the fiscal year.</summary>
+        <OperationContract()>
+        Function GetFundBreakdownByFiscalYear(FundID As Integer, FiscalYearID As Integer, StateAgencyID As Integer) As List(Of Tuple(Of String, Decimal))
+
+        ''' <summary>What the state agency's grants put into the fund for the fiscal year, in all.</summary>
+        <OperationContract()>
+        Function GetFundAmountByFiscalYear(StateAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As Decimal
+
+        ''' <summary>Saves the grant with its allocations, award documents and letters of credit; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveGrant(Grant As Grant) As Integer
+
+        ''' <summary>The grants of the type (0 for every type) running in the year, deleted ones left out.</summary>
+        <OperationContract()>
+        Function GetAllGrants(GrantTypeID As Integer, GrantYear As Integer) As List(Of Grant)
+
+        ''' <summary>Removes a grant that was saved with IsDeleted set.</summary>
+        <OperationContract()>
+        Sub FinishSoftDeletionOfGrant(GrantID As Integer)
+
+        ' b4: FNS-798 reports
+        ''' <summary>The reports made or imported for the participation month.</summary>
+        <OperationContract()>
+        Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of FNS798Report)
+
+        ''' <summary>Saves the report record, and the file content under its month and file name; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFNS798Report(Report As FNS798Report, Content As Byte()) As Integer
+
     End Interface
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property GrantAwardDocuments As List(Of GrantAwardDocument)
-        Public Property GrantAllocations As String
+        Public Property GrantAllocations As New List(Of GrantAllocation)
         Public Property GrantTitle As String
         Public Property GrantStartDate As Date
         Public Property GrantEndDate As Date
@@ -25,5 +25,53 @@ Namespace Tormevo.Model
         Public Property GrantAllocation As String
         Public Property LetterOfCredit As LetterOfCredit
         Public Property GrantAwardDocument As GrantAwardDocument
+
+        Public Sub AddGrantAllocation(Allocation As GrantAllocation)
+            GrantAllocations.Add(Allocation)
+        End Sub
+
+        Public Sub RemoveGrantAllocation(Allocation As GrantAllocation)
+            GrantAllocations.Remove(Allocation)
+        End Sub
+
+        Public Sub AddGrantAwardDocument(Document As GrantAwardDocument)
+            If GrantAwardDocuments Is Nothing Then GrantAwardDocuments = New List(Of GrantAwardDocument)
+            GrantAwardDocuments.Add(Document)
+        End Sub
+
+        Public Sub RemoveGrantAwardDocument(Document As GrantAwardDocument)
+            If GrantAwardDocuments IsNot Nothing Then GrantAwardDocuments.Remove(Document)
+        End Sub
+
+        Public Sub AddLetterOfCredit(Letter As LetterOfCredit)
+            If LetterOfCredits Is Nothing Then LetterOfCredits = New List(Of LetterOfCredit)
+            LetterOfCredits.Add(Letter)
+        End Sub
+
+        Public Sub RemoveLetterOfCredit(Letter As LetterOfCredit)
+            If LetterOfCredits IsNot Nothing Then LetterOfCredits.Remove(Letter)
+        End Sub
+
+        ''' <summary>
+        ''' Saves the grant with its allocations, award documents and letters of credit; a new grant
+        ''' takes the ID it was saved under.
+        ''' </summary>
+        Public Sub AddorUpdate()
+            ID = DataServicesFactory.GetFinanceDataService().SaveGrant(Me)
+        End Sub
+
+        ''' <summary>
+        ''' The grants of the type (0 for every type) running in the year, deleted ones left out.
+        ''' </summary>
+        Public Shared Function GetAllGrants(GrantTypeID As Integer, GrantYear As Integer) As List(Of Grant)
+            Return DataServicesFactory.GetFinanceDataService().GetAllGrants(GrantTypeID, GrantYear)
+        End Function
+
+        ''' <summary>
+        ''' Removes a grant that was saved with IsDeleted set.
+        ''' </summary>
+        Public Shared Sub FinishSoftDeletionOfGrant(GrantID As Integer)
+            DataServicesFactory.GetFinanceDataService().FinishSoftDeletionOfGrant(GrantID)
+        End Sub
     End Class
 End Namespace

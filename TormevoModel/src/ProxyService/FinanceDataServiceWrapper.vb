@@ -31,6 +31,56 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
+        ' b4: funds and grants
+        Public Function GetAllFunds() As List(Of Model.Fund) Implements Model.IFinanceDataService.GetAllFunds
+            Return Service.GetAllFunds()
+        End Function
+
+        Public Function GetFundByID(ID As Integer) As Model.Fund Implements Model.IFinanceDataService.GetFundByID
+            Return Service.GetFundByID(ID)
+        End Function
+
+        Public Function GetFundByLevelInfoID(LevelInfoID As Integer) As Model.Fund Implements Model.IFinanceDataService.GetFundByLevelInfoID
+            Return Service.GetFundByLevelInfoID(LevelInfoID)
+        End Function
+
+        Public Function GetFundIDByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer, FiscalYearID As Integer?, AsOf As Date?) As Integer Implements Model.IFinanceDataService.GetFundIDByExpenseRevenueCategory
+            Return Service.GetFundIDByExpenseRevenueCategory(ExpenseRevenueCategoryID, FiscalYearID, AsOf)
+        End Function
+
+        Public Function GetAllFundIDsByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer) As List(Of Integer) Implements Model.IFinanceDataService.GetAllFundIDsByExpenseRevenueCategory
+            Return Service.GetAllFundIDsByExpenseRevenueCategory(ExpenseRevenueCategoryID)
+        End Function
+
+        Public Function GetFundBreakdownByFiscalYear(FundID As Integer, FiscalYearID As Integer, StateAgencyID As Integer) As List(Of Tuple(Of String, Decimal)) Implements Model.IFinanceDataService.GetFundBreakdownByFiscalYear
+            Return Service.GetFundBreakdownByFiscalYear(FundID, FiscalYearID, StateAgencyID)
+        End Function
+
+        Public Function GetFundAmountByFiscalYear(StateAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As Decimal Implements Model.IFinanceDataService.GetFundAmountByFiscalYear
+            Return Service.GetFundAmountByFiscalYear(StateAgencyID, FundID, FiscalYearID)
+        End Function
+
+        Public Function SaveGrant(Grant As Model.Grant) As Integer Implements Model.IFinanceDataService.SaveGrant
+            Return Service.SaveGrant(Grant)
+        End Function
+
+        Public Function GetAllGrants(GrantTypeID As Integer, GrantYear As Integer) As List(Of Model.Grant) Implements Model.IFinanceDataService.GetAllGrants
+            Return Service.GetAllGrants(GrantTypeID, GrantYear)
+        End Function
+
+        Public Sub FinishSoftDeletionOfGrant(GrantID As Integer) Implements Model.IFinanceDataService.FinishSoftDeletionOfGrant
+            Service.FinishSoftDeletionOfGrant(GrantID)
+        End Sub
+
+        ' b4: FNS-798 reports
+        Public Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of Model.FNS798Report) Implements Model.IFinanceDataService.GetFNS798ReportByParticipationMonthID
+            Return Service.GetFNS798ReportByParticipationMonthID(ParticipationMonthID)
+        End Function
+
+        Public Function SaveFNS798Report(Report As Model.FNS798Report, Content As Byte()) As Integer Implements Model.IFinanceDataService.SaveFNS798Report
+            Return Service.SaveFNS798Report(Report, Content)
+        End Function
+
     End Class
 
 End Namespace
