@@ -284,7 +284,7 @@ Public Class CreateAndMaintainInventoryProduct
 
         ' The bound list is replaced on the UI dispatcher because this method runs through
         ' StartAsynchronousTasks rather than on the UI thread.
-        Tormevo.Framework.Presentation.Shell.UIDispatcher.Invoke(New Action(
+        Shell.UIDispatcher.Invoke(New Action(
                 Sub()
                     InventoryProducts = New ThreadSafeObservableCollection(Of Product)(
                     m_AllInventoryProducts.Select(Function(Product) Product).ToList())

@@ -23,11 +23,11 @@ Public Module EBTValidation
                 ' limit as the second format argument, for example label City with limit 30.
                 If maxLength = 1 Then
                     Dim msg1 = String.Format(StringTable.EBT.InformationMessages.InvalidStringLength1, PropertyLabel)
-                    viewModel.AddValidationError(PropertyName, msg1, Tormevo.Framework.Utility.MessageType.Erratum)
+                    viewModel.AddValidationError(PropertyName, msg1, MessageType.Erratum)
                     Exit Sub
                 ElseIf maxLength > 1 Then
                     Dim msg = String.Format(StringTable.EBT.InformationMessages.InvalidStringLength, PropertyLabel, maxLength)
-                    viewModel.AddValidationError(PropertyName, msg, Tormevo.Framework.Utility.MessageType.Erratum)
+                    viewModel.AddValidationError(PropertyName, msg, MessageType.Erratum)
                     Exit Sub
                 End If
             End If

@@ -186,14 +186,14 @@ Public Class FIRejectionOverride
 
         If String.Equals(propertyName, "ReasonSelected") Then
             If Me.ReasonSelected Is Nothing Then
-                AddValidationError(propertyName, StringTable.FIOverridePayment.ValidationErrorMessages.ReasonSelected, Tormevo.Framework.ViewModel.MessageType.Erratum)
+                AddValidationError(propertyName, StringTable.FIOverridePayment.ValidationErrorMessages.ReasonSelected, MessageType.Erratum)
             End If
         ElseIf String.Equals(propertyName, "Amount") Then
             ' A zero amount is an error only when a reason is chosen and its SelectVendor is
             ' False. With no reason, any amount passes.
             If Not ReasonSelected Is Nothing AndAlso ReasonSelected.SelectVendor.Value = False Then
                 If (Amount = 0) Then
-                    AddValidationError(propertyName, StringTable.FIOverridePayment.ValidationErrorMessages.Amount, Tormevo.Framework.ViewModel.MessageType.Erratum)
+                    AddValidationError(propertyName, StringTable.FIOverridePayment.ValidationErrorMessages.Amount, MessageType.Erratum)
                 End If
             End If
 

@@ -20,7 +20,7 @@ Public Class GeographicAreaFilterItem
     End Sub
 
     Public Sub New( _
-        ByVal GeographicArea As GeographicArea _
+        ByVal GeographicArea As Model.GeographicArea _
     )
         m_ID = GeographicArea.ID
         m_Name = GeographicArea.Name

@@ -147,7 +147,7 @@ Public Class PeerGroupControl
                     If Not IsNothing(_GroupCriteria.GeographicAreaID) Then
                         ' Single requires exactly one geographic area with this ID. No match or a
                         ' duplicate ID raises an exception and stops the constructor.
-                        Dim area As GeographicArea = GeographicArea.GetAllGeographicArea.Where(Function(_Item As GeographicArea) _Item.ID = _GroupCriteria.GeographicAreaID).Single
+                        Dim area As Model.GeographicArea = Model.GeographicArea.GetAllGeographicArea.Where(Function(_Item As Model.GeographicArea) _Item.ID = _GroupCriteria.GeographicAreaID).Single
                         item.CriteriaValue = area.Name
                     Else
                         item.CriteriaValue = "Any Area"

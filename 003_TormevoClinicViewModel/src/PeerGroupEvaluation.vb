@@ -672,7 +672,7 @@ Public Class PeerGroupEvaluation
         If GroupCriteriaSetting.GeographicAreaActive Then
             ' This reads the first physical address history entry, so the vendor must have at
             ' least one. If no area is determined, the criterion row is left out.
-            Dim _geographicArea As GeographicArea = GeographicArea. _
+            Dim _geographicArea As Model.GeographicArea = Model.GeographicArea. _
               DetermineGeographicArea(_vendor.PhysicalAddressHistory(0).CountyID, _vendor.PhysicalAddressHistory(0).ZipCode)
 
             ' Determine Geographic Area

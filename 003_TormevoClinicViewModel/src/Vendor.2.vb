@@ -229,7 +229,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
     ''' becomes required.
     ''' </summary>
     Private Sub SetGeographicAreaAvailability()
-        m_GeographicArea = GeographicArea.DetermineGeographicArea(Me.PhysicalAddressVM.County.ID, Me.PhysicalAddressVM.ZipCode)
+        m_GeographicArea = Model.GeographicArea.DetermineGeographicArea(Me.PhysicalAddressVM.County.ID, Me.PhysicalAddressVM.ZipCode)
 
         ' Without an authorization, availability comes from the live counts. With one, the stored
         ' SlotOverrideRequired decides instead.
@@ -241,7 +241,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
                 If m_GeographicArea.Slots IsNot Nothing Then
                     Dim GeographicAreaAvailability = CInt(m_GeographicArea.Slots)
                     TotalSlots = GeographicAreaAvailability.ToString()
-                    Dim NoOfVendors = GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
+                    Dim NoOfVendors = Model.GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
                     Dim result = GeographicAreaAvailability - NoOfVendors
                     If result > 0 Then
                         Availability = "Slot Assigned"
@@ -264,7 +264,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
                 If m_GeographicArea.Slots IsNot Nothing Then
                     Dim GeographicAreaAvailability = CInt(m_GeographicArea.Slots)
                     TotalSlots = GeographicAreaAvailability.ToString()
-                    Dim NoOfVendors = GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
+                    Dim NoOfVendors = Model.GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
                     Dim result = GeographicAreaAvailability - NoOfVendors
 
                     ' SlotOverrideRequired is nullable. When it is Nothing, neither branch runs

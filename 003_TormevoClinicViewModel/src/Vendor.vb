@@ -48,7 +48,7 @@ Partial Public Class Vendor
     Private m_StoreTypes As List(Of Lookup.VendorStoreType)
     Private m_StoreType As Lookup.VendorStoreType
     Private m_SlotOverrideAvailable As Boolean
-    Private m_GeographicArea As GeographicArea
+    Private m_GeographicArea As Model.GeographicArea
     Private m_TotalSlots As String
     Private m_SlotStatus As String
     Private m_SlotOverride As Boolean

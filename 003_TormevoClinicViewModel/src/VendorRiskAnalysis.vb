@@ -2359,7 +2359,7 @@ Public Class VendorRiskAnalysis
 
     End Sub
     Private Sub GetGeographicAreas()
-        Dim _GeographicAreas As IList(Of GeographicArea) = GeographicArea.GetAllGeographicArea()
+        Dim _GeographicAreas As IList(Of Model.GeographicArea) = Model.GeographicArea.GetAllGeographicArea()
 
         Dim _GeographicArea As GeographicAreaFilterItem
 

@@ -459,7 +459,7 @@ Public Class VendorSearchControl
    Public Property GeographicAreas() As List(Of GeographicAreaFilterItem)
        Get
            If m_GeographicAreas Is Nothing Then
-               Dim geoAreas As IList(Of GeographicArea) = GeographicArea.GetAllGeographicArea
+               Dim geoAreas As IList(Of Model.GeographicArea) = Model.GeographicArea.GetAllGeographicArea
                m_GeographicAreas = geoAreas.ConvertAll(Of GeographicAreaFilterItem)(Function(Item) New GeographicAreaFilterItem(Item)).ToList()
 
            End If

@@ -123,4 +123,22 @@ Public Class VendorService
         Return Supplier
     End Function
 
+    ' b4: geographic areas
+    Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements IVendorDataService.GetNumberOfVendorsInGeographicArea
+        Dim area = Table(Of GeographicArea).Find(GeographicAreaID)
+        If area Is Nothing OrElse area.GeographicAreaDefinitions Is Nothing Then Return 0
+        Dim zips = area.GeographicAreaDefinitions.Select(Function(d) d.ZipCode).Where(Function(z) z IsNot Nothing).ToList()
+        Return Table(Of Vendor).Where(Function(v) v.CurrentPhysicalAddress IsNot Nothing AndAlso zips.Contains(v.CurrentPhysicalAddress.ZipCode)).Count
+    End Function
+
+    Public Function SaveGeographicArea(Area As GeographicArea) As GeographicArea Implements IVendorDataService.SaveGeographicArea
+        Dim id = Table(Of GeographicArea).Save(Area)
+        If Area.GeographicAreaDefinitions IsNot Nothing Then
+            For Each d In Area.GeographicAreaDefinitions
+                d.GeographicAreaID = id
+            Next
+        End If
+        Return Area
+    End Function
+
 End Class

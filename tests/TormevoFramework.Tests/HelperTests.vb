@@ -10,6 +10,17 @@ Public Class HelperTests
         Public Property Inner As Visit
     End Class
 
+    Public Enum Level
+        <System.ComponentModel.Description("State Agency")> State
+        Clinic
+    End Enum
+
+    <Fact>
+    Public Sub EnumDescription_FallsBackToName()
+        Assert.Equal("State Agency", Tormevo.Framework.Enums.GetDescription(Level.State))
+        Assert.Equal("Clinic", Tormevo.Framework.Enums.GetDescription(Level.Clinic))
+    End Sub
+
     <Fact>
     Public Sub TextHelpers()
         Assert.Equal("JOHN OCONNOR JR", Text.Normalize("  John  O'Connor, Jr.  "))

@@ -76,6 +76,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier
 
+        ' b4: geographic areas
+        ''' <summary>How many vendors are located in the area (by the zip code of their current physical address).</summary>
+        <OperationContract()>
+        Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer
+
+        ''' <summary>Saves the area with its definitions and returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
+
     End Interface
 
 End Namespace

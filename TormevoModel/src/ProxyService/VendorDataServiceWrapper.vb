@@ -93,6 +93,15 @@ Namespace Tormevo.ProxyService
             Return Service.InsertOrUpdateGrocerySupplier(Supplier)
         End Function
 
+        ' b4: geographic areas
+        Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements Model.IVendorDataService.GetNumberOfVendorsInGeographicArea
+            Return Service.GetNumberOfVendorsInGeographicArea(GeographicAreaID)
+        End Function
+
+        Public Function SaveGeographicArea(Area As Model.GeographicArea) As Model.GeographicArea Implements Model.IVendorDataService.SaveGeographicArea
+            Return Service.SaveGeographicArea(Area)
+        End Function
+
     End Class
 
 End Namespace
