@@ -90,4 +90,120 @@ Public Class FinanceService
         Return id
     End Function
 
+    ' b4: forecast components
+    Public Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation) Implements IFinanceDataService.GetAllFoodCostInflationForecastComponents
+        Return Table(Of ForecastComponentFoodCostInflation).All()
+    End Function
+
+    Public Function SaveForecastComponentFoodCostInflation(Component As ForecastComponentFoodCostInflation) As ForecastComponentFoodCostInflation Implements IFinanceDataService.SaveForecastComponentFoodCostInflation
+        If Component.ForecastComponent IsNot Nothing Then Component.ForecastComponentID = Table(Of ForecastComponent).Save(Component.ForecastComponent)
+        Dim id = Table(Of ForecastComponentFoodCostInflation).Save(Component)
+        If Component.ForecastComponentFoodCategoryInflations IsNot Nothing Then
+            For Each r In Component.ForecastComponentFoodCategoryInflations
+                r.ForecastComponentFoodCostInflationID = id
+                Table(Of ForecastComponentFoodCategoryInflation).Save(r)
+            Next
+        End If
+        Return Component
+    End Function
+
+    Public Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentFoodCostInflation
+        Dim c = Table(Of ForecastComponentFoodCostInflation).Find(ID)
+        If c Is Nothing Then Return False
+        For Each r In Table(Of ForecastComponentFoodCategoryInflation).Where(Function(x) x.ForecastComponentFoodCostInflationID = ID)
+            Table(Of ForecastComponentFoodCategoryInflation).Remove(r.ID)
+        Next
+        Table(Of ForecastComponent).Remove(c.ForecastComponentID)
+        Return Table(Of ForecastComponentFoodCostInflation).Remove(ID)
+    End Function
+
+    Public Function DeleteForecastComponentFoodCategoryInflation(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentFoodCategoryInflation
+        Return Table(Of ForecastComponentFoodCategoryInflation).Remove(ID)
+    End Function
+
+    Public Function GetAllRebateContractChangeForecastComponents() As List(Of ForecastComponentRebateContractChange) Implements IFinanceDataService.GetAllRebateContractChangeForecastComponents
+        Return Table(Of ForecastComponentRebateContractChange).All()
+    End Function
+
+    Public Function SaveForecastComponentRebateContractChange(Component As ForecastComponentRebateContractChange) As ForecastComponentRebateContractChange Implements IFinanceDataService.SaveForecastComponentRebateContractChange
+        If Component.ForecastComponent IsNot Nothing Then Component.ForecastComponentID = Table(Of ForecastComponent).Save(Component.ForecastComponent)
+        Table(Of ForecastComponentRebateContractChange).Save(Component)
+        Return Component
+    End Function
+
+    Public Function DeleteForecastComponentRebateContractChange(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentRebateContractChange
+        Dim c = Table(Of ForecastComponentRebateContractChange).Find(ID)
+        If c Is Nothing Then Return False
+        Table(Of ForecastComponent).Remove(c.ForecastComponentID)
+        Return Table(Of ForecastComponentRebateContractChange).Remove(ID)
+    End Function
+
+    Public Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList) Implements IFinanceDataService.GetAllWaitListForecastComponents
+        Return Table(Of ForecastComponentWaitList).All()
+    End Function
+
+    Public Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As Integer Implements IFinanceDataService.SaveForecastComponentWaitList
+        Return Table(Of ForecastComponentWaitList).Save(Component)
+    End Function
+
+    Public Function DeleteForecastComponentWaitList(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentWaitList
+        Return Table(Of ForecastComponentWaitList).Remove(ID)
+    End Function
+
+    Public Function SaveForecastComponentFoodBasket(Component As ForecastComponentFoodBasket) As ForecastComponentFoodBasket Implements IFinanceDataService.SaveForecastComponentFoodBasket
+        If Component.ForecastComponent IsNot Nothing Then Component.ForecastComponentID = Table(Of ForecastComponent).Save(Component.ForecastComponent)
+        Table(Of ForecastComponentFoodBasket).Save(Component)
+        Return Component
+    End Function
+
+    Public Function GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID As Integer) As List(Of ForecastComponentFoodPrescription) Implements IFinanceDataService.GetForecastComponentFoodPrescriptions
+        Return Table(Of ForecastComponentFoodPrescription).Where(Function(p) p.ForecastComponentFoodBasketID = ForecastComponentFoodBasketID)
+    End Function
+
+    Public Sub SaveForecastComponentFoodPrescriptions(Prescriptions As List(Of ForecastComponentFoodPrescription)) Implements IFinanceDataService.SaveForecastComponentFoodPrescriptions
+        For Each p In Prescriptions
+            Table(Of ForecastComponentFoodPrescription).Save(p)
+        Next
+    End Sub
+
+    ' b4: fund year-end closings, conversions and allocations
+    Public Function GetFundYearsEndClose(FundID As Integer?) As List(Of FundYearEndClose) Implements IFinanceDataService.GetFundYearsEndClose
+        Return Table(Of FundYearEndClose).Where(Function(c) Not FundID.HasValue OrElse c.FundID = FundID.Value)
+    End Function
+
+    Public Function SaveFundYearEndClose(Closing As FundYearEndClose) As Integer Implements IFinanceDataService.SaveFundYearEndClose
+        Return Table(Of FundYearEndClose).Save(Closing)
+    End Function
+
+    Public Function GetFundConversionByID(ID As Integer) As FundConversion Implements IFinanceDataService.GetFundConversionByID
+        Return Table(Of FundConversion).Find(ID)
+    End Function
+
+    Public Function GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of FundConversion) Implements IFinanceDataService.GetFundConversionsByFiscalYearAndStateAgency
+        Return Table(Of FundConversion).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID)
+    End Function
+
+    Public Function SaveFundConversion(Conversion As FundConversion) As Integer Implements IFinanceDataService.SaveFundConversion
+        Return Table(Of FundConversion).Save(Conversion)
+    End Function
+
+    Public Function SaveFundAllocation(Allocation As FundAllocation) As Integer Implements IFinanceDataService.SaveFundAllocation
+        If Allocation.ID = 0 Then Allocation.Version = Table(Of FundAllocation).Where(Function(a) a.FundID = Allocation.FundID AndAlso a.FiscalYearID = Allocation.FiscalYearID).Count + 1
+        If Allocation.CreatedDate = Date.MinValue Then Allocation.CreatedDate = Date.Now
+        Return Table(Of FundAllocation).Save(Allocation)
+    End Function
+
+    Public Function GetFundAllocationVersions(FundID As Integer, FiscalYearID As Integer) As Dictionary(Of Integer, Date) Implements IFinanceDataService.GetFundAllocationVersions
+        Return Table(Of FundAllocation).Where(Function(a) a.FundID = FundID AndAlso a.FiscalYearID = FiscalYearID).ToDictionary(Function(a) a.Version, Function(a) a.CreatedDate)
+    End Function
+
+    Public Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As FundAllocation Implements IFinanceDataService.GetLatestFundAllocation
+        Dim latest = Table(Of FundAllocation).Where(Function(a) a.FundID = FundID AndAlso a.FiscalYearID = FiscalYearID).OrderBy(Function(a) a.Version).LastOrDefault()
+        If latest Is Nothing OrElse Not LocalAgencyID.HasValue OrElse latest.FundAllocationDetailClinics Is Nothing Then Return latest
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = LocalAgencyID.Value).Select(Function(c) c.ID).ToList()
+        Return New FundAllocation With {.ID = latest.ID, .CreatedDate = latest.CreatedDate, .FundID = latest.FundID, .FiscalYearID = latest.FiscalYearID, .Version = latest.Version,
+                                        .IsPublished = latest.IsPublished, .StateAllocation = latest.StateAllocation, .FundAllocationDetails = latest.FundAllocationDetails,
+                                        .FundAllocationDetailClinics = latest.FundAllocationDetailClinics.Where(Function(d) clinicIDs.Contains(d.ClinicID)).ToList()}
+    End Function
+
 End Class

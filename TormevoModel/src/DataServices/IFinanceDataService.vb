@@ -74,6 +74,89 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFNS798Report(Report As FNS798Report, Content As Byte()) As Integer
 
+        ' b4: forecast components
+        <OperationContract()>
+        Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
+
+        ''' <summary>Saves the component with its ForecastComponent and category rates; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentFoodCostInflation(Component As ForecastComponentFoodCostInflation) As ForecastComponentFoodCostInflation
+
+        ''' <summary>Deletes the component, its category rates and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean
+
+        ''' <summary>Deletes the category rate; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentFoodCategoryInflation(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllRebateContractChangeForecastComponents() As List(Of ForecastComponentRebateContractChange)
+
+        ''' <summary>Saves the component with its ForecastComponent; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentRebateContractChange(Component As ForecastComponentRebateContractChange) As ForecastComponentRebateContractChange
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentRebateContractChange(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList)
+
+        ''' <summary>Saves the wait list component; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As Integer
+
+        ''' <summary>Deletes the component; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentWaitList(ID As Integer) As Boolean
+
+        ''' <summary>Saves the basket with its ForecastComponent; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentFoodBasket(Component As ForecastComponentFoodBasket) As ForecastComponentFoodBasket
+
+        ''' <summary>The food packages of the basket (0: the default packages).</summary>
+        <OperationContract()>
+        Function GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID As Integer) As List(Of ForecastComponentFoodPrescription)
+
+        ''' <summary>Saves the food packages.</summary>
+        <OperationContract()>
+        Sub SaveForecastComponentFoodPrescriptions(Prescriptions As List(Of ForecastComponentFoodPrescription))
+
+        ' b4: fund year-end closings, conversions and allocations
+        ''' <summary>The closed (or reopened) fiscal years of the fund, or of every fund when FundID is Nothing.</summary>
+        <OperationContract()>
+        Function GetFundYearsEndClose(FundID As Integer?) As List(Of FundYearEndClose)
+
+        ''' <summary>Saves the closing (or reopening); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundYearEndClose(Closing As FundYearEndClose) As Integer
+
+        ''' <summary>The conversion of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundConversionByID(ID As Integer) As FundConversion
+
+        ''' <summary>The state agency's conversions of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of FundConversion)
+
+        ''' <summary>Saves the conversion; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundConversion(Conversion As FundConversion) As Integer
+
+        ''' <summary>Saves the allocation with its local agency and clinic amounts; a new one becomes the next version of the fund's allocation for the fiscal year. Returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundAllocation(Allocation As FundAllocation) As Integer
+
+        ''' <summary>The versions of the fund's allocation for the fiscal year, with when each was made.</summary>
+        <OperationContract()>
+        Function GetFundAllocationVersions(FundID As Integer, FiscalYearID As Integer) As Dictionary(Of Integer, Date)
+
+        ''' <summary>The latest version of the fund's allocation for the fiscal year; with LocalAgencyID, only the clinic amounts of that agency's clinics. Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As FundAllocation
+
     End Interface
 
 End Namespace

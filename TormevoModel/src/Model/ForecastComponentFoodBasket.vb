@@ -11,6 +11,15 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property StartDate As Date
 
+        Public Property ForecastComponentID As Integer
+
+        ''' <summary>Saves the basket with its ForecastComponent; a new one takes its IDs.</summary>
+        Public Sub Save()
+            Dim Saved = DataServicesFactory.GetFinanceDataService().SaveForecastComponentFoodBasket(Me)
+            ID = Saved.ID
+            ForecastComponentID = Saved.ForecastComponentID
+            ForecastComponent = Saved.ForecastComponent
+        End Sub
     End Class
 
 End Namespace

@@ -11,6 +11,10 @@ Namespace Tormevo.Model
         Public Property ForecastComponentFoodCostInflationID As Integer
         Public Property InflationRate As Decimal
 
+
+        Public Shared Function DeleteForecastComponentFoodCategoryInflation(ID As Integer) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().DeleteForecastComponentFoodCategoryInflation(ID)
+        End Function
     End Class
 
 End Namespace

@@ -12,6 +12,23 @@ Namespace Tormevo.Model
 
         Public Property ForecastComponent As ForecastComponent
         Public Property ForecastComponentID As Integer
+
+        Public Shared Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
+            Return DataServicesFactory.GetFinanceDataService().GetAllFoodCostInflationForecastComponents()
+        End Function
+
+        ''' <summary>Saves the component (with its ForecastComponent and category rates); a new one takes its IDs.</summary>
+        Public Sub Save()
+            Dim Saved = DataServicesFactory.GetFinanceDataService().SaveForecastComponentFoodCostInflation(Me)
+            ID = Saved.ID
+            ForecastComponentID = Saved.ForecastComponentID
+            ForecastComponent = Saved.ForecastComponent
+        End Sub
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        Public Shared Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().DeleteForecastComponentFoodCostInflation(ID)
+        End Function
     End Class
 
 End Namespace

@@ -13,6 +13,19 @@ Namespace Tormevo.Model
         Public Property ForecastComponentFoodBasketID As Integer
         Public Property ParticipationPercent As Decimal
 
+
+        ''' <summary>The default food packages new baskets start from (those of no basket).</summary>
+        Public Shared Function GetDefaultFoodBasket(StateAgencyID As Integer) As List(Of ForecastComponentFoodPrescription)
+            Return GetByFoodBasketComponentID(0, StateAgencyID)
+        End Function
+
+        Public Shared Function GetByFoodBasketComponentID(ForecastComponentFoodBasketID As Integer, StateAgencyID As Integer) As List(Of ForecastComponentFoodPrescription)
+            Return DataServicesFactory.GetFinanceDataService().GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID)
+        End Function
+
+        Public Shared Sub SaveList(Prescriptions As List(Of ForecastComponentFoodPrescription))
+            DataServicesFactory.GetFinanceDataService().SaveForecastComponentFoodPrescriptions(Prescriptions)
+        End Sub
     End Class
 
 End Namespace

@@ -9,6 +9,21 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property ctForecastComponentTypeID As Integer
         Public Property WaitListCriteriaID As Integer
+        Public Property ForecastComponentID As Integer
+
+        Public Shared Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList)
+            Return DataServicesFactory.GetFinanceDataService().GetAllWaitListForecastComponents()
+        End Function
+
+        ''' <summary>Saves the wait list component; a new one takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetFinanceDataService().SaveForecastComponentWaitList(Me)
+        End Sub
+
+        ''' <summary>Deletes the component; False when there was none.</summary>
+        Public Shared Function DeleteWaitlistForecastComponentbyId(ID As Integer) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().DeleteForecastComponentWaitList(ID)
+        End Function
     End Class
 
 End Namespace

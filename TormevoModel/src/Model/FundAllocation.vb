@@ -12,8 +12,33 @@ Namespace Tormevo.Model
         Public Property FundID As Integer
         Public Property IsPublished As Boolean
         Public Property StateAllocation As Integer
-        Public Property Version As String
+        Public Property Version As Integer
 
+
+        ''' <summary>Saves the allocation with its local agency amounts; a new one takes its ID.</summary>
+        Public Sub AddOrUpdate()
+            ID = DataServicesFactory.GetFinanceDataService().SaveFundAllocation(Me)
+        End Sub
+
+        ''' <summary>Saves the allocation with its clinic amounts.</summary>
+        Public Sub SaveClinics()
+            AddOrUpdate()
+        End Sub
+
+        ''' <summary>The saved versions of the fund's allocation for the fiscal year, with when each was saved.</summary>
+        Public Shared Function GetVersions(FundID As Integer, FiscalYearID As Integer) As Dictionary(Of Integer, Date)
+            Return DataServicesFactory.GetFinanceDataService().GetFundAllocationVersions(FundID, FiscalYearID)
+        End Function
+
+        ''' <summary>The latest allocation of the fund for the fiscal year, with every local agency's amount.</summary>
+        Public Shared Function GetLastestAllocationAllAgencies(FundID As Integer, FiscalYearID As Integer) As FundAllocation
+            Return DataServicesFactory.GetFinanceDataService().GetLatestFundAllocation(FundID, FiscalYearID, Nothing)
+        End Function
+
+        ''' <summary>The latest allocation of the fund for the fiscal year, with the amounts of the local agency's clinics.</summary>
+        Public Shared Function GetLatestAllocationAllClinics(LocalAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As FundAllocation
+            Return DataServicesFactory.GetFinanceDataService().GetLatestFundAllocation(FundID, FiscalYearID, LocalAgencyID)
+        End Function
     End Class
 
 End Namespace

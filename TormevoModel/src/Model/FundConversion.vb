@@ -17,6 +17,22 @@ Namespace Tormevo.Model
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property StateAgencyID As Integer
 
+        Public Property ToStateAccountingTransactionID As Integer
+        ''' <summary>The transaction that moved the converted amount into the target fund.</summary>
+        Public Property ToStateAccountingTransaction As StateAccountingTransaction
+
+        Public Shared Function GetFundConversionByID(ID As Integer) As FundConversion
+            Return DataServicesFactory.GetFinanceDataService().GetFundConversionByID(ID)
+        End Function
+
+        Public Shared Function GetFundConversionByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of FundConversion)
+            Return DataServicesFactory.GetFinanceDataService().GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID, StateAgencyID)
+        End Function
+
+        ''' <summary>Saves the conversion; a new one takes its ID.</summary>
+        Public Sub save()
+            ID = DataServicesFactory.GetFinanceDataService().SaveFundConversion(Me)
+        End Sub
     End Class
 
 End Namespace

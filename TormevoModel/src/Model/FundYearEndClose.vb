@@ -15,6 +15,20 @@ Namespace Tormevo.Model
         Public Property YearReopenByAppUserID As Integer
         Public Property YearReopenOnDateTime As Date
 
+
+        ''' <summary>Every fund's closed (or reopened) fiscal years.</summary>
+        Public Shared Function GetFundYearsEndClose() As List(Of FundYearEndClose)
+            Return DataServicesFactory.GetFinanceDataService().GetFundYearsEndClose(Nothing)
+        End Function
+
+        Public Shared Function GetFundYearsEndCloseByFundID(FundID As Integer) As List(Of FundYearEndClose)
+            Return DataServicesFactory.GetFinanceDataService().GetFundYearsEndClose(FundID)
+        End Function
+
+        ''' <summary>Saves the closing (or reopening); a new one takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetFinanceDataService().SaveFundYearEndClose(Me)
+        End Sub
     End Class
 
 End Namespace

@@ -81,6 +81,92 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFNS798Report(Report, Content)
         End Function
 
+        ' b4: forecast components
+        Public Function GetAllFoodCostInflationForecastComponents() As List(Of Model.ForecastComponentFoodCostInflation) Implements Model.IFinanceDataService.GetAllFoodCostInflationForecastComponents
+            Return Service.GetAllFoodCostInflationForecastComponents()
+        End Function
+
+        Public Function SaveForecastComponentFoodCostInflation(Component As Model.ForecastComponentFoodCostInflation) As Model.ForecastComponentFoodCostInflation Implements Model.IFinanceDataService.SaveForecastComponentFoodCostInflation
+            Return Service.SaveForecastComponentFoodCostInflation(Component)
+        End Function
+
+        Public Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentFoodCostInflation
+            Return Service.DeleteForecastComponentFoodCostInflation(ID)
+        End Function
+
+        Public Function DeleteForecastComponentFoodCategoryInflation(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentFoodCategoryInflation
+            Return Service.DeleteForecastComponentFoodCategoryInflation(ID)
+        End Function
+
+        Public Function GetAllRebateContractChangeForecastComponents() As List(Of Model.ForecastComponentRebateContractChange) Implements Model.IFinanceDataService.GetAllRebateContractChangeForecastComponents
+            Return Service.GetAllRebateContractChangeForecastComponents()
+        End Function
+
+        Public Function SaveForecastComponentRebateContractChange(Component As Model.ForecastComponentRebateContractChange) As Model.ForecastComponentRebateContractChange Implements Model.IFinanceDataService.SaveForecastComponentRebateContractChange
+            Return Service.SaveForecastComponentRebateContractChange(Component)
+        End Function
+
+        Public Function DeleteForecastComponentRebateContractChange(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentRebateContractChange
+            Return Service.DeleteForecastComponentRebateContractChange(ID)
+        End Function
+
+        Public Function GetAllWaitListForecastComponents() As List(Of Model.ForecastComponentWaitList) Implements Model.IFinanceDataService.GetAllWaitListForecastComponents
+            Return Service.GetAllWaitListForecastComponents()
+        End Function
+
+        Public Function SaveForecastComponentWaitList(Component As Model.ForecastComponentWaitList) As Integer Implements Model.IFinanceDataService.SaveForecastComponentWaitList
+            Return Service.SaveForecastComponentWaitList(Component)
+        End Function
+
+        Public Function DeleteForecastComponentWaitList(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentWaitList
+            Return Service.DeleteForecastComponentWaitList(ID)
+        End Function
+
+        Public Function SaveForecastComponentFoodBasket(Component As Model.ForecastComponentFoodBasket) As Model.ForecastComponentFoodBasket Implements Model.IFinanceDataService.SaveForecastComponentFoodBasket
+            Return Service.SaveForecastComponentFoodBasket(Component)
+        End Function
+
+        Public Function GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID As Integer) As List(Of Model.ForecastComponentFoodPrescription) Implements Model.IFinanceDataService.GetForecastComponentFoodPrescriptions
+            Return Service.GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID)
+        End Function
+
+        Public Sub SaveForecastComponentFoodPrescriptions(Prescriptions As List(Of Model.ForecastComponentFoodPrescription)) Implements Model.IFinanceDataService.SaveForecastComponentFoodPrescriptions
+            Service.SaveForecastComponentFoodPrescriptions(Prescriptions)
+        End Sub
+
+        ' b4: fund year-end closings, conversions and allocations
+        Public Function GetFundYearsEndClose(FundID As Integer?) As List(Of Model.FundYearEndClose) Implements Model.IFinanceDataService.GetFundYearsEndClose
+            Return Service.GetFundYearsEndClose(FundID)
+        End Function
+
+        Public Function SaveFundYearEndClose(Closing As Model.FundYearEndClose) As Integer Implements Model.IFinanceDataService.SaveFundYearEndClose
+            Return Service.SaveFundYearEndClose(Closing)
+        End Function
+
+        Public Function GetFundConversionByID(ID As Integer) As Model.FundConversion Implements Model.IFinanceDataService.GetFundConversionByID
+            Return Service.GetFundConversionByID(ID)
+        End Function
+
+        Public Function GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of Model.FundConversion) Implements Model.IFinanceDataService.GetFundConversionsByFiscalYearAndStateAgency
+            Return Service.GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID, StateAgencyID)
+        End Function
+
+        Public Function SaveFundConversion(Conversion As Model.FundConversion) As Integer Implements Model.IFinanceDataService.SaveFundConversion
+            Return Service.SaveFundConversion(Conversion)
+        End Function
+
+        Public Function SaveFundAllocation(Allocation As Model.FundAllocation) As Integer Implements Model.IFinanceDataService.SaveFundAllocation
+            Return Service.SaveFundAllocation(Allocation)
+        End Function
+
+        Public Function GetFundAllocationVersions(FundID As Integer, FiscalYearID As Integer) As Dictionary(Of Integer, Date) Implements Model.IFinanceDataService.GetFundAllocationVersions
+            Return Service.GetFundAllocationVersions(FundID, FiscalYearID)
+        End Function
+
+        Public Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As Model.FundAllocation Implements Model.IFinanceDataService.GetLatestFundAllocation
+            Return Service.GetLatestFundAllocation(FundID, FiscalYearID, LocalAgencyID)
+        End Function
+
     End Class
 
 End Namespace
