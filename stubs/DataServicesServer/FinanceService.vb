@@ -206,4 +206,26 @@ Public Class FinanceService
                                         .FundAllocationDetailClinics = latest.FundAllocationDetailClinics.Where(Function(d) clinicIDs.Contains(d.ClinicID)).ToList()}
     End Function
 
+    ' b4: forecast models
+    Public Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel) Implements IFinanceDataService.GetAllForecastModels
+        Return Table(Of ForecastModel).Where(Function(m) m.StateAgencyID = StateAgencyID)
+    End Function
+
+    ' b4: fund allocation search
+    Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult) Implements IFinanceDataService.GetFundAllocationDetails
+        Dim a = Table(Of FundAllocation).Where(Function(x) x.FundID = FundID AndAlso x.FiscalYearID = FiscalYearID AndAlso x.Version = Version).FirstOrDefault()
+        If a Is Nothing Then Return New List(Of FundAllocationDetailSearchResult)
+        Dim audit = Function(r As FundAllocationDetailSearchResult) As FundAllocationDetailSearchResult
+                        r.CreatedDate = a.CreatedDate : r.CreatedByAppUserID = a.CreatedByAppUserID : r.LastModifiedDate = a.LastModifiedDate : r.LastModifiedByAppUserID = a.LastModifiedByAppUserID
+                        Return r
+                    End Function
+        If LocalAgencyID.HasValue Then
+            Return (From d In If(a.FundAllocationDetailClinics, New List(Of FundAllocationDetailClinic))
+                    Let c = Table(Of Clinic).Find(d.ClinicID) Where c IsNot Nothing AndAlso c.LocalAgencyID = LocalAgencyID.Value
+                    Select audit(New FundAllocationDetailSearchResult With {.Name = c.ClinicName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
+        End If
+        Return (From d In If(a.FundAllocationDetails, New List(Of FundAllocationDetail))
+                Select audit(New FundAllocationDetailSearchResult With {.Name = Table(Of LocalAgency).Find(d.LocalAgencyID)?.DisplayName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
+    End Function
+
 End Class

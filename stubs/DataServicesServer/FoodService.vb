@@ -134,4 +134,29 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
+    ' b4: farmers market booklets, participations and seasons
+    Public Function SaveFarmersMarketFoodInstruments(Instruments As List(Of FarmersMarketFoodInstrument)) As List(Of Integer) Implements IFoodDataService.SaveFarmersMarketFoodInstruments
+        Return Instruments.Select(Function(i) Table(Of FarmersMarketFoodInstrument).Save(i)).ToList()
+    End Function
+
+    Public Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of FarmersMarketFoodInstrument) Implements IFoodDataService.GetFarmersMarketFoodInstrumentsByFamily
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(i) i.FamilyID = FamilyID)
+    End Function
+
+    Public Sub DeleteFarmersMarketFoodInstruments(IDs As List(Of Integer)) Implements IFoodDataService.DeleteFarmersMarketFoodInstruments
+        For Each id In IDs
+            Table(Of FarmersMarketFoodInstrument).Remove(id)
+        Next
+    End Sub
+
+    Public Sub SaveFarmersMarketParticipations(Participations As List(Of FarmersMarketParticipation)) Implements IFoodDataService.SaveFarmersMarketParticipations
+        For Each p In Participations
+            Table(Of FarmersMarketParticipation).Save(p)
+        Next
+    End Sub
+
+    Public Function GetAllFarmersMarketSeasons() As List(Of FarmersMarketSeason) Implements IFoodDataService.GetAllFarmersMarketSeasons
+        Return Table(Of FarmersMarketSeason).All()
+    End Function
+
 End Class

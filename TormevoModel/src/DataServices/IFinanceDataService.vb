@@ -157,6 +157,16 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As FundAllocation
 
+        ' b4: forecast models
+        ''' <summary>The state agency's forecast models.</summary>
+        <OperationContract()>
+        Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
+
+        ' b4: fund allocation search
+        ''' <summary>The rows of that version of the fund's allocation for the fiscal year: a row per local agency, or with LocalAgencyID a row per clinic of that agency.</summary>
+        <OperationContract()>
+        Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
+
     End Interface
 
 End Namespace

@@ -97,6 +97,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceCurrentEBTFormulaBenefits(ServerID As Integer, FamilyID As Integer, ClinicID As Integer, IssuanceDay As Date, LastIssuanceDay As Date, NewFormula As List(Of FoodIssuanceAggregation), CurrentFormula As List(Of FoodIssuanceAggregation), Participations As List(Of Participation)) As FoodIssuanceReturnObject
 
+        ' b4: farmers market booklets, participations and seasons
+        ''' <summary>Saves the booklets; returns their IDs in the same order.</summary>
+        <OperationContract()>
+        Function SaveFarmersMarketFoodInstruments(Instruments As List(Of FarmersMarketFoodInstrument)) As List(Of Integer)
+
+        ''' <summary>The family's booklets.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of FarmersMarketFoodInstrument)
+
+        ''' <summary>Deletes the booklets.</summary>
+        <OperationContract()>
+        Sub DeleteFarmersMarketFoodInstruments(IDs As List(Of Integer))
+
+        ''' <summary>Saves the participations.</summary>
+        <OperationContract()>
+        Sub SaveFarmersMarketParticipations(Participations As List(Of FarmersMarketParticipation))
+
+        <OperationContract()>
+        Function GetAllFarmersMarketSeasons() As List(Of FarmersMarketSeason)
+
     End Interface
 
 End Namespace

@@ -22,6 +22,26 @@ Namespace Tormevo.Model
         Public Property PrintDate As Date?
         ''' <summary>The name printed on the booklet (the family's first parent or guardian).</summary>
         Public Property PrintName As String
+        Public Property FarmersMarketRedemptionPeriodID As Integer?
+
+        ''' <summary>Saves the booklet; a new one takes its ID.</summary>
+        Public Sub AddOrUpdate()
+            ID = DataServicesFactory.GetFoodDataService().SaveFarmersMarketFoodInstruments(New List(Of FarmersMarketFoodInstrument) From {Me}).Single()
+        End Sub
+
+        Public Shared Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of FarmersMarketFoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().GetFarmersMarketFoodInstrumentsByFamily(FamilyID)
+        End Function
+
+        ''' <summary>What the family's booklets of the redemption period are worth, in all.</summary>
+        Public Shared Function GetFarmersMarketRedemptionPeriodIssuanceAmountByFamily(FamilyID As Integer, FarmersMarketRedemptionPeriodID As Integer) As Decimal
+            Return GetFarmersMarketFoodInstrumentsByFamily(FamilyID).Where(Function(_F) _F.FarmersMarketRedemptionPeriodID = FarmersMarketRedemptionPeriodID).Sum(Function(_F) _F.ObligationAmount.GetValueOrDefault())
+        End Function
+
+        ''' <summary>Deletes the booklets (prepared but not issued).</summary>
+        Public Shared Sub DeleteFMFoodinstruments(Instruments As List(Of FarmersMarketFoodInstrument))
+            DataServicesFactory.GetFoodDataService().DeleteFarmersMarketFoodInstruments(Instruments.Select(Function(_F) _F.ID).ToList())
+        End Sub
     End Class
 
 End Namespace

@@ -19,6 +19,10 @@ Namespace Tormevo.Model
         Public Property ParticipationToFarmersMarketFoodInstruments As List(Of FarmersMarketFoodInstrument)
         Public Property PriorityLevelID As Integer
 
+
+        Public Shared Sub SaveFMParticipations(Participations As List(Of FarmersMarketParticipation))
+            DataServicesFactory.GetFoodDataService().SaveFarmersMarketParticipations(Participations)
+        End Sub
     End Class
 
 End Namespace

@@ -9,6 +9,11 @@ Namespace Tormevo.Model
         Public Property Is798Model As Boolean
         Public Property Name As String
 
+        Public Property StateAgencyID As Integer
+
+        Public Shared Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
+            Return DataServicesFactory.GetFinanceDataService().GetAllForecastModels(StateAgencyID)
+        End Function
     End Class
 
 End Namespace

@@ -167,6 +167,16 @@ Namespace Tormevo.ProxyService
             Return Service.GetLatestFundAllocation(FundID, FiscalYearID, LocalAgencyID)
         End Function
 
+        ' b4: forecast models
+        Public Function GetAllForecastModels(StateAgencyID As Integer) As List(Of Model.ForecastModel) Implements Model.IFinanceDataService.GetAllForecastModels
+            Return Service.GetAllForecastModels(StateAgencyID)
+        End Function
+
+        ' b4: fund allocation search
+        Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of Model.FundAllocationDetailSearchResult) Implements Model.IFinanceDataService.GetFundAllocationDetails
+            Return Service.GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID)
+        End Function
+
     End Class
 
 End Namespace

@@ -111,6 +111,27 @@ Namespace Tormevo.ProxyService
             Return Service.ReplaceCurrentEBTFormulaBenefits(ServerID, FamilyID, ClinicID, IssuanceDay, LastIssuanceDay, NewFormula, CurrentFormula, Participations)
         End Function
 
+        ' b4: farmers market booklets, participations and seasons
+        Public Function SaveFarmersMarketFoodInstruments(Instruments As List(Of Model.FarmersMarketFoodInstrument)) As List(Of Integer) Implements Model.IFoodDataService.SaveFarmersMarketFoodInstruments
+            Return Service.SaveFarmersMarketFoodInstruments(Instruments)
+        End Function
+
+        Public Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of Model.FarmersMarketFoodInstrument) Implements Model.IFoodDataService.GetFarmersMarketFoodInstrumentsByFamily
+            Return Service.GetFarmersMarketFoodInstrumentsByFamily(FamilyID)
+        End Function
+
+        Public Sub DeleteFarmersMarketFoodInstruments(IDs As List(Of Integer)) Implements Model.IFoodDataService.DeleteFarmersMarketFoodInstruments
+            Service.DeleteFarmersMarketFoodInstruments(IDs)
+        End Sub
+
+        Public Sub SaveFarmersMarketParticipations(Participations As List(Of Model.FarmersMarketParticipation)) Implements Model.IFoodDataService.SaveFarmersMarketParticipations
+            Service.SaveFarmersMarketParticipations(Participations)
+        End Sub
+
+        Public Function GetAllFarmersMarketSeasons() As List(Of Model.FarmersMarketSeason) Implements Model.IFoodDataService.GetAllFarmersMarketSeasons
+            Return Service.GetAllFarmersMarketSeasons()
+        End Function
+
     End Class
 
 End Namespace
