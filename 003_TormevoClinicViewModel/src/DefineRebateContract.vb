@@ -22,8 +22,8 @@ Public Class DefineRebateContract
     Private m_ContractStartDate As DateTime?
     Private m_ContractEndDate As DateTime?
     Private m_AccountNumber As String
-    Private m_Manufacturers As IList(Of FormulaSupplier)
-    Private m_SelectedManufacturer As FormulaSupplier
+    Private m_Manufacturers As IList(Of Model.FormulaSupplier)
+    Private m_SelectedManufacturer As Model.FormulaSupplier
     Private m_Description As String
     Private m_RebateContract As RebateContract
     Private m_ScanningDialogsVM As ScanningDialogsControlVM = New ScanningDialogsControlVM()
@@ -45,7 +45,7 @@ Public Class DefineRebateContract
     Public Sub New()
         ListenforErrorChanges = True
         Me.HelpLink = Help.Define_Rebate_Contract
-        Manufacturers = FormulaSupplier.GetAllRebateFormulaSuppliers
+        Manufacturers = Model.FormulaSupplier.GetAllRebateFormulaSuppliers
         m_MailingAddressVM = New AddressControlVM
         RemoveHandler MailingAddressVM.PrintMailingLabelButtonClicked, AddressOf OnPrintMailingAddress
         AddHandler MailingAddressVM.PrintMailingLabelButtonClicked, AddressOf OnPrintMailingAddress
@@ -142,21 +142,21 @@ Public Class DefineRebateContract
         End Get
     End Property
 
-    Public Property Manufacturers As IList(Of FormulaSupplier)
+    Public Property Manufacturers As IList(Of Model.FormulaSupplier)
         Get
             Return m_Manufacturers
         End Get
-        Set(ByVal value As IList(Of FormulaSupplier))
+        Set(ByVal value As IList(Of Model.FormulaSupplier))
             m_Manufacturers = value
             RaisePropertyChanged("Manufacturers")
         End Set
     End Property
 
-    Public Property SelectedManufacturer As FormulaSupplier
+    Public Property SelectedManufacturer As Model.FormulaSupplier
         Get
             Return m_SelectedManufacturer
         End Get
-        Set(ByVal value As FormulaSupplier)
+        Set(ByVal value As Model.FormulaSupplier)
             ' Choosing a supplier builds a new address control. It is filled from the
             ' supplier's address when MailingAddressID has a value and left blank otherwise.
             ' Setting Nothing keeps the current control, which is why OnClear blanks its
@@ -513,7 +513,7 @@ Public Class DefineRebateContract
 
         m_RebateContract = RebateContract
         ' Load the manufacturers, and preselect the one associated with the rebate contract
-        Manufacturers = FormulaSupplier.GetAllRebateFormulaSuppliers
+        Manufacturers = Model.FormulaSupplier.GetAllRebateFormulaSuppliers
 
         ' Single throws if the contract's supplier is missing from the rebate supplier list or
         ' appears more than once.
@@ -716,7 +716,7 @@ Public Class DefineRebateContract
 
         ' Save the manufacturer
         SelectedManufacturer.Address = MailingAddressVM.Address
-        FormulaSupplier.InsertOrUpdateFormulaSupplier(SelectedManufacturer)
+        Model.FormulaSupplier.InsertOrUpdateFormulaSupplier(SelectedManufacturer)
         ' Update the product information
         m_RebateContract.RebateContractDetails.Clear()
 

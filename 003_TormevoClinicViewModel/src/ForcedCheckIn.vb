@@ -135,7 +135,7 @@ Public Class ForcedCheckIn
     End Sub
 
     Private Sub OnCancel(ByVal Param As Object)
-        Me.EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
 
     Private Sub StartForceCheckIn()

@@ -192,7 +192,7 @@ Public Class FormulaSupplier
     ''' validate or mark the page dirty.
     ''' </summary>
     Private Sub Initialize()
-        HelpLink = Tormevo.Model.Help.Formula_Supplier
+        HelpLink = Help.Formula_Supplier
         If Not m_FormulaSupplierModel Is Nothing Then
             ID = m_FormulaSupplierModel.ID
             m_Name = m_FormulaSupplierModel.Name

@@ -34,9 +34,9 @@ Public Class GenerateRebateInvoice : Inherits ViewModelBase
 
     Private m_IsMidMonthEnabled As Boolean
     Private m_MidMonthInvoiceConfirmationVM As MidMonthInvoiceConfirmation
-    Private m_SelectedManufacturer As FormulaSupplier
+    Private m_SelectedManufacturer As Model.FormulaSupplier
     Private m_SelectedContractId As String
-    Private m_Manufacturers As IList(Of FormulaSupplier)
+    Private m_Manufacturers As IList(Of Model.FormulaSupplier)
     Private m_ContractIds As List(Of String)
     Private m_SelectedInvoiceNumber As String
     Private m_InvoiceNumbers As List(Of String)
@@ -53,7 +53,7 @@ Public Class GenerateRebateInvoice : Inherits ViewModelBase
         ' The list is loaded here, but the flag set below makes the first search load it
         ' again.
         m_AllRebateInvoices = RebateInvoice.GetAllRebateInvoices()
-        Manufacturers = FormulaSupplier.GetAllRebateFormulaSuppliers()
+        Manufacturers = Model.FormulaSupplier.GetAllRebateFormulaSuppliers()
         ContractIds = New List(Of String)
         m_GetAllRebateInvoices = True
 
@@ -123,11 +123,11 @@ Public Class GenerateRebateInvoice : Inherits ViewModelBase
         End Set
     End Property
 
-    Public Property Manufacturers As IList(Of FormulaSupplier)
+    Public Property Manufacturers As IList(Of Model.FormulaSupplier)
         Get
             Return m_Manufacturers
         End Get
-        Set(value As IList(Of FormulaSupplier))
+        Set(value As IList(Of Model.FormulaSupplier))
             m_Manufacturers = value
             RaisePropertyChanged("Manufacturers")
         End Set
@@ -143,11 +143,11 @@ Public Class GenerateRebateInvoice : Inherits ViewModelBase
         End Set
     End Property
 
-    Public Property SelectedManufacturer As FormulaSupplier
+    Public Property SelectedManufacturer As Model.FormulaSupplier
         Get
             Return m_SelectedManufacturer
         End Get
-        Set(value As FormulaSupplier)
+        Set(value As Model.FormulaSupplier)
             m_SelectedManufacturer = value
 
             If m_SelectedManufacturer IsNot Nothing Then

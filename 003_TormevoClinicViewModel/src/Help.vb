@@ -822,6 +822,12 @@ Public Class Help
         End Get
     End Property
 
+    Public Shared ReadOnly Property MyMELVAVIA_Communications As String
+        Get
+            Return "MyMELVAVIA_Communications.htm"
+        End Get
+    End Property
+
     Public Shared ReadOnly Property Family_Appointments As String
         Get
             Return "Family_Appointments.htm"

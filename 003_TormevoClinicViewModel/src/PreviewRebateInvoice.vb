@@ -25,11 +25,11 @@ Public Class PreviewRebateInvoice
         End Get
     End Property
     Private m_NetInvoiceAmount As Decimal
-    Private m_SelectedManufacturer As FormulaSupplier
+    Private m_SelectedManufacturer As Model.FormulaSupplier
     Private m_SelectedContractId As String
     Private m_IsPaperSelected As Boolean
     Private m_FileName As String
-    Private m_Manufacturers As IList(Of FormulaSupplier)
+    Private m_Manufacturers As IList(Of Model.FormulaSupplier)
     Private m_ContractIds As List(Of String)
     Private m_TransactionDetails As ObservableCollection(Of RebateInvoiceAdjustment)
     Private m_LastRedemptionDate As Nullable(Of Date)
@@ -57,7 +57,7 @@ Public Class PreviewRebateInvoice
 #Region "Constructors"
     Public Sub New()
         MessageBoxVM = New MessageBoxVM
-        Manufacturers = FormulaSupplier.GetAllRebateFormulaSuppliers
+        Manufacturers = Model.FormulaSupplier.GetAllRebateFormulaSuppliers
 
         ContractIds = New List(Of String)
         ' This runs before the handlers are attached, so setting the date computes an invoice
@@ -76,7 +76,7 @@ Public Class PreviewRebateInvoice
         m_RebateInvoice = rebateInvoice
         ' A missing IsEBT flag is treated as paper.
         IsPaperSelected = Not If(rebateInvoice.IsEBT, False)
-        Manufacturers = FormulaSupplier.GetAllFormulaSuppliers
+        Manufacturers = Model.FormulaSupplier.GetAllFormulaSuppliers
         ' A saved invoice looks up its supplier in the full supplier list. If the ID is not
         ' found, the selection is Nothing.
         Dim sm As FormulaSupplier = Manufacturers.Where(Function(_i) _i.ID = m_RebateInvoice.FormulaSupplier.ID).FirstOrDefault
@@ -163,11 +163,11 @@ Public Class PreviewRebateInvoice
         End Set
     End Property
 
-    Public Property Manufacturers As IList(Of FormulaSupplier)
+    Public Property Manufacturers As IList(Of Model.FormulaSupplier)
         Get
             Return m_Manufacturers
         End Get
-        Set(value As IList(Of FormulaSupplier))
+        Set(value As IList(Of Model.FormulaSupplier))
 
             m_Manufacturers = value
             RaisePropertyChanged("Manufacturers")
@@ -184,11 +184,11 @@ Public Class PreviewRebateInvoice
         End Set
     End Property
 
-    Public Property SelectedManufacturer As FormulaSupplier
+    Public Property SelectedManufacturer As Model.FormulaSupplier
         Get
             Return m_SelectedManufacturer
         End Get
-        Set(value As FormulaSupplier)
+        Set(value As Model.FormulaSupplier)
             ' Reference comparison, so a different instance for the same supplier still counts
             ' as a change and reloads everything.
             If value Is m_SelectedManufacturer Then Return

@@ -2394,11 +2394,11 @@ Public Class VendorRiskAnalysis
         Next
     End Sub
     Private Sub GetFormulaSuppliers()
-        Dim _FormulaSuppliers As IList(Of FormulaSupplier) = FormulaSupplier.GetAllFormulaSuppliers()
+        Dim _FormulaSuppliers As IList(Of Model.FormulaSupplier) = Model.FormulaSupplier.GetAllFormulaSuppliers()
 
         Dim _FormulaSupplier As FormulaSupplierFilterItem
 
-        For Each _FormulaSupplierModel As FormulaSupplier In _FormulaSuppliers
+        For Each _FormulaSupplierModel As Model.FormulaSupplier In _FormulaSuppliers
             ' Only suppliers explicitly marked inactive are skipped. A supplier whose IsActive is
             ' Nothing is listed as active.
             If _FormulaSupplierModel.IsActive.HasValue AndAlso _FormulaSupplierModel.IsActive.Value = False Then

@@ -515,7 +515,7 @@ Public Class ViewModelBase
         End Get
     End Property
 
-    Default Public ReadOnly Property Item(ByVal PropertyName As String) As String Implements IDataErrorInfo.Item
+    Private ReadOnly Property PropertyError(ByVal PropertyName As String) As String Implements IDataErrorInfo.Item
         Get
             ' Under IDataErrorInfo, an empty or missing name asks for the whole-object error.
             If ((String.IsNullOrEmpty(PropertyName))) Then

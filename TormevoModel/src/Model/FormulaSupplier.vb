@@ -7,7 +7,7 @@ Namespace Tormevo.Model
     Public Class FormulaSupplier
         Inherits ModelBase
 
-        Public Property Fax As Object
+        Public Property Fax As Phone
         Public Property IsActive As Boolean?
         Public Property IsAddressRequired As Boolean
         Public Property Name As String
