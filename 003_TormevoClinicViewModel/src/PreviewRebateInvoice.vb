@@ -79,7 +79,7 @@ Public Class PreviewRebateInvoice
         Manufacturers = Model.FormulaSupplier.GetAllFormulaSuppliers
         ' A saved invoice looks up its supplier in the full supplier list. If the ID is not
         ' found, the selection is Nothing.
-        Dim sm As FormulaSupplier = Manufacturers.Where(Function(_i) _i.ID = m_RebateInvoice.FormulaSupplier.ID).FirstOrDefault
+        Dim sm As Model.FormulaSupplier = Manufacturers.Where(Function(_i) _i.ID = m_RebateInvoice.FormulaSupplier.ID).FirstOrDefault
         SelectedManufacturer = sm
 
         ' Contract IDs are lowercased here, and the saved contract below is lowercased too, so

@@ -770,6 +770,13 @@ Public Class ViewModelBase
         PageIsDirty = value
     End Sub
 
+    ''' <summary>
+    ''' Whether the signed-in user may change what the permission covers (see SecurityManager).
+    ''' </summary>
+    Protected Shared Function HasUpdateAccess(ByVal PermissionCode As Integer, Optional ByVal BusinessLogicValue As Boolean = True) As Boolean
+        Return SecurityManager.HasUpdateAccess(PermissionCode, BusinessLogicValue)
+    End Function
+
 #End Region
 
 
@@ -1104,6 +1111,12 @@ Public Class ViewModelBase
     Public ReadOnly Property HasErrors As Boolean
         Get
             Return Not IsValid
+        End Get
+    End Property
+
+    Public ReadOnly Property HasValidationErrors As Boolean
+        Get
+            Return HasErrors
         End Get
     End Property
     Public ReadOnly Property ValidationErrorSummary() As String

@@ -42,6 +42,8 @@ Namespace Tormevo.Model
         Public Shared Sub DeleteFMFoodinstruments(Instruments As List(Of FarmersMarketFoodInstrument))
             DataServicesFactory.GetFoodDataService().DeleteFarmersMarketFoodInstruments(Instruments.Select(Function(_F) _F.ID).ToList())
         End Sub
+        ''' <summary>The signature of whoever received the booklet.</summary>
+        Public Property SignatureID As Integer?
     End Class
 
 End Namespace
