@@ -1357,7 +1357,7 @@ Public Class EditWoman
             End If
             EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(New StatusMessageEventArgs(SaveMessage, StatusMessageTypeEnum.Informational))
             ' The cached entry is dropped so that the next read reloads the saved woman.
-            Cache.Remove(m_Woman)
+            Model.Cache.Remove(m_Woman)
         Else
             AddValidationError(String.Empty, StringTable.Participant.OnSave.ErrorOnSaving, MessageType.Erratum)
             IsValidationErrorSummaryVisible = True

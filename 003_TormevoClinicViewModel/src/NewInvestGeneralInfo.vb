@@ -343,7 +343,7 @@ Public Class InvestigationSummary
                     ovendoralert.Update()
                 End If
                 Dim args As Events.StatusMessageEventArgs = New Tormevo.Clinic.ViewModel.Events.StatusMessageEventArgs(StringTable.Investigation.InformationalMessages.SaveSuccess, Events.StatusMessageTypeEnum.Informational)
-                MyBase.EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(args)
+                EventAggregatorservice.EventService.GetEvent(Of Events.ShowStatusMessageBoxEvent)().Publish(args)
                 ' The dialog is hidden and marked clean before the event is raised, so handlers
                 ' see the closed state.
                 Me.ShowPopup = False

@@ -16,7 +16,7 @@ Public Class ReferenceTableVM
         ' to get the display column name for a foreign key table
         ' Just in case we get a variries of case in the XML we store
         ' All compares will be done converting to lower case first
-        Dim displayCol = From t In Lookup.ReferenceTable.ForeignKeyToColumnMappings.Elements("Table")
+        Dim displayCol = From t In Model.ReferenceTable.ForeignKeyToColumnMappings.Elements("Table")
             Where t.Attribute("Name").Value.ToLower = foreignTableName.ToLower()
             Select t.Attribute("ColumnName").Value
 
@@ -34,7 +34,7 @@ Public Class ReferenceTableVM
     Public Shared Function GetColumnNamesToHide(ByVal TableName As String) As List(Of String)
         ' Uses LINQ to XML (http://msdn.microsoft.com/en-us/netframework/dd544703.aspx) 
         ' to get the columns defined to hide per table in an instance of this application
-        Dim columnsToHide = (From e In Lookup.ReferenceTable.HideColumnsPerTable.Elements("HideColumn")
+        Dim columnsToHide = (From e In Model.ReferenceTable.HideColumnsPerTable.Elements("HideColumn")
                 Where e.Attribute("TableName").Value = TableName
                 Select e.Attribute("ColumnName").Value).ToList()
         If columnsToHide Is Nothing OrElse columnsToHide.Count = 0 Then
@@ -42,7 +42,7 @@ Public Class ReferenceTableVM
         End If
 
         ' Any common column names we want to always hide do here
-        columnsToHide.AddRange(Lookup.ReferenceTable.DefaultHiddenColumns)
+        columnsToHide.AddRange(Model.ReferenceTable.DefaultHiddenColumns)
         Return columnsToHide
 
     End Function
@@ -51,7 +51,7 @@ Public Class ReferenceTableVM
         ' If IDColumnName is "ID", then "ClinicID" counts as a foreign key but "ID" itself
         ' does not. Names listed in ExcludedColumns never count. And evaluates every part, so
         ' a Nothing name throws.
-        If colName.EndsWith(Lookup.ReferenceTable.IDColumnName) And colName <> Lookup.ReferenceTable.IDColumnName And Lookup.ReferenceTable.ExcludedColumns.IndexOf(colName) < 0 Then
+        If colName.EndsWith(Model.ReferenceTable.IDColumnName) And colName <> Model.ReferenceTable.IDColumnName And Model.ReferenceTable.ExcludedColumns.IndexOf(colName) < 0 Then
             Return True
         Else
             Return False
@@ -59,7 +59,7 @@ Public Class ReferenceTableVM
     End Function
 
     Public Shared Function GetActualForeignTableName(ByVal sourceTable As String, ByVal columnName As String) As String
-        Return Lookup.ReferenceTable.GetActualForeignTableName(sourceTable, columnName)
+        Return Model.ReferenceTable.GetActualForeignTableName(sourceTable, columnName)
     End Function
 
 #End Region 'Methods

@@ -295,7 +295,7 @@ Public Class RiskContactVM
     Private ReadOnly Property Application As Application
         Get
             If m_Application IsNot Nothing Then
-                m_Application = Cache.Retrieve(Of Application)(m_Application.IndividualID)
+                m_Application = Model.Cache.Retrieve(Of Application)(m_Application.IndividualID)
             End If
 
             Return m_Application
@@ -310,9 +310,9 @@ Public Class RiskContactVM
         Get
             If m_Individual IsNot Nothing Then
                 If m_Individual.IsWoman = True Then
-                    m_Individual = Cache.Retrieve(Of Woman)(m_Individual.ID)
+                    m_Individual = Model.Cache.Retrieve(Of Woman)(m_Individual.ID)
                 Else
-                    m_Individual = Cache.Retrieve(Of Child)(m_Individual.ID)
+                    m_Individual = Model.Cache.Retrieve(Of Child)(m_Individual.ID)
                 End If
             End If
             Return m_Individual

@@ -48,6 +48,11 @@ Namespace Tormevo.Model
             s_Items.TryRemove(Tuple.Create(ItemType, ID), Nothing)
         End Sub
 
+        ''' <summary>Evicts the record (kept under its own ID).</summary>
+        Public Shared Sub Remove(Item As ModelBase)
+            Remove(Item, Item.ID)
+        End Sub
+
         Private Shared Function Fetch(ItemType As Type, ID As Integer) As Object
             Dim Key = Tuple.Create(ItemType, ID)
             Dim Value As Object = Nothing
