@@ -132,22 +132,29 @@ Public Class FinanceService
     End Function
 
     Public Function DeleteForecastComponentRebateContractChange(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentRebateContractChange
-        Dim c = Table(Of ForecastComponentRebateContractChange).Find(ID)
-        If c Is Nothing Then Return False
-        Table(Of ForecastComponent).Remove(c.ForecastComponentID)
-        Return Table(Of ForecastComponentRebateContractChange).Remove(ID)
+        Return DeleteComponent(Of ForecastComponentRebateContractChange)(ID)
     End Function
 
     Public Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList) Implements IFinanceDataService.GetAllWaitListForecastComponents
         Return Table(Of ForecastComponentWaitList).All()
     End Function
 
-    Public Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As Integer Implements IFinanceDataService.SaveForecastComponentWaitList
-        Return Table(Of ForecastComponentWaitList).Save(Component)
+    Public Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As ForecastComponentWaitList Implements IFinanceDataService.SaveForecastComponentWaitList
+        If Component.ForecastComponent IsNot Nothing Then Component.ForecastComponentID = Table(Of ForecastComponent).Save(Component.ForecastComponent)
+        Table(Of ForecastComponentWaitList).Save(Component)
+        Return Component
     End Function
 
     Public Function DeleteForecastComponentWaitList(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentWaitList
-        Return Table(Of ForecastComponentWaitList).Remove(ID)
+        Return DeleteComponent(Of ForecastComponentWaitList)(ID)
+    End Function
+
+    ''' <summary>Removes the component record and its ForecastComponent; False when there was none.</summary>
+    Private Shared Function DeleteComponent(Of T As ForecastComponentBaseClass)(ID As Integer) As Boolean
+        Dim c = Table(Of T).Find(ID)
+        If c Is Nothing Then Return False
+        Table(Of ForecastComponent).Remove(c.ForecastComponentID)
+        Return Table(Of T).Remove(ID)
     End Function
 
     Public Function SaveForecastComponentFoodBasket(Component As ForecastComponentFoodBasket) As ForecastComponentFoodBasket Implements IFinanceDataService.SaveForecastComponentFoodBasket
@@ -226,6 +233,35 @@ Public Class FinanceService
         End If
         Return (From d In If(a.FundAllocationDetails, New List(Of FundAllocationDetail))
                 Select audit(New FundAllocationDetailSearchResult With {.Name = Table(Of LocalAgency).Find(d.LocalAgencyID)?.DisplayName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
+    End Function
+
+    ' b4: participation and cost forecast components
+    Public Function GetAllForecastComponentParticipationTrendByMonths() As List(Of ForecastComponentParticipationTrendByMonth) Implements IFinanceDataService.GetAllForecastComponentParticipationTrendByMonths
+        Return Table(Of ForecastComponentParticipationTrendByMonth).All()
+    End Function
+
+    Public Function DeleteForecastComponentParticipationTrendByMonth(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentParticipationTrendByMonth
+        Return DeleteComponent(Of ForecastComponentParticipationTrendByMonth)(ID)
+    End Function
+
+    Public Function GetAllForecastComponentSeasonalityFoodCosts() As List(Of ForecastComponentSeasonalityFoodCost) Implements IFinanceDataService.GetAllForecastComponentSeasonalityFoodCosts
+        Return Table(Of ForecastComponentSeasonalityFoodCost).All()
+    End Function
+
+    Public Function DeleteForecastComponentSeasonalityFoodCost(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentSeasonalityFoodCost
+        Return DeleteComponent(Of ForecastComponentSeasonalityFoodCost)(ID)
+    End Function
+
+    Public Function GetAllForecastComponentExternalFactors() As List(Of ForecastComponentExternalFactor) Implements IFinanceDataService.GetAllForecastComponentExternalFactors
+        Return Table(Of ForecastComponentExternalFactor).All()
+    End Function
+
+    Public Function DeleteForecastComponentExternalFactor(ID As Integer) As Boolean Implements IFinanceDataService.DeleteForecastComponentExternalFactor
+        Return DeleteComponent(Of ForecastComponentExternalFactor)(ID)
+    End Function
+
+    Public Function GetAllForecastComponentParticipationGrowths() As List(Of ForecastComponentParticipationGrowth) Implements IFinanceDataService.GetAllForecastComponentParticipationGrowths
+        Return Table(Of ForecastComponentParticipationGrowth).All()
     End Function
 
 End Class

@@ -104,9 +104,9 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList)
 
-        ''' <summary>Saves the wait list component; returns its ID.</summary>
+        ''' <summary>Saves the wait list component with its ForecastComponent; returns it as saved.</summary>
         <OperationContract()>
-        Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As Integer
+        Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As ForecastComponentWaitList
 
         ''' <summary>Deletes the component; False when there was none.</summary>
         <OperationContract()>
@@ -166,6 +166,31 @@ Namespace Tormevo.Model
         ''' <summary>The rows of that version of the fund's allocation for the fiscal year: a row per local agency, or with LocalAgencyID a row per clinic of that agency.</summary>
         <OperationContract()>
         Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
+
+        ' b4: participation and cost forecast components
+        <OperationContract()>
+        Function GetAllForecastComponentParticipationTrendByMonths() As List(Of ForecastComponentParticipationTrendByMonth)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentParticipationTrendByMonth(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentSeasonalityFoodCosts() As List(Of ForecastComponentSeasonalityFoodCost)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentSeasonalityFoodCost(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentExternalFactors() As List(Of ForecastComponentExternalFactor)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentExternalFactor(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentParticipationGrowths() As List(Of ForecastComponentParticipationGrowth)
 
     End Interface
 

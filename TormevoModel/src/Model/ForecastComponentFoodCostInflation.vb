@@ -4,14 +4,12 @@ Namespace Tormevo.Model
     ''' Forecast component food cost inflation record, as the view models read it.
     ''' </summary>
     Public Class ForecastComponentFoodCostInflation
-        Inherits ModelBase
+        Inherits ForecastComponentBaseClass
 
         Public Property DurationInMonths As Integer
         Public Property ForecastComponentFoodCategoryInflations As List(Of ForecastComponentFoodCategoryInflation)
         Public Property OverallInflationRate As Decimal
 
-        Public Property ForecastComponent As ForecastComponent
-        Public Property ForecastComponentID As Integer
 
         Public Shared Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
             Return DataServicesFactory.GetFinanceDataService().GetAllFoodCostInflationForecastComponents()

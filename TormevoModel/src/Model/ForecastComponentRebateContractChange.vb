@@ -4,10 +4,8 @@ Namespace Tormevo.Model
     ''' Forecast component rebate contract change record, as the view models read it.
     ''' </summary>
     Public Class ForecastComponentRebateContractChange
-        Inherits ModelBase
+        Inherits ForecastComponentBaseClass
 
-        Public Property ForecastComponent As ForecastComponent
-        Public Property ForecastComponentID As Integer
 
         Public Property RebateContractID As Integer
 

@@ -4,20 +4,21 @@ Namespace Tormevo.Model
     ''' Forecast component wait list record, as the view models read it.
     ''' </summary>
     Public Class ForecastComponentWaitList
-        Inherits ModelBase
+        Inherits ForecastComponentBaseClass
 
-        Public Property Name As String
         Public Property ctForecastComponentTypeID As Integer
         Public Property WaitListCriteriaID As Integer
-        Public Property ForecastComponentID As Integer
 
         Public Shared Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList)
             Return DataServicesFactory.GetFinanceDataService().GetAllWaitListForecastComponents()
         End Function
 
-        ''' <summary>Saves the wait list component; a new one takes its ID.</summary>
+        ''' <summary>Saves the wait list component with its ForecastComponent; a new one takes its IDs.</summary>
         Public Sub Save()
-            ID = DataServicesFactory.GetFinanceDataService().SaveForecastComponentWaitList(Me)
+            Dim Saved = DataServicesFactory.GetFinanceDataService().SaveForecastComponentWaitList(Me)
+            ID = Saved.ID
+            ForecastComponentID = Saved.ForecastComponentID
+            ForecastComponent = Saved.ForecastComponent
         End Sub
 
         ''' <summary>Deletes the component; False when there was none.</summary>

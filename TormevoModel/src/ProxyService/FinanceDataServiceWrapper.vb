@@ -114,7 +114,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllWaitListForecastComponents()
         End Function
 
-        Public Function SaveForecastComponentWaitList(Component As Model.ForecastComponentWaitList) As Integer Implements Model.IFinanceDataService.SaveForecastComponentWaitList
+        Public Function SaveForecastComponentWaitList(Component As Model.ForecastComponentWaitList) As Model.ForecastComponentWaitList Implements Model.IFinanceDataService.SaveForecastComponentWaitList
             Return Service.SaveForecastComponentWaitList(Component)
         End Function
 
@@ -175,6 +175,35 @@ Namespace Tormevo.ProxyService
         ' b4: fund allocation search
         Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of Model.FundAllocationDetailSearchResult) Implements Model.IFinanceDataService.GetFundAllocationDetails
             Return Service.GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID)
+        End Function
+
+        ' b4: participation and cost forecast components
+        Public Function GetAllForecastComponentParticipationTrendByMonths() As List(Of Model.ForecastComponentParticipationTrendByMonth) Implements Model.IFinanceDataService.GetAllForecastComponentParticipationTrendByMonths
+            Return Service.GetAllForecastComponentParticipationTrendByMonths()
+        End Function
+
+        Public Function DeleteForecastComponentParticipationTrendByMonth(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentParticipationTrendByMonth
+            Return Service.DeleteForecastComponentParticipationTrendByMonth(ID)
+        End Function
+
+        Public Function GetAllForecastComponentSeasonalityFoodCosts() As List(Of Model.ForecastComponentSeasonalityFoodCost) Implements Model.IFinanceDataService.GetAllForecastComponentSeasonalityFoodCosts
+            Return Service.GetAllForecastComponentSeasonalityFoodCosts()
+        End Function
+
+        Public Function DeleteForecastComponentSeasonalityFoodCost(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentSeasonalityFoodCost
+            Return Service.DeleteForecastComponentSeasonalityFoodCost(ID)
+        End Function
+
+        Public Function GetAllForecastComponentExternalFactors() As List(Of Model.ForecastComponentExternalFactor) Implements Model.IFinanceDataService.GetAllForecastComponentExternalFactors
+            Return Service.GetAllForecastComponentExternalFactors()
+        End Function
+
+        Public Function DeleteForecastComponentExternalFactor(ID As Integer) As Boolean Implements Model.IFinanceDataService.DeleteForecastComponentExternalFactor
+            Return Service.DeleteForecastComponentExternalFactor(ID)
+        End Function
+
+        Public Function GetAllForecastComponentParticipationGrowths() As List(Of Model.ForecastComponentParticipationGrowth) Implements Model.IFinanceDataService.GetAllForecastComponentParticipationGrowths
+            Return Service.GetAllForecastComponentParticipationGrowths()
         End Function
 
     End Class
