@@ -14,7 +14,7 @@ Public Class FNS798XmlGenerator
         Dim submissionElement As XmlElement = rootElement.AppendChild(document.CreateElement("submission", documentNamespace))
 
         ' The format is determined from the FormRendering attribute and the property
-        Dim PropertyAndAttributeTuples = From p As Reflection.PropertyInfo In GetType(FNS798DataForm).GetProperties() Let attr = p.GetCustomAttributes(GetType(FormRenderingAttribute), True) Where attr.Length = 1 Select New With {.Property = p, .Attribute = TryCast(attr.First(), FormRenderingAttribute)}
+        Dim PropertyAndAttributeTuples = From p As Reflection.PropertyInfo In GetType(FNS798DataForm).GetProperties() Let attr = p.GetCustomAttributes(GetType(Framework.FormRenderingAttribute), True) Where attr.Length = 1 Select New With {.Property = p, .Attribute = TryCast(attr.First(), Framework.FormRenderingAttribute)}
         ' GetProperties has no guaranteed order, so sorting by Order is what fixes the element
         ' sequence. Properties without exactly one FormRendering attribute are skipped.
         For Each propertyAndAttribute In PropertyAndAttributeTuples.OrderBy(Function(item) item.Attribute.Order)

@@ -24,5 +24,10 @@ Namespace Lookup
         Public Sub New(ByVal forecastComponentType As Tormevo.Model.Lookup.ForecastComponentType)
             m_LookupBase = forecastComponentType
         End Sub
+
+        ''' <summary>The kinds of component, by their ForecastComponentType codes.</summary>
+        Public Enum Type
+            RebateContract = Tormevo.Model.ForecastComponentTypeEnum.RebateContractChange
+        End Enum
     End Class
 End Namespace

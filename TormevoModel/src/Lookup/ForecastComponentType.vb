@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class ForecastComponentType
         Inherits LookupBase
 
+        ''' <summary>The kind of component last picked on the maintain forecast components screen.</summary>
+        Public Shared Property SelectedForecastComponentTypeID As Integer
     End Class
 
 End Namespace
