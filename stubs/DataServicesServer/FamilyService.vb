@@ -23,4 +23,173 @@ Public Class FamilyService
         Table(Of CndsTransactionHistory).Save(Record)
     End Sub
 
+    ' b5
+
+    Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
+        Return Table(Of Family).Find(FamilyID)
+    End Function
+
+    Public Function SaveFamily(Family As Family) As Integer Implements IFamilyDataService.SaveFamily
+        Return Table(Of Family).Save(Family)
+    End Function
+
+    Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
+        Return Table(Of Individual).Find(IndividualID)
+    End Function
+
+    Public Function GetIndividuals(FamilyID As Integer) As List(Of Individual) Implements IFamilyDataService.GetIndividuals
+        Return Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID)
+    End Function
+
+    Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread)) Implements IFamilyDataService.GetParticipantComments
+        Throw Lacks("link from a CommentThread to its participant and ParticipantCommentType")
+    End Function
+
+    Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker Implements IFamilyDataService.GetParentGuardianCareTaker
+        Throw Lacks("ParentGuardianCareTaker.ID")
+    End Function
+
+    Public Function GetProxy(ProxyID As Integer) As Proxy Implements IFamilyDataService.GetProxy
+        Return Table(Of Proxy).Find(ProxyID)
+    End Function
+
+    Public Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Appointment) Implements IFamilyDataService.GetScheduledAppointmentsForFamily
+        Return Table(Of Appointment).Where(Function(a) a.FamilyID = FamilyID AndAlso Not a.IsCancelled AndAlso a.StartDate >= Date.Today)
+    End Function
+
+    Public Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Application) Implements IFamilyDataService.GetApplicationsByIndividualID
+        Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID)
+    End Function
+
+    Public Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact) Implements IFamilyDataService.GetDietaryContactsByIndividualID
+        Return Table(Of DietaryContact).Where(Function(d) d.IndividualID = IndividualID)
+    End Function
+
+    Public Function SaveDietaryContact(Contact As DietaryContact) As Integer Implements IFamilyDataService.SaveDietaryContact
+        Table(Of DietaryContact).Save(Contact)
+        Return 1
+    End Function
+
+    Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAssessmentQuestions
+        Throw Lacks("AssessmentQuestion's WIC category and dietary age category")
+    End Function
+
+    Public Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAllActiveAssessmentQuestions
+        Return Table(Of AssessmentQuestion).All()
+    End Function
+
+    Public Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Participation) Implements IFamilyDataService.GetParticipationsByFoodInstrumentID
+        Throw Lacks("link from a Participation to its food instruments")
+    End Function
+
+    Public Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer Implements IFamilyDataService.GetParticipationCountByStateAgencyAndMonth
+        Throw Lacks("link from a Participation to its clinic's state agency")
+    End Function
+
+    Public Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer Implements IFamilyDataService.GetParticipationCountByStateMonthFoodClassifications
+        Throw Lacks("Participation.FoodClassificationID and the link to its clinic's state agency")
+    End Function
+
+    Public Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth Implements IFamilyDataService.GetParticipationMonth
+        Return Table(Of ParticipationMonth).Find(ParticipationMonthID)
+    End Function
+
+    Public Function GetZipCodesByStateIDs(StateIDs As List(Of Integer)) As List(Of ZipCode) Implements IFamilyDataService.GetZipCodesByStateIDs
+        Return Table(Of ZipCode).Where(Function(z) StateIDs.Contains(z.StateID))
+    End Function
+
+    Public Function GetZipCodesByCodes(Codes As List(Of String)) As List(Of ZipCode) Implements IFamilyDataService.GetZipCodesByCodes
+        Return Table(Of ZipCode).Where(Function(z) Codes.Contains(z.Code))
+    End Function
+
+    Public Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType) Implements IFamilyDataService.GetRiskFactorAssignmentTypes
+        Throw Lacks("store of lookup rows (Lookup.RiskFactorAssignmentType)")
+    End Function
+
+    Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements IFamilyDataService.UpdateRiskCodeAndRiskAssignmentType
+        Dim code As RiskCode = Table(Of RiskCode).Find(RiskCodeID)
+        If code Is Nothing Then Return False
+        code.IsHighRisk = IsHighRisk
+        code.IsActive = IsActive
+        For Each factor In Table(Of RiskFactor).Where(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.ID = RiskCodeID)
+            factor.RiskFactorAssignmentTypeID = RiskFactorAssignmentTypeID
+            factor.RiskCode = code
+        Next
+        Return True
+    End Function
+
+    Public Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Organization) Implements IFamilyDataService.GetListOfReferredOrganization
+        Throw Lacks("Organization position, county, zip code, programs and search type")
+    End Function
+
+    Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact) Implements IFamilyDataService.GetReferralContactsByIndividualIDs
+        Return Table(Of ReferralContact).Where(Function(r) IndividualIDs.Contains(r.IndividualID))
+    End Function
+
+    Public Function SaveReferralContacts(Contacts As List(Of ReferralContact)) As Boolean Implements IFamilyDataService.SaveReferralContacts
+        For Each contact In Contacts
+            Table(Of ReferralContact).Save(contact)
+            For Each detail In If(contact.ReferralContactDetails, New List(Of ReferralContactDetail))
+                detail.ReferralContactID = contact.ID
+                Table(Of ReferralContactDetail).Save(detail)
+            Next
+        Next
+        Return True
+    End Function
+
+    Public Function SaveReferralContactDetail(Detail As ReferralContactDetail) As Integer Implements IFamilyDataService.SaveReferralContactDetail
+        Return Table(Of ReferralContactDetail).Save(Detail)
+    End Function
+
+    Public Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer) Implements IFamilyDataService.DeleteReferralContactDetail
+        Table(Of ReferralContactDetail).Remove(ReferralContactDetailID)
+    End Sub
+
+    ' --- b8 ---
+    Public Function SaveTelehealthCommMessage(Message As TelehealthCommMessage) As Integer Implements IFamilyDataService.SaveTelehealthCommMessage
+        Return Table(Of TelehealthCommMessage).Save(Message)
+    End Function
+
+    Public Function GetTelehealthCommMessages(FamilyID As Integer) As List(Of TelehealthCommMessage) Implements IFamilyDataService.GetTelehealthCommMessages
+        Return Table(Of TelehealthCommMessage).Where(Function(m) m.FamilyID = FamilyID)
+    End Function
+
+    Public Function SaveTelehealthCommDocument(Document As TelehealthCommDocument) As Integer Implements IFamilyDataService.SaveTelehealthCommDocument
+        Return Table(Of TelehealthCommDocument).Save(Document)
+    End Function
+
+    Public Function GetTelehealthCommDocuments(FamilyID As Integer) As List(Of TelehealthCommDocument) Implements IFamilyDataService.GetTelehealthCommDocuments
+        Return Table(Of TelehealthCommDocument).Where(Function(d) d.FamilyID = FamilyID)
+    End Function
+
+    Public Function SaveTelehealthDocumentContent(Content As TelehealthDocumentContent) As Integer Implements IFamilyDataService.SaveTelehealthDocumentContent
+        Return Table(Of TelehealthDocumentContent).Save(Content)
+    End Function
+
+    Public Function GetTelehealthDocumentContent(ID As Integer) As TelehealthDocumentContent Implements IFamilyDataService.GetTelehealthDocumentContent
+        Return Table(Of TelehealthDocumentContent).Find(ID)
+    End Function
+
+    Public Function SaveTelehealthMeetingLink(Link As TelehealthMeetingLink) As Integer Implements IFamilyDataService.SaveTelehealthMeetingLink
+        Return Table(Of TelehealthMeetingLink).Save(Link)
+    End Function
+
+    Public Function GetTelehealthMeetingLinks(AppointmentID As Integer) As List(Of TelehealthMeetingLink) Implements IFamilyDataService.GetTelehealthMeetingLinks
+        Return Table(Of TelehealthMeetingLink).Where(Function(l) l.AppointmentID = AppointmentID)
+    End Function
+
+    Public Function GetTelehealthPortalData(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthPortalData) Implements IFamilyDataService.GetTelehealthPortalData
+        Return Table(Of TelehealthPortalData).Where(Function(d) d.TelehealthDataTypeID = TelehealthDataTypeID AndAlso If(FamilyID > 0, d.FamilyID.GetValueOrDefault() = FamilyID, d.IndividualID.GetValueOrDefault() = IndividualID))
+    End Function
+
+    Public Function GetTelehealthDocumentResults(FamilyID As Integer, IndividualID As Integer, TelehealthDataTypeID As Integer) As List(Of TelehealthDocumentResult) Implements IFamilyDataService.GetTelehealthDocumentResults
+        Return Table(Of TelehealthDocumentResult).Where(Function(d) d.TelehealthDataTypeID = TelehealthDataTypeID AndAlso If(FamilyID > 0, d.FamilyID.GetValueOrDefault() = FamilyID, d.IndividualID.GetValueOrDefault() = IndividualID))
+    End Function
+
+    Public Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte() Implements IFamilyDataService.GetTelehealthPortalDocument
+        Dim doc = Table(Of TelehealthDocumentResult).Where(Function(d) d.TelehealthDocumentID = TelehealthDocumentID).FirstOrDefault()
+        Return If(doc Is Nothing, Nothing, doc.Content)
+    End Function
+
+    ' --- end b8 ---
 End Class

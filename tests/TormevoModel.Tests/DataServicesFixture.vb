@@ -39,6 +39,11 @@ Public Class DataServicesFixture
         m_Server.Dispose()
     End Sub
 
+    ''' <summary>Another set of test calls, made in the client's domain.</summary>
+    Public Function CreateClient(Of T As MarshalByRefObject)() As T
+        Return CType(m_ClientDomain.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
+    End Function
+
 End Class
 
 ''' <summary>The data-service calls of the tests, made in the client's domain.</summary>
@@ -63,6 +68,26 @@ Public Class DataServicesClient
 
     Public Function GetUpcCodesBySubcategoryID(FoodSubcategoryID As Integer, PackageTypesOnly As Boolean) As String()
         Return DataServicesFactory.GetFoodDataService().GetUpcsBySubcategoryID(FoodSubcategoryID, PackageTypesOnly).Select(Function(u) u.Code).ToArray()
+    End Function
+
+
+    ''' <summary>Saves a new family through the model (as a guardian update does); returns its ID.</summary>
+    Public Function SaveFamily(WicId As Integer) As Integer
+        Dim family As New Family With {.WicId = WicId}
+        family.UpdateParentGuardian1()
+        Return family.ID
+    End Function
+
+    Public Function GetWicID(FamilyID As Integer) As String
+        Return Family.GetWicID(FamilyID)
+    End Function
+
+    ''' <summary>Saves risk settings of that name and reads the current ones back: (name, first code, last code).</summary>
+    Public Function SaveAndReadRiskSettings(Name As String, CodeFormat As String) As String()
+        Dim setting As New VendorRiskAnalysisSetting With {.NewVendorName = Name}
+        setting.Save()
+        Dim current = VendorRiskAnalysis.GetRiskSettings(Nothing, CodeFormat)
+        Return {current.NewVendorName, current.LowVarianceInPriceCode, current.TotalHighRiskAssessmentCode}
     End Function
 
 End Class

@@ -33,7 +33,6 @@ Namespace Tormevo.Model
         Public Shared Function InsertOrUpdateFormulaSupplier(Supplier As FormulaSupplier) As FormulaSupplier
             Return DataServicesFactory.GetVendorDataservice().InsertOrUpdateFormulaSupplier(Supplier)
         End Function
-
     End Class
 
 End Namespace
