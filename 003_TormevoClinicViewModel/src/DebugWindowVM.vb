@@ -129,11 +129,11 @@ Public Class DebugWindowVM
     End Sub
     Public Shared Sub Write(value As String)
         Dim Ioutput As New StringBuilder
-        If File.Exists(FilePath) = False Then
+        If IO.File.Exists(FilePath) = False Then
 
             ' The stream from File.Create is disposed at once so the file is closed before
             ' StreamReader opens it.
-            Using fs = File.Create(FilePath)
+            Using fs = IO.File.Create(FilePath)
             End Using
         End If
         ' The whole file is read and then written back with the new line added, so each call

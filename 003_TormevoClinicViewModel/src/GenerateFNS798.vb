@@ -364,7 +364,7 @@ Public Class GenerateFNS798
                 .NewLineHandling = System.Xml.NewLineHandling.Replace
             }
 
-            Using filewriter As StreamWriter = File.CreateText(_FileName)
+            Using filewriter As StreamWriter = IO.File.CreateText(_FileName)
                 Using w As XmlWriter = XmlWriter.Create(filewriter, xmlSettings)
                     xmlDoc.WriteContentTo(w)
                     w.Close()

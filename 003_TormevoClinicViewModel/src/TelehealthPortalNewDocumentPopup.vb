@@ -122,7 +122,7 @@ Public Class TelehealthPortalNewDocumentPopup
             Try
                 ' The file is read when saving, not when browsing, so the bytes reflect the
                 ' file as it is at save time.
-                Dim fileBits As New MemoryStream(File.ReadAllBytes(UploadFilePath))
+                Dim fileBits As New MemoryStream(IO.File.ReadAllBytes(UploadFilePath))
                 Dim arrBytes() As Byte = fileBits.ToArray()
 
                 Dim commDoc = New TelehealthCommDocument() With {.Description = DocumentDescription, .Comments = Comments, .DocumentContent = arrBytes, .DocumentName = UploadFileName, .IsImportant = IsImportant}

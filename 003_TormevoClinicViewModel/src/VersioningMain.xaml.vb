@@ -476,12 +476,12 @@ Partial Public Class VersioningMain
         End If
 
         Dim configFile As String = Path.Combine(filePath, "Tormevo.Clinic.View.exe.config.deploy")
-        If Not File.Exists(configFile) Then
+        If Not IO.File.Exists(configFile) Then
             MessageBox.Show("App Config File not exist", configFile)
             Return False
         End If
 
-        Dim content As String = File.ReadAllText(configFile)
+        Dim content As String = IO.File.ReadAllText(configFile)
         If content.Length < 100 Then
             MessageBox.Show("Empty App Config File", configFile)
             Return False
@@ -509,7 +509,7 @@ Partial Public Class VersioningMain
         content = ResetDisconnectedServiceEndpoints("VersioningDataService", hubName, serverName, content)
         content = ResetDisconnectedServiceEndpoints("DataSyncDataService", hubName, serverName, content)
         content = ResetDisconnectedServiceEndpoints("SyncService", hubName, serverName, content)
-        File.WriteAllText(configFile, content)
+        IO.File.WriteAllText(configFile, content)
         Return True
     End Function
 
@@ -522,7 +522,7 @@ Partial Public Class VersioningMain
 
     Private Function ModifyWebConfigFile(filePath As String, connString As String) As Boolean
         Dim configFile As String = Path.Combine(filePath, "web.config")
-        Dim content As String = File.ReadAllText(configFile)
+        Dim content As String = IO.File.ReadAllText(configFile)
 
         If content.Length < 100 Then
             MessageBox.Show("Empty web.config file")
@@ -596,7 +596,7 @@ Partial Public Class VersioningMain
             Return False
         End If
 
-        File.WriteAllText(configFile, newContent)
+        IO.File.WriteAllText(configFile, newContent)
         Return True
     End Function
 
@@ -1250,7 +1250,7 @@ Partial Public Class VersioningMain
         'Copy current local Bin files to the backup local directory
         'VERY Important to copy to local directory ONLY so no accidents...
         For Each fileInfo As FileInfo In Files
-            File.Copy(fileInfo.FullName, m_BackUpDirPath & "\" & fileInfo.Name, True)
+            IO.File.Copy(fileInfo.FullName, m_BackUpDirPath & "\" & fileInfo.Name, True)
         Next
         Return True
     End Function
@@ -1339,7 +1339,7 @@ Partial Public Class VersioningMain
                 CurrentTaskProgress = CurrentTaskProgress + FilePercent
                 'Now delete files as directories are unwound
                 Dim FileName As String = Path.GetFileName(SourceFile)
-                File.Delete(SourceFile)
+                IO.File.Delete(SourceFile)
                 m_VersioningMessageCollection.Add(m_DoubleTab & SourceFile)
                 Dim files = Directory.GetFiles(SourceFolder)
             Next
@@ -1348,7 +1348,7 @@ Partial Public Class VersioningMain
             For Each SourceFile As String In SourceFiles
                 'Now delete files as directories are unwound
                 Dim FileName As String = Path.GetFileName(SourceFile)
-                File.Delete(SourceFile)
+                IO.File.Delete(SourceFile)
                 m_VersioningMessageCollection.Add(m_DoubleTab & SourceFile)
                 Dim files = Directory.GetFiles(SourceFolder)
             Next
@@ -1400,7 +1400,7 @@ Partial Public Class VersioningMain
                 'Copy all new solution files to current solution files
                 Dim FileName As String = Path.GetFileName(SourceFile)
                 Dim DestFile As String = Path.Combine(DestFolder, FileName)
-                File.Copy(SourceFile, DestFile)
+                IO.File.Copy(SourceFile, DestFile)
                 m_VersioningMessageCollection.Add(m_DoubleTab & SourceFile)
             Next
 
@@ -1409,7 +1409,7 @@ Partial Public Class VersioningMain
             For Each SourceFile As String In SourceFiles
                 Dim FileName As String = Path.GetFileName(SourceFile)
                 Dim DestFile As String = Path.Combine(DestFolder, FileName)
-                File.Copy(SourceFile, DestFile)
+                IO.File.Copy(SourceFile, DestFile)
                 m_VersioningMessageCollection.Add(m_DoubleTab & SourceFile)
             Next
 
