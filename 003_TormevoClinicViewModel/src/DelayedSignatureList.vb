@@ -76,7 +76,7 @@ Public Class DelayedSignatureList
 
         ' Only created when absent, so reloading keeps the existing message box.
         If MessageBoxVM Is Nothing Then
-            MessageBoxVM = New Framework.ViewModel.MessageBoxVM
+            MessageBoxVM = New MessageBoxVM
         End If
 
         DelayedList = New ObservableCollection(Of DelayedSignatureHelperClass)

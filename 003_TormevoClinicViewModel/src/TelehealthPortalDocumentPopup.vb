@@ -234,7 +234,7 @@ Public Class TelehealthPortalDocumentPopup
             ' Reads the store's root folder from the non-public m_RootDir field of
             ' IsolatedStorageFile by reflection; this runs before the Try, so a failure here
             ' is not caught below.
-            Dim dir As String = isoStore.GetType().GetField("m_RootDir", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(isoStore).ToString()
+            Dim dir As String = isoStore.GetType().GetField("m_RootDir", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic).GetValue(isoStore).ToString()
             Try
                 targetFile = GetStorageTargetPath(dir, document.DocumentName)
 
@@ -516,7 +516,7 @@ Public Class TelehealthPortalDocumentPopup
 
                 Dim isoStore As System.IO.IsolatedStorage.IsolatedStorageFile = Tormevo.Framework.FileStorage.GetIsolatedStorageFile()
                 Dim targetFile As String = String.Empty
-                Dim dir As String = isoStore.GetType().GetField("m_RootDir", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(isoStore).ToString()
+                Dim dir As String = isoStore.GetType().GetField("m_RootDir", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic).GetValue(isoStore).ToString()
                 Try
                     targetFile = GetStorageTargetPath(dir, Doc.DocumentName)
 

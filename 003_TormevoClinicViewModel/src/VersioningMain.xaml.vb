@@ -652,7 +652,7 @@ Partial Public Class VersioningMain
             If Not String.IsNullOrEmpty(m_TormevoSourceReleasePath) Then
                 If m_TormevoSourceReleasePath.ToLower().StartsWith("http") Then
                     Dim httpCheck As New Framework.Http.UrlValidation
-                    If Not httpCheck.UrlValidation(m_TormevoSourceReleasePath) Then
+                    If Not httpCheck.ValidateUrl(m_TormevoSourceReleasePath) Then
                         UpgradePrepStatus = "Failed"
                         VersioningMessageCollection.Add(m_SingleTab & "Tormevo source release path is not found!")
                         StopUpdater("Tormevo source release path is not found!", eStopUpdaterPriority.Immediate)
@@ -1460,7 +1460,7 @@ Partial Public Class VersioningMain
         For indInt As Int32 = 1 To pageURISCount
 
             Dim httpCheck As New Framework.Http.UrlValidation
-            Me.m_UrlValidation = httpCheck.UrlValidation(RootUri & pageURIs.Item(indInt - 1))
+            Me.m_UrlValidation = httpCheck.ValidateUrl(RootUri & pageURIs.Item(indInt - 1))
 
             If (pageURIs.Item(indInt - 1)).Contains(".") Then
 
