@@ -401,7 +401,7 @@ Public Class BatchFileProcessConfig
             Me.TestResponse = "testing..."
             Tormevo.Framework.Network.FTP.TestConnection(m_Config.FTPHost, m_Config.Port, m_Config.UserName, m_Config.Password, m_Config.InputDirectory, m_Config.OutputDirectory)
             Me.TestResponse = "Test Succeeded!"
-        Catch e As FtpException
+        Catch e As Framework.FtpException
             Me.TestResponse = e.Message
         Catch e As Exception
             Me.TestResponse = "Test Failed: "

@@ -1182,7 +1182,7 @@ Partial Public Class VersioningMain
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_DBBackUpDirPath)
         Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
-        Dim Access As New Security.AccessControl.FileSystemAccessRule(userSid, Security.AccessControl.FileSystemRights.Modify, Security.AccessControl.AccessControlType.Allow)
+        Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
         dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
@@ -1202,7 +1202,7 @@ Partial Public Class VersioningMain
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_BackUpDirPath)
         Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
-        Dim Access As New Security.AccessControl.FileSystemAccessRule(userSid, Security.AccessControl.FileSystemRights.Modify, Security.AccessControl.AccessControlType.Allow)
+        Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
         dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
@@ -1222,7 +1222,7 @@ Partial Public Class VersioningMain
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_CurrentVerPath)
         Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
-        Dim Access As New Security.AccessControl.FileSystemAccessRule(userSid, Security.AccessControl.FileSystemRights.Modify, Security.AccessControl.AccessControlType.Allow)
+        Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
         dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
