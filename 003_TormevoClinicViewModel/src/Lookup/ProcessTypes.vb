@@ -12,7 +12,7 @@ Namespace Lookup
     ''' Kinds of automated processing task (AutomatedProcessingTask.AutomatedProcessingTypeID).
     ''' </summary>
     Public Enum AutomatedProcessingTypes
-        FormulaSupplierRebateFiles = 1
+        FormulaSupplierRebateFiles = 25
     End Enum
 
     ''' <summary>
