@@ -62,9 +62,60 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
+    ' b2: certifications and their terminations
+    Public Function GetCertification(ID As Integer) As Certification Implements ICertificationDataService.GetCertification
+        Return Table(Of Certification).Find(ID)
+    End Function
+
+    Public Function GetCertificationsByIndividualID(IndividualID As Integer) As List(Of Certification) Implements ICertificationDataService.GetCertificationsByIndividualID
+        Return Table(Of Certification).Where(Function(c) c.IndividualID = IndividualID)
+    End Function
+
+    Public Function SaveCertification(Certification As Certification) As Integer Implements ICertificationDataService.SaveCertification
+        Return Table(Of Certification).Save(Certification)
+    End Function
+
+    Public Function GetCertificationTermination(CertificationID As Integer) As CertificationTermination Implements ICertificationDataService.GetCertificationTermination
+        Return Table(Of CertificationTermination).Where(Function(t) t.CertificationID = CertificationID).LastOrDefault()
+    End Function
+
+    Public Function SaveCertificationTermination(Termination As CertificationTermination) As Integer Implements ICertificationDataService.SaveCertificationTermination
+        Return Table(Of CertificationTermination).Save(Termination)
+    End Function
+
+    ' b2: ID card issuances
+    Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance) Implements ICertificationDataService.GetCardIssuances
+        If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardIssuance).Where(Function(c) c.FamilyID = FamilyID.GetValueOrDefault() AndAlso Not c.FosterIndividualID.HasValue)
+    End Function
+
+    Public Function SaveCardIssuance(CardIssuance As CardIssuance) As Integer Implements ICertificationDataService.SaveCardIssuance
+        Return Table(Of CardIssuance).Save(CardIssuance)
+    End Function
+
+    Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation) Implements ICertificationDataService.GetCardDeactivations
+        If FosterIndividualID.HasValue Then Return Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso d.CardIssuance.FosterIndividualID = FosterIndividualID.Value)
+        Return Table(Of CardDeactivation).Where(Function(d) d.FamilyID = FamilyID.GetValueOrDefault() AndAlso (d.CardIssuance Is Nothing OrElse Not d.CardIssuance.FosterIndividualID.HasValue))
+    End Function
+
+    Public Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer Implements ICertificationDataService.SaveCardDeactivation
+        Return Table(Of CardDeactivation).Save(CardDeactivation)
+    End Function
+
     ' b6: food-benefit and M-O operations
     Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
         Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
+    End Function
+
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function SaveRiskContact(Contact As RiskContact) As Integer Implements ICertificationDataService.SaveRiskContact
+        Dim id As Integer = Table(Of RiskContact).Save(Contact)
+        If Contact.RiskContactDetails IsNot Nothing Then Contact.RiskContactDetails.ForEach(Sub(d) Table(Of RiskContactDetail).Save(d))
+        Return id
+    End Function
+
+    Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact) Implements ICertificationDataService.GetRiskContactHistory
+        Return Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate).ToList()
     End Function
 
 End Class

@@ -38,6 +38,31 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
+    ' b2: call list criteria and counties
+    Public Function GetCallListCriterias() As List(Of CallListCriteria) Implements ICommonDataService.GetCallListCriterias
+        Return Table(Of CallListCriteria).All()
+    End Function
+
+    Public Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer Implements ICommonDataService.SaveCallListCriteria
+        Return Table(Of CallListCriteria).Save(Criteria)
+    End Function
+
+    Public Function GetCounties() As List(Of County) Implements ICommonDataService.GetCounties
+        Return Table(Of County).All()
+    End Function
+
+    Public Function SaveCommentThread(CommentThread As CommentThread) As Integer Implements ICommonDataService.SaveCommentThread
+        Return Table(Of CommentThread).Save(CommentThread)
+    End Function
+
+    Public Function SaveComments(Comments As List(Of Comment)) As List(Of Integer) Implements ICommonDataService.SaveComments
+        Return Comments.Select(Function(c) Table(Of Comment).Save(c)).ToList()
+    End Function
+
+    Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements ICommonDataService.GetComments
+        Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
+    End Function
+
 
     Private Shared Function MatchingIssues(c As CustomerServiceIssueSearchCriteria) As List(Of CustomerServiceIssue)
         Return Table(Of CustomerServiceIssue).Where(Function(i) (Not c.IssueID.HasValue OrElse i.ID = c.IssueID.Value) AndAlso (c.ShowConfidentialIssues OrElse Not i.IsConfidential) AndAlso
@@ -156,6 +181,53 @@ Public Class CommonService
 
     Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
         Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
+    End Function
+
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer Implements ICommonDataService.AddOrUpdateToCommunicationQueue
+        Return Table(Of CommunicationQueue).Save(Queue)
+    End Function
+
+    Public Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean Implements ICommonDataService.AddOrUpdateToCommunicationQueueResults
+        SentCommunicationDocuments(Table(Of CommunicationQueue).Save(Queue)) = DocumentXaml
+        Return True
+    End Function
+
+    Public Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate Implements ICommonDataService.GetCommunicationTemplate
+        Return Table(Of CommunicationTemplate).Where(Function(t) t.CommunicationTypeID = CommunicationTypeID AndAlso t.ctCommunicationTemplateTypeID = TemplateTypeID).FirstOrDefault()
+    End Function
+
+    Public Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType) Implements ICommonDataService.GetPrintLabelTypes
+        SyncLock PrintLabelTypes
+            Return PrintLabelTypes.ToList()
+        End SyncLock
+    End Function
+
+    Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType) Implements ICommonDataService.GetCommunicationTypesByClinicID
+        Return Table(Of CommunicationType).Where(Function(t) Not t.ClinicID.HasValue OrElse t.ClinicID.Value = ClinicID)
+    End Function
+
+    Public Function GetCommunicationTemplateByID(ID As Integer) As CommunicationTemplate Implements ICommonDataService.GetCommunicationTemplateByID
+        Return Table(Of CommunicationTemplate).Find(ID)
+    End Function
+
+    Public Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of CommunicationTemplate) Implements ICommonDataService.GetCommunicationTemplatesByTemplateEnumID
+        Return Table(Of CommunicationTemplate).Where(Function(t) t.TemplateEnumID = TemplateEnumID AndAlso t.CommunicationTypeID = CommunicationTypeID)
+    End Function
+
+    Public Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of CommunicationTemplateContent) Implements ICommonDataService.GetCommunicationTemplateContents
+        Return Table(Of CommunicationTemplateContent).Where(Function(c) c.CommunicationTemplateID = CommunicationTemplateID)
+    End Function
+
+    Public Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer Implements ICommonDataService.AddOrUpdateCommunicationTemplate
+        Dim id As Integer = Table(Of CommunicationTemplate).Save(Template)
+        Content.CommunicationTemplateID = id
+        If Content.ID = 0 Then
+            Dim existing = GetCommunicationTemplateContents(id).FirstOrDefault(Function(c) c.lkLanguageReadID = Content.lkLanguageReadID)
+            If existing IsNot Nothing Then Content.ID = existing.ID
+        End If
+        Table(Of CommunicationTemplateContent).Save(Content)
+        Return id
     End Function
 
     ' b4: stored files of scanned documents and signatures

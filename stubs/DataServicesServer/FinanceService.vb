@@ -29,6 +29,36 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
+    ' b2: fiscal years
+    Public Function GetFiscalYears() As List(Of FiscalYear) Implements IFinanceDataService.GetFiscalYears
+        Return Table(Of FiscalYear).All()
+    End Function
+
+    Public Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer Implements IFinanceDataService.SaveFiscalYear
+        Return Table(Of FiscalYear).Save(FiscalYear)
+    End Function
+
+    ' b2: caseload allocations
+    Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency) Implements IFinanceDataService.GetCaseloadStateAgencies
+        Return Table(Of CaseloadStateAgency).Where(Function(c) c.FiscalYearID = FiscalYearID)
+    End Function
+
+    Public Function SaveCaseloadStateAgency(Caseload As CaseloadStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadStateAgency
+        Return Table(Of CaseloadStateAgency).Save(Caseload)
+    End Function
+
+    Public Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadTrialStateAgency) Implements IFinanceDataService.GetCaseloadTrialStateAgencies
+        Return Table(Of CaseloadTrialStateAgency).Where(Function(t) t.FiscalYearID = FiscalYearID AndAlso String.Equals(t.TrialAllocationName, TrialAllocationName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Public Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer Implements IFinanceDataService.SaveCaseloadTrialStateAgency
+        Return Table(Of CaseloadTrialStateAgency).Save(Trial)
+    End Function
+
+    Public Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation) Implements IFinanceDataService.GetCaseloadTrialAllocations
+        Return Table(Of CaseloadTrialAllocation).Where(Function(t) t.StateAgencyID = StateAgencyID)
+    End Function
+
     ''' <summary>The fiscal year of the same type just before that one; 0 when there is none.</summary>
     Private Shared Function PriorFiscalYearID(FiscalYearID As Integer) As Integer
         Dim fy = Table(Of FiscalYear).Find(FiscalYearID)

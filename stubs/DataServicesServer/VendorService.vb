@@ -103,6 +103,58 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
+    ' b2: case files
+    Public Function SaveCaseFile(CaseFile As CaseFile) As CaseFile Implements IVendorDataService.SaveCaseFile
+        If CaseFile.CaseFileNumber = 0 Then CaseFile.CaseFileNumber = Table(Of CaseFile).All().Select(Function(c) c.CaseFileNumber).DefaultIfEmpty(0).Max() + 1
+        Table(Of CaseFile).Save(CaseFile)
+        Return CaseFile
+    End Function
+
+    Public Function GetCaseFile(ID As Integer) As CaseFile Implements IVendorDataService.GetCaseFile
+        Dim caseFile As CaseFile = Table(Of CaseFile).Find(ID)
+        If caseFile Is Nothing Then Return Nothing
+        caseFile.CaseInvestigations = Table(Of CaseInvestigation).Where(Function(i) i.CaseFileID = ID)
+        caseFile.CaseSanctions = Table(Of CaseSanction).Where(Function(s) s.CaseFileID = ID)
+        If caseFile.AppUserID.HasValue Then caseFile.AppUser = Table(Of AppUser).Find(caseFile.AppUserID.Value)
+        Return caseFile
+    End Function
+
+    Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile) Implements IVendorDataService.GetCaseFiles
+        Return Table(Of CaseFile).Where(Function(c) (Not CaseFileNumber.HasValue OrElse c.CaseFileNumber = CaseFileNumber.Value) AndAlso
+            (Not OpenedOn.HasValue OrElse c.DateOpened.Date = OpenedOn.Value.Date) AndAlso
+            (Not IsClosed.HasValue OrElse IsClosed.Value = c.DateClosed.HasValue) AndAlso
+            (Not WICID.HasValue OrElse c.WICID = WICID.Value) AndAlso
+            (Not AppUserID.HasValue OrElse c.AppUserID = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
+    End Function
+
+    Public Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer Implements IVendorDataService.SaveCaseInvestigation
+        Return Table(Of CaseInvestigation).Save(CaseInvestigation)
+    End Function
+
+    Public Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer Implements IVendorDataService.SaveCaseSanction
+        Return Table(Of CaseSanction).Save(CaseSanction)
+    End Function
+
+    Public Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer Implements IVendorDataService.SaveCaseFairHearing
+        Return Table(Of CaseFairHearing).Save(CaseFairHearing)
+    End Function
+
+    Public Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator) Implements IVendorDataService.GetCaseInvestigators
+        Return Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID)
+    End Function
+
+    Public Sub DeleteCorporateBankInfo(ID As Integer) Implements IVendorDataService.DeleteCorporateBankInfo
+        Table(Of CorporateBankInfo).Remove(ID)
+    End Sub
+
+    Public Function SaveCaseInvestigator(CaseInvestigator As CaseInvestigator) As Integer Implements IVendorDataService.SaveCaseInvestigator
+        Return Table(Of CaseInvestigator).Save(CaseInvestigator)
+    End Function
+
+    Public Sub DeleteCaseInvestigators(CaseInvestigationID As Integer) Implements IVendorDataService.DeleteCaseInvestigators
+        Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID).ForEach(Sub(i) Table(Of CaseInvestigator).Remove(i.ID))
+    End Sub
+
     ' --- b3 ---
     Public Function GetVendorBySNAPID(SNAPID As String) As Vendor Implements IVendorDataService.GetVendorBySNAPID
         Return Table(Of Vendor).Where(Function(v) v.VendorSNAPId = SNAPID).FirstOrDefault()
@@ -308,6 +360,19 @@ Public Class VendorService
 
     Public Function GetComplianceBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetComplianceBuyParticipants
         Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
+    End Function
+
+    ' b7: appointments, clinic hours and calendar operations
+    Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup) Implements IVendorDataService.GetPeerGroups
+        Return Table(Of PeerGroup).Where(Function(g) IncludeInactive OrElse Not g.Inactive)
+    End Function
+
+    Public Function GetPeerGroup(ID As Integer) As PeerGroup Implements IVendorDataService.GetPeerGroup
+        Return Table(Of PeerGroup).Find(ID)
+    End Function
+
+    Public Function DeletePeerGroup(ID As Integer) As Boolean Implements IVendorDataService.DeletePeerGroup
+        Return Table(Of PeerGroup).Remove(ID)
     End Function
 
     ' b4: formula and grocery suppliers

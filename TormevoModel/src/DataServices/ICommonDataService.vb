@@ -26,6 +26,27 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
+
+        ' b2: call list criteria and counties
+        <OperationContract()>
+        Function GetCallListCriterias() As List(Of CallListCriteria)
+
+        <OperationContract()>
+        Function SaveCallListCriteria(Criteria As CallListCriteria) As Integer
+
+        <OperationContract()>
+        Function GetCounties() As List(Of County)
+
+        <OperationContract()>
+        Function SaveCommentThread(CommentThread As CommentThread) As Integer
+
+        ''' <summary>Saves the comments; returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveComments(Comments As List(Of Comment)) As List(Of Integer)
+
+        <OperationContract()>
+        Function GetComments(CommentThreadID As Integer) As List(Of Comment)
+
         ' --- b8 ---
         ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
         <OperationContract()>
@@ -110,6 +131,42 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
+
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>Queues (or updates) the communication; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer
+
+        ''' <summary>Saves the queued communication's outcome with the document that was sent.</summary>
+        <OperationContract()>
+        Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean
+
+        ''' <summary>The template of the communication type for that way of sending (print, email, text...); Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As CommunicationTemplate
+
+        ''' <summary>The label sheets labels can be printed on.</summary>
+        <OperationContract()>
+        Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType)
+
+        ''' <summary>The clinic's own communication types and those kept for every clinic.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType)
+
+        <OperationContract()>
+        Function GetCommunicationTemplateByID(ID As Integer) As CommunicationTemplate
+
+        ''' <summary>The templates of the communication type for that notice, at every level (state, local agency, clinic).</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of CommunicationTemplate)
+
+        ''' <summary>The template's text in each language.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of CommunicationTemplateContent)
+
+        ''' <summary>Saves the template and its text in one language (replacing the text it had in that language); returns the template's ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
 
         ' b4: stored files of scanned documents and signatures
         ''' <summary>Keeps the file under its name, replacing one of the same name.</summary>

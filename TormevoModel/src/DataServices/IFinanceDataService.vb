@@ -25,6 +25,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
+
+        ' b2: fiscal years
+        <OperationContract()>
+        Function GetFiscalYears() As List(Of FiscalYear)
+
+        ''' <summary>Saves the fiscal year (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer
+
+        ' b2: caseload allocations
+        <OperationContract()>
+        Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency)
+
+        <OperationContract()>
+        Function SaveCaseloadStateAgency(Caseload As CaseloadStateAgency) As Integer
+
+        <OperationContract()>
+        Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of CaseloadTrialStateAgency)
+
+        <OperationContract()>
+        Function SaveCaseloadTrialStateAgency(Trial As CaseloadTrialStateAgency) As Integer
+
+        ''' <summary>The trial allocations made for the state agency (its own and its local agencies').</summary>
+        <OperationContract()>
+        Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation)
+
         ' --- b8 ---
         <OperationContract()>
         Function GetLevelInfoByID(ID As Integer) As LevelInfo

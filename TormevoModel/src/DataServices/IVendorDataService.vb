@@ -59,6 +59,42 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
+
+        ' b2: case files
+        ''' <summary>Saves the case file, numbering a new one after the highest number; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveCaseFile(CaseFile As CaseFile) As CaseFile
+
+        ''' <summary>The case file with its investigations and sanctions; Nothing when none.</summary>
+        <OperationContract()>
+        Function GetCaseFile(ID As Integer) As CaseFile
+
+        ''' <summary>The case files matching every filter given (Nothing filters nothing).</summary>
+        <OperationContract()>
+        Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of CaseFile)
+
+        <OperationContract()>
+        Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer
+
+        <OperationContract()>
+        Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer
+
+        <OperationContract()>
+        Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer
+
+        <OperationContract()>
+        Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of CaseInvestigator)
+
+        <OperationContract()>
+        Sub DeleteCorporateBankInfo(ID As Integer)
+
+        <OperationContract()>
+        Function SaveCaseInvestigator(CaseInvestigator As CaseInvestigator) As Integer
+
+        ''' <summary>Removes every investigator of the investigation.</summary>
+        <OperationContract()>
+        Sub DeleteCaseInvestigators(CaseInvestigationID As Integer)
+
         ' --- b3 ---
         <OperationContract()>
         Function GetVendorBySNAPID(SNAPID As String) As Vendor
@@ -176,6 +212,18 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetComplianceBuyParticipants() As List(Of MockParticipant)
+
+        ' b7: appointments, clinic hours and calendar operations
+        ''' <summary>The vendor peer groups, the inactive ones too when asked.</summary>
+        <OperationContract()>
+        Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup)
+
+        <OperationContract()>
+        Function GetPeerGroup(ID As Integer) As PeerGroup
+
+        ''' <summary>False when there is no such peer group.</summary>
+        <OperationContract()>
+        Function DeletePeerGroup(ID As Integer) As Boolean
 
         ' b4: formula and grocery suppliers
         ''' <summary>The supplier of that ID; Nothing when there is none.</summary>

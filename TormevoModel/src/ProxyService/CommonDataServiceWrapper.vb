@@ -31,6 +31,31 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
+        ' b2: call list criteria and counties
+        Public Function GetCallListCriterias() As List(Of Model.CallListCriteria) Implements Model.ICommonDataService.GetCallListCriterias
+            Return Service.GetCallListCriterias()
+        End Function
+
+        Public Function SaveCallListCriteria(Criteria As Model.CallListCriteria) As Integer Implements Model.ICommonDataService.SaveCallListCriteria
+            Return Service.SaveCallListCriteria(Criteria)
+        End Function
+
+        Public Function GetCounties() As List(Of Model.County) Implements Model.ICommonDataService.GetCounties
+            Return Service.GetCounties()
+        End Function
+
+        Public Function SaveCommentThread(CommentThread As Model.CommentThread) As Integer Implements Model.ICommonDataService.SaveCommentThread
+            Return Service.SaveCommentThread(CommentThread)
+        End Function
+
+        Public Function SaveComments(Comments As List(Of Model.Comment)) As List(Of Integer) Implements Model.ICommonDataService.SaveComments
+            Return Service.SaveComments(Comments)
+        End Function
+
+        Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.ICommonDataService.GetComments
+            Return Service.GetComments(CommentThreadID)
+        End Function
+
         ' --- b8 ---
         Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup
             Service.RestartBatchProcessGroup(BatchGroupID, FormulaSupplierID)
@@ -132,6 +157,43 @@ Namespace Tormevo.ProxyService
 
         Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of Model.OutreachCampaign) Implements Model.ICommonDataService.SearchOutreachCampaigns
             Return Service.SearchOutreachCampaigns(SearchCriteria)
+        End Function
+
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function AddOrUpdateToCommunicationQueue(Queue As Model.CommunicationQueue) As Integer Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueue
+            Return Service.AddOrUpdateToCommunicationQueue(Queue)
+        End Function
+
+        Public Function AddOrUpdateToCommunicationQueueResults(Queue As Model.CommunicationQueue, DocumentXaml As String) As Boolean Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueueResults
+            Return Service.AddOrUpdateToCommunicationQueueResults(Queue, DocumentXaml)
+        End Function
+
+        Public Function GetCommunicationTemplate(CommunicationTypeID As Integer, TemplateTypeID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplate
+            Return Service.GetCommunicationTemplate(CommunicationTypeID, TemplateTypeID)
+        End Function
+
+        Public Function GetPrintLabelTypes() As List(Of Model.Lookup.PrintLabelType) Implements Model.ICommonDataService.GetPrintLabelTypes
+            Return Service.GetPrintLabelTypes()
+        End Function
+
+        Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of Model.CommunicationType) Implements Model.ICommonDataService.GetCommunicationTypesByClinicID
+            Return Service.GetCommunicationTypesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetCommunicationTemplateByID(ID As Integer) As Model.CommunicationTemplate Implements Model.ICommonDataService.GetCommunicationTemplateByID
+            Return Service.GetCommunicationTemplateByID(ID)
+        End Function
+
+        Public Function GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID As Integer, CommunicationTypeID As Integer) As List(Of Model.CommunicationTemplate) Implements Model.ICommonDataService.GetCommunicationTemplatesByTemplateEnumID
+            Return Service.GetCommunicationTemplatesByTemplateEnumID(TemplateEnumID, CommunicationTypeID)
+        End Function
+
+        Public Function GetCommunicationTemplateContents(CommunicationTemplateID As Integer) As List(Of Model.CommunicationTemplateContent) Implements Model.ICommonDataService.GetCommunicationTemplateContents
+            Return Service.GetCommunicationTemplateContents(CommunicationTemplateID)
+        End Function
+
+        Public Function AddOrUpdateCommunicationTemplate(Template As Model.CommunicationTemplate, Content As Model.CommunicationTemplateContent) As Integer Implements Model.ICommonDataService.AddOrUpdateCommunicationTemplate
+            Return Service.AddOrUpdateCommunicationTemplate(Template, Content)
         End Function
 
         ' b4: stored files of scanned documents and signatures

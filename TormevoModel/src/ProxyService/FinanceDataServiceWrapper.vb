@@ -31,6 +31,36 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
+        ' b2: fiscal years
+        Public Function GetFiscalYears() As List(Of Model.FiscalYear) Implements Model.IFinanceDataService.GetFiscalYears
+            Return Service.GetFiscalYears()
+        End Function
+
+        Public Function SaveFiscalYear(FiscalYear As Model.FiscalYear) As Integer Implements Model.IFinanceDataService.SaveFiscalYear
+            Return Service.SaveFiscalYear(FiscalYear)
+        End Function
+
+        ' b2: caseload allocations
+        Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of Model.CaseloadStateAgency) Implements Model.IFinanceDataService.GetCaseloadStateAgencies
+            Return Service.GetCaseloadStateAgencies(FiscalYearID)
+        End Function
+
+        Public Function SaveCaseloadStateAgency(Caseload As Model.CaseloadStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadStateAgency
+            Return Service.SaveCaseloadStateAgency(Caseload)
+        End Function
+
+        Public Function GetCaseloadTrialStateAgencies(FiscalYearID As Integer, TrialAllocationName As String) As List(Of Model.CaseloadTrialStateAgency) Implements Model.IFinanceDataService.GetCaseloadTrialStateAgencies
+            Return Service.GetCaseloadTrialStateAgencies(FiscalYearID, TrialAllocationName)
+        End Function
+
+        Public Function SaveCaseloadTrialStateAgency(Trial As Model.CaseloadTrialStateAgency) As Integer Implements Model.IFinanceDataService.SaveCaseloadTrialStateAgency
+            Return Service.SaveCaseloadTrialStateAgency(Trial)
+        End Function
+
+        Public Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of Model.CaseloadTrialAllocation) Implements Model.IFinanceDataService.GetCaseloadTrialAllocations
+            Return Service.GetCaseloadTrialAllocations(StateAgencyID)
+        End Function
+
         ' --- b8 ---
         Public Function GetLevelInfoByID(ID As Integer) As Model.LevelInfo Implements Model.IFinanceDataService.GetLevelInfoByID
             Return Service.GetLevelInfoByID(ID)

@@ -47,6 +47,51 @@ Namespace Tormevo.ProxyService
             Return Service.GetUser(ID)
         End Function
 
+        ' b2: users, sign-in and permissions
+        Public Function GetSecurityConfiguration() As Model.SecurityConfiguration Implements Model.ISecurityDataService.GetSecurityConfiguration
+            Return Service.GetSecurityConfiguration()
+        End Function
+
+        Public Function SaveAppUser(AppUser As Model.AppUser) As Integer Implements Model.ISecurityDataService.SaveAppUser
+            Return Service.SaveAppUser(AppUser)
+        End Function
+
+        Public Function GetUserByGUID(GUID As String, EmailAddress As String) As Model.AppUser Implements Model.ISecurityDataService.GetUserByGUID
+            Return Service.GetUserByGUID(GUID, EmailAddress)
+        End Function
+
+        Public Function GetUsersByCriteria(Filter As Model.AppUserSearchFilter) As List(Of Model.AppUser) Implements Model.ISecurityDataService.GetUsersByCriteria
+            Return Service.GetUsersByCriteria(Filter)
+        End Function
+
+        Public Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of Model.AppRole) Implements Model.ISecurityDataService.GetAppUserRolesForUser
+            Return Service.GetAppUserRolesForUser(AppUserID)
+        End Function
+
+        Public Function GetAppPermissionsByAppUserID(AppUserID As Integer) As List(Of Model.AppPermission) Implements Model.ISecurityDataService.GetAppPermissionsByAppUserID
+            Return Service.GetAppPermissionsByAppUserID(AppUserID)
+        End Function
+
+        Public Function GetAllAppRoles() As List(Of Model.AppRole) Implements Model.ISecurityDataService.GetAllAppRoles
+            Return Service.GetAllAppRoles()
+        End Function
+
+        Public Function DeleteAppRole(AppRoleID As Integer) As Boolean Implements Model.ISecurityDataService.DeleteAppRole
+            Return Service.DeleteAppRole(AppRoleID)
+        End Function
+
+        Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.AppUserAppRoleClinic) Implements Model.ISecurityDataService.GetAppUserAppRoleClinicsByLocation
+            Return Service.GetAppUserAppRoleClinicsByLocation(StateAgencyID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function SaveAppUserAppRoleClinics(AppUserAppRoleClinics As List(Of Model.AppUserAppRoleClinic)) As List(Of Integer) Implements Model.ISecurityDataService.SaveAppUserAppRoleClinics
+            Return Service.SaveAppUserAppRoleClinics(AppUserAppRoleClinics)
+        End Function
+
+        Public Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer)) Implements Model.ISecurityDataService.DeleteAppUserAppRoleClinics
+            Service.DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs)
+        End Sub
+
     End Class
 
 End Namespace

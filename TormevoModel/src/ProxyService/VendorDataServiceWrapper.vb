@@ -75,6 +75,47 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
+        ' b2: case files
+        Public Function SaveCaseFile(CaseFile As Model.CaseFile) As Model.CaseFile Implements Model.IVendorDataService.SaveCaseFile
+            Return Service.SaveCaseFile(CaseFile)
+        End Function
+
+        Public Function GetCaseFile(ID As Integer) As Model.CaseFile Implements Model.IVendorDataService.GetCaseFile
+            Return Service.GetCaseFile(ID)
+        End Function
+
+        Public Function GetCaseFiles(CaseFileNumber As Integer?, OpenedOn As Date?, IsClosed As Boolean?, WICID As Integer?, AppUserID As Integer?) As List(Of Model.CaseFile) Implements Model.IVendorDataService.GetCaseFiles
+            Return Service.GetCaseFiles(CaseFileNumber, OpenedOn, IsClosed, WICID, AppUserID)
+        End Function
+
+        Public Function SaveCaseInvestigation(CaseInvestigation As Model.CaseInvestigation) As Integer Implements Model.IVendorDataService.SaveCaseInvestigation
+            Return Service.SaveCaseInvestigation(CaseInvestigation)
+        End Function
+
+        Public Function SaveCaseSanction(CaseSanction As Model.CaseSanction) As Integer Implements Model.IVendorDataService.SaveCaseSanction
+            Return Service.SaveCaseSanction(CaseSanction)
+        End Function
+
+        Public Function SaveCaseFairHearing(CaseFairHearing As Model.CaseFairHearing) As Integer Implements Model.IVendorDataService.SaveCaseFairHearing
+            Return Service.SaveCaseFairHearing(CaseFairHearing)
+        End Function
+
+        Public Function GetCaseInvestigators(CaseInvestigationID As Integer) As List(Of Model.CaseInvestigator) Implements Model.IVendorDataService.GetCaseInvestigators
+            Return Service.GetCaseInvestigators(CaseInvestigationID)
+        End Function
+
+        Public Sub DeleteCorporateBankInfo(ID As Integer) Implements Model.IVendorDataService.DeleteCorporateBankInfo
+            Service.DeleteCorporateBankInfo(ID)
+        End Sub
+
+        Public Function SaveCaseInvestigator(CaseInvestigator As Model.CaseInvestigator) As Integer Implements Model.IVendorDataService.SaveCaseInvestigator
+            Return Service.SaveCaseInvestigator(CaseInvestigator)
+        End Function
+
+        Public Sub DeleteCaseInvestigators(CaseInvestigationID As Integer) Implements Model.IVendorDataService.DeleteCaseInvestigators
+            Service.DeleteCaseInvestigators(CaseInvestigationID)
+        End Sub
+
         ' --- b3 ---
         Public Function GetVendorBySNAPID(SNAPID As String) As Model.Vendor Implements Model.IVendorDataService.GetVendorBySNAPID
             Return Service.GetVendorBySNAPID(SNAPID)
@@ -231,6 +272,19 @@ Namespace Tormevo.ProxyService
 
         Public Function GetComplianceBuyParticipants() As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetComplianceBuyParticipants
             Return Service.GetComplianceBuyParticipants()
+        End Function
+
+        ' b7: appointments, clinic hours and calendar operations
+        Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of Model.PeerGroup) Implements Model.IVendorDataService.GetPeerGroups
+            Return Service.GetPeerGroups(IncludeInactive)
+        End Function
+
+        Public Function GetPeerGroup(ID As Integer) As Model.PeerGroup Implements Model.IVendorDataService.GetPeerGroup
+            Return Service.GetPeerGroup(ID)
+        End Function
+
+        Public Function DeletePeerGroup(ID As Integer) As Boolean Implements Model.IVendorDataService.DeletePeerGroup
+            Return Service.DeletePeerGroup(ID)
         End Function
 
         ' b4: formula and grocery suppliers
