@@ -288,24 +288,6 @@ Public Module AppointmentModule
             End Get
         End Property
 
-        Public ReadOnly Property AppRole As Model.AppRole
-            Get
-                Return m_GenericStaffRoleModel.AppRole
-            End Get
-        End Property
-
-        Public ReadOnly Property AppRoleID As Integer
-            Get
-                Return m_GenericStaffRoleModel.AppRoleID
-            End Get
-        End Property
-
-        Public ReadOnly Property SequenceNumber As Integer
-            Get
-                Return m_GenericStaffRoleModel.SequenceNumber
-            End Get
-        End Property
-
         Public ReadOnly Property Name() As String
             Get
                 ' Name and IsActive, unlike ID, need a model to be set. A positive SequenceNumber
