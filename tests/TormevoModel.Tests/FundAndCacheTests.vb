@@ -1,6 +1,6 @@
 ''' <summary>Funds by chart-of-accounts category, grant amounts, fund allocation versions and the record cache, through the model against the stand-in.</summary>
+<Collection("DataServices")>
 Public Class FundAndCacheTests
-    Implements IClassFixture(Of DataServicesFixture)
 
     Private ReadOnly m_Client As FundAndCacheClient
     Private ReadOnly m_Fixture As DataServicesFixture
