@@ -229,7 +229,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
     ''' becomes required.
     ''' </summary>
     Private Sub SetGeographicAreaAvailability()
-        m_GeographicArea = GeographicArea.DetermineGeographicArea(Me.PhysicalAddressVM.County.ID, Me.PhysicalAddressVM.ZipCode)
+        m_GeographicArea = Model.GeographicArea.DetermineGeographicArea(Me.PhysicalAddressVM.County.ID, Me.PhysicalAddressVM.ZipCode)
 
         ' Without an authorization, availability comes from the live counts. With one, the stored
         ' SlotOverrideRequired decides instead.
@@ -241,7 +241,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
                 If m_GeographicArea.Slots IsNot Nothing Then
                     Dim GeographicAreaAvailability = CInt(m_GeographicArea.Slots)
                     TotalSlots = GeographicAreaAvailability.ToString()
-                    Dim NoOfVendors = GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
+                    Dim NoOfVendors = Model.GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
                     Dim result = GeographicAreaAvailability - NoOfVendors
                     If result > 0 Then
                         Availability = "Slot Assigned"
@@ -264,7 +264,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
                 If m_GeographicArea.Slots IsNot Nothing Then
                     Dim GeographicAreaAvailability = CInt(m_GeographicArea.Slots)
                     TotalSlots = GeographicAreaAvailability.ToString()
-                    Dim NoOfVendors = GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
+                    Dim NoOfVendors = Model.GeographicArea.GetNumberOfVendorsInGeographicArea(m_GeographicArea.ID)
                     Dim result = GeographicAreaAvailability - NoOfVendors
 
                     ' SlotOverrideRequired is nullable. When it is Nothing, neither branch runs
@@ -334,9 +334,9 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
     Public Sub GetAllGrocerySupplier()
         GrocerySuppliers.Clear()
         GrocerySuppliers = New ObservableCollection(Of GrocerySupplierVM)
-        Dim GrocerySuppliersModel As List(Of GrocerySupplier) = GrocerySupplier.GetAllGrocerySuppliers().ToList()
-        Dim DefaultGrocerySupplier As GrocerySupplier = Nothing
-        For Each FGrocerySupplier As GrocerySupplier In GrocerySuppliersModel
+        Dim GrocerySuppliersModel As List(Of Model.GrocerySupplier) = Model.GrocerySupplier.GetAllGrocerySuppliers().ToList()
+        Dim DefaultGrocerySupplier As Model.GrocerySupplier = Nothing
+        For Each FGrocerySupplier As Model.GrocerySupplier In GrocerySuppliersModel
             Dim GrocerySupplierVM = New GrocerySupplierVM()
             GrocerySupplierVM.ID = FGrocerySupplier.ID
             GrocerySupplierVM.DisplayName = FGrocerySupplier.Name

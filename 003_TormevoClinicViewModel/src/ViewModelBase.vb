@@ -515,7 +515,7 @@ Public Class ViewModelBase
         End Get
     End Property
 
-    Default Public ReadOnly Property Item(ByVal PropertyName As String) As String Implements IDataErrorInfo.Item
+    Private ReadOnly Property PropertyError(ByVal PropertyName As String) As String Implements IDataErrorInfo.Item
         Get
             ' Under IDataErrorInfo, an empty or missing name asks for the whole-object error.
             If ((String.IsNullOrEmpty(PropertyName))) Then
@@ -765,6 +765,17 @@ Public Class ViewModelBase
         EventService.GetEvent(Of UpdateSelectedParticipantDirtyIndicator).Publish(value)
         EventService.GetEvent(Of SetContentPageIsDirtyEvent).Publish(value)
     End Sub
+
+    Protected Sub SetPageDirty(ByVal value As Boolean)
+        PageIsDirty = value
+    End Sub
+
+    ''' <summary>
+    ''' Whether the signed-in user may change what the permission covers (see SecurityManager).
+    ''' </summary>
+    Protected Shared Function HasUpdateAccess(ByVal PermissionCode As Integer, Optional ByVal BusinessLogicValue As Boolean = True) As Boolean
+        Return SecurityManager.HasUpdateAccess(PermissionCode, BusinessLogicValue)
+    End Function
 
 #End Region
 
@@ -1100,6 +1111,12 @@ Public Class ViewModelBase
     Public ReadOnly Property HasErrors As Boolean
         Get
             Return Not IsValid
+        End Get
+    End Property
+
+    Public ReadOnly Property HasValidationErrors As Boolean
+        Get
+            Return HasErrors
         End Get
     End Property
     Public ReadOnly Property ValidationErrorSummary() As String

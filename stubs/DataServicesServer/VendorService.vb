@@ -375,6 +375,44 @@ Public Class VendorService
         Return Table(Of PeerGroup).Remove(ID)
     End Function
 
+    ' b4: formula and grocery suppliers
+
+    Public Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier Implements IVendorDataService.GetFormulaSupplierByID
+        Return Table(Of FormulaSupplier).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateFormulaSupplier(Supplier As FormulaSupplier) As FormulaSupplier Implements IVendorDataService.InsertOrUpdateFormulaSupplier
+        Table(Of FormulaSupplier).Save(Supplier)
+        Return Supplier
+    End Function
+
+    Public Function GetGrocerySupplierByID(ID As Integer) As GrocerySupplier Implements IVendorDataService.GetGrocerySupplierByID
+        Return Table(Of GrocerySupplier).Find(ID)
+    End Function
+
+    Public Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier Implements IVendorDataService.InsertOrUpdateGrocerySupplier
+        Table(Of GrocerySupplier).Save(Supplier)
+        Return Supplier
+    End Function
+
+    ' b4: geographic areas
+    Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements IVendorDataService.GetNumberOfVendorsInGeographicArea
+        Dim area = Table(Of GeographicArea).Find(GeographicAreaID)
+        If area Is Nothing OrElse area.GeographicAreaDefinitions Is Nothing Then Return 0
+        Dim zips = area.GeographicAreaDefinitions.Select(Function(d) d.ZipCode).Where(Function(z) z IsNot Nothing).ToList()
+        Return Table(Of Vendor).Where(Function(v) v.CurrentPhysicalAddress IsNot Nothing AndAlso zips.Contains(v.CurrentPhysicalAddress.ZipCode)).Count
+    End Function
+
+    Public Function SaveGeographicArea(Area As GeographicArea) As GeographicArea Implements IVendorDataService.SaveGeographicArea
+        Dim id = Table(Of GeographicArea).Save(Area)
+        If Area.GeographicAreaDefinitions IsNot Nothing Then
+            For Each d In Area.GeographicAreaDefinitions
+                d.GeographicAreaID = id
+            Next
+        End If
+        Return Area
+    End Function
+
     ' b1
     Public Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor) Implements IVendorDataService.GetAlertsForVendor
         Return Table(Of AlertVendor).Where(Function(a) a.VendorID = VendorID)

@@ -214,6 +214,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
 
+        ' b4: stored files of scanned documents and signatures
+        ''' <summary>Keeps the file under its name, replacing one of the same name.</summary>
+        <OperationContract()>
+        Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean
+
+        ''' <summary>The content of the file of that name; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetStoredFile(FileName As String) As Byte()
+
+        ''' <summary>Saves the documents and keeps them as the staff event's document list.</summary>
+        <OperationContract()>
+        Function SaveStaffEventScannedDocuments(StaffEventID As Integer, Documents As List(Of ScannedDocument)) As Boolean
         ''' <summary>The batch groups, each with its system process and the logs its batch processes wrote.</summary>
         <OperationContract()>
         Function GetBatchProcessGroups() As List(Of BatchProcessGroup)

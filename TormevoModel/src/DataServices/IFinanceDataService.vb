@@ -171,6 +171,172 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory)
 
+        ' b4: funds and grants
+        <OperationContract()>
+        Function GetAllFunds() As List(Of Fund)
+
+        ''' <summary>The fund of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundByID(ID As Integer) As Fund
+
+        ''' <summary>The fund the chart-of-accounts line books to; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundByLevelInfoID(LevelInfoID As Integer) As Fund
+
+        ''' <summary>The fund the chart of accounts books the category to in the fiscal year (given, or the one AsOf falls in); 0 when none does.</summary>
+        <OperationContract()>
+        Function GetFundIDByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer, FiscalYearID As Integer?, AsOf As Date?) As Integer
+
+        ''' <summary>Every fund the chart of accounts books the category to.</summary>
+        <OperationContract()>
+        Function GetAllFundIDsByExpenseRevenueCategory(ExpenseRevenueCategoryID As Integer) As List(Of Integer)
+
+        ''' <summary>(grant title, amount) of what each of the state agency's grants put into the fund for the fiscal year.</summary>
+        <OperationContract()>
+        Function GetFundBreakdownByFiscalYear(FundID As Integer, FiscalYearID As Integer, StateAgencyID As Integer) As List(Of Tuple(Of String, Decimal))
+
+        ''' <summary>What the state agency's grants put into the fund for the fiscal year, in all.</summary>
+        <OperationContract()>
+        Function GetFundAmountByFiscalYear(StateAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As Decimal
+
+        ''' <summary>Saves the grant with its allocations, award documents and letters of credit; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveGrant(Grant As Grant) As Integer
+
+        ''' <summary>The grants of the type (0 for every type) running in the year, deleted ones left out.</summary>
+        <OperationContract()>
+        Function GetAllGrants(GrantTypeID As Integer, GrantYear As Integer) As List(Of Grant)
+
+        ''' <summary>Removes a grant that was saved with IsDeleted set.</summary>
+        <OperationContract()>
+        Sub FinishSoftDeletionOfGrant(GrantID As Integer)
+
+        ' b4: FNS-798 reports
+        ''' <summary>The reports made or imported for the participation month.</summary>
+        <OperationContract()>
+        Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of FNS798Report)
+
+        ''' <summary>Saves the report record, and the file content under its month and file name; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFNS798Report(Report As FNS798Report, Content As Byte()) As Integer
+
+        ' b4: forecast components
+        <OperationContract()>
+        Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
+
+        ''' <summary>Saves the component with its ForecastComponent and category rates; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentFoodCostInflation(Component As ForecastComponentFoodCostInflation) As ForecastComponentFoodCostInflation
+
+        ''' <summary>Deletes the component, its category rates and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean
+
+        ''' <summary>Deletes the category rate; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentFoodCategoryInflation(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllRebateContractChangeForecastComponents() As List(Of ForecastComponentRebateContractChange)
+
+        ''' <summary>Saves the component with its ForecastComponent; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentRebateContractChange(Component As ForecastComponentRebateContractChange) As ForecastComponentRebateContractChange
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentRebateContractChange(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllWaitListForecastComponents() As List(Of ForecastComponentWaitList)
+
+        ''' <summary>Saves the wait list component with its ForecastComponent; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentWaitList(Component As ForecastComponentWaitList) As ForecastComponentWaitList
+
+        ''' <summary>Deletes the component; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentWaitList(ID As Integer) As Boolean
+
+        ''' <summary>Saves the basket with its ForecastComponent; returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveForecastComponentFoodBasket(Component As ForecastComponentFoodBasket) As ForecastComponentFoodBasket
+
+        ''' <summary>The food packages of the basket (0: the default packages).</summary>
+        <OperationContract()>
+        Function GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID As Integer) As List(Of ForecastComponentFoodPrescription)
+
+        ''' <summary>Saves the food packages.</summary>
+        <OperationContract()>
+        Sub SaveForecastComponentFoodPrescriptions(Prescriptions As List(Of ForecastComponentFoodPrescription))
+
+        ' b4: fund year-end closings, conversions and allocations
+        ''' <summary>The closed (or reopened) fiscal years of the fund, or of every fund when FundID is Nothing.</summary>
+        <OperationContract()>
+        Function GetFundYearsEndClose(FundID As Integer?) As List(Of FundYearEndClose)
+
+        ''' <summary>Saves the closing (or reopening); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundYearEndClose(Closing As FundYearEndClose) As Integer
+
+        ''' <summary>The conversion of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFundConversionByID(ID As Integer) As FundConversion
+
+        ''' <summary>The state agency's conversions of the fiscal year.</summary>
+        <OperationContract()>
+        Function GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of FundConversion)
+
+        ''' <summary>Saves the conversion; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundConversion(Conversion As FundConversion) As Integer
+
+        ''' <summary>Saves the allocation with its local agency and clinic amounts; a new one becomes the next version of the fund's allocation for the fiscal year. Returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFundAllocation(Allocation As FundAllocation) As Integer
+
+        ''' <summary>The versions of the fund's allocation for the fiscal year, with when each was made.</summary>
+        <OperationContract()>
+        Function GetFundAllocationVersions(FundID As Integer, FiscalYearID As Integer) As Dictionary(Of Integer, Date)
+
+        ''' <summary>The latest version of the fund's allocation for the fiscal year; with LocalAgencyID, only the clinic amounts of that agency's clinics. Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As FundAllocation
+
+        ' b4: forecast models
+        ''' <summary>The state agency's forecast models.</summary>
+        <OperationContract()>
+        Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
+
+        ' b4: fund allocation search
+        ''' <summary>The rows of that version of the fund's allocation for the fiscal year: a row per local agency, or with LocalAgencyID a row per clinic of that agency.</summary>
+        <OperationContract()>
+        Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
+
+        ' b4: participation and cost forecast components
+        <OperationContract()>
+        Function GetAllForecastComponentParticipationTrendByMonths() As List(Of ForecastComponentParticipationTrendByMonth)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentParticipationTrendByMonth(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentSeasonalityFoodCosts() As List(Of ForecastComponentSeasonalityFoodCost)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentSeasonalityFoodCost(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentExternalFactors() As List(Of ForecastComponentExternalFactor)
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteForecastComponentExternalFactor(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function GetAllForecastComponentParticipationGrowths() As List(Of ForecastComponentParticipationGrowth)
         ' b1
         ''' <summary>The first chart-of-accounts level headings kept for expense (True) or revenue (False) codes.</summary>
         <OperationContract()>

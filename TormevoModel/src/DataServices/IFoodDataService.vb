@@ -326,6 +326,25 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject
 
+        ' b4: farmers market booklets, participations and seasons
+        ''' <summary>Saves the booklets; returns their IDs in the same order.</summary>
+        <OperationContract()>
+        Function SaveFarmersMarketFoodInstruments(Instruments As List(Of FarmersMarketFoodInstrument)) As List(Of Integer)
+
+        ''' <summary>The family's booklets.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of FarmersMarketFoodInstrument)
+
+        ''' <summary>Deletes the booklets.</summary>
+        <OperationContract()>
+        Sub DeleteFarmersMarketFoodInstruments(IDs As List(Of Integer))
+
+        ''' <summary>Saves the participations.</summary>
+        <OperationContract()>
+        Sub SaveFarmersMarketParticipations(Participations As List(Of FarmersMarketParticipation))
+
+        <OperationContract()>
+        Function GetAllFarmersMarketSeasons() As List(Of FarmersMarketSeason)
         ' b1
         ''' <summary>The EBT messages sent for the family, or for the (foster child) individual.</summary>
         <OperationContract()>

@@ -257,6 +257,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DismissEBTRedemptionDiscrepancies(IDs As List(Of Integer)) As Boolean
 
+        ' b4: formula and grocery suppliers
+        ''' <summary>The supplier of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier
+
+        ''' <summary>Saves the supplier (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateFormulaSupplier(Supplier As FormulaSupplier) As FormulaSupplier
+
+        ''' <summary>The supplier of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetGrocerySupplierByID(ID As Integer) As GrocerySupplier
+
+        ''' <summary>Saves the supplier (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier
+
+        ' b4: geographic areas
+        ''' <summary>How many vendors are located in the area (by the zip code of their current physical address).</summary>
+        <OperationContract()>
+        Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer
+
+        ''' <summary>Saves the area with its definitions and returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
+
     End Interface
 
 End Namespace

@@ -4,13 +4,19 @@ Namespace Tormevo.Model
     ''' Forecast component food basket record, as the view models read it.
     ''' </summary>
     Public Class ForecastComponentFoodBasket
-        Inherits ModelBase
+        Inherits ForecastComponentBaseClass
 
         Public Property EndDate As Date
-        Public Property ForecastComponent As Object
-        Public Property Name As String
         Public Property StartDate As Date
 
+
+        ''' <summary>Saves the basket with its ForecastComponent; a new one takes its IDs.</summary>
+        Public Sub Save()
+            Dim Saved = DataServicesFactory.GetFinanceDataService().SaveForecastComponentFoodBasket(Me)
+            ID = Saved.ID
+            ForecastComponentID = Saved.ForecastComponentID
+            ForecastComponent = Saved.ForecastComponent
+        End Sub
     End Class
 
 End Namespace

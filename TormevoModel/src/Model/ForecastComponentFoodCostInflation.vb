@@ -4,12 +4,29 @@ Namespace Tormevo.Model
     ''' Forecast component food cost inflation record, as the view models read it.
     ''' </summary>
     Public Class ForecastComponentFoodCostInflation
-        Inherits ModelBase
+        Inherits ForecastComponentBaseClass
 
         Public Property DurationInMonths As Integer
         Public Property ForecastComponentFoodCategoryInflations As List(Of ForecastComponentFoodCategoryInflation)
         Public Property OverallInflationRate As Decimal
 
+
+        Public Shared Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
+            Return DataServicesFactory.GetFinanceDataService().GetAllFoodCostInflationForecastComponents()
+        End Function
+
+        ''' <summary>Saves the component (with its ForecastComponent and category rates); a new one takes its IDs.</summary>
+        Public Sub Save()
+            Dim Saved = DataServicesFactory.GetFinanceDataService().SaveForecastComponentFoodCostInflation(Me)
+            ID = Saved.ID
+            ForecastComponentID = Saved.ForecastComponentID
+            ForecastComponent = Saved.ForecastComponent
+        End Sub
+
+        ''' <summary>Deletes the component and its ForecastComponent; False when there was none.</summary>
+        Public Shared Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().DeleteForecastComponentFoodCostInflation(ID)
+        End Function
     End Class
 
 End Namespace

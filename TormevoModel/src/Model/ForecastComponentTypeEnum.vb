@@ -1,14 +1,22 @@
 Namespace Tormevo.Model
-
-    ''' <summary>The forecast components, by their ForecastComponentType lookup ID.</summary>
+    ''' <summary>
+    ''' The kinds of forecast component a forecast model combines (ctForecastComponentTypeID; the
+    ''' ForecastComponentType code table, where 3 is a food basket).
+    ''' </summary>
     Public Enum ForecastComponentTypeEnum
-        ParticipationGrowth = 1
-        ParticipationTrendByMonth = 2
-        FoodCostInflation = 3
-        FoodCategoryCostInflation = 4
-        RebateContractChange = 5
+        FoodCostInflation = 1
+        FoodCategoryCostInflation = 2
+        ParticipationTrendByMonth = 4
+        ParticipationGrowth = 5
         WaitlistPlacementDistribution = 6
-        ExternalFactorAnalysis = 7
+        RebateContractChange = 7
+        ExternalFactorAnalysis = 8
     End Enum
 
+    ''' <summary>
+    ''' The same codes under the names the wait list screens use.
+    ''' </summary>
+    Public Enum ForecastComponentTypeID
+        WaitList_FC = ForecastComponentTypeEnum.WaitlistPlacementDistribution
+    End Enum
 End Namespace

@@ -217,6 +217,19 @@ Namespace Tormevo.ProxyService
             Return Service.AddOrUpdateCommunicationTemplate(Template, Content)
         End Function
 
+        ' b4: stored files of scanned documents and signatures
+        Public Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean Implements Model.ICommonDataService.SaveStoredFile
+            Return Service.SaveStoredFile(FileName, Content)
+        End Function
+
+        Public Function GetStoredFile(FileName As String) As Byte() Implements Model.ICommonDataService.GetStoredFile
+            Return Service.GetStoredFile(FileName)
+        End Function
+
+        Public Function SaveStaffEventScannedDocuments(StaffEventID As Integer, Documents As List(Of Model.ScannedDocument)) As Boolean Implements Model.ICommonDataService.SaveStaffEventScannedDocuments
+            Return Service.SaveStaffEventScannedDocuments(StaffEventID, Documents)
+        End Function
+
         Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of Model.AppUser) Implements Model.ICommonDataService.GetActiveAppUsersByClinicID
             Return Service.GetActiveAppUsersByClinicID(ClinicID)
         End Function

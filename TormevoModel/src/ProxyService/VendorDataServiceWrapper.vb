@@ -287,6 +287,33 @@ Namespace Tormevo.ProxyService
             Return Service.DeletePeerGroup(ID)
         End Function
 
+        ' b4: formula and grocery suppliers
+
+        Public Function GetFormulaSupplierByID(ID As Integer) As Model.FormulaSupplier Implements Model.IVendorDataService.GetFormulaSupplierByID
+            Return Service.GetFormulaSupplierByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateFormulaSupplier(Supplier As Model.FormulaSupplier) As Model.FormulaSupplier Implements Model.IVendorDataService.InsertOrUpdateFormulaSupplier
+            Return Service.InsertOrUpdateFormulaSupplier(Supplier)
+        End Function
+
+        Public Function GetGrocerySupplierByID(ID As Integer) As Model.GrocerySupplier Implements Model.IVendorDataService.GetGrocerySupplierByID
+            Return Service.GetGrocerySupplierByID(ID)
+        End Function
+
+        Public Function InsertOrUpdateGrocerySupplier(Supplier As Model.GrocerySupplier) As Model.GrocerySupplier Implements Model.IVendorDataService.InsertOrUpdateGrocerySupplier
+            Return Service.InsertOrUpdateGrocerySupplier(Supplier)
+        End Function
+
+        ' b4: geographic areas
+        Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements Model.IVendorDataService.GetNumberOfVendorsInGeographicArea
+            Return Service.GetNumberOfVendorsInGeographicArea(GeographicAreaID)
+        End Function
+
+        Public Function SaveGeographicArea(Area As Model.GeographicArea) As Model.GeographicArea Implements Model.IVendorDataService.SaveGeographicArea
+            Return Service.SaveGeographicArea(Area)
+        End Function
+
         ' b1
         Public Function GetAlertsForVendor(VendorID As Integer) As List(Of Model.AlertVendor) Implements Model.IVendorDataService.GetAlertsForVendor
             Return Service.GetAlertsForVendor(VendorID)
