@@ -323,4 +323,14 @@ Public Class CommonService
         Return Table(Of BatchProcessGroup).All()
     End Function
 
+    Public Function GetBatchGroup(ID As Integer) As Lookup.BatchGroup Implements ICommonDataService.GetBatchGroup
+        Dim group As Lookup.BatchGroup = Nothing
+        BatchGroupRecords.TryGetValue(ID, group)
+        Return group
+    End Function
+
+    Public Sub SaveBatchGroup(Group As Lookup.BatchGroup) Implements ICommonDataService.SaveBatchGroup
+        BatchGroupRecords(Group.ID) = Group
+    End Sub
+
 End Class

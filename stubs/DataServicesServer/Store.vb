@@ -69,6 +69,9 @@ Friend Module Store
     ''' <summary>The PC study worksheet answers by question ID.</summary>
     Friend ReadOnly StudyAnswers As New ConcurrentDictionary(Of Integer, AssessmentAnswer)
 
+    ''' <summary>Batch groups (names, restart visibility) by ID.</summary>
+    Friend ReadOnly BatchGroupRecords As New ConcurrentDictionary(Of Integer, Lookup.BatchGroup)
+
 End Module
 
 ''' <summary>

@@ -230,6 +230,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetBatchProcessGroups() As List(Of BatchProcessGroup)
 
+        ''' <summary>The batch group of that ID; Nothing when none is kept.</summary>
+        <OperationContract()>
+        Function GetBatchGroup(ID As Integer) As Lookup.BatchGroup
+
+        ''' <summary>Stores the batch group under its ID.</summary>
+        <OperationContract()>
+        Sub SaveBatchGroup(Group As Lookup.BatchGroup)
+
     End Interface
 
 End Namespace

@@ -262,6 +262,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetBatchProcessGroups()
         End Function
 
+        Public Function GetBatchGroup(ID As Integer) As Model.Lookup.BatchGroup Implements Model.ICommonDataService.GetBatchGroup
+            Return Service.GetBatchGroup(ID)
+        End Function
+
+        Public Sub SaveBatchGroup(Group As Model.Lookup.BatchGroup) Implements Model.ICommonDataService.SaveBatchGroup
+            Service.SaveBatchGroup(Group)
+        End Sub
+
     End Class
 
 End Namespace
