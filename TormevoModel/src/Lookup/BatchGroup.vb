@@ -24,6 +24,13 @@ Namespace Tormevo.Model.Lookup
             DataServicesFactory.GetCommonDataservice().SaveBatchGroup(Me)
         End Sub
 
+
+        ''' <summary>Whether the dashboards offer to restart the group; False when none is kept.</summary>
+        Public Shared Function GetIsVisible(Group As BatchGroups) As Boolean
+            Dim kept As BatchGroup = GetBatchGroup(Group)
+            Return kept IsNot Nothing AndAlso kept.IsVisible
+        End Function
+
     End Class
 
 End Namespace
