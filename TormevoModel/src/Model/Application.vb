@@ -97,6 +97,11 @@ Namespace Tormevo.Model
             Save()
         End Sub
 
+        ''' <summary>A child's birth measurements (length, weight): the pregnancy outcome the application holds.</summary>
+        Public Function GetChildHealthSummary() As PregnancyOutcome
+            Return PregnancyOutcome
+        End Function
+
     End Class
 
 End Namespace
