@@ -133,10 +133,4 @@ Public Class BatchProcessLog
         End Get
     End Property
 
-    Public ReadOnly Property IsCurrentlyRunning() As Boolean
-        Get
-            Return m_BatchProcessLog.IsCurrentlyRunning
-        End Get
-    End Property
-
 End Class

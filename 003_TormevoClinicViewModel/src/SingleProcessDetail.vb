@@ -3,14 +3,14 @@ Imports Tormevo.Model.Lookup
 Imports System.Collections.Generic
 
 Public Class SingleProcessDetail
-    Private m_CalculationLog As BatchProcessLog
-    Private m_DownloadEBTExceptionLog As BatchProcessLog
-    Private m_ProcessEBTExceptionLog As BatchProcessLog
+    Private m_CalculationLog As Model.BatchProcessLog
+    Private m_DownloadEBTExceptionLog As Model.BatchProcessLog
+    Private m_ProcessEBTExceptionLog As Model.BatchProcessLog
     Private m_BatchProcessLogs As List(Of BatchProcessLog)
     'Start #633
-    Private m_ReadMQLog As BatchProcessLog
-    Private m_ParseMQMessageLog As BatchProcessLog
-    Private m_UpdateDBLog As BatchProcessLog
+    Private m_ReadMQLog As Model.BatchProcessLog
+    Private m_ParseMQMessageLog As Model.BatchProcessLog
+    Private m_UpdateDBLog As Model.BatchProcessLog
     'End #633
 
     ''' <summary>
@@ -110,7 +110,7 @@ Public Class SingleProcessDetail
     ''' Returns 0 for a missing log, a log not run on schedule, or a running step. A null
     ''' IsSuccessful counts as failure (2).
     ''' </summary>
-    Private Shared Function DetermineProcessStatus(ByVal log As BatchProcessLog) As Integer?
+    Private Shared Function DetermineProcessStatus(ByVal log As Model.BatchProcessLog) As Integer?
         If log IsNot Nothing AndAlso log.ExecutedOnSchedule Then
             If log.IsCurrentlyRunning Then
                 Return 0
