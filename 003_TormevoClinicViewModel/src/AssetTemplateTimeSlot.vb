@@ -53,10 +53,10 @@ Public Class AssetTemplateTimeSlot
         End Set
     End Property
 
-    ''' <summary>The stored time slot behind this template slot.</summary>
-    Public ReadOnly Property DBTimeSlot As Tormevo.Model.TimeSlot
+    ''' <summary>The time slot record itself, as stored.</summary>
+    Public ReadOnly Property DBTimeSlot As Tormevo.Model.AssetTemplateTimeSlot
         Get
-            Return m_AssetTemplateTimeSlot.DBTimeSlot
+            Return m_AssetTemplateTimeSlot
         End Get
     End Property
 

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property Description As String
         Public Property IsEnabled As Boolean
         Public Property Name As String
-        Public Property TimeSlots As List(Of TimeSlot)
+        Public Property TimeSlots As List(Of AssetTemplateTimeSlot)
 
 
         ''' <summary>Stores the template with its time slots and assets.</summary>

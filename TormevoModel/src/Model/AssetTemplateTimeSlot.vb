@@ -12,6 +12,14 @@ Namespace Tormevo.Model
         Public Property EndTime As TimeSpan
         Public Property StartTime As TimeSpan
 
+
+        ''' <summary>Copies every value of this slot onto the other.</summary>
+        Public Sub CopyValuesTo(Target As AssetTemplateTimeSlot)
+            For Each [property] In GetType(AssetTemplateTimeSlot).GetProperties().Where(Function(p) p.CanRead AndAlso p.CanWrite)
+                [property].SetValue(Target, [property].GetValue(Me))
+            Next
+        End Sub
+
     End Class
 
 End Namespace
