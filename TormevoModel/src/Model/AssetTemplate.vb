@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class AssetTemplate
         Inherits ModelBase
 
-        Public Property AppointmentTemplateDurationType As Lookup.AppointmentTemplateDurationType
+        Public Property AppointmentTemplateDurationType As AppointmentModule.AppointmentTemplateDurationType
         Public Property AppointmentTemplateDurationTypeID As Integer
         Public Property AssetTemplateAssets As List(Of AssetTemplateAsset)
         Public Property ClinicID As Integer

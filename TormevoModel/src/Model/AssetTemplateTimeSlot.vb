@@ -8,7 +8,7 @@ Namespace Tormevo.Model
 
         Public Property AssetTemplateID As Integer
         Public Property DBTimeSlot As TimeSlot
-        Public Property DayOfWeek As String
+        Public Property DayOfWeek As Integer?
         Public Property EndTime As TimeSpan
         Public Property StartTime As TimeSpan
 
