@@ -86,7 +86,6 @@ namespace Tormevo.Clinic.App.Tests
 
         public void Dispose()
         {
-            AppDomain.Unload(domain);
             host.Close();
             File.Delete(configFile);
         }

@@ -93,7 +93,6 @@ namespace Tormevo.Clinic.App.Tests
         {
             foreach (var (domain, config) in domains)
             {
-                AppDomain.Unload(domain);
                 File.Delete(config);
             }
             server.Kill();
