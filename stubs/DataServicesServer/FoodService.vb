@@ -454,4 +454,13 @@ Public Class FoodService
         Return Table(Of AlternateUnitOfMeasure).Save(UnitOfMeasure)
     End Function
 
+    ' ==r3==
+    Public Function GetFoodClassificationByID(ID As Integer) As FoodClassification Implements IFoodDataService.GetFoodClassificationByID
+        Return Table(Of FoodClassification).Find(ID)
+    End Function
+
+    Public Function GetAllFoodClassifications() As List(Of FoodClassification) Implements IFoodDataService.GetAllFoodClassifications
+        Return Table(Of FoodClassification).All()
+    End Function
+
 End Class

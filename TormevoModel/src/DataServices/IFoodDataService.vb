@@ -358,6 +358,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlternateUnitOfMeasure(UnitOfMeasure As AlternateUnitOfMeasure) As Integer
 
+        ' ==r3==
+        ''' <summary>The food classification with this ID, or Nothing.</summary>
+        <OperationContract()>
+        Function GetFoodClassificationByID(ID As Integer) As FoodClassification
+
+        ''' <summary>Every food classification.</summary>
+        <OperationContract()>
+        Function GetAllFoodClassifications() As List(Of FoodClassification)
+
     End Interface
 
 End Namespace

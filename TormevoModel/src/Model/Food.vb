@@ -13,6 +13,15 @@ Namespace Tormevo.Model
         Public Property MaximumQuantity As Integer
         Public Property MedicalDocumentationQuantity As Integer
 
+        ''' <summary>A copy that the food package screen edits, leaving this food as it was.</summary>
+        Public Function Clone() As Food
+            Return DirectCast(MemberwiseClone(), Food)
+        End Function
+
+        Public Function GetFoodClassification() As FoodClassification
+            Return FoodClassification.GetByID(FoodClassificationID)
+        End Function
+
         Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
             Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(ID, ID2)
         End Function

@@ -12,6 +12,14 @@ Namespace Tormevo.Model
         Public Property ctFormulaGivenAmountID As Integer
         Public Property ctWicCategoryID As Integer
 
+        Public Shared Function GetByID(ID As Integer) As FoodClassification
+            Return DataServicesFactory.GetFoodDataService().GetFoodClassificationByID(ID)
+        End Function
+
+        Public Shared Function GetAll() As List(Of FoodClassification)
+            Return DataServicesFactory.GetFoodDataService().GetAllFoodClassifications()
+        End Function
+
     End Class
 
 End Namespace

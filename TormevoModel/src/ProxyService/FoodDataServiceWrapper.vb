@@ -410,6 +410,15 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlternateUnitOfMeasure(UnitOfMeasure)
         End Function
 
+        ' ==r3==
+        Public Function GetFoodClassificationByID(ID As Integer) As Model.FoodClassification Implements Model.IFoodDataService.GetFoodClassificationByID
+            Return Service.GetFoodClassificationByID(ID)
+        End Function
+
+        Public Function GetAllFoodClassifications() As List(Of Model.FoodClassification) Implements Model.IFoodDataService.GetAllFoodClassifications
+            Return Service.GetAllFoodClassifications()
+        End Function
+
     End Class
 
 End Namespace
