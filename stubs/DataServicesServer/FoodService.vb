@@ -45,7 +45,7 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodClassification(WicCategoryID As Integer, FoodAgeCategoryID As Integer, FormulaGivenAmountID As Integer, IsMotherOfMultiples As Boolean) As FoodClassification Implements IFoodDataService.GetFoodClassification
-        Throw Lacks("FoodClassification.IsMotherOfMultiples")
+        Return Table(Of FoodClassification).Where(Function(c) c.ctWicCategoryID = WicCategoryID AndAlso c.ctFoodAgeCategoryID = FoodAgeCategoryID AndAlso c.ctFormulaGivenAmountID = FormulaGivenAmountID AndAlso c.IsMotherOfMultiples = IsMotherOfMultiples).FirstOrDefault()
     End Function
 
     Public Function CreateOrUpdateEBA(Request As EBTUpdateEBARequest) As EBTResponseMessage Implements IFoodDataService.CreateOrUpdateEBA
