@@ -45,7 +45,7 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodClassification(WicCategoryID As Integer, FoodAgeCategoryID As Integer, FormulaGivenAmountID As Integer, IsMotherOfMultiples As Boolean) As FoodClassification Implements IFoodDataService.GetFoodClassification
-        Throw Lacks("FoodClassification.IsMotherOfMultiples")
+        Return Table(Of FoodClassification).Where(Function(c) c.ctWicCategoryID = WicCategoryID AndAlso c.ctFoodAgeCategoryID = FoodAgeCategoryID AndAlso c.ctFormulaGivenAmountID = FormulaGivenAmountID AndAlso c.IsMotherOfMultiples = IsMotherOfMultiples).FirstOrDefault()
     End Function
 
     Public Function CreateOrUpdateEBA(Request As EBTUpdateEBARequest) As EBTResponseMessage Implements IFoodDataService.CreateOrUpdateEBA
@@ -452,6 +452,15 @@ Public Class FoodService
 
     Public Function SaveAlternateUnitOfMeasure(UnitOfMeasure As AlternateUnitOfMeasure) As Integer Implements IFoodDataService.SaveAlternateUnitOfMeasure
         Return Table(Of AlternateUnitOfMeasure).Save(UnitOfMeasure)
+    End Function
+
+    ' ==r3==
+    Public Function GetFoodClassificationByID(ID As Integer) As FoodClassification Implements IFoodDataService.GetFoodClassificationByID
+        Return Table(Of FoodClassification).Find(ID)
+    End Function
+
+    Public Function GetAllFoodClassifications() As List(Of FoodClassification) Implements IFoodDataService.GetAllFoodClassifications
+        Return Table(Of FoodClassification).All()
     End Function
 
 End Class
