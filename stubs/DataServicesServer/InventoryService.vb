@@ -64,4 +64,42 @@ Public Class InventoryService
         End Function).ToList()
     End Function
 
+    ' ==r8==
+    Public Function GetWarehouse(ID As Integer) As Warehouse Implements IInventoryDataService.GetWarehouse
+        Return WithInventories(Table(Of Warehouse).Find(ID))
+    End Function
+
+    Public Function GetWarehouseByLocation(ClinicID As Integer?, LocalAgencyID As Integer?, StateAgencyID As Integer?) As Warehouse Implements IInventoryDataService.GetWarehouseByLocation
+        Return WithInventories(Table(Of Warehouse).Where(Function(w) If(ClinicID.HasValue, Nullable.Equals(w.ClinicID, ClinicID),
+            If(LocalAgencyID.HasValue, Not w.ClinicID.HasValue AndAlso Nullable.Equals(w.LocalAgencyID, LocalAgencyID),
+               Not w.ClinicID.HasValue AndAlso Not w.LocalAgencyID.HasValue AndAlso Nullable.Equals(w.StateAgencyID, StateAgencyID)))).FirstOrDefault())
+    End Function
+
+    Public Function GetClinicProductInventories(LocalAgencyID As Integer, ProductID As Integer) As List(Of ProductInventory) Implements IInventoryDataService.GetClinicProductInventories
+        Dim clinicWarehouses = Table(Of Warehouse).Where(Function(w) w.ClinicID.HasValue AndAlso Nullable.Equals(w.LocalAgencyID, LocalAgencyID))
+        Return Table(Of ProductInventory).Where(Function(p) p.ProductID = ProductID AndAlso clinicWarehouses.Any(Function(w) w.ID = p.WarehouseID)).
+            Select(Function(p) New ProductInventory With {.ID = p.ID, .ProductID = p.ProductID, .WarehouseID = p.WarehouseID, .QuantityOnHand = p.QuantityOnHand,
+                .QuantityReserved = p.QuantityReserved, .Warehouse = clinicWarehouses.First(Function(w) w.ID = p.WarehouseID)}).ToList()
+    End Function
+
+    Public Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction Implements IInventoryDataService.PostInventoryTransaction
+        If ItemID <> 0 Then ProductID = If(Table(Of Item).Find(ItemID)?.ProductID, ProductID)
+        Dim stock = Table(Of ProductInventory).Where(Function(p) p.WarehouseID = WarehouseID AndAlso p.ProductID = ProductID).FirstOrDefault()
+        If stock Is Nothing Then stock = New ProductInventory With {.WarehouseID = WarehouseID, .ProductID = ProductID}
+        If stock.QuantityOnHand + OnHandChange < 0 Then Return Nothing
+        stock.QuantityOnHand += OnHandChange
+        stock.QuantityReserved += ReservedChange
+        Table(Of ProductInventory).Save(stock)
+        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now}
+        Table(Of InventoryTransaction).Save(posted)
+        Return posted
+    End Function
+
+    ''' <summary>The warehouse (a copy) with its product inventories; Nothing stays Nothing.</summary>
+    Private Shared Function WithInventories(Found As Warehouse) As Warehouse
+        If Found Is Nothing Then Return Nothing
+        Return New Warehouse With {.ID = Found.ID, .Name = Found.Name, .ClinicID = Found.ClinicID, .LocalAgencyID = Found.LocalAgencyID,
+            .StateAgencyID = Found.StateAgencyID, .ProductInventories = Table(Of ProductInventory).Where(Function(p) p.WarehouseID = Found.ID)}
+    End Function
+
 End Class

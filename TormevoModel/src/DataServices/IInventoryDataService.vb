@@ -54,6 +54,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsCurrentlyIssued(FamilyID As Integer) As List(Of ProductInventoryItemSearchResult)
 
+        ' ==r8==
+        ''' <summary>The warehouse with its product inventories; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetWarehouse(ID As Integer) As Warehouse
+
+        ''' <summary>The warehouse of the clinic, the local agency or the state agency given; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetWarehouseByLocation(ClinicID As Integer?, LocalAgencyID As Integer?, StateAgencyID As Integer?) As Warehouse
+
+        ''' <summary>The product's inventories in the warehouses of the local agency's clinics.</summary>
+        <OperationContract()>
+        Function GetClinicProductInventories(LocalAgencyID As Integer, ProductID As Integer) As List(Of ProductInventory)
+
+        ''' <summary>
+        ''' Posts a transaction on the warehouse's stock of the product (or of the item's product):
+        ''' changes on-hand and reserved quantities; Nothing, and no change, when on hand would go below zero.
+        ''' </summary>
+        <OperationContract()>
+        Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction
+
     End Interface
 
 End Namespace

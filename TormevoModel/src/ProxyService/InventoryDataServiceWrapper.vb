@@ -65,6 +65,23 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsCurrentlyIssued(FamilyID)
         End Function
 
+        ' ==r8==
+        Public Function GetWarehouse(ID As Integer) As Model.Warehouse Implements Model.IInventoryDataService.GetWarehouse
+            Return Service.GetWarehouse(ID)
+        End Function
+
+        Public Function GetWarehouseByLocation(ClinicID As Integer?, LocalAgencyID As Integer?, StateAgencyID As Integer?) As Model.Warehouse Implements Model.IInventoryDataService.GetWarehouseByLocation
+            Return Service.GetWarehouseByLocation(ClinicID, LocalAgencyID, StateAgencyID)
+        End Function
+
+        Public Function GetClinicProductInventories(LocalAgencyID As Integer, ProductID As Integer) As List(Of Model.ProductInventory) Implements Model.IInventoryDataService.GetClinicProductInventories
+            Return Service.GetClinicProductInventories(LocalAgencyID, ProductID)
+        End Function
+
+        Public Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As Model.InventoryTransaction Implements Model.IInventoryDataService.PostInventoryTransaction
+            Return Service.PostInventoryTransaction(WarehouseID, ProductID, ItemID, OnHandChange, ReservedChange, ctTransactionTypeID, FamilyID)
+        End Function
+
     End Class
 
 End Namespace
