@@ -333,4 +333,20 @@ Public Class CommonService
         BatchGroupRecords(Group.ID) = Group
     End Sub
 
+    ' ==r8==
+    Public Function SaveWICTask(Task As WICTask) As Integer Implements ICommonDataService.SaveWICTask
+        Return Table(Of WICTask).Save(Task)
+    End Function
+
+    Public Function CloseWICTasks(VendorID As Integer?, CustomerServiceIssueID As Integer?, WICTaskTypeID As Integer, ClosedStatusID As Integer) As Integer Implements ICommonDataService.CloseWICTasks
+        Dim open = Table(Of WICTask).Where(Function(t) t.WICTaskTypeID = WICTaskTypeID AndAlso t.WICTaskStatusID <> ClosedStatusID AndAlso
+            (Not VendorID.HasValue OrElse Nullable.Equals(t.VendorID, VendorID)) AndAlso
+            (Not CustomerServiceIssueID.HasValue OrElse t.CustomerServiceIssueID = CustomerServiceIssueID.Value))
+        For Each task In open
+            task.WICTaskStatusID = ClosedStatusID
+            task.CompletionDate = Date.Today
+        Next
+        Return open.Count
+    End Function
+
 End Class

@@ -238,6 +238,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
+        ' ==r8==
+        ''' <summary>Adds the WIC task, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveWICTask(Task As WICTask) As Integer
+
+        ''' <summary>
+        ''' Gives the open tasks of that type (and of the vendor or customer service issue, when given)
+        ''' the closed status and today's completion date; returns how many.
+        ''' </summary>
+        <OperationContract()>
+        Function CloseWICTasks(VendorID As Integer?, CustomerServiceIssueID As Integer?, WICTaskTypeID As Integer, ClosedStatusID As Integer) As Integer
+
     End Interface
 
 End Namespace

@@ -270,6 +270,15 @@ Namespace Tormevo.ProxyService
             Service.SaveBatchGroup(Group)
         End Sub
 
+        ' ==r8==
+        Public Function SaveWICTask(Task As Model.WICTask) As Integer Implements Model.ICommonDataService.SaveWICTask
+            Return Service.SaveWICTask(Task)
+        End Function
+
+        Public Function CloseWICTasks(VendorID As Integer?, CustomerServiceIssueID As Integer?, WICTaskTypeID As Integer, ClosedStatusID As Integer) As Integer Implements Model.ICommonDataService.CloseWICTasks
+            Return Service.CloseWICTasks(VendorID, CustomerServiceIssueID, WICTaskTypeID, ClosedStatusID)
+        End Function
+
     End Class
 
 End Namespace
