@@ -43,7 +43,7 @@ Public Class BreastPumpReturnVM
        Private m_Individual As Individual
        Private m_Quantity As Integer
        Private Property ItemQuantity As Integer
-       Private Property TransactionItem As Item
+       Private Property TransactionItem As Model.Item
        Private Property IsActualReturnDateChanged As Boolean
        Private Property TransactionWarehouse As Warehouse
        Private Property TransferTransactionWarehouse As Warehouse

@@ -6,16 +6,16 @@ Imports System.Collections.Generic
 ''' a null model makes them throw.
 ''' </summary>
 Public Class ViolationHelper
-    Private m_ViolationModel As Violation
+    Private m_ViolationModel As Model.Violation
 
-    Sub New(ViolationModel As Violation)
+    Sub New(ViolationModel As Model.Violation)
         Me.m_ViolationModel = ViolationModel
     End Sub
-    Public Property ViolationModel As Violation
+    Public Property ViolationModel As Model.Violation
         Get
             Return Me.m_ViolationModel
         End Get
-        Set(value As Violation)
+        Set(value As Model.Violation)
             Me.m_ViolationModel = value
         End Set
     End Property

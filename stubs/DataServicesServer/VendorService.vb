@@ -469,4 +469,21 @@ Public Class VendorService
         Return True
     End Function
 
+    ' ==r8==
+    Public Function GetViolation(ID As Integer) As Violation Implements IVendorDataService.GetViolation
+        Return Table(Of Violation).Find(ID)
+    End Function
+
+    Public Function GetAllViolations() As List(Of Violation) Implements IVendorDataService.GetAllViolations
+        Return Table(Of Violation).All()
+    End Function
+
+    Public Function GetIsViolationUsed(ViolationID As Integer) As Boolean Implements IVendorDataService.GetIsViolationUsed
+        Return Table(Of VendorViolation).Where(Function(v) v.ViolationID = ViolationID).Count > 0
+    End Function
+
+    Public Function SaveViolation(Violation As Violation) As Integer Implements IVendorDataService.SaveViolation
+        Return Table(Of Violation).Save(Violation)
+    End Function
+
 End Class

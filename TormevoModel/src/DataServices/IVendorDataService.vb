@@ -283,6 +283,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
+        ' ==r8==
+        ''' <summary>The violation definition; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetViolation(ID As Integer) As Violation
+
+        ''' <summary>Every violation definition, inactive ones too.</summary>
+        <OperationContract()>
+        Function GetAllViolations() As List(Of Violation)
+
+        ''' <summary>Whether any vendor violation names the definition.</summary>
+        <OperationContract()>
+        Function GetIsViolationUsed(ViolationID As Integer) As Boolean
+
+        ''' <summary>Adds the violation definition, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveViolation(Violation As Violation) As Integer
+
     End Interface
 
 End Namespace

@@ -85,11 +85,17 @@ Namespace Tormevo.Model
             Post(0, ItemID, Quantity, 0, TransferInTransactionTypeID, 0)
         End Sub
 
+        ''' <summary>Puts returned formula cans of the product's item back in stock.</summary>
+        Public Function FormulaReturn(ProductID As Integer, ItemID As Integer, Quantity As Integer) As InventoryTransaction
+            Return Post(ProductID, ItemID, Quantity, 0, FormulaReturnTransactionTypeID, 0)
+        End Function
+
         ' Guessed transaction type IDs (7 is the breast pump return, as the return screen reads it).
         Private Const IssuanceTransactionTypeID As Integer = 6
         Private Const ReserveTransactionTypeID As Integer = 8
         Private Const TransferOutTransactionTypeID As Integer = 9
         Private Const TransferInTransactionTypeID As Integer = 10
+        Private Const FormulaReturnTransactionTypeID As Integer = 11
 
         ''' <summary>Posts one transaction; there isn't enough on hand when the server posts nothing.</summary>
         Private Function Post(ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, TransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction

@@ -347,6 +347,23 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
+        ' ==r8==
+        Public Function GetViolation(ID As Integer) As Model.Violation Implements Model.IVendorDataService.GetViolation
+            Return Service.GetViolation(ID)
+        End Function
+
+        Public Function GetAllViolations() As List(Of Model.Violation) Implements Model.IVendorDataService.GetAllViolations
+            Return Service.GetAllViolations()
+        End Function
+
+        Public Function GetIsViolationUsed(ViolationID As Integer) As Boolean Implements Model.IVendorDataService.GetIsViolationUsed
+            Return Service.GetIsViolationUsed(ViolationID)
+        End Function
+
+        Public Function SaveViolation(Violation As Model.Violation) As Integer Implements Model.IVendorDataService.SaveViolation
+            Return Service.SaveViolation(Violation)
+        End Function
+
     End Class
 
 End Namespace
