@@ -272,7 +272,7 @@ Partial Public Class AppointmentSlotTemplateManagement
 
             'If Conflicting appointment types exist, display a message box describing the conflict
             If ConflictingAppointmentTypes IsNot Nothing AndAlso ConflictingAppointmentTypes.Count > 0 Then
-              ShowMessageBox(String.Format(Tormevo.Model.StringTable.Appointment.Templates.AppointmentSlotTemplate.ValidationErrorMessages.TimeSlotOverbookingAppointmentTypesConflict,
+              ShowMessageBox(String.Format(StringTable.Appointment.Templates.AppointmentSlotTemplate.ValidationErrorMessages.TimeSlotOverbookingAppointmentTypesConflict,
                                                  OBTS.StartTimeDisplayValue, OBTS.EndTimeDisplayValue),
                                  "Delete Warning", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
               WarningsExist += 1
@@ -285,7 +285,7 @@ Partial Public Class AppointmentSlotTemplateManagement
       End If
       ' WarningsExist is only ever 0 or 1 because the loop exits on the first conflict.
       If WarningsExist = 0 Then 'No warnings have been displayed yet, display the delete confirmation prompt
-        ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.TimeSlotDeleteConfirmation,
+        ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.TimeSlotDeleteConfirmation,
                        "Delete Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, ATS, AddressOf OnDeleteTimeSlotConfirmation, False, False)
       End If
     End If
@@ -394,25 +394,25 @@ Partial Public Class AppointmentSlotTemplateManagement
         'switch templates in the left hand panel list without first saving is made
         If m_DaySpecificTimeSlotPropertyChanged OrElse (IsAnyWeekDaySelected AndAlso (m_TimeSlotPageDirty OrElse m_OverbookingTimeSlotPageDirty)) Then
           Dim Day As TemplateDayInfo = AppointmentSlotTemplateTimeSlots.TimeSlots.SingleOrDefault(Function(_Day) _Day.IsSelected = True)
-          ShowMessageBox(String.Format(Tormevo.Model.StringTable.Appointment.Templates.AppointmentSlotTemplate.PromptMessages.SaveTemplateApplyConfirmation.Replace("\n", Environment.NewLine),
+          ShowMessageBox(String.Format(StringTable.Appointment.Templates.AppointmentSlotTemplate.PromptMessages.SaveTemplateApplyConfirmation.Replace("\n", Environment.NewLine),
                                        Day.DayOfWeek.ToString), "Save Template?", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
         Else
           ' All three variants pass SelectionChange so that
           ' OnAddOrUpdateIncludeChangesConfirmation can put the previous selection back on failure
           ' or Cancel.
           If m_TimeSlotPageDirty AndAlso m_OverbookingTimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.TimeSlotsDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.TimeSlotsDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.SelectionChange, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           ElseIf m_TimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.TimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.TimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.SelectionChange, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           ElseIf m_OverbookingTimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.OverbookingTimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.OverbookingTimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.SelectionChange, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           Else
             'There are no dirty timeslots so just prompt to save those changes and any that are not saved 
             'will be retained when switching to another template from the template list
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.SaveTemplateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.SaveTemplateConfirmation.Replace("\n", Environment.NewLine),
                          "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.SelectionChange, AddressOf OnSaveTemplateConfirmation, True, False)
           End If
         End If
@@ -440,20 +440,20 @@ Partial Public Class AppointmentSlotTemplateManagement
       If m_InternalTemplateExpansion = False Then
         If m_DaySpecificTimeSlotPropertyChanged OrElse (IsAnyWeekDaySelected AndAlso (m_TimeSlotPageDirty OrElse m_OverbookingTimeSlotPageDirty)) Then
           Dim Day As TemplateDayInfo = AppointmentSlotTemplateTimeSlots.TimeSlots.SingleOrDefault(Function(_Day) _Day.IsSelected = True)
-          ShowMessageBox(String.Format(Tormevo.Model.StringTable.Appointment.Templates.AppointmentSlotTemplate.PromptMessages.SaveTemplateApplyConfirmation.Replace("\n", Environment.NewLine),
+          ShowMessageBox(String.Format(StringTable.Appointment.Templates.AppointmentSlotTemplate.PromptMessages.SaveTemplateApplyConfirmation.Replace("\n", Environment.NewLine),
                                        Day.DayOfWeek.ToString), "Save Template?", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
         Else
           If m_TimeSlotPageDirty AndAlso m_OverbookingTimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.TimeSlotsDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.TimeSlotsDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.TemplateListExpansion, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           ElseIf m_TimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.TimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.TimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.TemplateListExpansion, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           ElseIf m_OverbookingTimeSlotPageDirty Then
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.OverbookingTimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.OverbookingTimeSlotDirtyAddOrUpdateConfirmation.Replace("\n", Environment.NewLine),
                            "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.TemplateListExpansion, AddressOf OnAddOrUpdateIncludeChangesConfirmation, True, False)
           Else
-            ShowMessageBox(Tormevo.Model.StringTable.Appointment.Templates.PromptMessages.SaveTemplateConfirmation.Replace("\n", Environment.NewLine),
+            ShowMessageBox(StringTable.Appointment.Templates.PromptMessages.SaveTemplateConfirmation.Replace("\n", Environment.NewLine),
                          "Save Template?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AppointmentModule.SaveTemplatePromptOption.TemplateListExpansion, AddressOf OnSaveTemplateConfirmation, True, False)
           End If
         End If

@@ -136,7 +136,7 @@ Public Class BreastPumpReturnVM
 
        Public ReadOnly Property BreastPumpReturnHelpLink As String
            Get
-               Return StringTable.Help.Breast_Pump_Return
+               Return Help.Breast_Pump_Return
            End Get
        End Property
 

@@ -162,7 +162,7 @@ Public Class EditDashboard
             If CType(param, DashboardUnit).IsValid Then
                 ' Selects the group so that OnDeleteConfirmation knows which one to delete.
                 SelectedDashboardGroup = param
-                ShowMessageBox(Tormevo.StringTable.Dashboard.InformationMessages.GroupDeleteConfirmation, "Delete Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf OnDeleteConfirmation, False)
+                ShowMessageBox(StringTable.Dashboard.InformationMessages.GroupDeleteConfirmation, "Delete Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf OnDeleteConfirmation, False)
             End If
         End If
     End Sub
@@ -235,11 +235,11 @@ Public Class EditDashboard
                 ' handlers.
                 Me.Initialize()
 
-                Dim SuccessArgs = New StatusMessageEventArgs(Tormevo.StringTable.Dashboard.InformationMessages.DashboardInformationSaveSuccess, StatusMessageTypeEnum.Informational)
+                Dim SuccessArgs = New StatusMessageEventArgs(StringTable.Dashboard.InformationMessages.DashboardInformationSaveSuccess, StatusMessageTypeEnum.Informational)
                 EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(SuccessArgs)
             End If
         Else
-            Dim e1 = New StatusMessageEventArgs(Tormevo.StringTable.Dashboard.InformationMessages.NoChangesMade, StatusMessageTypeEnum.Informational)
+            Dim e1 = New StatusMessageEventArgs(StringTable.Dashboard.InformationMessages.NoChangesMade, StatusMessageTypeEnum.Informational)
             EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(e1)
         End If
 

@@ -378,7 +378,7 @@ Public Class FoodBasketDetail
 
     Private Sub GetCategories()
         FoodCategories = FoodCategory.GetAllFoodCategories()
-        AllFoodSubCategories = FoodSubcategory.GetFoodSubcategoriesActiveNow(0)
+        AllFoodSubCategories = Model.FoodSubcategory.GetFoodSubcategoriesActiveNow(0)
     End Sub
 
     Private Sub InitializeProperties()
@@ -387,7 +387,7 @@ Public Class FoodBasketDetail
         For Each _Item In FoodBasket.FoodBasketDetails
             ' The subcategory must be resolved first, since the category lookup uses its
             ' FoodCategoryID.
-            _Item.FoodSubCategoryItem = FoodSubcategory.GetFoodSubcategory(_Item.FoodSubcategoryID)
+            _Item.FoodSubCategoryItem = Model.FoodSubcategory.GetFoodSubcategory(_Item.FoodSubcategoryID)
             _Item.FoodCategoryItem = FoodCategory.GetFoodCategory(_Item.FoodSubCategoryItem.FoodCategoryID)
         Next
 

@@ -383,7 +383,7 @@ Public Class InventoryAuditInvoice
         Dim SelectedInvoiceVM As InventoryAuditInvoiceVM = selectedInvoice
         ' A Nothing argument does nothing, and removal goes ahead only on a Yes answer.
         If SelectedInvoiceVM Is Nothing Then Exit Sub
-        If MessageBoxHelper.Ask(Tormevo.StringTable.InventoryAudit.InformationalMessages.RemoveInventoryAuditInvoice,
+        If MessageBoxHelper.Ask(StringTable.InventoryAudit.InformationalMessages.RemoveInventoryAuditInvoice,
                                 "Remove Inventory Audit Invoice?",
                                 MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
             RemoveInvoice(SelectedInvoiceVM.Base)
@@ -463,7 +463,7 @@ Public Class InventoryAuditInvoice
                     ' The audit line is required, except while the form is being reset or
                     ' filled programmatically.
                     If m_SelectedInventoryAuditDetail Is Nothing Then
-                        AddValidationError(e.PropertyName, Tormevo.StringTable.InventoryAudit.ValidationErrorMessages.SelectedInventoryAuditDetail, MessageType.Erratum)
+                        AddValidationError(e.PropertyName, StringTable.InventoryAudit.ValidationErrorMessages.SelectedInventoryAuditDetail, MessageType.Erratum)
                     End If
 
             End Select

@@ -284,11 +284,11 @@ Public Class VoidandPrintFoodInstruments
                     _IssuedFoodInstruments = FoodInstrument.IssueFoodInstruments(_NewFoodInstruments, 0, Not DisconnectedParameters.Online)
                 End If
 
-                Dim _Family As Family = ParticipantServicesNavigationManager.Current.CurrentFamily
+                Dim _Family As Model.Family = ParticipantServicesNavigationManager.Current.CurrentFamily
                 ' If no family is current, it is taken from the first selected instrument.
                 ' This assumes all selected checks belong to one family.
                 If _Family Is Nothing AndAlso _VoidFoodInstruments.Any Then
-                    _Family = Family.GetFamily(_VoidFoodInstruments.First().FamilyID)
+                    _Family = Model.Family.GetFamily(_VoidFoodInstruments.First().FamilyID)
                 End If
 
                 ' Get delayed signatures

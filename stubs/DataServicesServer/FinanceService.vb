@@ -544,4 +544,13 @@ Public Class FinanceService
         Table(Of Algorithm).Remove(ID)
     End Sub
 
+    ' ==r7==
+    Public Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of StateAccountingYearEndConversion) Implements IFinanceDataService.GetStateAccountingYearEndConversions
+        Return Table(Of StateAccountingYearEndConversion).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.IsBackSpend = IsBackSpend).OrderBy(Function(c) c.ID).ToList()
+    End Function
+
+    Public Function SaveStateAccountingYearEndConversion(Conversion As StateAccountingYearEndConversion) As Integer Implements IFinanceDataService.SaveStateAccountingYearEndConversion
+        Return Table(Of StateAccountingYearEndConversion).Save(Conversion)
+    End Function
+
 End Class

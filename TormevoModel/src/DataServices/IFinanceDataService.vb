@@ -357,6 +357,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAlgorithm(ID As Integer)
 
+        ' ==r7==
+        ''' <summary>The year-end conversions (back spends or forward spends) recorded for the fiscal year, in the order saved.</summary>
+        <OperationContract()>
+        Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of StateAccountingYearEndConversion)
+
+        ''' <summary>Stores the year-end conversion; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStateAccountingYearEndConversion(Conversion As StateAccountingYearEndConversion) As Integer
+
     End Interface
 
 End Namespace

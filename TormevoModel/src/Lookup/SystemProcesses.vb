@@ -20,5 +20,6 @@ Namespace Tormevo.Model.Lookup
         MedicaidBilling
         Reporting
         VoucherGeneration
+        ClinicProcess
     End Enum
 End Namespace

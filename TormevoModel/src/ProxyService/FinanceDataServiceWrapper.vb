@@ -400,6 +400,15 @@ Namespace Tormevo.ProxyService
             Service.DeleteAlgorithm(ID)
         End Sub
 
+        ' ==r7==
+        Public Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of Model.StateAccountingYearEndConversion) Implements Model.IFinanceDataService.GetStateAccountingYearEndConversions
+            Return Service.GetStateAccountingYearEndConversions(FiscalYearID, IsBackSpend)
+        End Function
+
+        Public Function SaveStateAccountingYearEndConversion(Conversion As Model.StateAccountingYearEndConversion) As Integer Implements Model.IFinanceDataService.SaveStateAccountingYearEndConversion
+            Return Service.SaveStateAccountingYearEndConversion(Conversion)
+        End Function
+
     End Class
 
 End Namespace
