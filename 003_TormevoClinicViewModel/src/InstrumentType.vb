@@ -11,5 +11,9 @@ Public Enum InstrumentType
     <EnumExtensions.StringValueAttribute("FMFI")> FarmersMarket                ' FMFI
     <EnumExtensions.StringValueAttribute("FPFI")> ForcePay                     ' FPFI
     <EnumExtensions.StringValueAttribute("Unknown")> Unknown                   ' Unknown - new
+    ' Check-printing names for the members above (same values, so nothing shifts).
+    FoodCheck = FoodInstrument
+    ManualFoodCheck = ManualFoodInstrument
+    MnlCashValueVoucher = ManualCashValueVoucher
 End Enum
 #End Region

@@ -544,4 +544,41 @@ Public Class FinanceService
         Table(Of Algorithm).Remove(ID)
     End Sub
 
+    ' ==r4==
+    Public Function GetAllLevel1() As List(Of Level1) Implements IFinanceDataService.GetAllLevel1
+        Return Table(Of Level1).All()
+    End Function
+
+    Public Function SaveLevel1(Level As Level1) As Integer Implements IFinanceDataService.SaveLevel1
+        Return Table(Of Level1).Save(Level)
+    End Function
+
+    Public Function GetAllLevel2() As List(Of Level2) Implements IFinanceDataService.GetAllLevel2
+        Return Table(Of Level2).All()
+    End Function
+
+    Public Function SaveLevel2(Level As Level2) As Integer Implements IFinanceDataService.SaveLevel2
+        Return Table(Of Level2).Save(Level)
+    End Function
+
+    Public Function GetAllLevel3() As List(Of Level3) Implements IFinanceDataService.GetAllLevel3
+        Return Table(Of Level3).All()
+    End Function
+
+    Public Function SaveLevel3(Level As Level3) As Integer Implements IFinanceDataService.SaveLevel3
+        Return Table(Of Level3).Save(Level)
+    End Function
+
+    Public Function GetAllLevel4() As List(Of Level4) Implements IFinanceDataService.GetAllLevel4
+        Return Table(Of Level4).All()
+    End Function
+
+    Public Function SaveLevel4(Level As Level4) As Integer Implements IFinanceDataService.SaveLevel4
+        Return Table(Of Level4).Save(Level)
+    End Function
+
+    Public Function SaveLevelDescription(Description As LevelDescription) As Integer Implements IFinanceDataService.SaveLevelDescription
+        Return Table(Of LevelDescription).Save(Description)
+    End Function
+
 End Class

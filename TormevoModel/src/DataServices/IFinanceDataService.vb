@@ -357,6 +357,43 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAlgorithm(ID As Integer)
 
+        ' ==r4==
+        ''' <summary>Every level 1 chart-of-accounts code.</summary>
+        <OperationContract()>
+        Function GetAllLevel1() As List(Of Level1)
+
+        ''' <summary>Stores the level 1 code; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveLevel1(Level As Level1) As Integer
+
+        ''' <summary>Every level 2 chart-of-accounts code.</summary>
+        <OperationContract()>
+        Function GetAllLevel2() As List(Of Level2)
+
+        ''' <summary>Stores the level 2 code; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveLevel2(Level As Level2) As Integer
+
+        ''' <summary>Every level 3 chart-of-accounts code.</summary>
+        <OperationContract()>
+        Function GetAllLevel3() As List(Of Level3)
+
+        ''' <summary>Stores the level 3 code; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveLevel3(Level As Level3) As Integer
+
+        ''' <summary>Every level 4 chart-of-accounts code.</summary>
+        <OperationContract()>
+        Function GetAllLevel4() As List(Of Level4)
+
+        ''' <summary>Stores the level 4 code; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveLevel4(Level As Level4) As Integer
+
+        ''' <summary>Stores the level headings; returns their ID.</summary>
+        <OperationContract()>
+        Function SaveLevelDescription(Description As LevelDescription) As Integer
+
     End Interface
 
 End Namespace

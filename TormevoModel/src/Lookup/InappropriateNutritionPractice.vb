@@ -4,5 +4,6 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class InappropriateNutritionPractice
         Inherits LookupBase
+        Public Property WICCategory As WICCategory
     End Class
 End Namespace

@@ -4,5 +4,7 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class IncomeProof
         Inherits LookupBase
+        ''' <summary>The choice that stands for "no proof shown".</summary>
+        Public Property IsNoProof As Boolean?
     End Class
 End Namespace

@@ -4,5 +4,6 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class InventoryAuditAssessment
         Inherits LookupBase
+        Public Property AssessmentTypeID As Integer
     End Class
 End Namespace

@@ -4,5 +4,7 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class IssuanceFrequency
         Inherits LookupBase
+        ''' <summary>How many months of benefits one issuance covers.</summary>
+        Public Property NumberOfMonths As Integer
     End Class
 End Namespace

@@ -4,5 +4,7 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class LengthWeightReferralSource
         Inherits LookupBase
+        ''' <summary>The source that stands for the WIC clinic itself.</summary>
+        Public Property IsWICClinic As Boolean
     End Class
 End Namespace

@@ -7,5 +7,9 @@ Namespace Tormevo.Model.Lookup
         Public Property Name As String
         Public Property DisplayOrder As Integer
         Public Property IsActive As Boolean
+        Public Property CreatedDate As Date
+        Public Property CreatedByAppUserID As Integer
+        Public Property LastModifiedDate As Date
+        Public Property LastModifiedByAppUserID As Integer
     End Class
 End Namespace

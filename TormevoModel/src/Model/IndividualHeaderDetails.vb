@@ -13,5 +13,6 @@ Namespace Tormevo.Model
         Public Property CertificationEndDate As Date
         Public Property NextScheduledAppointment As Appointment
         Public Property LinkedIndividuals As String
+        Public Property IndividualID As Integer
     End Class
 End Namespace

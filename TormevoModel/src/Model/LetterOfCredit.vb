@@ -3,6 +3,8 @@ Namespace Tormevo.Model
     ''' Letter Of Credit record, as the view models read it.
     ''' </summary>
     Public Class LetterOfCredit
+        Inherits ModelBase
+
         Public Property EffectiveDate As Date
         Public Property ReceivedDate As Date
         Public Property TrackingNumber As String

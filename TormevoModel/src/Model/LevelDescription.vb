@@ -17,6 +17,12 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().GetFirstLevelDescription(IsExpense)
         End Function
 
+        ''' <summary>Stores new headings (ID 0) or the changes to existing ones; returns their ID.</summary>
+        Public Shared Function AddorUpdateLevelDescription(Description As LevelDescription) As Integer
+            Description.ID = DataServicesFactory.GetFinanceDataService().SaveLevelDescription(Description)
+            Return Description.ID
+        End Function
+
     End Class
 
 End Namespace

@@ -26,5 +26,16 @@ Namespace Tormevo.Model
         LocalHealthAgency = LocalAgency
         Agency = LocalAgency
         ClinicLocation = Clinic
+        ' The contexts a signed-in user works in (AppUser.GetWorkLocation sets State, Local or Clinic), by the names the sign-in screens use.
+        StateContext = State
+        LocalAgencyContext = Local
+        ClinicContext = Clinic
+        SA = State
+        LA = Local
+        CL = Clinic
+        StateAgencyLevel = State
+        LocalAgencyLevel = Local
+        ClinicLevel = Clinic
+        Local_Office = Clinic
     End Enum
 End Namespace

@@ -400,6 +400,43 @@ Namespace Tormevo.ProxyService
             Service.DeleteAlgorithm(ID)
         End Sub
 
+        ' ==r4==
+        Public Function GetAllLevel1() As List(Of Model.Level1) Implements Model.IFinanceDataService.GetAllLevel1
+            Return Service.GetAllLevel1()
+        End Function
+
+        Public Function SaveLevel1(Level As Model.Level1) As Integer Implements Model.IFinanceDataService.SaveLevel1
+            Return Service.SaveLevel1(Level)
+        End Function
+
+        Public Function GetAllLevel2() As List(Of Model.Level2) Implements Model.IFinanceDataService.GetAllLevel2
+            Return Service.GetAllLevel2()
+        End Function
+
+        Public Function SaveLevel2(Level As Model.Level2) As Integer Implements Model.IFinanceDataService.SaveLevel2
+            Return Service.SaveLevel2(Level)
+        End Function
+
+        Public Function GetAllLevel3() As List(Of Model.Level3) Implements Model.IFinanceDataService.GetAllLevel3
+            Return Service.GetAllLevel3()
+        End Function
+
+        Public Function SaveLevel3(Level As Model.Level3) As Integer Implements Model.IFinanceDataService.SaveLevel3
+            Return Service.SaveLevel3(Level)
+        End Function
+
+        Public Function GetAllLevel4() As List(Of Model.Level4) Implements Model.IFinanceDataService.GetAllLevel4
+            Return Service.GetAllLevel4()
+        End Function
+
+        Public Function SaveLevel4(Level As Model.Level4) As Integer Implements Model.IFinanceDataService.SaveLevel4
+            Return Service.SaveLevel4(Level)
+        End Function
+
+        Public Function SaveLevelDescription(Description As Model.LevelDescription) As Integer Implements Model.IFinanceDataService.SaveLevelDescription
+            Return Service.SaveLevelDescription(Description)
+        End Function
+
     End Class
 
 End Namespace
