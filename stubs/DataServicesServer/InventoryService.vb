@@ -64,4 +64,13 @@ Public Class InventoryService
         End Function).ToList()
     End Function
 
+    ' ==r4==
+    Public Function GetItem(ID As Integer) As Item Implements IInventoryDataService.GetItem
+        Return Table(Of Item).Find(ID)
+    End Function
+
+    Public Function GetItemsByProductID(ProductID As Integer) As List(Of Item) Implements IInventoryDataService.GetItemsByProductID
+        Return Table(Of Item).Where(Function(i) i.ProductID = ProductID)
+    End Function
+
 End Class

@@ -113,4 +113,9 @@ Public Class SecurityService
         AppUserAppRoleClinicIDs.ForEach(Sub(id) Table(Of AppUserAppRoleClinic).Remove(id))
     End Sub
 
+    ' ==r4==
+    Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser) Implements ISecurityDataService.GetAppUsersByAppPermission
+        Return Table(Of AppUser).Where(Function(u) GetAppPermissionsByAppUserID(u.ID).Any(Function(p) p.ID = AppPermissionID))
+    End Function
+
 End Class

@@ -469,4 +469,13 @@ Public Class VendorService
         Return True
     End Function
 
+    ' ==r4==
+    Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation) Implements IVendorDataService.GetInvestigationsByVendorID
+        Return Table(Of Investigation).Where(Function(i) i.VendorID = VendorID)
+    End Function
+
+    Public Function SaveInvestigation(Investigation As Investigation) As Integer Implements IVendorDataService.SaveInvestigation
+        Return Table(Of Investigation).Save(Investigation)
+    End Function
+
 End Class

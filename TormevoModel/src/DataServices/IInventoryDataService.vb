@@ -54,6 +54,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsCurrentlyIssued(FamilyID As Integer) As List(Of ProductInventoryItemSearchResult)
 
+        ' ==r4==
+        ''' <summary>The stock item of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetItem(ID As Integer) As Item
+
+        ''' <summary>The stock items of the product.</summary>
+        <OperationContract()>
+        Function GetItemsByProductID(ProductID As Integer) As List(Of Item)
+
     End Interface
 
 End Namespace

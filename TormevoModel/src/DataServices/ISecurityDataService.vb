@@ -80,6 +80,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer))
 
+        ' ==r4==
+        ''' <summary>The users whose active roles grant that permission.</summary>
+        <OperationContract()>
+        Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser)
+
     End Interface
 
 End Namespace

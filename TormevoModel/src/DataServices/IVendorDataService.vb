@@ -283,6 +283,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
+        ' ==r4==
+        ''' <summary>The vendor's investigation cases.</summary>
+        <OperationContract()>
+        Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation)
+
+        ''' <summary>Stores the investigation case; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveInvestigation(Investigation As Investigation) As Integer
+
     End Interface
 
 End Namespace

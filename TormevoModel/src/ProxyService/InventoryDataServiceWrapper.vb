@@ -65,6 +65,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsCurrentlyIssued(FamilyID)
         End Function
 
+        ' ==r4==
+        Public Function GetItem(ID As Integer) As Model.Item Implements Model.IInventoryDataService.GetItem
+            Return Service.GetItem(ID)
+        End Function
+
+        Public Function GetItemsByProductID(ProductID As Integer) As List(Of Model.Item) Implements Model.IInventoryDataService.GetItemsByProductID
+            Return Service.GetItemsByProductID(ProductID)
+        End Function
+
     End Class
 
 End Namespace

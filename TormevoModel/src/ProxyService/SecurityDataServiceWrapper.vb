@@ -92,6 +92,11 @@ Namespace Tormevo.ProxyService
             Service.DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs)
         End Sub
 
+        ' ==r4==
+        Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of Model.AppUser) Implements Model.ISecurityDataService.GetAppUsersByAppPermission
+            Return Service.GetAppUsersByAppPermission(AppPermissionID)
+        End Function
+
     End Class
 
 End Namespace

@@ -347,6 +347,15 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
+        ' ==r4==
+        Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Model.Investigation) Implements Model.IVendorDataService.GetInvestigationsByVendorID
+            Return Service.GetInvestigationsByVendorID(VendorID)
+        End Function
+
+        Public Function SaveInvestigation(Investigation As Model.Investigation) As Integer Implements Model.IVendorDataService.SaveInvestigation
+            Return Service.SaveInvestigation(Investigation)
+        End Function
+
     End Class
 
 End Namespace
