@@ -220,4 +220,33 @@ Public Class FamilyService
         Return Table(Of AlertFamily).Save(Alert)
     End Function
 
+    ' ==r4==
+    Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail) Implements IFamilyDataService.GetFoodPrescriptionDetails
+        Throw Lacks("FoodPrescriptionDetail.FoodPrescriptionID")
+    End Function
+
+    Public Function GetCarePlanGoalAssigned(ID As Integer) As CarePlanGoalAssigned Implements IFamilyDataService.GetCarePlanGoalAssigned
+        Return Table(Of CarePlanGoalAssigned).Find(ID)
+    End Function
+
+    Public Function GetCardIssuance(ID As Integer) As CardIssuance Implements IFamilyDataService.GetCardIssuance
+        Return Table(Of CardIssuance).Find(ID)
+    End Function
+
+    Public Function GetBreastPumpIssuanceContact(ID As Integer) As BreastPumpIssuanceContact Implements IFamilyDataService.GetBreastPumpIssuanceContact
+        Return Table(Of BreastPumpIssuanceContact).Find(ID)
+    End Function
+
+    Public Function GetNutritionEducationContactDetail(ID As Integer) As NutritionEducationContactDetail Implements IFamilyDataService.GetNutritionEducationContactDetail
+        Return Table(Of NutritionEducationContactDetail).Find(ID)
+    End Function
+
+    Public Function GetReferralContactDetail(ID As Integer) As ReferralContactDetail Implements IFamilyDataService.GetReferralContactDetail
+        Return Table(Of ReferralContactDetail).Find(ID)
+    End Function
+
+    Public Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling Implements IFamilyDataService.GetBreastFeedingPeerCounseling
+        Return Table(Of BreastFeedingPeerCounseling).Find(ID)
+    End Function
+
 End Class

@@ -162,6 +162,29 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertFamily(Alert As AlertFamily) As Integer
 
+        ' ==r4==
+        ''' <summary>The detail rows of the food prescription.</summary>
+        <OperationContract()>
+        Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail)
+
+        <OperationContract()>
+        Function GetCarePlanGoalAssigned(ID As Integer) As CarePlanGoalAssigned
+
+        <OperationContract()>
+        Function GetCardIssuance(ID As Integer) As CardIssuance
+
+        <OperationContract()>
+        Function GetBreastPumpIssuanceContact(ID As Integer) As BreastPumpIssuanceContact
+
+        <OperationContract()>
+        Function GetNutritionEducationContactDetail(ID As Integer) As NutritionEducationContactDetail
+
+        <OperationContract()>
+        Function GetReferralContactDetail(ID As Integer) As ReferralContactDetail
+
+        <OperationContract()>
+        Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling
+
     End Interface
 
 End Namespace

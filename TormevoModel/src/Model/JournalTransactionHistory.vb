@@ -21,5 +21,39 @@ Namespace Tormevo.Model
         Public Property VendorWicId As String
         Public Property LaneNumber As Integer
         Public Property ActivityType As String
+
+        ' The details behind a journal entry: its ActivityId is the ID of the record the activity wrote.
+
+        Public Function GetFoodPrescriptionDetailsForPrescription(ActivityId As Integer) As List(Of FoodPrescriptionDetail)
+            Return DataServicesFactory.GetFamilyDataservice().GetFoodPrescriptionDetails(ActivityId)
+        End Function
+
+        Public Function GetGoalsInformation(ActivityId As Integer) As CarePlanGoalAssigned
+            Return DataServicesFactory.GetFamilyDataservice().GetCarePlanGoalAssigned(ActivityId)
+        End Function
+
+        Public Function GetIDEBTCardIssuanceInformation(ActivityId As Integer) As CardIssuance
+            Return DataServicesFactory.GetFamilyDataservice().GetCardIssuance(ActivityId)
+        End Function
+
+        Public Function GetBreastPumpInformation(ActivityId As Integer) As BreastPumpIssuanceContact
+            Return DataServicesFactory.GetFamilyDataservice().GetBreastPumpIssuanceContact(ActivityId)
+        End Function
+
+        Public Function GetCertificationInformation(ActivityId As Integer) As Certification
+            Return DataServicesFactory.GetCertificationDataService().GetCertification(ActivityId)
+        End Function
+
+        Public Function GetNutritionEducationInformation(ActivityId As Integer) As NutritionEducationContactDetail
+            Return DataServicesFactory.GetFamilyDataservice().GetNutritionEducationContactDetail(ActivityId)
+        End Function
+
+        Public Shared Function GetReferralInformation(ActivityId As Integer) As ReferralContactDetail
+            Return DataServicesFactory.GetFamilyDataservice().GetReferralContactDetail(ActivityId)
+        End Function
+
+        Public Function GetPeerInformation(ActivityId As Integer) As BreastFeedingPeerCounseling
+            Return DataServicesFactory.GetFamilyDataservice().GetBreastFeedingPeerCounseling(ActivityId)
+        End Function
     End Class
 End Namespace

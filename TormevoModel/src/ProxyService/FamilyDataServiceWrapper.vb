@@ -197,6 +197,35 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertFamily(Alert)
         End Function
 
+        ' ==r4==
+        Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of Model.FoodPrescriptionDetail) Implements Model.IFamilyDataService.GetFoodPrescriptionDetails
+            Return Service.GetFoodPrescriptionDetails(FoodPrescriptionID)
+        End Function
+
+        Public Function GetCarePlanGoalAssigned(ID As Integer) As Model.CarePlanGoalAssigned Implements Model.IFamilyDataService.GetCarePlanGoalAssigned
+            Return Service.GetCarePlanGoalAssigned(ID)
+        End Function
+
+        Public Function GetCardIssuance(ID As Integer) As Model.CardIssuance Implements Model.IFamilyDataService.GetCardIssuance
+            Return Service.GetCardIssuance(ID)
+        End Function
+
+        Public Function GetBreastPumpIssuanceContact(ID As Integer) As Model.BreastPumpIssuanceContact Implements Model.IFamilyDataService.GetBreastPumpIssuanceContact
+            Return Service.GetBreastPumpIssuanceContact(ID)
+        End Function
+
+        Public Function GetNutritionEducationContactDetail(ID As Integer) As Model.NutritionEducationContactDetail Implements Model.IFamilyDataService.GetNutritionEducationContactDetail
+            Return Service.GetNutritionEducationContactDetail(ID)
+        End Function
+
+        Public Function GetReferralContactDetail(ID As Integer) As Model.ReferralContactDetail Implements Model.IFamilyDataService.GetReferralContactDetail
+            Return Service.GetReferralContactDetail(ID)
+        End Function
+
+        Public Function GetBreastFeedingPeerCounseling(ID As Integer) As Model.BreastFeedingPeerCounseling Implements Model.IFamilyDataService.GetBreastFeedingPeerCounseling
+            Return Service.GetBreastFeedingPeerCounseling(ID)
+        End Function
+
     End Class
 
 End Namespace
