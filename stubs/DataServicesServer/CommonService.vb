@@ -333,4 +333,50 @@ Public Class CommonService
         BatchGroupRecords(Group.ID) = Group
     End Sub
 
+    ' ==r4==
+    ''' <summary>The IDs of each monitoring functional area's tasks, by area ID.</summary>
+    Private Shared ReadOnly s_FunctionalAreaTasks As New ConcurrentDictionary(Of Integer, List(Of Integer))
+
+    Public Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of ClinicMonitoring) Implements ICommonDataService.GetClinicMonitoringsByClinicID
+        Return Table(Of ClinicMonitoring).Where(Function(m) m.ClinicID = ClinicID)
+    End Function
+
+    Public Function GetClinicMonitoringsByLocalAgencyID(LocalAgencyID As Integer) As List(Of ClinicMonitoring) Implements ICommonDataService.GetClinicMonitoringsByLocalAgencyID
+        Return Table(Of ClinicMonitoring).Where(Function(m) m.LocalAgencyID = LocalAgencyID)
+    End Function
+
+    Public Function GetAllMonitoringFunctionalAreas() As List(Of MonitoringFunctionalArea) Implements ICommonDataService.GetAllMonitoringFunctionalAreas
+        Return Table(Of MonitoringFunctionalArea).All()
+    End Function
+
+    Public Function SaveMonitoringFunctionalArea(Area As MonitoringFunctionalArea, Tasks As List(Of ClinicMonitoringTask)) As Integer Implements ICommonDataService.SaveMonitoringFunctionalArea
+        Dim id = Table(Of MonitoringFunctionalArea).Save(Area)
+        s_FunctionalAreaTasks(id) = If(Tasks, New List(Of ClinicMonitoringTask)).Select(Function(t) Table(Of ClinicMonitoringTask).Save(t)).ToList()
+        Return id
+    End Function
+
+    Public Function GetClinicMonitoringTasksByFunctionalArea(MonitoringFunctionalAreaID As Integer) As List(Of ClinicMonitoringTask) Implements ICommonDataService.GetClinicMonitoringTasksByFunctionalArea
+        Dim ids As List(Of Integer) = Nothing
+        If Not s_FunctionalAreaTasks.TryGetValue(MonitoringFunctionalAreaID, ids) Then Return New List(Of ClinicMonitoringTask)
+        Return ids.Select(Function(i) Table(Of ClinicMonitoringTask).Find(i)).Where(Function(t) t IsNot Nothing).ToList()
+    End Function
+
+    Public Function DeleteMonitoringFunctionalArea(ID As Integer) As Boolean Implements ICommonDataService.DeleteMonitoringFunctionalArea
+        Dim ids As List(Of Integer) = Nothing
+        If s_FunctionalAreaTasks.TryRemove(ID, ids) Then ids.ForEach(Sub(i) Table(Of ClinicMonitoringTask).Remove(i))
+        Return Table(Of MonitoringFunctionalArea).Remove(ID)
+    End Function
+
+    Public Function DeleteClinicMonitoringTask(ID As Integer) As Boolean Implements ICommonDataService.DeleteClinicMonitoringTask
+        Return Table(Of ClinicMonitoringTask).Remove(ID)
+    End Function
+
+    Public Function GetLocalAgencyMonitoringSWOT(LocalAgencyMonitoringID As Integer) As LocalAgencyMonitoringSWOT Implements ICommonDataService.GetLocalAgencyMonitoringSWOT
+        Return Table(Of LocalAgencyMonitoringSWOT).Where(Function(s) s.LocalAgencyMonitoringID = LocalAgencyMonitoringID).FirstOrDefault()
+    End Function
+
+    Public Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer Implements ICommonDataService.SaveLocalAgencyMonitoringSWOT
+        Return Table(Of LocalAgencyMonitoringSWOT).Save(SWOT)
+    End Function
+
 End Class

@@ -238,6 +238,40 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
+        ' ==r4==
+        ''' <summary>The clinic's monitoring records.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of ClinicMonitoring)
+
+        ''' <summary>The local agency's monitoring records.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringsByLocalAgencyID(LocalAgencyID As Integer) As List(Of ClinicMonitoring)
+
+        <OperationContract()>
+        Function GetAllMonitoringFunctionalAreas() As List(Of MonitoringFunctionalArea)
+
+        ''' <summary>Stores the functional area and its task list (in place of the one it had); returns the area's ID.</summary>
+        <OperationContract()>
+        Function SaveMonitoringFunctionalArea(Area As MonitoringFunctionalArea, Tasks As List(Of ClinicMonitoringTask)) As Integer
+
+        ''' <summary>The task list of the functional area.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringTasksByFunctionalArea(MonitoringFunctionalAreaID As Integer) As List(Of ClinicMonitoringTask)
+
+        ''' <summary>Removes the functional area and its task list; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteMonitoringFunctionalArea(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function DeleteClinicMonitoringTask(ID As Integer) As Boolean
+
+        ''' <summary>The SWOT analysis of the monitoring; Nothing when none was written.</summary>
+        <OperationContract()>
+        Function GetLocalAgencyMonitoringSWOT(LocalAgencyMonitoringID As Integer) As LocalAgencyMonitoringSWOT
+
+        <OperationContract()>
+        Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer
+
     End Interface
 
 End Namespace

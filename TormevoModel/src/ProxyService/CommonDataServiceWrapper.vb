@@ -270,6 +270,43 @@ Namespace Tormevo.ProxyService
             Service.SaveBatchGroup(Group)
         End Sub
 
+        ' ==r4==
+        Public Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of Model.ClinicMonitoring) Implements Model.ICommonDataService.GetClinicMonitoringsByClinicID
+            Return Service.GetClinicMonitoringsByClinicID(ClinicID)
+        End Function
+
+        Public Function GetClinicMonitoringsByLocalAgencyID(LocalAgencyID As Integer) As List(Of Model.ClinicMonitoring) Implements Model.ICommonDataService.GetClinicMonitoringsByLocalAgencyID
+            Return Service.GetClinicMonitoringsByLocalAgencyID(LocalAgencyID)
+        End Function
+
+        Public Function GetAllMonitoringFunctionalAreas() As List(Of Model.MonitoringFunctionalArea) Implements Model.ICommonDataService.GetAllMonitoringFunctionalAreas
+            Return Service.GetAllMonitoringFunctionalAreas()
+        End Function
+
+        Public Function SaveMonitoringFunctionalArea(Area As Model.MonitoringFunctionalArea, Tasks As List(Of Model.ClinicMonitoringTask)) As Integer Implements Model.ICommonDataService.SaveMonitoringFunctionalArea
+            Return Service.SaveMonitoringFunctionalArea(Area, Tasks)
+        End Function
+
+        Public Function GetClinicMonitoringTasksByFunctionalArea(MonitoringFunctionalAreaID As Integer) As List(Of Model.ClinicMonitoringTask) Implements Model.ICommonDataService.GetClinicMonitoringTasksByFunctionalArea
+            Return Service.GetClinicMonitoringTasksByFunctionalArea(MonitoringFunctionalAreaID)
+        End Function
+
+        Public Function DeleteMonitoringFunctionalArea(ID As Integer) As Boolean Implements Model.ICommonDataService.DeleteMonitoringFunctionalArea
+            Return Service.DeleteMonitoringFunctionalArea(ID)
+        End Function
+
+        Public Function DeleteClinicMonitoringTask(ID As Integer) As Boolean Implements Model.ICommonDataService.DeleteClinicMonitoringTask
+            Return Service.DeleteClinicMonitoringTask(ID)
+        End Function
+
+        Public Function GetLocalAgencyMonitoringSWOT(LocalAgencyMonitoringID As Integer) As Model.LocalAgencyMonitoringSWOT Implements Model.ICommonDataService.GetLocalAgencyMonitoringSWOT
+            Return Service.GetLocalAgencyMonitoringSWOT(LocalAgencyMonitoringID)
+        End Function
+
+        Public Function SaveLocalAgencyMonitoringSWOT(SWOT As Model.LocalAgencyMonitoringSWOT) As Integer Implements Model.ICommonDataService.SaveLocalAgencyMonitoringSWOT
+            Return Service.SaveLocalAgencyMonitoringSWOT(SWOT)
+        End Function
+
     End Class
 
 End Namespace
