@@ -353,7 +353,7 @@ Public Class BreastPumpReturnVM
                    ' quantity below come from where the item now sits rather than where it was
                    ' issued.
                    If TransferInventoryTransaction IsNot Nothing AndAlso TransferInventoryTransaction.TransactionDatetime > BreastPumpIssuanceContact.InventoryTransaction.TransactionDatetime Then
-                       TransferInventoryTransaction.Item = Item.GetItem(TransferInventoryTransaction.ItemID)
+                       TransferInventoryTransaction.Item = Model.Item.GetItem(TransferInventoryTransaction.ItemID)
                        BreastPumpIssuanceContact.InventoryTransaction = TransferInventoryTransaction
                        BreastPumpIssuanceContact.InventoryTransactionID = TransferInventoryTransaction.ID
                    End If

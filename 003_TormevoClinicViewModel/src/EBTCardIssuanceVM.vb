@@ -800,13 +800,13 @@ Public Class EBTCardIssuanceVM
                         Me.AddValidationError(propertyName, StringTable.EBTCardIssuance.ValidationErrorMessages.CheckDigitInvalid, MessageType.Erratum)
                     Else
                         'Lookup for CardNumber in Item table for SerialNumber
-                        Dim m_Item As Item = Nothing
+                        Dim m_Item As Model.Item = Nothing
                         Dim ebtProduct As Product = Product.GetProducts(ProductType.EBT).FirstOrDefault()
 
                         ' If no EBT product exists, or no item has this serial number, the card
                         ' passes. Only a card found in stock is checked against its transactions.
                         If ebtProduct IsNot Nothing Then
-                            m_Item = Item.GetItembySerialNumber(CardNumber, ebtProduct.ID)
+                            m_Item = Model.Item.GetItembySerialNumber(CardNumber, ebtProduct.ID)
                         End If
                         If (Not IsNothing(m_Item)) Then
                             Dim m_Product As Product = Product.GetProduct(m_Item.ProductID)

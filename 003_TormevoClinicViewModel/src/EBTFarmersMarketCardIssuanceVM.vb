@@ -893,12 +893,12 @@ Public Class EBTFarmersMarketCardIssuanceVM
                         AddValidationError(propertyName, StringTable.EBTCardIssuance.ValidationErrorMessages.CheckDigitInvalid, MessageType.Erratum)
                         ' Code to validate a new card issuance if it already exists in inventory.
                     Else
-                        Dim cardItem As Item = Nothing
+                        Dim cardItem As Model.Item = Nothing
                         ' A number not found in inventory passes, as does any number when
                         ' GetProducts(5) returns nothing. Only numbers already known to inventory
                         ' are checked further.
                         Dim cardProduct As Product = Product.GetProducts(5).FirstOrDefault
-                        If cardProduct IsNot Nothing Then cardItem = Item.GetItembySerialNumber(CardNumber, cardProduct.ID)
+                        If cardProduct IsNot Nothing Then cardItem = Model.Item.GetItembySerialNumber(CardNumber, cardProduct.ID)
 
                         If Not IsNothing(cardItem) Then
                             Dim existProduct As Product = Product.GetProduct(cardItem.ProductID)

@@ -168,7 +168,7 @@ Public Class IssueNewIDCardVM
                 RaisePropertyChanged("CardNumber")
             End If
 
-            Item.GetItemByProductType(CardNumber, 7)
+            Model.Item.GetItemByProductType(CardNumber, 7)
         End If
         ' In foster mode there is no member to choose, so only the card number is checked.
         If (m_VisiableFoster = False) Then

@@ -177,7 +177,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
 
             Dim m_product_item_issuance = ProductItemIssuance.GetProductItemIssuance(BreastPumpIssuance.ActivityId)
             If m_product_item_issuance IsNot Nothing Then
-                Dim m_item As Item = Item.GetItem(m_product_item_issuance.ItemID)
+                Dim m_item As Model.Item = Model.Item.GetItem(m_product_item_issuance.ItemID)
                 ' The time part is dropped.
                 m_IssuedDate = m_product_item_issuance.IssuedDate.Date
 
@@ -197,7 +197,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
 
 
             m_it = InventoryTransaction.GetInventoryTransaction(m_BreastPumpIssuanceContact.InventoryTransactionID)
-            Dim current_Item As Item = Item.GetItem(m_it.ItemID)
+            Dim current_Item As Model.Item = Model.Item.GetItem(m_it.ItemID)
 
             ' For a return or cancellation, the linked transaction is replaced by the first later
             ' transaction (by ID) on the same item of type 8 or 23. For example, with linked ID 10

@@ -3,4 +3,7 @@
 ''' </summary>
 Public Class LabVM
     Inherits ViewModelBase
+    Public Property WasAnthropometricContactDocumentScannedToday As Boolean
+    Public Property WasBloodworkContactDocumentScannedToday As Boolean
+    Public Property WasLeadContactDocumentScannedToday As Boolean
 End Class

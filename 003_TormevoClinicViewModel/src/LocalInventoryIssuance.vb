@@ -151,7 +151,7 @@ Public Class LocalInventoryIssuance : Inherits ViewModelBase
             m_Product = m_FoodSubCategory.GetAssociatedProduct
 
             If m_Product IsNot Nothing Then
-                Dim _items = Item.GetItems(m_Product.ID)
+                Dim _items = Model.Item.GetItems(m_Product.ID)
                 If _items IsNot Nothing AndAlso _items.Count <> 0 Then
                     ' Only the first item of the product is used. ItemID stays 0 when the product
                     ' has no items.

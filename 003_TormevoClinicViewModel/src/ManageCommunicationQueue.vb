@@ -29,7 +29,7 @@ Partial Public Class ManageCommunicationQueue
             Dim _Individual As Individual = Nothing
 
             Dim _Clinic As Tormevo.Model.Clinic = Nothing
-            Dim _ClinicMonitoring As List(Of ClinicMonitoring) = Nothing
+            Dim _ClinicMonitoring As List(Of Model.ClinicMonitoring) = Nothing
             Dim _LocalAgency As LocalAgency = Nothing
             Dim _StaffEvent As StaffEvent = Nothing
             Dim _User As AppUser = Nothing
@@ -113,7 +113,7 @@ Partial Public Class ManageCommunicationQueue
                         _ParticipantCommunication.ParentGuardianName = _Clinic.ClinicName.Trim()
 
                         ' Grab the on-site monitoring
-                        _ClinicMonitoring = LocalAgencyMonitoring.GetClinicMonitoringByClinicID(_ParticipantCommunication.ClinicID)
+                        _ClinicMonitoring = Model.LocalAgencyMonitoring.GetClinicMonitoringByClinicID(_ParticipantCommunication.ClinicID)
                         If _ClinicMonitoring.Any() Then
                             ' The last monitoring entry supplies the date and template. A missing
                             ' start date becomes Date's default, 1/1/0001.
@@ -137,7 +137,7 @@ Partial Public Class ManageCommunicationQueue
                         End If
                     ElseIf _ParticipantCommunication.LocalAgencyID IsNot Nothing Then
                         ' Grab the on-site monitoring
-                        _ClinicMonitoring = LocalAgencyMonitoring.GetClinicMonitoringByLocalAgencyID(_ParticipantCommunication.LocalAgencyID)
+                        _ClinicMonitoring = Model.LocalAgencyMonitoring.GetClinicMonitoringByLocalAgencyID(_ParticipantCommunication.LocalAgencyID)
                         If _ClinicMonitoring.Any() Then
                             _ParticipantCommunication.AppointmentDate = _ClinicMonitoring.Last().ScheduledStartDate.GetValueOrDefault()
                             _ParticipantCommunication.TemplateType = If(_ClinicMonitoring.Last().IsOnSiteMonitoring, "On-Site Monitoring", "Self Monitoring")

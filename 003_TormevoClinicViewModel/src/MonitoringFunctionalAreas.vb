@@ -244,7 +244,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
         ' Only areas with IsActive True are listed, and a null IsActive counts as inactive.
         ' Backing fields are written directly here and below so loading the page does not set
         ' PageIsDirty.
-        m_FunctionalAreaList = New ObservableCollection(Of MonitoringFunctionalArea)(LocalAgencyMonitoring.GetAllMonitoringFunctionalAreas().Where(Function(_fa) _fa.IsActive.GetValueOrDefault))
+        m_FunctionalAreaList = New ObservableCollection(Of MonitoringFunctionalArea)(Model.LocalAgencyMonitoring.GetAllMonitoringFunctionalAreas().Where(Function(_fa) _fa.IsActive.GetValueOrDefault))
         m_AddorUpdateBtn = "Add"
         m_IsMonitoringTaskInAddMode = True
         HelpLink = Tormevo.Common.Constants.Help.Maintain_Functional_Areas
@@ -299,13 +299,13 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
         If SelectedFunctionalArea IsNot Nothing Then
             SelectedFunctionalArea.Name = m_FunctionalAreaName
             SelectedFunctionalArea.Description = m_FunctionalAreaDescription
-            _id = LocalAgencyMonitoring.AddOrUpdateMonitoringFunctionalArea(SelectedFunctionalArea, _tasklist)
+            _id = Model.LocalAgencyMonitoring.AddOrUpdateMonitoringFunctionalArea(SelectedFunctionalArea, _tasklist)
         Else
             Dim _maf As New MonitoringFunctionalArea
             _maf.Name = m_FunctionalAreaName
             _maf.IsActive = True
             _maf.Description = m_FunctionalAreaDescription
-            _id = LocalAgencyMonitoring.AddOrUpdateMonitoringFunctionalArea(_maf, _tasklist)
+            _id = Model.LocalAgencyMonitoring.AddOrUpdateMonitoringFunctionalArea(_maf, _tasklist)
             _maf.ID = _id
             m_FunctionalAreaList.Add(_maf)
             RaisePropertyChanged("FunctionalAreaList")
@@ -557,7 +557,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
 
                                              ' Tasks are reloaded from the store, so unsaved task
                                              ' edits for this area are dropped.
-                                             m_MonitoringTaskList = New ObservableCollection(Of ClinicMonitoringTask)(LocalAgencyMonitoring.GetClinicTaskListByFunctionalArea(SelectedFunctionalArea.ID))
+                                             m_MonitoringTaskList = New ObservableCollection(Of ClinicMonitoringTask)(Model.LocalAgencyMonitoring.GetClinicTaskListByFunctionalArea(SelectedFunctionalArea.ID))
 
 
                                              RaisePropertyChanged("MonitoringTaskList", "FunctionalAreaName", "FunctionalAreaDescription")
@@ -593,7 +593,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
                 m_FunctionalAreaDescription = SelectedFunctionalArea.Description
 
 
-                m_MonitoringTaskList = New ObservableCollection(Of ClinicMonitoringTask)(LocalAgencyMonitoring.GetClinicTaskListByFunctionalArea(SelectedFunctionalArea.ID))
+                m_MonitoringTaskList = New ObservableCollection(Of ClinicMonitoringTask)(Model.LocalAgencyMonitoring.GetClinicTaskListByFunctionalArea(SelectedFunctionalArea.ID))
 
 
                 RaisePropertyChanged("MonitoringTaskList", "FunctionalAreaName", "FunctionalAreaDescription")
@@ -659,7 +659,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
                                  Dim success As Boolean
                                  If Args.Result = MessageBoxResult.Yes Then
 
-                                     success = LocalAgencyMonitoring.RemoveMonitoringFunctionalArea(SelectedFunctionalArea.ID)
+                                     success = Model.LocalAgencyMonitoring.RemoveMonitoringFunctionalArea(SelectedFunctionalArea.ID)
 
                                      If success Then
                                          FunctionalAreaList.Remove(SelectedFunctionalArea)
@@ -688,7 +688,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
                                       ' Only tasks with a positive ID exist in the store. Unsaved
                                       ' ones are just removed from the list.
                                       If SelectedMonitoringTask.ID > 0 Then
-                                          LocalAgencyMonitoring.RemoveClinicTaskList(SelectedMonitoringTask.ID)
+                                          Model.LocalAgencyMonitoring.RemoveClinicTaskList(SelectedMonitoringTask.ID)
                                       End If
                                       If Me.m_MonitoringTaskList.Count = 1 Then
                                           Me.m_MonitoringTaskList.Clear()

@@ -74,7 +74,7 @@ Partial Public Class ReturnFormula
                     ' We really shouldn't need to call the database every time to get a warehouse,
                     ' we should have it available from the Clinic object itself.
                     Dim returnWarehouse = Warehouse.GetWarehouseByClinicID(Model.Clinic.Current.ID)
-                    Dim ii As Item = Nothing
+                    Dim ii As Model.Item = Nothing
 
                     If p Is Nothing Then
                         '20211101-Inventory & Warehouse Clean Up
@@ -86,7 +86,7 @@ Partial Public Class ReturnFormula
                         '20211101-Inventory & Warehouse Clean Up
                     Else
                         ' We need to find the inventory item for the food product
-                        Dim lii = Item.GetItems(p.ID)
+                        Dim lii = Model.Item.GetItems(p.ID)
 
                         ' When a product has several inventory items, the first one receives
                         ' the returned cans.

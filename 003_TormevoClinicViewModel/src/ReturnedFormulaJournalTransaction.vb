@@ -235,7 +235,7 @@ Public Class ReturnedFormulaJournalTransaction
             ' The inventory item name is used only when no subcategory description was found.
             If String.IsNullOrEmpty(m_IssuedSubCategory) Then
                 If ITD.ItemID > 0 Then
-                    m_IssuedSubCategory = (Item.GetItem(ITD.ItemID)).Name
+                    m_IssuedSubCategory = (Model.Item.GetItem(ITD.ItemID)).Name
                 End If
             End If
             ' Replaces rather than adds to the count from issued benefits. For example, 8 cans on
