@@ -74,6 +74,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction
 
+        ' ==r4==
+        ''' <summary>The stock item of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetItem(ID As Integer) As Item
+
+        ''' <summary>The stock items of the product.</summary>
+        <OperationContract()>
+        Function GetItemsByProductID(ProductID As Integer) As List(Of Item)
+
     End Interface
 
 End Namespace
