@@ -220,4 +220,25 @@ Public Class FamilyService
         Return Table(Of AlertFamily).Save(Alert)
     End Function
 
+    ' ==r2==
+    Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink) Implements IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
+        Return Table(Of DuplicateIndividualLink).Where(Function(l) (l.IndividualID = IndividualID OrElse l.DuplicateIndividualID = IndividualID) AndAlso Not (ActiveOnly AndAlso l.IsUnlinked))
+    End Function
+
+    Public Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer Implements IFamilyDataService.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID
+        Return GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly).Where(Function(l)
+            Dim other = Table(Of Individual).Find(If(l.IndividualID = IndividualID, l.DuplicateIndividualID, l.IndividualID))
+            Return other IsNot Nothing AndAlso other.ParticipantID IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(other.ParticipantID, "^\d{9}[A-Za-z]{1}$")
+        End Function).Count()
+    End Function
+
+    Public Function AddDuplicateIndividualLink(Link As DuplicateIndividualLink) As Integer Implements IFamilyDataService.AddDuplicateIndividualLink
+        Return Table(Of DuplicateIndividualLink).Save(Link)
+    End Function
+
+    Public Sub UnlinkDuplicateIndividualLink(ID As Integer) Implements IFamilyDataService.UnlinkDuplicateIndividualLink
+        Dim link = Table(Of DuplicateIndividualLink).Find(ID)
+        If link IsNot Nothing Then link.IsUnlinked = True
+    End Sub
+
 End Class

@@ -469,4 +469,16 @@ Public Class VendorService
         Return True
     End Function
 
+    ' ==r2==
+    Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy Implements IVendorDataService.InsertOrUpdateEducationalBuy
+        Table(Of EducationalBuy).Save(Buy)
+        For Each detail In Buy.EducationalBuyDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        For Each detail In Buy.EducationalBuyFoodInstrumentDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        Return Buy
+    End Function
+
 End Class

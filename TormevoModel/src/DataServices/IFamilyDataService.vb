@@ -162,6 +162,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertFamily(Alert As AlertFamily) As Integer
 
+        ' ==r2==
+        ''' <summary>The links the individual is in, on either side; with ActiveOnly, unlinked ones are left out.</summary>
+        <OperationContract()>
+        Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink)
+
+        ''' <summary>How many of those links join the individual to one whose participant ID is a CNDS ID.</summary>
+        <OperationContract()>
+        Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer
+
+        ''' <summary>Saves a new link and returns its ID.</summary>
+        <OperationContract()>
+        Function AddDuplicateIndividualLink(Link As DuplicateIndividualLink) As Integer
+
+        ''' <summary>Marks the link unlinked.</summary>
+        <OperationContract()>
+        Sub UnlinkDuplicateIndividualLink(ID As Integer)
+
     End Interface
 
 End Namespace

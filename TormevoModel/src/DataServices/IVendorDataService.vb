@@ -283,6 +283,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
+        ' ==r2==
+        ''' <summary>Saves the educational buy with its details (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy
+
     End Interface
 
 End Namespace

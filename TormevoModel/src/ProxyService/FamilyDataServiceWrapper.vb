@@ -197,6 +197,23 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertFamily(Alert)
         End Function
 
+        ' ==r2==
+        Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of Model.DuplicateIndividualLink) Implements Model.IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
+            Return Service.GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer Implements Model.IFamilyDataService.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID
+            Return Service.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function AddDuplicateIndividualLink(Link As Model.DuplicateIndividualLink) As Integer Implements Model.IFamilyDataService.AddDuplicateIndividualLink
+            Return Service.AddDuplicateIndividualLink(Link)
+        End Function
+
+        Public Sub UnlinkDuplicateIndividualLink(ID As Integer) Implements Model.IFamilyDataService.UnlinkDuplicateIndividualLink
+            Service.UnlinkDuplicateIndividualLink(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -347,6 +347,11 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
+        ' ==r2==
+        Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As Model.EducationalBuy) As Model.EducationalBuy Implements Model.IVendorDataService.InsertOrUpdateEducationalBuy
+            Return Service.InsertOrUpdateEducationalBuy(ServerID, Buy)
+        End Function
+
     End Class
 
 End Namespace
