@@ -95,7 +95,14 @@ Public Class CommonService
     End Function
 
     Public Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue Implements ICommonDataService.GetCustomerServiceIssueByID
-        Return Table(Of CustomerServiceIssue).Find(ID)
+        Dim issue = Table(Of CustomerServiceIssue).Find(ID)
+        ' The issue comes back with its assignment and parties, found by the IDs stored on it.
+        If issue IsNot Nothing Then
+            issue.CustomerServiceIssueAssignment = If(issue.CustomerServiceIssueAssignmentID.HasValue, Table(Of CustomerServiceIssueAssignment).Find(issue.CustomerServiceIssueAssignmentID.Value), Nothing)
+            issue.CustomerServiceIssueComplainer = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainerID)
+            issue.CustomerServiceIssueComplainee = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainteeID)
+        End If
+        Return issue
     End Function
 
     Public Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue Implements ICommonDataService.InsertOrUpdateCustomerServiceIssue
@@ -332,5 +339,17 @@ Public Class CommonService
     Public Sub SaveBatchGroup(Group As Lookup.BatchGroup) Implements ICommonDataService.SaveBatchGroup
         BatchGroupRecords(Group.ID) = Group
     End Sub
+
+    ' ==r2==
+    Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment Implements ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
+        Assignment.LastModifiedDate = Date.Now
+        Table(Of CustomerServiceIssueAssignment).Save(Assignment)
+        Return Assignment
+    End Function
+
+    Public Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty Implements ICommonDataService.SaveCustomerServiceIssueParty
+        Table(Of CustomerServiceIssueParty).Save(Party)
+        Return Party
+    End Function
 
 End Class

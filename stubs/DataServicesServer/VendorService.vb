@@ -481,4 +481,16 @@ Public Class VendorService
         Return Buy
     End Function
 
+
+    Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String Implements IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+        SyncLock GetType(FoodInstrument)
+            Dim first = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
+            For i = 0 To FoodInstruments.Count - 1
+                FoodInstruments(i).SerialNumber = first + i
+                Table(Of FoodInstrument).Save(FoodInstruments(i))
+            Next
+            Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))
+        End SyncLock
+    End Function
+
 End Class

@@ -238,6 +238,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
+        ' ==r2==
+        ''' <summary>Saves the issue's assignment (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment
+
+        ''' <summary>Saves a reporter or subject of an issue and returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty
+
     End Interface
 
 End Namespace

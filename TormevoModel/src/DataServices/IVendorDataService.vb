@@ -288,6 +288,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy
 
+
+        ''' <summary>Numbers the compliance buy's food instruments after the highest serial number in use, saves them and returns "first-last".</summary>
+        <OperationContract()>
+        Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
+
     End Interface
 
 End Namespace

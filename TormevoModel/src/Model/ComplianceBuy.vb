@@ -7,6 +7,21 @@ Namespace Tormevo.Model
     Public Class ComplianceBuy
         Inherits ModelBase
 
+        Public Property ComplianceBuyAssessment As Lookup.ComplianceBuyAssessment
+        Public Property CompletedDate As Date
+        Public Property CompletedByAppUserID As Integer?
+        Public Property CommentThreadID As Integer
+
+        ''' <summary>The comments of the buy's comment thread.</summary>
+        Public Function GetComments() As List(Of Comment)
+            Return DataServicesFactory.GetVendorDataService().GetComments(CommentThreadID)
+        End Function
+
+        ''' <summary>The vendor violations assessed by the buy.</summary>
+        Public Function GetAssessedVendorViolations() As List(Of VendorViolation)
+            Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations(ID)
+        End Function
+
         ''' <summary>
         ''' The mock participants with food instruments (WithFoodInstruments) or EBT transactions
         ''' (WithEBTTransactions) at the vendor not yet in a compliance buy, used between the dates
@@ -29,6 +44,19 @@ Namespace Tormevo.Model
         ''' <summary>The user (investigator) of that ID.</summary>
         Public Shared Function GetPersonByID(AppUserID As Integer) As AppUser
             Return DataServicesFactory.GetSecurityDataservice().GetUser(AppUserID)
+        End Function
+
+        ''' <summary>
+        ''' Numbers the buy's food instruments on the central server and saves them; returns the
+        ''' serial range as "first-last".
+        ''' </summary>
+        Public Shared Function GenerateFoodInstrumentForComplianceBuy(FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
+            Return GenerateFoodInstrumentForComplianceBuy(1, FoodInstruments, IsEBTEnabled)
+        End Function
+
+        ''' <summary>The same on that server (a disconnected clinic's own).</summary>
+        Public Shared Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
+            Return DataServicesFactory.GetVendorDataService().GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
         End Function
 
     End Class

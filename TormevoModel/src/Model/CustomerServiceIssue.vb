@@ -7,10 +7,10 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property CommentThreadID As Integer?
-        Public Property CustomerServiceIssueAssignment As String
+        Public Property CustomerServiceIssueAssignment As CustomerServiceIssueAssignment
         Public Property CustomerServiceIssueAssignmentID As Integer?
-        Public Property CustomerServiceIssueComplainee As String
-        Public Property CustomerServiceIssueComplainer As String
+        Public Property CustomerServiceIssueComplainee As CustomerServiceIssueParty
+        Public Property CustomerServiceIssueComplainer As CustomerServiceIssueParty
         Public Property CustomerServiceIssuePartyComplainerID As Integer
         Public Property CustomerServiceIssuePartyComplainteeID As Integer
         Public Property CustomerServieIssueRelatedID As Integer?

@@ -270,6 +270,15 @@ Namespace Tormevo.ProxyService
             Service.SaveBatchGroup(Group)
         End Sub
 
+        ' ==r2==
+        Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As Model.CustomerServiceIssueAssignment) As Model.CustomerServiceIssueAssignment Implements Model.ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
+            Return Service.InsertOrUpdateCustomerServiceIssueAssignment(Assignment)
+        End Function
+
+        Public Function SaveCustomerServiceIssueParty(Party As Model.CustomerServiceIssueParty) As Model.CustomerServiceIssueParty Implements Model.ICommonDataService.SaveCustomerServiceIssueParty
+            Return Service.SaveCustomerServiceIssueParty(Party)
+        End Function
+
     End Class
 
 End Namespace

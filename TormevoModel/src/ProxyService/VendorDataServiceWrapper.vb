@@ -352,6 +352,11 @@ Namespace Tormevo.ProxyService
             Return Service.InsertOrUpdateEducationalBuy(ServerID, Buy)
         End Function
 
+
+        Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of Model.FoodInstrument), IsEBTEnabled As Boolean) As String Implements Model.IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+            Return Service.GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
+        End Function
+
     End Class
 
 End Namespace
