@@ -352,4 +352,12 @@ Public Class CommonService
         Return Party
     End Function
 
+    Public Function GetCommunicationTypeByID(ID As Integer) As CommunicationType Implements ICommonDataService.GetCommunicationTypeByID
+        Return Table(Of CommunicationType).Find(ID)
+    End Function
+
+    Public Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea) Implements ICommonDataService.GetAllCommunicationFunctionalAreas
+        Return Table(Of CommunicationFunctionalArea).All()
+    End Function
+
 End Class

@@ -241,4 +241,30 @@ Public Class FamilyService
         If link IsNot Nothing Then link.IsUnlinked = True
     End Sub
 
+
+    Public Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As CallList.CallListStatus) As List(Of CallList) Implements IFamilyDataService.GetCallListsWithExtendedProperties
+        Dim startsWith = Function(name As String, part As String) String.IsNullOrEmpty(part) OrElse (name IsNot Nothing AndAlso name.StartsWith(part, StringComparison.OrdinalIgnoreCase))
+        Dim result As New List(Of CallList)
+        For Each entry In Table(Of CallList).Where(Function(c) c.ClinicID = ClinicID AndAlso c.lkWaitListRemovalReasonID.HasValue = (Status = CallList.CallListStatus.INACTIVE))
+            Dim person = Table(Of Individual).Find(entry.IndividualID)
+            If person IsNot Nothing Then entry.IndividualName = person.FullName
+            If person Is Nothing OrElse (startsWith(person.FirstName, FirstName) AndAlso startsWith(person.LastName, LastName)) Then result.Add(entry)
+        Next
+        Return result
+    End Function
+
+    Public Sub NotifyCallListForAppointment(CallListID As Integer) Implements IFamilyDataService.NotifyCallListForAppointment
+        Dim entry = Table(Of CallList).Find(CallListID)
+        If entry IsNot Nothing Then entry.IsNotificationQueued = True
+    End Sub
+
+    Public Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer) Implements IFamilyDataService.RemoveFromCallList
+        Dim entry = Table(Of CallList).Find(CallListID)
+        If entry Is Nothing Then Return
+        entry.RemovalDate = Date.Today
+        entry.lkWaitListRemovalReasonID = WaitListRemovalReasonID
+        entry.LastModifiedByAppUserID = AppUserID
+        entry.LastModifiedDate = Date.Now
+    End Sub
+
 End Class

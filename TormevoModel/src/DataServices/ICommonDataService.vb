@@ -247,6 +247,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty
 
+
+        ''' <summary>The communication type of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypeByID(ID As Integer) As CommunicationType
+
+        <OperationContract()>
+        Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
+
     End Interface
 
 End Namespace

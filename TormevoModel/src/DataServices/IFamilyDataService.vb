@@ -179,6 +179,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub UnlinkDuplicateIndividualLink(ID As Integer)
 
+
+        ''' <summary>The clinic's call list entries (waiting or removed, by Status), filtered by the start of the names, with the individual's name filled in.</summary>
+        <OperationContract()>
+        Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As CallList.CallListStatus) As List(Of CallList)
+
+        ''' <summary>Queues an appointment notification for the call list entry.</summary>
+        <OperationContract()>
+        Sub NotifyCallListForAppointment(CallListID As Integer)
+
+        ''' <summary>Takes the entry off the call list: removal date today, the reason and the user.</summary>
+        <OperationContract()>
+        Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
+
     End Interface
 
 End Namespace

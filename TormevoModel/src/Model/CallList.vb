@@ -33,6 +33,26 @@ Namespace Tormevo.Model
         Public Property WicCategory As WicCategory
         Public Property lkWaitListRemovalReasonID As Integer?
         Public Property Address As String
+        Public Property ClinicID As Integer
+
+        ''' <summary>
+        ''' The clinic's call list entries with the individual's name, address and latest
+        ''' notification filled in: with CURRENT those still waiting, with INACTIVE those removed;
+        ''' names filter by the start of the first and last name when given.
+        ''' </summary>
+        Public Shared Function GetAllWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As CallListStatus) As List(Of CallList)
+            Return DataServicesFactory.GetFamilyDataservice().GetCallListsWithExtendedProperties(ClinicID, FirstName, LastName, Status)
+        End Function
+
+        ''' <summary>Queues an appointment notification for the entry.</summary>
+        Public Shared Sub NotifyForAppointment(CallListID As Integer)
+            DataServicesFactory.GetFamilyDataservice().NotifyCallListForAppointment(CallListID)
+        End Sub
+
+        ''' <summary>Takes the entry off the call list for that reason, by that user.</summary>
+        Public Shared Sub Remove(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
+            DataServicesFactory.GetFamilyDataservice().RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
+        End Sub
 
     End Class
 

@@ -6,6 +6,10 @@ Namespace Tormevo.Model
     Public Class ClinicMonitoringToMonitoringFunctionalAreaToClinicMonitoringTask
         Inherits ModelBase
 
+        ''' <summary>The task's assessment (ClinicMonitoringTaskAssessmentStatus lookup); Nothing until assessed.</summary>
+        Public Property lkClinicMonitoringTaskAssessmentStatusID As Integer?
+        Public Property ClosedByAppUserID As Integer?
+
     End Class
 
 End Namespace

@@ -17,6 +17,11 @@ Namespace Tormevo.Model
         Public Shared Function GetCommunicationTypeByClinicID(ClinicID As Integer) As List(Of CommunicationType)
             Return DataServicesFactory.GetCommonDataService().GetCommunicationTypesByClinicID(ClinicID)
         End Function
+
+        ''' <summary>The communication type of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetCommunicationTypeByID(ID As Integer) As CommunicationType
+            Return DataServicesFactory.GetCommonDataService().GetCommunicationTypeByID(ID)
+        End Function
     End Class
 
 End Namespace

@@ -279,6 +279,15 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCustomerServiceIssueParty(Party)
         End Function
 
+
+        Public Function GetCommunicationTypeByID(ID As Integer) As Model.CommunicationType Implements Model.ICommonDataService.GetCommunicationTypeByID
+            Return Service.GetCommunicationTypeByID(ID)
+        End Function
+
+        Public Function GetAllCommunicationFunctionalAreas() As List(Of Model.CommunicationFunctionalArea) Implements Model.ICommonDataService.GetAllCommunicationFunctionalAreas
+            Return Service.GetAllCommunicationFunctionalAreas()
+        End Function
+
     End Class
 
 End Namespace

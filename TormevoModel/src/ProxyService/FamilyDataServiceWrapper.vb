@@ -214,6 +214,19 @@ Namespace Tormevo.ProxyService
             Service.UnlinkDuplicateIndividualLink(ID)
         End Sub
 
+
+        Public Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As Model.CallList.CallListStatus) As List(Of Model.CallList) Implements Model.IFamilyDataService.GetCallListsWithExtendedProperties
+            Return Service.GetCallListsWithExtendedProperties(ClinicID, FirstName, LastName, Status)
+        End Function
+
+        Public Sub NotifyCallListForAppointment(CallListID As Integer) Implements Model.IFamilyDataService.NotifyCallListForAppointment
+            Service.NotifyCallListForAppointment(CallListID)
+        End Sub
+
+        Public Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer) Implements Model.IFamilyDataService.RemoveFromCallList
+            Service.RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
+        End Sub
+
     End Class
 
 End Namespace
