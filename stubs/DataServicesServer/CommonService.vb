@@ -95,7 +95,14 @@ Public Class CommonService
     End Function
 
     Public Function GetCustomerServiceIssueByID(ID As Integer) As CustomerServiceIssue Implements ICommonDataService.GetCustomerServiceIssueByID
-        Return Table(Of CustomerServiceIssue).Find(ID)
+        Dim issue = Table(Of CustomerServiceIssue).Find(ID)
+        ' The issue comes back with its assignment and parties, found by the IDs stored on it.
+        If issue IsNot Nothing Then
+            issue.CustomerServiceIssueAssignment = If(issue.CustomerServiceIssueAssignmentID.HasValue, Table(Of CustomerServiceIssueAssignment).Find(issue.CustomerServiceIssueAssignmentID.Value), Nothing)
+            issue.CustomerServiceIssueComplainer = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainerID)
+            issue.CustomerServiceIssueComplainee = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainteeID)
+        End If
+        Return issue
     End Function
 
     Public Function InsertOrUpdateCustomerServiceIssue(Issue As CustomerServiceIssue) As CustomerServiceIssue Implements ICommonDataService.InsertOrUpdateCustomerServiceIssue
@@ -393,6 +400,26 @@ Public Class CommonService
 
     Public Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer Implements ICommonDataService.SaveLocalAgencyMonitoringSWOT
         Return Table(Of LocalAgencyMonitoringSWOT).Save(SWOT)
+    End Function
+
+    ' ==r2==
+    Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment Implements ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
+        Assignment.LastModifiedDate = Date.Now
+        Table(Of CustomerServiceIssueAssignment).Save(Assignment)
+        Return Assignment
+    End Function
+
+    Public Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty Implements ICommonDataService.SaveCustomerServiceIssueParty
+        Table(Of CustomerServiceIssueParty).Save(Party)
+        Return Party
+    End Function
+
+    Public Function GetCommunicationTypeByID(ID As Integer) As CommunicationType Implements ICommonDataService.GetCommunicationTypeByID
+        Return Table(Of CommunicationType).Find(ID)
+    End Function
+
+    Public Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea) Implements ICommonDataService.GetAllCommunicationFunctionalAreas
+        Return Table(Of CommunicationFunctionalArea).All()
     End Function
 
 End Class

@@ -495,4 +495,28 @@ Public Class VendorService
         Return Table(Of Investigation).Save(Investigation)
     End Function
 
+    ' ==r2==
+    Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy Implements IVendorDataService.InsertOrUpdateEducationalBuy
+        Table(Of EducationalBuy).Save(Buy)
+        For Each detail In Buy.EducationalBuyDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        For Each detail In Buy.EducationalBuyFoodInstrumentDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        Return Buy
+    End Function
+
+
+    Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String Implements IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+        SyncLock GetType(FoodInstrument)
+            Dim first = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
+            For i = 0 To FoodInstruments.Count - 1
+                FoodInstruments(i).SerialNumber = first + i
+                Table(Of FoodInstrument).Save(FoodInstruments(i))
+            Next
+            Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))
+        End SyncLock
+    End Function
+
 End Class

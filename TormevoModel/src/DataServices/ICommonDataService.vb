@@ -284,6 +284,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer
 
+        ' ==r2==
+        ''' <summary>Saves the issue's assignment (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment
+
+        ''' <summary>Saves a reporter or subject of an issue and returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty
+
+
+        ''' <summary>The communication type of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypeByID(ID As Integer) As CommunicationType
+
+        <OperationContract()>
+        Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
+
     End Interface
 
 End Namespace

@@ -309,6 +309,16 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInvestigation(Investigation As Investigation) As Integer
 
+        ' ==r2==
+        ''' <summary>Saves the educational buy with its details (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy
+
+
+        ''' <summary>Numbers the compliance buy's food instruments after the highest serial number in use, saves them and returns "first-last".</summary>
+        <OperationContract()>
+        Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
+
     End Interface
 
 End Namespace

@@ -316,6 +316,24 @@ Namespace Tormevo.ProxyService
             Return Service.SaveLocalAgencyMonitoringSWOT(SWOT)
         End Function
 
+        ' ==r2==
+        Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As Model.CustomerServiceIssueAssignment) As Model.CustomerServiceIssueAssignment Implements Model.ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
+            Return Service.InsertOrUpdateCustomerServiceIssueAssignment(Assignment)
+        End Function
+
+        Public Function SaveCustomerServiceIssueParty(Party As Model.CustomerServiceIssueParty) As Model.CustomerServiceIssueParty Implements Model.ICommonDataService.SaveCustomerServiceIssueParty
+            Return Service.SaveCustomerServiceIssueParty(Party)
+        End Function
+
+
+        Public Function GetCommunicationTypeByID(ID As Integer) As Model.CommunicationType Implements Model.ICommonDataService.GetCommunicationTypeByID
+            Return Service.GetCommunicationTypeByID(ID)
+        End Function
+
+        Public Function GetAllCommunicationFunctionalAreas() As List(Of Model.CommunicationFunctionalArea) Implements Model.ICommonDataService.GetAllCommunicationFunctionalAreas
+            Return Service.GetAllCommunicationFunctionalAreas()
+        End Function
+
     End Class
 
 End Namespace

@@ -226,6 +226,36 @@ Namespace Tormevo.ProxyService
             Return Service.GetBreastFeedingPeerCounseling(ID)
         End Function
 
+        ' ==r2==
+        Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of Model.DuplicateIndividualLink) Implements Model.IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
+            Return Service.GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer Implements Model.IFamilyDataService.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID
+            Return Service.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function AddDuplicateIndividualLink(Link As Model.DuplicateIndividualLink) As Integer Implements Model.IFamilyDataService.AddDuplicateIndividualLink
+            Return Service.AddDuplicateIndividualLink(Link)
+        End Function
+
+        Public Sub UnlinkDuplicateIndividualLink(ID As Integer) Implements Model.IFamilyDataService.UnlinkDuplicateIndividualLink
+            Service.UnlinkDuplicateIndividualLink(ID)
+        End Sub
+
+
+        Public Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As Model.CallList.CallListStatus) As List(Of Model.CallList) Implements Model.IFamilyDataService.GetCallListsWithExtendedProperties
+            Return Service.GetCallListsWithExtendedProperties(ClinicID, FirstName, LastName, Status)
+        End Function
+
+        Public Sub NotifyCallListForAppointment(CallListID As Integer) Implements Model.IFamilyDataService.NotifyCallListForAppointment
+            Service.NotifyCallListForAppointment(CallListID)
+        End Sub
+
+        Public Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer) Implements Model.IFamilyDataService.RemoveFromCallList
+            Service.RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -373,6 +373,16 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInvestigation(Investigation)
         End Function
 
+        ' ==r2==
+        Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As Model.EducationalBuy) As Model.EducationalBuy Implements Model.IVendorDataService.InsertOrUpdateEducationalBuy
+            Return Service.InsertOrUpdateEducationalBuy(ServerID, Buy)
+        End Function
+
+
+        Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of Model.FoodInstrument), IsEBTEnabled As Boolean) As String Implements Model.IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+            Return Service.GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
+        End Function
+
     End Class
 
 End Namespace
