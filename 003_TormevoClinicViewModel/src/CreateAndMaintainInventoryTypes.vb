@@ -81,7 +81,7 @@ Partial Public Class CreateAndMaintainInventoryType
 #Region "Private Methods"
     Private Sub Initialize()
 
-        Dim productTypes As List(Of ProductType)
+        Dim productTypes As List(Of Model.ProductType)
 
         ' A fresh collection is built on every load. The InventoryTypes setter raises no
         ' notification, so the RaisePropertyChanged below is what makes bound views pick up the
@@ -90,14 +90,14 @@ Partial Public Class CreateAndMaintainInventoryType
 
         ' IsAll is passed straight through as the status flag for the query.
         If IsAll Then
-            productTypes = ProductType.GetProductTypesByStatus(True)
+            productTypes = Model.ProductType.GetProductTypesByStatus(True)
 
         Else
-            productTypes = ProductType.GetProductTypesByStatus(False)
+            productTypes = Model.ProductType.GetProductTypesByStatus(False)
 
         End If
 
-        For Each productTypeItem As ProductType In productTypes
+        For Each productTypeItem As Model.ProductType In productTypes
             ' Each boolean flag becomes a display string taken from ProductTypeBoolValue. Compare
             ' row values against those StringValue constants, not True or False.
             Dim inv = New InventoryTypesVM With

@@ -213,8 +213,8 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
                     m_it = m_it_list.Where(Function(IT) IT.TransactionType.ID = 23 And IT.ID > m_it.ID).FirstOrDefault()
                 End If
             End If
-            Dim m_product_Type As New ProductType
-            m_product_Type = ProductType.GetProductTypesByEnum(m_BreastPumpIssuanceContact.ProductTypeID).FirstOrDefault()
+            Dim m_product_Type As New Model.ProductType
+            m_product_Type = Model.ProductType.GetProductTypesByEnum(m_BreastPumpIssuanceContact.ProductTypeID).FirstOrDefault()
             Dim m_product As New Product
             m_product = Product.GetProduct(current_Item.ProductID)
 

@@ -211,12 +211,12 @@ Public Class ManageBreastPumpIssuanceQuestions
         End Set
     End Property
 
-    Private _SelectedBreastPumpType As ProductType
-    Public Property SelectedBreastPumpType As ProductType
+    Private _SelectedBreastPumpType As Model.ProductType
+    Public Property SelectedBreastPumpType As Model.ProductType
         Get
             Return _SelectedBreastPumpType
         End Get
-        Set(value As ProductType)
+        Set(value As Model.ProductType)
             _SelectedBreastPumpType = value
 
             ' Writes the chosen pump type into the selected answer and marks the page dirty,
@@ -481,12 +481,12 @@ Public Class ManageBreastPumpIssuanceQuestions
         End Set
     End Property
 
-    Private _BreastPumpTypes As List(Of ProductType)
-    Public Property BreastPumpTypes As List(Of ProductType)
+    Private _BreastPumpTypes As List(Of Model.ProductType)
+    Public Property BreastPumpTypes As List(Of Model.ProductType)
         Get
             Return _BreastPumpTypes
         End Get
-        Set(value As List(Of ProductType))
+        Set(value As List(Of Model.ProductType))
             _BreastPumpTypes = value
         End Set
     End Property
@@ -526,7 +526,7 @@ Public Class ManageBreastPumpIssuanceQuestions
 
     End Sub
 
-    Private _AnswerProductType As ProductType
+    Private _AnswerProductType As Model.ProductType
 
     ''' <summary>
     ''' Save sends the selected question, reloads everything so the list holds the database's
@@ -707,7 +707,7 @@ Public Class ManageBreastPumpIssuanceQuestions
         Me.HelpLink = Help.Manage_Breast_Pump_Issuance_Questions
 
         'load lookups
-        _BreastPumpTypes = ProductType.GetProductTypesByIsBreastPump
+        _BreastPumpTypes = Model.ProductType.GetProductTypesByIsBreastPump
         m_DeletedBreastPumpIssuanceQuestionAnswers = New List(Of BreastPumpIssuanceQuestionAnswer)
         _AllBreastPumpIssuanceQuestions = New List(Of BreastPumpIssuanceQuestion)
         _AllBreastPumpIssuanceQuestions = BreastPumpIssuanceContact.GetBreastPumpIssuanceQuestions(False).ToList

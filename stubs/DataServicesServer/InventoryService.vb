@@ -64,4 +64,13 @@ Public Class InventoryService
         End Function).ToList()
     End Function
 
+    ' ==r6==
+    Public Function GetProductTypes(IncludeInactive As Boolean) As List(Of ProductType) Implements IInventoryDataService.GetProductTypes
+        Return Table(Of ProductType).Where(Function(t) IncludeInactive OrElse t.IsActive)
+    End Function
+
+    Public Function SaveProductType(Type As ProductType) As Integer Implements IInventoryDataService.SaveProductType
+        Return Table(Of ProductType).Save(Type)
+    End Function
+
 End Class

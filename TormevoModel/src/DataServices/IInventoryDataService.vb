@@ -54,6 +54,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsCurrentlyIssued(FamilyID As Integer) As List(Of ProductInventoryItemSearchResult)
 
+        ' ==r6==
+        ''' <summary>The product types; the inactive ones only when asked.</summary>
+        <OperationContract()>
+        Function GetProductTypes(IncludeInactive As Boolean) As List(Of ProductType)
+
+        ''' <summary>Stores the product type (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveProductType(Type As ProductType) As Integer
+
     End Interface
 
 End Namespace

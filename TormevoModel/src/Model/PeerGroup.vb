@@ -17,6 +17,12 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().GetPeerGroups(True)
         End Function
 
+        ''' <summary>The active peer groups without the hidden MAR group the system configuration names.</summary>
+        Public Shared Function GetPeerGroupsExcludingMAR() As List(Of PeerGroup)
+            Dim MARID As Integer = SystemConfiguration.Current.HiddenMARPeerGroupID
+            Return GetAllPeerGroups().Where(Function(g) g.ID <> MARID).ToList()
+        End Function
+
         Public Shared Function GetPeerGroup(ID As Integer) As PeerGroup
             Return DataServicesFactory.GetVendorDataservice().GetPeerGroup(ID)
         End Function

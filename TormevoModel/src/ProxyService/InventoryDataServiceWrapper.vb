@@ -65,6 +65,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsCurrentlyIssued(FamilyID)
         End Function
 
+        ' ==r6==
+        Public Function GetProductTypes(IncludeInactive As Boolean) As List(Of Model.ProductType) Implements Model.IInventoryDataService.GetProductTypes
+            Return Service.GetProductTypes(IncludeInactive)
+        End Function
+
+        Public Function SaveProductType(Type As Model.ProductType) As Integer Implements Model.IInventoryDataService.SaveProductType
+            Return Service.SaveProductType(Type)
+        End Function
+
     End Class
 
 End Namespace
