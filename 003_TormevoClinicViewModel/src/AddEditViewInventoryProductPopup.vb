@@ -10,8 +10,8 @@ Public Class AddEditViewInventoryProductPopup
     Public Event CancelButtonPressed()
 #Region "Data Members"
     Private m_Product As New Product
-    Private m_SelectedProductType As Model.ProductType
-    Private m_ModelInventoryProductTypes As List(Of Model.ProductType)
+    Private m_SelectedProductType As ProductType
+    Private m_ModelInventoryProductTypes As List(Of ProductType)
     Private m_FoodCategories As List(Of FoodCategory)
     Private m_FoodSubCategories As List(Of FoodSubcategory)
     Private m_SelectedFoodSubCategory As FoodSubcategory
@@ -36,7 +36,7 @@ Public Class AddEditViewInventoryProductPopup
             Me.IsEditMode = True
         End If
 
-        ProductTypes = Model.ProductType.GetProductTypesByStatus(False)
+        ProductTypes = ProductType.GetProductTypesByStatus(False)
         FoodCategories = FoodCategory.GetAllFoodCategories()
 
 
@@ -93,12 +93,12 @@ Public Class AddEditViewInventoryProductPopup
             m_Product = value
         End Set
     End Property
-    Public Overridable Property SelectedProductType() As Model.ProductType
+    Public Overridable Property SelectedProductType() As ProductType
         Get
             Return m_SelectedProductType
 
         End Get
-        Set(ByVal Value As Model.ProductType)
+        Set(ByVal Value As ProductType)
             ClearValidationErrors("SelectedProductType")
             m_SelectedProductType = Value
             ' A Nothing type leaves EnableReorderPoint at its previous value.
@@ -112,11 +112,11 @@ Public Class AddEditViewInventoryProductPopup
             RaisePropertyChanged("SelectedProductType", "EnableReorderPoint")
         End Set
     End Property
-    Public Property ProductTypes As List(Of Model.ProductType)
+    Public Property ProductTypes As List(Of ProductType)
         Get
             Return m_ModelInventoryProductTypes
         End Get
-        Set(ByVal Value As List(Of Model.ProductType))
+        Set(ByVal Value As List(Of ProductType))
             m_ModelInventoryProductTypes = Value
             ' Replacing the list re-announces the selection so the view can match it against the
             ' new items.

@@ -130,7 +130,7 @@ Public Class CreateAndMaintainInventoryProduct
             If m_AllProductTypes Is Nothing Then
                 ' Loaded once and cached; selection flags live on these instances, so searches and
                 ' Select All must use this same list.
-                m_AllProductTypes = Model.ProductType.GetProductTypesByStatus(False).ConvertAll(Function(Item) New ProductTypeVM(Item)).ToList
+                m_AllProductTypes = ProductType.GetProductTypesByStatus(False).ConvertAll(Function(Item) New ProductTypeVM(Item)).ToList
             End If
             Return m_AllProductTypes
         End Get

@@ -109,7 +109,7 @@ Public Class ProductSearchControl
             If (Me.m_AllProductTypes Is Nothing) Then
                 ' Loaded once on first read and then cached. The setter replaces the list
                 ' without raising a change notification.
-                m_AllProductTypes = Model.ProductType.GetProductTypesByStatus(False).ConvertAll(Function(Item) New ProductTypeVM(Item)).ToList
+                m_AllProductTypes = ProductType.GetProductTypesByStatus(False).ConvertAll(Function(Item) New ProductTypeVM(Item)).ToList
 
             End If
             Return Me.m_AllProductTypes

@@ -491,7 +491,7 @@ Public Class SearchInventoryRequests
         Get
             If m_AllProductTypes Is Nothing Then
                 ' Loaded once per instance on first read.
-                m_AllProductTypes = Model.ProductType.GetProductTypesByStatus(False).ConvertAll(Function(x) New ProductTypeVM(x)).ToList
+                m_AllProductTypes = ProductType.GetProductTypesByStatus(False).ConvertAll(Function(x) New ProductTypeVM(x)).ToList
             End If
             Return m_AllProductTypes
         End Get

@@ -469,4 +469,21 @@ Public Class VendorService
         Return True
     End Function
 
+    ' ==r6==
+    Public Function GetPriceSurvey(ID As Integer) As PriceSurvey Implements IVendorDataService.GetPriceSurvey
+        Return Table(Of PriceSurvey).Find(ID)
+    End Function
+
+    Public Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of PriceSurvey) Implements IVendorDataService.GetPriceSurveysByVendor
+        Return Table(Of PriceSurvey).Where(Function(s) s.VendorID = VendorID)
+    End Function
+
+    Public Function SavePriceSurvey(Survey As PriceSurvey) As Integer Implements IVendorDataService.SavePriceSurvey
+        Return Table(Of PriceSurvey).Save(Survey)
+    End Function
+
+    Public Sub DeletePriceSurvey(ID As Integer) Implements IVendorDataService.DeletePriceSurvey
+        Table(Of PriceSurvey).Remove(ID)
+    End Sub
+
 End Class

@@ -283,6 +283,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
+        ' ==r6==
+        ''' <summary>The price survey of that ID with its UPCs; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetPriceSurvey(ID As Integer) As PriceSurvey
+
+        ''' <summary>The vendor's price surveys, soft-deleted ones included.</summary>
+        <OperationContract()>
+        Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of PriceSurvey)
+
+        ''' <summary>Stores the price survey (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SavePriceSurvey(Survey As PriceSurvey) As Integer
+
+        ''' <summary>Removes the price survey for good.</summary>
+        <OperationContract()>
+        Sub DeletePriceSurvey(ID As Integer)
+
     End Interface
 
 End Namespace

@@ -14,5 +14,75 @@ Namespace Tormevo.Model
         Public Property PriceSurveyStatus As Lookup.PriceSurveyStatus
         Public Property UploadFilename As String
         Public Property IsVendorSubmitted As Boolean
+        Public Property PeerGroupID As Integer?
+        Public Property ScannedDocuments As List(Of PriceSurveyToScannedDocument)
+
+        ''' <summary>The submission rules a price survey can break (see PriceSurveyValidationException).</summary>
+        Public Enum PriceSurveySubmissionRule
+            TooManyFuturePriceSurveys
+            DuplicateEffectiveDate
+            MissingMinimumInventory
+        End Enum
+
+        ''' <summary>The IDs of the configured price survey statuses that deny the survey (their name says "Denied").</summary>
+        Public Shared Function GetDeniedStatuses() As List(Of Integer)
+            Return If(Configuration.Current.PriceSurveyStatuses, New List(Of Lookup.PriceSurveyStatus)) _
+                .Where(Function(s) s.Name IsNot Nothing AndAlso s.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0) _
+                .Select(Function(s) s.ID).ToList()
+        End Function
+
+        ''' <summary>The status a submit gives a survey (the price survey screen sets it); lower IDs are not submitted yet.</summary>
+        Public Const SubmittedStatusID As Integer = 2
+
+        ''' <summary>Set by a soft delete: the survey stays stored but no list shows it.</summary>
+        Public Property IsDeleted As Boolean
+
+        Public Shared Function GetPriceSurvey(ID As Integer) As PriceSurvey
+            Return DataServicesFactory.GetVendorDataservice().GetPriceSurvey(ID)
+        End Function
+
+        Private Shared Function GetVendorSurveys(VendorID As Integer) As IEnumerable(Of PriceSurvey)
+            Return DataServicesFactory.GetVendorDataservice().GetPriceSurveysByVendor(VendorID).Where(Function(s) Not s.IsDeleted)
+        End Function
+
+        ''' <summary>The vendor's submitted surveys, newest effective date first.</summary>
+        Public Shared Function GetSubmittedPriceSurveysByVendor(VendorID As Integer) As List(Of PriceSurvey)
+            Return GetVendorSurveys(VendorID).Where(Function(s) s.PriceSurveyStatusID >= SubmittedStatusID) _
+                .OrderByDescending(Function(s) s.EffectiveDate).ToList()
+        End Function
+
+        ''' <summary>
+        ''' The survey in force for the vendor on that date (today when none is given): the submitted,
+        ''' not denied one with the latest effective date on or before it; Nothing when there is none.
+        ''' </summary>
+        Public Shared Function GetCurrentPriceSurvey(VendorID As Integer, AsOf As Date?) As PriceSurvey
+            Dim Day As Date = AsOf.GetValueOrDefault(Date.Today).Date
+            Dim Denied = GetDeniedStatuses()
+            Return GetSubmittedPriceSurveysByVendor(VendorID) _
+                .FirstOrDefault(Function(s) s.EffectiveDate.Date <= Day AndAlso Not Denied.Contains(s.PriceSurveyStatusID))
+        End Function
+
+        ''' <summary>The vendor's survey that is saved but not submitted yet; Nothing when there is none.</summary>
+        Public Shared Function GetUnsubmittedPriceSurvey(VendorID As Integer) As PriceSurvey
+            Return GetVendorSurveys(VendorID).FirstOrDefault(Function(s) s.PriceSurveyStatusID < SubmittedStatusID)
+        End Function
+
+        Public Shared Sub DeletePriceSurvey(ID As Integer)
+            DataServicesFactory.GetVendorDataservice().DeletePriceSurvey(ID)
+        End Sub
+
+        ''' <summary>Marks the survey deleted and keeps it stored.</summary>
+        Public Shared Sub SoftDeletePriceSurvey(ID As Integer)
+            Dim Survey As PriceSurvey = GetPriceSurvey(ID)
+            If Survey Is Nothing Then Return
+            Survey.IsDeleted = True
+            DataServicesFactory.GetVendorDataservice().SavePriceSurvey(Survey)
+        End Sub
+
+        ''' <summary>Stores the survey; a new one gets its ID here.</summary>
+        Public Shared Function SavePriceSurvey(Survey As PriceSurvey) As PriceSurvey
+            Survey.ID = DataServicesFactory.GetVendorDataservice().SavePriceSurvey(Survey)
+            Return Survey
+        End Function
     End Class
 End Namespace

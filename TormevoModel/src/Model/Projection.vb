@@ -5,8 +5,8 @@ Namespace Tormevo.Model
     Public Class Projection
         Public Property ParticipationMonth As ParticipationMonth
         Public Property MonthDescription As String
-        Public Property Current As String
-        Public Property Projected As String
-        Public Property FundsToSpend As String
+        Public Property Current As ProjectionDetail
+        Public Property Projected As ProjectionDetail
+        Public Property FundsToSpend As Decimal
     End Class
 End Namespace

@@ -347,6 +347,23 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
+        ' ==r6==
+        Public Function GetPriceSurvey(ID As Integer) As Model.PriceSurvey Implements Model.IVendorDataService.GetPriceSurvey
+            Return Service.GetPriceSurvey(ID)
+        End Function
+
+        Public Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of Model.PriceSurvey) Implements Model.IVendorDataService.GetPriceSurveysByVendor
+            Return Service.GetPriceSurveysByVendor(VendorID)
+        End Function
+
+        Public Function SavePriceSurvey(Survey As Model.PriceSurvey) As Integer Implements Model.IVendorDataService.SavePriceSurvey
+            Return Service.SavePriceSurvey(Survey)
+        End Function
+
+        Public Sub DeletePriceSurvey(ID As Integer) Implements Model.IVendorDataService.DeletePriceSurvey
+            Service.DeletePriceSurvey(ID)
+        End Sub
+
     End Class
 
 End Namespace
