@@ -111,4 +111,13 @@ Public Class InventoryService
         Return Table(Of Item).Where(Function(i) i.ProductID = ProductID)
     End Function
 
+    ' ==r6==
+    Public Function GetProductTypes(IncludeInactive As Boolean) As List(Of ProductType) Implements IInventoryDataService.GetProductTypes
+        Return Table(Of ProductType).Where(Function(t) IncludeInactive OrElse t.IsActive)
+    End Function
+
+    Public Function SaveProductType(Type As ProductType) As Integer Implements IInventoryDataService.SaveProductType
+        Return Table(Of ProductType).Save(Type)
+    End Function
+
 End Class
