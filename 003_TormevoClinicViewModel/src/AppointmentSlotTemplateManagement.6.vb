@@ -249,7 +249,7 @@ Partial Public Class AppointmentSlotTemplateManagement
     ''' moved to the selected list. Example: 3 configured languages and 1 on the slot leave 2
     ''' available and 1 selected.
     ''' </summary>
-    Private Sub UpdateLanguages(ByRef TimeSlotLanguages As List(Of AppointmentSlotTemplateTimeSlotLanguage),
+    Private Sub UpdateLanguages(ByRef TimeSlotLanguages As List(Of Model.AppointmentSlotTemplateTimeSlotLanguage),
                                 ByRef LanguagesValue As ObservableCollection(Of Object),
                                 ByRef SelectedLanguagesValue As ObservableCollection(Of Object))
 
@@ -285,7 +285,7 @@ Partial Public Class AppointmentSlotTemplateManagement
 
     End Sub
 
-    Private Sub UpdateAppointmentLanguages(ByRef TimeSlotLanguages As List(Of AppointmentSlotTemplateTimeSlotLanguage))
+    Private Sub UpdateAppointmentLanguages(ByRef TimeSlotLanguages As List(Of Model.AppointmentSlotTemplateTimeSlotLanguage))
         If TimeSlotLanguages IsNot Nothing AndAlso TimeSlotLanguages.Any Then
             UpdateLanguages(TimeSlotLanguages,
                             m_AppointmentLanguages,
@@ -302,7 +302,7 @@ Partial Public Class AppointmentSlotTemplateManagement
 
     End Sub
 
-    Private Sub UpdateOverbookingAppointmentLanguages(ByRef TimeSlotLanguages As List(Of AppointmentSlotTemplateTimeSlotLanguage))
+    Private Sub UpdateOverbookingAppointmentLanguages(ByRef TimeSlotLanguages As List(Of Model.AppointmentSlotTemplateTimeSlotLanguage))
         If TimeSlotLanguages IsNot Nothing AndAlso TimeSlotLanguages.Any Then
             UpdateLanguages(TimeSlotLanguages,
                             m_OverbookingLanguages,
@@ -319,15 +319,15 @@ Partial Public Class AppointmentSlotTemplateManagement
 
     End Sub
 
-    Private Function ConvertToModelLanguages(SelectedLanguagesValue As ObservableCollection(Of Object)) As List(Of AppointmentSlotTemplateTimeSlotLanguage)
+    Private Function ConvertToModelLanguages(SelectedLanguagesValue As ObservableCollection(Of Object)) As List(Of Model.AppointmentSlotTemplateTimeSlotLanguage)
 
-        Dim _Languages As New List(Of AppointmentSlotTemplateTimeSlotLanguage)
+        Dim _Languages As New List(Of Model.AppointmentSlotTemplateTimeSlotLanguage)
 
         For Each _selectedItem In SelectedLanguagesValue
 
             ' Every selected item must be a Lookup.LanguageSpoken, or CType throws.
             Dim _langSpoken = CType(_selectedItem, Lookup.LanguageSpoken)
-            _Languages.Add(New AppointmentSlotTemplateTimeSlotLanguage With {
+            _Languages.Add(New Model.AppointmentSlotTemplateTimeSlotLanguage With {
                                 .ID = _langSpoken.ID,
                                 .LanguageSpoken = _langSpoken.LanguageSpokenModel})
         Next

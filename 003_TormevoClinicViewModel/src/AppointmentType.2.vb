@@ -9,6 +9,13 @@ Partial Public Class AppointmentType
         End Get
     End Property
 
+    ''' <summary>The wrapped model; the time slot screens read it under this name.</summary>
+    Public ReadOnly Property AppointmentType As Model.AppointmentType
+        Get
+            Return m_AppointmentType
+        End Get
+    End Property
+
     Public ReadOnly Property CreatedDate As Date
         Get
             Return m_AppointmentType.CreatedDate

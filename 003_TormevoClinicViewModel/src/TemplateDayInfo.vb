@@ -35,7 +35,7 @@ Public Class TemplateDayInfo
     ''' Constructor
     ''' </summary>
     ''' <remarks>Constructor for AppointmentTimeSlotsView definition</remarks>
-    Public Sub New(ByVal AppointmentSlots As List(Of AppointmentSlotTemplateTimeSlot))
+    Public Sub New(ByVal AppointmentSlots As List(Of Model.AppointmentSlotTemplateTimeSlot))
         ' A null or empty slot list leaves TemplateDayInfoDetails as the empty collection from its
         ' initializer.
         If AppointmentSlots IsNot Nothing AndAlso AppointmentSlots.Any() Then
@@ -43,10 +43,10 @@ Public Class TemplateDayInfo
             lDayDetails.Add(New TemplateDayInfoDetail() With { _
                             .Detail = "Appointment Types & Working Hours"})
             Dim lDetailSubDetails As New List(Of TemplateDayInfoSubDetail)()
-            Dim lSortedList As New SortedList(Of String, AppointmentSlotTemplateTimeSlot)
-            Dim lOverbookingSortedList As New SortedList(Of String, AppointmentSlotTemplateTimeSlot)
+            Dim lSortedList As New SortedList(Of String, Model.AppointmentSlotTemplateTimeSlot)
+            Dim lOverbookingSortedList As New SortedList(Of String, Model.AppointmentSlotTemplateTimeSlot)
             For Each lSlot In AppointmentSlots
-                Dim lMemoryCopySlot As New AppointmentSlotTemplateTimeSlot()
+                Dim lMemoryCopySlot As New Model.AppointmentSlotTemplateTimeSlot()
                 lSlot.CopyValuesTo(lMemoryCopySlot)
                 ' Keys sort as strings, which is chronological only because TimeSpan.ToString()
                 ' zero-pads times under a day, e.g. "08:00:00 - 12:00:00 - 7". The ID keeps keys
@@ -61,7 +61,7 @@ Public Class TemplateDayInfo
             Next
 
             For Each lSlotKeyValuePair In lSortedList
-                Dim lSlot As AppointmentSlotTemplateTimeSlot = lSlotKeyValuePair.Value
+                Dim lSlot As Model.AppointmentSlotTemplateTimeSlot = lSlotKeyValuePair.Value
                 Dim lSubDetail As New TemplateDayInfoSubDetail()
                 lSubDetail.SubDetail = BuildTimeSpanSubDetailText(lSlot.StartTime, lSlot.EndTime, "to")
 
@@ -101,7 +101,7 @@ Public Class TemplateDayInfo
                 lDetailSubDetails = New List(Of TemplateDayInfoSubDetail)()
 
                 For Each lSlotKeyValuePair In lOverbookingSortedList
-                    Dim lSlot As AppointmentSlotTemplateTimeSlot = lSlotKeyValuePair.Value
+                    Dim lSlot As Model.AppointmentSlotTemplateTimeSlot = lSlotKeyValuePair.Value
                     Dim lSubDetail As New TemplateDayInfoSubDetail()
                     lSubDetail.SubDetail = BuildTimeSpanSubDetailText(lSlot.StartTime, lSlot.EndTime, "to")
                     ' A Nullable without a value converts to an empty string, giving "(OB Slots -
@@ -125,7 +125,7 @@ Public Class TemplateDayInfo
     ''' Constructor
     ''' </summary>
     ''' <remarks>Constructor for AppointmentSlots</remarks>
-    Public Sub New(ByVal AppointmentSlots As List(Of AppointmentSlotTemplateTimeSlot), ByVal AppointmentTemplate As AppointmentSlotTemplate)
+    Public Sub New(ByVal AppointmentSlots As List(Of Model.AppointmentSlotTemplateTimeSlot), ByVal AppointmentTemplate As AppointmentSlotTemplate)
         ' AppointmentTemplate is dereferenced without a null check. An empty or null slot list
         ' leaves the details as the collection they held before.
         If AppointmentSlots IsNot Nothing AndAlso AppointmentSlots.Count > 0 Then
@@ -142,10 +142,10 @@ Public Class TemplateDayInfo
             lDayDetails.Add(New TemplateDayInfoDetail() With {.Detail = "Appointment Types & Working Hours"})
 
             Dim lDetailSubDetails As New List(Of TemplateDayInfoSubDetail)
-            Dim lSlots As New List(Of AppointmentSlotTemplateTimeSlot)
-            Dim lOverbookingSlots As New List(Of AppointmentSlotTemplateTimeSlot)
+            Dim lSlots As New List(Of Model.AppointmentSlotTemplateTimeSlot)
+            Dim lOverbookingSlots As New List(Of Model.AppointmentSlotTemplateTimeSlot)
             For Each lSlot In AppointmentSlots
-                Dim lMemoryCopySlot As New AppointmentSlotTemplateTimeSlot()
+                Dim lMemoryCopySlot As New Model.AppointmentSlotTemplateTimeSlot()
                 lSlot.CopyValuesTo(lMemoryCopySlot)
                 ' Unlike the single-argument constructor, slots keep the caller's order here and
                 ' no concurrent count is shown.
@@ -270,8 +270,8 @@ Public Class TemplateDayInfo
         Dim lDayDetails As New List(Of TemplateDayInfoDetail)
         lDayDetails.Add(New TemplateDayInfoDetail() With {.Detail = "Working Hours"})
         Dim lDetailSubDetails As New List(Of TemplateDayInfoSubDetail)
-        Dim lSlots As New List(Of AppointmentSlotTemplateTimeSlot)
-        Dim lOverbookingSlots As New List(Of AppointmentSlotTemplateTimeSlot)
+        Dim lSlots As New List(Of Model.AppointmentSlotTemplateTimeSlot)
+        Dim lOverbookingSlots As New List(Of Model.AppointmentSlotTemplateTimeSlot)
         For Each lSlot As ClinicHoursTemplateTimeSlot In ClinicHoursTemplateTimeSlot
             Dim lSubDetail As New TemplateDayInfoSubDetail()
             lSubDetail.SubDetail = BuildTimeSpanSubDetailText(lSlot.StartTime, lSlot.EndTime, "to")

@@ -312,4 +312,17 @@ Public Class AppointmentService
         Return Table(Of Asset).Save(Asset)
     End Function
 
+    ' ==r1==
+    Public Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer Implements IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
+        Return Table(Of AppointmentSlotTemplate).Save(Template)
+    End Function
+
+    Public Function GetAppointmentSlotTemplateByID(ID As Integer) As AppointmentSlotTemplate Implements IAppointmentDataService.GetAppointmentSlotTemplateByID
+        Return Table(Of AppointmentSlotTemplate).Find(ID)
+    End Function
+
+    Public Function GetAppointmentSlotTemplatesByClinicID(ClinicID As Integer) As List(Of AppointmentSlotTemplate) Implements IAppointmentDataService.GetAppointmentSlotTemplatesByClinicID
+        Return Table(Of AppointmentSlotTemplate).Where(Function(t) t.Clinic IsNot Nothing AndAlso t.Clinic.ID = ClinicID)
+    End Function
+
 End Class

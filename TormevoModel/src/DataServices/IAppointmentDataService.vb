@@ -222,6 +222,17 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAsset(Asset As Asset) As Integer
 
+        ' ==r1==
+        ''' <summary>Stores the appointment slot template with its time slots; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer
+
+        <OperationContract()>
+        Function GetAppointmentSlotTemplateByID(ID As Integer) As AppointmentSlotTemplate
+
+        <OperationContract()>
+        Function GetAppointmentSlotTemplatesByClinicID(ClinicID As Integer) As List(Of AppointmentSlotTemplate)
+
     End Interface
 
 End Namespace

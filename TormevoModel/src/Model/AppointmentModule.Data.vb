@@ -126,9 +126,31 @@ Namespace Tormevo.Model
                     Return GetClinicHoursTemplateByID(TemplateID)
                 Case TemplateType.Asset, TemplateType.AssetTemplate
                     Return GetAssetTemplateByID(TemplateID)
+                Case TemplateType.NumbersTemplate, TemplateType.DaysTemplate
+                    Return GetAppointmentSlotTemplate(TemplateID)
                 Case Else
                     Throw New NotSupportedException("No audit details are kept for " & Type.ToString() & " templates.")
             End Select
+        End Function
+
+        ' ==r1==
+        Public Function GetAppointmentSlotTemplate(ID As Integer) As AppointmentSlotTemplate
+            Return Service.GetAppointmentSlotTemplateByID(ID)
+        End Function
+
+        ''' <summary>The clinic's number-based appointment slot templates, for the template lists.</summary>
+        Public Function GetAllNumberBasedAppointmentTemplates(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAppointmentSlotTemplatesList(ClinicID, True)
+        End Function
+
+        ''' <summary>The clinic's resource-based (day or week) appointment slot templates, for the template lists.</summary>
+        Public Function GetAllResourceBasedAppointmentTemplates(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAppointmentSlotTemplatesList(ClinicID, False)
+        End Function
+
+        Private Function GetAppointmentSlotTemplatesList(ClinicID As Integer, IsNumberTemplate As Boolean) As List(Of AppointmentTemplateListItem)
+            Return Service.GetAppointmentSlotTemplatesByClinicID(ClinicID).Where(Function(_T) _T.IsNumberTemplate = IsNumberTemplate).
+                Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
         End Function
 
     End Module

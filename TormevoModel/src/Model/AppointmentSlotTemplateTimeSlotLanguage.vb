@@ -7,6 +7,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property LanguageSpoken As Lookup.LanguageSpoken
+        ''' <summary>Back to the owner; not sent, as the owner carries this record.</summary>
+        <System.Runtime.Serialization.IgnoreDataMember>
         Public Property TimeSlot As AppointmentSlotTemplateTimeSlot
         Public Property lkLanguageSpokenID As Integer
 

@@ -256,6 +256,19 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAsset(Asset)
         End Function
 
+        ' ==r1==
+        Public Function AddOrUpdateAppointmentSlotTemplate(Template As Model.AppointmentSlotTemplate) As Integer Implements Model.IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
+            Return Service.AddOrUpdateAppointmentSlotTemplate(Template)
+        End Function
+
+        Public Function GetAppointmentSlotTemplateByID(ID As Integer) As Model.AppointmentSlotTemplate Implements Model.IAppointmentDataService.GetAppointmentSlotTemplateByID
+            Return Service.GetAppointmentSlotTemplateByID(ID)
+        End Function
+
+        Public Function GetAppointmentSlotTemplatesByClinicID(ClinicID As Integer) As List(Of Model.AppointmentSlotTemplate) Implements Model.IAppointmentDataService.GetAppointmentSlotTemplatesByClinicID
+            Return Service.GetAppointmentSlotTemplatesByClinicID(ClinicID)
+        End Function
+
     End Class
 
 End Namespace
