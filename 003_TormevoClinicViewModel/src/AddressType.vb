@@ -5,4 +5,8 @@ Public Enum AddressType As Byte
     Unknown = 0
     Physical
     Mailing
+    ' No particular kind (a vendor representative's address): the same as Unknown.
+    None = Unknown
+    Administrative
+    Residential
 End Enum

@@ -12,15 +12,20 @@ Public Class AppointmentService
     Public Function GetAppUserCalendarCriteria(AppUser As AppUser, ClinicID As Integer) As AppUserCalendarCriteria Implements IAppointmentDataService.GetAppUserCalendarCriteria
         Dim criteria As AppUserCalendarCriteria = Nothing
         CalendarCriteria.TryGetValue(Tuple.Create(AppUser.ID, ClinicID), criteria)
+        If criteria IsNot Nothing Then criteria.AppUserCalendarCriteriaDetails = Table(Of AppUserCalendarCriteriaDetail).Where(Function(d) d.AppUserCalendarCriteriaID = criteria.ID)
         Return criteria
     End Function
 
     Public Function SaveAppUserCalendarCriteriaInformation(Criteria As AppUserCalendarCriteria) As Integer Implements IAppointmentDataService.SaveAppUserCalendarCriteriaInformation
-        Throw Lacks("AppUserCalendarCriteria.ID, AppUserID and ClinicID")
+        Table(Of AppUserCalendarCriteria).Save(Criteria)
+        CalendarCriteria(Tuple.Create(Criteria.AppUserID, Criteria.ClinicID)) = Criteria
+        Return Criteria.ID
     End Function
 
     Public Function DeleteAppUserCalendarCriteriaDetails(Criteria As AppUserCalendarCriteria) As Integer Implements IAppointmentDataService.DeleteAppUserCalendarCriteriaDetails
-        Throw Lacks("AppUserCalendarCriteria.ID")
+        Dim details = Table(Of AppUserCalendarCriteriaDetail).Where(Function(d) d.AppUserCalendarCriteriaID = Criteria.ID)
+        details.ForEach(Sub(d) Table(Of AppUserCalendarCriteriaDetail).Remove(d.ID))
+        Return details.Count
     End Function
 
     Public Function SaveAppUserCalendarCriteriaDetail(Details As List(Of AppUserCalendarCriteriaDetail)) As Integer Implements IAppointmentDataService.SaveAppUserCalendarCriteriaDetail

@@ -61,22 +61,34 @@ Public Class SecurityService
                   users.FirstOrDefault(Function(u) Not String.IsNullOrEmpty(EmailAddress) AndAlso String.Equals(If(u.EmailAddress, u.Person?.EmailAddress), EmailAddress, StringComparison.OrdinalIgnoreCase)))
     End Function
 
-    ''' <summary>Names match exactly or by their start; the "only" flags are "True"/"False"; type IDs are comma-separated.</summary>
+    ''' <summary>
+    ''' Names match exactly or by their start; type IDs none means any. When any level is asked
+    ''' for, the user must hold a role at one of the asked levels (the state agency, or one of the
+    ''' local agencies or clinics chosen).
+    ''' </summary>
     Public Function GetUsersByCriteria(Filter As AppUserSearchFilter) As List(Of AppUser) Implements ISecurityDataService.GetUsersByCriteria
         Dim matches = Function(value As String, wanted As String, exact As Boolean) String.IsNullOrEmpty(wanted) OrElse
             If(exact, String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase), If(value, "").StartsWith(wanted, StringComparison.OrdinalIgnoreCase))
-        Dim flag = Function(value As String) String.Equals(value, Boolean.TrueString, StringComparison.OrdinalIgnoreCase)
         Dim userID As Integer = CInt(Val(Filter.UserID))
-        Dim typeIDs = If(Filter.ManageableAppUserTypeIDs, "").Split(","c).Where(Function(t) t.Trim() <> "").Select(Function(t) CInt(t)).ToList()
+        Dim typeIDs = If(Filter.ManageableAppUserTypeIDs, New List(Of Integer))
         Dim roleUserIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.AppRoleID = Filter.SelectedAppRoleID).Select(Function(r) r.AppUserID).ToList()
+        Dim anyLevel As Boolean = Filter.GetStateUsers OrElse Filter.GetLocalAgencyUsers OrElse Filter.GetClinicUsers
+        Dim levelUserIDs = Table(Of AppUserAppRoleClinic).Where(Function(r)
+                                                                     If r.ClinicID.HasValue Then Return Filter.GetClinicUsers AndAlso If(Filter.SelectedClinicIds, New List(Of Integer)).Contains(r.ClinicID.Value)
+                                                                     If r.LocalAgencyID.HasValue Then Return Filter.GetLocalAgencyUsers AndAlso If(Filter.SelectedLocalAgencyIds, New List(Of Integer)).Contains(r.LocalAgencyID.Value)
+                                                                     Return Filter.GetStateUsers AndAlso r.StateAgencyID.GetValueOrDefault() = Filter.SelectedStateAgencyId
+                                                                 End Function).Select(Function(r) r.AppUserID).ToList()
         Return Table(Of AppUser).Where(Function(u) matches(u.FirstName, Filter.FirstName, Filter.IsFirstNameExact) AndAlso
             matches(u.LastName, Filter.LastName, Filter.IsLastNameExact) AndAlso
+            matches(If(u.EmailAddress, u.Person?.EmailAddress), Filter.EmailAddress, False) AndAlso
             (userID = 0 OrElse u.ID = userID) AndAlso
-            (Not flag(Filter.ActiveUsersOnly) OrElse u.IsActive) AndAlso
-            (Not flag(Filter.ArchivedUsersOnly) OrElse u.IsArchived) AndAlso
-            (Not flag(Filter.LockedUsersOnly) OrElse u.IsAccountLocked) AndAlso
+            (Not Filter.ActiveUsersOnly OrElse u.IsActive) AndAlso
+            (Not Filter.ArchivedUsersOnly OrElse u.IsArchived) AndAlso
+            (Not Filter.LockedUsersOnly OrElse u.IsAccountLocked) AndAlso
             (typeIDs.Count = 0 OrElse typeIDs.Contains(u.AppUserTypeID)) AndAlso
-            (Filter.SelectedAppRoleID = 0 OrElse roleUserIDs.Contains(u.ID)))
+            (Filter.SelectedAppUserTypeID = 0 OrElse u.AppUserTypeID = Filter.SelectedAppUserTypeID) AndAlso
+            (Filter.SelectedAppRoleID = 0 OrElse roleUserIDs.Contains(u.ID)) AndAlso
+            (Not anyLevel OrElse levelUserIDs.Contains(u.ID)))
     End Function
 
     Public Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of AppRole) Implements ISecurityDataService.GetAppUserRolesForUser

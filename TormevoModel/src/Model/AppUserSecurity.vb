@@ -107,17 +107,33 @@ Namespace Tormevo.Model
             Return If(user Is Nothing, String.Empty, user.FullName)
         End Function
 
+        ''' <summary>The users the filter finds; only the page it asks for (ordered by its sort fields) when it sets a record count.</summary>
         Public Shared Function GetUsersByCriteria(Filter As AppUserSearchFilter) As List(Of AppUser)
-            Return DataServicesFactory.GetSecurityDataservice().GetUsersByCriteria(Filter)
+            Dim rows As IEnumerable(Of AppUser) = DataServicesFactory.GetSecurityDataservice().GetUsersByCriteria(Filter)
+            If Filter.TakeRecordCount <= 0 Then Return rows.ToList()
+            Dim sorted As IOrderedEnumerable(Of AppUser) = Nothing
+            For Each field In If(Filter.SortFields, New List(Of SortDescription))
+                Dim prop = GetType(AppUser).GetProperty(field.FieldName)
+                If prop Is Nothing Then Continue For
+                Dim key As Func(Of AppUser, Object) = Function(r) prop.GetValue(r)
+                Dim descending As Boolean = field.Direction = ListSortDirection.Descending
+                If sorted Is Nothing Then
+                    sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
+                Else
+                    sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+                End If
+            Next
+            Return If(sorted, rows).Skip(Filter.StartRecord).Take(Filter.TakeRecordCount).ToList()
         End Function
 
+        ''' <summary>How many users the filter finds, whatever page it asks for.</summary>
         Public Shared Function GetUserCountByCriteria(Filter As AppUserSearchFilter) As Integer
-            Return GetUsersByCriteria(Filter).Count
+            Return DataServicesFactory.GetSecurityDataservice().GetUsersByCriteria(Filter).Count
         End Function
 
         ''' <summary>The active staff users.</summary>
         Public Shared Function GetWICStaff() As List(Of AppUser)
-            Return GetUsersByCriteria(New AppUserSearchFilter With {.ActiveUsersOnly = "True", .ManageableAppUserTypeIDs = CInt(AppUserType.Analyst).ToString()})
+            Return GetUsersByCriteria(New AppUserSearchFilter With {.ActiveUsersOnly = True, .ManageableAppUserTypeIDs = New List(Of Integer) From {CInt(AppUserType.Analyst)}})
         End Function
 
         Public Shared Function GetAppUserRolesForUser(AppUserID As Integer) As List(Of AppRole)

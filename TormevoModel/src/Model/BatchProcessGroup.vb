@@ -9,7 +9,15 @@ Namespace Tormevo.Model
         ''' <summary>
         ''' One past run of the group, for the process history lists.
         ''' </summary>
+        ''' <summary>One past run of the batch process, as its history list shows it.</summary>
         Public Class BatchProcessHistoryItem
+            Public Property BatchProcessID As Integer
+            Public Property ProcessStartTime As Date
+            Public Property IsSuccessful As Boolean?
+            Public Property ErrorDescription As String
+            Public Property FileName As String
+            Public Property Duration As TimeSpan?
+            Public Property CountOfRecordsInFile As Integer?
         End Class
 
         Public Property BatchProcessHistoryItems As List(Of BatchProcessHistoryItem)
