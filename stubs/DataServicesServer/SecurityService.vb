@@ -125,4 +125,27 @@ Public Class SecurityService
         AppUserAppRoleClinicIDs.ForEach(Sub(id) Table(Of AppUserAppRoleClinic).Remove(id))
     End Sub
 
+    ' ==r1==
+    Public Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinicApproval) Implements ISecurityDataService.GetAppUserAppRoleClinicApprovals
+        Return Table(Of AppUserAppRoleClinicApproval).Where(Function(a) (Not AppUserID.HasValue OrElse a.AppUserID = AppUserID.Value) AndAlso
+                                                                (Not LocalAgencyID.HasValue OrElse a.LocalAgencyID = LocalAgencyID.Value) AndAlso
+                                                                (Not ClinicID.HasValue OrElse a.ClinicID = ClinicID.Value))
+    End Function
+
+    Public Sub DeleteAppUserAppRoleClinicApprovals(AppUserAppRoleClinicApprovalIDs As List(Of Integer)) Implements ISecurityDataService.DeleteAppUserAppRoleClinicApprovals
+        AppUserAppRoleClinicApprovalIDs.ForEach(Sub(id) Table(Of AppUserAppRoleClinicApproval).Remove(id))
+    End Sub
+
+    Public Function GetAppRoletoStaffTrainingTypes() As List(Of AppRoletoStaffTrainingType) Implements ISecurityDataService.GetAppRoletoStaffTrainingTypes
+        Return Table(Of AppRoletoStaffTrainingType).All()
+    End Function
+
+    Public Function SaveAppRoletoStaffTrainingType(AppRoletoStaffTrainingType As AppRoletoStaffTrainingType) As Integer Implements ISecurityDataService.SaveAppRoletoStaffTrainingType
+        Return Table(Of AppRoletoStaffTrainingType).Save(AppRoletoStaffTrainingType)
+    End Function
+
+    Public Sub DeleteAppRoletoStaffTrainingType(ID As Integer) Implements ISecurityDataService.DeleteAppRoletoStaffTrainingType
+        Table(Of AppRoletoStaffTrainingType).Remove(ID)
+    End Sub
+
 End Class

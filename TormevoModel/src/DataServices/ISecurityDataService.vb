@@ -80,6 +80,24 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer))
 
+        ' ==r1==
+        ''' <summary>The role approvals waiting for a user, local agency or clinic (each filter left out when Nothing).</summary>
+        <OperationContract()>
+        Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinicApproval)
+
+        <OperationContract()>
+        Sub DeleteAppUserAppRoleClinicApprovals(AppUserAppRoleClinicApprovalIDs As List(Of Integer))
+
+        <OperationContract()>
+        Function GetAppRoletoStaffTrainingTypes() As List(Of AppRoletoStaffTrainingType)
+
+        ''' <summary>Stores the link of a role to a staff training type; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAppRoletoStaffTrainingType(AppRoletoStaffTrainingType As AppRoletoStaffTrainingType) As Integer
+
+        <OperationContract()>
+        Sub DeleteAppRoletoStaffTrainingType(ID As Integer)
+
     End Interface
 
 End Namespace

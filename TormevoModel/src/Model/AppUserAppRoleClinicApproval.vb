@@ -16,6 +16,24 @@ Namespace Tormevo.Model
         Public Property LocalAgencyID As Integer
         Public Property StateAgencyID As Integer
 
+
+        Public Shared Function GetAppUserAppRoleClinicApprovalsByUserSystemID(AppUserID As Integer) As List(Of AppUserAppRoleClinicApproval)
+            Return DataServicesFactory.GetSecurityDataservice().GetAppUserAppRoleClinicApprovals(AppUserID, Nothing, Nothing)
+        End Function
+
+        Public Shared Function GetAppUserAppRoleClinicApprovalsByLocalAgency(LocalAgencyID As Integer) As List(Of AppUserAppRoleClinicApproval)
+            Return DataServicesFactory.GetSecurityDataservice().GetAppUserAppRoleClinicApprovals(Nothing, LocalAgencyID, Nothing)
+        End Function
+
+        Public Shared Function GetAppUserAppRoleClinicApprovalsByClinic(ClinicID As Integer) As List(Of AppUserAppRoleClinicApproval)
+            Return DataServicesFactory.GetSecurityDataservice().GetAppUserAppRoleClinicApprovals(Nothing, Nothing, ClinicID)
+        End Function
+
+        ''' <summary>Drops the approvals (once they are turned into assigned roles, or withdrawn).</summary>
+        Public Shared Sub DeleteAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval))
+            DataServicesFactory.GetSecurityDataservice().DeleteAppUserAppRoleClinicApprovals(Approvals.Select(Function(_A) _A.ID).ToList())
+        End Sub
+
     End Class
 
 End Namespace

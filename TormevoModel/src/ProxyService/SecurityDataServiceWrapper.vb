@@ -92,6 +92,27 @@ Namespace Tormevo.ProxyService
             Service.DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs)
         End Sub
 
+        ' ==r1==
+        Public Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.AppUserAppRoleClinicApproval) Implements Model.ISecurityDataService.GetAppUserAppRoleClinicApprovals
+            Return Service.GetAppUserAppRoleClinicApprovals(AppUserID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Sub DeleteAppUserAppRoleClinicApprovals(AppUserAppRoleClinicApprovalIDs As List(Of Integer)) Implements Model.ISecurityDataService.DeleteAppUserAppRoleClinicApprovals
+            Service.DeleteAppUserAppRoleClinicApprovals(AppUserAppRoleClinicApprovalIDs)
+        End Sub
+
+        Public Function GetAppRoletoStaffTrainingTypes() As List(Of Model.AppRoletoStaffTrainingType) Implements Model.ISecurityDataService.GetAppRoletoStaffTrainingTypes
+            Return Service.GetAppRoletoStaffTrainingTypes()
+        End Function
+
+        Public Function SaveAppRoletoStaffTrainingType(AppRoletoStaffTrainingType As Model.AppRoletoStaffTrainingType) As Integer Implements Model.ISecurityDataService.SaveAppRoletoStaffTrainingType
+            Return Service.SaveAppRoletoStaffTrainingType(AppRoletoStaffTrainingType)
+        End Function
+
+        Public Sub DeleteAppRoletoStaffTrainingType(ID As Integer) Implements Model.ISecurityDataService.DeleteAppRoletoStaffTrainingType
+            Service.DeleteAppRoletoStaffTrainingType(ID)
+        End Sub
+
     End Class
 
 End Namespace
