@@ -97,6 +97,13 @@ Namespace Tormevo.Model
             Save()
         End Sub
 
+        ''' <summary>Records the pregnancy outcome the child was linked to and stores the application.</summary>
+        Public Sub AddOrUpdatePregnancyOutcome(Outcome As PregnancyOutcome)
+            PregnancyOutcome = Outcome
+            PregnancyOutcomeID = If(Outcome Is Nothing, New Integer?, Outcome.ID)
+            Save()
+        End Sub
+
         ''' <summary>A child's birth measurements (length, weight): the pregnancy outcome the application holds.</summary>
         Public Function GetChildHealthSummary() As PregnancyOutcome
             Return PregnancyOutcome
