@@ -148,4 +148,10 @@ Public Class SecurityService
         Table(Of AppRoletoStaffTrainingType).Remove(ID)
     End Sub
 
+
+    ' ==r4==
+    Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser) Implements ISecurityDataService.GetAppUsersByAppPermission
+        Return Table(Of AppUser).Where(Function(u) GetAppPermissionsByAppUserID(u.ID).Any(Function(p) p.ID = AppPermissionID))
+    End Function
+
 End Class

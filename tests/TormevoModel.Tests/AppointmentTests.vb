@@ -49,6 +49,15 @@ Public Class AppointmentTests
         Assert.Equal("Jane", New ParentGuardianCareTaker With {.FirstName = "Jane"}.FirstNameMiddleInitial)
     End Sub
 
+    <Fact>
+    Public Sub SlotTemplateWithLinkedSlotsIsSavedAndListedOnlyAmongItsKind()
+        Dim numberTemplateID = m_Client.SaveSlotTemplate(93, "Numbers", True)
+        m_Client.SaveSlotTemplate(93, "Days", False)
+
+        Assert.Equal({numberTemplateID}, m_Client.NumberTemplateIDs(93))
+        Assert.Equal(1, m_Client.SlotTemplateSlotCount(numberTemplateID))
+    End Sub
+
 End Class
 
 ''' <summary>The appointment calls of the tests, made in the client's domain.</summary>
@@ -94,6 +103,24 @@ Public Class AppointmentClient
 
     Public Function FutureAppointmentIDs(FamilyID As Integer) As Integer()
         Return AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {FamilyID}).Select(Function(a) a.ID).ToArray()
+    End Function
+
+    ''' <summary>Saves a template with one 9:00-10:00 slot linked to an appointment type (links point back at their owners); returns its ID.</summary>
+    Public Function SaveSlotTemplate(ClinicID As Integer, Name As String, IsNumberTemplate As Boolean) As Integer
+        Dim template As New AppointmentSlotTemplate With {.Name = Name, .IsNumberTemplate = IsNumberTemplate, .Clinic = New Clinic With {.ID = ClinicID}}
+        Dim slot As New AppointmentSlotTemplateTimeSlot With {.AppointmentSlotTemplate = template, .StartTime = TimeSpan.FromHours(9), .EndTime = TimeSpan.FromHours(10)}
+        slot.AppointmentTypes = New List(Of AppointmentSlotTemplateTimeSlotAppointmentType) From {New AppointmentSlotTemplateTimeSlotAppointmentType With {.TimeSlot = slot, .AppointmentType = New AppointmentType With {.ID = 3}}}
+        template.TimeSlots = New List(Of AppointmentSlotTemplateTimeSlot) From {slot}
+        Assert.True(template.AddOrUpdateAppointmentSlotTemplate())
+        Return template.ID
+    End Function
+
+    Public Function NumberTemplateIDs(ClinicID As Integer) As Integer()
+        Return AppointmentModule.GetAllNumberBasedAppointmentTemplates(ClinicID).Select(Function(t) t.ID).ToArray()
+    End Function
+
+    Public Function SlotTemplateSlotCount(TemplateID As Integer) As Integer
+        Return AppointmentModule.GetAppointmentSlotTemplate(TemplateID).TimeSlots.Single().AppointmentTypes.Count
     End Function
 
 End Class

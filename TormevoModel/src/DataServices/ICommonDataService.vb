@@ -238,6 +238,69 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
+        ' ==r8==
+        ''' <summary>Adds the WIC task, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveWICTask(Task As WICTask) As Integer
+
+        ''' <summary>
+        ''' Gives the open tasks of that type (and of the vendor or customer service issue, when given)
+        ''' the closed status and today's completion date; returns how many.
+        ''' </summary>
+        <OperationContract()>
+        Function CloseWICTasks(VendorID As Integer?, CustomerServiceIssueID As Integer?, WICTaskTypeID As Integer, ClosedStatusID As Integer) As Integer
+
+        ' ==r4==
+        ''' <summary>The clinic's monitoring records.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of ClinicMonitoring)
+
+        ''' <summary>The local agency's monitoring records.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringsByLocalAgencyID(LocalAgencyID As Integer) As List(Of ClinicMonitoring)
+
+        <OperationContract()>
+        Function GetAllMonitoringFunctionalAreas() As List(Of MonitoringFunctionalArea)
+
+        ''' <summary>Stores the functional area and its task list (in place of the one it had); returns the area's ID.</summary>
+        <OperationContract()>
+        Function SaveMonitoringFunctionalArea(Area As MonitoringFunctionalArea, Tasks As List(Of ClinicMonitoringTask)) As Integer
+
+        ''' <summary>The task list of the functional area.</summary>
+        <OperationContract()>
+        Function GetClinicMonitoringTasksByFunctionalArea(MonitoringFunctionalAreaID As Integer) As List(Of ClinicMonitoringTask)
+
+        ''' <summary>Removes the functional area and its task list; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteMonitoringFunctionalArea(ID As Integer) As Boolean
+
+        <OperationContract()>
+        Function DeleteClinicMonitoringTask(ID As Integer) As Boolean
+
+        ''' <summary>The SWOT analysis of the monitoring; Nothing when none was written.</summary>
+        <OperationContract()>
+        Function GetLocalAgencyMonitoringSWOT(LocalAgencyMonitoringID As Integer) As LocalAgencyMonitoringSWOT
+
+        <OperationContract()>
+        Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer
+
+        ' ==r2==
+        ''' <summary>Saves the issue's assignment (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment
+
+        ''' <summary>Saves a reporter or subject of an issue and returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveCustomerServiceIssueParty(Party As CustomerServiceIssueParty) As CustomerServiceIssueParty
+
+
+        ''' <summary>The communication type of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCommunicationTypeByID(ID As Integer) As CommunicationType
+
+        <OperationContract()>
+        Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
+
     End Interface
 
 End Namespace

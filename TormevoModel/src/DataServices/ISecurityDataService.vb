@@ -98,6 +98,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAppRoletoStaffTrainingType(ID As Integer)
 
+        ' ==r4==
+        ''' <summary>The users whose active roles grant that permission.</summary>
+        <OperationContract()>
+        Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser)
+
     End Interface
 
 End Namespace

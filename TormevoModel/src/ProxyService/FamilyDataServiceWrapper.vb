@@ -197,6 +197,65 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertFamily(Alert)
         End Function
 
+        ' ==r4==
+        Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of Model.FoodPrescriptionDetail) Implements Model.IFamilyDataService.GetFoodPrescriptionDetails
+            Return Service.GetFoodPrescriptionDetails(FoodPrescriptionID)
+        End Function
+
+        Public Function GetCarePlanGoalAssigned(ID As Integer) As Model.CarePlanGoalAssigned Implements Model.IFamilyDataService.GetCarePlanGoalAssigned
+            Return Service.GetCarePlanGoalAssigned(ID)
+        End Function
+
+        Public Function GetCardIssuance(ID As Integer) As Model.CardIssuance Implements Model.IFamilyDataService.GetCardIssuance
+            Return Service.GetCardIssuance(ID)
+        End Function
+
+        Public Function GetBreastPumpIssuanceContact(ID As Integer) As Model.BreastPumpIssuanceContact Implements Model.IFamilyDataService.GetBreastPumpIssuanceContact
+            Return Service.GetBreastPumpIssuanceContact(ID)
+        End Function
+
+        Public Function GetNutritionEducationContactDetail(ID As Integer) As Model.NutritionEducationContactDetail Implements Model.IFamilyDataService.GetNutritionEducationContactDetail
+            Return Service.GetNutritionEducationContactDetail(ID)
+        End Function
+
+        Public Function GetReferralContactDetail(ID As Integer) As Model.ReferralContactDetail Implements Model.IFamilyDataService.GetReferralContactDetail
+            Return Service.GetReferralContactDetail(ID)
+        End Function
+
+        Public Function GetBreastFeedingPeerCounseling(ID As Integer) As Model.BreastFeedingPeerCounseling Implements Model.IFamilyDataService.GetBreastFeedingPeerCounseling
+            Return Service.GetBreastFeedingPeerCounseling(ID)
+        End Function
+
+        ' ==r2==
+        Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of Model.DuplicateIndividualLink) Implements Model.IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
+            Return Service.GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer Implements Model.IFamilyDataService.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID
+            Return Service.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID, ActiveOnly)
+        End Function
+
+        Public Function AddDuplicateIndividualLink(Link As Model.DuplicateIndividualLink) As Integer Implements Model.IFamilyDataService.AddDuplicateIndividualLink
+            Return Service.AddDuplicateIndividualLink(Link)
+        End Function
+
+        Public Sub UnlinkDuplicateIndividualLink(ID As Integer) Implements Model.IFamilyDataService.UnlinkDuplicateIndividualLink
+            Service.UnlinkDuplicateIndividualLink(ID)
+        End Sub
+
+
+        Public Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As Model.CallList.CallListStatus) As List(Of Model.CallList) Implements Model.IFamilyDataService.GetCallListsWithExtendedProperties
+            Return Service.GetCallListsWithExtendedProperties(ClinicID, FirstName, LastName, Status)
+        End Function
+
+        Public Sub NotifyCallListForAppointment(CallListID As Integer) Implements Model.IFamilyDataService.NotifyCallListForAppointment
+            Service.NotifyCallListForAppointment(CallListID)
+        End Sub
+
+        Public Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer) Implements Model.IFamilyDataService.RemoveFromCallList
+            Service.RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -113,6 +113,12 @@ Namespace Tormevo.ProxyService
             Service.DeleteAppRoletoStaffTrainingType(ID)
         End Sub
 
+
+        ' ==r4==
+        Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of Model.AppUser) Implements Model.ISecurityDataService.GetAppUsersByAppPermission
+            Return Service.GetAppUsersByAppPermission(AppPermissionID)
+        End Function
+
     End Class
 
 End Namespace
