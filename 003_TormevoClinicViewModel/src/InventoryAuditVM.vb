@@ -50,6 +50,28 @@ Public Class InventoryAuditVM
         End Set
     End Property
 
+    ''' <summary>Date of the first visit; a second visit needs it.</summary>
+    Public Property Date1 As Date?
+        Get
+            Return Base.Date1
+        End Get
+        Set(value As Date?)
+            Base.Date1 = value
+            RaisePropertyChanged("Date1")
+        End Set
+    End Property
+
+    ''' <summary>Date of the second visit.</summary>
+    Public Property Date2 As Date?
+        Get
+            Return Base.Date2
+        End Get
+        Set(value As Date?)
+            Base.Date2 = value
+            RaisePropertyChanged("Date2")
+        End Set
+    End Property
+
     Public Property CommentThreadID As Integer
         Get
             Return Base.CommentThreadID

@@ -12,6 +12,9 @@ Namespace Tormevo.Model
         Public Property InventoryAuditReports As List(Of InventoryAuditReport)
         Public Property CommentThreadID As Integer
         Public Property InvestigationID As Integer
+        ''' <summary>Dates of the first and second visits; empty until that visit is recorded.</summary>
+        Public Property Date1 As Date?
+        Public Property Date2 As Date?
 
         Public Shared Function GetInventoryAudit(InventoryAuditID As Integer) As InventoryAudit
             Return DataServicesFactory.GetInventoryDataService().GetInventoryAudit(InventoryAuditID)

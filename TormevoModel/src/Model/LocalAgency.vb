@@ -39,6 +39,11 @@ Namespace Tormevo.Model
             Return GetAllLocalAgencies().FirstOrDefault(Function(l) String.Equals(l.LocalAgencyName, Name, StringComparison.OrdinalIgnoreCase))
         End Function
 
+        ''' <summary>The alternate ID padded on the left with zeros, as the program site on checks and food instruments shows it.</summary>
+        Public Function GetAlternateIDByPadLeftZero() As String
+            Return If(AlternateId, String.Empty).PadLeft(3, "0"c)
+        End Function
+
         Public Shared Function GetLocalAgenciesByStateAgencyID(StateAgencyID As Integer) As List(Of LocalAgency)
             Return GetAllLocalAgencies().Where(Function(l) l.StateAgencyID = StateAgencyID).ToList()
         End Function
