@@ -590,4 +590,28 @@ Public Class FinanceService
         Return Table(Of LevelDescription).Save(Description)
     End Function
 
+    ' ==s6==
+    Public Function GetRebateContract(ID As Integer) As RebateContract Implements IFinanceDataService.GetRebateContract
+        Return Table(Of RebateContract).Find(ID)
+    End Function
+
+    Public Function GetRebateContracts(FormulaSupplierID As Integer?, StartDate As Date?, EndDate As Date?, IsForecastingModel As Boolean) As List(Of RebateContract) Implements IFinanceDataService.GetRebateContracts
+        Return Table(Of RebateContract).Where(Function(c) c.IsForecastingModel = IsForecastingModel AndAlso
+            (Not FormulaSupplierID.HasValue OrElse c.FormulaSupplierID = FormulaSupplierID.Value) AndAlso
+            (Not StartDate.HasValue OrElse c.ContractEndDate >= StartDate.Value) AndAlso
+            (Not EndDate.HasValue OrElse c.ContractStartDate <= EndDate.Value))
+    End Function
+
+    Public Function SaveRebateContract(Contract As RebateContract) As RebateContract Implements IFinanceDataService.SaveRebateContract
+        Return Table(Of RebateContract).Find(Table(Of RebateContract).Save(Contract))
+    End Function
+
+    Public Function GetRebateInvoices() As List(Of RebateInvoice) Implements IFinanceDataService.GetRebateInvoices
+        Dim invoices = Table(Of RebateInvoice).All()
+        For Each invoice In invoices
+            If invoice.StateAccountingPreTransactionID.HasValue Then invoice.StateAccountingPreTransaction = Table(Of StateAccountingPreTransaction).Find(invoice.StateAccountingPreTransactionID.Value)
+        Next
+        Return invoices
+    End Function
+
 End Class

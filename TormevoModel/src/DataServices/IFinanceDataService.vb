@@ -403,6 +403,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveLevelDescription(Description As LevelDescription) As Integer
 
+        ' ==s6==
+        ''' <summary>The rebate contract of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetRebateContract(ID As Integer) As RebateContract
+
+        ''' <summary>The contracts of the supplier (any when Nothing) that run on some day between StartDate and EndDate (open when Nothing), forecast ones or the others.</summary>
+        <OperationContract()>
+        Function GetRebateContracts(FormulaSupplierID As Integer?, StartDate As Date?, EndDate As Date?, IsForecastingModel As Boolean) As List(Of RebateContract)
+
+        ''' <summary>Stores the contract (new when its ID is 0) and returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveRebateContract(Contract As RebateContract) As RebateContract
+
+        ''' <summary>Every rebate invoice, with its pre-transaction.</summary>
+        <OperationContract()>
+        Function GetRebateInvoices() As List(Of RebateInvoice)
+
     End Interface
 
 End Namespace

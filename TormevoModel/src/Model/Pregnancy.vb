@@ -10,11 +10,11 @@ Namespace Tormevo.Model
         Public Property DeliveryDate As Date?
         Public Property WomanMedicalHealthConditions As List(Of WomanMedicalHealthCondition)
         Public Property WomanPregnancyInducedHealthConditions As List(Of WomanPregnancyInducedHealthCondition)
-        Public Property CigaretteLastTrimester As String
-        Public Property CigarettePostpartum As String
-        Public Property CigarettePrePregnancy As String
-        Public Property DrinksLastTrimester As String
-        Public Property DrinksPrePregnancy As String
+        Public Property CigaretteLastTrimester As Integer?
+        Public Property CigarettePostpartum As Integer?
+        Public Property CigarettePrePregnancy As Integer?
+        Public Property DrinksLastTrimester As Integer?
+        Public Property DrinksPrePregnancy As Integer?
         Public Property PrePregnancyWeight As Weight
         Public Property AgeAtConception As String
         Public Property Gravida As Integer?
@@ -30,5 +30,22 @@ Namespace Tormevo.Model
         Public Property OnlineApplicantStatusID As Integer?
         Public Property CurrentWeeksInGestation As Integer
         Public Property WeightAtDelivery As Weight
+
+        ''' <summary>Cigarettes a day, kept by the top of its band: 0, 1-10, 11-20, 21+.</summary>
+        Public Shared ReadOnly Property AvailableSmokingAmounts As IList(Of DictionaryEntry) = AmountBands()
+
+        ''' <summary>Drinks, kept by the top of its band like the cigarettes: 0, 1-10, 11-20, 21+.</summary>
+        Public Shared ReadOnly Property AvailableDrinkingAmounts As IList(Of DictionaryEntry) = AmountBands()
+
+        Private Shared Function AmountBands() As IList(Of DictionaryEntry)
+            Return New List(Of DictionaryEntry) From {New DictionaryEntry(0, "0"), New DictionaryEntry(10, "1-10"), New DictionaryEntry(20, "11-20"), New DictionaryEntry(21, "21+")}.AsReadOnly()
+        End Function
+
+        ''' <summary>Copies every value of the other pregnancy onto this one.</summary>
+        Public Sub CopyValues(Source As Pregnancy)
+            For Each [property] In GetType(Pregnancy).GetProperties().Where(Function(_P) _P.CanRead AndAlso _P.CanWrite)
+                [property].SetValue(Me, [property].GetValue(Source))
+            Next
+        End Sub
     End Class
 End Namespace

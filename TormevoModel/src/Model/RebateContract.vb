@@ -15,5 +15,25 @@ Namespace Tormevo.Model
         Public Property AccountNumber As String
         Public Property FormulaSupplier As FormulaSupplier
         Public Property FormulaSupplierID As Integer
+        ''' <summary>True for a contract kept for a forecast component's rebate contract change, not for invoicing.</summary>
+        Public Property IsForecastingModel As Boolean
+
+        Public Shared Function GetRebateContractbyId(ID As Integer) As RebateContract
+            Return DataServicesFactory.GetFinanceDataService().GetRebateContract(ID)
+        End Function
+
+        ''' <summary>The forecast contracts of the supplier (any when Nothing) running between the dates (open when Nothing).</summary>
+        Public Shared Function GetRebateContractsForForecastModeling(FormulaSupplierID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of RebateContract)
+            Return DataServicesFactory.GetFinanceDataService().GetRebateContracts(FormulaSupplierID, StartDate, EndDate, True)
+        End Function
+
+        ''' <summary>The invoicing (non-forecast) contracts of the supplier (any when Nothing) running between the dates (open when Nothing).</summary>
+        Public Shared Function GetRebateContractsForNormalNonForecastRelated(FormulaSupplierID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of RebateContract)
+            Return DataServicesFactory.GetFinanceDataService().GetRebateContracts(FormulaSupplierID, StartDate, EndDate, False)
+        End Function
+
+        Public Shared Function SaveOrUpdateRebateContract(Contract As RebateContract) As RebateContract
+            Return DataServicesFactory.GetFinanceDataService().SaveRebateContract(Contract)
+        End Function
     End Class
 End Namespace

@@ -446,6 +446,23 @@ Namespace Tormevo.ProxyService
             Return Service.SaveLevelDescription(Description)
         End Function
 
+        ' ==s6==
+        Public Function GetRebateContract(ID As Integer) As Model.RebateContract Implements Model.IFinanceDataService.GetRebateContract
+            Return Service.GetRebateContract(ID)
+        End Function
+
+        Public Function GetRebateContracts(FormulaSupplierID As Integer?, StartDate As Date?, EndDate As Date?, IsForecastingModel As Boolean) As List(Of Model.RebateContract) Implements Model.IFinanceDataService.GetRebateContracts
+            Return Service.GetRebateContracts(FormulaSupplierID, StartDate, EndDate, IsForecastingModel)
+        End Function
+
+        Public Function SaveRebateContract(Contract As Model.RebateContract) As Model.RebateContract Implements Model.IFinanceDataService.SaveRebateContract
+            Return Service.SaveRebateContract(Contract)
+        End Function
+
+        Public Function GetRebateInvoices() As List(Of Model.RebateInvoice) Implements Model.IFinanceDataService.GetRebateInvoices
+            Return Service.GetRebateInvoices()
+        End Function
+
     End Class
 
 End Namespace
