@@ -422,4 +422,30 @@ Public Class CommonService
         Return Table(Of CommunicationFunctionalArea).All()
     End Function
 
+    ' ==s6==
+    Public Function GetReports() As List(Of Reports) Implements ICommonDataService.GetReports
+        Dim reports = Table(Of Reports).All()
+        For Each report In reports
+            report.ReportType = Table(Of ReportType).Find(report.ReportTypeID)
+        Next
+        Return reports
+    End Function
+
+    Public Function SaveReports(Reports As List(Of Reports)) As Boolean Implements ICommonDataService.SaveReports
+        Reports.ForEach(Sub(r) Table(Of Reports).Save(r))
+        Return True
+    End Function
+
+    Public Function GetReportTypes() As List(Of ReportType) Implements ICommonDataService.GetReportTypes
+        Return Table(Of ReportType).All()
+    End Function
+
+    Public Function GetRegionalArea(ID As Integer) As RegionalArea Implements ICommonDataService.GetRegionalArea
+        Return Table(Of RegionalArea).Find(ID)
+    End Function
+
+    Public Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic) Implements ICommonDataService.GetRegionalAreaClinics
+        Return Table(Of RegionalAreaClinic).Where(Function(a) a.ClinicID = ClinicID)
+    End Function
+
 End Class

@@ -536,4 +536,17 @@ Public Class VendorService
         Table(Of PriceSurvey).Remove(ID)
     End Sub
 
+    ' ==s6==
+    Public Function GetPeerGroupCriteria() As List(Of PeerGroupCriteria) Implements IVendorDataService.GetPeerGroupCriteria
+        Return Table(Of PeerGroupCriteria).All()
+    End Function
+
+    Public Function GetActivePeerGroupCriteriaSetting(AsOf As Date) As PeerGroupCriteriaSetting Implements IVendorDataService.GetActivePeerGroupCriteriaSetting
+        Return Table(Of PeerGroupCriteriaSetting).Where(Function(s) s.EffectiveDate <= AsOf).OrderByDescending(Function(s) s.EffectiveDate).ThenByDescending(Function(s) s.ID).FirstOrDefault()
+    End Function
+
+    Public Function SavePeerGroupCriteriaSetting(Setting As PeerGroupCriteriaSetting) As Integer Implements IVendorDataService.SavePeerGroupCriteriaSetting
+        Return Table(Of PeerGroupCriteriaSetting).Save(Setting)
+    End Function
+
 End Class

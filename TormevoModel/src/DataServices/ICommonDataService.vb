@@ -301,6 +301,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
 
+        ' ==s6==
+        ''' <summary>Every report kept, with its report type.</summary>
+        <OperationContract()>
+        Function GetReports() As List(Of Reports)
+
+        ''' <summary>Stores every report of the list (new ones when their ID is 0).</summary>
+        <OperationContract()>
+        Function SaveReports(Reports As List(Of Reports)) As Boolean
+
+        <OperationContract()>
+        Function GetReportTypes() As List(Of ReportType)
+
+        ''' <summary>The regional area of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetRegionalArea(ID As Integer) As RegionalArea
+
+        ''' <summary>The clinic's regional area associations, past and present.</summary>
+        <OperationContract()>
+        Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic)
+
     End Interface
 
 End Namespace

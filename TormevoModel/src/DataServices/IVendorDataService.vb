@@ -336,6 +336,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeletePriceSurvey(ID As Integer)
 
+        ' ==s6==
+        ''' <summary>The criteria of every peer group.</summary>
+        <OperationContract()>
+        Function GetPeerGroupCriteria() As List(Of PeerGroupCriteria)
+
+        ''' <summary>The criteria settings in force on that day (the latest effective by then); Nothing when there are none.</summary>
+        <OperationContract()>
+        Function GetActivePeerGroupCriteriaSetting(AsOf As Date) As PeerGroupCriteriaSetting
+
+        ''' <summary>Stores the criteria settings (new when ID is 0); returns their ID.</summary>
+        <OperationContract()>
+        Function SavePeerGroupCriteriaSetting(Setting As PeerGroupCriteriaSetting) As Integer
+
     End Interface
 
 End Namespace

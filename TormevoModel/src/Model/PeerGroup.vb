@@ -27,6 +27,14 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().GetPeerGroup(ID)
         End Function
 
+        Public Shared Function GetCriteriaForAllPeerGroups() As List(Of PeerGroupCriteria)
+            Return DataServicesFactory.GetVendorDataservice().GetPeerGroupCriteria()
+        End Function
+
+        Public Shared Function GetActiveSettings() As PeerGroupCriteriaSetting
+            Return PeerGroupCriteriaSetting.GetActiveSettings()
+        End Function
+
         Public Sub DeletePeerGroup(Group As PeerGroup)
             DataServicesFactory.GetVendorDataservice().DeletePeerGroup(Group.ID)
         End Sub

@@ -3,6 +3,8 @@ Namespace Tormevo.Model
     ''' Peer Group Criteria record, as the view models read it.
     ''' </summary>
     Public Class PeerGroupCriteria
+        Inherits ModelBase
+
         Public Property SalesVolumeMinRange As Decimal
         Public Property SalesVolumeMaxRange As Decimal
         Public Property SNAPSalesMinRange As Decimal

@@ -31,5 +31,18 @@ Namespace Tormevo.Model
         Public Property Above50PercentPriority As Integer
         Public Property PreviouslyAuthorizedActive As Boolean
         Public Property PreviouslyAuthorizedPriority As Integer
+        Public Property NumberOfFulltimeEmployeesActive As Boolean
+        Public Property NumberOfParttimeEmployeesActive As Boolean
+        ''' <summary>The day the settings were saved; the latest ones effective by today are in force.</summary>
+        Public Property EffectiveDate As Date
+
+        ''' <summary>The settings in force today; new (every criterion off) when none were ever saved.</summary>
+        Public Shared Function GetActiveSettings() As PeerGroupCriteriaSetting
+            Return If(DataServicesFactory.GetVendorDataservice().GetActivePeerGroupCriteriaSetting(TormevoDate.Today), New PeerGroupCriteriaSetting())
+        End Function
+
+        Public Sub Save()
+            ID = DataServicesFactory.GetVendorDataservice().SavePeerGroupCriteriaSetting(Me)
+        End Sub
     End Class
 End Namespace

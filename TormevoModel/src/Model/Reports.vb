@@ -21,5 +21,27 @@ Namespace Tormevo.Model
         Public Property Description As String
         Public Property ReportType As ReportType
         Public Property HasPermission As Boolean
+
+        Public Shared Function GetAllReports() As List(Of Reports)
+            Return DataServicesFactory.GetCommonDataservice().GetReports()
+        End Function
+
+        ''' <summary>The reports published on the report server, the ones the maintenance screen keeps.</summary>
+        Public Shared Function GetAllServerReports() As List(Of Reports)
+            Return GetAllReports().Where(Function(r) r.IsOnReportServer).ToList()
+        End Function
+
+        ''' <summary>The report of that name (case ignored); Nothing when there is none.</summary>
+        Public Shared Function GetReportByName(Name As String) As Reports
+            Return GetAllReports().FirstOrDefault(Function(r) String.Equals(r.Name, Name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Public Shared Function AddOrUpdateReports(ReportList As List(Of Reports)) As Boolean
+            Return DataServicesFactory.GetCommonDataservice().SaveReports(ReportList)
+        End Function
+
+        Public Shared Function GetAllReportTypes() As List(Of ReportType)
+            Return DataServicesFactory.GetCommonDataservice().GetReportTypes()
+        End Function
     End Class
 End Namespace

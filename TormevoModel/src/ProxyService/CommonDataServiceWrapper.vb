@@ -334,6 +334,27 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllCommunicationFunctionalAreas()
         End Function
 
+        ' ==s6==
+        Public Function GetReports() As List(Of Model.Reports) Implements Model.ICommonDataService.GetReports
+            Return Service.GetReports()
+        End Function
+
+        Public Function SaveReports(Reports As List(Of Model.Reports)) As Boolean Implements Model.ICommonDataService.SaveReports
+            Return Service.SaveReports(Reports)
+        End Function
+
+        Public Function GetReportTypes() As List(Of Model.ReportType) Implements Model.ICommonDataService.GetReportTypes
+            Return Service.GetReportTypes()
+        End Function
+
+        Public Function GetRegionalArea(ID As Integer) As Model.RegionalArea Implements Model.ICommonDataService.GetRegionalArea
+            Return Service.GetRegionalArea(ID)
+        End Function
+
+        Public Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of Model.RegionalAreaClinic) Implements Model.ICommonDataService.GetRegionalAreaClinics
+            Return Service.GetRegionalAreaClinics(ClinicID)
+        End Function
+
     End Class
 
 End Namespace

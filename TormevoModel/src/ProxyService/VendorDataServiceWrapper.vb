@@ -400,6 +400,19 @@ Namespace Tormevo.ProxyService
             Service.DeletePriceSurvey(ID)
         End Sub
 
+        ' ==s6==
+        Public Function GetPeerGroupCriteria() As List(Of Model.PeerGroupCriteria) Implements Model.IVendorDataService.GetPeerGroupCriteria
+            Return Service.GetPeerGroupCriteria()
+        End Function
+
+        Public Function GetActivePeerGroupCriteriaSetting(AsOf As Date) As Model.PeerGroupCriteriaSetting Implements Model.IVendorDataService.GetActivePeerGroupCriteriaSetting
+            Return Service.GetActivePeerGroupCriteriaSetting(AsOf)
+        End Function
+
+        Public Function SavePeerGroupCriteriaSetting(Setting As Model.PeerGroupCriteriaSetting) As Integer Implements Model.IVendorDataService.SavePeerGroupCriteriaSetting
+            Return Service.SavePeerGroupCriteriaSetting(Setting)
+        End Function
+
     End Class
 
 End Namespace
