@@ -814,7 +814,7 @@ Partial Public Class VendorPriceSurvey
     ''' Starts out very similar to IA RulesAndIneligibleRulesRules
     ''' </summary>
     ''' <remarks></remarks>
-    Private Shared Function ConvertModelListForTreeView(ByVal VendorModelsList As List(Of VendorSearchResult)) As ObservableCollection(Of VendorCascadeGeographicArea)
+    Private Shared Function ConvertModelListForTreeView(ByVal VendorModelsList As List(Of Model.VendorSearchResult)) As ObservableCollection(Of VendorCascadeGeographicArea)
 
         ' One area node is built per distinct GeographicAreaID, in the order each ID first
         ' appears. An empty vendor list gives an empty collection.

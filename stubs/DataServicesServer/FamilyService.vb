@@ -296,4 +296,33 @@ Public Class FamilyService
         entry.LastModifiedDate = Date.Now
     End Sub
 
+    ' ==s8==
+    Public Function GetWaitListCriteriaSetting(ID As Integer) As WaitListCriteriaSetting Implements IFamilyDataService.GetWaitListCriteriaSetting
+        Return Table(Of WaitListCriteriaSetting).Find(ID)
+    End Function
+
+    Public Function GetCurrentWaitListCriteriaSetting() As WaitListCriteriaSetting Implements IFamilyDataService.GetCurrentWaitListCriteriaSetting
+        Return Table(Of WaitListCriteriaSetting).All().OrderBy(Function(s) s.ID).LastOrDefault()
+    End Function
+
+    Public Function GetWaitListCriteria(ID As Integer) As WaitListCriteria Implements IFamilyDataService.GetWaitListCriteria
+        Return Table(Of WaitListCriteria).Find(ID)
+    End Function
+
+    Public Function GetWaitListCriterias(IncludeInactive As Boolean) As List(Of WaitListCriteria) Implements IFamilyDataService.GetWaitListCriterias
+        Return Table(Of WaitListCriteria).Where(Function(c) IncludeInactive OrElse c.IsActive)
+    End Function
+
+    Public Function SaveWaitListCriteria(Criteria As WaitListCriteria) As Integer Implements IFamilyDataService.SaveWaitListCriteria
+        Return Table(Of WaitListCriteria).Save(Criteria)
+    End Function
+
+    Public Function DeleteWaitListCriteria(ID As Integer) As Boolean Implements IFamilyDataService.DeleteWaitListCriteria
+        Dim criteria = Table(Of WaitListCriteria).Find(ID)
+        If criteria Is Nothing Then Return False
+        criteria.IsActive = False
+        Table(Of WaitListCriteria).Save(criteria)
+        Return True
+    End Function
+
 End Class

@@ -536,4 +536,9 @@ Public Class VendorService
         Table(Of PriceSurvey).Remove(ID)
     End Sub
 
+    ' ==s8==
+    Public Function GetVendorCommunicationTemplates() As List(Of VendorCommunicationTemplate) Implements IVendorDataService.GetVendorCommunicationTemplates
+        Return Table(Of VendorCommunicationTemplate).All()
+    End Function
+
 End Class

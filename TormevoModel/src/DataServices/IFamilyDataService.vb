@@ -215,6 +215,29 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
 
+        ' ==s8==
+        <OperationContract()>
+        Function GetWaitListCriteriaSetting(ID As Integer) As WaitListCriteriaSetting
+
+        ''' <summary>The latest wait list criteria setting; Nothing when none is stored.</summary>
+        <OperationContract()>
+        Function GetCurrentWaitListCriteriaSetting() As WaitListCriteriaSetting
+
+        <OperationContract()>
+        Function GetWaitListCriteria(ID As Integer) As WaitListCriteria
+
+        ''' <summary>The wait list criteria; the inactive ones only with IncludeInactive.</summary>
+        <OperationContract()>
+        Function GetWaitListCriterias(IncludeInactive As Boolean) As List(Of WaitListCriteria)
+
+        ''' <summary>Stores the criteria (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveWaitListCriteria(Criteria As WaitListCriteria) As Integer
+
+        ''' <summary>Marks the criteria inactive; False when there is none of that ID.</summary>
+        <OperationContract()>
+        Function DeleteWaitListCriteria(ID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -336,6 +336,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeletePriceSurvey(ID As Integer)
 
+        ' ==s8==
+        <OperationContract()>
+        Function GetVendorCommunicationTemplates() As List(Of VendorCommunicationTemplate)
+
     End Interface
 
 End Namespace

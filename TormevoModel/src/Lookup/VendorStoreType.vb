@@ -4,5 +4,6 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class VendorStoreType
         Inherits LookupBase
+        Public Property TIPCode As String
     End Class
 End Namespace

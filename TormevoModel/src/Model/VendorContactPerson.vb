@@ -22,5 +22,6 @@ Namespace Tormevo.Model
         Public Property IsNew As Boolean
         ''' <summary>Tells unsaved contacts apart while they have no ID.</summary>
         Public Property TempIDForNew As Guid
+        Public Property VendorParentID As Integer?
     End Class
 End Namespace

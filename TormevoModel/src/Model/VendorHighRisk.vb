@@ -7,5 +7,8 @@ Namespace Tormevo.Model
 
         Public Property ExpirationDate As Date
         Public Property AssignmentComment As String
+        Public Property VendorID As Integer
+        Public Property EffectiveDate As Date
+        Public Property RemovalComment As String
     End Class
 End Namespace

@@ -6,5 +6,6 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Details As String
+        Public Property Selected As Boolean
     End Class
 End Namespace

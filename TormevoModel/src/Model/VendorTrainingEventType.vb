@@ -20,5 +20,6 @@ Namespace Tormevo.Model
         Public Property IsNonWic As Boolean
         Public Property IsSystemDefined As Boolean
         Public Property IsNutritionEducationSubType As Boolean
+        Public Property IsEnabled As Boolean
     End Class
 End Namespace

@@ -13,5 +13,7 @@ Namespace Tormevo.Model
         Public Property VendorID As Integer
         Public Property IsAssessed As Boolean
         Public Property OverrideByUserId As Integer
+        Public Property [Date] As Date
+        Public Property InvestigationID As Integer?
     End Class
 End Namespace

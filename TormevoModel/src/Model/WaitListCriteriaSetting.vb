@@ -15,5 +15,13 @@ Namespace Tormevo.Model
         Public Property HighRiskPriority As Integer?
         Public Property RiskScorePriority As Integer?
         Public Property AgePriority As Integer?
+
+        Public Shared Function GetCurrentWaitListCriteriaSetting() As WaitListCriteriaSetting
+            Return DataServicesFactory.GetFamilyDataservice().GetCurrentWaitListCriteriaSetting()
+        End Function
+
+        Public Shared Function GetWaitListCriteriaSettingByID(ID As Integer) As WaitListCriteriaSetting
+            Return DataServicesFactory.GetFamilyDataservice().GetWaitListCriteriaSetting(ID)
+        End Function
     End Class
 End Namespace

@@ -4,5 +4,6 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class WomanMedicalHealthCondition
         Public Property HealthCondition As Lookup.HealthCondition
+        Public Property CommentThreadID As Integer?
     End Class
 End Namespace

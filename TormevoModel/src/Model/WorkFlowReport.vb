@@ -10,5 +10,8 @@ Namespace Tormevo.Model
         Public Property StartTime As DateTime
         Public Property TotalWaitTime As DateTime
         Public Property TotalServiceTime As DateTime
+        Public Property AppointmentTypeID As Integer
+        Public Property CheckInDateTime As Date
+        Public Property CheckOutDateTime As Date?
     End Class
 End Namespace

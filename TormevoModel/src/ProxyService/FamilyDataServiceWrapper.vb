@@ -256,6 +256,31 @@ Namespace Tormevo.ProxyService
             Service.RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
         End Sub
 
+        ' ==s8==
+        Public Function GetWaitListCriteriaSetting(ID As Integer) As Model.WaitListCriteriaSetting Implements Model.IFamilyDataService.GetWaitListCriteriaSetting
+            Return Service.GetWaitListCriteriaSetting(ID)
+        End Function
+
+        Public Function GetCurrentWaitListCriteriaSetting() As Model.WaitListCriteriaSetting Implements Model.IFamilyDataService.GetCurrentWaitListCriteriaSetting
+            Return Service.GetCurrentWaitListCriteriaSetting()
+        End Function
+
+        Public Function GetWaitListCriteria(ID As Integer) As Model.WaitListCriteria Implements Model.IFamilyDataService.GetWaitListCriteria
+            Return Service.GetWaitListCriteria(ID)
+        End Function
+
+        Public Function GetWaitListCriterias(IncludeInactive As Boolean) As List(Of Model.WaitListCriteria) Implements Model.IFamilyDataService.GetWaitListCriterias
+            Return Service.GetWaitListCriterias(IncludeInactive)
+        End Function
+
+        Public Function SaveWaitListCriteria(Criteria As Model.WaitListCriteria) As Integer Implements Model.IFamilyDataService.SaveWaitListCriteria
+            Return Service.SaveWaitListCriteria(Criteria)
+        End Function
+
+        Public Function DeleteWaitListCriteria(ID As Integer) As Boolean Implements Model.IFamilyDataService.DeleteWaitListCriteria
+            Return Service.DeleteWaitListCriteria(ID)
+        End Function
+
     End Class
 
 End Namespace

@@ -400,6 +400,11 @@ Namespace Tormevo.ProxyService
             Service.DeletePriceSurvey(ID)
         End Sub
 
+        ' ==s8==
+        Public Function GetVendorCommunicationTemplates() As List(Of Model.VendorCommunicationTemplate) Implements Model.IVendorDataService.GetVendorCommunicationTemplates
+            Return Service.GetVendorCommunicationTemplates()
+        End Function
+
     End Class
 
 End Namespace
