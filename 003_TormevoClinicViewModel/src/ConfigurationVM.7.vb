@@ -208,7 +208,7 @@ Partial Public Class ConfigurationVM
     ''' <summary>
     ''' Gets the Vendor High Risk Reasons.
     ''' </summary>
-    Public Shared ReadOnly Property VendorHighRiskReasons As IList(Of VendorHighRiskReason)
+    Public Shared ReadOnly Property VendorHighRiskReasons As IList(Of Lookup.VendorHighRiskReason)
         Get
             ' The cache for this property is the field m_HighRiskReasons, not a field named after
             ' the property. Code that clears or preloads this list must use that field.

@@ -392,7 +392,7 @@ Public Class HighRiskIndication
 
     Private Sub CheckForCurrentHighRiskStatus(VendorID As Integer)
         Dim mVendorHighRisks As List(Of VendorHighRisk)
-        Dim mVendorHighRiskReasons As List(Of VendorHighRiskReason)
+        Dim mVendorHighRiskReasons As List(Of Model.VendorHighRiskReason)
         mVendorHighRisks = VendorHighRisk.GetCurrentHighRisksByVendor(VendorID)
         If Not IsNothing(mVendorHighRisks) AndAlso mVendorHighRisks.Count > 0 Then
             ' Only the first current high risk record is loaded. Saving then updates that
@@ -403,9 +403,9 @@ Public Class HighRiskIndication
             HighRiskExpirationDate = m_VendorHighRisk.ExpirationDate
             Comments = m_VendorHighRisk.AssignmentComment
 
-            mVendorHighRiskReasons = VendorHighRiskReason.GetHighRiskReasonsByHighRiskID(m_VendorHighRisk.ID)
+            mVendorHighRiskReasons = Model.VendorHighRiskReason.GetHighRiskReasonsByHighRiskID(m_VendorHighRisk.ID)
 
-            For Each r As VendorHighRiskReason In mVendorHighRiskReasons
+            For Each r As Model.VendorHighRiskReason In mVendorHighRiskReasons
                 For n As Integer = 0 To m_SourceHighRiskReason.Count - 1
                     If CType(m_SourceHighRiskReason(n), Tormevo.Model.Lookup.VendorHighRiskReason).ID = r.lkVendorHighRiskReasonID Then
                         m_DestinationHighRiskReason.Add(m_SourceHighRiskReason(n))

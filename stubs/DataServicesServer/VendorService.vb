@@ -541,4 +541,28 @@ Public Class VendorService
         Return Table(Of VendorCommunicationTemplate).All()
     End Function
 
+    Public Function SaveVendorHighRisk(HighRisk As VendorHighRisk) As VendorHighRisk Implements IVendorDataService.SaveVendorHighRisk
+        Table(Of VendorHighRisk).Save(HighRisk)
+        Return HighRisk
+    End Function
+
+    Public Function GetVendorHighRisksByVendor(VendorID As Integer) As List(Of VendorHighRisk) Implements IVendorDataService.GetVendorHighRisksByVendor
+        Return Table(Of VendorHighRisk).Where(Function(h) h.VendorID = VendorID)
+    End Function
+
+    Public Function SaveVendorHighRiskReasons(Reasons As List(Of VendorHighRiskReason)) As List(Of VendorHighRiskReason) Implements IVendorDataService.SaveVendorHighRiskReasons
+        SyncLock GetType(VendorHighRiskReason)
+            Dim highRiskIDs = Reasons.Select(Function(r) r.VendorHighRiskID).Distinct().ToList()
+            For Each old In Table(Of VendorHighRiskReason).Where(Function(r) highRiskIDs.Contains(r.VendorHighRiskID))
+                Table(Of VendorHighRiskReason).Remove(old.ID)
+            Next
+            Reasons.ForEach(Sub(r) Table(Of VendorHighRiskReason).Save(r))
+        End SyncLock
+        Return Reasons
+    End Function
+
+    Public Function GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID As Integer) As List(Of VendorHighRiskReason) Implements IVendorDataService.GetVendorHighRiskReasonsByHighRisk
+        Return Table(Of VendorHighRiskReason).Where(Function(r) r.VendorHighRiskID = VendorHighRiskID)
+    End Function
+
 End Class

@@ -340,6 +340,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorCommunicationTemplates() As List(Of VendorCommunicationTemplate)
 
+        ''' <summary>Stores the high risk record (new when its ID is 0) and returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveVendorHighRisk(HighRisk As VendorHighRisk) As VendorHighRisk
+
+        ''' <summary>All high risk records of the vendor, ended ones included.</summary>
+        <OperationContract()>
+        Function GetVendorHighRisksByVendor(VendorID As Integer) As List(Of VendorHighRisk)
+
+        ''' <summary>Makes these the reasons of their high risk records (earlier reasons of those records are dropped) and returns them as stored.</summary>
+        <OperationContract()>
+        Function SaveVendorHighRiskReasons(Reasons As List(Of VendorHighRiskReason)) As List(Of VendorHighRiskReason)
+
+        <OperationContract()>
+        Function GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID As Integer) As List(Of VendorHighRiskReason)
+
     End Interface
 
 End Namespace

@@ -27,5 +27,15 @@ Namespace Tormevo.Model
         Public Shared Function LoadWoman(IndividualID As Integer) As Woman
             Return TryCast(Family.GetIndividual(IndividualID), Woman)
         End Function
+
+        ''' <summary>The woman's pregnancies as stored; an empty list when she has none or is not found.</summary>
+        Public Shared Function GetAllPregnancies(IndividualID As Integer) As List(Of Pregnancy)
+            Return If(LoadWoman(IndividualID)?.Pregnancies, New List(Of Pregnancy))
+        End Function
+
+        ''' <summary>All her pregnancies, past and current, as stored.</summary>
+        Public Function GetPregnancyHistory() As List(Of Pregnancy)
+            Return GetAllPregnancies(ID)
+        End Function
     End Class
 End Namespace

@@ -405,6 +405,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorCommunicationTemplates()
         End Function
 
+        Public Function SaveVendorHighRisk(HighRisk As Model.VendorHighRisk) As Model.VendorHighRisk Implements Model.IVendorDataService.SaveVendorHighRisk
+            Return Service.SaveVendorHighRisk(HighRisk)
+        End Function
+
+        Public Function GetVendorHighRisksByVendor(VendorID As Integer) As List(Of Model.VendorHighRisk) Implements Model.IVendorDataService.GetVendorHighRisksByVendor
+            Return Service.GetVendorHighRisksByVendor(VendorID)
+        End Function
+
+        Public Function SaveVendorHighRiskReasons(Reasons As List(Of Model.VendorHighRiskReason)) As List(Of Model.VendorHighRiskReason) Implements Model.IVendorDataService.SaveVendorHighRiskReasons
+            Return Service.SaveVendorHighRiskReasons(Reasons)
+        End Function
+
+        Public Function GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID As Integer) As List(Of Model.VendorHighRiskReason) Implements Model.IVendorDataService.GetVendorHighRiskReasonsByHighRisk
+            Return Service.GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID)
+        End Function
+
     End Class
 
 End Namespace
