@@ -358,4 +358,23 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
     End Sub
 #End Region
 
+#Region "Error summary"
+    ''' <summary>
+    ''' Published (with True) by the search panels of a calendar screen after they add or clear a
+    ''' validation error, so the screen's error summary, which includes the panels' errors, is
+    ''' read again.
+    ''' </summary>
+    Public Class UpdateErrorSummary
+        Inherits Microsoft.Practices.Composite.Presentation.Events.CompositePresentationEvent(Of Boolean)
+    End Class
+
+    ''' <summary>
+    ''' Re-reads the error summary; an open summary closes once no errors are left.
+    ''' </summary>
+    Protected Overridable Sub OnUpdateErrorSummary(Value As Boolean)
+        If ValidationErrors.Count = 0 AndAlso IsValidationErrorSummaryVisible Then IsValidationErrorSummaryVisible = False
+        RaisePropertyChanged("ValidationErrorSummary", "ValidationErrors", "ErrorMessages", "WarningMessages", "InformationalMessages", "IsErrorsSeperatorVisible", "IsInformationSeperatorVisible")
+    End Sub
+#End Region
+
 End Class
