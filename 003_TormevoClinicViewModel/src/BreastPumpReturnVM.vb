@@ -412,11 +412,11 @@ Public Class BreastPumpReturnVM
        End Sub
 
        Private Sub OnReturnAgreement(NavigateTo As Object)
-           Dim _type As New CommunicationType
+           Dim _type As New Model.CommunicationType
            Dim _template As New CommunicationTemplate
            Dim _content As New List(Of CommunicationTemplateContent)
 
-           _type = CommunicationType.GetCommunicationTypeByID(CommunicationType.Types.BreastPumpReturnAgreement)
+           _type = Model.CommunicationType.GetCommunicationTypeByID(CommunicationType.Types.BreastPumpReturnAgreement)
            Dim _templateID As Integer
            Dim _temps As List(Of CommunicationTemplate) = CommunicationTemplate.GetCommunicationTemplatesByTemplateEnumID(CommTemplateEnum.BreastPumpReturnAgreement, _type.ID)
 

@@ -81,12 +81,12 @@ Public Class ManageCommunicationTemplates
 
         'set the template fields 
         Dim listOfAllTemplateFields As New List(Of CommunicationTemplateFields)
-        Dim lCurrentCommunicationType As New CommunicationType
+        Dim lCurrentCommunicationType As New Model.CommunicationType
         Dim lCommunicationFunctionalArea As New CommunicationFunctionalArea
         Dim lCommunicationFunctionalAreaToCommunicationTemplateFieldsList As New List(Of CommunicationFunctionalAreaToCommunicationTemplateFields)
         Dim lCommunicationTemplateFieldHeaderList As New List(Of CommunicationTemplateFieldHeader)
         listOfAllTemplateFields = CommunicationTemplateFields.GetCommunicationTemplateFields
-        lCurrentCommunicationType = CommunicationType.GetCommunicationTypeByID(m_CommunicationTemplate.CommunicationTypeID)
+        lCurrentCommunicationType = Model.CommunicationType.GetCommunicationTypeByID(m_CommunicationTemplate.CommunicationTypeID)
 
         lCommunicationFunctionalArea = CommunicationFunctionalArea.GetAllCommunicationFunctionalAreasByFunctionalAreaID(lCurrentCommunicationType.CommunicationFunctionalAreaID)
         lCommunicationFunctionalAreaToCommunicationTemplateFieldsList = CommunicationFunctionalAreaToCommunicationTemplateFields.GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(lCommunicationFunctionalArea.ID)
@@ -492,8 +492,8 @@ Public Class ManageCommunicationTemplates
 
     Private Sub OnPrintPreviewTemplate(ByVal param As Object)
         Dim TemplateString As String = Nothing
-        Dim lCurrentCommunicationType As New CommunicationType
-        lCurrentCommunicationType = CommunicationType.GetCommunicationTypeByID(m_CommunicationTemplate.CommunicationTypeID)
+        Dim lCurrentCommunicationType As New Model.CommunicationType
+        lCurrentCommunicationType = Model.CommunicationType.GetCommunicationTypeByID(m_CommunicationTemplate.CommunicationTypeID)
         Dim lCommunicationFunctionalArea As New CommunicationFunctionalArea
         lCommunicationFunctionalArea = CommunicationFunctionalArea.GetAllCommunicationFunctionalAreasByFunctionalAreaID(lCurrentCommunicationType.CommunicationFunctionalAreaID)
         Dim templateReader As New StringReader(TemplateString)

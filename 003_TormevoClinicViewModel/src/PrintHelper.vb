@@ -47,7 +47,7 @@ Public Class PrintHelper
   Public Shared Function GetPositionAndFormattingDataByInstrumentTypeAndFieldName(ByVal instrumentType As InstrumentType, ByVal fieldName As String) As PositionFormatData
 
     Dim instrumentTypeText As String = instrumentType.GetStringValue()
-    Dim checkPosition As Lookup.CheckPosition = (From item In Configuration.Current.CheckPositions
+    Dim checkPosition As Model.Lookup.CheckPosition = (From item In Configuration.Current.CheckPositions
                                                  Where item.Type = instrumentTypeText AndAlso String.Equals(item.Description, fieldName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault
 
     If checkPosition Is Nothing Then Throw New ArgumentException(String.Format("No matching position/format data was found for the specified instrument type ({0}) and field name ({1})", instrumentTypeText, fieldName), "fieldName")

@@ -1844,10 +1844,10 @@ Public Class ReferralContactVM
 
     End Sub
     Private Sub OnPrintReferralNotificationForm(ByVal NavigateTo As Object)
-        Dim CT As New CommunicationType
+        Dim CT As New Model.CommunicationType
         Dim TEMP As New CommunicationTemplate
         Dim CTCL As New List(Of CommunicationTemplateContent)
-        CT = CommunicationType.GetCommunicationTypeByID(15)
+        CT = Model.CommunicationType.GetCommunicationTypeByID(15)
         Dim TemplateEnumID As Integer
         Dim CTLIST As List(Of CommunicationTemplate) = CommunicationTemplate.GetCommunicationTemplatesByTemplateEnumID(35, CT.ID) '35 is the templateenumid for Referral
 

@@ -133,8 +133,8 @@ Public Class SendEmailPopup
 #Region " Private Functions "
 
     Private Sub Initialize()
-        Dim _arr As New CommunicationType
-        _arr = CommunicationType.GetCommunicationTypeByID(m_Queue.CommunicationTypeID)
+        Dim _arr As New Model.CommunicationType
+        _arr = Model.CommunicationType.GetCommunicationTypeByID(m_Queue.CommunicationTypeID)
         Dim _arr2 As New CommunicationFunctionalArea
         _arr2 = CommunicationFunctionalArea.GetAllCommunicationFunctionalAreasByFunctionalAreaID(_arr.CommunicationFunctionalAreaID)
         ' Finance, Food and Vendor share the family merge. Any other area name leaves

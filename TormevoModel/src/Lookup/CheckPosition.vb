@@ -8,9 +8,9 @@ Namespace Tormevo.Model.Lookup
 
         Public Property Description As String
         Public Property FontSize As Integer?
-        Public Property IsFixedWidth As Boolean
-        Public Property MaxLength As Length
-        Public Property Pitch As Object
+        Public Property IsFixedWidth As Boolean?
+        Public Property MaxLength As Integer?
+        Public Property Pitch As Integer?
         Public Property [Type] As String
         Public Property Value As Decimal
         Public Property ctFontID As Integer?

@@ -9,7 +9,10 @@ Namespace Tormevo.Model
         Public Property ActualWeightGain As Object
         Public Property Contact As Object
         Public Property CurrentAnthropometricContact As Object
+        Public Property ExpectedWeightGain As Weight
         Public Property IncrementalWeightGain As Object
+        ''' <summary>The incremental gain is kept as a size; this says it was a loss.</summary>
+        Public Property IsIncrementalWeightGainNegative As Boolean
         Public Property PreviousChildAnthropometricContact As String
 
     End Class
