@@ -463,4 +463,22 @@ Public Class FoodService
         Return Table(Of FoodClassification).All()
     End Function
 
+    ' ==s2==
+    ''' <summary>The food instrument of the delayed-signature entry, as saved with it or by its ID.</summary>
+    Private Shared Function InstrumentOf(Entry As DelayedSignatureFoodInstrumentParticipation) As FoodInstrument
+        Return If(Entry.FoodInstrument, Table(Of FoodInstrument).Find(Entry.FoodInstrumentID))
+    End Function
+
+    Public Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipations
+        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).FamilyID = FamilyID)
+    End Function
+
+    Public Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByIndividualID
+        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing AndAlso e.DelayedSignatureParticipation.IndividualID = IndividualID)
+    End Function
+
+    Public Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByClinicID
+        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID = ClinicID)
+    End Function
+
 End Class

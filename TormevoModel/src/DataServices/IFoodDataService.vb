@@ -367,6 +367,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllFoodClassifications() As List(Of FoodClassification)
 
+        ' ==s2==
+        ''' <summary>The delayed-signature food instrument participations of the family's food instruments.</summary>
+        <OperationContract()>
+        Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+
+        ''' <summary>The delayed-signature food instrument participations whose participation is the individual's.</summary>
+        <OperationContract()>
+        Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+
+        ''' <summary>The delayed-signature food instrument participations of the clinic's food instruments.</summary>
+        <OperationContract()>
+        Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+
     End Interface
 
 End Namespace

@@ -11,6 +11,28 @@ Namespace Tormevo.Model
         Public Property FoodInstrumentID As Integer
         Public Property FoodInstrumentParticipation As Object
 
+        ''' <summary>The individual of the participation; 0 when the entry has none.</summary>
+        Public ReadOnly Property IndividualID As Integer
+            Get
+                Return If(DelayedSignatureParticipation Is Nothing, 0, DelayedSignatureParticipation.IndividualID)
+            End Get
+        End Property
+
+        ''' <summary>The entries of the family's food instruments still waiting for a signature.</summary>
+        Public Shared Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Return DataServicesFactory.GetFoodDataService().GetDelayedSignatureFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        ''' <summary>The entries whose participation is the individual's (a foster child is looked up this way).</summary>
+        Public Shared Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Return DataServicesFactory.GetFoodDataService().GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID)
+        End Function
+
+        ''' <summary>The entries of the clinic's food instruments still waiting for a signature.</summary>
+        Public Shared Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Return DataServicesFactory.GetFoodDataService().GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID)
+        End Function
+
     End Class
 
 End Namespace

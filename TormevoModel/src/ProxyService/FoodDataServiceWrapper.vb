@@ -419,6 +419,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodClassifications()
         End Function
 
+        ' ==s2==
+        Public Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of Model.DelayedSignatureFoodInstrumentParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFoodInstrumentParticipations
+            Return Service.GetDelayedSignatureFoodInstrumentParticipations(FamilyID)
+        End Function
+
+        Public Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of Model.DelayedSignatureFoodInstrumentParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByIndividualID
+            Return Service.GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID)
+        End Function
+
+        Public Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of Model.DelayedSignatureFoodInstrumentParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByClinicID
+            Return Service.GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID)
+        End Function
+
     End Class
 
 End Namespace
