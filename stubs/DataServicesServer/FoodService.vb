@@ -463,4 +463,41 @@ Public Class FoodService
         Return Table(Of FoodClassification).All()
     End Function
 
+    ' ==s7==
+
+    Public Function GetUpc(UPCID As Integer) As UPC Implements IFoodDataService.GetUpc
+        Return Table(Of UPC).Find(UPCID)
+    End Function
+
+    Public Function UPCPLUExist(Code As String) As Boolean Implements IFoodDataService.UPCPLUExist
+        Return Table(Of UPC).Where(Function(u) String.Equals(u.Code, Code, StringComparison.OrdinalIgnoreCase)).Any()
+    End Function
+
+    Public Function FindUpcs(Filter As UpcSearchFilter) As List(Of UPC) Implements IFoodDataService.FindUpcs
+        Dim has = Function(text As String, part As String) String.IsNullOrEmpty(part) OrElse (text IsNot Nothing AndAlso text.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
+        Return Table(Of UPC).Where(Function(u) has(u.Code, Filter.UPCCode) AndAlso has(u.Description, Filter.Description) _
+            AndAlso (Filter.FoodSubCategoryID = 0 OrElse u.FoodSubcategoryID = Filter.FoodSubCategoryID) _
+            AndAlso (Filter.FoodCategoryID = 0 OrElse (u.FoodSubcategory IsNot Nothing AndAlso u.FoodSubcategory.FoodCategoryID = Filter.FoodCategoryID)) _
+            AndAlso (Filter.ManufacturerID = 0 OrElse u.ManufacturerID = Filter.ManufacturerID) _
+            AndAlso (Filter.PricingTierID = 0 OrElse u.FoodSubcategoryPricingTierID = Filter.PricingTierID)).OrderBy(Function(u) u.Code).ToList()
+    End Function
+
+    Public Function UPCExistsInPriceSurvey(UPCID As Integer) As Boolean Implements IFoodDataService.UPCExistsInPriceSurvey
+        Dim upc As UPC = Table(Of UPC).Find(UPCID)
+        If upc Is Nothing Then Return False
+        Return Table(Of PriceSurvey).Where(Function(s) s.PriceSurveyUpcs IsNot Nothing AndAlso s.PriceSurveyUpcs.Any(Function(p) p.UpcCode = upc.Code)).Any()
+    End Function
+
+    Public Function GetUpcAuthorizations(UPCID As Integer) As List(Of UpcAuthorization) Implements IFoodDataService.GetUpcAuthorizations
+        Return Table(Of UpcAuthorization).Where(Function(a) a.Upc IsNot Nothing AndAlso a.Upc.ID = UPCID)
+    End Function
+
+    Public Function AddOrUpdateUpcAuthorization(Authorization As UpcAuthorization) As Integer Implements IFoodDataService.AddOrUpdateUpcAuthorization
+        Return Table(Of UpcAuthorization).Save(Authorization)
+    End Function
+
+    Public Function GetFoodSubcategoryPricingTier(ID As Integer) As FoodSubcategoryPricingTier Implements IFoodDataService.GetFoodSubcategoryPricingTier
+        Return Table(Of FoodSubcategoryPricingTier).Find(ID)
+    End Function
+
 End Class

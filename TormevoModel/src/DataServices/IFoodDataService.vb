@@ -367,6 +367,36 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllFoodClassifications() As List(Of FoodClassification)
 
+        ' ==s7==
+
+        ''' <summary>The UPC of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetUpc(UPCID As Integer) As UPC
+
+        ''' <summary>Whether a UPC or PLU with that code is stored.</summary>
+        <OperationContract()>
+        Function UPCPLUExist(Code As String) As Boolean
+
+        ''' <summary>The UPCs that match every field the filter sets (code and description by part), by code; paging is left to the caller.</summary>
+        <OperationContract()>
+        Function FindUpcs(Filter As UpcSearchFilter) As List(Of UPC)
+
+        ''' <summary>Whether any price survey lists the code of the UPC of that ID.</summary>
+        <OperationContract()>
+        Function UPCExistsInPriceSurvey(UPCID As Integer) As Boolean
+
+        ''' <summary>The approvals and denials of the UPC of that ID.</summary>
+        <OperationContract()>
+        Function GetUpcAuthorizations(UPCID As Integer) As List(Of UpcAuthorization)
+
+        ''' <summary>Adds the approval or denial, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateUpcAuthorization(Authorization As UpcAuthorization) As Integer
+
+        ''' <summary>The pricing tier of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFoodSubcategoryPricingTier(ID As Integer) As FoodSubcategoryPricingTier
+
     End Interface
 
 End Namespace

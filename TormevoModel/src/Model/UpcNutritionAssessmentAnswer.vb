@@ -4,5 +4,6 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class UpcNutritionAssessmentAnswer
         Public Property UpcNutritionAssessmentQuestionID As Integer
+        Public Property UPC As UPC
     End Class
 End Namespace

@@ -11,6 +11,6 @@ Namespace Tormevo.Model
         Public Property PricingTierID As Integer
         Public Property StartRow As Integer
         Public Property TakeRecordCount As Integer
-        Public Property SortFields As String
+        Public Property SortFields As List(Of SortDescription)
     End Class
 End Namespace

@@ -419,6 +419,36 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodClassifications()
         End Function
 
+        ' ==s7==
+
+        Public Function GetUpc(UPCID As Integer) As Model.UPC Implements Model.IFoodDataService.GetUpc
+            Return Service.GetUpc(UPCID)
+        End Function
+
+        Public Function UPCPLUExist(Code As String) As Boolean Implements Model.IFoodDataService.UPCPLUExist
+            Return Service.UPCPLUExist(Code)
+        End Function
+
+        Public Function FindUpcs(Filter As Model.UpcSearchFilter) As List(Of Model.UPC) Implements Model.IFoodDataService.FindUpcs
+            Return Service.FindUpcs(Filter)
+        End Function
+
+        Public Function UPCExistsInPriceSurvey(UPCID As Integer) As Boolean Implements Model.IFoodDataService.UPCExistsInPriceSurvey
+            Return Service.UPCExistsInPriceSurvey(UPCID)
+        End Function
+
+        Public Function GetUpcAuthorizations(UPCID As Integer) As List(Of Model.UpcAuthorization) Implements Model.IFoodDataService.GetUpcAuthorizations
+            Return Service.GetUpcAuthorizations(UPCID)
+        End Function
+
+        Public Function AddOrUpdateUpcAuthorization(Authorization As Model.UpcAuthorization) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcAuthorization
+            Return Service.AddOrUpdateUpcAuthorization(Authorization)
+        End Function
+
+        Public Function GetFoodSubcategoryPricingTier(ID As Integer) As Model.FoodSubcategoryPricingTier Implements Model.IFoodDataService.GetFoodSubcategoryPricingTier
+            Return Service.GetFoodSubcategoryPricingTier(ID)
+        End Function
+
     End Class
 
 End Namespace
