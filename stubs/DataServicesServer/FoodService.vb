@@ -500,4 +500,20 @@ Public Class FoodService
         Return Table(Of FoodSubcategoryPricingTier).Find(ID)
     End Function
 
+    Public Function GetAllUpcNutritionAssessmentQuestions() As List(Of UpcNutritionAssessmentQuestion) Implements IFoodDataService.GetAllUpcNutritionAssessmentQuestions
+        Return Table(Of UpcNutritionAssessmentQuestion).All()
+    End Function
+
+    Public Function AddOrUpdateUpcNutritionAssessmentQuestion(Question As UpcNutritionAssessmentQuestion) As Integer Implements IFoodDataService.AddOrUpdateUpcNutritionAssessmentQuestion
+        Return Table(Of UpcNutritionAssessmentQuestion).Save(Question)
+    End Function
+
+    Public Function GetUpcNutritionAssessmentAnswers(UPCID As Integer) As List(Of UpcNutritionAssessmentAnswer) Implements IFoodDataService.GetUpcNutritionAssessmentAnswers
+        Return Table(Of UpcNutritionAssessmentAnswer).Where(Function(a) a.UPC IsNot Nothing AndAlso a.UPC.ID = UPCID)
+    End Function
+
+    Public Function AddOrUpdateUpcNutritionAssessmentAnswer(Answer As UpcNutritionAssessmentAnswer) As Integer Implements IFoodDataService.AddOrUpdateUpcNutritionAssessmentAnswer
+        Return Table(Of UpcNutritionAssessmentAnswer).Save(Answer)
+    End Function
+
 End Class

@@ -397,6 +397,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFoodSubcategoryPricingTier(ID As Integer) As FoodSubcategoryPricingTier
 
+        ''' <summary>Every UPC nutrition assessment question.</summary>
+        <OperationContract()>
+        Function GetAllUpcNutritionAssessmentQuestions() As List(Of UpcNutritionAssessmentQuestion)
+
+        ''' <summary>Adds the question, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateUpcNutritionAssessmentQuestion(Question As UpcNutritionAssessmentQuestion) As Integer
+
+        ''' <summary>The nutrition assessment answers stored for the UPC of that ID.</summary>
+        <OperationContract()>
+        Function GetUpcNutritionAssessmentAnswers(UPCID As Integer) As List(Of UpcNutritionAssessmentAnswer)
+
+        ''' <summary>Adds the answer, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateUpcNutritionAssessmentAnswer(Answer As UpcNutritionAssessmentAnswer) As Integer
+
     End Interface
 
 End Namespace

@@ -125,5 +125,30 @@ Namespace Tormevo.Model
             Authorization.ID = DataServicesFactory.GetFoodDataService().AddOrUpdateUpcAuthorization(Authorization)
             Return Authorization.ID > 0
         End Function
+
+        ''' <summary>Every nutrition assessment question, active or not.</summary>
+        Public Shared Function GetAllNutritionAssessmentQuestions() As List(Of UpcNutritionAssessmentQuestion)
+            Return DataServicesFactory.GetFoodDataService().GetAllUpcNutritionAssessmentQuestions()
+        End Function
+
+        ''' <summary>The active questions of this UPC's food category, in their sort order.</summary>
+        Public Function GetNutritionAssessmentQuestions() As List(Of UpcNutritionAssessmentQuestion)
+            Dim categoryID As Integer = If(FoodSubcategory Is Nothing, 0, FoodSubcategory.FoodCategoryID)
+            Return GetAllNutritionAssessmentQuestions().Where(Function(q) q.IsActive AndAlso q.FoodCategoryID = categoryID).OrderBy(Function(q) q.SortOrder).ToList()
+        End Function
+
+        ''' <summary>The answers stored for this UPC.</summary>
+        Public Function GetNutritionAssessmentAnswers() As List(Of UpcNutritionAssessmentAnswer)
+            Return DataServicesFactory.GetFoodDataService().GetUpcNutritionAssessmentAnswers(ID)
+        End Function
+
+        ''' <summary>Stores each answer against its UPC; new ones take the IDs the store gives them.</summary>
+        Public Shared Function AddOrUpdateNutritionAssessmentAnswers(Answers As IEnumerable(Of UpcNutritionAssessmentAnswer)) As Boolean
+            For Each answer In Answers
+                answer.ID = DataServicesFactory.GetFoodDataService().AddOrUpdateUpcNutritionAssessmentAnswer(answer)
+                If answer.ID <= 0 Then Return False
+            Next
+            Return True
+        End Function
     End Class
 End Namespace

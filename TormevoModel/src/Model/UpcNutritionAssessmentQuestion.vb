@@ -12,5 +12,16 @@ Namespace Tormevo.Model
         Public Property SortOrder As Integer
         Public Property IsActive As Boolean
         Public Property FoodCategoryID As Integer
+        Public Property ctOperatorID As Integer
+        ''' <summary>Set by the screen on a question it changed, so that only changed questions are saved.</summary>
+        Public Property IsUpdated As Boolean
+        ''' <summary>Set by the screen on a question it made, so that it is saved.</summary>
+        Public Property IsAdded As Boolean
+
+        ''' <summary>Stores the question; a new one takes the ID the store gives it.</summary>
+        Public Function AddOrUpdateNutrtitionAssesmentQuestion() As Boolean
+            ID = DataServicesFactory.GetFoodDataService().AddOrUpdateUpcNutritionAssessmentQuestion(Me)
+            Return ID > 0
+        End Function
     End Class
 End Namespace

@@ -449,6 +449,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodSubcategoryPricingTier(ID)
         End Function
 
+        Public Function GetAllUpcNutritionAssessmentQuestions() As List(Of Model.UpcNutritionAssessmentQuestion) Implements Model.IFoodDataService.GetAllUpcNutritionAssessmentQuestions
+            Return Service.GetAllUpcNutritionAssessmentQuestions()
+        End Function
+
+        Public Function AddOrUpdateUpcNutritionAssessmentQuestion(Question As Model.UpcNutritionAssessmentQuestion) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcNutritionAssessmentQuestion
+            Return Service.AddOrUpdateUpcNutritionAssessmentQuestion(Question)
+        End Function
+
+        Public Function GetUpcNutritionAssessmentAnswers(UPCID As Integer) As List(Of Model.UpcNutritionAssessmentAnswer) Implements Model.IFoodDataService.GetUpcNutritionAssessmentAnswers
+            Return Service.GetUpcNutritionAssessmentAnswers(UPCID)
+        End Function
+
+        Public Function AddOrUpdateUpcNutritionAssessmentAnswer(Answer As Model.UpcNutritionAssessmentAnswer) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcNutritionAssessmentAnswer
+            Return Service.AddOrUpdateUpcNutritionAssessmentAnswer(Answer)
+        End Function
+
     End Class
 
 End Namespace
