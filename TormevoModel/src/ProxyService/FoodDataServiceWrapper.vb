@@ -432,6 +432,52 @@ Namespace Tormevo.ProxyService
             Return Service.GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID)
         End Function
 
+        ' ==s7==
+
+        Public Function GetUpc(UPCID As Integer) As Model.UPC Implements Model.IFoodDataService.GetUpc
+            Return Service.GetUpc(UPCID)
+        End Function
+
+        Public Function UPCPLUExist(Code As String) As Boolean Implements Model.IFoodDataService.UPCPLUExist
+            Return Service.UPCPLUExist(Code)
+        End Function
+
+        Public Function FindUpcs(Filter As Model.UpcSearchFilter) As List(Of Model.UPC) Implements Model.IFoodDataService.FindUpcs
+            Return Service.FindUpcs(Filter)
+        End Function
+
+        Public Function UPCExistsInPriceSurvey(UPCID As Integer) As Boolean Implements Model.IFoodDataService.UPCExistsInPriceSurvey
+            Return Service.UPCExistsInPriceSurvey(UPCID)
+        End Function
+
+        Public Function GetUpcAuthorizations(UPCID As Integer) As List(Of Model.UpcAuthorization) Implements Model.IFoodDataService.GetUpcAuthorizations
+            Return Service.GetUpcAuthorizations(UPCID)
+        End Function
+
+        Public Function AddOrUpdateUpcAuthorization(Authorization As Model.UpcAuthorization) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcAuthorization
+            Return Service.AddOrUpdateUpcAuthorization(Authorization)
+        End Function
+
+        Public Function GetFoodSubcategoryPricingTier(ID As Integer) As Model.FoodSubcategoryPricingTier Implements Model.IFoodDataService.GetFoodSubcategoryPricingTier
+            Return Service.GetFoodSubcategoryPricingTier(ID)
+        End Function
+
+        Public Function GetAllUpcNutritionAssessmentQuestions() As List(Of Model.UpcNutritionAssessmentQuestion) Implements Model.IFoodDataService.GetAllUpcNutritionAssessmentQuestions
+            Return Service.GetAllUpcNutritionAssessmentQuestions()
+        End Function
+
+        Public Function AddOrUpdateUpcNutritionAssessmentQuestion(Question As Model.UpcNutritionAssessmentQuestion) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcNutritionAssessmentQuestion
+            Return Service.AddOrUpdateUpcNutritionAssessmentQuestion(Question)
+        End Function
+
+        Public Function GetUpcNutritionAssessmentAnswers(UPCID As Integer) As List(Of Model.UpcNutritionAssessmentAnswer) Implements Model.IFoodDataService.GetUpcNutritionAssessmentAnswers
+            Return Service.GetUpcNutritionAssessmentAnswers(UPCID)
+        End Function
+
+        Public Function AddOrUpdateUpcNutritionAssessmentAnswer(Answer As Model.UpcNutritionAssessmentAnswer) As Integer Implements Model.IFoodDataService.AddOrUpdateUpcNutritionAssessmentAnswer
+            Return Service.AddOrUpdateUpcNutritionAssessmentAnswer(Answer)
+        End Function
+
     End Class
 
 End Namespace
