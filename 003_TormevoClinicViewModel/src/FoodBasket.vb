@@ -385,7 +385,7 @@ Public Class FoodBasket
     'handles Cancel button
     Private Sub OnCancel(ByVal NavigateTo As Object)
 
-        Me.EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
+        EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
 
     End Sub
     ''' <summary>

@@ -132,8 +132,8 @@ Public Class FoodInstrumentIssuanceHelper
         End Get
         Set(Value As Boolean)
             Me.SetIsSelected(Value)
-            Me.EventAggregatorservice.EventService.GetEvent(Of FoodInstrumentIssuanceHelperOnIssueSelectionChangedEvent).Publish(m_FoodInstrumentIssuance.Individual.ID)
-            Me.EventAggregatorservice.EventService.GetEvent(Of FoodBenefitsIssueSelectionChangeEvent).Publish(Nothing)
+            EventAggregatorservice.EventService.GetEvent(Of FoodInstrumentIssuanceHelperOnIssueSelectionChangedEvent).Publish(m_FoodInstrumentIssuance.Individual.ID)
+            EventAggregatorservice.EventService.GetEvent(Of FoodBenefitsIssueSelectionChangeEvent).Publish(Nothing)
         End Set
     End Property
     ''' <summary>
@@ -155,7 +155,7 @@ Public Class FoodInstrumentIssuanceHelper
         End Get
         Set(value As Boolean)
             m_IsAttended = value
-            Me.EventAggregatorservice.EventService.GetEvent(Of AttendeesSelectionChangeEvent).Publish(Nothing)
+            EventAggregatorservice.EventService.GetEvent(Of AttendeesSelectionChangeEvent).Publish(Nothing)
             RaisePropertyChanged("IsAttended")
         End Set
     End Property

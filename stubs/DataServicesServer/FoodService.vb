@@ -463,4 +463,24 @@ Public Class FoodService
         Return Table(Of FoodClassification).All()
     End Function
 
+    ' ==s3==
+    Public Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of FoodSubcategoryPricingTier) Implements IFoodDataService.GetPricingTiersBySubcatID
+        Return Table(Of FoodSubcategoryPricingTier).Where(Function(t) t.FoodSubcategoryID = FoodSubcategoryID)
+    End Function
+
+    Public Function GetAllPricingTiers(IncludeDefaults As Boolean) As List(Of FoodSubcategoryPricingTier) Implements IFoodDataService.GetAllPricingTiers
+        Return Table(Of FoodSubcategoryPricingTier).Where(Function(t) IncludeDefaults OrElse Not t.IsDefault)
+    End Function
+
+    Public Function SavePricingTiers(Tiers As List(Of FoodSubcategoryPricingTier)) As Boolean Implements IFoodDataService.SavePricingTiers
+        For Each tier In Tiers
+            Table(Of FoodSubcategoryPricingTier).Save(tier)
+        Next
+        Return True
+    End Function
+
+    Public Function DeletePricingTier(ID As Integer) As Boolean Implements IFoodDataService.DeletePricingTier
+        Return Table(Of FoodSubcategoryPricingTier).Remove(ID)
+    End Function
+
 End Class

@@ -536,4 +536,28 @@ Public Class VendorService
         Table(Of PriceSurvey).Remove(ID)
     End Sub
 
+    ' ==s3==
+    Public Function SaveFoodBasket(Basket As FoodBasket) As FoodBasket Implements IVendorDataService.SaveFoodBasket
+        Table(Of FoodBasket).Save(Basket)
+        For Each old In Table(Of FoodBasketDetail).Where(Function(d) d.FoodBasketID = Basket.ID)
+            Table(Of FoodBasketDetail).Remove(old.ID)
+        Next
+        For Each detail In Basket.FoodBasketDetails
+            detail.FoodBasketID = Basket.ID
+            Table(Of FoodBasketDetail).Save(detail)
+        Next
+        Return Basket
+    End Function
+
+    Public Sub DeleteFoodBasket(FoodBasketID As Integer) Implements IVendorDataService.DeleteFoodBasket
+        For Each detail In Table(Of FoodBasketDetail).Where(Function(d) d.FoodBasketID = FoodBasketID)
+            Table(Of FoodBasketDetail).Remove(detail.ID)
+        Next
+        Table(Of FoodBasket).Remove(FoodBasketID)
+    End Sub
+
+    Public Function GetIsFoodBasketUsed(FoodBasketID As Integer) As Boolean Implements IVendorDataService.GetIsFoodBasketUsed
+        Throw Lacks("record that refers to a food basket from elsewhere (e.g. a food basket analysis' FoodBasketID)")
+    End Function
+
 End Class

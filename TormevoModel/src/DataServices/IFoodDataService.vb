@@ -367,6 +367,23 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllFoodClassifications() As List(Of FoodClassification)
 
+        ' ==s3==
+        ''' <summary>The pricing tiers of the food subcategory.</summary>
+        <OperationContract()>
+        Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of FoodSubcategoryPricingTier)
+
+        ''' <summary>Every pricing tier; the default tiers only when IncludeDefaults.</summary>
+        <OperationContract()>
+        Function GetAllPricingTiers(IncludeDefaults As Boolean) As List(Of FoodSubcategoryPricingTier)
+
+        ''' <summary>Stores the pricing tiers; whether they were stored.</summary>
+        <OperationContract()>
+        Function SavePricingTiers(Tiers As List(Of FoodSubcategoryPricingTier)) As Boolean
+
+        ''' <summary>Removes the pricing tier; whether it was there.</summary>
+        <OperationContract()>
+        Function DeletePricingTier(ID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -336,6 +336,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeletePriceSurvey(ID As Integer)
 
+        ' ==s3==
+        ''' <summary>Stores the food basket with its details (replacing the ones kept before); returns it as saved.</summary>
+        <OperationContract()>
+        Function SaveFoodBasket(Basket As FoodBasket) As FoodBasket
+
+        ''' <summary>Removes the food basket and its details.</summary>
+        <OperationContract()>
+        Sub DeleteFoodBasket(FoodBasketID As Integer)
+
+        ''' <summary>Whether a record elsewhere refers to the food basket (then it may not be deleted).</summary>
+        <OperationContract()>
+        Function GetIsFoodBasketUsed(FoodBasketID As Integer) As Boolean
+
     End Interface
 
 End Namespace

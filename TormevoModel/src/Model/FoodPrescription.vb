@@ -11,6 +11,19 @@ Namespace Tormevo.Model
         Public Property IsExpiredMedicalDocumentation As Boolean
         Public Property PrescriptionDate As Date
 
+        ''' <summary>Whether the subcategory's items may be substituted for milk.</summary>
+        Public Shared Function CanSubstituteForMilk(Subcategory As FoodSubcategory) As Boolean
+            Return Subcategory IsNot Nothing AndAlso Subcategory.CanSubstituteForMilk
+        End Function
+
+        Public Shared Function CanSubstituteForEggs(Subcategory As FoodSubcategory) As Boolean
+            Return Subcategory IsNot Nothing AndAlso Subcategory.CanSubstituteForEgg
+        End Function
+
+        Public Shared Function CanSubstituteForCash(Subcategory As FoodSubcategory) As Boolean
+            Return Subcategory IsNot Nothing AndAlso Subcategory.CanSubstituteForCash
+        End Function
+
     End Class
 
 End Namespace

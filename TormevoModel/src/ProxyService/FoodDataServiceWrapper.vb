@@ -419,6 +419,23 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodClassifications()
         End Function
 
+        ' ==s3==
+        Public Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of Model.FoodSubcategoryPricingTier) Implements Model.IFoodDataService.GetPricingTiersBySubcatID
+            Return Service.GetPricingTiersBySubcatID(FoodSubcategoryID)
+        End Function
+
+        Public Function GetAllPricingTiers(IncludeDefaults As Boolean) As List(Of Model.FoodSubcategoryPricingTier) Implements Model.IFoodDataService.GetAllPricingTiers
+            Return Service.GetAllPricingTiers(IncludeDefaults)
+        End Function
+
+        Public Function SavePricingTiers(Tiers As List(Of Model.FoodSubcategoryPricingTier)) As Boolean Implements Model.IFoodDataService.SavePricingTiers
+            Return Service.SavePricingTiers(Tiers)
+        End Function
+
+        Public Function DeletePricingTier(ID As Integer) As Boolean Implements Model.IFoodDataService.DeletePricingTier
+            Return Service.DeletePricingTier(ID)
+        End Function
+
     End Class
 
 End Namespace

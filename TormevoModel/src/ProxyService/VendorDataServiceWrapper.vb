@@ -400,6 +400,19 @@ Namespace Tormevo.ProxyService
             Service.DeletePriceSurvey(ID)
         End Sub
 
+        ' ==s3==
+        Public Function SaveFoodBasket(Basket As Model.FoodBasket) As Model.FoodBasket Implements Model.IVendorDataService.SaveFoodBasket
+            Return Service.SaveFoodBasket(Basket)
+        End Function
+
+        Public Sub DeleteFoodBasket(FoodBasketID As Integer) Implements Model.IVendorDataService.DeleteFoodBasket
+            Service.DeleteFoodBasket(FoodBasketID)
+        End Sub
+
+        Public Function GetIsFoodBasketUsed(FoodBasketID As Integer) As Boolean Implements Model.IVendorDataService.GetIsFoodBasketUsed
+            Return Service.GetIsFoodBasketUsed(FoodBasketID)
+        End Function
+
     End Class
 
 End Namespace
