@@ -333,4 +333,9 @@ Public Class CommonService
         BatchGroupRecords(Group.ID) = Group
     End Sub
 
+    ' ==r5==
+    Public Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue) Implements ICommonDataService.GetUnsentCommunicationQueue
+        Return Table(Of CommunicationQueue).Where(Function(q) Not q.CommunicationSent).ToList()
+    End Function
+
 End Class

@@ -238,6 +238,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
+        ' ==r5==
+        ''' <summary>The communication queue entries not sent yet.</summary>
+        <OperationContract()>
+        Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue)
+
     End Interface
 
 End Namespace

@@ -270,6 +270,11 @@ Namespace Tormevo.ProxyService
             Service.SaveBatchGroup(Group)
         End Sub
 
+        ' ==r5==
+        Public Function GetUnsentCommunicationQueue() As List(Of Model.CommunicationQueue) Implements Model.ICommonDataService.GetUnsentCommunicationQueue
+            Return Service.GetUnsentCommunicationQueue()
+        End Function
+
     End Class
 
 End Namespace
