@@ -200,11 +200,11 @@ Public Class CommonService
     End Function
 
     Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId
-        Throw Lacks("News data behind DeleteNewsbyId")
+        Return Table(Of News).Remove(ID)
     End Function
 
     Public Function GetNewsbyId(NewsId As Integer) As Object Implements ICommonDataService.GetNewsbyId
-        Throw Lacks("News data behind GetNewsbyId")
+        Return Table(Of News).Find(NewsId)
     End Function
 
     Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
@@ -336,6 +336,30 @@ Public Class CommonService
     ' ==r5==
     Public Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue) Implements ICommonDataService.GetUnsentCommunicationQueue
         Return Table(Of CommunicationQueue).Where(Function(q) Not q.CommunicationSent).ToList()
+    End Function
+
+    ''' <summary>Whether the news is posted for one of the levels asked (0 for a level not asked).</summary>
+    Private Shared Function IsPostedFor(Item As News, StateID As Integer, LAID As Integer, ClinicID As Integer) As Boolean
+        Return (StateID > 0 AndAlso Item.StateID.GetValueOrDefault() = StateID) OrElse
+               (LAID > 0 AndAlso Item.LAID.GetValueOrDefault() = LAID) OrElse
+               (ClinicID > 0 AndAlso Item.ClinicID.GetValueOrDefault() = ClinicID)
+    End Function
+
+    Public Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetDashboardNewsList
+        Return GetAllUnexpiredNews(StateID, LAID, ClinicID).Where(Function(n) n.EffectiveDate <= Date.Today).
+            OrderBy(Function(n) n.PriorityID).ThenByDescending(Function(n) n.EffectiveDate).ToList()
+    End Function
+
+    Public Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetAllUnexpiredNews
+        Return Table(Of News).Where(Function(n) IsPostedFor(n, StateID, LAID, ClinicID) AndAlso n.ExpirationDate >= Date.Today)
+    End Function
+
+    Public Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetAllNews
+        Return Table(Of News).Where(Function(n) IsPostedFor(n, StateID, LAID, ClinicID))
+    End Function
+
+    Public Function SaveNews(Item As News) As Integer Implements ICommonDataService.SaveNews
+        Return Table(Of News).Save(Item)
     End Function
 
 End Class

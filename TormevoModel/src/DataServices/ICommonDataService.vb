@@ -243,6 +243,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue)
 
+        ''' <summary>The news posted for the state agency, local agency or clinic given (0 for a level not asked), current now, by priority.</summary>
+        <OperationContract()>
+        Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>The news posted for the levels given (0 for a level not asked) that has not expired.</summary>
+        <OperationContract()>
+        Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>All news posted for the levels given (0 for a level not asked), expired or not.</summary>
+        <OperationContract()>
+        Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>Stores the news item; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveNews(Item As News) As Integer
+
     End Interface
 
 End Namespace

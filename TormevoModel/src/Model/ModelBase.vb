@@ -13,5 +13,22 @@ Namespace Tormevo.Model
         Public Property CreatedBy As String
         ''' <summary>Display name of the user who last changed the record.</summary>
         Public Property LastModifiedBy As String
+
+        ''' <summary>
+        ''' The record of that ID: Current when it already is the one, else the one of that ID among
+        ''' Items; Nothing when there is no ID or no such record.
+        ''' </summary>
+        Public Shared Function EnsureModel(Of T As ModelBase)(Current As T, ID As Integer?, Items As IEnumerable) As T
+            If Not ID.HasValue Then Return Nothing
+            If Current IsNot Nothing AndAlso Current.ID = ID.Value Then Return Current
+            If Items Is Nothing Then Return Nothing
+            Return Items.OfType(Of T)().FirstOrDefault(Function(_M) _M.ID = ID.Value)
+        End Function
+
+        ''' <summary>The ID of the record; Nothing when there is no record.</summary>
+        Public Shared Function EnsureModelID(Of T As ModelBase)(Model As T) As Integer?
+            If Model Is Nothing Then Return Nothing
+            Return Model.ID
+        End Function
     End Class
 End Namespace

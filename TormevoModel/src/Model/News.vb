@@ -21,5 +21,21 @@ Namespace Tormevo.Model
         Public Shared Function GetNewsbyId(NewsId As Integer) As Object
             Return DataServicesFactory.GetCommonDataService().GetNewsbyId(NewsId)
         End Function
+
+        Public Shared Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+            Return DataServicesFactory.GetCommonDataService().GetDashboardNewsList(StateID, LAID, ClinicID)
+        End Function
+
+        Public Shared Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+            Return DataServicesFactory.GetCommonDataService().GetAllUnexpiredNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Shared Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+            Return DataServicesFactory.GetCommonDataService().GetAllNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Sub Save()
+            ID = DataServicesFactory.GetCommonDataService().SaveNews(Me)
+        End Sub
     End Class
 End Namespace

@@ -275,6 +275,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetUnsentCommunicationQueue()
         End Function
 
+        Public Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetDashboardNewsList
+            Return Service.GetDashboardNewsList(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetAllUnexpiredNews
+            Return Service.GetAllUnexpiredNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetAllNews
+            Return Service.GetAllNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function SaveNews(Item As Model.News) As Integer Implements Model.ICommonDataService.SaveNews
+            Return Service.SaveNews(Item)
+        End Function
+
     End Class
 
 End Namespace
