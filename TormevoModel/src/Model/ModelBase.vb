@@ -16,19 +16,20 @@ Namespace Tormevo.Model
 
         ''' <summary>
         ''' The record of that ID: Current when it already is the one, else the one of that ID among
-        ''' Items; Nothing when there is no ID or no such record.
+        ''' Items; Nothing when there is no ID or no such record. The records are models or the
+        ''' screens' rows over them, read by their ID property.
         ''' </summary>
-        Public Shared Function EnsureModel(Of T As ModelBase)(Current As T, ID As Integer?, Items As IEnumerable) As T
+        Public Shared Function EnsureModel(Of T As Class)(Current As T, ID As Integer?, Items As IEnumerable) As T
             If Not ID.HasValue Then Return Nothing
-            If Current IsNot Nothing AndAlso Current.ID = ID.Value Then Return Current
+            If Current IsNot Nothing AndAlso CObj(Current).ID = ID.Value Then Return Current
             If Items Is Nothing Then Return Nothing
-            Return Items.OfType(Of T)().FirstOrDefault(Function(_M) _M.ID = ID.Value)
+            Return Items.OfType(Of T)().FirstOrDefault(Function(_M) CObj(_M).ID = ID.Value)
         End Function
 
-        ''' <summary>The ID of the record; Nothing when there is no record.</summary>
-        Public Shared Function EnsureModelID(Of T As ModelBase)(Model As T) As Integer?
+        ''' <summary>The ID of the record (a model or a row over one); Nothing when there is no record.</summary>
+        Public Shared Function EnsureModelID(Of T As Class)(Model As T) As Integer?
             If Model Is Nothing Then Return Nothing
-            Return Model.ID
+            Return CInt(CObj(Model).ID)
         End Function
     End Class
 End Namespace
