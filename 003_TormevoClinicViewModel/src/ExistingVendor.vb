@@ -402,10 +402,10 @@ Public Class ExistingVendor
             ' needs a current authorization with a status on the reloaded retailer.
             If VendorOpen.CurrentVendorAuthorization.VendorAuthorizationStatus.ID = Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress Then
                 Dim Auth As New VendorAuthorization
-                ModuleReferences.EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent).Publish("VendorAuthorization")
+                EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent).Publish("VendorAuthorization")
             Else
                 Dim _VendorFolder As New VendorFolder
-                ModuleReferences.EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent).Publish("VendorFolder")
+                EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent).Publish("VendorFolder")
             End If
 
         End If

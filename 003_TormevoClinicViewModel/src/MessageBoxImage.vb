@@ -16,4 +16,5 @@ Public Enum MessageBoxImage
     ''' by name rather than casting.
     ''' </summary>
     Question
+    Warning = Exclamation
 End Enum

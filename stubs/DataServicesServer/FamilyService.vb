@@ -220,4 +220,13 @@ Public Class FamilyService
         Return Table(Of AlertFamily).Save(Alert)
     End Function
 
+    ' ==r5==
+    Public Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer Implements IFamilyDataService.SaveMedicaidVerification
+        Return Table(Of MedicaidVerification).Save(Record)
+    End Function
+
+    Public Function GetMedicaidVerificationForDate(IndividualID As Integer, Day As Date) As MedicaidVerification Implements IFamilyDataService.GetMedicaidVerificationForDate
+        Return Table(Of MedicaidVerification).Where(Function(v) v.IndividualID = IndividualID AndAlso v.EligibilityFromDate.Date <= Day.Date AndAlso v.EligibilityToDate.Date >= Day.Date).LastOrDefault()
+    End Function
+
 End Class

@@ -162,6 +162,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertFamily(Alert As AlertFamily) As Integer
 
+        ' ==r5==
+        ''' <summary>Stores the Medicaid verification; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer
+
+        ''' <summary>The latest Medicaid verification of the individual whose eligibility covers the day; Nothing when none does.</summary>
+        <OperationContract()>
+        Function GetMedicaidVerificationForDate(IndividualID As Integer, Day As Date) As MedicaidVerification
+
     End Interface
 
 End Namespace

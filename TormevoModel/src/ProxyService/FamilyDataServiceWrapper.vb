@@ -197,6 +197,15 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertFamily(Alert)
         End Function
 
+        ' ==r5==
+        Public Function SaveMedicaidVerification(Record As Model.MedicaidVerification) As Integer Implements Model.IFamilyDataService.SaveMedicaidVerification
+            Return Service.SaveMedicaidVerification(Record)
+        End Function
+
+        Public Function GetMedicaidVerificationForDate(IndividualID As Integer, Day As Date) As Model.MedicaidVerification Implements Model.IFamilyDataService.GetMedicaidVerificationForDate
+            Return Service.GetMedicaidVerificationForDate(IndividualID, Day)
+        End Function
+
     End Class
 
 End Namespace
