@@ -362,4 +362,36 @@ Public Class CommonService
         Return Table(Of News).Save(Item)
     End Function
 
+    ''' <summary>
+    ''' Every group with its stored links in display order. The stand-in keeps no permissions, so
+    ''' every user at every location sees every group.
+    ''' </summary>
+    Public Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of NavDashboardGroup) Implements ICommonDataService.GetNavDashboardGroupsForUser
+        Dim groups = Table(Of NavDashboardGroup).All()
+        For Each g In groups
+            Dim groupID = g.ID
+            g.NavDashboardItems = Table(Of NavDashboardItem).Where(Function(i) i.NavDashboardGroupID = groupID).OrderBy(Function(i) i.DisplayOrder).ToList()
+        Next
+        Return groups
+    End Function
+
+    Public Function SaveNavDashboardGroup(Group As NavDashboardGroup) As Integer Implements ICommonDataService.SaveNavDashboardGroup
+        Return Table(Of NavDashboardGroup).Save(Group)
+    End Function
+
+    Public Sub DeleteNavDashboardGroup(ID As Integer) Implements ICommonDataService.DeleteNavDashboardGroup
+        For Each i In Table(Of NavDashboardItem).Where(Function(_I) _I.NavDashboardGroupID = ID)
+            Table(Of NavDashboardItem).Remove(i.ID)
+        Next
+        Table(Of NavDashboardGroup).Remove(ID)
+    End Sub
+
+    Public Function SaveNavDashboardItem(Item As NavDashboardItem) As Integer Implements ICommonDataService.SaveNavDashboardItem
+        Return Table(Of NavDashboardItem).Save(Item)
+    End Function
+
+    Public Sub DeleteNavDashboardItem(ID As Integer) Implements ICommonDataService.DeleteNavDashboardItem
+        Table(Of NavDashboardItem).Remove(ID)
+    End Sub
+
 End Class

@@ -259,6 +259,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveNews(Item As News) As Integer
 
+        ''' <summary>The dashboard groups, each with its links in display order, shown to the user at the location.</summary>
+        <OperationContract()>
+        Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of NavDashboardGroup)
+
+        <OperationContract()>
+        Function SaveNavDashboardGroup(Group As NavDashboardGroup) As Integer
+
+        <OperationContract()>
+        Sub DeleteNavDashboardGroup(ID As Integer)
+
+        <OperationContract()>
+        Function SaveNavDashboardItem(Item As NavDashboardItem) As Integer
+
+        <OperationContract()>
+        Sub DeleteNavDashboardItem(ID As Integer)
+
     End Interface
 
 End Namespace

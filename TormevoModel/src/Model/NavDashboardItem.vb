@@ -3,6 +3,9 @@ Namespace Tormevo.Model
     ''' Nav Dashboard Item record, as the view models read it.
     ''' </summary>
     Public Class NavDashboardItem
+        Inherits ModelBase
+        ''' <summary>The dashboard group the link shows in.</summary>
+        Public Property NavDashboardGroupID As Integer
         Public Property AppPermission As AppPermission
         Public Property AppPermissionParentID As Integer
         Public Property Name As String
@@ -14,5 +17,15 @@ Namespace Tormevo.Model
         Public Property IsExternalCommand As Boolean
 
         Public Property ExternalNavCommand As Object
+
+        ''' <summary>Stores the link; returns it as stored (with its ID).</summary>
+        Public Function AddOrUpdateNavDashboardItem() As NavDashboardItem
+            ID = DataServicesFactory.GetCommonDataService().SaveNavDashboardItem(Me)
+            Return Me
+        End Function
+
+        Public Sub DeleteNavDashboardItem()
+            DataServicesFactory.GetCommonDataService().DeleteNavDashboardItem(ID)
+        End Sub
     End Class
 End Namespace

@@ -291,6 +291,26 @@ Namespace Tormevo.ProxyService
             Return Service.SaveNews(Item)
         End Function
 
+        Public Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.NavDashboardGroup) Implements Model.ICommonDataService.GetNavDashboardGroupsForUser
+            Return Service.GetNavDashboardGroupsForUser(AppUserID, StateAgencyID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function SaveNavDashboardGroup(Group As Model.NavDashboardGroup) As Integer Implements Model.ICommonDataService.SaveNavDashboardGroup
+            Return Service.SaveNavDashboardGroup(Group)
+        End Function
+
+        Public Sub DeleteNavDashboardGroup(ID As Integer) Implements Model.ICommonDataService.DeleteNavDashboardGroup
+            Service.DeleteNavDashboardGroup(ID)
+        End Sub
+
+        Public Function SaveNavDashboardItem(Item As Model.NavDashboardItem) As Integer Implements Model.ICommonDataService.SaveNavDashboardItem
+            Return Service.SaveNavDashboardItem(Item)
+        End Function
+
+        Public Sub DeleteNavDashboardItem(ID As Integer) Implements Model.ICommonDataService.DeleteNavDashboardItem
+            Service.DeleteNavDashboardItem(ID)
+        End Sub
+
     End Class
 
 End Namespace
