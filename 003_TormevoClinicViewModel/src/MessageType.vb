@@ -6,4 +6,5 @@ Public Enum MessageType
     ' CAB-1840 - moved to top
     Warning
     Informational
+    ClearValidation
 End Enum

@@ -6,5 +6,7 @@ Namespace Events
         PatientServices
         VendorManagement
         None
+        ShowPinned
+        ShowUnpinned
     End Enum
 End Namespace
