@@ -43,7 +43,7 @@ Public Class BreastPumpReturnVM
        Private m_Individual As Individual
        Private m_Quantity As Integer
        Private Property ItemQuantity As Integer
-       Private Property TransactionItem As Item
+       Private Property TransactionItem As Model.Item
        Private Property IsActualReturnDateChanged As Boolean
        Private Property TransactionWarehouse As Warehouse
        Private Property TransferTransactionWarehouse As Warehouse
@@ -136,7 +136,7 @@ Public Class BreastPumpReturnVM
 
        Public ReadOnly Property BreastPumpReturnHelpLink As String
            Get
-               Return StringTable.Help.Breast_Pump_Return
+               Return Help.Breast_Pump_Return
            End Get
        End Property
 
@@ -353,7 +353,7 @@ Public Class BreastPumpReturnVM
                    ' quantity below come from where the item now sits rather than where it was
                    ' issued.
                    If TransferInventoryTransaction IsNot Nothing AndAlso TransferInventoryTransaction.TransactionDatetime > BreastPumpIssuanceContact.InventoryTransaction.TransactionDatetime Then
-                       TransferInventoryTransaction.Item = Item.GetItem(TransferInventoryTransaction.ItemID)
+                       TransferInventoryTransaction.Item = Model.Item.GetItem(TransferInventoryTransaction.ItemID)
                        BreastPumpIssuanceContact.InventoryTransaction = TransferInventoryTransaction
                        BreastPumpIssuanceContact.InventoryTransactionID = TransferInventoryTransaction.ID
                    End If

@@ -220,6 +220,82 @@ Public Class FamilyService
         Return Table(Of AlertFamily).Save(Alert)
     End Function
 
+    ' ==r4==
+    Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail) Implements IFamilyDataService.GetFoodPrescriptionDetails
+        Throw Lacks("FoodPrescriptionDetail.FoodPrescriptionID")
+    End Function
+
+    Public Function GetCarePlanGoalAssigned(ID As Integer) As CarePlanGoalAssigned Implements IFamilyDataService.GetCarePlanGoalAssigned
+        Return Table(Of CarePlanGoalAssigned).Find(ID)
+    End Function
+
+    Public Function GetCardIssuance(ID As Integer) As CardIssuance Implements IFamilyDataService.GetCardIssuance
+        Return Table(Of CardIssuance).Find(ID)
+    End Function
+
+    Public Function GetBreastPumpIssuanceContact(ID As Integer) As BreastPumpIssuanceContact Implements IFamilyDataService.GetBreastPumpIssuanceContact
+        Return Table(Of BreastPumpIssuanceContact).Find(ID)
+    End Function
+
+    Public Function GetNutritionEducationContactDetail(ID As Integer) As NutritionEducationContactDetail Implements IFamilyDataService.GetNutritionEducationContactDetail
+        Return Table(Of NutritionEducationContactDetail).Find(ID)
+    End Function
+
+    Public Function GetReferralContactDetail(ID As Integer) As ReferralContactDetail Implements IFamilyDataService.GetReferralContactDetail
+        Return Table(Of ReferralContactDetail).Find(ID)
+    End Function
+
+    Public Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling Implements IFamilyDataService.GetBreastFeedingPeerCounseling
+        Return Table(Of BreastFeedingPeerCounseling).Find(ID)
+    End Function
+
+    ' ==r2==
+    Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink) Implements IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
+        Return Table(Of DuplicateIndividualLink).Where(Function(l) (l.IndividualID = IndividualID OrElse l.DuplicateIndividualID = IndividualID) AndAlso Not (ActiveOnly AndAlso l.IsUnlinked))
+    End Function
+
+    Public Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer Implements IFamilyDataService.GetDuplicateIndividualLinksWithCndsIdCountByIndividualID
+        Return GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly).Where(Function(l)
+            Dim other = Table(Of Individual).Find(If(l.IndividualID = IndividualID, l.DuplicateIndividualID, l.IndividualID))
+            Return other IsNot Nothing AndAlso other.ParticipantID IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(other.ParticipantID, "^\d{9}[A-Za-z]{1}$")
+        End Function).Count()
+    End Function
+
+    Public Function AddDuplicateIndividualLink(Link As DuplicateIndividualLink) As Integer Implements IFamilyDataService.AddDuplicateIndividualLink
+        Return Table(Of DuplicateIndividualLink).Save(Link)
+    End Function
+
+    Public Sub UnlinkDuplicateIndividualLink(ID As Integer) Implements IFamilyDataService.UnlinkDuplicateIndividualLink
+        Dim link = Table(Of DuplicateIndividualLink).Find(ID)
+        If link IsNot Nothing Then link.IsUnlinked = True
+    End Sub
+
+
+    Public Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As CallList.CallListStatus) As List(Of CallList) Implements IFamilyDataService.GetCallListsWithExtendedProperties
+        Dim startsWith = Function(name As String, part As String) String.IsNullOrEmpty(part) OrElse (name IsNot Nothing AndAlso name.StartsWith(part, StringComparison.OrdinalIgnoreCase))
+        Dim result As New List(Of CallList)
+        For Each entry In Table(Of CallList).Where(Function(c) c.ClinicID = ClinicID AndAlso c.lkWaitListRemovalReasonID.HasValue = (Status = CallList.CallListStatus.INACTIVE))
+            Dim person = Table(Of Individual).Find(entry.IndividualID)
+            If person IsNot Nothing Then entry.IndividualName = person.FullName
+            If person Is Nothing OrElse (startsWith(person.FirstName, FirstName) AndAlso startsWith(person.LastName, LastName)) Then result.Add(entry)
+        Next
+        Return result
+    End Function
+
+    Public Sub NotifyCallListForAppointment(CallListID As Integer) Implements IFamilyDataService.NotifyCallListForAppointment
+        Dim entry = Table(Of CallList).Find(CallListID)
+        If entry IsNot Nothing Then entry.IsNotificationQueued = True
+    End Sub
+
+    Public Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer) Implements IFamilyDataService.RemoveFromCallList
+        Dim entry = Table(Of CallList).Find(CallListID)
+        If entry Is Nothing Then Return
+        entry.RemovalDate = Date.Today
+        entry.lkWaitListRemovalReasonID = WaitListRemovalReasonID
+        entry.LastModifiedByAppUserID = AppUserID
+        entry.LastModifiedDate = Date.Now
+    End Sub
+
     ' ==r5==
     Public Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer Implements IFamilyDataService.SaveMedicaidVerification
         Return Table(Of MedicaidVerification).Save(Record)

@@ -469,4 +469,71 @@ Public Class VendorService
         Return True
     End Function
 
+    ' ==r8==
+    Public Function GetViolation(ID As Integer) As Violation Implements IVendorDataService.GetViolation
+        Return Table(Of Violation).Find(ID)
+    End Function
+
+    Public Function GetAllViolations() As List(Of Violation) Implements IVendorDataService.GetAllViolations
+        Return Table(Of Violation).All()
+    End Function
+
+    Public Function GetIsViolationUsed(ViolationID As Integer) As Boolean Implements IVendorDataService.GetIsViolationUsed
+        Return Table(Of VendorViolation).Where(Function(v) v.ViolationID = ViolationID).Count > 0
+    End Function
+
+    Public Function SaveViolation(Violation As Violation) As Integer Implements IVendorDataService.SaveViolation
+        Return Table(Of Violation).Save(Violation)
+    End Function
+
+    ' ==r4==
+    Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation) Implements IVendorDataService.GetInvestigationsByVendorID
+        Return Table(Of Investigation).Where(Function(i) i.VendorID = VendorID)
+    End Function
+
+    Public Function SaveInvestigation(Investigation As Investigation) As Integer Implements IVendorDataService.SaveInvestigation
+        Return Table(Of Investigation).Save(Investigation)
+    End Function
+
+    ' ==r2==
+    Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy Implements IVendorDataService.InsertOrUpdateEducationalBuy
+        Table(Of EducationalBuy).Save(Buy)
+        For Each detail In Buy.EducationalBuyDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        For Each detail In Buy.EducationalBuyFoodInstrumentDetails
+            detail.EducationalBuyID = Buy.ID
+        Next
+        Return Buy
+    End Function
+
+
+    Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String Implements IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+        SyncLock GetType(FoodInstrument)
+            Dim first = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
+            For i = 0 To FoodInstruments.Count - 1
+                FoodInstruments(i).SerialNumber = first + i
+                Table(Of FoodInstrument).Save(FoodInstruments(i))
+            Next
+            Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))
+        End SyncLock
+    End Function
+
+    ' ==r6==
+    Public Function GetPriceSurvey(ID As Integer) As PriceSurvey Implements IVendorDataService.GetPriceSurvey
+        Return Table(Of PriceSurvey).Find(ID)
+    End Function
+
+    Public Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of PriceSurvey) Implements IVendorDataService.GetPriceSurveysByVendor
+        Return Table(Of PriceSurvey).Where(Function(s) s.VendorID = VendorID)
+    End Function
+
+    Public Function SavePriceSurvey(Survey As PriceSurvey) As Integer Implements IVendorDataService.SavePriceSurvey
+        Return Table(Of PriceSurvey).Save(Survey)
+    End Function
+
+    Public Sub DeletePriceSurvey(ID As Integer) Implements IVendorDataService.DeletePriceSurvey
+        Table(Of PriceSurvey).Remove(ID)
+    End Sub
+
 End Class

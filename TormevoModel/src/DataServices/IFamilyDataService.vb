@@ -162,6 +162,58 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertFamily(Alert As AlertFamily) As Integer
 
+        ' ==r4==
+        ''' <summary>The detail rows of the food prescription.</summary>
+        <OperationContract()>
+        Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail)
+
+        <OperationContract()>
+        Function GetCarePlanGoalAssigned(ID As Integer) As CarePlanGoalAssigned
+
+        <OperationContract()>
+        Function GetCardIssuance(ID As Integer) As CardIssuance
+
+        <OperationContract()>
+        Function GetBreastPumpIssuanceContact(ID As Integer) As BreastPumpIssuanceContact
+
+        <OperationContract()>
+        Function GetNutritionEducationContactDetail(ID As Integer) As NutritionEducationContactDetail
+
+        <OperationContract()>
+        Function GetReferralContactDetail(ID As Integer) As ReferralContactDetail
+
+        <OperationContract()>
+        Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling
+
+        ' ==r2==
+        ''' <summary>The links the individual is in, on either side; with ActiveOnly, unlinked ones are left out.</summary>
+        <OperationContract()>
+        Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink)
+
+        ''' <summary>How many of those links join the individual to one whose participant ID is a CNDS ID.</summary>
+        <OperationContract()>
+        Function GetDuplicateIndividualLinksWithCndsIdCountByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As Integer
+
+        ''' <summary>Saves a new link and returns its ID.</summary>
+        <OperationContract()>
+        Function AddDuplicateIndividualLink(Link As DuplicateIndividualLink) As Integer
+
+        ''' <summary>Marks the link unlinked.</summary>
+        <OperationContract()>
+        Sub UnlinkDuplicateIndividualLink(ID As Integer)
+
+
+        ''' <summary>The clinic's call list entries (waiting or removed, by Status), filtered by the start of the names, with the individual's name filled in.</summary>
+        <OperationContract()>
+        Function GetCallListsWithExtendedProperties(ClinicID As Integer, FirstName As String, LastName As String, Status As CallList.CallListStatus) As List(Of CallList)
+
+        ''' <summary>Queues an appointment notification for the call list entry.</summary>
+        <OperationContract()>
+        Sub NotifyCallListForAppointment(CallListID As Integer)
+
+        ''' <summary>Takes the entry off the call list: removal date today, the reason and the user.</summary>
+        <OperationContract()>
+        Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
         ' ==r5==
         ''' <summary>Stores the Medicaid verification; returns its ID.</summary>
         <OperationContract()>

@@ -283,6 +283,59 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
+        ' ==r8==
+        ''' <summary>The violation definition; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetViolation(ID As Integer) As Violation
+
+        ''' <summary>Every violation definition, inactive ones too.</summary>
+        <OperationContract()>
+        Function GetAllViolations() As List(Of Violation)
+
+        ''' <summary>Whether any vendor violation names the definition.</summary>
+        <OperationContract()>
+        Function GetIsViolationUsed(ViolationID As Integer) As Boolean
+
+        ''' <summary>Adds the violation definition, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveViolation(Violation As Violation) As Integer
+
+        ' ==r4==
+        ''' <summary>The vendor's investigation cases.</summary>
+        <OperationContract()>
+        Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation)
+
+        ''' <summary>Stores the investigation case; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveInvestigation(Investigation As Investigation) As Integer
+
+        ' ==r2==
+        ''' <summary>Saves the educational buy with its details (a new one when ID is 0) and returns it as saved.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy
+
+
+        ''' <summary>Numbers the compliance buy's food instruments after the highest serial number in use, saves them and returns "first-last".</summary>
+        <OperationContract()>
+        Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
+
+        ' ==r6==
+        ''' <summary>The price survey of that ID with its UPCs; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetPriceSurvey(ID As Integer) As PriceSurvey
+
+        ''' <summary>The vendor's price surveys, soft-deleted ones included.</summary>
+        <OperationContract()>
+        Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of PriceSurvey)
+
+        ''' <summary>Stores the price survey (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SavePriceSurvey(Survey As PriceSurvey) As Integer
+
+        ''' <summary>Removes the price survey for good.</summary>
+        <OperationContract()>
+        Sub DeletePriceSurvey(ID As Integer)
+
     End Interface
 
 End Namespace

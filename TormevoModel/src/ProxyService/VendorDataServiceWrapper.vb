@@ -347,6 +347,59 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
+        ' ==r8==
+        Public Function GetViolation(ID As Integer) As Model.Violation Implements Model.IVendorDataService.GetViolation
+            Return Service.GetViolation(ID)
+        End Function
+
+        Public Function GetAllViolations() As List(Of Model.Violation) Implements Model.IVendorDataService.GetAllViolations
+            Return Service.GetAllViolations()
+        End Function
+
+        Public Function GetIsViolationUsed(ViolationID As Integer) As Boolean Implements Model.IVendorDataService.GetIsViolationUsed
+            Return Service.GetIsViolationUsed(ViolationID)
+        End Function
+
+        Public Function SaveViolation(Violation As Model.Violation) As Integer Implements Model.IVendorDataService.SaveViolation
+            Return Service.SaveViolation(Violation)
+        End Function
+
+        ' ==r4==
+        Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Model.Investigation) Implements Model.IVendorDataService.GetInvestigationsByVendorID
+            Return Service.GetInvestigationsByVendorID(VendorID)
+        End Function
+
+        Public Function SaveInvestigation(Investigation As Model.Investigation) As Integer Implements Model.IVendorDataService.SaveInvestigation
+            Return Service.SaveInvestigation(Investigation)
+        End Function
+
+        ' ==r2==
+        Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As Model.EducationalBuy) As Model.EducationalBuy Implements Model.IVendorDataService.InsertOrUpdateEducationalBuy
+            Return Service.InsertOrUpdateEducationalBuy(ServerID, Buy)
+        End Function
+
+
+        Public Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of Model.FoodInstrument), IsEBTEnabled As Boolean) As String Implements Model.IVendorDataService.GenerateFoodInstrumentForComplianceBuy
+            Return Service.GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
+        End Function
+
+        ' ==r6==
+        Public Function GetPriceSurvey(ID As Integer) As Model.PriceSurvey Implements Model.IVendorDataService.GetPriceSurvey
+            Return Service.GetPriceSurvey(ID)
+        End Function
+
+        Public Function GetPriceSurveysByVendor(VendorID As Integer) As List(Of Model.PriceSurvey) Implements Model.IVendorDataService.GetPriceSurveysByVendor
+            Return Service.GetPriceSurveysByVendor(VendorID)
+        End Function
+
+        Public Function SavePriceSurvey(Survey As Model.PriceSurvey) As Integer Implements Model.IVendorDataService.SavePriceSurvey
+            Return Service.SavePriceSurvey(Survey)
+        End Function
+
+        Public Sub DeletePriceSurvey(ID As Integer) Implements Model.IVendorDataService.DeletePriceSurvey
+            Service.DeletePriceSurvey(ID)
+        End Sub
+
     End Class
 
 End Namespace
