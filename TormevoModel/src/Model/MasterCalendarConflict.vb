@@ -4,19 +4,19 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class MasterCalendarConflict
         Public Property CalendarDate As Date
-        Public Property AppliedMasterCalendarSlots As String
-        Public Property AppliedClinicHours As String
-        Public Property AppliedNutritionEducationClasses As String
-        Public Property AppliedMasterCalendarDayAssets As String
+        Public Property AppliedMasterCalendarSlots As List(Of MasterCalendarSlot)
+        Public Property AppliedClinicHours As List(Of MasterCalendarDayClinicHour)
+        Public Property AppliedNutritionEducationClasses As List(Of NutritionEducationClass)
+        Public Property AppliedMasterCalendarDayAssets As List(Of MasterCalendarDayAsset)
         Public Property HasConflicts As Boolean
         Public Property AppointmentsCount As Integer
         Public Property Appointments As List(Of Appointment)
         Public Property ClassesCount As Integer
-        Public Property Classes As String
+        Public Property Classes As List(Of NutritionEducationClass)
         Public Property MasterCalendarSlotsCount As Integer
         Public Property MasterCalendarSlots As List(Of MasterCalendarSlot)
         Public Property MasterCalendarDayAssetsCount As Integer
-        Public Property MasterCalendarAssets As String
+        Public Property MasterCalendarAssets As List(Of MasterCalendarDayAsset)
         Public Property AssetsCount As Integer
         Public Property Assets As List(Of Asset)
         Public Property MasterCalendarDayClinicHoursCount As Integer
