@@ -207,11 +207,11 @@ Public Class CommonService
     End Function
 
     Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId
-        Throw Lacks("News data behind DeleteNewsbyId")
+        Return Table(Of News).Remove(ID)
     End Function
 
     Public Function GetNewsbyId(NewsId As Integer) As Object Implements ICommonDataService.GetNewsbyId
-        Throw Lacks("News data behind GetNewsbyId")
+        Return Table(Of News).Find(NewsId)
     End Function
 
     Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
@@ -421,6 +421,66 @@ Public Class CommonService
     Public Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea) Implements ICommonDataService.GetAllCommunicationFunctionalAreas
         Return Table(Of CommunicationFunctionalArea).All()
     End Function
+    ' ==r5==
+    Public Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue) Implements ICommonDataService.GetUnsentCommunicationQueue
+        Return Table(Of CommunicationQueue).Where(Function(q) Not q.CommunicationSent).ToList()
+    End Function
+
+    ''' <summary>Whether the news is posted for one of the levels asked (0 for a level not asked).</summary>
+    Private Shared Function IsPostedFor(Item As News, StateID As Integer, LAID As Integer, ClinicID As Integer) As Boolean
+        Return (StateID > 0 AndAlso Item.StateID.GetValueOrDefault() = StateID) OrElse
+               (LAID > 0 AndAlso Item.LAID.GetValueOrDefault() = LAID) OrElse
+               (ClinicID > 0 AndAlso Item.ClinicID.GetValueOrDefault() = ClinicID)
+    End Function
+
+    Public Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetDashboardNewsList
+        Return GetAllUnexpiredNews(StateID, LAID, ClinicID).Where(Function(n) n.EffectiveDate <= Date.Today).
+            OrderBy(Function(n) n.PriorityID).ThenByDescending(Function(n) n.EffectiveDate).ToList()
+    End Function
+
+    Public Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetAllUnexpiredNews
+        Return Table(Of News).Where(Function(n) IsPostedFor(n, StateID, LAID, ClinicID) AndAlso n.ExpirationDate >= Date.Today)
+    End Function
+
+    Public Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News) Implements ICommonDataService.GetAllNews
+        Return Table(Of News).Where(Function(n) IsPostedFor(n, StateID, LAID, ClinicID))
+    End Function
+
+    Public Function SaveNews(Item As News) As Integer Implements ICommonDataService.SaveNews
+        Return Table(Of News).Save(Item)
+    End Function
+
+    ''' <summary>
+    ''' Every group with its stored links in display order. The stand-in keeps no permissions, so
+    ''' every user at every location sees every group.
+    ''' </summary>
+    Public Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of NavDashboardGroup) Implements ICommonDataService.GetNavDashboardGroupsForUser
+        Dim groups = Table(Of NavDashboardGroup).All()
+        For Each g In groups
+            Dim groupID = g.ID
+            g.NavDashboardItems = Table(Of NavDashboardItem).Where(Function(i) i.NavDashboardGroupID = groupID).OrderBy(Function(i) i.DisplayOrder).ToList()
+        Next
+        Return groups
+    End Function
+
+    Public Function SaveNavDashboardGroup(Group As NavDashboardGroup) As Integer Implements ICommonDataService.SaveNavDashboardGroup
+        Return Table(Of NavDashboardGroup).Save(Group)
+    End Function
+
+    Public Sub DeleteNavDashboardGroup(ID As Integer) Implements ICommonDataService.DeleteNavDashboardGroup
+        For Each i In Table(Of NavDashboardItem).Where(Function(_I) _I.NavDashboardGroupID = ID)
+            Table(Of NavDashboardItem).Remove(i.ID)
+        Next
+        Table(Of NavDashboardGroup).Remove(ID)
+    End Sub
+
+    Public Function SaveNavDashboardItem(Item As NavDashboardItem) As Integer Implements ICommonDataService.SaveNavDashboardItem
+        Return Table(Of NavDashboardItem).Save(Item)
+    End Function
+
+    Public Sub DeleteNavDashboardItem(ID As Integer) Implements ICommonDataService.DeleteNavDashboardItem
+        Table(Of NavDashboardItem).Remove(ID)
+    End Sub
 
     ' ==s6==
     Public Function GetReports() As List(Of Reports) Implements ICommonDataService.GetReports

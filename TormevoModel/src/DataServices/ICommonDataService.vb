@@ -300,6 +300,42 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
+        ' ==r5==
+        ''' <summary>The communication queue entries not sent yet.</summary>
+        <OperationContract()>
+        Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue)
+
+        ''' <summary>The news posted for the state agency, local agency or clinic given (0 for a level not asked), current now, by priority.</summary>
+        <OperationContract()>
+        Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>The news posted for the levels given (0 for a level not asked) that has not expired.</summary>
+        <OperationContract()>
+        Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>All news posted for the levels given (0 for a level not asked), expired or not.</summary>
+        <OperationContract()>
+        Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of News)
+
+        ''' <summary>Stores the news item; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveNews(Item As News) As Integer
+
+        ''' <summary>The dashboard groups, each with its links in display order, shown to the user at the location.</summary>
+        <OperationContract()>
+        Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of NavDashboardGroup)
+
+        <OperationContract()>
+        Function SaveNavDashboardGroup(Group As NavDashboardGroup) As Integer
+
+        <OperationContract()>
+        Sub DeleteNavDashboardGroup(ID As Integer)
+
+        <OperationContract()>
+        Function SaveNavDashboardItem(Item As NavDashboardItem) As Integer
+
+        <OperationContract()>
+        Sub DeleteNavDashboardItem(ID As Integer)
 
         ' ==s6==
         ''' <summary>Every report kept, with its report type.</summary>

@@ -214,6 +214,14 @@ Namespace Tormevo.Model
         ''' <summary>Takes the entry off the call list: removal date today, the reason and the user.</summary>
         <OperationContract()>
         Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
+        ' ==r5==
+        ''' <summary>Stores the Medicaid verification; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer
+
+        ''' <summary>The latest Medicaid verification of the individual whose eligibility covers the day; Nothing when none does.</summary>
+        <OperationContract()>
+        Function GetMedicaidVerificationForDate(IndividualID As Integer, Day As Date) As MedicaidVerification
 
         ' ==s8==
         <OperationContract()>

@@ -333,6 +333,46 @@ Namespace Tormevo.ProxyService
         Public Function GetAllCommunicationFunctionalAreas() As List(Of Model.CommunicationFunctionalArea) Implements Model.ICommonDataService.GetAllCommunicationFunctionalAreas
             Return Service.GetAllCommunicationFunctionalAreas()
         End Function
+        ' ==r5==
+        Public Function GetUnsentCommunicationQueue() As List(Of Model.CommunicationQueue) Implements Model.ICommonDataService.GetUnsentCommunicationQueue
+            Return Service.GetUnsentCommunicationQueue()
+        End Function
+
+        Public Function GetDashboardNewsList(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetDashboardNewsList
+            Return Service.GetDashboardNewsList(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function GetAllUnexpiredNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetAllUnexpiredNews
+            Return Service.GetAllUnexpiredNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function GetAllNews(StateID As Integer, LAID As Integer, ClinicID As Integer) As List(Of Model.News) Implements Model.ICommonDataService.GetAllNews
+            Return Service.GetAllNews(StateID, LAID, ClinicID)
+        End Function
+
+        Public Function SaveNews(Item As Model.News) As Integer Implements Model.ICommonDataService.SaveNews
+            Return Service.SaveNews(Item)
+        End Function
+
+        Public Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.NavDashboardGroup) Implements Model.ICommonDataService.GetNavDashboardGroupsForUser
+            Return Service.GetNavDashboardGroupsForUser(AppUserID, StateAgencyID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function SaveNavDashboardGroup(Group As Model.NavDashboardGroup) As Integer Implements Model.ICommonDataService.SaveNavDashboardGroup
+            Return Service.SaveNavDashboardGroup(Group)
+        End Function
+
+        Public Sub DeleteNavDashboardGroup(ID As Integer) Implements Model.ICommonDataService.DeleteNavDashboardGroup
+            Service.DeleteNavDashboardGroup(ID)
+        End Sub
+
+        Public Function SaveNavDashboardItem(Item As Model.NavDashboardItem) As Integer Implements Model.ICommonDataService.SaveNavDashboardItem
+            Return Service.SaveNavDashboardItem(Item)
+        End Function
+
+        Public Sub DeleteNavDashboardItem(ID As Integer) Implements Model.ICommonDataService.DeleteNavDashboardItem
+            Service.DeleteNavDashboardItem(ID)
+        End Sub
 
         ' ==s6==
         Public Function GetReports() As List(Of Model.Reports) Implements Model.ICommonDataService.GetReports
