@@ -3,4 +3,10 @@
 ''' </summary>
 Public Class FoodInstrumentsSearchHelperVM
     Inherits ViewModelBase
+
+    Public Property FoodInstrumentID As Integer
+    Public Property SerialNumber As Decimal
+    Public Property VendorID As Integer?
+    Public Property PaidAmount As Decimal?
+    Public Property PresentmentAmount As Decimal?
 End Class

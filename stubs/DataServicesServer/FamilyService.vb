@@ -334,4 +334,17 @@ Public Class FamilyService
         Return Table(Of MedicaidVerification).Where(Function(v) v.IndividualID = IndividualID AndAlso v.EligibilityFromDate.Date <= Day.Date AndAlso v.EligibilityToDate.Date >= Day.Date).LastOrDefault()
     End Function
 
+    ' ==t3==
+    Public Function SaveFamilyProxyActivation(Activation As FamilyProxyActivation) As Integer Implements IFamilyDataService.SaveFamilyProxyActivation
+        Return Table(Of FamilyProxyActivation).Save(Activation)
+    End Function
+
+    Public Function UpdateFamilyProxyActivationInactiveDate(ID As Integer, InactiveDate As Date?) As Boolean Implements IFamilyDataService.UpdateFamilyProxyActivationInactiveDate
+        Dim stored = Table(Of FamilyProxyActivation).Find(ID)
+        If stored Is Nothing Then Return False
+        stored.InactiveDate = InactiveDate
+        Table(Of FamilyProxyActivation).Save(stored)
+        Return True
+    End Function
+
 End Class

@@ -554,4 +554,21 @@ Public Class FoodService
         Return Table(Of FoodSubcategoryPricingTier).Remove(ID)
     End Function
 
+    ' ==t3==
+    Public Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of FoodInstrumentRejection) Implements IFoodDataService.GetFoodInstrumentRejectionsByFoodInstrumentID
+        Return Table(Of FoodInstrumentRejection).Where(Function(r) r.FoodInstrumentID = FoodInstrumentID)
+    End Function
+
+    Public Function GetFoodInstrumentReconciliationExceptionbyId(ID As Integer) As FoodInstrumentReconciliationException Implements IFoodDataService.GetFoodInstrumentReconciliationExceptionbyId
+        Return Table(Of FoodInstrumentReconciliationException).Find(ID)
+    End Function
+
+    Public Function GetFIReconciliationExceptionBySerialNumber(SerialNumber As String) As List(Of FoodInstrumentReconciliationException) Implements IFoodDataService.GetFIReconciliationExceptionBySerialNumber
+        Return Table(Of FoodInstrumentReconciliationException).Where(Function(e) e.PresentedSerialNumber = SerialNumber)
+    End Function
+
+    Public Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of FoodInstrumentReconciliationException) Implements IFoodDataService.GetFIReconciliationExceptionByExceptionDate
+        Return Table(Of FoodInstrumentReconciliationException).Where(Function(e) e.ExceptionDate.Date >= StartDate.Date AndAlso e.ExceptionDate.Date <= EndDate.Date)
+    End Function
+
 End Class

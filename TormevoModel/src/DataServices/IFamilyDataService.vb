@@ -246,6 +246,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteWaitListCriteria(ID As Integer) As Boolean
 
+        ' ==t3==
+        ''' <summary>Inserts or updates the family proxy activation; its ID.</summary>
+        <OperationContract()>
+        Function SaveFamilyProxyActivation(Activation As FamilyProxyActivation) As Integer
+
+        ''' <summary>Sets the inactive date of the stored activation; whether it was there.</summary>
+        <OperationContract()>
+        Function UpdateFamilyProxyActivationInactiveDate(ID As Integer, InactiveDate As Date?) As Boolean
+
     End Interface
 
 End Namespace

@@ -443,6 +443,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeletePricingTier(ID As Integer) As Boolean
 
+        ' ==t3==
+        <OperationContract()>
+        Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of FoodInstrumentRejection)
+
+        <OperationContract()>
+        Function GetFoodInstrumentReconciliationExceptionbyId(ID As Integer) As FoodInstrumentReconciliationException
+
+        <OperationContract()>
+        Function GetFIReconciliationExceptionBySerialNumber(SerialNumber As String) As List(Of FoodInstrumentReconciliationException)
+
+        <OperationContract()>
+        Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of FoodInstrumentReconciliationException)
+
     End Interface
 
 End Namespace

@@ -7,6 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property FIVoidReason As Lookup.FIVoidReason
+        Public Property VoidDate As Date
 
     End Class
 

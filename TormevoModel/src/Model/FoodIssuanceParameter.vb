@@ -10,6 +10,8 @@ Namespace Tormevo.Model
         Public Property FoodInstrumentsLocalInventory As List(Of Object)
         Public Property FormulaOrderFormulaWarehouse As List(Of Object)
         Public Property ProductIssuanceLocalInventory As List(Of Object)
+        Public Property FoodInstrumentsNormal As New List(Of FoodInstrument)
+        Public Property ParticipationIDs As List(Of Integer)
 
     End Class
 

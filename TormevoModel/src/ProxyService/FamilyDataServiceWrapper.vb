@@ -290,6 +290,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetMedicaidVerificationForDate(IndividualID, Day)
         End Function
 
+        ' ==t3==
+        Public Function SaveFamilyProxyActivation(Activation As Model.FamilyProxyActivation) As Integer Implements Model.IFamilyDataService.SaveFamilyProxyActivation
+            Return Service.SaveFamilyProxyActivation(Activation)
+        End Function
+
+        Public Function UpdateFamilyProxyActivationInactiveDate(ID As Integer, InactiveDate As Date?) As Boolean Implements Model.IFamilyDataService.UpdateFamilyProxyActivationInactiveDate
+            Return Service.UpdateFamilyProxyActivationInactiveDate(ID, InactiveDate)
+        End Function
+
     End Class
 
 End Namespace

@@ -495,6 +495,23 @@ Namespace Tormevo.ProxyService
             Return Service.DeletePricingTier(ID)
         End Function
 
+        ' ==t3==
+        Public Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Model.FoodInstrumentRejection) Implements Model.IFoodDataService.GetFoodInstrumentRejectionsByFoodInstrumentID
+            Return Service.GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID)
+        End Function
+
+        Public Function GetFoodInstrumentReconciliationExceptionbyId(ID As Integer) As Model.FoodInstrumentReconciliationException Implements Model.IFoodDataService.GetFoodInstrumentReconciliationExceptionbyId
+            Return Service.GetFoodInstrumentReconciliationExceptionbyId(ID)
+        End Function
+
+        Public Function GetFIReconciliationExceptionBySerialNumber(SerialNumber As String) As List(Of Model.FoodInstrumentReconciliationException) Implements Model.IFoodDataService.GetFIReconciliationExceptionBySerialNumber
+            Return Service.GetFIReconciliationExceptionBySerialNumber(SerialNumber)
+        End Function
+
+        Public Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of Model.FoodInstrumentReconciliationException) Implements Model.IFoodDataService.GetFIReconciliationExceptionByExceptionDate
+            Return Service.GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,13 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' Creation status IDs of a food instrument (ctFICreationStatusID): new instruments are created
+    ''' with 1, reprinted ones get 2 with their print date, farmers' market booklets handed out 3.
+    ''' </summary>
+    Public Enum FoodInstrumentCreationStatus
+        Created = 1
+        Printed = 2
+        Sent = 3
+    End Enum
+
+End Namespace
