@@ -154,4 +154,34 @@ Public Class SecurityService
         Return Table(Of AppUser).Where(Function(u) GetAppPermissionsByAppUserID(u.ID).Any(Function(p) p.ID = AppPermissionID))
     End Function
 
+    ' ==t6==
+    Public Function GetStaffTrainingTypes() As List(Of StaffTrainingType) Implements ISecurityDataService.GetStaffTrainingTypes
+        Return Table(Of StaffTrainingType).All()
+    End Function
+
+    Public Function SaveStaffTrainingType(StaffTrainingType As StaffTrainingType) As Integer Implements ISecurityDataService.SaveStaffTrainingType
+        Return Table(Of StaffTrainingType).Save(StaffTrainingType)
+    End Function
+
+    Public Function GetStaffTrainingHistories() As List(Of StaffTrainingHistory) Implements ISecurityDataService.GetStaffTrainingHistories
+        Return Table(Of StaffTrainingHistory).All()
+    End Function
+
+    Public Function SaveStaffTrainingHistory(StaffTrainingHistory As StaffTrainingHistory) As Integer Implements ISecurityDataService.SaveStaffTrainingHistory
+        Return Table(Of StaffTrainingHistory).Save(StaffTrainingHistory)
+    End Function
+
+    Public Function GetStaffEducationsByAppUserID(AppUserID As Integer) As List(Of StaffEducation) Implements ISecurityDataService.GetStaffEducationsByAppUserID
+        Return Table(Of StaffEducation).Where(Function(e) e.AppUserID = AppUserID)
+    End Function
+
+    Public Function SaveStaffEducation(StaffEducation As StaffEducation) As StaffEducation Implements ISecurityDataService.SaveStaffEducation
+        Table(Of StaffEducation).Save(StaffEducation)
+        Return StaffEducation
+    End Function
+
+    Public Function DeleteStaffEducation(ID As Integer) As Boolean Implements ISecurityDataService.DeleteStaffEducation
+        Return Table(Of StaffEducation).Remove(ID)
+    End Function
+
 End Class

@@ -103,6 +103,35 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser)
 
+        ' ==t6==
+        ''' <summary>Every staff training type.</summary>
+        <OperationContract()>
+        Function GetStaffTrainingTypes() As List(Of StaffTrainingType)
+
+        ''' <summary>Stores the staff training type; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStaffTrainingType(StaffTrainingType As StaffTrainingType) As Integer
+
+        ''' <summary>Every staff training history record.</summary>
+        <OperationContract()>
+        Function GetStaffTrainingHistories() As List(Of StaffTrainingHistory)
+
+        ''' <summary>Stores the staff training history record; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStaffTrainingHistory(StaffTrainingHistory As StaffTrainingHistory) As Integer
+
+        ''' <summary>The education records of that user.</summary>
+        <OperationContract()>
+        Function GetStaffEducationsByAppUserID(AppUserID As Integer) As List(Of StaffEducation)
+
+        ''' <summary>Stores the education record (new when its ID is 0) and returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveStaffEducation(StaffEducation As StaffEducation) As StaffEducation
+
+        ''' <summary>Removes the education record; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteStaffEducation(ID As Integer) As Boolean
+
     End Interface
 
 End Namespace

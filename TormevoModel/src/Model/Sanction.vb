@@ -9,13 +9,13 @@ Namespace Tormevo.Model
             Vendor
             Participant
         End Enum
-        Public Property TransactionHistory As String
+        Public Property TransactionHistory As List(Of SanctionTransactionHistory)
         Public Property CommentThreadID As Integer?
         Public Property HasScannedDocuments As Boolean
         Public Property VendorID As Integer?
         Public Property BalanceDue As Decimal
         Public Property StateAccountingPreTransactionID As Integer
-        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property ScannedDocuments As List(Of SanctionScannedDocument)
         Public Property AlternateID As String
         Public Property Name As String
         Public Property CaseNumber As String

@@ -7,5 +7,8 @@ Namespace Tormevo.Model
         Public Property VendorName As String
         Public Property FirstName As String
         Public Property LastName As String
+        ''' <summary>True lists every sanction; False only those with a balance still due.</summary>
+        Public Property ViewAll As Boolean
+        Public Property CaseNumber As String
     End Class
 End Namespace

@@ -9,5 +9,18 @@ Namespace Tormevo.Model
         Public Property Description As String
         Public Property IsActive As Boolean
         Public Property IsContinuingEducation As Boolean
+
+        Public Sub Save()
+            ID = DataServicesFactory.GetSecurityDataservice().SaveStaffTrainingType(Me)
+        End Sub
+
+        Public Shared Function GetAllStaffTrainingTypes() As List(Of StaffTrainingType)
+            Return DataServicesFactory.GetSecurityDataservice().GetStaffTrainingTypes()
+        End Function
+
+        ''' <summary>The type of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetStaffTrainingTypeByID(StaffTrainingTypeID As Integer) As StaffTrainingType
+            Return GetAllStaffTrainingTypes().FirstOrDefault(Function(t) t.ID = StaffTrainingTypeID)
+        End Function
     End Class
 End Namespace

@@ -3,5 +3,6 @@ Namespace Tormevo.Model
     ''' State Accounting Unallocated Transaction record, as the view models read it.
     ''' </summary>
     Public Class StateAccountingUnallocatedTransaction
+        Public Property TransactionAmount As Decimal
     End Class
 End Namespace

@@ -8,6 +8,7 @@ Namespace Tormevo.Model
         Public Property TemplateTypeID As Integer
         Public Property AppliedDateTime As Date
         Public Property FromDate As Date
+        Public Property ToDate As Date
         Public Property AppliedTemplateName As String
         Public Property ApplyOptionData As String
         Public Property TemplateAppliedDates As List(Of TemplateAppliedDate)

@@ -119,6 +119,35 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppUsersByAppPermission(AppPermissionID)
         End Function
 
+        ' ==t6==
+        Public Function GetStaffTrainingTypes() As List(Of Model.StaffTrainingType) Implements Model.ISecurityDataService.GetStaffTrainingTypes
+            Return Service.GetStaffTrainingTypes()
+        End Function
+
+        Public Function SaveStaffTrainingType(StaffTrainingType As Model.StaffTrainingType) As Integer Implements Model.ISecurityDataService.SaveStaffTrainingType
+            Return Service.SaveStaffTrainingType(StaffTrainingType)
+        End Function
+
+        Public Function GetStaffTrainingHistories() As List(Of Model.StaffTrainingHistory) Implements Model.ISecurityDataService.GetStaffTrainingHistories
+            Return Service.GetStaffTrainingHistories()
+        End Function
+
+        Public Function SaveStaffTrainingHistory(StaffTrainingHistory As Model.StaffTrainingHistory) As Integer Implements Model.ISecurityDataService.SaveStaffTrainingHistory
+            Return Service.SaveStaffTrainingHistory(StaffTrainingHistory)
+        End Function
+
+        Public Function GetStaffEducationsByAppUserID(AppUserID As Integer) As List(Of Model.StaffEducation) Implements Model.ISecurityDataService.GetStaffEducationsByAppUserID
+            Return Service.GetStaffEducationsByAppUserID(AppUserID)
+        End Function
+
+        Public Function SaveStaffEducation(StaffEducation As Model.StaffEducation) As Model.StaffEducation Implements Model.ISecurityDataService.SaveStaffEducation
+            Return Service.SaveStaffEducation(StaffEducation)
+        End Function
+
+        Public Function DeleteStaffEducation(ID As Integer) As Boolean Implements Model.ISecurityDataService.DeleteStaffEducation
+            Return Service.DeleteStaffEducation(ID)
+        End Function
+
     End Class
 
 End Namespace
