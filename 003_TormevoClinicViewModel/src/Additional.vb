@@ -271,7 +271,7 @@ Public Class MonitoringVisitDocumentPrint
     Dim m_Vendor As Tormevo.Model.Vendor
     Dim m_PrinterName As String
     Dim m_PriceSurveyModel As PriceSurvey
-    Dim m_MonitoringVisit As MonitoringVisit
+    Dim m_MonitoringVisit As Model.MonitoringVisit
     Dim m_MinInventoryReq As VendorMinimumInventory
     Dim m_ShowPopup As Boolean
     Dim m_PrintDocumentList As List(Of PrintDocument)

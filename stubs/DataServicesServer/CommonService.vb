@@ -508,4 +508,44 @@ Public Class CommonService
         Return Table(Of RegionalAreaClinic).Where(Function(a) a.ClinicID = ClinicID)
     End Function
 
+    ' ==t4==
+    ''' <summary>The local agencies and clinics each outreach organization serves, by organization ID.</summary>
+    Private Shared ReadOnly s_OutreachServedBy As New ConcurrentDictionary(Of Integer, List(Of OutreachOrganizationToClinic))
+
+    Private Shared Function SameText(A As String, B As String) As Boolean
+        Return String.Equals(If(A, "").Trim(), If(B, "").Trim(), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Public Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Address, ExceptID As Integer) As List(Of OutreachOrganization) Implements ICommonDataService.FindOutreachOrganizationsAtAddress
+        If PhysicalAddress Is Nothing Then Return New List(Of OutreachOrganization)
+        Return Table(Of OutreachOrganization).Where(Function(o) o.ID <> ExceptID AndAlso o.CurrentPhysicalAddress IsNot Nothing AndAlso
+                                                        SameText(o.CurrentPhysicalAddress.StreetAddress1, PhysicalAddress.StreetAddress1) AndAlso
+                                                        SameText(o.CurrentPhysicalAddress.City, PhysicalAddress.City) AndAlso
+                                                        SameText(o.CurrentPhysicalAddress.ZipCode, PhysicalAddress.ZipCode))
+    End Function
+
+    Public Function OutreachOrganizationNameExists(Name As String, ExceptID As Integer) As Boolean Implements ICommonDataService.OutreachOrganizationNameExists
+        Return Table(Of OutreachOrganization).Where(Function(o) o.ID <> ExceptID AndAlso SameText(o.Name, Name)).Any()
+    End Function
+
+    Public Function SaveOutreachOrganization(Organization As OutreachOrganization, ServedAgenciesAndClinics As List(Of OutreachOrganizationToClinic)) As OutreachOrganization Implements ICommonDataService.SaveOutreachOrganization
+        If Organization.OutreachOrganizationContactPersons IsNot Nothing Then Organization.OutreachOrganizationContactPersons.ForEach(Sub(c) Table(Of OutreachOrganizationContactPerson).Save(c))
+        Dim id = Table(Of OutreachOrganization).Save(Organization)
+        s_OutreachServedBy(id) = If(ServedAgenciesAndClinics, New List(Of OutreachOrganizationToClinic))
+        Return Organization
+    End Function
+
+    Public Function DeleteOutreachOrganizationContactPerson(OutreachOrganizationID As Integer, ContactPersonID As Integer) As Boolean Implements ICommonDataService.DeleteOutreachOrganizationContactPerson
+        Dim organization = Table(Of OutreachOrganization).Find(OutreachOrganizationID)
+        If organization IsNot Nothing AndAlso organization.OutreachOrganizationContactPersons IsNot Nothing Then organization.OutreachOrganizationContactPersons.RemoveAll(Function(c) c.ID = ContactPersonID)
+        Return Table(Of OutreachOrganizationContactPerson).Remove(ContactPersonID)
+    End Function
+
+    Public Function SaveOutreachOrganizationSite(Site As OutreachOrganizationSite) As OutreachOrganizationSite Implements ICommonDataService.SaveOutreachOrganizationSite
+        If Site.OutreachOrganizationContactPersons IsNot Nothing Then Site.OutreachOrganizationContactPersons.ForEach(Sub(c) Table(Of OutreachOrganizationContactPerson).Save(c))
+        Dim id = Table(Of OutreachOrganizationSite).Save(Site)
+        If Site.PhysicalAddress IsNot Nothing Then SitePhysicalAddresses(id) = Site.PhysicalAddress
+        Return Site
+    End Function
+
 End Class

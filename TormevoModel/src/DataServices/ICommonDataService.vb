@@ -357,6 +357,27 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic)
 
+        ' ==t4==
+        ''' <summary>The organizations other than ExceptID whose physical address has the same street, city and zip code.</summary>
+        <OperationContract()>
+        Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Address, ExceptID As Integer) As List(Of OutreachOrganization)
+
+        ''' <summary>True when an organization other than ExceptID has this name (case ignored).</summary>
+        <OperationContract()>
+        Function OutreachOrganizationNameExists(Name As String, ExceptID As Integer) As Boolean
+
+        ''' <summary>Stores the organization (new when its ID is 0) with its contacts and the local agencies and clinics it serves; returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveOutreachOrganization(Organization As OutreachOrganization, ServedAgenciesAndClinics As List(Of OutreachOrganizationToClinic)) As OutreachOrganization
+
+        ''' <summary>Deletes the contact and drops it from the organization's contacts; False when there is no such contact.</summary>
+        <OperationContract()>
+        Function DeleteOutreachOrganizationContactPerson(OutreachOrganizationID As Integer, ContactPersonID As Integer) As Boolean
+
+        ''' <summary>Stores the site (new when its ID is 0) with its contacts and physical address; returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveOutreachOrganizationSite(Site As OutreachOrganizationSite) As OutreachOrganizationSite
+
     End Interface
 
 End Namespace

@@ -12,6 +12,17 @@ Namespace Tormevo.Model
         Public Property ContactDate As Date
         Public Property TotalIncome As Decimal?
         Public Property TotalIncomeFrequency As Lookup.TotalIncomeFrequency
+        Public Property IncomeDetails As New List(Of IncomeDetail)
+
+        ''' <summary>Adds a detail row of the family's income.</summary>
+        Public Sub AddIncomeDetail(Detail As IncomeDetail)
+            IncomeDetails.Add(Detail)
+        End Sub
+
+        ''' <summary>Drops a detail row of the family's income.</summary>
+        Public Sub RemoveIncomeDetail(Detail As IncomeDetail)
+            IncomeDetails.Remove(Detail)
+        End Sub
         Public Property IsFamilyEligible As Boolean
         Public Property FamilyIncomeProofVerified As String
         Public Property IncomeEligibleAmount As Decimal

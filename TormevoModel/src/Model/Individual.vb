@@ -41,6 +41,13 @@ Namespace Tormevo.Model
         ''' <summary>Whether the individual has ever been certified.</summary>
         Public Property IsEverCertified As Boolean
 
+        ''' <summary>The first name followed by the middle initial, as food instruments print it ("Ann M").</summary>
+        Public ReadOnly Property FirstNameMiddleInitial As String
+            Get
+                Return FormatName(FirstName, If(String.IsNullOrWhiteSpace(MiddleName), Nothing, MiddleName.Trim().Substring(0, 1)), Nothing)
+            End Get
+        End Property
+
         ''' <summary>"First Middle Last", leaving out the parts that are empty.</summary>
         Public Shared Function FormatName(FirstName As String, MiddleName As String, LastName As String) As String
             Return String.Join(" ", {FirstName, MiddleName, LastName}.Where(Function(part) Not String.IsNullOrWhiteSpace(part)).Select(Function(part) part.Trim()))

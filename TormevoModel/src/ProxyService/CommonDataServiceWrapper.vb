@@ -395,6 +395,27 @@ Namespace Tormevo.ProxyService
             Return Service.GetRegionalAreaClinics(ClinicID)
         End Function
 
+        ' ==t4==
+        Public Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Model.Address, ExceptID As Integer) As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.FindOutreachOrganizationsAtAddress
+            Return Service.FindOutreachOrganizationsAtAddress(PhysicalAddress, ExceptID)
+        End Function
+
+        Public Function OutreachOrganizationNameExists(Name As String, ExceptID As Integer) As Boolean Implements Model.ICommonDataService.OutreachOrganizationNameExists
+            Return Service.OutreachOrganizationNameExists(Name, ExceptID)
+        End Function
+
+        Public Function SaveOutreachOrganization(Organization As Model.OutreachOrganization, ServedAgenciesAndClinics As List(Of Model.OutreachOrganizationToClinic)) As Model.OutreachOrganization Implements Model.ICommonDataService.SaveOutreachOrganization
+            Return Service.SaveOutreachOrganization(Organization, ServedAgenciesAndClinics)
+        End Function
+
+        Public Function DeleteOutreachOrganizationContactPerson(OutreachOrganizationID As Integer, ContactPersonID As Integer) As Boolean Implements Model.ICommonDataService.DeleteOutreachOrganizationContactPerson
+            Return Service.DeleteOutreachOrganizationContactPerson(OutreachOrganizationID, ContactPersonID)
+        End Function
+
+        Public Function SaveOutreachOrganizationSite(Site As Model.OutreachOrganizationSite) As Model.OutreachOrganizationSite Implements Model.ICommonDataService.SaveOutreachOrganizationSite
+            Return Service.SaveOutreachOrganizationSite(Site)
+        End Function
+
     End Class
 
 End Namespace
