@@ -5,11 +5,11 @@ Namespace Tormevo.Model
     Public Class OutreachOrganizationHoursOfOperation
         Inherits ModelBase
 
-        Public Property StartTime As TimeSpan
-        Public Property EndTime As TimeSpan
-        Public Property TwentyFourHour As String
-        Public Property Closed As String
-        Public Property DayOfWeek As String
+        Public Property StartTime As Short?
+        Public Property EndTime As Short?
+        Public Property TwentyFourHour As Boolean
+        Public Property Closed As Boolean
+        Public Property DayOfWeek As Short
         Public Property OutreachOrganizationID As Integer
     End Class
 End Namespace
