@@ -18,7 +18,7 @@ Namespace Tormevo.Model
         Public Property OutreachOrganizationSites As List(Of OutreachOrganizationSite)
         Public Property OutreachOrganizationContactPersons As List(Of OutreachOrganizationContactPerson)
         Public Property OutreachOrganizationHoursOfOperations As List(Of OutreachOrganizationHoursOfOperation)
-        Public Property Comments As List(Of Comment)
+        Public Property Comments As String
         Public Property MailingAddressID As Integer
         Public Shared Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
             Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationByID(OutreachOrganizationID)
