@@ -508,4 +508,79 @@ Public Class CommonService
         Return Table(Of RegionalAreaClinic).Where(Function(a) a.ClinicID = ClinicID)
     End Function
 
+    ' ==t5==
+    Public Function SavePotentialEligible(Data As PotentialEligible, DeletedIDs As List(Of Integer)) As Integer Implements ICommonDataService.SavePotentialEligible
+        Dim details As List(Of PotentialEligibleDetail) = Data.PotentialEligibleDetail
+        Data.PotentialEligibleDetail = Nothing
+        Dim id As Integer = Table(Of PotentialEligible).Save(Data)
+        If details IsNot Nothing Then
+            For Each detail In details
+                detail.PotentialEligibleID = id
+            Next
+            SavePotentialEligibleDetails(details)
+        End If
+        For Each detailID In DeletedIDs
+            Table(Of PotentialEligibleDetail).Remove(detailID)
+        Next
+        Return id
+    End Function
+
+    Public Function SearchPotentialEligibleData(PotentialEligibleTypeID As Integer, StartDate As Date?, EndDate As Date?) As List(Of PotentialEligible) Implements ICommonDataService.SearchPotentialEligibleData
+        Return Table(Of PotentialEligible).Where(Function(p) (PotentialEligibleTypeID = 0 OrElse p.PotentialEligibleTypeID = PotentialEligibleTypeID) AndAlso
+                                                     (Not StartDate.HasValue OrElse p.TrackingDate >= StartDate.Value.Date) AndAlso
+                                                     (Not EndDate.HasValue OrElse p.TrackingDate < EndDate.Value.Date.AddDays(1))).OrderBy(Function(p) p.TrackingDate).ToList()
+    End Function
+
+    Public Function DeletePotentialEligibleData(ID As Integer) As Boolean Implements ICommonDataService.DeletePotentialEligibleData
+        For Each detail In Table(Of PotentialEligibleDetail).Where(Function(d) d.PotentialEligibleID = ID)
+            Table(Of PotentialEligibleDetail).Remove(detail.ID)
+        Next
+        Return Table(Of PotentialEligible).Remove(ID)
+    End Function
+
+    Public Sub SavePotentialEligibleDetails(Details As List(Of PotentialEligibleDetail)) Implements ICommonDataService.SavePotentialEligibleDetails
+        For Each detail In Details
+            Table(Of PotentialEligibleDetail).Save(detail)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The detail rows that pass the filter: each field given (not 0, Nothing or empty) must match. The
+    ''' filter's county FIPS code is not matched: the rows hold a county ID.
+    ''' </summary>
+    Private Shared Function FilteredPotentialEligibleDetails(Filter As PotentialEligibleDetailFilter) As List(Of PotentialEligibleDetail)
+        If Filter Is Nothing Then Return Table(Of PotentialEligibleDetail).All()
+        Return Table(Of PotentialEligibleDetail).Where(Function(d) (Filter.PotentialEligibleID = 0 OrElse d.PotentialEligibleID = Filter.PotentialEligibleID) AndAlso
+            (Filter.ExcludedIDs Is Nothing OrElse Not Filter.ExcludedIDs.Contains(d.ID)) AndAlso
+            (Filter.WicCategoryID = 0 OrElse d.WICCategoryID = Filter.WicCategoryID) AndAlso
+            (Filter.StateID = 0 OrElse d.StateID.Equals(Filter.StateID)) AndAlso
+            (Filter.LocalAgencyID = 0 OrElse d.LocalAgencyID.Equals(Filter.LocalAgencyID)) AndAlso
+            (Filter.ClinicID = 0 OrElse d.ClinicID.Equals(Filter.ClinicID)) AndAlso
+            (Filter.ZipCode Is Nothing OrElse d.ZipCodeID = Filter.ZipCode.ID) AndAlso
+            (String.IsNullOrEmpty(Filter.ZCTA) OrElse d.ZCTA = Filter.ZCTA) AndAlso
+            (String.IsNullOrEmpty(Filter.CensusTract) OrElse d.CensusTract = Filter.CensusTract))
+    End Function
+
+    Public Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As PotentialEligibleDetailFilter) As List(Of PotentialEligibleDetail) Implements ICommonDataService.GetPotentialEligibleDetailPage
+        Dim rows As IEnumerable(Of PotentialEligibleDetail) = FilteredPotentialEligibleDetails(Filter)
+        Dim sorted As IOrderedEnumerable(Of PotentialEligibleDetail) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(PotentialEligibleDetail).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of PotentialEligibleDetail, Object) = Function(d) prop.GetValue(d)
+            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
+            If sorted Is Nothing Then
+                sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
+            Else
+                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+            End If
+        Next
+        If sorted IsNot Nothing Then rows = sorted
+        Return rows.Skip(StartRecord).Take(RecordCount).ToList()
+    End Function
+
+    Public Function GetPotentialEligibleDetailCount(Filter As PotentialEligibleDetailFilter) As Integer Implements ICommonDataService.GetPotentialEligibleDetailCount
+        Return FilteredPotentialEligibleDetails(Filter).Count
+    End Function
+
 End Class

@@ -357,6 +357,31 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic)
 
+        ' ==t5==
+        ''' <summary>Stores the caseload eligibility data set with its detail rows, less the detail rows of DeletedIDs; returns its ID.</summary>
+        <OperationContract()>
+        Function SavePotentialEligible(Data As PotentialEligible, DeletedIDs As List(Of Integer)) As Integer
+
+        ''' <summary>The data sets of that type (0: any) tracked within the dates (Nothing: open), by tracking date.</summary>
+        <OperationContract()>
+        Function SearchPotentialEligibleData(PotentialEligibleTypeID As Integer, StartDate As Date?, EndDate As Date?) As List(Of PotentialEligible)
+
+        ''' <summary>Deletes the data set and its detail rows; False when there was none.</summary>
+        <OperationContract()>
+        Function DeletePotentialEligibleData(ID As Integer) As Boolean
+
+        ''' <summary>Stores the detail rows.</summary>
+        <OperationContract()>
+        Sub SavePotentialEligibleDetails(Details As List(Of PotentialEligibleDetail))
+
+        ''' <summary>A page of the detail rows that pass the filter, sorted.</summary>
+        <OperationContract()>
+        Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As PotentialEligibleDetailFilter) As List(Of PotentialEligibleDetail)
+
+        ''' <summary>How many detail rows pass the filter.</summary>
+        <OperationContract()>
+        Function GetPotentialEligibleDetailCount(Filter As PotentialEligibleDetailFilter) As Integer
+
     End Interface
 
 End Namespace

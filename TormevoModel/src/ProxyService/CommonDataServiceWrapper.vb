@@ -395,6 +395,31 @@ Namespace Tormevo.ProxyService
             Return Service.GetRegionalAreaClinics(ClinicID)
         End Function
 
+        ' ==t5==
+        Public Function SavePotentialEligible(Data As Model.PotentialEligible, DeletedIDs As List(Of Integer)) As Integer Implements Model.ICommonDataService.SavePotentialEligible
+            Return Service.SavePotentialEligible(Data, DeletedIDs)
+        End Function
+
+        Public Function SearchPotentialEligibleData(PotentialEligibleTypeID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.PotentialEligible) Implements Model.ICommonDataService.SearchPotentialEligibleData
+            Return Service.SearchPotentialEligibleData(PotentialEligibleTypeID, StartDate, EndDate)
+        End Function
+
+        Public Function DeletePotentialEligibleData(ID As Integer) As Boolean Implements Model.ICommonDataService.DeletePotentialEligibleData
+            Return Service.DeletePotentialEligibleData(ID)
+        End Function
+
+        Public Sub SavePotentialEligibleDetails(Details As List(Of Model.PotentialEligibleDetail)) Implements Model.ICommonDataService.SavePotentialEligibleDetails
+            Service.SavePotentialEligibleDetails(Details)
+        End Sub
+
+        Public Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.PotentialEligibleDetailFilter) As List(Of Model.PotentialEligibleDetail) Implements Model.ICommonDataService.GetPotentialEligibleDetailPage
+            Return Service.GetPotentialEligibleDetailPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetPotentialEligibleDetailCount(Filter As Model.PotentialEligibleDetailFilter) As Integer Implements Model.ICommonDataService.GetPotentialEligibleDetailCount
+            Return Service.GetPotentialEligibleDetailCount(Filter)
+        End Function
+
     End Class
 
 End Namespace
