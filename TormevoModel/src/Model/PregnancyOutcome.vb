@@ -7,6 +7,20 @@ Namespace Tormevo.Model
 
         Public Property BirthWeight As Weight
         Public Property BirthLength As Length
+
+        ''' <summary>The birth weight in grams; Nothing when no birth weight was taken.</summary>
+        Public ReadOnly Property BirthWeightInGrams As Decimal?
+            Get
+                Return If(BirthWeight Is Nothing, CType(Nothing, Decimal?), BirthWeight.TotalWeightInGrams)
+            End Get
+        End Property
+
+        ''' <summary>The birth length in centimeters; Nothing when no birth length was taken.</summary>
+        Public ReadOnly Property BirthLengthInCentimeters As Decimal?
+            Get
+                Return If(BirthLength Is Nothing, CType(Nothing, Decimal?), BirthLength.TotalCentimeters)
+            End Get
+        End Property
         Public Property Child As Child
         Public Property PregnancyBirthResult As Lookup.PregnancyBirthResult
         Public Property Pregnancy As Pregnancy
