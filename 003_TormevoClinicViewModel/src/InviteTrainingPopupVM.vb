@@ -76,9 +76,9 @@ Public Class InviteTrainingPopupVM
                     ' "Unknown".
                     If x.VendorTrainingEventHistories.Count = 1 Then
                         If x.VendorTrainingEventHistories.Item(0).Registered Then
-                            ev.Status = VendorTrainingHistoryStatus.Registered.StringValue
+                            ev.Status = Model.VendorTrainingHistoryStatus.Registered.StringValue
                         Else
-                            ev.Status = VendorTrainingHistoryStatus.Cancelled.StringValue
+                            ev.Status = Model.VendorTrainingHistoryStatus.Cancelled.StringValue
                         End If
                     Else
                         ev.Status = "Unknown"

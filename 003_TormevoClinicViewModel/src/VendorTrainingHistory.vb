@@ -218,7 +218,7 @@ Public Class VendorTrainingHistory
             ' Lookups are written to backing fields, so no change notification is raised for
             ' them here. Permission 200042 is passed through to the agency query.
             m_LocalAgencies = AppUser.LoggedInUser.GetVendorAvailableLocalAgencies(SecurityManager.HasAccess(200042, True), True)
-            m_VendorCorporations = VendorParent.GetvendorParentAll.ToList
+            m_VendorCorporations = Model.VendorParent.GetvendorParentAll.ToList
             Dim tempTrainingEventTypes As IList(Of Model.Lookup.TrainingEventType) = Configuration.Current.TrainingEventTypes
             m_TrainingTypes = tempTrainingEventTypes.ConvertAll(Function(Item) New ViewModel.Lookup.TrainingEventType(Item))
             ' Only users holding permission 200027 whose AppUserTypeID is 2 become trainers.

@@ -602,4 +602,23 @@ Public Class VendorService
         Return Table(Of VendorHighRiskReason).Where(Function(r) r.VendorHighRiskID = VendorHighRiskID)
     End Function
 
+    ' ==t7==
+    Public Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of VendorPortalAppUser) Implements IVendorDataService.GetVendorPortalAppUsers
+        Return Table(Of VendorPortalAppUser).Where(Function(u) (Not VendorID.HasValue OrElse u.VendorID = VendorID) AndAlso (Not VendorParentID.HasValue OrElse u.VendorParentID = VendorParentID))
+    End Function
+
+    Public Sub SetVendorPortalUserActiveFlag(IsActive As Boolean, AppUserID As Integer) Implements IVendorDataService.SetVendorPortalUserActiveFlag
+        Dim user = Table(Of AppUser).Find(AppUserID)
+        If user Is Nothing Then Throw New FaultException("No user " & AppUserID & ".")
+        user.IsActive = IsActive
+        Table(Of AppUser).Save(user)
+    End Sub
+
+    Public Sub SetVendorPortalUserArchiveFlag(IsArchived As Boolean, AppUserID As Integer) Implements IVendorDataService.SetVendorPortalUserArchiveFlag
+        Dim user = Table(Of AppUser).Find(AppUserID)
+        If user Is Nothing Then Throw New FaultException("No user " & AppUserID & ".")
+        user.IsArchived = IsArchived
+        Table(Of AppUser).Save(user)
+    End Sub
+
 End Class

@@ -381,6 +381,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID As Integer) As List(Of VendorHighRiskReason)
 
+        ' ==t7==
+        ''' <summary>The portal users of that vendor and/or that parent (a Nothing argument doesn't filter).</summary>
+        <OperationContract()>
+        Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of VendorPortalAppUser)
+
+        ''' <summary>Sets IsActive of the user's account.</summary>
+        <OperationContract()>
+        Sub SetVendorPortalUserActiveFlag(IsActive As Boolean, AppUserID As Integer)
+
+        ''' <summary>Sets IsArchived of the user's account.</summary>
+        <OperationContract()>
+        Sub SetVendorPortalUserArchiveFlag(IsArchived As Boolean, AppUserID As Integer)
+
     End Interface
 
 End Namespace

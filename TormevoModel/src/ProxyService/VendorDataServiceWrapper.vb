@@ -447,6 +447,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID)
         End Function
 
+        ' ==t7==
+        Public Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of Model.VendorPortalAppUser) Implements Model.IVendorDataService.GetVendorPortalAppUsers
+            Return Service.GetVendorPortalAppUsers(VendorID, VendorParentID)
+        End Function
+
+        Public Sub SetVendorPortalUserActiveFlag(IsActive As Boolean, AppUserID As Integer) Implements Model.IVendorDataService.SetVendorPortalUserActiveFlag
+            Service.SetVendorPortalUserActiveFlag(IsActive, AppUserID)
+        End Sub
+
+        Public Sub SetVendorPortalUserArchiveFlag(IsArchived As Boolean, AppUserID As Integer) Implements Model.IVendorDataService.SetVendorPortalUserArchiveFlag
+            Service.SetVendorPortalUserArchiveFlag(IsArchived, AppUserID)
+        End Sub
+
     End Class
 
 End Namespace
