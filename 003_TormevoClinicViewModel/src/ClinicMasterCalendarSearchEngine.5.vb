@@ -19,7 +19,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
             With classEvent
                 .ID = cls.ID
-                .EventType = Calendar.CalendarEventType.CalendarClass
+                .EventType = CalendarEventType.CalendarClass
                 ' For any mode other than PartiallyConducted, the subject shows the number of
                 ' distinct families against ActualMaxCapacity. For example, 5 non-cancelled
                 ' attendees from 3 families with a maximum of 10 gives "Subject ( 3/10 )".
@@ -60,7 +60,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         .Status.Name = C.AppointmentModule.NutritionEducationClassMode.Complete.StringValue()
                 End Select
 
-                .EventSubType = New CalendarEventSubType With {.ID = cls.TopicID, .Name = cls.NutritionEducationTopic.Subject, .Description = cls.NutritionEducationTopic.Subject, .EventType = Calendar.CalendarEventType.CalendarClass}
+                .EventSubType = New CalendarEventSubType With {.ID = cls.TopicID, .Name = cls.NutritionEducationTopic.Subject, .Description = cls.NutritionEducationTopic.Subject, .EventType = CalendarEventType.CalendarClass}
 
                 If Not cls.CalendarResourceClassFamilyDetails Is Nothing AndAlso cls.CalendarResourceClassFamilyDetails.Count > 0 Then
                     For Each rcfd As C.CalendarResourceClassFamilyQuickInfo In cls.CalendarResourceClassFamilyDetails
@@ -142,7 +142,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
             With ca
                 .ID = appt.ID
-                .EventType = Calendar.CalendarEventType.CalendarAppointment
+                .EventType = CalendarEventType.CalendarAppointment
                 If appt.MasterCalendarSlotID.HasValue Then .SlotID = appt.MasterCalendarSlotID.Value
 
                 .Attendees.Add(New CalendarContact() With {.LastName = appt.CalendarResourceIndividualDetails.IndividualLastName,
@@ -267,7 +267,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                     .Description = FirstName,
                     .Location = Clinic.ClinicName,
                     .Subject = FirstName,
-                    .EventType = Calendar.CalendarEventType.FamilyAppointment,
+                    .EventType = CalendarEventType.FamilyAppointment,
                     .EventSubType = New CalendarEventSubType With {.ID = -1, .EventType = CalendarEventType.FamilyAppointment, .ShortName = "FAE", .Description = "Family Appointment Event SubType", .Name = "Family Appointment Event SubType"}
                 }
 

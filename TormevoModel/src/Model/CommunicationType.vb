@@ -12,6 +12,11 @@ Namespace Tormevo.Model
         Public Property Name As String
         Public Property TemplateManagerID As Integer
 
+        ''' <summary>IDs of the communication types that screens send by name.</summary>
+        Public Enum Types
+            BreastPumpReturnAgreement = 36
+        End Enum
+
 
         ''' <summary>The clinic's own communication types and those kept for every clinic.</summary>
         Public Shared Function GetCommunicationTypeByClinicID(ClinicID As Integer) As List(Of CommunicationType)
