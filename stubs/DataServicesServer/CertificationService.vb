@@ -181,4 +181,9 @@ Public Class CertificationService
         Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID).LastOrDefault()
     End Function
 
+    ' ==t2==
+    Public Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport) Implements ICertificationDataService.GetCertificationReportsByClinicIDList
+        Return Table(Of CertificationReport).Where(Function(r) r.Month = Month AndAlso r.Year = Year AndAlso ClinicIDs.Contains(r.ClinicID))
+    End Function
+
 End Class

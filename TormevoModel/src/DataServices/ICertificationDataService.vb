@@ -126,6 +126,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetApplicationByIndividualID(IndividualID As Integer) As Application
 
+        ' ==t2==
+        ''' <summary>The certification counts of those clinics for that month, with and without income.</summary>
+        <OperationContract()>
+        Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport)
+
     End Interface
 
 End Namespace

@@ -136,6 +136,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetApplicationByIndividualID(IndividualID)
         End Function
 
+        ' ==t2==
+        Public Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.CertificationReport) Implements Model.ICertificationDataService.GetCertificationReportsByClinicIDList
+            Return Service.GetCertificationReportsByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
     End Class
 
 End Namespace
