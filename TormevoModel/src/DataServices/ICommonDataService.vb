@@ -357,6 +357,52 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic)
 
+        ' ==t4==
+        ''' <summary>The organizations other than ExceptID whose physical address has the same street, city and zip code.</summary>
+        <OperationContract()>
+        Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Address, ExceptID As Integer) As List(Of OutreachOrganization)
+
+        ''' <summary>True when an organization other than ExceptID has this name (case ignored).</summary>
+        <OperationContract()>
+        Function OutreachOrganizationNameExists(Name As String, ExceptID As Integer) As Boolean
+
+        ''' <summary>Stores the organization (new when its ID is 0) with its contacts and the local agencies and clinics it serves; returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveOutreachOrganization(Organization As OutreachOrganization, ServedAgenciesAndClinics As List(Of OutreachOrganizationToClinic)) As OutreachOrganization
+
+        ''' <summary>Deletes the contact and drops it from the organization's contacts; False when there is no such contact.</summary>
+        <OperationContract()>
+        Function DeleteOutreachOrganizationContactPerson(OutreachOrganizationID As Integer, ContactPersonID As Integer) As Boolean
+
+        ''' <summary>Stores the site (new when its ID is 0) with its contacts and physical address; returns it as stored.</summary>
+        <OperationContract()>
+        Function SaveOutreachOrganizationSite(Site As OutreachOrganizationSite) As OutreachOrganizationSite
+
+        ' ==t5==
+        ''' <summary>Stores the caseload eligibility data set with its detail rows, less the detail rows of DeletedIDs; returns its ID.</summary>
+        <OperationContract()>
+        Function SavePotentialEligible(Data As PotentialEligible, DeletedIDs As List(Of Integer)) As Integer
+
+        ''' <summary>The data sets of that type (0: any) tracked within the dates (Nothing: open), by tracking date.</summary>
+        <OperationContract()>
+        Function SearchPotentialEligibleData(PotentialEligibleTypeID As Integer, StartDate As Date?, EndDate As Date?) As List(Of PotentialEligible)
+
+        ''' <summary>Deletes the data set and its detail rows; False when there was none.</summary>
+        <OperationContract()>
+        Function DeletePotentialEligibleData(ID As Integer) As Boolean
+
+        ''' <summary>Stores the detail rows.</summary>
+        <OperationContract()>
+        Sub SavePotentialEligibleDetails(Details As List(Of PotentialEligibleDetail))
+
+        ''' <summary>A page of the detail rows that pass the filter, sorted.</summary>
+        <OperationContract()>
+        Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As PotentialEligibleDetailFilter) As List(Of PotentialEligibleDetail)
+
+        ''' <summary>How many detail rows pass the filter.</summary>
+        <OperationContract()>
+        Function GetPotentialEligibleDetailCount(Filter As PotentialEligibleDetailFilter) As Integer
+
     End Interface
 
 End Namespace
