@@ -114,4 +114,17 @@ Partial Public Module AppointmentModule
 
     End Class
 
+    ' ==t1==
+    Public Function DefaultStaffEventSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.DefaultStaffEventSearch(Criteria)
+    End Function
+
+    Public Function NutritionEducationClassSearchWithApp(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.NutritionEducationClass)
+        Return Model.AppointmentModule.NutritionEducationClassSearchWithApp(Criteria)
+    End Function
+
+    Public Function GetDaysRemaining(Individual As Model.Individual) As Integer
+        Return Model.AppointmentModule.GetDaysRemaining(Individual)
+    End Function
+
 End Module

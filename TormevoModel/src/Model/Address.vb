@@ -4,7 +4,7 @@ Namespace Tormevo.Model
     ''' Address record, as the view models read it.
     ''' </summary>
     Public Class Address
-        Inherits ModelBase
+        Inherits BaseMailingAddress
 
         Public Property City As String
         Public Property State As Lookup.State

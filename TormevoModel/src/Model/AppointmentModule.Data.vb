@@ -153,6 +153,30 @@ Namespace Tormevo.Model
                 Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
         End Function
 
+        ' ==t1==
+        ''' <summary>The clinic's staff events in the range, for the default (past) staff event search.</summary>
+        Public Function DefaultStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent)
+            Return ScheduledStaffEventSearch(Criteria)
+        End Function
+
+        ''' <summary>The clinic's nutrition education classes in the range, with their appointments.</summary>
+        Public Function NutritionEducationClassSearchWithApp(Criteria As AppointmentSearchCriteriaBase) As List(Of NutritionEducationClass)
+            Return ScheduledNutritionEducationClassSearch(Criteria)
+        End Function
+
+        ''' <summary>
+        ''' Days allowed between a pending-list entry and the individual's appointment: WIC processing
+        ''' standards give pregnant women and infants 10 days, everyone else 20.
+        ''' </summary>
+        Public Function GetDaysRemaining(Individual As Individual) As Integer
+            Select Case Individual.GetWICCategory()
+                Case WicCategory.Pregnant, WicCategory.Infant, WicCategory.BirthInfant
+                    Return 10
+                Case Else
+                    Return 20
+            End Select
+        End Function
+
     End Module
 
 End Namespace
