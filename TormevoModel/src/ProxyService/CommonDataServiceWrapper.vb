@@ -395,6 +395,52 @@ Namespace Tormevo.ProxyService
             Return Service.GetRegionalAreaClinics(ClinicID)
         End Function
 
+        ' ==t4==
+        Public Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Model.Address, ExceptID As Integer) As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.FindOutreachOrganizationsAtAddress
+            Return Service.FindOutreachOrganizationsAtAddress(PhysicalAddress, ExceptID)
+        End Function
+
+        Public Function OutreachOrganizationNameExists(Name As String, ExceptID As Integer) As Boolean Implements Model.ICommonDataService.OutreachOrganizationNameExists
+            Return Service.OutreachOrganizationNameExists(Name, ExceptID)
+        End Function
+
+        Public Function SaveOutreachOrganization(Organization As Model.OutreachOrganization, ServedAgenciesAndClinics As List(Of Model.OutreachOrganizationToClinic)) As Model.OutreachOrganization Implements Model.ICommonDataService.SaveOutreachOrganization
+            Return Service.SaveOutreachOrganization(Organization, ServedAgenciesAndClinics)
+        End Function
+
+        Public Function DeleteOutreachOrganizationContactPerson(OutreachOrganizationID As Integer, ContactPersonID As Integer) As Boolean Implements Model.ICommonDataService.DeleteOutreachOrganizationContactPerson
+            Return Service.DeleteOutreachOrganizationContactPerson(OutreachOrganizationID, ContactPersonID)
+        End Function
+
+        Public Function SaveOutreachOrganizationSite(Site As Model.OutreachOrganizationSite) As Model.OutreachOrganizationSite Implements Model.ICommonDataService.SaveOutreachOrganizationSite
+            Return Service.SaveOutreachOrganizationSite(Site)
+        End Function
+
+        ' ==t5==
+        Public Function SavePotentialEligible(Data As Model.PotentialEligible, DeletedIDs As List(Of Integer)) As Integer Implements Model.ICommonDataService.SavePotentialEligible
+            Return Service.SavePotentialEligible(Data, DeletedIDs)
+        End Function
+
+        Public Function SearchPotentialEligibleData(PotentialEligibleTypeID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.PotentialEligible) Implements Model.ICommonDataService.SearchPotentialEligibleData
+            Return Service.SearchPotentialEligibleData(PotentialEligibleTypeID, StartDate, EndDate)
+        End Function
+
+        Public Function DeletePotentialEligibleData(ID As Integer) As Boolean Implements Model.ICommonDataService.DeletePotentialEligibleData
+            Return Service.DeletePotentialEligibleData(ID)
+        End Function
+
+        Public Sub SavePotentialEligibleDetails(Details As List(Of Model.PotentialEligibleDetail)) Implements Model.ICommonDataService.SavePotentialEligibleDetails
+            Service.SavePotentialEligibleDetails(Details)
+        End Sub
+
+        Public Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.PotentialEligibleDetailFilter) As List(Of Model.PotentialEligibleDetail) Implements Model.ICommonDataService.GetPotentialEligibleDetailPage
+            Return Service.GetPotentialEligibleDetailPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetPotentialEligibleDetailCount(Filter As Model.PotentialEligibleDetailFilter) As Integer Implements Model.ICommonDataService.GetPotentialEligibleDetailCount
+            Return Service.GetPotentialEligibleDetailCount(Filter)
+        End Function
+
     End Class
 
 End Namespace
