@@ -33,6 +33,7 @@ Public Class DataServicesFixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        AppDomain.Unload(m_ClientDomain)
         IO.File.Delete(m_ClientConfig)
         m_Server.Kill()
         m_Server.Dispose()
