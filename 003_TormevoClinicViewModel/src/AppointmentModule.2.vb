@@ -114,7 +114,6 @@ Partial Public Module AppointmentModule
 
     End Class
 
-    ' ==t1==
     Public Function DefaultStaffEventSearch(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent)
         Return Model.AppointmentModule.DefaultStaffEventSearch(Criteria)
     End Function

@@ -446,15 +446,10 @@ Public Class MultiSelectAppointmentType
         RaisePropertyChanged("IsSelected")
     End Sub
 
-    Public Property AppointmentTypeModel As AppointmentType
+    ''' <summary>The appointment type this row wraps; another list builds its own rows from it.</summary>
+    Public ReadOnly Property AppointmentTypeItem As Model.AppointmentType
         Get
-            Return m_AppointmentTypeModel
+            Return AppointmentTypeModel
         End Get
-        Set(value As AppointmentType)
-            m_AppointmentTypeModel = value
-            RaisePropertyChanged("AppointmentTypeModel")
-        End Set
     End Property
-
-        Public Property AppointmentTypeItem As Object
 End Class

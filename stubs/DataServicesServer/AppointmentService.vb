@@ -53,13 +53,12 @@ Public Class AppointmentService
         Return Table(Of WICStaff).Find(ID)
     End Function
 
-    ' --- b8 ---
     Public Function GetStaffEventByID(ID As Integer) As StaffEvent Implements IAppointmentDataService.GetStaffEventByID
         Return Table(Of StaffEvent).Find(ID)
     End Function
 
     ' --- end b8 ---
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay) Implements IAppointmentDataService.GetTemplateApplieds
         Throw Lacks("MasterCalendarDay data behind GetTemplateApplieds")
     End Function
@@ -120,7 +119,7 @@ Public Class AppointmentService
         Throw Lacks("NutritionalEducationProvider data behind GetNutritionEducationProviders")
     End Function
 
-    ' b7: appointments, clinic hours and calendar operations
+    ' Appointments, clinic hours and calendar operations
     Public Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole Implements IAppointmentDataService.GetGenericStaffRoleByID
         Return Table(Of GenericStaffRole).Find(ID)
     End Function
@@ -293,7 +292,6 @@ Public Class AppointmentService
         Return conflicts
     End Function
 
-    ' b1
     Public Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of NavPagesByAppointmentType) Implements IAppointmentDataService.GetNavPagesByAppointmentType
         Dim used = Table(Of NavPagesByAppointmentType).Where(Function(l) l.AppointmentTypeID = AppointmentTypeID).Select(Function(l) l.NavPageID).ToList()
         Return Table(Of NavPage).All().Select(Function(p) New NavPagesByAppointmentType With {
@@ -317,7 +315,6 @@ Public Class AppointmentService
         Return Table(Of Asset).Save(Asset)
     End Function
 
-    ' ==r1==
     Public Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer Implements IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
         Return Table(Of AppointmentSlotTemplate).Save(Template)
     End Function

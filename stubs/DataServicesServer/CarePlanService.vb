@@ -8,7 +8,7 @@ Public Class CarePlanService
         Return Table(Of NutritionEducationTopic).All()
     End Function
 
-    ' b2: care plan goals and their assignments
+    ' Care plan goals and their assignments
     Public Function GetCarePlanGoal(ID As Integer) As CarePlanGoal Implements ICarePlanDataService.GetCarePlanGoal
         Return Table(Of CarePlanGoal).Find(ID)
     End Function

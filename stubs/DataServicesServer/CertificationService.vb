@@ -62,7 +62,7 @@ Public Class CertificationService
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
-    ' b2: certifications and their terminations
+    ' Certifications and their terminations
     Public Function GetCertification(ID As Integer) As Certification Implements ICertificationDataService.GetCertification
         Return Table(Of Certification).Find(ID)
     End Function
@@ -83,7 +83,7 @@ Public Class CertificationService
         Return Table(Of CertificationTermination).Save(Termination)
     End Function
 
-    ' b2: ID card issuances
+    ' ID card issuances
     Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance) Implements ICertificationDataService.GetCardIssuances
         If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID = FosterIndividualID.Value)
         Return Table(Of CardIssuance).Where(Function(c) c.FamilyID = FamilyID.GetValueOrDefault() AndAlso Not c.FosterIndividualID.HasValue)
@@ -102,12 +102,12 @@ Public Class CertificationService
         Return Table(Of CardDeactivation).Save(CardDeactivation)
     End Function
 
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
         Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
     End Function
 
-    ' b7: appointments, clinic hours and calendar operations
+    ' Appointments, clinic hours and calendar operations
     Public Function SaveRiskContact(Contact As RiskContact) As Integer Implements ICertificationDataService.SaveRiskContact
         Dim id As Integer = Table(Of RiskContact).Save(Contact)
         If Contact.RiskContactDetails IsNot Nothing Then Contact.RiskContactDetails.ForEach(Sub(d) Table(Of RiskContactDetail).Save(d))
@@ -118,7 +118,6 @@ Public Class CertificationService
         Return Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate).ToList()
     End Function
 
-    ' b1
     Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact) Implements ICertificationDataService.GetBreastPumpIssuanceContacts
         Return Table(Of BreastPumpIssuanceContact).Where(Function(c) c.IndividualID = IndividualID)
     End Function
@@ -181,7 +180,6 @@ Public Class CertificationService
         Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID).LastOrDefault()
     End Function
 
-    ' ==t2==
     Public Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport) Implements ICertificationDataService.GetCertificationReportsByClinicIDList
         Return Table(Of CertificationReport).Where(Function(r) r.Month = Month AndAlso r.Year = Year AndAlso ClinicIDs.Contains(r.ClinicID))
     End Function

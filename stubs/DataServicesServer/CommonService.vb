@@ -38,7 +38,7 @@ Public Class CommonService
         Return Table(Of PhalconMessage).Where(Function(m) m.MessageControlID = MessageControlID)
     End Function
 
-    ' b2: call list criteria and counties
+    ' Call list criteria and counties
     Public Function GetCallListCriterias() As List(Of CallListCriteria) Implements ICommonDataService.GetCallListCriterias
         Return Table(Of CallListCriteria).All()
     End Function
@@ -72,7 +72,6 @@ Public Class CommonService
             (Not c.ResolutionDate.HasValue OrElse i.ResolutionDate.GetValueOrDefault() = c.ResolutionDate.Value) AndAlso (Not c.ResolutionReasonID.HasValue OrElse i.lkCustomerServiceIssueResolutionTypeID.GetValueOrDefault() = c.ResolutionReasonID.Value) AndAlso
             (Not c.IssueTypeID.HasValue OrElse i.lkCustomerServiceIssueTypeID = c.IssueTypeID.Value) AndAlso (Not c.IssueStatusID.HasValue OrElse i.ctCustomerServiceIssueStatusID = c.IssueStatusID.Value))
     End Function
-    ' --- b8 ---
     Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements ICommonDataService.RestartBatchProcessGroup
         For Each g In Table(Of BatchProcessGroup).Where(Function(x) x.BatchGroupID.GetValueOrDefault() = BatchGroupID)
             g.ProcessStartDateTime = Date.Now
@@ -132,7 +131,6 @@ Public Class CommonService
         Return Table(Of AppRole).All()
     End Function
 
-    ' b1
     Public Function GetSystemConfiguration() As SystemConfiguration Implements ICommonDataService.GetSystemConfiguration
         Return If(Table(Of SystemConfiguration).All().FirstOrDefault(), New SystemConfiguration())
     End Function
@@ -173,7 +171,7 @@ Public Class CommonService
     End Function
 
     ' --- end b8 ---
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
         Throw Lacks("OutreachOrganizationToClinic data behind GetOutreachOrganizationToClinics")
     End Function
@@ -218,7 +216,7 @@ Public Class CommonService
         Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
     End Function
 
-    ' b7: appointments, clinic hours and calendar operations
+    ' Appointments, clinic hours and calendar operations
     Public Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer Implements ICommonDataService.AddOrUpdateToCommunicationQueue
         Return Table(Of CommunicationQueue).Save(Queue)
     End Function
@@ -265,7 +263,7 @@ Public Class CommonService
         Return id
     End Function
 
-    ' b4: stored files of scanned documents and signatures
+    ' Stored files of scanned documents and signatures
     ''' <summary>Files kept by file name (case-insensitive).</summary>
     Private Shared ReadOnly StoredFiles As New System.Collections.Concurrent.ConcurrentDictionary(Of String, Byte())(StringComparer.OrdinalIgnoreCase)
 
@@ -340,7 +338,6 @@ Public Class CommonService
         BatchGroupRecords(Group.ID) = Group
     End Sub
 
-    ' ==r8==
     Public Function SaveWICTask(Task As WICTask) As Integer Implements ICommonDataService.SaveWICTask
         Return Table(Of WICTask).Save(Task)
     End Function
@@ -356,7 +353,6 @@ Public Class CommonService
         Return open.Count
     End Function
 
-    ' ==r4==
     ''' <summary>The IDs of each monitoring functional area's tasks, by area ID.</summary>
     Private Shared ReadOnly s_FunctionalAreaTasks As New ConcurrentDictionary(Of Integer, List(Of Integer))
 
@@ -402,7 +398,6 @@ Public Class CommonService
         Return Table(Of LocalAgencyMonitoringSWOT).Save(SWOT)
     End Function
 
-    ' ==r2==
     Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment Implements ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
         Assignment.LastModifiedDate = Date.Now
         Table(Of CustomerServiceIssueAssignment).Save(Assignment)
@@ -421,7 +416,6 @@ Public Class CommonService
     Public Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea) Implements ICommonDataService.GetAllCommunicationFunctionalAreas
         Return Table(Of CommunicationFunctionalArea).All()
     End Function
-    ' ==r5==
     Public Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue) Implements ICommonDataService.GetUnsentCommunicationQueue
         Return Table(Of CommunicationQueue).Where(Function(q) Not q.CommunicationSent).ToList()
     End Function
@@ -482,7 +476,6 @@ Public Class CommonService
         Table(Of NavDashboardItem).Remove(ID)
     End Sub
 
-    ' ==s6==
     Public Function GetReports() As List(Of Reports) Implements ICommonDataService.GetReports
         Dim reports = Table(Of Reports).All()
         For Each report In reports
@@ -508,7 +501,6 @@ Public Class CommonService
         Return Table(Of RegionalAreaClinic).Where(Function(a) a.ClinicID = ClinicID)
     End Function
 
-    ' ==t4==
     ''' <summary>The local agencies and clinics each outreach organization serves, by organization ID.</summary>
     Private Shared ReadOnly s_OutreachServedBy As New ConcurrentDictionary(Of Integer, List(Of OutreachOrganizationToClinic))
 
@@ -548,7 +540,6 @@ Public Class CommonService
         Return Site
     End Function
 
-    ' ==t5==
     Public Function SavePotentialEligible(Data As PotentialEligible, DeletedIDs As List(Of Integer)) As Integer Implements ICommonDataService.SavePotentialEligible
         Dim details As List(Of PotentialEligibleDetail) = Data.PotentialEligibleDetail
         Data.PotentialEligibleDetail = Nothing

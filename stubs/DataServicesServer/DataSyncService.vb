@@ -13,7 +13,7 @@ Public Class DataSyncService
         Return info
     End Function
 
-    ' b2: forced check-in
+    ' Forced check-in
     Public Function GetCheckouts() As List(Of Checkout) Implements IDataSyncDataService.GetCheckouts
         Return Table(Of Checkout).Where(Function(c) Not c.CheckInDate.HasValue)
     End Function

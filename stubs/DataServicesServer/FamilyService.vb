@@ -23,7 +23,6 @@ Public Class FamilyService
         Table(Of CndsTransactionHistory).Save(Record)
     End Sub
 
-    ' b5
 
     Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
         Return Table(Of Family).Find(FamilyID)
@@ -145,7 +144,6 @@ Public Class FamilyService
         Table(Of ReferralContactDetail).Remove(ReferralContactDetailID)
     End Sub
 
-    ' --- b8 ---
     Public Function SaveTelehealthCommMessage(Message As TelehealthCommMessage) As Integer Implements IFamilyDataService.SaveTelehealthCommMessage
         Return Table(Of TelehealthCommMessage).Save(Message)
     End Function
@@ -193,7 +191,6 @@ Public Class FamilyService
 
     ' --- end b8 ---
 
-    ' b1
     Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual) Implements IFamilyDataService.GetSanctionedIndividuals
         Dim rows = Table(Of SanctionedIndividual).Where(Function(s) s.CaseSanctionID = CaseSanctionID)
         For Each row In rows
@@ -220,7 +217,6 @@ Public Class FamilyService
         Return Table(Of AlertFamily).Save(Alert)
     End Function
 
-    ' ==r4==
     Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail) Implements IFamilyDataService.GetFoodPrescriptionDetails
         Throw Lacks("FoodPrescriptionDetail.FoodPrescriptionID")
     End Function
@@ -249,7 +245,6 @@ Public Class FamilyService
         Return Table(Of BreastFeedingPeerCounseling).Find(ID)
     End Function
 
-    ' ==r2==
     Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink) Implements IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
         Return Table(Of DuplicateIndividualLink).Where(Function(l) (l.IndividualID = IndividualID OrElse l.DuplicateIndividualID = IndividualID) AndAlso Not (ActiveOnly AndAlso l.IsUnlinked))
     End Function
@@ -296,7 +291,6 @@ Public Class FamilyService
         entry.LastModifiedDate = Date.Now
     End Sub
 
-    ' ==s8==
     Public Function GetWaitListCriteriaSetting(ID As Integer) As WaitListCriteriaSetting Implements IFamilyDataService.GetWaitListCriteriaSetting
         Return Table(Of WaitListCriteriaSetting).Find(ID)
     End Function
@@ -325,7 +319,6 @@ Public Class FamilyService
         Return True
     End Function
 
-    ' ==r5==
     Public Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer Implements IFamilyDataService.SaveMedicaidVerification
         Return Table(Of MedicaidVerification).Save(Record)
     End Function
@@ -334,7 +327,6 @@ Public Class FamilyService
         Return Table(Of MedicaidVerification).Where(Function(v) v.IndividualID = IndividualID AndAlso v.EligibilityFromDate.Date <= Day.Date AndAlso v.EligibilityToDate.Date >= Day.Date).LastOrDefault()
     End Function
 
-    ' ==t3==
     Public Function SaveFamilyProxyActivation(Activation As FamilyProxyActivation) As Integer Implements IFamilyDataService.SaveFamilyProxyActivation
         Return Table(Of FamilyProxyActivation).Save(Activation)
     End Function

@@ -29,7 +29,7 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoice).All()
     End Function
 
-    ' b2: fiscal years
+    ' Fiscal years
     Public Function GetFiscalYears() As List(Of FiscalYear) Implements IFinanceDataService.GetFiscalYears
         Return Table(Of FiscalYear).All()
     End Function
@@ -38,7 +38,7 @@ Public Class FinanceService
         Return Table(Of FiscalYear).Save(FiscalYear)
     End Function
 
-    ' b2: caseload allocations
+    ' Caseload allocations
     Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency) Implements IFinanceDataService.GetCaseloadStateAgencies
         Return Table(Of CaseloadStateAgency).Where(Function(c) c.FiscalYearID = FiscalYearID)
     End Function
@@ -67,7 +67,6 @@ Public Class FinanceService
         Return If(prior Is Nothing, 0, prior.ID)
     End Function
 
-    ' --- b8 ---
     Public Function GetLevelInfoByID(ID As Integer) As LevelInfo Implements IFinanceDataService.GetLevelInfoByID
         Return Table(Of LevelInfo).Find(ID)
     End Function
@@ -234,7 +233,7 @@ Public Class FinanceService
     End Sub
 
     ' --- end b8 ---
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
         Throw Lacks("MonthEndClose data behind GetMonthEndCloseByParticipationMonth")
     End Function
@@ -287,7 +286,7 @@ Public Class FinanceService
         Return Table(Of MonthlyTotalWICCategory).Where(Function(t) t.StateAgencyID = StateAgencyID AndAlso t.MonthStartDate >= StartDate AndAlso t.MonthStartDate <= EndDate)
     End Function
 
-    ' b4: funds and grants
+    ' Funds and grants
     Public Function GetAllFunds() As List(Of Fund) Implements IFinanceDataService.GetAllFunds
         Return Table(Of Fund).All()
     End Function
@@ -337,7 +336,7 @@ Public Class FinanceService
         If g IsNot Nothing AndAlso g.IsDeleted Then Table(Of Grant).Remove(GrantID)
     End Sub
 
-    ' b4: FNS-798 reports
+    ' FNS-798 reports
     Public Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of FNS798Report) Implements IFinanceDataService.GetFNS798ReportByParticipationMonthID
         Return Table(Of FNS798Report).Where(Function(r) r.ParticipationMonthID = ParticipationMonthID)
     End Function
@@ -348,7 +347,7 @@ Public Class FinanceService
         Return id
     End Function
 
-    ' b4: forecast components
+    ' Forecast components
     Public Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation) Implements IFinanceDataService.GetAllFoodCostInflationForecastComponents
         Return Table(Of ForecastComponentFoodCostInflation).All()
     End Function
@@ -431,7 +430,7 @@ Public Class FinanceService
         Next
     End Sub
 
-    ' b4: fund year-end closings, conversions and allocations
+    ' Fund year-end closings, conversions and allocations
     Public Function GetFundYearsEndClose(FundID As Integer?) As List(Of FundYearEndClose) Implements IFinanceDataService.GetFundYearsEndClose
         Return Table(Of FundYearEndClose).Where(Function(c) Not FundID.HasValue OrElse c.FundID = FundID.Value)
     End Function
@@ -471,12 +470,12 @@ Public Class FinanceService
                                         .FundAllocationDetailClinics = latest.FundAllocationDetailClinics.Where(Function(d) clinicIDs.Contains(d.ClinicID)).ToList()}
     End Function
 
-    ' b4: forecast models
+    ' Forecast models
     Public Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel) Implements IFinanceDataService.GetAllForecastModels
         Return Table(Of ForecastModel).Where(Function(m) m.StateAgencyID = StateAgencyID)
     End Function
 
-    ' b4: fund allocation search
+    ' Fund allocation search
     Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult) Implements IFinanceDataService.GetFundAllocationDetails
         Dim a = Table(Of FundAllocation).Where(Function(x) x.FundID = FundID AndAlso x.FiscalYearID = FiscalYearID AndAlso x.Version = Version).FirstOrDefault()
         If a Is Nothing Then Return New List(Of FundAllocationDetailSearchResult)
@@ -493,7 +492,7 @@ Public Class FinanceService
                 Select audit(New FundAllocationDetailSearchResult With {.Name = Table(Of LocalAgency).Find(d.LocalAgencyID)?.DisplayName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
     End Function
 
-    ' b4: participation and cost forecast components
+    ' Participation and cost forecast components
     Public Function GetAllForecastComponentParticipationTrendByMonths() As List(Of ForecastComponentParticipationTrendByMonth) Implements IFinanceDataService.GetAllForecastComponentParticipationTrendByMonths
         Return Table(Of ForecastComponentParticipationTrendByMonth).All()
     End Function
@@ -522,7 +521,6 @@ Public Class FinanceService
         Return Table(Of ForecastComponentParticipationGrowth).All()
     End Function
 
-    ' b1
     Public Function GetFirstLevelDescription(IsExpense As Boolean) As LevelDescription Implements IFinanceDataService.GetFirstLevelDescription
         Return Table(Of LevelDescription).Where(Function(d) d.IsExpense = IsExpense).FirstOrDefault()
     End Function
@@ -544,7 +542,6 @@ Public Class FinanceService
         Table(Of Algorithm).Remove(ID)
     End Sub
 
-    ' ==r7==
     Public Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of StateAccountingYearEndConversion) Implements IFinanceDataService.GetStateAccountingYearEndConversions
         Return Table(Of StateAccountingYearEndConversion).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.IsBackSpend = IsBackSpend).OrderBy(Function(c) c.ID).ToList()
     End Function
@@ -553,7 +550,6 @@ Public Class FinanceService
         Return Table(Of StateAccountingYearEndConversion).Save(Conversion)
     End Function
 
-    ' ==r4==
     Public Function GetAllLevel1() As List(Of Level1) Implements IFinanceDataService.GetAllLevel1
         Return Table(Of Level1).All()
     End Function
@@ -590,7 +586,6 @@ Public Class FinanceService
         Return Table(Of LevelDescription).Save(Description)
     End Function
 
-    ' ==s6==
     Public Function GetRebateContract(ID As Integer) As RebateContract Implements IFinanceDataService.GetRebateContract
         Return Table(Of RebateContract).Find(ID)
     End Function

@@ -134,7 +134,7 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product) Implements IFoodDataService.SearchProducts
         Return Table(Of Product).Where(Function(p) (Not ProductID.HasValue OrElse p.ID = ProductID.Value) AndAlso
                                             (String.IsNullOrEmpty(Name) OrElse String.Equals(p.Name, Name, StringComparison.OrdinalIgnoreCase)) AndAlso
@@ -408,7 +408,7 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
-    ' b4: farmers market booklets, participations and seasons
+    ' Farmers market booklets, participations and seasons
     Public Function SaveFarmersMarketFoodInstruments(Instruments As List(Of FarmersMarketFoodInstrument)) As List(Of Integer) Implements IFoodDataService.SaveFarmersMarketFoodInstruments
         Return Instruments.Select(Function(i) Table(Of FarmersMarketFoodInstrument).Save(i)).ToList()
     End Function
@@ -433,7 +433,6 @@ Public Class FoodService
         Return Table(Of FarmersMarketSeason).All()
     End Function
 
-    ' b1
     Public Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of EBTActivityHistory) Implements IFoodDataService.GetEBTActivityHistory
         Return Table(Of EBTActivityHistory).Where(Function(h) (FamilyID.HasValue AndAlso h.FamilyID = FamilyID.Value) OrElse
                                                       (IndividualID.HasValue AndAlso h.IndividualID.Equals(IndividualID)))
@@ -454,7 +453,6 @@ Public Class FoodService
         Return Table(Of AlternateUnitOfMeasure).Save(UnitOfMeasure)
     End Function
 
-    ' ==r3==
     Public Function GetFoodClassificationByID(ID As Integer) As FoodClassification Implements IFoodDataService.GetFoodClassificationByID
         Return Table(Of FoodClassification).Find(ID)
     End Function
@@ -463,7 +461,6 @@ Public Class FoodService
         Return Table(Of FoodClassification).All()
     End Function
 
-    ' ==s2==
     ''' <summary>The food instrument of the delayed-signature entry, as saved with it or by its ID.</summary>
     Private Shared Function InstrumentOf(Entry As DelayedSignatureFoodInstrumentParticipation) As FoodInstrument
         Return If(Entry.FoodInstrument, Table(Of FoodInstrument).Find(Entry.FoodInstrumentID))
@@ -481,7 +478,6 @@ Public Class FoodService
         Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID = ClinicID)
     End Function
 
-    ' ==s7==
 
     Public Function GetUpc(UPCID As Integer) As UPC Implements IFoodDataService.GetUpc
         Return Table(Of UPC).Find(UPCID)
@@ -534,7 +530,6 @@ Public Class FoodService
         Return Table(Of UpcNutritionAssessmentAnswer).Save(Answer)
     End Function
 
-    ' ==s3==
     Public Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of FoodSubcategoryPricingTier) Implements IFoodDataService.GetPricingTiersBySubcatID
         Return Table(Of FoodSubcategoryPricingTier).Where(Function(t) t.FoodSubcategoryID = FoodSubcategoryID)
     End Function
@@ -554,7 +549,6 @@ Public Class FoodService
         Return Table(Of FoodSubcategoryPricingTier).Remove(ID)
     End Function
 
-    ' ==t3==
     Public Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of FoodInstrumentRejection) Implements IFoodDataService.GetFoodInstrumentRejectionsByFoodInstrumentID
         Return Table(Of FoodInstrumentRejection).Where(Function(r) r.FoodInstrumentID = FoodInstrumentID)
     End Function

@@ -10,7 +10,7 @@ Public Class InventoryService
         Return address
     End Function
 
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetAppUsersByRole(ID As Integer) As Object Implements IInventoryDataService.GetAppUsersByRole
         Throw Lacks("InventorySurvey data behind GetAppUsersByRole")
     End Function
@@ -47,7 +47,6 @@ Public Class InventoryService
         Return Table(Of InventoryAudit).Save(InventoryAudit)
     End Function
 
-    ' b1
     Public Function GetProductItemIssuance(ID As Integer) As ProductItemIssuance Implements IInventoryDataService.GetProductItemIssuance
         Return Table(Of ProductItemIssuance).Find(ID)
     End Function
@@ -64,7 +63,6 @@ Public Class InventoryService
         End Function).ToList()
     End Function
 
-    ' ==r8==
     Public Function GetWarehouse(ID As Integer) As Warehouse Implements IInventoryDataService.GetWarehouse
         Return WithInventories(Table(Of Warehouse).Find(ID))
     End Function
@@ -102,7 +100,6 @@ Public Class InventoryService
             .StateAgencyID = Found.StateAgencyID, .ProductInventories = Table(Of ProductInventory).Where(Function(p) p.WarehouseID = Found.ID)}
     End Function
 
-    ' ==r4==
     Public Function GetItem(ID As Integer) As Item Implements IInventoryDataService.GetItem
         Return Table(Of Item).Find(ID)
     End Function
@@ -111,7 +108,6 @@ Public Class InventoryService
         Return Table(Of Item).Where(Function(i) i.ProductID = ProductID)
     End Function
 
-    ' ==r6==
     Public Function GetProductTypes(IncludeInactive As Boolean) As List(Of ProductType) Implements IInventoryDataService.GetProductTypes
         Return Table(Of ProductType).Where(Function(t) IncludeInactive OrElse t.IsActive)
     End Function

@@ -43,7 +43,7 @@ Public Class SecurityService
         Return Table(Of AppUser).Find(ID)
     End Function
 
-    ' b2: users, sign-in and permissions
+    ' Users, sign-in and permissions
     ''' <summary>The saved rules; until some are saved, three attempts, a 30-minute wait and time-out, 90-day passwords of 8 to 20 characters.</summary>
     Public Function GetSecurityConfiguration() As SecurityConfiguration Implements ISecurityDataService.GetSecurityConfiguration
         Return If(Table(Of SecurityConfiguration).All().FirstOrDefault(), New SecurityConfiguration With {
@@ -125,7 +125,6 @@ Public Class SecurityService
         AppUserAppRoleClinicIDs.ForEach(Sub(id) Table(Of AppUserAppRoleClinic).Remove(id))
     End Sub
 
-    ' ==r1==
     Public Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinicApproval) Implements ISecurityDataService.GetAppUserAppRoleClinicApprovals
         Return Table(Of AppUserAppRoleClinicApproval).Where(Function(a) (Not AppUserID.HasValue OrElse a.AppUserID = AppUserID.Value) AndAlso
                                                                 (Not LocalAgencyID.HasValue OrElse a.LocalAgencyID = LocalAgencyID.Value) AndAlso
@@ -149,12 +148,10 @@ Public Class SecurityService
     End Sub
 
 
-    ' ==r4==
     Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser) Implements ISecurityDataService.GetAppUsersByAppPermission
         Return Table(Of AppUser).Where(Function(u) GetAppPermissionsByAppUserID(u.ID).Any(Function(p) p.ID = AppPermissionID))
     End Function
 
-    ' ==t6==
     Public Function GetStaffTrainingTypes() As List(Of StaffTrainingType) Implements ISecurityDataService.GetStaffTrainingTypes
         Return Table(Of StaffTrainingType).All()
     End Function

@@ -59,7 +59,6 @@ Friend Module Store
         Return New FaultException("The data-services stand-in can't answer this yet: the model has no " & Members & ".")
     End Function
 
-    ' b1
     ''' <summary>The mail the services were asked to send, in order.</summary>
     Friend ReadOnly Outbox As New ConcurrentQueue(Of Tormevo.Framework.Network.SerializeableMailMessage)
 

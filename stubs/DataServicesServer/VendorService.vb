@@ -103,7 +103,7 @@ Public Class VendorService
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
 
-    ' b2: case files
+    ' Case files
     Public Function SaveCaseFile(CaseFile As CaseFile) As CaseFile Implements IVendorDataService.SaveCaseFile
         If CaseFile.CaseFileNumber = 0 Then CaseFile.CaseFileNumber = Table(Of CaseFile).All().Select(Function(c) c.CaseFileNumber).DefaultIfEmpty(0).Max() + 1
         Table(Of CaseFile).Save(CaseFile)
@@ -155,7 +155,6 @@ Public Class VendorService
         Table(Of CaseInvestigator).Where(Function(i) i.CaseInvestigationID = CaseInvestigationID).ForEach(Sub(i) Table(Of CaseInvestigator).Remove(i.ID))
     End Sub
 
-    ' --- b3 ---
     Public Function GetVendorBySNAPID(SNAPID As String) As Vendor Implements IVendorDataService.GetVendorBySNAPID
         Return Table(Of Vendor).Where(Function(v) v.VendorSNAPId = SNAPID).FirstOrDefault()
     End Function
@@ -309,7 +308,7 @@ Public Class VendorService
         Return [step]
     End Function
 
-    ' b6: food-benefit and M-O operations
+    ' Food-benefit and M-O operations
     Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements IVendorDataService.GetComments
         Throw Lacks("Comment.CommentThreadID")
     End Function
@@ -362,7 +361,7 @@ Public Class VendorService
         Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
     End Function
 
-    ' b7: appointments, clinic hours and calendar operations
+    ' Appointments, clinic hours and calendar operations
     Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup) Implements IVendorDataService.GetPeerGroups
         Return Table(Of PeerGroup).Where(Function(g) IncludeInactive OrElse Not g.Inactive)
     End Function
@@ -375,7 +374,7 @@ Public Class VendorService
         Return Table(Of PeerGroup).Remove(ID)
     End Function
 
-    ' b4: formula and grocery suppliers
+    ' Formula and grocery suppliers
 
     Public Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier Implements IVendorDataService.GetFormulaSupplierByID
         Return Table(Of FormulaSupplier).Find(ID)
@@ -395,7 +394,7 @@ Public Class VendorService
         Return Supplier
     End Function
 
-    ' b4: geographic areas
+    ' Geographic areas
     Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements IVendorDataService.GetNumberOfVendorsInGeographicArea
         Dim area = Table(Of GeographicArea).Find(GeographicAreaID)
         If area Is Nothing OrElse area.GeographicAreaDefinitions Is Nothing Then Return 0
@@ -413,7 +412,6 @@ Public Class VendorService
         Return Area
     End Function
 
-    ' b1
     Public Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor) Implements IVendorDataService.GetAlertsForVendor
         Return Table(Of AlertVendor).Where(Function(a) a.VendorID = VendorID)
     End Function
@@ -469,7 +467,6 @@ Public Class VendorService
         Return True
     End Function
 
-    ' ==r8==
     Public Function GetViolation(ID As Integer) As Violation Implements IVendorDataService.GetViolation
         Return Table(Of Violation).Find(ID)
     End Function
@@ -486,7 +483,6 @@ Public Class VendorService
         Return Table(Of Violation).Save(Violation)
     End Function
 
-    ' ==r4==
     Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation) Implements IVendorDataService.GetInvestigationsByVendorID
         Return Table(Of Investigation).Where(Function(i) i.VendorID = VendorID)
     End Function
@@ -495,7 +491,6 @@ Public Class VendorService
         Return Table(Of Investigation).Save(Investigation)
     End Function
 
-    ' ==r2==
     Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy Implements IVendorDataService.InsertOrUpdateEducationalBuy
         Table(Of EducationalBuy).Save(Buy)
         For Each detail In Buy.EducationalBuyDetails
@@ -519,7 +514,6 @@ Public Class VendorService
         End SyncLock
     End Function
 
-    ' ==r6==
     Public Function GetPriceSurvey(ID As Integer) As PriceSurvey Implements IVendorDataService.GetPriceSurvey
         Return Table(Of PriceSurvey).Find(ID)
     End Function
@@ -536,7 +530,6 @@ Public Class VendorService
         Table(Of PriceSurvey).Remove(ID)
     End Sub
 
-    ' ==s3==
     Public Function SaveFoodBasket(Basket As FoodBasket) As FoodBasket Implements IVendorDataService.SaveFoodBasket
         Table(Of FoodBasket).Save(Basket)
         For Each old In Table(Of FoodBasketDetail).Where(Function(d) d.FoodBasketID = Basket.ID)
@@ -560,7 +553,6 @@ Public Class VendorService
         Throw Lacks("record that refers to a food basket from elsewhere (e.g. a food basket analysis' FoodBasketID)")
     End Function
 
-    ' ==s6==
     Public Function GetPeerGroupCriteria() As List(Of PeerGroupCriteria) Implements IVendorDataService.GetPeerGroupCriteria
         Return Table(Of PeerGroupCriteria).All()
     End Function
@@ -573,7 +565,6 @@ Public Class VendorService
         Return Table(Of PeerGroupCriteriaSetting).Save(Setting)
     End Function
 
-    ' ==s8==
     Public Function GetVendorCommunicationTemplates() As List(Of VendorCommunicationTemplate) Implements IVendorDataService.GetVendorCommunicationTemplates
         Return Table(Of VendorCommunicationTemplate).All()
     End Function
@@ -602,7 +593,6 @@ Public Class VendorService
         Return Table(Of VendorHighRiskReason).Where(Function(r) r.VendorHighRiskID = VendorHighRiskID)
     End Function
 
-    ' ==t7==
     Public Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of VendorPortalAppUser) Implements IVendorDataService.GetVendorPortalAppUsers
         Return Table(Of VendorPortalAppUser).Where(Function(u) (Not VendorID.HasValue OrElse u.VendorID = VendorID) AndAlso (Not VendorParentID.HasValue OrElse u.VendorParentID = VendorParentID))
     End Function

@@ -77,7 +77,7 @@ Public Class DataServicesClient
     End Function
 
 
-    ' b2: sign-in and fiscal years
+    ' Sign-in and fiscal years
     ''' <summary>Saves an active user whose password is stored the way sign-in checks it; returns the ID.</summary>
     Public Function SaveUser(UserName As String, Password As String) As Integer
         Return DataServicesFactory.GetSecurityDataservice().SaveAppUser(New AppUser With {.UserName = UserName, .Password = AppUser.HashPassword(UserName, Password), .IsActive = True, .StartDate = Date.Today})
@@ -105,7 +105,6 @@ Public Class DataServicesClient
         Return numbers("Active") & "|" & numbers("Closed")
     End Function
 
-    ' b5
 
 
     ''' <summary>Saves a new family through the model (as a guardian update does); returns its ID.</summary>

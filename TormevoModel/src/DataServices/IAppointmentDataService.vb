@@ -44,12 +44,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICStaffByID(ID As Integer) As WICStaff
 
-        ' --- b8 ---
         <OperationContract()>
         Function GetStaffEventByID(ID As Integer) As StaffEvent
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
 
@@ -95,7 +94,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         ''' <summary>The generic staff role of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetGenericStaffRoleByID(ID As Integer) As GenericStaffRole
@@ -205,7 +204,6 @@ Namespace Tormevo.Model
         ''' <summary>Saves the appointments that fit; returns the IDs of those that overlap another booked appointment of the same staff member on the same day, which are left unsaved.</summary>
         <OperationContract()>
         Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer)
-        ' b1
         ''' <summary>Every navigation page, marked Selected when the appointment type uses it.</summary>
         <OperationContract()>
         Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of NavPagesByAppointmentType)
@@ -222,7 +220,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAsset(Asset As Asset) As Integer
 
-        ' ==r1==
         ''' <summary>Stores the appointment slot template with its time slots; returns its ID.</summary>
         <OperationContract()>
         Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer

@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Function GetNutritionEducationTopics() As List(Of NutritionEducationTopic)
 
 
-        ' b2: care plan goals and their assignments
+        ' Care plan goals and their assignments
         <OperationContract()>
         Function GetCarePlanGoal(ID As Integer) As CarePlanGoal
 

@@ -37,7 +37,7 @@ Namespace Tormevo.Model
         Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse
 
 
-        ' b2: certifications and their terminations
+        ' Certifications and their terminations
         <OperationContract()>
         Function GetCertification(ID As Integer) As Certification
 
@@ -55,7 +55,7 @@ Namespace Tormevo.Model
         Function SaveCertificationTermination(Termination As CertificationTermination) As Integer
 
 
-        ' b2: ID card issuances
+        ' ID card issuances
         ''' <summary>The ID cards issued to the family (FosterIndividualID Nothing) or to that foster child.</summary>
         <OperationContract()>
         Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance)
@@ -69,11 +69,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveCardDeactivation(CardDeactivation As CardDeactivation) As Integer
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         ''' <summary>Saves the risk contact with its details; returns its ID.</summary>
         <OperationContract()>
         Function SaveRiskContact(Contact As RiskContact) As Integer
@@ -81,7 +81,6 @@ Namespace Tormevo.Model
         ''' <summary>The individual's risk contacts, oldest first.</summary>
         <OperationContract()>
         Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
-        ' b1
         ''' <summary>The breast pumps issued to the individual.</summary>
         <OperationContract()>
         Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact)
@@ -126,7 +125,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetApplicationByIndividualID(IndividualID As Integer) As Application
 
-        ' ==t2==
         ''' <summary>The certification counts of those clinics for that month, with and without income.</summary>
         <OperationContract()>
         Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport)

@@ -27,7 +27,7 @@ Namespace Tormevo.Model
         Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage)
 
 
-        ' b2: call list criteria and counties
+        ' Call list criteria and counties
         <OperationContract()>
         Function GetCallListCriterias() As List(Of CallListCriteria)
 
@@ -47,7 +47,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetComments(CommentThreadID As Integer) As List(Of Comment)
 
-        ' --- b8 ---
         ''' <summary>Starts the batch group's processes again; FormulaSupplierID (0: none) picks the rebate files.</summary>
         <OperationContract()>
         Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer)
@@ -87,7 +86,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppRoles() As List(Of AppRole)
 
-        ' b1
         ''' <summary>The system-wide settings; a new, empty set when none were saved yet.</summary>
         <OperationContract()>
         Function GetSystemConfiguration() As SystemConfiguration
@@ -118,7 +116,7 @@ Namespace Tormevo.Model
         Function GetWICElementRanges() As List(Of WICElementRangeValidation)
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic)
 
@@ -178,7 +176,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAutomatedProcessingTask(Task As AutomatedProcessingTask) As Integer
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         ''' <summary>Queues (or updates) the communication; returns its ID.</summary>
         <OperationContract()>
         Function AddOrUpdateToCommunicationQueue(Queue As CommunicationQueue) As Integer
@@ -214,7 +212,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddOrUpdateCommunicationTemplate(Template As CommunicationTemplate, Content As CommunicationTemplateContent) As Integer
 
-        ' b4: stored files of scanned documents and signatures
+        ' Stored files of scanned documents and signatures
         ''' <summary>Keeps the file under its name, replacing one of the same name.</summary>
         <OperationContract()>
         Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean
@@ -238,7 +236,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveBatchGroup(Group As Lookup.BatchGroup)
 
-        ' ==r8==
         ''' <summary>Adds the WIC task, or updates it when it has an ID; returns its ID.</summary>
         <OperationContract()>
         Function SaveWICTask(Task As WICTask) As Integer
@@ -250,7 +247,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function CloseWICTasks(VendorID As Integer?, CustomerServiceIssueID As Integer?, WICTaskTypeID As Integer, ClosedStatusID As Integer) As Integer
 
-        ' ==r4==
         ''' <summary>The clinic's monitoring records.</summary>
         <OperationContract()>
         Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of ClinicMonitoring)
@@ -284,7 +280,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveLocalAgencyMonitoringSWOT(SWOT As LocalAgencyMonitoringSWOT) As Integer
 
-        ' ==r2==
         ''' <summary>Saves the issue's assignment (a new one when ID is 0) and returns it as saved.</summary>
         <OperationContract()>
         Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As CustomerServiceIssueAssignment) As CustomerServiceIssueAssignment
@@ -300,7 +295,6 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetAllCommunicationFunctionalAreas() As List(Of CommunicationFunctionalArea)
-        ' ==r5==
         ''' <summary>The communication queue entries not sent yet.</summary>
         <OperationContract()>
         Function GetUnsentCommunicationQueue() As List(Of CommunicationQueue)
@@ -337,7 +331,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteNavDashboardItem(ID As Integer)
 
-        ' ==s6==
         ''' <summary>Every report kept, with its report type.</summary>
         <OperationContract()>
         Function GetReports() As List(Of Reports)
@@ -357,7 +350,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRegionalAreaClinics(ClinicID As Integer) As List(Of RegionalAreaClinic)
 
-        ' ==t4==
         ''' <summary>The organizations other than ExceptID whose physical address has the same street, city and zip code.</summary>
         <OperationContract()>
         Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Address, ExceptID As Integer) As List(Of OutreachOrganization)
@@ -378,7 +370,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveOutreachOrganizationSite(Site As OutreachOrganizationSite) As OutreachOrganizationSite
 
-        ' ==t5==
         ''' <summary>Stores the caseload eligibility data set with its detail rows, less the detail rows of DeletedIDs; returns its ID.</summary>
         <OperationContract()>
         Function SavePotentialEligible(Data As PotentialEligible, DeletedIDs As List(Of Integer)) As Integer

@@ -15,7 +15,7 @@ Namespace Tormevo.Model
         Function GetCheckOutInfo(ClinicID As Integer) As Tormevo.Framework.DataSyncCheckOutInfo
 
 
-        ' b2: forced check-in
+        ' Forced check-in
         ''' <summary>The clinic check-outs not yet checked in.</summary>
         <OperationContract()>
         Function GetCheckouts() As List(Of Checkout)

@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Sub SaveCndsTxHistory(Record As CndsTransactionHistory)
 
 
-        ' b5: families, individuals and their comments, guardians and proxies.
+        ' Families, individuals and their comments, guardians and proxies.
 
         <OperationContract()>
         Function GetFamily(FamilyID As Integer) As Family
@@ -106,7 +106,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteReferralContactDetail(ReferralContactDetailID As Integer)
 
-        ' --- b8 ---
         <OperationContract()>
         Function SaveTelehealthCommMessage(Message As TelehealthCommMessage) As Integer
 
@@ -145,7 +144,6 @@ Namespace Tormevo.Model
 
         ' --- end b8 ---
 
-        ' b1
         ''' <summary>The individuals a case sanction applies to, with their names.</summary>
         <OperationContract()>
         Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual)
@@ -162,7 +160,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlertFamily(Alert As AlertFamily) As Integer
 
-        ' ==r4==
         ''' <summary>The detail rows of the food prescription.</summary>
         <OperationContract()>
         Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail)
@@ -185,7 +182,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling
 
-        ' ==r2==
         ''' <summary>The links the individual is in, on either side; with ActiveOnly, unlinked ones are left out.</summary>
         <OperationContract()>
         Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of DuplicateIndividualLink)
@@ -214,7 +210,6 @@ Namespace Tormevo.Model
         ''' <summary>Takes the entry off the call list: removal date today, the reason and the user.</summary>
         <OperationContract()>
         Sub RemoveFromCallList(CallListID As Integer, AppUserID As Integer, WaitListRemovalReasonID As Integer)
-        ' ==r5==
         ''' <summary>Stores the Medicaid verification; returns its ID.</summary>
         <OperationContract()>
         Function SaveMedicaidVerification(Record As MedicaidVerification) As Integer
@@ -223,7 +218,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetMedicaidVerificationForDate(IndividualID As Integer, Day As Date) As MedicaidVerification
 
-        ' ==s8==
         <OperationContract()>
         Function GetWaitListCriteriaSetting(ID As Integer) As WaitListCriteriaSetting
 
@@ -246,7 +240,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteWaitListCriteria(ID As Integer) As Boolean
 
-        ' ==t3==
         ''' <summary>Inserts or updates the family proxy activation; its ID.</summary>
         <OperationContract()>
         Function SaveFamilyProxyActivation(Activation As FamilyProxyActivation) As Integer

@@ -26,7 +26,7 @@ Namespace Tormevo.Model
         Function GetStateAgencyInvoiceTransactions() As List(Of StateAgencyInvoice)
 
 
-        ' b2: fiscal years
+        ' Fiscal years
         <OperationContract()>
         Function GetFiscalYears() As List(Of FiscalYear)
 
@@ -34,7 +34,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFiscalYear(FiscalYear As FiscalYear) As Integer
 
-        ' b2: caseload allocations
+        ' Caseload allocations
         <OperationContract()>
         Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of CaseloadStateAgency)
 
@@ -51,7 +51,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCaseloadTrialAllocations(StateAgencyID As Integer) As List(Of CaseloadTrialAllocation)
 
-        ' --- b8 ---
         <OperationContract()>
         Function GetLevelInfoByID(ID As Integer) As LevelInfo
 
@@ -130,7 +129,7 @@ Namespace Tormevo.Model
         Sub SaveCaseloadTrialClinics(Caseloads As List(Of CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean)
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
 
@@ -171,7 +170,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory)
 
-        ' b4: funds and grants
+        ' Funds and grants
         <OperationContract()>
         Function GetAllFunds() As List(Of Fund)
 
@@ -211,7 +210,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub FinishSoftDeletionOfGrant(GrantID As Integer)
 
-        ' b4: FNS-798 reports
+        ' FNS-798 reports
         ''' <summary>The reports made or imported for the participation month.</summary>
         <OperationContract()>
         Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of FNS798Report)
@@ -220,7 +219,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFNS798Report(Report As FNS798Report, Content As Byte()) As Integer
 
-        ' b4: forecast components
+        ' Forecast components
         <OperationContract()>
         Function GetAllFoodCostInflationForecastComponents() As List(Of ForecastComponentFoodCostInflation)
 
@@ -270,7 +269,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveForecastComponentFoodPrescriptions(Prescriptions As List(Of ForecastComponentFoodPrescription))
 
-        ' b4: fund year-end closings, conversions and allocations
+        ' Fund year-end closings, conversions and allocations
         ''' <summary>The closed (or reopened) fiscal years of the fund, or of every fund when FundID is Nothing.</summary>
         <OperationContract()>
         Function GetFundYearsEndClose(FundID As Integer?) As List(Of FundYearEndClose)
@@ -303,17 +302,17 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetLatestFundAllocation(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?) As FundAllocation
 
-        ' b4: forecast models
+        ' Forecast models
         ''' <summary>The state agency's forecast models.</summary>
         <OperationContract()>
         Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
 
-        ' b4: fund allocation search
+        ' Fund allocation search
         ''' <summary>The rows of that version of the fund's allocation for the fiscal year: a row per local agency, or with LocalAgencyID a row per clinic of that agency.</summary>
         <OperationContract()>
         Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
 
-        ' b4: participation and cost forecast components
+        ' Participation and cost forecast components
         <OperationContract()>
         Function GetAllForecastComponentParticipationTrendByMonths() As List(Of ForecastComponentParticipationTrendByMonth)
 
@@ -337,7 +336,6 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetAllForecastComponentParticipationGrowths() As List(Of ForecastComponentParticipationGrowth)
-        ' b1
         ''' <summary>The first chart-of-accounts level headings kept for expense (True) or revenue (False) codes.</summary>
         <OperationContract()>
         Function GetFirstLevelDescription(IsExpense As Boolean) As LevelDescription
@@ -357,7 +355,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAlgorithm(ID As Integer)
 
-        ' ==r7==
         ''' <summary>The year-end conversions (back spends or forward spends) recorded for the fiscal year, in the order saved.</summary>
         <OperationContract()>
         Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of StateAccountingYearEndConversion)
@@ -366,7 +363,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveStateAccountingYearEndConversion(Conversion As StateAccountingYearEndConversion) As Integer
 
-        ' ==r4==
         ''' <summary>Every level 1 chart-of-accounts code.</summary>
         <OperationContract()>
         Function GetAllLevel1() As List(Of Level1)
@@ -403,7 +399,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveLevelDescription(Description As LevelDescription) As Integer
 
-        ' ==s6==
         ''' <summary>The rebate contract of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetRebateContract(ID As Integer) As RebateContract

@@ -97,7 +97,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceCurrentEBTFormulaBenefits(ServerID As Integer, FamilyID As Integer, ClinicID As Integer, IssuanceDay As Date, LastIssuanceDay As Date, NewFormula As List(Of FoodIssuanceAggregation), CurrentFormula As List(Of FoodIssuanceAggregation), Participations As List(Of Participation)) As FoodIssuanceReturnObject
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Product)
 
@@ -326,7 +326,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject
 
-        ' b4: farmers market booklets, participations and seasons
+        ' Farmers market booklets, participations and seasons
         ''' <summary>Saves the booklets; returns their IDs in the same order.</summary>
         <OperationContract()>
         Function SaveFarmersMarketFoodInstruments(Instruments As List(Of FarmersMarketFoodInstrument)) As List(Of Integer)
@@ -345,7 +345,6 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetAllFarmersMarketSeasons() As List(Of FarmersMarketSeason)
-        ' b1
         ''' <summary>The EBT messages sent for the family, or for the (foster child) individual.</summary>
         <OperationContract()>
         Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of EBTActivityHistory)
@@ -358,7 +357,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAlternateUnitOfMeasure(UnitOfMeasure As AlternateUnitOfMeasure) As Integer
 
-        ' ==r3==
         ''' <summary>The food classification with this ID, or Nothing.</summary>
         <OperationContract()>
         Function GetFoodClassificationByID(ID As Integer) As FoodClassification
@@ -367,7 +365,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllFoodClassifications() As List(Of FoodClassification)
 
-        ' ==s2==
         ''' <summary>The delayed-signature food instrument participations of the family's food instruments.</summary>
         <OperationContract()>
         Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
@@ -380,7 +377,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation)
 
-        ' ==s7==
 
         ''' <summary>The UPC of that ID; Nothing when there is none.</summary>
         <OperationContract()>
@@ -426,7 +422,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddOrUpdateUpcNutritionAssessmentAnswer(Answer As UpcNutritionAssessmentAnswer) As Integer
 
-        ' ==s3==
         ''' <summary>The pricing tiers of the food subcategory.</summary>
         <OperationContract()>
         Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of FoodSubcategoryPricingTier)
@@ -443,7 +438,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeletePricingTier(ID As Integer) As Boolean
 
-        ' ==t3==
         <OperationContract()>
         Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of FoodInstrumentRejection)
 

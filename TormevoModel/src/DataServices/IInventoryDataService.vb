@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetAppUsersByRole(ID As Integer) As Object
 
@@ -41,7 +41,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInventoryAudit(InventoryAudit As InventoryAudit) As Integer
 
-        ' b1
         ''' <summary>The item issuance of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetProductItemIssuance(ID As Integer) As ProductItemIssuance
@@ -54,7 +53,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsCurrentlyIssued(FamilyID As Integer) As List(Of ProductInventoryItemSearchResult)
 
-        ' ==r8==
         ''' <summary>The warehouse with its product inventories; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetWarehouse(ID As Integer) As Warehouse
@@ -74,7 +72,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction
 
-        ' ==r4==
         ''' <summary>The stock item of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetItem(ID As Integer) As Item
@@ -83,7 +80,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsByProductID(ProductID As Integer) As List(Of Item)
 
-        ' ==r6==
         ''' <summary>The product types; the inactive ones only when asked.</summary>
         <OperationContract()>
         Function GetProductTypes(IncludeInactive As Boolean) As List(Of ProductType)

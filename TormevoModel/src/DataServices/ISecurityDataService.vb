@@ -38,7 +38,7 @@ Namespace Tormevo.Model
         Function GetUser(ID As Integer) As AppUser
 
 
-        ' b2: users, sign-in and permissions
+        ' Users, sign-in and permissions
         ''' <summary>The security rules (lock-out, time-out, password rules).</summary>
         <OperationContract()>
         Function GetSecurityConfiguration() As SecurityConfiguration
@@ -80,7 +80,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs As List(Of Integer))
 
-        ' ==r1==
         ''' <summary>The role approvals waiting for a user, local agency or clinic (each filter left out when Nothing).</summary>
         <OperationContract()>
         Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinicApproval)
@@ -98,12 +97,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteAppRoletoStaffTrainingType(ID As Integer)
 
-        ' ==r4==
         ''' <summary>The users whose active roles grant that permission.</summary>
         <OperationContract()>
         Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of AppUser)
 
-        ' ==t6==
         ''' <summary>Every staff training type.</summary>
         <OperationContract()>
         Function GetStaffTrainingTypes() As List(Of StaffTrainingType)

@@ -60,7 +60,7 @@ Namespace Tormevo.Model
         Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult)
 
 
-        ' b2: case files
+        ' Case files
         ''' <summary>Saves the case file, numbering a new one after the highest number; returns it as saved.</summary>
         <OperationContract()>
         Function SaveCaseFile(CaseFile As CaseFile) As CaseFile
@@ -95,7 +95,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteCaseInvestigators(CaseInvestigationID As Integer)
 
-        ' --- b3 ---
         <OperationContract()>
         Function GetVendorBySNAPID(SNAPID As String) As Vendor
 
@@ -173,7 +172,7 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetComments(CommentThreadID As Integer) As List(Of Comment)
 
@@ -213,7 +212,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetComplianceBuyParticipants() As List(Of MockParticipant)
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         ''' <summary>The vendor peer groups, the inactive ones too when asked.</summary>
         <OperationContract()>
         Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup)
@@ -224,7 +223,6 @@ Namespace Tormevo.Model
         ''' <summary>False when there is no such peer group.</summary>
         <OperationContract()>
         Function DeletePeerGroup(ID As Integer) As Boolean
-        ' b1
         ''' <summary>Every alert of the vendor.</summary>
         <OperationContract()>
         Function GetAlertsForVendor(VendorID As Integer) As List(Of AlertVendor)
@@ -257,7 +255,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DismissEBTRedemptionDiscrepancies(IDs As List(Of Integer)) As Boolean
 
-        ' b4: formula and grocery suppliers
+        ' Formula and grocery suppliers
         ''' <summary>The supplier of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetFormulaSupplierByID(ID As Integer) As FormulaSupplier
@@ -274,7 +272,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function InsertOrUpdateGrocerySupplier(Supplier As GrocerySupplier) As GrocerySupplier
 
-        ' b4: geographic areas
+        ' Geographic areas
         ''' <summary>How many vendors are located in the area (by the zip code of their current physical address).</summary>
         <OperationContract()>
         Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer
@@ -283,7 +281,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveGeographicArea(Area As GeographicArea) As GeographicArea
 
-        ' ==r8==
         ''' <summary>The violation definition; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetViolation(ID As Integer) As Violation
@@ -300,7 +297,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveViolation(Violation As Violation) As Integer
 
-        ' ==r4==
         ''' <summary>The vendor's investigation cases.</summary>
         <OperationContract()>
         Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Investigation)
@@ -309,7 +305,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInvestigation(Investigation As Investigation) As Integer
 
-        ' ==r2==
         ''' <summary>Saves the educational buy with its details (a new one when ID is 0) and returns it as saved.</summary>
         <OperationContract()>
         Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As EducationalBuy) As EducationalBuy
@@ -319,7 +314,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GenerateFoodInstrumentForComplianceBuy(ServerID As Integer, FoodInstruments As List(Of FoodInstrument), IsEBTEnabled As Boolean) As String
 
-        ' ==r6==
         ''' <summary>The price survey of that ID with its UPCs; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetPriceSurvey(ID As Integer) As PriceSurvey
@@ -336,7 +330,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeletePriceSurvey(ID As Integer)
 
-        ' ==s3==
         ''' <summary>Stores the food basket with its details (replacing the ones kept before); returns it as saved.</summary>
         <OperationContract()>
         Function SaveFoodBasket(Basket As FoodBasket) As FoodBasket
@@ -349,7 +342,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetIsFoodBasketUsed(FoodBasketID As Integer) As Boolean
 
-        ' ==s6==
         ''' <summary>The criteria of every peer group.</summary>
         <OperationContract()>
         Function GetPeerGroupCriteria() As List(Of PeerGroupCriteria)
@@ -362,7 +354,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SavePeerGroupCriteriaSetting(Setting As PeerGroupCriteriaSetting) As Integer
 
-        ' ==s8==
         <OperationContract()>
         Function GetVendorCommunicationTemplates() As List(Of VendorCommunicationTemplate)
 
@@ -381,7 +372,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID As Integer) As List(Of VendorHighRiskReason)
 
-        ' ==t7==
         ''' <summary>The portal users of that vendor and/or that parent (a Nothing argument doesn't filter).</summary>
         <OperationContract()>
         Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of VendorPortalAppUser)

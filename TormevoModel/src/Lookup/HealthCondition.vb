@@ -7,7 +7,7 @@ Namespace Tormevo.Model.Lookup
 
         Public Property CommentThreadID As Integer?
         Public Property CommentTitle As String
-        ' b1: what Configuration.GetCleanCopyOfHealthConditions sorts by.
+        ' What Configuration.GetCleanCopyOfHealthConditions sorts by.
         ''' <summary>1 pregnancy-induced, 2 nutrition-related (postpartum).</summary>
         Public Property HealthConditionTypeID As Integer
         ''' <summary>The categories the condition applies to; Nothing for all.</summary>

@@ -133,7 +133,6 @@ Namespace Tormevo.Model
             End Select
         End Function
 
-        ' ==r1==
         Public Function GetAppointmentSlotTemplate(ID As Integer) As AppointmentSlotTemplate
             Return Service.GetAppointmentSlotTemplateByID(ID)
         End Function
@@ -153,7 +152,6 @@ Namespace Tormevo.Model
                 Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
         End Function
 
-        ' ==t1==
         ''' <summary>The clinic's staff events in the range, for the default (past) staff event search.</summary>
         Public Function DefaultStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent)
             Return ScheduledStaffEventSearch(Criteria)

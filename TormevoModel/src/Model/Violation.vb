@@ -16,7 +16,6 @@ Namespace Tormevo.Model
         Public Property IdDisplay As String
         Public Property ViolationTypeName As String
 
-        ' r8
         Public Shared Function GetViolation(ID As Integer) As Violation
             Return DataServicesFactory.GetVendorDataservice().GetViolation(ID)
         End Function

@@ -30,7 +30,6 @@ Namespace Tormevo.Model
         Public Property AppUserAppRoleClinicApprovalID As String
         Public Property AppRoleID As Integer
 
-        ' r8
         Public Property Description As String
         Public Property WICTaskPriorityLevel As Lookup.WICTaskPriorityLevel
         Public Property StateAccountingExpenseReportID As Integer?

@@ -51,13 +51,12 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICStaffByID(ID)
         End Function
 
-        ' --- b8 ---
         Public Function GetStaffEventByID(ID As Integer) As Model.StaffEvent Implements Model.IAppointmentDataService.GetStaffEventByID
             Return Service.GetStaffEventByID(ID)
         End Function
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.GetTemplateApplieds
             Return Service.GetTemplateApplieds(CurrentClinicID)
         End Function
@@ -118,7 +117,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationProviders()
         End Function
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         Public Function GetGenericStaffRoleByID(ID As Integer) As Model.GenericStaffRole Implements Model.IAppointmentDataService.GetGenericStaffRoleByID
             Return Service.GetGenericStaffRoleByID(ID)
         End Function
@@ -239,7 +238,6 @@ Namespace Tormevo.ProxyService
             Return Service.AddOrUpdateAppointments(Appointments, MarkCalendarSlotsAsAvailable, MarkAssetSlotsAsAvailable)
         End Function
 
-        ' b1
         Public Function GetNavPagesByAppointmentType(AppointmentTypeID As Integer) As List(Of Model.NavPagesByAppointmentType) Implements Model.IAppointmentDataService.GetNavPagesByAppointmentType
             Return Service.GetNavPagesByAppointmentType(AppointmentTypeID)
         End Function
@@ -256,7 +254,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAsset(Asset)
         End Function
 
-        ' ==r1==
         Public Function AddOrUpdateAppointmentSlotTemplate(Template As Model.AppointmentSlotTemplate) As Integer Implements Model.IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
             Return Service.AddOrUpdateAppointmentSlotTemplate(Template)
         End Function

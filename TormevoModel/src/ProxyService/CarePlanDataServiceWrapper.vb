@@ -15,7 +15,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationTopics()
         End Function
 
-        ' b2: care plan goals and their assignments
+        ' Care plan goals and their assignments
         Public Function GetCarePlanGoal(ID As Integer) As Model.CarePlanGoal Implements Model.ICarePlanDataService.GetCarePlanGoal
             Return Service.GetCarePlanGoal(ID)
         End Function

@@ -39,7 +39,7 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateDataItem(Request)
         End Function
 
-        ' b2: certifications and their terminations
+        ' Certifications and their terminations
         Public Function GetCertification(ID As Integer) As Model.Certification Implements Model.ICertificationDataService.GetCertification
             Return Service.GetCertification(ID)
         End Function
@@ -60,7 +60,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCertificationTermination(Termination)
         End Function
 
-        ' b2: ID card issuances
+        ' ID card issuances
         Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of Model.CardIssuance) Implements Model.ICertificationDataService.GetCardIssuances
             Return Service.GetCardIssuances(FamilyID, FosterIndividualID)
         End Function
@@ -77,12 +77,12 @@ Namespace Tormevo.ProxyService
             Return Service.SaveCardDeactivation(CardDeactivation)
         End Function
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetMedicalDocumentation(ActivityId As Integer) As Model.MedicalDocumentation Implements Model.ICertificationDataService.GetMedicalDocumentation
             Return Service.GetMedicalDocumentation(ActivityId)
         End Function
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         Public Function SaveRiskContact(Contact As Model.RiskContact) As Integer Implements Model.ICertificationDataService.SaveRiskContact
             Return Service.SaveRiskContact(Contact)
         End Function
@@ -91,7 +91,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetRiskContactHistory(IndividualID)
         End Function
 
-        ' b1
         Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of Model.BreastPumpIssuanceContact) Implements Model.ICertificationDataService.GetBreastPumpIssuanceContacts
             Return Service.GetBreastPumpIssuanceContacts(IndividualID)
         End Function
@@ -136,7 +135,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetApplicationByIndividualID(IndividualID)
         End Function
 
-        ' ==t2==
         Public Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.CertificationReport) Implements Model.ICertificationDataService.GetCertificationReportsByClinicIDList
             Return Service.GetCertificationReportsByClinicIDList(Month, Year, ClinicIDs)
         End Function

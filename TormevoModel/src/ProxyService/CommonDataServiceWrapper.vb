@@ -31,7 +31,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetPhalconMessages(MessageControlID)
         End Function
 
-        ' b2: call list criteria and counties
+        ' Call list criteria and counties
         Public Function GetCallListCriterias() As List(Of Model.CallListCriteria) Implements Model.ICommonDataService.GetCallListCriterias
             Return Service.GetCallListCriterias()
         End Function
@@ -56,7 +56,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetComments(CommentThreadID)
         End Function
 
-        ' --- b8 ---
         Public Sub RestartBatchProcessGroup(BatchGroupID As Integer, FormulaSupplierID As Integer) Implements Model.ICommonDataService.RestartBatchProcessGroup
             Service.RestartBatchProcessGroup(BatchGroupID, FormulaSupplierID)
         End Sub
@@ -101,7 +100,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppRoles()
         End Function
 
-        ' b1
         Public Function GetSystemConfiguration() As Model.SystemConfiguration Implements Model.ICommonDataService.GetSystemConfiguration
             Return Service.GetSystemConfiguration()
         End Function
@@ -135,7 +133,7 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
             Return Service.GetOutreachOrganizationToClinics(ID, Arg1, Arg2)
         End Function
@@ -180,7 +178,7 @@ Namespace Tormevo.ProxyService
             Return Service.SearchOutreachCampaigns(SearchCriteria)
         End Function
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         Public Function AddOrUpdateToCommunicationQueue(Queue As Model.CommunicationQueue) As Integer Implements Model.ICommonDataService.AddOrUpdateToCommunicationQueue
             Return Service.AddOrUpdateToCommunicationQueue(Queue)
         End Function
@@ -217,7 +215,7 @@ Namespace Tormevo.ProxyService
             Return Service.AddOrUpdateCommunicationTemplate(Template, Content)
         End Function
 
-        ' b4: stored files of scanned documents and signatures
+        ' Stored files of scanned documents and signatures
         Public Function SaveStoredFile(FileName As String, Content As Byte()) As Boolean Implements Model.ICommonDataService.SaveStoredFile
             Return Service.SaveStoredFile(FileName, Content)
         End Function
@@ -270,7 +268,6 @@ Namespace Tormevo.ProxyService
             Service.SaveBatchGroup(Group)
         End Sub
 
-        ' ==r8==
         Public Function SaveWICTask(Task As Model.WICTask) As Integer Implements Model.ICommonDataService.SaveWICTask
             Return Service.SaveWICTask(Task)
         End Function
@@ -279,7 +276,6 @@ Namespace Tormevo.ProxyService
             Return Service.CloseWICTasks(VendorID, CustomerServiceIssueID, WICTaskTypeID, ClosedStatusID)
         End Function
 
-        ' ==r4==
         Public Function GetClinicMonitoringsByClinicID(ClinicID As Integer) As List(Of Model.ClinicMonitoring) Implements Model.ICommonDataService.GetClinicMonitoringsByClinicID
             Return Service.GetClinicMonitoringsByClinicID(ClinicID)
         End Function
@@ -316,7 +312,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveLocalAgencyMonitoringSWOT(SWOT)
         End Function
 
-        ' ==r2==
         Public Function InsertOrUpdateCustomerServiceIssueAssignment(Assignment As Model.CustomerServiceIssueAssignment) As Model.CustomerServiceIssueAssignment Implements Model.ICommonDataService.InsertOrUpdateCustomerServiceIssueAssignment
             Return Service.InsertOrUpdateCustomerServiceIssueAssignment(Assignment)
         End Function
@@ -333,7 +328,6 @@ Namespace Tormevo.ProxyService
         Public Function GetAllCommunicationFunctionalAreas() As List(Of Model.CommunicationFunctionalArea) Implements Model.ICommonDataService.GetAllCommunicationFunctionalAreas
             Return Service.GetAllCommunicationFunctionalAreas()
         End Function
-        ' ==r5==
         Public Function GetUnsentCommunicationQueue() As List(Of Model.CommunicationQueue) Implements Model.ICommonDataService.GetUnsentCommunicationQueue
             Return Service.GetUnsentCommunicationQueue()
         End Function
@@ -374,7 +368,6 @@ Namespace Tormevo.ProxyService
             Service.DeleteNavDashboardItem(ID)
         End Sub
 
-        ' ==s6==
         Public Function GetReports() As List(Of Model.Reports) Implements Model.ICommonDataService.GetReports
             Return Service.GetReports()
         End Function
@@ -395,7 +388,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetRegionalAreaClinics(ClinicID)
         End Function
 
-        ' ==t4==
         Public Function FindOutreachOrganizationsAtAddress(PhysicalAddress As Model.Address, ExceptID As Integer) As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.FindOutreachOrganizationsAtAddress
             Return Service.FindOutreachOrganizationsAtAddress(PhysicalAddress, ExceptID)
         End Function
@@ -416,7 +408,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveOutreachOrganizationSite(Site)
         End Function
 
-        ' ==t5==
         Public Function SavePotentialEligible(Data As Model.PotentialEligible, DeletedIDs As List(Of Integer)) As Integer Implements Model.ICommonDataService.SavePotentialEligible
             Return Service.SavePotentialEligible(Data, DeletedIDs)
         End Function

@@ -19,7 +19,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetCheckOutInfo(ClinicID)
         End Function
 
-        ' b2: forced check-in
+        ' Forced check-in
         Public Function GetCheckouts() As List(Of Model.Checkout) Implements Model.IDataSyncDataService.GetCheckouts
             Return Service.GetCheckouts()
         End Function

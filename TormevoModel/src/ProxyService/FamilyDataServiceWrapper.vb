@@ -27,7 +27,6 @@ Namespace Tormevo.ProxyService
             Service.SaveCndsTxHistory(Record)
         End Sub
 
-        ' b5
 
         Public Function GetFamily(FamilyID As Integer) As Model.Family Implements Model.IFamilyDataService.GetFamily
             Return Service.GetFamily(FamilyID)
@@ -133,7 +132,6 @@ Namespace Tormevo.ProxyService
             Service.DeleteReferralContactDetail(ReferralContactDetailID)
         End Sub
 
-        ' --- b8 ---
         Public Function SaveTelehealthCommMessage(Message As Model.TelehealthCommMessage) As Integer Implements Model.IFamilyDataService.SaveTelehealthCommMessage
             Return Service.SaveTelehealthCommMessage(Message)
         End Function
@@ -180,7 +178,6 @@ Namespace Tormevo.ProxyService
 
         ' --- end b8 ---
 
-        ' b1
         Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of Model.SanctionedIndividual) Implements Model.IFamilyDataService.GetSanctionedIndividuals
             Return Service.GetSanctionedIndividuals(CaseSanctionID)
         End Function
@@ -197,7 +194,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlertFamily(Alert)
         End Function
 
-        ' ==r4==
         Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of Model.FoodPrescriptionDetail) Implements Model.IFamilyDataService.GetFoodPrescriptionDetails
             Return Service.GetFoodPrescriptionDetails(FoodPrescriptionID)
         End Function
@@ -226,7 +222,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetBreastFeedingPeerCounseling(ID)
         End Function
 
-        ' ==r2==
         Public Function GetDuplicateIndividualLinksByIndividualID(IndividualID As Integer, ActiveOnly As Boolean) As List(Of Model.DuplicateIndividualLink) Implements Model.IFamilyDataService.GetDuplicateIndividualLinksByIndividualID
             Return Service.GetDuplicateIndividualLinksByIndividualID(IndividualID, ActiveOnly)
         End Function
@@ -256,7 +251,6 @@ Namespace Tormevo.ProxyService
             Service.RemoveFromCallList(CallListID, AppUserID, WaitListRemovalReasonID)
         End Sub
 
-        ' ==s8==
         Public Function GetWaitListCriteriaSetting(ID As Integer) As Model.WaitListCriteriaSetting Implements Model.IFamilyDataService.GetWaitListCriteriaSetting
             Return Service.GetWaitListCriteriaSetting(ID)
         End Function
@@ -281,7 +275,6 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteWaitListCriteria(ID)
         End Function
 
-        ' ==r5==
         Public Function SaveMedicaidVerification(Record As Model.MedicaidVerification) As Integer Implements Model.IFamilyDataService.SaveMedicaidVerification
             Return Service.SaveMedicaidVerification(Record)
         End Function
@@ -290,7 +283,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetMedicaidVerificationForDate(IndividualID, Day)
         End Function
 
-        ' ==t3==
         Public Function SaveFamilyProxyActivation(Activation As Model.FamilyProxyActivation) As Integer Implements Model.IFamilyDataService.SaveFamilyProxyActivation
             Return Service.SaveFamilyProxyActivation(Activation)
         End Function

@@ -31,7 +31,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceTransactions()
         End Function
 
-        ' b2: fiscal years
+        ' Fiscal years
         Public Function GetFiscalYears() As List(Of Model.FiscalYear) Implements Model.IFinanceDataService.GetFiscalYears
             Return Service.GetFiscalYears()
         End Function
@@ -40,7 +40,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFiscalYear(FiscalYear)
         End Function
 
-        ' b2: caseload allocations
+        ' Caseload allocations
         Public Function GetCaseloadStateAgencies(FiscalYearID As Integer) As List(Of Model.CaseloadStateAgency) Implements Model.IFinanceDataService.GetCaseloadStateAgencies
             Return Service.GetCaseloadStateAgencies(FiscalYearID)
         End Function
@@ -61,7 +61,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetCaseloadTrialAllocations(StateAgencyID)
         End Function
 
-        ' --- b8 ---
         Public Function GetLevelInfoByID(ID As Integer) As Model.LevelInfo Implements Model.IFinanceDataService.GetLevelInfoByID
             Return Service.GetLevelInfoByID(ID)
         End Function
@@ -151,7 +150,7 @@ Namespace Tormevo.ProxyService
         End Sub
 
         ' --- end b8 ---
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
             Return Service.GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
@@ -204,7 +203,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetMonthlyTotalWICCategoriesInRange(StateAgencyID, StartDate, EndDate)
         End Function
 
-        ' b4: funds and grants
+        ' Funds and grants
         Public Function GetAllFunds() As List(Of Model.Fund) Implements Model.IFinanceDataService.GetAllFunds
             Return Service.GetAllFunds()
         End Function
@@ -245,7 +244,7 @@ Namespace Tormevo.ProxyService
             Service.FinishSoftDeletionOfGrant(GrantID)
         End Sub
 
-        ' b4: FNS-798 reports
+        ' FNS-798 reports
         Public Function GetFNS798ReportByParticipationMonthID(ParticipationMonthID As Integer) As List(Of Model.FNS798Report) Implements Model.IFinanceDataService.GetFNS798ReportByParticipationMonthID
             Return Service.GetFNS798ReportByParticipationMonthID(ParticipationMonthID)
         End Function
@@ -254,7 +253,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFNS798Report(Report, Content)
         End Function
 
-        ' b4: forecast components
+        ' Forecast components
         Public Function GetAllFoodCostInflationForecastComponents() As List(Of Model.ForecastComponentFoodCostInflation) Implements Model.IFinanceDataService.GetAllFoodCostInflationForecastComponents
             Return Service.GetAllFoodCostInflationForecastComponents()
         End Function
@@ -307,7 +306,7 @@ Namespace Tormevo.ProxyService
             Service.SaveForecastComponentFoodPrescriptions(Prescriptions)
         End Sub
 
-        ' b4: fund year-end closings, conversions and allocations
+        ' Fund year-end closings, conversions and allocations
         Public Function GetFundYearsEndClose(FundID As Integer?) As List(Of Model.FundYearEndClose) Implements Model.IFinanceDataService.GetFundYearsEndClose
             Return Service.GetFundYearsEndClose(FundID)
         End Function
@@ -340,17 +339,17 @@ Namespace Tormevo.ProxyService
             Return Service.GetLatestFundAllocation(FundID, FiscalYearID, LocalAgencyID)
         End Function
 
-        ' b4: forecast models
+        ' Forecast models
         Public Function GetAllForecastModels(StateAgencyID As Integer) As List(Of Model.ForecastModel) Implements Model.IFinanceDataService.GetAllForecastModels
             Return Service.GetAllForecastModels(StateAgencyID)
         End Function
 
-        ' b4: fund allocation search
+        ' Fund allocation search
         Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of Model.FundAllocationDetailSearchResult) Implements Model.IFinanceDataService.GetFundAllocationDetails
             Return Service.GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID)
         End Function
 
-        ' b4: participation and cost forecast components
+        ' Participation and cost forecast components
         Public Function GetAllForecastComponentParticipationTrendByMonths() As List(Of Model.ForecastComponentParticipationTrendByMonth) Implements Model.IFinanceDataService.GetAllForecastComponentParticipationTrendByMonths
             Return Service.GetAllForecastComponentParticipationTrendByMonths()
         End Function
@@ -379,7 +378,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllForecastComponentParticipationGrowths()
         End Function
 
-        ' b1
         Public Function GetFirstLevelDescription(IsExpense As Boolean) As Model.LevelDescription Implements Model.IFinanceDataService.GetFirstLevelDescription
             Return Service.GetFirstLevelDescription(IsExpense)
         End Function
@@ -400,7 +398,6 @@ Namespace Tormevo.ProxyService
             Service.DeleteAlgorithm(ID)
         End Sub
 
-        ' ==r7==
         Public Function GetStateAccountingYearEndConversions(FiscalYearID As Integer, IsBackSpend As Boolean) As List(Of Model.StateAccountingYearEndConversion) Implements Model.IFinanceDataService.GetStateAccountingYearEndConversions
             Return Service.GetStateAccountingYearEndConversions(FiscalYearID, IsBackSpend)
         End Function
@@ -409,7 +406,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveStateAccountingYearEndConversion(Conversion)
         End Function
 
-        ' ==r4==
         Public Function GetAllLevel1() As List(Of Model.Level1) Implements Model.IFinanceDataService.GetAllLevel1
             Return Service.GetAllLevel1()
         End Function
@@ -446,7 +442,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveLevelDescription(Description)
         End Function
 
-        ' ==s6==
         Public Function GetRebateContract(ID As Integer) As Model.RebateContract Implements Model.IFinanceDataService.GetRebateContract
             Return Service.GetRebateContract(ID)
         End Function

@@ -111,7 +111,7 @@ Namespace Tormevo.ProxyService
             Return Service.ReplaceCurrentEBTFormulaBenefits(ServerID, FamilyID, ClinicID, IssuanceDay, LastIssuanceDay, NewFormula, CurrentFormula, Participations)
         End Function
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function SearchProducts(ProductID As Integer?, Name As String, ProductTypeIDs As List(Of Integer)) As List(Of Model.Product) Implements Model.IFoodDataService.SearchProducts
             Return Service.SearchProducts(ProductID, Name, ProductTypeIDs)
         End Function
@@ -376,7 +376,7 @@ Namespace Tormevo.ProxyService
             Return Service.IssueEBTFoodBenefits(LocationID, FamilyWicID, FoodInstruments, IsOffline, RetryCount)
         End Function
 
-        ' b4: farmers market booklets, participations and seasons
+        ' Farmers market booklets, participations and seasons
         Public Function SaveFarmersMarketFoodInstruments(Instruments As List(Of Model.FarmersMarketFoodInstrument)) As List(Of Integer) Implements Model.IFoodDataService.SaveFarmersMarketFoodInstruments
             Return Service.SaveFarmersMarketFoodInstruments(Instruments)
         End Function
@@ -397,7 +397,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFarmersMarketSeasons()
         End Function
 
-        ' b1
         Public Function GetEBTActivityHistory(FamilyID As Integer?, IndividualID As Integer?) As List(Of Model.EBTActivityHistory) Implements Model.IFoodDataService.GetEBTActivityHistory
             Return Service.GetEBTActivityHistory(FamilyID, IndividualID)
         End Function
@@ -410,7 +409,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAlternateUnitOfMeasure(UnitOfMeasure)
         End Function
 
-        ' ==r3==
         Public Function GetFoodClassificationByID(ID As Integer) As Model.FoodClassification Implements Model.IFoodDataService.GetFoodClassificationByID
             Return Service.GetFoodClassificationByID(ID)
         End Function
@@ -419,7 +417,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodClassifications()
         End Function
 
-        ' ==s2==
         Public Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of Model.DelayedSignatureFoodInstrumentParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFoodInstrumentParticipations
             Return Service.GetDelayedSignatureFoodInstrumentParticipations(FamilyID)
         End Function
@@ -432,7 +429,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID)
         End Function
 
-        ' ==s7==
 
         Public Function GetUpc(UPCID As Integer) As Model.UPC Implements Model.IFoodDataService.GetUpc
             Return Service.GetUpc(UPCID)
@@ -478,7 +474,6 @@ Namespace Tormevo.ProxyService
             Return Service.AddOrUpdateUpcNutritionAssessmentAnswer(Answer)
         End Function
 
-        ' ==s3==
         Public Function GetPricingTiersBySubcatID(FoodSubcategoryID As Integer) As List(Of Model.FoodSubcategoryPricingTier) Implements Model.IFoodDataService.GetPricingTiersBySubcatID
             Return Service.GetPricingTiersBySubcatID(FoodSubcategoryID)
         End Function
@@ -495,7 +490,6 @@ Namespace Tormevo.ProxyService
             Return Service.DeletePricingTier(ID)
         End Function
 
-        ' ==t3==
         Public Function GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Model.FoodInstrumentRejection) Implements Model.IFoodDataService.GetFoodInstrumentRejectionsByFoodInstrumentID
             Return Service.GetFoodInstrumentRejectionsByFoodInstrumentID(FoodInstrumentID)
         End Function

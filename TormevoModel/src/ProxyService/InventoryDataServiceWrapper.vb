@@ -15,7 +15,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID)
         End Function
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetAppUsersByRole(ID As Integer) As Object Implements Model.IInventoryDataService.GetAppUsersByRole
             Return Service.GetAppUsersByRole(ID)
         End Function
@@ -52,7 +52,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryAudit(InventoryAudit)
         End Function
 
-        ' b1
         Public Function GetProductItemIssuance(ID As Integer) As Model.ProductItemIssuance Implements Model.IInventoryDataService.GetProductItemIssuance
             Return Service.GetProductItemIssuance(ID)
         End Function
@@ -65,7 +64,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsCurrentlyIssued(FamilyID)
         End Function
 
-        ' ==r8==
         Public Function GetWarehouse(ID As Integer) As Model.Warehouse Implements Model.IInventoryDataService.GetWarehouse
             Return Service.GetWarehouse(ID)
         End Function
@@ -82,7 +80,6 @@ Namespace Tormevo.ProxyService
             Return Service.PostInventoryTransaction(WarehouseID, ProductID, ItemID, OnHandChange, ReservedChange, ctTransactionTypeID, FamilyID)
         End Function
 
-        ' ==r4==
         Public Function GetItem(ID As Integer) As Model.Item Implements Model.IInventoryDataService.GetItem
             Return Service.GetItem(ID)
         End Function
@@ -91,7 +88,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsByProductID(ProductID)
         End Function
 
-        ' ==r6==
         Public Function GetProductTypes(IncludeInactive As Boolean) As List(Of Model.ProductType) Implements Model.IInventoryDataService.GetProductTypes
             Return Service.GetProductTypes(IncludeInactive)
         End Function

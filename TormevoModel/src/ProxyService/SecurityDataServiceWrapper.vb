@@ -47,7 +47,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetUser(ID)
         End Function
 
-        ' b2: users, sign-in and permissions
+        ' Users, sign-in and permissions
         Public Function GetSecurityConfiguration() As Model.SecurityConfiguration Implements Model.ISecurityDataService.GetSecurityConfiguration
             Return Service.GetSecurityConfiguration()
         End Function
@@ -92,7 +92,6 @@ Namespace Tormevo.ProxyService
             Service.DeleteAppUserAppRoleClinics(AppUserAppRoleClinicIDs)
         End Sub
 
-        ' ==r1==
         Public Function GetAppUserAppRoleClinicApprovals(AppUserID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.AppUserAppRoleClinicApproval) Implements Model.ISecurityDataService.GetAppUserAppRoleClinicApprovals
             Return Service.GetAppUserAppRoleClinicApprovals(AppUserID, LocalAgencyID, ClinicID)
         End Function
@@ -114,12 +113,10 @@ Namespace Tormevo.ProxyService
         End Sub
 
 
-        ' ==r4==
         Public Function GetAppUsersByAppPermission(AppPermissionID As Integer) As List(Of Model.AppUser) Implements Model.ISecurityDataService.GetAppUsersByAppPermission
             Return Service.GetAppUsersByAppPermission(AppPermissionID)
         End Function
 
-        ' ==t6==
         Public Function GetStaffTrainingTypes() As List(Of Model.StaffTrainingType) Implements Model.ISecurityDataService.GetStaffTrainingTypes
             Return Service.GetStaffTrainingTypes()
         End Function

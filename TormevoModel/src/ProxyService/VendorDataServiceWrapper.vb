@@ -75,7 +75,7 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorTrainingHistory(Criteria)
         End Function
 
-        ' b2: case files
+        ' Case files
         Public Function SaveCaseFile(CaseFile As Model.CaseFile) As Model.CaseFile Implements Model.IVendorDataService.SaveCaseFile
             Return Service.SaveCaseFile(CaseFile)
         End Function
@@ -116,7 +116,6 @@ Namespace Tormevo.ProxyService
             Service.DeleteCaseInvestigators(CaseInvestigationID)
         End Sub
 
-        ' --- b3 ---
         Public Function GetVendorBySNAPID(SNAPID As String) As Model.Vendor Implements Model.IVendorDataService.GetVendorBySNAPID
             Return Service.GetVendorBySNAPID(SNAPID)
         End Function
@@ -221,7 +220,7 @@ Namespace Tormevo.ProxyService
             Return Service.FinishSystemVendorAuthorizationStep(VendorAuthorizationID, SystemStep, Comment)
         End Function
 
-        ' b6: food-benefit and M-O operations
+        ' Food-benefit and M-O operations
         Public Function GetComments(CommentThreadID As Integer) As List(Of Model.Comment) Implements Model.IVendorDataService.GetComments
             Return Service.GetComments(CommentThreadID)
         End Function
@@ -274,7 +273,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetComplianceBuyParticipants()
         End Function
 
-        ' b7: appointments, clinic hours and calendar operations
+        ' Appointments, clinic hours and calendar operations
         Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of Model.PeerGroup) Implements Model.IVendorDataService.GetPeerGroups
             Return Service.GetPeerGroups(IncludeInactive)
         End Function
@@ -287,7 +286,7 @@ Namespace Tormevo.ProxyService
             Return Service.DeletePeerGroup(ID)
         End Function
 
-        ' b4: formula and grocery suppliers
+        ' Formula and grocery suppliers
 
         Public Function GetFormulaSupplierByID(ID As Integer) As Model.FormulaSupplier Implements Model.IVendorDataService.GetFormulaSupplierByID
             Return Service.GetFormulaSupplierByID(ID)
@@ -305,7 +304,7 @@ Namespace Tormevo.ProxyService
             Return Service.InsertOrUpdateGrocerySupplier(Supplier)
         End Function
 
-        ' b4: geographic areas
+        ' Geographic areas
         Public Function GetNumberOfVendorsInGeographicArea(GeographicAreaID As Integer) As Integer Implements Model.IVendorDataService.GetNumberOfVendorsInGeographicArea
             Return Service.GetNumberOfVendorsInGeographicArea(GeographicAreaID)
         End Function
@@ -314,7 +313,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveGeographicArea(Area)
         End Function
 
-        ' b1
         Public Function GetAlertsForVendor(VendorID As Integer) As List(Of Model.AlertVendor) Implements Model.IVendorDataService.GetAlertsForVendor
             Return Service.GetAlertsForVendor(VendorID)
         End Function
@@ -347,7 +345,6 @@ Namespace Tormevo.ProxyService
             Return Service.DismissEBTRedemptionDiscrepancies(IDs)
         End Function
 
-        ' ==r8==
         Public Function GetViolation(ID As Integer) As Model.Violation Implements Model.IVendorDataService.GetViolation
             Return Service.GetViolation(ID)
         End Function
@@ -364,7 +361,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveViolation(Violation)
         End Function
 
-        ' ==r4==
         Public Function GetInvestigationsByVendorID(VendorID As Integer) As List(Of Model.Investigation) Implements Model.IVendorDataService.GetInvestigationsByVendorID
             Return Service.GetInvestigationsByVendorID(VendorID)
         End Function
@@ -373,7 +369,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInvestigation(Investigation)
         End Function
 
-        ' ==r2==
         Public Function InsertOrUpdateEducationalBuy(ServerID As Integer, Buy As Model.EducationalBuy) As Model.EducationalBuy Implements Model.IVendorDataService.InsertOrUpdateEducationalBuy
             Return Service.InsertOrUpdateEducationalBuy(ServerID, Buy)
         End Function
@@ -383,7 +378,6 @@ Namespace Tormevo.ProxyService
             Return Service.GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
         End Function
 
-        ' ==r6==
         Public Function GetPriceSurvey(ID As Integer) As Model.PriceSurvey Implements Model.IVendorDataService.GetPriceSurvey
             Return Service.GetPriceSurvey(ID)
         End Function
@@ -400,7 +394,6 @@ Namespace Tormevo.ProxyService
             Service.DeletePriceSurvey(ID)
         End Sub
 
-        ' ==s3==
         Public Function SaveFoodBasket(Basket As Model.FoodBasket) As Model.FoodBasket Implements Model.IVendorDataService.SaveFoodBasket
             Return Service.SaveFoodBasket(Basket)
         End Function
@@ -413,7 +406,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetIsFoodBasketUsed(FoodBasketID)
         End Function
 
-        ' ==s6==
         Public Function GetPeerGroupCriteria() As List(Of Model.PeerGroupCriteria) Implements Model.IVendorDataService.GetPeerGroupCriteria
             Return Service.GetPeerGroupCriteria()
         End Function
@@ -426,7 +418,6 @@ Namespace Tormevo.ProxyService
             Return Service.SavePeerGroupCriteriaSetting(Setting)
         End Function
 
-        ' ==s8==
         Public Function GetVendorCommunicationTemplates() As List(Of Model.VendorCommunicationTemplate) Implements Model.IVendorDataService.GetVendorCommunicationTemplates
             Return Service.GetVendorCommunicationTemplates()
         End Function
@@ -447,7 +438,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorHighRiskReasonsByHighRisk(VendorHighRiskID)
         End Function
 
-        ' ==t7==
         Public Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of Model.VendorPortalAppUser) Implements Model.IVendorDataService.GetVendorPortalAppUsers
             Return Service.GetVendorPortalAppUsers(VendorID, VendorParentID)
         End Function
