@@ -416,7 +416,7 @@ Public Class BreastPumpReturnVM
            Dim _template As New CommunicationTemplate
            Dim _content As New List(Of CommunicationTemplateContent)
 
-           _type = Model.CommunicationType.GetCommunicationTypeByID(CommunicationType.Types.BreastPumpReturnAgreement)
+           _type = Model.CommunicationType.GetCommunicationTypeByID(Model.CommunicationType.Types.BreastPumpReturnAgreement)
            Dim _templateID As Integer
            Dim _temps As List(Of CommunicationTemplate) = CommunicationTemplate.GetCommunicationTemplatesByTemplateEnumID(CommTemplateEnum.BreastPumpReturnAgreement, _type.ID)
 

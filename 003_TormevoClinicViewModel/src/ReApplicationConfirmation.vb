@@ -111,7 +111,7 @@ Public Class ReApplicationConfirmation
                 '1245/*added to show the confirmation message if the user-the most recent certification was terminated, also added the WIC category in confirmation message*/
                 GetWicCategories(Nothing)
 
-                Dim _CertificationDetail As CertificationDetail = m_Individual.GetRecentCertificationDetails()
+                Dim _CertificationDetail As Model.CertificationDetail = m_Individual.GetRecentCertificationDetails()
 
                 ' An ID of 0 or less is treated the same as having no recent certification
                 ' detail.

@@ -6,6 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class CustomerServiceIssueType
         Inherits LookupBase
 
+        Public Property IssueTypeCategory As Integer
+
     End Class
 
 End Namespace

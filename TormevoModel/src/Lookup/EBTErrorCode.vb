@@ -6,6 +6,15 @@ Namespace Tormevo.Model.Lookup
     Public Class EBTErrorCode
         Inherits LookupBase
 
+        ''' <summary>The code the EBT host replies with ("0000" is success).</summary>
+        Public Property Code As String
+
+        ''' <summary>The name kept for that reply code; Nothing when the code is not kept.</summary>
+        Public Shared Function GetErrorCodeName(Code As String) As String
+            Dim kept As EBTErrorCode = Configuration.Current.EBTErrorCodes?.FirstOrDefault(Function(c) c.Code = Code)
+            Return kept?.Name
+        End Function
+
     End Class
 
 End Namespace
