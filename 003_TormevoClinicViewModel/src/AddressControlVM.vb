@@ -143,6 +143,11 @@ Public Class AddressControlVM
             RaisePropertyChanged("County")
         End Set
     End Property
+
+    ''' <summary>
+    ''' Set by screens whose address must also pass the EBT processor's checks (vendor pre-screen).
+    ''' </summary>
+    Public Property IsEBTValidationEnabled As Boolean
 #End Region
 
 #Region "Validation"
@@ -176,6 +181,15 @@ Public Class AddressControlVM
         Return String.IsNullOrWhiteSpace(m_Address.StreetAddress1) AndAlso String.IsNullOrWhiteSpace(m_Address.StreetAddress2) AndAlso
                String.IsNullOrWhiteSpace(m_Address.City) AndAlso m_Address.State Is Nothing AndAlso String.IsNullOrWhiteSpace(m_Address.ZipCode)
     End Function
+
+    ''' <summary>
+    ''' Turns validation on for good and checks the whole address, as the owning screen does when it
+    ''' validates all of its fields.
+    ''' </summary>
+    Public Sub ValidateAll()
+        m_IsValidationActive = True
+        Validate()
+    End Sub
 
     Public Overrides Sub CheckPreSaveValidation()
         Dim WasActive = m_IsValidationActive
