@@ -223,21 +223,21 @@ Public Class CaseInvestigation
     ''' </summary>
     Public ReadOnly Property BPSaveCommand As System.Windows.Input.ICommand
         Get
-            Return New Infrastructure.RelayCommand(AddressOf OnSave,
-                                                   Function() Proxies.SecurityManager.HasUpdateAccess(CInt(Model.SecurityModule.CaseFile), True))
+            Return New RelayCommand(AddressOf OnSave,
+                                                   Function() SecurityManager.HasUpdateAccess(CInt(Model.SecurityModule.CaseFile), True))
         End Get
     End Property
 
 	Public ReadOnly Property BPCancelCommand As System.Windows.Input.ICommand
 		Get
-			Return New Infrastructure.RelayCommand(AddressOf OnCancel)
+			Return New RelayCommand(AddressOf OnCancel)
 		End Get
 	End Property
 
     Public ReadOnly Property ItemCommand As System.Windows.Input.ICommand
         Get
-            Return New Infrastructure.RelayCommand(AddressOf OnSliderAction,
-                                                          Function() Proxies.SecurityManager.HasUpdateAccess(CInt(Model.SecurityModule.CaseFile), True))
+            Return New RelayCommand(AddressOf OnSliderAction,
+                                                          Function() SecurityManager.HasUpdateAccess(CInt(Model.SecurityModule.CaseFile), True))
         End Get
     End Property
 #End Region

@@ -66,7 +66,7 @@ Public Class RetrieveTrialAllocation
 
     Public ReadOnly Property BPCancelCommand() As System.Windows.Input.ICommand
         Get
-            Return New Infrastructure.Commands.RelayCommand(AddressOf OnCancel)
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 
@@ -79,7 +79,7 @@ Public Class RetrieveTrialAllocation
 
     Public ReadOnly Property SelectAllocationCommand() As System.Windows.Input.ICommand
         Get
-            Return New Infrastructure.Commands.RelayCommand(AddressOf OnSelectAllocation)
+            Return New RelayCommand(AddressOf OnSelectAllocation)
         End Get
     End Property
 
@@ -88,7 +88,7 @@ Public Class RetrieveTrialAllocation
     ''' </summary>
     Public ReadOnly Property GridDoubleClickCommand() As System.Windows.Input.ICommand
         Get
-            Return New Infrastructure.Commands.RelayCommand(AddressOf OnSelectAllocation)
+            Return New RelayCommand(AddressOf OnSelectAllocation)
         End Get
     End Property
 
