@@ -331,7 +331,7 @@ Public Class ClinicLookup
         Else
             ' A message is posted only when nothing was found. A successful search posts no
             ' status.
-            PostStatusMessage(FamilySearch.NoResultsFound)
+            PostStatusMessage(StringTable.FamilySearch.NoResultsFound)
         End If
 
     End Sub
@@ -376,7 +376,7 @@ Public Class ClinicLookup
                                           ' ResultsCount reports 0 and DisplayResultsCount posts
                                           ' the no-results message.
                                           Me.SearchResults = New ObservableCollection(Of ClinicSearchResultVM)
-                                          NoResultMessage = FamilySearch.NoResultsFound
+                                          NoResultMessage = StringTable.FamilySearch.NoResultsFound
                                       End If
 
 

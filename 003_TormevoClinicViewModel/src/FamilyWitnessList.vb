@@ -9,4 +9,13 @@ Public Class FamilyWitnessList
         ParentGuardianCaretaker = 1
         Proxy = 2
     End Enum
+
+    ''' <summary>One witness: its type and the ParentGuardianCaretaker or Proxy it stands for.</summary>
+    Public Class Witness
+        Public Property Witnesstype As WitnessType
+        Public Property WitnessValue As Object
+    End Class
+
+    ''' <summary>The witness chosen for the issuance being signed.</summary>
+    Public Property SelectedWitness As Witness
 End Class

@@ -44,6 +44,8 @@ Namespace Tormevo.Model
         End Sub
         ''' <summary>The signature of whoever received the booklet.</summary>
         Public Property SignatureID As Integer?
+        Public Property SignatureParentGuardianCareTakerID As Integer?
+        Public Property SignatureProxyID As Integer?
     End Class
 
 End Namespace

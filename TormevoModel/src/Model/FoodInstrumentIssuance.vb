@@ -14,6 +14,7 @@ Namespace Tormevo.Model
         Public Property IsEnable As Boolean
         Public Property IssuanceFrequency As Lookup.IssuanceFrequency
         Public Property MaximumBenefit As String
+        Public Property NutritionEducationClassAttendee As NutritionEducationClassAttendee
 
     End Class
 
