@@ -609,4 +609,13 @@ Public Class FinanceService
         Return invoices
     End Function
 
+    ' ==u7==
+    Public Function SaveYearEndClose(Closing As YearEndClose) As Integer Implements IFinanceDataService.SaveYearEndClose
+        Return Table(Of YearEndClose).Save(Closing)
+    End Function
+
+    Public Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean Implements IFinanceDataService.IsFiscalYearClosed
+        Return Table(Of YearEndClose).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID).Any()
+    End Function
+
 End Class

@@ -611,4 +611,21 @@ Public Class VendorService
         Table(Of AppUser).Save(user)
     End Sub
 
+    ' ==u7==
+    Public Function GetVendorBankInfo(VendorID As Integer) As VendorBankInfo Implements IVendorDataService.GetVendorBankInfo
+        Return Table(Of VendorBankInfo).Where(Function(b) b.VendorID = VendorID).FirstOrDefault()
+    End Function
+
+    Public Function SaveVendorBankInfo(Info As VendorBankInfo) As Integer Implements IVendorDataService.SaveVendorBankInfo
+        Return Table(Of VendorBankInfo).Save(Info)
+    End Function
+
+    Public Function GetVendorTermination(ID As Integer) As VendorTermination Implements IVendorDataService.GetVendorTermination
+        Return Table(Of VendorTermination).Find(ID)
+    End Function
+
+    Public Function SaveVendorTermination(Termination As VendorTermination) As Integer Implements IVendorDataService.SaveVendorTermination
+        Return Table(Of VendorTermination).Save(Termination)
+    End Function
+
 End Class

@@ -415,6 +415,15 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateInvoices() As List(Of RebateInvoice)
 
+        ' ==u7==
+        ''' <summary>Saves the closing of a state agency's fiscal year; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveYearEndClose(Closing As YearEndClose) As Integer
+
+        ''' <summary>True when the state agency has a closing of the fiscal year.</summary>
+        <OperationContract()>
+        Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -384,6 +384,20 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SetVendorPortalUserArchiveFlag(IsArchived As Boolean, AppUserID As Integer)
 
+        ' ==u7==
+        ''' <summary>The vendor's bank record; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetVendorBankInfo(VendorID As Integer) As VendorBankInfo
+
+        <OperationContract()>
+        Function SaveVendorBankInfo(Info As VendorBankInfo) As Integer
+
+        <OperationContract()>
+        Function GetVendorTermination(ID As Integer) As VendorTermination
+
+        <OperationContract()>
+        Function SaveVendorTermination(Termination As VendorTermination) As Integer
+
     End Interface
 
 End Namespace

@@ -9,5 +9,15 @@ Namespace Tormevo.Model
         Public Property BankAccountNumber As String
         Public Property BankRoutingNumber As Integer
         Public Property VendorID As Integer
+
+        ''' <summary>The vendor's bank record; Nothing when it has none yet.</summary>
+        Public Shared Function GetVendorBankInfo(VendorID As Integer) As VendorBankInfo
+            Return DataServicesFactory.GetVendorDataservice().GetVendorBankInfo(VendorID)
+        End Function
+
+        ''' <summary>Saves the record (new when ID is 0); returns its ID.</summary>
+        Public Function InsertOrUpdateVendorBankInfo() As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveVendorBankInfo(Me)
+        End Function
     End Class
 End Namespace

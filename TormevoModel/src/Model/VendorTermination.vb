@@ -10,5 +10,14 @@ Namespace Tormevo.Model
         Public Property Comment As String
         Public Property lkVendorTerminationReasonID As Integer
         Public Property VendorID As Integer
+
+        Public Shared Function GetVendorTermination(ID As Integer) As VendorTermination
+            Return DataServicesFactory.GetVendorDataservice().GetVendorTermination(ID)
+        End Function
+
+        ''' <summary>Saves the termination (new when ID is 0; IsOffline: working on the offline server); returns its ID.</summary>
+        Public Shared Function AddOrUpdateVendorTermination(Termination As VendorTermination, IsOffline As Boolean) As Integer
+            Return DataServicesFactory.GetVendorDataservice().SaveVendorTermination(Termination)
+        End Function
     End Class
 End Namespace

@@ -458,6 +458,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetRebateInvoices()
         End Function
 
+        ' ==u7==
+        Public Function SaveYearEndClose(Closing As Model.YearEndClose) As Integer Implements Model.IFinanceDataService.SaveYearEndClose
+            Return Service.SaveYearEndClose(Closing)
+        End Function
+
+        Public Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean Implements Model.IFinanceDataService.IsFiscalYearClosed
+            Return Service.IsFiscalYearClosed(FiscalYearID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace

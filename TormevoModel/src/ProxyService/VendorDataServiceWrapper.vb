@@ -450,6 +450,23 @@ Namespace Tormevo.ProxyService
             Service.SetVendorPortalUserArchiveFlag(IsArchived, AppUserID)
         End Sub
 
+        ' ==u7==
+        Public Function GetVendorBankInfo(VendorID As Integer) As Model.VendorBankInfo Implements Model.IVendorDataService.GetVendorBankInfo
+            Return Service.GetVendorBankInfo(VendorID)
+        End Function
+
+        Public Function SaveVendorBankInfo(Info As Model.VendorBankInfo) As Integer Implements Model.IVendorDataService.SaveVendorBankInfo
+            Return Service.SaveVendorBankInfo(Info)
+        End Function
+
+        Public Function GetVendorTermination(ID As Integer) As Model.VendorTermination Implements Model.IVendorDataService.GetVendorTermination
+            Return Service.GetVendorTermination(ID)
+        End Function
+
+        Public Function SaveVendorTermination(Termination As Model.VendorTermination) As Integer Implements Model.IVendorDataService.SaveVendorTermination
+            Return Service.SaveVendorTermination(Termination)
+        End Function
+
     End Class
 
 End Namespace
