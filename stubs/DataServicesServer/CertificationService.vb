@@ -184,4 +184,15 @@ Public Class CertificationService
         Return Table(Of CertificationReport).Where(Function(r) r.Month = Month AndAlso r.Year = Year AndAlso ClinicIDs.Contains(r.ClinicID))
     End Function
 
+    ' ==u4==
+    Public Function SaveImmunizationContact(Contact As ImmunizationContact, ApplicationID As Integer) As Integer Implements ICertificationDataService.SaveImmunizationContact
+        Dim id As Integer = Table(Of ImmunizationContact).Save(Contact)
+        Dim stored = Table(Of Application).Find(ApplicationID)
+        If stored IsNot Nothing Then
+            stored.ImmunizationContactID = id
+            Table(Of Application).Save(stored)
+        End If
+        Return id
+    End Function
+
 End Class

@@ -339,4 +339,13 @@ Public Class FamilyService
         Return True
     End Function
 
+    ' ==u4==
+    Public Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual) Implements IFamilyDataService.GetParticipantsByClinicIDList
+        Dim FirstDay As New Date(Year, Month, 1)
+        Dim LastDay As Date = FirstDay.AddMonths(1).AddDays(-1)
+        Dim FamilyIDs = Table(Of Family).Where(Function(f) ClinicIDs.Contains(f.ClinicID)).Select(Function(f) f.ID).ToList()
+        Dim CertifiedIDs = Table(Of Certification).Where(Function(c) c.StartDate.Date <= LastDay AndAlso c.EndDate.Date >= FirstDay).Select(Function(c) c.IndividualID).ToList()
+        Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
+    End Function
+
 End Class

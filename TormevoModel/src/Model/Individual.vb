@@ -58,6 +58,11 @@ Namespace Tormevo.Model
             Return If(found Is Nothing, Nothing, FormatName(found.FirstName, found.MiddleName, found.LastName))
         End Function
 
+        ''' <summary>The participants of those clinics in that month: certified for some day of it.</summary>
+        Public Shared Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
+            Return DataServicesFactory.GetFamilyDataservice().GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
         ''' <summary>The individual ID of that participant ID; 0 when there is none.</summary>
         Public Shared Function GetIDByParticipantID(ParticipantID As String) As Integer
             Return If(DataServicesFactory.GetFamilyDataservice().GetIndividualIDByParticipantID(ParticipantID), 0)

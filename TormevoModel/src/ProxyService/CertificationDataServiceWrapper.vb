@@ -139,6 +139,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetCertificationReportsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        ' ==u4==
+        Public Function SaveImmunizationContact(Contact As Model.ImmunizationContact, ApplicationID As Integer) As Integer Implements Model.ICertificationDataService.SaveImmunizationContact
+            Return Service.SaveImmunizationContact(Contact, ApplicationID)
+        End Function
+
     End Class
 
 End Namespace
