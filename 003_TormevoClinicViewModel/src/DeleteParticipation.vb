@@ -54,7 +54,7 @@ Public Class DeleteParticipation
     End Sub
 
     Public Overrides Function Execute() As Boolean
-        Dim request As UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.DeleteParticipation)
+        Dim request As Model.UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.DeleteParticipation)
         Dim response = Model.DataServicesFactory.GetCertificationDataService().UpdateDataItem(request)
         ExecutionLogItems.AddRange(response.Messages)
         Return response.Success

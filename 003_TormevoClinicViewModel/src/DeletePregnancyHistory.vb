@@ -40,7 +40,7 @@ Public Class DeletePregnancyHistory
     End Sub
 
     Public Overrides Function Execute() As Boolean
-        Dim request As UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdatePregnancyHistory)
+        Dim request As Model.UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdatePregnancyHistory)
         Dim response = Model.DataServicesFactory.GetCertificationDataService().UpdateDataItem(request)
         ExecutionLogItems.AddRange(response.Messages)
         Return response.Success

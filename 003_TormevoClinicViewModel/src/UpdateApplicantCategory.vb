@@ -95,7 +95,7 @@ Public Class UpdateApplicantCategory
     End Sub
 
     Public Overrides Function Execute() As Boolean
-        Dim request As UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateApplicantCategory)
+        Dim request As Model.UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateApplicantCategory)
         Dim response = Model.DataServicesFactory.GetCertificationDataService().UpdateDataItem(request)
         ExecutionLogItems.AddRange(response.Messages)
         Return response.Success

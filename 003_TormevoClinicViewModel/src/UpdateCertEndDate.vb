@@ -22,7 +22,7 @@ Public Class UpdateCertEndDate
     End Sub
 
     Public Overrides Function Execute() As Boolean
-        Dim request As UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateCertificationEndDate)
+        Dim request As Model.UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateCertificationEndDate)
         Dim response = Model.DataServicesFactory.GetCertificationDataService().UpdateDataItem(request)
         ExecutionLogItems.AddRange(response.Messages)
         Return response.Success

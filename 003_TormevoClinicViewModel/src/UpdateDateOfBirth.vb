@@ -23,7 +23,7 @@ Public Class UpdateDateOfBirth
     End Sub
 
     Public Overrides Function Execute() As Boolean
-        Dim request As UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateCustomerDOB)
+        Dim request As Model.UpdateDataItemRequest = Me.GetUpdateDataItemRequest(Model.SystemAlert.UpdateCustomerDOB)
         Dim response = Model.DataServicesFactory.GetCertificationDataService().UpdateDataItem(request)
         ExecutionLogItems.AddRange(response.Messages)
         Return response.Success

@@ -184,4 +184,9 @@ Public Class CertificationService
         Return Table(Of CertificationReport).Where(Function(r) r.Month = Month AndAlso r.Year = Year AndAlso ClinicIDs.Contains(r.ClinicID))
     End Function
 
+    ' ==u6==
+    Public Function SaveSignature(Signature As Signature) As Integer Implements ICertificationDataService.SaveSignature
+        Return Table(Of Signature).Save(Signature)
+    End Function
+
 End Class

@@ -609,4 +609,17 @@ Public Class FinanceService
         Return invoices
     End Function
 
+    ' ==u6==
+    Public Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer Implements IFinanceDataService.SaveStateAgencyInvoice
+        Return Table(Of StateAgencyInvoice).Save(Invoice)
+    End Function
+
+    Public Function GetLastStateAgencyInvoice(IsEBT As Boolean) As StateAgencyInvoice Implements IFinanceDataService.GetLastStateAgencyInvoice
+        Return Table(Of StateAgencyInvoice).Where(Function(i) i.IsEBT = IsEBT).OrderBy(Function(i) i.LastRedemptionDate).LastOrDefault()
+    End Function
+
+    Public Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceSetting
+        Return Table(Of StateAgencyInvoiceSetting).Save(Setting)
+    End Function
+
 End Class

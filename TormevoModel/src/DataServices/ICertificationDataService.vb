@@ -129,6 +129,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport)
 
+        ' ==u6==
+        ''' <summary>Stores the signature record (the image file is saved apart); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveSignature(Signature As Signature) As Integer
+
     End Interface
 
 End Namespace

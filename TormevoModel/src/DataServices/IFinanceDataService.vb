@@ -415,6 +415,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateInvoices() As List(Of RebateInvoice)
 
+        ' ==u6==
+        ''' <summary>Stores the state agency invoice; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer
+
+        ''' <summary>The EBT (or the non-EBT) invoice with the latest redemption date; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetLastStateAgencyInvoice(IsEBT As Boolean) As StateAgencyInvoice
+
+        ''' <summary>Stores the fees an invoice was calculated with; returns the ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer
+
     End Interface
 
 End Namespace

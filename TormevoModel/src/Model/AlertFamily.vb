@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property IsActive As Boolean
         Public Property IsDismissed As Boolean
         Public Property StartDate As Date
-        Public Property SystemAlert As SystemAlert
+        Public Property SystemAlert As Lookup.SystemAlert
         Public Property SystemAlertID As Integer
         Public Property Text As String
         Public Property Title As String

@@ -209,7 +209,7 @@ Namespace Tormevo.Model
         Public Property StaffRoleCodes As IList(Of Lookup.StaffRoleCode)
         Public Property StaffTrainingStatuses As IList(Of Lookup.StaffTrainingStatus)
         Public Property SupplementGivenAges As IList(Of Lookup.SupplementGivenAge)
-        Public Property SystemAlerts As IList(Of SystemAlert)
+        Public Property SystemAlerts As IList(Of Lookup.SystemAlert)
         Public Property SystemProcesses As IList(Of Lookup.SystemProcess)
         Public Property ThirdPartyBillingParties As IList(Of ThirdPartyBillingParty)
         Public Property TotalIncomeFrequencies As IList(Of Lookup.TotalIncomeFrequency)

@@ -139,6 +139,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetCertificationReportsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        ' ==u6==
+        Public Function SaveSignature(Signature As Model.Signature) As Integer Implements Model.ICertificationDataService.SaveSignature
+            Return Service.SaveSignature(Signature)
+        End Function
+
     End Class
 
 End Namespace

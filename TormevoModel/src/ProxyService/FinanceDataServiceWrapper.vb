@@ -458,6 +458,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetRebateInvoices()
         End Function
 
+        ' ==u6==
+        Public Function SaveStateAgencyInvoice(Invoice As Model.StateAgencyInvoice) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoice
+            Return Service.SaveStateAgencyInvoice(Invoice)
+        End Function
+
+        Public Function GetLastStateAgencyInvoice(IsEBT As Boolean) As Model.StateAgencyInvoice Implements Model.IFinanceDataService.GetLastStateAgencyInvoice
+            Return Service.GetLastStateAgencyInvoice(IsEBT)
+        End Function
+
+        Public Function SaveStateAgencyInvoiceSetting(Setting As Model.StateAgencyInvoiceSetting) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoiceSetting
+            Return Service.SaveStateAgencyInvoiceSetting(Setting)
+        End Function
+
     End Class
 
 End Namespace
