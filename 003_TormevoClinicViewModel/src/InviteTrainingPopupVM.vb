@@ -25,7 +25,7 @@ Public Class InviteTrainingPopupVM
         Dim allUpcomingVendorTrainingEvents As List(Of StaffEvent) = StaffEvent.GetFutureOpenVendorTrainingEvents(New Integer() {VendorID})
         Dim pastAndFutureVendorAppointmentEvents As List(Of StaffEvent)
 
-        Dim srchCriteria = New ScheduledVendorTrainingEventSearchCriteria
+        Dim srchCriteria = New Model.ScheduledVendorTrainingEventSearchCriteria
         srchCriteria.VendorID = VendorID
         srchCriteria.StartDate = Today
         srchCriteria.IsDefaultSearch = True
