@@ -195,4 +195,9 @@ Public Class CertificationService
         Return id
     End Function
 
+    ' ==u6==
+    Public Function SaveSignature(Signature As Signature) As Integer Implements ICertificationDataService.SaveSignature
+        Return Table(Of Signature).Save(Signature)
+    End Function
+
 End Class

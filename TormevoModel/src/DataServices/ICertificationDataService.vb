@@ -134,6 +134,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveImmunizationContact(Contact As ImmunizationContact, ApplicationID As Integer) As Integer
 
+        ' ==u6==
+        ''' <summary>Stores the signature record (the image file is saved apart); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveSignature(Signature As Signature) As Integer
+
     End Interface
 
 End Namespace

@@ -144,6 +144,11 @@ Namespace Tormevo.ProxyService
             Return Service.SaveImmunizationContact(Contact, ApplicationID)
         End Function
 
+        ' ==u6==
+        Public Function SaveSignature(Signature As Model.Signature) As Integer Implements Model.ICertificationDataService.SaveSignature
+            Return Service.SaveSignature(Signature)
+        End Function
+
     End Class
 
 End Namespace
