@@ -184,7 +184,6 @@ Public Class CertificationService
         Return Table(Of CertificationReport).Where(Function(r) r.Month = Month AndAlso r.Year = Year AndAlso ClinicIDs.Contains(r.ClinicID))
     End Function
 
-    ' ==u4==
     Public Function SaveImmunizationContact(Contact As ImmunizationContact, ApplicationID As Integer) As Integer Implements ICertificationDataService.SaveImmunizationContact
         Dim id As Integer = Table(Of ImmunizationContact).Save(Contact)
         Dim stored = Table(Of Application).Find(ApplicationID)
@@ -195,7 +194,6 @@ Public Class CertificationService
         Return id
     End Function
 
-    ' ==u6==
     Public Function SaveSignature(Signature As Signature) As Integer Implements ICertificationDataService.SaveSignature
         Return Table(Of Signature).Save(Signature)
     End Function

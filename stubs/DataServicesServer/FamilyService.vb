@@ -339,7 +339,6 @@ Public Class FamilyService
         Return True
     End Function
 
-    ' ==u4==
     Public Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual) Implements IFamilyDataService.GetParticipantsByClinicIDList
         Dim FirstDay As New Date(Year, Month, 1)
         Dim LastDay As Date = FirstDay.AddMonths(1).AddDays(-1)

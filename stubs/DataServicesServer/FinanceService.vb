@@ -609,7 +609,6 @@ Public Class FinanceService
         Return invoices
     End Function
 
-    ' ==u6==
     Public Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer Implements IFinanceDataService.SaveStateAgencyInvoice
         Return Table(Of StateAgencyInvoice).Save(Invoice)
     End Function
@@ -622,7 +621,6 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoiceSetting).Save(Setting)
     End Function
 
-    ' ==u7==
     Public Function SaveYearEndClose(Closing As YearEndClose) As Integer Implements IFinanceDataService.SaveYearEndClose
         Return Table(Of YearEndClose).Save(Closing)
     End Function

@@ -611,7 +611,6 @@ Public Class VendorService
         Table(Of AppUser).Save(user)
     End Sub
 
-    ' ==u7==
     Public Function GetVendorBankInfo(VendorID As Integer) As VendorBankInfo Implements IVendorDataService.GetVendorBankInfo
         Return Table(Of VendorBankInfo).Where(Function(b) b.VendorID = VendorID).FirstOrDefault()
     End Function

@@ -129,12 +129,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport)
 
-        ' ==u4==
         ''' <summary>Stores the immunization contact and links it to that application; the contact's ID.</summary>
         <OperationContract()>
         Function SaveImmunizationContact(Contact As ImmunizationContact, ApplicationID As Integer) As Integer
 
-        ' ==u6==
         ''' <summary>Stores the signature record (the image file is saved apart); returns its ID.</summary>
         <OperationContract()>
         Function SaveSignature(Signature As Signature) As Integer

@@ -248,7 +248,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateFamilyProxyActivationInactiveDate(ID As Integer, InactiveDate As Date?) As Boolean
 
-        ' ==u4==
         ''' <summary>The individuals of families in those clinics whose certification runs into that month.</summary>
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)

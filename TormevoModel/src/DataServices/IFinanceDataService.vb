@@ -415,7 +415,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateInvoices() As List(Of RebateInvoice)
 
-        ' ==u6==
         ''' <summary>Stores the state agency invoice; returns its ID.</summary>
         <OperationContract()>
         Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer
@@ -428,7 +427,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer
 
-        ' ==u7==
         ''' <summary>Saves the closing of a state agency's fiscal year; returns its ID.</summary>
         <OperationContract()>
         Function SaveYearEndClose(Closing As YearEndClose) As Integer

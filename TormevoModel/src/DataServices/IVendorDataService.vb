@@ -384,7 +384,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SetVendorPortalUserArchiveFlag(IsArchived As Boolean, AppUserID As Integer)
 
-        ' ==u7==
         ''' <summary>The vendor's bank record; Nothing when it has none.</summary>
         <OperationContract()>
         Function GetVendorBankInfo(VendorID As Integer) As VendorBankInfo

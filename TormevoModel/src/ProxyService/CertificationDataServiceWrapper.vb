@@ -139,12 +139,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCertificationReportsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
-        ' ==u4==
         Public Function SaveImmunizationContact(Contact As Model.ImmunizationContact, ApplicationID As Integer) As Integer Implements Model.ICertificationDataService.SaveImmunizationContact
             Return Service.SaveImmunizationContact(Contact, ApplicationID)
         End Function
 
-        ' ==u6==
         Public Function SaveSignature(Signature As Model.Signature) As Integer Implements Model.ICertificationDataService.SaveSignature
             Return Service.SaveSignature(Signature)
         End Function

@@ -291,7 +291,6 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateFamilyProxyActivationInactiveDate(ID, InactiveDate)
         End Function
 
-        ' ==u4==
         Public Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.Individual) Implements Model.IFamilyDataService.GetParticipantsByClinicIDList
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function

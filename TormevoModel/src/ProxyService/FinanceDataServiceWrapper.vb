@@ -458,7 +458,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetRebateInvoices()
         End Function
 
-        ' ==u6==
         Public Function SaveStateAgencyInvoice(Invoice As Model.StateAgencyInvoice) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoice
             Return Service.SaveStateAgencyInvoice(Invoice)
         End Function
@@ -471,7 +470,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveStateAgencyInvoiceSetting(Setting)
         End Function
 
-        ' ==u7==
         Public Function SaveYearEndClose(Closing As Model.YearEndClose) As Integer Implements Model.IFinanceDataService.SaveYearEndClose
             Return Service.SaveYearEndClose(Closing)
         End Function

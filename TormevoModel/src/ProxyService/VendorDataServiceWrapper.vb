@@ -450,7 +450,6 @@ Namespace Tormevo.ProxyService
             Service.SetVendorPortalUserArchiveFlag(IsArchived, AppUserID)
         End Sub
 
-        ' ==u7==
         Public Function GetVendorBankInfo(VendorID As Integer) As Model.VendorBankInfo Implements Model.IVendorDataService.GetVendorBankInfo
             Return Service.GetVendorBankInfo(VendorID)
         End Function
