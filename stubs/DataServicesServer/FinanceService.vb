@@ -609,4 +609,24 @@ Public Class FinanceService
         Return invoices
     End Function
 
+    Public Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer Implements IFinanceDataService.SaveStateAgencyInvoice
+        Return Table(Of StateAgencyInvoice).Save(Invoice)
+    End Function
+
+    Public Function GetLastStateAgencyInvoice(IsEBT As Boolean) As StateAgencyInvoice Implements IFinanceDataService.GetLastStateAgencyInvoice
+        Return Table(Of StateAgencyInvoice).Where(Function(i) i.IsEBT = IsEBT).OrderBy(Function(i) i.LastRedemptionDate).LastOrDefault()
+    End Function
+
+    Public Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceSetting
+        Return Table(Of StateAgencyInvoiceSetting).Save(Setting)
+    End Function
+
+    Public Function SaveYearEndClose(Closing As YearEndClose) As Integer Implements IFinanceDataService.SaveYearEndClose
+        Return Table(Of YearEndClose).Save(Closing)
+    End Function
+
+    Public Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean Implements IFinanceDataService.IsFiscalYearClosed
+        Return Table(Of YearEndClose).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID).Any()
+    End Function
+
 End Class

@@ -415,6 +415,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateInvoices() As List(Of RebateInvoice)
 
+        ''' <summary>Stores the state agency invoice; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoice(Invoice As StateAgencyInvoice) As Integer
+
+        ''' <summary>The EBT (or the non-EBT) invoice with the latest redemption date; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetLastStateAgencyInvoice(IsEBT As Boolean) As StateAgencyInvoice
+
+        ''' <summary>Stores the fees an invoice was calculated with; returns the ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer
+
+        ''' <summary>Saves the closing of a state agency's fiscal year; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveYearEndClose(Closing As YearEndClose) As Integer
+
+        ''' <summary>True when the state agency has a closing of the fiscal year.</summary>
+        <OperationContract()>
+        Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -291,6 +291,10 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateFamilyProxyActivationInactiveDate(ID, InactiveDate)
         End Function
 
+        Public Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.Individual) Implements Model.IFamilyDataService.GetParticipantsByClinicIDList
+            Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
     End Class
 
 End Namespace

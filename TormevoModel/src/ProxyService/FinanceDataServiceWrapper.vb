@@ -458,6 +458,26 @@ Namespace Tormevo.ProxyService
             Return Service.GetRebateInvoices()
         End Function
 
+        Public Function SaveStateAgencyInvoice(Invoice As Model.StateAgencyInvoice) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoice
+            Return Service.SaveStateAgencyInvoice(Invoice)
+        End Function
+
+        Public Function GetLastStateAgencyInvoice(IsEBT As Boolean) As Model.StateAgencyInvoice Implements Model.IFinanceDataService.GetLastStateAgencyInvoice
+            Return Service.GetLastStateAgencyInvoice(IsEBT)
+        End Function
+
+        Public Function SaveStateAgencyInvoiceSetting(Setting As Model.StateAgencyInvoiceSetting) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoiceSetting
+            Return Service.SaveStateAgencyInvoiceSetting(Setting)
+        End Function
+
+        Public Function SaveYearEndClose(Closing As Model.YearEndClose) As Integer Implements Model.IFinanceDataService.SaveYearEndClose
+            Return Service.SaveYearEndClose(Closing)
+        End Function
+
+        Public Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean Implements Model.IFinanceDataService.IsFiscalYearClosed
+            Return Service.IsFiscalYearClosed(FiscalYearID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace
