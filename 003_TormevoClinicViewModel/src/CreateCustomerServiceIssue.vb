@@ -1113,9 +1113,9 @@ Public Class CreateCustomerServiceIssue
                 ' contact person is flagged primary.
                 Dim primaryContactPerson As Model.VendorContactPerson = (From _Item In m_SelectedReportedByVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
                 If (primaryContactPerson Is Nothing) Then
-                    Dim vendorOwners As List(Of VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedByVendor.ID)
+                    Dim vendorOwners As List(Of Model.VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedByVendor.ID)
                     If (vendorOwners IsNot Nothing) Then
-                        Dim primaryVendorOwner As VendorOwner = vendorOwners.OrderBy(Function(_Item) _Item.PercentOwned).FirstOrDefault()
+                        Dim primaryVendorOwner As Model.VendorOwner = vendorOwners.OrderBy(Function(_Item) _Item.PercentOwned).FirstOrDefault()
                         If (primaryVendorOwner IsNot Nothing) Then
                             contactPerson = primaryVendorOwner.Person
                             contactPhone = primaryVendorOwner.Phone
@@ -1366,9 +1366,9 @@ Public Class CreateCustomerServiceIssue
                 ' rather than empty.
                 Dim primaryContactPerson As Model.VendorContactPerson = (From _Item In m_SelectedReportedAboutVendor.VendorContactPersons Where _Item.IsPrimary = True).FirstOrDefault
                 If (primaryContactPerson Is Nothing) Then
-                    Dim vendorOwners As List(Of VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedAboutVendor.ID)
+                    Dim vendorOwners As List(Of Model.VendorOwner) = Model.Vendor.GetVendorOwners(m_SelectedReportedAboutVendor.ID)
                     If (vendorOwners IsNot Nothing) Then
-                        Dim primaryVendorOwner As VendorOwner = vendorOwners.OrderBy(Function(_Item) _Item.PercentOwned).FirstOrDefault()
+                        Dim primaryVendorOwner As Model.VendorOwner = vendorOwners.OrderBy(Function(_Item) _Item.PercentOwned).FirstOrDefault()
                         If (primaryVendorOwner IsNot Nothing) Then
                             contactPerson = primaryVendorOwner.Person
                             contactPhone = primaryVendorOwner.Phone
