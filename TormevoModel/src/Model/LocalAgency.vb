@@ -18,6 +18,8 @@ Namespace Tormevo.Model
         Public Property EmailAddress As String
         Public Property IsCorporate As Boolean
         Public Property FinanceBillingCode As String
+        Public Property RegionID As Integer
+        Public Property OrganizationTypeID As Integer
 
         ''' <summary>What an appointment count of GetAppointmentsCountByCustomDateRange counts.</summary>
         Public Enum AppointmentPurposes
@@ -46,6 +48,15 @@ Namespace Tormevo.Model
 
         Public Shared Function GetLocalAgenciesByStateAgencyID(StateAgencyID As Integer) As List(Of LocalAgency)
             Return GetAllLocalAgencies().Where(Function(l) l.StateAgencyID = StateAgencyID).ToList()
+        End Function
+
+        ''' <summary>The agencies matching every criterion given: name (part, any case), ID, alternate ID; a region or organization type of 0 matches any. FeatureID: the AppFeature the search runs under (every agency here is visible to it).</summary>
+        Public Shared Function GetLocalAgenciesByCriteria(LocalAgencyName As String, LocalAgencyID As Integer?, AlternateId As String, RegionID As Integer, OrganizationTypeID As Integer, FeatureID As Integer) As List(Of LocalAgency)
+            Return GetAllLocalAgencies().Where(Function(l) (String.IsNullOrEmpty(LocalAgencyName) OrElse If(l.LocalAgencyName, "").IndexOf(LocalAgencyName, StringComparison.OrdinalIgnoreCase) >= 0) AndAlso
+                                                   (Not LocalAgencyID.HasValue OrElse l.ID = LocalAgencyID.Value) AndAlso
+                                                   (String.IsNullOrEmpty(AlternateId) OrElse String.Equals(l.AlternateId, AlternateId, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                                   (RegionID = 0 OrElse l.RegionID = RegionID) AndAlso
+                                                   (OrganizationTypeID = 0 OrElse l.OrganizationTypeID = OrganizationTypeID)).ToList()
         End Function
     End Class
 End Namespace
