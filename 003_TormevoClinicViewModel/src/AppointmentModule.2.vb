@@ -126,4 +126,16 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.GetDaysRemaining(Individual)
     End Function
 
+    Public Function GetAllClinicHolidays(ClinicID As Integer) As List(Of Model.Holiday)
+        Return Model.AppointmentModule.GetAllClinicHolidays(ClinicID)
+    End Function
+
+    Public Function GetAllLocalAgencyHolidays(LocalAgencyID As Integer) As List(Of Model.Holiday)
+        Return Model.AppointmentModule.GetAllLocalAgencyHolidays(LocalAgencyID)
+    End Function
+
+    Public Function GetAllStateHolidays(StateAgencyID As Integer) As List(Of Model.Holiday)
+        Return Model.AppointmentModule.GetAllStateHolidays(StateAgencyID)
+    End Function
+
 End Module

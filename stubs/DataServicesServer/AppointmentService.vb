@@ -327,4 +327,16 @@ Public Class AppointmentService
         Return Table(Of AppointmentSlotTemplate).Where(Function(t) t.Clinic IsNot Nothing AndAlso t.Clinic.ID = ClinicID)
     End Function
 
+    ' ==v1==
+    Public Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday) Implements IAppointmentDataService.GetHolidaysByLocationID
+        Select Case Context
+            Case LocationContext.Clinic, LocationContext.ClinicLevelContext
+                Return Holidays.Where(Function(h) h.ClinicID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+            Case LocationContext.Local, LocationContext.LocalAgency, LocationContext.LocalAgencyLevelContext
+                Return Holidays.Where(Function(h) h.LocalAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+            Case Else
+                Return Holidays.Where(Function(h) h.StateAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+        End Select
+    End Function
+
 End Class

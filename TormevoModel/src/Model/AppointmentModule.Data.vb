@@ -175,6 +175,19 @@ Namespace Tormevo.Model
             End Select
         End Function
 
+        ' ==v1==
+        Public Function GetAllClinicHolidays(ClinicID As Integer) As List(Of Holiday)
+            Return Service.GetHolidaysByLocationID(ClinicID, LocationContext.Clinic)
+        End Function
+
+        Public Function GetAllLocalAgencyHolidays(LocalAgencyID As Integer) As List(Of Holiday)
+            Return Service.GetHolidaysByLocationID(LocalAgencyID, LocationContext.LocalAgency)
+        End Function
+
+        Public Function GetAllStateHolidays(StateAgencyID As Integer) As List(Of Holiday)
+            Return Service.GetHolidaysByLocationID(StateAgencyID, LocationContext.StateAgency)
+        End Function
+
     End Module
 
 End Namespace

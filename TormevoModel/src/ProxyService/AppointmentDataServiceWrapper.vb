@@ -266,6 +266,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentSlotTemplatesByClinicID(ClinicID)
         End Function
 
+        ' ==v1==
+        Public Function GetHolidaysByLocationID(LocationID As Integer, Context As Model.LocationContext) As List(Of Model.Holiday) Implements Model.IAppointmentDataService.GetHolidaysByLocationID
+            Return Service.GetHolidaysByLocationID(LocationID, Context)
+        End Function
+
     End Class
 
 End Namespace
