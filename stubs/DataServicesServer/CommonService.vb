@@ -98,8 +98,8 @@ Public Class CommonService
         ' The issue comes back with its assignment and parties, found by the IDs stored on it.
         If issue IsNot Nothing Then
             issue.CustomerServiceIssueAssignment = If(issue.CustomerServiceIssueAssignmentID.HasValue, Table(Of CustomerServiceIssueAssignment).Find(issue.CustomerServiceIssueAssignmentID.Value), Nothing)
-            issue.CustomerServiceIssueComplainer = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainerID)
-            issue.CustomerServiceIssueComplainee = Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainteeID)
+            issue.CustomerServiceIssueComplainer = If(issue.CustomerServiceIssuePartyComplainerID.HasValue, Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainerID.Value), Nothing)
+            issue.CustomerServiceIssueComplainee = If(issue.CustomerServiceIssuePartyComplainteeID.HasValue, Table(Of CustomerServiceIssueParty).Find(issue.CustomerServiceIssuePartyComplainteeID.Value), Nothing)
         End If
         Return issue
     End Function

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
             INACTIVE = 2
         End Enum
 
-        Public Property Age As Age
+        Public Property Age As Integer?
         Public Property CallListAddDate As Date
         Public Property CertificationID As Integer
         Public Property Email As String
@@ -23,14 +23,14 @@ Namespace Tormevo.Model
         Public Property IsNotificationQueued As Boolean
         Public Property IsVOC As Boolean
         Public Property LastNotificationDate As Date
-        Public Property LastNotificationIsEmail As String
-        Public Property LastNotificationIsMail As Object
-        Public Property LastNotificationIsPhone As Phone
+        Public Property LastNotificationIsEmail As Boolean?
+        Public Property LastNotificationIsMail As Boolean?
+        Public Property LastNotificationIsPhone As Boolean?
         Public Property ParentGuardianName As String
-        Public Property Phone As Phone
+        Public Property Phone As String
         Public Property RemovalDate As Date
-        Public Property RemovalReason As Object
-        Public Property WicCategory As WicCategory
+        Public Property RemovalReason As Lookup.WaitListRemovalReason
+        Public Property WicCategory As Lookup.WICCategory
         Public Property lkWaitListRemovalReasonID As Integer?
         Public Property Address As String
         Public Property ClinicID As Integer

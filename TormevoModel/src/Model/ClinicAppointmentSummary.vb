@@ -6,10 +6,11 @@ Namespace Tormevo.Model
     Public Class ClinicAppointmentSummary
 
         Public Property Appointments As Integer
+        Public Property CheckedIn As Integer
         Public Property ClinicID As Integer
         Public Property ClinicName As String
-        Public Property Completed As String
-        Public Property InProgress As String
+        Public Property Completed As Integer
+        Public Property InProgress As Integer
 
     End Class
 

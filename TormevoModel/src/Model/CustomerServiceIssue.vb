@@ -11,8 +11,8 @@ Namespace Tormevo.Model
         Public Property CustomerServiceIssueAssignmentID As Integer?
         Public Property CustomerServiceIssueComplainee As CustomerServiceIssueParty
         Public Property CustomerServiceIssueComplainer As CustomerServiceIssueParty
-        Public Property CustomerServiceIssuePartyComplainerID As Integer
-        Public Property CustomerServiceIssuePartyComplainteeID As Integer
+        Public Property CustomerServiceIssuePartyComplainerID As Integer?
+        Public Property CustomerServiceIssuePartyComplainteeID As Integer?
         Public Property CustomerServieIssueRelatedID As Integer?
         Public Property Description As String
         Public Property IncidentDate As Date
