@@ -6,7 +6,6 @@ Namespace Tormevo.Model
     Public Class ClinicAppointmentSummary
 
         Public Property Appointments As Integer
-        Public Property CheckedIn As Integer
         Public Property ClinicID As Integer
         Public Property CheckedIn As Integer
         Public Property ClinicName As String
