@@ -463,7 +463,7 @@ Public Class CaseSanction
         Get
             ' A new command is built on every read. It can run only when the user has update
             ' access to CaseSanction_B_P.
-            Return New RelayCommand(AddressOf OnSave, Function(b) SecurityManager.HasUpdateAccess(SecureableElement.CaseSanction_B_P, True))
+            Return New RelayCommand(AddressOf OnSave, Function(b) SecurityManager.HasUpdateAccess(Model.SecureableElement.CaseSanction_B_P, True))
         End Get
     End Property
 
@@ -484,7 +484,7 @@ Public Class CaseSanction
         Get
             ' The test commands use the same access check as save and call the model without
             ' any sanction or case file ID.
-            Return New RelayCommand(AddressOf OnSetIndividualDQTest, Function(b) SecurityManager.HasUpdateAccess(SecureableElement.CaseSanction_B_P, True))
+            Return New RelayCommand(AddressOf OnSetIndividualDQTest, Function(b) SecurityManager.HasUpdateAccess(Model.SecureableElement.CaseSanction_B_P, True))
         End Get
     End Property
     Private Sub OnSetIndividualDQTest(ByVal NavigateTo As Object)
@@ -492,7 +492,7 @@ Public Class CaseSanction
     End Sub
     Public ReadOnly Property RemoveIndividualDQTest() As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand(AddressOf OnRemoveIndividualDQTest, Function(b) SecurityManager.HasUpdateAccess(SecureableElement.CaseSanction_B_P, True))
+            Return New RelayCommand(AddressOf OnRemoveIndividualDQTest, Function(b) SecurityManager.HasUpdateAccess(Model.SecureableElement.CaseSanction_B_P, True))
         End Get
     End Property
     Private Sub OnRemoveIndividualDQTest(ByVal NavigateTo As Object)

@@ -102,7 +102,7 @@ Public Class CorporateBankingInformation
 
     Public ReadOnly Property BPOkCommand() As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand(AddressOf OnSave, Function(o) SecurityManager.HasUpdateAccess(SecurityFunctionType.Vendor, True))
+            Return New RelayCommand(AddressOf OnSave, Function(o) SecurityManager.HasUpdateAccess(Model.SecurityFunctionType.Vendor, True))
         End Get
     End Property
 
@@ -114,7 +114,7 @@ Public Class CorporateBankingInformation
 
     Public ReadOnly Property BPDeleteCommand() As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand(Sub(o) RaiseEvent BankDeleteButtonPressed(), Function(o) CanDelete AndAlso SecurityManager.HasUpdateAccess(SecurityFunctionType.Vendor, True))
+            Return New RelayCommand(Sub(o) RaiseEvent BankDeleteButtonPressed(), Function(o) CanDelete AndAlso SecurityManager.HasUpdateAccess(Model.SecurityFunctionType.Vendor, True))
         End Get
     End Property
 

@@ -320,7 +320,7 @@ Public Class DualParticipationDetail
         Get
             ' Each read returns a new RelayCommand, so the access check runs against whichever
             ' instance the view bound.
-            Return New RelayCommand((Sub(x) OnDisassociate(x)), Function(x) SecurityManager.HasUpdateAccess(SecurityFunction.ParticipantIndividualSearch, True))
+            Return New RelayCommand((Sub(x) OnDisassociate(x)), Function(x) SecurityManager.HasUpdateAccess(Model.SecurityFunction.ParticipantIndividualSearch, True))
         End Get
     End Property
 
@@ -332,7 +332,7 @@ Public Class DualParticipationDetail
 
     Public ReadOnly Property ShowFamilyCommand As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand((Sub(x) OnShowFamily(x)), Function(x) SecurityManager.HasAccess(SecurityFunction.FamilyView, True))
+            Return New RelayCommand((Sub(x) OnShowFamily(x)), Function(x) SecurityManager.HasAccess(Model.SecurityFunction.FamilyView, True))
         End Get
     End Property
 
@@ -421,7 +421,7 @@ Public Class DualParticipationDetail
 
     Public ReadOnly Property OpenCaseFileCommand As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand((Sub(x) OnOpenCaseFile(x)), Function(x) SecurityManager.HasAccess(SecurityFunction.DualParticipation_OpenCaseFile, True))
+            Return New RelayCommand((Sub(x) OnOpenCaseFile(x)), Function(x) SecurityManager.HasAccess(Model.SecurityFunction.DualParticipation_OpenCaseFile, True))
         End Get
     End Property
 
@@ -511,9 +511,9 @@ Public Class DualParticipationDetail
         If Not EditWoman.BypassCnds() AndAlso Regex.IsMatch(m_Participant1.ParticipantID, EditWoman.CndsIdFormat) AndAlso Regex.IsMatch(m_Participant2.ParticipantID, EditWoman.CndsIdFormat) Then
             ' When the merge branch of OnLink would run, linking also needs the
             ' AllowMergeCndsWomen update right.
-            m_AllowParticipantLinking = SecurityManager.HasUpdateAccess(SecurityFunction.ParticipantIndividualSearch, True) AndAlso SecurityManager.HasUpdateAccess(SecurityFunction.AllowMergeCndsWomen, True)
+            m_AllowParticipantLinking = SecurityManager.HasUpdateAccess(Model.SecurityFunction.ParticipantIndividualSearch, True) AndAlso SecurityManager.HasUpdateAccess(Model.SecurityFunction.AllowMergeCndsWomen, True)
         Else
-            m_AllowParticipantLinking = SecurityManager.HasUpdateAccess(SecurityFunction.ParticipantIndividualSearch, True)
+            m_AllowParticipantLinking = SecurityManager.HasUpdateAccess(Model.SecurityFunction.ParticipantIndividualSearch, True)
         End If
     End Sub
 

@@ -22,7 +22,7 @@ Partial Public Class PrepareFamilyFoodInstruments
     ''' </summary>
     Public ReadOnly Property EditFamilyIssuanceDayCommand() As ICommand
         Get
-            Return New RelayCommand(AddressOf OnFamilyIssuanceDayEdit, Function() SecurityManager.HasAccess(SecurableFDR.PrepareFamilyFoodInstrumentsEditFamilyDate, Not PageIsReadOnly))
+            Return New RelayCommand(AddressOf OnFamilyIssuanceDayEdit, Function() SecurityManager.HasAccess(Model.SecurableFDR.PrepareFamilyFoodInstrumentsEditFamilyDate, Not PageIsReadOnly))
         End Get
     End Property
 
@@ -32,7 +32,7 @@ Partial Public Class PrepareFamilyFoodInstruments
     ''' </summary>
     Public ReadOnly Property EditIssuanceFrequencyCommand() As ICommand
         Get
-            Return New RelayCommand(AddressOf OnIssuanceFrequencyEdit, Function() SecurityManager.HasAccess(SecurableFDR.PrepareFamilyFoodInstrumentsEditFrequency, Not PageIsReadOnly))
+            Return New RelayCommand(AddressOf OnIssuanceFrequencyEdit, Function() SecurityManager.HasAccess(Model.SecurableFDR.PrepareFamilyFoodInstrumentsEditFrequency, Not PageIsReadOnly))
         End Get
     End Property
 
@@ -41,7 +41,7 @@ Partial Public Class PrepareFamilyFoodInstruments
     ''' </summary>
     Public ReadOnly Property ChangeRxCommand() As ICommand
         Get
-            Return New RelayCommand(AddressOf OnChangeRx, Function() SecurityManager.HasAccess(SecurableFDR.PrepareFamilyFoodInstrumentsChangeRx, Not PageIsReadOnly))
+            Return New RelayCommand(AddressOf OnChangeRx, Function() SecurityManager.HasAccess(Model.SecurableFDR.PrepareFamilyFoodInstrumentsChangeRx, Not PageIsReadOnly))
         End Get
     End Property
 

@@ -36,7 +36,7 @@ Public Class RiskContactSummaryControl
             ' empty URL, or any other, yields False.
             Select Case URL
                 Case "RiskContact"
-                    Return SecurityManager.HasAccess(SecuredObject.SocialContact, True)
+                    Return SecurityManager.HasAccess(Model.SecuredObject.SocialContact, True)
             End Select
         Else
             Return False

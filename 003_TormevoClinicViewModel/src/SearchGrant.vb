@@ -274,7 +274,7 @@ Public Class SearchGrant
     ''' <remarks></remarks>
     Private Function EditGrant_CanExecute(ByVal sender As Object) As Boolean
         ' Edit and create share the same Finance_Grant access check.
-        Return SecurityManager.HasAccess(SecurityFunctionEnum.Finance_Grant, True)
+        Return SecurityManager.HasAccess(Model.SecurityFunctionEnum.Finance_Grant, True)
 
     End Function
     ''' <summary>
@@ -312,7 +312,7 @@ Public Class SearchGrant
     ''' <returns>Boolean</returns>
     ''' <remarks></remarks>
     Private Function CreateGrant_CanExecute(ByVal sender As Object) As Boolean
-        Return SecurityManager.HasAccess(SecurityFunctionEnum.Finance_Grant, True)
+        Return SecurityManager.HasAccess(Model.SecurityFunctionEnum.Finance_Grant, True)
     End Function
 
     ''' <summary>

@@ -139,7 +139,7 @@ Partial Public Class Vendor
         VendorOwnerVM.ResidentialAddress.PageIsDirty = False
         VendorOwnerVM.MessageBoxVM = Me.MessageBoxVM
         VendorOwnerVM.PageIsDirty = False
-        VendorOwnerVM.AppPermissionCode = SecurityPermission.VENDOR_PARENT_UPDATE
+        VendorOwnerVM.AppPermissionCode = Model.SecurityPermission.VENDOR_PARENT_UPDATE
         ' The address takes the popup's read-only state as it stands after the permission code
         ' is assigned.
         VendorOwnerVM.ResidentialAddress.PageIsReadOnly = VendorOwnerVM.PageIsReadOnly
@@ -151,7 +151,7 @@ Partial Public Class Vendor
     Private Sub OnAuthorizedStatesPopup(NavigateTo As Object)
         Dim VendorStateID = m_PhysicalAddressVM.State.ID
         AuthorizedStates = New AuthorizedStates(m_VendorOperationToStates, IsVendorEnabled, VendorStateID)
-        AuthorizedStates.AppPermissionCode = SecurityPermission.VENDOR_UPDATE
+        AuthorizedStates.AppPermissionCode = Model.SecurityPermission.VENDOR_UPDATE
         AuthorizedStates.MessageBoxVM = MessageBoxVM
         AuthorizedStates.ShowPopup = True
         AddHandler AuthorizedStates.OKButtonPressed, AddressOf OnAuthorizedStatesPopupClosed
@@ -191,7 +191,7 @@ Partial Public Class Vendor
         Dim VendorParentID = SelectedVendorParent.Value
 
         VendorExistingCorporationsPopup = New VendorExistingCorporationsPopup(VendorParentID)
-        VendorExistingCorporationsPopup.AppPermissionCode = SecurityPermission.VENDOR_PARENT_UPDATE
+        VendorExistingCorporationsPopup.AppPermissionCode = Model.SecurityPermission.VENDOR_PARENT_UPDATE
         VendorExistingCorporationsPopup.MessageBoxVM = MessageBoxVM
         VendorExistingCorporationsPopup.ShowPopup = True
         AddHandler VendorExistingCorporationsPopup.ApproveButtonPressed, AddressOf OnApproveExistingVendorParent
@@ -467,7 +467,7 @@ Partial Public Class Vendor
             m_IsNew = False
             ' The permission code is set only when editing. The address then copies the
             ' popup's read-only state as it stands after that assignment.
-            FormulaSupplierPopup.AppPermissionCode = SecurityPermission.VENDOR_FORMULA_SUP_UPDATE
+            FormulaSupplierPopup.AppPermissionCode = Model.SecurityPermission.VENDOR_FORMULA_SUP_UPDATE
             FormulaSupplierPopup.Address.PageIsReadOnly = FormulaSupplierPopup.PageIsReadOnly
             FormulaSupplierPopup.ShowPopup = True
             RaisePropertyChanged("FormulaSupplierPopup")
@@ -488,7 +488,7 @@ Partial Public Class Vendor
             m_IsNew = False
             ' The permission code is set only when editing. The address then copies the
             ' popup's read-only state as it stands after that assignment.
-            GrocerySupplierPopup.AppPermissionCode = SecurityPermission.VENDOR_GROCERY_SUP_UPDATE
+            GrocerySupplierPopup.AppPermissionCode = Model.SecurityPermission.VENDOR_GROCERY_SUP_UPDATE
             GrocerySupplierPopup.Address.PageIsReadOnly = GrocerySupplierPopup.PageIsReadOnly
             GrocerySupplierPopup.ShowPopup = True
             RaisePropertyChanged("GrocerySupplierPopup")

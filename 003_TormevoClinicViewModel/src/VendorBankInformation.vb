@@ -113,7 +113,7 @@ Public Class VendorBankInformation
         Get
             ' Save can only run for users with update access to vendors. Each read of this
             ' property builds a new command.
-            Return New RelayCommand(AddressOf OnSaveSettings, Function(o) SecurityManager.HasUpdateAccess(SecurityFunctionType.Vendor, True))
+            Return New RelayCommand(AddressOf OnSaveSettings, Function(o) SecurityManager.HasUpdateAccess(Model.SecurityFunctionType.Vendor, True))
         End Get
     End Property
 

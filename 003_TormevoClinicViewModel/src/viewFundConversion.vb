@@ -117,7 +117,7 @@ Public Class ViewFundConversion
 
 
     Private Function NewCommand_CanExecute(ByVal sender As Object) As Boolean
-        Return SecurityManager.HasAccess(SecurityOption.CreateAFundConversion, True)
+        Return SecurityManager.HasAccess(Model.SecurityOption.CreateAFundConversion, True)
     End Function
 
     Public ReadOnly Property OnCancelCommand() As ICommand
@@ -145,7 +145,7 @@ Public Class ViewFundConversion
     ''' one.
     ''' </summary>
     Private Function ViewCommand_CanExecute(ByVal sender As Object) As Boolean
-        Return SecurityManager.HasAccess(SecurityOption.CreateAFundConversion, True)
+        Return SecurityManager.HasAccess(Model.SecurityOption.CreateAFundConversion, True)
     End Function
 
     Public ReadOnly Property SearchResultsDoubleClickCommand() As ICommand
