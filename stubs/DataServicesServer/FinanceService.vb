@@ -614,7 +614,7 @@ Public Class FinanceService
     End Function
 
     Public Function GetLastStateAgencyInvoice(IsEBT As Boolean) As StateAgencyInvoice Implements IFinanceDataService.GetLastStateAgencyInvoice
-        Return Table(Of StateAgencyInvoice).Where(Function(i) i.IsEBT = IsEBT).OrderBy(Function(i) i.LastRedemptionDate).LastOrDefault()
+        Return Table(Of StateAgencyInvoice).Where(Function(i) i.IsEBT.GetValueOrDefault() = IsEBT).OrderBy(Function(i) i.LastRedemptionDate).LastOrDefault()
     End Function
 
     Public Function SaveStateAgencyInvoiceSetting(Setting As StateAgencyInvoiceSetting) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceSetting

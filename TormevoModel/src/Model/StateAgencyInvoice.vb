@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property LastRedemptionDate As Date
         Public Property IsPaid As Boolean?
         Public Property StateAccountingPreTransactionID As Integer
-        Public Property IsEBT As Boolean
+        Public Property IsEBT As Boolean?
         Public Property StateAgencyID As Integer
 
         ''' <summary>Stores the invoice and returns the ID it was stored under.</summary>

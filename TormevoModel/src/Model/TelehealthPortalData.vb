@@ -9,16 +9,16 @@ Namespace Tormevo.Model
         Public Property FamilyID As Integer?
         Public Property IndividualID As Integer?
         Public Property TelehealthDataTypeID As Integer
-        Public Property FamilyDemographic As String
-        Public Property DiscussionFreeFormTopic As String
-        Public Property ParticipantDemographics As String
-        Public Property DietHealthList As String
-        Public Property DiscussionCategoryTopicsList As String
-        Public Property NewFamilyMembers As String
-        Public Property FamilyAssessmentList As String
+        Public Property FamilyDemographic As TelehealthFamilyDemographic
+        Public Property DiscussionFreeFormTopic As TelehealthDiscussionFreeFormTopic
+        Public Property ParticipantDemographics As List(Of TelehealthAssessmentQA)
+        Public Property DietHealthList As List(Of TelehealthAssessmentQA)
+        Public Property DiscussionCategoryTopicsList As List(Of String)
+        Public Property NewFamilyMembers As List(Of TelehealthNewFamilyMember) = New List(Of TelehealthNewFamilyMember)
+        Public Property FamilyAssessmentList As List(Of TelehealthAssessmentQA) = New List(Of TelehealthAssessmentQA)
         Public Property AnthroLabSourceText As String
-        Public Property HealthInformationList As String
-        Public Property EcoSocialList As String
+        Public Property HealthInformationList As List(Of TelehealthAssessmentQA) = New List(Of TelehealthAssessmentQA)
+        Public Property EcoSocialList As List(Of TelehealthAssessmentQA) = New List(Of TelehealthAssessmentQA)
 
         Private Shared Function Service() As IFamilyDataService
             Return DataServicesFactory.GetFamilyDataservice()
