@@ -15,8 +15,8 @@ Namespace Tormevo.Model
         Public Property ImportantImage As String
         Public Property LastUpdateByName As String
         Public Property SentToName As String
-        Public Property DocumentContent As String
-        Public Property Comments As List(Of Comment)
+        Public Property DocumentContent As Byte()
+        Public Property Comments As String
         Public Property FamilyID As Integer
         Public Property DeletedDate As Date?
         Public Property IsDeleted As Boolean

@@ -5,6 +5,6 @@ Namespace Tormevo.Model
     Public Class TelehealthDocumentContent
         Inherits ModelBase
 
-        Public Property DocumentContent As String
+        Public Property DocumentContent As Byte()
     End Class
 End Namespace
