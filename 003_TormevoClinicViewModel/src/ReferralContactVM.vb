@@ -1984,10 +1984,10 @@ Public Class ReferralContactVM
 
             If SelectedOrg IsNot Nothing AndAlso SelectedOrg.Count > 0 Then
 
-                Dim _ReferralContactDetailList As List(Of ReferralContactDetail) = New List(Of ReferralContactDetail)()
+                Dim _ReferralContactDetailList As List(Of Model.ReferralContactDetail) = New List(Of Model.ReferralContactDetail)()
 
                 For Each _Item In SelectedOrg
-                    Dim _ReferralContactDetail As New ReferralContactDetail
+                    Dim _ReferralContactDetail As New Model.ReferralContactDetail
                     _ReferralContactDetail.NotificationDate = TormevoDate.Today
                     ' Every detail takes the same referral result from the page-level
                     ' m_ReferralContactDetail.
@@ -2068,7 +2068,7 @@ Public Class ReferralContactVM
 
         For Each RC As ReferralContact In _ReferralContactHistory
 
-            For Each RCD As ReferralContactDetail In RC.ReferralContactDetails
+            For Each RCD As Model.ReferralContactDetail In RC.ReferralContactDetails
                 Dim tempItem As New ReferralContactDetail(RCD, RC)
                 m_ReferralContactHistory.Add(tempItem)
 

@@ -4,5 +4,7 @@ Namespace Tormevo.Model.Lookup
     ''' </summary>
     Public Class ReferralType
         Inherits LookupBase
+
+        Public Property IsSystemDefined As Boolean
     End Class
 End Namespace

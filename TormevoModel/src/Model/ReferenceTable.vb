@@ -8,5 +8,10 @@ Namespace Tormevo.Model
         Public Property IsStatic As Boolean
         Public Property IsAllowAdd As Boolean
         Public Property DataType As String
+
+        ''' <summary>Suffix of a foreign key column and the name of a table's own key column.</summary>
+        Public Shared ReadOnly Property IDColumnName As String = "ID"
+        ''' <summary>System tracking fields that the reference table editor leaves alone.</summary>
+        Public Shared ReadOnly Property ExcludedColumns As New List(Of String) From {"CreatedBy", "LastModifiedBy", "LastModifiedDate", "Logmaster"}
     End Class
 End Namespace

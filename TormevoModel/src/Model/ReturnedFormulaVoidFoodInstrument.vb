@@ -4,5 +4,6 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class ReturnedFormulaVoidFoodInstrument
         Public Property FoodInstrument As FoodInstrument
+        Public Property FoodInstrumentID As Integer
     End Class
 End Namespace
