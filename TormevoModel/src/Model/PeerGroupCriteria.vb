@@ -19,12 +19,12 @@ Namespace Tormevo.Model
         Public Property NumberOfRegistersMaxRange As Decimal
         Public Property SquareFootageMinRange As Decimal
         Public Property SquareFootageMaxRange As Decimal
-        Public Property StoreTypes As String
+        Public Property StoreTypes As List(Of Integer?)
         Public Property PeerGroupID As Integer
         Public Property GeographicAreaID As Integer
         Public Property HasScanners As Boolean?
         Public Property HasWICScanners As Boolean?
         Public Property Above50Percent As Decimal?
-        Public Property PreviouslyAuthorized As String
+        Public Property PreviouslyAuthorized As Boolean?
     End Class
 End Namespace

@@ -23,7 +23,7 @@ Namespace Tormevo.Model
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property PrePregnancyBMI As Decimal?
         Public Property PregnancyOutcomes As List(Of PregnancyOutcome)
-        Public Property PregnancyLaborMedications As String
+        Public Property PregnancyLaborMedications As List(Of PregnancyLaborMedication)
         Public Property LMP As String
         Public Property MedicalHomeID As Integer?
         Public Property OnlineApplicantStatus As Lookup.OnlineApplicantStatus

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property UploadFilename As String
         Public Property PriceSurveyUpcs As List(Of PriceSurveyUpc)
         Public Property IsVendorSubmitted As Boolean
-        Public Property FoodBasketAnalysisID As Integer
+        Public Property FoodBasketAnalysisID As Integer?
         Public Property PriceSurveyStatus As Lookup.PriceSurveyStatus
         Public Property VendorWicId As String
         Public Property VendorName As String

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class ProductInventorySearchResult
         Inherits ModelBase
 
-        Public Property ItemSearchResults As String
+        Public Property ItemSearchResults As List(Of ProductInventoryItemSearchResult)
         Public Property ProductProductTypeIsSerialized As String
         Public Property ProductProductTypeName As String
         Public Property ProductName As String

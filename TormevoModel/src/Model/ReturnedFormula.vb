@@ -3,9 +3,9 @@ Namespace Tormevo.Model
     ''' Returned Formula record, as the view models read it.
     ''' </summary>
     Public Class ReturnedFormula
-        Public Property EBTVoidTransaction As String
+        Public Property EBTVoidTransaction As EBTVoidTransaction
         Public Property ReturnedInventoryTransactionID As Integer?
-        Public Property IncreasedFormulaIssuance As String
+        Public Property IncreasedFormulaIssuance As MidMonthIssuedFormula
         Public Property IssuedInventoryTransactionID As Integer?
         Public Property EBTVoidTransactionID As Integer?
         Public Property ReturnedFormulaIssuedFoodInstruments As List(Of ReturnedFormulaIssuedFoodInstrument)
