@@ -327,7 +327,6 @@ Public Class AppointmentService
         Return Table(Of AppointmentSlotTemplate).Where(Function(t) t.Clinic IsNot Nothing AndAlso t.Clinic.ID = ClinicID)
     End Function
 
-    ' ==v1==
     Public Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday) Implements IAppointmentDataService.GetHolidaysByLocationID
         Select Case Context
             Case LocationContext.Clinic, LocationContext.ClinicLevelContext

@@ -71,7 +71,6 @@ Friend Module Store
     ''' <summary>Batch groups (names, restart visibility) by ID.</summary>
     Friend ReadOnly BatchGroupRecords As New ConcurrentDictionary(Of Integer, Lookup.BatchGroup)
 
-    ' ==v1==
     ''' <summary>The clinic, local agency and state holidays.</summary>
     Friend ReadOnly Holidays As New ConcurrentBag(Of Holiday)
 

@@ -230,7 +230,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentSlotTemplatesByClinicID(ClinicID As Integer) As List(Of AppointmentSlotTemplate)
 
-        ' ==v1==
         ''' <summary>The holidays kept for the clinic, local agency or state agency (by Context) of that ID.</summary>
         <OperationContract()>
         Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday)

@@ -175,7 +175,6 @@ Namespace Tormevo.Model
             End Select
         End Function
 
-        ' ==v1==
         Public Function GetAllClinicHolidays(ClinicID As Integer) As List(Of Holiday)
             Return Service.GetHolidaysByLocationID(ClinicID, LocationContext.Clinic)
         End Function

@@ -266,7 +266,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentSlotTemplatesByClinicID(ClinicID)
         End Function
 
-        ' ==v1==
         Public Function GetHolidaysByLocationID(LocationID As Integer, Context As Model.LocationContext) As List(Of Model.Holiday) Implements Model.IAppointmentDataService.GetHolidaysByLocationID
             Return Service.GetHolidaysByLocationID(LocationID, Context)
         End Function
