@@ -627,4 +627,19 @@ Public Class VendorService
         Return Table(Of VendorTermination).Save(Termination)
     End Function
 
+    ' ==w7==
+    Public Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As VendorMinimumInventory Implements IVendorDataService.GetCurrentVendorMinimumInventoryForPriceSurvey
+        Return Table(Of VendorMinimumInventory).Where(Function(m) m.PeerGroupID = PeerGroupID).LastOrDefault()
+    End Function
+
+    Public Function SaveVendorMinimumInventory(Inventory As VendorMinimumInventory) As Integer Implements IVendorDataService.SaveVendorMinimumInventory
+        Return Table(Of VendorMinimumInventory).Save(Inventory)
+    End Function
+
+    ''' <summary>Counts the peer groups, not the inventories, whose details name the subcategory.</summary>
+    Public Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer Implements IVendorDataService.SearchVendorPriceSurveyAndMinimumInventoryDefintion
+        Return Table(Of VendorMinimumInventory).Where(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.FoodSubCategoryID = FoodSubcategoryID)) _
+            .Select(Function(m) m.PeerGroupID).Distinct().Count()
+    End Function
+
 End Class

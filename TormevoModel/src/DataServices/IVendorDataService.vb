@@ -397,6 +397,19 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveVendorTermination(Termination As VendorTermination) As Integer
 
+        ' ==w7==
+        ''' <summary>The minimum inventory (with its details) of that peer group; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As VendorMinimumInventory
+
+        ''' <summary>Saves the minimum inventory with its details (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorMinimumInventory(Inventory As VendorMinimumInventory) As Integer
+
+        ''' <summary>How many peer groups' minimum inventory or price survey holds that food subcategory.</summary>
+        <OperationContract()>
+        Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
+
     End Interface
 
 End Namespace

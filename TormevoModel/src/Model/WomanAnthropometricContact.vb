@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property ReferralSource As String
         Public Property CommentThreadID As Integer?
         Public Property ScannedDocuments As List(Of ScannedDocument)
-        Public Property lkHeightWeightDeferredReasonID As Integer
+        Public Property lkHeightWeightDeferredReasonID As Integer?
         Public Property MeasurementCollectedByAppUser As AppUser
         Public Property LastModifiedByAppUser As AppUser
         Public Property LengthWeightReferralSourceID As Integer?
@@ -22,5 +22,13 @@ Namespace Tormevo.Model
         Public Property CreatedByAppUser As AppUser
         Public Property HeightWeightDeferredReason As Lookup.HeightWeightDeferredReason
         Public Property CreatedByUser As String
+        ''' <summary>The woman's age at the measurement, as the growth chart shows it.</summary>
+        Public Property AgeAtMeasurementDisplay As String
+        Public Property CurrentWeeksGestation As Double
+        Public Property GestationPeriod As Double
+        ''' <summary>The weight gained since the pre-pregnancy weight; a loss is kept as its size with IsTotalWeightGainNegative set.</summary>
+        Public Property TotalWeightGain As Weight
+        Public Property IsTotalWeightGainNegative As Boolean
+        Public Property ExpectedWeightGain As Weight
     End Class
 End Namespace

@@ -3,8 +3,8 @@ Namespace Tormevo.Model
     ''' Woman Anthropometric Contact History Item record, as the view models read it.
     ''' </summary>
     Public Class WomanAnthropometricContactHistoryItem
-        Public Property Contact As String
-        Public Property CurrentAnthropometricContact As String
+        Public Property Contact As WomanAnthropometricContact
+        Public Property CurrentAnthropometricContact As WomanAnthropometricContact
         Public Property Parent1Weight As Weight
         Public Property MeasurementDate As Date
         Public Property WeightInGrams As Decimal

@@ -466,6 +466,19 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorTermination(Termination)
         End Function
 
+        ' ==w7==
+        Public Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As Model.VendorMinimumInventory Implements Model.IVendorDataService.GetCurrentVendorMinimumInventoryForPriceSurvey
+            Return Service.GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID)
+        End Function
+
+        Public Function SaveVendorMinimumInventory(Inventory As Model.VendorMinimumInventory) As Integer Implements Model.IVendorDataService.SaveVendorMinimumInventory
+            Return Service.SaveVendorMinimumInventory(Inventory)
+        End Function
+
+        Public Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer Implements Model.IVendorDataService.SearchVendorPriceSurveyAndMinimumInventoryDefintion
+            Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
+        End Function
+
     End Class
 
 End Namespace
