@@ -7,10 +7,10 @@ Namespace Tormevo.Model
 
         Public Property Vendor As Vendor
         Public Property Communication As String
-        Public Property FoodInstrumentOverpaymentList As String
-        Public Property Email As String
-        Public Property Print As String
-        Public Property Overpayment As String
+        Public Property FoodInstrumentOverpaymentList As List(Of FoodInstrumentOverpayment)
+        Public Property Email As Boolean
+        Public Property Print As Boolean
+        Public Property Overpayment As Decimal?
         Public Property ParentEmailAddress As String
         Public Property ContactEmailAddress As String
         Public Property ctCommunicationPreferenceID As Integer
