@@ -35,6 +35,13 @@ Namespace Tormevo.Model
             Return PeerGroupCriteriaSetting.GetActiveSettings()
         End Function
 
+        ''' <summary>The name of a peer group whose criteria use the geographic area; Nothing when none does.</summary>
+        Public Shared Function CheckGeographicAreaForPeerGroup(GeographicAreaID As Integer) As String
+            Dim Criteria = GetCriteriaForAllPeerGroups().FirstOrDefault(Function(c) c.GeographicAreaID = GeographicAreaID)
+            If Criteria Is Nothing Then Return Nothing
+            Return GetPeerGroup(Criteria.PeerGroupID)?.Name
+        End Function
+
         Public Sub DeletePeerGroup(Group As PeerGroup)
             DataServicesFactory.GetVendorDataservice().DeletePeerGroup(Group.ID)
         End Sub

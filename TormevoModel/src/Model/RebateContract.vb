@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property RebateContractDetails As List(Of RebateContractDetail)
         Public Property ContractStartDate As Date
-        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property ScannedDocuments As List(Of RebateContractScannedDocument)
         Public Property ContractId As String
         Public Property CommentThreadID As Integer?
         Public Property Description As String
