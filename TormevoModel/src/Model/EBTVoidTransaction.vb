@@ -6,7 +6,8 @@ Namespace Tormevo.Model
     Public Class EBTVoidTransaction
         Inherits ModelBase
 
-        Public Property EBTVoid As Object
+        Public Property EBTVoid As EBTVoid
+        Public Property EBTVoidID As Integer?
         Public Property FoodInstrument As FoodInstrument
         Public Property SerialNumber As Object
 
