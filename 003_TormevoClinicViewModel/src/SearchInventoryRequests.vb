@@ -715,7 +715,7 @@ Public Class SearchInventoryRequests
         Dim fromLocationWarehouseId As Integer? = If(fromLocationWareHouse IsNot Nothing, fromLocationWareHouse.ID, 0)
 
         ' The fourth argument is always Nothing here.
-        Dim results As List(Of InventoryTransferRequestResult) = InventoryTransferRequest.SearchInventoryTransferRequests(toLocationWarehouseId, fromLocationWarehouseId, statusId, Nothing, productTypeId)
+        Dim results As List(Of InventoryTransferRequestResult) = Model.InventoryTransferRequest.SearchInventoryTransferRequests(toLocationWarehouseId, fromLocationWarehouseId, statusId, Nothing, productTypeId)
         ' The no-results message depends on the query alone. If the Order filter below removes
         ' every row, an empty list is shown with no message.
         If results.Any Then

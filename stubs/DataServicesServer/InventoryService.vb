@@ -116,4 +116,15 @@ Public Class InventoryService
         Return Table(Of ProductType).Save(Type)
     End Function
 
+    ' ==w4==
+    Public Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer Implements IInventoryDataService.SaveInventoryTransferRequest
+        For Each line In Request.InventoryTransferRequestProducts
+            For Each item In line.InventoryTransferRequestItems
+                Table(Of InventoryTransferRequestItem).Save(item)
+            Next
+            Table(Of InventoryTransferRequestProduct).Save(line)
+        Next
+        Return Table(Of InventoryTransferRequest).Save(Request)
+    End Function
+
 End Class

@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Property MiddleName As String
         Public Property ActiveCertification As Certification
         Public Property IsCertified As Boolean
-        Public Property IndividualRaces As String
+        Public Property IndividualRaces As List(Of IndividualRace)
         Public Property WicStatus As WicStatus
         Public Property SSN As String
         Public Property DietaryAgeCategory As String

@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property ApprovalDate As Date
         Public Property ctInventoryTransferRequestStatusID As Integer
         Public Property FamilyID As Integer
-        Public Property InventoryTransferRequestProducts As String
+        Public Property InventoryTransferRequestProducts As New List(Of InventoryTransferRequestProduct)
         Public Property ApprovalAppUserID As Integer
         Public Property CommentThreadID As Integer?
         Public Property SingleOrMultipleProduct As Product
@@ -28,5 +28,10 @@ Namespace Tormevo.Model
         End Function
 
         Public Property FromWarehouse As Object
+
+        ''' <summary>Adds the request with its products and items, or updates it when it has an ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetInventoryDataService().SaveInventoryTransferRequest(Me)
+        End Sub
     End Class
 End Namespace

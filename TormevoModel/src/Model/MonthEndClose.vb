@@ -19,6 +19,14 @@ Namespace Tormevo.Model
         Public Property ParticipationCount As Integer
         Public Property FoodIssuedCount As Integer
         Public Property FoodRedemptionAmountPaid As String
+        ''' <summary>The participation month this close is for.</summary>
+        Public Property ParticipationMonth As ParticipationMonth
+
+        ''' <summary>Adds the close record, or updates it when it has an ID; returns its ID.</summary>
+        Public Function Save() As Integer
+            Return DataServicesFactory.GetFinanceDataService().SaveMonthEndClose(Me)
+        End Function
+
         Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
             Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
