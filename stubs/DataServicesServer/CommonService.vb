@@ -614,7 +614,6 @@ Public Class CommonService
         Return FilteredPotentialEligibleDetails(Filter).Count
     End Function
 
-    ' ==w6==
     Public Function SaveScannedDocument(Document As ScannedDocument) As Integer Implements ICommonDataService.SaveScannedDocument
         Return Table(Of ScannedDocument).Save(Document)
     End Function

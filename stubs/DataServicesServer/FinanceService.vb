@@ -629,7 +629,6 @@ Public Class FinanceService
         Return Table(Of YearEndClose).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID).Any()
     End Function
 
-    ' ==w4==
     Public Function SaveMonthEndClose(Close As MonthEndClose) As Integer Implements IFinanceDataService.SaveMonthEndClose
         Return Table(Of MonthEndClose).Save(Close)
     End Function

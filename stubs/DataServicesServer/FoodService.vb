@@ -565,7 +565,6 @@ Public Class FoodService
         Return Table(Of FoodInstrumentReconciliationException).Where(Function(e) e.ExceptionDate.Date >= StartDate.Date AndAlso e.ExceptionDate.Date <= EndDate.Date)
     End Function
 
-' ==w2==
     Public Function GetEBTVoidbyId(ID As Integer) As EBTVoid Implements IFoodDataService.GetEBTVoidbyId
         Return Table(Of EBTVoid).Find(ID)
     End Function

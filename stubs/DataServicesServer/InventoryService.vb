@@ -116,7 +116,6 @@ Public Class InventoryService
         Return Table(Of ProductType).Save(Type)
     End Function
 
-    ' ==w4==
     Public Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer Implements IInventoryDataService.SaveInventoryTransferRequest
         For Each line In Request.InventoryTransferRequestProducts
             For Each item In line.InventoryTransferRequestItems

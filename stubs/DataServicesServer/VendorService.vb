@@ -627,7 +627,6 @@ Public Class VendorService
         Return Table(Of VendorTermination).Save(Termination)
     End Function
 
-    ' ==w7==
     Public Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As VendorMinimumInventory Implements IVendorDataService.GetCurrentVendorMinimumInventoryForPriceSurvey
         Return Table(Of VendorMinimumInventory).Where(Function(m) m.PeerGroupID = PeerGroupID).LastOrDefault()
     End Function

@@ -394,7 +394,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPotentialEligibleDetailCount(Filter As PotentialEligibleDetailFilter) As Integer
 
-        ' ==w6==
         ''' <summary>Stores a scanned document (a new one gets the next ID); returns its ID.</summary>
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer

@@ -435,7 +435,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function IsFiscalYearClosed(FiscalYearID As Integer, StateAgencyID As Integer) As Boolean
 
-        ' ==w4==
         ''' <summary>Stores the month-end close record (new when its ID is 0) and returns its ID.</summary>
         <OperationContract()>
         Function SaveMonthEndClose(Close As MonthEndClose) As Integer

@@ -450,7 +450,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of FoodInstrumentReconciliationException)
 
-    ' ==w2==
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 

@@ -88,7 +88,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveProductType(Type As ProductType) As Integer
 
-        ' ==w4==
         ''' <summary>Stores the transfer request with its product lines and items (new when its ID is 0) and returns its ID.</summary>
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer

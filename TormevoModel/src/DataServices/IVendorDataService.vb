@@ -397,7 +397,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveVendorTermination(Termination As VendorTermination) As Integer
 
-        ' ==w7==
         ''' <summary>The minimum inventory (with its details) of that peer group; Nothing when it has none.</summary>
         <OperationContract()>
         Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As VendorMinimumInventory

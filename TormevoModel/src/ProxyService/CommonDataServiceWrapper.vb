@@ -432,7 +432,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetPotentialEligibleDetailCount(Filter)
         End Function
 
-        ' ==w6==
         Public Function SaveScannedDocument(Document As Model.ScannedDocument) As Integer Implements Model.ICommonDataService.SaveScannedDocument
             Return Service.SaveScannedDocument(Document)
         End Function

@@ -478,7 +478,6 @@ Namespace Tormevo.ProxyService
             Return Service.IsFiscalYearClosed(FiscalYearID, StateAgencyID)
         End Function
 
-        ' ==w4==
         Public Function SaveMonthEndClose(Close As Model.MonthEndClose) As Integer Implements Model.IFinanceDataService.SaveMonthEndClose
             Return Service.SaveMonthEndClose(Close)
         End Function

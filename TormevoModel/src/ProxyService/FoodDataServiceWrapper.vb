@@ -506,7 +506,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate)
         End Function
 
-    ' ==w2==
         Public Function GetEBTVoidbyId(ID As Integer) As Model.EBTVoid Implements Model.IFoodDataService.GetEBTVoidbyId
             Return Service.GetEBTVoidbyId(ID)
         End Function

@@ -96,7 +96,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveProductType(Type)
         End Function
 
-        ' ==w4==
         Public Function SaveInventoryTransferRequest(Request As Model.InventoryTransferRequest) As Integer Implements Model.IInventoryDataService.SaveInventoryTransferRequest
             Return Service.SaveInventoryTransferRequest(Request)
         End Function

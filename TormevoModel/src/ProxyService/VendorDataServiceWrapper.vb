@@ -466,7 +466,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorTermination(Termination)
         End Function
 
-        ' ==w7==
         Public Function GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID As Integer) As Model.VendorMinimumInventory Implements Model.IVendorDataService.GetCurrentVendorMinimumInventoryForPriceSurvey
             Return Service.GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID)
         End Function
