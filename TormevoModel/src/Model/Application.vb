@@ -109,6 +109,13 @@ Namespace Tormevo.Model
             Return PregnancyOutcome
         End Function
 
+        ''' <summary>The anthro contact's length, weight and BMI (standard units: inches, pounds); Nothing without an anthro contact.</summary>
+        Public Function GetAnthroContactSummary() As AnthroContactSummary
+            If AnthropometricContact Is Nothing Then Return Nothing
+            Return New AnthroContactSummary With {.Length = AnthropometricContact.Height, .Weight = AnthropometricContact.Weight,
+                                                  .BMI = AnthropometricContact.BMI(True)}
+        End Function
+
     End Class
 
 End Namespace
