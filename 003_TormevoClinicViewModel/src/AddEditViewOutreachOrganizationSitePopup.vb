@@ -7,6 +7,27 @@ Public Class AddEditViewOutreachOrganizationSitePopup
     Public Event SaveButtonPressed()
     Public Event CancelButtonPressed()
 
+    Private m_Parent As AddEditViewOutreachOrganization
+
+    ''' <summary>A new site when Site is Nothing; otherwise the given site with its contact persons and hours.</summary>
+    Public Sub New(Parent As AddEditViewOutreachOrganization, Optional Site As Tormevo.Model.OutreachOrganizationSite = Nothing,
+                   Optional ContactPersons As List(Of OutreachOrganizationContactPerson) = Nothing,
+                   Optional HoursOfOperations As List(Of Tormevo.Model.OutreachOrganizationHoursOfOperation) = Nothing)
+        m_Parent = Parent
+        m_IsNew = Site Is Nothing
+        m_OutreachOrganizationSite = If(Site Is Nothing, New OutreachOrganizationSite(New Tormevo.Model.OutreachOrganizationSite), New OutreachOrganizationSite(Site))
+        If ContactPersons IsNot Nothing Then m_OutreachOrganizationSite.OutreachOrganizationContactPersons = ContactPersons
+        If HoursOfOperations IsNot Nothing Then m_OutreachOrganizationSite.OutreachOrganizationHoursOfOperations = HoursOfOperations
+    End Sub
+
+    Private m_OutreachOrganizationSite As OutreachOrganizationSite
+    ''' <summary>The site being added or edited, as the organization's site list holds it.</summary>
+    Public ReadOnly Property OutreachOrganizationSite As OutreachOrganizationSite
+        Get
+            Return m_OutreachOrganizationSite
+        End Get
+    End Property
+
     Private m_IsNew As Boolean
     Public Property IsNew As Boolean
         Get
