@@ -234,6 +234,11 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday)
 
+        ' ==w1==
+        ''' <summary>The template imports made into the destination clinic.</summary>
+        <OperationContract()>
+        Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
+
     End Interface
 
 End Namespace

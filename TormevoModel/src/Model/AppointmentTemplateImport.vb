@@ -11,6 +11,16 @@ Namespace Tormevo.Model
         Public Property DestinationClinic As Clinic
         Public Property SourceClinic As Clinic
 
+        ''' <summary>Every template import made into the clinic: the import history.</summary>
+        Public Shared Function GetTemplatesImported(DestinationClinicID As Integer) As IList(Of AppointmentTemplateImport)
+            Return DataServicesFactory.GetAppointmentDataService().GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
+        End Function
+
+        ''' <summary>The template imports made from the source clinic into the destination clinic.</summary>
+        Public Shared Function GetAppointmentTemplateImport(SourceClinicID As Integer, DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
+            Return GetTemplatesImported(DestinationClinicID).Where(Function(_I) _I.SourceClinic IsNot Nothing AndAlso _I.SourceClinic.ID = SourceClinicID).ToList()
+        End Function
+
     End Class
 
 End Namespace
