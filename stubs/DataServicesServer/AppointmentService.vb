@@ -338,7 +338,6 @@ Public Class AppointmentService
         End Select
     End Function
 
-    ' ==w1==
     Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport) Implements IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
     End Function

@@ -234,7 +234,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday)
 
-        ' ==w1==
         ''' <summary>The template imports made into the destination clinic.</summary>
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)

@@ -270,7 +270,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetHolidaysByLocationID(LocationID, Context)
         End Function
 
-        ' ==w1==
         Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of Model.AppointmentTemplateImport) Implements Model.IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
