@@ -336,7 +336,8 @@ Public Class FileStorage
     ''' <summary>
     ''' The target is always a disk file, while the source may be on disk or in the store. The
     ''' target is deleted first so that OpenOrCreate cannot keep trailing bytes from a longer old
-    ''' file. An unreadable or empty source leaves an empty target.
+    ''' file. An unreadable or empty source leaves an empty target; the result is whether the source
+    ''' was read and copied.
     ''' </summary>
     Public Shared Function CopyToLocalFile(ByVal sourceFilePath As String, ByVal outputFilePath As String) As Boolean
         DeleteLocalFile(outputFilePath)
@@ -345,6 +346,7 @@ Public Class FileStorage
             If data IsNot Nothing AndAlso data.Any Then
                 fle.Write(data, 0, data.Length)
             End If
+            Return data IsNot Nothing
         End Using
     End Function
     ''' <summary>

@@ -265,10 +265,10 @@ Public Class LineItemValidationCollection
     End Function
 
     ''' <summary>
-    ''' This fails when the trimmed length equals ExpectedLength.
+    ''' This fails when the trimmed length differs from ExpectedLength.
     ''' </summary>
     Public Function ValidateStringLengthEquality(FieldName As String, Value As String, Optional ExpectedLength As Integer? = Nothing) As Boolean
-        If Not ExpectedLength Is Nothing AndAlso ExpectedLength > 0 AndAlso Value.Trim.Length = ExpectedLength Then
+        If Not ExpectedLength Is Nothing AndAlso ExpectedLength > 0 AndAlso Value.Trim.Length <> ExpectedLength Then
             AddValidationError(FieldName, String.Format("must be {0} characters long.", ExpectedLength.ToString()))
             Return False
         Else

@@ -53,6 +53,13 @@ Public Class DataImportTests
             Dim patients = File.ReadListFromCSVFile(Of Patient)(stream, "name", "zip")
             Assert.Equal({"12345", "54321"}, patients.Select(Function(p) p.Zip))
         End Using
+        IO.File.WriteAllText(path, "Roe,54321" & vbCrLf)
+        Dim named As New System.Xml.XmlDocument()
+        named.LoadXml("<FormatDefinition Delimiter="",""><Content><Columns><Column Name=""Name"" DataType=""String""/>" &
+                      "<Column DataType=""Integer""/></Columns></Content></FormatDefinition>")
+        Dim table = File.ReadCSVFile(path, named)
+        Assert.Equal({"Name", "Column2"}, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal(54321, table.Rows(0)("Column2"))
         IO.File.Delete(path)
     End Sub
 
@@ -73,10 +80,12 @@ Public Class DataImportTests
         Assert.False(v.ValidateDistinctValues("Sex", "X", "F", "M", "U"))
         Assert.False(v.ValidateDateImport("Born", "2020-13-45", "yyyy-MM-dd"))
         Assert.True(v.ValidateDateImport("Born", "2020-02-03", "yyyy-MM-dd"))
+        Assert.True(v.ValidateStringLengthEquality("State", "IL", 2))
+        Assert.False(v.ValidateStringLengthEquality("State", "ILL", 2))
         Assert.True(v.HasErrors())
         Dim lines = v.GetMessage().Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal({"Line 2: Name is a required field.", "Zip cannot be the word null.", "Visits must be a whole number.",
-                      "Amount has an additional decimal point.", "Id 5 has been specified.", "Sex must be equal to F, M or U.", "Born is invalid."}, lines)
+                      "Amount has an additional decimal point.", "Id 5 has been specified.", "Sex must be equal to F, M or U.", "Born is invalid.", "State must be 2 characters long."}, lines)
         v.Clear()
         Assert.True(v.IsValid())
     End Sub

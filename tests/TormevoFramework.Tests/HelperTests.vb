@@ -38,6 +38,12 @@ Public Class HelperTests
         Assert.Equal("Lab", back.Inner.Name)
         Assert.Equal(4, CType(Tormevo.Framework.Serialization.Binary.Deserialize(Tormevo.Framework.Serialization.Binary.SerializeToByteArray(visit)), Visit).Room)
         Assert.Equal("Checkup", Tormevo.Framework.Xml.XmlDOM(xmlText).SelectSingleNode("//Name").InnerText)
+        Dim path = IO.Path.GetTempFileName()
+        Tormevo.Framework.Serialization.Binary.SerializeToFile(visit, path)
+        Assert.Equal(4, CType(Tormevo.Framework.Serialization.Binary.DeserializeFile(path), Visit).Room)
+        Tormevo.Framework.Serialization.Xml.SerializeToFile(visit, path)
+        Assert.Equal("Lab", CType(Tormevo.Framework.Serialization.Xml.DeserializeFile(path, GetType(Visit)), Visit).Inner.Name)
+        IO.File.Delete(path)
         Assert.Null(Tormevo.Framework.Xml.XmlDOM("<unclosed>"))
     End Sub
 

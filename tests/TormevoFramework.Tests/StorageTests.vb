@@ -87,7 +87,7 @@ Public Class StorageTests
         Assert.True(FileStorage.LocalFileExists(source))
         Assert.Equal(New Byte() {1, 2, 3}, FileStorage.ReadLocalFile(source))
         Assert.Equal(New Byte() {1, 2, 3}, FileStorage.ReadFile(source))
-        FileStorage.CopyToLocalFile(source, target)
+        Assert.True(FileStorage.CopyToLocalFile(source, target))
         Assert.Equal(New Byte() {1, 2, 3}, IO.File.ReadAllBytes(target))
         Assert.True(FileStorage.DeleteLocalFile(target))
         Assert.False(IO.File.Exists(target))

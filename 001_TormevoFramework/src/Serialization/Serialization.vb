@@ -123,7 +123,7 @@ Namespace Serialization
 
             ' Validate arguments.
             If String.IsNullOrEmpty(FilePath) Then Throw New ArgumentException("FilePath cannot be Nothing or empty.")
-            If Not File.Exists(FilePath) Then Throw New ArgumentException("The file specified in FilePath does not exist.")
+            If Not IO.File.Exists(FilePath) Then Throw New ArgumentException("The file specified in FilePath does not exist.")
 
             ' Deserialize the file.
             Dim _FileStream As New FileStream(FilePath, FileMode.Open)
@@ -296,7 +296,7 @@ Namespace Serialization
 
             ' Validate arguments.
             If String.IsNullOrEmpty(FilePath) Then Throw New ArgumentException("FilePath cannot be Nothing or empty.")
-            If Not File.Exists(FilePath) Then Throw New ArgumentException("The file specified in FilePath does not exist.")
+            If Not IO.File.Exists(FilePath) Then Throw New ArgumentException("The file specified in FilePath does not exist.")
             If IsNothing(DeserializedType) Then Throw New ArgumentException("DeserializedType cannot be Nothing.")
 
             Dim _FileStream As New FileStream(FilePath, FileMode.Open)
