@@ -194,16 +194,34 @@ Public Class VendorService
         v.IsHighRisk = IsHighRisk
     End Sub
 
-    Public Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer Implements IVendorDataService.SaveVendor
-        If Vendor.CurrentVendorOperation IsNot Nothing Then Table(Of VendorOperation).Save(Vendor.CurrentVendorOperation)
+    Public Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Vendor Implements IVendorDataService.SaveVendor
+        Dim operation = Vendor.CurrentVendorOperation
+        If operation IsNot Nothing Then Table(Of VendorOperation).Save(operation)
         If Vendor.VendorOwners IsNot Nothing Then Vendor.VendorOwners.ForEach(Sub(o) Table(Of VendorOwner).Save(o))
-        If HoursOfOperations IsNot Nothing AndAlso Vendor.CurrentVendorOperation IsNot Nothing Then
-            For Each h In HoursOfOperations
-                h.VendorOperationID = Vendor.CurrentVendorOperation.ID
-                Table(Of HoursOfOperation).Save(h)
-            Next
+        ' The vendor screen builds one link beside each owner, in the same order; a new owner's link takes its ID.
+        For i = 0 To If(Vendor.VendorToVendorOwners?.Count, 0) - 1
+            Dim link = Vendor.VendorToVendorOwners(i)
+            If link.VendorOwner IsNot Nothing AndAlso link.VendorOwner.ID = 0 AndAlso i < If(Vendor.VendorOwners?.Count, 0) Then link.VendorOwner = Vendor.VendorOwners(i)
+        Next
+        If operation IsNot Nothing Then
+            If Vendor.VendorOperationToStates IsNot Nothing Then Vendor.VendorOperationToStates.ForEach(Sub(s) s.VendorOperationID = operation.ID)
+            If HoursOfOperations IsNot Nothing Then
+                For Each old In Table(Of HoursOfOperation).Where(Function(h) h.VendorOperationID = operation.ID)
+                    Table(Of HoursOfOperation).Remove(old.ID)
+                Next
+                For Each h In HoursOfOperations
+                    h.VendorOperationID = operation.ID
+                    Table(Of HoursOfOperation).Save(h)
+                Next
+            End If
         End If
-        Return Table(Of Vendor).Save(Vendor)
+        Dim authorization = Vendor.CurrentVendorAuthorization
+        If authorization IsNot Nothing Then
+            If authorization.AssessmentAnswers IsNot Nothing Then authorization.AssessmentAnswers.ForEach(Sub(a) Table(Of AssessmentAnswer).Save(a))
+            Table(Of VendorAuthorization).Save(authorization)
+        End If
+        Table(Of Vendor).Save(Vendor)
+        Return Vendor
     End Function
 
     Public Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer Implements IVendorDataService.SaveVendorRiskAnalysisSetting

@@ -119,8 +119,13 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SetVendorHighRisk(VendorID As Integer, IsHighRisk As Boolean)
 
+        ''' <summary>
+        ''' Saves the vendor with its operation (whose hours become HoursOfOperations), owners and their links,
+        ''' operation states and current authorization with its assessment answers; returns the vendor as saved,
+        ''' every part with its ID.
+        ''' </summary>
         <OperationContract()>
-        Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Integer
+        Function SaveVendor(Vendor As Vendor, HoursOfOperations As List(Of HoursOfOperation)) As Vendor
 
         <OperationContract()>
         Function SaveVendorRiskAnalysisSetting(Setting As VendorRiskAnalysisSetting) As Integer

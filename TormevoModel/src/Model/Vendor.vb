@@ -62,6 +62,12 @@ Namespace Tormevo.Model
         Public Property ParentCity As String
         Public Property ParentMailingStateAbbreviation As String
         Public Property ParentZipCode As String
+        ''' <summary>The vendor's status as the vendor screen keeps it (0, 1 and 3 leave the vendor editable).</summary>
+        Public Property VendorStatus As Integer
+        ''' <summary>The vendor's links to its owners, with each owner's share and whether it is active.</summary>
+        Public Property VendorToVendorOwners As List(Of VendorToVendorOwner)
+        ''' <summary>The other states the vendor's operation is authorized in.</summary>
+        Public Property VendorOperationToStates As List(Of VendorOperationToState)
 
         Public Shared Function GetVendor(ID As Integer) As Vendor
             Return DataServicesFactory.GetVendorDataservice().GetVendor(ID)
@@ -128,15 +134,39 @@ Namespace Tormevo.Model
         End Sub
 
         ''' <summary>
-        ''' Saves the vendor with its operation, hours and owners; a new vendor (ID 0) gets its ID.
+        ''' Saves the vendor with its status, address, operation, hours, owners and their links, the operation's
+        ''' states, and the slot-override flags and assessment answers on its current authorization; the vendor and
+        ''' each saved part take back the IDs they got, so saving again updates them.
         ''' </summary>
         Public Sub Save(VendorStatus As Integer, PhysicalAddress As Address, Operation As VendorOperation, HoursOfOperations As List(Of HoursOfOperation),
                         Owners As List(Of VendorOwner), VendorToVendorOwners As List(Of VendorToVendorOwner), OperationToStates As List(Of VendorOperationToState),
                         SlotOverrideRequired As Boolean, SlotOverrideAuthorized As Boolean, AssessmentAnswers As List(Of AssessmentAnswer))
+            Me.VendorStatus = VendorStatus
             CurrentPhysicalAddress = PhysicalAddress
             VendorOwners = Owners
             CurrentVendorOperation = Operation
-            ID = DataServicesFactory.GetVendorDataservice().SaveVendor(Me, HoursOfOperations)
+            Me.VendorToVendorOwners = VendorToVendorOwners
+            VendorOperationToStates = OperationToStates
+            If CurrentVendorAuthorization Is Nothing Then CurrentVendorAuthorization = New VendorAuthorization
+            CurrentVendorAuthorization.SlotOverrideRequired = SlotOverrideRequired
+            CurrentVendorAuthorization.SlotOverrideAuthorized = SlotOverrideAuthorized
+            CurrentVendorAuthorization.AssessmentAnswers = AssessmentAnswers
+            Dim saved = DataServicesFactory.GetVendorDataservice().SaveVendor(Me, HoursOfOperations)
+            ID = saved.ID
+            If Operation IsNot Nothing Then Operation.ID = saved.CurrentVendorOperation.ID
+            CurrentVendorAuthorization.ID = saved.CurrentVendorAuthorization.ID
+            For i = 0 To If(Owners?.Count, 0) - 1
+                Owners(i).ID = saved.VendorOwners(i).ID
+            Next
+            For i = 0 To If(VendorToVendorOwners?.Count, 0) - 1
+                VendorToVendorOwners(i).VendorOwner.ID = saved.VendorToVendorOwners(i).VendorOwner.ID
+            Next
+            For i = 0 To If(OperationToStates?.Count, 0) - 1
+                OperationToStates(i).VendorOperationID = saved.VendorOperationToStates(i).VendorOperationID
+            Next
+            For i = 0 To If(AssessmentAnswers?.Count, 0) - 1
+                AssessmentAnswers(i).ID = saved.CurrentVendorAuthorization.AssessmentAnswers(i).ID
+            Next
         End Sub
 
         ''' <summary>The vendor's events of that type dated from StartDate through EndDate (either end open when not given).</summary>

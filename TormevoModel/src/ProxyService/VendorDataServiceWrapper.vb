@@ -148,7 +148,7 @@ Namespace Tormevo.ProxyService
             Service.SetVendorHighRisk(VendorID, IsHighRisk)
         End Sub
 
-        Public Function SaveVendor(Vendor As Model.Vendor, HoursOfOperations As List(Of Model.HoursOfOperation)) As Integer Implements Model.IVendorDataService.SaveVendor
+        Public Function SaveVendor(Vendor As Model.Vendor, HoursOfOperations As List(Of Model.HoursOfOperation)) As Model.Vendor Implements Model.IVendorDataService.SaveVendor
             Return Service.SaveVendor(Vendor, HoursOfOperations)
         End Function
 
