@@ -138,4 +138,24 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.GetAllStateHolidays(StateAgencyID)
     End Function
 
+    Public Function GetDefaultAppointmentData(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.MasterCalendarDay)
+        Return Model.AppointmentModule.GetDefaultAppointmentData(Criteria)
+    End Function
+
+    Public Function StaffEventSearchWithAppointments(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.StaffEventSearchWithAppointments(Criteria)
+    End Function
+
+    Public Function StaffEventSearchByLocation(Criteria As Model.ScheduledStaffEventSearchCriteria) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.StaffEventSearchByLocation(Criteria)
+    End Function
+
+    Public Function VendorTrainingAppointmentSearch(Criteria As Model.ScheduledVendorTrainingEventSearchCriteria) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.VendorTrainingAppointmentSearch(Criteria)
+    End Function
+
+    Public Function GetClinicDefaultHoursOfOperation(ClinicID As Integer) As List(Of Model.ClinicDefaultHoursOfOperation)
+        Return Model.AppointmentModule.GetClinicDefaultHoursOfOperation(ClinicID)
+    End Function
+
 End Module

@@ -35,7 +35,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                     Dim APPSerachCriteriaBase As New AppointmentSearchCriteriaBase()
                     Dim pastAPPSearchCrietria As New PastAppointmentSearchCriteria()
 
-                    Dim arrayResult As New List(Of Appointment)
+                    Dim arrayResult As New List(Of Model.Appointment)
                     ' The calendar views choose one of three date windows. If the start is
                     ' today, or both start and end are after today, one current search covers
                     ' the whole range. If the start is before today and the end is today or
@@ -100,7 +100,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                     ' narrows it. The scheduled appointment and class searches here therefore
                     ' always receive the whole range, including any days before today.
                     Dim commonSearchCriteria As StandardClinicSearchCriteria = GetCommonClinicSearchCriteria(Me.CalendarSearchCriteria)
-                    Dim aptArray As New List(Of Appointment)
+                    Dim aptArray As New List(Of Model.Appointment)
                     Dim pastAppointmentCriteria As New PastAppointmentSearchCriteria
                     Dim pastNutritionCriteria As New PastNutritionEducationClassSearchCriteria
                     Dim nutritionClassArray As New List(Of NutritionEducationClass)
@@ -113,7 +113,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         aptArray = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                     Sub()
-                                                                        scheduledAppointments = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
+                                                                        commonResoult = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub})
 
                     ElseIf Me.CalendarSearchCriteria.StartDate < TormevoDate.Today.Date AndAlso Not Me.CalendarSearchCriteria.EndDate < TormevoDate.Today.Date Then
@@ -137,7 +137,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         aptArray = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                     Sub()
-                                                                        scheduledAppointments = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
+                                                                        commonResoult = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                     Sub()
                                                                         'load past Nutrition education class before search 
@@ -174,7 +174,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         ' finish until both inner searches complete, so the
                                                                         ' enclosing wait covers them as well.
                                                                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                                                                        scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                                                                     End Sub,
                                                                                                         Sub()
                                                                                                             nutritionClassArray = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
@@ -213,7 +213,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                     ' receive the full requested range. The today-forward staff load uses its
                     ' own criteria instead.
                     Dim commonSearchCriteria As StandardClinicSearchCriteria = GetCommonClinicSearchCriteria(Me.CalendarSearchCriteria)
-                    Dim aptArray As New List(Of Appointment)
+                    Dim aptArray As New List(Of Model.Appointment)
                     Dim scheduledAppointments As New List(Of MasterCalendarDay)
                     Dim staffEvents As New List(Of StaffEvent)
                     ' This is declared without New, so it stays Nothing unless a staff load
@@ -298,7 +298,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                 Case ClinicMasterCalendarSearchType.AppointmentAndNutritionEducationClassAndStaffEvent
 
                     Dim commonSearchCriteria As StandardClinicSearchCriteria = GetCommonClinicSearchCriteria(Me.CalendarSearchCriteria)
-                    Dim aptArray As New List(Of Appointment)
+                    Dim aptArray As New List(Of Model.Appointment)
                     Dim pastNutritionEducationClass As New PastNutritionEducationClassSearchCriteria()
                     Dim pastNutritionArray As New List(Of NutritionEducationClass)
                     Dim commonNutritionEducationClassPast As New AppointmentSearchCriteriaBase()
@@ -363,7 +363,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                          aptArray = LoadPastAppointments(pastAppointmentCriteria)
                                                                      End Sub,
                                                                     Sub()
-                                                                        commonResoult = NutritionEducationClassSearchWithApp(commonNutritionEducationClassPast)
+                                                                        commonResoult = StaffEventSearchWithAppointments(commonNutritionEducationClassPast)
                                                                     End Sub})
 
                     ElseIf Me.CalendarSearchCriteria.StartDate < TormevoDate.Today.Date AndAlso Me.CalendarSearchCriteria.EndDate < TormevoDate.Today.Date Then
@@ -385,7 +385,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         pastNutritionArray = LoadPastNutritionEducationClassesByLocation(pastNutritionEducationClass)
                                                                     End Sub,
                                                                      Sub()
-                                                                         commonResoult = NutritionEducationClassSearchWithApp(commonNutritionEducationClassPast)
+                                                                         commonResoult = StaffEventSearchWithAppointments(commonNutritionEducationClassPast)
                                                                      End Sub})
 
                     End If
@@ -441,7 +441,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         nutritionClasses = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
-                                                                            scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                            scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                         End Sub})
 
                     ElseIf Me.CalendarSearchCriteria.StartDate < TormevoDate.Today.Date AndAlso Not Me.CalendarSearchCriteria.EndDate < TormevoDate.Today.Date Then
@@ -458,7 +458,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         nutritionClasses = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
-                                                                            scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                            scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                         End Sub,
                                                                        Sub()
                                                                            commonResoult = LoadPastNutritionEducationClassesByLocation(pastNutritionEducationClass)
@@ -517,7 +517,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         nutritionClasses = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
-                                                                            scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                            scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                         End Sub,
                                                                         Sub()
                                                                             staffArray = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
@@ -545,7 +545,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                         nutritionClasses = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
-                                                                            scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                            scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                         End Sub,
                                                                         Sub()
                                                                             staffArray = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
@@ -619,7 +619,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                     ''If Me.CalendarSearchCriteria.StartDate = Today can get both both queries starDate > today or startDate= today 
                     If Me.CalendarSearchCriteria.StartDate = TormevoDate.Today.Date OrElse (Me.CalendarSearchCriteria.StartDate > TormevoDate.Today.Date AndAlso Me.CalendarSearchCriteria.EndDate > TormevoDate.Today.Date) Then
                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                        scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
                                                                             staffEvents = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
@@ -637,7 +637,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         commonSearchCriteria.EndDate = Me.CalendarSearchCriteria.EndDate
                         commonSearchCriteria.ClinicID = Me.CalendarSearchCriteria.Groups(0).ID
                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                        scheduledAppointments = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteria)
                                                                     End Sub,
                                                                         Sub()
                                                                             staffEvents = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
@@ -700,7 +700,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         ' generic text is kept.
                         If availabilityCriteria.AppointmentTypeSearchFilters IsNot Nothing AndAlso availabilityCriteria.AppointmentTypeSearchFilters.Count > 0 Then
                             Dim appointmentTypeID = availabilityCriteria.AppointmentTypeSearchFilters.FirstOrDefault.AppointmentTypeID
-                            Dim foundAppointmentType As AppointmentType = Me.Clinic.AppointmentTypes.Where(Function(apptType) apptType.ID = appointmentTypeID).FirstOrDefault
+                            Dim foundAppointmentType As Model.AppointmentType = Me.Clinic.AppointmentTypes.Where(Function(apptType) apptType.ID = appointmentTypeID).FirstOrDefault
                             If foundAppointmentType IsNot Nothing Then
                                 msg = "No availability found while searching for " & foundAppointmentType.Name & " appointments. Select a different appointment type to see calendar availability."
                             End If
@@ -734,7 +734,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
                 Case ClinicMasterCalendarSearchType.ScheduledAppointment
 
-                    Dim appointments As New List(Of Appointment)
+                    Dim appointments As New List(Of Model.Appointment)
                     ' Criteria is passed without a cast, and the conversion produces the model
                     ' criteria for the scheduled appointment search.
                     Dim scheduledAppointmentCriteria As Tormevo.Model.ScheduledAppointmentSearchCriteria = ConvertToModelScheduledAppointmentSearchCriteria(Criteria)

@@ -18,6 +18,15 @@ Partial Public Class ClinicMasterCalendarSearchEngine
         objCriteria.ClinicID = criteria.Groups(0).ID
         Return objCriteria
     End Function
+
+    ''' <summary>
+    ''' Copies the date range and clinic of a model criteria into a new one, so a caller can
+    ''' search with its own copy.
+    ''' </summary>
+    Public Shared Function GetCommonClinicSearchCriteria(ByVal criteria As Model.AppointmentSearchCriteriaBase) As Model.AppointmentSearchCriteriaBase
+        Return New Model.AppointmentSearchCriteriaBase() With {.StartDate = criteria.StartDate, .EndDate = criteria.EndDate, .ClinicID = criteria.ClinicID}
+    End Function
+
     Public Shared Function ConvertToModelScheduledAppointmentSearchCriteria(ByVal Criteria As ScheduledAppointmentSearchCriteria) As Model.ScheduledAppointmentSearchCriteria
         Dim criteriaToReturn As New Model.ScheduledAppointmentSearchCriteria()
 
@@ -25,7 +34,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
             criteriaToReturn.ClinicID = Criteria.Groups(0).ID
         Else
             ' With no group selected, the search falls back to the current clinic.
-            criteriaToReturn.ClinicID = Clinic.Current.ID
+            criteriaToReturn.ClinicID = Model.Clinic.Current.ID
         End If
 
         criteriaToReturn.StartDate = Criteria.StartDate

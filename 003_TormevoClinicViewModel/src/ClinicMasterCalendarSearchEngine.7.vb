@@ -57,6 +57,14 @@ Partial Public Class ClinicMasterCalendarSearchEngine
     End Function
 
     ''' <summary>
+    ''' Loads the past nutrition education classes held at the criteria's clinic.
+    ''' </summary>
+    ''' <param name="Criteria">The criteria.</param>
+    Private Function LoadPastNutritionEducationClassesByLocation(Criteria As PastNutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+        Return LoadPastNutritionEducationClasses(Criteria)
+    End Function
+
+    ''' <summary>
     ''' Loads the past staff events.
     ''' </summary>
     ''' <param name="Criteria">The criteria.</param>

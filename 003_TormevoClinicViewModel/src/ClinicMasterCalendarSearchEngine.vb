@@ -20,7 +20,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
     ''' Shared fields are held by every instance of this engine, so past records loaded by one
     ''' search stay visible to the others.
     ''' </summary>
-    Private Shared m_LoadedPastAppointments As List(Of Appointment)
+    Private Shared m_LoadedPastAppointments As List(Of Model.Appointment)
     Private Shared m_LoadedPastNutritionEducationClasses As List(Of NutritionEducationClass)
     Private Shared m_LoadedPastStaffEvents As List(Of StaffEvent)
 

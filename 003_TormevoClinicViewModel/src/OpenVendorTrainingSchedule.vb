@@ -138,9 +138,9 @@ Public Class OpenVendorTrainingSchedule
   ''' representative at most once, even when several of its associations match. Representatives with
   ''' no association list are skipped. The list is empty when none match.
   ''' </summary>
-  Public Function GetStaffVendorRepsByVendor(_StaffEvent As StaffEvent, VendorID As Integer) As List(Of VendorRepresentative)
-    Dim VendorRepList As List(Of VendorRepresentative) = New List(Of VendorRepresentative)
-    For Each _VsModel As VendorRepresentative In _StaffEvent.VendorRepresentatives
+  Public Function GetStaffVendorRepsByVendor(_StaffEvent As StaffEvent, VendorID As Integer) As List(Of Model.VendorRepresentative)
+    Dim VendorRepList As List(Of Model.VendorRepresentative) = New List(Of Model.VendorRepresentative)
+    For Each _VsModel As Model.VendorRepresentative In _StaffEvent.VendorRepresentatives
 
       If _VsModel.VendorToVendorRepresentatives IsNot Nothing Then
 

@@ -171,7 +171,7 @@ Public Class StaffEventSearch : Inherits ViewModelBase
         ' Only the clinic context adds a calendar group. The agency contexts set just an ID,
         ' and any other context sets no location filter.
         If AppUser.LocationContext = LocationContext.Clinic Then
-            Criteria.Groups.Add(New CalendarGroup() With {.ID = Tormevo.Model.Clinic.Current.ID, .Name = Tormevo.Model.Clinic.Current.ClinicName, .Description = Tormevo.Model.Clinic.Current.ClinicName, .GroupType = Utility.CalendarGroupType.Clinic})
+            Criteria.Groups.Add(New CalendarGroup() With {.ID = Tormevo.Model.Clinic.Current.ID, .Name = Tormevo.Model.Clinic.Current.ClinicName, .Description = Tormevo.Model.Clinic.Current.ClinicName, .GroupType = CalendarGroupType.Clinic})
             Criteria.ClinicID = Tormevo.Model.Clinic.Current.ID
         ElseIf AppUser.LocationContext = LocationContext.Local_Agency Then
             Criteria.LocalAgencyID = AppUser.SelectedLocalAgency.ID

@@ -163,7 +163,7 @@ Public Class VendorTrainingEventSearch
       Criteria.EndDate = If(EndDate.HasValue, EndDate.Value, Date.MinValue)
       If SelectedTrainingType IsNot Nothing Then Criteria.ScheduledEventSubTypes.Add(SelectedTrainingType)
       ' Guards against criteria whose Groups starts out as Nothing.
-      If Criteria.Groups Is Nothing Then Criteria.Groups = New Framework.ThreadSafeObservableCollection(Of Model.CalendarGroup)
+      If Criteria.Groups Is Nothing Then Criteria.Groups = New Framework.ThreadSafeObservableCollection(Of CalendarGroup)
       ' Exactly one group is always added: the chosen local agency, or else the user's selected
       ' state agency.
       If SelectedLocalAgency Is Nothing Then

@@ -226,7 +226,7 @@ Public Class VendorTrainingHistory
             Dim TrainersWithCompleteEventPermission As List(Of AppUser) = Investigation.GetAppUsersAppPermission(200027)
             For Each User As AppUser In TrainersWithCompleteEventPermission
                 If User.AppUserTypeID = 2 Then
-                    Dim Trainer As WICStaff = DataServicesFactory.GetAppointmentDataService().GetWICStaffByID(User.ID)
+                    Dim Trainer As Model.WICStaff = DataServicesFactory.GetAppointmentDataService().GetWICStaffByID(User.ID)
                     Me.EventTrainers.Add(Trainer)
                 End If
             Next

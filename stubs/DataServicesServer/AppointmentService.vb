@@ -330,9 +330,9 @@ Public Class AppointmentService
     Public Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday) Implements IAppointmentDataService.GetHolidaysByLocationID
         Select Case Context
             Case LocationContext.Clinic, LocationContext.ClinicLevelContext
-                Return Holidays.Where(Function(h) h.ClinicID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+                Return Holidays.Where(Function(h) h.ClinicID.GetValueOrDefault() = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
             Case LocationContext.Local, LocationContext.LocalAgency, LocationContext.LocalAgencyLevelContext
-                Return Holidays.Where(Function(h) h.LocalAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+                Return Holidays.Where(Function(h) h.LocalAgencyID.GetValueOrDefault() = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
             Case Else
                 Return Holidays.Where(Function(h) h.StateAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
         End Select
@@ -340,6 +340,44 @@ Public Class AppointmentService
 
     Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport) Implements IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
+    End Function
+
+    Public Function StaffEventSearchByLocation(Criteria As ScheduledStaffEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.StaffEventSearchByLocation
+        Return Table(Of StaffEvent).Where(Function(s) s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date AndAlso
+                                              If(Criteria.ClinicID > 0, Nullable.Equals(s.ClinicID, Criteria.ClinicID),
+                                                 If(Criteria.LocalAgencyID.HasValue, Nullable.Equals(s.LocalAgencyID, Criteria.LocalAgencyID),
+                                                    Not Criteria.StateAgencyID.HasValue OrElse Nullable.Equals(s.StateAgencyID, Criteria.StateAgencyID))) AndAlso
+                                              (String.IsNullOrEmpty(Criteria.Title) OrElse
+                                               If(Criteria.IsTitleExact, String.Equals(s.Title, Criteria.Title, StringComparison.OrdinalIgnoreCase),
+                                                  s.Title IsNot Nothing AndAlso s.Title.IndexOf(Criteria.Title, StringComparison.OrdinalIgnoreCase) >= 0)))
+    End Function
+
+    Public Function VendorTrainingAppointmentSearch(Criteria As ScheduledVendorTrainingEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.VendorTrainingAppointmentSearch
+        Dim events = Table(Of StaffEvent).Where(Function(s) s.ctTrainingEventTypeID.HasValue AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso
+                                                    (Criteria.EndDate = Date.MinValue OrElse s.ScheduledDate.Date <= Criteria.EndDate.Date) AndAlso
+                                                    (Criteria.ClinicID = 0 OrElse Nullable.Equals(s.ClinicID, Criteria.ClinicID)) AndAlso
+                                                    (Not Criteria.LocalAgencyID.HasValue OrElse Nullable.Equals(s.LocalAgencyID, Criteria.LocalAgencyID)) AndAlso
+                                                    (Not Criteria.StateAgencyID.HasValue OrElse Nullable.Equals(s.StateAgencyID, Criteria.StateAgencyID)) AndAlso
+                                                    (Not Criteria.TrainingTypeID.HasValue OrElse Nullable.Equals(s.ctTrainingEventTypeID, Criteria.TrainingTypeID)))
+        events.ForEach(Sub(s) s.VendorTrainingEventHistories = GetVendorTrainingEventHistoryForEvent(s.ID))
+        Return events.Where(Function(s) Not Criteria.VendorID.HasValue OrElse s.VendorTrainingEventHistories.Any(Function(h) h.VendorID = Criteria.VendorID.Value)).ToList()
+    End Function
+
+    Public Function StaffTrainingAppointmentSearch(Criteria As ScheduledStaffTrainingEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.StaffTrainingAppointmentSearch
+        Return Table(Of StaffEvent).Where(Function(s) s.StaffTrainingTypeID > 0 AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date AndAlso
+                                              (Criteria.ClinicIDs Is Nothing OrElse Criteria.ClinicIDs.Count = 0 OrElse (s.ClinicID.HasValue AndAlso Criteria.ClinicIDs.Contains(s.ClinicID.Value))) AndAlso
+                                              (Not Criteria.StaffTrainingTypeID.HasValue OrElse s.StaffTrainingTypeID = Criteria.StaffTrainingTypeID.Value))
+    End Function
+
+    Public Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of StaffEvent) Implements IAppointmentDataService.GetFutureOpenVendorTrainingEvents
+        Dim events = Table(Of StaffEvent).Where(Function(s) s.ctTrainingEventTypeID.HasValue AndAlso s.ScheduledDate.Date >= Date.Today AndAlso
+                                                    GetVendorTrainingEventHistoryForEvent(s.ID).Where(Function(h) h.Registered).Count() < s.Capacity + s.OverbookingCapacity)
+        events.ForEach(Sub(s) s.VendorTrainingEventHistories = GetVendorTrainingEventHistoryForEvent(s.ID).Where(Function(h) VendorIDs Is Nothing OrElse VendorIDs.Count = 0 OrElse VendorIDs.Contains(h.VendorID)).ToList())
+        Return events
+    End Function
+
+    Public Function SaveVendorTrainingEventHistory(History As VendorTrainingEventHistory) As Integer Implements IAppointmentDataService.SaveVendorTrainingEventHistory
+        Return Table(Of VendorTrainingEventHistory).Save(History)
     End Function
 
 End Class

@@ -238,6 +238,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
 
+        ''' <summary>The staff events in the range at the criteria's clinic (or local / state agency), matching its title when one is given.</summary>
+        <OperationContract()>
+        Function StaffEventSearchByLocation(Criteria As ScheduledStaffEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The vendor training events from the start date (to the end date when given), with their registrations; with a VendorID only those the vendor is registered for.</summary>
+        <OperationContract()>
+        Function VendorTrainingAppointmentSearch(Criteria As ScheduledVendorTrainingEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The staff training events in the range at the criteria's clinics, of its training type when given.</summary>
+        <OperationContract()>
+        Function StaffTrainingAppointmentSearch(Criteria As ScheduledStaffTrainingEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The vendor training events from today on with seats left; given vendors, only their registrations are carried.</summary>
+        <OperationContract()>
+        Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of StaffEvent)
+
+        ''' <summary>Saves a vendor's training event registration; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorTrainingEventHistory(History As VendorTrainingEventHistory) As Integer
+
     End Interface
 
 End Namespace

@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property LanguageSpokenID As Integer
         Public Property PreferredTime As TimeSlot
         Public Property Resources As List(Of Object)
-        Public Property SelectedDays As Integer
+        Public Property SelectedDays As List(Of Integer)
         Public Property StartDate As Date?
         Public Property WICStaffID As Integer
 

@@ -187,6 +187,48 @@ Namespace Tormevo.Model
             Return Service.GetHolidaysByLocationID(StateAgencyID, LocationContext.StateAgency)
         End Function
 
+        ''' <summary>
+        ''' The clinic's scheduled appointments in the range, one master calendar day per scheduled
+        ''' date (in date order), each holding that day's appointments.
+        ''' </summary>
+        Public Function GetDefaultAppointmentData(Criteria As AppointmentSearchCriteriaBase) As List(Of MasterCalendarDay)
+            Return ScheduledAppointmentSearch(Criteria).GroupBy(Function(_A) _A.ScheduledDate.Date).OrderBy(Function(_G) _G.Key).
+                Select(Function(_G) New MasterCalendarDay With {.ScheduledDate = _G.Key, .Appointments = _G.ToList()}).ToList()
+        End Function
+
+        ''' <summary>The clinic's staff events in the range, for the calendar views that show them beside appointments.</summary>
+        Public Function StaffEventSearchWithAppointments(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent)
+            Return ScheduledStaffEventSearch(Criteria)
+        End Function
+
+        ''' <summary>
+        ''' The staff events in the range held at the criteria's clinic (or, without one, its local or
+        ''' state agency), whose title matches the criteria's (exactly or in part) when one is given.
+        ''' </summary>
+        Public Function StaffEventSearchByLocation(Criteria As ScheduledStaffEventSearchCriteria) As List(Of StaffEvent)
+            Return Service.StaffEventSearchByLocation(Criteria)
+        End Function
+
+        ''' <summary>
+        ''' The vendor training events from the criteria's start date (to its end date, when one is
+        ''' given), with their registrations; with a VendorID only the events that vendor is registered for.
+        ''' </summary>
+        Public Function VendorTrainingAppointmentSearch(Criteria As ScheduledVendorTrainingEventSearchCriteria) As List(Of StaffEvent)
+            Return Service.VendorTrainingAppointmentSearch(Criteria)
+        End Function
+
+        ''' <summary>The staff training events in the range at the criteria's clinics, of its training type when one is given.</summary>
+        Public Function StaffTrainingAppointmentSearch(Criteria As ScheduledStaffTrainingEventSearchCriteria) As List(Of StaffEvent)
+            Return Service.StaffTrainingAppointmentSearch(Criteria)
+        End Function
+
+        ''' <summary>The clinic's default hours of operation (its opening spans), in start-time order.</summary>
+        Public Function GetClinicDefaultHoursOfOperation(ClinicID As Integer) As List(Of ClinicDefaultHoursOfOperation)
+            Dim found As Clinic = Clinic.GetClinic(ClinicID)
+            If found Is Nothing OrElse found.DefaultHoursOfOperation Is Nothing Then Return New List(Of ClinicDefaultHoursOfOperation)
+            Return found.DefaultHoursOfOperation.OrderBy(Function(_H) _H.StartTime).ToList()
+        End Function
+
     End Module
 
 End Namespace

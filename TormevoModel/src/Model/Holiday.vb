@@ -4,8 +4,8 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class Holiday
         Public Property HolidayDate As Date
-        Public Property ClinicID As Integer
-        Public Property LocalAgencyID As Integer
+        Public Property ClinicID As Integer?
+        Public Property LocalAgencyID As Integer?
         Public Property StateAgencyID As Integer
         Public Property Name As String
     End Class

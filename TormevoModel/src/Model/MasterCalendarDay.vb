@@ -11,7 +11,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetAppointmentDataService().CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
         End Function
 
-        Public Property Appointments As List(Of Object)
+        Public Property Appointments As List(Of Appointment)
 
         Public Property ScheduledDate As Date
 

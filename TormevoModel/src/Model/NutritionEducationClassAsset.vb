@@ -9,6 +9,8 @@ Namespace Tormevo.Model
         Public Property Asset As Asset
         Public Property AssetID As Integer
         Public Property NutritionEducationClassID As Integer
+        ''' <summary>The asset's master calendar day booking the class holds; Nothing when none.</summary>
+        Public Property MasterCalendarDayAssetID As Integer?
 
     End Class
 

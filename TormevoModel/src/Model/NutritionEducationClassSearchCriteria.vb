@@ -9,8 +9,8 @@ Namespace Tormevo.Model
         Public Property WICStaffID As Integer?
         Public Property LanguageSpokenID As Integer?
         Public Property AppointmentSlotTypeID As Integer?
-        Public Property PreferredTime As DateTime
-        Public Property SelectedDays As Integer
+        Public Property PreferredTime As TimeSlot
+        Public Property SelectedDays As List(Of Integer)
         Public Property IncludeOverbookingSlots As Boolean
         Public Property ParticipantID As String
         Public Property WicID As String
@@ -21,9 +21,9 @@ Namespace Tormevo.Model
         Public Property DateOfBirth As Date
         Public Property GenericWICStaffID As Integer
         Public Property EducationTopicIDs As List(Of Integer)
-        Public Property HighRisk As String
-        Public Property RequiredSpecialNeedIDs As List(Of Integer)
-        Public Property NotFetchClosedClass As String
+        Public Property HighRisk As Boolean
+        Public Property RequiredSpecialNeedIDs As List(Of Integer?)
+        Public Property NotFetchClosedClass As Boolean
         Public Property GenericStaffID As Integer
         Public Property AppointmentTypeSearchFilters As String
         Public Property Resources As String

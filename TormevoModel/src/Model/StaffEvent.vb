@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property ScheduledDate As Date
-        Public Property StaffEventAssets As String
+        Public Property StaffEventAssets As List(Of StaffEventAsset)
         Public Property ScheduledStartTime As TimeSpan
         Public Property ScheduledEndTime As TimeSpan
         Public Property Title As String
@@ -53,6 +53,14 @@ Namespace Tormevo.Model
 
         Public Function GetTrainingEventScannedDocuments(ID As Integer) As StaffEvent
             Return GetTrainingEvent(ID)
+        End Function
+
+        ''' <summary>
+        ''' The vendor training events from today on that still have seats left, with their
+        ''' registrations; given vendors, only those vendors' registrations are carried.
+        ''' </summary>
+        Public Shared Function GetFutureOpenVendorTrainingEvents(Optional VendorIDs As IEnumerable(Of Integer) = Nothing) As List(Of StaffEvent)
+            Return DataServicesFactory.GetAppointmentDataService().GetFutureOpenVendorTrainingEvents(If(VendorIDs Is Nothing, New List(Of Integer), VendorIDs.ToList()))
         End Function
     End Class
 End Namespace

@@ -11,6 +11,6 @@ Namespace Tormevo.Model
         Public Property Title As String
         Public Property LastName As String
         Public Property FirstName As String
-        Public Property VendorToVendorRepresentatives As String
+        Public Property VendorToVendorRepresentatives As List(Of VendorToVendorRepresentative)
     End Class
 End Namespace

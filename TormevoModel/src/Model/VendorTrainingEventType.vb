@@ -8,11 +8,11 @@ Namespace Tormevo.Model
         Public Property DisplayOrder As Integer
         Public Property ClinicID As Integer
         Public Property IncreamentalDuration As String
-        Public Property DefaultTime As DateTime
-        Public Property MinimumTime As DateTime
-        Public Property MaximumTime As DateTime
-        Public Property ProviderStartTime As DateTime
-        Public Property ProviderEndTime As DateTime
+        Public Property DefaultTime As Integer
+        Public Property MinimumTime As Integer
+        Public Property MaximumTime As Integer
+        Public Property ProviderStartTime As Integer?
+        Public Property ProviderEndTime As Integer?
         Public Property Name As String
         Public Property IsAvailableOpenAccess As Boolean
         Public Property IsAvailableOnline As Boolean

@@ -274,6 +274,26 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
 
+        Public Function StaffEventSearchByLocation(Criteria As Model.ScheduledStaffEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.StaffEventSearchByLocation
+            Return Service.StaffEventSearchByLocation(Criteria)
+        End Function
+
+        Public Function VendorTrainingAppointmentSearch(Criteria As Model.ScheduledVendorTrainingEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.VendorTrainingAppointmentSearch
+            Return Service.VendorTrainingAppointmentSearch(Criteria)
+        End Function
+
+        Public Function StaffTrainingAppointmentSearch(Criteria As Model.ScheduledStaffTrainingEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.StaffTrainingAppointmentSearch
+            Return Service.StaffTrainingAppointmentSearch(Criteria)
+        End Function
+
+        Public Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.GetFutureOpenVendorTrainingEvents
+            Return Service.GetFutureOpenVendorTrainingEvents(VendorIDs)
+        End Function
+
+        Public Function SaveVendorTrainingEventHistory(History As Model.VendorTrainingEventHistory) As Integer Implements Model.IAppointmentDataService.SaveVendorTrainingEventHistory
+            Return Service.SaveVendorTrainingEventHistory(History)
+        End Function
+
     End Class
 
 End Namespace
