@@ -154,6 +154,10 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.VendorTrainingAppointmentSearch(Criteria)
     End Function
 
+    Public Function GetAvailableWICStaffForStaffEvent(Criteria As Model.StaffEventWICStaffSearchCriteria) As List(Of Model.StaffEventWICStaffSearchResult)
+        Return Model.AppointmentModule.GetAvailableWICStaffForStaffEvent(Criteria)
+    End Function
+
     Public Function GetClinicDefaultHoursOfOperation(ClinicID As Integer) As List(Of Model.ClinicDefaultHoursOfOperation)
         Return Model.AppointmentModule.GetClinicDefaultHoursOfOperation(ClinicID)
     End Function

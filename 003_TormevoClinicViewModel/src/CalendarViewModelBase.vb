@@ -34,10 +34,14 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
 #End Region
 
 #Region "Task context"
-    Public ReadOnly Property ActiveTaskContext As T
+    Public Property ActiveTaskContext As T
         Get
             Return m_ActiveTaskContext
         End Get
+        Set(value As T)
+            m_ActiveTaskContext = value
+            RaisePropertyChanged("ActiveTaskContext")
+        End Set
     End Property
 
     Public ReadOnly Property ResultSet As CalendarResultSetManager
@@ -207,10 +211,14 @@ Public MustInherit Class CalendarViewModelBase(Of T As CalendarTaskContextBase)
         End Set
     End Property
 
-    Public ReadOnly Property SelectedEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
+    Public Property SelectedEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)
         Get
             Return m_SelectedEvents
         End Get
+        Set(value As Framework.ThreadSafeObservableCollection(Of ICalendarEvent))
+            m_SelectedEvents = value
+            RaisePropertyChanged("SelectedEvents")
+        End Set
     End Property
 
     Public ReadOnly Property SelectedAvailableEvents As Framework.ThreadSafeObservableCollection(Of ICalendarEvent)

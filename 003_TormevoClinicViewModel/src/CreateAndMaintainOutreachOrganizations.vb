@@ -785,7 +785,7 @@ Public Class CreateAndMaintainOutreachOrganizations
 
     Private Sub GetAllWorkLocationsForUser()
 
-        Dim _ClinicsForUser As New List(Of Clinic)
+        Dim _ClinicsForUser As New List(Of Model.Clinic)
         Dim _LocalAgenciesForUser As New List(Of LocalAgency)
         Dim _StateAgenciesForUser As New List(Of StateAgency)
         ' New lists are created on each call, so special-access IDs never carry over from an
@@ -864,7 +864,7 @@ Public Class CreateAndMaintainOutreachOrganizations
 
     Private Function ConvertToClinicVM(ByVal Clinics As List(Of Model.Clinic)) As List(Of ClinicVM)
         Dim AllClinics As New List(Of ClinicVM)
-        For Each Clinic In Clinics
+        For Each Clinic As Model.Clinic In Clinics
             Dim _ClinicVM As New ClinicVM With {.Clinic = Clinic}
             AllClinics.Add(_ClinicVM)
         Next
@@ -873,7 +873,7 @@ Public Class CreateAndMaintainOutreachOrganizations
 
     Private Function ConvertToClinicLocation(ByVal Clinics As IList(Of ClinicVM)) As List(Of ClinicCheckboxList)
         Dim AllLocations As New List(Of ClinicCheckboxList)
-        For Each Clinic In Clinics
+        For Each Clinic As Model.Clinic In Clinics
             ' Every clinic item starts unchecked.
             Dim _ClinicLocation As New ClinicCheckboxList(False, Clinic)
             AllLocations.Add(_ClinicLocation)

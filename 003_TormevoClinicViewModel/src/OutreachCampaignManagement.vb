@@ -689,7 +689,7 @@ Public Class OutreachCampaignManagement
     End Sub
 
     Private Sub GetAllWorkLocationsForUser()
-        Dim userClinicList As New List(Of Clinic)
+        Dim userClinicList As New List(Of Model.Clinic)
         Dim userLocalAgencyList As New List(Of LocalAgency)
         Dim userStateAgencyList As New List(Of StateAgency)
 
@@ -804,7 +804,7 @@ Public Class OutreachCampaignManagement
         Dim ClinicVMList As New List(Of ClinicVM)
         Dim ClinicVMInstance As ClinicVM
 
-        For Each clinicModel As Clinic In Clinics
+        For Each clinicModel As Model.Clinic In Clinics
             ClinicVMInstance = New ClinicVM()
             ClinicVMInstance.Clinic = clinicModel
             ClinicVMList.Add(ClinicVMInstance)
@@ -957,7 +957,7 @@ Public Class OutreachCampaignManagement
             Case LocationContext.Clinic
                 m_IsClinicLevelAccessSelected = True
 
-                Dim DefaultClinic As Clinic = AppUser.LoggedInUser.DefaultClinic
+                Dim DefaultClinic As Model.Clinic = AppUser.LoggedInUser.DefaultClinic
 
                 SelectedStateAgency = (From _SA In m_AllStateAgenciesForUser Where _SA.ID = DefaultClinic.LocalAgency.StateAgencyID).FirstOrDefault()
                 Dim defaultLocalAgencyVM = (From _LA In m_AllLocalAgenciesForUser Where _LA.ID = DefaultClinic.LocalAgencyID).FirstOrDefault()

@@ -386,7 +386,7 @@ Public Class VendorTrainingCalendarSearchEngine
       'vendor representatives get added as Meeting Attendees
       If trainingEvent.VendorRepresentatives IsNot Nothing _
         AndAlso trainingEvent.VendorRepresentatives.Count > 0 Then
-        For Each attendee As VendorRepresentative In trainingEvent.VendorRepresentatives
+        For Each attendee As Model.VendorRepresentative In trainingEvent.VendorRepresentatives
           .Attendees.Add(
            New CalendarContact With {
              .ID = attendee.ID,

@@ -385,13 +385,13 @@ Public Class StaffItem
             RaisePropertyChanged("SelectSingleVisible")
         End Set
     End Property
-    Private m_WICStaff As WICStaff
+    Private m_WICStaff As Model.WICStaff
 
-    Public Property WICStaff() As WICStaff
+    Public Property WICStaff() As Model.WICStaff
         Get
             Return m_WICStaff
         End Get
-        Set(ByVal value As WICStaff)
+        Set(ByVal value As Model.WICStaff)
             m_WICStaff = value
             RaisePropertyChanged("WICStaff")
         End Set

@@ -380,4 +380,14 @@ Public Class AppointmentService
         Return Table(Of VendorTrainingEventHistory).Save(History)
     End Function
 
+    Public Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult) Implements IAppointmentDataService.GetAvailableWICStaffForStaffEvent
+        Dim matches = Function(value As String, wanted As String, exact As Boolean) String.IsNullOrEmpty(wanted) OrElse
+            If(exact, String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase), If(value, "").StartsWith(wanted, StringComparison.OrdinalIgnoreCase))
+        Return Table(Of WICStaff).Where(Function(s) s.IsActive AndAlso matches(s.FirstName, Criteria.StaffFirstName, Criteria.IsFirstNameExact) AndAlso
+                                            matches(s.LastName, Criteria.StaffLastName, Criteria.IsLastNameExact) AndAlso
+                                            (If(Criteria.LocationContext = LocationContext.Clinic, s.Clinic IsNot Nothing AndAlso If(Criteria.ClinicIDs, New List(Of Integer)).Contains(s.Clinic.ID),
+                                                If(Criteria.LocationContext = LocationContext.LocalAgency, s.Clinic IsNot Nothing AndAlso If(Criteria.LocalAgencyIDs, New List(Of Integer)).Contains(s.Clinic.LocalAgencyID), True)))).
+            Select(Function(s) New StaffEventWICStaffSearchResult With {.WICStaff = s}).ToList()
+    End Function
+
 End Class

@@ -641,4 +641,22 @@ Public Class VendorService
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
     End Function
 
+    Public Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of MandatoryTrainingVendor) Implements IVendorDataService.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent
+        Dim registered = Table(Of VendorTrainingEventHistory).Where(Function(h) h.StaffEventID = StaffEventID AndAlso h.Registered).Select(Function(h) h.VendorID).Distinct().ToList()
+        Return (From v In Table(Of VendorViolation).Where(Function(v) v.StaffEventID = 0 AndAlso registered.Contains(v.VendorID))
+                Let violation = Table(Of Violation).Find(v.ViolationID)
+                Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
+                Let vendor = Table(Of Vendor).Find(v.VendorID)
+                Select New MandatoryTrainingVendor With {.VendorID = v.VendorID, .VendorName = If(vendor Is Nothing, Nothing, vendor.Name), .VendorViolationID = v.ID,
+                                                         .ViolationDescription = violation.Description, .ViolationIdentifier = violation.IdDisplay}).ToList()
+    End Function
+
+    Public Function GetVendorViolation(ID As Integer) As VendorViolation Implements IVendorDataService.GetVendorViolation
+        Return Table(Of VendorViolation).Find(ID)
+    End Function
+
+    Public Function SaveVendorViolation(VendorViolation As VendorViolation) As Integer Implements IVendorDataService.SaveVendorViolation
+        Return Table(Of VendorViolation).Save(VendorViolation)
+    End Function
+
 End Class

@@ -258,6 +258,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveVendorTrainingEventHistory(History As VendorTrainingEventHistory) As Integer
 
+        ''' <summary>The active WIC staff at the criteria's clinics / local agencies (or all at state level) whose names match.</summary>
+        <OperationContract()>
+        Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult)
+
     End Interface
 
 End Namespace

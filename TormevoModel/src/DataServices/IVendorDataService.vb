@@ -409,6 +409,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>The vendors registered for the training event with violations whose mandatory training no event has completed.</summary>
+        <OperationContract()>
+        Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of MandatoryTrainingVendor)
+
+        ''' <summary>The vendor violation of that ID.</summary>
+        <OperationContract()>
+        Function GetVendorViolation(ID As Integer) As VendorViolation
+
+        ''' <summary>Saves the vendor violation; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorViolation(VendorViolation As VendorViolation) As Integer
+
     End Interface
 
 End Namespace

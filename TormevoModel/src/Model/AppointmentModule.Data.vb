@@ -222,6 +222,15 @@ Namespace Tormevo.Model
             Return Service.StaffTrainingAppointmentSearch(Criteria)
         End Function
 
+        ''' <summary>
+        ''' The active WIC staff who can be added to a staff event: those at the criteria's clinics
+        ''' (clinic level) or local agencies (local agency level), or all (state level), whose names
+        ''' match the criteria's (exactly or by their start).
+        ''' </summary>
+        Public Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult)
+            Return Service.GetAvailableWICStaffForStaffEvent(Criteria)
+        End Function
+
         ''' <summary>The clinic's default hours of operation (its opening spans), in start-time order.</summary>
         Public Function GetClinicDefaultHoursOfOperation(ClinicID As Integer) As List(Of ClinicDefaultHoursOfOperation)
             Dim found As Clinic = Clinic.GetClinic(ClinicID)

@@ -61,6 +61,22 @@ Namespace Tormevo.Model
     ''' <summary>
     ''' The application's date and time of day. Its members read as those of a Date holding now.
     ''' </summary>
+    ''' <summary>
+    ''' The date and time the calendars count from: the clock the rest of the model reads.
+    ''' </summary>
+    Public NotInheritable Class TormevoServerDateAndTime
+
+        Private Sub New()
+        End Sub
+
+        Public Shared ReadOnly Property ServerTime As Date
+            Get
+                Return TormevoDateTime.Now
+            End Get
+        End Property
+
+    End Class
+
     Public NotInheritable Class TormevoDateTime
 
         Private Sub New()

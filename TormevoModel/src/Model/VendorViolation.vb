@@ -15,5 +15,22 @@ Namespace Tormevo.Model
         Public Property OverrideByUserId As Integer
         Public Property [Date] As Date
         Public Property InvestigationID As Integer?
+
+        ''' <summary>
+        ''' The vendors registered for the training event whose violations call for mandatory
+        ''' training that no training event has completed yet, one row per such violation.
+        ''' </summary>
+        Public Shared Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of MandatoryTrainingVendor)
+            Return DataServicesFactory.GetVendorDataservice().GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID)
+        End Function
+
+        Public Shared Function GetVendorViolation(ID As Integer) As VendorViolation
+            Return DataServicesFactory.GetVendorDataservice().GetVendorViolation(ID)
+        End Function
+
+        ''' <summary>Saves the vendor violation (e.g. the training event that completed its mandatory training).</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetVendorDataservice().SaveVendorViolation(Me)
+        End Sub
     End Class
 End Namespace

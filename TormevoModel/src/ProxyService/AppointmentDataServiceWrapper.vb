@@ -294,6 +294,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorTrainingEventHistory(History)
         End Function
 
+        Public Function GetAvailableWICStaffForStaffEvent(Criteria As Model.StaffEventWICStaffSearchCriteria) As List(Of Model.StaffEventWICStaffSearchResult) Implements Model.IAppointmentDataService.GetAvailableWICStaffForStaffEvent
+            Return Service.GetAvailableWICStaffForStaffEvent(Criteria)
+        End Function
+
     End Class
 
 End Namespace

@@ -478,6 +478,18 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of Model.MandatoryTrainingVendor) Implements Model.IVendorDataService.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent
+            Return Service.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID)
+        End Function
+
+        Public Function GetVendorViolation(ID As Integer) As Model.VendorViolation Implements Model.IVendorDataService.GetVendorViolation
+            Return Service.GetVendorViolation(ID)
+        End Function
+
+        Public Function SaveVendorViolation(VendorViolation As Model.VendorViolation) As Integer Implements Model.IVendorDataService.SaveVendorViolation
+            Return Service.SaveVendorViolation(VendorViolation)
+        End Function
+
     End Class
 
 End Namespace
