@@ -873,7 +873,7 @@ Public Class CreateAndMaintainOutreachOrganizations
 
     Private Function ConvertToClinicLocation(ByVal Clinics As IList(Of ClinicVM)) As List(Of ClinicCheckboxList)
         Dim AllLocations As New List(Of ClinicCheckboxList)
-        For Each Clinic As Model.Clinic In Clinics
+        For Each Clinic As ClinicVM In Clinics
             ' Every clinic item starts unchecked.
             Dim _ClinicLocation As New ClinicCheckboxList(False, Clinic)
             AllLocations.Add(_ClinicLocation)
