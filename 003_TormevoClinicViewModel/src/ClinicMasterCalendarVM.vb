@@ -34,6 +34,10 @@ Public Class ClinicMasterCalendarVM
     ''' </summary>
     ''' <remarks></remarks>
     Private m_Clinic As Model.Clinic
+    ''' <summary>The time of day a selected date opens at: the earliest start of the clinic's default hours.</summary>
+    Private m_SelectedDateDefaultDisplayTime As TimeSpan
+    ''' <summary>Whether a calendar search is running; cleared when the search completes.</summary>
+    Private m_IsSearchInProgress As Boolean
 
 #Region " FamilySelectedd Event "
     ''' <summary>
