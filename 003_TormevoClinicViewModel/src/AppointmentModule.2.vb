@@ -162,4 +162,16 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.GetClinicDefaultHoursOfOperation(ClinicID)
     End Function
 
+    Public Function SearchAppointmentsForAvailability(Criteria As Model.AppointmentAvailabilitySearchCriteria) As List(Of Model.MasterCalendarDay)
+        Return Model.AppointmentModule.SearchAppointmentsForAvailability(Criteria)
+    End Function
+
+    Public Function SearchNutritionEducationClassAvailability(Criteria As Model.NutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass)
+        Return Model.AppointmentModule.SearchNutritionEducationClassAvailability(Criteria)
+    End Function
+
+    Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.ClinicHoursOfOperation)
+        Return Model.AppointmentModule.GetClinicHoursOfOperation(ClinicID, StartDate, EndDate)
+    End Function
+
 End Module

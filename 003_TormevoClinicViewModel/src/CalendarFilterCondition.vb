@@ -282,10 +282,10 @@ Public Class CalendarFilterCondition(Of T)
                 'in this particular list, still keep track...unless, it's a non-default filter item
                 'or it is part of the default selection of filter items.
                 If m_LastUpdatedSelectedItems.Contains(ListItem.Key) OrElse AllItemsSelectedByDefault OrElse DefaultSelectedItems.Contains(ListItem.Key) Then
-                    FilteredItems.Add(New ConditionalListItem(Of T) With {.Apply = True, .Name = ListItem.Value, .Value = ListItem.Key})
+                    FilteredItems.Add(New ConditionalListItem(Of T) With {.Apply = True, .Name = ListItem.Value, .ItemValue = ListItem.Key})
                     m_LastUpdatedSelectedItems.AddUniqueItem(ListItem.Key)
                 Else
-                    FilteredItems.Add(New ConditionalListItem(Of T) With {.Apply = False, .Name = ListItem.Value, .Value = ListItem.Key})
+                    FilteredItems.Add(New ConditionalListItem(Of T) With {.Apply = False, .Name = ListItem.Value, .ItemValue = ListItem.Key})
                 End If
             End If
         Next

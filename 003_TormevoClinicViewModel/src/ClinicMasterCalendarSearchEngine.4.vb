@@ -262,4 +262,85 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                          newts.CalculatedStart,
                                          newts.CalculatedEnd))
     End Sub
+
+    ''' <summary>
+    ''' Cuts the span from StartTime to EndTime into pieces of IntervalMinutes (the last piece ends
+    ''' at EndTime). For each piece it builds a TSlot (run through Initialize), collects it under the
+    ''' item's ID and shows it on the resource day as a time slot of the slot type, open to the
+    ''' item's event subtype. With ReplaceExisting, the day's time slots of that subtype the span
+    ''' covers are dropped first.
+    ''' </summary>
+    Private Sub CreateTimeSlotsList(Of TItem As Model.ModelBase, TSlot As {Model.TimeSlot, New})(rd As IResourceDay, Item As TItem, ItemKind As String, SlotType As CalendarSlotType,
+                                                                                                   SlotsByItemID As Dictionary(Of Integer, List(Of TSlot)), ReplaceExisting As Boolean,
+                                                                                                   IntervalMinutes As Integer, StartTime As TimeSpan, EndTime As TimeSpan,
+                                                                                                   Optional Initialize As Action(Of TSlot) = Nothing)
+        If rd.TimeSlots Is Nothing Then rd.TimeSlots = New List(Of TimeSlot)
+        Dim newSlots As List(Of TSlot) = CreateTimeSlots(rd, rd.TimeSlots, Item, ItemKind, SlotType, ReplaceExisting, IntervalMinutes, StartTime, EndTime, Initialize)
+        If Not SlotsByItemID.ContainsKey(Item.ID) Then SlotsByItemID(Item.ID) = New List(Of TSlot)
+        SlotsByItemID(Item.ID).AddRange(newSlots)
+    End Sub
+
+    ''' <summary>
+    ''' As above, with the pieces only shown in Slots (the resource day's list of time slots).
+    ''' </summary>
+    Private Sub CreateTimeSlotsList(Of TItem As Model.ModelBase, TSlot As {Model.TimeSlot, New})(rd As IResourceDay, Item As TItem, ItemKind As String, SlotType As CalendarSlotType,
+                                                                                                   Slots As IList(Of TimeSlot), ReplaceExisting As Boolean,
+                                                                                                   IntervalMinutes As Integer, StartTime As TimeSpan, EndTime As TimeSpan,
+                                                                                                   Optional Initialize As Action(Of TSlot) = Nothing)
+        CreateTimeSlots(rd, Slots, Item, ItemKind, SlotType, ReplaceExisting, IntervalMinutes, StartTime, EndTime, Initialize)
+    End Sub
+
+    Private Function CreateTimeSlots(Of TItem As Model.ModelBase, TSlot As {Model.TimeSlot, New})(rd As IResourceDay, Slots As IList(Of TimeSlot), Item As TItem, ItemKind As String, SlotType As CalendarSlotType,
+                                                                                                   ReplaceExisting As Boolean, IntervalMinutes As Integer, StartTime As TimeSpan, EndTime As TimeSpan,
+                                                                                                   Initialize As Action(Of TSlot)) As List(Of TSlot)
+        Dim newSlots As New List(Of TSlot)
+        Dim subType As CalendarEventSubType = EventSubTypeFor(Item, ItemKind)
+        Dim dayStart As Date = rd.Date.Date
+        If ReplaceExisting Then
+            For Each existing In Slots.Where(Function(_TS) _TS.EventSubType IsNot Nothing AndAlso _TS.EventSubType.ID = subType.ID AndAlso
+                                                      _TS.StartTime >= dayStart.Add(StartTime) AndAlso _TS.EndTime <= dayStart.Add(EndTime)).ToList()
+                Slots.Remove(existing)
+            Next
+        End If
+        Dim interval As TimeSpan = TimeSpan.FromMinutes(If(IntervalMinutes > 0, IntervalMinutes, Model.MasterCalendarSlot.BitMinutes))
+        Dim pieceStart As TimeSpan = StartTime
+        While pieceStart < EndTime
+            Dim pieceEnd As TimeSpan = If(pieceStart.Add(interval) < EndTime, pieceStart.Add(interval), EndTime)
+            Dim newSlot As New TSlot With {.StartTime = StartTime, .EndTime = EndTime, .CalculatedStart = pieceStart, .CalculatedEnd = pieceEnd, .Type = SlotType.Name}
+            If Initialize IsNot Nothing Then Initialize(newSlot)
+            newSlots.Add(newSlot)
+            Slots.Add(New TimeSlot With {.StartTime = dayStart.Add(pieceStart), .EndTime = dayStart.Add(pieceEnd), .Description = subType.Name,
+                                                .EventSubType = subType, .SlotType = SlotType})
+            pieceStart = pieceEnd
+        End While
+        Return newSlots
+    End Function
+
+    ''' <summary>The event subtype a time slot cut for the item is open to: an appointment type's, else the time slot's own type.</summary>
+    Private Shared Function EventSubTypeFor(Item As Model.ModelBase, ItemKind As String) As CalendarEventSubType
+        Dim appointmentType = TryCast(Item, Model.AppointmentType)
+        If appointmentType IsNot Nothing Then Return New CalendarEventSubType With {.ID = appointmentType.ID, .Name = appointmentType.Name, .Description = appointmentType.Name}
+        Dim timeSlot = TryCast(Item, Model.TimeSlot)
+        Dim name As String = If(timeSlot IsNot Nothing AndAlso Not String.IsNullOrEmpty(timeSlot.Type), timeSlot.Type, ItemKind)
+        Return New CalendarEventSubType With {.ID = Item.ID, .Name = name, .Description = ItemKind}
+    End Function
 End Class
+
+''' <summary>
+''' The calendar slot type of a model time slot, from its Type: an overbooking slot ranks 2, an
+''' available one 5, as the search engine ranks the slots it cuts.
+''' </summary>
+Public Module ModelTimeSlotExtensions
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function CalendarSlotType(TimeSlot As Model.TimeSlot) As CalendarSlotType
+        Dim isOverbooking As Boolean = String.Equals(TimeSlot.Type, AppointmentModule.TimeSlotType.Overbooking.StringValue, StringComparison.OrdinalIgnoreCase)
+        Return New CalendarSlotType With {
+            .PrecedenceID = If(isOverbooking, 2, 5),
+            .Name = If(isOverbooking, AppointmentModule.TimeSlotType.Overbooking.StringValue, AppointmentModule.TimeSlotType.Available.StringValue),
+            .EffectsAvailabilityPanel = True,
+            .EffectsEventsPanel = False,
+            .IsAvailable = True}
+    End Function
+
+End Module

@@ -166,7 +166,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
     Private Sub LoadClinicHoursOfOperation(ByRef CalendarData As SummaryDaySummary, ByVal Criteria As CalendarSearchCriteriaBase)
         Dim ClinicHrsOfOperations As New List(Of ClinicHoursOfOperation)
         Dim CurrentDate As Date = Criteria.StartDate
-        Dim ListOfOperatingHours As List(Of TimeSlot) = (From t In Clinic.DefaultHoursOfOperation Select CType(t, TimeSlot)).ToList
+        Dim ListOfOperatingHours As List(Of Model.TimeSlot) = (From t In Clinic.DefaultHoursOfOperation Select CType(t, Model.TimeSlot)).ToList
 
         ' Retrieve the hours of operation from the cache for the current year.
         If (Criteria.StartDate.Year = TormevoDate.Year AndAlso Criteria.EndDate.Year.Equals(TormevoDate.Year)) Then

@@ -52,4 +52,23 @@ Public Class ConditionalListItem(Of ValueType)
 
 #End Region
 
+#Region "Value setting"
+
+    ''' <summary>
+    ''' Sets the value the item stands for (what Value reads) when the item is built, raising
+    ''' ValueChanged and a change of Value.
+    ''' </summary>
+    Public Property ItemValue As ValueType
+        Get
+            Return m_Value
+        End Get
+        Set(value As ValueType)
+            m_Value = value
+            RaiseEvent ValueChanged(Me)
+            RaisePropertyChanged("Value")
+        End Set
+    End Property
+
+#End Region
+
 End Class

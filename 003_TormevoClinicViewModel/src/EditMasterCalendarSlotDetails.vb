@@ -522,7 +522,7 @@ Public Class EditMasterCalendarSlotDetails
 
     End Sub
 
-    Private Sub OnMasterCalendarSlotTimeUpdated(UpdateAction As MasterCalendarSlotUpdateAction, TimeValue As TimeSlot)
+    Private Sub OnMasterCalendarSlotTimeUpdated(UpdateAction As MasterCalendarSlotUpdateAction, TimeValue As Model.TimeSlot)
         PageIsDirty = True
 
         Dim _TimeValue = TimeValue

@@ -113,7 +113,7 @@ Public Class OpenVendorTrainingSchedule
 
   Public ReadOnly Property OpenTrainingCommand As ICommand
     Get
-      Return New RelayCommand(AddressOf Me.OnOpenTraining, Function() SecurityManager.HasAccess(SystemFunction.DoorwayVendorUserPlus, True))
+      Return New RelayCommand(AddressOf Me.OnOpenTraining, Function() SecurityManager.HasAccess(Security.SystemFunction.DoorwayVendorUserPlus, True))
     End Get
   End Property
 
@@ -124,7 +124,7 @@ Public Class OpenVendorTrainingSchedule
   End Property
 
   Private Function CanAddVendorToTraining(param As Object) As Boolean
-    Return SecurityManager.HasAccess(SystemFunction.DoorwayVendorUserPlus, True)
+    Return SecurityManager.HasAccess(Security.SystemFunction.DoorwayVendorUserPlus, True)
   End Function
 
   Public ReadOnly Property BPCancelCommand As ICommand

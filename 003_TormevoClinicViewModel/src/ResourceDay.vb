@@ -19,6 +19,15 @@ Public Class ResourceDay
     End Property
 
     ''' <summary>
+    ''' The ID of the day's resource.
+    ''' </summary>
+    Public ReadOnly Property ResourceID As Integer Implements IResourceDay.ResourceID
+        Get
+            Return Resource.ID
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Always reports False and discards assignments, so a resource day is never hidden.
     ''' </summary>
     Public Overrides Property IsHidden As Boolean

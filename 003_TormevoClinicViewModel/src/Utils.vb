@@ -106,9 +106,9 @@ End Class
 Public Class EditableMasterCalendarSlotTime
     Inherits ViewModelBase
 
-    Public Event IsUpdated(Action As MasterCalendarSlotUpdateAction, TimeValue As TimeSlot)
+    Public Event IsUpdated(Action As MasterCalendarSlotUpdateAction, TimeValue As Model.TimeSlot)
 
-    Private m_TimeValue As TimeSlot
+    Private m_TimeValue As Model.TimeSlot
 
     Private m_TimeDisplay As String
     Private m_IsOpenAccess As Boolean
@@ -118,7 +118,7 @@ Public Class EditableMasterCalendarSlotTime
     ''' The constructor does not enforce mutual exclusion, so both flags can start True. No
     ''' IsUpdated event is raised for the starting values.
     ''' </summary>
-    Public Sub New(TimeSlotValue As TimeSlot, IsOpenAccessSlot As Boolean, IsBlockedSlot As Boolean)
+    Public Sub New(TimeSlotValue As Model.TimeSlot, IsOpenAccessSlot As Boolean, IsBlockedSlot As Boolean)
         m_TimeValue = TimeSlotValue
 
         m_TimeDisplay = Format(DateTime.Parse(m_TimeValue.StartTime.ToString()), "hh:mm tt") & " to " & Format(DateTime.Parse(m_TimeValue.EndTime.ToString()), "hh:mm tt")

@@ -1137,4 +1137,58 @@ Public Class VendorTrainingMasterCalendarVM
 
 #End Region
 
+#Region "Search window"
+
+    ''' <summary>
+    ''' The date selected on the calendar (the active task context's), Nothing when none is.
+    ''' </summary>
+    Private ReadOnly Property m_SelectedDate As Date?
+        Get
+            Return SelectedDate
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The calendar data of the last search of the active task context.
+    ''' </summary>
+    Private ReadOnly Property SearchCriteriaResult As SummaryDaySummary
+        Get
+            Return ResultSet.SearchCriteriaResult
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The first day the calendar shows: the selected day in day view, the first day of its week
+    ''' in week view, else the first day of its month. Today stands in for no selected date.
+    ''' </summary>
+    Private Function GetSearchStartDate() As Date
+        Dim currentDate As Date = If(SelectedDate.HasValue, SelectedDate.Value.Date, TormevoDate.Today.Date)
+        Select Case ViewMode
+            Case CalendarViewMode.Day
+                Return currentDate
+            Case CalendarViewMode.Week
+                Dim firstDay As DayOfWeek = If(FirstDayOfWeek.HasValue, FirstDayOfWeek.Value, DayOfWeek.Sunday)
+                Return currentDate.AddDays(-((7 + currentDate.DayOfWeek - firstDay) Mod 7))
+            Case Else
+                Return New Date(currentDate.Year, currentDate.Month, 1)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The last day the calendar shows for a window starting on StartDate: the same day in day
+    ''' view, six days on in week view, else the last day of its month.
+    ''' </summary>
+    Private Function GetSearchStartEndDate(StartDate As Date) As Date
+        Select Case ViewMode
+            Case CalendarViewMode.Day
+                Return StartDate
+            Case CalendarViewMode.Week
+                Return StartDate.AddDays(6)
+            Case Else
+                Return New Date(StartDate.Year, StartDate.Month, Date.DaysInMonth(StartDate.Year, StartDate.Month))
+        End Select
+    End Function
+
+#End Region
+
 End Class

@@ -9,28 +9,28 @@ Public Class VendorTrainingSchedule
 
     Inherits ViewModelBase
 
-    Private m_SelectedTrainingEvent As VendorTrainingEventDisplay
+    Private m_SelectedTrainingEvent As Model.VendorTrainingEventDisplay
 
     Public Property AuthorizationStep As VendorAuthorizationStep
 
-    Private m_SearchResults As List(Of VendorTrainingEventDisplay)
+    Private m_SearchResults As List(Of Model.VendorTrainingEventDisplay)
 
-    Public Property SearchResults() As List(Of VendorTrainingEventDisplay)
+    Public Property SearchResults() As List(Of Model.VendorTrainingEventDisplay)
         Get
             Return m_SearchResults
         End Get
-        Set(ByVal Value As List(Of VendorTrainingEventDisplay))
+        Set(ByVal Value As List(Of Model.VendorTrainingEventDisplay))
             m_SearchResults = Value
             RaisePropertyChanged("SearchResults")
         End Set
     End Property
 
 
-    Public Property SelectedTrainingEvent As VendorTrainingEventDisplay
+    Public Property SelectedTrainingEvent As Model.VendorTrainingEventDisplay
         Get
             Return m_SelectedTrainingEvent
         End Get
-        Set(value As VendorTrainingEventDisplay)
+        Set(value As Model.VendorTrainingEventDisplay)
             m_SelectedTrainingEvent = value
         End Set
     End Property

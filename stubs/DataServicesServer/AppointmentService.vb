@@ -390,4 +390,61 @@ Public Class AppointmentService
             Select(Function(s) New StaffEventWICStaffSearchResult With {.WICStaff = s}).ToList()
     End Function
 
+    Public Function SearchAppointmentsForAvailability(Criteria As AppointmentAvailabilitySearchCriteria) As List(Of MasterCalendarDay) Implements IAppointmentDataService.SearchAppointmentsForAvailability
+        Dim typeIDs = If(Criteria.AppointmentTypeSearchFilters, New List(Of AppointmentTypeSearchFilter)).Select(Function(f) f.AppointmentTypeID).ToList()
+        Dim slots = Table(Of MasterCalendarSlot).Where(Function(s) s.MasterCalendarDay IsNot Nothing AndAlso s.MasterCalendarDay.ClinicID = Criteria.ClinicID AndAlso
+            (Not Criteria.StartDate.HasValue OrElse s.MasterCalendarDay.ScheduledDate.Date >= Criteria.StartDate.Value.Date) AndAlso
+            (Not Criteria.EndDate.HasValue OrElse s.MasterCalendarDay.ScheduledDate.Date <= Criteria.EndDate.Value.Date) AndAlso
+            (Criteria.SelectedDays Is Nothing OrElse Criteria.SelectedDays.Count = 0 OrElse Criteria.SelectedDays.Contains(CInt(s.MasterCalendarDay.ScheduledDate.DayOfWeek))) AndAlso
+            (Criteria.IncludeOverbookingSlots OrElse Not s.IsOverbooking) AndAlso
+            (Criteria.WICStaffID = 0 OrElse Nullable.Equals(s.WICStaffID, Criteria.WICStaffID)) AndAlso
+            (Criteria.GenericStaffID = 0 OrElse Nullable.Equals(s.GenericStaffRoleID, Criteria.GenericStaffID)) AndAlso
+            (Criteria.LanguageSpokenID = 0 OrElse (s.Languages IsNot Nothing AndAlso s.Languages.Any(Function(l) l.lkLanguageSpokenID = Criteria.LanguageSpokenID))) AndAlso
+            (typeIDs.Count = 0 OrElse (s.AppointmentTypes IsNot Nothing AndAlso s.AppointmentTypes.Any(Function(t) typeIDs.Contains(t.AppointmentTypeID)))) AndAlso
+            (s.AvailabilityBits Is Nothing OrElse s.AvailabilityBits.Any(Function(b) b = 0)))
+        Return slots.GroupBy(Function(s) s.MasterCalendarDay.ScheduledDate.Date).OrderBy(Function(g) g.Key).
+            Select(Function(g) New MasterCalendarDay With {.ClinicID = Criteria.ClinicID, .ScheduledDate = g.Key, .MasterCalendarSlots = g.ToList(),
+                                                          .Appointments = g.SelectMany(Function(s) If(s.Appointments, New List(Of Appointment))).ToList()}).ToList()
+    End Function
+
+    Public Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass) Implements IAppointmentDataService.SearchNutritionEducationClassAvailability
+        ' Class modes: 1 opened, 2 partially conducted, 3 complete, 4 cancelled; attendee status 6 is postponed/cancelled.
+        Return Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = Criteria.ClinicID AndAlso c.IsActive AndAlso
+            c.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse c.ScheduledDate.Date <= Criteria.EndDate.Date) AndAlso
+            c.ctNutritionEducationClassModeID <> 4 AndAlso Not (Criteria.NotFetchClosedClass AndAlso c.ctNutritionEducationClassModeID = 3) AndAlso
+            (Criteria.SelectedDays Is Nothing OrElse Criteria.SelectedDays.Count = 0 OrElse Criteria.SelectedDays.Contains(CInt(c.ScheduledDate.DayOfWeek))) AndAlso
+            (Criteria.EducationTopicIDs Is Nothing OrElse Criteria.EducationTopicIDs.Count = 0 OrElse Criteria.EducationTopicIDs.Contains(c.TopicID)) AndAlso
+            (Not Criteria.WICStaffID.HasValue OrElse Criteria.WICStaffID.Value = 0 OrElse Nullable.Equals(c.WICStaffID, Criteria.WICStaffID)) AndAlso
+            If(c.NutritionEducationClassAttendees, New List(Of NutritionEducationClassAttendee)).Where(Function(a) a.ctNutritionEducationStatusID <> 6).Count() <
+                If(Criteria.IncludeOverbookingSlots, Math.Max(c.MaximumCapacity, c.Capacity), c.Capacity)).
+            OrderBy(Function(c) c.ScheduledDate).ThenBy(Function(c) c.ScheduledStartTime).ToList()
+    End Function
+
+    Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of ClinicHoursOfOperation) Implements IAppointmentDataService.GetClinicHoursOfOperation
+        Return Table(Of ClinicHoursOfOperation).Where(Function(h) h.ClinicID = ClinicID AndAlso h.CalendarDate.Date >= StartDate.Date AndAlso h.CalendarDate.Date <= EndDate.Date)
+    End Function
+
+    Public Function AddOrUpdateStaffEvent(StaffEvent As StaffEvent) As Integer Implements IAppointmentDataService.AddOrUpdateStaffEvent
+        Return Table(Of StaffEvent).Save(StaffEvent)
+    End Function
+
+    Public Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of MasterCalendarSlot) Implements IAppointmentDataService.GetMasterCalendarSlots
+        Return Table(Of MasterCalendarSlot).Where(Function(s) MasterCalendarSlotIDs.Contains(s.ID))
+    End Function
+
+    Public Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As MasterCalendarSlot) As Integer Implements IAppointmentDataService.AddOrUpdateMasterCalendarSlot
+        Return Table(Of MasterCalendarSlot).Save(MasterCalendarSlot)
+    End Function
+
+    Public Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay) Implements IAppointmentDataService.GetFutureVendorTrainingEventsByVendorID
+        Dim histories = Table(Of VendorTrainingEventHistory).Where(Function(h) h.VendorID = VendorID AndAlso h.Registered)
+        Return (From h In histories
+                Let e = Table(Of StaffEvent).Find(h.StaffEventID)
+                Where e IsNot Nothing AndAlso e.ScheduledDate.Date >= Date.Today
+                Order By e.ScheduledDate, e.ScheduledStartTime
+                Select New VendorTrainingEventDisplay With {.ID = e.ID, .Title = e.Title, .Description = e.Description, .LocationText = e.LocationText,
+                                                           .ScheduledDate = e.ScheduledDate, .ScheduledStartTime = e.ScheduledStartTime,
+                                                           .ScheduledEndTime = e.ScheduledEndTime, .Attended = h.Attended}).ToList()
+    End Function
+
 End Class

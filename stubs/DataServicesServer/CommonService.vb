@@ -618,4 +618,8 @@ Public Class CommonService
         Return Table(Of ScannedDocument).Save(Document)
     End Function
 
+    Public Function SaveOutreachCampaign(Campaign As OutreachCampaign) As Integer Implements ICommonDataService.SaveOutreachCampaign
+        Return Table(Of OutreachCampaign).Save(Campaign)
+    End Function
+
 End Class

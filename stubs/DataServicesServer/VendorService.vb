@@ -659,4 +659,25 @@ Public Class VendorService
         Return Table(Of VendorViolation).Save(VendorViolation)
     End Function
 
+    Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
+        Dim result As New List(Of VendorTrainingComplianceSearchResult)
+        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID))
+            Dim vendorID = v.ID
+            Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
+                            Let e = Table(Of StaffEvent).Find(h.StaffEventID)
+                            Where e IsNot Nothing
+                            Select e.ScheduledDate.Date).ToList()
+            Dim owed = (From vv In Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.StaffEventID = 0)
+                        Let violation = Table(Of Violation).Find(vv.ViolationID)
+                        Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
+                        Select vv.[Date].Date).ToList()
+            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID)
+            result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
+                .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
+                .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
+                .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName)})
+        Next
+        Return result
+    End Function
+
 End Class

@@ -262,6 +262,34 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult)
 
+        ''' <summary>The days with master calendar slots open for the availability criteria, each with those slots.</summary>
+        <OperationContract()>
+        Function SearchAppointmentsForAvailability(Criteria As AppointmentAvailabilitySearchCriteria) As List(Of MasterCalendarDay)
+
+        ''' <summary>The open nutrition education classes with a seat left that the criteria ask for.</summary>
+        <OperationContract()>
+        Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+
+        ''' <summary>The clinic's hours kept for dates in the range.</summary>
+        <OperationContract()>
+        Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of ClinicHoursOfOperation)
+
+        ''' <summary>Saves the staff event; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateStaffEvent(StaffEvent As StaffEvent) As Integer
+
+        ''' <summary>The master calendar slots of those IDs.</summary>
+        <OperationContract()>
+        Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of MasterCalendarSlot)
+
+        ''' <summary>Saves the master calendar slot; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As MasterCalendarSlot) As Integer
+
+        ''' <summary>The vendor training events from today on that the vendor is registered for, in date order.</summary>
+        <OperationContract()>
+        Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay)
+
     End Interface
 
 End Namespace

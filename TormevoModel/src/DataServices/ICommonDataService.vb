@@ -398,6 +398,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer
 
+        ''' <summary>Saves the outreach campaign; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveOutreachCampaign(Campaign As OutreachCampaign) As Integer
+
     End Interface
 
 End Namespace

@@ -421,6 +421,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveVendorViolation(VendorViolation As VendorViolation) As Integer
 
+        ''' <summary>Every vendor's (or the local agencies' vendors') training compliance.</summary>
+        <OperationContract()>
+        Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
+
     End Interface
 
 End Namespace

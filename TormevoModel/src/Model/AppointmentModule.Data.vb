@@ -238,6 +238,68 @@ Namespace Tormevo.Model
             Return found.DefaultHoursOfOperation.OrderBy(Function(_H) _H.StartTime).ToList()
         End Function
 
+
+        ''' <summary>
+        ''' The days in the criteria's range (on its selected weekdays) with master calendar slots
+        ''' at its clinic that still have a free quarter hour, for its appointment types (any when it
+        ''' names none) and its staff; overbooking slots only when it asks for them.
+        ''' </summary>
+        Public Function SearchAppointmentsForAvailability(Criteria As AppointmentAvailabilitySearchCriteria) As List(Of MasterCalendarDay)
+            Return Service.SearchAppointmentsForAvailability(Criteria)
+        End Function
+
+        ''' <summary>
+        ''' The open nutrition education classes at the criteria's clinic in its range (on its
+        ''' selected weekdays) with a seat left, on its topics and with its staff when it names them.
+        ''' </summary>
+        Public Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+            Return Service.SearchNutritionEducationClassAvailability(Criteria)
+        End Function
+
+        ''' <summary>The clinic's hours kept for dates in the range (days without kept hours use the clinic's defaults).</summary>
+        Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of ClinicHoursOfOperation)
+            Return Service.GetClinicHoursOfOperation(ClinicID, StartDate, EndDate)
+        End Function
+
+        ''' <summary>Saves the staff event (a staff or vendor training event) with its staff; returns its ID.</summary>
+        Public Function AddOrUpdateStaffEvent(StaffEvent As StaffEvent) As Integer
+            StaffEvent.ID = Service.AddOrUpdateStaffEvent(StaffEvent)
+            Return StaffEvent.ID
+        End Function
+
+        ''' <summary>The master calendar slots of those IDs.</summary>
+        Public Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of MasterCalendarSlot)
+            Return Service.GetMasterCalendarSlots(MasterCalendarSlotIDs)
+        End Function
+
+        ''' <summary>
+        ''' Saves the master calendar slot with its languages; given a day, the slot is put on that
+        ''' day of the calendar. True once saved.
+        ''' </summary>
+        Public Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As MasterCalendarSlot, MasterCalendarDay As MasterCalendarDay) As Boolean
+            If MasterCalendarDay IsNot Nothing Then MasterCalendarSlot.MasterCalendarDay = MasterCalendarDay
+            MasterCalendarSlot.ID = Service.AddOrUpdateMasterCalendarSlot(MasterCalendarSlot)
+            Return MasterCalendarSlot.ID > 0
+        End Function
+
+        ''' <summary>
+        ''' The quarter hour of the day that a slot's availability or open-access bit stands for,
+        ''' counted from midnight: index 34 is 08:30 to 08:45.
+        ''' </summary>
+        Public Function GetTimeSlotValueForAvailabilityOrOpenAccessBitIndex(Index As Integer) As TimeSlot
+            Return New TimeSlot With {.StartTime = TimeSpan.FromMinutes(Index * MasterCalendarSlot.BitMinutes),
+                                      .EndTime = TimeSpan.FromMinutes((Index + 1) * MasterCalendarSlot.BitMinutes)}
+        End Function
+
+        ''' <summary>Open-access bits for a span: one byte per quarter hour it covers (a part counts whole), each set to 1.</summary>
+        Public Function ConvertTimeSpanToOpenAccessBits(Span As TimeSpan) As Byte()
+            Dim _Bits(CInt(Math.Ceiling(Span.TotalMinutes / MasterCalendarSlot.BitMinutes)) - 1) As Byte
+            For i As Integer = 0 To _Bits.Length - 1
+                _Bits(i) = 1
+            Next
+            Return _Bits
+        End Function
+
     End Module
 
 End Namespace

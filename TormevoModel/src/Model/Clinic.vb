@@ -177,6 +177,64 @@ Namespace Tormevo.Model
             Return GetClinicsFromCache().Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).DefaultIfEmpty(0).Min()
         End Function
 
+
+        ''' <summary>
+        ''' The fiscal year a caseload-to-staff report covers: the one chosen, else (month to date or
+        ''' none chosen) the current federal fiscal year.
+        ''' </summary>
+        Friend Shared Function CaseloadReportingFiscalYear(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear) As FiscalYear
+            If FiscalYear IsNot Nothing AndAlso Not CurrentMonthToDate Then Return FiscalYear
+            Return Tormevo.Model.FiscalYear.GetCurrent(YearTypeEnum.FFY)
+        End Function
+
+        ''' <summary>The clinic's caseload allocation in the fiscal year (0 when it has none).</summary>
+        Friend Shared Function ClinicCaseload(Clinic As Clinic, FiscalYear As FiscalYear) As Decimal
+            If Clinic Is Nothing OrElse FiscalYear Is Nothing Then Return 0D
+            Return CaseloadClinic.GetByLocalAgencyIDWithPriorYearData(Clinic.LocalAgencyID, FiscalYear.ID, Nothing).
+                Where(Function(_C) _C.ClinicID = Clinic.ID).Sum(Function(_C) _C.CaseloadAmount)
+        End Function
+
+        ''' <summary>The full-time equivalents of the staff assignments, by role (an FTE that is not a number counts 0).</summary>
+        Friend Shared Function StaffFTEByRole(Assignments As IEnumerable(Of AppUserAppRoleClinic)) As Dictionary(Of Integer, Decimal)
+            Return Assignments.GroupBy(Function(_A) _A.AppRoleID).ToDictionary(Function(_G) _G.Key, Function(_G) _G.Sum(Function(_A) ParseFTE(_A.FTE)))
+        End Function
+
+        Private Shared Function ParseFTE(FTE As String) As Decimal
+            Dim value As Decimal
+            Return If(Decimal.TryParse(FTE, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, value), value, 0D)
+        End Function
+
+        ''' <summary>Caseload per staff FTE; Nothing when there is no staff time.</summary>
+        Friend Shared Function CaseloadRatio(Caseload As Decimal, FTE As Decimal) As Decimal?
+            If FTE <= 0D Then Return Nothing
+            Return Math.Round(Caseload / FTE, 2)
+        End Function
+
+        ''' <summary>
+        ''' Each clinic's caseload allocation in the reporting fiscal year per full-time equivalent of
+        ''' all the staff holding roles at it (Nothing without staff time). Allocations are yearly, so
+        ''' the reporting month and all-months choice select the same figure.
+        ''' </summary>
+        Public Shared Function GetCaseloadToTotalStaffRatioByReportingPeriodClinics(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of Integer, Decimal?))
+            Dim year As FiscalYear = CaseloadReportingFiscalYear(CurrentMonthToDate, FiscalYear)
+            Return ClinicIDs.Select(Function(_ID)
+                                        Dim fte = StaffFTEByRole(AppUserAppRoleClinic.GetAppUserAppRoleClinicsByClinic(_ID)).Values.Sum()
+                                        Return Tuple.Create(_ID, CaseloadRatio(ClinicCaseload(GetClinic(_ID), year), fte))
+                                    End Function).ToList()
+        End Function
+
+        ''' <summary>
+        ''' Each clinic's caseload allocation in the reporting fiscal year per full-time equivalent of
+        ''' the staff in each role at it, by role ID.
+        ''' </summary>
+        Public Shared Function GetCaseloadToStaffRatioByReportingPeriodRoleClinics(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Decimal?))))
+            Dim year As FiscalYear = CaseloadReportingFiscalYear(CurrentMonthToDate, FiscalYear)
+            Return ClinicIDs.Select(Function(_ID)
+                                        Dim caseload As Decimal = ClinicCaseload(GetClinic(_ID), year)
+                                        Dim byRole = StaffFTEByRole(AppUserAppRoleClinic.GetAppUserAppRoleClinicsByClinic(_ID))
+                                        Return Tuple.Create(_ID, byRole.Select(Function(_R) Tuple.Create(_R.Key, CaseloadRatio(caseload, _R.Value))).ToList())
+                                    End Function).ToList()
+        End Function
     End Class
 
 End Namespace

@@ -7,7 +7,10 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property CalendarDate As Date
-        Public Property OperatingHours As List(Of Object)
+        ''' <summary>The clinic's opening spans on that date, in start-time order.</summary>
+        Public Property OperatingHours As List(Of TimeSlot)
+        ''' <summary>The clinic the hours are kept for.</summary>
+        Public Property ClinicID As Integer
 
     End Class
 

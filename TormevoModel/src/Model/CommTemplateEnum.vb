@@ -6,6 +6,8 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Enum CommTemplateEnum
         BreastPumpReturnAgreement = 36
+        ''' <summary>Tells a family of the nutrition education classes its members were scheduled into.</summary>
+        NutritionEducationClassScheduled = 37
     End Enum
 
 End Namespace

@@ -44,6 +44,20 @@ Namespace Tormevo.Model
         Public Shared Function AddOrUpdateToCommunicationQueueResults(Queue As CommunicationQueue, DocumentXaml As String) As Boolean
             Return DataServicesFactory.GetCommonDataService().AddOrUpdateToCommunicationQueueResults(Queue, DocumentXaml)
         End Function
+
+        ''' <summary>
+        ''' Queues a nutrition education class notice for each attendee (one per family member and
+        ''' class); True once every notice is queued.
+        ''' </summary>
+        Public Shared Function AddOrUpdateNutritionEducationToCommunicationQueue(Attendees As List(Of NutritionEducationClassAttendee)) As Boolean
+            Dim _Queued As Boolean = True
+            For Each _Attendee In Attendees
+                Dim _Queue As New CommunicationQueue With {.FamilyID = _Attendee.FamilyID, .IndividualID = _Attendee.IndividualID,
+                    .ParentID = _Attendee.NutritionEducationClassID, .TemplateEnumID = CommTemplateEnum.NutritionEducationClassScheduled}
+                _Queued = AddOrUpdateToCommunicationQueue(_Queue) > 0 AndAlso _Queued
+            Next
+            Return _Queued
+        End Function
     End Class
 
 End Namespace

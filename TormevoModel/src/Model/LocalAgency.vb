@@ -58,5 +58,29 @@ Namespace Tormevo.Model
                                                    (RegionID = 0 OrElse l.RegionID = RegionID) AndAlso
                                                    (OrganizationTypeID = 0 OrElse l.OrganizationTypeID = OrganizationTypeID)).ToList()
         End Function
+
+        ''' <summary>
+        ''' The local agency's caseload-to-staff figures for the reporting fiscal year: Item1 the
+        ''' caseload allocated to its clinics, Item2 the state agency's ratio and Item3 the local
+        ''' agency's (caseload per full-time equivalent of the staff holding roles at their clinics),
+        ''' Item4 the local agency's ratio per role name.
+        ''' </summary>
+        Public Shared Function GetLocalAgenyCaseloadToStaffRatioByReportingPeriod(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Integer?, Decimal?, Decimal?, List(Of Tuple(Of String, Decimal?)))
+            Dim year As FiscalYear = Clinic.CaseloadReportingFiscalYear(CurrentMonthToDate, FiscalYear)
+            Dim agency As LocalAgency = GetLocalAgency(LocalAgencyID)
+            Dim stateAgencyID As Integer = If(agency Is Nothing, 0, agency.StateAgencyID)
+            Dim stateClinics As List(Of CaseloadClinic) = If(year Is Nothing, New List(Of CaseloadClinic), CaseloadClinic.GetByStateAgencyIDWithPriorYearData(stateAgencyID, year.ID, Nothing))
+            Dim agencyClinicIDs As List(Of Integer) = stateClinics.Where(Function(_C) _C.Clinic IsNot Nothing AndAlso _C.Clinic.LocalAgencyID = LocalAgencyID).Select(Function(_C) _C.ClinicID).ToList()
+            Dim agencyCaseload As Decimal = stateClinics.Where(Function(_C) agencyClinicIDs.Contains(_C.ClinicID)).Sum(Function(_C) _C.CaseloadAmount)
+            Dim agencyStaff = agencyClinicIDs.SelectMany(Function(_ID) AppUserAppRoleClinic.GetAppUserAppRoleClinicsByClinic(_ID)).ToList()
+            Dim stateStaff = stateClinics.Select(Function(_C) _C.ClinicID).Distinct().SelectMany(Function(_ID) AppUserAppRoleClinic.GetAppUserAppRoleClinicsByClinic(_ID)).ToList()
+            Dim roleNames As Dictionary(Of Integer, String) = AppRole.GetAllAppRoles().ToDictionary(Function(_R) _R.ID, Function(_R) _R.Name)
+            Dim byRole = Clinic.StaffFTEByRole(agencyStaff).
+                Select(Function(_R) Tuple.Create(If(roleNames.ContainsKey(_R.Key), roleNames(_R.Key), _R.Key.ToString()), Clinic.CaseloadRatio(agencyCaseload, _R.Value))).ToList()
+            Return Tuple.Create(CType(CInt(agencyCaseload), Integer?),
+                                Clinic.CaseloadRatio(stateClinics.Sum(Function(_C) _C.CaseloadAmount), Clinic.StaffFTEByRole(stateStaff).Values.Sum()),
+                                Clinic.CaseloadRatio(agencyCaseload, Clinic.StaffFTEByRole(agencyStaff).Values.Sum()),
+                                byRole)
+        End Function
     End Class
 End Namespace

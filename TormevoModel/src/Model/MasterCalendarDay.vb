@@ -16,5 +16,11 @@ Namespace Tormevo.Model
         Public Property ScheduledDate As Date
 
         Public Property IsWithinOpenAccessWindow As Boolean
+
+        ''' <summary>The clinic whose calendar day it is.</summary>
+        Public Property ClinicID As Integer
+
+        ''' <summary>The day's master calendar slots (the availability searches fill them).</summary>
+        Public Property MasterCalendarSlots As List(Of MasterCalendarSlot)
     End Class
 End Namespace

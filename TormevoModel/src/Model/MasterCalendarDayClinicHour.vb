@@ -10,5 +10,10 @@ Namespace Tormevo.Model
         Public Shared Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayClinicHoursForSelectedDates(ID, SelectedDates)
         End Function
+
+        ''' <summary>The clinic's hours stored for each of the dates, one entry per date, in the dates' order.</summary>
+        Public Shared Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
+            Return SelectedDates.SelectMany(Function(_D) GetMasterCalendarDayClinicHoursForSelectedDates(ID, _D)).ToList()
+        End Function
     End Class
 End Namespace

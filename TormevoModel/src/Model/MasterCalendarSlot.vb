@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property Appointments As List(Of Appointment)
         ''' <summary>One byte per quarter hour of the slot, from its start: 0 where the interval is free, else blocked.</summary>
         Public Property AvailabilityBits As Byte()
-        Public Property AppointmentTypes As List(Of AppointmentType)
+        Public Property AppointmentTypes As List(Of MasterCalendarSlotAppointmentType)
         Public Property MasterCalendarDay As MasterCalendarDay
         Public Property MasterCalendarDayID As Integer
         Public Property CanHandleHighRisk As Boolean
@@ -60,5 +60,20 @@ Namespace Tormevo.Model
         Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
         End Function
+
+        ''' <summary>The clinic's master calendar slots on each of the dates, one entry per date, in the dates' order.</summary>
+        Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
+            Return SelectedDates.SelectMany(Function(_D) GetMasterCalendarSlotsForSelectedDates(ID, _D)).ToList()
+        End Function
+
+        ''' <summary>Blocks every quarter hour of the slot that lies wholly between the two times of day.</summary>
+        Public Sub MarkTimeSpanAsNotAvailable(FromTime As TimeSpan, ToTime As TimeSpan)
+            MarkTimeSpanAsNotAvailable(Date.MinValue.Add(FromTime), Date.MinValue.Add(ToTime))
+        End Sub
+
+        ''' <summary>Frees every quarter hour of the slot that lies wholly between the two times of day.</summary>
+        Public Sub MarkTimeSpanAsAvailable(FromTime As TimeSpan, ToTime As TimeSpan)
+            MarkTimeSpanAsAvailable(Date.MinValue.Add(FromTime), Date.MinValue.Add(ToTime))
+        End Sub
     End Class
 End Namespace

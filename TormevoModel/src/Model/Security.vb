@@ -25,9 +25,10 @@ Namespace Tormevo.Model.Security
         FeatureDelayedFoodINstrumentSignatures = 975301
     End Enum
 
-    ''' <summary>Checked by FarmersMarketDelayedSignatureList.</summary>
+    ''' <summary>Checked by FarmersMarketDelayedSignatureList and OpenVendorTrainingSchedule (vendor users adding themselves to training).</summary>
     Public Enum SystemFunction
         DashBoard_FarmersMarketDelayedSignatureList = 975401
+        DoorwayVendorUserPlus = 975402
     End Enum
 
     ''' <summary>

@@ -62,5 +62,18 @@ Namespace Tormevo.Model
         Public Shared Function GetFutureOpenVendorTrainingEvents(Optional VendorIDs As IEnumerable(Of Integer) = Nothing) As List(Of StaffEvent)
             Return DataServicesFactory.GetAppointmentDataService().GetFutureOpenVendorTrainingEvents(If(VendorIDs Is Nothing, New List(Of Integer), VendorIDs.ToList()))
         End Function
+
+        ''' <summary>
+        ''' The vendor training events from today on that still have seats left, which vendors
+        ''' signing up for authorization training can join (the screen keeps the user's agency's).
+        ''' </summary>
+        Public Shared Function GetFutureOpenVendorAuthorizationTrainingEvents() As List(Of StaffEvent)
+            Return GetFutureOpenVendorTrainingEvents()
+        End Function
+
+        ''' <summary>The vendor training events from today on that the vendor is registered for, in date order.</summary>
+        Public Shared Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay)
+            Return DataServicesFactory.GetAppointmentDataService().GetFutureVendorTrainingEventsByVendorID(VendorID)
+        End Function
     End Class
 End Namespace

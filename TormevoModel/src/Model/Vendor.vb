@@ -143,5 +143,15 @@ Namespace Tormevo.Model
         Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
             Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
         End Function
+
+        ''' <summary>
+        ''' The vendor's current authorization's step for that system-defined step; a finished step
+        ''' only when IncludeFinished. Nothing when the vendor has no current authorization or no such step.
+        ''' </summary>
+        Public Shared Function GetCurrentSystemDefinedAuthorizationStep(Vendor As Vendor, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, IncludeFinished As Boolean) As VendorAuthorizationStep
+            If Vendor Is Nothing OrElse Vendor.CurrentVendorAuthorization Is Nothing Then Return Nothing
+            Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.CurrentVendorAuthorization.ID).
+                FirstOrDefault(Function(_S) _S.SystemDefinedVendorAuthorizationStepID = SystemStep AndAlso (IncludeFinished OrElse Not _S.IsFinished))
+        End Function
     End Class
 End Namespace

@@ -298,6 +298,34 @@ Namespace Tormevo.ProxyService
             Return Service.GetAvailableWICStaffForStaffEvent(Criteria)
         End Function
 
+        Public Function SearchAppointmentsForAvailability(Criteria As Model.AppointmentAvailabilitySearchCriteria) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.SearchAppointmentsForAvailability
+            Return Service.SearchAppointmentsForAvailability(Criteria)
+        End Function
+
+        Public Function SearchNutritionEducationClassAvailability(Criteria As Model.NutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass) Implements Model.IAppointmentDataService.SearchNutritionEducationClassAvailability
+            Return Service.SearchNutritionEducationClassAvailability(Criteria)
+        End Function
+
+        Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.ClinicHoursOfOperation) Implements Model.IAppointmentDataService.GetClinicHoursOfOperation
+            Return Service.GetClinicHoursOfOperation(ClinicID, StartDate, EndDate)
+        End Function
+
+        Public Function AddOrUpdateStaffEvent(StaffEvent As Model.StaffEvent) As Integer Implements Model.IAppointmentDataService.AddOrUpdateStaffEvent
+            Return Service.AddOrUpdateStaffEvent(StaffEvent)
+        End Function
+
+        Public Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of Model.MasterCalendarSlot) Implements Model.IAppointmentDataService.GetMasterCalendarSlots
+            Return Service.GetMasterCalendarSlots(MasterCalendarSlotIDs)
+        End Function
+
+        Public Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As Model.MasterCalendarSlot) As Integer Implements Model.IAppointmentDataService.AddOrUpdateMasterCalendarSlot
+            Return Service.AddOrUpdateMasterCalendarSlot(MasterCalendarSlot)
+        End Function
+
+        Public Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of Model.VendorTrainingEventDisplay) Implements Model.IAppointmentDataService.GetFutureVendorTrainingEventsByVendorID
+            Return Service.GetFutureVendorTrainingEventsByVendorID(VendorID)
+        End Function
+
     End Class
 
 End Namespace

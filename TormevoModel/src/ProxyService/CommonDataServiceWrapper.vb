@@ -436,6 +436,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function SaveOutreachCampaign(Campaign As Model.OutreachCampaign) As Integer Implements Model.ICommonDataService.SaveOutreachCampaign
+            Return Service.SaveOutreachCampaign(Campaign)
+        End Function
+
     End Class
 
 End Namespace

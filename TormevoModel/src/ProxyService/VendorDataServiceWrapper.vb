@@ -490,6 +490,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorViolation(VendorViolation)
         End Function
 
+        Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of Model.VendorTrainingComplianceSearchResult) Implements Model.IVendorDataService.VendorTrainingComplianceSearch
+            Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
+        End Function
+
     End Class
 
 End Namespace
