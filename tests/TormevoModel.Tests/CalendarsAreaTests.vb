@@ -34,6 +34,32 @@ Public Class CalendarsAreaTests
         Assert.Equal({"Quillfeather"}, m_Client.AvailableStaffLastNames(702, "Quill"))
     End Sub
 
+    <Fact>
+    Public Sub AvailabilitySearchFindsTheDaysWithAFreeSlotOfTheSearchedAppointmentType()
+        Dim offsets = m_Client.AvailableDayOffsets(710, 5)
+
+        Assert.Equal({3}, offsets)
+    End Sub
+
+    <Fact>
+    Public Sub SavedStaffTrainingEventIsFoundByTheTrainingCalendar()
+        Assert.Equal({"CPR refresher"}, m_Client.SaveAndFindStaffTraining(711, 4, "CPR refresher"))
+    End Sub
+
+    <Fact>
+    Public Sub VendorTrainingScheduleListsOnlyTheVendorsFutureRegisteredEvents()
+        Assert.Equal({"Upcoming vendor training"}, m_Client.VendorScheduleTitles(4101))
+    End Sub
+
+    <Fact>
+    Public Sub TrainingComplianceCountsDaysToTheAnnualTrainingAndDaysMandatoryTrainingIsOwed()
+        Dim compliance = m_Client.Compliance(7301)
+
+        Assert.False(compliance.Item1)
+        Assert.Equal(CType((Date.Today.AddDays(-100).AddYears(1) - Date.Today).Days, Integer?), compliance.Item2)
+        Assert.Equal(CType(20, Integer?), compliance.Item3)
+    End Sub
+
 End Class
 
 ''' <summary>The calendar and training calls of the tests, made in the client's domain.</summary>
@@ -96,4 +122,62 @@ Public Class CalendarsClient
         Return AppointmentModule.GetAvailableWICStaffForStaffEvent(criteria).Select(Function(r) r.WICStaff.LastName).ToArray()
     End Function
 
+    ''' <summary>
+    ''' Saves slots at the clinic: a free one of the type in 3 days, a fully booked one of it in 4, a free
+    ''' one of another type in 5; returns the days (as offsets from today) an availability search for the type finds.
+    ''' </summary>
+    Public Function AvailableDayOffsets(ClinicID As Integer, AppointmentTypeID As Integer) As Integer()
+        Dim save = Sub(Offset As Integer, TypeID As Integer, Bits As Byte())
+                       AppointmentModule.AddOrUpdateMasterCalendarSlot(
+                           New MasterCalendarSlot With {.StartTime = TimeSpan.FromHours(9), .EndTime = TimeSpan.FromHours(9.5), .AvailabilityBits = Bits,
+                                                        .AppointmentTypes = New List(Of MasterCalendarSlotAppointmentType) From {New MasterCalendarSlotAppointmentType With {.AppointmentTypeID = TypeID}}},
+                           New MasterCalendarDay With {.ClinicID = ClinicID, .ScheduledDate = Date.Today.AddDays(Offset)})
+                   End Sub
+        save(3, AppointmentTypeID, New Byte() {1, 0})
+        save(4, AppointmentTypeID, New Byte() {1, 1})
+        save(5, AppointmentTypeID + 1, New Byte() {0, 0})
+        Dim criteria As New AppointmentAvailabilitySearchCriteria With {.ClinicID = ClinicID, .StartDate = Date.Today, .EndDate = Date.Today.AddDays(10),
+            .AppointmentTypeSearchFilters = New List(Of AppointmentTypeSearchFilter) From {New AppointmentTypeSearchFilter With {.AppointmentTypeID = AppointmentTypeID}}}
+        Return AppointmentModule.SearchAppointmentsForAvailability(criteria).Select(Function(d) (d.ScheduledDate.Date - Date.Today).Days).ToArray()
+    End Function
+
+    ''' <summary>Saves a staff training event at the clinic; returns the titles the staff training calendar finds there this week.</summary>
+    Public Function SaveAndFindStaffTraining(ClinicID As Integer, StaffTrainingTypeID As Integer, Title As String) As String()
+        AppointmentModule.AddOrUpdateStaffEvent(New StaffEvent With {.Title = Title, .ClinicID = ClinicID, .StaffTrainingTypeID = StaffTrainingTypeID,
+            .ScheduledDate = Date.Today.AddDays(2), .ScheduledStartTime = TimeSpan.FromHours(8), .ScheduledEndTime = TimeSpan.FromHours(9)})
+        Dim criteria As New ScheduledStaffTrainingEventSearchCriteria With {.ClinicIDs = New List(Of Integer) From {ClinicID}, .StartDate = Date.Today, .EndDate = Date.Today.AddDays(7)}
+        Return AppointmentModule.StaffTrainingAppointmentSearch(criteria).Select(Function(e) e.Title).ToArray()
+    End Function
+
+    ''' <summary>Registers the vendor for a future and a past training and another vendor for a third; returns the vendor's schedule titles.</summary>
+    Public Function VendorScheduleTitles(VendorID As Integer) As String()
+        Dim saveEvent = Function(Title As String, Offset As Integer) AppointmentModule.AddOrUpdateStaffEvent(New StaffEvent With {.Title = Title, .ctTrainingEventTypeID = 1,
+            .ScheduledDate = Date.Today.AddDays(Offset), .ScheduledStartTime = TimeSpan.FromHours(10), .ScheduledEndTime = TimeSpan.FromHours(12)})
+        Dim register = Sub(Vendor As Integer, EventID As Integer) VendorTrainingEventHistory.AddOrUpdateVendorTrainingEventHistory(
+            New VendorTrainingEventHistory With {.VendorID = Vendor, .StaffEventID = EventID, .Registered = True})
+        register(VendorID, saveEvent("Upcoming vendor training", 6))
+        register(VendorID, saveEvent("Past vendor training", -6))
+        register(VendorID + 1, saveEvent("Other vendor's training", 8))
+        Return StaffEvent.GetFutureVendorTrainingEventsByVendorID(VendorID).Select(Function(e) e.Title).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Saves a vendor of the local agency that attended a training 100 days ago and has owed mandatory
+    ''' training for 20 days; returns its row of the agency's compliance search (never attended, annual days due, mandatory days owed).
+    ''' </summary>
+    Public Function Compliance(LocalAgencyID As Integer) As Tuple(Of Boolean, Integer?, Integer?)
+        Dim vendorID = DataServicesFactory.GetVendorDataservice().SaveVendor(New Vendor With {.Name = "Corner Grocer", .LocalAgencyID = LocalAgencyID}, Nothing)
+        Dim pastEventID = AppointmentModule.AddOrUpdateStaffEvent(New StaffEvent With {.Title = "Annual training", .ctTrainingEventTypeID = 1,
+            .ScheduledDate = Date.Today.AddDays(-100), .ScheduledStartTime = TimeSpan.FromHours(10), .ScheduledEndTime = TimeSpan.FromHours(12)})
+        VendorTrainingEventHistory.AddOrUpdateVendorTrainingEventHistory(New VendorTrainingEventHistory With {.VendorID = vendorID, .StaffEventID = pastEventID, .Registered = True, .Attended = True})
+        Dim violation As New Violation With {.ShortDescription = "Training owed", .Description = "Training owed", .IsActive = True,
+            .ViolationPenalties = New List(Of ViolationPenalty) From {New ViolationPenalty With {.Occurrence = 1, .MandatoryTraining = True}}}
+        violation.Save()
+        Dim owed As New VendorViolation With {.VendorID = vendorID, .ViolationID = violation.ID, .IsAssessed = True, .[Date] = Date.Today.AddDays(-20)}
+        owed.Save()
+        Dim row = VendorTrainingComplianceSearchResult.VendorTrainingComplianceSearch(New List(Of Integer) From {LocalAgencyID}).Single(Function(r) r.VendorID = vendorID)
+        Return Tuple.Create(row.HasNeverAttended, row.AnnualDaysDue, row.MandatoryDaysDue)
+    End Function
+
 End Class
+
