@@ -96,7 +96,10 @@ Public Class AppointmentService
     End Function
 
     Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
-        Throw Lacks("MasterCalendarSlot data behind GetMasterCalendarSlotsForSelectedDates")
+        Return New List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) From {
+            Tuple.Create(SelectedDates.Date, Table(Of MasterCalendarSlot).Where(Function(s) s.MasterCalendarDay IsNot Nothing AndAlso s.MasterCalendarDay.ClinicID = ID AndAlso
+                                                                                      s.MasterCalendarDay.ScheduledDate.Date = SelectedDates.Date).
+                                                                        OrderBy(Function(s) s.StartTime).ToList())}
     End Function
 
     Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact

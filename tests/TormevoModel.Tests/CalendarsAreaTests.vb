@@ -60,6 +60,11 @@ Public Class CalendarsAreaTests
         Assert.Equal(CType(20, Integer?), compliance.Item3)
     End Sub
 
+    <Fact>
+    Public Sub MasterCalendarSlotsForSelectedDatesHoldEachDatesSavedSlotsOfTheClinic()
+        Assert.Equal({"1:09:00:00", "2:", "3:10:00:00"}, m_Client.SlotStartsOnDates(712))
+    End Sub
+
 End Class
 
 ''' <summary>The calendar and training calls of the tests, made in the client's domain.</summary>
@@ -179,5 +184,19 @@ Public Class CalendarsClient
         Return Tuple.Create(row.HasNeverAttended, row.AnnualDaysDue, row.MandatoryDaysDue)
     End Function
 
+    ''' <summary>Saves slots on days 1 and 3 at the clinic and one on day 2 elsewhere; returns "offset:starts" for days 1 to 3.</summary>
+    Public Function SlotStartsOnDates(ClinicID As Integer) As String()
+        Dim save = Sub(Clinic As Integer, Offset As Integer, Hour As Integer) AppointmentModule.AddOrUpdateMasterCalendarSlot(
+            New MasterCalendarSlot With {.StartTime = TimeSpan.FromHours(Hour), .EndTime = TimeSpan.FromHours(Hour + 1)},
+            New MasterCalendarDay With {.ClinicID = Clinic, .ScheduledDate = Date.Today.AddDays(Offset)})
+        save(ClinicID, 1, 9)
+        save(ClinicID + 1, 2, 9)
+        save(ClinicID, 3, 10)
+        Dim dates As New List(Of Date) From {Date.Today.AddDays(1), Date.Today.AddDays(2), Date.Today.AddDays(3)}
+        Return MasterCalendarSlot.GetMasterCalendarSlotsForSelectedDates(ClinicID, dates).
+            Select(Function(d) (d.Item1 - Date.Today).Days & ":" & String.Join(",", d.Item2.Select(Function(x) x.StartTime.ToString()))).ToArray()
+    End Function
+
 End Class
+
 
