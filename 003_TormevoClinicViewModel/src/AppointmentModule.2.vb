@@ -138,4 +138,40 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.GetAllStateHolidays(StateAgencyID)
     End Function
 
+    Public Function GetDefaultAppointmentData(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.MasterCalendarDay)
+        Return Model.AppointmentModule.GetDefaultAppointmentData(Criteria)
+    End Function
+
+    Public Function StaffEventSearchWithAppointments(Criteria As Model.AppointmentSearchCriteriaBase) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.StaffEventSearchWithAppointments(Criteria)
+    End Function
+
+    Public Function StaffEventSearchByLocation(Criteria As Model.ScheduledStaffEventSearchCriteria) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.StaffEventSearchByLocation(Criteria)
+    End Function
+
+    Public Function VendorTrainingAppointmentSearch(Criteria As Model.ScheduledVendorTrainingEventSearchCriteria) As List(Of Model.StaffEvent)
+        Return Model.AppointmentModule.VendorTrainingAppointmentSearch(Criteria)
+    End Function
+
+    Public Function GetAvailableWICStaffForStaffEvent(Criteria As Model.StaffEventWICStaffSearchCriteria) As List(Of Model.StaffEventWICStaffSearchResult)
+        Return Model.AppointmentModule.GetAvailableWICStaffForStaffEvent(Criteria)
+    End Function
+
+    Public Function GetClinicDefaultHoursOfOperation(ClinicID As Integer) As List(Of Model.ClinicDefaultHoursOfOperation)
+        Return Model.AppointmentModule.GetClinicDefaultHoursOfOperation(ClinicID)
+    End Function
+
+    Public Function SearchAppointmentsForAvailability(Criteria As Model.AppointmentAvailabilitySearchCriteria) As List(Of Model.MasterCalendarDay)
+        Return Model.AppointmentModule.SearchAppointmentsForAvailability(Criteria)
+    End Function
+
+    Public Function SearchNutritionEducationClassAvailability(Criteria As Model.NutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass)
+        Return Model.AppointmentModule.SearchNutritionEducationClassAvailability(Criteria)
+    End Function
+
+    Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.ClinicHoursOfOperation)
+        Return Model.AppointmentModule.GetClinicHoursOfOperation(ClinicID, StartDate, EndDate)
+    End Function
+
 End Module

@@ -113,7 +113,7 @@ Public Class OpenVendorTrainingSchedule
 
   Public ReadOnly Property OpenTrainingCommand As ICommand
     Get
-      Return New RelayCommand(AddressOf Me.OnOpenTraining, Function() SecurityManager.HasAccess(SystemFunction.DoorwayVendorUserPlus, True))
+      Return New RelayCommand(AddressOf Me.OnOpenTraining, Function() SecurityManager.HasAccess(Security.SystemFunction.DoorwayVendorUserPlus, True))
     End Get
   End Property
 
@@ -124,7 +124,7 @@ Public Class OpenVendorTrainingSchedule
   End Property
 
   Private Function CanAddVendorToTraining(param As Object) As Boolean
-    Return SecurityManager.HasAccess(SystemFunction.DoorwayVendorUserPlus, True)
+    Return SecurityManager.HasAccess(Security.SystemFunction.DoorwayVendorUserPlus, True)
   End Function
 
   Public ReadOnly Property BPCancelCommand As ICommand
@@ -138,9 +138,9 @@ Public Class OpenVendorTrainingSchedule
   ''' representative at most once, even when several of its associations match. Representatives with
   ''' no association list are skipped. The list is empty when none match.
   ''' </summary>
-  Public Function GetStaffVendorRepsByVendor(_StaffEvent As StaffEvent, VendorID As Integer) As List(Of VendorRepresentative)
-    Dim VendorRepList As List(Of VendorRepresentative) = New List(Of VendorRepresentative)
-    For Each _VsModel As VendorRepresentative In _StaffEvent.VendorRepresentatives
+  Public Function GetStaffVendorRepsByVendor(_StaffEvent As StaffEvent, VendorID As Integer) As List(Of Model.VendorRepresentative)
+    Dim VendorRepList As List(Of Model.VendorRepresentative) = New List(Of Model.VendorRepresentative)
+    For Each _VsModel As Model.VendorRepresentative In _StaffEvent.VendorRepresentatives
 
       If _VsModel.VendorToVendorRepresentatives IsNot Nothing Then
 

@@ -96,7 +96,10 @@ Public Class AppointmentService
     End Function
 
     Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
-        Throw Lacks("MasterCalendarSlot data behind GetMasterCalendarSlotsForSelectedDates")
+        Return New List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) From {
+            Tuple.Create(SelectedDates.Date, Table(Of MasterCalendarSlot).Where(Function(s) s.MasterCalendarDay IsNot Nothing AndAlso s.MasterCalendarDay.ClinicID = ID AndAlso
+                                                                                      s.MasterCalendarDay.ScheduledDate.Date = SelectedDates.Date).
+                                                                        OrderBy(Function(s) s.StartTime).ToList())}
     End Function
 
     Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
@@ -330,9 +333,9 @@ Public Class AppointmentService
     Public Function GetHolidaysByLocationID(LocationID As Integer, Context As LocationContext) As List(Of Holiday) Implements IAppointmentDataService.GetHolidaysByLocationID
         Select Case Context
             Case LocationContext.Clinic, LocationContext.ClinicLevelContext
-                Return Holidays.Where(Function(h) h.ClinicID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+                Return Holidays.Where(Function(h) h.ClinicID.GetValueOrDefault() = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
             Case LocationContext.Local, LocationContext.LocalAgency, LocationContext.LocalAgencyLevelContext
-                Return Holidays.Where(Function(h) h.LocalAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+                Return Holidays.Where(Function(h) h.LocalAgencyID.GetValueOrDefault() = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
             Case Else
                 Return Holidays.Where(Function(h) h.StateAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
         End Select
@@ -340,6 +343,111 @@ Public Class AppointmentService
 
     Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport) Implements IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
+    End Function
+
+    Public Function StaffEventSearchByLocation(Criteria As ScheduledStaffEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.StaffEventSearchByLocation
+        Return Table(Of StaffEvent).Where(Function(s) s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date AndAlso
+                                              If(Criteria.ClinicID > 0, Nullable.Equals(s.ClinicID, Criteria.ClinicID),
+                                                 If(Criteria.LocalAgencyID.HasValue, Nullable.Equals(s.LocalAgencyID, Criteria.LocalAgencyID),
+                                                    Not Criteria.StateAgencyID.HasValue OrElse Nullable.Equals(s.StateAgencyID, Criteria.StateAgencyID))) AndAlso
+                                              (String.IsNullOrEmpty(Criteria.Title) OrElse
+                                               If(Criteria.IsTitleExact, String.Equals(s.Title, Criteria.Title, StringComparison.OrdinalIgnoreCase),
+                                                  s.Title IsNot Nothing AndAlso s.Title.IndexOf(Criteria.Title, StringComparison.OrdinalIgnoreCase) >= 0)))
+    End Function
+
+    Public Function VendorTrainingAppointmentSearch(Criteria As ScheduledVendorTrainingEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.VendorTrainingAppointmentSearch
+        Dim events = Table(Of StaffEvent).Where(Function(s) s.ctTrainingEventTypeID.HasValue AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso
+                                                    (Criteria.EndDate = Date.MinValue OrElse s.ScheduledDate.Date <= Criteria.EndDate.Date) AndAlso
+                                                    (Criteria.ClinicID = 0 OrElse Nullable.Equals(s.ClinicID, Criteria.ClinicID)) AndAlso
+                                                    (Not Criteria.LocalAgencyID.HasValue OrElse Nullable.Equals(s.LocalAgencyID, Criteria.LocalAgencyID)) AndAlso
+                                                    (Not Criteria.StateAgencyID.HasValue OrElse Nullable.Equals(s.StateAgencyID, Criteria.StateAgencyID)) AndAlso
+                                                    (Not Criteria.TrainingTypeID.HasValue OrElse Nullable.Equals(s.ctTrainingEventTypeID, Criteria.TrainingTypeID)))
+        events.ForEach(Sub(s) s.VendorTrainingEventHistories = GetVendorTrainingEventHistoryForEvent(s.ID))
+        Return events.Where(Function(s) Not Criteria.VendorID.HasValue OrElse s.VendorTrainingEventHistories.Any(Function(h) h.VendorID = Criteria.VendorID.Value)).ToList()
+    End Function
+
+    Public Function StaffTrainingAppointmentSearch(Criteria As ScheduledStaffTrainingEventSearchCriteria) As List(Of StaffEvent) Implements IAppointmentDataService.StaffTrainingAppointmentSearch
+        Return Table(Of StaffEvent).Where(Function(s) s.StaffTrainingTypeID > 0 AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date AndAlso
+                                              (Criteria.ClinicIDs Is Nothing OrElse Criteria.ClinicIDs.Count = 0 OrElse (s.ClinicID.HasValue AndAlso Criteria.ClinicIDs.Contains(s.ClinicID.Value))) AndAlso
+                                              (Not Criteria.StaffTrainingTypeID.HasValue OrElse s.StaffTrainingTypeID = Criteria.StaffTrainingTypeID.Value))
+    End Function
+
+    Public Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of StaffEvent) Implements IAppointmentDataService.GetFutureOpenVendorTrainingEvents
+        Dim events = Table(Of StaffEvent).Where(Function(s) s.ctTrainingEventTypeID.HasValue AndAlso s.ScheduledDate.Date >= Date.Today AndAlso
+                                                    GetVendorTrainingEventHistoryForEvent(s.ID).Where(Function(h) h.Registered).Count() < s.Capacity + s.OverbookingCapacity)
+        events.ForEach(Sub(s) s.VendorTrainingEventHistories = GetVendorTrainingEventHistoryForEvent(s.ID).Where(Function(h) VendorIDs Is Nothing OrElse VendorIDs.Count = 0 OrElse VendorIDs.Contains(h.VendorID)).ToList())
+        Return events
+    End Function
+
+    Public Function SaveVendorTrainingEventHistory(History As VendorTrainingEventHistory) As Integer Implements IAppointmentDataService.SaveVendorTrainingEventHistory
+        Return Table(Of VendorTrainingEventHistory).Save(History)
+    End Function
+
+    Public Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult) Implements IAppointmentDataService.GetAvailableWICStaffForStaffEvent
+        Dim matches = Function(value As String, wanted As String, exact As Boolean) String.IsNullOrEmpty(wanted) OrElse
+            If(exact, String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase), If(value, "").StartsWith(wanted, StringComparison.OrdinalIgnoreCase))
+        Return Table(Of WICStaff).Where(Function(s) s.IsActive AndAlso matches(s.FirstName, Criteria.StaffFirstName, Criteria.IsFirstNameExact) AndAlso
+                                            matches(s.LastName, Criteria.StaffLastName, Criteria.IsLastNameExact) AndAlso
+                                            (If(Criteria.LocationContext = LocationContext.Clinic, s.Clinic IsNot Nothing AndAlso If(Criteria.ClinicIDs, New List(Of Integer)).Contains(s.Clinic.ID),
+                                                If(Criteria.LocationContext = LocationContext.LocalAgency, s.Clinic IsNot Nothing AndAlso If(Criteria.LocalAgencyIDs, New List(Of Integer)).Contains(s.Clinic.LocalAgencyID), True)))).
+            Select(Function(s) New StaffEventWICStaffSearchResult With {.WICStaff = s}).ToList()
+    End Function
+
+    Public Function SearchAppointmentsForAvailability(Criteria As AppointmentAvailabilitySearchCriteria) As List(Of MasterCalendarDay) Implements IAppointmentDataService.SearchAppointmentsForAvailability
+        Dim typeIDs = If(Criteria.AppointmentTypeSearchFilters, New List(Of AppointmentTypeSearchFilter)).Select(Function(f) f.AppointmentTypeID).ToList()
+        Dim slots = Table(Of MasterCalendarSlot).Where(Function(s) s.MasterCalendarDay IsNot Nothing AndAlso s.MasterCalendarDay.ClinicID = Criteria.ClinicID AndAlso
+            (Not Criteria.StartDate.HasValue OrElse s.MasterCalendarDay.ScheduledDate.Date >= Criteria.StartDate.Value.Date) AndAlso
+            (Not Criteria.EndDate.HasValue OrElse s.MasterCalendarDay.ScheduledDate.Date <= Criteria.EndDate.Value.Date) AndAlso
+            (Criteria.SelectedDays Is Nothing OrElse Criteria.SelectedDays.Count = 0 OrElse Criteria.SelectedDays.Contains(CInt(s.MasterCalendarDay.ScheduledDate.DayOfWeek))) AndAlso
+            (Criteria.IncludeOverbookingSlots OrElse Not s.IsOverbooking) AndAlso
+            (Criteria.WICStaffID = 0 OrElse Nullable.Equals(s.WICStaffID, Criteria.WICStaffID)) AndAlso
+            (Criteria.GenericStaffID = 0 OrElse Nullable.Equals(s.GenericStaffRoleID, Criteria.GenericStaffID)) AndAlso
+            (Criteria.LanguageSpokenID = 0 OrElse (s.Languages IsNot Nothing AndAlso s.Languages.Any(Function(l) l.lkLanguageSpokenID = Criteria.LanguageSpokenID))) AndAlso
+            (typeIDs.Count = 0 OrElse (s.AppointmentTypes IsNot Nothing AndAlso s.AppointmentTypes.Any(Function(t) typeIDs.Contains(t.AppointmentTypeID)))) AndAlso
+            (s.AvailabilityBits Is Nothing OrElse s.AvailabilityBits.Any(Function(b) b = 0)))
+        Return slots.GroupBy(Function(s) s.MasterCalendarDay.ScheduledDate.Date).OrderBy(Function(g) g.Key).
+            Select(Function(g) New MasterCalendarDay With {.ClinicID = Criteria.ClinicID, .ScheduledDate = g.Key, .MasterCalendarSlots = g.ToList(),
+                                                          .Appointments = g.SelectMany(Function(s) If(s.Appointments, New List(Of Appointment))).ToList()}).ToList()
+    End Function
+
+    Public Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass) Implements IAppointmentDataService.SearchNutritionEducationClassAvailability
+        ' Class modes: 1 opened, 2 partially conducted, 3 complete, 4 cancelled; attendee status 6 is postponed/cancelled.
+        Return Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = Criteria.ClinicID AndAlso c.IsActive AndAlso
+            c.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse c.ScheduledDate.Date <= Criteria.EndDate.Date) AndAlso
+            c.ctNutritionEducationClassModeID <> 4 AndAlso Not (Criteria.NotFetchClosedClass AndAlso c.ctNutritionEducationClassModeID = 3) AndAlso
+            (Criteria.SelectedDays Is Nothing OrElse Criteria.SelectedDays.Count = 0 OrElse Criteria.SelectedDays.Contains(CInt(c.ScheduledDate.DayOfWeek))) AndAlso
+            (Criteria.EducationTopicIDs Is Nothing OrElse Criteria.EducationTopicIDs.Count = 0 OrElse Criteria.EducationTopicIDs.Contains(c.TopicID)) AndAlso
+            (Not Criteria.WICStaffID.HasValue OrElse Criteria.WICStaffID.Value = 0 OrElse Nullable.Equals(c.WICStaffID, Criteria.WICStaffID)) AndAlso
+            If(c.NutritionEducationClassAttendees, New List(Of NutritionEducationClassAttendee)).Where(Function(a) a.ctNutritionEducationStatusID <> 6).Count() <
+                If(Criteria.IncludeOverbookingSlots, Math.Max(c.MaximumCapacity, c.Capacity), c.Capacity)).
+            OrderBy(Function(c) c.ScheduledDate).ThenBy(Function(c) c.ScheduledStartTime).ToList()
+    End Function
+
+    Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of ClinicHoursOfOperation) Implements IAppointmentDataService.GetClinicHoursOfOperation
+        Return Table(Of ClinicHoursOfOperation).Where(Function(h) h.ClinicID = ClinicID AndAlso h.CalendarDate.Date >= StartDate.Date AndAlso h.CalendarDate.Date <= EndDate.Date)
+    End Function
+
+    Public Function AddOrUpdateStaffEvent(StaffEvent As StaffEvent) As Integer Implements IAppointmentDataService.AddOrUpdateStaffEvent
+        Return Table(Of StaffEvent).Save(StaffEvent)
+    End Function
+
+    Public Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of MasterCalendarSlot) Implements IAppointmentDataService.GetMasterCalendarSlots
+        Return Table(Of MasterCalendarSlot).Where(Function(s) MasterCalendarSlotIDs.Contains(s.ID))
+    End Function
+
+    Public Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As MasterCalendarSlot) As Integer Implements IAppointmentDataService.AddOrUpdateMasterCalendarSlot
+        Return Table(Of MasterCalendarSlot).Save(MasterCalendarSlot)
+    End Function
+
+    Public Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay) Implements IAppointmentDataService.GetFutureVendorTrainingEventsByVendorID
+        Dim histories = Table(Of VendorTrainingEventHistory).Where(Function(h) h.VendorID = VendorID AndAlso h.Registered)
+        Return (From h In histories
+                Let e = Table(Of StaffEvent).Find(h.StaffEventID)
+                Where e IsNot Nothing AndAlso e.ScheduledDate.Date >= Date.Today
+                Order By e.ScheduledDate, e.ScheduledStartTime
+                Select New VendorTrainingEventDisplay With {.ID = e.ID, .Title = e.Title, .Description = e.Description, .LocationText = e.LocationText,
+                                                           .ScheduledDate = e.ScheduledDate, .ScheduledStartTime = e.ScheduledStartTime,
+                                                           .ScheduledEndTime = e.ScheduledEndTime, .Attended = h.Attended}).ToList()
     End Function
 
 End Class

@@ -238,6 +238,58 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
 
+        ''' <summary>The staff events in the range at the criteria's clinic (or local / state agency), matching its title when one is given.</summary>
+        <OperationContract()>
+        Function StaffEventSearchByLocation(Criteria As ScheduledStaffEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The vendor training events from the start date (to the end date when given), with their registrations; with a VendorID only those the vendor is registered for.</summary>
+        <OperationContract()>
+        Function VendorTrainingAppointmentSearch(Criteria As ScheduledVendorTrainingEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The staff training events in the range at the criteria's clinics, of its training type when given.</summary>
+        <OperationContract()>
+        Function StaffTrainingAppointmentSearch(Criteria As ScheduledStaffTrainingEventSearchCriteria) As List(Of StaffEvent)
+
+        ''' <summary>The vendor training events from today on with seats left; given vendors, only their registrations are carried.</summary>
+        <OperationContract()>
+        Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of StaffEvent)
+
+        ''' <summary>Saves a vendor's training event registration; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorTrainingEventHistory(History As VendorTrainingEventHistory) As Integer
+
+        ''' <summary>The active WIC staff at the criteria's clinics / local agencies (or all at state level) whose names match.</summary>
+        <OperationContract()>
+        Function GetAvailableWICStaffForStaffEvent(Criteria As StaffEventWICStaffSearchCriteria) As List(Of StaffEventWICStaffSearchResult)
+
+        ''' <summary>The days with master calendar slots open for the availability criteria, each with those slots.</summary>
+        <OperationContract()>
+        Function SearchAppointmentsForAvailability(Criteria As AppointmentAvailabilitySearchCriteria) As List(Of MasterCalendarDay)
+
+        ''' <summary>The open nutrition education classes with a seat left that the criteria ask for.</summary>
+        <OperationContract()>
+        Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass)
+
+        ''' <summary>The clinic's hours kept for dates in the range.</summary>
+        <OperationContract()>
+        Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of ClinicHoursOfOperation)
+
+        ''' <summary>Saves the staff event; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateStaffEvent(StaffEvent As StaffEvent) As Integer
+
+        ''' <summary>The master calendar slots of those IDs.</summary>
+        <OperationContract()>
+        Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of MasterCalendarSlot)
+
+        ''' <summary>Saves the master calendar slot; returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As MasterCalendarSlot) As Integer
+
+        ''' <summary>The vendor training events from today on that the vendor is registered for, in date order.</summary>
+        <OperationContract()>
+        Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay)
+
     End Interface
 
 End Namespace

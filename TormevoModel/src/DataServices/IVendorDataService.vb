@@ -414,6 +414,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>The vendors registered for the training event with violations whose mandatory training no event has completed.</summary>
+        <OperationContract()>
+        Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of MandatoryTrainingVendor)
+
+        ''' <summary>The vendor violation of that ID.</summary>
+        <OperationContract()>
+        Function GetVendorViolation(ID As Integer) As VendorViolation
+
+        ''' <summary>Saves the vendor violation; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorViolation(VendorViolation As VendorViolation) As Integer
+
+        ''' <summary>Every vendor's (or the local agencies' vendors') training compliance.</summary>
+        <OperationContract()>
+        Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
+
     End Interface
 
 End Namespace

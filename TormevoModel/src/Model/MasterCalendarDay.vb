@@ -11,10 +11,16 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetAppointmentDataService().CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
         End Function
 
-        Public Property Appointments As List(Of Object)
+        Public Property Appointments As List(Of Appointment)
 
         Public Property ScheduledDate As Date
 
         Public Property IsWithinOpenAccessWindow As Boolean
+
+        ''' <summary>The clinic whose calendar day it is.</summary>
+        Public Property ClinicID As Integer
+
+        ''' <summary>The day's master calendar slots (the availability searches fill them).</summary>
+        Public Property MasterCalendarSlots As List(Of MasterCalendarSlot)
     End Class
 End Namespace

@@ -274,6 +274,58 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
 
+        Public Function StaffEventSearchByLocation(Criteria As Model.ScheduledStaffEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.StaffEventSearchByLocation
+            Return Service.StaffEventSearchByLocation(Criteria)
+        End Function
+
+        Public Function VendorTrainingAppointmentSearch(Criteria As Model.ScheduledVendorTrainingEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.VendorTrainingAppointmentSearch
+            Return Service.VendorTrainingAppointmentSearch(Criteria)
+        End Function
+
+        Public Function StaffTrainingAppointmentSearch(Criteria As Model.ScheduledStaffTrainingEventSearchCriteria) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.StaffTrainingAppointmentSearch
+            Return Service.StaffTrainingAppointmentSearch(Criteria)
+        End Function
+
+        Public Function GetFutureOpenVendorTrainingEvents(VendorIDs As List(Of Integer)) As List(Of Model.StaffEvent) Implements Model.IAppointmentDataService.GetFutureOpenVendorTrainingEvents
+            Return Service.GetFutureOpenVendorTrainingEvents(VendorIDs)
+        End Function
+
+        Public Function SaveVendorTrainingEventHistory(History As Model.VendorTrainingEventHistory) As Integer Implements Model.IAppointmentDataService.SaveVendorTrainingEventHistory
+            Return Service.SaveVendorTrainingEventHistory(History)
+        End Function
+
+        Public Function GetAvailableWICStaffForStaffEvent(Criteria As Model.StaffEventWICStaffSearchCriteria) As List(Of Model.StaffEventWICStaffSearchResult) Implements Model.IAppointmentDataService.GetAvailableWICStaffForStaffEvent
+            Return Service.GetAvailableWICStaffForStaffEvent(Criteria)
+        End Function
+
+        Public Function SearchAppointmentsForAvailability(Criteria As Model.AppointmentAvailabilitySearchCriteria) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.SearchAppointmentsForAvailability
+            Return Service.SearchAppointmentsForAvailability(Criteria)
+        End Function
+
+        Public Function SearchNutritionEducationClassAvailability(Criteria As Model.NutritionEducationClassSearchCriteria) As List(Of Model.NutritionEducationClass) Implements Model.IAppointmentDataService.SearchNutritionEducationClassAvailability
+            Return Service.SearchNutritionEducationClassAvailability(Criteria)
+        End Function
+
+        Public Function GetClinicHoursOfOperation(ClinicID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.ClinicHoursOfOperation) Implements Model.IAppointmentDataService.GetClinicHoursOfOperation
+            Return Service.GetClinicHoursOfOperation(ClinicID, StartDate, EndDate)
+        End Function
+
+        Public Function AddOrUpdateStaffEvent(StaffEvent As Model.StaffEvent) As Integer Implements Model.IAppointmentDataService.AddOrUpdateStaffEvent
+            Return Service.AddOrUpdateStaffEvent(StaffEvent)
+        End Function
+
+        Public Function GetMasterCalendarSlots(MasterCalendarSlotIDs As List(Of Integer)) As List(Of Model.MasterCalendarSlot) Implements Model.IAppointmentDataService.GetMasterCalendarSlots
+            Return Service.GetMasterCalendarSlots(MasterCalendarSlotIDs)
+        End Function
+
+        Public Function AddOrUpdateMasterCalendarSlot(MasterCalendarSlot As Model.MasterCalendarSlot) As Integer Implements Model.IAppointmentDataService.AddOrUpdateMasterCalendarSlot
+            Return Service.AddOrUpdateMasterCalendarSlot(MasterCalendarSlot)
+        End Function
+
+        Public Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of Model.VendorTrainingEventDisplay) Implements Model.IAppointmentDataService.GetFutureVendorTrainingEventsByVendorID
+            Return Service.GetFutureVendorTrainingEventsByVendorID(VendorID)
+        End Function
+
     End Class
 
 End Namespace

@@ -478,6 +478,22 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID As Integer) As List(Of Model.MandatoryTrainingVendor) Implements Model.IVendorDataService.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent
+            Return Service.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID)
+        End Function
+
+        Public Function GetVendorViolation(ID As Integer) As Model.VendorViolation Implements Model.IVendorDataService.GetVendorViolation
+            Return Service.GetVendorViolation(ID)
+        End Function
+
+        Public Function SaveVendorViolation(VendorViolation As Model.VendorViolation) As Integer Implements Model.IVendorDataService.SaveVendorViolation
+            Return Service.SaveVendorViolation(VendorViolation)
+        End Function
+
+        Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of Model.VendorTrainingComplianceSearchResult) Implements Model.IVendorDataService.VendorTrainingComplianceSearch
+            Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
+        End Function
+
     End Class
 
 End Namespace
