@@ -31,7 +31,15 @@ Public Class CommonService
     End Function
 
     Public Function GetStateAgencies() As List(Of StateAgency) Implements ICommonDataService.GetStateAgencies
-        Return Table(Of StateAgency).All()
+        ' Each state agency comes with its local agencies, each with its clinics.
+        Dim states = Table(Of StateAgency).All()
+        For Each state In states
+            state.LocalAgencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = state.ID)
+            For Each local In state.LocalAgencies
+                local.Clinics = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = local.ID)
+            Next
+        Next
+        Return states
     End Function
 
     Public Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage) Implements ICommonDataService.GetPhalconMessages
@@ -141,11 +149,15 @@ Public Class CommonService
         Return Configuration
     End Function
 
-    ''' <summary>The lookup lists; with no code tables kept here, every list is empty.</summary>
+    ''' <summary>The lookup lists, each the rows kept of its type (code table or saved record); empty for a type none are kept of.</summary>
     Public Function GetConfiguration() As Tormevo.Model.Configuration Implements ICommonDataService.GetConfiguration
         Dim config As New Tormevo.Model.Configuration()
         For Each p In GetType(Tormevo.Model.Configuration).GetProperties().Where(Function(x) x.CanWrite AndAlso x.PropertyType.IsGenericType)
-            p.SetValue(config, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments())))
+            Dim item As Type = p.PropertyType.GetGenericArguments()(0)
+            Dim table As Type = If(GetType(Lookup.LookupBase).IsAssignableFrom(item), GetType(LookupTable(Of )), If(GetType(ModelBase).IsAssignableFrom(item), GetType(Table(Of )), Nothing))
+            Dim rows As Object = If(table Is Nothing, Nothing, table.MakeGenericType(item).GetMethod("All", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing))
+            If rows IsNot Nothing AndAlso Not p.PropertyType.IsAssignableFrom(rows.GetType()) Then rows = Nothing
+            p.SetValue(config, If(rows, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments()))))
         Next
         Return config
     End Function
@@ -193,7 +205,12 @@ Public Class CommonService
     End Function
 
     Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
-        Throw Lacks("NavPage data behind GetNavPages")
+        ' Each page comes with its module, found by NavModuleID.
+        Dim pages = Table(Of NavPage).All()
+        For Each page In pages.Where(Function(p) p.NavModule Is Nothing)
+            page.NavModule = LookupTable(Of Lookup.NavModule).Find(page.NavModuleID)
+        Next
+        Return pages
     End Function
 
     Public Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup) Implements ICommonDataService.GetAllNavDashboardGroups

@@ -1,6 +1,8 @@
 ''' <summary>
 ''' Stand-in for the document-generation service: Word templates kept in the store by name; the text
-''' of a filled template is read from its word/document.xml, one line a paragraph. It makes no PDF.
+''' of a filled template is read from its word/document.xml, one line a paragraph. Nothing served
+''' converts Word, so the PDF of a filled template is a plain one holding that text, a paragraph a line
+''' (written by the PdfSharpWrapper stand-in over the served iTextSharp).
 ''' </summary>
 Public Class DocumentGenerationService
     Implements IDocumentGenerationDataService
@@ -17,7 +19,14 @@ Public Class DocumentGenerationService
     End Function
 
     Public Function GeneratePDFFromWord(TemplateLocation As String, DataDictionary As Dictionary(Of String, String)) As Byte() Implements IDocumentGenerationDataService.GeneratePDFFromWord
-        Throw New FaultException("The data-services stand-in does not convert Word documents to PDF.")
+        Dim document As New PdfSharp.Wrapper.FlowDocument()
+        For Each line In GenerateTextFromWord(TemplateLocation, DataDictionary).Split({Environment.NewLine}, StringSplitOptions.None)
+            document.Paragraphs.Add(line)
+        Next
+        Using pdf As New MemoryStream()
+            PdfSharp.Wrapper.MediumHelper.Save(document, PdfSharp.Wrapper.FlowDocumentMimeType.PDF, pdf)
+            Return pdf.ToArray()
+        End Using
     End Function
 
     Public Function GenerateTextFromWord(TemplateLocation As String, DataDictionary As Dictionary(Of String, String)) As String Implements IDocumentGenerationDataService.GenerateTextFromWord

@@ -32,7 +32,7 @@ Public Class SecurityService
     End Function
 
     Public Function GetSecurityQuestions(AppUserTypeID As Integer) As List(Of SecurityQuestion) Implements ISecurityDataService.GetSecurityQuestions
-        Throw Lacks("SecurityQuestion.AppUserTypeID")
+        Return Table(Of SecurityQuestion).Where(Function(q) q.AppUserTypeID = AppUserTypeID)
     End Function
 
     Public Function GetUserByUserName(UserName As String) As AppUser Implements ISecurityDataService.GetUserByUserName

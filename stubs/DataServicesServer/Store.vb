@@ -115,3 +115,33 @@ Friend NotInheritable Class Table(Of T As ModelBase)
     End Function
 
 End Class
+
+''' <summary>
+''' The rows of one code table (lookup), by ID, for the life of the process.
+''' </summary>
+Friend NotInheritable Class LookupTable(Of T As Lookup.LookupBase)
+
+    Private Shared ReadOnly s_Rows As New ConcurrentDictionary(Of Integer, T)
+
+    ''' <summary>Keeps the row under its ID, giving a new one (ID 0) the next free ID; returns the ID.</summary>
+    Friend Shared Function Save(Row As T) As Integer
+        SyncLock s_Rows
+            If Row.ID = 0 Then Row.ID = If(s_Rows.IsEmpty, 0, s_Rows.Keys.Max()) + 1
+            s_Rows(Row.ID) = Row
+        End SyncLock
+        Return Row.ID
+    End Function
+
+    ''' <summary>The row of that ID; Nothing when there is none.</summary>
+    Friend Shared Function Find(ID As Integer) As T
+        Dim row As T = Nothing
+        s_Rows.TryGetValue(ID, row)
+        Return row
+    End Function
+
+    ''' <summary>The rows, in display order then ID order.</summary>
+    Friend Shared Function All() As List(Of T)
+        Return s_Rows.Values.OrderBy(Function(r) r.DisplayOrder).ThenBy(Function(r) r.ID).ToList()
+    End Function
+
+End Class

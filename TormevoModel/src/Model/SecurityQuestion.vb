@@ -6,5 +6,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Question As String
+
+        ''' <summary>The kind of user (AppUser.AppUserType) the question is offered to.</summary>
+        Public Property AppUserTypeID As Integer
     End Class
 End Namespace
