@@ -9,7 +9,7 @@ Public Class SecurityOperationsTests
 
     <Fact>
     Public Sub SeededAdministratorSignsInAtTheSeededClinicWithEveryMenu()
-        Assert.Equal("Success ONLY_ONE_ASSOCIATED_LOCATION_SET_AS_DEFAULT|Denver Central Clinic|True|True|30", m_Client.SignInAsAdministrator())
+        Assert.Equal("Success True|Denver Central Clinic|True|True|30", m_Client.SignInAsAdministrator())
     End Sub
 
     <Fact>
@@ -25,7 +25,7 @@ Public Class SecurityOperationsClient
 
     ''' <summary>
     ''' Signs in as the seeded administrator the way LoginVM does and takes the work location; answers
-    ''' "result location-status|clinic|every page permitted|a screen's permission granted|days in advance".
+    ''' "result default-location-set|clinic|every page permitted|a screen's permission granted|days in advance".
     ''' </summary>
     Public Function SignInAsAdministrator() As String
         Dim result As AppUser.ReturnCode, status As AssociatedLocationStatus, needsInternalLogin As Boolean, errorMessage As String = Nothing
@@ -33,7 +33,7 @@ Public Class SecurityOperationsClient
         AppUser.GetWorkLocation()
         Dim permittedPages = AppUser.AppUserPermissions.Where(Function(p) p.NavPageID.HasValue).Select(Function(p) p.NavPageID.Value).ToList()
         Dim everyPage As Boolean = NavPage.GetNavPages().Any() AndAlso NavPage.GetNavPages().All(Function(p) permittedPages.Contains(p.ID))
-        Return result.ToString() & " " & status.ToString() & "|" & AppUser.SelectedClinicLocation?.ClinicName & "|" & everyPage & "|" &
+        Return result.ToString() & " " & (status = AssociatedLocationStatus.ONLY_ONE_ASSOCIATED_LOCATION_SET_AS_DEFAULT) & "|" & AppUser.SelectedClinicLocation?.ClinicName & "|" & everyPage & "|" &
             Security.SecurityManager.HasAccess(60042) & "|" & SystemConfiguration.Current.DaysInAdvance
     End Function
 
