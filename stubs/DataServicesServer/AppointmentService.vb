@@ -59,16 +59,21 @@ Public Class AppointmentService
 
     ' --- end b8 ---
     ' Food-benefit and M-O operations
-    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay) Implements IAppointmentDataService.GetTemplateApplieds
-        Throw Lacks("MasterCalendarDay data behind GetTemplateApplieds")
+    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied) Implements IAppointmentDataService.GetTemplateApplieds
+        Return Table(Of TemplateApplied).Where(Function(t) t.ClinicID = CurrentClinicID)
     End Function
 
-    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
-        Throw Lacks("MasterCalendarDay data behind CheckIfWeCanApplyTemplateOnSelectedDates")
+    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        ' A template can't be applied over the clinic's coming days that already hold appointments.
+        Return Not Table(Of MasterCalendarDay).Where(Function(d) d.ClinicID = CurrentClinicID AndAlso d.ScheduledDate >= Date.Today AndAlso d.Appointments IsNot Nothing AndAlso d.Appointments.Count > 0).Any()
     End Function
 
-    Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
-        Throw Lacks("MasterCalendarDayClinicHour data behind GetMasterCalendarDayClinicHoursForSelectedDates")
+    Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
+        ' For each selected date, the rows of the clinic's calendar day of that date (none when it has no day).
+        Return SelectedDates.Select(Function(d)
+                                        Dim dayIDs = Table(Of MasterCalendarDay).Where(Function(m) m.ClinicID = ID AndAlso m.ScheduledDate.Date = d.Date).Select(Function(m) m.ID).ToList()
+                                        Return Tuple.Create(d, Table(Of MasterCalendarDayClinicHour).Where(Function(r) dayIDs.Contains(r.MasterCalendarDayID)))
+                                    End Function).ToList()
     End Function
 
     Public Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic Implements IAppointmentDataService.GetNutritionEducationTopicByID
@@ -76,47 +81,68 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic) Implements IAppointmentDataService.GetNutritionEducationTopics
-        Throw Lacks("NutritionEducationTopic data behind GetNutritionEducationTopics")
+        Return Table(Of NutritionEducationTopic).All()
     End Function
 
-    Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
-        Throw Lacks("NutritionEducationClass data behind SaveOrUpdateNutritionEducationClassAttendee")
+    Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As List(Of NutritionEducationClassAttendee)) As Boolean Implements IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
+        For Each attendee In NutritionEducationClassAttendeeList
+            Table(Of NutritionEducationClassAttendee).Save(attendee)
+        Next
+        Return True
     End Function
 
     Public Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass Implements IAppointmentDataService.UpdateNutritionEducationClass
-        Throw Lacks("NutritionEducationClass data behind UpdateNutritionEducationClass")
+        Dim nutritionClass As NutritionEducationClass = Table(Of NutritionEducationClass).Find(ID)
+        If nutritionClass Is Nothing Then Return Nothing
+        nutritionClass.ctNutritionEducationClassModeID = ClassMode
+        Table(Of NutritionEducationClass).Save(nutritionClass)
+        Return nutritionClass
     End Function
 
     Public Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean Implements IAppointmentDataService.IsNutritionEducationClassScheduledForFamily
-        Throw Lacks("NutritionEducationClass data behind IsNutritionEducationClassScheduledForFamily")
+        ' A member of the family (ID) is an attendee of a class that is still to come.
+        Dim classIDs = Table(Of NutritionEducationClassAttendee).Where(Function(a) a.FamilyID = ID).Select(Function(a) a.NutritionEducationClassID).ToList()
+        Return Table(Of NutritionEducationClass).Where(Function(c) classIDs.Contains(c.ID) AndAlso c.ScheduledDate.Date >= Date.Today).Any()
     End Function
 
-    Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset))) Implements IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
-        Throw Lacks("MasterCalendarDayAsset data behind GetMasterCalendarDayAssetsForSelectedDates")
+    Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset))) Implements IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
+        ' For each selected date, the rows of the clinic's calendar day of that date (none when it has no day).
+        Return SelectedDates.Select(Function(d)
+                                        Dim dayIDs = Table(Of MasterCalendarDay).Where(Function(m) m.ClinicID = ID AndAlso m.ScheduledDate.Date = d.Date).Select(Function(m) m.ID).ToList()
+                                        Return Tuple.Create(d, Table(Of MasterCalendarDayAsset).Where(Function(r) dayIDs.Contains(r.MasterCalendarDayID)))
+                                    End Function).ToList()
     End Function
 
-    Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
-        Throw Lacks("MasterCalendarSlot data behind GetMasterCalendarSlotsForSelectedDates")
+    Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot))) Implements IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
+        ' For each selected date, the rows of the clinic's calendar day of that date (none when it has no day).
+        Return SelectedDates.Select(Function(d)
+                                        Dim dayIDs = Table(Of MasterCalendarDay).Where(Function(m) m.ClinicID = ID AndAlso m.ScheduledDate.Date = d.Date).Select(Function(m) m.ID).ToList()
+                                        Return Tuple.Create(d, Table(Of MasterCalendarSlot).Where(Function(r) dayIDs.Contains(r.MasterCalendarDayID)))
+                                    End Function).ToList()
     End Function
 
     Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
-        Throw Lacks("NutritionEducationContact store (it is no ModelBase)")
+        Return Table(Of NutritionEducationContact).Find(NutritionEducationContactID)
     End Function
 
-    Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
-        Throw Lacks("NutritionEducationContact data behind GetNutritionEducationContactByIndividualAndDate")
+    Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As List(Of Integer), ContactDate As Date, R As String) As List(Of NutritionEducationContact) Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
+        ' The individuals' contacts of that day; R ("R") asks for those holding refusals only.
+        Return Table(Of NutritionEducationContact).Where(Function(c) IndividualListIds.Contains(c.IndividualID) AndAlso c.ContactDate.Date = ContactDate.Date AndAlso
+            (R <> "R" OrElse (c.NutritionEducationContactRefusals IsNot Nothing AndAlso c.NutritionEducationContactRefusals.Count > 0)))
     End Function
 
     Public Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm) Implements IAppointmentDataService.GetAllNTEAlgorithms
         Return Table(Of NTEAlgorithm).All()
     End Function
 
-    Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer Implements IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
-        Throw Lacks("NutritionEducationContactDetail data behind SaveOrUpdateNutritionEducationContactDetail")
+    Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As NutritionEducationContactDetail, ContactDetailID As Integer) As Integer Implements IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
+        ' ContactDetailID, when not 0, is the detail being updated.
+        If ContactDetailID <> 0 Then ObjNutritionEducationContactDetail.ID = ContactDetailID
+        Return Table(Of NutritionEducationContactDetail).Save(ObjNutritionEducationContactDetail)
     End Function
 
     Public Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider) Implements IAppointmentDataService.GetNutritionEducationProviders
-        Throw Lacks("NutritionalEducationProvider data behind GetNutritionEducationProviders")
+        Return Table(Of NutritionalEducationProvider).All()
     End Function
 
     ' Appointments, clinic hours and calendar operations

@@ -50,13 +50,13 @@ Namespace Tormevo.Model
         ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
-        Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+        Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied)
 
         <OperationContract()>
-        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean
+        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean
 
         <OperationContract()>
-        Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
+        Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
 
         <OperationContract()>
         Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
@@ -65,7 +65,7 @@ Namespace Tormevo.Model
         Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic)
 
         <OperationContract()>
-        Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean
+        Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As List(Of NutritionEducationClassAttendee)) As Boolean
 
         <OperationContract()>
         Function UpdateNutritionEducationClass(ID As Integer, ClassMode As Integer) As NutritionEducationClass
@@ -74,22 +74,22 @@ Namespace Tormevo.Model
         Function IsNutritionEducationClassScheduledForFamily(ID As Integer) As Boolean
 
         <OperationContract()>
-        Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
+        Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
 
         <OperationContract()>
-        Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
+        Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
 
         <OperationContract()>
         Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
 
         <OperationContract()>
-        Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object
+        Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As List(Of Integer), ContactDate As Date, R As String) As List(Of NutritionEducationContact)
 
         <OperationContract()>
         Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm)
 
         <OperationContract()>
-        Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer
+        Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As NutritionEducationContactDetail, ContactDetailID As Integer) As Integer
 
         <OperationContract()>
         Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)

@@ -3,11 +3,13 @@ Namespace Tormevo.Model
     ''' Master Calendar Day record, as the view models read it.
     ''' </summary>
     Public Class MasterCalendarDay
-        Public Shared Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+        Inherits ModelBase
+
+        Public Shared Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied)
             Return DataServicesFactory.GetAppointmentDataService().GetTemplateApplieds(CurrentClinicID)
         End Function
 
-        Public Shared Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean
+        Public Shared Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean
             Return DataServicesFactory.GetAppointmentDataService().CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
         End Function
 
@@ -16,5 +18,8 @@ Namespace Tormevo.Model
         Public Property ScheduledDate As Date
 
         Public Property IsWithinOpenAccessWindow As Boolean
+        ''' <summary>The clinic whose calendar day this is.</summary>
+        Public Property ClinicID As Integer
+
     End Class
 End Namespace

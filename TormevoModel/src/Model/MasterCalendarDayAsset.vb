@@ -9,8 +9,11 @@ Namespace Tormevo.Model
         Public Property EndTime As TimeSpan
         Public Property Asset As Asset
         Public Property AssetID As Integer
-        Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
+        Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
         End Function
+        ''' <summary>The calendar day the asset is booked on.</summary>
+        Public Property MasterCalendarDayID As Integer
+
     End Class
 End Namespace

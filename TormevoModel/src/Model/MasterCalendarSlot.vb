@@ -57,7 +57,7 @@ Namespace Tormevo.Model
             Next
         End Sub
 
-        Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
+        Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
             Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
         End Function
     End Class

@@ -3,6 +3,8 @@ Namespace Tormevo.Model
     ''' Nutrition Education Contact record, as the view models read it.
     ''' </summary>
     Public Class NutritionEducationContact
+        Inherits ModelBase
+
         Public Property Individual As Individual
         Public Property NutritionEducationContactRefusals As List(Of NutritionEducationContactRefusal)
         Public Property IndividualID As Integer
@@ -15,7 +17,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContact(NutritionEducationContactID)
         End Function
 
-        Public Shared Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object
+        Public Shared Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As List(Of Integer), ContactDate As Date, R As String) As List(Of NutritionEducationContact)
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContactByIndividualAndDate(IndividualListIds, ContactDate, R)
         End Function
     End Class

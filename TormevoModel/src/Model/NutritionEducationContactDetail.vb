@@ -17,7 +17,7 @@ Namespace Tormevo.Model
         Public Property Individual As Individual
         Public Property NutritionEducationTopicMethodID As Integer
         Public Property NutritionEducationStatusID As Integer
-        Public Shared Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer
+        Public Shared Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As NutritionEducationContactDetail, ContactDetailID As Integer) As Integer
             Return DataServicesFactory.GetAppointmentDataService().SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail, ContactDetailID)
         End Function
     End Class

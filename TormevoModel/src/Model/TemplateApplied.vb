@@ -12,5 +12,8 @@ Namespace Tormevo.Model
         Public Property AppliedTemplateName As String
         Public Property ApplyOptionData As String
         Public Property TemplateAppliedDates As List(Of TemplateAppliedDate)
+        ''' <summary>The clinic whose calendar the template was applied to.</summary>
+        Public Property ClinicID As Integer
+
     End Class
 End Namespace

@@ -57,15 +57,15 @@ Namespace Tormevo.ProxyService
 
         ' --- end b8 ---
         ' Food-benefit and M-O operations
-        Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.GetTemplateApplieds
+        Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.TemplateApplied) Implements Model.IAppointmentDataService.GetTemplateApplieds
             Return Service.GetTemplateApplieds(CurrentClinicID)
         End Function
 
-        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
             Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
         End Function
 
-        Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayClinicHour))) Implements Model.IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
+        Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayClinicHour))) Implements Model.IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
             Return Service.GetMasterCalendarDayClinicHoursForSelectedDates(ID, SelectedDates)
         End Function
 
@@ -77,7 +77,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationTopics()
         End Function
 
-        Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
+        Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As List(Of Model.NutritionEducationClassAttendee)) As Boolean Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
             Return Service.SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList)
         End Function
 
@@ -89,11 +89,11 @@ Namespace Tormevo.ProxyService
             Return Service.IsNutritionEducationClassScheduledForFamily(ID)
         End Function
 
-        Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayAsset))) Implements Model.IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
+        Public Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayAsset))) Implements Model.IAppointmentDataService.GetMasterCalendarDayAssetsForSelectedDates
             Return Service.GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
         End Function
 
-        Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarSlot))) Implements Model.IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
+        Public Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarSlot))) Implements Model.IAppointmentDataService.GetMasterCalendarSlotsForSelectedDates
             Return Service.GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
         End Function
 
@@ -101,7 +101,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationContact(NutritionEducationContactID)
         End Function
 
-        Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements Model.IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
+        Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As List(Of Integer), ContactDate As Date, R As String) As List(Of Model.NutritionEducationContact) Implements Model.IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
             Return Service.GetNutritionEducationContactByIndividualAndDate(IndividualListIds, ContactDate, R)
         End Function
 
@@ -109,7 +109,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllNTEAlgorithms()
         End Function
 
-        Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Object, ContactDetailID As Integer) As Integer Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
+        Public Function SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail As Model.NutritionEducationContactDetail, ContactDetailID As Integer) As Integer Implements Model.IAppointmentDataService.SaveOrUpdateNutritionEducationContactDetail
             Return Service.SaveOrUpdateNutritionEducationContactDetail(ObjNutritionEducationContactDetail, ContactDetailID)
         End Function
 
