@@ -185,19 +185,30 @@ Public Class CommonService
     ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
-        Throw Lacks("OutreachOrganizationToClinic data behind GetOutreachOrganizationToClinics")
+        ' The organization's (ID) links; Arg1 narrows them to a local agency, Arg2 to a clinic (0: the agency-level links).
+        Return Table(Of OutreachOrganizationToClinic).Where(Function(l) l.OutreachOrganizationID = ID AndAlso
+            (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value))
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
         Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
     End Function
 
-    Public Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization) Implements ICommonDataService.GetOutreachOrganizationTypes
-        Throw Lacks("OutreachOrganization data behind GetOutreachOrganizationTypes")
+    Public Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType) Implements ICommonDataService.GetOutreachOrganizationTypes
+        Return LookupTable(Of Lookup.OutreachOrganizationType).All()
     End Function
 
-    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements ICommonDataService.SearchOutreachOrganization
-        Throw Lacks("OutreachOrganization data behind SearchOutreachOrganization")
+    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization) Implements ICommonDataService.SearchOutreachOrganization
+        ' By ID, type and name start; linked to the state agency (ID) and, when any are chosen, to one of the
+        ' local agencies (AgencyItem) or clinics (ClinicItem).
+        Dim links = Table(Of OutreachOrganizationToClinic).Where(Function(l) l.StateAgencyID = ID OrElse Table(Of LocalAgency).Where(Function(a) a.ID = l.LocalAgencyID AndAlso a.StateAgencyID = ID).Any())
+        Dim agencies = If(AgencyItem, New List(Of Integer)), clinics = If(ClinicItem, New List(Of Integer))
+        If agencies.Count > 0 OrElse clinics.Count > 0 Then links = links.Where(Function(l) (l.ClinicID = 0 AndAlso agencies.Contains(l.LocalAgencyID)) OrElse clinics.Contains(l.ClinicID)).ToList()
+        Dim linked = links.Select(Function(l) l.OutreachOrganizationID).ToList()
+        Return Table(Of OutreachOrganization).Where(Function(o) linked.Contains(o.ID) AndAlso
+            (Not OutreachOrganizationID.HasValue OrElse o.ID = OutreachOrganizationID.Value) AndAlso
+            (Not NullableOutreachOrganizationTypeID.HasValue OrElse o.lkOutreachOrganizationTypeID = NullableOutreachOrganizationTypeID.Value) AndAlso
+            (String.IsNullOrEmpty(Name) OrElse If(o.Name, "").StartsWith(Name, StringComparison.OrdinalIgnoreCase)))
     End Function
 
     Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
@@ -229,8 +240,16 @@ Public Class CommonService
         Return Table(Of News).Find(NewsId)
     End Function
 
-    Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
-        Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
+    Public Function SearchOutreachCampaigns(SearchCriteria As OutreachCampaignSearchCriteria) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
+        ' Name and description by their start, from the start date on, at the state agency and, when any are chosen,
+        ' at one of the local agencies or clinics.
+        Dim c = SearchCriteria
+        Return Table(Of OutreachCampaign).Where(Function(o) (String.IsNullOrEmpty(c.Name) OrElse If(o.Name, "").StartsWith(c.Name, StringComparison.OrdinalIgnoreCase)) AndAlso
+            (String.IsNullOrEmpty(c.Description) OrElse If(o.Description, "").StartsWith(c.Description, StringComparison.OrdinalIgnoreCase)) AndAlso
+            (Not c.StartDate.HasValue OrElse o.StartDate.GetValueOrDefault() >= c.StartDate.Value) AndAlso
+            (Not c.StateAgencyID.HasValue OrElse o.StateAgencyID = c.StateAgencyID) AndAlso
+            (If(c.LocalAgencyIDs, New List(Of Integer)).Count = 0 OrElse c.LocalAgencyIDs.Contains(o.LocalAgencyID.GetValueOrDefault())) AndAlso
+            (If(c.ClinicIDs, New List(Of Integer)).Count = 0 OrElse c.ClinicIDs.Contains(o.ClinicID.GetValueOrDefault())))
     End Function
 
     ' Appointments, clinic hours and calendar operations

@@ -124,10 +124,10 @@ Namespace Tormevo.Model
         Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization
 
         <OperationContract()>
-        Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization)
+        Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType)
 
         <OperationContract()>
-        Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object
+        Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization)
 
         <OperationContract()>
         Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite
@@ -148,7 +148,7 @@ Namespace Tormevo.Model
         Function GetNewsbyId(NewsId As Integer) As Object
 
         <OperationContract()>
-        Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign)
+        Function SearchOutreachCampaigns(SearchCriteria As OutreachCampaignSearchCriteria) As List(Of OutreachCampaign)
         ''' <summary>The active users holding a role in that clinic.</summary>
         <OperationContract()>
         Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser)

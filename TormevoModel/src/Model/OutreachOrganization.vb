@@ -24,11 +24,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationByID(OutreachOrganizationID)
         End Function
 
-        Public Shared Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization)
+        Public Shared Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType)
             Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationTypes()
         End Function
 
-        Public Shared Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object
+        Public Shared Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization)
             Return DataServicesFactory.GetCommonDataService().SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
         End Function
 

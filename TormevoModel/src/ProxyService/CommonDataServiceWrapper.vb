@@ -142,11 +142,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetOutreachOrganizationByID(OutreachOrganizationID)
         End Function
 
-        Public Function GetOutreachOrganizationTypes() As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.GetOutreachOrganizationTypes
+        Public Function GetOutreachOrganizationTypes() As List(Of Model.Lookup.OutreachOrganizationType) Implements Model.ICommonDataService.GetOutreachOrganizationTypes
             Return Service.GetOutreachOrganizationTypes()
         End Function
 
-        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements Model.ICommonDataService.SearchOutreachOrganization
+        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.SearchOutreachOrganization
             Return Service.SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
         End Function
 
@@ -174,7 +174,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNewsbyId(NewsId)
         End Function
 
-        Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of Model.OutreachCampaign) Implements Model.ICommonDataService.SearchOutreachCampaigns
+        Public Function SearchOutreachCampaigns(SearchCriteria As Model.OutreachCampaignSearchCriteria) As List(Of Model.OutreachCampaign) Implements Model.ICommonDataService.SearchOutreachCampaigns
             Return Service.SearchOutreachCampaigns(SearchCriteria)
         End Function
 
