@@ -38,8 +38,8 @@ Public Class CertificationService
     End Function
 
     ''' <summary>
-    ''' Changes a certification's end date or an individual's date of birth, or deletes a pregnancy;
-    ''' the other corrections change members the model does not have yet.
+    ''' Makes the data correction the alert names: a certification's end date, a date of birth, a pregnancy's
+    ''' estimated delivery date, an applicant's category or a child's gender; or deletes a pregnancy or a participation.
     ''' </summary>
     Public Function UpdateDataItem(Request As UpdateDataItemRequest) As UpdateDataItemResponse Implements ICertificationDataService.UpdateDataItem
         Dim alert = CType(Request.SystemAlertID, SystemAlert)
@@ -50,8 +50,18 @@ Public Class CertificationService
                 Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".")
             Case SystemAlert.UpdatePregnancyHistory
                 Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) Table(Of Pregnancy).Remove(p.ID), "Pregnancy deleted.")
+            Case SystemAlert.ChangeEstimatedDeliveryDate
+                Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) p.LatestEDD = Request.Date1Value.ToString("MM/dd/yyyy"), "Estimated delivery date changed to " & Request.Date1Value.ToShortDateString() & ".")
+            Case SystemAlert.DeleteParticipation
+                Return Apply(Of Participation)(Request.ParticipationID, Sub(p) p.IsDeleted = True, "Participation deleted.")
+            Case SystemAlert.UpdateApplicantCategory
+                ' String1Value is the category's code, the WicCategory name.
+                Return Apply(Of Application)(Request.ApplicationID, Sub(a) a.WICCategoryID = CInt([Enum].Parse(GetType(WicCategory), Request.String1Value)), "Category changed to " & Request.String1Value & ".")
+            Case SystemAlert.GenderChangeExecuted
+                ' String1Value is the gender code, "M" or "F".
+                Return Apply(Of Individual)(Request.IndividualID, Sub(i) CType(i, Child).GenderValue = Request.String1Value, "Gender changed to " & Request.String1Value & ".")
             Case Else
-                Throw Lacks("member that " & alert.ToString() & " changes")
+                Throw New FaultException("Unknown data correction " & Request.SystemAlertID & ".")
         End Select
     End Function
 
