@@ -11,16 +11,21 @@ Public Class InventoryService
     End Function
 
     ' Food-benefit and M-O operations
-    Public Function GetAppUsersByRole(ID As Integer) As Object Implements IInventoryDataService.GetAppUsersByRole
-        Throw Lacks("InventorySurvey data behind GetAppUsersByRole")
+    Public Function GetAppUsersByRole(ID As Integer) As List(Of AppUser) Implements IInventoryDataService.GetAppUsersByRole
+        ' The users who hold the role (ID) anywhere.
+        Dim userIDs = Table(Of AppUserAppRoleClinic).Where(Function(a) a.AppRoleID = ID).Select(Function(a) a.AppUserID).ToList()
+        Return Table(Of AppUser).Where(Function(u) userIDs.Contains(u.ID))
     End Function
 
     Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction) Implements IInventoryDataService.GetInventoryTransactionByItemID
-        Throw Lacks("InventoryTransaction data behind GetInventoryTransactionByItemID")
+        Return Table(Of InventoryTransaction).Where(Function(t) t.ItemID = ItemID)
     End Function
 
-    Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Object Implements IInventoryDataService.GetCurrentlyReservedFamilyID
-        Throw Lacks("InventoryTransaction data behind GetCurrentlyReservedFamilyID")
+    Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer Implements IInventoryDataService.GetCurrentlyReservedFamilyID
+        ' The family that still holds a reservation on the item (ID): its reservations outweigh their releases;
+        ' the latest such family, 0 when there is none.
+        Return Table(Of InventoryTransaction).Where(Function(t) t.ItemID = ID AndAlso t.FamilyID <> 0).GroupBy(Function(t) t.FamilyID).
+            Where(Function(g) g.Sum(Function(t) t.ReservedChange) > 0).OrderByDescending(Function(g) g.Max(Function(t) t.ID)).Select(Function(g) g.Key).FirstOrDefault()
     End Function
 
     Public Function GetInventoryTransaction(ID As Integer) As InventoryTransaction Implements IInventoryDataService.GetInventoryTransaction
@@ -28,11 +33,16 @@ Public Class InventoryService
     End Function
 
     Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
-        Throw Lacks("InventoryTransferRequest data behind SearchInventoryTransferRequests")
+        ' 0 (or Nothing) asks for any; Arg3 is the family the request is for.
+        Return Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId) AndAlso
+            (FromLocationWarehouseId = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId) AndAlso
+            (StatusId = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId) AndAlso (ProductTypeId = 0 OrElse r.ProductTypeID = ProductTypeId) AndAlso
+            (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value)).
+            Select(Function(r) New InventoryTransferRequestResult With {.InventoryTransferRequest = r}).ToList()
     End Function
 
-    Public Function GetAllMCHProductInventory() As Object Implements IInventoryDataService.GetAllMCHProductInventory
-        Throw Lacks("MCHProductInventory data behind GetAllMCHProductInventory")
+    Public Function GetAllMCHProductInventory() As List(Of MCHProductInventory) Implements IInventoryDataService.GetAllMCHProductInventory
+        Return Table(Of MCHProductInventory).All()
     End Function
 
     Public Function SaveProduct(Product As Product) As Integer Implements IInventoryDataService.SaveProduct
@@ -88,7 +98,7 @@ Public Class InventoryService
         stock.QuantityOnHand += OnHandChange
         stock.QuantityReserved += ReservedChange
         Table(Of ProductInventory).Save(stock)
-        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now}
+        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .FamilyID = FamilyID, .ReservedChange = ReservedChange}
         Table(Of InventoryTransaction).Save(posted)
         Return posted
     End Function

@@ -12,13 +12,13 @@ Namespace Tormevo.Model
 
         ' Food-benefit and M-O operations
         <OperationContract()>
-        Function GetAppUsersByRole(ID As Integer) As Object
+        Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)
 
         <OperationContract()>
         Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)
 
         <OperationContract()>
-        Function GetCurrentlyReservedFamilyID(ID As Integer) As Object
+        Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer
 
         <OperationContract()>
         Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
@@ -27,7 +27,7 @@ Namespace Tormevo.Model
         Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)
 
         <OperationContract()>
-        Function GetAllMCHProductInventory() As Object
+        Function GetAllMCHProductInventory() As List(Of MCHProductInventory)
 
         ''' <summary>Adds the product, or updates it when it has an ID; returns its ID.</summary>
         <OperationContract()>

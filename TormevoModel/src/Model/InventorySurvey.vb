@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property InventorySurveyAssessment As Lookup.InventorySurveyAssessment
         Public Property SurveyStatus As String
         Public Property CompletedByAppUserID As Integer?
-        Public Shared Function GetAppUsersByRole(ID As Integer) As Object
+        Public Shared Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)
             Return DataServicesFactory.GetInventoryDataService().GetAppUsersByRole(ID)
         End Function
     End Class

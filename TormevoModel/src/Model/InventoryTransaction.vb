@@ -15,12 +15,18 @@ Namespace Tormevo.Model
 
         Public Property ctTransactionTypeID As Integer
 
-        Public Shared Function GetCurrentlyReservedFamilyID(ID As Integer) As Object
+        Public Shared Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer
             Return DataServicesFactory.GetInventoryDataService().GetCurrentlyReservedFamilyID(ID)
         End Function
 
         Public Shared Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
             Return DataServicesFactory.GetInventoryDataService().GetInventoryTransaction(ID)
         End Function
+        ''' <summary>The family the transaction was made for (0 for none).</summary>
+        Public Property FamilyID As Integer
+
+        ''' <summary>How the transaction changed the reserved quantity: a reservation adds, its release subtracts.</summary>
+        Public Property ReservedChange As Integer
+
     End Class
 End Namespace

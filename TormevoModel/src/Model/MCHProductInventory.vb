@@ -3,7 +3,9 @@ Namespace Tormevo.Model
     ''' MCHProduct Inventory record, as the view models read it.
     ''' </summary>
     Public Class MCHProductInventory
-        Public Shared Function GetAllMCHProductInventory() As Object
+        Inherits ModelBase
+
+        Public Shared Function GetAllMCHProductInventory() As List(Of MCHProductInventory)
             Return DataServicesFactory.GetInventoryDataService().GetAllMCHProductInventory()
         End Function
     End Class

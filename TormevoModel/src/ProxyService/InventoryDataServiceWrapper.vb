@@ -16,7 +16,7 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' Food-benefit and M-O operations
-        Public Function GetAppUsersByRole(ID As Integer) As Object Implements Model.IInventoryDataService.GetAppUsersByRole
+        Public Function GetAppUsersByRole(ID As Integer) As List(Of Model.AppUser) Implements Model.IInventoryDataService.GetAppUsersByRole
             Return Service.GetAppUsersByRole(ID)
         End Function
 
@@ -24,7 +24,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetInventoryTransactionByItemID(ItemID)
         End Function
 
-        Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Object Implements Model.IInventoryDataService.GetCurrentlyReservedFamilyID
+        Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer Implements Model.IInventoryDataService.GetCurrentlyReservedFamilyID
             Return Service.GetCurrentlyReservedFamilyID(ID)
         End Function
 
@@ -36,7 +36,7 @@ Namespace Tormevo.ProxyService
             Return Service.SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
         End Function
 
-        Public Function GetAllMCHProductInventory() As Object Implements Model.IInventoryDataService.GetAllMCHProductInventory
+        Public Function GetAllMCHProductInventory() As List(Of Model.MCHProductInventory) Implements Model.IInventoryDataService.GetAllMCHProductInventory
             Return Service.GetAllMCHProductInventory()
         End Function
 
