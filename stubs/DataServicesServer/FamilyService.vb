@@ -41,11 +41,18 @@ Public Class FamilyService
     End Function
 
     Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread)) Implements IFamilyDataService.GetParticipantComments
-        Throw Lacks("link from a CommentThread to its participant and ParticipantCommentType")
+        ' The threads of that type about the individual and, unless the individual is a foster child (whose
+        ' comments are the child's own), those about the whole family.
+        Dim threads = Table(Of CommentThread).Where(Function(t) t.ParticipantCommentType = CommentType AndAlso
+            ((t.IndividualID.HasValue AndAlso t.IndividualID.Value = IndividualID) OrElse (Not IsFosterChild AndAlso Not t.IndividualID.HasValue AndAlso t.FamilyID = FamilyID)))
+        For Each thread In threads
+            thread.Comments = Table(Of Comment).Where(Function(c) c.CommentThreadID = thread.ID)
+        Next
+        Return New Dictionary(Of ParticipantCommentType, List(Of CommentThread)) From {{CommentType, threads}}
     End Function
 
     Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker Implements IFamilyDataService.GetParentGuardianCareTaker
-        Throw Lacks("ParentGuardianCareTaker.ID")
+        Return Table(Of ParentGuardianCareTaker).Find(ParentGuardianCareTakerID)
     End Function
 
     Public Function GetProxy(ProxyID As Integer) As Proxy Implements IFamilyDataService.GetProxy
@@ -70,7 +77,8 @@ Public Class FamilyService
     End Function
 
     Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAssessmentQuestions
-        Throw Lacks("AssessmentQuestion's WIC category and dietary age category")
+        Return Table(Of AssessmentQuestion).Where(Function(q) (Not q.WICCategoryID.HasValue OrElse q.WICCategoryID.Value = CInt(Category)) AndAlso
+            (Not q.DietaryAgeCategoryID.HasValue OrElse q.DietaryAgeCategoryID.Value = DietaryAgeCategoryID)).OrderBy(Function(q) q.SortOrder).ToList()
     End Function
 
     Public Function GetAllActiveAssessmentQuestions() As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAllActiveAssessmentQuestions
@@ -78,15 +86,22 @@ Public Class FamilyService
     End Function
 
     Public Function GetParticipationsByFoodInstrumentID(FoodInstrumentID As Integer) As List(Of Participation) Implements IFamilyDataService.GetParticipationsByFoodInstrumentID
-        Throw Lacks("link from a Participation to its food instruments")
+        ' The participations the instrument was issued for: its family's members in its participation month.
+        Dim instrument As FoodInstrument = Table(Of FoodInstrument).Find(FoodInstrumentID)
+        If instrument Is Nothing OrElse Not instrument.FamilyID.HasValue Then Return New List(Of Participation)
+        Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = instrument.FamilyID.Value).Select(Function(i) i.ID).ToList()
+        Return Table(Of Participation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso p.ParticipationMonthID = instrument.ParticipationMonthID)
     End Function
 
     Public Function GetParticipationCountByStateAgencyAndMonth(StateAgencyID As Integer, Month As Integer, Year As Integer) As Integer Implements IFamilyDataService.GetParticipationCountByStateAgencyAndMonth
-        Throw Lacks("link from a Participation to its clinic's state agency")
+        ' The live participations of that month in the state agency's clinics.
+        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) m.Month = Month AndAlso m.Year = Year).Select(Function(m) m.ID).ToList()
+        Return Table(Of Participation).Where(Function(p) monthIDs.Contains(p.ParticipationMonthID) AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded AndAlso StateAgencyIDOfIndividual(p.IndividualID) = StateAgencyID).Count
     End Function
 
     Public Function GetParticipationCountByStateMonthFoodClassifications(StateAgencyID As Integer, ParticipationMonthID As Integer, FoodClassificationIDs As List(Of Integer)) As Integer Implements IFamilyDataService.GetParticipationCountByStateMonthFoodClassifications
-        Throw Lacks("Participation.FoodClassificationID and the link to its clinic's state agency")
+        Return Table(Of Participation).Where(Function(p) p.ParticipationMonthID = ParticipationMonthID AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded AndAlso
+            FoodClassificationIDs.Contains(p.FoodClassificationID) AndAlso StateAgencyIDOfIndividual(p.IndividualID) = StateAgencyID).Count
     End Function
 
     Public Function GetParticipationMonth(ParticipationMonthID As Integer) As ParticipationMonth Implements IFamilyDataService.GetParticipationMonth
@@ -102,7 +117,7 @@ Public Class FamilyService
     End Function
 
     Public Function GetRiskFactorAssignmentTypes() As List(Of Lookup.RiskFactorAssignmentType) Implements IFamilyDataService.GetRiskFactorAssignmentTypes
-        Throw Lacks("store of lookup rows (Lookup.RiskFactorAssignmentType)")
+        Return LookupTable(Of Lookup.RiskFactorAssignmentType).All()
     End Function
 
     Public Function UpdateRiskCodeAndRiskAssignmentType(RiskCodeID As Integer, IsHighRisk As Boolean, IsActive As Boolean, RiskFactorAssignmentTypeID As Integer) As Boolean Implements IFamilyDataService.UpdateRiskCodeAndRiskAssignmentType
@@ -118,7 +133,28 @@ Public Class FamilyService
     End Function
 
     Public Function GetListOfReferredOrganization(Latitude As Decimal?, Longitude As Decimal?, ClinicLatitude As Decimal?, ClinicLongitude As Decimal?, ProgramID As Integer?, Miles As Integer?, SearchType As String, CountyID As Integer?, ZipCode As String) As List(Of Organization) Implements IFamilyDataService.GetListOfReferredOrganization
-        Throw Lacks("Organization position, county, zip code, programs and search type")
+        ' Active organizations offering the program (when one is given), found by county, by ZIP code, or within
+        ' Miles of the participant (else of the clinic); each one's Miles is its distance from that point.
+        Dim fromLatitude = If(Latitude, ClinicLatitude), fromLongitude = If(Longitude, ClinicLongitude)
+        Dim found = Table(Of Organization).Where(Function(o) o.IsActive AndAlso (Not ProgramID.HasValue OrElse (o.ReferralProgramIDs IsNot Nothing AndAlso o.ReferralProgramIDs.Contains(ProgramID.Value))))
+        Select Case SearchType
+            Case "County"
+                Return found.Where(Function(o) o.PhysicalAddress IsNot Nothing AndAlso o.PhysicalAddress.CountyID = CountyID).ToList()
+            Case "ZIP Code"
+                Return found.Where(Function(o) o.PhysicalAddress IsNot Nothing AndAlso String.Equals(o.PhysicalAddress.ZipCode, ZipCode)).ToList()
+        End Select
+        Dim near As New List(Of Organization)
+        For Each o In found.Where(Function(x) x.PhysicalAddress IsNot Nothing AndAlso x.PhysicalAddress.Latitude.HasValue AndAlso x.PhysicalAddress.Longitude.HasValue AndAlso fromLatitude.HasValue AndAlso fromLongitude.HasValue)
+            ' Great-circle distance in miles.
+            Dim rad = Function(d As Decimal) CDbl(d) * Math.PI / 180
+            Dim dLat = rad(o.PhysicalAddress.Latitude.Value - fromLatitude.Value), dLon = rad(o.PhysicalAddress.Longitude.Value - fromLongitude.Value)
+            Dim h = Math.Sin(dLat / 2) ^ 2 + Math.Cos(rad(fromLatitude.Value)) * Math.Cos(rad(o.PhysicalAddress.Latitude.Value)) * Math.Sin(dLon / 2) ^ 2
+            Dim distance As Double = 2 * 3958.8 * Math.Asin(Math.Sqrt(h))
+            If Miles.HasValue AndAlso distance > Miles.Value Then Continue For
+            o.Miles = distance.ToString("0.0")
+            near.Add(o)
+        Next
+        Return near.OrderBy(Function(o) CDbl(o.Miles)).ToList()
     End Function
 
     Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact) Implements IFamilyDataService.GetReferralContactsByIndividualIDs
@@ -218,7 +254,7 @@ Public Class FamilyService
     End Function
 
     Public Function GetFoodPrescriptionDetails(FoodPrescriptionID As Integer) As List(Of FoodPrescriptionDetail) Implements IFamilyDataService.GetFoodPrescriptionDetails
-        Throw Lacks("FoodPrescriptionDetail.FoodPrescriptionID")
+        Return Table(Of FoodPrescriptionDetail).Where(Function(d) d.FoodPrescriptionID = FoodPrescriptionID)
     End Function
 
     Public Function GetCarePlanGoalAssigned(ID As Integer) As CarePlanGoalAssigned Implements IFamilyDataService.GetCarePlanGoalAssigned

@@ -10,6 +10,12 @@ Namespace Tormevo.Model
         Public Property QuestionText As String
         Public Property SortOrder As Integer
 
+        ''' <summary>The WIC category (WicCategory) the question is asked of; Nothing for every category.</summary>
+        Public Property WICCategoryID As Integer?
+
+        ''' <summary>The dietary age category the question is asked of; Nothing for every one.</summary>
+        Public Property DietaryAgeCategoryID As Integer?
+
     End Class
 
 End Namespace

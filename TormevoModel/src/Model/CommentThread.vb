@@ -26,6 +26,15 @@ Namespace Tormevo.Model
             Return True
         End Function
 
+        ''' <summary>The family the comments are about.</summary>
+        Public Property FamilyID As Integer
+
+        ''' <summary>The member the comments are about; Nothing for the whole family.</summary>
+        Public Property IndividualID As Integer?
+
+        ''' <summary>The part of the participant record the comments belong to.</summary>
+        Public Property ParticipantCommentType As ParticipantCommentType
+
     End Class
 
 End Namespace

@@ -12,6 +12,9 @@ Namespace Tormevo.Model
         Public Property Quantity As Integer
         Public Property ctAlternateFundingSouceID As Integer?
 
+        ''' <summary>The food prescription the detail belongs to.</summary>
+        Public Property FoodPrescriptionID As Integer
+
     End Class
 
 End Namespace

@@ -25,5 +25,8 @@ Namespace Tormevo.Model
         End Function
 
         Public Property ReferralTypeID As Integer
+        ''' <summary>The referral programs the organization offers.</summary>
+        Public Property ReferralProgramIDs As List(Of Integer)
+
     End Class
 End Namespace

@@ -30,5 +30,8 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetParticipationCountByStateMonthFoodClassifications(StateAgencyID, ParticipationMonthID, FoodClassificationIDs)
         End Function
 
+        ''' <summary>The food classification (food package) the participation was issued under.</summary>
+        Public Property FoodClassificationID As Integer
+
     End Class
 End Namespace

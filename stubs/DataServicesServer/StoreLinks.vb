@@ -1,0 +1,31 @@
+''' <summary>
+''' Stand-in for the joins of the state database: which state agency a clinic, a family or an
+''' individual belongs to (clinic, its local agency, that agency's state agency), found in the store.
+''' </summary>
+Friend Module StoreLinks
+
+    ''' <summary>The state agency of the clinic's local agency; 0 when the clinic or agency is not kept.</summary>
+    Friend Function StateAgencyIDOfClinic(ClinicID As Integer?) As Integer
+        Dim clinic As Clinic = If(ClinicID.HasValue, Table(Of Clinic).Find(ClinicID.Value), Nothing)
+        If clinic Is Nothing Then Return 0
+        Dim agency As LocalAgency = Table(Of LocalAgency).Find(clinic.LocalAgencyID)
+        Return If(agency Is Nothing, 0, agency.StateAgencyID)
+    End Function
+
+    ''' <summary>The local agency of the clinic; 0 when the clinic is not kept.</summary>
+    Friend Function LocalAgencyIDOfClinic(ClinicID As Integer?) As Integer
+        Dim clinic As Clinic = If(ClinicID.HasValue, Table(Of Clinic).Find(ClinicID.Value), Nothing)
+        Return If(clinic Is Nothing, 0, clinic.LocalAgencyID)
+    End Function
+
+    Friend Function StateAgencyIDOfFamily(FamilyID As Integer?) As Integer
+        Dim family As Family = If(FamilyID.HasValue, Table(Of Family).Find(FamilyID.Value), Nothing)
+        Return If(family Is Nothing, 0, StateAgencyIDOfClinic(family.ClinicID))
+    End Function
+
+    Friend Function StateAgencyIDOfIndividual(IndividualID As Integer) As Integer
+        Dim individual As Individual = Table(Of Individual).Find(IndividualID)
+        Return If(individual Is Nothing, 0, StateAgencyIDOfFamily(individual.FamilyID))
+    End Function
+
+End Module
