@@ -234,12 +234,15 @@ Public Class FinanceService
 
     ' --- end b8 ---
     ' Food-benefit and M-O operations
-    Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
-        Throw Lacks("MonthEndClose data behind GetMonthEndCloseByParticipationMonth")
+    Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
+        ' The state agency's close of the month (ID); a month not closed yet gets a new, unsaved one.
+        Return If(Table(Of MonthEndClose).Where(Function(c) c.ParticipationMonthID = ID AndAlso c.StateAgencyID = StateAgencyID).LastOrDefault(),
+                  New MonthEndClose With {.ParticipationMonthID = ID, .StateAgencyID = StateAgencyID, .ParticipationMonth = Table(Of ParticipationMonth).Find(ID)})
     End Function
 
-    Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetFoodBenefitDetails
-        Throw Lacks("MonthEndClose data behind GetFoodBenefitDetails")
+    Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetFoodBenefitDetails
+        ' The state agency's closes of the month.
+        Return Table(Of MonthEndClose).Where(Function(c) Month IsNot Nothing AndAlso c.ParticipationMonthID = Month.ID AndAlso c.StateAgencyID = StateAgencyID)
     End Function
 
     Public Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetLastClosedMonth
@@ -247,39 +250,60 @@ Public Class FinanceService
     End Function
 
     Public Function GetAllClosedMonths(GetStateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetAllClosedMonths
-        Throw Lacks("MonthEndClose data behind GetAllClosedMonths")
+        ' The months the state agency closed (not reopened, not a pre-closure estimate), in month order.
+        Return Table(Of MonthEndClose).Where(Function(c) c.StateAgencyID = GetStateAgencyID AndAlso Not c.IsMonthReopen AndAlso Not c.IsPreClosureEstimate).
+            OrderBy(Function(c) If(Table(Of ParticipationMonth).Find(c.ParticipationMonthID)?.StartDate, Date.MinValue)).ToList()
     End Function
 
     Public Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer) Implements IFinanceDataService.GetClosedParticipationMonthIDs
-        Throw Lacks("MonthEndClose data behind GetClosedParticipationMonthIDs")
+        Return GetAllClosedMonths(StateAgencyID).Select(Function(c) c.ParticipationMonthID).Distinct().ToList()
     End Function
 
-    Public Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object Implements IFinanceDataService.GetPage
-        Throw Lacks("MedicaidBillingDetail data behind GetPage")
+    Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPage
+        Return SortedDetails(Filter, SortFields).Skip(StartRecord).Take(RecordCount).ToList()
     End Function
 
-    Public Function GetRecordCount(Filter As Object) As Object Implements IFinanceDataService.GetRecordCount
-        Throw Lacks("MedicaidBillingDetail data behind GetRecordCount")
+    Public Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer Implements IFinanceDataService.GetRecordCount
+        Return SortedDetails(Filter, Nothing).Count
     End Function
 
-    Public Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPreviews
-        Throw Lacks("MedicaidBillingDetail data behind GetPreviews")
+    Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements IFinanceDataService.GetPreviews
+        ' For each page (from 0) of PageSize rows, up to RecordCount rows in all: "first - last" individual name.
+        Dim rows = SortedDetails(Filter, SortFields).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
+        Dim previews As New Dictionary(Of Integer, String)
+        For page As Integer = 0 To CInt(Math.Ceiling(rows.Count / Math.Max(PageSize, 1))) - 1
+            Dim onPage = rows.Skip(page * PageSize).Take(PageSize).ToList()
+            previews(page) = onPage.First().IndividualName & " - " & onPage.Last().IndividualName
+        Next
+        Return previews
     End Function
 
-    Public Function SaveStatuses(UpdatedDetails As Object) As Integer Implements IFinanceDataService.SaveStatuses
-        Throw Lacks("MedicaidBillingDetail data behind SaveStatuses")
+    Public Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer Implements IFinanceDataService.SaveStatuses
+        ' Sets each detail's status (its name); returns how many details were changed.
+        Dim saved As Integer = 0
+        For Each change In UpdatedDetails
+            Dim detail As MedicaidBillingDetail = Table(Of MedicaidBillingDetail).Find(change.Key)
+            If detail Is Nothing Then Continue For
+            detail.Status = change.Value.ToString()
+            detail.OriginalStatus = detail.Status
+            saved += 1
+        Next
+        Return saved
     End Function
 
-    Public Function GetFileDates() As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFileDates
-        Throw Lacks("MedicaidBillingFile data behind GetFileDates")
+    Public Function GetFileDates() As Dictionary(Of Integer, Date) Implements IFinanceDataService.GetFileDates
+        Return Table(Of MedicaidBillingFile).All().ToDictionary(Function(f) f.ID, Function(f) f.FileDate)
     End Function
 
     Public Function GetByID(ID As Integer) As MedicaidBillingFile Implements IFinanceDataService.GetByID
         Return Table(Of MedicaidBillingFile).Find(CInt(ID))
     End Function
 
-    Public Function GetFiltered(Filter As Object) As Object Implements IFinanceDataService.GetFiltered
-        Throw Lacks("MedicaidBillingFile data behind GetFiltered")
+    Public Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFiltered
+        Return Table(Of MedicaidBillingFile).Where(Function(f) f.StateAgencyID = Filter.StateAgencyID AndAlso
+            (Not Filter.StartDate.HasValue OrElse f.FileDate.Date >= Filter.StartDate.Value.Date) AndAlso (Not Filter.EndDate.HasValue OrElse f.FileDate.Date <= Filter.EndDate.Value.Date) AndAlso
+            (Filter.lkThirdPartyBillingPartyID = 0 OrElse f.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingPartyID) AndAlso
+            (Filter.Status = MedicaidBillingFile.ResolutionStatus.NotSet OrElse String.Equals(f.Status, Filter.Status.ToString(), StringComparison.OrdinalIgnoreCase)))
     End Function
 
     Public Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory) Implements IFinanceDataService.GetMonthlyTotalWICCategoriesInRange
@@ -631,6 +655,29 @@ Public Class FinanceService
 
     Public Function SaveMonthEndClose(Close As MonthEndClose) As Integer Implements IFinanceDataService.SaveMonthEndClose
         Return Table(Of MonthEndClose).Save(Close)
+    End Function
+
+    ''' <summary>
+    ''' The billing details the filter finds (state agency; statuses, party, file, individual and response
+    ''' code when given), ordered by the sort fields (properties of MedicaidBillingDetail), else by ID.
+    ''' </summary>
+    Private Shared Function SortedDetails(Filter As MedicaidBillingDetailFilter, SortFields As List(Of SortDescription)) As IEnumerable(Of MedicaidBillingDetail)
+        Dim statuses = If(Filter.Statuses, New List(Of Lookup.MedicaidBillingDetailStatus.Status)).Select(Function(x) x.ToString()).ToList()
+        Dim rows As IEnumerable(Of MedicaidBillingDetail) = Table(Of MedicaidBillingDetail).Where(Function(d) d.StateAgencyID = Filter.StateAgencyID AndAlso
+            (statuses.Count = 0 OrElse statuses.Contains(d.Status)) AndAlso
+            (Not Filter.lkThirdPartyBillingParty.HasValue OrElse d.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingParty.Value) AndAlso
+            (Filter.BillingFileID = 0 OrElse d.MedicaidBillingFileID = Filter.BillingFileID) AndAlso
+            (Filter.IndividualID = 0 OrElse d.IndividualID = Filter.IndividualID) AndAlso
+            (String.IsNullOrEmpty(Filter.ResponseCode) OrElse String.Equals(d.MedicaidResponseCode, Filter.ResponseCode)))
+        Dim sorted As IOrderedEnumerable(Of MedicaidBillingDetail) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(MedicaidBillingDetail).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of MedicaidBillingDetail, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = System.ComponentModel.ListSortDirection.Descending
+            sorted = If(sorted Is Nothing, If(descending, rows.OrderByDescending(key), rows.OrderBy(key)), If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key)))
+        Next
+        Return If(sorted, rows)
     End Function
 
 End Class

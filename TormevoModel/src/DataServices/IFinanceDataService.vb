@@ -131,10 +131,10 @@ Namespace Tormevo.Model
         ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
-        Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+        Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose
 
         <OperationContract()>
-        Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose)
+        Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose)
 
         <OperationContract()>
         Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose
@@ -146,25 +146,25 @@ Namespace Tormevo.Model
         Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer)
 
         <OperationContract()>
-        Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+        Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
 
         <OperationContract()>
-        Function GetRecordCount(Filter As Object) As Object
+        Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer
 
         <OperationContract()>
-        Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+        Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String)
 
         <OperationContract()>
-        Function SaveStatuses(UpdatedDetails As Object) As Integer
+        Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer
 
         <OperationContract()>
-        Function GetFileDates() As List(Of MedicaidBillingFile)
+        Function GetFileDates() As Dictionary(Of Integer, Date)
 
         <OperationContract()>
         Function GetByID(ID As Integer) As MedicaidBillingFile
 
         <OperationContract()>
-        Function GetFiltered(Filter As Object) As Object
+        Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile)
 
         ''' <summary>The state agency's monthly WIC category totals of the months that start within the range.</summary>
         <OperationContract()>

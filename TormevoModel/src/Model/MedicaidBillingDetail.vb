@@ -22,20 +22,29 @@ Namespace Tormevo.Model
         Public Property RequestedAmount As Decimal
         Public Property PaidAmount As Decimal
         Public Property MedicaidResponseCode As String
-        Public Shared Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+        Public Shared Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
             Return DataServicesFactory.GetFinanceDataService().GetPage(StartRecord, RecordCount, SortFields, Filter)
         End Function
 
-        Public Shared Function GetRecordCount(Filter As Object) As Object
+        Public Shared Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer
             Return DataServicesFactory.GetFinanceDataService().GetRecordCount(Filter)
         End Function
 
-        Public Shared Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+        Public Shared Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String)
             Return DataServicesFactory.GetFinanceDataService().GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
-        Public Shared Function SaveStatuses(UpdatedDetails As Object) As Integer
+        Public Shared Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer
             Return DataServicesFactory.GetFinanceDataService().SaveStatuses(UpdatedDetails)
         End Function
+        ''' <summary>The state agency that billed the detail.</summary>
+        Public Property StateAgencyID As Integer
+
+        ''' <summary>The billing file the detail was sent in.</summary>
+        Public Property MedicaidBillingFileID As Integer
+
+        ''' <summary>The third-party billing party billed.</summary>
+        Public Property ThirdPartyBillingPartyID As Integer
+
     End Class
 End Namespace

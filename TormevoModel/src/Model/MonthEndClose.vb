@@ -27,11 +27,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().SaveMonthEndClose(Me)
         End Function
 
-        Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+        Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose
             Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 
-        Public Shared Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose)
+        Public Shared Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose)
             Return DataServicesFactory.GetFinanceDataService().GetFoodBenefitDetails(EnrollmentOrExtensions, Lostorbconvert, PurchaseCategoryList, Month, StateAgencyID)
         End Function
 

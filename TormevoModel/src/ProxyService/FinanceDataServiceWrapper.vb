@@ -151,11 +151,11 @@ Namespace Tormevo.ProxyService
 
         ' --- end b8 ---
         ' Food-benefit and M-O operations
-        Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
+        Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Model.MonthEndClose Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
             Return Service.GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 
-        Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of Model.MonthEndClose) Implements Model.IFinanceDataService.GetFoodBenefitDetails
+        Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Model.ParticipationMonth, StateAgencyID As Integer) As List(Of Model.MonthEndClose) Implements Model.IFinanceDataService.GetFoodBenefitDetails
             Return Service.GetFoodBenefitDetails(EnrollmentOrExtensions, Lostorbconvert, PurchaseCategoryList, Month, StateAgencyID)
         End Function
 
@@ -171,23 +171,23 @@ Namespace Tormevo.ProxyService
             Return Service.GetClosedParticipationMonthIDs(StateAgencyID)
         End Function
 
-        Public Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object Implements Model.IFinanceDataService.GetPage
+        Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.MedicaidBillingDetailFilter) As List(Of Model.MedicaidBillingDetail) Implements Model.IFinanceDataService.GetPage
             Return Service.GetPage(StartRecord, RecordCount, SortFields, Filter)
         End Function
 
-        Public Function GetRecordCount(Filter As Object) As Object Implements Model.IFinanceDataService.GetRecordCount
+        Public Function GetRecordCount(Filter As Model.MedicaidBillingDetailFilter) As Integer Implements Model.IFinanceDataService.GetRecordCount
             Return Service.GetRecordCount(Filter)
         End Function
 
-        Public Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of Model.MedicaidBillingDetail) Implements Model.IFinanceDataService.GetPreviews
+        Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements Model.IFinanceDataService.GetPreviews
             Return Service.GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
-        Public Function SaveStatuses(UpdatedDetails As Object) As Integer Implements Model.IFinanceDataService.SaveStatuses
+        Public Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Model.Lookup.MedicaidBillingDetailStatus.Status)) As Integer Implements Model.IFinanceDataService.SaveStatuses
             Return Service.SaveStatuses(UpdatedDetails)
         End Function
 
-        Public Function GetFileDates() As List(Of Model.MedicaidBillingFile) Implements Model.IFinanceDataService.GetFileDates
+        Public Function GetFileDates() As Dictionary(Of Integer, Date) Implements Model.IFinanceDataService.GetFileDates
             Return Service.GetFileDates()
         End Function
 
@@ -195,7 +195,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetByID(ID)
         End Function
 
-        Public Function GetFiltered(Filter As Object) As Object Implements Model.IFinanceDataService.GetFiltered
+        Public Function GetFiltered(Filter As Model.MedicaidBillingFileFilter) As List(Of Model.MedicaidBillingFile) Implements Model.IFinanceDataService.GetFiltered
             Return Service.GetFiltered(Filter)
         End Function
 
