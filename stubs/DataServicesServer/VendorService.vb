@@ -46,7 +46,7 @@ Public Class VendorService
     End Function
 
     Public Function GetVendorViolationsByInvestigation(InvestigationID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetVendorViolationsByInvestigation
-        Throw Lacks("VendorViolation.InvestigationID")
+        Return Table(Of VendorViolation).Where(Function(v) v.InvestigationID.GetValueOrDefault() = InvestigationID)
     End Function
 
     Public Function GetAllFormulaSuppliers() As List(Of FormulaSupplier) Implements IVendorDataService.GetAllFormulaSuppliers
@@ -77,7 +77,6 @@ Public Class VendorService
     ''' "Attended" or "Registered" and can't be searched by.
     ''' </summary>
     Public Function SearchVendorTrainingHistory(Criteria As VendorTrainingHistorySearchCriteria) As List(Of VendorTrainingHistorySearchResult) Implements IVendorDataService.SearchVendorTrainingHistory
-        If Criteria.Status.HasValue Then Throw Lacks("status on VendorTrainingEventHistory")
         Dim c = Criteria
         Return (From history In Table(Of VendorTrainingEventHistory).All()
                 Let training = Table(Of StaffEvent).Find(history.StaffEventID), vendor = Table(Of Vendor).Find(history.VendorID)
@@ -89,7 +88,10 @@ Public Class VendorService
                       (Not c.TrainerID.HasValue OrElse (training.StaffEventStaffs IsNot Nothing AndAlso training.StaffEventStaffs.Any(Function(s) s.WICStaffID = c.TrainerID.Value))) AndAlso
                       (c.VendorWICID Is Nothing OrElse vendor.WicId = c.VendorWICID) AndAlso
                       (c.VendorName Is Nothing OrElse (vendor.Name IsNot Nothing AndAlso vendor.Name.IndexOf(c.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
-                      (Not c.VendorCorporationID.HasValue OrElse (vendor.VendorParent IsNot Nothing AndAlso vendor.VendorParent.ID = c.VendorCorporationID.Value))
+                      (Not c.VendorCorporationID.HasValue OrElse (vendor.VendorParent IsNot Nothing AndAlso vendor.VendorParent.ID = c.VendorCorporationID.Value)) AndAlso
+                      (Not c.Status.HasValue OrElse (c.Status.Value = VendorTrainingHistoryStatus.Attended AndAlso history.Attended) OrElse
+                       (c.Status.Value = VendorTrainingHistoryStatus.Registered AndAlso history.Registered AndAlso Not history.Attended) OrElse
+                       (c.Status.Value = VendorTrainingHistoryStatus.Cancelled AndAlso Not history.Registered AndAlso Not history.Attended))
                 Order By training.ScheduledDate
                 Select New VendorTrainingHistorySearchResult With {
                     .TrainingEventDate = training.ScheduledDate,
@@ -294,7 +296,7 @@ Public Class VendorService
     End Function
 
     Public Function GetVendorAssessmentQuestions() As List(Of AssessmentQuestion) Implements IVendorDataService.GetVendorAssessmentQuestions
-        Throw Lacks("question type on AssessmentQuestion")
+        Return Table(Of AssessmentQuestion).Where(Function(q) q.IsVendorAssessment).OrderBy(Function(q) q.SortOrder).ToList()
     End Function
 
     Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep Implements IVendorDataService.FinishSystemVendorAuthorizationStep
@@ -310,55 +312,71 @@ Public Class VendorService
 
     ' Food-benefit and M-O operations
     Public Function GetComments(CommentThreadID As Integer) As List(Of Comment) Implements IVendorDataService.GetComments
-        Throw Lacks("Comment.CommentThreadID")
+        Return Table(Of Comment).Where(Function(c) c.CommentThreadID = CommentThreadID)
     End Function
 
     Public Function GetAssessedVendorViolations(InvestigationActionID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolations
-        Throw Lacks("VendorViolation link to an investigation action")
+        Return Table(Of VendorViolation).Where(Function(v) v.IsAssessed AndAlso v.InvestigationActionID.GetValueOrDefault() = InvestigationActionID)
     End Function
 
     Public Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit Implements IVendorDataService.GetMonitoringVisitByID
         Return Table(Of MonitoringVisit).Find(CInt(ID))
     End Function
 
-    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
-        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentageCalCulationDates")
+    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        ' The days percentages were calculated on, latest first.
+        Return Table(Of ObligationRedemptionPercentage).All().Select(Function(p) p.CalculationDate.Date).Distinct().OrderByDescending(Function(d) d).ToList()
     End Function
 
-    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
-        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentagesbyCalculationDate")
+    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Return Table(Of ObligationRedemptionPercentage).Where(Function(p) p.CalculationDate.Date = SelectedCalculationDate.Date)
     End Function
 
-    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
-        Throw Lacks("ObligationRedemptionPercentage data behind CalculateProbableFoodInstrumentObligation")
+    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
+        ' What the state agency's food instruments of the participation month (ID) will probably cost: each unpaid,
+        ' unexpired instrument's obligation times the latest redemption percentage of its creation status (100 when none
+        ' is calculated); Arg2 adds what the paid ones cost.
+        Dim latest = Table(Of ObligationRedemptionPercentage).All().GroupBy(Function(p) p.ctFICreationStatusID).
+            ToDictionary(Function(g) g.Key, Function(g) g.OrderByDescending(Function(p) p.CalculationDate).First().RedemptionPercentage)
+        Dim total As Decimal = 0
+        For Each fi In Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = ID AndAlso StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)
+            If fi.PaidAmount <> 0 Then
+                If Arg2 Then total += fi.PaidAmount
+            ElseIf Not fi.IsExpired Then
+                total += fi.ObligationAmount * If(latest.ContainsKey(fi.ctFICreationStatusID), latest(fi.ctFICreationStatusID), 100D) / 100D
+            End If
+        Next
+        Return total
     End Function
 
     Public Function GetAllManufacturers() As List(Of Manufacturer) Implements IVendorDataService.GetAllManufacturers
         Return Table(Of Manufacturer).All()
     End Function
 
-    Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements IVendorDataService.AddOrUpdateNteRule
-        Throw Lacks("NTERule data behind AddOrUpdateNteRule")
+    Public Function AddOrUpdateNteRule(NTERule As NTERule) As Integer Implements IVendorDataService.AddOrUpdateNteRule
+        Return Table(Of NTERule).Save(NTERule)
     End Function
 
-    Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements IVendorDataService.CheckNTERuleName
-        Throw Lacks("NTERule data behind CheckNTERuleName")
+    Public Function CheckNTERuleName(RuleName As String) As Boolean Implements IVendorDataService.CheckNTERuleName
+        ' True when a rule of that name exists already.
+        Return Table(Of NTERule).Where(Function(r) String.Equals(If(r.Name, "").Trim(), If(RuleName, "").Trim(), StringComparison.OrdinalIgnoreCase)).Any()
     End Function
 
-    Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements IVendorDataService.GetNteRule
-        Throw Lacks("NTERule data behind GetNteRule")
+    Public Function GetNteRule(NTERuleSetID As Integer) As NTERule Implements IVendorDataService.GetNteRule
+        Return Table(Of NTERule).Find(NTERuleSetID)
     End Function
 
-    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
-        Throw Lacks("MockParticipant data behind GetMockParticipantsActiveCardDetails")
+    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
+        ' The fictional participants of that kind whose EBT account holds a card.
+        Return Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy = IsEducationalBuy AndAlso Not String.IsNullOrEmpty(m.FamilyIdentifier) AndAlso EBTCards.ContainsKey(m.FamilyIdentifier))
     End Function
 
     Public Function GetEducationalBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetEducationalBuyParticipants
-        Throw Lacks("MockParticipant data behind GetEducationalBuyParticipants")
+        Return Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy)
     End Function
 
     Public Function GetComplianceBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetComplianceBuyParticipants
-        Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
+        Return Table(Of MockParticipant).Where(Function(m) Not m.IsEducationalBuy)
     End Function
 
     ' Appointments, clinic hours and calendar operations
@@ -550,7 +568,8 @@ Public Class VendorService
     End Sub
 
     Public Function GetIsFoodBasketUsed(FoodBasketID As Integer) As Boolean Implements IVendorDataService.GetIsFoodBasketUsed
-        Throw Lacks("record that refers to a food basket from elsewhere (e.g. a food basket analysis' FoodBasketID)")
+        ' A basket is used once a price survey priced it.
+        Return Table(Of PriceSurvey).Where(Function(s) s.FoodBasketID.GetValueOrDefault() = FoodBasketID).Any()
     End Function
 
     Public Function GetPeerGroupCriteria() As List(Of PeerGroupCriteria) Implements IVendorDataService.GetPeerGroupCriteria

@@ -183,28 +183,28 @@ Namespace Tormevo.Model
         Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
 
         <OperationContract()>
-        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date)
 
         <OperationContract()>
-        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage)
 
         <OperationContract()>
-        Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
+        Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal
 
         <OperationContract()>
         Function GetAllManufacturers() As List(Of Manufacturer)
 
         <OperationContract()>
-        Function AddOrUpdateNteRule(NTERule As Object) As Integer
+        Function AddOrUpdateNteRule(NTERule As NTERule) As Integer
 
         <OperationContract()>
-        Function CheckNTERuleName(RuleName As Object) As Boolean
+        Function CheckNTERuleName(RuleName As String) As Boolean
 
         <OperationContract()>
-        Function GetNteRule(NTERuleSetID As Integer) As Object
+        Function GetNteRule(NTERuleSetID As Integer) As NTERule
 
         <OperationContract()>
-        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant)
 
         <OperationContract()>
         Function GetEducationalBuyParticipants() As List(Of MockParticipant)

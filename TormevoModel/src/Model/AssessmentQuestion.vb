@@ -16,6 +16,9 @@ Namespace Tormevo.Model
         ''' <summary>The dietary age category the question is asked of; Nothing for every one.</summary>
         Public Property DietaryAgeCategoryID As Integer?
 
+        ''' <summary>True for the questions of the vendor assessment (authorization), not of a participant.</summary>
+        Public Property IsVendorAssessment As Boolean
+
     End Class
 
 End Namespace

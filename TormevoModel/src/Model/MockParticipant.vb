@@ -35,7 +35,7 @@ Namespace Tormevo.Model
         Public Property ExpirationDate As Date
         Public Property FoodInstrumentTypeID As Integer
         Public Property IsExcludedFromNTE As Boolean
-        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant)
             Return DataServicesFactory.GetVendorDataService().GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 
@@ -46,5 +46,8 @@ Namespace Tormevo.Model
         Public Shared Function GetComplianceBuyParticipants() As List(Of MockParticipant)
             Return DataServicesFactory.GetVendorDataService().GetComplianceBuyParticipants()
         End Function
+        ''' <summary>True for a fictional participant of educational buys, False for one of compliance buys.</summary>
+        Public Property IsEducationalBuy As Boolean
+
     End Class
 End Namespace

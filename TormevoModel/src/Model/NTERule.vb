@@ -13,15 +13,15 @@ Namespace Tormevo.Model
         Public Property NTEDataInputID As Integer
         Public Property SpanInDays As Integer
         Public Property AlertPercentageThreshold As Decimal
-        Public Shared Function AddOrUpdateNteRule(NTERule As Object) As Integer
+        Public Shared Function AddOrUpdateNteRule(NTERule As NTERule) As Integer
             Return DataServicesFactory.GetVendorDataService().AddOrUpdateNteRule(NTERule)
         End Function
 
-        Public Shared Function CheckNTERuleName(RuleName As Object) As Boolean
+        Public Shared Function CheckNTERuleName(RuleName As String) As Boolean
             Return DataServicesFactory.GetVendorDataService().CheckNTERuleName(RuleName)
         End Function
 
-        Public Shared Function GetNteRule(NTERuleSetID As Integer) As Object
+        Public Shared Function GetNteRule(NTERuleSetID As Integer) As NTERule
             Return DataServicesFactory.GetVendorDataService().GetNteRule(NTERuleSetID)
         End Function
     End Class

@@ -3,18 +3,26 @@ Namespace Tormevo.Model
     ''' Obligation Redemption Percentage record, as the view models read it.
     ''' </summary>
     Public Class ObligationRedemptionPercentage
+        Inherits ModelBase
+
         Public Property RedemptionPercentage As Decimal
         Public Property FICreationStatus As Lookup.FICreationStatus
-        Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+        Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date)
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentageCalCulationDates()
         End Function
 
-        Public Shared Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+        Public Shared Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage)
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
-        Public Shared Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
+        Public Shared Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal
             Return DataServicesFactory.GetVendorDataService().CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
         End Function
+        ''' <summary>When the percentage was calculated.</summary>
+        Public Property CalculationDate As Date
+
+        ''' <summary>The food instrument creation status the percentage applies to.</summary>
+        Public Property ctFICreationStatusID As Integer
+
     End Class
 End Namespace

@@ -84,5 +84,8 @@ Namespace Tormevo.Model
             Survey.ID = DataServicesFactory.GetVendorDataservice().SavePriceSurvey(Survey)
             Return Survey
         End Function
+        ''' <summary>The food basket the survey priced.</summary>
+        Public Property FoodBasketID As Integer?
+
     End Class
 End Namespace

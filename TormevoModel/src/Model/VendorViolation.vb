@@ -15,5 +15,8 @@ Namespace Tormevo.Model
         Public Property OverrideByUserId As Integer
         Public Property [Date] As Date
         Public Property InvestigationID As Integer?
+        ''' <summary>The investigation action (monitoring visit, inventory audit or compliance buy) that found the violation.</summary>
+        Public Property InvestigationActionID As Integer?
+
     End Class
 End Namespace

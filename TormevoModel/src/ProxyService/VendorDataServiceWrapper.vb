@@ -233,15 +233,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetMonitoringVisitByID(ID)
         End Function
 
-        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
             Return Service.GetObligationRedemptionPercentageCalCulationDates()
         End Function
 
-        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
             Return Service.GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
-        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
+        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
             Return Service.CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
         End Function
 
@@ -249,19 +249,19 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllManufacturers()
         End Function
 
-        Public Function AddOrUpdateNteRule(NTERule As Object) As Integer Implements Model.IVendorDataService.AddOrUpdateNteRule
+        Public Function AddOrUpdateNteRule(NTERule As Model.NTERule) As Integer Implements Model.IVendorDataService.AddOrUpdateNteRule
             Return Service.AddOrUpdateNteRule(NTERule)
         End Function
 
-        Public Function CheckNTERuleName(RuleName As Object) As Boolean Implements Model.IVendorDataService.CheckNTERuleName
+        Public Function CheckNTERuleName(RuleName As String) As Boolean Implements Model.IVendorDataService.CheckNTERuleName
             Return Service.CheckNTERuleName(RuleName)
         End Function
 
-        Public Function GetNteRule(NTERuleSetID As Integer) As Object Implements Model.IVendorDataService.GetNteRule
+        Public Function GetNteRule(NTERuleSetID As Integer) As Model.NTERule Implements Model.IVendorDataService.GetNteRule
             Return Service.GetNteRule(NTERuleSetID)
         End Function
 
-        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
+        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
             Return Service.GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 
