@@ -19,7 +19,7 @@ Public Class FoodService
     End Function
 
     Public Function GetProductByFoodSubCategoryID(FoodSubcategoryID As Integer) As Product Implements IFoodDataService.GetProductByFoodSubCategoryID
-        Throw Lacks("link from Product to its food subcategories")
+        Return Table(Of Product).Where(Function(p) p.FoodSubcategoryID.GetValueOrDefault() = FoodSubcategoryID).FirstOrDefault()
     End Function
 
     Public Function GetMostRecentFIbyFamilyID(FamilyID As Integer, RangeFrom As Date, RangeTo As Date) As FoodInstrument Implements IFoodDataService.GetMostRecentFIbyFamilyID
@@ -75,23 +75,51 @@ Public Class FoodService
     End Function
 
     Public Function UpdateEBTCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTCardStatus
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        ' Deactivates the issued card: the deactivation is kept with the issuance.
+        Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return Answer("NoCard")
+        Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                   .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
+        Return Answer(Nothing)
     End Function
 
     Public Function UpdateEBTFarmersMarketCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTFarmersMarketCardStatus
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        Dim issuance As FarmersMarketCardIssuance = Table(Of FarmersMarketCardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return Answer("NoCard")
+        Table(Of FarmersMarketCardDeactivation).Save(New FarmersMarketCardDeactivation With {.FamilyID = issuance.FamilyID, .FarmersMarketCardIssuanceID = issuance.ID, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                                           .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
+        Return Answer(Nothing)
     End Function
 
     Public Function DeactivateEBTCardLocalOnly(Request As EBTUpdateCardStatusRequest) As Integer Implements IFoodDataService.DeactivateEBTCardLocalOnly
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        ' Records the deactivation here only (the EBT host is not told); answers the deactivation's ID, 0 when the issuance is unknown.
+        Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return 0
+        Return Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                          .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
     End Function
 
     Public Function GetCardIssuances(Filter As EBTCardIssuanceFilter) As CardIssuanceHistory(Of CardIssuance, CardDeactivation) Implements IFoodDataService.GetCardIssuances
-        Throw Lacks("EBTCardIssuanceFilter members (family or foster child) or card numbers on CardIssuance")
+        ' The family's (or foster child's) cards: those still active with their numbers, and the deactivations.
+        Dim issued = Table(Of CardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID))
+        Dim issuedIDs = issued.Select(Function(i) i.ID).ToList()
+        Dim deactivations = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso issuedIDs.Contains(d.CardIssuance.ID))
+        Dim deactivatedIDs = deactivations.Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim history As New CardIssuanceHistory(Of CardIssuance, CardDeactivation)
+        If Filter.IncludeCardIssuances Then history.CardIssuances = issued.Where(Function(i) Not deactivatedIDs.Contains(i.ID)).Select(Function(i) Tuple.Create(i.CardNumber, i)).ToList()
+        If Filter.IncludeCardDeactivations Then history.CardDeactivations = deactivations
+        Return history
     End Function
 
     Public Function GetFarmersMarketCardIssuances(Filter As EBTCardIssuanceFilter) As CardIssuanceHistory(Of FarmersMarketCardIssuance, FarmersMarketCardDeactivation) Implements IFoodDataService.GetFarmersMarketCardIssuances
-        Throw Lacks("EBTCardIssuanceFilter members (family or foster child) or card numbers on FarmersMarketCardIssuance")
+        Dim issued = Table(Of FarmersMarketCardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID))
+        Dim issuedIDs = issued.Select(Function(i) i.ID).ToList()
+        Dim deactivations = Table(Of FarmersMarketCardDeactivation).Where(Function(d) issuedIDs.Contains(d.FarmersMarketCardIssuanceID))
+        Dim deactivatedIDs = deactivations.Select(Function(d) d.FarmersMarketCardIssuanceID).ToList()
+        Dim history As New CardIssuanceHistory(Of FarmersMarketCardIssuance, FarmersMarketCardDeactivation)
+        If Filter.IncludeCardIssuances Then history.CardIssuances = issued.Where(Function(i) Not deactivatedIDs.Contains(i.ID)).Select(Function(i) Tuple.Create(i.CardNumber, i)).ToList()
+        If Filter.IncludeCardDeactivations Then history.CardDeactivations = deactivations
+        Return history
     End Function
 
     Public Function GetFarmersMarketEBANumber(ID As Integer?, FamilyID As Integer?, IndividualID As Integer?, FMNPAccountNumber As String) As List(Of FarmersMarketEBANumber) Implements IFoodDataService.GetFarmersMarketEBANumber
@@ -153,8 +181,10 @@ Public Class FoodService
         Return Table(Of FoodCategory).All()
     End Function
 
-    Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowablePerClassification
-        Throw Lacks("FoodCategory data behind GetAllAllowablePerClassification")
+    Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of FoodCategory) Implements IFoodDataService.GetAllAllowablePerClassification
+        ' The categories the food classification allows some of.
+        Dim categoryIDs = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.MaximumQuantity > 0).Select(Function(f) f.FoodCategoryID).ToList()
+        Return Table(Of FoodCategory).Where(Function(c) categoryIDs.Contains(c.ID))
     End Function
 
     Public Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategory
@@ -162,19 +192,22 @@ Public Class FoodService
     End Function
 
     Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory) Implements IFoodDataService.GetAllFoodSubcategoriesAllowed
-        Throw Lacks("FoodSubcategory data behind GetAllFoodSubcategoriesAllowed")
+        ' The category's (ID) subcategories active today.
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = ID AndAlso IsActiveOn(s, Date.Today))
     End Function
 
     Public Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategoriesActiveNow
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoriesActiveNow")
+        ' The subcategories active today, of the category (ID) or, for 0, of every category.
+        Return Table(Of FoodSubcategory).Where(Function(s) (ID = 0 OrElse s.FoodCategoryID = ID) AndAlso IsActiveOn(s, Date.Today))
     End Function
 
-    Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements IFoodDataService.GetFoodSubcategoryMaintenanceONLY
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoryMaintenanceONLY")
+    Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+        Return Table(Of FoodSubcategory).Find(ID)
     End Function
 
     Public Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategories
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategories")
+        ' Every subcategory of the category (ID) or, for 0, of every category, active or not.
+        Return Table(Of FoodSubcategory).Where(Function(s) ID = 0 OrElse s.FoodCategoryID = ID)
     End Function
 
     Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory
@@ -233,44 +266,58 @@ Public Class FoodService
         Return Table(Of EBTRedemptionTransactionDetail).Find(CInt(EBTRedemptionTransactionDetailID))
     End Function
 
-    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
-        Throw Lacks("Food data behind GetMaximumFoodQuantityBySubCategory")
+    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        ' The most of the subcategory (ID2) the food classification (ID) allows; 0 when it allows none.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = ID AndAlso f.FoodSubcategoryID = ID2).Select(Function(f) f.MaximumQuantity).FirstOrDefault()
     End Function
 
-    Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
-        Throw Lacks("Food data behind UpdateFoodListByFoodCategory")
+    Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
+        ' Sets the maximum and initial quantity of the classification's foods of the category (ID); False when it has none.
+        Dim foods = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = ID)
+        For Each food In foods
+            food.MaximumQuantity = MaximumQuantity
+            food.InitialQuantity = Quantity
+        Next
+        Return foods.Count > 0
     End Function
 
     Public Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationIDMaintenanceONLY
-        Throw Lacks("Food data behind GetFoodsByFoodClassificationIDMaintenanceONLY")
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = ID)
     End Function
 
     Public Function GetFoodsForAllSubcategories() As List(Of Food) Implements IFoodDataService.GetFoodsForAllSubcategories
-        Throw Lacks("Food data behind GetFoodsForAllSubcategories")
+        Return Table(Of Food).All()
     End Function
 
-    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetFoodsByFoodClassificationID
-        Throw Lacks("Food data behind GetFoodsByFoodClassificationID")
+    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationID
+        ' The classification's foods whose subcategory is active today.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso IsActiveOn(Table(Of FoodSubcategory).Find(f.FoodSubcategoryID), Date.Today))
     End Function
 
-    Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
-        Throw Lacks("Food data behind GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory")
+    Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+        ' The category's subcategories that may be prescribed with medical documentation in the classification, and those
+        ' already prescribed medically (MedicallyPrescribedSubcatIDs).
+        Dim prescribable = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = FoodCategoryID AndAlso f.MedicalDocumentationQuantity > 0).Select(Function(f) f.FoodSubcategoryID).ToList()
+        Dim prescribed = If(MedicallyPrescribedSubcatIDs, New List(Of Integer))
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = FoodCategoryID AndAlso (prescribable.Contains(s.ID) OrElse prescribed.Contains(s.ID)))
     End Function
 
     Public Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food Implements IFoodDataService.GetFoodByFoodClassificationAndFoodSubcategory
-        Throw Lacks("Food data behind GetFoodByFoodClassificationAndFoodSubcategory")
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodSubcategoryID = FoodSubcategoryID).FirstOrDefault()
     End Function
 
     Public Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsBySubcategoryMaintenanceONLY
-        Throw Lacks("Food data behind GetFoodsBySubcategoryMaintenanceONLY")
+        Return Table(Of Food).Where(Function(f) f.FoodSubcategoryID = ID)
     End Function
 
-    Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetDefaultFoodPrescription
-        Throw Lacks("Food data behind GetDefaultFoodPrescription")
+    Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetDefaultFoodPrescription
+        ' The classification's foods given by default: those with an initial quantity.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.InitialQuantity.GetValueOrDefault() > 0)
     End Function
 
-    Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowableFood
-        Throw Lacks("Food data behind GetAllAllowableFood")
+    Public Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetAllAllowableFood
+        ' The classification's foods it allows some of.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.MaximumQuantity > 0)
     End Function
 
     Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
@@ -397,7 +444,7 @@ Public Class FoodService
     End Function
 
     Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory) Implements IFoodDataService.GetActiveFoodSubcategories
-        Throw Lacks("FoodSubcategory active dates")
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = FoodCategoryID AndAlso IsActiveOn(s, AsOfDate))
     End Function
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
@@ -567,6 +614,12 @@ Public Class FoodService
 
     Public Function GetEBTVoidbyId(ID As Integer) As EBTVoid Implements IFoodDataService.GetEBTVoidbyId
         Return Table(Of EBTVoid).Find(ID)
+    End Function
+
+    ''' <summary>Whether the subcategory may be prescribed on that day (no start or end date means no bound).</summary>
+    Private Shared Function IsActiveOn(Subcategory As FoodSubcategory, Day As Date) As Boolean
+        If Subcategory Is Nothing Then Return False
+        Return (Not Subcategory.StartDate.HasValue OrElse Subcategory.StartDate.Value.Date <= Day.Date) AndAlso (Not Subcategory.EndDate.HasValue OrElse Subcategory.EndDate.Value.Date >= Day.Date)
     End Function
 
 End Class

@@ -111,7 +111,7 @@ Namespace Tormevo.Model
         Function GetAllFoodCategories() As List(Of FoodCategory)
 
         <OperationContract()>
-        Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
+        Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of FoodCategory)
 
         <OperationContract()>
         Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
@@ -123,7 +123,7 @@ Namespace Tormevo.Model
         Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory)
 
         <OperationContract()>
-        Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object
+        Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As FoodSubcategory
 
         <OperationContract()>
         Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory)
@@ -171,10 +171,10 @@ Namespace Tormevo.Model
         Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
 
         <OperationContract()>
-        Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+        Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer
 
         <OperationContract()>
-        Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean
+        Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean
 
         <OperationContract()>
         Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food)
@@ -183,10 +183,10 @@ Namespace Tormevo.Model
         Function GetFoodsForAllSubcategories() As List(Of Food)
 
         <OperationContract()>
-        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
+        Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory)
 
         <OperationContract()>
         Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food
@@ -195,10 +195,10 @@ Namespace Tormevo.Model
         Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object
+        Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
+        Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
         Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object

@@ -12,6 +12,15 @@ Namespace Tormevo.Model
         Public Property DeactivateReason As Lookup.DeactivateReason
         Public Property InventoryTransaction As Object
 
+        ''' <summary>The family whose card was deactivated.</summary>
+        Public Property FamilyID As Integer
+
+        ''' <summary>The farmers market issuance of the card.</summary>
+        Public Property FarmersMarketCardIssuanceID As Integer
+
+        ''' <summary>Why the card was deactivated (lookup DeactivateReason ID).</summary>
+        Public Property lkDeactivateReasonID As Integer
+
     End Class
 
 End Namespace

@@ -22,11 +22,11 @@ Namespace Tormevo.Model
             Return FoodClassification.GetByID(FoodClassificationID)
         End Function
 
-        Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+        Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer
             Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(ID, ID2)
         End Function
 
-        Public Shared Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean
+        Public Shared Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean
             Return DataServicesFactory.GetFoodDataService().UpdateFoodListByFoodCategory(FoodClassificationID, ID, MaximumQuantity, Quantity)
         End Function
 
@@ -42,11 +42,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFoodsForAllSubcategories()
         End Function
 
-        Public Shared Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+        Public Shared Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food)
             Return DataServicesFactory.GetFoodDataService().GetFoodsByFoodClassificationID(FoodClassificationID)
         End Function
 
-        Public Shared Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
+        Public Shared Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory)
             Return DataServicesFactory.GetFoodDataService().GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID, FoodCategoryID, MedicallyPrescribedSubcatIDs)
         End Function
 
@@ -58,11 +58,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFoodsBySubcategoryMaintenanceONLY(ID)
         End Function
 
-        Public Shared Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object
+        Public Shared Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food)
             Return DataServicesFactory.GetFoodDataService().GetDefaultFoodPrescription(FoodClassificationID)
         End Function
 
-        Public Shared Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
+        Public Shared Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food)
             Return DataServicesFactory.GetFoodDataService().GetAllAllowableFood(FoodClassificationID)
         End Function
     End Class

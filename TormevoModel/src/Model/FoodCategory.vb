@@ -24,7 +24,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFoodCategory(FoodCategoryID)
         End Function
 
-        Public Shared Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
+        Public Shared Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of FoodCategory)
             Return DataServicesFactory.GetFoodDataService().GetAllAllowablePerClassification(FoodClassificationID)
         End Function
 

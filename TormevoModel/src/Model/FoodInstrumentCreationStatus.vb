@@ -8,6 +8,8 @@ Namespace Tormevo.Model
         Created = 1
         Printed = 2
         Sent = 3
+        ''' <summary>Printed vouchers whose inventory update is still to be confirmed.</summary>
+        Pending = 4
     End Enum
 
 End Namespace

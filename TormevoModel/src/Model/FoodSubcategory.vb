@@ -56,7 +56,7 @@ Namespace Tormevo.Model
 
         Public Property IsMilk As Boolean
 
-        Public Shared Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object
+        Public Shared Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As FoodSubcategory
             Return DataServicesFactory.GetFoodDataService().GetFoodSubcategoryMaintenanceONLY(ID)
         End Function
 
@@ -128,6 +128,12 @@ Namespace Tormevo.Model
         Public Function SearchFoodByName(CategoryDescription As String, SubCategoryDescription As String) As List(Of FoodSubcategory)
             Return DataServicesFactory.GetFoodDataService().SearchFoodSubcategoriesByName(CategoryDescription, SubCategoryDescription)
         End Function
+
+        ''' <summary>From when the subcategory may be prescribed; Nothing for always.</summary>
+        Public Property StartDate As Date?
+
+        ''' <summary>Until when the subcategory may be prescribed; Nothing for no end.</summary>
+        Public Property EndDate As Date?
 
     End Class
 

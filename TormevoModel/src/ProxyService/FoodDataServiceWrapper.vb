@@ -128,7 +128,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodCategories()
         End Function
 
-        Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowablePerClassification
+        Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of Model.FoodCategory) Implements Model.IFoodDataService.GetAllAllowablePerClassification
             Return Service.GetAllAllowablePerClassification(FoodClassificationID)
         End Function
 
@@ -144,7 +144,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodSubcategoriesActiveNow(ID)
         End Function
 
-        Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements Model.IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+        Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Model.FoodSubcategory Implements Model.IFoodDataService.GetFoodSubcategoryMaintenanceONLY
             Return Service.GetFoodSubcategoryMaintenanceONLY(ID)
         End Function
 
@@ -208,11 +208,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID)
         End Function
 
-        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
             Return Service.GetMaximumFoodQuantityBySubCategory(ID, ID2)
         End Function
 
-        Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
+        Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
             Return Service.UpdateFoodListByFoodCategory(FoodClassificationID, ID, MaximumQuantity, Quantity)
         End Function
 
@@ -224,11 +224,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodsForAllSubcategories()
         End Function
 
-        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
+        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
             Return Service.GetFoodsByFoodClassificationID(FoodClassificationID)
         End Function
 
-        Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+        Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
             Return Service.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID, FoodCategoryID, MedicallyPrescribedSubcatIDs)
         End Function
 
@@ -240,11 +240,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodsBySubcategoryMaintenanceONLY(ID)
         End Function
 
-        Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetDefaultFoodPrescription
+        Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetDefaultFoodPrescription
             Return Service.GetDefaultFoodPrescription(FoodClassificationID)
         End Function
 
-        Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowableFood
+        Public Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetAllAllowableFood
             Return Service.GetAllAllowableFood(FoodClassificationID)
         End Function
 
