@@ -211,55 +211,103 @@ Public Class FoodService
     End Function
 
     Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory
-        Throw Lacks("FoodInstrument data behind GetOverrideHistory")
+        ' The forced payments of the instrument (ID), found by its serial number.
+        Dim instrument As FoodInstrument = Table(Of FoodInstrument).Find(ID)
+        If instrument Is Nothing Then Return New List(Of FoodInstrumentOverrideWithVendor)
+        Return Table(Of FoodInstrumentOverrideWithVendor).Where(Function(o) o.FISerialNumber = instrument.SerialNumber)
     End Function
 
-    Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements IFoodDataService.UpdatePrintDates
-        Throw Lacks("FoodInstrument data behind UpdatePrintDates")
+    Public Function UpdatePrintDates(FoodInstrumentsList As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.UpdatePrintDates
+        ' Marks the stored instruments printed: their print date (today when none is given) and print name.
+        For Each printed In FoodInstrumentsList
+            Dim stored As FoodInstrument = Table(Of FoodInstrument).Find(printed.ID)
+            If stored Is Nothing Then Return False
+            stored.PrintDate = If(printed.PrintDate, Date.Today)
+            stored.PrintName = If(printed.PrintName, stored.PrintName)
+        Next
+        Return True
     End Function
 
-    Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements IFoodDataService.GetFoodInstrumentBySerialNumber
-        Throw Lacks("FoodInstrument data behind GetFoodInstrumentBySerialNumber")
+    Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As FoodInstrument Implements IFoodDataService.GetFoodInstrumentBySerialNumber
+        Return Table(Of FoodInstrument).Where(Function(f) f.SerialNumber = SerialNumber).FirstOrDefault()
     End Function
 
-    Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
-        Throw Lacks("FoodInstrument data behind GetFoodInstrumentIssuanceByDateRangeAndClinicIDList")
+    Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+        ' The instruments the clinics issued between the two days.
+        Return Table(Of FoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= DateCounterStart.Date AndAlso f.IssuedDate.Value.Date <= DateCounterEnd.Date AndAlso
+            f.ClinicID.HasValue AndAlso ClinicIDList.Contains(f.ClinicID.Value))
     End Function
 
-    Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
-        Throw Lacks("FoodInstrument data behind GetIssuedOrPreviouslyIssuedFoodInstrumentCount")
+    Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer Implements IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+        ' How many instruments issued to the family (ID) can still be used after today (last day to use later than today).
+        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = ID AndAlso f.IssuedDate.HasValue AndAlso f.LastUseDate.HasValue AndAlso f.LastUseDate.Value.Date > Date.Today).Count
     End Function
 
-    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
-        Throw Lacks("FoodInstrument data behind IssueEBTFoodBenefitsByMockParticipantIdentifier")
+    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        ' Issues the instruments at the clinic (ID) to the fictional participant's EBT account, as instruments of the type CashValue
+        ' (FoodInstrumentTypeEnum); fails when the EBT host has no such account.
+        If Not EBTAccounts.ContainsKey(If(FamilyIdentifier, "")) Then
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+        End If
+        For Each instrument In ToList
+            instrument.ClinicID = ID
+            instrument.FoodInstrumentTypeID = CashValue
+            instrument.IssuedDate = Date.Today
+            Table(Of FoodInstrument).Save(instrument)
+        Next
+        Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
-    Public Function CreateFINumberString(FoodInstruments As Object) As String Implements IFoodDataService.CreateFINumberString
-        Throw Lacks("FoodInstrument data behind CreateFINumberString")
+    Public Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String Implements IFoodDataService.CreateFINumberString
+        ' The instruments' serial numbers, in order, apart by commas.
+        Return String.Join(", ", FoodInstruments.Select(Function(f) f.SerialNumber).OrderBy(Function(n) n))
     End Function
 
-    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements IFoodDataService.IssueFoodInstruments
-        Throw Lacks("FoodInstrument data behind IssueFoodInstruments")
+    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
+        ' Keeps the new instruments as issued today, each numbered after the last serial number when it has none; answers them.
+        For Each instrument In NewFoodInstruments
+            If instrument.SerialNumber = 0 Then instrument.SerialNumber = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
+            If Not instrument.IssuedDate.HasValue Then instrument.IssuedDate = Date.Today
+            instrument.IsOnline = Online
+            Table(Of FoodInstrument).Save(instrument)
+        Next
+        Return NewFoodInstruments
     End Function
 
-    Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements IFoodDataService.CalculateTotalRedemptionAmount
-        Throw Lacks("EBTRedemptionTransaction data behind CalculateTotalRedemptionAmount")
+    Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements IFoodDataService.CalculateTotalRedemptionAmount
+        ' What the state agency paid for the EBT redemptions of the participation month (ID).
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.StateAgencyID = GetStateAgencyID AndAlso t.ParticipationMonthID = ID).Sum(Function(t) t.PaidAmount)
     End Function
 
     Public Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction Implements IFoodDataService.GetEBTRedemptionTransactionByID
         Return Table(Of EBTRedemptionTransaction).Find(CInt(EBTRedemptionTransactionID))
     End Function
 
-    Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForClinicView")
+    Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+        ' The EBT redemptions between the two days of the families of the clinic (ID), newest first.
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.EBTTransactionDateTime.Date >= StartDate.Date AndAlso t.EBTTransactionDateTime.Date <= EndDate.Date AndAlso
+            t.FamilyID.HasValue AndAlso Table(Of Family).Find(t.FamilyID.Value)?.ClinicID = ID).
+            OrderByDescending(Function(t) t.EBTTransactionDateTime).Select(AddressOf JournalRow).ToList()
     End Function
 
-    Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForVendorView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForVendorView")
+    Public Function GetAllEBTTransactionDetailsForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+        ' The page (rows from StartRow, counted from 1, TakeRecordCount of them) of the vendor's redemptions between the two days,
+        ' ordered by the sort fields (JournalTransactionHistory properties).
+        Dim rows As IEnumerable(Of JournalTransactionHistory) = VendorRedemptions(Filter).Select(AddressOf JournalRow)
+        Dim sorted As IOrderedEnumerable(Of JournalTransactionHistory) = Nothing
+        For Each field In If(Filter.SortFields, New List(Of SortDescription))
+            Dim prop = GetType(JournalTransactionHistory).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of JournalTransactionHistory, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = System.ComponentModel.ListSortDirection.Descending
+            sorted = If(sorted Is Nothing, If(descending, rows.OrderByDescending(key), rows.OrderBy(key)), If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key)))
+        Next
+        rows = If(sorted, rows).Skip(Math.Max(CInt(Val(Filter.StartRow)) - 1, 0))
+        Return If(Filter.TakeRecordCount > 0, rows.Take(Filter.TakeRecordCount), rows).ToList()
     End Function
 
-    Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements IFoodDataService.GetAllEBTTransactionCountForVendorView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionCountForVendorView")
+    Public Function GetAllEBTTransactionCountForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As Integer Implements IFoodDataService.GetAllEBTTransactionCountForVendorView
+        Return VendorRedemptions(Filter).Count
     End Function
 
     Public Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail Implements IFoodDataService.GetEBTRedemptionTransactionDetail
@@ -320,8 +368,12 @@ Public Class FoodService
         Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.MaximumQuantity > 0)
     End Function
 
-    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
-        Throw Lacks("FormulaIssued data behind GetIssuedFormulaFromInventoryOrWarehouse")
+    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of FormulaIssued) Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        ' The formula issued between the two days at the clinic (or, for clinic 0, in the local agency; for both 0, in the state agency),
+        ' to the family when a WIC ID is given; warehouse issues only when asked for.
+        Return Table(Of FormulaIssued).Where(Function(f) f.IssuedDate.Date >= StartDate.Date AndAlso f.IssuedDate.Date <= EndDate.Date AndAlso
+            (IsIncludeFormulaWareHouse OrElse Not f.IsFromFormulaWarehouse) AndAlso (String.IsNullOrEmpty(FamilyWICID) OrElse f.FamilyWICID = FamilyWICID) AndAlso
+            If(ClinicID <> 0, f.ClinicID = ClinicID, If(LocalAgencyID <> 0, LocalAgencyIDOfClinic(f.ClinicID) = LocalAgencyID, StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)))
     End Function
 
     Public Function GetAllManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetAllManualTemplateTypes
@@ -620,6 +672,20 @@ Public Class FoodService
     Private Shared Function IsActiveOn(Subcategory As FoodSubcategory, Day As Date) As Boolean
         If Subcategory Is Nothing Then Return False
         Return (Not Subcategory.StartDate.HasValue OrElse Subcategory.StartDate.Value.Date <= Day.Date) AndAlso (Not Subcategory.EndDate.HasValue OrElse Subcategory.EndDate.Value.Date >= Day.Date)
+    End Function
+
+    ''' <summary>The journal row of an EBT redemption: when, the family, the vendor, the amount paid.</summary>
+    Private Shared Function JournalRow(Transaction As EBTRedemptionTransaction) As JournalTransactionHistory
+        Dim vendor As Vendor = Table(Of Vendor).Find(Transaction.VendorID)
+        Return New JournalTransactionHistory With {.ActivityId = Transaction.ID, .OccurrenceDate = Transaction.EBTTransactionDateTime,
+            .ActivityDescription = "EBT redemption " & Transaction.PaidAmount.ToString("C"), .FamilyWICId = Transaction.FamilyWicID.ToString(),
+            .VendorName = vendor?.Name, .VendorWicId = If(vendor Is Nothing, Nothing, CStr(vendor.WicId))}
+    End Function
+
+    ''' <summary>The vendor's EBT redemptions between the criteria's two days (any vendor when none is given).</summary>
+    Private Shared Function VendorRedemptions(Criteria As EBTTransactionByVendorSearchCriteria) As List(Of EBTRedemptionTransaction)
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) (Not Criteria.VendorID.HasValue OrElse t.VendorID = Criteria.VendorID.Value) AndAlso
+            t.EBTTransactionDateTime.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse t.EBTTransactionDateTime.Date <= Criteria.EndDate.Date))
     End Function
 
 End Class

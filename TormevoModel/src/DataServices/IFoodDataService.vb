@@ -132,40 +132,40 @@ Namespace Tormevo.Model
         Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
 
         <OperationContract()>
-        Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean
+        Function UpdatePrintDates(FoodInstrumentsList As List(Of FoodInstrument)) As Boolean
 
         <OperationContract()>
-        Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object
+        Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As FoodInstrument
 
         <OperationContract()>
-        Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object
+        Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of FoodInstrument)
 
         <OperationContract()>
-        Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
+        Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer
 
         <OperationContract()>
-        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject
 
         <OperationContract()>
-        Function CreateFINumberString(FoodInstruments As Object) As String
+        Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String
 
         <OperationContract()>
-        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean
+        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument)
 
         <OperationContract()>
-        Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+        Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal
 
         <OperationContract()>
         Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction
 
         <OperationContract()>
-        Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object
+        Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory)
 
         <OperationContract()>
-        Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory)
+        Function GetAllEBTTransactionDetailsForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As List(Of JournalTransactionHistory)
 
         <OperationContract()>
-        Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
+        Function GetAllEBTTransactionCountForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As Integer
 
         <OperationContract()>
         Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
@@ -201,7 +201,7 @@ Namespace Tormevo.Model
         Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object
+        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of FormulaIssued)
 
         <OperationContract()>
         Function GetAllManualTemplateTypes() As List(Of ManualTemplate)

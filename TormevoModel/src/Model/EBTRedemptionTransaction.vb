@@ -40,7 +40,7 @@ Namespace Tormevo.Model
         Public Property ctEBTRedemptionTransactionTypeID As Integer
         Public Property lkEBTRejectionReasonID As Integer
 
-        Public Shared Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+        Public Shared Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal
             Return DataServicesFactory.GetFoodDataService().CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
         End Function
 
@@ -48,15 +48,15 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID)
         End Function
 
-        Public Shared Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object
+        Public Shared Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory)
             Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionDetailsForClinicView(StartDate, EndDate, ID)
         End Function
 
-        Public Shared Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory)
+        Public Shared Function GetAllEBTTransactionDetailsForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As List(Of JournalTransactionHistory)
             Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionDetailsForVendorView(Filter)
         End Function
 
-        Public Shared Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
+        Public Shared Function GetAllEBTTransactionCountForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As Integer
             Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionCountForVendorView(Filter)
         End Function
     End Class

@@ -42,31 +42,31 @@ Namespace Tormevo.Model
 
         Public Property IsExpired As Boolean
 
-        Public Shared Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean
+        Public Shared Function UpdatePrintDates(FoodInstrumentsList As List(Of FoodInstrument)) As Boolean
             Return DataServicesFactory.GetFoodDataService().UpdatePrintDates(FoodInstrumentsList)
         End Function
 
-        Public Shared Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object
+        Public Shared Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As FoodInstrument
             Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentBySerialNumber(SerialNumber)
         End Function
 
-        Public Shared Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object
+        Public Shared Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of FoodInstrument)
             Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart, DateCounterEnd, ClinicIDList)
         End Function
 
-        Public Shared Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
+        Public Shared Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer
             Return DataServicesFactory.GetFoodDataService().GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
         End Function
 
-        Public Shared Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+        Public Shared Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject
             Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
         End Function
 
-        Public Shared Function CreateFINumberString(FoodInstruments As Object) As String
+        Public Shared Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String
             Return DataServicesFactory.GetFoodDataService().CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Shared Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Optional Online As Object = Nothing) As Boolean
+        Public Shared Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Optional Online As Boolean = Nothing) As List(Of FoodInstrument)
             Return DataServicesFactory.GetFoodDataService().IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
         End Function
         Public Property PrintDate As Date?
@@ -83,6 +83,12 @@ Namespace Tormevo.Model
             If SerialNumber.HasValue Then Me.SerialNumber = CInt(SerialNumber.Value)
             ID = DataServicesFactory.GetFoodDataService().SaveFoodInstrument(ServerID, Me)
         End Sub
+
+        ''' <summary>True when the instrument was made on the online (state) server, not on an offline one.</summary>
+        Public Property IsOnline As Boolean
+
+        ''' <summary>True when sending the benefits of the instrument to the EBT host failed.</summary>
+        Public Property EBTIssuanceFailed As Boolean
 
     End Class
 

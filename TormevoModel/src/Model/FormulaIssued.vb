@@ -6,9 +6,21 @@ Namespace Tormevo.Model
     Public Class FormulaIssued
         Inherits ModelBase
 
-        Public Shared Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object
+        Public Shared Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of FormulaIssued)
             Return DataServicesFactory.GetFoodDataService().GetIssuedFormulaFromInventoryOrWarehouse(ClinicID, LocalAgencyID, StateAgencyID, FamilyWICID, StartDate, EndDate, IsIncludeFormulaWareHouse)
         End Function
+        ''' <summary>The clinic that issued the formula.</summary>
+        Public Property ClinicID As Integer
+
+        ''' <summary>The WIC ID of the family the formula was issued to.</summary>
+        Public Property FamilyWICID As String
+
+        ''' <summary>When the formula was issued.</summary>
+        Public Property IssuedDate As Date
+
+        ''' <summary>True when it came from the formula warehouse, not the clinic inventory.</summary>
+        Public Property IsFromFormulaWarehouse As Boolean
+
     End Class
 
 End Namespace

@@ -156,35 +156,35 @@ Namespace Tormevo.ProxyService
             Return Service.GetOverrideHistory(ID)
         End Function
 
-        Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements Model.IFoodDataService.UpdatePrintDates
+        Public Function UpdatePrintDates(FoodInstrumentsList As List(Of Model.FoodInstrument)) As Boolean Implements Model.IFoodDataService.UpdatePrintDates
             Return Service.UpdatePrintDates(FoodInstrumentsList)
         End Function
 
-        Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentBySerialNumber
+        Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As Model.FoodInstrument Implements Model.IFoodDataService.GetFoodInstrumentBySerialNumber
             Return Service.GetFoodInstrumentBySerialNumber(SerialNumber)
         End Function
 
-        Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+        Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
             Return Service.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart, DateCounterEnd, ClinicIDList)
         End Function
 
-        Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements Model.IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+        Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer Implements Model.IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
             Return Service.GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
         End Function
 
-        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of Model.FoodInstrument), CashValue As Integer) As Model.FoodIssuanceReturnObject Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
             Return Service.IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
         End Function
 
-        Public Function CreateFINumberString(FoodInstruments As Object) As String Implements Model.IFoodDataService.CreateFINumberString
+        Public Function CreateFINumberString(FoodInstruments As List(Of Model.FoodInstrument)) As String Implements Model.IFoodDataService.CreateFINumberString
             Return Service.CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements Model.IFoodDataService.IssueFoodInstruments
+        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of Model.FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.IssueFoodInstruments
             Return Service.IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
         End Function
 
-        Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
+        Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
             Return Service.CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
         End Function
 
@@ -192,15 +192,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID)
         End Function
 
-        Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+        Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForClinicView
             Return Service.GetAllEBTTransactionDetailsForClinicView(StartDate, EndDate, ID)
         End Function
 
-        Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+        Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Model.EBTTransactionByVendorSearchCriteria) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForVendorView
             Return Service.GetAllEBTTransactionDetailsForVendorView(Filter)
         End Function
 
-        Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements Model.IFoodDataService.GetAllEBTTransactionCountForVendorView
+        Public Function GetAllEBTTransactionCountForVendorView(Filter As Model.EBTTransactionByVendorSearchCriteria) As Integer Implements Model.IFoodDataService.GetAllEBTTransactionCountForVendorView
             Return Service.GetAllEBTTransactionCountForVendorView(Filter)
         End Function
 
@@ -248,7 +248,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllAllowableFood(FoodClassificationID)
         End Function
 
-        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of Model.FormulaIssued) Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
             Return Service.GetIssuedFormulaFromInventoryOrWarehouse(ClinicID, LocalAgencyID, StateAgencyID, FamilyWICID, StartDate, EndDate, IsIncludeFormulaWareHouse)
         End Function
 
