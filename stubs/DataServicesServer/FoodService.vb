@@ -381,23 +381,28 @@ Public Class FoodService
     End Function
 
     Public Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFoodInstrumentIssuanceMembers
-        Throw Lacks("FoodInstrumentIssuance link to a family")
+        ' The family's members certified today, each with the certification.
+        Return CertifiedMembers(Family).Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
     End Function
 
     Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
-        Throw Lacks("FoodInstrumentIssuance link to a family")
+        ' The family's members certified today who got no farmers' market instrument this year.
+        Dim served = Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Year = Date.Today.Year).Select(Function(f) f.IndividualID).ToList()
+        Return CertifiedMembers(Family).Where(Function(m) Not served.Contains(m.Item1.ID)).
+            Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
     End Function
 
     Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay) Implements IFoodDataService.GetFamilyIssuanceDays
-        Throw Lacks("FamilyIssuanceDay.FamilyID")
+        Return Table(Of FamilyIssuanceDay).Where(Function(d) d.FamilyID = FamilyID)
     End Function
 
     Public Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFoodInstruments
-        Throw Lacks("FoodInstrument delayed-signature flag")
+        ' Issued instruments still waiting for the signature.
+        Return Table(Of FoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso Not f.SignatureID.HasValue)
     End Function
 
     Public Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of FarmersMarketFoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFarmersMarketFoodInstruments
-        Throw Lacks("FarmersMarketFoodInstrument delayed-signature flag")
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso Not f.SignatureID.HasValue)
     End Function
 
     Public Function GetManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetManualTemplateTypes
@@ -405,11 +410,14 @@ Public Class FoodService
     End Function
 
     Public Function GetStandardPackageTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetStandardPackageTypes
-        Throw Lacks("ManualTemplate standard-package flag")
+        Return Table(Of ManualTemplate).Where(Function(t) t.IsStandardPackage)
     End Function
 
     Public Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
-        Throw Lacks("ProrationRule link to an issuance day")
+        ' The rule for the day of the month the family's benefits start (its issuance day, else today).
+        Dim day As Integer = CInt(Val(If(IssuanceDay?.IssuanceDay, "")))
+        If day < 1 OrElse day > 31 Then day = Date.Today.Day
+        Return Table(Of ProrationRule).Where(Function(r) r.StartDay <= day AndAlso day <= r.EndDay).FirstOrDefault()
     End Function
 
     Public Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail) Implements IFoodDataService.GetFoodInstrumentDetails
@@ -417,47 +425,61 @@ Public Class FoodService
     End Function
 
     Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsExpired
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount = 0 AndAlso (f.IsExpired OrElse f.ExpirationDate.Date < Date.Today) AndAlso Not IsVoided(f)).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsRedeemed
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount <> 0).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsVoided
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(AddressOf IsVoided).Count
     End Function
 
     Public Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.CalculateTotalFIRedemptionPaidAmount
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Sum(Function(f) f.PaidAmount)
     End Function
 
     Public Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As FarmersMarketSeason Implements IFoodDataService.DetermineIfClinicIsInAFarmersMarketSeason
-        Throw Lacks("FarmersMarketSeason dates by clinic")
+        ' The season of the clinic's state agency that today falls in; Nothing out of season.
+        Dim stateAgencyID As Integer = StateAgencyIDOfClinic(ClinicID)
+        Return Table(Of FarmersMarketSeason).Where(Function(s) s.StateAgencyID = stateAgencyID AndAlso s.SeasonStartDate.Date <= Date.Today AndAlso Date.Today <= s.SeasonEndDate.Date).FirstOrDefault()
     End Function
 
-    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
-        Throw Lacks("farmers' market state eligibility")
+    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.Year = Date.Today.Year).FirstOrDefault()
     End Function
 
-    Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
-        Throw Lacks("FarmersMarketFoodInstrument amounts by agency")
+    Public Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
+        ' What this year's farmers' market instruments of the clinic (or, for clinic 0, of the local agency; for both 0, of the state agency) obligate.
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Year = Date.Today.Year AndAlso
+            If(Clinic <> 0, f.ClinicID = Clinic, If(LocalAgencyID <> 0, LocalAgencyIDOfClinic(f.ClinicID) = LocalAgencyID, StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID))).
+            Sum(Function(f) f.ObligationAmount.GetValueOrDefault())
     End Function
 
     Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation) Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
-        Throw Lacks("food instrument participation by family")
+        ' The live participations of the family's members in the participation month of today.
+        Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) i.ID).ToList()
+        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= Date.Today AndAlso Date.Today <= m.EndDate.Date).Select(Function(m) m.ID).ToList()
+        Return Table(Of Participation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso monthIDs.Contains(p.ParticipationMonthID) AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded)
     End Function
 
     Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation) Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
-        Throw Lacks("farmers' market participation by family")
+        ' The family's members' live farmers' market participations in a redemption period that today falls in.
+        Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) i.ID).ToList()
+        Dim periodIDs = Table(Of FarmersMarketRedemptionPeriod).Where(Function(r) r.RedemptionPeriodStartDate.Date <= Date.Today AndAlso Date.Today <= r.RedemptionPeriodEndDate.Date).Select(Function(r) r.ID).ToList()
+        Return Table(Of FarmersMarketParticipation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso periodIDs.Contains(p.FarmersMarketRedemptionPeriodID) AndAlso Not p.IsDeleted)
     End Function
 
     Public Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid Implements IFoodDataService.GetFoodInstrumentVoid
-        Throw Lacks("FoodInstrumentVoid.FoodInstrumentID")
+        Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = FoodInstrumentID).LastOrDefault()
     End Function
 
-    Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
-        Throw Lacks("FoodInstrument serial number and creation status")
+    Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+        ' The instruments numbered from the first to the last serial number in that creation status; IsOnline, when given,
+        ' keeps those made on the online (True) or an offline (False) server.
+        Return Table(Of FoodInstrument).Where(Function(f) f.SerialNumber >= StartingSerialNumber AndAlso f.SerialNumber <= EndingSerialNumber AndAlso f.ctFICreationStatusID = FICreationStatusID AndAlso
+            (Not IsOnline.HasValue OrElse f.IsOnline = IsOnline.Value)).OrderBy(Function(f) f.SerialNumber).ToList()
     End Function
 
     Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.SaveOrUpdateFoodInstrumentsList
@@ -465,20 +487,37 @@ Public Class FoodService
         Return True
     End Function
 
-    Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
-        Throw Lacks("FoodInstrument creation status")
+    Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean Implements IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+        ' Puts the printed instruments of the range in the Pending creation status; False when the range holds none.
+        Dim printed = Table(Of FoodInstrument).Where(Function(f) f.SerialNumber >= StartingSerialNumber AndAlso f.SerialNumber <= EndingSerialNumber)
+        For Each instrument In printed
+            instrument.ctFICreationStatusID = FoodInstrumentCreationStatus.Pending
+        Next
+        Return printed.Count > 0
     End Function
 
     Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements IFoodDataService.VoidSelectedFoodInstruments
-        Throw Lacks("FoodInstrument void status")
+        ' Voids each instrument on that day for that reason (lookup FIVoidReason ID); False when one is unknown.
+        For Each id In FoodInstrumentIDs
+            If Table(Of FoodInstrument).Find(id) Is Nothing Then Return False
+            Table(Of FoodInstrumentVoid).Save(New FoodInstrumentVoid With {.FoodInstrumentID = id, .VoidDate = VoidDate, .lkFIVoidReasonID = VoidReason})
+        Next
+        Return True
     End Function
 
     Public Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean Implements IFoodDataService.VoidSelectedFarmersMarketFoodInstruments
-        Throw Lacks("FarmersMarketFoodInstrument void status")
+        ' Voids each farmers' market instrument on that day; PrintNew only tells whether new ones are printed in their place.
+        For Each id In FoodInstrumentIDs
+            Dim instrument As FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(id)
+            If instrument Is Nothing Then Return False
+            instrument.VoidDate = VoidDate
+            instrument.VoidCriteria = Criteria
+        Next
+        Return True
     End Function
 
     Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.DeterminePreviousEBTIssuanceFailures
-        Throw Lacks("EBT issuance results by food instrument")
+        Return FoodInstrumentIDs.Where(Function(id) If(Table(Of FoodInstrument).Find(id)?.EBTIssuanceFailed, False)).ToList()
     End Function
 
     Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer Implements IFoodDataService.SaveFoodInstrument
@@ -686,6 +725,26 @@ Public Class FoodService
     Private Shared Function VendorRedemptions(Criteria As EBTTransactionByVendorSearchCriteria) As List(Of EBTRedemptionTransaction)
         Return Table(Of EBTRedemptionTransaction).Where(Function(t) (Not Criteria.VendorID.HasValue OrElse t.VendorID = Criteria.VendorID.Value) AndAlso
             t.EBTTransactionDateTime.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse t.EBTTransactionDateTime.Date <= Criteria.EndDate.Date))
+    End Function
+
+    ''' <summary>The family's living members with a certification that covers today, each with it.</summary>
+    Private Shared Function CertifiedMembers(Family As Family) As List(Of Tuple(Of Individual, Certification))
+        Dim members As New List(Of Tuple(Of Individual, Certification))
+        If Family Is Nothing Then Return members
+        For Each member In Table(Of Individual).Where(Function(i) i.FamilyID = Family.ID)
+            Dim current = Table(Of Certification).Where(Function(c) c.IndividualID = member.ID AndAlso c.StartDate.Date <= Date.Today AndAlso Date.Today <= c.EndDate.Date).LastOrDefault()
+            If current IsNot Nothing Then members.Add(Tuple.Create(member, current))
+        Next
+        Return members
+    End Function
+
+    ''' <summary>The food instruments of the participation month issued in the state agency's clinics.</summary>
+    Private Shared Function MonthInstruments(ParticipationMonthID As Integer, StateAgencyID As Integer) As List(Of FoodInstrument)
+        Return Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = ParticipationMonthID AndAlso StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)
+    End Function
+
+    Private Shared Function IsVoided(Instrument As FoodInstrument) As Boolean
+        Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = Instrument.ID).Any()
     End Function
 
 End Class

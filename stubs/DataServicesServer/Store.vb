@@ -51,14 +51,6 @@ Friend Module Store
         Return Table(Of AppUser).Where(Function(u) String.Equals(u.UserName, UserName, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
     End Function
 
-    ''' <summary>
-    ''' The fault of an operation the stand-in can't answer because the model's entity lacks what the
-    ''' operation is asked by (e.g. "Participation.IndividualID").
-    ''' </summary>
-    Friend Function Lacks(Members As String) As FaultException
-        Return New FaultException("The data-services stand-in can't answer this yet: the model has no " & Members & ".")
-    End Function
-
     ''' <summary>The mail the services were asked to send, in order.</summary>
     Friend ReadOnly Outbox As New ConcurrentQueue(Of Tormevo.Framework.Network.SerializeableMailMessage)
 

@@ -264,11 +264,11 @@ Namespace Tormevo.Model
 
         ''' <summary>The state's farmers' market eligibility for this year.</summary>
         <OperationContract()>
-        Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+        Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility
 
         ''' <summary>The farmers' market funds issued so far.</summary>
         <OperationContract()>
-        Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
+        Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
 
         ''' <summary>The family's current food instrument participations.</summary>
         <OperationContract()>
@@ -284,7 +284,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The food instruments of the serial number range in the creation status.</summary>
         <OperationContract()>
-        Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
+        Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
 
         ''' <summary>Saves the food instruments.</summary>
         <OperationContract()>
@@ -292,7 +292,7 @@ Namespace Tormevo.Model
 
         ''' <summary>Sets the range's food instruments back to pending.</summary>
         <OperationContract()>
-        Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean
+        Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean
 
         ''' <summary>Voids the food instruments.</summary>
         <OperationContract()>

@@ -8,6 +8,9 @@ Namespace Tormevo.Model
 
         Public Property IssuanceDay As String
 
+        ''' <summary>The family the issuance day is set for.</summary>
+        Public Property FamilyID As Integer
+
     End Class
 
 End Namespace

@@ -46,6 +46,12 @@ Namespace Tormevo.Model
         Public Property SignatureID As Integer?
         Public Property SignatureParentGuardianCareTakerID As Integer?
         Public Property SignatureProxyID As Integer?
+        ''' <summary>When the instrument was voided; Nothing while it is not.</summary>
+        Public Property VoidDate As Date?
+
+        ''' <summary>Why it was voided (the void-and-print selection criteria).</summary>
+        Public Property VoidCriteria As Integer
+
     End Class
 
 End Namespace

@@ -28,6 +28,9 @@ Namespace Tormevo.Model
             If Season Is Nothing Then Return New List(Of Integer)
             Return Seasons.Where(Function(_S) _S.SeasonStartDate = Season.SeasonStartDate AndAlso _S.SeasonEndDate = Season.SeasonEndDate).Select(Function(_S) _S.ID).ToList()
         End Function
+        ''' <summary>The state agency whose season it is.</summary>
+        Public Property StateAgencyID As Integer
+
     End Class
 
 End Namespace

@@ -9,6 +9,12 @@ Namespace Tormevo.Model
         Public Property FIVoidReason As Lookup.FIVoidReason
         Public Property VoidDate As Date
 
+        ''' <summary>The voided food instrument.</summary>
+        Public Property FoodInstrumentID As Integer
+
+        ''' <summary>Why it was voided (lookup FIVoidReason ID).</summary>
+        Public Property lkFIVoidReasonID As Integer
+
     End Class
 
 End Namespace

@@ -84,12 +84,12 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The state's farmers' market eligibility for this year.</summary>
-        Public Shared Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+        Public Shared Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility
             Return DataServicesFactory.GetFoodDataService().GetFarmersMarketStateEligibilityforCurrentYear()
         End Function
 
         ''' <summary>The farmers' market funds issued so far.</summary>
-        Public Shared Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
+        Public Shared Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
             Return DataServicesFactory.GetFoodDataService().GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
         End Function
 
@@ -109,7 +109,7 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The food instruments of the serial number range in the creation status.</summary>
-        Public Shared Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
+        Public Shared Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
             Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber, EndingSerialNumber, FICreationStatusID, IsOnline)
         End Function
 
@@ -119,7 +119,7 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>Sets the range's food instruments back to pending.</summary>
-        Public Shared Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean
+        Public Shared Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean
             Return DataServicesFactory.GetFoodDataService().UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
         End Function
 

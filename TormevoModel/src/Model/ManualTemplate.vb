@@ -10,5 +10,8 @@ Namespace Tormevo.Model
         Public Shared Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
             Return DataServicesFactory.GetFoodDataService().GetAllManualTemplateTypes()
         End Function
+        ''' <summary>True for the templates of the standard food packages.</summary>
+        Public Property IsStandardPackage As Boolean
+
     End Class
 End Namespace

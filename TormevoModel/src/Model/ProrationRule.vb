@@ -3,6 +3,14 @@ Namespace Tormevo.Model
     ''' Proration Rule record, as the view models read it.
     ''' </summary>
     Public Class ProrationRule
+        Inherits ModelBase
+
         Public Property ProrationDescription As String
+        ''' <summary>The first day of the month the rule applies to.</summary>
+        Public Property StartDay As Integer
+
+        ''' <summary>The last day of the month the rule applies to.</summary>
+        Public Property EndDay As Integer
+
     End Class
 End Namespace

@@ -312,11 +312,11 @@ Namespace Tormevo.ProxyService
             Return Service.DetermineIfClinicIsInAFarmersMarketSeason(ClinicID)
         End Function
 
-        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
             Return Service.GetFarmersMarketStateEligibilityforCurrentYear()
         End Function
 
-        Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.GetFarmersMarketFundsUsed
+        Public Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.GetFarmersMarketFundsUsed
             Return Service.GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
         End Function
 
@@ -332,7 +332,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodInstrumentVoid(FoodInstrumentID)
         End Function
 
-        Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+        Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
             Return Service.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber, EndingSerialNumber, FICreationStatusID, IsOnline)
         End Function
 
@@ -340,7 +340,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveOrUpdateFoodInstrumentsList(FoodInstruments)
         End Function
 
-        Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+        Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean Implements Model.IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
             Return Service.UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
         End Function
 
