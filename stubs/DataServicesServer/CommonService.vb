@@ -185,9 +185,11 @@ Public Class CommonService
     ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
-        ' The organization's (ID) links; Arg1 narrows them to a local agency, Arg2 to a clinic (0: the agency-level links).
-        Return Table(Of OutreachOrganizationToClinic).Where(Function(l) l.OutreachOrganizationID = ID AndAlso
-            (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value))
+        ' The local agencies and clinics the organization (ID) serves, as last saved; Arg1 narrows them to a local agency,
+        ' Arg2 to a clinic (0: the agency-level links).
+        Dim links As List(Of OutreachOrganizationToClinic) = Nothing
+        If Not s_OutreachServedBy.TryGetValue(ID, links) Then Return New List(Of OutreachOrganizationToClinic)
+        Return links.Where(Function(l) (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value)).ToList()
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
@@ -199,12 +201,12 @@ Public Class CommonService
     End Function
 
     Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization) Implements ICommonDataService.SearchOutreachOrganization
-        ' By ID, type and name start; linked to the state agency (ID) and, when any are chosen, to one of the
-        ' local agencies (AgencyItem) or clinics (ClinicItem).
-        Dim links = Table(Of OutreachOrganizationToClinic).Where(Function(l) l.StateAgencyID = ID OrElse Table(Of LocalAgency).Where(Function(a) a.ID = l.LocalAgencyID AndAlso a.StateAgencyID = ID).Any())
+        ' By ID, type and name start; serving the state agency (ID) and, when any are chosen, one of the local agencies
+        ' (AgencyItem) or clinics (ClinicItem).
         Dim agencies = If(AgencyItem, New List(Of Integer)), clinics = If(ClinicItem, New List(Of Integer))
-        If agencies.Count > 0 OrElse clinics.Count > 0 Then links = links.Where(Function(l) (l.ClinicID = 0 AndAlso agencies.Contains(l.LocalAgencyID)) OrElse clinics.Contains(l.ClinicID)).ToList()
-        Dim linked = links.Select(Function(l) l.OutreachOrganizationID).ToList()
+        Dim serves = Function(l As OutreachOrganizationToClinic) (l.StateAgencyID = ID OrElse If(Table(Of LocalAgency).Find(l.LocalAgencyID)?.StateAgencyID, 0) = ID) AndAlso
+            ((agencies.Count = 0 AndAlso clinics.Count = 0) OrElse (l.ClinicID = 0 AndAlso agencies.Contains(l.LocalAgencyID)) OrElse clinics.Contains(l.ClinicID))
+        Dim linked = s_OutreachServedBy.Where(Function(e) e.Value.Any(serves)).Select(Function(e) e.Key).ToList()
         Return Table(Of OutreachOrganization).Where(Function(o) linked.Contains(o.ID) AndAlso
             (Not OutreachOrganizationID.HasValue OrElse o.ID = OutreachOrganizationID.Value) AndAlso
             (Not NullableOutreachOrganizationTypeID.HasValue OrElse o.lkOutreachOrganizationTypeID = NullableOutreachOrganizationTypeID.Value) AndAlso
