@@ -52,7 +52,9 @@ Public Class FamilyService
     End Function
 
     Public Function GetParentGuardianCareTaker(ParentGuardianCareTakerID As Integer) As ParentGuardianCareTaker Implements IFamilyDataService.GetParentGuardianCareTaker
-        Return Table(Of ParentGuardianCareTaker).Find(ParentGuardianCareTakerID)
+        ' Kept on its own or as a family's first or second parent/guardian.
+        Return If(Table(Of ParentGuardianCareTaker).Find(ParentGuardianCareTakerID),
+                  Table(Of Family).All().SelectMany(Function(f) {f.ParentGuardian1, f.ParentGuardian2}).OfType(Of ParentGuardianCareTaker)().FirstOrDefault(Function(p) p.ID = ParentGuardianCareTakerID))
     End Function
 
     Public Function GetProxy(ProxyID As Integer) As Proxy Implements IFamilyDataService.GetProxy

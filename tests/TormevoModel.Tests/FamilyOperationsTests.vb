@@ -1,0 +1,38 @@
+<Collection("DataServices")>
+Public Class FamilyOperationsTests
+
+    Private ReadOnly m_Client As FamilyOperationsClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of FamilyOperationsClient)()
+    End Sub
+
+    <Fact>
+    Public Sub ParticipantCommentsAreTheIndividualsAndTheFamilysOfThatType()
+        Assert.Equal({"Own health note", "Family health note"}, m_Client.HealthComments(7301, 7302))
+    End Sub
+
+End Class
+
+''' <summary>The participant comment calls of the tests, made in the client's domain.</summary>
+Public Class FamilyOperationsClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>
+    ''' Saves health comments about the individual and about the family, and an income comment; answers the health
+    ''' comments ParticipantComments shows for the individual.
+    ''' </summary>
+    Public Function HealthComments(FamilyID As Integer, IndividualID As Integer) As String()
+        Dim common = DataServicesFactory.GetCommonDataservice()
+        Dim save = Sub(individual As Integer?, type As ParticipantCommentType, text As String)
+                       Dim threadID As Integer = common.SaveCommentThread(New CommentThread With {.FamilyID = FamilyID, .IndividualID = individual, .ParticipantCommentType = type})
+                       common.SaveComments(New List(Of Comment) From {New Comment With {.CommentThreadID = threadID, .PlainText = text}})
+                   End Sub
+        save(IndividualID, ParticipantCommentType.Health, "Own health note")
+        save(Nothing, ParticipantCommentType.Health, "Family health note")
+        save(IndividualID, ParticipantCommentType.Income, "Income note")
+        Dim comments = Family.GetParticipantComments(FamilyID, IndividualID, False, True, ParticipantCommentType.Health)
+        Return comments(ParticipantCommentType.Health).SelectMany(Function(t) t.Comments).Select(Function(c) c.PlainText).ToArray()
+    End Function
+
+End Class
