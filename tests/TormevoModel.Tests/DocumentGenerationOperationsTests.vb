@@ -22,21 +22,20 @@ Public Class DocumentGenerationOperationsTests
 
     ''' <summary>The text of the PDF's content streams (inflated where they are compressed).</summary>
     Private Shared Function PageText(Pdf As Byte()) As String
-        Dim raw As String = Encoding.GetEncoding("ISO-8859-1").GetString(Pdf)
+        Dim latin As Encoding = Encoding.GetEncoding("ISO-8859-1")
+        Dim raw As String = latin.GetString(Pdf)
         Dim text As New StringBuilder()
-        Dim at As Integer = raw.IndexOf("stream" & vbCr & vbLf, StringComparison.Ordinal)
-        While at >= 0
-            Dim start As Integer = at + 8, finish As Integer = raw.IndexOf("endstream", start, StringComparison.Ordinal)
+        For Each found As RegularExpressions.Match In RegularExpressions.Regex.Matches(raw, "(?<!end)stream\r?\n")
+            Dim start As Integer = found.Index + found.Length, finish As Integer = raw.IndexOf("endstream", start, StringComparison.Ordinal)
             Dim data As Byte() = Pdf.Skip(start).Take(finish - start).ToArray()
             Try
-                Using inflated As New DeflateStream(New MemoryStream(data, 2, data.Length - 2), CompressionMode.Decompress), reader As New StreamReader(inflated, Encoding.GetEncoding("ISO-8859-1"))
+                Using inflated As New DeflateStream(New MemoryStream(data, 2, data.Length - 2), CompressionMode.Decompress), reader As New StreamReader(inflated, latin)
                     text.Append(reader.ReadToEnd())
                 End Using
             Catch ex As InvalidDataException
-                text.Append(Encoding.GetEncoding("ISO-8859-1").GetString(data))
+                text.Append(latin.GetString(data))
             End Try
-            at = raw.IndexOf("stream" & vbCr & vbLf, finish + 9, StringComparison.Ordinal)
-        End While
+        Next
         Return text.ToString()
     End Function
 
