@@ -413,10 +413,9 @@ Public Class FoodService
         Return Table(Of ManualTemplate).Where(Function(t) t.IsStandardPackage)
     End Function
 
-    Public Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
-        ' The rule for the day of the month the family's benefits start (its issuance day, else today).
-        Dim day As Integer = CInt(Val(If(IssuanceDay?.IssuanceDay, "")))
-        If day < 1 OrElse day > 31 Then day = Date.Today.Day
+    Public Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
+        ' The rule for the day of the month (IssuanceDay) the family's benefits start on; a day out of 1 to 31 counts as today.
+        Dim day As Integer = If(IssuanceDay < 1 OrElse IssuanceDay > 31, Date.Today.Day, IssuanceDay)
         Return Table(Of ProrationRule).Where(Function(r) r.StartDay <= day AndAlso day <= r.EndDay).FirstOrDefault()
     End Function
 

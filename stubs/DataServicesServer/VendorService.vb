@@ -366,9 +366,16 @@ Public Class VendorService
         Return Table(Of NTERule).Find(NTERuleSetID)
     End Function
 
-    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
-        ' The fictional participants of that kind whose EBT account holds a card.
-        Return Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy = IsEducationalBuy AndAlso Not String.IsNullOrEmpty(m.FamilyIdentifier) AndAlso EBTCards.ContainsKey(m.FamilyIdentifier))
+    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date)) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
+        ' For each fictional participant of that kind with an active card (its family's latest card issuance not deactivated):
+        ' (participant ID, card issuance ID, card number, when the card was issued).
+        Dim deactivated = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing).Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim details As New List(Of Tuple(Of Integer, Integer, String, Date))
+        For Each participant In Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy = IsEducationalBuy)
+            Dim card = Table(Of CardIssuance).Where(Function(c) c.FamilyID = participant.FamilyID AndAlso Not c.FosterIndividualID.HasValue).LastOrDefault()
+            If card IsNot Nothing AndAlso Not deactivated.Contains(card.ID) Then details.Add(Tuple.Create(participant.ID, card.ID, card.CardNumber, If(card.IssueDate = Date.MinValue, card.CreatedDate, card.IssueDate)))
+        Next
+        Return details
     End Function
 
     Public Function GetEducationalBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetEducationalBuyParticipants

@@ -236,7 +236,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The proration of the first month's benefits for the issuance day.</summary>
         <OperationContract()>
-        Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule
+        Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule
 
         ''' <summary>The food instrument's details.</summary>
         <OperationContract()>

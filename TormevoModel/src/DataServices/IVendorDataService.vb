@@ -204,7 +204,7 @@ Namespace Tormevo.Model
         Function GetNteRule(NTERuleSetID As Integer) As NTERule
 
         <OperationContract()>
-        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant)
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date))
 
         <OperationContract()>
         Function GetEducationalBuyParticipants() As List(Of MockParticipant)

@@ -90,6 +90,11 @@ Namespace Tormevo.Model
         ''' <summary>True when sending the benefits of the instrument to the EBT host failed.</summary>
         Public Property EBTIssuanceFailed As Boolean
 
+
+        ''' <summary>Issues the new instruments on the online (state) server, as IssueFoodInstruments does for an offline one.</summary>
+        Public Shared Function IssueFoodInstruments(NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Optional Online As Boolean = Nothing) As List(Of FoodInstrument)
+            Return IssueFoodInstruments(0, NewFoodInstruments, Arg2, Online)
+        End Function
     End Class
 
 End Namespace

@@ -44,7 +44,7 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The proration of the first month's benefits for the issuance day.</summary>
-        Public Shared Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule
+        Public Shared Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule
             Return DataServicesFactory.GetFoodDataService().GetFirstMonthBenefitProration(IssuanceDay)
         End Function
 

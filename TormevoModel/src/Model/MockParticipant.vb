@@ -35,7 +35,7 @@ Namespace Tormevo.Model
         Public Property ExpirationDate As Date
         Public Property FoodInstrumentTypeID As Integer
         Public Property IsExcludedFromNTE As Boolean
-        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of MockParticipant)
+        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date))
             Return DataServicesFactory.GetVendorDataService().GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 

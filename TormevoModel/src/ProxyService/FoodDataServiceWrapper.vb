@@ -284,7 +284,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetStandardPackageTypes()
         End Function
 
-        Public Function GetFirstMonthBenefitProration(IssuanceDay As Model.FamilyIssuanceDay) As Model.ProrationRule Implements Model.IFoodDataService.GetFirstMonthBenefitProration
+        Public Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As Model.ProrationRule Implements Model.IFoodDataService.GetFirstMonthBenefitProration
             Return Service.GetFirstMonthBenefitProration(IssuanceDay)
         End Function
 

@@ -261,7 +261,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNteRule(NTERuleSetID)
         End Function
 
-        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
+        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date)) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
             Return Service.GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 
