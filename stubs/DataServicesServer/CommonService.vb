@@ -200,7 +200,7 @@ Public Class CommonService
         Return LookupTable(Of Lookup.OutreachOrganizationType).All()
     End Function
 
-    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization) Implements ICommonDataService.SearchOutreachOrganization
+    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganizationSearchResults) Implements ICommonDataService.SearchOutreachOrganization
         ' By ID, type and name start; serving the state agency (ID) and, when any are chosen, one of the local agencies
         ' (AgencyItem) or clinics (ClinicItem).
         Dim agencies = If(AgencyItem, New List(Of Integer)), clinics = If(ClinicItem, New List(Of Integer))
@@ -210,7 +210,8 @@ Public Class CommonService
         Return Table(Of OutreachOrganization).Where(Function(o) linked.Contains(o.ID) AndAlso
             (Not OutreachOrganizationID.HasValue OrElse o.ID = OutreachOrganizationID.Value) AndAlso
             (Not NullableOutreachOrganizationTypeID.HasValue OrElse o.lkOutreachOrganizationTypeID = NullableOutreachOrganizationTypeID.Value) AndAlso
-            (String.IsNullOrEmpty(Name) OrElse If(o.Name, "").StartsWith(Name, StringComparison.OrdinalIgnoreCase)))
+            (String.IsNullOrEmpty(Name) OrElse If(o.Name, "").StartsWith(Name, StringComparison.OrdinalIgnoreCase))).
+            Select(Function(o) New OutreachOrganizationSearchResults With {.OutreachOrganizationID = o.ID, .Name = o.Name, .OutreachOrganizationTypeID = o.lkOutreachOrganizationTypeID}).ToList()
     End Function
 
     Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID

@@ -706,6 +706,10 @@ Public Class FoodService
         Return Table(Of EBTVoid).Find(ID)
     End Function
 
+    Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibility
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.FiscalYearID = FiscalYearID AndAlso e.StateAgencyID = StateAgencyID).LastOrDefault()
+    End Function
+
     ''' <summary>Whether the subcategory may be prescribed on that day (no start or end date means no bound).</summary>
     Private Shared Function IsActiveOn(Subcategory As FoodSubcategory, Day As Date) As Boolean
         If Subcategory Is Nothing Then Return False

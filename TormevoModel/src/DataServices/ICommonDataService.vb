@@ -127,7 +127,7 @@ Namespace Tormevo.Model
         Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType)
 
         <OperationContract()>
-        Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganization)
+        Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganizationSearchResults)
 
         <OperationContract()>
         Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite

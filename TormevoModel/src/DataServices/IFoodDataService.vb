@@ -453,6 +453,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 
+        ''' <summary>The state agency's farmers' market rules for the fiscal year; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
+
     End Interface
 
 End Namespace

@@ -4,5 +4,11 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class OutreachOrganizationSearchResults
         Public Property OutreachOrganizationID As Integer
+        ''' <summary>The organization name.</summary>
+        Public Property Name As String
+
+        ''' <summary>The organization type (lookup OutreachOrganizationType ID).</summary>
+        Public Property OutreachOrganizationTypeID As Integer
+
     End Class
 End Namespace

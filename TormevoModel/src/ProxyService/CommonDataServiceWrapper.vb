@@ -146,7 +146,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetOutreachOrganizationTypes()
         End Function
 
-        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of Model.OutreachOrganization) Implements Model.ICommonDataService.SearchOutreachOrganization
+        Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of Model.OutreachOrganizationSearchResults) Implements Model.ICommonDataService.SearchOutreachOrganization
             Return Service.SearchOutreachOrganization(OutreachOrganizationID, NullableOutreachOrganizationTypeID, Name, ID, AgencyItem, ClinicItem)
         End Function
 

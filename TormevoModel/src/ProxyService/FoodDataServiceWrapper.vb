@@ -510,6 +510,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTVoidbyId(ID)
         End Function
 
+        Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibility
+            Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace
