@@ -31,7 +31,15 @@ Public Class CommonService
     End Function
 
     Public Function GetStateAgencies() As List(Of StateAgency) Implements ICommonDataService.GetStateAgencies
-        Return Table(Of StateAgency).All()
+        ' Each state agency comes with its local agencies, each with its clinics.
+        Dim states = Table(Of StateAgency).All()
+        For Each state In states
+            state.LocalAgencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = state.ID)
+            For Each local In state.LocalAgencies
+                local.Clinics = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = local.ID)
+            Next
+        Next
+        Return states
     End Function
 
     Public Function GetPhalconMessages(MessageControlID As String) As List(Of PhalconMessage) Implements ICommonDataService.GetPhalconMessages
@@ -141,11 +149,15 @@ Public Class CommonService
         Return Configuration
     End Function
 
-    ''' <summary>The lookup lists; with no code tables kept here, every list is empty.</summary>
+    ''' <summary>The lookup lists, each the rows kept of its type (code table or saved record); empty for a type none are kept of.</summary>
     Public Function GetConfiguration() As Tormevo.Model.Configuration Implements ICommonDataService.GetConfiguration
         Dim config As New Tormevo.Model.Configuration()
         For Each p In GetType(Tormevo.Model.Configuration).GetProperties().Where(Function(x) x.CanWrite AndAlso x.PropertyType.IsGenericType)
-            p.SetValue(config, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments())))
+            Dim item As Type = p.PropertyType.GetGenericArguments()(0)
+            Dim table As Type = If(GetType(Lookup.LookupBase).IsAssignableFrom(item), GetType(LookupTable(Of )), If(GetType(ModelBase).IsAssignableFrom(item), GetType(Table(Of )), Nothing))
+            Dim rows As Object = If(table Is Nothing, Nothing, table.MakeGenericType(item).GetMethod("All", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing))
+            If rows IsNot Nothing AndAlso Not p.PropertyType.IsAssignableFrom(rows.GetType()) Then rows = Nothing
+            p.SetValue(config, If(rows, Activator.CreateInstance(GetType(List(Of )).MakeGenericType(p.PropertyType.GetGenericArguments()))))
         Next
         Return config
     End Function
@@ -173,19 +185,33 @@ Public Class CommonService
     ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
-        Throw Lacks("OutreachOrganizationToClinic data behind GetOutreachOrganizationToClinics")
+        ' The local agencies and clinics the organization (ID) serves, as last saved; Arg1 narrows them to a local agency,
+        ' Arg2 to a clinic (0: the agency-level links).
+        Dim links As List(Of OutreachOrganizationToClinic) = Nothing
+        If Not s_OutreachServedBy.TryGetValue(ID, links) Then Return New List(Of OutreachOrganizationToClinic)
+        Return links.Where(Function(l) (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value)).ToList()
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
         Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
     End Function
 
-    Public Function GetOutreachOrganizationTypes() As List(Of OutreachOrganization) Implements ICommonDataService.GetOutreachOrganizationTypes
-        Throw Lacks("OutreachOrganization data behind GetOutreachOrganizationTypes")
+    Public Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType) Implements ICommonDataService.GetOutreachOrganizationTypes
+        Return LookupTable(Of Lookup.OutreachOrganizationType).All()
     End Function
 
-    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer, NullableOutreachOrganizationTypeID As Integer, Name As Object, ID As Integer, AgencyItem As Object, ClinicItem As Object) As Object Implements ICommonDataService.SearchOutreachOrganization
-        Throw Lacks("OutreachOrganization data behind SearchOutreachOrganization")
+    Public Function SearchOutreachOrganization(OutreachOrganizationID As Integer?, NullableOutreachOrganizationTypeID As Integer?, Name As String, ID As Integer, AgencyItem As List(Of Integer), ClinicItem As List(Of Integer)) As List(Of OutreachOrganizationSearchResults) Implements ICommonDataService.SearchOutreachOrganization
+        ' By ID, type and name start; serving the state agency (ID) and, when any are chosen, one of the local agencies
+        ' (AgencyItem) or clinics (ClinicItem).
+        Dim agencies = If(AgencyItem, New List(Of Integer)), clinics = If(ClinicItem, New List(Of Integer))
+        Dim serves = Function(l As OutreachOrganizationToClinic) (l.StateAgencyID = ID OrElse If(Table(Of LocalAgency).Find(l.LocalAgencyID)?.StateAgencyID, 0) = ID) AndAlso
+            ((agencies.Count = 0 AndAlso clinics.Count = 0) OrElse (l.ClinicID = 0 AndAlso agencies.Contains(l.LocalAgencyID)) OrElse clinics.Contains(l.ClinicID))
+        Dim linked = s_OutreachServedBy.Where(Function(e) e.Value.Any(serves)).Select(Function(e) e.Key).ToList()
+        Return Table(Of OutreachOrganization).Where(Function(o) linked.Contains(o.ID) AndAlso
+            (Not OutreachOrganizationID.HasValue OrElse o.ID = OutreachOrganizationID.Value) AndAlso
+            (Not NullableOutreachOrganizationTypeID.HasValue OrElse o.lkOutreachOrganizationTypeID = NullableOutreachOrganizationTypeID.Value) AndAlso
+            (String.IsNullOrEmpty(Name) OrElse If(o.Name, "").StartsWith(Name, StringComparison.OrdinalIgnoreCase))).
+            Select(Function(o) New OutreachOrganizationSearchResults With {.OutreachOrganizationID = o.ID, .Name = o.Name, .OutreachOrganizationTypeID = o.lkOutreachOrganizationTypeID}).ToList()
     End Function
 
     Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
@@ -193,7 +219,12 @@ Public Class CommonService
     End Function
 
     Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
-        Throw Lacks("NavPage data behind GetNavPages")
+        ' Each page comes with its module, found by NavModuleID.
+        Dim pages = Table(Of NavPage).All()
+        For Each page In pages.Where(Function(p) p.NavModule Is Nothing)
+            page.NavModule = LookupTable(Of Lookup.NavModule).Find(page.NavModuleID)
+        Next
+        Return pages
     End Function
 
     Public Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup) Implements ICommonDataService.GetAllNavDashboardGroups
@@ -212,8 +243,16 @@ Public Class CommonService
         Return Table(Of News).Find(NewsId)
     End Function
 
-    Public Function SearchOutreachCampaigns(SearchCriteria As Object) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
-        Throw Lacks("OutreachCampaign data behind SearchOutreachCampaigns")
+    Public Function SearchOutreachCampaigns(SearchCriteria As OutreachCampaignSearchCriteria) As List(Of OutreachCampaign) Implements ICommonDataService.SearchOutreachCampaigns
+        ' Name and description by their start, from the start date on, at the state agency and, when any are chosen,
+        ' at one of the local agencies or clinics.
+        Dim c = SearchCriteria
+        Return Table(Of OutreachCampaign).Where(Function(o) (String.IsNullOrEmpty(c.Name) OrElse If(o.Name, "").StartsWith(c.Name, StringComparison.OrdinalIgnoreCase)) AndAlso
+            (String.IsNullOrEmpty(c.Description) OrElse If(o.Description, "").StartsWith(c.Description, StringComparison.OrdinalIgnoreCase)) AndAlso
+            (Not c.StartDate.HasValue OrElse o.StartDate.GetValueOrDefault() >= c.StartDate.Value) AndAlso
+            (Not c.StateAgencyID.HasValue OrElse o.StateAgencyID = c.StateAgencyID) AndAlso
+            (If(c.LocalAgencyIDs, New List(Of Integer)).Count = 0 OrElse c.LocalAgencyIDs.Contains(o.LocalAgencyID.GetValueOrDefault())) AndAlso
+            (If(c.ClinicIDs, New List(Of Integer)).Count = 0 OrElse c.ClinicIDs.Contains(o.ClinicID.GetValueOrDefault())))
     End Function
 
     ' Appointments, clinic hours and calendar operations

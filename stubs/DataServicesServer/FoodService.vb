@@ -19,7 +19,7 @@ Public Class FoodService
     End Function
 
     Public Function GetProductByFoodSubCategoryID(FoodSubcategoryID As Integer) As Product Implements IFoodDataService.GetProductByFoodSubCategoryID
-        Throw Lacks("link from Product to its food subcategories")
+        Return Table(Of Product).Where(Function(p) p.FoodSubcategoryID.GetValueOrDefault() = FoodSubcategoryID).FirstOrDefault()
     End Function
 
     Public Function GetMostRecentFIbyFamilyID(FamilyID As Integer, RangeFrom As Date, RangeTo As Date) As FoodInstrument Implements IFoodDataService.GetMostRecentFIbyFamilyID
@@ -75,23 +75,51 @@ Public Class FoodService
     End Function
 
     Public Function UpdateEBTCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTCardStatus
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        ' Deactivates the issued card: the deactivation is kept with the issuance.
+        Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return Answer("NoCard")
+        Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                   .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
+        Return Answer(Nothing)
     End Function
 
     Public Function UpdateEBTFarmersMarketCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTFarmersMarketCardStatus
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        Dim issuance As FarmersMarketCardIssuance = Table(Of FarmersMarketCardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return Answer("NoCard")
+        Table(Of FarmersMarketCardDeactivation).Save(New FarmersMarketCardDeactivation With {.FamilyID = issuance.FamilyID, .FarmersMarketCardIssuanceID = issuance.ID, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                                           .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
+        Return Answer(Nothing)
     End Function
 
     Public Function DeactivateEBTCardLocalOnly(Request As EBTUpdateCardStatusRequest) As Integer Implements IFoodDataService.DeactivateEBTCardLocalOnly
-        Throw Lacks("EBTUpdateCardStatusRequest members (card number, issuance, reason)")
+        ' Records the deactivation here only (the EBT host is not told); answers the deactivation's ID, 0 when the issuance is unknown.
+        Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
+        If issuance Is Nothing Then Return 0
+        Return Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+                                                                          .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
     End Function
 
     Public Function GetCardIssuances(Filter As EBTCardIssuanceFilter) As CardIssuanceHistory(Of CardIssuance, CardDeactivation) Implements IFoodDataService.GetCardIssuances
-        Throw Lacks("EBTCardIssuanceFilter members (family or foster child) or card numbers on CardIssuance")
+        ' The family's (or foster child's) cards: those still active with their numbers, and the deactivations.
+        Dim issued = Table(Of CardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID))
+        Dim issuedIDs = issued.Select(Function(i) i.ID).ToList()
+        Dim deactivations = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso issuedIDs.Contains(d.CardIssuance.ID))
+        Dim deactivatedIDs = deactivations.Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim history As New CardIssuanceHistory(Of CardIssuance, CardDeactivation)
+        If Filter.IncludeCardIssuances Then history.CardIssuances = issued.Where(Function(i) Not deactivatedIDs.Contains(i.ID)).Select(Function(i) Tuple.Create(i.CardNumber, i)).ToList()
+        If Filter.IncludeCardDeactivations Then history.CardDeactivations = deactivations
+        Return history
     End Function
 
     Public Function GetFarmersMarketCardIssuances(Filter As EBTCardIssuanceFilter) As CardIssuanceHistory(Of FarmersMarketCardIssuance, FarmersMarketCardDeactivation) Implements IFoodDataService.GetFarmersMarketCardIssuances
-        Throw Lacks("EBTCardIssuanceFilter members (family or foster child) or card numbers on FarmersMarketCardIssuance")
+        Dim issued = Table(Of FarmersMarketCardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID))
+        Dim issuedIDs = issued.Select(Function(i) i.ID).ToList()
+        Dim deactivations = Table(Of FarmersMarketCardDeactivation).Where(Function(d) issuedIDs.Contains(d.FarmersMarketCardIssuanceID))
+        Dim deactivatedIDs = deactivations.Select(Function(d) d.FarmersMarketCardIssuanceID).ToList()
+        Dim history As New CardIssuanceHistory(Of FarmersMarketCardIssuance, FarmersMarketCardDeactivation)
+        If Filter.IncludeCardIssuances Then history.CardIssuances = issued.Where(Function(i) Not deactivatedIDs.Contains(i.ID)).Select(Function(i) Tuple.Create(i.CardNumber, i)).ToList()
+        If Filter.IncludeCardDeactivations Then history.CardDeactivations = deactivations
+        Return history
     End Function
 
     Public Function GetFarmersMarketEBANumber(ID As Integer?, FamilyID As Integer?, IndividualID As Integer?, FMNPAccountNumber As String) As List(Of FarmersMarketEBANumber) Implements IFoodDataService.GetFarmersMarketEBANumber
@@ -153,8 +181,10 @@ Public Class FoodService
         Return Table(Of FoodCategory).All()
     End Function
 
-    Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowablePerClassification
-        Throw Lacks("FoodCategory data behind GetAllAllowablePerClassification")
+    Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of FoodCategory) Implements IFoodDataService.GetAllAllowablePerClassification
+        ' The categories the food classification allows some of.
+        Dim categoryIDs = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.MaximumQuantity > 0).Select(Function(f) f.FoodCategoryID).ToList()
+        Return Table(Of FoodCategory).Where(Function(c) categoryIDs.Contains(c.ID))
     End Function
 
     Public Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategory
@@ -162,119 +192,188 @@ Public Class FoodService
     End Function
 
     Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory) Implements IFoodDataService.GetAllFoodSubcategoriesAllowed
-        Throw Lacks("FoodSubcategory data behind GetAllFoodSubcategoriesAllowed")
+        ' The category's (ID) subcategories active today.
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = ID AndAlso IsActiveOn(s, Date.Today))
     End Function
 
     Public Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategoriesActiveNow
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoriesActiveNow")
+        ' The subcategories active today, of the category (ID) or, for 0, of every category.
+        Return Table(Of FoodSubcategory).Where(Function(s) (ID = 0 OrElse s.FoodCategoryID = ID) AndAlso IsActiveOn(s, Date.Today))
     End Function
 
-    Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements IFoodDataService.GetFoodSubcategoryMaintenanceONLY
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategoryMaintenanceONLY")
+    Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+        Return Table(Of FoodSubcategory).Find(ID)
     End Function
 
     Public Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategories
-        Throw Lacks("FoodSubcategory data behind GetFoodSubcategories")
+        ' Every subcategory of the category (ID) or, for 0, of every category, active or not.
+        Return Table(Of FoodSubcategory).Where(Function(s) ID = 0 OrElse s.FoodCategoryID = ID)
     End Function
 
     Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory
-        Throw Lacks("FoodInstrument data behind GetOverrideHistory")
+        ' The forced payments of the instrument (ID), found by its serial number.
+        Dim instrument As FoodInstrument = Table(Of FoodInstrument).Find(ID)
+        If instrument Is Nothing Then Return New List(Of FoodInstrumentOverrideWithVendor)
+        Return Table(Of FoodInstrumentOverrideWithVendor).Where(Function(o) o.FISerialNumber = instrument.SerialNumber)
     End Function
 
-    Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements IFoodDataService.UpdatePrintDates
-        Throw Lacks("FoodInstrument data behind UpdatePrintDates")
+    Public Function UpdatePrintDates(FoodInstrumentsList As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.UpdatePrintDates
+        ' Marks the stored instruments printed: their print date (today when none is given) and print name.
+        For Each printed In FoodInstrumentsList
+            Dim stored As FoodInstrument = Table(Of FoodInstrument).Find(printed.ID)
+            If stored Is Nothing Then Return False
+            stored.PrintDate = If(printed.PrintDate, Date.Today)
+            stored.PrintName = If(printed.PrintName, stored.PrintName)
+        Next
+        Return True
     End Function
 
-    Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements IFoodDataService.GetFoodInstrumentBySerialNumber
-        Throw Lacks("FoodInstrument data behind GetFoodInstrumentBySerialNumber")
+    Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As FoodInstrument Implements IFoodDataService.GetFoodInstrumentBySerialNumber
+        Return Table(Of FoodInstrument).Where(Function(f) f.SerialNumber = SerialNumber).FirstOrDefault()
     End Function
 
-    Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
-        Throw Lacks("FoodInstrument data behind GetFoodInstrumentIssuanceByDateRangeAndClinicIDList")
+    Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+        ' The instruments the clinics issued between the two days.
+        Return Table(Of FoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= DateCounterStart.Date AndAlso f.IssuedDate.Value.Date <= DateCounterEnd.Date AndAlso
+            f.ClinicID.HasValue AndAlso ClinicIDList.Contains(f.ClinicID.Value))
     End Function
 
-    Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
-        Throw Lacks("FoodInstrument data behind GetIssuedOrPreviouslyIssuedFoodInstrumentCount")
+    Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer Implements IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+        ' How many instruments issued to the family (ID) can still be used after today (last day to use later than today).
+        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = ID AndAlso f.IssuedDate.HasValue AndAlso f.LastUseDate.HasValue AndAlso f.LastUseDate.Value.Date > Date.Today).Count
     End Function
 
-    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
-        Throw Lacks("FoodInstrument data behind IssueEBTFoodBenefitsByMockParticipantIdentifier")
+    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        ' Issues the instruments at the clinic (ID) to the fictional participant's EBT account, as instruments of the type CashValue
+        ' (FoodInstrumentTypeEnum); fails when the EBT host has no such account.
+        If Not EBTAccounts.ContainsKey(If(FamilyIdentifier, "")) Then
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+        End If
+        For Each instrument In ToList
+            instrument.ClinicID = ID
+            instrument.FoodInstrumentTypeID = CashValue
+            instrument.IssuedDate = Date.Today
+            Table(Of FoodInstrument).Save(instrument)
+        Next
+        Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
-    Public Function CreateFINumberString(FoodInstruments As Object) As String Implements IFoodDataService.CreateFINumberString
-        Throw Lacks("FoodInstrument data behind CreateFINumberString")
+    Public Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String Implements IFoodDataService.CreateFINumberString
+        ' The instruments' serial numbers, in order, apart by commas.
+        Return String.Join(", ", FoodInstruments.Select(Function(f) f.SerialNumber).OrderBy(Function(n) n))
     End Function
 
-    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements IFoodDataService.IssueFoodInstruments
-        Throw Lacks("FoodInstrument data behind IssueFoodInstruments")
+    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
+        ' Keeps the new instruments as issued today, each numbered after the last serial number when it has none; answers them.
+        For Each instrument In NewFoodInstruments
+            If instrument.SerialNumber = 0 Then instrument.SerialNumber = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
+            If Not instrument.IssuedDate.HasValue Then instrument.IssuedDate = Date.Today
+            instrument.IsOnline = Online
+            Table(Of FoodInstrument).Save(instrument)
+        Next
+        Return NewFoodInstruments
     End Function
 
-    Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements IFoodDataService.CalculateTotalRedemptionAmount
-        Throw Lacks("EBTRedemptionTransaction data behind CalculateTotalRedemptionAmount")
+    Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements IFoodDataService.CalculateTotalRedemptionAmount
+        ' What the state agency paid for the EBT redemptions of the participation month (ID).
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.StateAgencyID = GetStateAgencyID AndAlso t.ParticipationMonthID = ID).Sum(Function(t) t.PaidAmount)
     End Function
 
     Public Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction Implements IFoodDataService.GetEBTRedemptionTransactionByID
         Return Table(Of EBTRedemptionTransaction).Find(CInt(EBTRedemptionTransactionID))
     End Function
 
-    Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForClinicView")
+    Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+        ' The EBT redemptions between the two days of the families of the clinic (ID), newest first.
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.EBTTransactionDateTime.Date >= StartDate.Date AndAlso t.EBTTransactionDateTime.Date <= EndDate.Date AndAlso
+            t.FamilyID.HasValue AndAlso Table(Of Family).Find(t.FamilyID.Value)?.ClinicID = ID).
+            OrderByDescending(Function(t) t.EBTTransactionDateTime).Select(AddressOf JournalRow).ToList()
     End Function
 
-    Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForVendorView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionDetailsForVendorView")
+    Public Function GetAllEBTTransactionDetailsForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+        ' The page (rows from StartRow, counted from 1, TakeRecordCount of them) of the vendor's redemptions between the two days,
+        ' ordered by the sort fields (JournalTransactionHistory properties).
+        Dim rows As IEnumerable(Of JournalTransactionHistory) = VendorRedemptions(Filter).Select(AddressOf JournalRow)
+        Dim sorted As IOrderedEnumerable(Of JournalTransactionHistory) = Nothing
+        For Each field In If(Filter.SortFields, New List(Of SortDescription))
+            Dim prop = GetType(JournalTransactionHistory).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of JournalTransactionHistory, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = System.ComponentModel.ListSortDirection.Descending
+            sorted = If(sorted Is Nothing, If(descending, rows.OrderByDescending(key), rows.OrderBy(key)), If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key)))
+        Next
+        rows = If(sorted, rows).Skip(Math.Max(CInt(Val(Filter.StartRow)) - 1, 0))
+        Return If(Filter.TakeRecordCount > 0, rows.Take(Filter.TakeRecordCount), rows).ToList()
     End Function
 
-    Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements IFoodDataService.GetAllEBTTransactionCountForVendorView
-        Throw Lacks("EBTRedemptionTransaction data behind GetAllEBTTransactionCountForVendorView")
+    Public Function GetAllEBTTransactionCountForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As Integer Implements IFoodDataService.GetAllEBTTransactionCountForVendorView
+        Return VendorRedemptions(Filter).Count
     End Function
 
     Public Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail Implements IFoodDataService.GetEBTRedemptionTransactionDetail
         Return Table(Of EBTRedemptionTransactionDetail).Find(CInt(EBTRedemptionTransactionDetailID))
     End Function
 
-    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
-        Throw Lacks("Food data behind GetMaximumFoodQuantityBySubCategory")
+    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        ' The most of the subcategory (ID2) the food classification (ID) allows; 0 when it allows none.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = ID AndAlso f.FoodSubcategoryID = ID2).Select(Function(f) f.MaximumQuantity).FirstOrDefault()
     End Function
 
-    Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
-        Throw Lacks("Food data behind UpdateFoodListByFoodCategory")
+    Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
+        ' Sets the maximum and initial quantity of the classification's foods of the category (ID); False when it has none.
+        Dim foods = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = ID)
+        For Each food In foods
+            food.MaximumQuantity = MaximumQuantity
+            food.InitialQuantity = Quantity
+        Next
+        Return foods.Count > 0
     End Function
 
     Public Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationIDMaintenanceONLY
-        Throw Lacks("Food data behind GetFoodsByFoodClassificationIDMaintenanceONLY")
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = ID)
     End Function
 
     Public Function GetFoodsForAllSubcategories() As List(Of Food) Implements IFoodDataService.GetFoodsForAllSubcategories
-        Throw Lacks("Food data behind GetFoodsForAllSubcategories")
+        Return Table(Of Food).All()
     End Function
 
-    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetFoodsByFoodClassificationID
-        Throw Lacks("Food data behind GetFoodsByFoodClassificationID")
+    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationID
+        ' The classification's foods whose subcategory is active today.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso IsActiveOn(Table(Of FoodSubcategory).Find(f.FoodSubcategoryID), Date.Today))
     End Function
 
-    Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
-        Throw Lacks("Food data behind GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory")
+    Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+        ' The category's subcategories that may be prescribed with medical documentation in the classification, and those
+        ' already prescribed medically (MedicallyPrescribedSubcatIDs).
+        Dim prescribable = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = FoodCategoryID AndAlso f.MedicalDocumentationQuantity > 0).Select(Function(f) f.FoodSubcategoryID).ToList()
+        Dim prescribed = If(MedicallyPrescribedSubcatIDs, New List(Of Integer))
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = FoodCategoryID AndAlso (prescribable.Contains(s.ID) OrElse prescribed.Contains(s.ID)))
     End Function
 
     Public Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food Implements IFoodDataService.GetFoodByFoodClassificationAndFoodSubcategory
-        Throw Lacks("Food data behind GetFoodByFoodClassificationAndFoodSubcategory")
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodSubcategoryID = FoodSubcategoryID).FirstOrDefault()
     End Function
 
     Public Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsBySubcategoryMaintenanceONLY
-        Throw Lacks("Food data behind GetFoodsBySubcategoryMaintenanceONLY")
+        Return Table(Of Food).Where(Function(f) f.FoodSubcategoryID = ID)
     End Function
 
-    Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetDefaultFoodPrescription
-        Throw Lacks("Food data behind GetDefaultFoodPrescription")
+    Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetDefaultFoodPrescription
+        ' The classification's foods given by default: those with an initial quantity.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.InitialQuantity.GetValueOrDefault() > 0)
     End Function
 
-    Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetAllAllowableFood
-        Throw Lacks("Food data behind GetAllAllowableFood")
+    Public Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetAllAllowableFood
+        ' The classification's foods it allows some of.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.MaximumQuantity > 0)
     End Function
 
-    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
-        Throw Lacks("FormulaIssued data behind GetIssuedFormulaFromInventoryOrWarehouse")
+    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of FormulaIssued) Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        ' The formula issued between the two days at the clinic (or, for clinic 0, in the local agency; for both 0, in the state agency),
+        ' to the family when a WIC ID is given; warehouse issues only when asked for.
+        Return Table(Of FormulaIssued).Where(Function(f) f.IssuedDate.Date >= StartDate.Date AndAlso f.IssuedDate.Date <= EndDate.Date AndAlso
+            (IsIncludeFormulaWareHouse OrElse Not f.IsFromFormulaWarehouse) AndAlso (String.IsNullOrEmpty(FamilyWICID) OrElse f.FamilyWICID = FamilyWICID) AndAlso
+            If(ClinicID <> 0, f.ClinicID = ClinicID, If(LocalAgencyID <> 0, LocalAgencyIDOfClinic(f.ClinicID) = LocalAgencyID, StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)))
     End Function
 
     Public Function GetAllManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetAllManualTemplateTypes
@@ -282,23 +381,28 @@ Public Class FoodService
     End Function
 
     Public Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFoodInstrumentIssuanceMembers
-        Throw Lacks("FoodInstrumentIssuance link to a family")
+        ' The family's members certified today, each with the certification.
+        Return CertifiedMembers(Family).Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
     End Function
 
     Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
-        Throw Lacks("FoodInstrumentIssuance link to a family")
+        ' The family's members certified today who got no farmers' market instrument this year.
+        Dim served = Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Year = Date.Today.Year).Select(Function(f) f.IndividualID).ToList()
+        Return CertifiedMembers(Family).Where(Function(m) Not served.Contains(m.Item1.ID)).
+            Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
     End Function
 
     Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay) Implements IFoodDataService.GetFamilyIssuanceDays
-        Throw Lacks("FamilyIssuanceDay.FamilyID")
+        Return Table(Of FamilyIssuanceDay).Where(Function(d) d.FamilyID = FamilyID)
     End Function
 
     Public Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFoodInstruments
-        Throw Lacks("FoodInstrument delayed-signature flag")
+        ' Issued instruments still waiting for the signature.
+        Return Table(Of FoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso Not f.SignatureID.HasValue)
     End Function
 
     Public Function GetAllDelayedSignatureFarmersMarketFoodInstruments() As List(Of FarmersMarketFoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFarmersMarketFoodInstruments
-        Throw Lacks("FarmersMarketFoodInstrument delayed-signature flag")
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso Not f.SignatureID.HasValue)
     End Function
 
     Public Function GetManualTemplateTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetManualTemplateTypes
@@ -306,11 +410,13 @@ Public Class FoodService
     End Function
 
     Public Function GetStandardPackageTypes() As List(Of ManualTemplate) Implements IFoodDataService.GetStandardPackageTypes
-        Throw Lacks("ManualTemplate standard-package flag")
+        Return Table(Of ManualTemplate).Where(Function(t) t.IsStandardPackage)
     End Function
 
-    Public Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
-        Throw Lacks("ProrationRule link to an issuance day")
+    Public Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule Implements IFoodDataService.GetFirstMonthBenefitProration
+        ' The rule for the day of the month (IssuanceDay) the family's benefits start on; a day out of 1 to 31 counts as today.
+        Dim day As Integer = If(IssuanceDay < 1 OrElse IssuanceDay > 31, Date.Today.Day, IssuanceDay)
+        Return Table(Of ProrationRule).Where(Function(r) r.StartDay <= day AndAlso day <= r.EndDay).FirstOrDefault()
     End Function
 
     Public Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail) Implements IFoodDataService.GetFoodInstrumentDetails
@@ -318,47 +424,61 @@ Public Class FoodService
     End Function
 
     Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsExpired
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount = 0 AndAlso (f.IsExpired OrElse f.ExpirationDate.Date < Date.Today) AndAlso Not IsVoided(f)).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsRedeemed
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount <> 0).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsVoided
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(AddressOf IsVoided).Count
     End Function
 
     Public Function CalculateTotalFIRedemptionPaidAmount(ParticipationMonthID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.CalculateTotalFIRedemptionPaidAmount
-        Throw Lacks("FoodInstrument participation month")
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Sum(Function(f) f.PaidAmount)
     End Function
 
     Public Function DetermineIfClinicIsInAFarmersMarketSeason(ClinicID As Integer) As FarmersMarketSeason Implements IFoodDataService.DetermineIfClinicIsInAFarmersMarketSeason
-        Throw Lacks("FarmersMarketSeason dates by clinic")
+        ' The season of the clinic's state agency that today falls in; Nothing out of season.
+        Dim stateAgencyID As Integer = StateAgencyIDOfClinic(ClinicID)
+        Return Table(Of FarmersMarketSeason).Where(Function(s) s.StateAgencyID = stateAgencyID AndAlso s.SeasonStartDate.Date <= Date.Today AndAlso Date.Today <= s.SeasonEndDate.Date).FirstOrDefault()
     End Function
 
-    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
-        Throw Lacks("farmers' market state eligibility")
+    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.Year = Date.Today.Year).FirstOrDefault()
     End Function
 
-    Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
-        Throw Lacks("FarmersMarketFoodInstrument amounts by agency")
+    Public Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
+        ' What this year's farmers' market instruments of the clinic (or, for clinic 0, of the local agency; for both 0, of the state agency) obligate.
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Year = Date.Today.Year AndAlso
+            If(Clinic <> 0, f.ClinicID = Clinic, If(LocalAgencyID <> 0, LocalAgencyIDOfClinic(f.ClinicID) = LocalAgencyID, StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID))).
+            Sum(Function(f) f.ObligationAmount.GetValueOrDefault())
     End Function
 
     Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation) Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
-        Throw Lacks("food instrument participation by family")
+        ' The live participations of the family's members in the participation month of today.
+        Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) i.ID).ToList()
+        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= Date.Today AndAlso Date.Today <= m.EndDate.Date).Select(Function(m) m.ID).ToList()
+        Return Table(Of Participation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso monthIDs.Contains(p.ParticipationMonthID) AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded)
     End Function
 
     Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation) Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations
-        Throw Lacks("farmers' market participation by family")
+        ' The family's members' live farmers' market participations in a redemption period that today falls in.
+        Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) i.ID).ToList()
+        Dim periodIDs = Table(Of FarmersMarketRedemptionPeriod).Where(Function(r) r.RedemptionPeriodStartDate.Date <= Date.Today AndAlso Date.Today <= r.RedemptionPeriodEndDate.Date).Select(Function(r) r.ID).ToList()
+        Return Table(Of FarmersMarketParticipation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso periodIDs.Contains(p.FarmersMarketRedemptionPeriodID) AndAlso Not p.IsDeleted)
     End Function
 
     Public Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid Implements IFoodDataService.GetFoodInstrumentVoid
-        Throw Lacks("FoodInstrumentVoid.FoodInstrumentID")
+        Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = FoodInstrumentID).LastOrDefault()
     End Function
 
-    Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
-        Throw Lacks("FoodInstrument serial number and creation status")
+    Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+        ' The instruments numbered from the first to the last serial number in that creation status; IsOnline, when given,
+        ' keeps those made on the online (True) or an offline (False) server.
+        Return Table(Of FoodInstrument).Where(Function(f) f.SerialNumber >= StartingSerialNumber AndAlso f.SerialNumber <= EndingSerialNumber AndAlso f.ctFICreationStatusID = FICreationStatusID AndAlso
+            (Not IsOnline.HasValue OrElse f.IsOnline = IsOnline.Value)).OrderBy(Function(f) f.SerialNumber).ToList()
     End Function
 
     Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.SaveOrUpdateFoodInstrumentsList
@@ -366,20 +486,37 @@ Public Class FoodService
         Return True
     End Function
 
-    Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
-        Throw Lacks("FoodInstrument creation status")
+    Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean Implements IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+        ' Puts the printed instruments of the range in the Pending creation status; False when the range holds none.
+        Dim printed = Table(Of FoodInstrument).Where(Function(f) f.SerialNumber >= StartingSerialNumber AndAlso f.SerialNumber <= EndingSerialNumber)
+        For Each instrument In printed
+            instrument.ctFICreationStatusID = FoodInstrumentCreationStatus.Pending
+        Next
+        Return printed.Count > 0
     End Function
 
     Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements IFoodDataService.VoidSelectedFoodInstruments
-        Throw Lacks("FoodInstrument void status")
+        ' Voids each instrument on that day for that reason (lookup FIVoidReason ID); False when one is unknown.
+        For Each id In FoodInstrumentIDs
+            If Table(Of FoodInstrument).Find(id) Is Nothing Then Return False
+            Table(Of FoodInstrumentVoid).Save(New FoodInstrumentVoid With {.FoodInstrumentID = id, .VoidDate = VoidDate, .lkFIVoidReasonID = VoidReason})
+        Next
+        Return True
     End Function
 
     Public Function VoidSelectedFarmersMarketFoodInstruments(FoodInstrumentIDs As List(Of Integer), Criteria As Integer, VoidDate As Date, PrintNew As Boolean) As Boolean Implements IFoodDataService.VoidSelectedFarmersMarketFoodInstruments
-        Throw Lacks("FarmersMarketFoodInstrument void status")
+        ' Voids each farmers' market instrument on that day; PrintNew only tells whether new ones are printed in their place.
+        For Each id In FoodInstrumentIDs
+            Dim instrument As FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(id)
+            If instrument Is Nothing Then Return False
+            instrument.VoidDate = VoidDate
+            instrument.VoidCriteria = Criteria
+        Next
+        Return True
     End Function
 
     Public Function DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.DeterminePreviousEBTIssuanceFailures
-        Throw Lacks("EBT issuance results by food instrument")
+        Return FoodInstrumentIDs.Where(Function(id) If(Table(Of FoodInstrument).Find(id)?.EBTIssuanceFailed, False)).ToList()
     End Function
 
     Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer Implements IFoodDataService.SaveFoodInstrument
@@ -397,7 +534,7 @@ Public Class FoodService
     End Function
 
     Public Function GetActiveFoodSubcategories(FoodCategoryID As Integer, AsOfDate As Date) As List(Of FoodSubcategory) Implements IFoodDataService.GetActiveFoodSubcategories
-        Throw Lacks("FoodSubcategory active dates")
+        Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = FoodCategoryID AndAlso IsActiveOn(s, AsOfDate))
     End Function
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
@@ -567,6 +704,50 @@ Public Class FoodService
 
     Public Function GetEBTVoidbyId(ID As Integer) As EBTVoid Implements IFoodDataService.GetEBTVoidbyId
         Return Table(Of EBTVoid).Find(ID)
+    End Function
+
+    Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibility
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.FiscalYearID = FiscalYearID AndAlso e.StateAgencyID = StateAgencyID).LastOrDefault()
+    End Function
+
+    ''' <summary>Whether the subcategory may be prescribed on that day (no start or end date means no bound).</summary>
+    Private Shared Function IsActiveOn(Subcategory As FoodSubcategory, Day As Date) As Boolean
+        If Subcategory Is Nothing Then Return False
+        Return (Not Subcategory.StartDate.HasValue OrElse Subcategory.StartDate.Value.Date <= Day.Date) AndAlso (Not Subcategory.EndDate.HasValue OrElse Subcategory.EndDate.Value.Date >= Day.Date)
+    End Function
+
+    ''' <summary>The journal row of an EBT redemption: when, the family, the vendor, the amount paid.</summary>
+    Private Shared Function JournalRow(Transaction As EBTRedemptionTransaction) As JournalTransactionHistory
+        Dim vendor As Vendor = Table(Of Vendor).Find(Transaction.VendorID)
+        Return New JournalTransactionHistory With {.ActivityId = Transaction.ID, .OccurrenceDate = Transaction.EBTTransactionDateTime,
+            .ActivityDescription = "EBT redemption " & Transaction.PaidAmount.ToString("C"), .FamilyWICId = Transaction.FamilyWicID.ToString(),
+            .VendorName = vendor?.Name, .VendorWicId = If(vendor Is Nothing, Nothing, CStr(vendor.WicId))}
+    End Function
+
+    ''' <summary>The vendor's EBT redemptions between the criteria's two days (any vendor when none is given).</summary>
+    Private Shared Function VendorRedemptions(Criteria As EBTTransactionByVendorSearchCriteria) As List(Of EBTRedemptionTransaction)
+        Return Table(Of EBTRedemptionTransaction).Where(Function(t) (Not Criteria.VendorID.HasValue OrElse t.VendorID = Criteria.VendorID.Value) AndAlso
+            t.EBTTransactionDateTime.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse t.EBTTransactionDateTime.Date <= Criteria.EndDate.Date))
+    End Function
+
+    ''' <summary>The family's living members with a certification that covers today, each with it.</summary>
+    Private Shared Function CertifiedMembers(Family As Family) As List(Of Tuple(Of Individual, Certification))
+        Dim members As New List(Of Tuple(Of Individual, Certification))
+        If Family Is Nothing Then Return members
+        For Each member In Table(Of Individual).Where(Function(i) i.FamilyID = Family.ID)
+            Dim current = Table(Of Certification).Where(Function(c) c.IndividualID = member.ID AndAlso c.StartDate.Date <= Date.Today AndAlso Date.Today <= c.EndDate.Date).LastOrDefault()
+            If current IsNot Nothing Then members.Add(Tuple.Create(member, current))
+        Next
+        Return members
+    End Function
+
+    ''' <summary>The food instruments of the participation month issued in the state agency's clinics.</summary>
+    Private Shared Function MonthInstruments(ParticipationMonthID As Integer, StateAgencyID As Integer) As List(Of FoodInstrument)
+        Return Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = ParticipationMonthID AndAlso StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)
+    End Function
+
+    Private Shared Function IsVoided(Instrument As FoodInstrument) As Boolean
+        Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = Instrument.ID).Any()
     End Function
 
 End Class

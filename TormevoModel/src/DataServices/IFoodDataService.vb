@@ -111,7 +111,7 @@ Namespace Tormevo.Model
         Function GetAllFoodCategories() As List(Of FoodCategory)
 
         <OperationContract()>
-        Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object
+        Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of FoodCategory)
 
         <OperationContract()>
         Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory
@@ -123,7 +123,7 @@ Namespace Tormevo.Model
         Function GetFoodSubcategoriesActiveNow(ID As Integer) As List(Of FoodSubcategory)
 
         <OperationContract()>
-        Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object
+        Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As FoodSubcategory
 
         <OperationContract()>
         Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory)
@@ -132,49 +132,49 @@ Namespace Tormevo.Model
         Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor)
 
         <OperationContract()>
-        Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean
+        Function UpdatePrintDates(FoodInstrumentsList As List(Of FoodInstrument)) As Boolean
 
         <OperationContract()>
-        Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object
+        Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As FoodInstrument
 
         <OperationContract()>
-        Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object
+        Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of FoodInstrument)
 
         <OperationContract()>
-        Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
+        Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer
 
         <OperationContract()>
-        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject
 
         <OperationContract()>
-        Function CreateFINumberString(FoodInstruments As Object) As String
+        Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String
 
         <OperationContract()>
-        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean
+        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument)
 
         <OperationContract()>
-        Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
+        Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal
 
         <OperationContract()>
         Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction
 
         <OperationContract()>
-        Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object
+        Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory)
 
         <OperationContract()>
-        Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of JournalTransactionHistory)
+        Function GetAllEBTTransactionDetailsForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As List(Of JournalTransactionHistory)
 
         <OperationContract()>
-        Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
+        Function GetAllEBTTransactionCountForVendorView(Filter As EBTTransactionByVendorSearchCriteria) As Integer
 
         <OperationContract()>
         Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail
 
         <OperationContract()>
-        Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object
+        Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer
 
         <OperationContract()>
-        Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean
+        Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean
 
         <OperationContract()>
         Function GetFoodsByFoodClassificationIDMaintenanceONLY(ID As Integer) As List(Of Food)
@@ -183,10 +183,10 @@ Namespace Tormevo.Model
         Function GetFoodsForAllSubcategories() As List(Of Food)
 
         <OperationContract()>
-        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
+        Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory)
 
         <OperationContract()>
         Function GetFoodByFoodClassificationAndFoodSubcategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Food
@@ -195,13 +195,13 @@ Namespace Tormevo.Model
         Function GetFoodsBySubcategoryMaintenanceONLY(ID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object
+        Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
+        Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
-        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object
+        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of FormulaIssued)
 
         <OperationContract()>
         Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
@@ -236,7 +236,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The proration of the first month's benefits for the issuance day.</summary>
         <OperationContract()>
-        Function GetFirstMonthBenefitProration(IssuanceDay As FamilyIssuanceDay) As ProrationRule
+        Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule
 
         ''' <summary>The food instrument's details.</summary>
         <OperationContract()>
@@ -264,11 +264,11 @@ Namespace Tormevo.Model
 
         ''' <summary>The state's farmers' market eligibility for this year.</summary>
         <OperationContract()>
-        Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+        Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility
 
         ''' <summary>The farmers' market funds issued so far.</summary>
         <OperationContract()>
-        Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
+        Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal
 
         ''' <summary>The family's current food instrument participations.</summary>
         <OperationContract()>
@@ -284,7 +284,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The food instruments of the serial number range in the creation status.</summary>
         <OperationContract()>
-        Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
+        Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument)
 
         ''' <summary>Saves the food instruments.</summary>
         <OperationContract()>
@@ -292,7 +292,7 @@ Namespace Tormevo.Model
 
         ''' <summary>Sets the range's food instruments back to pending.</summary>
         <OperationContract()>
-        Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean
+        Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean
 
         ''' <summary>Voids the food instruments.</summary>
         <OperationContract()>
@@ -452,6 +452,10 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
+
+        ''' <summary>The state agency's farmers' market rules for the fiscal year; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
 
     End Interface
 

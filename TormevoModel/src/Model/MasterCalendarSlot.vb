@@ -58,12 +58,12 @@ Namespace Tormevo.Model
         End Sub
 
         Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
-            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
+            Return GetMasterCalendarSlotsForSelectedDates(ID, New List(Of Date) From {SelectedDates})
         End Function
 
         ''' <summary>The clinic's master calendar slots on each of the dates, one entry per date, in the dates' order.</summary>
         Public Shared Function GetMasterCalendarSlotsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarSlot)))
-            Return SelectedDates.SelectMany(Function(_D) GetMasterCalendarSlotsForSelectedDates(ID, _D)).ToList()
+            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarSlotsForSelectedDates(ID, SelectedDates)
         End Function
 
         ''' <summary>Blocks every quarter hour of the slot that lies wholly between the two times of day.</summary>

@@ -32,5 +32,9 @@ Namespace Tormevo.Model
         Public Sub Save()
             ID = DataServicesFactory.GetVendorDataservice().SaveVendorViolation(Me)
         End Sub
+
+        ''' <summary>The investigation action (monitoring visit, inventory audit or compliance buy) that found the violation.</summary>
+        Public Property InvestigationActionID As Integer?
+
     End Class
 End Namespace

@@ -128,7 +128,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllFoodCategories()
         End Function
 
-        Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowablePerClassification
+        Public Function GetAllAllowablePerClassification(FoodClassificationID As Integer) As List(Of Model.FoodCategory) Implements Model.IFoodDataService.GetAllAllowablePerClassification
             Return Service.GetAllAllowablePerClassification(FoodClassificationID)
         End Function
 
@@ -144,7 +144,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodSubcategoriesActiveNow(ID)
         End Function
 
-        Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Object Implements Model.IFoodDataService.GetFoodSubcategoryMaintenanceONLY
+        Public Function GetFoodSubcategoryMaintenanceONLY(ID As Integer) As Model.FoodSubcategory Implements Model.IFoodDataService.GetFoodSubcategoryMaintenanceONLY
             Return Service.GetFoodSubcategoryMaintenanceONLY(ID)
         End Function
 
@@ -156,35 +156,35 @@ Namespace Tormevo.ProxyService
             Return Service.GetOverrideHistory(ID)
         End Function
 
-        Public Function UpdatePrintDates(FoodInstrumentsList As Object) As Boolean Implements Model.IFoodDataService.UpdatePrintDates
+        Public Function UpdatePrintDates(FoodInstrumentsList As List(Of Model.FoodInstrument)) As Boolean Implements Model.IFoodDataService.UpdatePrintDates
             Return Service.UpdatePrintDates(FoodInstrumentsList)
         End Function
 
-        Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentBySerialNumber
+        Public Function GetFoodInstrumentBySerialNumber(SerialNumber As Long) As Model.FoodInstrument Implements Model.IFoodDataService.GetFoodInstrumentBySerialNumber
             Return Service.GetFoodInstrumentBySerialNumber(SerialNumber)
         End Function
 
-        Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Object, DateCounterEnd As Object, ClinicIDList As Object) As Object Implements Model.IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
+        Public Function GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart As Date, DateCounterEnd As Date, ClinicIDList As List(Of Integer)) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList
             Return Service.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(DateCounterStart, DateCounterEnd, ClinicIDList)
         End Function
 
-        Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object Implements Model.IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
+        Public Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Integer Implements Model.IFoodDataService.GetIssuedOrPreviouslyIssuedFoodInstrumentCount
             Return Service.GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
         End Function
 
-        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of Model.FoodInstrument), CashValue As Integer) As Model.FoodIssuanceReturnObject Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
             Return Service.IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
         End Function
 
-        Public Function CreateFINumberString(FoodInstruments As Object) As String Implements Model.IFoodDataService.CreateFINumberString
+        Public Function CreateFINumberString(FoodInstruments As List(Of Model.FoodInstrument)) As String Implements Model.IFoodDataService.CreateFINumberString
             Return Service.CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements Model.IFoodDataService.IssueFoodInstruments
+        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of Model.FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.IssueFoodInstruments
             Return Service.IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
         End Function
 
-        Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
+        Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
             Return Service.CalculateTotalRedemptionAmount(GetStateAgencyID, ID)
         End Function
 
@@ -192,15 +192,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID)
         End Function
 
-        Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As Object Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForClinicView
+        Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForClinicView
             Return Service.GetAllEBTTransactionDetailsForClinicView(StartDate, EndDate, ID)
         End Function
 
-        Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Object) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForVendorView
+        Public Function GetAllEBTTransactionDetailsForVendorView(Filter As Model.EBTTransactionByVendorSearchCriteria) As List(Of Model.JournalTransactionHistory) Implements Model.IFoodDataService.GetAllEBTTransactionDetailsForVendorView
             Return Service.GetAllEBTTransactionDetailsForVendorView(Filter)
         End Function
 
-        Public Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object Implements Model.IFoodDataService.GetAllEBTTransactionCountForVendorView
+        Public Function GetAllEBTTransactionCountForVendorView(Filter As Model.EBTTransactionByVendorSearchCriteria) As Integer Implements Model.IFoodDataService.GetAllEBTTransactionCountForVendorView
             Return Service.GetAllEBTTransactionCountForVendorView(Filter)
         End Function
 
@@ -208,11 +208,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID)
         End Function
 
-        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Object Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
             Return Service.GetMaximumFoodQuantityBySubCategory(ID, ID2)
         End Function
 
-        Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Object, Quantity As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
+        Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
             Return Service.UpdateFoodListByFoodCategory(FoodClassificationID, ID, MaximumQuantity, Quantity)
         End Function
 
@@ -224,11 +224,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodsForAllSubcategories()
         End Function
 
-        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
+        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
             Return Service.GetFoodsByFoodClassificationID(FoodClassificationID)
         End Function
 
-        Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
+        Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of Model.FoodSubcategory) Implements Model.IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
             Return Service.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID, FoodCategoryID, MedicallyPrescribedSubcatIDs)
         End Function
 
@@ -240,15 +240,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodsBySubcategoryMaintenanceONLY(ID)
         End Function
 
-        Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetDefaultFoodPrescription
+        Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetDefaultFoodPrescription
             Return Service.GetDefaultFoodPrescription(FoodClassificationID)
         End Function
 
-        Public Function GetAllAllowableFood(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetAllAllowableFood
+        Public Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetAllAllowableFood
             Return Service.GetAllAllowableFood(FoodClassificationID)
         End Function
 
-        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As String, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Boolean) As List(Of Model.FormulaIssued) Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
             Return Service.GetIssuedFormulaFromInventoryOrWarehouse(ClinicID, LocalAgencyID, StateAgencyID, FamilyWICID, StartDate, EndDate, IsIncludeFormulaWareHouse)
         End Function
 
@@ -284,7 +284,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetStandardPackageTypes()
         End Function
 
-        Public Function GetFirstMonthBenefitProration(IssuanceDay As Model.FamilyIssuanceDay) As Model.ProrationRule Implements Model.IFoodDataService.GetFirstMonthBenefitProration
+        Public Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As Model.ProrationRule Implements Model.IFoodDataService.GetFirstMonthBenefitProration
             Return Service.GetFirstMonthBenefitProration(IssuanceDay)
         End Function
 
@@ -312,11 +312,11 @@ Namespace Tormevo.ProxyService
             Return Service.DetermineIfClinicIsInAFarmersMarketSeason(ClinicID)
         End Function
 
-        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
             Return Service.GetFarmersMarketStateEligibilityforCurrentYear()
         End Function
 
-        Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.GetFarmersMarketFundsUsed
+        Public Function GetFarmersMarketFundsUsed(Clinic As Integer, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFoodDataService.GetFarmersMarketFundsUsed
             Return Service.GetFarmersMarketFundsUsed(Clinic, LocalAgencyID, StateAgencyID)
         End Function
 
@@ -332,7 +332,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodInstrumentVoid(FoodInstrumentID)
         End Function
 
-        Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
+        Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
             Return Service.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber, EndingSerialNumber, FICreationStatusID, IsOnline)
         End Function
 
@@ -340,7 +340,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveOrUpdateFoodInstrumentsList(FoodInstruments)
         End Function
 
-        Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Object, EndingSerialNumber As Object) As Boolean Implements Model.IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
+        Public Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean Implements Model.IFoodDataService.UpdateFoodInstrumentFICreationStatustoPending
             Return Service.UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
         End Function
 
@@ -508,6 +508,10 @@ Namespace Tormevo.ProxyService
 
         Public Function GetEBTVoidbyId(ID As Integer) As Model.EBTVoid Implements Model.IFoodDataService.GetEBTVoidbyId
             Return Service.GetEBTVoidbyId(ID)
+        End Function
+
+        Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibility
+            Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
         End Function
 
     End Class
