@@ -171,7 +171,7 @@ Public Class CalendarsClient
     ''' training for 20 days; returns its row of the agency's compliance search (never attended, annual days due, mandatory days owed).
     ''' </summary>
     Public Function Compliance(LocalAgencyID As Integer) As Tuple(Of Boolean, Integer?, Integer?)
-        Dim vendorID = DataServicesFactory.GetVendorDataservice().SaveVendor(New Vendor With {.Name = "Corner Grocer", .LocalAgencyID = LocalAgencyID}, Nothing)
+        Dim vendorID = DataServicesFactory.GetVendorDataservice().SaveVendor(New Vendor With {.Name = "Corner Grocer", .LocalAgencyID = LocalAgencyID}, Nothing).ID
         Dim pastEventID = AppointmentModule.AddOrUpdateStaffEvent(New StaffEvent With {.Title = "Annual training", .ctTrainingEventTypeID = 1,
             .ScheduledDate = Date.Today.AddDays(-100), .ScheduledStartTime = TimeSpan.FromHours(10), .ScheduledEndTime = TimeSpan.FromHours(12)})
         VendorTrainingEventHistory.AddOrUpdateVendorTrainingEventHistory(New VendorTrainingEventHistory With {.VendorID = vendorID, .StaffEventID = pastEventID, .Registered = True, .Attended = True})

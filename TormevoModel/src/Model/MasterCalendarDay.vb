@@ -25,8 +25,5 @@ Namespace Tormevo.Model
         ''' <summary>The day's master calendar slots (the availability searches fill them).</summary>
         Public Property MasterCalendarSlots As List(Of MasterCalendarSlot)
 
-        ''' <summary>The clinic whose calendar day this is.</summary>
-        Public Property ClinicID As Integer
-
     End Class
 End Namespace

@@ -9,13 +9,13 @@ Namespace Tormevo.Model
         Public Property EndTime As TimeSpan
         Public Property Asset As Asset
         Public Property AssetID As Integer
-        Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
-            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
+        Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
+            Return GetMasterCalendarDayAssetsForSelectedDates(ID, New List(Of Date) From {SelectedDates})
         End Function
 
         ''' <summary>The clinic's asset hours on each of the dates, one entry per date, in the dates' order.</summary>
         Public Shared Function GetMasterCalendarDayAssetsForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayAsset)))
-            Return SelectedDates.SelectMany(Function(_D) GetMasterCalendarDayAssetsForSelectedDates(ID, _D)).ToList()
+            Return DataServicesFactory.GetAppointmentDataService().GetMasterCalendarDayAssetsForSelectedDates(ID, SelectedDates)
         End Function
 
         ''' <summary>
