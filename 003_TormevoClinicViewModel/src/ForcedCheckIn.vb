@@ -163,6 +163,14 @@ Public Class ForcedCheckIn
         End If
     End Sub
 
+    ''' <summary>
+    ''' True when clinics this machine checked out were checked in by force on the state server,
+    ''' so the machine's offline database must be cleaned up.
+    ''' </summary>
+    Public Shared Function CheckIfMachineWasForceCheckedIn(ByVal MachineName As String) As Boolean
+        Return Model.Checkout.GetForcedCheckIns(MachineName).Any()
+    End Function
+
     Private Sub UpdateClinicListing()
         Dim newClinicList As New ObjectModel.ObservableCollection(Of ForcedCheckInClinicGridItem)
 

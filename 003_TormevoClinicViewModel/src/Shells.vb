@@ -4,4 +4,5 @@
 Public Enum Shells
     ParticipantShell
     VendorShell
+    FamilySummary
 End Enum

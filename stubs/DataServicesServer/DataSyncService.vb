@@ -22,4 +22,8 @@ Public Class DataSyncService
         Checkouts.ForEach(Sub(c) Table(Of Checkout).Save(c))
     End Sub
 
+    Public Function GetForcedCheckIns(MachineName As String) As List(Of Checkout) Implements IDataSyncDataService.GetForcedCheckIns
+        Return Table(Of Checkout).Where(Function(c) c.CheckInByAppUserID.HasValue AndAlso String.Equals(c.MachineName, MachineName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
 End Class

@@ -23,6 +23,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveCheckouts(Checkouts As List(Of Checkout))
 
+        ''' <summary>The check-outs of that machine that were checked in by force (by a user, while the machine still held them).</summary>
+        <OperationContract()>
+        Function GetForcedCheckIns(MachineName As String) As List(Of Checkout)
+
     End Interface
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class Checkout
         Inherits ModelBase
 
-        Public Property ClinicCheckouts As List(Of Object)
+        Public Property ClinicCheckouts As List(Of ClinicCheckout)
         Public Property MachineName As String
         Public Property CheckOutDate As Date
         Public Property CheckInDate As Date?
@@ -21,6 +21,26 @@ Namespace Tormevo.Model
         Public Shared Sub ForceCheckIn(Checkouts As List(Of Checkout))
             DataServicesFactory.GetDataSyncDataservice().SaveCheckouts(Checkouts)
         End Sub
+
+        ''' <summary>
+        ''' The check-outs of that machine that a user checked in by force while the machine still
+        ''' held them (its database must be cleaned up).
+        ''' </summary>
+        Public Shared Function GetForcedCheckIns(MachineName As String) As List(Of Checkout)
+            Return DataServicesFactory.GetDataSyncDataservice().GetForcedCheckIns(MachineName)
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' One clinic of a check-out.
+    ''' </summary>
+    Public Class ClinicCheckout
+        Inherits ModelBase
+
+        Public Property CheckoutID As Integer
+        Public Property ClinicID As Integer
+        Public Property Clinic As Clinic
 
     End Class
 

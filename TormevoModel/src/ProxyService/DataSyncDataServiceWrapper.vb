@@ -28,6 +28,10 @@ Namespace Tormevo.ProxyService
             Service.SaveCheckouts(Checkouts)
         End Sub
 
+        Public Function GetForcedCheckIns(MachineName As String) As List(Of Model.Checkout) Implements Model.IDataSyncDataService.GetForcedCheckIns
+            Return Service.GetForcedCheckIns(MachineName)
+        End Function
+
     End Class
 
 End Namespace
