@@ -44,6 +44,18 @@ Public Class ObjectWrapper(Of T)
         End Set
     End Property
 
+    ''' <summary>
+    ''' The object instance being wrapped, under the name of its dependency property (the same as Item)
+    ''' </summary>
+    Public Property WrappedObject As T
+        Get
+            Return Item
+        End Get
+        Set(value As T)
+            Item = value
+        End Set
+    End Property
+
     Public Property Selected As Boolean
         Get
             Return GetValue(SelectedProperty)

@@ -125,8 +125,8 @@ Public Class AppRoleVM
         modelAppRoles = AppRole.GetAllAppRoles
 
         Dim VMList As New ThreadSafeObservableCollection(Of AppRoleVM)
-        For Each model In modelAppRoles
-            VMList.Add(New AppRoleVM(model))
+        For Each appRoleModel In modelAppRoles
+            VMList.Add(New AppRoleVM(appRoleModel))
         Next
         Return VMList
     End Function
@@ -136,7 +136,7 @@ Public Class AppRoleVM
         ' A Static local in an instance method is kept per object. The first result is cached
         ' for this object's lifetime, and later changes to generic staff roles are not seen.
         Static isInUse As Boolean? = Nothing
-        Dim GenericStaffRoles As List(Of GenericStaffRole)
+        Dim GenericStaffRoles As List(Of Model.GenericStaffRole)
         If isInUse.HasValue Then
             Return isInUse.Value
         Else

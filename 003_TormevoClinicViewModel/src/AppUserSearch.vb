@@ -34,7 +34,7 @@ Public Class AppUserSearch
 
     Private m_SelectedLocalAgency As LocalAgency
 
-    Private m_Clinics As ObservableCollection(Of Model.Clinic) = New ObservableCollection(Of Clinic)
+    Private m_Clinics As ObservableCollection(Of Model.Clinic) = New ObservableCollection(Of Model.Clinic)
     Private m_SelectedClinic As Model.Clinic
 
     Private m_IsCustomerServiceIssue As Boolean
@@ -84,7 +84,7 @@ Public Class AppUserSearch
     Private m_ClinicsEnabled As Boolean = False
     Private m_SelectAllClinics As Boolean
     Private m_SelectedLocals As IList(Of LocalAgency) = New ThreadSafeObservableCollection(Of LocalAgency)()
-    Private m_SelectedClinics As IList(Of Model.Clinic) = New ThreadSafeObservableCollection(Of Clinic)()
+    Private m_SelectedClinics As IList(Of Model.Clinic) = New ThreadSafeObservableCollection(Of Model.Clinic)()
 
 #End Region
 
@@ -603,8 +603,8 @@ Public Class AppUserSearch
             m_SelectAllClinics = value
             If (value) Then
                 ' Only clinics under the currently selected locals are added.
-                For Each clinic In Clinics
-                    SelectedClinics.AddUniqueItem(clinic)
+                For Each selectableClinic In Clinics
+                    SelectedClinics.AddUniqueItem(selectableClinic)
                 Next
             Else
                 SelectedClinics.Clear()
@@ -621,12 +621,12 @@ Public Class AppUserSearch
             ' Reads the shared field directly rather than the lazy property, so it depends on the
             ' shared lists having been loaded, which Initialize does. For example, locals 5 and 7
             ' selected returns every clinic whose LocalAgencyID is 5 or 7, ordered by DisplayName.
-            Dim ClinicList As List(Of Clinic) = m_ClinicNamesAndAlternateIds.Where(Function(x) LocalAgencyIDs.Contains(x.LocalAgencyID)).Distinct().ToList()
+            Dim ClinicList As List(Of Model.Clinic) = m_ClinicNamesAndAlternateIds.Where(Function(x) LocalAgencyIDs.Contains(x.LocalAgencyID)).Distinct().ToList()
 
             If ClinicList.Count > 0 Then
                 Return ClinicList.OrderBy(Function(_Item) _Item.DisplayName).ToList()
             Else
-                Return New List(Of Clinic)
+                Return New List(Of Model.Clinic)
             End If
 
         End Get
@@ -908,7 +908,7 @@ Public Class AppUserSearch
     End Function
 
     Public Shared Sub GetAllStateAgencyLocalAgencyClinicNamesAndAlternateIds()
-        Dim t As System.Tuple(Of List(Of StateAgency), List(Of LocalAgency), List(Of Clinic)) = StateAgency.GetAllStateAgencyLocalAgencyClinicNamesAndAlternateIds()
+        Dim t As System.Tuple(Of List(Of StateAgency), List(Of LocalAgency), List(Of Model.Clinic)) = StateAgency.GetAllStateAgencyLocalAgencyClinicNamesAndAlternateIds()
         m_StateAgencyNames = t.Item1
         m_LocalAgencyNamesAndAlternateIds = t.Item2
         m_ClinicNamesAndAlternateIds = t.Item3

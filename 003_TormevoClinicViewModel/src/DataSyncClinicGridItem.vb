@@ -42,7 +42,7 @@ Public Class DataSyncClinicGridItem
             Me.CanCheckOut = False
             Me.m_IsChecked = True
             Dim service As Model.IDataSyncDataService = Model.DataServicesFactory.GetDataSyncDataservice()
-            Dim checkOutInfo As New DataSyncCheckOutInfo()
+            Dim checkOutInfo As New Tormevo.Framework.DataSyncCheckOutInfo()
             ' The empty DataSyncCheckOutInfo created above is replaced by the service result.
             checkOutInfo = service.GetCheckOutInfo(Me.m_Clinic.ID)
             Me.m_CheckedOutBy = checkOutInfo.Username

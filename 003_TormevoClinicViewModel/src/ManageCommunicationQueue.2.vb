@@ -19,6 +19,7 @@ Imports System.Net.Mail
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
+    Implements ISavable
 
 
 #Region " Private Methods "

@@ -10,6 +10,7 @@ Imports Tormevo.Common
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
+    Implements ISavable
 
 #Region "Member Variables"
     Private m_CommunicationQueue As ObservableCollection(Of CommunicationQueue)

@@ -13,7 +13,7 @@ Imports Tormevo.Common.WebServices
 
 Partial Public Class ManageCommunicationQueue
     Inherits ViewModelBase
-    ' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
+    Implements ISavable
 
 #Region "Private Functions"
     ''' <summary>
@@ -285,6 +285,28 @@ Partial Public Class ManageCommunicationQueue
         m_fd.ColumnWidth = m_fd.PageWidth - m_fd.ColumnGap - m_fd.PagePadding.Left - m_fd.PagePadding.Right
         ' WPF treats the comma list as font fallbacks, tried in order.
         m_fd.FontFamily = New System.Windows.Media.FontFamily("arial, courier, times")
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The screen is valid when, with some print selected, whether mailing labels are printed is
+    ''' answered.
+    ''' </summary>
+    Public Overloads Function Validate() As Boolean Implements ISavable.Validate
+        If IsAnyPrintSelected Then
+            Validate("PrintMailingLabelsYN")
+        End If
+        Return IsValid
+    End Function
+
+    ''' <summary>
+    ''' Saving completes the checked communications (OnCompleteCommunications): each one sent is
+    ''' recorded in the communication queue with its outcome. False when nothing is checked or the
+    ''' screen is not valid.
+    ''' </summary>
+    Public Function Save() As Boolean Implements ISavable.Save
+        If Not GetAllCheckedCommunications().Any() OrElse Not Validate() Then Return False
+        OnCompleteCommunications(Nothing)
         Return True
     End Function
 

@@ -144,7 +144,7 @@ Public Class TelehealthPortalNewGroupMessagePopup
                     ' here.
                     m_AllClinicsForUser = m_AllClinicsForUser.Where(Function(x) x.Clinic.LocalAgencyID = SelectedLocalAgency.ID).ToList
                 Else
-                    Dim allClinicsForThisVendor As List(Of Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(SecurityManager.HasAccess(200042, True), HideUnassignedLocalAgencies)
+                    Dim allClinicsForThisVendor As List(Of Model.Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(SecurityManager.HasAccess(200042, True), HideUnassignedLocalAgencies)
                     m_AllClinicsForUser = ConvertToClinicVM(allClinicsForThisVendor)
                 End If
 
@@ -300,7 +300,7 @@ Public Class TelehealthPortalNewGroupMessagePopup
 
     Private Sub GetAllClinicWorkLocationForUser()
         ' Item1 holds clinics, Item2 local agencies and Item3 state agencies.
-        Dim tuple As Tuple(Of List(Of Clinic), List(Of LocalAgency), List(Of StateAgency), List(Of Integer), List(Of Integer), List(Of Integer)) = AppUser.GetLoggedInUserLocations(AppUser.LoggedInUser.ID, True)
+        Dim tuple As Tuple(Of List(Of Model.Clinic), List(Of LocalAgency), List(Of StateAgency), List(Of Integer), List(Of Integer), List(Of Integer)) = AppUser.GetLoggedInUserLocations(AppUser.LoggedInUser.ID, True)
         m_AllStateAgenciesForUser = ConvertToStateAgencyVM(tuple.Item3)
         m_AllLocalAgenciesForUser = ConvertToLocalAgencyVM(tuple.Item2)
         m_AllClinicsForUser = ConvertToClinicVM(tuple.Item1)
@@ -406,7 +406,7 @@ Public Class TelehealthPortalNewGroupMessagePopup
     Private Function ConvertToClinicVM(ByVal Clinics As IList(Of Model.Clinic)) As List(Of ClinicVM)
 
         Dim output As New List(Of ClinicVM)
-        For Each item As Clinic In Clinics
+        For Each item As Model.Clinic In Clinics
             Dim temp As New ClinicVM()
             temp.Clinic = item
             output.Add(temp)

@@ -1114,6 +1114,12 @@ Public Class ViewModelBase
         End Get
     End Property
 
+    ''' <summary>
+    ''' True while a user is signed in only to check clinics out to or in from an offline server
+    ''' (the data-sync sign-in); screens then treat their edits as unsaved until the sync ends.
+    ''' </summary>
+    Public Shared Property IsDataSyncLoginActive As Boolean
+
     Public ReadOnly Property HasValidationErrors As Boolean
         Get
             Return HasErrors

@@ -11,8 +11,9 @@ Public Class InventoryService
     End Function
 
     ' Food-benefit and M-O operations
-    Public Function GetAppUsersByRole(ID As Integer) As Object Implements IInventoryDataService.GetAppUsersByRole
-        Throw Lacks("InventorySurvey data behind GetAppUsersByRole")
+    Public Function GetAppUsersByRole(ID As Integer) As List(Of AppUser) Implements IInventoryDataService.GetAppUsersByRole
+        Return Table(Of AppUserAppRoleClinic).Where(Function(a) a.AppRoleID = ID).Select(Function(a) a.AppUserID).Distinct().
+            Select(Function(userID) Table(Of AppUser).Find(userID)).Where(Function(u) u IsNot Nothing).ToList()
     End Function
 
     Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction) Implements IInventoryDataService.GetInventoryTransactionByItemID

@@ -181,4 +181,15 @@ Public Class SecurityService
         Return Table(Of StaffEducation).Remove(ID)
     End Function
 
+    Public Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As AppUserAppRoleClinicApproval Implements ISecurityDataService.GetAppUserAppRoleClinicApprovalByID
+        Return Table(Of AppUserAppRoleClinicApproval).Find(ID)
+    End Function
+
+    Public Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage) Implements ISecurityDataService.SaveAppUserAppRoleClinicApprovals
+        Return Approvals.Select(Function(a)
+                                     If a.AppUserID = 0 OrElse a.AppRoleID = 0 Then Return New UpdateRecordStatusMessage With {.Success = False, .StatusMessage = "Not saved", .StatusMessageDetails = "The role approval names no user or no role."}
+                                     Return New UpdateRecordStatusMessage With {.Success = True, .RecordId = Table(Of AppUserAppRoleClinicApproval).Save(a), .StatusMessage = "Saved"}
+                                 End Function).ToList()
+    End Function
+
 End Class

@@ -11,8 +11,9 @@ Namespace Tormevo.Model
         Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
         ' Food-benefit and M-O operations
+        ''' <summary>The users assigned the role of that ID (at any location).</summary>
         <OperationContract()>
-        Function GetAppUsersByRole(ID As Integer) As Object
+        Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)
 
         <OperationContract()>
         Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction)

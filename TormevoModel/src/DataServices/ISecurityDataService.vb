@@ -129,6 +129,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteStaffEducation(ID As Integer) As Boolean
 
+        ''' <summary>The role approval of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As AppUserAppRoleClinicApproval
+
+        ''' <summary>Stores the role approvals (new ones get IDs); one status message per approval, in order, with its ID.</summary>
+        <OperationContract()>
+        Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage)
+
     End Interface
 
 End Namespace

@@ -15,6 +15,8 @@ Namespace Tormevo.Model
         Public Property IsDenied As Boolean
         Public Property LocalAgencyID As Integer
         Public Property StateAgencyID As Integer
+        ''' <summary>Why the approval was denied (set with IsDenied).</summary>
+        Public Property DeniedReason As String
 
 
         Public Shared Function GetAppUserAppRoleClinicApprovalsByUserSystemID(AppUserID As Integer) As List(Of AppUserAppRoleClinicApproval)
@@ -33,6 +35,11 @@ Namespace Tormevo.Model
         Public Shared Sub DeleteAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval))
             DataServicesFactory.GetSecurityDataservice().DeleteAppUserAppRoleClinicApprovals(Approvals.Select(Function(_A) _A.ID).ToList())
         End Sub
+
+        ''' <summary>Stores the approvals (new ones get IDs); one status message per approval, in order, with its ID.</summary>
+        Public Shared Function SaveOrUpdateAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage)
+            Return DataServicesFactory.GetSecurityDataservice().SaveAppUserAppRoleClinicApprovals(Approvals)
+        End Function
 
     End Class
 

@@ -10,7 +10,8 @@ Namespace Tormevo.Model
         Public Property InventorySurveyAssessment As Lookup.InventorySurveyAssessment
         Public Property SurveyStatus As String
         Public Property CompletedByAppUserID As Integer?
-        Public Shared Function GetAppUsersByRole(ID As Integer) As Object
+        ''' <summary>The users assigned the role of that ID (at any location).</summary>
+        Public Shared Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)
             Return DataServicesFactory.GetInventoryDataService().GetAppUsersByRole(ID)
         End Function
     End Class

@@ -8,12 +8,12 @@ Namespace Tormevo.Model
         Public Property LocalAgencyName As String
         Public Property DisplayName As String
         Public Property StateAgencyID As Integer
-        Public Property ContactPerson As String
-        Public Property PhysicalAddress As Address
+        Public Property ContactPerson As LocalAgencyContactPerson
+        Public Property PhysicalAddress As LocalAgencyAddress
         Public Property Clinics As List(Of Clinic)
-        Public Property MailingAddress As Address
+        Public Property MailingAddress As LocalAgencyAddress
         Public Property AlternateId As String
-        Public Property Telephone As String
+        Public Property Telephone As LocalAgencyTelephone
         Public Property StateAgency As StateAgency
         Public Property EmailAddress As String
         Public Property IsCorporate As Boolean
@@ -58,5 +58,17 @@ Namespace Tormevo.Model
                                                    (RegionID = 0 OrElse l.RegionID = RegionID) AndAlso
                                                    (OrganizationTypeID = 0 OrElse l.OrganizationTypeID = OrganizationTypeID)).ToList()
         End Function
+    End Class
+
+    ''' <summary>An address of a local agency (its physical or mailing address).</summary>
+    Public Class LocalAgencyAddress
+        Public Property AddressID As Integer
+        Public Property Address As Address
+    End Class
+
+    ''' <summary>The main telephone of a local agency.</summary>
+    Public Class LocalAgencyTelephone
+        Public Property PhoneID As Integer
+        Public Property Phone As Phone
     End Class
 End Namespace

@@ -27,7 +27,7 @@ Namespace Tormevo.Model
         Public Property ClinicID As Integer
         Public Property AssignmentDate As Date
         Public Property AppUserID As Integer?
-        Public Property AppUserAppRoleClinicApprovalID As String
+        Public Property AppUserAppRoleClinicApprovalID As Integer?
         Public Property AppRoleID As Integer
 
         Public Property Description As String

@@ -16,7 +16,7 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' Food-benefit and M-O operations
-        Public Function GetAppUsersByRole(ID As Integer) As Object Implements Model.IInventoryDataService.GetAppUsersByRole
+        Public Function GetAppUsersByRole(ID As Integer) As List(Of Model.AppUser) Implements Model.IInventoryDataService.GetAppUsersByRole
             Return Service.GetAppUsersByRole(ID)
         End Function
 

@@ -145,6 +145,14 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteStaffEducation(ID)
         End Function
 
+        Public Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As Model.AppUserAppRoleClinicApproval Implements Model.ISecurityDataService.GetAppUserAppRoleClinicApprovalByID
+            Return Service.GetAppUserAppRoleClinicApprovalByID(ID)
+        End Function
+
+        Public Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of Model.AppUserAppRoleClinicApproval)) As List(Of Model.UpdateRecordStatusMessage) Implements Model.ISecurityDataService.SaveAppUserAppRoleClinicApprovals
+            Return Service.SaveAppUserAppRoleClinicApprovals(Approvals)
+        End Function
+
     End Class
 
 End Namespace
