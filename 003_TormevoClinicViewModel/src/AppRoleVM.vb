@@ -82,7 +82,7 @@ Public Class AppRoleVM
     ''' </summary>
     Public ReadOnly Property AssignedUsersCount() As Integer
         Get
-            Return InventorySurvey.GetAppUsersByRole(ID).Count
+            Return Model.InventorySurvey.GetAppUsersByRole(ID).Count
         End Get
     End Property
 

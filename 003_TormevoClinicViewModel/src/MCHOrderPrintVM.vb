@@ -277,7 +277,7 @@ Public Class MCHOrderPrintVM
         ' header row prints.
         For Each ritirp As InventoryTransferRequestProduct In m_InventoryTransferRequest.Model.InventoryTransferRequestProducts
             Dim oRow As New TableRow
-            Dim orderProduct As Product = ritirp.Product
+            Dim orderProduct As Model.Product = ritirp.Product
             oRow.FontSize = 10
             ' Falls back to loading by ProductID when the related product is not already
             ' attached.

@@ -383,7 +383,7 @@ Partial Public Class ManageCommunicationQueue
         If m_fd IsNot Nothing Then
 
             ' Send print job to print server 
-            m_prntDialog.PrintDocument(m_fd.DocumentPaginator, "A Flow Document")
+            m_prntDialog.PrintDocument(CType(m_fd, IDocumentPaginatorSource).DocumentPaginator, "A Flow Document")
         End If
 
     End Sub

@@ -20,7 +20,7 @@ Partial Public Class ManageCommunicationQueue
     Private m_IsPreviewButtonEnabled As Boolean
     Private m_IsAttachmentsButtonEnabled As Boolean
     Private m_AllFamilies As List(Of Family)
-    Private m_AllAppointments As List(Of Appointment)
+    Private m_AllAppointments As List(Of Model.Appointment)
     Private m_IsMail As Boolean
     Private m_IsEMail As Boolean
     Private m_IsPhone As Boolean
@@ -171,7 +171,7 @@ Partial Public Class ManageCommunicationQueue
 
             Dim index As Integer = 0
             Dim sliceSize As Integer = 5000
-            Dim moreAppointments As List(Of Appointment)
+            Dim moreAppointments As List(Of Model.Appointment)
 
 
             ' IDs are fetched 5000 per call. For example, 12000 new IDs take three calls covering

@@ -225,7 +225,7 @@ Partial Public Class ManageCommunicationQueue
     ''' </summary>
     Private Sub Initialize()
         If m_AllFamilies Is Nothing Then m_AllFamilies = New List(Of Model.Family)
-        If m_AllAppointments Is Nothing Then m_AllAppointments = New List(Of Appointment)
+        If m_AllAppointments Is Nothing Then m_AllAppointments = New List(Of Model.Appointment)
         If m_FamilyIDs Is Nothing Then m_FamilyIDs = New List(Of Integer)
         If m_AppointmentIDs Is Nothing Then m_AppointmentIDs = New List(Of Integer)
         If m_CommunicationQueue Is Nothing Then

@@ -192,4 +192,8 @@ Public Class SecurityService
                                  End Function).ToList()
     End Function
 
+    Public Function SaveAppRole(AppRole As AppRole) As Integer Implements ISecurityDataService.SaveAppRole
+        Return Table(Of AppRole).Save(AppRole)
+    End Function
+
 End Class

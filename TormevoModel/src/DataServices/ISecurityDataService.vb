@@ -137,6 +137,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage)
 
+        ''' <summary>Stores the role (a new one, ID 0, gets the next ID); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAppRole(AppRole As AppRole) As Integer
+
     End Interface
 
 End Namespace

@@ -21,6 +21,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetSecurityDataservice().DeleteAppRole(ID)
         End Function
 
+        ''' <summary>Saves the role (a new one gets its ID).</summary>
+        Public Sub SaveAppRole()
+            ID = DataServicesFactory.GetSecurityDataservice().SaveAppRole(Me)
+        End Sub
+
     End Class
 
 End Namespace

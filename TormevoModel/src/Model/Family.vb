@@ -42,7 +42,7 @@ Namespace Tormevo.Model
         Public Property ResidenceProof As Lookup.ResidenceProof
         Public Property Telephones As List(Of Phone)
         Public Property VoterRegistration As Lookup.VoterRegistration
-        Public Property WicId As Integer
+        Public Property WicId As String
         Public Property ctMilitaryStatusID As Integer?
         Public Property lkLanguageSpokenID As Integer
         Public Property lkMigrantStatusID As Integer?

@@ -153,6 +153,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAppUserAppRoleClinicApprovals(Approvals)
         End Function
 
+        Public Function SaveAppRole(AppRole As Model.AppRole) As Integer Implements Model.ISecurityDataService.SaveAppRole
+            Return Service.SaveAppRole(AppRole)
+        End Function
+
     End Class
 
 End Namespace
