@@ -1879,7 +1879,7 @@ Public Class CheckDocument
         ' serial number is followed by one. All three are drawn with m_micrFont at the same
         ' anchors the printer output uses.
         If m_PrintMicr Then
-            Dim microne As New Text.StringBuilder
+            Dim microne As New System.Text.StringBuilder
 
             microne.Append("c")
             microne.Append(Check.AccountNumber)
@@ -1897,7 +1897,7 @@ Public Class CheckDocument
             pt.X = m_PosAccountNumber.X
             fixedPage.Children.Add(GetPrintCheckTextControl(pt, microne.ToString, PrintFontSize.MicrFont))
 
-            microne = New Text.StringBuilder
+            microne = New System.Text.StringBuilder
             microne.Append("a")
             microne.Append(Check.RountingNumber)
             microne.Append("a")
@@ -1905,7 +1905,7 @@ Public Class CheckDocument
             pt.X = m_PosRountingNumber.X
             fixedPage.Children.Add(GetPrintCheckTextControl(pt, microne.ToString, PrintFontSize.MicrFont))
 
-            microne = New Text.StringBuilder
+            microne = New System.Text.StringBuilder
             microne.Append(Check.SerialNumber)
             microne.Append("c")
             pt.Y = m_PosMicrSerialNumber.Y + YPositionChange

@@ -370,7 +370,7 @@ Public Class CommunicationPopup
         With Family
             ' Writes the field directly, so no Address change notification is raised here.
             m_Address = New Address
-            m_Address.State = New Lookup.State
+            m_Address.State = New Model.Lookup.State
             If Family.PhysicalAddress IsNot Nothing Then
                 m_Address.StreetAddress1 = .PhysicalAddress.StreetAddress1
                 m_Address.StreetAddress2 = .PhysicalAddress.StreetAddress2
@@ -407,7 +407,7 @@ Public Class CommunicationPopup
     Private Sub CheckContactInfo(ByVal AppUser As AppUser)
         With AppUser
             m_Address = New Address
-            m_Address.State = New Lookup.State
+            m_Address.State = New Model.Lookup.State
 
             EmailAddress = AppUser.Person.EmailAddress
             EmailOK = (EmailAddress IsNot Nothing)

@@ -89,9 +89,9 @@ Partial Public Class ConfigurationVM
         End Get
     End Property
 
-    Public Shared ReadOnly Property SpecialNeeds() As IList(Of SpecialNeed)
+    Public Shared ReadOnly Property SpecialNeeds() As IList(Of Lookup.SpecialNeed)
         Get
-            m_SpecialNeeds = (From _WCM In m_Configuration.SpecialNeeds Select New SpecialNeed(_WCM)).ToList()
+            m_SpecialNeeds = (From _WCM In m_Configuration.SpecialNeeds Select New Lookup.SpecialNeed(_WCM)).ToList()
             Return m_SpecialNeeds
         End Get
     End Property

@@ -134,10 +134,10 @@ Partial Public Class ConfigurationVM
     ''' <summary>
     ''' Gets the Inventory Transfer Request Statuses.
     ''' </summary>
-    Public Shared ReadOnly Property InventoryTransferRequestStatuses As IList(Of InventoryTransferRequestStatus)
+    Public Shared ReadOnly Property InventoryTransferRequestStatuses As IList(Of Lookup.InventoryTransferRequestStatus)
         Get
             If m_InventoryTransferRequestStatuses Is Nothing Then
-                m_InventoryTransferRequestStatuses = m_Configuration.InventoryTransferRequestStatuses.Select(Function(_Item) New InventoryTransferRequestStatus(_Item)).ToList()
+                m_InventoryTransferRequestStatuses = m_Configuration.InventoryTransferRequestStatuses.Select(Function(_Item) New Lookup.InventoryTransferRequestStatus(_Item)).ToList()
             End If
             Return m_InventoryTransferRequestStatuses
         End Get

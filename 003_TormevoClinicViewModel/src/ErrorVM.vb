@@ -250,7 +250,7 @@ Public Class ErrorVM
         ElseIf TypeOf e.Exception Is WebException AndAlso e.Exception.Message.Contains("502") Then
             Dim Sig As String = Logging.Logs.TormevoConnectionException.Log(e.Exception, NavModules.NoModule)
             ErrorVM.DisplayException(StringTable.GeneralExceptionExternalSystemDown, Sig, e.Exception)
-        ElseIf TypeOf e.Exception Is EntityException Then
+        ElseIf TypeOf e.Exception Is System.Data.Entity.Core.EntityException Then
             Dim db As Exception = e.Exception.InnerException
             If TypeOf db Is SqlClient.SqlException Then
                 Dim sqlEx As SqlClient.SqlException = CType(db, SqlClient.SqlException)

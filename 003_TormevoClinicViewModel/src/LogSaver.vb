@@ -112,7 +112,7 @@ Public Class LogSaver
                     ' If we get here the whole environmnet is corrupt. Try last ditch effort
                     ' to log that occured.
                     Try
-                        Dim store As IsolatedStorage.IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
+                        Dim store As System.IO.IsolatedStorage.IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
                         ' FileMode.Create overwrites, so Error.trc holds only the latest failure.
                         Dim writer As New StreamWriter(New IsolatedStorageFileStream("Error.trc", FileMode.Create, store))
                         writer.WriteLine("Reason for Event Log failure: " & ex2.Message)

@@ -3,6 +3,14 @@
 ''' same status match in lists and selections.
 ''' </summary>
 Public Class PendingListStatus
+
+    ''' <summary>ctPendingListStatusID of an entry still waiting on the list.</summary>
+    Public Const Active As Integer = 1
+    ''' <summary>ctPendingListStatusID of an entry served out of order (with an override reason).</summary>
+    Public Const Override As Integer = 2
+    ''' <summary>ctPendingListStatusID of an entry removed from the list (or cleared with it).</summary>
+    Public Const Removed As Integer = 3
+
     Private m_PendingListStatusModel As Model.PendingListStatus
     Public ReadOnly Property PendingListStatusModel As Model.PendingListStatus
         Get

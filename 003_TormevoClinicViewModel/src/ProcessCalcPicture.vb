@@ -122,7 +122,7 @@ Public Class ProcessCalcPicture
     ''' </summary>
     Public Overrides Property PageIsReadOnly As Boolean
         Get
-            Return SecurityManager.IsReadOnly(Security.Role.ProcessFlow, False)
+            Return SecurityManager.IsReadOnly(Model.Security.Role.ProcessFlow, False)
         End Get
         Set(value As Boolean)
             MyBase.PageIsReadOnly = value

@@ -259,7 +259,7 @@ Public Class ProcessConnector
 
     Public Overrides Property PageIsReadOnly As Boolean
         Get
-            Return SecurityManager.IsReadOnly(Security.Role.ProcessFlow, False)
+            Return SecurityManager.IsReadOnly(Model.Security.Role.ProcessFlow, False)
         End Get
         Set(value As Boolean)
             MyBase.PageIsReadOnly = value

@@ -100,7 +100,7 @@ Public Class ScanningDialogsControlVM
 
         ' Use reflection to find the type of the objects in the list so we can create an instance of the object
         ' Go through the list type, find the Items indexer property and return its dynamic return type (IE ScannedDocument).
-        Dim pInfo As Reflection.PropertyInfo = ScannedDocuments.GetType().GetProperty("Item")
+        Dim pInfo As System.Reflection.PropertyInfo = ScannedDocuments.GetType().GetProperty("Item")
         ' For a List(Of X), this is X.
         Dim scannedDocumentType = pInfo.PropertyType
 

@@ -363,11 +363,11 @@ Public Class ThreadedComments
         'if there are any comment items in the list
         If Me.CommentItems.Count > 0 Then
             'check if the object needs to be moved out of edit mode before being saved
-            If Not Application.Current Is Nothing Then
+            If Not System.Windows.Application.Current Is Nothing Then
                 ' Closing the editor can remove items from a bound collection, and that must
                 ' happen on the UI thread.
-                If Not Application.Current.Dispatcher.CheckAccess() Then
-                    Application.Current.Dispatcher.Invoke(Sub() MoveCurrentCommentItemOutOfEditMode())
+                If Not System.Windows.Application.Current.Dispatcher.CheckAccess() Then
+                    System.Windows.Application.Current.Dispatcher.Invoke(Sub() MoveCurrentCommentItemOutOfEditMode())
                 Else
                     MoveCurrentCommentItemOutOfEditMode()
                 End If

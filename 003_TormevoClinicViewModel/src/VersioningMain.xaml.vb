@@ -1174,18 +1174,18 @@ Partial Public Class VersioningMain
     End Function
 
     Public Function CreateDBBackupVersionPath() As String
-        Dim userSid As New Security.Principal.SecurityIdentifier(Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
+        Dim userSid As New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
 
         If (Directory.Exists(m_DBBackUpDirPath)) Then
             Directory.Delete(m_DBBackUpDirPath, True)
         End If
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_DBBackUpDirPath)
-        Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
+        Dim dirSecurity As System.Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
         Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
-        dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
+        dirSecurity.ModifyAccessRule(System.Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
 
         'Apply Application Path Permissions
         dir.SetAccessControl(dirSecurity)
@@ -1194,18 +1194,18 @@ Partial Public Class VersioningMain
     End Function
 
     Public Function CreateBackupVersionPath() As String
-        Dim userSid As New Security.Principal.SecurityIdentifier(Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
+        Dim userSid As New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
 
         If (Directory.Exists(m_BackUpDirPath)) Then
             Directory.Delete(m_BackUpDirPath, True)
         End If
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_BackUpDirPath)
-        Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
+        Dim dirSecurity As System.Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
         Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
-        dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
+        dirSecurity.ModifyAccessRule(System.Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
 
         'Apply Application Path Permissions
         dir.SetAccessControl(dirSecurity)
@@ -1214,18 +1214,18 @@ Partial Public Class VersioningMain
     End Function
 
     Public Function CreateCurrentVersionPath() As String
-        Dim userSid As New Security.Principal.SecurityIdentifier(Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
+        Dim userSid As New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
 
         If (Directory.Exists(m_CurrentVerPath)) Then
             Directory.Delete(m_CurrentVerPath, True)
         End If
 
         Dim dir As DirectoryInfo = Directory.CreateDirectory(m_CurrentVerPath)
-        Dim dirSecurity As Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
+        Dim dirSecurity As System.Security.AccessControl.DirectorySecurity = dir.GetAccessControl()
         Dim Access As New System.Security.AccessControl.FileSystemAccessRule(userSid, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
         'Update Permissions
-        dirSecurity.ModifyAccessRule(Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
+        dirSecurity.ModifyAccessRule(System.Security.AccessControl.AccessControlModification.Add, Access, m_Modified)
 
         'Apply permissions
         dir.SetAccessControl(dirSecurity)

@@ -624,4 +624,18 @@ Public Class CommonService
         Return String.Empty
     End Function
 
+    Public Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer Implements ICommonDataService.InsertOrUpdateFormulaSupplierToAutomatedProcess
+        Dim link As FormulaSupplierToAutomatedProcess = If(Table(Of FormulaSupplierToAutomatedProcess).Where(Function(l) l.AutomatedProcessID = AutomatedProcessID).FirstOrDefault(), New FormulaSupplierToAutomatedProcess With {.AutomatedProcessID = AutomatedProcessID})
+        link.FormulaSupplierID = FormulaSupplierID
+        Return Table(Of FormulaSupplierToAutomatedProcess).Save(link)
+    End Function
+
+    Public Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As FormulaSupplierToAutomatedProcess Implements ICommonDataService.GetFormulaSupplierToAutomatedProcess
+        Return Table(Of FormulaSupplierToAutomatedProcess).Where(Function(l) l.AutomatedProcessID = AutomatedProcessID).FirstOrDefault()
+    End Function
+
+    Public Function GetColorSchemes() As List(Of ctColorScheme) Implements ICommonDataService.GetColorSchemes
+        Return Table(Of ctColorScheme).All().OrderBy(Function(c) c.DisplayOrder).ToList()
+    End Function
+
 End Class

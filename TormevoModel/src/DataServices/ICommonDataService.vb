@@ -402,6 +402,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function CallSavePhalconData(PhalconData As String) As String
 
+        ''' <summary>Links the automated processing task to the formula supplier, replacing the task's earlier link; returns the link's ID.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer
+
+        ''' <summary>The formula supplier link of that automated processing task; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As FormulaSupplierToAutomatedProcess
+
+        ''' <summary>Every colour scheme, in display order.</summary>
+        <OperationContract()>
+        Function GetColorSchemes() As List(Of ctColorScheme)
+
     End Interface
 
 End Namespace

@@ -18,7 +18,7 @@ Namespace Tormevo.Model
         Public Property IdentificationProof As Lookup.IdentityDocument
         Public Property IdentityDocumentID As Integer?
         Public Property ImmunizationContact As ImmunizationContact
-        Public Property ImmunizationContactID As Integer
+        Public Property ImmunizationContactID As Integer?
         Public Property InEligibilityDeterminationDate As Date?
         Public Property InEligibilityDeterminedByAppUserID As Integer
         Public Property InEligibilityReason As Lookup.ApplicationInEligibilityReason

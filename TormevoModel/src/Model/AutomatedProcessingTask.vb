@@ -8,7 +8,7 @@ Namespace Tormevo.Model
 
         Public Property AutomatedProcessingTypeID As Integer
         Public Property DayOfMonth As Integer
-        Public Property EndTime As Date
+        Public Property EndTime As TimeSpan
         Public Property FormulaSupplierID As Integer?
         Public Property IsEnabled As Boolean
         Public Property IsMultithreadingUtilized As Boolean
@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property IsOnlyExecuteOnceAMonth As Boolean
         Public Property IsRestartableProcessVisible As Boolean?
         Public Property LastExecutionDate As Date
-        Public Property StartTime As Date
+        Public Property StartTime As TimeSpan
         Public Property SystemProcessID As Integer?
         Public Property TaskName As String
         Public Property ctBatchGroupID As Integer?

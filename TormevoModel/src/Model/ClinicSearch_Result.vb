@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property ContactNumber As Integer
         Public Property ID As Integer
         Public Property Number As Integer
-        Public Property State As Lookup.State
+        Public Property State As String
         Public Property StreetAddress1 As String
         Public Property StreetAddress2 As String
         Public Property ZipCode As String

@@ -234,6 +234,8 @@ Namespace Tormevo.Model
         Public Property WICTaskPriorityLevels As IList(Of Lookup.WICTaskPriorityLevel)
         Public Property WICTaskStatuses As IList(Of Lookup.WICTaskStatus)
         Public Property ZeroIncomeReasons As IList(Of Lookup.ZeroIncomeReason)
+        ''' <summary>Why a food instrument may be voided (or force-paid).</summary>
+        Public Property FIVoidReasons As IList(Of Lookup.FIVoidReason)
 
     End Class
 

@@ -30,7 +30,7 @@ Namespace Tormevo.Model
         Public Property LivingIndividuals As List(Of Individual)
         Public Property MailingAddress As Address
         Public Property MigrantStatus As Lookup.MigrantStatus
-        Public Property ParentGuardian1 As Object
+        Public Property ParentGuardian1 As ParentGuardianCareTaker
         Public Property ParentGuardian1ID As Integer
         Public Property ParentGuardian2 As Object
         Public Property PhysicalAddress As Address

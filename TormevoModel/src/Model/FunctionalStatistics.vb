@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class FunctionalStatistics
 
         Public Property AggregateTime As Integer
-        Public Property AverageFunctionTime As Date?
+        Public Property AverageFunctionTime As Double?
         Public Property FunctionFrequency As String
         Public Property FunctionName As String
 

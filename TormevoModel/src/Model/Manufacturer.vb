@@ -5,8 +5,8 @@ Namespace Tormevo.Model
     Public Class Manufacturer
         Inherits ModelBase
 
-        Public Property Address2 As Address
-        Public Property Address1 As Address
+        Public Property Address2 As String
+        Public Property Address1 As String
         Public Property Name As String
         Public Property City As String
         Public Property State As Lookup.State

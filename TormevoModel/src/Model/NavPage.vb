@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property ParentID As Integer?
-        Public Property LocationType As String
+        Public Property LocationType As Lookup.LocationType
         Public Property LinkText As String
         Public Property NavModuleID As Integer?
         Public Property DisplayOrder As Integer

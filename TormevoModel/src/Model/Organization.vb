@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property PhysicalAddress As Address
         Public Property MailingAddress As Address
-        Public Property ContactPerson As String
+        Public Property ContactPerson As Person
         Public Property Name As String
         Public Property ContactPersonID As Integer
         Public Property PhysicalAddressID As Integer
@@ -15,7 +15,7 @@ Namespace Tormevo.Model
         Public Property ReferralType As Lookup.ReferralType
         Public Property TelephoneNumber As String
         Public Property WebsiteURL As String
-        Public Property Comments As List(Of Comment)
+        Public Property Comments As String
         Public Property IsEligible As Boolean
         Public Property HoursOfOperations As List(Of HoursOfOperation)
         Public Property IsActive As Boolean

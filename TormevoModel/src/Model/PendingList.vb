@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class PendingList
         Inherits ModelBase
 
-        Public Property Comments As List(Of Comment)
+        Public Property Comments As String
         Public Property ctPendingListStatusID As Integer
         Public Property DateAdded As Date
         Public Property lkPendingListRemovedReasonID As Integer?

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Woman As Woman
-        Public Property LatestEDD As String
+        Public Property LatestEDD As Date?
         Public Property DeliveryDate As Date?
         Public Property WomanMedicalHealthConditions As List(Of WomanMedicalHealthCondition)
         Public Property WomanPregnancyInducedHealthConditions As List(Of WomanPregnancyInducedHealthCondition)
@@ -19,7 +19,7 @@ Namespace Tormevo.Model
         Public Property AgeAtConception As String
         Public Property Gravida As Integer?
         Public Property Para As Integer?
-        Public Property FirstPrenatalHealthcareVisit As String
+        Public Property FirstPrenatalHealthcareVisit As Date?
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property PrePregnancyBMI As Decimal?
         Public Property PregnancyOutcomes As List(Of PregnancyOutcome)

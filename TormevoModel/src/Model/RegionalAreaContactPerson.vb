@@ -4,10 +4,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class RegionalAreaContactPerson
         Public Property Person As Person
-        Public Property PrimaryTelephone As String
+        Public Property PrimaryTelephone As Phone
         Public Property PrimaryTelephoneID As Integer
         Public Property Title As String
-        Public Property Telephones As String
+        Public Property Telephones As List(Of Phone)
         Public Property PersonID As Integer
     End Class
 End Namespace

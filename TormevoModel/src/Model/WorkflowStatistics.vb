@@ -3,9 +3,9 @@ Namespace Tormevo.Model
     ''' Workflow Statistics record, as the view models read it.
     ''' </summary>
     Public Class WorkflowStatistics
-        Public Property AverageTotalAppointmentTime As DateTime
-        Public Property AverageTotalWaitTime As DateTime
-        Public Property AverageTotalServiceTime As DateTime
+        Public Property AverageTotalAppointmentTime As Double
+        Public Property AverageTotalWaitTime As Double
+        Public Property AverageTotalServiceTime As Double
         Public Property LocalAgencyName As String
         Public Property LocalAgencyID As Integer
         Public Property ClinicName As String

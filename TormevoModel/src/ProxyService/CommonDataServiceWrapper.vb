@@ -440,6 +440,18 @@ Namespace Tormevo.ProxyService
             Return Service.CallSavePhalconData(PhalconData)
         End Function
 
+        Public Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer Implements Model.ICommonDataService.InsertOrUpdateFormulaSupplierToAutomatedProcess
+            Return Service.InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID, AutomatedProcessID)
+        End Function
+
+        Public Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As Model.FormulaSupplierToAutomatedProcess Implements Model.ICommonDataService.GetFormulaSupplierToAutomatedProcess
+            Return Service.GetFormulaSupplierToAutomatedProcess(AutomatedProcessID)
+        End Function
+
+        Public Function GetColorSchemes() As List(Of Model.ctColorScheme) Implements Model.ICommonDataService.GetColorSchemes
+            Return Service.GetColorSchemes()
+        End Function
+
     End Class
 
 End Namespace
