@@ -83,7 +83,7 @@ Namespace Tormevo.Model
                 .Select(Function(c) New ClinicSearch_Result With {
                     .ID = c.ID, .Number = c.ID, .AlternateId = c.AlternateId, .ClinicName = c.ClinicName,
                     .StreetAddress1 = c.CurrentPhysicalAddress?.StreetAddress1, .StreetAddress2 = c.CurrentPhysicalAddress?.StreetAddress2,
-                    .City = c.CurrentPhysicalAddress?.City, .State = c.CurrentPhysicalAddress?.State, .ZipCode = c.CurrentPhysicalAddress?.ZipCode}).ToList()
+                    .City = c.CurrentPhysicalAddress?.City, .State = c.CurrentPhysicalAddress?.State?.Abbreviation, .ZipCode = c.CurrentPhysicalAddress?.ZipCode}).ToList()
         End Function
 
         Public Shared Function GetAllStateAgencies() As List(Of StateAgency)
