@@ -303,7 +303,7 @@ Public Class AppUserVM
 
     Public ReadOnly Property UserType() As String
         Get
-            Dim ut = (From x As Lookup.AppUserType In Tormevo.Model.Configuration.Current.AppUserTypes Where x.ID = m_AppUserModel.AppUserTypeID).SingleOrDefault
+            Dim ut = (From x As Model.Lookup.AppUserType In Tormevo.Model.Configuration.Current.AppUserTypes Where x.ID = m_AppUserModel.AppUserTypeID).SingleOrDefault
             Return ut.Name
         End Get
     End Property
