@@ -220,7 +220,7 @@ Public Class AddCommunicationTypePopup
         End If
 
         Dim _CommunicationType As New CommunicationType
-        Dim CommunicationTypeList As New List(Of CommunicationType)
+        Dim CommunicationTypeList As New List(Of Model.CommunicationType)
 
         ' Null is treated as empty, then every space is removed and the result lower-cased, so "
         ' Follow Up " and "followup" both become "followup" and count as the same name.
@@ -272,7 +272,7 @@ Public Class AddCommunicationTypePopup
         ClearAllValidationErrors()
         Dim ErrorCount = 0
         Dim _CommunicationType As New CommunicationType
-        Dim CommunicationTypeList As New List(Of CommunicationType)
+        Dim CommunicationTypeList As New List(Of Model.CommunicationType)
 
         ' Same normalization as in Validate, so the field check and the save check agree on what
         ' counts as empty or duplicate.

@@ -111,7 +111,7 @@ Public Class LogViewer
 
     Private Sub ShowDetail()
         If SelectedLog IsNot Nothing Then
-            Dim log As Log = LogSearchResult.GetResearchLog(SelectedLog.ID)
+            Dim log As Model.Log = LogSearchResult.GetResearchLog(SelectedLog.ID)
             Dim fmt As Runtime.Serialization.Formatters.Binary.BinaryFormatter = New Runtime.Serialization.Formatters.Binary.BinaryFormatter
             If Not log.SerializedContent Is Nothing Then
                 Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream(log.SerializedContent.ToArray)

@@ -57,7 +57,7 @@ Public Class AppUser_VM
     ''' </summary>
     Public Sub Initialize()
 
-        AppUserType = New Tormevo.Clinic.ViewModel.Lookup.AppUserType(Me.m_ModelAppUser.AppUserType)
+        AppUserType = New Tormevo.Clinic.ViewModel.Lookup.AppUserType(Tormevo.Model.Configuration.Current.AppUserTypes.SingleOrDefault(Function(x) x.ID = Me.m_ModelAppUser.AppUserTypeID))
 
         ' Person is built from the whole user model, not from PersonID alone.
         Person = New Person(m_ModelAppUser)

@@ -436,3 +436,28 @@ Public Class ApplyOptionsData
 	End Function
 
 End Class
+
+''' <summary>
+''' Reads the attributes of the apply-options XML: the value of an element's attribute, or of the
+''' first element's attribute in a sequence; Nothing when there is no such attribute.
+''' </summary>
+Public Module ApplyOptionsXmlExtensions
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function AttributeValue(Element As XElement, Name As String) As String
+        If Element Is Nothing OrElse Element.Attribute(Name) Is Nothing Then Return Nothing
+        Return Element.Attribute(Name).Value
+    End Function
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function AttributeValue(Elements As IEnumerable(Of XElement), Name As String) As String
+        Return Elements.Attributes(Name).Select(Function(_Attribute) _Attribute.Value).FirstOrDefault()
+    End Function
+
+    ''' <summary>The items of an untyped sequence as a list of T (the apply options read from the XML).</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ToList(Of T)(Items As IEnumerable) As List(Of T)
+        Return Items.Cast(Of T)().ToList()
+    End Function
+
+End Module

@@ -593,7 +593,7 @@ Public Class BatchProcessDetail
 		' once. Reinitialize runs as the callback when the task finishes and clears the flag
 		' again.
 		IsCurrentlyRunning = True
-		StartAsynchronousTasksWithCallBack({Sub() BatchProcessGroup.RestartProcess(m_BatchGroup)}, New ReinitializeProcessFlowDelegate(AddressOf Reinitialize))
+		StartAsynchronousTasksWithCallBack({Sub() BatchProcessGroup.RestartProcess(m_BatchGroup)}, New Action(AddressOf New ReinitializeProcessFlowDelegate(AddressOf Reinitialize).Invoke))
 
 	End Sub
 

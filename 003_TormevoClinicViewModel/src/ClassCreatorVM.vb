@@ -141,8 +141,8 @@ Public Class ProgramHeaders
     End Sub
 
     Private Sub LoadEachCellItem()
-        If (NutritionEducationTopicVM.NutritionEducationContactV.NutritionEducationContactList IsNot Nothing AndAlso NutritionEducationTopicVM.NutritionEducationContactV.NutritionEducationContactList.Count > 0) Then
-            For Each itemrow As NutritionEducationContactWrapperVM In NutritionEducationTopicVM.NutritionEducationContactV.NutritionEducationContactList
+        If (NutritionEducationTopic.NutritionEducationContactV.NutritionEducationContactList IsNot Nothing AndAlso NutritionEducationTopic.NutritionEducationContactV.NutritionEducationContactList.Count > 0) Then
+            For Each itemrow As NutritionEducationContactWrapperVM In NutritionEducationTopic.NutritionEducationContactV.NutritionEducationContactList
                 ' SingleOrDefault throws if a contact has two details for this program, so
                 ' each contact holds at most one per ProgramID.
                 Dim detailitem As NutritionEducationContactDetailVM = itemrow.NutritionEdicationDetailVMs.Where(Function(_item As NutritionEducationContactDetailVM) _item.ProgramID = ProgramID).SingleOrDefault()

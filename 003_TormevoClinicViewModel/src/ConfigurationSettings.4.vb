@@ -490,4 +490,99 @@ Partial Public Class ConfigurationSettings
         NoOfDaysAfterApptToRemoveTelehealthDocuments = Tormevo.Model.SystemConfiguration.Current.NoOfDaysAfterApptToRemoveTelehealthDocuments
     End Sub
 
+    Public Property FMEBTIssuerID As String
+        Get
+            Return m_FMEBTIssuerID
+        End Get
+        Set(value As String)
+            If Not Object.Equals(m_FMEBTIssuerID, value) Then
+                m_FMEBTIssuerID = value
+                SetPageDirty(True)
+                RaisePropertyChanged("FMEBTIssuerID")
+            End If
+        End Set
+    End Property
+
+    Public Property FMEBTNumLength As Integer
+        Get
+            Return m_FMEBTNumLength
+        End Get
+        Set(value As Integer)
+            If Not Object.Equals(m_FMEBTNumLength, value) Then
+                m_FMEBTNumLength = value
+                SetPageDirty(True)
+                RaisePropertyChanged("FMEBTNumLength")
+            End If
+        End Set
+    End Property
+
+    ''' <summary>Whether local agencies and clinics may keep holidays of their own besides the state's.</summary>
+    Public Property AllowLocalHolidays As Boolean
+        Get
+            Return m_AllowLocalHolidays
+        End Get
+        Set(value As Boolean)
+            If Not Object.Equals(m_AllowLocalHolidays, value) Then
+                m_AllowLocalHolidays = value
+                SetPageDirty(True)
+                RaisePropertyChanged("AllowLocalHolidays")
+            End If
+        End Set
+    End Property
+
+    ''' <summary>The state agency's holidays of the displayed year, in date order.</summary>
+    Public Property Holidays As ObservableCollection(Of StateHolidayVM)
+        Get
+            Return m_Holidays
+        End Get
+        Set(value As ObservableCollection(Of StateHolidayVM))
+            m_Holidays = value
+            RaisePropertyChanged("Holidays")
+        End Set
+    End Property
+
+    ''' <summary>Shown as the standard food package choice: the same setting as IsStandardPackageSelected.</summary>
+    Public Property IsStandardFoodPackage As Boolean
+        Get
+            Return IsStandardPackageSelected
+        End Get
+        Set(value As Boolean)
+            IsStandardPackageSelected = value
+        End Set
+    End Property
+
+    ''' <summary>Shown as the manual template choice: the same setting as IsManualTemplateSelected.</summary>
+    Public Property IsManualTemplate As Boolean
+        Get
+            Return IsManualTemplateSelected
+        End Get
+        Set(value As Boolean)
+            IsManualTemplateSelected = value
+        End Set
+    End Property
+
+    ''' <summary>Fills the month list with the twelve month names the SelectedMonth setter knows.</summary>
+    Private Sub LoadMonths()
+        CalendarMonths = Globalization.CultureInfo.InvariantCulture.DateTimeFormat.MonthNames.Where(Function(_Name) Not String.IsNullOrEmpty(_Name)).ToList()
+    End Sub
+
+    ''' <summary>Loads the selected state agency's holidays of the displayed year.</summary>
+    Private Sub LoadHolidays()
+        Dim _StateHolidays = Tormevo.Model.AppointmentModule.GetAllStateHolidays(Tormevo.Model.AppUser.SelectedStateAgency.ID)
+        Holidays = New ObservableCollection(Of StateHolidayVM)(From _Holiday In _StateHolidays
+                                                               Where _Holiday.HolidayDate.Year = m_DisplayYear
+                                                               Order By _Holiday.HolidayDate
+                                                               Select New StateHolidayVM With {.HolidayDate = _Holiday.HolidayDate, .Name = _Holiday.Name, .Level = "State"})
+    End Sub
+
+    ''' <summary>Fills the day list with the days of the week, Sunday first.</summary>
+    Private Sub LoadDaysOfWeek()
+        DaysOfWeek = [Enum].GetValues(GetType(DayOfWeek)).Cast(Of DayOfWeek)().ToList()
+    End Sub
+
+    ''' <summary>A clinic holiday's date changed: the holiday list is loaded again.</summary>
+    Private Sub OnHolidayDateUpdated(ByVal NewDate As Object)
+        LoadHolidays()
+    End Sub
+
 End Class

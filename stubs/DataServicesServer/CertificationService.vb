@@ -198,4 +198,20 @@ Public Class CertificationService
         Return Table(Of Signature).Save(Signature)
     End Function
 
+    ''' <summary>
+    ''' The external program's enrolment is the adjunct details saved for the individual in a
+    ''' program of that name: enrolled when one holds the identifier asked about, unknown when
+    ''' only others are held, not enrolled when none is.
+    ''' </summary>
+    Public Function VerifyExternalAdjunctProgramParticipation(Criteria As AdjunctProgramVerificationCriteria) As AdjunctProgramVerificationResponse Implements ICertificationDataService.VerifyExternalAdjunctProgramParticipation
+        Dim held = Table(Of AdjunctDetail).Where(Function(d) d.IndividualID = Criteria.IndividualId AndAlso
+                                                 String.Equals(If(d.AdjunctProgram?.ProgramName, Table(Of AdjunctProgram).Find(d.AdjunctProgramID)?.ProgramName), Criteria.ProgramName, StringComparison.OrdinalIgnoreCase))
+        If held.Any(Function(d) String.Equals(d.ExternalProgramIdentifier, Criteria.ProgramID, StringComparison.OrdinalIgnoreCase)) Then
+            Return New AdjunctProgramVerificationResponse With {.Result = 1}
+        ElseIf held.Any() Then
+            Return New AdjunctProgramVerificationResponse With {.Result = 0, .Description = "The program identifier does not match the one the program holds for this person."}
+        End If
+        Return New AdjunctProgramVerificationResponse With {.Result = 2}
+    End Function
+
 End Class

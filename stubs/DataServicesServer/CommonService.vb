@@ -638,4 +638,26 @@ Public Class CommonService
         Return Table(Of ctColorScheme).All().OrderBy(Function(c) c.DisplayOrder).ToList()
     End Function
 
+    Public Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of LogSearchResult) Implements ICommonDataService.LogResearchSearch
+        Return Table(Of Log).Where(Function(l) (String.IsNullOrEmpty(SearchID) OrElse String.Equals(l.SearchID, SearchID, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                       l.CreatedDate.Date >= FromDate.Date AndAlso l.CreatedDate.Date <= ToDate.Date).
+            Select(Function(l) New LogSearchResult With {.ID = l.ID, .SearchID = l.SearchID, .Title = l.Title, .CreatedDate = l.CreatedDate, .CreatedByAppUserID = l.CreatedByAppUserID}).ToList()
+    End Function
+
+    Public Function GetResearchLog(ID As Integer) As Log Implements ICommonDataService.GetResearchLog
+        Return Table(Of Log).Find(ID)
+    End Function
+
+    Public Function GetWICElementThresholds() As List(Of WICElementThreshold) Implements ICommonDataService.GetWICElementThresholds
+        Return Table(Of WICElementThreshold).All()
+    End Function
+
+    Public Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder) Implements ICommonDataService.GetClinicFunctionOrders
+        Dim orders = Table(Of ClinicFunctionOrder).Where(Function(o) o.ClinicID = ClinicID AndAlso o.StateAgencyID = StateAgencyID).OrderBy(Function(o) o.DisplayOrder).ToList()
+        For Each order In orders.Where(Function(o) o.NavPage Is Nothing)
+            order.NavPage = Table(Of NavPage).Find(order.NavPageID)
+        Next
+        Return orders
+    End Function
+
 End Class

@@ -633,4 +633,14 @@ Public Class FinanceService
         Return Table(Of MonthEndClose).Save(Close)
     End Function
 
+    Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
+        Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
+        If Not File.Exists(detail) Then
+            ErrorDescription = "Rebate invoice detail file not found: " & FileName
+            Return False
+        End If
+        FileStream = File.ReadAllText(detail)
+        Return True
+    End Function
+
 End Class

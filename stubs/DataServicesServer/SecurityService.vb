@@ -196,4 +196,8 @@ Public Class SecurityService
         Return Table(Of AppRole).Save(AppRole)
     End Function
 
+    Public Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer Implements ISecurityDataService.GetAppUserToFamilyByAppUserID
+        Return Table(Of AppUserToFamily).Where(Function(l) l.AppUserID = AppUserID).Select(Function(l) l.FamilyID).FirstOrDefault()
+    End Function
+
 End Class

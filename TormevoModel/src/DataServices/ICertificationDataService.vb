@@ -137,6 +137,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveSignature(Signature As Signature) As Integer
 
+        ''' <summary>Asks the external adjunct program whether the individual of the criteria is enrolled.</summary>
+        <OperationContract()>
+        Function VerifyExternalAdjunctProgramParticipation(Criteria As AdjunctProgramVerificationCriteria) As AdjunctProgramVerificationResponse
+
     End Interface
 
 End Namespace

@@ -414,6 +414,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetColorSchemes() As List(Of ctColorScheme)
 
+        ''' <summary>The logs written under the search ID (any when empty) created from FromDate to ToDate, days included.</summary>
+        <OperationContract()>
+        Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of LogSearchResult)
+
+        ''' <summary>The log of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetResearchLog(ID As Integer) As Log
+
+        ''' <summary>Every configured WIC element threshold.</summary>
+        <OperationContract()>
+        Function GetWICElementThresholds() As List(Of WICElementThreshold)
+
+        ''' <summary>The function orders of the clinic (0: the state agency's order) in display order, with their pages.</summary>
+        <OperationContract()>
+        Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder)
+
     End Interface
 
 End Namespace

@@ -439,6 +439,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveMonthEndClose(Close As MonthEndClose) As Integer
 
+        ''' <summary>Reads the rebate invoice detail file of that name; False with the reason when it can't be read.</summary>
+        <OperationContract()>
+        Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
+
     End Interface
 
 End Namespace

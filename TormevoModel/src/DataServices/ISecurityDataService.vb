@@ -141,6 +141,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAppRole(AppRole As AppRole) As Integer
 
+        ''' <summary>The ID of the family the user belongs to; 0 when none.</summary>
+        <OperationContract()>
+        Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer
+
     End Interface
 
 End Namespace

@@ -19,6 +19,11 @@ Namespace Tormevo.Model
         Public Property WICCategory As Lookup.WICCategory
         Public Property ctWICCategoryID As Integer
 
+        ''' <summary>Asks the external adjunct program whether the individual is enrolled in it.</summary>
+        Public Shared Function VerifyExternalAdjunctProgramParticipation(Criteria As AdjunctProgramVerificationCriteria) As AdjunctProgramVerificationResponse
+            Return DataServicesFactory.GetCertificationDataService().VerifyExternalAdjunctProgramParticipation(Criteria)
+        End Function
+
     End Class
 
 End Namespace

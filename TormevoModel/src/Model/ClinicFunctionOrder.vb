@@ -12,6 +12,14 @@ Namespace Tormevo.Model
         Public Property NavPageID As Integer
         Public Property StateAgencyID As Integer
 
+        ''' <summary>
+        ''' The certification function orders of the clinic (0: the state agency's own order), in
+        ''' display order, each with its navigation page.
+        ''' </summary>
+        Public Shared Function GetClinicCertificationFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder)
+            Return DataServicesFactory.GetCommonDataservice().GetClinicFunctionOrders(ClinicID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace

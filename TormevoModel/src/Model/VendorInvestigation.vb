@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class VendorInvestigation
         Inherits ModelBase
 
-        Public Property RiskReason As String
+        Public Property RiskReason As Lookup.NonAnalysisOpenInvestigationReason
         Public Property VendorID As Integer
         Public Property OpenDate As Date
         Public Property CaseNumber As String

@@ -147,6 +147,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveSignature(Signature)
         End Function
 
+        Public Function VerifyExternalAdjunctProgramParticipation(Criteria As Model.AdjunctProgramVerificationCriteria) As Model.AdjunctProgramVerificationResponse Implements Model.ICertificationDataService.VerifyExternalAdjunctProgramParticipation
+            Return Service.VerifyExternalAdjunctProgramParticipation(Criteria)
+        End Function
+
     End Class
 
 End Namespace

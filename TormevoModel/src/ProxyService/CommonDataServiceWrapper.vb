@@ -452,6 +452,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetColorSchemes()
         End Function
 
+        Public Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of Model.LogSearchResult) Implements Model.ICommonDataService.LogResearchSearch
+            Return Service.LogResearchSearch(SearchID, FromDate, ToDate)
+        End Function
+
+        Public Function GetResearchLog(ID As Integer) As Model.Log Implements Model.ICommonDataService.GetResearchLog
+            Return Service.GetResearchLog(ID)
+        End Function
+
+        Public Function GetWICElementThresholds() As List(Of Model.WICElementThreshold) Implements Model.ICommonDataService.GetWICElementThresholds
+            Return Service.GetWICElementThresholds()
+        End Function
+
+        Public Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of Model.ClinicFunctionOrder) Implements Model.ICommonDataService.GetClinicFunctionOrders
+            Return Service.GetClinicFunctionOrders(ClinicID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace

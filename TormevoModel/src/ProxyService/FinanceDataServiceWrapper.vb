@@ -482,6 +482,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveMonthEndClose(Close)
         End Function
 
+        Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements Model.IFinanceDataService.ReadRebateInvoiceDetailFile
+            Return Service.ReadRebateInvoiceDetailFile(FileName, FileStream, ErrorDescription)
+        End Function
+
     End Class
 
 End Namespace

@@ -157,6 +157,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAppRole(AppRole)
         End Function
 
+        Public Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer Implements Model.ISecurityDataService.GetAppUserToFamilyByAppUserID
+            Return Service.GetAppUserToFamilyByAppUserID(AppUserID)
+        End Function
+
     End Class
 
 End Namespace
