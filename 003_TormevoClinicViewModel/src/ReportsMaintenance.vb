@@ -738,7 +738,7 @@ Public Class ReportsMaintenance
             For Each ctRep In lst
                 ' Maps the category ID to a permission module code through the enum's description
                 ' text. CInt throws if that description is not numeric.
-                Dim AppPermissionModuleCode = CInt(Enums.GetDescription(CType(ctRep.ID, Enums.ReportCategoryToNavModule)))
+                Dim AppPermissionModuleCode = CInt(Model.Enums.GetDescription(CType(ctRep.ID, Model.Enums.ReportCategoryToNavModule)))
                 Dim Mdl As New ReportsToctNavModule
                 Dim AppPerm As New ReportsToAppPermission
 

@@ -660,4 +660,21 @@ Public Class CommonService
         Return orders
     End Function
 
+    Public Function GetReferenceTableSettings() As String Implements ICommonDataService.GetReferenceTableSettings
+        Return ReferenceTableSettings.ToString()
+    End Function
+
+    Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements ICommonDataService.GetReferenceTableRecords
+        Dim kept As DataTable = Nothing
+        If ReferenceTables.TryGetValue(TableName, kept) Then Return kept.Copy()
+        Return New DataTable(TableName)
+    End Function
+
+    Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements ICommonDataService.SaveReferenceTableRecords
+        Dim kept = Table.Copy()
+        kept.AcceptChanges()
+        ReferenceTables(Table.TableName) = kept
+        Return True
+    End Function
+
 End Class

@@ -74,6 +74,13 @@ Friend Module Store
     ''' <summary>The clinic, local agency and state holidays.</summary>
     Friend ReadOnly Holidays As New ConcurrentBag(Of Holiday)
 
+    ''' <summary>The reference tables' records, by table name.</summary>
+    Friend ReadOnly ReferenceTables As New ConcurrentDictionary(Of String, System.Data.DataTable)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The reference table settings: foreign table mappings, locked records, display columns of foreign tables, hidden columns.</summary>
+    Friend ReadOnly ReferenceTableSettings As New XElement("ReferenceTableSettings",
+        New XElement("ForeignTableMappings"), New XElement("LockedRecords"), New XElement("ForeignKeyToColumnMappings"), New XElement("HideColumnsPerTable"))
+
 End Module
 
 ''' <summary>

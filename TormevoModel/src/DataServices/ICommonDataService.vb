@@ -430,6 +430,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder)
 
+        ''' <summary>The reference table settings (foreign table mappings, locked records, display and hidden columns) as an XML document.</summary>
+        <OperationContract()>
+        Function GetReferenceTableSettings() As String
+
+        ''' <summary>Every record of the reference table of that name.</summary>
+        <OperationContract()>
+        Function GetReferenceTableRecords(TableName As String) As DataTable
+
+        ''' <summary>Keeps the records of the reference table named by the table's TableName.</summary>
+        <OperationContract()>
+        Function SaveReferenceTableRecords(Table As DataTable) As Boolean
+
     End Interface
 
 End Namespace

@@ -21,7 +21,7 @@ Namespace Tormevo.Model
         Public Property ctNavModuleID As Integer
 
         ' Every permission, system tasks included.
-        Public Function GetAllAppPermissions() As List(Of AppPermission)
+        Public Function GetAllAppPermissions() As List(Of Tormevo.Model.AppPermission)
             Return DataServicesFactory.GetSecurityDataservice().GetAllAppPermissionsAndSystemTasks()
         End Function
 
@@ -52,6 +52,12 @@ Namespace Tormevo.Model
         Public Enum AppPermissionCodes
             DashboardViewPermissionCode = 900741
             SelectLocationViewPermissionCode
+        End Enum
+
+        ''' <summary>Parent permission codes whose child permissions screens list.</summary>
+        Public Enum appPermission
+            ''' <summary>Parent of the update data tools (children 200043 on, UpdateDataItemBase).</summary>
+            UpdateDataTools = 900751
         End Enum
 
     End Class

@@ -237,6 +237,9 @@ Namespace Tormevo.Model
         ''' <summary>Why a food instrument may be voided (or force-paid).</summary>
         Public Property FIVoidReasons As IList(Of Lookup.FIVoidReason)
 
+        ''' <summary>The report categories of the reports menu.</summary>
+        Public Property ReportCategories As IList(Of ctReportCategory)
+
     End Class
 
 End Namespace

@@ -25,6 +25,20 @@ Namespace Tormevo.Model
             FSDeltaCards = 1
         End Enum
 
+        ''' <summary>
+        ''' The permission module code (in each Description) of the report category of that ID;
+        ''' a category ID not listed is its own module code.
+        ''' </summary>
+        Public Enum ReportCategoryToNavModule
+            <System.ComponentModel.Description("2")> Appointments = 2
+            <System.ComponentModel.Description("3")> Scheduling = 3
+        End Enum
+
+        ''' <summary>The text of the value's Description attribute, or the value's name (its number when it has none).</summary>
+        Public Shared Function GetDescription(Value As [Enum]) As String
+            Return Tormevo.Framework.Enums.GetDescription(Value)
+        End Function
+
     End Class
 
 End Namespace

@@ -13,10 +13,10 @@ Namespace Tormevo.Model
         Public Property IsActive As Boolean
         Public Property Name As String
         Public Property DisplayName As String
-        Public Property ReportsToctNavModule As Lookup.NavModule
+        Public Property ReportsToctNavModule As New List(Of ReportsToctNavModule)
         Public Property IsOnReportServer As Boolean
         Public Property ReportTypeID As Integer
-        Public Property ReportsToAppPermission As AppPermission
+        Public Property ReportsToAppPermission As New List(Of ReportsToAppPermission)
         Public Property ReportNotes As String
         Public Property Description As String
         Public Property ReportType As ReportType

@@ -51,6 +51,13 @@ Namespace Tormevo.Model
             Return AppRole.GetAllAppRoles().Where(Function(r) roleIDs.Contains(r.ID)).OrderBy(Function(r) r.Name).ToList()
         End Function
 
+        ''' <summary>The child permissions of the permission of that code; none when no permission has the code.</summary>
+        Public Shared Function GetAllAppPermissionsByParentCode(ParentCode As Integer) As List(Of AppPermission)
+            Dim permissions = DataServicesFactory.GetSecurityDataservice().GetAllAppPermissionsAndSystemTasks()
+            Dim parentIDs = permissions.Where(Function(p) p.AppPermissionCode = CStr(ParentCode)).Select(Function(p) p.ID).ToList()
+            Return permissions.Where(Function(p) parentIDs.Contains(p.AppPermissionParentID)).ToList()
+        End Function
+
     End Class
 
 End Namespace

@@ -5,5 +5,10 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class ctReportCategory
         Inherits Lookup.LookupBase
+        ''' <summary>Every report category, as the configuration lists them.</summary>
+        Public Shared Function GetAllctReportCategory() As List(Of ctReportCategory)
+            Return If(Configuration.Current.ReportCategories, New List(Of ctReportCategory)).ToList()
+        End Function
+
     End Class
 End Namespace

@@ -468,6 +468,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetClinicFunctionOrders(ClinicID, StateAgencyID)
         End Function
 
+        Public Function GetReferenceTableSettings() As String Implements Model.ICommonDataService.GetReferenceTableSettings
+            Return Service.GetReferenceTableSettings()
+        End Function
+
+        Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements Model.ICommonDataService.GetReferenceTableRecords
+            Return Service.GetReferenceTableRecords(TableName)
+        End Function
+
+        Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements Model.ICommonDataService.SaveReferenceTableRecords
+            Return Service.SaveReferenceTableRecords(Table)
+        End Function
+
     End Class
 
 End Namespace
