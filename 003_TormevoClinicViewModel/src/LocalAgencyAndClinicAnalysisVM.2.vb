@@ -72,7 +72,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             If InfantParticipants.Count <> 0 Then
                 ' Rounding happens before scaling, e.g. 37 / 120 = 0.3083 rounds to 0.31 and
                 ' charts as 31. Decimal.Round uses banker's rounding, so 0.125 becomes 0.12.
-                dblInfantRatio = Decimal.Round(InfantCount / InfantParticipants.Count, 2)
+                dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
             End If
             oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
 
@@ -117,7 +117,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
 
                 If InfantParticipants.Count <> 0 Then
-                    dblInfantRatio = Decimal.Round(InfantCount / InfantParticipants.Count, 2)
+                    dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
                 End If
 
                 oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
@@ -149,7 +149,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
 
                     If InfantParticipants.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(InfantCount / InfantParticipants.Count, 2)
+                        dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
                     End If
                     oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
                     If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
@@ -184,7 +184,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
 
                     If InfantParticipants.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(InfantCount / InfantParticipants.Count, 2)
+                        dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
                     End If
                     oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
                     If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
@@ -256,7 +256,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             If PregnantPlusPostPartumWomen.Count <> 0 Then
                 ' Issuances can outnumber the women, e.g. 90 / 60 = 1.5 charts as 150 and lifts
                 ' the axis maximum to 150. With no such women the month stays at 0.
-                dblInfantRatio = Decimal.Round(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count, 2)
+                dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
             End If
@@ -297,7 +297,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                 If PregnantPlusPostPartumWomen.Count <> 0 Then
-                    dblInfantRatio = Decimal.Round(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count, 2)
+                    dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
                 End If
@@ -331,7 +331,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                     If PregnantPlusPostPartumWomen.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count, 2)
+                        dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
                     End If
                     oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
@@ -366,7 +366,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                     If PregnantPlusPostPartumWomen.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count, 2)
+                        dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
                     End If

@@ -10,6 +10,8 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
     Private m_titleList As List(Of String)
 
     Private m_XAxisLabel As String
+    ''' <summary>The x-axis label of the monthly charts.</summary>
+    Private Const cmdMonthsLabel As String = "Months"
     Private m_YAxisLabel As String
     Private m_YAxisMinimum As Double
     Private m_YAxisMaximum As Double

@@ -342,4 +342,20 @@ Public Class AppointmentService
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
     End Function
 
+    ''' <summary>
+    ''' Cancelled and no-show appointments (status 4 and 5) count as CancelNoShow, appointments of a
+    ''' type named as medical as Medical, the rest as Appointment.
+    ''' </summary>
+    Public Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of LocalAgency.AppointmentPurposes, Integer, Integer)) Implements IAppointmentDataService.GetAppointmentsCountByCustomDateRange
+        Dim purposeOf = Function(a As Appointment) As LocalAgency.AppointmentPurposes
+                            If a.IsCancelled OrElse a.AppointmentStatusID = 4 OrElse a.AppointmentStatusID = 5 Then Return LocalAgency.AppointmentPurposes.CancelNoShow
+                            Dim typeName = If(a.AppointmentType?.Name, Table(Of AppointmentType).Find(a.AppointmentTypeID)?.Name)
+                            If typeName IsNot Nothing AndAlso typeName.IndexOf("Medical", StringComparison.OrdinalIgnoreCase) >= 0 Then Return LocalAgency.AppointmentPurposes.Medical
+                            Return LocalAgency.AppointmentPurposes.Appointment
+                        End Function
+        Return Table(Of Appointment).Where(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.ScheduledDate.Date >= FromDate.Date AndAlso a.ScheduledDate.Date <= ToDate.Date).
+            GroupBy(Function(a) Tuple.Create(purposeOf(a), a.ClinicID)).
+            Select(Function(g) Tuple.Create(g.Key.Item1, g.Key.Item2, g.Count())).ToList()
+    End Function
+
 End Class

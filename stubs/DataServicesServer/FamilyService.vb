@@ -347,4 +347,18 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    Public Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument) Implements IFamilyDataService.GetFormulaIssuancesByClinicIDList
+        Dim isFormula = Function(d As FoodInstrumentDetail) If(d.FoodSubcategory, Table(Of FoodSubcategory).Find(d.FoodSubcategoryID))?.IsFormula = True
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.ClinicID.HasValue AndAlso ClinicIDs.Contains(fi.ClinicID.Value) AndAlso
+                                                  fi.FirstUseDate.HasValue AndAlso fi.FirstUseDate.Value.Month = Month AndAlso fi.FirstUseDate.Value.Year = Year AndAlso
+                                                  fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Any(isFormula))
+    End Function
+
+    Public Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As WicStatus) Implements IFamilyDataService.UpdateIndividualWicStatus
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return
+        individual.WicStatus = Status
+        individual.IsCertified = Status = WicStatus.Certified OrElse Status = WicStatus.Participating OrElse Status = WicStatus.Active
+    End Sub
+
 End Class

@@ -238,6 +238,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
 
+        ''' <summary>The clinics' appointments scheduled from FromDate to ToDate, counted by purpose and clinic: (purpose, clinic ID, count).</summary>
+        <OperationContract()>
+        Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of LocalAgency.AppointmentPurposes, Integer, Integer))
+
     End Interface
 
 End Namespace

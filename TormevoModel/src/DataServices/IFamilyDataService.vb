@@ -252,6 +252,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>The food instruments with a formula item whose first use date falls in the month, issued at the clinics.</summary>
+        <OperationContract()>
+        Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument)
+
+        ''' <summary>Sets the individual's WIC status (not certified unless Certified, Participating or Active).</summary>
+        <OperationContract()>
+        Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As WicStatus)
+
     End Interface
 
 End Namespace

@@ -14,6 +14,8 @@ Namespace Tormevo.Model
         Public Property WICCategoryID As Integer
 
         Public Property UpdatedEndDate As Date?
+        ''' <summary>The WIC category of the certification (WICCategoryID).</summary>
+        Public Property WICCategory As Lookup.WICCategory
     End Class
 
 End Namespace

@@ -6,8 +6,8 @@ Namespace Tormevo.Model
     Public Class ClinicDefaultHoursOfOperation
         Inherits ModelBase
 
-        Public Property EndTime As Date
-        Public Property StartTime As Date
+        Public Property EndTime As TimeSpan
+        Public Property StartTime As TimeSpan
 
     End Class
 

@@ -103,5 +103,62 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetDietaryContactsByIndividualID(ID).OrderByDescending(Function(d) d.CreatedDate).ToList()
         End Function
 
+        ''' <summary>The food instruments with formula first usable in that month, issued at the clinics.</summary>
+        Public Shared Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFamilyDataservice().GetFormulaIssuancesByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
+        ''' <summary>
+        ''' The details of the individual's most recently started certification, with its WIC
+        ''' category; Nothing when the individual was never certified.
+        ''' </summary>
+        Public Function GetRecentCertificationDetails() As CertificationDetail
+            Dim recent = DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(ID).
+                OrderByDescending(Function(c) c.StartDate).ThenByDescending(Function(c) c.ID).FirstOrDefault()
+            If recent Is Nothing Then Return Nothing
+            Return New CertificationDetail With {.ID = recent.ID, .StartDate = recent.StartDate, .EndDate = recent.EndDate, .IsHighRisk = recent.IsHighRisk,
+                .PriorityLevelID = recent.ctPriorityLevelID, .UpdatedEndDate = recent.UpdatedEndDate, .WICCategoryID = recent.ctWICCategoryID,
+                .WICCategory = If(recent.WicCategory, Configuration.Current.WICCategories?.FirstOrDefault(Function(w) w.ID = recent.ctWICCategoryID))}
+        End Function
+
+        ''' <summary>
+        ''' Saves the new application of the individual in the family (its category and status as
+        ''' set on it) and makes it the individual's current application; returns it as saved.
+        ''' </summary>
+        Public Function StartNewApplication(NewApplication As Application, Family As Family) As Application
+            NewApplication.IndividualID = ID
+            If NewApplication.WICCategory IsNot Nothing Then NewApplication.WICCategoryID = NewApplication.WICCategory.ID
+            If NewApplication.ApplicationStatus IsNot Nothing Then NewApplication.ApplicationStatusID = NewApplication.ApplicationStatus.ID
+            Dim saved = DataServicesFactory.GetCertificationDataService().SaveApplication(NewApplication)
+            If Family IsNot Nothing Then
+                Me.Family = Family
+                FamilyID = Family.ID
+            End If
+            Application = saved
+            Return saved
+        End Function
+
+        ''' <summary>Starts the woman's new application in the WIC category of that ID.</summary>
+        Public Function StartNewApplication(NewApplication As Application, Woman As Woman, WICCategoryID As Integer, Family As Family) As Application
+            NewApplication.WICCategoryID = WICCategoryID
+            If NewApplication.WICCategory Is Nothing OrElse NewApplication.WICCategory.ID <> WICCategoryID Then
+                NewApplication.WICCategory = Configuration.Current.WICCategories?.FirstOrDefault(Function(w) w.ID = WICCategoryID)
+            End If
+            Return Woman.StartNewApplication(NewApplication, Family)
+        End Function
+
+        ''' <summary>
+        ''' Sets the individual's WIC status back after the change: a removal from the family or a
+        ''' system determination of non-certifiability leaves the individual not certified, pending a
+        ''' new certification; a level of care change keeps the status. The status is saved.
+        ''' </summary>
+        Public Sub ResetCertificationStatus(Action As WICStatusChangeAction)
+            If Action = WICStatusChangeAction.LevelOfCareChange Then Return
+            WicStatus = WicStatus.PendingCertification
+            IsCertified = False
+            ActiveCertification = Nothing
+            DataServicesFactory.GetFamilyDataservice().UpdateIndividualWicStatus(ID, WicStatus)
+        End Sub
+
     End Class
 End Namespace

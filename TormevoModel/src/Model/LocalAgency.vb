@@ -58,6 +58,14 @@ Namespace Tormevo.Model
                                                    (RegionID = 0 OrElse l.RegionID = RegionID) AndAlso
                                                    (OrganizationTypeID = 0 OrElse l.OrganizationTypeID = OrganizationTypeID)).ToList()
         End Function
+        ''' <summary>
+        ''' The appointments of the clinics scheduled from FromDate to ToDate (days included), counted
+        ''' by clinic and purpose: (purpose, clinic ID, count).
+        ''' </summary>
+        Public Shared Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of AppointmentPurposes, Integer, Integer))
+            Return DataServicesFactory.GetAppointmentDataService().GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
+        End Function
+
     End Class
 
     ''' <summary>An address of a local agency (its physical or mailing address).</summary>

@@ -274,6 +274,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
 
+        Public Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of Model.LocalAgency.AppointmentPurposes, Integer, Integer)) Implements Model.IAppointmentDataService.GetAppointmentsCountByCustomDateRange
+            Return Service.GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
+        End Function
+
     End Class
 
 End Namespace

@@ -295,6 +295,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.FoodInstrument) Implements Model.IFamilyDataService.GetFormulaIssuancesByClinicIDList
+            Return Service.GetFormulaIssuancesByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
+        Public Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As Model.WicStatus) Implements Model.IFamilyDataService.UpdateIndividualWicStatus
+            Service.UpdateIndividualWicStatus(IndividualID, Status)
+        End Sub
+
     End Class
 
 End Namespace
