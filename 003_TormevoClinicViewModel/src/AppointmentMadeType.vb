@@ -50,4 +50,7 @@ Public Class AppointmentMadeType
     Overrides Function GetHashCode() As Integer
         Return ID.GetHashCode
     End Function
+    ''' <summary>The made type of a walk-in appointment made when the family is checked in at the clinic dashboard.</summary>
+    Public Const CheckIn As Integer = 4
+
 End Class

@@ -266,9 +266,9 @@ Public Class ClinicalSummaryControl
                 Case "Health"
                     If m_Individual IsNot Nothing Then
                         If m_Individual.IsChild Then
-                            Return SecurityManager.HasAccess(Enums.SecurableItem.Child_ClinicalSummary_NavigateToHealth, True)
+                            Return SecurityManager.HasAccess(Model.Enums.SecurableItem.Child_ClinicalSummary_NavigateToHealth, True)
                         Else
-                            Return SecurityManager.HasAccess(Enums.SecurableItem.Woman_ClinicalSummary_NavigateToHealth, True)
+                            Return SecurityManager.HasAccess(Model.Enums.SecurableItem.Woman_ClinicalSummary_NavigateToHealth, True)
                         End If
                     End If
             End Select

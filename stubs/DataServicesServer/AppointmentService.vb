@@ -358,4 +358,52 @@ Public Class AppointmentService
             Select(Function(g) Tuple.Create(g.Key.Item1, g.Key.Item2, g.Count())).ToList()
     End Function
 
+    Public Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of NavPagesByClinicRoom) Implements IAppointmentDataService.GetNavPagesByClinicRoom
+        Dim room = Table(Of ClinicRoom).Find(ClinicRoomID)
+        Dim otherRoomIDs = If(room Is Nothing, New List(Of Integer), Table(Of ClinicRoom).Where(Function(r) r.ClinicID = room.ClinicID AndAlso r.ID <> ClinicRoomID).Select(Function(r) r.ID).ToList())
+        Dim links = Table(Of NavPagesByClinicRoom).All()
+        Dim used = links.Where(Function(l) l.ClinicRoomID = ClinicRoomID).Select(Function(l) l.NavPageID).ToList()
+        Dim usedElsewhere = links.Where(Function(l) otherRoomIDs.Contains(l.ClinicRoomID)).Select(Function(l) l.NavPageID).ToList()
+        Return Table(Of NavPage).All().Select(Function(p) New NavPagesByClinicRoom With {
+            .ClinicRoomID = ClinicRoomID, .NavPageID = p.ID, .NavPageName = p.LinkText, .Selected = used.Contains(p.ID), .InUse = usedElsewhere.Contains(p.ID)}).ToList()
+    End Function
+
+    Public Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer)) Implements IAppointmentDataService.SaveNavPagesByClinicRoom
+        For Each link In Table(Of NavPagesByClinicRoom).Where(Function(l) l.ClinicRoomID = ClinicRoomID)
+            Table(Of NavPagesByClinicRoom).Remove(link.ID)
+        Next
+        For Each navPageID In NavPageIDs
+            Table(Of NavPagesByClinicRoom).Save(New NavPagesByClinicRoom With {.ClinicRoomID = ClinicRoomID, .NavPageID = navPageID, .Selected = True})
+        Next
+    End Sub
+
+    Public Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date) Implements IAppointmentDataService.CheckInAppointments
+        For Each appointmentID In AppointmentIDs
+            Dim id = appointmentID
+            Dim timing = If(Table(Of AppointmentTiming).Where(Function(t) t.AppointmentID = id).FirstOrDefault(), New AppointmentTiming With {.AppointmentID = id})
+            timing.ClinicID = ClinicID
+            timing.FamilyID = FamilyID
+            timing.CheckInTime = CheckInTime
+            timing.CheckOutTime = Nothing
+            Table(Of AppointmentTiming).Save(timing)
+            For Each detail In Table(Of ClinicRoom).Where(Function(r) r.ClinicID = ClinicID AndAlso r.ClinicRoomDetails IsNot Nothing).SelectMany(Function(r) r.ClinicRoomDetails).Where(Function(d) d.AppointmentID = id)
+                detail.CheckInTime = CheckInTime
+            Next
+        Next
+    End Sub
+
+    Public Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date) Implements IAppointmentDataService.CheckOutAppointments
+        For Each timing In Table(Of AppointmentTiming).Where(Function(t) AppointmentIDs.Contains(t.AppointmentID))
+            timing.CheckOutTime = CheckOutTime
+        Next
+    End Sub
+
+    Public Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary Implements IAppointmentDataService.GetClinicAppointmentSummary
+        Dim appointmentIDs = Table(Of Appointment).Where(Function(a) a.ClinicID = ClinicID AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date = Day.Date).Select(Function(a) a.ID).ToList()
+        Dim timings = Table(Of AppointmentTiming).Where(Function(t) appointmentIDs.Contains(t.AppointmentID) AndAlso t.CheckInTime.HasValue)
+        Return New ClinicAppointmentSummary With {.ClinicID = ClinicID, .ClinicName = Table(Of Clinic).Find(ClinicID)?.ClinicName,
+            .Appointments = appointmentIDs.Count, .CheckedIn = timings.Count,
+            .InProgress = timings.Where(Function(t) Not t.CheckOutTime.HasValue).Count(), .Completed = timings.Where(Function(t) t.CheckOutTime.HasValue).Count()}
+    End Function
+
 End Class

@@ -242,6 +242,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of LocalAgency.AppointmentPurposes, Integer, Integer))
 
+        ''' <summary>Every navigation page, marked Selected when the clinic room has it and InUse when another room of its clinic has it.</summary>
+        <OperationContract()>
+        Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of NavPagesByClinicRoom)
+
+        ''' <summary>Makes those pages, and only those, the clinic room's.</summary>
+        <OperationContract()>
+        Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer))
+
+        ''' <summary>Records the family's check-in for the appointments at that time.</summary>
+        <OperationContract()>
+        Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date)
+
+        ''' <summary>Records the check-out of the appointments at that time.</summary>
+        <OperationContract()>
+        Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date)
+
+        ''' <summary>The clinic's appointments of the day: scheduled, checked in, in progress (checked in, not out) and completed (checked out).</summary>
+        <OperationContract()>
+        Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary
+
     End Interface
 
 End Namespace

@@ -12,6 +12,11 @@ Namespace Tormevo.Model
         Public Property Completed As Integer
         Public Property InProgress As Integer
 
+        ''' <summary>The clinic's appointments of the day, counted as scheduled, checked in, in progress and completed.</summary>
+        Public Shared Function GetByClinicID(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary
+            Return DataServicesFactory.GetAppointmentDataService().GetClinicAppointmentSummary(ClinicID, Day)
+        End Function
+
     End Class
 
 End Namespace

@@ -39,6 +39,12 @@ Namespace Tormevo.Model
             Return Tormevo.Framework.Enums.GetDescription(Value)
         End Function
 
+        ''' <summary>Permission codes of the clinical summary (ClinicalSummaryControl), numbered as in SecurityCodes.Administration.vb.</summary>
+        Public Enum SecurableItem
+            Child_ClinicalSummary_NavigateToHealth = 974901
+            Woman_ClinicalSummary_NavigateToHealth
+        End Enum
+
     End Class
 
 End Namespace

@@ -278,6 +278,26 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
         End Function
 
+        Public Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of Model.NavPagesByClinicRoom) Implements Model.IAppointmentDataService.GetNavPagesByClinicRoom
+            Return Service.GetNavPagesByClinicRoom(ClinicRoomID)
+        End Function
+
+        Public Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer)) Implements Model.IAppointmentDataService.SaveNavPagesByClinicRoom
+            Service.SaveNavPagesByClinicRoom(ClinicRoomID, NavPageIDs)
+        End Sub
+
+        Public Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date) Implements Model.IAppointmentDataService.CheckInAppointments
+            Service.CheckInAppointments(ClinicID, AppointmentIDs, FamilyID, CheckInTime)
+        End Sub
+
+        Public Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date) Implements Model.IAppointmentDataService.CheckOutAppointments
+            Service.CheckOutAppointments(ClinicID, AppointmentIDs, CheckOutTime)
+        End Sub
+
+        Public Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As Model.ClinicAppointmentSummary Implements Model.IAppointmentDataService.GetClinicAppointmentSummary
+            Return Service.GetClinicAppointmentSummary(ClinicID, Day)
+        End Function
+
     End Class
 
 End Namespace

@@ -654,6 +654,13 @@ Namespace Events
         ''' </summary>
         Public Property IgnoreDirtyPageMessage As Boolean = False
 
+        ''' <summary>The payload that opens the risk contact view.</summary>
+        Public Shared ReadOnly Property RiskContactView As NavMgrNavigationPayload
+            Get
+                Return "RiskContactView"
+            End Get
+        End Property
+
         ''' <summary>
         ''' Publishing a bare view name converts it here. ViewModel becomes Nothing and
         ''' IgnoreDirtyPageMessage keeps its False default, so use the object form when either one
