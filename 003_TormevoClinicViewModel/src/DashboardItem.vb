@@ -10,10 +10,15 @@ Public Class DashboardItem
         m_NavDashboardItem = NavDashboardItem
     End Sub
 
-    Public ReadOnly Property NavDashboardItem As Model.NavDashboardItem
+    ''' <summary>The wrapped item; set to the item as saved once its changes are stored.</summary>
+    Public Property NavDashboardItem As Model.NavDashboardItem
         Get
             Return m_NavDashboardItem
         End Get
+        Set(value As Model.NavDashboardItem)
+            m_NavDashboardItem = value
+            RaisePropertyChanged("NavDashboardItem")
+        End Set
     End Property
 
     ''' <summary>

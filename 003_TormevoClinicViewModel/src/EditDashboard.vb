@@ -118,7 +118,7 @@ Public Class EditDashboard
     ''' </summary>
     Public Overrides Property PageIsDirty As Boolean
         Get
-            If _PageIsReadOnly = False Then
+            If m_PageIsReadOnly = False Then
                 Return DashboardGroups.Any(Function(c) c.PageIsDirty)
             Else
                 Return True

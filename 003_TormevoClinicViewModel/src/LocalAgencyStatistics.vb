@@ -271,7 +271,7 @@ Public Class LocalAgencyStatistics
 #Region " Command Functions "
     Private Sub OnCancel(e As Object)
         ' Back navigation carries no payload, so Nothing is published.
-        Dim _Event As NavigationManagerNavigateBackEvent = Me.EventAggregatorService.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)
+        Dim _Event As NavigationManagerNavigateBackEvent = EventAggregatorService.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)
         _Event.Publish(Nothing)
     End Sub
 

@@ -282,7 +282,7 @@ Public Class MCHOrderPrintVM
             ' Falls back to loading by ProductID when the related product is not already
             ' attached.
             If IsNothing(orderProduct) Then
-                orderProduct = Product.GetProduct(ritirp.ProductID)
+                orderProduct = Model.Product.GetProduct(ritirp.ProductID)
             End If
             oTable.RowGroups(0).Rows.Add(New TableRow)
             ' Takes back the row just added, so the cells below land in the table's last row.

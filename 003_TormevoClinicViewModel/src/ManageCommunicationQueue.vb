@@ -33,7 +33,7 @@ Partial Public Class ManageCommunicationQueue
             Dim _LocalAgency As LocalAgency = Nothing
             Dim _StaffEvent As StaffEvent = Nothing
             Dim _User As AppUser = Nothing
-            Dim _Appt As Appointment = Nothing
+            Dim _Appt As Model.Appointment = Nothing
             Dim _FunctionalArea As String = String.Empty
             For Each _CommunicationQueue As CommunicationQueue In CommunicationQueue
                 _ParticipantCommunication = New ParticipantCommunication()

@@ -14,7 +14,7 @@ Public Class PendingListItemDetails
     Private m_TimeRemaining As Integer
     Private m_SlotType As String
     Private m_ID As Integer
-    Private m_Appointment As Appointment
+    Private m_Appointment As Model.Appointment
     Private m_PendingList As PendingList
     Private m_FamilyName As String
     Private m_SpecialNeedsInfo As String
@@ -33,7 +33,7 @@ Public Class PendingListItemDetails
         End Set
     End Property
 
-    Public ReadOnly Property Appointment As Appointment
+    Public ReadOnly Property Appointment As Model.Appointment
         Get
             Return m_Appointment
         End Get
@@ -144,7 +144,7 @@ Public Class PendingListItemDetails
     ''' </summary>
     Private Sub PopulatePendingList()
         If m_Appointment Is Nothing Then
-            m_Appointment = New Appointment
+            m_Appointment = New Model.Appointment
         End If
 
         ID = m_PendingList.ID

@@ -4,14 +4,9 @@ Namespace Tormevo.Model
     ''' Contact scanned document record, as the view models read it.
     ''' </summary>
     Public Class ContactScannedDocument
-        Inherits ModelBase
+        Inherits ScannedDocument
 
-        Public Property DateTimeScanned As String
-        Public Property FileType As String
-        Public Property LocalFilePath As String
-        Public Property ScannedBy As String
         Public Property ScannedDocumentID As Integer
-        Public Property Title As String
 
     End Class
 
