@@ -138,4 +138,24 @@ Partial Public Module AppointmentModule
         Return Model.AppointmentModule.GetAllStateHolidays(StateAgencyID)
     End Function
 
+    Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthAppointment)
+        Return Model.AppointmentModule.GetUpcomingTelehealthAppointments(ClinicIDs)
+    End Function
+
+    Public Function GetNewTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthApptRequest)
+        Return Model.AppointmentModule.GetNewTelehealthAppointmentRequestList(ClinicIDs)
+    End Function
+
+    Public Function GetRescheduleTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthApptRequest)
+        Return Model.AppointmentModule.GetRescheduleTelehealthAppointmentRequestList(ClinicIDs)
+    End Function
+
+    Public Function GetCancelTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthApptCancel)
+        Return Model.AppointmentModule.GetCancelTelehealthAppointmentRequestList(ClinicIDs)
+    End Function
+
+    Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer)
+        Model.AppointmentModule.UpdateTelehealthAppointmentUpdateStatus(AppointmentID)
+    End Sub
+
 End Module

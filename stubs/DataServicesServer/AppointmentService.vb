@@ -406,4 +406,26 @@ Public Class AppointmentService
             .InProgress = timings.Where(Function(t) Not t.CheckOutTime.HasValue).Count(), .Completed = timings.Where(Function(t) t.CheckOutTime.HasValue).Count()}
     End Function
 
+    Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment) Implements IAppointmentDataService.GetUpcomingTelehealthAppointments
+        Dim kept = Table(Of TelehealthAppointment).All()
+        Return Table(Of Appointment).Where(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.AppointmentMadeTypeID = 3 AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= Date.Today).
+            OrderBy(Function(a) a.ScheduledDate).ThenBy(Function(a) a.ScheduledStartTime).
+            Select(Function(a) New TelehealthAppointment With {.ID = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.ID, 0), .AppointmentID = a.ID, .Appointment = a,
+                       .HasUpdate = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.HasUpdate, False)}).ToList()
+    End Function
+
+    Public Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of TelehealthApptRequest) Implements IAppointmentDataService.GetTelehealthAppointmentRequests
+        Return Table(Of TelehealthApptRequest).Where(Function(r) ClinicIDs.Contains(r.ClinicID) AndAlso r.IsReschedule = Reschedule AndAlso Not r.IsCompleted).OrderBy(Function(r) r.RequestDate).ToList()
+    End Function
+
+    Public Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptCancel) Implements IAppointmentDataService.GetTelehealthAppointmentCancellations
+        Return Table(Of TelehealthApptCancel).Where(Function(c) ClinicIDs.Contains(c.ClinicID)).OrderBy(Function(c) c.CancelDate).ToList()
+    End Function
+
+    Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer) Implements IAppointmentDataService.UpdateTelehealthAppointmentUpdateStatus
+        Dim telehealth = If(Table(Of TelehealthAppointment).Where(Function(t) t.AppointmentID = AppointmentID).FirstOrDefault(), New TelehealthAppointment With {.AppointmentID = AppointmentID})
+        telehealth.HasUpdate = False
+        Table(Of TelehealthAppointment).Save(telehealth)
+    End Sub
+
 End Class

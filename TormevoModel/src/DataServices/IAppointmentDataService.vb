@@ -262,6 +262,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary
 
+        ''' <summary>The telehealth appointments (made type 3, not cancelled) of the clinics scheduled from today on, with their appointments.</summary>
+        <OperationContract()>
+        Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment)
+
+        ''' <summary>The open telehealth appointment requests at the clinics: the reschedule requests or the requests for a new appointment.</summary>
+        <OperationContract()>
+        Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of TelehealthApptRequest)
+
+        ''' <summary>The telehealth appointments at the clinics that participants cancelled.</summary>
+        <OperationContract()>
+        Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptCancel)
+
+        ''' <summary>Marks the telehealth appointment's update as seen.</summary>
+        <OperationContract()>
+        Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer)
+
     End Interface
 
 End Namespace

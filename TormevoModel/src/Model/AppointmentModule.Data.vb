@@ -187,6 +187,31 @@ Namespace Tormevo.Model
             Return Service.GetHolidaysByLocationID(StateAgencyID, LocationContext.StateAgency)
         End Function
 
+        ''' <summary>The telehealth appointments (made type 3) of the clinics from today on, each with its appointment.</summary>
+        Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment)
+            Return Service.GetUpcomingTelehealthAppointments(ClinicIDs)
+        End Function
+
+        ''' <summary>The open requests of participants for a new telehealth appointment at the clinics.</summary>
+        Public Function GetNewTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptRequest)
+            Return Service.GetTelehealthAppointmentRequests(ClinicIDs, False)
+        End Function
+
+        ''' <summary>The open requests of participants to move a telehealth appointment at the clinics.</summary>
+        Public Function GetRescheduleTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptRequest)
+            Return Service.GetTelehealthAppointmentRequests(ClinicIDs, True)
+        End Function
+
+        ''' <summary>The telehealth appointments at the clinics that participants cancelled.</summary>
+        Public Function GetCancelTelehealthAppointmentRequestList(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptCancel)
+            Return Service.GetTelehealthAppointmentCancellations(ClinicIDs)
+        End Function
+
+        ''' <summary>Marks the telehealth appointment's update as seen by the staff.</summary>
+        Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer)
+            Service.UpdateTelehealthAppointmentUpdateStatus(AppointmentID)
+        End Sub
+
     End Module
 
 End Namespace

@@ -298,6 +298,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetClinicAppointmentSummary(ClinicID, Day)
         End Function
 
+        Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthAppointment) Implements Model.IAppointmentDataService.GetUpcomingTelehealthAppointments
+            Return Service.GetUpcomingTelehealthAppointments(ClinicIDs)
+        End Function
+
+        Public Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of Model.TelehealthApptRequest) Implements Model.IAppointmentDataService.GetTelehealthAppointmentRequests
+            Return Service.GetTelehealthAppointmentRequests(ClinicIDs, Reschedule)
+        End Function
+
+        Public Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthApptCancel) Implements Model.IAppointmentDataService.GetTelehealthAppointmentCancellations
+            Return Service.GetTelehealthAppointmentCancellations(ClinicIDs)
+        End Function
+
+        Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer) Implements Model.IAppointmentDataService.UpdateTelehealthAppointmentUpdateStatus
+            Service.UpdateTelehealthAppointmentUpdateStatus(AppointmentID)
+        End Sub
+
     End Class
 
 End Namespace
