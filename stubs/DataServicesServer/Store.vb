@@ -81,6 +81,9 @@ Friend Module Store
     Friend ReadOnly ReferenceTableSettings As New XElement("ReferenceTableSettings",
         New XElement("ForeignTableMappings"), New XElement("LockedRecords"), New XElement("ForeignKeyToColumnMappings"), New XElement("HideColumnsPerTable"))
 
+    ''' <summary>The health information system's records, by individual ID.</summary>
+    Friend ReadOnly HisRecords As New ConcurrentDictionary(Of Integer, His.outResults)
+
 End Module
 
 ''' <summary>

@@ -260,6 +260,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As WicStatus)
 
+        ''' <summary>Registers the person in the CNDS registry, giving it a new CNDS ID.</summary>
+        <OperationContract()>
+        Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse
+
+        ''' <summary>The registry persons with the person's first and last name and date of birth.</summary>
+        <OperationContract()>
+        Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse
+
+        ''' <summary>The registry person of that CNDS ID.</summary>
+        <OperationContract()>
+        Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
+
+        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID.</summary>
+        <OperationContract()>
+        Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
+
+        ''' <summary>The health information system's data of the individual.</summary>
+        <OperationContract()>
+        Function GetHisData(IndividualID As Integer) As His.HisDataResponse
+
     End Interface
 
 End Namespace

@@ -3,7 +3,7 @@ Namespace Tormevo.Model.His
     ''' status record, as the view models read it.
     ''' </summary>
     Public Class status
-        Public Property statusId As Integer
+        Public Property statusId As String
         Public Property statusMessage As String
     End Class
 End Namespace

@@ -303,6 +303,26 @@ Namespace Tormevo.ProxyService
             Service.UpdateIndividualWicStatus(IndividualID, Status)
         End Sub
 
+        Public Function CreatePersonInCnds(Person As Model.CndsPerson) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.CreatePersonInCnds
+            Return Service.CreatePersonInCnds(Person)
+        End Function
+
+        Public Function SearchPersonInCnds(Person As Model.CndsPerson) As Model.SearchCndsPersonResponse Implements Model.IFamilyDataService.SearchPersonInCnds
+            Return Service.SearchPersonInCnds(Person)
+        End Function
+
+        Public Function LookupPersonByCndsId(CndsID As String) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.LookupPersonByCndsId
+            Return Service.LookupPersonByCndsId(CndsID)
+        End Function
+
+        Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As Model.MergeCndsPersonResponse Implements Model.IFamilyDataService.MergePersonInCnds
+            Return Service.MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
+        End Function
+
+        Public Function GetHisData(IndividualID As Integer) As Model.His.HisDataResponse Implements Model.IFamilyDataService.GetHisData
+            Return Service.GetHisData(IndividualID)
+        End Function
+
     End Class
 
 End Namespace
