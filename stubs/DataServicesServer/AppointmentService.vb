@@ -428,4 +428,13 @@ Public Class AppointmentService
         Table(Of TelehealthAppointment).Save(telehealth)
     End Sub
 
+    Public Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of FunctionalStatistics) Implements IAppointmentDataService.GetFunctionalStatistics
+        Dim timings = Table(Of FunctionTiming).Where(Function(t) (Not FromDate.HasValue OrElse t.StartTime.Date >= FromDate.Value.Date) AndAlso (Not ToDate.HasValue OrElse t.StartTime.Date <= ToDate.Value.Date) AndAlso
+                                                     If(ClinicID.GetValueOrDefault() > 0, t.ClinicID = ClinicID.Value, Not LocalAgencyID.HasValue OrElse t.LocalAgencyID = LocalAgencyID.Value))
+        Return timings.GroupBy(Function(t) t.FunctionName).OrderBy(Function(g) g.Key).
+            Select(Function(g) New FunctionalStatistics With {.FunctionName = g.Key, .FunctionFrequency = g.Count().ToString(),
+                       .AggregateTime = CInt(g.Sum(Function(t) (t.EndTime - t.StartTime).TotalMinutes)),
+                       .AverageFunctionTime = g.Average(Function(t) (t.EndTime - t.StartTime).TotalMinutes)}).ToList()
+    End Function
+
 End Class

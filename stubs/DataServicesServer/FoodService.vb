@@ -569,4 +569,8 @@ Public Class FoodService
         Return Table(Of EBTVoid).Find(ID)
     End Function
 
+    Public Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date? Implements IFoodDataService.GetFoodLastUseDateForFamily
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID = FamilyID AndAlso fi.LastUseDate.HasValue).Select(Function(fi) fi.LastUseDate).Max()
+    End Function
+
 End Class

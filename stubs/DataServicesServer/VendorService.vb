@@ -641,4 +641,8 @@ Public Class VendorService
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
     End Function
 
+    Public Function GetAllNTEDataInputs() As List(Of NTEDataInput) Implements IVendorDataService.GetAllNTEDataInputs
+        Return Table(Of NTEDataInput).All()
+    End Function
+
 End Class

@@ -278,6 +278,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer)
 
+        ''' <summary>The functions performed from FromDate to ToDate (days included; open ends unbounded) at the clinic, or at every clinic of the local agency: count, total and average minutes.</summary>
+        <OperationContract()>
+        Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of FunctionalStatistics)
+
     End Interface
 
 End Namespace

@@ -453,6 +453,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 
+        ''' <summary>The latest last-use date of the family's food instruments; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date?
+
     End Interface
 
 End Namespace

@@ -409,6 +409,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>Every NTE data input.</summary>
+        <OperationContract()>
+        Function GetAllNTEDataInputs() As List(Of NTEDataInput)
+
     End Interface
 
 End Namespace

@@ -155,6 +155,11 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+        ''' <summary>The last day the family's food instruments can be used (the latest last-use date of any); Nothing when it has none.</summary>
+        Public Function GetFoodLastUseDateForFamily() As Date?
+            Return DataServicesFactory.GetFoodDataService().GetFoodLastUseDateForFamily(ID)
+        End Function
+
     End Class
 
 End Namespace

@@ -11,6 +11,14 @@ Namespace Tormevo.Model
 
         Public Property StateAgencyID As Integer
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A new forecast model of the state agency.</summary>
+        Public Sub New(StateAgencyID As Integer)
+            Me.StateAgencyID = StateAgencyID
+        End Sub
+
         Public Shared Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
             Return DataServicesFactory.GetFinanceDataService().GetAllForecastModels(StateAgencyID)
         End Function

@@ -17,5 +17,15 @@ Namespace Tormevo.Model
         Public Sub AddOrUpdateImmunizationContact(ApplicationID As Integer)
             ID = DataServicesFactory.GetCertificationDataService().SaveImmunizationContact(Me, ApplicationID)
         End Sub
+        ''' <summary>Immunization statuses (ctImmunizationStatusID), each with the name the status lookup shows.</summary>
+        Public Enum ImmunizationStatusEnum
+            <Framework.Attributes.StringEnumValue("Unknown")> Unknown = 1
+            <Framework.Attributes.StringEnumValue("Up-to-Date")> UpToDate = 2
+            <Framework.Attributes.StringEnumValue("Not-Up-to-Date")> NotUpToDate = 3
+            <Framework.Attributes.StringEnumValue("Allow")> Allow = 4
+            <Framework.Attributes.StringEnumValue("Defer")> Defer = 5
+            <Framework.Attributes.StringEnumValue("Refer")> Refer = 6
+        End Enum
+
     End Class
 End Namespace

@@ -314,6 +314,10 @@ Namespace Tormevo.ProxyService
             Service.UpdateTelehealthAppointmentUpdateStatus(AppointmentID)
         End Sub
 
+        Public Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.FunctionalStatistics) Implements Model.IAppointmentDataService.GetFunctionalStatistics
+            Return Service.GetFunctionalStatistics(FromDate, ToDate, LocalAgencyID, ClinicID)
+        End Function
+
     End Class
 
 End Namespace

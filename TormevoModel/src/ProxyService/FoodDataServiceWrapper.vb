@@ -510,6 +510,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTVoidbyId(ID)
         End Function
 
+        Public Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date? Implements Model.IFoodDataService.GetFoodLastUseDateForFamily
+            Return Service.GetFoodLastUseDateForFamily(FamilyID)
+        End Function
+
     End Class
 
 End Namespace

@@ -478,6 +478,10 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function GetAllNTEDataInputs() As List(Of Model.NTEDataInput) Implements Model.IVendorDataService.GetAllNTEDataInputs
+            Return Service.GetAllNTEDataInputs()
+        End Function
+
     End Class
 
 End Namespace
