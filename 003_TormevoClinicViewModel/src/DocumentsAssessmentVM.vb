@@ -130,7 +130,7 @@ Public Class DocumentsAssessment
 
     Private Function FormatPhoneNumberWithTypeName(ByVal _Phone As Phone) As String
         ' Shown as the formatted number followed by the phone type name in parentheses.
-        Return String.Format("{0} ({1})", FormatPhoneNumber(_Phone.Number), _Phone.Type.Name)
+        Return String.Format("{0} ({1})", US.FormatPhoneNumber(_Phone.Number), _Phone.Type.Name)
     End Function
 
     ''' <summary>

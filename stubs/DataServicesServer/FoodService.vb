@@ -573,4 +573,19 @@ Public Class FoodService
         Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID = FamilyID AndAlso fi.LastUseDate.HasValue).Select(Function(fi) fi.LastUseDate).Max()
     End Function
 
+    Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity)) Implements IFoodDataService.SaveAlternatingQuantityDefinition
+        For Each kept In Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+            Table(Of FoodAlternatingQuantity).Remove(kept.ID)
+        Next
+        For Each quantity In Quantities
+            quantity.ID = 0
+            quantity.FoodClassificationID = FoodClassificationID
+            Table(Of FoodAlternatingQuantity).Save(quantity)
+        Next
+    End Sub
+
+    Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity) Implements IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+        Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+    End Function
+
 End Class

@@ -457,6 +457,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date?
 
+        ''' <summary>Replaces the alternating quantities of the food classification with these.</summary>
+        <OperationContract()>
+        Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
+
+        ''' <summary>The alternating quantities of the food classification.</summary>
+        <OperationContract()>
+        Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
+
     End Interface
 
 End Namespace

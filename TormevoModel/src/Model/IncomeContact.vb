@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Income Contact record, as the view models read it.
     ''' </summary>
     Public Class IncomeContact
-        Public Property AdjunctDetails As String
+        Public Property AdjunctDetails As List(Of AdjunctDetail)
         Public Property FamilyCount As Integer
         Public Property IsAdjunctEligible As Boolean?
         Public Property IsIncomeEligible As Boolean?

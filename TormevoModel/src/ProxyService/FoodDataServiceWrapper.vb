@@ -514,6 +514,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodLastUseDateForFamily(FamilyID)
         End Function
 
+        Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of Model.FoodAlternatingQuantity)) Implements Model.IFoodDataService.SaveAlternatingQuantityDefinition
+            Service.SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
+        End Sub
+
+        Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+            Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
+        End Function
+
     End Class
 
 End Namespace
