@@ -11,9 +11,14 @@ Namespace Tormevo.Model
         Public Property FoodSubCategoryDescription As String
         Public Property FoodSubcategory As FoodSubcategory
         Public Property FoodSubcategoryID As Integer
-        Public Property IsOrOptionSelected As Boolean
+        Public Property IsOrOptionSelected As Boolean?
         Public Property Quantity As Integer
-        Public Property QuantityString As String
+        ''' <summary>The quantity as printed, with its unit; formula in cans as of the first use and issue dates.</summary>
+        Public Function QuantityString(FirstUseDate As Date, IssueDate As Date) As String
+            Dim subcategory = If(FoodSubcategory, FoodSubcategory.GetFoodSubcategory(FoodSubcategoryID))
+            If subcategory Is Nothing Then Return Quantity.ToString()
+            Return subcategory.GetQuantityStringbyCategoryCode(Quantity, FirstUseDate, IssueDate)
+        End Function
 
     End Class
 

@@ -167,8 +167,7 @@ Namespace Tormevo.Model
             Else
                 Aggregations.Add(New FoodIssuanceAggregation With {.FoodSubCategory = Detail.FoodSubcategory, .Quantity = quantity, .IsOrOptionSelected = IsOrOptionSelected,
                                  .FoodSubCategoryDescription = Detail.FoodSubcategory.Description,
-                                 .UoM = Detail.FoodSubcategory.GetUnitOfMeasureByCategoryCode(),
-                                 .QuantityString = Detail.FoodSubcategory.GetQuantityStringbyCategoryCode(quantity, FirstUseDate, IssueDateTime)})
+                                 .UoM = Detail.FoodSubcategory.GetUnitOfMeasureByCategoryCode()})
             End If
         End Sub
 

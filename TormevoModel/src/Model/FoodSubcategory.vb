@@ -129,6 +129,16 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().SearchFoodSubcategoriesByName(CategoryDescription, SubCategoryDescription)
         End Function
 
+        ''' <summary>
+        ''' The issued quantity of the subcategory as the purchases it is printed as: one line of the
+        ''' quantity in the unit given (formula in cans), with the or-option choice.
+        ''' </summary>
+        Public Function ConvertToFoodPurchaseSize(Quantity As Integer, UnitOfMeasure As String, IsOrOptionSelected As Boolean) As IList(Of FoodIssuanceAggregation)
+            Return New List(Of FoodIssuanceAggregation) From {
+                New FoodIssuanceAggregation With {.FoodSubCategory = Me, .Quantity = Quantity, .UoM = UnitOfMeasure, .IsOrOptionSelected = IsOrOptionSelected,
+                    .FoodSubCategoryDescription = Description, .FoodCategoryDescription = FoodCategory?.Description}}
+        End Function
+
     End Class
 
 End Namespace
