@@ -164,7 +164,7 @@ Public Class InvestigationSummary
 
             Dim AssignedViolations As List(Of Model.VendorViolation) = MonitoringVisit.GetAssessedVendorViolations
             For Each AssignedViolation As Model.VendorViolation In AssignedViolations
-                Dim ODetailViolation As New DetailViolation
+                Dim ODetailViolation As New Model.DetailViolation
                 ODetailViolation.ActionDate = AssignedViolation.Date.ToShortDateString
                 ODetailViolation.Actions = AssignedViolation.AssessmentSummary
                 ODetailViolation.Overturned = AssignedViolation.OverrideReason
@@ -203,7 +203,7 @@ Public Class InvestigationSummary
 
             Dim AssignedViolations As List(Of Model.VendorViolation) = inventoryAudit.GetAssessedVendorViolations
             For Each AssignedViolation As Model.VendorViolation In AssignedViolations
-                Dim ODetailViolation As New DetailViolation
+                Dim ODetailViolation As New Model.DetailViolation
                 ODetailViolation.ActionDate = AssignedViolation.Date.ToShortDateString
                 ODetailViolation.Actions = AssignedViolation.AssessmentSummary
                 ODetailViolation.Overturned = AssignedViolation.OverrideReason
@@ -242,7 +242,7 @@ Public Class InvestigationSummary
 
             Dim AssignedViolations As List(Of Model.VendorViolation) = complianceBuy.GetAssessedVendorViolations
             For Each AssignedViolation As Model.VendorViolation In AssignedViolations
-                Dim ODetailViolation As New DetailViolation
+                Dim ODetailViolation As New Model.DetailViolation
                 ODetailViolation.Actions = AssignedViolation.AssessmentSummary
                 ODetailViolation.ActionDate = AssignedViolation.Date.ToShortDateString
                 ODetailViolation.Overturned = AssignedViolation.OverrideReason

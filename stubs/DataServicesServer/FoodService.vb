@@ -588,4 +588,15 @@ Public Class FoodService
         Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
     End Function
 
+    ''' <summary>The check images the bank sent, kept in the CheckImageDirectory folder as {serial}_front.* and {serial}_back.*.</summary>
+    Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements IFoodDataService.GetCheckImage
+        Dim folder = If(ConfigurationManager.AppSettings("CheckImageDirectory"), "")
+        Dim side = Function(name As String) As Byte()
+                       If Not Directory.Exists(folder) Then Return Nothing
+                       Dim found = Directory.GetFiles(folder, SerialNumber & "_" & name & ".*").FirstOrDefault()
+                       Return If(found Is Nothing, Nothing, File.ReadAllBytes(found))
+                   End Function
+        Return Tuple.Create(side("front"), side("back"))
+    End Function
+
 End Class

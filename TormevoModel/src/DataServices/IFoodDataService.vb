@@ -465,6 +465,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
 
+        ''' <summary>The front and back images of the redeemed check of that serial number.</summary>
+        <OperationContract()>
+        Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte())
+
     End Interface
 
 End Namespace

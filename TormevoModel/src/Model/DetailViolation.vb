@@ -6,10 +6,10 @@ Namespace Tormevo.Model
     Public Class DetailViolation
         Inherits ModelBase
 
-        Public Property ActionDate As Date
+        Public Property ActionDate As String
         Public Property Actions As String
         Public Property Overturned As String
-        Public Property Violation As Violation
+        Public Property Violation As String
 
     End Class
 
