@@ -127,7 +127,7 @@ Public Class FoodService
     ''' <summary>Keeps the farmers' market food instrument as issued at the clinic when the account exists.</summary>
     Private Shared Function IssueFMBenefits(ClinicID As Integer, AccountNumber As String, FoodInstrument As FarmersMarketFoodInstrument) As FoodIssuanceReturnObject
         If Not EBTAccounts.ContainsKey(If(AccountNumber, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
         End If
         FoodInstrument.ClinicID = ClinicID
         Table(Of FarmersMarketFoodInstrument).Save(FoodInstrument)
@@ -402,7 +402,7 @@ Public Class FoodService
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
         End If
         FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
@@ -597,6 +597,11 @@ Public Class FoodService
                        Return If(found Is Nothing, Nothing, File.ReadAllBytes(found))
                    End Function
         Return Tuple.Create(side("front"), side("back"))
+    End Function
+
+    Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+        Return Table(Of FormulaInventoryFoodInstrument).Where(Function(f) f.ClinicID = ClinicID AndAlso f.IsCAPWarehouse = CAPWarehouse).
+            Where(Function(f) Not If(Table(Of FoodInstrument).Find(f.FoodInstrumentID)?.SignatureID, 0) > 0).Select(Function(f) f.FoodInstrumentID).Distinct().ToList()
     End Function
 
 End Class

@@ -469,6 +469,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte())
 
+        ''' <summary>The IDs of the clinic's food instruments with formula from its inventory (or the CAP warehouse) not yet signed for.</summary>
+        <OperationContract()>
+        Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -22,6 +22,30 @@ Namespace Tormevo.Model
         Public Property ParticipationToFoodInstruments As List(Of DelayedSignatureFoodInstrumentParticipation)
         Public Property ctPriorityLevelID As Integer
 
+        ''' <summary>
+        ''' The participations of the entries, once each (by ID), each holding its entries in
+        ''' ParticipationToFoodInstruments.
+        ''' </summary>
+        Public Shared Function CreateDelayedSignatureParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureParticipation)
+            Dim participations As New List(Of DelayedSignatureParticipation)
+            For Each entries In Entries.Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing).GroupBy(Function(e) e.DelayedSignatureParticipation.ID)
+                Dim participation = entries.First().DelayedSignatureParticipation
+                participation.ParticipationToFoodInstruments = entries.ToList()
+                participations.Add(participation)
+            Next
+            Return participations
+        End Function
+
+        ''' <summary>The entries of those participations, each pointing at the one participation object of its ID.</summary>
+        Public Shared Function CreateDelayedSignatureParticipationToFIs(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Dim participations = CreateDelayedSignatureParticipations(Entries).ToDictionary(Function(p) p.ID)
+            Return Entries.Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing).
+                Select(Function(e)
+                           e.DelayedSignatureParticipation = participations(e.DelayedSignatureParticipation.ID)
+                           Return e
+                       End Function).ToList()
+        End Function
+
     End Class
 
 End Namespace

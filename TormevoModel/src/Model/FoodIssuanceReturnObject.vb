@@ -9,9 +9,16 @@ Namespace Tormevo.Model
         Public Property FormulaInsufficient As Boolean
         ''' <summary>Food instruments the EBT host voided on its own while the benefits were adjusted.</summary>
         Public Property AutomaticallyVoidedFoodInstruments As List(Of FoodInstrument)
-        Public Property EBTResponses As String
+        ''' <summary>The requests sent to the EBT host with its answers.</summary>
+        Public Property EBTResponses As List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest))
         Public Property IsSuccessfullyCommunicated As Boolean
         Public Property IsUnrecoverableFailure As Boolean
+
+        ''' <summary>The error code of the first failed EBT answer; Nothing when none failed.</summary>
+        Public Function GetEBTErrorCode() As String
+            If EBTResponses Is Nothing Then Return Nothing
+            Return EBTResponses.Where(Function(p) p.Response IsNot Nothing AndAlso Not p.Response.IsSuccess).Select(Function(p) p.Response.ErrorCode).FirstOrDefault()
+        End Function
 
         Public Function GetAutomaticallyVoidedFoodInstrumentCount() As Integer
             Return If(AutomaticallyVoidedFoodInstruments Is Nothing, 0, AutomaticallyVoidedFoodInstruments.Count)

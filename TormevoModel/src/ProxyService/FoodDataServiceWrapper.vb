@@ -526,6 +526,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCheckImage(SerialNumber)
         End Function
 
+        Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements Model.IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+            Return Service.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID, CAPWarehouse)
+        End Function
+
     End Class
 
 End Namespace
