@@ -32,4 +32,38 @@ Public Class InStateIndividualToFamilyTransferWorkflow
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
 
+    ''' <summary>The participant being moved: the current individual when the transfer started.</summary>
+    Public Property IndividualToTransfer As Tormevo.Model.Individual = ParticipantServicesNavigationManager.Current.CurrentIndividual
+
+    ''' <summary>The family the participant moves into, as chosen in the family search.</summary>
+    Public Property TargetFamily As Tormevo.Model.Family
+
+    ''' <summary>Moves the participant into a new family at the same clinic.</summary>
+    Public ReadOnly Property NewFamilyCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnNewFamily, Function() IndividualToTransfer IsNot Nothing)
+        End Get
+    End Property
+
+    ''' <summary>Moves the participant into the chosen family.</summary>
+    Public ReadOnly Property TransferCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnTransfer, Function() IndividualToTransfer IsNot Nothing AndAlso TargetFamily IsNot Nothing AndAlso TargetFamily.ID <> IndividualToTransfer.FamilyID)
+        End Get
+    End Property
+
+    Private Sub OnNewFamily(Param As Object)
+        Dim _NewFamilyID As Integer = IndividualToTransfer.TransferToNewFamily()
+        If _NewFamilyID > 0 Then ShowFamily(Tormevo.Model.Family.GetFamily(_NewFamilyID))
+    End Sub
+
+    Private Sub OnTransfer(Param As Object)
+        If IndividualToTransfer.TransferToFamily(TargetFamily.ID) Then ShowFamily(Tormevo.Model.Family.GetFamily(TargetFamily.ID))
+    End Sub
+
+    ''' <summary>Makes the family the participant now belongs to the current one.</summary>
+    Private Sub ShowFamily(Family As Tormevo.Model.Family)
+        EventAggregatorservice.EventService.GetEvent(Of Events.UpdateCurrentFamilyEvent)().Publish(Family)
+    End Sub
+
 End Class

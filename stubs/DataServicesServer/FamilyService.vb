@@ -408,4 +408,22 @@ Public Class FamilyService
         Return New His.HisDataResponse With {.return = New His.HisDataReturn With {.outresults = {kept}}}
     End Function
 
+    Public Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean Implements IFamilyDataService.TransferIndividualToFamily
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing OrElse Table(Of Family).Find(ToFamilyID) Is Nothing Then Return False
+        individual.FamilyID = ToFamilyID
+        individual.Family = Nothing
+        Return True
+    End Function
+
+    Public Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer Implements IFamilyDataService.TransferIndividualToNewFamily
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return 0
+        Dim fromFamily = Table(Of Family).Find(individual.FamilyID)
+        Dim newFamilyID = Table(Of Family).Save(New Family With {.ClinicID = If(fromFamily Is Nothing, 0, fromFamily.ClinicID)})
+        individual.FamilyID = newFamilyID
+        individual.Family = Nothing
+        Return newFamilyID
+    End Function
+
 End Class

@@ -280,6 +280,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetHisData(IndividualID As Integer) As His.HisDataResponse
 
+        ''' <summary>Moves the individual into the other family; False when the individual or the family is not kept.</summary>
+        <OperationContract()>
+        Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean
+
+        ''' <summary>Moves the individual into a new family at its family's clinic; returns the new family's ID, 0 when the individual is not kept.</summary>
+        <OperationContract()>
+        Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer
+
     End Interface
 
 End Namespace

@@ -195,5 +195,19 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetHisData(ID)
         End Function
 
+        ''' <summary>Moves the individual from its family into the other family of the state; False when either is not kept.</summary>
+        Public Function TransferToFamily(ToFamilyID As Integer) As Boolean
+            Dim moved = DataServicesFactory.GetFamilyDataservice().TransferIndividualToFamily(ID, ToFamilyID)
+            If moved Then FamilyID = ToFamilyID
+            Return moved
+        End Function
+
+        ''' <summary>Moves the individual out of its family into a new family at the same clinic; returns the new family's ID (0 when the individual is not kept).</summary>
+        Public Function TransferToNewFamily() As Integer
+            Dim newFamilyID = DataServicesFactory.GetFamilyDataservice().TransferIndividualToNewFamily(ID)
+            If newFamilyID > 0 Then FamilyID = newFamilyID
+            Return newFamilyID
+        End Function
+
     End Class
 End Namespace

@@ -323,6 +323,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetHisData(IndividualID)
         End Function
 
+        Public Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean Implements Model.IFamilyDataService.TransferIndividualToFamily
+            Return Service.TransferIndividualToFamily(IndividualID, ToFamilyID)
+        End Function
+
+        Public Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer Implements Model.IFamilyDataService.TransferIndividualToNewFamily
+            Return Service.TransferIndividualToNewFamily(IndividualID)
+        End Function
+
     End Class
 
 End Namespace
