@@ -32,6 +32,46 @@ Public Class AdminAreaTests
         Assert.Equal("True 6", m_Client.LinkSupplierTwice(7701, 5, 6))
     End Sub
 
+    <Fact>
+    Public Sub ReferenceTableRecordsAreKeptUnderTheTableName()
+        Assert.Equal("2 Teal", m_Client.ReferenceTableRoundTrip("adm_Colour"))
+    End Sub
+
+    <Fact>
+    Public Sub AppointmentsAreCountedByPurposeWithinTheRange()
+        Assert.Equal("2 1 1", m_Client.AppointmentCountsByPurpose(9101))
+    End Sub
+
+    <Fact>
+    Public Sub CheckInsAndCheckOutsMakeTheDaySummary()
+        Assert.Equal("3 2 1 1", m_Client.CheckInAndOutSummary(9102))
+    End Sub
+
+    <Fact>
+    Public Sub UpcomingTelehealthAppointmentsAreTodaysAndLatersOnly()
+        Assert.Equal("1 False", m_Client.UpcomingTelehealth(9103))
+    End Sub
+
+    <Fact>
+    Public Sub CndsRegistryCreatesFindsAndMergesPersons()
+        Assert.Equal("True True 1 True False", m_Client.CndsRegistry("Adminia", "Registry"))
+    End Sub
+
+    <Fact>
+    Public Sub NewApplicationIsSavedInItsWicCategory()
+        Assert.Equal("1 1 8804", m_Client.StartNewApplication(8804))
+    End Sub
+
+    <Fact>
+    Public Sub AlternatingQuantityDefinitionReplacesTheEarlierOne()
+        Assert.Equal("1 7", m_Client.AlternatingQuantitiesReplaced(6601))
+    End Sub
+
+    <Fact>
+    Public Sub MailMergeFillsTheTemplateFieldsFromTheQueuedFamily()
+        Assert.Contains("Your WIC ID is ADM-5501 at clinic 17, &lt;Unknown Field&gt;.", m_Client.FamilyMailMerge("ADM-5501", 17))
+    End Sub
+
 End Class
 
 ''' <summary>The administration calls of the tests, made in the client's domain.</summary>
@@ -110,6 +150,100 @@ Public Class AdminAreaClient
         Dim first = FormulaSupplierToAutomatedProcess.InsertOrUpdateFormulaSupplierToAutomatedProcess(FirstSupplierID, AutomatedProcessID)
         Dim second = FormulaSupplierToAutomatedProcess.InsertOrUpdateFormulaSupplierToAutomatedProcess(SecondSupplierID, AutomatedProcessID)
         Return (first = second) & " " & FormulaSupplierToAutomatedProcess.GetFormulaSupplierToAutomatedProcess(AutomatedProcessID).FormulaSupplierID
+    End Function
+
+    ''' <summary>Keeps a reference table of two colours and reads it back by name in other case: "rows second-name".</summary>
+    Public Function ReferenceTableRoundTrip(TableName As String) As String
+        Dim table As New System.Data.DataTable(TableName)
+        table.Columns.Add("ID", GetType(Integer))
+        table.Columns.Add("Name", GetType(String))
+        table.Rows.Add(1, "Red")
+        table.Rows.Add(2, "Teal")
+        ReferenceTable.PersistReferenceTableData(table)
+        Dim kept = ReferenceTable.GetRecordsForTable(TableName.ToUpper())
+        Return kept.Rows.Count & " " & CStr(kept.Rows(1)("Name"))
+    End Function
+
+    Private Shared Function NewAppointment(ClinicID As Integer, Day As Date, Optional MadeTypeID As Integer = 1, Optional Cancelled As Boolean = False, Optional FamilyID As Integer = 0) As Appointment
+        Return New Appointment With {.ClinicID = ClinicID, .ScheduledDate = Day, .ScheduledStartTime = New TimeSpan(9, 0, 0), .ScheduledEndTime = New TimeSpan(9, 30, 0),
+            .AppointmentMadeTypeID = MadeTypeID, .IsCancelled = Cancelled, .AppointmentStatusID = If(Cancelled, 4, 1), .FamilyID = FamilyID}
+    End Function
+
+    ''' <summary>Keeps the appointments as the scheduling screens do; returns their IDs.</summary>
+    Private Shared Function SaveAppointments(ParamArray Appointments As Appointment()) As List(Of Integer)
+        Return DataServicesFactory.GetAppointmentDataService().SaveAppointments(Appointments.ToList())
+    End Function
+
+    ''' <summary>Two kept and one cancelled appointment in the month, one kept after it: "kept cancelled clinics".</summary>
+    Public Function AppointmentCountsByPurpose(ClinicID As Integer) As String
+        Dim first As New Date(2030, 3, 1)
+        SaveAppointments(NewAppointment(ClinicID, first), NewAppointment(ClinicID, first.AddDays(10)), NewAppointment(ClinicID, first.AddDays(3), Cancelled:=True),
+                         NewAppointment(ClinicID, first.AddMonths(1)))
+        Dim counts = LocalAgency.GetAppointmentsCountByCustomDateRange(first, first.AddMonths(1).AddDays(-1), New List(Of Integer) From {ClinicID})
+        Dim kept = counts.Where(Function(c) c.Item1 = LocalAgency.AppointmentPurposes.Appointment).Sum(Function(c) c.Item3)
+        Dim cancelled = counts.Where(Function(c) c.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow).Sum(Function(c) c.Item3)
+        Return kept & " " & cancelled & " " & counts.Select(Function(c) c.Item2).Distinct().Count()
+    End Function
+
+    ''' <summary>Checks in two of three appointments of the day and one out again: "appointments checked-in in-progress completed".</summary>
+    Public Function CheckInAndOutSummary(ClinicID As Integer) As String
+        Dim ids = SaveAppointments(NewAppointment(ClinicID, Date.Today, FamilyID:=41), NewAppointment(ClinicID, Date.Today, FamilyID:=41), NewAppointment(ClinicID, Date.Today, FamilyID:=42))
+        AppointmentTiming.CheckInFamily(ClinicID, ids.Take(2).ToList(), 41, Date.Now)
+        AppointmentTiming.CheckOutFamily(ClinicID, ids.Take(1).ToList(), Date.Now)
+        Dim summary = ClinicAppointmentSummary.GetByClinicID(ClinicID, Date.Today)
+        Return summary.Appointments & " " & summary.CheckedIn & " " & summary.InProgress & " " & summary.Completed
+    End Function
+
+    ''' <summary>A telehealth appointment today, one yesterday and an office one today; the update seen: "upcoming has-update".</summary>
+    Public Function UpcomingTelehealth(ClinicID As Integer) As String
+        SaveAppointments(NewAppointment(ClinicID, Date.Today, MadeTypeID:=3), NewAppointment(ClinicID, Date.Today.AddDays(-1), MadeTypeID:=3), NewAppointment(ClinicID, Date.Today))
+        Dim upcoming = AppointmentModule.GetUpcomingTelehealthAppointments(New List(Of Integer) From {ClinicID})
+        AppointmentModule.UpdateTelehealthAppointmentUpdateStatus(upcoming.Single().AppointmentID)
+        Return upcoming.Count & " " & AppointmentModule.GetUpcomingTelehealthAppointments(New List(Of Integer) From {ClinicID}).Single().HasUpdate
+    End Function
+
+    ''' <summary>
+    ''' Registers a person, looks it up and searches for it, registers a second and merges the
+    ''' first into it: "created id-format matches found-and-merged first-still-there".
+    ''' </summary>
+    Public Function CndsRegistry(FirstName As String, LastName As String) As String
+        Dim person As New Woman With {.ID = 8803, .FirstName = FirstName, .LastName = LastName, .DateOfBirth = New Date(1990, 5, 4)}
+        Dim created = person.CreatePersonInCnds()
+        Dim idFormat = System.Text.RegularExpressions.Regex.IsMatch(created.CreatedPerson.ParticipantId, "^\d{9}[A-Za-z]{1}$")
+        Dim found = Individual.LookupPersonByCndsId(created.CreatedPerson.ParticipantId).CreatedPerson IsNot Nothing
+        Dim matches = person.SearchPersonInCnds().MatchingPersons.Count
+        Dim other As New Woman With {.ID = 8813, .FirstName = FirstName & "-b", .LastName = LastName, .DateOfBirth = New Date(1990, 5, 4)}
+        Dim target = other.CreatePersonInCnds().CreatedPerson
+        Dim merged = Individual.MergePersonInCnds(created.CreatedPerson.ParticipantId, target.ParticipantId, person.ID).IsSuccess
+        Dim stillThere = Individual.LookupPersonByCndsId(created.CreatedPerson.ParticipantId).CreatedPerson IsNot Nothing
+        Return created.IsSuccess & " " & idFormat & " " & matches & " " & (found AndAlso merged) & " " & stillThere
+    End Function
+
+    ''' <summary>Starts a woman's application in the pregnancy category: "applications category individual".</summary>
+    Public Function StartNewApplication(IndividualID As Integer) As String
+        Dim woman As New Woman With {.ID = IndividualID}
+        woman.StartNewApplication(New Application(), woman, WicCategoryType.Pregnancy, Nothing)
+        Dim kept = woman.GetApplications()
+        Return kept.Count & " " & kept.Single().WICCategoryID & " " & kept.Single().IndividualID
+    End Function
+
+    ''' <summary>Defines two alternating quantities of a classification, then one: "kept month-1-quantity".</summary>
+    Public Function AlternatingQuantitiesReplaced(FoodClassificationID As Integer) As String
+        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(FoodClassificationID, New List(Of FoodAlternatingQuantity) From {
+            New FoodAlternatingQuantity With {.FoodSubcategoryID = 1, .Month1Quantity = 2}, New FoodAlternatingQuantity With {.FoodSubcategoryID = 2, .Month1Quantity = 3}})
+        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(FoodClassificationID, New List(Of FoodAlternatingQuantity) From {
+            New FoodAlternatingQuantity With {.FoodSubcategoryID = 3, .Month1Quantity = 7}})
+        Dim kept = FoodAlternatingQuantity.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
+        Return kept.Count & " " & kept.Single().Month1Quantity
+    End Function
+
+    ''' <summary>Merges a plain-text family template, one of whose fields no record has, for a queued family communication.</summary>
+    Public Function FamilyMailMerge(WicId As String, ClinicID As Integer) As String
+        Dim family As New Family With {.WicId = WicId, .ClinicID = ClinicID}
+        family.UpdateFamilyDetailsOnSaveNewParticipants()
+        Dim template As New CommunicationTemplate With {.Subject = "Reminder"}
+        CommunicationTemplate.AddOrUpdateCommunicationTemplate(template, New CommunicationTemplateContent With {.Content = "Your WIC ID is <Wic Id> at clinic <FamilyClinicID>, <Unknown Field>."})
+        Return CommunicationModule.FamilyCommunicationMailMerge(New CommunicationQueue With {.FamilyID = family.ID}, template)
     End Function
 
 End Class
