@@ -277,12 +277,12 @@ Public Class MCHOrderPrintVM
         ' header row prints.
         For Each ritirp As InventoryTransferRequestProduct In m_InventoryTransferRequest.Model.InventoryTransferRequestProducts
             Dim oRow As New TableRow
-            Dim orderProduct As Product = ritirp.Product
+            Dim orderProduct As Model.Product = ritirp.Product
             oRow.FontSize = 10
             ' Falls back to loading by ProductID when the related product is not already
             ' attached.
             If IsNothing(orderProduct) Then
-                orderProduct = Product.GetProduct(ritirp.ProductID)
+                orderProduct = Model.Product.GetProduct(ritirp.ProductID)
             End If
             oTable.RowGroups(0).Rows.Add(New TableRow)
             ' Takes back the row just added, so the cells below land in the table's last row.

@@ -472,4 +472,99 @@ Public Class AppointmentService
                                                            .ScheduledEndTime = e.ScheduledEndTime, .Attended = h.Attended}).ToList()
     End Function
 
+    ''' <summary>
+    ''' Cancelled and no-show appointments (status 4 and 5) count as CancelNoShow, appointments of a
+    ''' type named as medical as Medical, the rest as Appointment.
+    ''' </summary>
+    Public Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of LocalAgency.AppointmentPurposes, Integer, Integer)) Implements IAppointmentDataService.GetAppointmentsCountByCustomDateRange
+        Dim purposeOf = Function(a As Appointment) As LocalAgency.AppointmentPurposes
+                            If a.IsCancelled OrElse a.AppointmentStatusID = 4 OrElse a.AppointmentStatusID = 5 Then Return LocalAgency.AppointmentPurposes.CancelNoShow
+                            Dim typeName = If(a.AppointmentType?.Name, Table(Of AppointmentType).Find(a.AppointmentTypeID)?.Name)
+                            If typeName IsNot Nothing AndAlso typeName.IndexOf("Medical", StringComparison.OrdinalIgnoreCase) >= 0 Then Return LocalAgency.AppointmentPurposes.Medical
+                            Return LocalAgency.AppointmentPurposes.Appointment
+                        End Function
+        Return Table(Of Appointment).Where(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.ScheduledDate.Date >= FromDate.Date AndAlso a.ScheduledDate.Date <= ToDate.Date).
+            GroupBy(Function(a) Tuple.Create(purposeOf(a), a.ClinicID)).
+            Select(Function(g) Tuple.Create(g.Key.Item1, g.Key.Item2, g.Count())).ToList()
+    End Function
+
+    Public Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of NavPagesByClinicRoom) Implements IAppointmentDataService.GetNavPagesByClinicRoom
+        Dim room = Table(Of ClinicRoom).Find(ClinicRoomID)
+        Dim otherRoomIDs = If(room Is Nothing, New List(Of Integer), Table(Of ClinicRoom).Where(Function(r) r.ClinicID = room.ClinicID AndAlso r.ID <> ClinicRoomID).Select(Function(r) r.ID).ToList())
+        Dim links = Table(Of NavPagesByClinicRoom).All()
+        Dim used = links.Where(Function(l) l.ClinicRoomID = ClinicRoomID).Select(Function(l) l.NavPageID).ToList()
+        Dim usedElsewhere = links.Where(Function(l) otherRoomIDs.Contains(l.ClinicRoomID)).Select(Function(l) l.NavPageID).ToList()
+        Return Table(Of NavPage).All().Select(Function(p) New NavPagesByClinicRoom With {
+            .ClinicRoomID = ClinicRoomID, .NavPageID = p.ID, .NavPageName = p.LinkText, .Selected = used.Contains(p.ID), .InUse = usedElsewhere.Contains(p.ID)}).ToList()
+    End Function
+
+    Public Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer)) Implements IAppointmentDataService.SaveNavPagesByClinicRoom
+        For Each link In Table(Of NavPagesByClinicRoom).Where(Function(l) l.ClinicRoomID = ClinicRoomID)
+            Table(Of NavPagesByClinicRoom).Remove(link.ID)
+        Next
+        For Each navPageID In NavPageIDs
+            Table(Of NavPagesByClinicRoom).Save(New NavPagesByClinicRoom With {.ClinicRoomID = ClinicRoomID, .NavPageID = navPageID, .Selected = True})
+        Next
+    End Sub
+
+    Public Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date) Implements IAppointmentDataService.CheckInAppointments
+        For Each appointmentID In AppointmentIDs
+            Dim id = appointmentID
+            Dim timing = If(Table(Of AppointmentTiming).Where(Function(t) t.AppointmentID = id).FirstOrDefault(), New AppointmentTiming With {.AppointmentID = id})
+            timing.ClinicID = ClinicID
+            timing.FamilyID = FamilyID
+            timing.CheckInTime = CheckInTime
+            timing.CheckOutTime = Nothing
+            Table(Of AppointmentTiming).Save(timing)
+            For Each detail In Table(Of ClinicRoom).Where(Function(r) r.ClinicID = ClinicID AndAlso r.ClinicRoomDetails IsNot Nothing).SelectMany(Function(r) r.ClinicRoomDetails).Where(Function(d) d.AppointmentID = id)
+                detail.CheckInTime = CheckInTime
+            Next
+        Next
+    End Sub
+
+    Public Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date) Implements IAppointmentDataService.CheckOutAppointments
+        For Each timing In Table(Of AppointmentTiming).Where(Function(t) AppointmentIDs.Contains(t.AppointmentID))
+            timing.CheckOutTime = CheckOutTime
+        Next
+    End Sub
+
+    Public Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary Implements IAppointmentDataService.GetClinicAppointmentSummary
+        Dim appointmentIDs = Table(Of Appointment).Where(Function(a) a.ClinicID = ClinicID AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date = Day.Date).Select(Function(a) a.ID).ToList()
+        Dim timings = Table(Of AppointmentTiming).Where(Function(t) appointmentIDs.Contains(t.AppointmentID) AndAlso t.CheckInTime.HasValue)
+        Return New ClinicAppointmentSummary With {.ClinicID = ClinicID, .ClinicName = Table(Of Clinic).Find(ClinicID)?.ClinicName,
+            .Appointments = appointmentIDs.Count, .CheckedIn = timings.Count,
+            .InProgress = timings.Where(Function(t) Not t.CheckOutTime.HasValue).Count(), .Completed = timings.Where(Function(t) t.CheckOutTime.HasValue).Count()}
+    End Function
+
+    Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment) Implements IAppointmentDataService.GetUpcomingTelehealthAppointments
+        Dim kept = Table(Of TelehealthAppointment).All()
+        Return Table(Of Appointment).Where(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.AppointmentMadeTypeID = 3 AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= Date.Today).
+            OrderBy(Function(a) a.ScheduledDate).ThenBy(Function(a) a.ScheduledStartTime).
+            Select(Function(a) New TelehealthAppointment With {.ID = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.ID, 0), .AppointmentID = a.ID, .Appointment = a,
+                       .HasUpdate = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.HasUpdate, False)}).ToList()
+    End Function
+
+    Public Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of TelehealthApptRequest) Implements IAppointmentDataService.GetTelehealthAppointmentRequests
+        Return Table(Of TelehealthApptRequest).Where(Function(r) ClinicIDs.Contains(r.ClinicID) AndAlso r.IsReschedule = Reschedule AndAlso Not r.IsCompleted).OrderBy(Function(r) r.RequestDate).ToList()
+    End Function
+
+    Public Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptCancel) Implements IAppointmentDataService.GetTelehealthAppointmentCancellations
+        Return Table(Of TelehealthApptCancel).Where(Function(c) ClinicIDs.Contains(c.ClinicID)).OrderBy(Function(c) c.CancelDate).ToList()
+    End Function
+
+    Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer) Implements IAppointmentDataService.UpdateTelehealthAppointmentUpdateStatus
+        Dim telehealth = If(Table(Of TelehealthAppointment).Where(Function(t) t.AppointmentID = AppointmentID).FirstOrDefault(), New TelehealthAppointment With {.AppointmentID = AppointmentID})
+        telehealth.HasUpdate = False
+        Table(Of TelehealthAppointment).Save(telehealth)
+    End Sub
+
+    Public Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of FunctionalStatistics) Implements IAppointmentDataService.GetFunctionalStatistics
+        Dim timings = Table(Of FunctionTiming).Where(Function(t) (Not FromDate.HasValue OrElse t.StartTime.Date >= FromDate.Value.Date) AndAlso (Not ToDate.HasValue OrElse t.StartTime.Date <= ToDate.Value.Date) AndAlso
+                                                     If(ClinicID.GetValueOrDefault() > 0, t.ClinicID = ClinicID.Value, Not LocalAgencyID.HasValue OrElse t.LocalAgencyID = LocalAgencyID.Value))
+        Return timings.GroupBy(Function(t) t.FunctionName).OrderBy(Function(g) g.Key).
+            Select(Function(g) New FunctionalStatistics With {.FunctionName = g.Key, .FunctionFrequency = g.Count().ToString(),
+                       .AggregateTime = CInt(g.Sum(Function(t) (t.EndTime - t.StartTime).TotalMinutes)),
+                       .AverageFunctionTime = g.Average(Function(t) (t.EndTime - t.StartTime).TotalMinutes)}).ToList()
+    End Function
+
 End Class

@@ -661,4 +661,63 @@ Public Class CommonService
         Return Table(Of OutreachCampaign).Save(Campaign)
     End Function
 
+    Public Function CallSavePhalconData(PhalconData As String) As String Implements ICommonDataService.CallSavePhalconData
+        If String.IsNullOrWhiteSpace(PhalconData) Then Return "The Phalcon request carries no demographic data."
+        Table(Of PhalconMessage).Save(New PhalconMessage With {.Source = "TORMEVO", .Text = PhalconData})
+        Return String.Empty
+    End Function
+
+    Public Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer Implements ICommonDataService.InsertOrUpdateFormulaSupplierToAutomatedProcess
+        Dim link As FormulaSupplierToAutomatedProcess = If(Table(Of FormulaSupplierToAutomatedProcess).Where(Function(l) l.AutomatedProcessID = AutomatedProcessID).FirstOrDefault(), New FormulaSupplierToAutomatedProcess With {.AutomatedProcessID = AutomatedProcessID})
+        link.FormulaSupplierID = FormulaSupplierID
+        Return Table(Of FormulaSupplierToAutomatedProcess).Save(link)
+    End Function
+
+    Public Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As FormulaSupplierToAutomatedProcess Implements ICommonDataService.GetFormulaSupplierToAutomatedProcess
+        Return Table(Of FormulaSupplierToAutomatedProcess).Where(Function(l) l.AutomatedProcessID = AutomatedProcessID).FirstOrDefault()
+    End Function
+
+    Public Function GetColorSchemes() As List(Of ctColorScheme) Implements ICommonDataService.GetColorSchemes
+        Return Table(Of ctColorScheme).All().OrderBy(Function(c) c.DisplayOrder).ToList()
+    End Function
+
+    Public Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of LogSearchResult) Implements ICommonDataService.LogResearchSearch
+        Return Table(Of Log).Where(Function(l) (String.IsNullOrEmpty(SearchID) OrElse String.Equals(l.SearchID, SearchID, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                       l.CreatedDate.Date >= FromDate.Date AndAlso l.CreatedDate.Date <= ToDate.Date).
+            Select(Function(l) New LogSearchResult With {.ID = l.ID, .SearchID = l.SearchID, .Title = l.Title, .CreatedDate = l.CreatedDate, .CreatedByAppUserID = l.CreatedByAppUserID}).ToList()
+    End Function
+
+    Public Function GetResearchLog(ID As Integer) As Log Implements ICommonDataService.GetResearchLog
+        Return Table(Of Log).Find(ID)
+    End Function
+
+    Public Function GetWICElementThresholds() As List(Of WICElementThreshold) Implements ICommonDataService.GetWICElementThresholds
+        Return Table(Of WICElementThreshold).All()
+    End Function
+
+    Public Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder) Implements ICommonDataService.GetClinicFunctionOrders
+        Dim orders = Table(Of ClinicFunctionOrder).Where(Function(o) o.ClinicID = ClinicID AndAlso o.StateAgencyID = StateAgencyID).OrderBy(Function(o) o.DisplayOrder).ToList()
+        For Each order In orders.Where(Function(o) o.NavPage Is Nothing)
+            order.NavPage = Table(Of NavPage).Find(order.NavPageID)
+        Next
+        Return orders
+    End Function
+
+    Public Function GetReferenceTableSettings() As String Implements ICommonDataService.GetReferenceTableSettings
+        Return ReferenceTableSettings.ToString()
+    End Function
+
+    Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements ICommonDataService.GetReferenceTableRecords
+        Dim kept As DataTable = Nothing
+        If ReferenceTables.TryGetValue(TableName, kept) Then Return kept.Copy()
+        Return New DataTable(TableName)
+    End Function
+
+    Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements ICommonDataService.SaveReferenceTableRecords
+        Dim kept = Table.Copy()
+        kept.AcceptChanges()
+        ReferenceTables(Table.TableName) = kept
+        Return True
+    End Function
+
 End Class

@@ -385,4 +385,83 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    Public Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument) Implements IFamilyDataService.GetFormulaIssuancesByClinicIDList
+        Dim isFormula = Function(d As FoodInstrumentDetail) If(d.FoodSubcategory, Table(Of FoodSubcategory).Find(d.FoodSubcategoryID))?.IsFormula = True
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.ClinicID.HasValue AndAlso ClinicIDs.Contains(fi.ClinicID.Value) AndAlso
+                                                  fi.FirstUseDate.HasValue AndAlso fi.FirstUseDate.Value.Month = Month AndAlso fi.FirstUseDate.Value.Year = Year AndAlso
+                                                  fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Any(isFormula))
+    End Function
+
+    Public Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As WicStatus) Implements IFamilyDataService.UpdateIndividualWicStatus
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return
+        individual.WicStatus = Status
+        individual.IsCertified = Status = WicStatus.Certified OrElse Status = WicStatus.Participating OrElse Status = WicStatus.Active
+    End Sub
+
+    ' The CNDS person registry: the persons kept in the store, each under a CNDS ID of nine digits
+    ' and a check letter made from its record ID.
+    Private Shared Function CndsID(RecordID As Integer) As String
+        Dim digits = RecordID.ToString("D9")
+        Return digits & ChrW(AscW("A"c) + digits.Sum(Function(c) AscW(c) - AscW("0"c)) Mod 26)
+    End Function
+
+    Public Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse Implements IFamilyDataService.CreatePersonInCnds
+        If String.IsNullOrEmpty(Person.FirstName) OrElse String.IsNullOrEmpty(Person.LastName) OrElse Not Person.DateOfBirth.HasValue Then
+            Return New CreateCndsPersonResponse With {.IsSuccess = False, .Message = "The registry needs a first name, a last name and a date of birth."}
+        End If
+        Person.ID = 0
+        Dim id = Table(Of CndsPerson).Save(Person)
+        Person.ParticipantId = CndsID(id)
+        Return New CreateCndsPersonResponse With {.IsSuccess = True, .CreatedPerson = Person}
+    End Function
+
+    Public Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse Implements IFamilyDataService.SearchPersonInCnds
+        Dim matches = Table(Of CndsPerson).Where(Function(p) String.Equals(p.FirstName, Person.FirstName, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                 String.Equals(p.LastName, Person.LastName, StringComparison.OrdinalIgnoreCase) AndAlso Nullable.Equals(p.DateOfBirth, Person.DateOfBirth))
+        Return New SearchCndsPersonResponse With {.IsSuccess = True, .MatchingPersons = New ObjectModel.ObservableCollection(Of CndsPerson)(matches)}
+    End Function
+
+    Public Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse Implements IFamilyDataService.LookupPersonByCndsId
+        Return New CreateCndsPersonResponse With {.IsSuccess = True,
+            .CreatedPerson = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, CndsID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()}
+    End Function
+
+    Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse Implements IFamilyDataService.MergePersonInCnds
+        Dim source = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, FromParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        Dim target = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, ToParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        If source Is Nothing OrElse target Is Nothing Then
+            Return New MergeCndsPersonResponse With {.IsSuccess = False, .Message = "The registry holds no person with CNDS ID " & If(source Is Nothing, FromParticipantID, ToParticipantID) & "."}
+        End If
+        Table(Of CndsPerson).Remove(source.ID)
+        target.IndividualId = IndividualID
+        Return New MergeCndsPersonResponse With {.IsSuccess = True}
+    End Function
+
+    Public Function GetHisData(IndividualID As Integer) As His.HisDataResponse Implements IFamilyDataService.GetHisData
+        Dim kept As His.outResults = Nothing
+        If Not HisRecords.TryGetValue(IndividualID, kept) Then
+            kept = New His.outResults With {.status = {New His.status With {.statusId = "01", .statusMessage = "The health information system holds no record of this person."}}}
+        End If
+        Return New His.HisDataResponse With {.return = New His.HisDataReturn With {.outresults = {kept}}}
+    End Function
+
+    Public Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean Implements IFamilyDataService.TransferIndividualToFamily
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing OrElse Table(Of Family).Find(ToFamilyID) Is Nothing Then Return False
+        individual.FamilyID = ToFamilyID
+        individual.Family = Nothing
+        Return True
+    End Function
+
+    Public Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer Implements IFamilyDataService.TransferIndividualToNewFamily
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return 0
+        Dim fromFamily = Table(Of Family).Find(individual.FamilyID)
+        Dim newFamilyID = Table(Of Family).Save(New Family With {.ClinicID = If(fromFamily Is Nothing, 0, fromFamily.ClinicID)})
+        individual.FamilyID = newFamilyID
+        individual.Family = Nothing
+        Return newFamilyID
+    End Function
+
 End Class

@@ -680,4 +680,14 @@ Public Class FinanceService
         Return If(sorted, rows)
     End Function
 
+    Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
+        Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
+        If Not File.Exists(detail) Then
+            ErrorDescription = "Rebate invoice detail file not found: " & FileName
+            Return False
+        End If
+        FileStream = File.ReadAllText(detail)
+        Return True
+    End Function
+
 End Class

@@ -155,7 +155,7 @@ Public Class FoodService
     ''' <summary>Keeps the farmers' market food instrument as issued at the clinic when the account exists.</summary>
     Private Shared Function IssueFMBenefits(ClinicID As Integer, AccountNumber As String, FoodInstrument As FarmersMarketFoodInstrument) As FoodIssuanceReturnObject
         If Not EBTAccounts.ContainsKey(If(AccountNumber, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
         End If
         FoodInstrument.ClinicID = ClinicID
         Table(Of FarmersMarketFoodInstrument).Save(FoodInstrument)
@@ -539,7 +539,7 @@ Public Class FoodService
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
         End If
         FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
@@ -748,6 +748,41 @@ Public Class FoodService
 
     Private Shared Function IsVoided(Instrument As FoodInstrument) As Boolean
         Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = Instrument.ID).Any()
+    End Function
+
+    Public Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date? Implements IFoodDataService.GetFoodLastUseDateForFamily
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID = FamilyID AndAlso fi.LastUseDate.HasValue).Select(Function(fi) fi.LastUseDate).Max()
+    End Function
+
+    Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity)) Implements IFoodDataService.SaveAlternatingQuantityDefinition
+        For Each kept In Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+            Table(Of FoodAlternatingQuantity).Remove(kept.ID)
+        Next
+        For Each quantity In Quantities
+            quantity.ID = 0
+            quantity.FoodClassificationID = FoodClassificationID
+            Table(Of FoodAlternatingQuantity).Save(quantity)
+        Next
+    End Sub
+
+    Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity) Implements IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+        Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+    End Function
+
+    ''' <summary>The check images the bank sent, kept in the CheckImageDirectory folder as {serial}_front.* and {serial}_back.*.</summary>
+    Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements IFoodDataService.GetCheckImage
+        Dim folder = If(ConfigurationManager.AppSettings("CheckImageDirectory"), "")
+        Dim side = Function(name As String) As Byte()
+                       If Not Directory.Exists(folder) Then Return Nothing
+                       Dim found = Directory.GetFiles(folder, SerialNumber & "_" & name & ".*").FirstOrDefault()
+                       Return If(found Is Nothing, Nothing, File.ReadAllBytes(found))
+                   End Function
+        Return Tuple.Create(side("front"), side("back"))
+    End Function
+
+    Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+        Return Table(Of FormulaInventoryFoodInstrument).Where(Function(f) f.ClinicID = ClinicID AndAlso f.IsCAPWarehouse = CAPWarehouse).
+            Where(Function(f) Not If(Table(Of FoodInstrument).Find(f.FoodInstrumentID)?.SignatureID, 0) > 0).Select(Function(f) f.FoodInstrumentID).Distinct().ToList()
     End Function
 
 End Class

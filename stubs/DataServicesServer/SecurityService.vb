@@ -181,4 +181,23 @@ Public Class SecurityService
         Return Table(Of StaffEducation).Remove(ID)
     End Function
 
+    Public Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As AppUserAppRoleClinicApproval Implements ISecurityDataService.GetAppUserAppRoleClinicApprovalByID
+        Return Table(Of AppUserAppRoleClinicApproval).Find(ID)
+    End Function
+
+    Public Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage) Implements ISecurityDataService.SaveAppUserAppRoleClinicApprovals
+        Return Approvals.Select(Function(a)
+                                     If a.AppUserID = 0 OrElse a.AppRoleID = 0 Then Return New UpdateRecordStatusMessage With {.Success = False, .StatusMessage = "Not saved", .StatusMessageDetails = "The role approval names no user or no role."}
+                                     Return New UpdateRecordStatusMessage With {.Success = True, .RecordId = Table(Of AppUserAppRoleClinicApproval).Save(a), .StatusMessage = "Saved"}
+                                 End Function).ToList()
+    End Function
+
+    Public Function SaveAppRole(AppRole As AppRole) As Integer Implements ISecurityDataService.SaveAppRole
+        Return Table(Of AppRole).Save(AppRole)
+    End Function
+
+    Public Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer Implements ISecurityDataService.GetAppUserToFamilyByAppUserID
+        Return Table(Of AppUserToFamily).Where(Function(l) l.AppUserID = AppUserID).Select(Function(l) l.FamilyID).FirstOrDefault()
+    End Function
+
 End Class

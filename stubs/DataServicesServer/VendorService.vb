@@ -724,4 +724,8 @@ Public Class VendorService
         Return result
     End Function
 
+    Public Function GetAllNTEDataInputs() As List(Of NTEDataInput) Implements IVendorDataService.GetAllNTEDataInputs
+        Return Table(Of NTEDataInput).All()
+    End Function
+
 End Class

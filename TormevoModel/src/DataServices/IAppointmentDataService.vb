@@ -290,6 +290,50 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFutureVendorTrainingEventsByVendorID(VendorID As Integer) As List(Of VendorTrainingEventDisplay)
 
+        ''' <summary>The clinics' appointments scheduled from FromDate to ToDate, counted by purpose and clinic: (purpose, clinic ID, count).</summary>
+        <OperationContract()>
+        Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of LocalAgency.AppointmentPurposes, Integer, Integer))
+
+        ''' <summary>Every navigation page, marked Selected when the clinic room has it and InUse when another room of its clinic has it.</summary>
+        <OperationContract()>
+        Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of NavPagesByClinicRoom)
+
+        ''' <summary>Makes those pages, and only those, the clinic room's.</summary>
+        <OperationContract()>
+        Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer))
+
+        ''' <summary>Records the family's check-in for the appointments at that time.</summary>
+        <OperationContract()>
+        Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date)
+
+        ''' <summary>Records the check-out of the appointments at that time.</summary>
+        <OperationContract()>
+        Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date)
+
+        ''' <summary>The clinic's appointments of the day: scheduled, checked in, in progress (checked in, not out) and completed (checked out).</summary>
+        <OperationContract()>
+        Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As ClinicAppointmentSummary
+
+        ''' <summary>The telehealth appointments (made type 3, not cancelled) of the clinics scheduled from today on, with their appointments.</summary>
+        <OperationContract()>
+        Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment)
+
+        ''' <summary>The open telehealth appointment requests at the clinics: the reschedule requests or the requests for a new appointment.</summary>
+        <OperationContract()>
+        Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of TelehealthApptRequest)
+
+        ''' <summary>The telehealth appointments at the clinics that participants cancelled.</summary>
+        <OperationContract()>
+        Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of TelehealthApptCancel)
+
+        ''' <summary>Marks the telehealth appointment's update as seen.</summary>
+        <OperationContract()>
+        Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer)
+
+        ''' <summary>The functions performed from FromDate to ToDate (days included; open ends unbounded) at the clinic, or at every clinic of the local agency: count, total and average minutes.</summary>
+        <OperationContract()>
+        Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of FunctionalStatistics)
+
     End Interface
 
 End Namespace

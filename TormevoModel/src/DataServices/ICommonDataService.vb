@@ -402,6 +402,50 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveOutreachCampaign(Campaign As OutreachCampaign) As Integer
 
+        ''' <summary>Keeps the demographic data of a Phalcon request (the Phalcon message text) for the participant it names; returns the error text, empty when it was kept.</summary>
+        <OperationContract()>
+        Function CallSavePhalconData(PhalconData As String) As String
+
+        ''' <summary>Links the automated processing task to the formula supplier, replacing the task's earlier link; returns the link's ID.</summary>
+        <OperationContract()>
+        Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer
+
+        ''' <summary>The formula supplier link of that automated processing task; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As FormulaSupplierToAutomatedProcess
+
+        ''' <summary>Every colour scheme, in display order.</summary>
+        <OperationContract()>
+        Function GetColorSchemes() As List(Of ctColorScheme)
+
+        ''' <summary>The logs written under the search ID (any when empty) created from FromDate to ToDate, days included.</summary>
+        <OperationContract()>
+        Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of LogSearchResult)
+
+        ''' <summary>The log of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetResearchLog(ID As Integer) As Log
+
+        ''' <summary>Every configured WIC element threshold.</summary>
+        <OperationContract()>
+        Function GetWICElementThresholds() As List(Of WICElementThreshold)
+
+        ''' <summary>The function orders of the clinic (0: the state agency's order) in display order, with their pages.</summary>
+        <OperationContract()>
+        Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of ClinicFunctionOrder)
+
+        ''' <summary>The reference table settings (foreign table mappings, locked records, display and hidden columns) as an XML document.</summary>
+        <OperationContract()>
+        Function GetReferenceTableSettings() As String
+
+        ''' <summary>Every record of the reference table of that name.</summary>
+        <OperationContract()>
+        Function GetReferenceTableRecords(TableName As String) As DataTable
+
+        ''' <summary>Keeps the records of the reference table named by the table's TableName.</summary>
+        <OperationContract()>
+        Function SaveReferenceTableRecords(Table As DataTable) As Boolean
+
     End Interface
 
 End Namespace

@@ -252,6 +252,42 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>The food instruments with a formula item whose first use date falls in the month, issued at the clinics.</summary>
+        <OperationContract()>
+        Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument)
+
+        ''' <summary>Sets the individual's WIC status (not certified unless Certified, Participating or Active).</summary>
+        <OperationContract()>
+        Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As WicStatus)
+
+        ''' <summary>Registers the person in the CNDS registry, giving it a new CNDS ID.</summary>
+        <OperationContract()>
+        Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse
+
+        ''' <summary>The registry persons with the person's first and last name and date of birth.</summary>
+        <OperationContract()>
+        Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse
+
+        ''' <summary>The registry person of that CNDS ID.</summary>
+        <OperationContract()>
+        Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
+
+        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID.</summary>
+        <OperationContract()>
+        Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
+
+        ''' <summary>The health information system's data of the individual.</summary>
+        <OperationContract()>
+        Function GetHisData(IndividualID As Integer) As His.HisDataResponse
+
+        ''' <summary>Moves the individual into the other family; False when the individual or the family is not kept.</summary>
+        <OperationContract()>
+        Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean
+
+        ''' <summary>Moves the individual into a new family at its family's clinic; returns the new family's ID, 0 when the individual is not kept.</summary>
+        <OperationContract()>
+        Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer
+
     End Interface
 
 End Namespace

@@ -457,6 +457,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
 
+        ''' <summary>The latest last-use date of the family's food instruments; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date?
+
+        ''' <summary>Replaces the alternating quantities of the food classification with these.</summary>
+        <OperationContract()>
+        Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
+
+        ''' <summary>The alternating quantities of the food classification.</summary>
+        <OperationContract()>
+        Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
+
+        ''' <summary>The front and back images of the redeemed check of that serial number.</summary>
+        <OperationContract()>
+        Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte())
+
+        ''' <summary>The IDs of the clinic's food instruments with formula from its inventory (or the CAP warehouse) not yet signed for.</summary>
+        <OperationContract()>
+        Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -11,6 +11,7 @@ Namespace Tormevo.Model
         Function GetOutreachOrganizationSitePhysicalAddress(OutreachOrganizationSiteID As Integer) As Address
 
         ' Food-benefit and M-O operations
+        ''' <summary>The users assigned the role of that ID (at any location).</summary>
         <OperationContract()>
         Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)
 

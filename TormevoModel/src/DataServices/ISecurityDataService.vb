@@ -129,6 +129,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteStaffEducation(ID As Integer) As Boolean
 
+        ''' <summary>The role approval of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As AppUserAppRoleClinicApproval
+
+        ''' <summary>Stores the role approvals (new ones get IDs); one status message per approval, in order, with its ID.</summary>
+        <OperationContract()>
+        Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of AppUserAppRoleClinicApproval)) As List(Of UpdateRecordStatusMessage)
+
+        ''' <summary>Stores the role (a new one, ID 0, gets the next ID); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveAppRole(AppRole As AppRole) As Integer
+
+        ''' <summary>The ID of the family the user belongs to; 0 when none.</summary>
+        <OperationContract()>
+        Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer
+
     End Interface
 
 End Namespace

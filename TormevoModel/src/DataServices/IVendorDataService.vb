@@ -430,6 +430,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
 
+        ''' <summary>Every NTE data input.</summary>
+        <OperationContract()>
+        Function GetAllNTEDataInputs() As List(Of NTEDataInput)
+
     End Interface
 
 End Namespace

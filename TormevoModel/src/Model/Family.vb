@@ -30,7 +30,7 @@ Namespace Tormevo.Model
         Public Property LivingIndividuals As List(Of Individual)
         Public Property MailingAddress As Address
         Public Property MigrantStatus As Lookup.MigrantStatus
-        Public Property ParentGuardian1 As Object
+        Public Property ParentGuardian1 As ParentGuardianCareTaker
         Public Property ParentGuardian1ID As Integer
         Public Property ParentGuardian2 As Object
         Public Property PhysicalAddress As Address
@@ -42,7 +42,7 @@ Namespace Tormevo.Model
         Public Property ResidenceProof As Lookup.ResidenceProof
         Public Property Telephones As List(Of Phone)
         Public Property VoterRegistration As Lookup.VoterRegistration
-        Public Property WicId As Integer
+        Public Property WicId As String
         Public Property ctMilitaryStatusID As Integer?
         Public Property lkLanguageSpokenID As Integer
         Public Property lkMigrantStatusID As Integer?
@@ -163,6 +163,11 @@ Namespace Tormevo.Model
             Dim filter As New AppUserSearchFilter With {.FirstName = FirstName, .LastName = LastName, .SelectedAppUserTypeID = 2}
             Return DataServicesFactory.GetSecurityDataservice().GetUsersByCriteria(filter).
                 Where(Function(_U) String.IsNullOrEmpty(UserName) OrElse If(_U.UserName, "").StartsWith(UserName, StringComparison.OrdinalIgnoreCase)).ToList()
+        End Function
+
+        ''' <summary>The last day the family's food instruments can be used (the latest last-use date of any); Nothing when it has none.</summary>
+        Public Function GetFoodLastUseDateForFamily() As Date?
+            Return DataServicesFactory.GetFoodDataService().GetFoodLastUseDateForFamily(ID)
         End Function
 
     End Class

@@ -103,5 +103,111 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetDietaryContactsByIndividualID(ID).OrderByDescending(Function(d) d.CreatedDate).ToList()
         End Function
 
+        ''' <summary>The food instruments with formula first usable in that month, issued at the clinics.</summary>
+        Public Shared Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFamilyDataservice().GetFormulaIssuancesByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
+        ''' <summary>
+        ''' The details of the individual's most recently started certification, with its WIC
+        ''' category; Nothing when the individual was never certified.
+        ''' </summary>
+        Public Function GetRecentCertificationDetails() As CertificationDetail
+            Dim recent = DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(ID).
+                OrderByDescending(Function(c) c.StartDate).ThenByDescending(Function(c) c.ID).FirstOrDefault()
+            If recent Is Nothing Then Return Nothing
+            Return New CertificationDetail With {.ID = recent.ID, .StartDate = recent.StartDate, .EndDate = recent.EndDate, .IsHighRisk = recent.IsHighRisk,
+                .PriorityLevelID = recent.ctPriorityLevelID, .UpdatedEndDate = recent.UpdatedEndDate, .WICCategoryID = recent.ctWICCategoryID,
+                .WICCategory = If(recent.WicCategory, Configuration.Current.WICCategories?.FirstOrDefault(Function(w) w.ID = recent.ctWICCategoryID))}
+        End Function
+
+        ''' <summary>
+        ''' Saves the new application of the individual in the family (its category and status as
+        ''' set on it) and makes it the individual's current application; returns it as saved.
+        ''' </summary>
+        Public Function StartNewApplication(NewApplication As Application, Family As Family) As Application
+            NewApplication.IndividualID = ID
+            If NewApplication.WICCategory IsNot Nothing Then NewApplication.WICCategoryID = NewApplication.WICCategory.ID
+            If NewApplication.ApplicationStatus IsNot Nothing Then NewApplication.ApplicationStatusID = NewApplication.ApplicationStatus.ID
+            Dim saved = DataServicesFactory.GetCertificationDataService().SaveApplication(NewApplication)
+            If Family IsNot Nothing Then
+                Me.Family = Family
+                FamilyID = Family.ID
+            End If
+            Application = saved
+            Return saved
+        End Function
+
+        ''' <summary>Starts the woman's new application in the WIC category of that ID.</summary>
+        Public Function StartNewApplication(NewApplication As Application, Woman As Woman, WICCategoryID As Integer, Family As Family) As Application
+            NewApplication.WICCategoryID = WICCategoryID
+            If NewApplication.WICCategory Is Nothing OrElse NewApplication.WICCategory.ID <> WICCategoryID Then
+                NewApplication.WICCategory = Configuration.Current.WICCategories?.FirstOrDefault(Function(w) w.ID = WICCategoryID)
+            End If
+            Return Woman.StartNewApplication(NewApplication, Family)
+        End Function
+
+        ''' <summary>
+        ''' Sets the individual's WIC status back after the change: a removal from the family or a
+        ''' system determination of non-certifiability leaves the individual not certified, pending a
+        ''' new certification; a level of care change keeps the status. The status is saved.
+        ''' </summary>
+        Public Sub ResetCertificationStatus(Action As WICStatusChangeAction)
+            If Action = WICStatusChangeAction.LevelOfCareChange Then Return
+            WicStatus = WicStatus.PendingCertification
+            IsCertified = False
+            ActiveCertification = Nothing
+            DataServicesFactory.GetFamilyDataservice().UpdateIndividualWicStatus(ID, WicStatus)
+        End Sub
+
+        ''' <summary>The individual as the CNDS person registry keeps persons.</summary>
+        Public Function ToCndsPerson() As CndsPerson
+            Dim sexCode As String = If(IsWoman, "F", If(TypeOf Me Is Child AndAlso Not String.IsNullOrEmpty(DirectCast(Me, Child).Gender), DirectCast(Me, Child).Gender.Substring(0, 1).ToUpperInvariant(), Nothing))
+            Return New CndsPerson With {.IndividualId = ID, .ParticipantId = ParticipantID, .FirstName = FirstName, .LastName = LastName,
+                .MiddleInitial = If(String.IsNullOrEmpty(MiddleName), Nothing, MiddleName.Substring(0, 1)), .NameSuffix = Suffix,
+                .DateOfBirth = If(DateOfBirth = Date.MinValue, CType(Nothing, Date?), DateOfBirth), .SexCode = sexCode, .PrimarySSN = SSN,
+                .RaceCodes = If(IndividualRaces Is Nothing, Nothing, String.Concat(IndividualRaces.Where(Function(r) r.Race IsNot Nothing).Select(Function(r) r.Race.ID.ToString()))),
+                .Ethnicity = If(Ethnicity Is Nothing, Nothing, Ethnicity.ID.ToString()), .EthnicityName = Ethnicity?.Name}
+        End Function
+
+        ''' <summary>Registers the individual as a new person in the CNDS registry; the answer holds the person created, with its CNDS ID.</summary>
+        Public Function CreatePersonInCnds() As CreateCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().CreatePersonInCnds(ToCndsPerson())
+        End Function
+
+        ''' <summary>The registry persons with the individual's first and last name and date of birth.</summary>
+        Public Function SearchPersonInCnds() As SearchCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().SearchPersonInCnds(ToCndsPerson())
+        End Function
+
+        ''' <summary>The registry person of that CNDS ID (none found is still a success, with no person).</summary>
+        Public Shared Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().LookupPersonByCndsId(CndsID)
+        End Function
+
+        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID, for the individual.</summary>
+        Public Shared Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
+        End Function
+
+        ''' <summary>The health information system's data of the individual; Nothing when the system can't be reached.</summary>
+        Public Function GetHisData() As His.HisDataResponse
+            Return DataServicesFactory.GetFamilyDataservice().GetHisData(ID)
+        End Function
+
+        ''' <summary>Moves the individual from its family into the other family of the state; False when either is not kept.</summary>
+        Public Function TransferToFamily(ToFamilyID As Integer) As Boolean
+            Dim moved = DataServicesFactory.GetFamilyDataservice().TransferIndividualToFamily(ID, ToFamilyID)
+            If moved Then FamilyID = ToFamilyID
+            Return moved
+        End Function
+
+        ''' <summary>Moves the individual out of its family into a new family at the same clinic; returns the new family's ID (0 when the individual is not kept).</summary>
+        Public Function TransferToNewFamily() As Integer
+            Dim newFamilyID = DataServicesFactory.GetFamilyDataservice().TransferIndividualToNewFamily(ID)
+            If newFamilyID > 0 Then FamilyID = newFamilyID
+            Return newFamilyID
+        End Function
+
     End Class
 End Namespace

@@ -8,12 +8,12 @@ Namespace Tormevo.Model
         Public Property LocalAgencyName As String
         Public Property DisplayName As String
         Public Property StateAgencyID As Integer
-        Public Property ContactPerson As String
-        Public Property PhysicalAddress As Address
+        Public Property ContactPerson As LocalAgencyContactPerson
+        Public Property PhysicalAddress As LocalAgencyAddress
         Public Property Clinics As List(Of Clinic)
-        Public Property MailingAddress As Address
+        Public Property MailingAddress As LocalAgencyAddress
         Public Property AlternateId As String
-        Public Property Telephone As String
+        Public Property Telephone As LocalAgencyTelephone
         Public Property StateAgency As StateAgency
         Public Property EmailAddress As String
         Public Property IsCorporate As Boolean
@@ -82,5 +82,26 @@ Namespace Tormevo.Model
                                 Clinic.CaseloadRatio(agencyCaseload, Clinic.StaffFTEByRole(agencyStaff).Values.Sum()),
                                 byRole)
         End Function
+
+        ''' <summary>
+        ''' The appointments of the clinics scheduled from FromDate to ToDate (days included), counted
+        ''' by clinic and purpose: (purpose, clinic ID, count).
+        ''' </summary>
+        Public Shared Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of AppointmentPurposes, Integer, Integer))
+            Return DataServicesFactory.GetAppointmentDataService().GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
+        End Function
+
+    End Class
+
+    ''' <summary>An address of a local agency (its physical or mailing address).</summary>
+    Public Class LocalAgencyAddress
+        Public Property AddressID As Integer
+        Public Property Address As Address
+    End Class
+
+    ''' <summary>The main telephone of a local agency.</summary>
+    Public Class LocalAgencyTelephone
+        Public Property PhoneID As Integer
+        Public Property Phone As Phone
     End Class
 End Namespace

@@ -326,6 +326,50 @@ Namespace Tormevo.ProxyService
             Return Service.GetFutureVendorTrainingEventsByVendorID(VendorID)
         End Function
 
+        Public Function GetAppointmentsCountByCustomDateRange(FromDate As Date, ToDate As Date, ClinicIDs As List(Of Integer)) As List(Of Tuple(Of Model.LocalAgency.AppointmentPurposes, Integer, Integer)) Implements Model.IAppointmentDataService.GetAppointmentsCountByCustomDateRange
+            Return Service.GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
+        End Function
+
+        Public Function GetNavPagesByClinicRoom(ClinicRoomID As Integer) As List(Of Model.NavPagesByClinicRoom) Implements Model.IAppointmentDataService.GetNavPagesByClinicRoom
+            Return Service.GetNavPagesByClinicRoom(ClinicRoomID)
+        End Function
+
+        Public Sub SaveNavPagesByClinicRoom(ClinicRoomID As Integer, NavPageIDs As List(Of Integer)) Implements Model.IAppointmentDataService.SaveNavPagesByClinicRoom
+            Service.SaveNavPagesByClinicRoom(ClinicRoomID, NavPageIDs)
+        End Sub
+
+        Public Sub CheckInAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), FamilyID As Integer, CheckInTime As Date) Implements Model.IAppointmentDataService.CheckInAppointments
+            Service.CheckInAppointments(ClinicID, AppointmentIDs, FamilyID, CheckInTime)
+        End Sub
+
+        Public Sub CheckOutAppointments(ClinicID As Integer, AppointmentIDs As List(Of Integer), CheckOutTime As Date) Implements Model.IAppointmentDataService.CheckOutAppointments
+            Service.CheckOutAppointments(ClinicID, AppointmentIDs, CheckOutTime)
+        End Sub
+
+        Public Function GetClinicAppointmentSummary(ClinicID As Integer, Day As Date) As Model.ClinicAppointmentSummary Implements Model.IAppointmentDataService.GetClinicAppointmentSummary
+            Return Service.GetClinicAppointmentSummary(ClinicID, Day)
+        End Function
+
+        Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthAppointment) Implements Model.IAppointmentDataService.GetUpcomingTelehealthAppointments
+            Return Service.GetUpcomingTelehealthAppointments(ClinicIDs)
+        End Function
+
+        Public Function GetTelehealthAppointmentRequests(ClinicIDs As List(Of Integer), Reschedule As Boolean) As List(Of Model.TelehealthApptRequest) Implements Model.IAppointmentDataService.GetTelehealthAppointmentRequests
+            Return Service.GetTelehealthAppointmentRequests(ClinicIDs, Reschedule)
+        End Function
+
+        Public Function GetTelehealthAppointmentCancellations(ClinicIDs As List(Of Integer)) As List(Of Model.TelehealthApptCancel) Implements Model.IAppointmentDataService.GetTelehealthAppointmentCancellations
+            Return Service.GetTelehealthAppointmentCancellations(ClinicIDs)
+        End Function
+
+        Public Sub UpdateTelehealthAppointmentUpdateStatus(AppointmentID As Integer) Implements Model.IAppointmentDataService.UpdateTelehealthAppointmentUpdateStatus
+            Service.UpdateTelehealthAppointmentUpdateStatus(AppointmentID)
+        End Sub
+
+        Public Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.FunctionalStatistics) Implements Model.IAppointmentDataService.GetFunctionalStatistics
+            Return Service.GetFunctionalStatistics(FromDate, ToDate, LocalAgencyID, ClinicID)
+        End Function
+
     End Class
 
 End Namespace

@@ -440,6 +440,50 @@ Namespace Tormevo.ProxyService
             Return Service.SaveOutreachCampaign(Campaign)
         End Function
 
+        Public Function CallSavePhalconData(PhalconData As String) As String Implements Model.ICommonDataService.CallSavePhalconData
+            Return Service.CallSavePhalconData(PhalconData)
+        End Function
+
+        Public Function InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID As Integer, AutomatedProcessID As Integer) As Integer Implements Model.ICommonDataService.InsertOrUpdateFormulaSupplierToAutomatedProcess
+            Return Service.InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID, AutomatedProcessID)
+        End Function
+
+        Public Function GetFormulaSupplierToAutomatedProcess(AutomatedProcessID As Integer) As Model.FormulaSupplierToAutomatedProcess Implements Model.ICommonDataService.GetFormulaSupplierToAutomatedProcess
+            Return Service.GetFormulaSupplierToAutomatedProcess(AutomatedProcessID)
+        End Function
+
+        Public Function GetColorSchemes() As List(Of Model.ctColorScheme) Implements Model.ICommonDataService.GetColorSchemes
+            Return Service.GetColorSchemes()
+        End Function
+
+        Public Function LogResearchSearch(SearchID As String, FromDate As Date, ToDate As Date) As List(Of Model.LogSearchResult) Implements Model.ICommonDataService.LogResearchSearch
+            Return Service.LogResearchSearch(SearchID, FromDate, ToDate)
+        End Function
+
+        Public Function GetResearchLog(ID As Integer) As Model.Log Implements Model.ICommonDataService.GetResearchLog
+            Return Service.GetResearchLog(ID)
+        End Function
+
+        Public Function GetWICElementThresholds() As List(Of Model.WICElementThreshold) Implements Model.ICommonDataService.GetWICElementThresholds
+            Return Service.GetWICElementThresholds()
+        End Function
+
+        Public Function GetClinicFunctionOrders(ClinicID As Integer, StateAgencyID As Integer) As List(Of Model.ClinicFunctionOrder) Implements Model.ICommonDataService.GetClinicFunctionOrders
+            Return Service.GetClinicFunctionOrders(ClinicID, StateAgencyID)
+        End Function
+
+        Public Function GetReferenceTableSettings() As String Implements Model.ICommonDataService.GetReferenceTableSettings
+            Return Service.GetReferenceTableSettings()
+        End Function
+
+        Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements Model.ICommonDataService.GetReferenceTableRecords
+            Return Service.GetReferenceTableRecords(TableName)
+        End Function
+
+        Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements Model.ICommonDataService.SaveReferenceTableRecords
+            Return Service.SaveReferenceTableRecords(Table)
+        End Function
+
     End Class
 
 End Namespace

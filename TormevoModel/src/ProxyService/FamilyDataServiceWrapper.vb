@@ -295,6 +295,42 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function GetFormulaIssuancesByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Model.FoodInstrument) Implements Model.IFamilyDataService.GetFormulaIssuancesByClinicIDList
+            Return Service.GetFormulaIssuancesByClinicIDList(Month, Year, ClinicIDs)
+        End Function
+
+        Public Sub UpdateIndividualWicStatus(IndividualID As Integer, Status As Model.WicStatus) Implements Model.IFamilyDataService.UpdateIndividualWicStatus
+            Service.UpdateIndividualWicStatus(IndividualID, Status)
+        End Sub
+
+        Public Function CreatePersonInCnds(Person As Model.CndsPerson) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.CreatePersonInCnds
+            Return Service.CreatePersonInCnds(Person)
+        End Function
+
+        Public Function SearchPersonInCnds(Person As Model.CndsPerson) As Model.SearchCndsPersonResponse Implements Model.IFamilyDataService.SearchPersonInCnds
+            Return Service.SearchPersonInCnds(Person)
+        End Function
+
+        Public Function LookupPersonByCndsId(CndsID As String) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.LookupPersonByCndsId
+            Return Service.LookupPersonByCndsId(CndsID)
+        End Function
+
+        Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As Model.MergeCndsPersonResponse Implements Model.IFamilyDataService.MergePersonInCnds
+            Return Service.MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
+        End Function
+
+        Public Function GetHisData(IndividualID As Integer) As Model.His.HisDataResponse Implements Model.IFamilyDataService.GetHisData
+            Return Service.GetHisData(IndividualID)
+        End Function
+
+        Public Function TransferIndividualToFamily(IndividualID As Integer, ToFamilyID As Integer) As Boolean Implements Model.IFamilyDataService.TransferIndividualToFamily
+            Return Service.TransferIndividualToFamily(IndividualID, ToFamilyID)
+        End Function
+
+        Public Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer Implements Model.IFamilyDataService.TransferIndividualToNewFamily
+            Return Service.TransferIndividualToNewFamily(IndividualID)
+        End Function
+
     End Class
 
 End Namespace

@@ -514,6 +514,26 @@ Namespace Tormevo.ProxyService
             Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
         End Function
 
+        Public Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date? Implements Model.IFoodDataService.GetFoodLastUseDateForFamily
+            Return Service.GetFoodLastUseDateForFamily(FamilyID)
+        End Function
+
+        Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of Model.FoodAlternatingQuantity)) Implements Model.IFoodDataService.SaveAlternatingQuantityDefinition
+            Service.SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
+        End Sub
+
+        Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+            Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
+        End Function
+
+        Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements Model.IFoodDataService.GetCheckImage
+            Return Service.GetCheckImage(SerialNumber)
+        End Function
+
+        Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements Model.IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+            Return Service.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID, CAPWarehouse)
+        End Function
+
     End Class
 
 End Namespace

@@ -145,6 +145,22 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteStaffEducation(ID)
         End Function
 
+        Public Function GetAppUserAppRoleClinicApprovalByID(ID As Integer) As Model.AppUserAppRoleClinicApproval Implements Model.ISecurityDataService.GetAppUserAppRoleClinicApprovalByID
+            Return Service.GetAppUserAppRoleClinicApprovalByID(ID)
+        End Function
+
+        Public Function SaveAppUserAppRoleClinicApprovals(Approvals As List(Of Model.AppUserAppRoleClinicApproval)) As List(Of Model.UpdateRecordStatusMessage) Implements Model.ISecurityDataService.SaveAppUserAppRoleClinicApprovals
+            Return Service.SaveAppUserAppRoleClinicApprovals(Approvals)
+        End Function
+
+        Public Function SaveAppRole(AppRole As Model.AppRole) As Integer Implements Model.ISecurityDataService.SaveAppRole
+            Return Service.SaveAppRole(AppRole)
+        End Function
+
+        Public Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer Implements Model.ISecurityDataService.GetAppUserToFamilyByAppUserID
+            Return Service.GetAppUserToFamilyByAppUserID(AppUserID)
+        End Function
+
     End Class
 
 End Namespace
