@@ -247,7 +247,7 @@ Public Class FoodService
         ' Issues the instruments at the clinic (ID) to the fictional participant's EBT account, as instruments of the type CashValue
         ' (FoodInstrumentTypeEnum); fails when the EBT host has no such account.
         If Not EBTAccounts.ContainsKey(If(FamilyIdentifier, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
         End If
         For Each instrument In ToList
             instrument.ClinicID = ID
