@@ -39,6 +39,7 @@ Public Class NavigationManager
                 If m_Current Is Nothing Then
                     m_Current = New NavigationManager
                     m_Current.Initialize()
+                    m_Current.SubscribeToNavigationEvents()
                 End If
             End SyncLock
             Return m_Current
@@ -289,6 +290,25 @@ Public Class NavigationManager
             End If
         End SyncLock
         If Publish Then EventAggregatorservice.EventService.GetEvent(Of Events.NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
+    End Sub
+
+    ''' <summary>
+    ''' The pages outside the participant and vendor modules ask for navigation through the
+    ''' NavigationManager events; the manager of those pages carries them out, as each module's
+    ''' manager does its own module's events.
+    ''' </summary>
+    Private Sub SubscribeToNavigationEvents()
+        With EventAggregatorservice.EventService
+            .GetEvent(Of Events.NavigationManagerNavigateEvent).Subscribe(
+                Sub(_P) Navigate(_P.View, _P.ViewModel, Nothing, True, Nothing, Nothing, _P.IgnoreDirtyPageMessage), Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread, True)
+            .GetEvent(Of Events.NavigationManagerNavigateAndForwardBackEvent).Subscribe(
+                Sub(_P) Navigate(_P.View, _P.ViewModel, Nothing, True, Sub() m_NavigateForwardToPreviousPage = True, Nothing, _P.IgnoreDirtyPageMessage), Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread, True)
+            .GetEvent(Of Events.NavigationManagerNavigateByIDEvent).Subscribe(
+                Sub(_ID)
+                    Dim Page As Model.NavPage = Nothing
+                    If NavPageIDDictionary.TryGetValue(_ID, Page) AndAlso Page IsNot Nothing Then Navigate(Page.View)
+                End Sub, Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread, True)
+        End With
     End Sub
 
     Protected Sub StartAsynchronousTasksOnNonUIThread(Work As Action)
