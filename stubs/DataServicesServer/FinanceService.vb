@@ -500,7 +500,7 @@ Public Class FinanceService
     End Function
 
     ' Fund allocation search
-    Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult) Implements IFinanceDataService.GetFundAllocationDetails
+    Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?, StateAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult) Implements IFinanceDataService.GetFundAllocationDetails
         Dim a = Table(Of FundAllocation).Where(Function(x) x.FundID = FundID AndAlso x.FiscalYearID = FiscalYearID AndAlso x.Version = Version).FirstOrDefault()
         If a Is Nothing Then Return New List(Of FundAllocationDetailSearchResult)
         Dim audit = Function(r As FundAllocationDetailSearchResult) As FundAllocationDetailSearchResult
@@ -513,7 +513,8 @@ Public Class FinanceService
                     Select audit(New FundAllocationDetailSearchResult With {.Name = c.ClinicName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
         End If
         Return (From d In If(a.FundAllocationDetails, New List(Of FundAllocationDetail))
-                Select audit(New FundAllocationDetailSearchResult With {.Name = Table(Of LocalAgency).Find(d.LocalAgencyID)?.DisplayName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
+                Let l = Table(Of LocalAgency).Find(d.LocalAgencyID) Where Not StateAgencyID.HasValue OrElse (l IsNot Nothing AndAlso l.StateAgencyID = StateAgencyID.Value)
+                Select audit(New FundAllocationDetailSearchResult With {.Name = l?.DisplayName, .AllocationAmount = d.AllocationAmount, .CalculatedAllocationAmount = d.CalculatedAllocationAmount})).ToList()
     End Function
 
     ' Participation and cost forecast components

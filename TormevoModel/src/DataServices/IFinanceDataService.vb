@@ -308,9 +308,12 @@ Namespace Tormevo.Model
         Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
 
         ' Fund allocation search
-        ''' <summary>The rows of that version of the fund's allocation for the fiscal year: a row per local agency, or with LocalAgencyID a row per clinic of that agency.</summary>
+        ''' <summary>
+        ''' The rows of that version of the fund's allocation for the fiscal year: a row per local agency (with
+        ''' StateAgencyID only those of that state agency), or with LocalAgencyID a row per clinic of that agency.
+        ''' </summary>
         <OperationContract()>
-        Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
+        Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?, StateAgencyID As Integer?) As List(Of FundAllocationDetailSearchResult)
 
         ' Participation and cost forecast components
         <OperationContract()>

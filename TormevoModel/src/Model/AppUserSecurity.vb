@@ -225,7 +225,11 @@ Namespace Tormevo.Model
             Return user
         End Function
 
-        ''' <summary>Signs in the user the OIDC provider vouched for, by GUID (then e-mail).</summary>
+        ''' <summary>
+        ''' Signs in the user the OIDC provider vouched for, by GUID (then e-mail). FirstName and LastName are
+        ''' the provider's names: the sign-in screen keeps them itself (its sign-up form saves a new user with
+        ''' them), and a signed-in user's name is the stored one.
+        ''' </summary>
         Public Shared Function LookupUser(GUID As String, Email As String, FirstName As String, LastName As String, ByRef Result As ReturnCode) As AppUser
             Dim user As AppUser = DataServicesFactory.GetSecurityDataservice().GetUserByGUID(GUID, Email)
             If user Is Nothing Then
@@ -352,6 +356,7 @@ Namespace Tormevo.Model
         ''' Every location the user may work at, and the IDs of those assigned directly: Item1-3 clinics, local
         ''' agencies and state agencies; Item4-6 the directly assigned clinic, local agency and state agency IDs.
         ''' A state assignment brings its local agencies and their clinics, a local agency its clinics.
+        ''' Every caller passes IncludeInactive True: inactive locations are listed too.
         ''' </summary>
         Public Shared Function GetLoggedInUserLocations(AppUserID As Integer, IncludeInactive As Boolean) As Tuple(Of List(Of Clinic), List(Of LocalAgency), List(Of StateAgency), List(Of Integer), List(Of Integer), List(Of Integer))
             Dim roles As List(Of AppUserAppRoleClinic) = DataServicesFactory.GetSecurityDataservice().GetAllAppUserAppRoleClinicByAppUserID(AppUserID)

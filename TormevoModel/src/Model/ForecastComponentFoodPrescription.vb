@@ -19,6 +19,10 @@ Namespace Tormevo.Model
             Return GetByFoodBasketComponentID(0, StateAgencyID)
         End Function
 
+        ''' <summary>
+        ''' The basket's rows. Baskets and their rows hold no state agency (the basket screen saves them with
+        ''' the basket ID only), so StateAgencyID does not narrow them.
+        ''' </summary>
         Public Shared Function GetByFoodBasketComponentID(ForecastComponentFoodBasketID As Integer, StateAgencyID As Integer) As List(Of ForecastComponentFoodPrescription)
             Return DataServicesFactory.GetFinanceDataService().GetForecastComponentFoodPrescriptions(ForecastComponentFoodBasketID)
         End Function

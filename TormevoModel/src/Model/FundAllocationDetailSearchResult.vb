@@ -15,14 +15,14 @@ Namespace Tormevo.Model
         Public Property AllocationAmount As Decimal?
         Public Property CalculatedAllocationAmount As Decimal
 
-        ''' <summary>Each local agency's amounts in that version of the fund's allocation for the fiscal year.</summary>
+        ''' <summary>The amounts of the state agency's local agencies in that version of the fund's allocation for the fiscal year.</summary>
         Public Shared Function GetFundAllocationDetailsByStateAgencyID(FundID As Integer, FiscalYearID As Integer, StateAgencyID As Integer, Version As Integer) As List(Of FundAllocationDetailSearchResult)
-            Return DataServicesFactory.GetFinanceDataService().GetFundAllocationDetails(FundID, FiscalYearID, Version, Nothing)
+            Return DataServicesFactory.GetFinanceDataService().GetFundAllocationDetails(FundID, FiscalYearID, Version, Nothing, StateAgencyID)
         End Function
 
         ''' <summary>The amounts of the local agency's clinics in that version of the fund's allocation for the fiscal year.</summary>
         Public Shared Function GetFundAllocationDetailsByLocalAgencyID(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer, Version As Integer) As List(Of FundAllocationDetailSearchResult)
-            Return DataServicesFactory.GetFinanceDataService().GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID)
+            Return DataServicesFactory.GetFinanceDataService().GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID, Nothing)
         End Function
     End Class
 

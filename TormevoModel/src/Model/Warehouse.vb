@@ -64,18 +64,25 @@ Namespace Tormevo.Model
 
         ''' <summary>
         ''' Puts a returned breast pump back in stock; when a family holds a reservation on it, it goes
-        ''' back reserved for them.
+        ''' back reserved for them. The return screen keeps ReturnDate itself, as the issuance contact's
+        ''' ActualReturnDate, which is what the follow-up, journal and return screens read.
         ''' </summary>
         Public Function ReturnBreastPumpToInventory(TransactionType As Lookup.TransactionType, Item As Item, Quantity As Integer, IsReserved As Boolean, ReturnDate As Date?) As InventoryTransaction
             Return Post(0, Item.ID, Quantity, If(IsReserved, Quantity, 0), TransactionType.ID, 0)
         End Function
 
-        ''' <summary>Holds the quantity of the item for the family.</summary>
+        ''' <summary>
+        ''' Holds the quantity of the item for the family. The reservation screen saves the comment thread
+        ''' (CommentThreadID) itself; no screen reads it back from the reservation.
+        ''' </summary>
         Public Function ReserveItemFromInventory(ItemID As Integer, Quantity As Integer, FamilyID As Integer, CommentThreadID As Integer, ModifyInventorySerializedItem As Boolean) As InventoryTransaction
             Return Post(0, ItemID, 0, Quantity, ReserveTransactionTypeID, FamilyID)
         End Function
 
-        ''' <summary>Sends the item out of this warehouse towards the other one.</summary>
+        ''' <summary>
+        ''' Sends the item out of this warehouse towards the other one. The transfer screen takes the item
+        ''' into ToWarehouseID itself (TransferIn) and saves the transfer request that names it.
+        ''' </summary>
         Public Sub TransferOut(ItemID As Integer, Quantity As Integer, ToWarehouseID As Integer?)
             Post(0, ItemID, -Quantity, 0, TransferOutTransactionTypeID, 0)
         End Sub

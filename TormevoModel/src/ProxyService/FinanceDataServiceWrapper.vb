@@ -345,8 +345,8 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' Fund allocation search
-        Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?) As List(Of Model.FundAllocationDetailSearchResult) Implements Model.IFinanceDataService.GetFundAllocationDetails
-            Return Service.GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID)
+        Public Function GetFundAllocationDetails(FundID As Integer, FiscalYearID As Integer, Version As Integer, LocalAgencyID As Integer?, StateAgencyID As Integer?) As List(Of Model.FundAllocationDetailSearchResult) Implements Model.IFinanceDataService.GetFundAllocationDetails
+            Return Service.GetFundAllocationDetails(FundID, FiscalYearID, Version, LocalAgencyID, StateAgencyID)
         End Function
 
         ' Participation and cost forecast components
