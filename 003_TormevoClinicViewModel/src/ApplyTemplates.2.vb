@@ -129,7 +129,7 @@ Partial Public Class ApplyTemplates
                     rd.IsConflictingDay = True
 
                     If (conflict.AppointmentsCount > 0) Then
-                        For Each app As Appointment In conflict.Appointments
+                        For Each app As Model.Appointment In conflict.Appointments
                             AddAppointmentToResourceDay(rd, app, True)
                         Next
                     End If
@@ -354,7 +354,7 @@ Partial Public Class ApplyTemplates
                                 rd.IsConflictingDay = True
 
                                 If (conflict.AppointmentsCount > 0) Then
-                                    For Each app As Appointment In conflict.Appointments
+                                    For Each app As Model.Appointment In conflict.Appointments
                                         AddAppointmentToResourceDay(rd, app, True)
                                     Next
                                 End If

@@ -11,6 +11,7 @@ Imports Tormevo.Clinic.ViewModel.Lookup
 
 Partial Public Class ApplyTemplates
     Inherits CalendarViewModelBase(Of ClinicCalendarTaskContext)
+    Implements ISavable
 
     Private m_CurrentClinicID As Integer
     Private m_Conflicts As List(Of MasterCalendarConflict)

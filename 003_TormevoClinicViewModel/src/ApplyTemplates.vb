@@ -20,7 +20,7 @@ Imports System.Security.Principal
 
 Partial Public Class ApplyTemplates
 	Inherits CalendarViewModelBase(Of ClinicCalendarTaskContext)
-	' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
+	Implements ISavable
 
 
 #Region "Calendar View"
@@ -153,7 +153,7 @@ Partial Public Class ApplyTemplates
 
 
 	Private Sub AddAvailableAssetTimeSlotsToResourceDay(ByVal rd As IResourceDay, ByVal CalendarTimeSlot As MasterCalendarDayAsset, ByVal IsConflicting As Boolean)
-		Dim ts As Calendar.MVVM.Models.TimeSlot = New TimeSlot With {.SlotID = CalendarTimeSlot.ID,
+		Dim ts As TimeSlot = New TimeSlot With {.SlotID = CalendarTimeSlot.ID,
 			.SlotType = New CalendarSlotType With {.PrecedenceID = 4, .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' default priority for time slots is 4 - asset
 		.StartTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, CalendarTimeSlot.StartTime.Hours, CalendarTimeSlot.StartTime.Minutes, CalendarTimeSlot.StartTime.Seconds),
 		.EndTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, CalendarTimeSlot.EndTime.Hours, CalendarTimeSlot.EndTime.Minutes, CalendarTimeSlot.EndTime.Seconds),
@@ -168,7 +168,7 @@ Partial Public Class ApplyTemplates
 	Private Sub AddConflictingAssetsToResourceDay(ByVal rd As IResourceDay, ByVal Asset As Asset, ByVal IsConflicting As Boolean)
 		' The window is fixed at 06:00-18:00 whatever the clinic hours are, and SlotID holds
 		' the asset ID rather than a master calendar slot ID.
-		Dim ts As Calendar.MVVM.Models.TimeSlot = New TimeSlot With {.SlotID = Asset.ID,
+		Dim ts As TimeSlot = New TimeSlot With {.SlotID = Asset.ID,
 			.SlotType = New CalendarSlotType With {.PrecedenceID = 4, .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' precedence of asset 4 as it is created programmatically
 		    .StartTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, 6, 0, 0),
 		    .EndTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, 18, 0, 0),

@@ -299,11 +299,11 @@ Public Class AppointmentSearch
         Return aRtnList
     End Function
 
-    Private Function ConvertGenericWicStaffToCalendarResource(ByVal _InputList As List(Of GenericStaffRole)) As IList(Of CalendarResource)
+    Private Function ConvertGenericWicStaffToCalendarResource(ByVal _InputList As List(Of Model.GenericStaffRole)) As IList(Of CalendarResource)
         Dim aRtnList As New List(Of CalendarResource)
 
         If _InputList.Count = 0 Then Return aRtnList
-        For Each aItem As GenericStaffRole In _InputList
+        For Each aItem As Model.GenericStaffRole In _InputList
             Dim aResource As New CalendarResource With {.ID = aItem.ID, .Description = "Generic", .ResourceType = CalendarResourceType.Staff}
             ' A positive sequence number tells roles apart. For example, role "Clerk" with
             ' sequence 2 becomes "Clerk 2", while a sequence of 0 or less gives just "Clerk".

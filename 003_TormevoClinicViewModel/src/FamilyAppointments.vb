@@ -54,7 +54,7 @@ Public Class FamilyAppointments
 
     Private Sub Initialize()
 
-        Dim appts As List(Of Appointment) = New List(Of Appointment)
+        Dim appts As List(Of Model.Appointment) = New List(Of Model.Appointment)
         Dim classes As List(Of NutritionEducationClass) = New List(Of NutritionEducationClass)
         Dim livingIndividuals As List(Of Individual)
         Dim headerDetails As List(Of IndividualHeaderDetails)
@@ -87,7 +87,7 @@ Public Class FamilyAppointments
 
             ' Walk-in appointments are not listed. Each remaining appointment must match
             ' exactly one living individual, because Single throws when none or several match.
-            For Each appt As Appointment In appts.Where(Function(_A) Not _A.IsWalkIn)
+            For Each appt As Model.Appointment In appts.Where(Function(_A) Not _A.IsWalkIn)
 
                 '' Link the living individuals and appointments
                 currentIndividual = livingIndividuals.Single(Function(_I) _I.ID = appt.IndividualID)
@@ -295,7 +295,7 @@ Public Class FamilyAppointments
 
     Private Function GetAppointmentHistory() As List(Of AppointmentHistoryItem)
 
-        Dim appointmentHistory As List(Of Appointment) = Nothing
+        Dim appointmentHistory As List(Of Model.Appointment) = Nothing
         Dim result As List(Of AppointmentHistoryItem) = Nothing
 
         Dim searchCriteria As New PastAppointmentSearchCriteria
@@ -321,7 +321,7 @@ Public Class FamilyAppointments
 
             result = New List(Of AppointmentHistoryItem)
 
-            For Each pastAppointment As Appointment In appointmentHistory
+            For Each pastAppointment As Model.Appointment In appointmentHistory
 
                 Dim historyItem As New AppointmentHistoryItem(pastAppointment, Me.m_Family)
 
@@ -431,7 +431,7 @@ Public Class FamilyAppointments
         ' Offered for cancellation are all listed appointments at or after the selected one,
         ' across all family members, including the selected one itself. For example, with rows
         ' at 9:00, 10:00 and 11:00, choosing 10:00 offers 10:00 and 11:00.
-        Dim lstOfFutureAppointments As List(Of Appointment) = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, Me.m_AppointmentToBeCancelled.ScheduledDate) >= 0).Select(Function(_A) _A.Appointment).ToList()
+        Dim lstOfFutureAppointments As List(Of Model.Appointment) = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, Me.m_AppointmentToBeCancelled.ScheduledDate) >= 0).Select(Function(_A) _A.Appointment).ToList()
         CancelFutureAppointmentsVM = New CancelFutureAppointments(lstOfFutureAppointments, Me.m_AppointmentToBeCancelled.ScheduledDate)
         Dim agencyMessageBoxVM As New MessageBoxVM
         Me.MessageBoxVM = agencyMessageBoxVM
@@ -465,7 +465,7 @@ Public Class FamilyAppointments
         ' The old collection is cleared first. If the reload finds nothing, this cleared
         ' collection is kept, so the grid shows no rows and HasAppointments becomes False.
         m_Appointments.Clear()
-        Dim lstFutureAppointments As List(Of Appointment) = New List(Of Appointment)
+        Dim lstFutureAppointments As List(Of Model.Appointment) = New List(Of Model.Appointment)
         Dim lstHeaderInDetail As List(Of IndividualHeaderDetails)
         Dim objIndividual As Individual
         Dim appointementDetail As FamilyAppointmentDetail
@@ -480,7 +480,7 @@ Public Class FamilyAppointments
             ' is raised again below.
             m_Appointments = New ObservableCollection(Of FamilyAppointmentDetail)
 
-            For Each objAppointment As Appointment In lstFutureAppointments
+            For Each objAppointment As Model.Appointment In lstFutureAppointments
                 ' As in Initialize, each appointment must belong to exactly one living
                 ' individual, or Single throws.
                 objIndividual = lstLivingIndividual.Single(Function(_I) _I.ID = objAppointment.IndividualID)

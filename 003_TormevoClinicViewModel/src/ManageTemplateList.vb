@@ -53,9 +53,9 @@ Public Class ManageTemplateList
 #End Region
 #Region "Attributes"
 
-    Private m_AllActiveTemplates As List(Of AppointmentTemplateListItem)
-    Private m_AllDayTemplates As List(Of AppointmentTemplateListItem)
-    Private m_AllWeekTemplates As List(Of AppointmentTemplateListItem)
+    Private m_AllActiveTemplates As List(Of Model.AppointmentTemplateListItem)
+    Private m_AllDayTemplates As List(Of Model.AppointmentTemplateListItem)
+    Private m_AllWeekTemplates As List(Of Model.AppointmentTemplateListItem)
     Private m_IsDayTemplate As Boolean = True
     Private m_IsWeekTemplate As Boolean = False
     Private m_TemplateType As TemplateType
@@ -461,7 +461,7 @@ Public Class ManageTemplateList
                 ' disabled drops the template from the active-only list and the active cache. Any
                 ' other combination only re-sorts below.
                 If ExistingItem.IsEnabled AndAlso TemplateItem.IsEnabled Then
-                    Dim AppointmentTemplateListItemModel As AppointmentTemplateListItem
+                    Dim AppointmentTemplateListItemModel As Model.AppointmentTemplateListItem
 
                     ExistingItem.Name = TemplateItem.Name
 
@@ -509,7 +509,7 @@ Public Class ManageTemplateList
 
                 If Not String.Equals(ExistingItem.Name.ToLower, TemplateItem.Name.ToLower) OrElse Not Object.Equals(ExistingItem.IsEnabled, TemplateItem.IsEnabled) Then
                     Dim _AppointmentTemplateListItem As AppointmentModule.AppointmentTemplateListItem
-                    Dim AppointmentTemplateListItemModel As AppointmentTemplateListItem
+                    Dim AppointmentTemplateListItemModel As Model.AppointmentTemplateListItem
 
                     If ExistingItem.IsEnabled = Not True AndAlso TemplateItem.IsEnabled = True Then
                         Dim AppointmentTemplateListItemModelToAdd = TemplateItem.AppointmentTemplateListItemModel
@@ -545,7 +545,7 @@ Public Class ManageTemplateList
                 ' As in the day branch, only a rename of an enabled template or a disable is
                 ' applied. A disabled template is removed from the active-only list.
                 If ExistingItem.IsEnabled AndAlso TemplateItem.IsEnabled Then
-                    Dim AppointmentTemplateListItemModel As AppointmentTemplateListItem
+                    Dim AppointmentTemplateListItemModel As Model.AppointmentTemplateListItem
 
                     ExistingItem.Name = TemplateItem.Name
 

@@ -419,7 +419,7 @@ Public Class MultiSelectAppointmentType
 
     Private m_IsSelected As Boolean
 
-    Public Sub New(AppointmentTypeModel As AppointmentType)
+    Public Sub New(AppointmentTypeModel As Model.AppointmentType)
         MyBase.New(AppointmentTypeModel)
         m_IsSelected = False
     End Sub

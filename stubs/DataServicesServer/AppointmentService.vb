@@ -59,12 +59,23 @@ Public Class AppointmentService
 
     ' --- end b8 ---
     ' Food-benefit and M-O operations
-    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay) Implements IAppointmentDataService.GetTemplateApplieds
-        Throw Lacks("MasterCalendarDay data behind GetTemplateApplieds")
+    Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied) Implements IAppointmentDataService.GetTemplateApplieds
+        Return Table(Of TemplateApplied).Where(Function(t) t.ClinicID = CurrentClinicID)
     End Function
 
-    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
-        Throw Lacks("MasterCalendarDay data behind CheckIfWeCanApplyTemplateOnSelectedDates")
+    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As AppointmentModule.TemplateType, DurationType As AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of MasterCalendarConflict) Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        Dim conflicts As New List(Of MasterCalendarConflict)
+        For Each selectedDate As Date In If(SelectedDates, New List(Of Date)())
+            Dim calendarDate As Date = selectedDate.Date
+            Dim appointments = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = CurrentClinicID AndAlso a.ScheduledDate.Date = calendarDate)
+            Dim classes = Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = CurrentClinicID AndAlso c.ScheduledDate.Date = calendarDate AndAlso
+                                                                    c.ctNutritionEducationClassModeID <> AppointmentModule.NutritionEducationClassMode.Canceled)
+            conflicts.Add(New MasterCalendarConflict With {.CalendarDate = calendarDate,
+                          .Appointments = appointments, .AppointmentsCount = appointments.Count,
+                          .Classes = classes, .ClassesCount = classes.Count,
+                          .HasConflicts = appointments.Count > 0 OrElse classes.Count > 0})
+        Next
+        Return conflicts
     End Function
 
     Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
@@ -340,6 +351,15 @@ Public Class AppointmentService
 
     Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport) Implements IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
+    End Function
+
+    Public Function ApplyTemplateOnSelectedDates(Applied As TemplateApplied) As Integer Implements IAppointmentDataService.ApplyTemplateOnSelectedDates
+        Applied.AppliedDateTime = Date.Now
+        Return Table(Of TemplateApplied).Save(Applied)
+    End Function
+
+    Public Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of NutritionEducationClassTemplate) Implements IAppointmentDataService.GetNutritionEducationClassTemplatesByClinicID
+        Return Table(Of NutritionEducationClassTemplate).Where(Function(t) t.ClinicID = ClinicID)
     End Function
 
 End Class

@@ -50,10 +50,10 @@ Namespace Tormevo.Model
         ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
-        Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of MasterCalendarDay)
+        Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied)
 
         <OperationContract()>
-        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean
+        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As AppointmentModule.TemplateType, DurationType As AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of MasterCalendarConflict)
 
         <OperationContract()>
         Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
@@ -237,6 +237,14 @@ Namespace Tormevo.Model
         ''' <summary>The template imports made into the destination clinic.</summary>
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
+
+        ''' <summary>Keeps an applied template in the clinic's apply history; returns its ID.</summary>
+        <OperationContract()>
+        Function ApplyTemplateOnSelectedDates(Applied As TemplateApplied) As Integer
+
+        ''' <summary>The clinic's nutrition education class templates.</summary>
+        <OperationContract()>
+        Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of NutritionEducationClassTemplate)
 
     End Interface
 

@@ -187,6 +187,65 @@ Namespace Tormevo.Model
             Return Service.GetHolidaysByLocationID(StateAgencyID, LocationContext.StateAgency)
         End Function
 
+        ''' <summary>The clinic's enabled asset templates, for the template lists.</summary>
+        Public Function GetActiveAssetTemplatesListByClinicID(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAllAssetTemplatesList(ClinicID).Where(Function(_T) _T.IsEnabled).ToList()
+        End Function
+
+        ''' <summary>The clinic's enabled clinic hours templates, for the template lists.</summary>
+        Public Function GetAllActiveClinicHoursTemplatesList(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAllClinicHoursTemplatesList(ClinicID).Where(Function(_T) _T.IsEnabled).ToList()
+        End Function
+
+        ''' <summary>The clinic's enabled number-based appointment slot templates, for the template lists.</summary>
+        Public Function GetActiveNumberBasedAppointmentTemplates(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAllNumberBasedAppointmentTemplates(ClinicID).Where(Function(_T) _T.IsEnabled).ToList()
+        End Function
+
+        ''' <summary>The clinic's enabled resource-based appointment slot templates, for the template lists.</summary>
+        Public Function GetActiveResourceBasedAppointmentTemplates(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAllResourceBasedAppointmentTemplates(ClinicID).Where(Function(_T) _T.IsEnabled).ToList()
+        End Function
+
+        ''' <summary>The clinic's nutrition education class templates, for the template lists.</summary>
+        Public Function GetAllNutritionEducationClassTemplatesList(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return Service.GetNutritionEducationClassTemplatesByClinicID(ClinicID).Select(Function(_T) New AppointmentTemplateListItem With {.ID = _T.ID, .Name = _T.Name, .AppointmentTemplateDurationTypeID = _T.AppointmentTemplateDurationTypeID, .IsEnabled = _T.IsEnabled}).ToList()
+        End Function
+
+        ''' <summary>The clinic's enabled nutrition education class templates, for the template lists.</summary>
+        Public Function GetActiveNutritionEducationClassTemplatesListByClinicID(ClinicID As Integer) As List(Of AppointmentTemplateListItem)
+            Return GetAllNutritionEducationClassTemplatesList(ClinicID).Where(Function(_T) _T.IsEnabled).ToList()
+        End Function
+
+        ''' <summary>The clinic's asset templates of that duration type (1 day, 2 week); only the enabled ones when IsActiveOnly.</summary>
+        Public Function GetAssetTemplatesListByClinicIDAndDurationType(ClinicID As Integer, DurationTypeID As Integer, IsActiveOnly As Boolean) As List(Of AppointmentTemplateListItem)
+            Return FilterTemplatesList(GetAllAssetTemplatesList(ClinicID), DurationTypeID, IsActiveOnly)
+        End Function
+
+        ''' <summary>All the clinic's clinic hours templates of that duration type (1 day, 2 week), enabled or not.</summary>
+        Public Function GetAllClinicHoursTemplatesListByDurationType(ClinicID As Integer, DurationTypeID As Integer) As List(Of AppointmentTemplateListItem)
+            Return FilterTemplatesList(GetAllClinicHoursTemplatesList(ClinicID), DurationTypeID, False)
+        End Function
+
+        ''' <summary>The clinic's number-based appointment slot templates of that duration type; only the enabled ones when IsActiveOnly.</summary>
+        Public Function GetNumberBasedAppointmentTemplateList(ClinicID As Integer, DurationTypeID As Integer, IsActiveOnly As Boolean) As List(Of AppointmentTemplateListItem)
+            Return FilterTemplatesList(GetAllNumberBasedAppointmentTemplates(ClinicID), DurationTypeID, IsActiveOnly)
+        End Function
+
+        ''' <summary>The clinic's resource-based appointment slot templates of that duration type; only the enabled ones when IsActiveOnly.</summary>
+        Public Function GetResourceBasedAppointmentTemplateList(ClinicID As Integer, DurationTypeID As Integer, IsActiveOnly As Boolean) As List(Of AppointmentTemplateListItem)
+            Return FilterTemplatesList(GetAllResourceBasedAppointmentTemplates(ClinicID), DurationTypeID, IsActiveOnly)
+        End Function
+
+        ''' <summary>The clinic's nutrition education class templates of that duration type; only the enabled ones when IsActiveOnly.</summary>
+        Public Function GetNutritionEducationClassTemplatesListByClinicIDAndDurationType(ClinicID As Integer, DurationTypeID As Integer, IsActiveOnly As Boolean) As List(Of AppointmentTemplateListItem)
+            Return FilterTemplatesList(GetAllNutritionEducationClassTemplatesList(ClinicID), DurationTypeID, IsActiveOnly)
+        End Function
+
+        Private Function FilterTemplatesList(Templates As List(Of AppointmentTemplateListItem), DurationTypeID As Integer, IsActiveOnly As Boolean) As List(Of AppointmentTemplateListItem)
+            Return Templates.Where(Function(_T) _T.AppointmentTemplateDurationTypeID = DurationTypeID AndAlso (_T.IsEnabled OrElse Not IsActiveOnly)).ToList()
+        End Function
+
     End Module
 
 End Namespace

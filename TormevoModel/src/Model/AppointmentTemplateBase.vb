@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class AppointmentTemplateBase
         Inherits ModelBase
 
-        Public Property AppointmentTemplateDurationType As Lookup.AppointmentTemplateDurationType
+        Public Property AppointmentTemplateDurationType As AppointmentModule.AppointmentTemplateDurationType
         Public Property Clinic As Clinic
         Public Property Description As String
         Public Property IsEnabled As Boolean

@@ -8,5 +8,11 @@ Namespace Tormevo.Model
         Public Property LocalAgencyID As Integer
         Public Property StateAgencyID As Integer
         Public Property Name As String
+        ''' <summary>The holiday's first day (its date).</summary>
+        Public ReadOnly Property StartDate As Date
+            Get
+                Return HolidayDate
+            End Get
+        End Property
     End Class
 End Namespace

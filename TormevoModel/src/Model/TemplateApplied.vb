@@ -12,5 +12,11 @@ Namespace Tormevo.Model
         Public Property AppliedTemplateName As String
         Public Property ApplyOptionData As String
         Public Property TemplateAppliedDates As List(Of TemplateAppliedDate)
+        ''' <summary>The clinic the template was applied to.</summary>
+        Public Property ClinicID As Integer
+        ''' <summary>The applied template (of the kind TemplateTypeID names).</summary>
+        Public Property TemplateID As Integer
+        ''' <summary>Whether a day or a week template was applied (AppointmentModule.AppointmentTemplateDurationType).</summary>
+        Public Property AppointmentTemplateDurationTypeID As Integer
     End Class
 End Namespace

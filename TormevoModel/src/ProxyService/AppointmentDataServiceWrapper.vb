@@ -57,12 +57,12 @@ Namespace Tormevo.ProxyService
 
         ' --- end b8 ---
         ' Food-benefit and M-O operations
-        Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.MasterCalendarDay) Implements Model.IAppointmentDataService.GetTemplateApplieds
+        Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.TemplateApplied) Implements Model.IAppointmentDataService.GetTemplateApplieds
             Return Service.GetTemplateApplieds(CurrentClinicID)
         End Function
 
-        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Object) As Boolean Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
-            Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
+        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Model.AppointmentModule.TemplateType, DurationType As Model.AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of Model.MasterCalendarConflict) Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+            Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType, DurationType, TemplateID, StartDate, EndDate, SelectedDates, IsPreview)
         End Function
 
         Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As Date) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayClinicHour))) Implements Model.IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
@@ -272,6 +272,14 @@ Namespace Tormevo.ProxyService
 
         Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of Model.AppointmentTemplateImport) Implements Model.IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
+        End Function
+
+        Public Function ApplyTemplateOnSelectedDates(Applied As Model.TemplateApplied) As Integer Implements Model.IAppointmentDataService.ApplyTemplateOnSelectedDates
+            Return Service.ApplyTemplateOnSelectedDates(Applied)
+        End Function
+
+        Public Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of Model.NutritionEducationClassTemplate) Implements Model.IAppointmentDataService.GetNutritionEducationClassTemplatesByClinicID
+            Return Service.GetNutritionEducationClassTemplatesByClinicID(ClinicID)
         End Function
 
     End Class
