@@ -26,7 +26,7 @@ Partial Public Class AppointmentSlotTemplateManagement
 
         ClearValidationErrors("CanBeBookedOnline")
 
-        Dim Message As New Text.StringBuilder
+        Dim Message As New System.Text.StringBuilder
         Dim count As Integer = 0
 
         If m_CanBeBookedOnline Then

@@ -236,11 +236,11 @@ Public Class NETemplateTimeSlotVM
         End Get
     End Property
 
-    Public Property SelectedWICStaff As WICStaff
+    Public Property SelectedWICStaff As Model.WICStaff
         Get
             Return m_NutritionEducationClassTemplateTimeSlotModel.WICStaff
         End Get
-        Set(ByVal value As WICStaff)
+        Set(ByVal value As Model.WICStaff)
             m_NutritionEducationClassTemplateTimeSlotModel.WICStaff = value
             RaisePropertyChanged("SelectedWICStaff", "SelectedWICStaffName")
         End Set
@@ -252,11 +252,11 @@ Public Class NETemplateTimeSlotVM
         End Get
     End Property
 
-    Public Property LanguageSpoken() As Lookup.LanguageSpoken
+    Public Property LanguageSpoken() As Model.Lookup.LanguageSpoken
         Get
             Return m_NutritionEducationClassTemplateTimeSlotModel.LanguageSpoken
         End Get
-        Set(ByVal value As Lookup.LanguageSpoken)
+        Set(ByVal value As Model.Lookup.LanguageSpoken)
             m_NutritionEducationClassTemplateTimeSlotModel.LanguageSpoken = value
             RaisePropertyChanged("LanguageSpoken", "LanguageSpokenName")
         End Set

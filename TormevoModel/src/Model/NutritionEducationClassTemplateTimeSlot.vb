@@ -5,8 +5,8 @@ Namespace Tormevo.Model
     Public Class NutritionEducationClassTemplateTimeSlot
         Inherits ModelBase
 
-        Public Property StartTime As DateTime?
-        Public Property EndTime As DateTime?
+        Public Property StartTime As TimeSpan
+        Public Property EndTime As TimeSpan
         Public Property NumberOfOpenAccessSlots As Integer
         Public Property PercentageOfOpenAccess As Decimal
         Public Property NutritionEducationTopic As NutritionEducationTopic
