@@ -12,6 +12,9 @@ Partial Public Class AppointmentSlotTemplateManagement
 
 #Region "Fields"
 
+    ''' <summary>Unsaved input in the template's own fields (name, description, enabled, ...).</summary>
+    Private m_PageIsDirty As Boolean
+
 #End Region
 
 #Region " Validations "
@@ -74,6 +77,16 @@ Partial Public Class AppointmentSlotTemplateManagement
 #End Region
 
 #Region " Helpers "
+
+    ''' <summary>
+    ''' Fills the generic staff role choices of resource-based time slots with the current
+    ''' clinic's roles; the field is written directly and GenericStaffRoles raised once.
+    ''' </summary>
+    Private Sub LoadGenericStaffRoles()
+        m_GenericStaffRoles = New ObservableCollection(Of AppointmentModule.GenericStaffRole)(
+            Model.AppointmentModule.GetGenericStaffRolesByClinicID(Tormevo.Model.Clinic.Current.ID).Select(Function(_R) New AppointmentModule.GenericStaffRole(_R)))
+        RaisePropertyChanged("GenericStaffRoles")
+    End Sub
 
     ''' <summary>
     ''' Start time, end time and concurrent slots are overwritten only by positive values. A

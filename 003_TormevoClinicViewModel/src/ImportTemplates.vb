@@ -211,8 +211,8 @@ Partial Public Class ImportTemplates
     End Sub
 
     Private Sub SetUpNumberbasedTemplateData()
-        Dim _UserDefinedAppointmentTypelist As New List(Of AppointmentType)
-        Dim _SystemDefinedAppointmentTypelist As New List(Of AppointmentType)
+        Dim _UserDefinedAppointmentTypelist As New List(Of Model.AppointmentType)
+        Dim _SystemDefinedAppointmentTypelist As New List(Of Model.AppointmentType)
         ' Appointment types used by all selected templates are collected here, de-duplicated by
         ' ID. For example, if two templates' slots both use user-defined type 7, it is listed
         ' once.

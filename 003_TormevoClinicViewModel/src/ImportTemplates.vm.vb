@@ -14,10 +14,10 @@ Partial Public Class ImportTemplates
     Private m_IsClassChecked As Boolean
     Private m_IsNumberBasedChecked As Boolean
     Private m_IsResourceBasedChecked As Boolean
-    Private m_AllSourceAppointmentTypeList As List(Of AppointmentType)
-    Private _AssetTemplates As ObservableCollection(Of AppointmentTemplateListItem)
-    Private _HoursOfOpeartionTemplates As ObservableCollection(Of AppointmentTemplateListItem)
-    Private _NumberBasedTemplates As ObservableCollection(Of AppointmentTemplateListItem)
+    Private m_AllSourceAppointmentTypeList As List(Of Model.AppointmentType)
+    Private _AssetTemplates As ObservableCollection(Of Model.AppointmentTemplateListItem)
+    Private _HoursOfOpeartionTemplates As ObservableCollection(Of Model.AppointmentTemplateListItem)
+    Private _NumberBasedTemplates As ObservableCollection(Of Model.AppointmentTemplateListItem)
     Private m_AppointmentTemplateImports As List(Of AppointmentTemplateImport)
     Private m_AppointmentSelectAllChecked As Boolean
     Private m_AppointmentTypeVisiable As Boolean
@@ -55,20 +55,20 @@ Partial Public Class ImportTemplates
         m_AllSourceAppointmentTypeList = Tormevo.Model.AppointmentModule.GetAllAppointmentTypes(SourceClinicID)
         CombineAppointmentTypes()
         ' Asset and hours-of-operation templates are loaded whatever the clinic types are.
-        _AssetTemplates = New ObservableCollection(Of AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllAssetTemplatesList(SourceClinicID))
-        _HoursOfOpeartionTemplates = New ObservableCollection(Of AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllClinicHoursTemplatesList(SourceClinicID))
+        _AssetTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllAssetTemplatesList(SourceClinicID))
+        _HoursOfOpeartionTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllClinicHoursTemplatesList(SourceClinicID))
 
         ' Number-based, resource-based and class templates are only offered when both clinics
         ' are the same type. Otherwise those lists stay empty, so checking those kinds adds no
         ' rows.
         If m_BothSelectedClinicsAreSameType Then
-            _NumberBasedTemplates = New ObservableCollection(Of AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllNumberBasedAppointmentTemplates(SourceClinicID))
-            _ResourceBasedTemplates = New ObservableCollection(Of AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllResourceBasedAppointmentTemplates(SourceClinicID))
-            _ClassTemplates = New ObservableCollection(Of AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllNutritionEducationClassTemplatesList(SourceClinicID))
+            _NumberBasedTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllNumberBasedAppointmentTemplates(SourceClinicID))
+            _ResourceBasedTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllResourceBasedAppointmentTemplates(SourceClinicID))
+            _ClassTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)(Tormevo.Model.AppointmentModule.GetAllNutritionEducationClassTemplatesList(SourceClinicID))
         Else
-            _NumberBasedTemplates = New ObservableCollection(Of AppointmentTemplateListItem)()
-            _ResourceBasedTemplates = New ObservableCollection(Of AppointmentTemplateListItem)()
-            _ClassTemplates = New ObservableCollection(Of AppointmentTemplateListItem)()
+            _NumberBasedTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)()
+            _ResourceBasedTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)()
+            _ClassTemplates = New ObservableCollection(Of Model.AppointmentTemplateListItem)()
         End If
 
         m_AppointmentTemplateImports = AppointmentTemplateImport.GetAppointmentTemplateImport(SelectedSourceClinic.ID, SelectedDestinationClinic.ID)
@@ -247,5 +247,115 @@ Partial Public Class ImportTemplates
 
 #End Region
 
+#Region "Bound Properties"
+
+    ''' <summary>The template rows listed for import, of every kind whose box is checked.</summary>
+    Public ReadOnly Property TemplatesVM As ObservableCollection(Of ImportTemplateItems)
+        Get
+            Return m_TemplatesVM
+        End Get
+    End Property
+
+    ''' <summary>Lists (or drops) the source clinic's hours of operation templates.</summary>
+    Public Property IsHoursOfOperationChecked As Boolean
+        Get
+            Return m_IsHoursOfOperationChecked
+        End Get
+        Set(value As Boolean)
+            m_IsHoursOfOperationChecked = value
+            LoadHoursofOperationTemplateData()
+            RaisePropertyChanged("IsHoursOfOperationChecked")
+        End Set
+    End Property
+
+    ''' <summary>Lists (or drops) the source clinic's asset templates.</summary>
+    Public Property IsAssetChecked As Boolean
+        Get
+            Return m_IsAssetChecked
+        End Get
+        Set(value As Boolean)
+            m_IsAssetChecked = value
+            LoadAssetTemplateData()
+            RaisePropertyChanged("IsAssetChecked")
+        End Set
+    End Property
+
+    ''' <summary>Lists (or drops) the source clinic's nutrition education class templates.</summary>
+    Public Property IsClassChecked As Boolean
+        Get
+            Return m_IsClassChecked
+        End Get
+        Set(value As Boolean)
+            m_IsClassChecked = value
+            LoadClassTemplateData()
+            RaisePropertyChanged("IsClassChecked")
+        End Set
+    End Property
+
+    ''' <summary>Lists (or drops) the source clinic's number-based appointment templates.</summary>
+    Public Property IsNumberBasedChecked As Boolean
+        Get
+            Return m_IsNumberBasedChecked
+        End Get
+        Set(value As Boolean)
+            m_IsNumberBasedChecked = value
+            LoadNumberBasedTemplateData()
+            RaisePropertyChanged("IsNumberBasedChecked")
+        End Set
+    End Property
+
+    ''' <summary>Lists (or drops) the source clinic's resource-based appointment templates.</summary>
+    Public Property IsResourceBasedChecked As Boolean
+        Get
+            Return m_IsResourceBasedChecked
+        End Get
+        Set(value As Boolean)
+            m_IsResourceBasedChecked = value
+            LoadResourceBasedTemplateData()
+            RaisePropertyChanged("IsResourceBasedChecked")
+        End Set
+    End Property
+
+    ''' <summary>The import button is enabled while template rows are listed.</summary>
+    Public Property IsImportButtonEnabled As Boolean
+        Get
+            Return m_IsImportButtonEnabled
+        End Get
+        Set(value As Boolean)
+            m_IsImportButtonEnabled = value
+            RaisePropertyChanged("IsImportButtonEnabled")
+        End Set
+    End Property
+    Private m_IsImportButtonEnabled As Boolean
+
+    ''' <summary>The user-defined appointment types of the selected templates, to be mapped to the destination clinic's.</summary>
+    Public ReadOnly Property MappingAppointmentTypes As List(Of MappingAppoitmentTypeItems)
+        Get
+            Return m_MappingAppointmentTypes
+        End Get
+    End Property
+
+    ''' <summary>Shows the appointment type mapping popup.</summary>
+    Public Property ShowPopup As Boolean
+        Get
+            Return m_ShowPopup
+        End Get
+        Set(value As Boolean)
+            m_ShowPopup = value
+            RaisePropertyChanged("ShowPopup")
+        End Set
+    End Property
+    Private m_ShowPopup As Boolean
+
+    ''' <summary>
+    ''' A template row was ticked or unticked: the select-all box follows whether every listed
+    ''' row is selected.
+    ''' </summary>
+    Private Sub OnSelectionChanged()
+        m_IsCheckSelectAll = m_TemplatesVM IsNot Nothing AndAlso m_TemplatesVM.Count > 0 AndAlso m_TemplatesVM.All(Function(_Item) _Item.Selected)
+        RaisePropertyChanged("IsCheckSelectAll")
+    End Sub
+
+#End Region
 
 End Class

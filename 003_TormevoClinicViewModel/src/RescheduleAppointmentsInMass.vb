@@ -812,7 +812,7 @@ Public Class RescheduleAppointmentsInMass
     ''' </summary>
     Private Sub OnRescheduleConfirm(ByVal e As MessageBoxButtonPressedEventArgs)
         If e.Result = MessageBoxResult.Ok Then
-            Dim Appointment As Appointment
+            Dim Appointment As Model.Appointment
             ' A family is flagged for a call when the new date falls on or before today plus two
             ' days. For example, today the 10th gives a cutoff of the 12th at midnight. If a
             ' RescheduledDate also carries a time later on the 12th, it lies past that cutoff and
@@ -820,7 +820,7 @@ Public Class RescheduleAppointmentsInMass
             Dim lastDayForViewingCommentMade As Date = DateAdd(DateInterval.Day, 2, TormevoDate.Today.Date)
 
             Dim ListOfFamilyIDs As New List(Of Integer)
-            Dim ListOfAppointments As New List(Of Appointment)
+            Dim ListOfAppointments As New List(Of Model.Appointment)
 
             Dim rescheduleInMassAppointment As RescheduleInMassAppointmentItem
             For Each rescheduleInMassAppointment In AppointmentsToReSchedule
