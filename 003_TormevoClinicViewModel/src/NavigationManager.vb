@@ -213,7 +213,16 @@ Public Class NavigationManager
                                        End SyncLock
                                        ShowPage(Target, False, Nothing, Nothing)
                                    End Sub
-        If Not ShowSaveChangesWarning(DoNavigate) Then DoNavigate()
+        ' The page being left knows a back navigation is under way while the save question runs.
+        Dim Leaving As ViewModelBase = If(CurrentPage Is Nothing, Nothing, CurrentPage.ViewModel)
+        If Leaving IsNot Nothing Then Leaving.IsNavigateBackInProgress = True
+        Dim Held As Boolean
+        Try
+            Held = ShowSaveChangesWarning(DoNavigate)
+        Finally
+            If Leaving IsNot Nothing Then Leaving.IsNavigateBackInProgress = False
+        End Try
+        If Not Held Then DoNavigate()
     End Sub
 
     Public Sub NavigateForward()

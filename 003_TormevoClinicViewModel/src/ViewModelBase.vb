@@ -1225,4 +1225,11 @@ Public Class ViewModelBase
         Return Nothing
     End Function
 #End Region
+
+    ''' <summary>
+    ''' True while the navigation manager is navigating back from this page and asks whether to
+    ''' save it; a page may report itself dirty meanwhile so the question is asked.
+    ''' </summary>
+    Public Property IsNavigateBackInProgress As Boolean
+
 End Class

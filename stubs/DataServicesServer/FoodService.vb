@@ -569,4 +569,25 @@ Public Class FoodService
         Return Table(Of EBTVoid).Find(ID)
     End Function
 
+    ''' <summary>
+    ''' Replaces the stored instrument's details when they are still the ones the caller read
+    ''' (same subcategories and quantities); otherwise nothing changes and a concurrent operation
+    ''' is reported.
+    ''' </summary>
+    Public Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of FoodInstrumentDetail), NewDetails As List(Of FoodInstrumentDetail)) As FoodIssuanceReturnObject Implements IFoodDataService.ReplaceFoodInstrumentDetails
+        Dim instrument = Table(Of FoodInstrument).Find(FoodInstrumentID)
+        If instrument Is Nothing Then Return New FoodIssuanceReturnObject With {.ConcurrentOperationDetected = True}
+        Dim key = Function(d As FoodInstrumentDetail) d.FoodSubcategoryID & ":" & d.Quantity
+        Dim stored = If(instrument.FoodInstrumentDetails, New List(Of FoodInstrumentDetail)).Select(key).OrderBy(Function(k) k).ToList()
+        Dim read = If(OriginalDetails, New List(Of FoodInstrumentDetail)).Select(key).OrderBy(Function(k) k).ToList()
+        If Not stored.SequenceEqual(read) Then Return New FoodIssuanceReturnObject With {.ConcurrentOperationDetected = True}
+        Dim details = If(NewDetails, New List(Of FoodInstrumentDetail))
+        For Each d In details
+            d.FoodInstrumentID = FoodInstrumentID
+        Next
+        instrument.FoodInstrumentDetails = details
+        Table(Of FoodInstrument).Save(instrument)
+        Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
+    End Function
+
 End Class

@@ -453,6 +453,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 
+        ''' <summary>Puts the new details on the food instrument in place of the ones read with it; reports a concurrent change when the stored details differ from those.</summary>
+        <OperationContract()>
+        Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of FoodInstrumentDetail), NewDetails As List(Of FoodInstrumentDetail)) As FoodIssuanceReturnObject
+
     End Interface
 
 End Namespace

@@ -29,7 +29,6 @@ Namespace Tormevo.Model
         Public Property ParticipationMonthID As Integer
         Public Property PeerGroupID As Integer?
         Public Property PresentmentAmount As Decimal
-        Public Property ReplaceFoodInstrumentDetails As List(Of FoodInstrumentDetail)
         Public Property SerialNumber As Integer
         Public Property SignatureID As Integer?
         Public Property VendorID As Integer?
@@ -83,6 +82,14 @@ Namespace Tormevo.Model
             If SerialNumber.HasValue Then Me.SerialNumber = CInt(SerialNumber.Value)
             ID = DataServicesFactory.GetFoodDataService().SaveFoodInstrument(ServerID, Me)
         End Sub
+
+        ''' <summary>
+        ''' Puts NewDetails on the food instrument in place of OriginalDetails (the details read with
+        ''' it); the result reports a concurrent operation when the stored details changed meanwhile.
+        ''' </summary>
+        Public Shared Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of FoodInstrumentDetail), NewDetails As List(Of FoodInstrumentDetail)) As FoodIssuanceReturnObject
+            Return DataServicesFactory.GetFoodDataService().ReplaceFoodInstrumentDetails(FoodInstrumentID, OriginalDetails, NewDetails)
+        End Function
 
     End Class
 

@@ -510,6 +510,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTVoidbyId(ID)
         End Function
 
+        Public Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of Model.FoodInstrumentDetail), NewDetails As List(Of Model.FoodInstrumentDetail)) As Model.FoodIssuanceReturnObject Implements Model.IFoodDataService.ReplaceFoodInstrumentDetails
+            Return Service.ReplaceFoodInstrumentDetails(FoodInstrumentID, OriginalDetails, NewDetails)
+        End Function
+
     End Class
 
 End Namespace
