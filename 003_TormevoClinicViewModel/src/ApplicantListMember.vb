@@ -8,7 +8,7 @@ Public Class FamilyAppointmentDetail
 
 #Region "Member Variables"
     Private m_Family As Family
-    Private m_Appointment As Appointment
+    Private m_Appointment As Model.Appointment
     Private m_Individual As Individual
     Private m_ParticipantAge As String
     Private m_IndividualDetails As IndividualHeaderDetails
@@ -35,19 +35,44 @@ Public Class FamilyAppointmentDetail
     ''' Event raised when Reschedule button is clicked
     ''' </summary>
     ''' <param name="Appointment">The appointment that Reschedule was clicked on</param>
-    Public Event ReScheduleAppointmentClicked(ByVal Appointment As Appointment)
+    Public Event ReScheduleAppointmentClicked(ByVal Appointment As Model.Appointment)
 
     ''' <summary>
     ''' Event raised when Cancel button is clicked
     ''' </summary>
     ''' <param name="Appointment">The appointment that Cancel was clicked on</param>
-    Public Event CancelAppointmentClicked(ByVal Appointment As Appointment)
+    Public Event CancelAppointmentClicked(ByVal Appointment As Model.Appointment)
 
-    Public Event TelehealthGoogleMeetAppointmentClicked(ByVal Appointment As Appointment)
+    Public Event TelehealthGoogleMeetAppointmentClicked(ByVal Appointment As Model.Appointment)
+#End Region
+
+#Region "Constructors"
+    ''' <summary>
+    ''' One appointment of a family member. The member's status, certification period and next
+    ''' food issuance come from the member's entry in HeaderDetails, when there is one.
+    ''' </summary>
+    Public Sub New(ByVal Appointment As Model.Appointment, ByVal Individual As Individual, ByVal Family As Family, ByVal HeaderDetails As List(Of IndividualHeaderDetails))
+        MyBase.New(Individual)
+        m_Appointment = Appointment
+        m_Individual = Individual
+        m_Family = Family
+        If HeaderDetails IsNot Nothing Then
+            m_IndividualDetails = HeaderDetails.FirstOrDefault(Function(_H) _H.IndividualID = Individual.ID)
+        End If
+        If m_IndividualDetails IsNot Nothing Then
+            m_Status = m_IndividualDetails.Status.ToString()
+            If m_IndividualDetails.IsCertified Then
+                m_CertificaitonPeriod = m_IndividualDetails.CertificationStartDate.ToShortDateString() & " - " & m_IndividualDetails.CertificationEndDate.ToShortDateString()
+            End If
+            If m_IndividualDetails.NextFoodIssuanceDate.HasValue Then
+                m_NextFoodIssuanceDate = m_IndividualDetails.NextFoodIssuanceDate.Value.ToShortDateString()
+            End If
+        End If
+    End Sub
 #End Region
 
 #Region "Public Properties"
-    Public ReadOnly Property Appointment As Appointment
+    Public ReadOnly Property Appointment As Model.Appointment
         Get
             Return m_Appointment
         End Get
@@ -289,7 +314,7 @@ Public Class AppointmentHistoryItem
 
 #Region "Member Variables"
     Private m_Family As Family
-    Private m_Appointment As Appointment
+    Private m_Appointment As Model.Appointment
     Private m_Individual As Individual
     Private m_ThreadedCommentsVM As ThreadedComments
     Private m_WICStaffName As String
@@ -303,7 +328,7 @@ Public Class AppointmentHistoryItem
     ''' Every display string is computed once here. Later changes to the appointment are not
     ''' shown until a new item is created.
     ''' </summary>
-    Public Sub New(ByVal Appointment As Appointment, ByVal Family As Family)
+    Public Sub New(ByVal Appointment As Model.Appointment, ByVal Family As Family)
         m_Appointment = Appointment
         m_Family = Family
 
@@ -341,7 +366,7 @@ Public Class AppointmentHistoryItem
 #End Region
 
 #Region "Public Properties"
-    Public ReadOnly Property Appointment As Appointment
+    Public ReadOnly Property Appointment As Model.Appointment
         Get
             Return m_Appointment
         End Get

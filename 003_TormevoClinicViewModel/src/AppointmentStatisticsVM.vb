@@ -21,7 +21,7 @@ Public Class AppointmentStatisticsVM
     Private m_SelectedAppointment As AppointmentVM
 
 
-    Private m_AppointmentTypes As List(Of AppointmentType)
+    Private m_AppointmentTypes As List(Of Model.AppointmentType)
 
 
     ''' <summary>

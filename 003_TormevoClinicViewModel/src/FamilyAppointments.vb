@@ -366,7 +366,7 @@ Public Class FamilyAppointments
         Return result
 
     End Function
-    Private Sub OnReScheduleAppointment(ByVal AppointmentToBeRescheduled As Appointment)
+    Private Sub OnReScheduleAppointment(ByVal AppointmentToBeRescheduled As Model.Appointment)
         ''Bug 7747 - Rescheduling Appointments
         Dim sameSlotAppointments = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, AppointmentToBeRescheduled.ScheduledDate) = 0 AndAlso _A.Appointment.ClinicID = AppointmentToBeRescheduled.ClinicID).Select(Function(_A) _A.Appointment).ToList()
 
@@ -382,7 +382,7 @@ Public Class FamilyAppointments
 
     End Sub
 
-    Private Sub OnTelehealthGoogleMeetAppointment(SelectedAppointment As Appointment)
+    Private Sub OnTelehealthGoogleMeetAppointment(SelectedAppointment As Model.Appointment)
 
         ' Only appointments whose AppointmentMadeType name contains "Video" get the popup, and
         ' this check is case-sensitive. AppointmentMadeType must not be Nothing.
@@ -425,7 +425,7 @@ Public Class FamilyAppointments
 
     End Sub
 
-    Private Sub OnCancelAppointment(ByVal SelectedAppointment As Appointment)
+    Private Sub OnCancelAppointment(ByVal SelectedAppointment As Model.Appointment)
         Me.m_AppointmentToBeCancelled = SelectedAppointment
 
         ' Offered for cancellation are all listed appointments at or after the selected one,
@@ -574,8 +574,8 @@ Public Class FamilyAppointments
     Private m_NutritionEducationClassesHistory As List(Of NutritionEducationClassDetail)
     Private m_AlternateAppointmentMessage As String
     Private m_AlternateNutritionEducationMessage As String
-    Private m_AppointmentToBeCancelled As Appointment
-    Private m_Appointment As Appointment
+    Private m_AppointmentToBeCancelled As Model.Appointment
+    Private m_Appointment As Model.Appointment
 #End Region
 
 End Class

@@ -59,12 +59,12 @@ Public Class TelehealthPortalVideoLinkPopup : Inherits ViewModelBase
         End Set
     End Property
 
-    Private m_SelectedAppointment As Appointment
-    Public Property SelectedAppointment() As Appointment
+    Private m_SelectedAppointment As Model.Appointment
+    Public Property SelectedAppointment() As Model.Appointment
         Get
             Return m_SelectedAppointment
         End Get
-        Set(ByVal value As Appointment)
+        Set(ByVal value As Model.Appointment)
             m_SelectedAppointment = value
             RaisePropertyChanged("SelectedAppointment")
         End Set
@@ -81,7 +81,7 @@ Public Class TelehealthPortalVideoLinkPopup : Inherits ViewModelBase
         End Set
     End Property
 
-    Public Sub New(_Appointment As Appointment)
+    Public Sub New(_Appointment As Model.Appointment)
         Me.SelectedAppointment = _Appointment
         ' Loads the link already stored for the appointment, so _Appointment must not be
         ' Nothing.

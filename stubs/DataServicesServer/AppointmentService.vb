@@ -362,4 +362,94 @@ Public Class AppointmentService
         Return Table(Of NutritionEducationClassTemplate).Where(Function(t) t.ClinicID = ClinicID)
     End Function
 
+    ''' <summary>
+    ''' The clinic's stored appointments (not cancelled), staff events and nutrition education
+    ''' classes between the dates, as calendar entries of the kinds asked by bit, of one staff
+    ''' member when given.
+    ''' </summary>
+    Public Function GetAppointmentsForExport(ExportType As Integer, ClinicID As Integer, WicStaffID As Integer?, StartDate As Date, EndDate As Date) As List(Of AppointmentICSExport) Implements IAppointmentDataService.GetAppointmentsForExport
+        Dim clinic = Table(Of Clinic).Find(ClinicID)
+        Dim location As String = If(clinic Is Nothing, Nothing, clinic.ClinicName)
+        Dim staffName = Function(ID As Integer?) As String
+                            If Not ID.HasValue Then Return Nothing
+                            Dim staff = Table(Of WICStaff).Find(ID.Value)
+                            Return If(staff Is Nothing, Nothing, staff.Name)
+                        End Function
+        Dim inRange = Function(Day As Date) Day.Date >= StartDate.Date AndAlso Day.Date <= EndDate.Date
+        Dim entries As New List(Of AppointmentICSExport)
+
+        If (ExportType And 1) <> 0 Then
+            For Each a In Table(Of Appointment).Where(Function(x) x.ClinicID = ClinicID AndAlso Not x.IsCancelled AndAlso inRange(x.ScheduledDate) AndAlso
+                                                           (Not WicStaffID.HasValue OrElse x.WICStaffID.GetValueOrDefault = WicStaffID.Value))
+                Dim person = If(a.Individual, Table(Of Individual).Find(a.IndividualID))
+                Dim type = If(a.AppointmentType, Table(Of AppointmentType).Find(a.AppointmentTypeID))
+                entries.Add(New AppointmentICSExport With {.ID = a.ID, .ExportTypeID = 1, .ScheduledDate = a.ScheduledDate,
+                            .ScheduledStartTime = a.ScheduledStartTime, .ScheduledEndTime = a.ScheduledEndTime,
+                            .Title = If(type Is Nothing, Nothing, type.Name), .Location = location, .OrganizerName = staffName(a.WICStaffID),
+                            .AttendeeNames = If(person Is Nothing, New List(Of String), New List(Of String) From {person.FullName})})
+            Next
+        End If
+
+        If (ExportType And 2) <> 0 Then
+            For Each e In Table(Of StaffEvent).Where(Function(x) x.ClinicID = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
+                                                          (Not WicStaffID.HasValue OrElse (x.StaffEventStaffs IsNot Nothing AndAlso x.StaffEventStaffs.Any(Function(s) s.WICStaffID = WicStaffID.Value))))
+                entries.Add(New AppointmentICSExport With {.ID = e.ID, .ExportTypeID = 2, .ScheduledDate = e.ScheduledDate,
+                            .ScheduledStartTime = e.ScheduledStartTime, .ScheduledEndTime = e.ScheduledEndTime,
+                            .Title = e.Title, .Location = If(e.LocationText, location),
+                            .AttendeeNames = If(e.StaffEventStaffs, New List(Of StaffEventStaff)).Select(Function(s) staffName(s.WICStaffID)).Where(Function(n) n IsNot Nothing).ToList()})
+            Next
+        End If
+
+        If (ExportType And 4) <> 0 Then
+            For Each c In Table(Of NutritionEducationClass).Where(Function(x) x.ClinicID = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
+                                                                       (Not WicStaffID.HasValue OrElse x.WICStaffID.GetValueOrDefault = WicStaffID.Value))
+                entries.Add(New AppointmentICSExport With {.ID = c.ID, .ExportTypeID = 4, .ScheduledDate = c.ScheduledDate,
+                            .ScheduledStartTime = c.ScheduledStartTime, .ScheduledEndTime = c.ScheduledEndTime,
+                            .Title = If(c.NutritionEducationTopic Is Nothing, Nothing, c.NutritionEducationTopic.Subject), .Location = location,
+                            .OrganizerName = staffName(c.WICStaffID), .AttendeeNames = New List(Of String)})
+            Next
+        End If
+
+        Return entries.OrderBy(Function(x) x.ScheduledDate).ThenBy(Function(x) x.ScheduledStartTime).ToList()
+    End Function
+
+    Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming) Implements IAppointmentDataService.GetWorkflowTimingsByAppointmentID
+        Return Table(Of WorkflowTiming).Where(Function(w) w.AppointmentID = AppointmentID).OrderBy(Function(w) w.NavPageStartDateTime).ToList()
+    End Function
+
+    Public Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType) Implements IAppointmentDataService.GetAllClinicsAppointmentTypes
+        Return Table(Of AppointmentType).All()
+    End Function
+
+    ''' <summary>
+    ''' The stored appointments of the clinic (or of the local agency's clinics) on the date or in
+    ''' the range that have workflow timings: check-in is the first start, check-out the last end,
+    ''' service the seconds inside the functions and wait the rest.
+    ''' </summary>
+    Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport) Implements IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
+        Dim first As Date = If(SelectedDate, If(StartDate, Date.MinValue)).Date
+        Dim last As Date = If(SelectedDate, If(EndDate, Date.MaxValue.Date)).Date
+        Dim clinicIDs As List(Of Integer)
+        If ClinicID.HasValue Then
+            clinicIDs = New List(Of Integer) From {ClinicID.Value}
+        Else
+            clinicIDs = Table(Of Clinic).Where(Function(c) Not LocalAgencyID.HasValue OrElse c.LocalAgencyID = LocalAgencyID.Value).Select(Function(c) c.ID).ToList()
+        End If
+        Dim rows As New List(Of WorkFlowReport)
+        For Each a In Table(Of Appointment).Where(Function(x) clinicIDs.Contains(x.ClinicID) AndAlso x.ScheduledDate.Date >= first AndAlso x.ScheduledDate.Date <= last)
+            Dim timings = GetWorkflowTimingsByAppointmentID(a.ID)
+            If timings.Count = 0 Then Continue For
+            Dim checkIn = timings.Min(Function(w) w.NavPageStartDateTime)
+            Dim checkOut = timings.Max(Function(w) w.NavPageEndDateTime)
+            Dim service = CLng(timings.Sum(Function(w) (w.NavPageEndDateTime - w.NavPageStartDateTime).TotalSeconds))
+            Dim person = If(a.Individual, Table(Of Individual).Find(a.IndividualID))
+            rows.Add(New WorkFlowReport With {.AppointmentID = a.ID, .AppointmentTypeID = a.AppointmentTypeID,
+                     .IndividualName = If(person Is Nothing, Nothing, person.FullName),
+                     .FamilyName = If(person Is Nothing, Nothing, person.LastName),
+                     .StartTime = checkIn, .CheckInDateTime = checkIn, .CheckOutDateTime = checkOut,
+                     .TotalServiceTime = service, .TotalWaitTime = Math.Max(0L, CLng((checkOut - checkIn).TotalSeconds) - service)})
+        Next
+        Return rows
+    End Function
+
 End Class

@@ -618,4 +618,16 @@ Public Class CommonService
         Return Table(Of ScannedDocument).Save(Document)
     End Function
 
+    Public Function GetCommunicationTemplateFields() As List(Of CommunicationTemplateFields) Implements ICommonDataService.GetCommunicationTemplateFields
+        Return Table(Of CommunicationTemplateFields).All()
+    End Function
+
+    Public Function GetCommunicationTemplateFieldHeaders() As List(Of CommunicationTemplateFieldHeader) Implements ICommonDataService.GetCommunicationTemplateFieldHeaders
+        Return Table(Of CommunicationTemplateFieldHeader).All()
+    End Function
+
+    Public Function GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID As Integer) As List(Of CommunicationFunctionalAreaToCommunicationTemplateFields) Implements ICommonDataService.GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID
+        Return Table(Of CommunicationFunctionalAreaToCommunicationTemplateFields).Where(Function(l) l.CommunicationFunctionalAreaID = FunctionalAreaID)
+    End Function
+
 End Class

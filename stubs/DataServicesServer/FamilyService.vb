@@ -347,4 +347,30 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    ''' <summary>
+    ''' Stored classes from today on with an attendee of the family.
+    ''' </summary>
+    Public Function GetScheduledNutritionEducationClassesForFamily(FamilyID As Integer) As List(Of NutritionEducationClass) Implements IFamilyDataService.GetScheduledNutritionEducationClassesForFamily
+        Return Table(Of NutritionEducationClass).Where(Function(c) c.ScheduledDate.Date >= Date.Today AndAlso c.NutritionEducationClassAttendees IsNot Nothing AndAlso
+                                                            c.NutritionEducationClassAttendees.Any(Function(a) a.FamilyID = FamilyID))
+    End Function
+
+    ''' <summary>
+    ''' For each member of the family with stored appointments but none scheduled on or after
+    ''' FromDate: the type of their last kept appointment, possible from that appointment's date
+    ''' plus the configuration's start offset to its date plus the end offset.
+    ''' </summary>
+    Public Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer)) Implements IFamilyDataService.GetNextPossibleAppointmentsForFamily
+        Dim configuration = If(Table(Of SystemConfiguration).All().FirstOrDefault(), New SystemConfiguration())
+        Dim result As New List(Of Tuple(Of Integer, Date, Date, Integer))
+        Dim appointments = Table(Of Appointment).Where(Function(a) a.FamilyID = FamilyID AndAlso Not a.IsCancelled)
+        For Each member In appointments.GroupBy(Function(a) a.IndividualID).OrderBy(Function(g) g.Key)
+            If member.Any(Function(a) a.ScheduledDate.Date >= FromDate.Date) Then Continue For
+            Dim last = member.OrderBy(Function(a) a.ScheduledDate).Last()
+            result.Add(Tuple.Create(member.Key, last.ScheduledDate.Date.AddDays(configuration.NextPossibleAppointmentStartDateOffset),
+                                    last.ScheduledDate.Date.AddDays(configuration.NextPossibleAppointmentEndDateOffset), last.AppointmentTypeID))
+        Next
+        Return result
+    End Function
+
 End Class

@@ -398,6 +398,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer
 
+        ''' <summary>Every communication template field.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplateFields() As List(Of CommunicationTemplateFields)
+
+        ''' <summary>Every communication template field header.</summary>
+        <OperationContract()>
+        Function GetCommunicationTemplateFieldHeaders() As List(Of CommunicationTemplateFieldHeader)
+
+        ''' <summary>The template field links of a communication functional area.</summary>
+        <OperationContract()>
+        Function GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID As Integer) As List(Of CommunicationFunctionalAreaToCommunicationTemplateFields)
+
     End Interface
 
 End Namespace

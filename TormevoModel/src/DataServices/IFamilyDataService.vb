@@ -252,6 +252,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>The nutrition education classes from today on attended by members of the family.</summary>
+        <OperationContract()>
+        Function GetScheduledNutritionEducationClassesForFamily(FamilyID As Integer) As List(Of NutritionEducationClass)
+
+        ''' <summary>The next possible appointment of each member of the family: (individual ID, first date, last date, appointment type ID).</summary>
+        <OperationContract()>
+        Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer))
+
     End Interface
 
 End Namespace

@@ -52,6 +52,16 @@ Namespace Tormevo.Model
             DataServicesFactory.GetAppointmentDataService().SaveAppointments(Appointments)
         End Sub
 
+        ''' <summary>Only an appointment not cancelled and not yet past can be rescheduled.</summary>
+        Public Function CanRescheduleAppointment(Param As Object) As Boolean
+            Return Not IsCancelled AndAlso ScheduledDate.Date >= TormevoDate.Today.Date
+        End Function
+
+        ''' <summary>Only an appointment not cancelled and not yet past can be cancelled.</summary>
+        Public Function CanCancelAppointment(Param As Object) As Boolean
+            Return CanRescheduleAppointment(Param)
+        End Function
+
     End Class
 
 End Namespace

@@ -47,6 +47,11 @@ Namespace Tormevo.Model
             Template.ID = Service.AddOrUpdateCommunicationTemplate(Template, Content)
             Return Template.ID
         End Function
+        ''' <summary>Every heading the template fields are grouped under.</summary>
+        Public Shared Function GetCommunicationTemplateFieldHeaders() As List(Of CommunicationTemplateFieldHeader)
+            Return DataServicesFactory.GetCommonDataService().GetCommunicationTemplateFieldHeaders()
+        End Function
+
     End Class
 
 End Namespace

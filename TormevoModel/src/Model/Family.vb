@@ -155,6 +155,25 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+        ''' <summary>
+        ''' The nutrition education classes scheduled from today on that members of the family
+        ''' attend.
+        ''' </summary>
+        Public Function GetScheduledNutritionEducationClassForIndividuals() As List(Of NutritionEducationClass)
+            Return DataServicesFactory.GetFamilyDataservice().GetScheduledNutritionEducationClassesForFamily(ID)
+        End Function
+
+        ''' <summary>
+        ''' The next appointment each living member may be given, as (individual ID, first possible
+        ''' date, last possible date, appointment type ID): a member without a scheduled appointment
+        ''' gets one of the type of their last kept appointment, within the system configuration's
+        ''' next possible appointment offsets (days) from that appointment. FromDate (today when
+        ''' Nothing) is the day scheduled appointments are counted from.
+        ''' </summary>
+        Public Function GetNextPossibleAppointmentsForIndividuals(FromDate As Date?) As List(Of Tuple(Of Integer, Date, Date, Integer))
+            Return DataServicesFactory.GetFamilyDataservice().GetNextPossibleAppointmentsForFamily(ID, If(FromDate, Date.Today))
+        End Function
+
     End Class
 
 End Namespace

@@ -31,7 +31,7 @@ Namespace Tormevo.Model
         Public Property Suffix As String
         Public Property Ethnicity As Lookup.Ethnicity
         Public Property PhysicalPresencelkExceptionReasonID As Integer?
-        Public Property IsIndividualNeedsNutritionEducationIndividualAppointment As Appointment
+        Public Property IsIndividualNeedsNutritionEducationIndividualAppointment As Boolean
         Public Property FosterCareEntryDate As Date
         Public Property ProofOfFosterCare As Lookup.ProofOfFosterCare
         Public Property ActiveCertificationDetails As String

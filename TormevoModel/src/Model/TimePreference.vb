@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class TimePreference
         Inherits ModelBase
 
-        Public Property TimeValue As String
+        Public Property TimeValue As TimeSlot
         Public Property Clinic As Clinic
         Public Property WicId As String
     End Class

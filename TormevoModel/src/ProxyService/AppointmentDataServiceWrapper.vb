@@ -282,6 +282,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetNutritionEducationClassTemplatesByClinicID(ClinicID)
         End Function
 
+        Public Function GetAppointmentsForExport(ExportType As Integer, ClinicID As Integer, WicStaffID As Integer?, StartDate As Date, EndDate As Date) As List(Of Model.AppointmentICSExport) Implements Model.IAppointmentDataService.GetAppointmentsForExport
+            Return Service.GetAppointmentsForExport(ExportType, ClinicID, WicStaffID, StartDate, EndDate)
+        End Function
+
+        Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of Model.WorkflowTiming) Implements Model.IAppointmentDataService.GetWorkflowTimingsByAppointmentID
+            Return Service.GetWorkflowTimingsByAppointmentID(AppointmentID)
+        End Function
+
+        Public Function GetAllClinicsAppointmentTypes() As List(Of Model.AppointmentType) Implements Model.IAppointmentDataService.GetAllClinicsAppointmentTypes
+            Return Service.GetAllClinicsAppointmentTypes()
+        End Function
+
+        Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.WorkFlowReport) Implements Model.IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
+            Return Service.GetWorkFlowReportsByClinicAgencyDate(SelectedDate, StartDate, EndDate, LocalAgencyID, ClinicID)
+        End Function
+
     End Class
 
 End Namespace

@@ -436,6 +436,18 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function GetCommunicationTemplateFields() As List(Of Model.CommunicationTemplateFields) Implements Model.ICommonDataService.GetCommunicationTemplateFields
+            Return Service.GetCommunicationTemplateFields()
+        End Function
+
+        Public Function GetCommunicationTemplateFieldHeaders() As List(Of Model.CommunicationTemplateFieldHeader) Implements Model.ICommonDataService.GetCommunicationTemplateFieldHeaders
+            Return Service.GetCommunicationTemplateFieldHeaders()
+        End Function
+
+        Public Function GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID As Integer) As List(Of Model.CommunicationFunctionalAreaToCommunicationTemplateFields) Implements Model.ICommonDataService.GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID
+            Return Service.GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID)
+        End Function
+
     End Class
 
 End Namespace

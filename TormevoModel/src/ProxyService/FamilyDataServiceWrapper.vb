@@ -295,6 +295,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function GetScheduledNutritionEducationClassesForFamily(FamilyID As Integer) As List(Of Model.NutritionEducationClass) Implements Model.IFamilyDataService.GetScheduledNutritionEducationClassesForFamily
+            Return Service.GetScheduledNutritionEducationClassesForFamily(FamilyID)
+        End Function
+
+        Public Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer)) Implements Model.IFamilyDataService.GetNextPossibleAppointmentsForFamily
+            Return Service.GetNextPossibleAppointmentsForFamily(FamilyID, FromDate)
+        End Function
+
     End Class
 
 End Namespace
