@@ -641,4 +641,10 @@ Public Class VendorService
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
     End Function
 
+    Public Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer Implements IVendorDataService.AddOrUpdateVendorCommunicationTemplate
+        If Template.ID = 0 Then Template.CreatedDate = Date.Now
+        Template.LastModifiedDate = Date.Now
+        Return Table(Of VendorCommunicationTemplate).Save(Template)
+    End Function
+
 End Class

@@ -409,6 +409,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>Saves a vendor communication template and returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer
+
     End Interface
 
 End Namespace

@@ -15,5 +15,17 @@ Namespace Tormevo.Model
         Public Shared Function GetCommunicationTemplateByName(Name As String) As VendorCommunicationTemplate
             Return DataServicesFactory.GetVendorDataservice().GetVendorCommunicationTemplates().FirstOrDefault(Function(t) t.Name = Name)
         End Function
+
+        ''' <summary>
+        ''' Saves the template (new when its ID is 0) and returns its ID; the service stamps it as
+        ''' last modified now.
+        ''' </summary>
+        Public Shared Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer
+            If Template.ID = 0 Then Template.CreatedByAppUserID = AppUser.LoggedInUserID
+            Template.LastModifiedByAppUserID = AppUser.LoggedInUserID
+            Template.ID = DataServicesFactory.GetVendorDataservice().AddOrUpdateVendorCommunicationTemplate(Template)
+            Return Template.ID
+        End Function
+
     End Class
 End Namespace

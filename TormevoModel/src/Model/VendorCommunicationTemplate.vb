@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property Location As String
         Public Property Name As String
-        Public Property PrintOnly As String
+        Public Property PrintOnly As Boolean?
         Public Property ctVendorCommunicationTemplateTypeID As Integer
         Public Property Description As String
         Public Property IsActive As Boolean

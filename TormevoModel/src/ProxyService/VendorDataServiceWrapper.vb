@@ -478,6 +478,10 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function AddOrUpdateVendorCommunicationTemplate(Template As Model.VendorCommunicationTemplate) As Integer Implements Model.IVendorDataService.AddOrUpdateVendorCommunicationTemplate
+            Return Service.AddOrUpdateVendorCommunicationTemplate(Template)
+        End Function
+
     End Class
 
 End Namespace
