@@ -373,4 +373,65 @@ Public Class FamilyService
         Return result
     End Function
 
+    ''' <summary>
+    ''' Applicants still on the call list (not removed) in the criteria's clinic, local agency or
+    ''' state agency; then, criterion by criterion, those whose certification has the WIC
+    ''' category or priority level, who are high risk (certification or individual), or whose
+    ''' age is not over the years/months/days.
+    ''' </summary>
+    Public Function GetWaitListParticipationCounts(Criteria As WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer) Implements IFamilyDataService.GetWaitListParticipationCounts
+        Dim inLocation = Function(entry As CallList) As Boolean
+                             If Criteria.ClinicID.HasValue Then Return entry.ClinicID = Criteria.ClinicID.Value
+                             Dim clinic = Table(Of Clinic).Find(entry.ClinicID)
+                             If Criteria.LocalAgencyID.HasValue Then Return clinic IsNot Nothing AndAlso clinic.LocalAgencyID = Criteria.LocalAgencyID.Value
+                             If Criteria.StateAgencyID.HasValue Then
+                                 Dim agency = If(clinic Is Nothing, Nothing, Table(Of LocalAgency).Find(clinic.LocalAgencyID))
+                                 Return agency IsNot Nothing AndAlso agency.StateAgencyID = Criteria.StateAgencyID.Value
+                             End If
+                             Return True
+                         End Function
+        Dim entries = Table(Of CallList).Where(Function(c) Not c.lkWaitListRemovalReasonID.HasValue AndAlso inLocation(c))
+        Dim counts As New List(Of Integer) From {entries.Count}
+        For Each name In If(CriterionNames, New List(Of String))
+            Select Case name
+                Case "WICCategory"
+                    If Criteria.WICCategoryID.HasValue Then
+                        entries = entries.Where(Function(c)
+                                                    Dim cert = Table(Of Certification).Find(c.CertificationID)
+                                                    Dim category = If(cert IsNot Nothing, cert.ctWICCategoryID, If(c.WicCategory Is Nothing, 0, c.WicCategory.ID))
+                                                    Return category = Criteria.WICCategoryID.Value
+                                                End Function).ToList()
+                    End If
+                Case "PriorityLevel"
+                    If Criteria.PriorityLevelID.HasValue Then
+                        entries = entries.Where(Function(c)
+                                                    Dim cert = Table(Of Certification).Find(c.CertificationID)
+                                                    Return cert IsNot Nothing AndAlso cert.ctPriorityLevelID = Criteria.PriorityLevelID.Value
+                                                End Function).ToList()
+                    End If
+                Case "HighRisk"
+                    If Criteria.HighRisk.GetValueOrDefault() Then
+                        entries = entries.Where(Function(c)
+                                                    Dim cert = Table(Of Certification).Find(c.CertificationID)
+                                                    Dim person = Table(Of Individual).Find(c.IndividualID)
+                                                    Return (cert IsNot Nothing AndAlso cert.IsHighRisk) OrElse (person IsNot Nothing AndAlso person.IsHighRisk)
+                                                End Function).ToList()
+                    End If
+                Case "RiskScore"
+                    If Criteria.RiskScore.GetValueOrDefault() > 0 Then Throw Lacks("risk score of an applicant (Certification or Individual)")
+                Case "Age"
+                    If Criteria.AgeInYear.HasValue OrElse Criteria.AgeInMonth.HasValue OrElse Criteria.AgeInDay.HasValue Then
+                        entries = entries.Where(Function(c)
+                                                    Dim person = Table(Of Individual).Find(c.IndividualID)
+                                                    If person Is Nothing Then Return False
+                                                    Dim oldest = person.DateOfBirth.Date.AddYears(Criteria.AgeInYear.GetValueOrDefault()).AddMonths(Criteria.AgeInMonth.GetValueOrDefault()).AddDays(Criteria.AgeInDay.GetValueOrDefault())
+                                                    Return oldest >= Date.Today
+                                                End Function).ToList()
+                    End If
+            End Select
+            counts.Add(entries.Count)
+        Next
+        Return counts
+    End Function
+
 End Class

@@ -260,6 +260,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer))
 
+        ''' <summary>
+        ''' The number of applicants on the call list of the criteria's location, then of those also
+        ''' meeting each named criterion in turn (WICCategory, PriorityLevel, HighRisk, RiskScore,
+        ''' Age): one count more than names.
+        ''' </summary>
+        <OperationContract()>
+        Function GetWaitListParticipationCounts(Criteria As WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class CallListCriteria
         Inherits ModelBase
 
-        Public Property AgeInDay As Object
+        Public Property AgeInDay As Integer?
         Public Property AgeInMonth As Integer?
         Public Property AgeInYear As Integer?
         Public Property ClinicID As Integer?

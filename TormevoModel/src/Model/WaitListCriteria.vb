@@ -12,13 +12,13 @@ Namespace Tormevo.Model
         Public Property PriorityLevelID As Integer?
         Public Property WICCategoryID As Integer?
         Public Property EffectiveDate As Date
-        Public Property RiskScore As Decimal
+        Public Property RiskScore As Integer?
         Public Property IsActive As Boolean
         Public Property IsNoWaitList As Boolean
-        Public Property HighRisk As String
-        Public Property AgeInYear As Integer
-        Public Property AgeInMonth As Integer
-        Public Property AgeInDay As String
+        Public Property HighRisk As Boolean?
+        Public Property AgeInYear As Integer?
+        Public Property AgeInMonth As Integer?
+        Public Property AgeInDay As Integer?
 
         Public Shared Function GetWaitListCriteriaByID(ID As Integer) As WaitListCriteria
             Return DataServicesFactory.GetFamilyDataservice().GetWaitListCriteria(ID)

@@ -303,6 +303,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetNextPossibleAppointmentsForFamily(FamilyID, FromDate)
         End Function
 
+        Public Function GetWaitListParticipationCounts(Criteria As Model.WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer) Implements Model.IFamilyDataService.GetWaitListParticipationCounts
+            Return Service.GetWaitListParticipationCounts(Criteria, CriterionNames)
+        End Function
+
     End Class
 
 End Namespace
