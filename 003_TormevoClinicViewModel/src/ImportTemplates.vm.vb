@@ -358,4 +358,286 @@ Partial Public Class ImportTemplates
 
 #End Region
 
+#Region "Clinics, Validation and Import"
+
+    ''' <summary>The clinic whose templates are listed for import.</summary>
+    Public Property SelectedSourceClinic As Model.Clinic
+        Get
+            Return m_SelectedSourceClinic
+        End Get
+        Set(value As Model.Clinic)
+            m_SelectedSourceClinic = value
+            OnSelectedClinicsChanged()
+            RaisePropertyChanged("SelectedSourceClinic")
+        End Set
+    End Property
+    Private m_SelectedSourceClinic As Model.Clinic
+
+    ''' <summary>The clinic the templates are imported into.</summary>
+    Public Property SelectedDestinationClinic As Model.Clinic
+        Get
+            Return m_SelectedDestinationClinic
+        End Get
+        Set(value As Model.Clinic)
+            m_SelectedDestinationClinic = value
+            OnSelectedClinicsChanged()
+            RaisePropertyChanged("SelectedDestinationClinic")
+        End Set
+    End Property
+    Private m_SelectedDestinationClinic As Model.Clinic
+
+    ''' <summary>
+    ''' With both clinics chosen and different, the source clinic's templates and appointment
+    ''' types are loaded afresh; the same clinic twice is an error.
+    ''' </summary>
+    Private Sub OnSelectedClinicsChanged()
+        CheckPreSaveValidation()
+        If m_SelectedSourceClinic IsNot Nothing AndAlso m_SelectedDestinationClinic IsNot Nothing AndAlso
+           m_SelectedSourceClinic.ID <> m_SelectedDestinationClinic.ID Then
+            InitializeSourceClinic(m_SelectedSourceClinic.ID)
+        End If
+        UpdateValidationErrorSummary()
+    End Sub
+
+    ''' <summary>
+    ''' Both clinics are required and must differ.
+    ''' </summary>
+    Public Overrides Sub CheckPreSaveValidation()
+        ClearValidationErrors("SelectedSourceClinic")
+        ClearValidationErrors("SelectedDestinationClinic")
+        If m_SelectedSourceClinic Is Nothing Then
+            AddValidationError("SelectedSourceClinic", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.SelectSourceClinic, MessageType.Erratum)
+        End If
+        If m_SelectedDestinationClinic Is Nothing Then
+            AddValidationError("SelectedDestinationClinic", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.SelectDestinationClinic, MessageType.Erratum)
+        ElseIf m_SelectedSourceClinic IsNot Nothing AndAlso m_SelectedSourceClinic.ID = m_SelectedDestinationClinic.ID Then
+            AddValidationError("SelectedDestinationClinic", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.SameAsClinic, MessageType.Erratum)
+        End If
+        RaisePropertyChanged("SelectedSourceClinic", "SelectedDestinationClinic")
+    End Sub
+
+    ''' <summary>
+    ''' Whether the two clinics keep the same kind of appointment templates (both resource based
+    ''' or both number based); the destination's kind decides how the import is set up.
+    ''' </summary>
+    Private Sub SelectedSourceAndDestinationClinicIsSame()
+        Dim sourceIsResourceBased As Boolean = IsResourceBased(m_SelectedSourceClinic)
+        m_IsResourceBasedClinic = IsResourceBased(m_SelectedDestinationClinic)
+        m_BothSelectedClinicsAreSameType = (sourceIsResourceBased = m_IsResourceBasedClinic)
+    End Sub
+
+    Private Shared Function IsResourceBased(Clinic As Model.Clinic) As Boolean
+        Return Clinic IsNot Nothing AndAlso Clinic.Configuration IsNot Nothing AndAlso Clinic.Configuration.UsesResourceBasedTemplates
+    End Function
+
+    ''' <summary>
+    ''' The source clinic's appointment types, each one a check box of its own (none checked).
+    ''' </summary>
+    Private Sub CombineAppointmentTypes()
+        m_SelectedAppointmentTypeList = If(m_AllSourceAppointmentTypeList, New List(Of Model.AppointmentType)).
+            OrderBy(Function(_AT) _AT.DisplayOrder).
+            Select(Function(_AT) New AppointmentTypes(_AT.Name, _AT.ID, False, _AT.IsSystemDefined)).ToList()
+        RaisePropertyChanged("SelectedAppointmentTypeList")
+    End Sub
+
+    ''' <summary>The source clinic's appointment types to tick for import.</summary>
+    Public ReadOnly Property SelectedAppointmentTypeList As List(Of AppointmentTypes)
+        Get
+            Return m_SelectedAppointmentTypeList
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' AtleastSelectOneTemplate: a listed template row or an appointment type must be ticked.
+    ''' </summary>
+    Private Overloads Sub Validate(PropertyName As String)
+        Select Case PropertyName
+            Case "AtleastSelectOneTemplate"
+                ClearValidationErrors(PropertyName)
+                Dim anyTemplate As Boolean = m_TemplatesVM IsNot Nothing AndAlso m_TemplatesVM.Any(Function(_T) _T.Selected)
+                Dim anyAppointmentType As Boolean = m_SelectedAppointmentTypeList IsNot Nothing AndAlso m_SelectedAppointmentTypeList.Any(Function(_AT) _AT.Checked)
+                If Not anyTemplate AndAlso Not anyAppointmentType Then
+                    AddValidationError(PropertyName, StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.AtleastSelectOne, MessageType.Erratum)
+                End If
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' A kind of template must be checked, or an appointment type ticked.
+    ''' </summary>
+    Private Sub ValidateIfAnyTemplateExist()
+        ClearValidationErrors("TemplateType")
+        Dim anyKind As Boolean = IsHoursOfOperationChecked OrElse IsAssetChecked OrElse IsClassChecked OrElse IsNumberBasedChecked OrElse IsResourceBasedChecked
+        Dim anyAppointmentType As Boolean = m_SelectedAppointmentTypeList IsNot Nothing AndAlso m_SelectedAppointmentTypeList.Any(Function(_AT) _AT.Checked)
+        If Not anyKind AndAlso Not anyAppointmentType Then
+            AddValidationError("TemplateType", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.TemplateType, MessageType.Erratum)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' No selected template may carry the name of a destination template of the same kind (in
+    ''' any case); the names found are listed with the error.
+    ''' </summary>
+    Private Sub ValidateIfAnyTemplateNamesExist()
+        ClearValidationErrors("TemplateName")
+        If m_SelectedDestinationClinic Is Nothing Then Return
+        Dim destinationID As Integer = m_SelectedDestinationClinic.ID
+        Dim usedNames As New List(Of String)
+        Dim collect = Sub(Selected As Dictionary(Of Integer, String), DestinationTemplates As Func(Of List(Of Model.AppointmentTemplateListItem)))
+                          If Selected Is Nothing OrElse Selected.Count = 0 Then Return
+                          Dim existing = DestinationTemplates()
+                          usedNames.AddRange(Selected.Values.Where(Function(_Name) existing.Any(Function(_T) String.Equals(_T.Name, _Name, StringComparison.OrdinalIgnoreCase))))
+                      End Sub
+        collect(_SourceClinicHoursofOperationTemplatedIDAndName, Function() Tormevo.Model.AppointmentModule.GetAllClinicHoursTemplatesList(destinationID))
+        collect(_SourceClinicAssetTemplatedIDAndName, Function() Tormevo.Model.AppointmentModule.GetAllAssetTemplatesList(destinationID))
+        collect(_SourceClinicNumberbasedTemplatedIDAndName, Function() Tormevo.Model.AppointmentModule.GetAllNumberBasedAppointmentTemplates(destinationID))
+        collect(_SourceClinicResourcebasedTemplatedIDAndName, Function() Tormevo.Model.AppointmentModule.GetAllResourceBasedAppointmentTemplates(destinationID))
+        collect(_SourceClinicClassTemplatedIDAndName, Function() Tormevo.Model.AppointmentModule.GetAllNutritionEducationClassTemplatesList(destinationID))
+        If usedNames.Count > 0 Then
+            AddValidationError("TemplateName", StringTable.Appointment.Templates.ValidationErrorMessages.DuplicateName & " (" & String.Join(", ", usedNames) & ")", MessageType.Erratum)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The system-defined appointment types the templates use must exist (by name) in the
+    ''' destination clinic, as they are matched there rather than mapped.
+    ''' </summary>
+    Private Sub ValidateOnSystemAppointments(SystemDefinedAppointmentTypes As List(Of Model.AppointmentType))
+        ClearValidationErrors("SystemDefinedAppointmentTypes")
+        If SystemDefinedAppointmentTypes Is Nothing OrElse SystemDefinedAppointmentTypes.Count = 0 OrElse m_SelectedDestinationClinic Is Nothing Then Return
+        Dim destinationTypes = Tormevo.Model.AppointmentModule.GetAllAppointmentTypes(m_SelectedDestinationClinic.ID)
+        Dim missing = SystemDefinedAppointmentTypes.Where(Function(_AT) Not destinationTypes.Any(Function(_D) _D.IsSystemDefined AndAlso String.Equals(_D.Name, _AT.Name, StringComparison.OrdinalIgnoreCase))).
+            Select(Function(_AT) _AT.Name).ToList()
+        If missing.Count > 0 Then
+            AddValidationError("SystemDefinedAppointmentTypes", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.MapAllAppointmentTypes & " (" & String.Join(", ", missing) & ")", MessageType.Erratum)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Resource-based destination: the appointment types of the selected resource-based and
+    ''' number-based templates are collected (each resource-based template keeps its own type
+    ''' IDs); system-defined ones are checked, user-defined ones go to the mapping popup, or the
+    ''' import runs at once when there are none.
+    ''' </summary>
+    Private Sub SetUpResourcebasedTemplateData()
+        Dim userDefinedTypes As New List(Of Model.AppointmentType)
+        Dim systemDefinedTypes As New List(Of Model.AppointmentType)
+        Dim templateIDs As New List(Of Integer)(m_SelectedResourceBasedIDs.Keys)
+        templateIDs.AddRange(m_SelectedNumberBasedIDs)
+        For Each _TemplateID In templateIDs
+            Dim template As AppointmentSlotTemplate = Tormevo.Model.AppointmentModule.GetAppointmentSlotTemplate(_TemplateID)
+            For Each _Slot In If(template.TimeSlots, New List(Of Model.AppointmentSlotTemplateTimeSlot))
+                For Each _Link In If(_Slot.AppointmentTypes, New List(Of Model.AppointmentSlotTemplateTimeSlotAppointmentType))
+                    If _Link.AppointmentType Is Nothing Then Continue For
+                    Dim typeID As Integer = _Link.AppointmentTypeID
+                    If m_SelectedResourceBasedIDs.ContainsKey(_TemplateID) AndAlso Not m_SelectedResourceBasedIDs(_TemplateID).Contains(typeID) Then
+                        m_SelectedResourceBasedIDs(_TemplateID).Add(typeID)
+                    End If
+                    Dim target = If(_Link.AppointmentType.IsSystemDefined, systemDefinedTypes, userDefinedTypes)
+                    If Not target.Any(Function(_AT) _AT.ID = typeID) Then target.Add(_Link.AppointmentType)
+                Next
+            Next
+        Next
+
+        ValidateOnSystemAppointments(systemDefinedTypes)
+        If IsValid Then
+            If userDefinedTypes.Count > 0 Then
+                m_MappingAppointmentTypes = New List(Of MappingAppoitmentTypeItems)
+                _UserDefinedAppointmentTypeIDs = userDefinedTypes.Select(Function(_AT) _AT.ID).ToList()
+                For Each _Type In userDefinedTypes
+                    Dim mappingItem As New MappingAppoitmentTypeItems(_Type, SelectedDestinationClinic.ID)
+                    AddHandler mappingItem.UserDefinedAppointmentTypeChanged, AddressOf OnUserDefinedAppointmentTypeChanged
+                    AddHandler mappingItem.UserDefinedAppointmentTypeDeleteChanged, AddressOf OnUserDefinedAppointmentTypeDeleteChanged
+                    m_MappingAppointmentTypes.Add(mappingItem)
+                Next
+                RaisePropertyChanged("MappingAppointmentTypes")
+                ShowPopup = True
+            Else
+                ContinueSave()
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A mapping row got a destination type (or, adding a new one, the source type's name for
+    ''' the type to be created): it replaces the row's earlier mapping.
+    ''' </summary>
+    Private Sub OnUserDefinedAppointmentTypeChanged(SelectedMappingAppointmentType As MappingAppoitmentTypeItems, IsAddingNew As Boolean)
+        Dim sourceTypeID As Integer = SelectedMappingAppointmentType.AppointmentTypeModel.ID
+        m_SelectedMappingAppointmentIDs.RemoveAll(Function(_M) _M.Item1 = sourceTypeID)
+        If IsAddingNew Then
+            m_SelectedMappingAppointmentIDs.Add(Tuple.Create(sourceTypeID, CType(Nothing, Integer?), SelectedMappingAppointmentType.AppointmentTypeModel.Name))
+        ElseIf SelectedMappingAppointmentType.SelectedUserDefinedAppointmentTypeList IsNot Nothing Then
+            Dim destinationType = SelectedMappingAppointmentType.SelectedUserDefinedAppointmentTypeList
+            m_SelectedMappingAppointmentIDs.Add(Tuple.Create(sourceTypeID, New Integer?(destinationType.ID), destinationType.Name))
+        End If
+        ClearValidationErrors("MappingAppointmentTypes")
+        UpdateValidationErrorSummary()
+    End Sub
+
+    ''' <summary>A mapping row was cleared: the source type is unmapped again.</summary>
+    Private Sub OnUserDefinedAppointmentTypeDeleteChanged(SelectedMappingAppointmentType As MappingAppoitmentTypeItems, IsAddingNew As Boolean)
+        Dim sourceTypeID As Integer = SelectedMappingAppointmentType.AppointmentTypeModel.ID
+        m_SelectedMappingAppointmentIDs.RemoveAll(Function(_M) _M.Item1 = sourceTypeID)
+    End Sub
+
+    Private Sub UpdateValidationErrorSummary()
+        IsValidationErrorSummaryVisible = ValidationErrors.Count > 0
+    End Sub
+
+    ''' <summary>
+    ''' The import: every user-defined appointment type of the templates must be mapped; the
+    ''' selected templates of each kind, the mapped types and the ticked user-defined types (to be
+    ''' created in the destination clinic when not mapped) are sent, and the import history is
+    ''' read again. Returns whether the import was made.
+    ''' </summary>
+    Private Function ContinueSave() As Boolean
+        ClearValidationErrors("MappingAppointmentTypes")
+        Dim unmapped = If(_UserDefinedAppointmentTypeIDs, New List(Of Integer)).Where(Function(_ID) Not m_SelectedMappingAppointmentIDs.Any(Function(_M) _M.Item1 = _ID)).ToList()
+        If unmapped.Count > 0 Then
+            AddValidationError("MappingAppointmentTypes", StringTable.Appointment.ExportAndImport.Importing.ValidationErrorMessages.MapAllAppointmentTypes, MessageType.Erratum)
+            UpdateValidationErrorSummary()
+            Return False
+        End If
+
+        Dim import As New AppointmentTemplateImport With {
+            .SourceClinic = SelectedSourceClinic,
+            .DestinationClinic = SelectedDestinationClinic,
+            .AppointmentTemplateImportTemplates = New List(Of AppointmentTemplateImportTemplate),
+            .AppointmentTemplateImportAppointmentTypes = New List(Of AppointmentTemplateImportAppointmentType)}
+        Dim addTemplates = Sub(Selected As Dictionary(Of Integer, String), Kind As Tormevo.Model.AppointmentModule.TemplateType)
+                               For Each _Entry In If(Selected, New Dictionary(Of Integer, String))
+                                   import.AppointmentTemplateImportTemplates.Add(New AppointmentTemplateImportTemplate With {.SourceTemplateID = _Entry.Key, .TemplateName = _Entry.Value, .TemplateTypeID = CInt(Kind)})
+                               Next
+                           End Sub
+        addTemplates(_SourceClinicHoursofOperationTemplatedIDAndName, Tormevo.Model.AppointmentModule.TemplateType.HoursOfOperationTemplate)
+        addTemplates(_SourceClinicAssetTemplatedIDAndName, Tormevo.Model.AppointmentModule.TemplateType.AssetTemplate)
+        addTemplates(_SourceClinicNumberbasedTemplatedIDAndName, Tormevo.Model.AppointmentModule.TemplateType.NumberBasedAppointmentTemplate)
+        addTemplates(_SourceClinicResourcebasedTemplatedIDAndName, Tormevo.Model.AppointmentModule.TemplateType.ResourceBasedAppointmentTemplate)
+        addTemplates(_SourceClinicClassTemplatedIDAndName, Tormevo.Model.AppointmentModule.TemplateType.NonEmployeeTemplate)
+
+        For Each _Mapping In m_SelectedMappingAppointmentIDs
+            import.AppointmentTemplateImportAppointmentTypes.Add(New AppointmentTemplateImportAppointmentType With {.SourceAppointmentTypeID = _Mapping.Item1, .DestinationAppointmentTypeID = _Mapping.Item2, .AppointmentTypeName = _Mapping.Item3})
+        Next
+        For Each _TypeID In If(m_SelectedUserDefinedAppointmentTypeIDs, New List(Of Integer))
+            If import.AppointmentTemplateImportAppointmentTypes.Any(Function(_T) _T.SourceAppointmentTypeID = _TypeID) Then Continue For
+            Dim sourceType = m_AllSourceAppointmentTypeList.FirstOrDefault(Function(_AT) _AT.ID = _TypeID)
+            import.AppointmentTemplateImportAppointmentTypes.Add(New AppointmentTemplateImportAppointmentType With {.SourceAppointmentTypeID = _TypeID, .AppointmentTypeName = If(sourceType Is Nothing, Nothing, sourceType.Name)})
+        Next
+
+        Try
+            AppointmentTemplateImport.ImportTemplates(import)
+        Catch ex As System.ServiceModel.FaultException
+            PostStatusMessage(StringTable.Appointment.ExportAndImport.Importing.InformationMessages.SaveFail, Events.StatusMessageTypeEnum.Warning)
+            Return False
+        End Try
+
+        ShowPopup = False
+        m_AppointmentTemplateImports = AppointmentTemplateImport.GetAppointmentTemplateImport(SelectedSourceClinic.ID, SelectedDestinationClinic.ID)
+        PostStatusMessage(StringTable.Appointment.ExportAndImport.Importing.InformationMessages.SaveSuccess)
+        Return True
+    End Function
+
+#End Region
+
 End Class

@@ -287,28 +287,28 @@ Public Class MappingAppoitmentTypeItems
 
     Public Event UserDefinedAppointmentTypeChanged(SelectedMappingAppointmentType As MappingAppoitmentTypeItems, IsAddingNew As Boolean)
     Public Event UserDefinedAppointmentTypeDeleteChanged(SelectedMappingAppointmentType As MappingAppoitmentTypeItems, IsAddingNew As Boolean)
-    Private m_UserDefinedAppointmentTypeList As List(Of AppointmentType)
-    Private m_SelectedUserDefinedAppointmentTypeList As AppointmentType
-    Private m_AppointmentTypeModel As AppointmentType
+    Private m_UserDefinedAppointmentTypeList As List(Of Model.AppointmentType)
+    Private m_SelectedUserDefinedAppointmentTypeList As Model.AppointmentType
+    Private m_AppointmentTypeModel As Model.AppointmentType
     Private m_AddAppointmentTypeVisible As Boolean
     Private m_AppointmentTypeNameVisible As Boolean
     Private m_ComboboxAppointmentTypeVisible As Boolean
 
-    Public Property UserDefinedAppointmentTypeList() As List(Of AppointmentType)
+    Public Property UserDefinedAppointmentTypeList() As List(Of Model.AppointmentType)
         Get
             Return m_UserDefinedAppointmentTypeList
         End Get
-        Set(value As List(Of AppointmentType))
+        Set(value As List(Of Model.AppointmentType))
             m_UserDefinedAppointmentTypeList = value
             RaisePropertyChanged("UserDefinedAppointmentTypeList")
         End Set
     End Property
 
-    Public Property SelectedUserDefinedAppointmentTypeList() As AppointmentType
+    Public Property SelectedUserDefinedAppointmentTypeList() As Model.AppointmentType
         Get
             Return m_SelectedUserDefinedAppointmentTypeList
         End Get
-        Set(value As AppointmentType)
+        Set(value As Model.AppointmentType)
             ' The backing fields are written directly, so the add button is hidden and the
             ' combo box shown in one combined notification. The event passes False for
             ' IsAddingNew because an existing type was chosen.
@@ -320,11 +320,11 @@ Public Class MappingAppoitmentTypeItems
         End Set
     End Property
 
-    Public Property AppointmentTypeModel() As AppointmentType
+    Public Property AppointmentTypeModel() As Model.AppointmentType
         Get
             Return m_AppointmentTypeModel
         End Get
-        Set(value As AppointmentType)
+        Set(value As Model.AppointmentType)
             m_AppointmentTypeModel = value
             RaisePropertyChanged("AppointmentTypeModel")
         End Set
@@ -362,14 +362,14 @@ Public Class MappingAppoitmentTypeItems
         End Set
     End Property
 
-    Public Sub New(AppointmentTypes As AppointmentType, ToClinicID As Integer)
+    Public Sub New(AppointmentTypes As Model.AppointmentType, ToClinicID As Integer)
 
         m_AppointmentTypeModel = AppointmentTypes
-        Dim AllAppointmentTypes As List(Of AppointmentType) = AppointmentModule.GetAllAppointmentTypes(ToClinicID)
+        Dim AllAppointmentTypes As List(Of Model.AppointmentType) = Model.AppointmentModule.GetAllAppointmentTypes(ToClinicID)
 
         ' Only user-defined types for the target clinic are offered. System-defined types are
         ' never mapped through this list.
-        UserDefinedAppointmentTypeList = (From _item As AppointmentType In AllAppointmentTypes
+        UserDefinedAppointmentTypeList = (From _item As Model.AppointmentType In AllAppointmentTypes
                                          Where _item.IsSystemDefined = False).ToList()
 
         AddAppointmentTypeVisible = True

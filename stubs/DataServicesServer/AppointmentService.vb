@@ -452,4 +452,105 @@ Public Class AppointmentService
         Return rows
     End Function
 
+    ''' <summary>
+    ''' Copies the listed stored templates to the destination clinic as new templates: clinic
+    ''' hours (1, 2, 10, 17), asset (7, 8, 16), appointment slot (3-6, 11, 12, 19, 20) and
+    ''' nutrition education class (9, 13, 18) templates. Appointment types with no destination type
+    ''' are first created there as copies of the source type under the given name; the slot
+    ''' templates' types are then mapped by the listed types, system-defined ones by name. The
+    ''' import is kept and returned with the copies' IDs.
+    ''' </summary>
+    Public Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport Implements IAppointmentDataService.ImportAppointmentTemplates
+        Dim source = Table(Of Clinic).Find(Import.SourceClinic.ID)
+        Dim destination = Table(Of Clinic).Find(Import.DestinationClinic.ID)
+        If source Is Nothing OrElse destination Is Nothing Then Throw New FaultException("Unknown source or destination clinic.")
+
+        Dim typeMap As New Dictionary(Of Integer, Integer)
+        For Each mapping In If(Import.AppointmentTemplateImportAppointmentTypes, New List(Of AppointmentTemplateImportAppointmentType))
+            If Not mapping.DestinationAppointmentTypeID.HasValue Then
+                Dim sourceType = Table(Of AppointmentType).Find(mapping.SourceAppointmentTypeID)
+                If sourceType Is Nothing Then Throw New FaultException("Unknown appointment type " & mapping.SourceAppointmentTypeID & ".")
+                Dim newType = CopyOf(sourceType)
+                newType.ID = 0
+                newType.ClinicID = destination.ID
+                If Not String.IsNullOrEmpty(mapping.AppointmentTypeName) Then newType.Name = mapping.AppointmentTypeName
+                mapping.DestinationAppointmentTypeID = Table(Of AppointmentType).Save(newType)
+            End If
+            typeMap(mapping.SourceAppointmentTypeID) = mapping.DestinationAppointmentTypeID.Value
+        Next
+        Dim destinationTypes = Table(Of AppointmentType).Where(Function(t) t.ClinicID = destination.ID)
+        Dim mapType = Function(Type As AppointmentType) As AppointmentType
+                          If Type Is Nothing Then Return Nothing
+                          If typeMap.ContainsKey(Type.ID) Then Return Table(Of AppointmentType).Find(typeMap(Type.ID))
+                          Return destinationTypes.FirstOrDefault(Function(t) t.IsSystemDefined = Type.IsSystemDefined AndAlso String.Equals(t.Name, Type.Name, StringComparison.OrdinalIgnoreCase))
+                      End Function
+
+        For Each entry In If(Import.AppointmentTemplateImportTemplates, New List(Of AppointmentTemplateImportTemplate))
+            Select Case entry.TemplateTypeID
+                Case 1, 2, 10, 17
+                    Dim copy = CopyOf(Table(Of ClinicHoursTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.Clinic = destination
+                    For Each slot In If(copy.ClinicHoursTemplateTimeSlots, New List(Of ClinicHoursTemplateTimeSlot))
+                        slot.ID = 0
+                    Next
+                    entry.DestinationTemplateID = Table(Of ClinicHoursTemplate).Save(copy)
+                Case 7, 8, 16
+                    Dim copy = CopyOf(Table(Of AssetTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.ClinicID = destination.ID
+                    For Each slot In If(copy.TimeSlots, New List(Of AssetTemplateTimeSlot))
+                        slot.ID = 0
+                    Next
+                    entry.DestinationTemplateID = Table(Of AssetTemplate).Save(copy)
+                Case 3, 4, 5, 6, 11, 12, 19, 20
+                    Dim copy = CopyOf(Table(Of AppointmentSlotTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.Clinic = destination
+                    For Each slot In If(copy.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot))
+                        slot.ID = 0
+                        slot.AppointmentSlotTemplate = copy
+                        For Each link In If(slot.AppointmentTypes, New List(Of AppointmentSlotTemplateTimeSlotAppointmentType))
+                            link.ID = 0
+                            link.TimeSlot = slot
+                            Dim mapped = mapType(link.AppointmentType)
+                            If mapped Is Nothing Then Throw New FaultException("Appointment type " & If(link.AppointmentType Is Nothing, "?", link.AppointmentType.Name) & " has no match in the destination clinic.")
+                            link.AppointmentType = mapped
+                        Next
+                        For Each language In If(slot.Languages, New List(Of AppointmentSlotTemplateTimeSlotLanguage))
+                            language.ID = 0
+                            language.TimeSlot = slot
+                        Next
+                    Next
+                    entry.DestinationTemplateID = Table(Of AppointmentSlotTemplate).Save(copy)
+                Case 9, 13, 18
+                    Dim copy = CopyOf(Table(Of NutritionEducationClassTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.ClinicID = destination.ID
+                    entry.DestinationTemplateID = Table(Of NutritionEducationClassTemplate).Save(copy)
+                Case Else
+                    Throw New FaultException("Templates of kind " & entry.TemplateTypeID & " are not imported.")
+            End Select
+        Next
+
+        Import.ID = 0
+        Import.SourceClinic = source
+        Import.DestinationClinic = destination
+        Import.CreatedDate = Date.Now
+        Import.LastModifiedDate = Import.CreatedDate
+        Table(Of AppointmentTemplateImport).Save(Import)
+        Return Import
+    End Function
+
+    ''' <summary>A separate copy of a stored record (its lists too), by a serialization round trip.</summary>
+    Private Shared Function CopyOf(Of T)(Record As T) As T
+        If Record Is Nothing Then Throw New FaultException("The " & GetType(T).Name & " to import is not stored.")
+        Dim serializer As New Runtime.Serialization.DataContractSerializer(GetType(T))
+        Using stream As New IO.MemoryStream()
+            serializer.WriteObject(stream, Record)
+            stream.Position = 0
+            Return CType(serializer.ReadObject(stream), T)
+        End Using
+    End Function
+
 End Class

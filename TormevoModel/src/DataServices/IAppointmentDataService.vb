@@ -262,6 +262,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport)
 
+        ''' <summary>Copies templates from one clinic to another and records the import.</summary>
+        <OperationContract()>
+        Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport
+
     End Interface
 
 End Namespace

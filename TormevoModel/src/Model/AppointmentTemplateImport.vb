@@ -21,6 +21,19 @@ Namespace Tormevo.Model
             Return GetTemplatesImported(DestinationClinicID).Where(Function(_I) _I.SourceClinic IsNot Nothing AndAlso _I.SourceClinic.ID = SourceClinicID).ToList()
         End Function
 
+
+        ''' <summary>
+        ''' Copies the listed templates of the source clinic to the destination clinic (slot
+        ''' templates' appointment types mapped by the listed appointment types, system-defined ones
+        ''' by name), creates the destination types asked for, and records the import. Returns the
+        ''' record with the copies' IDs.
+        ''' </summary>
+        Public Shared Function ImportTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport
+            Import.CreatedByAppUserID = AppUser.LoggedInUserID
+            Import.LastModifiedByAppUserID = AppUser.LoggedInUserID
+            Return DataServicesFactory.GetAppointmentDataService().ImportAppointmentTemplates(Import)
+        End Function
+
     End Class
 
 End Namespace

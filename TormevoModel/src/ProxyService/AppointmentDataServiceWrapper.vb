@@ -298,6 +298,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetWorkFlowReportsByClinicAgencyDate(SelectedDate, StartDate, EndDate, LocalAgencyID, ClinicID)
         End Function
 
+        Public Function ImportAppointmentTemplates(Import As Model.AppointmentTemplateImport) As Model.AppointmentTemplateImport Implements Model.IAppointmentDataService.ImportAppointmentTemplates
+            Return Service.ImportAppointmentTemplates(Import)
+        End Function
+
     End Class
 
 End Namespace
