@@ -461,9 +461,9 @@ Public Class AppointmentService
     ''' import is kept and returned with the copies' IDs.
     ''' </summary>
     Public Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport Implements IAppointmentDataService.ImportAppointmentTemplates
-        Dim source = Table(Of Clinic).Find(Import.SourceClinic.ID)
-        Dim destination = Table(Of Clinic).Find(Import.DestinationClinic.ID)
-        If source Is Nothing OrElse destination Is Nothing Then Throw New FaultException("Unknown source or destination clinic.")
+        If Import.SourceClinic Is Nothing OrElse Import.DestinationClinic Is Nothing Then Throw New FaultException("The source and destination clinics are required.")
+        Dim source = If(Table(Of Clinic).Find(Import.SourceClinic.ID), Import.SourceClinic)
+        Dim destination = If(Table(Of Clinic).Find(Import.DestinationClinic.ID), Import.DestinationClinic)
 
         Dim typeMap As New Dictionary(Of Integer, Integer)
         For Each mapping In If(Import.AppointmentTemplateImportAppointmentTypes, New List(Of AppointmentTemplateImportAppointmentType))

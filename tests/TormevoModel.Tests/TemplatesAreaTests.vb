@@ -31,6 +31,63 @@ Public Class TemplatesAreaTests
         Assert.Equal({dayEnabled, dayDisabled}, m_Client.NumberBasedList(73, 1, False))
     End Sub
 
+    <Fact>
+    Public Sub ReplacingFoodInstrumentDetailsTakesTheNewDetailsUnlessTheStoredOnesChangedMeanwhile()
+        Dim instrumentID = m_Client.SaveFoodInstrument(880, {101, 102})
+
+        Assert.False(m_Client.ReplaceDetails(instrumentID, {101, 102}, {103}))
+        Assert.Equal({103}, m_Client.StoredDetails(880))
+        Assert.True(m_Client.ReplaceDetails(instrumentID, {101, 102}, {104}))
+        Assert.Equal({103}, m_Client.StoredDetails(880))
+    End Sub
+
+    <Fact>
+    Public Sub AppointmentsExportGivesTheClinicsKeptAppointmentsInTheRangeAsCalendarEvents()
+        m_Client.SaveAppointment(81, 810, 8101, 1, New Date(2032, 5, 3), 9, False)
+        m_Client.SaveAppointment(81, 810, 8102, 1, New Date(2032, 5, 4), 10, True)
+        m_Client.SaveAppointment(82, 820, 8201, 1, New Date(2032, 5, 3), 11, False)
+        m_Client.SaveAppointment(81, 810, 8101, 1, New Date(2032, 6, 3), 12, False)
+
+        Dim events = m_Client.ExportedEvents(81, New Date(2032, 5, 1), New Date(2032, 5, 31))
+
+        Assert.Single(events)
+        Assert.Contains("BEGIN:VCALENDAR", events(0))
+        Assert.Contains("DTSTART:20320503T090000", events(0))
+    End Sub
+
+    <Fact>
+    Public Sub NextPossibleAppointmentsFollowTheLastKeptAppointmentOfMembersWithoutAScheduledOne()
+        m_Client.SetNextPossibleAppointmentOffsets(20, 40)
+        m_Client.SaveAppointment(83, 830, 8301, 7, New Date(2020, 1, 10), 9, False)
+        m_Client.SaveAppointment(83, 830, 8302, 7, New Date(2020, 1, 10), 10, False)
+        m_Client.SaveAppointment(83, 830, 8302, 7, Date.Today.AddDays(5), 10, False)
+
+        Assert.Equal({"8301:" & New Date(2020, 1, 30).ToShortDateString() & ":" & New Date(2020, 2, 19).ToShortDateString() & ":7"}, m_Client.NextPossibleAppointments(830))
+    End Sub
+
+    <Fact>
+    Public Sub VendorCommunicationTemplatesAreSavedAndStampedAsModified()
+        Dim id = m_Client.SaveVendorTemplate("Renewal letter 84")
+
+        Assert.True(id > 0)
+        Assert.Equal(id & ":" & Date.Today.ToShortDateString(), m_Client.VendorTemplateByName("Renewal letter 84"))
+    End Sub
+
+    <Fact>
+    Public Sub WaitListTreeFollowsTheSettingsPrioritiesAndCountsTheCallListOfTheLocation()
+        Assert.Equal({"Age:0", "WIC Category:0", "High Risk:0"}, m_Client.WaitListTree(8501))
+    End Sub
+
+    <Fact>
+    Public Sub ImportingTemplatesCopiesThemToTheDestinationClinicAndKeepsTheImport()
+        m_Client.SaveClinicHoursTemplate(86, "Imported hours 86")
+
+        Dim copyID = m_Client.ImportClinicHoursTemplates(86, 87)
+
+        Assert.Equal({"Imported hours 86"}, m_Client.ClinicHoursTemplateNames(87))
+        Assert.Equal({"86>87:" & copyID}, m_Client.ImportHistory(87))
+    End Sub
+
 End Class
 
 Public Class TemplatesClient
@@ -63,6 +120,99 @@ Public Class TemplatesClient
 
     Public Function NumberBasedList(ClinicID As Integer, DurationTypeID As Integer, IsActiveOnly As Boolean) As Integer()
         Return AppointmentModule.GetNumberBasedAppointmentTemplateList(ClinicID, DurationTypeID, IsActiveOnly).Select(Function(t) t.ID).OrderBy(Function(i) i).ToArray()
+    End Function
+
+    Public Function SaveFoodInstrument(FamilyID As Integer, SubcategoryIDs As Integer()) As Integer
+        Dim instrument As New FoodInstrument With {.FamilyID = FamilyID, .FirstUseDate = New Date(2033, 1, 1), .LastUseDate = New Date(2033, 1, 31),
+                                                   .FoodInstrumentDetails = SubcategoryIDs.Select(Function(i) New FoodInstrumentDetail With {.FoodSubcategoryID = i, .Quantity = 1}).ToList()}
+        instrument.Save(0)
+        Return instrument.ID
+    End Function
+
+    ''' <summary>Replaces the details read as Original with NewDetails; True when a concurrent change was reported.</summary>
+    Public Function ReplaceDetails(FoodInstrumentID As Integer, Original As Integer(), NewDetails As Integer()) As Boolean
+        Dim result = FoodInstrument.ReplaceFoodInstrumentDetails(FoodInstrumentID,
+                                                                 Original.Select(Function(i) New FoodInstrumentDetail With {.FoodSubcategoryID = i, .Quantity = 1}).ToList(),
+                                                                 NewDetails.Select(Function(i) New FoodInstrumentDetail With {.FoodSubcategoryID = i, .Quantity = 1}).ToList())
+        Return result.ConcurrentOperationDetected
+    End Function
+
+    ''' <summary>The food subcategories of the family's stored instrument.</summary>
+    Public Function StoredDetails(FamilyID As Integer) As Integer()
+        Dim instrument = DataServicesFactory.GetFoodDataService().GetMostRecentFIbyFamilyID(FamilyID, New Date(2033, 1, 1), New Date(2033, 1, 31))
+        Return instrument.FoodInstrumentDetails.Select(Function(d) d.FoodSubcategoryID).ToArray()
+    End Function
+
+    Public Sub SaveAppointment(ClinicID As Integer, FamilyID As Integer, IndividualID As Integer, AppointmentTypeID As Integer, Day As Date, Hour As Integer, IsCancelled As Boolean)
+        AppointmentModule.AddOrUpdateAppointments(New List(Of Appointment) From {New Appointment With {.ClinicID = ClinicID, .FamilyID = FamilyID, .IndividualID = IndividualID, .AppointmentTypeID = AppointmentTypeID,
+                                                  .ScheduledDate = Day, .StartDate = Day, .ScheduledStartTime = TimeSpan.FromHours(Hour), .ScheduledEndTime = TimeSpan.FromHours(Hour + 1), .IsCancelled = IsCancelled}}, False, False)
+    End Sub
+
+    Public Function ExportedEvents(ClinicID As Integer, StartDate As Date, EndDate As Date) As String()
+        Return AppointmentICSExport.GetAppointmentsForExport(1, ClinicID, Nothing, StartDate, EndDate).Select(Function(e) AppointmentICSExport.GetCalanderEvent(e).EmitText()).ToArray()
+    End Function
+
+    Public Sub SetNextPossibleAppointmentOffsets(StartOffset As Integer, EndOffset As Integer)
+        Dim configuration = SystemConfiguration.Current
+        configuration.NextPossibleAppointmentStartDateOffset = StartOffset
+        configuration.NextPossibleAppointmentEndDateOffset = EndOffset
+        configuration.Save()
+    End Sub
+
+    ''' <summary>The family's next possible appointments as "individual:first:last:type".</summary>
+    Public Function NextPossibleAppointments(FamilyID As Integer) As String()
+        Return New Family With {.ID = FamilyID}.GetNextPossibleAppointmentsForIndividuals(Nothing).
+            Select(Function(t) t.Item1 & ":" & t.Item2.ToShortDateString() & ":" & t.Item3.ToShortDateString() & ":" & t.Item4).ToArray()
+    End Function
+
+    Public Function SaveVendorTemplate(Name As String) As Integer
+        Return VendorCommunication.AddOrUpdateVendorCommunicationTemplate(New VendorCommunicationTemplate With {.Name = Name, .Location = Name & ".docx", .IsActive = True, .PrintOnly = False})
+    End Function
+
+    ''' <summary>The template of that name as "ID:last modified day".</summary>
+    Public Function VendorTemplateByName(Name As String) As String
+        Dim template = VendorCommunication.GetCommunicationTemplateByName(Name)
+        Return template.ID & ":" & template.LastModifiedDate.ToShortDateString()
+    End Function
+
+    ''' <summary>The tree of a setting with age first, then WIC category, then high risk, as "level:count" from the top.</summary>
+    Public Function WaitListTree(ClinicID As Integer) As String()
+        Dim setting As New WaitListCriteriaSetting With {.WICCategoryActive = True, .WICCategoryPriority = 2, .HighRiskActive = True, .HighRiskPriority = 3, .AgeActive = True, .AgePriority = 1}
+        Dim criteria As New WaitOrCallListCriteria(New WaitListCriteria With {.ClinicID = ClinicID, .WICCategoryID = WICCategoryID.Infant, .HighRisk = True, .AgeInYear = 1})
+        Dim roots = WaitListCriteriaNode.CreateWaitListTree(criteria, setting)
+        WaitListCriteriaNode.CalculateParticipationCount(roots, criteria, setting)
+        Dim levels As New List(Of String)
+        Dim node = roots.FirstOrDefault()
+        While node IsNot Nothing
+            levels.Add(node.PriorityLevel & ":" & node.ParticipationCount)
+            node = node.Children.FirstOrDefault()
+        End While
+        Return levels.ToArray()
+    End Function
+
+    Public Sub SaveClinicHoursTemplate(ClinicID As Integer, Name As String)
+        Dim template As New ClinicHoursTemplate With {.Clinic = New Clinic With {.ID = ClinicID}, .Name = Name, .IsEnabled = True, .AppointmentTemplateDurationTypeID = 1}
+        template.AddOrUpdateClinicHoursTemplate(New List(Of Integer))
+    End Sub
+
+    ''' <summary>Imports every clinic hours template of the source clinic; returns the last copy's ID.</summary>
+    Public Function ImportClinicHoursTemplates(SourceClinicID As Integer, DestinationClinicID As Integer) As Integer
+        Dim import As New AppointmentTemplateImport With {
+            .SourceClinic = New Clinic With {.ID = SourceClinicID}, .DestinationClinic = New Clinic With {.ID = DestinationClinicID},
+            .AppointmentTemplateImportTemplates = AppointmentModule.GetAllClinicHoursTemplatesList(SourceClinicID).
+                Select(Function(t) New AppointmentTemplateImportTemplate With {.SourceTemplateID = t.ID, .TemplateName = t.Name, .TemplateTypeID = CInt(AppointmentModule.TemplateType.HoursOfOperationTemplate)}).ToList(),
+            .AppointmentTemplateImportAppointmentTypes = New List(Of AppointmentTemplateImportAppointmentType)}
+        Return AppointmentTemplateImport.ImportTemplates(import).AppointmentTemplateImportTemplates.Last().DestinationTemplateID
+    End Function
+
+    Public Function ClinicHoursTemplateNames(ClinicID As Integer) As String()
+        Return AppointmentModule.GetAllClinicHoursTemplatesList(ClinicID).Select(Function(t) t.Name).ToArray()
+    End Function
+
+    ''' <summary>The imports into the clinic as "source>destination:copy IDs".</summary>
+    Public Function ImportHistory(DestinationClinicID As Integer) As String()
+        Return AppointmentTemplateImport.GetTemplatesImported(DestinationClinicID).
+            Select(Function(i) i.SourceClinic.ID & ">" & i.DestinationClinic.ID & ":" & String.Join(",", i.AppointmentTemplateImportTemplates.Select(Function(t) t.DestinationTemplateID))).ToArray()
     End Function
 
 End Class
