@@ -19,7 +19,7 @@ Public Class RescheduleAppointmentsInMass
     Private m_SelectedDate As Date
     Private m_RescheduleInMassPrintPreview As PrintPreviewTemplate
     Private m_PrintDialog As New System.Windows.Controls.PrintDialog
-    Private m_AppointmentsToReSchedulePrinterFields As New List(Of RescheduleAppointmentPrintField)
+    Private m_AppointmentsToReSchedulePrinterFields As New List(Of Model.RescheduleAppointmentPrintField)
     Private m_GetPrintPreviewTemplates As PrintPreviewTemplate
     Public Sub New(ClinicID As Integer, SelectedDate As Date, SelectedAppointmentIDs As List(Of Integer), IsResourceBasedClinic As Boolean)
         m_ClinicID = ClinicID
@@ -207,11 +207,11 @@ Public Class RescheduleAppointmentsInMass
         End Set
     End Property
 
-    Public Property AppointmentsToReSchedulePrinterFields As List(Of RescheduleAppointmentPrintField)
+    Public Property AppointmentsToReSchedulePrinterFields As List(Of Model.RescheduleAppointmentPrintField)
         Get
             Return m_AppointmentsToReSchedulePrinterFields
         End Get
-        Set(ByVal Value As List(Of RescheduleAppointmentPrintField))
+        Set(ByVal Value As List(Of Model.RescheduleAppointmentPrintField))
             m_AppointmentsToReSchedulePrinterFields = Value
             RaisePropertyChanged("AppointmentsToReSchedulePrinterFields")
         End Set
@@ -315,7 +315,7 @@ Public Class RescheduleAppointmentsInMass
         Dim rownum As Integer = 0
 
         If AppointmentsToReSchedulePrinterFields IsNot Nothing Then
-            For Each FamilyDetail As RescheduleAppointmentPrintField In AppointmentsToReSchedulePrinterFields
+            For Each FamilyDetail As Model.RescheduleAppointmentPrintField In AppointmentsToReSchedulePrinterFields
 
                 'Family Details
                 'Blank  row
@@ -537,7 +537,7 @@ Public Class RescheduleAppointmentsInMass
 
                 ' The leading empty cell on each participant row indents it by one column under
                 ' the family block.
-                For Each RescheduleParticipant As RescheduleParticipantAppointmentDetail In FamilyDetail.RescheduleParticipantAppointmentDetails
+                For Each RescheduleParticipant As Model.RescheduleParticipantAppointmentDetail In FamilyDetail.RescheduleParticipantAppointmentDetails
 
                     'Heading- Participant details
                     FamilyParticipantAppointmentDetailTable.RowGroups(0).Rows.Add(New System.Windows.Documents.TableRow())
@@ -894,7 +894,7 @@ Public Class RescheduleAppointmentsInMass
             {
             Sub()
                 ' All Action calls here are called Asynchronously so be mindful of the UI!
-                AppointmentsToReSchedulePrinterFields = New List(Of RescheduleAppointmentPrintField)
+                AppointmentsToReSchedulePrinterFields = New List(Of Model.RescheduleAppointmentPrintField)
                 ' The fresh list assigned just above is handed to the search, so each run starts
                 ' from an empty print list.
                 Dim appointmentList = Model.AppointmentModule.GetFirstAvailabilityForRescheduleAppointmentsInMass(m_ClinicID, m_SelectedDate, m_UseSameStaff, m_AppointmentIDs, AppointmentsToReSchedulePrinterFields)

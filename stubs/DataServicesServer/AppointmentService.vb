@@ -553,4 +553,92 @@ Public Class AppointmentService
         End Using
     End Function
 
+    ''' <summary>
+    ''' Each stored appointment (in the order asked) gets the first time after SelectedDate on the
+    ''' dates an appointment slot template (apply type 2) was applied to the clinic: a regular time
+    ''' slot of the template for that day offering the appointment type (of the template's staff
+    ''' being the appointment's when UseSameStaff), at the first start, in steps of the
+    ''' appointment's length, where the appointments already there (stored ones and those placed
+    ''' before in this search) leave one of the slot's concurrent places. The new appointment is a
+    ''' copy not saved. The notices list each family's participants with the old and new times.
+    ''' </summary>
+    Public Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As RescheduleInMassResult Implements IAppointmentDataService.GetFirstAvailabilityForRescheduleAppointmentsInMass
+        Dim applied = Table(Of TemplateApplied).Where(Function(t) t.ClinicID = ClinicID AndAlso t.TemplateTypeID = 2).
+            SelectMany(Function(t) If(t.TemplateAppliedDates, New List(Of TemplateAppliedDate)).Where(Function(d) d.AppliedDate.Date > SelectedDate.Date).
+                Select(Function(d) Tuple.Create(d.AppliedDate.Date, Table(Of AppointmentSlotTemplate).Find(t.TemplateID)))).
+            Where(Function(x) x.Item2 IsNot Nothing).OrderBy(Function(x) x.Item1).ToList()
+        Dim placed As New List(Of Appointment)
+        Dim result As New RescheduleInMassResult With {.Appointments = New List(Of Appointment), .RescheduledAppointments = New List(Of Appointment), .PrintFields = New List(Of RescheduleAppointmentPrintField)}
+
+        For Each id In If(AppointmentIDs, New List(Of Integer))
+            Dim original = Table(Of Appointment).Find(id)
+            If original Is Nothing Then Continue For
+            Dim length As TimeSpan = original.ScheduledEndTime - original.ScheduledStartTime
+            Dim found As Appointment = Nothing
+            For Each appliedDay In applied
+                Dim template = appliedDay.Item2
+                If UseSameStaff AndAlso Not Nullable.Equals(template.WICStaffID, original.WICStaffID) Then Continue For
+                Dim dayDate As Date = appliedDay.Item1
+                Dim slots = If(template.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot)).
+                    Where(Function(s) Not s.IsOverbookingSlot AndAlso s.StartTime.HasValue AndAlso s.EndTime.HasValue AndAlso
+                                      (template.AppointmentTemplateDurationTypeID <> 2 OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)) AndAlso
+                                      s.AppointmentTypes IsNot Nothing AndAlso s.AppointmentTypes.Any(Function(l) l.AppointmentTypeID = original.AppointmentTypeID)).
+                    OrderBy(Function(s) s.StartTime.Value)
+                Dim there = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = ClinicID AndAlso a.ScheduledDate.Date = dayDate).
+                    Concat(placed.Where(Function(a) a.ScheduledDate.Date = dayDate)).ToList()
+                For Each slot In slots
+                    Dim places As Integer = Math.Max(1, slot.NumberOfConcurrencySlots.GetValueOrDefault(1))
+                    Dim start As TimeSpan = slot.StartTime.Value
+                    While length > TimeSpan.Zero AndAlso start + length <= slot.EndTime.Value
+                        Dim candidateStart = start
+                        Dim overlapping = there.Where(Function(a) a.ScheduledStartTime < candidateStart + length AndAlso candidateStart < a.ScheduledEndTime).Count()
+                        If overlapping < places Then
+                            found = CopyOf(original)
+                            found.ID = 0
+                            found.ScheduledDate = dayDate
+                            found.StartDate = dayDate
+                            found.EndDate = dayDate
+                            found.ScheduledStartTime = candidateStart
+                            found.ScheduledEndTime = candidateStart + length
+                            If template.WICStaffID.HasValue Then found.WICStaffID = template.WICStaffID
+                            If template.GenericStaffRoleID.HasValue Then found.GenericStaffRoleID = template.GenericStaffRoleID
+                            Exit While
+                        End If
+                        start += length
+                    End While
+                    If found IsNot Nothing Then Exit For
+                Next
+                If found IsNot Nothing Then Exit For
+            Next
+            If found IsNot Nothing Then placed.Add(found)
+            result.Appointments.Add(original)
+            result.RescheduledAppointments.Add(found)
+        Next
+
+        For Each family In result.Appointments.Select(Function(a, i) Tuple.Create(a, result.RescheduledAppointments(i))).GroupBy(Function(p) p.Item1.FamilyID)
+            Dim stored = Table(Of Family).Find(family.Key)
+            Dim guardian = If(stored Is Nothing, Nothing, Table(Of ParentGuardianCareTaker).Find(stored.ParentGuardian1ID))
+            Dim field As New RescheduleAppointmentPrintField With {
+                .FamilyID = family.Key,
+                .ParentGuardianName = If(guardian Is Nothing, Nothing, (guardian.FirstName & " " & guardian.LastName).Trim()),
+                .PreferredMethodOfContact = If(stored Is Nothing, Nothing, stored.PreferredMethodOfContact),
+                .ListofPhones = If(stored Is Nothing OrElse stored.Telephones Is Nothing, New List(Of Phone), stored.Telephones),
+                .EmailAddress = If(stored Is Nothing, Nothing, stored.EmailAddress)}
+            For Each pair In family
+                Dim person = Table(Of Individual).Find(pair.Item1.IndividualID)
+                Dim type = If(pair.Item1.AppointmentType, Table(Of AppointmentType).Find(pair.Item1.AppointmentTypeID))
+                field.RescheduleParticipantAppointmentDetails.Add(New RescheduleParticipantAppointmentDetail With {
+                    .ParticipantID = If(person Is Nothing, pair.Item1.IndividualID.ToString(), If(person.ParticipantID, person.ID.ToString())),
+                    .ParticipantName = If(person Is Nothing, Nothing, person.FullName),
+                    .AppointmentType = If(type Is Nothing, Nothing, type.Name),
+                    .OldScheduledDate = pair.Item1.ScheduledDate.Date,
+                    .OldScheduledTime = pair.Item1.ScheduledStartTime.ToString("hh\:mm") & " - " & pair.Item1.ScheduledEndTime.ToString("hh\:mm"),
+                    .NewScheduledDate = If(pair.Item2 Is Nothing, Nothing, pair.Item2.ScheduledDate.Date),
+                    .NewScheduledTime = If(pair.Item2 Is Nothing, Nothing, pair.Item2.ScheduledStartTime.ToString("hh\:mm") & " - " & pair.Item2.ScheduledEndTime.ToString("hh\:mm"))})
+            Next
+            result.PrintFields.Add(field)
+        Next
+        Return result
+    End Function
+
 End Class

@@ -88,6 +88,17 @@ Public Class TemplatesAreaTests
         Assert.Equal({"86>87:" & copyID}, m_Client.ImportHistory(87))
     End Sub
 
+    <Fact>
+    Public Sub ReschedulingInMassFindsTheFirstFreeTimesInTheAppliedSlotTemplates()
+        Dim templateID = m_Client.SaveSlotTemplateWithSlot(89, 5, 9, 11)
+        m_Client.ApplySlotTemplate(89, templateID, New Date(2034, 2, 1))
+        Dim first = m_Client.SaveAppointmentGetID(89, 890, 8901, 5, New Date(2034, 1, 31), 9)
+        Dim second = m_Client.SaveAppointmentGetID(89, 890, 8902, 5, New Date(2034, 1, 31), 10)
+
+        Assert.Equal({first & ">" & New Date(2034, 2, 1).ToShortDateString() & " 09:00:00", second & ">" & New Date(2034, 2, 1).ToShortDateString() & " 10:00:00", "890:2"},
+                     m_Client.RescheduleInMass(89, New Date(2034, 1, 31), {first, second}))
+    End Sub
+
 End Class
 
 Public Class TemplatesClient
@@ -213,6 +224,35 @@ Public Class TemplatesClient
     Public Function ImportHistory(DestinationClinicID As Integer) As String()
         Return AppointmentTemplateImport.GetTemplatesImported(DestinationClinicID).
             Select(Function(i) i.SourceClinic.ID & ">" & i.DestinationClinic.ID & ":" & String.Join(",", i.AppointmentTemplateImportTemplates.Select(Function(t) t.DestinationTemplateID))).ToArray()
+    End Function
+
+    ''' <summary>A day template with one regular slot from StartHour to EndHour offering the type; returns its ID.</summary>
+    Public Function SaveSlotTemplateWithSlot(ClinicID As Integer, AppointmentTypeID As Integer, StartHour As Integer, EndHour As Integer) As Integer
+        Dim template As New AppointmentSlotTemplate With {.Clinic = New Clinic With {.ID = ClinicID}, .Name = "Reschedule " & ClinicID, .IsNumberTemplate = True, .AppointmentTemplateDurationTypeID = 1, .IsEnabled = True}
+        Dim slot As New AppointmentSlotTemplateTimeSlot With {.StartTime = TimeSpan.FromHours(StartHour), .EndTime = TimeSpan.FromHours(EndHour), .NumberOfConcurrencySlots = 1}
+        slot.AppointmentTypes = New List(Of AppointmentSlotTemplateTimeSlotAppointmentType) From {New AppointmentSlotTemplateTimeSlotAppointmentType With {.AppointmentType = New AppointmentType With {.ID = AppointmentTypeID}}}
+        template.TimeSlots = New List(Of AppointmentSlotTemplateTimeSlot) From {slot}
+        template.AddOrUpdateAppointmentSlotTemplate()
+        Return template.ID
+    End Function
+
+    Public Sub ApplySlotTemplate(ClinicID As Integer, TemplateID As Integer, Day As Date)
+        MasterCalendarDay.ApplyTemplateOnSelectedDates(New TemplateApplied With {.ClinicID = ClinicID, .TemplateTypeID = 2, .TemplateID = TemplateID, .AppointmentTemplateDurationTypeID = 1,
+                                                       .AppliedTemplateName = "Reschedule", .FromDate = Day, .ToDate = Day,
+                                                       .TemplateAppliedDates = New List(Of TemplateAppliedDate) From {New TemplateAppliedDate With {.AppliedDate = Day}}})
+    End Sub
+
+    Public Function SaveAppointmentGetID(ClinicID As Integer, FamilyID As Integer, IndividualID As Integer, AppointmentTypeID As Integer, Day As Date, Hour As Integer) As Integer
+        SaveAppointment(ClinicID, FamilyID, IndividualID, AppointmentTypeID, Day, Hour, False)
+        Return New Family With {.ID = FamilyID}.GetScheduledAppointmentsForIndividuals().Where(Function(a) a.IndividualID = IndividualID AndAlso a.ScheduledDate = Day).Single().ID
+    End Function
+
+    ''' <summary>Each appointment as "ID>new date and start", then each notice as "family:participants".</summary>
+    Public Function RescheduleInMass(ClinicID As Integer, SelectedDate As Date, AppointmentIDs As Integer()) As String()
+        Dim notices As New List(Of RescheduleAppointmentPrintField)
+        Dim moves = AppointmentModule.GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID, SelectedDate, False, AppointmentIDs.ToList(), notices)
+        Return moves.Select(Function(m) m.Item1.ID & ">" & m.Item2.ScheduledDate.ToShortDateString() & " " & m.Item2.ScheduledStartTime.ToString()).
+            Concat(notices.Select(Function(n) n.FamilyID & ":" & n.RescheduleParticipantAppointmentDetails.Count)).ToArray()
     End Function
 
 End Class

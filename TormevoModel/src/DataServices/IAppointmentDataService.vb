@@ -266,6 +266,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport
 
+        ''' <summary>The first available times after a date for appointments rescheduled in mass, with the notices per family.</summary>
+        <OperationContract()>
+        Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As RescheduleInMassResult
+
     End Interface
 
 End Namespace

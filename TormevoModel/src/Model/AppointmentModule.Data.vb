@@ -246,6 +246,18 @@ Namespace Tormevo.Model
             Return Templates.Where(Function(_T) _T.AppointmentTemplateDurationTypeID = DurationTypeID AndAlso (_T.IsEnabled OrElse Not IsActiveOnly)).ToList()
         End Function
 
+
+        ''' <summary>
+        ''' For each appointment, the first available time after SelectedDate in the appointment
+        ''' slot templates applied to the clinic (of the same staff when UseSameStaff), as a new
+        ''' appointment not yet saved; PrintFields gets the notice of each family.
+        ''' </summary>
+        Public Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer), PrintFields As List(Of RescheduleAppointmentPrintField)) As List(Of Tuple(Of Appointment, Appointment))
+            Dim result = Service.GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID, SelectedDate, UseSameStaff, AppointmentIDs)
+            If PrintFields IsNot Nothing Then PrintFields.AddRange(result.PrintFields)
+            Return result.Appointments.Select(Function(_A, _I) Tuple.Create(_A, result.RescheduledAppointments(_I))).ToList()
+        End Function
+
     End Module
 
 End Namespace

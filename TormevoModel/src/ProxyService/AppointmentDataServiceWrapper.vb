@@ -302,6 +302,10 @@ Namespace Tormevo.ProxyService
             Return Service.ImportAppointmentTemplates(Import)
         End Function
 
+        Public Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As Model.RescheduleInMassResult Implements Model.IAppointmentDataService.GetFirstAvailabilityForRescheduleAppointmentsInMass
+            Return Service.GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID, SelectedDate, UseSameStaff, AppointmentIDs)
+        End Function
+
     End Class
 
 End Namespace
