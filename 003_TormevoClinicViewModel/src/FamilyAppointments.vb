@@ -54,7 +54,7 @@ Public Class FamilyAppointments
 
     Private Sub Initialize()
 
-        Dim appts As List(Of Appointment) = New List(Of Appointment)
+        Dim appts As List(Of Model.Appointment) = New List(Of Model.Appointment)
         Dim classes As List(Of NutritionEducationClass) = New List(Of NutritionEducationClass)
         Dim livingIndividuals As List(Of Individual)
         Dim headerDetails As List(Of IndividualHeaderDetails)
@@ -87,7 +87,7 @@ Public Class FamilyAppointments
 
             ' Walk-in appointments are not listed. Each remaining appointment must match
             ' exactly one living individual, because Single throws when none or several match.
-            For Each appt As Appointment In appts.Where(Function(_A) Not _A.IsWalkIn)
+            For Each appt As Model.Appointment In appts.Where(Function(_A) Not _A.IsWalkIn)
 
                 '' Link the living individuals and appointments
                 currentIndividual = livingIndividuals.Single(Function(_I) _I.ID = appt.IndividualID)
@@ -295,7 +295,7 @@ Public Class FamilyAppointments
 
     Private Function GetAppointmentHistory() As List(Of AppointmentHistoryItem)
 
-        Dim appointmentHistory As List(Of Appointment) = Nothing
+        Dim appointmentHistory As List(Of Model.Appointment) = Nothing
         Dim result As List(Of AppointmentHistoryItem) = Nothing
 
         Dim searchCriteria As New PastAppointmentSearchCriteria
@@ -321,7 +321,7 @@ Public Class FamilyAppointments
 
             result = New List(Of AppointmentHistoryItem)
 
-            For Each pastAppointment As Appointment In appointmentHistory
+            For Each pastAppointment As Model.Appointment In appointmentHistory
 
                 Dim historyItem As New AppointmentHistoryItem(pastAppointment, Me.m_Family)
 
@@ -366,7 +366,7 @@ Public Class FamilyAppointments
         Return result
 
     End Function
-    Private Sub OnReScheduleAppointment(ByVal AppointmentToBeRescheduled As Appointment)
+    Private Sub OnReScheduleAppointment(ByVal AppointmentToBeRescheduled As Model.Appointment)
         ''Bug 7747 - Rescheduling Appointments
         Dim sameSlotAppointments = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, AppointmentToBeRescheduled.ScheduledDate) = 0 AndAlso _A.Appointment.ClinicID = AppointmentToBeRescheduled.ClinicID).Select(Function(_A) _A.Appointment).ToList()
 
@@ -382,7 +382,7 @@ Public Class FamilyAppointments
 
     End Sub
 
-    Private Sub OnTelehealthGoogleMeetAppointment(SelectedAppointment As Appointment)
+    Private Sub OnTelehealthGoogleMeetAppointment(SelectedAppointment As Model.Appointment)
 
         ' Only appointments whose AppointmentMadeType name contains "Video" get the popup, and
         ' this check is case-sensitive. AppointmentMadeType must not be Nothing.
@@ -425,13 +425,13 @@ Public Class FamilyAppointments
 
     End Sub
 
-    Private Sub OnCancelAppointment(ByVal SelectedAppointment As Appointment)
+    Private Sub OnCancelAppointment(ByVal SelectedAppointment As Model.Appointment)
         Me.m_AppointmentToBeCancelled = SelectedAppointment
 
         ' Offered for cancellation are all listed appointments at or after the selected one,
         ' across all family members, including the selected one itself. For example, with rows
         ' at 9:00, 10:00 and 11:00, choosing 10:00 offers 10:00 and 11:00.
-        Dim lstOfFutureAppointments As List(Of Appointment) = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, Me.m_AppointmentToBeCancelled.ScheduledDate) >= 0).Select(Function(_A) _A.Appointment).ToList()
+        Dim lstOfFutureAppointments As List(Of Model.Appointment) = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, Me.m_AppointmentToBeCancelled.ScheduledDate) >= 0).Select(Function(_A) _A.Appointment).ToList()
         CancelFutureAppointmentsVM = New CancelFutureAppointments(lstOfFutureAppointments, Me.m_AppointmentToBeCancelled.ScheduledDate)
         Dim agencyMessageBoxVM As New MessageBoxVM
         Me.MessageBoxVM = agencyMessageBoxVM
@@ -465,7 +465,7 @@ Public Class FamilyAppointments
         ' The old collection is cleared first. If the reload finds nothing, this cleared
         ' collection is kept, so the grid shows no rows and HasAppointments becomes False.
         m_Appointments.Clear()
-        Dim lstFutureAppointments As List(Of Appointment) = New List(Of Appointment)
+        Dim lstFutureAppointments As List(Of Model.Appointment) = New List(Of Model.Appointment)
         Dim lstHeaderInDetail As List(Of IndividualHeaderDetails)
         Dim objIndividual As Individual
         Dim appointementDetail As FamilyAppointmentDetail
@@ -480,7 +480,7 @@ Public Class FamilyAppointments
             ' is raised again below.
             m_Appointments = New ObservableCollection(Of FamilyAppointmentDetail)
 
-            For Each objAppointment As Appointment In lstFutureAppointments
+            For Each objAppointment As Model.Appointment In lstFutureAppointments
                 ' As in Initialize, each appointment must belong to exactly one living
                 ' individual, or Single throws.
                 objIndividual = lstLivingIndividual.Single(Function(_I) _I.ID = objAppointment.IndividualID)
@@ -574,8 +574,8 @@ Public Class FamilyAppointments
     Private m_NutritionEducationClassesHistory As List(Of NutritionEducationClassDetail)
     Private m_AlternateAppointmentMessage As String
     Private m_AlternateNutritionEducationMessage As String
-    Private m_AppointmentToBeCancelled As Appointment
-    Private m_Appointment As Appointment
+    Private m_AppointmentToBeCancelled As Model.Appointment
+    Private m_Appointment As Model.Appointment
 #End Region
 
 End Class

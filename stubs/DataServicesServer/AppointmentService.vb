@@ -63,9 +63,19 @@ Public Class AppointmentService
         Return Table(Of TemplateApplied).Where(Function(t) t.ClinicID = CurrentClinicID)
     End Function
 
-    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
-        ' A template can't be applied over the clinic's coming days that already hold appointments.
-        Return Not Table(Of MasterCalendarDay).Where(Function(d) d.ClinicID = CurrentClinicID AndAlso d.ScheduledDate >= Date.Today AndAlso d.Appointments IsNot Nothing AndAlso d.Appointments.Count > 0).Any()
+    Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As AppointmentModule.TemplateType, DurationType As AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of MasterCalendarConflict) Implements IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+        Dim conflicts As New List(Of MasterCalendarConflict)
+        For Each selectedDate As Date In If(SelectedDates, New List(Of Date)())
+            Dim calendarDate As Date = selectedDate.Date
+            Dim appointments = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = CurrentClinicID AndAlso a.ScheduledDate.Date = calendarDate)
+            Dim classes = Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = CurrentClinicID AndAlso c.ScheduledDate.Date = calendarDate AndAlso
+                                                                    c.ctNutritionEducationClassModeID <> AppointmentModule.NutritionEducationClassMode.Canceled)
+            conflicts.Add(New MasterCalendarConflict With {.CalendarDate = calendarDate,
+                          .Appointments = appointments, .AppointmentsCount = appointments.Count,
+                          .Classes = classes, .ClassesCount = classes.Count,
+                          .HasConflicts = appointments.Count > 0 OrElse classes.Count > 0})
+        Next
+        Return conflicts
     End Function
 
     Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour))) Implements IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
@@ -565,6 +575,294 @@ Public Class AppointmentService
             Select(Function(g) New FunctionalStatistics With {.FunctionName = g.Key, .FunctionFrequency = g.Count().ToString(),
                        .AggregateTime = CInt(g.Sum(Function(t) (t.EndTime - t.StartTime).TotalMinutes)),
                        .AverageFunctionTime = g.Average(Function(t) (t.EndTime - t.StartTime).TotalMinutes)}).ToList()
+    End Function
+
+    Public Function ApplyTemplateOnSelectedDates(Applied As TemplateApplied) As Integer Implements IAppointmentDataService.ApplyTemplateOnSelectedDates
+        Applied.AppliedDateTime = Date.Now
+        Return Table(Of TemplateApplied).Save(Applied)
+    End Function
+
+    Public Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of NutritionEducationClassTemplate) Implements IAppointmentDataService.GetNutritionEducationClassTemplatesByClinicID
+        Return Table(Of NutritionEducationClassTemplate).Where(Function(t) t.ClinicID = ClinicID)
+    End Function
+
+    ''' <summary>
+    ''' The clinic's stored appointments (not cancelled), staff events and nutrition education
+    ''' classes between the dates, as calendar entries of the kinds asked by bit, of one staff
+    ''' member when given.
+    ''' </summary>
+    Public Function GetAppointmentsForExport(ExportType As Integer, ClinicID As Integer, WicStaffID As Integer?, StartDate As Date, EndDate As Date) As List(Of AppointmentICSExport) Implements IAppointmentDataService.GetAppointmentsForExport
+        Dim clinic = Table(Of Clinic).Find(ClinicID)
+        Dim location As String = If(clinic Is Nothing, Nothing, clinic.ClinicName)
+        Dim staffName = Function(ID As Integer?) As String
+                            If Not ID.HasValue Then Return Nothing
+                            Dim staff = Table(Of WICStaff).Find(ID.Value)
+                            Return If(staff Is Nothing, Nothing, staff.Name)
+                        End Function
+        Dim inRange = Function(Day As Date) Day.Date >= StartDate.Date AndAlso Day.Date <= EndDate.Date
+        Dim entries As New List(Of AppointmentICSExport)
+
+        If (ExportType And 1) <> 0 Then
+            For Each a In Table(Of Appointment).Where(Function(x) x.ClinicID = ClinicID AndAlso Not x.IsCancelled AndAlso inRange(x.ScheduledDate) AndAlso
+                                                           (Not WicStaffID.HasValue OrElse x.WICStaffID.GetValueOrDefault = WicStaffID.Value))
+                Dim person = If(a.Individual, Table(Of Individual).Find(a.IndividualID))
+                Dim type = If(a.AppointmentType, Table(Of AppointmentType).Find(a.AppointmentTypeID))
+                entries.Add(New AppointmentICSExport With {.ID = a.ID, .ExportTypeID = 1, .ScheduledDate = a.ScheduledDate,
+                            .ScheduledStartTime = a.ScheduledStartTime, .ScheduledEndTime = a.ScheduledEndTime,
+                            .Title = If(type Is Nothing, Nothing, type.Name), .Location = location, .OrganizerName = staffName(a.WICStaffID),
+                            .AttendeeNames = If(person Is Nothing, New List(Of String), New List(Of String) From {person.FullName})})
+            Next
+        End If
+
+        If (ExportType And 2) <> 0 Then
+            For Each e In Table(Of StaffEvent).Where(Function(x) x.ClinicID = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
+                                                          (Not WicStaffID.HasValue OrElse (x.StaffEventStaffs IsNot Nothing AndAlso x.StaffEventStaffs.Any(Function(s) s.WICStaffID = WicStaffID.Value))))
+                entries.Add(New AppointmentICSExport With {.ID = e.ID, .ExportTypeID = 2, .ScheduledDate = e.ScheduledDate,
+                            .ScheduledStartTime = e.ScheduledStartTime, .ScheduledEndTime = e.ScheduledEndTime,
+                            .Title = e.Title, .Location = If(e.LocationText, location),
+                            .AttendeeNames = If(e.StaffEventStaffs, New List(Of StaffEventStaff)).Select(Function(s) staffName(s.WICStaffID)).Where(Function(n) n IsNot Nothing).ToList()})
+            Next
+        End If
+
+        If (ExportType And 4) <> 0 Then
+            For Each c In Table(Of NutritionEducationClass).Where(Function(x) x.ClinicID = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
+                                                                       (Not WicStaffID.HasValue OrElse x.WICStaffID.GetValueOrDefault = WicStaffID.Value))
+                entries.Add(New AppointmentICSExport With {.ID = c.ID, .ExportTypeID = 4, .ScheduledDate = c.ScheduledDate,
+                            .ScheduledStartTime = c.ScheduledStartTime, .ScheduledEndTime = c.ScheduledEndTime,
+                            .Title = If(c.NutritionEducationTopic Is Nothing, Nothing, c.NutritionEducationTopic.Subject), .Location = location,
+                            .OrganizerName = staffName(c.WICStaffID), .AttendeeNames = New List(Of String)})
+            Next
+        End If
+
+        Return entries.OrderBy(Function(x) x.ScheduledDate).ThenBy(Function(x) x.ScheduledStartTime).ToList()
+    End Function
+
+    Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming) Implements IAppointmentDataService.GetWorkflowTimingsByAppointmentID
+        Return Table(Of WorkflowTiming).Where(Function(w) w.AppointmentID = AppointmentID).OrderBy(Function(w) w.NavPageStartDateTime).ToList()
+    End Function
+
+    Public Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType) Implements IAppointmentDataService.GetAllClinicsAppointmentTypes
+        Return Table(Of AppointmentType).All()
+    End Function
+
+    ''' <summary>
+    ''' The stored appointments of the clinic (or of the local agency's clinics) on the date or in
+    ''' the range that have workflow timings: check-in is the first start, check-out the last end,
+    ''' service the seconds inside the functions and wait the rest.
+    ''' </summary>
+    Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport) Implements IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
+        Dim first As Date = If(SelectedDate, If(StartDate, Date.MinValue)).Date
+        Dim last As Date = If(SelectedDate, If(EndDate, Date.MaxValue.Date)).Date
+        Dim clinicIDs As List(Of Integer)
+        If ClinicID.HasValue Then
+            clinicIDs = New List(Of Integer) From {ClinicID.Value}
+        Else
+            clinicIDs = Table(Of Clinic).Where(Function(c) Not LocalAgencyID.HasValue OrElse c.LocalAgencyID = LocalAgencyID.Value).Select(Function(c) c.ID).ToList()
+        End If
+        Dim rows As New List(Of WorkFlowReport)
+        For Each a In Table(Of Appointment).Where(Function(x) clinicIDs.Contains(x.ClinicID) AndAlso x.ScheduledDate.Date >= first AndAlso x.ScheduledDate.Date <= last)
+            Dim timings = GetWorkflowTimingsByAppointmentID(a.ID)
+            If timings.Count = 0 Then Continue For
+            Dim checkIn = timings.Min(Function(w) w.NavPageStartDateTime)
+            Dim checkOut = timings.Max(Function(w) w.NavPageEndDateTime)
+            Dim service = CLng(timings.Sum(Function(w) (w.NavPageEndDateTime - w.NavPageStartDateTime).TotalSeconds))
+            Dim person = If(a.Individual, Table(Of Individual).Find(a.IndividualID))
+            rows.Add(New WorkFlowReport With {.AppointmentID = a.ID, .AppointmentTypeID = a.AppointmentTypeID,
+                     .IndividualName = If(person Is Nothing, Nothing, person.FullName),
+                     .FamilyName = If(person Is Nothing, Nothing, person.LastName),
+                     .StartTime = checkIn, .CheckInDateTime = checkIn, .CheckOutDateTime = checkOut,
+                     .TotalServiceTime = service, .TotalWaitTime = Math.Max(0L, CLng((checkOut - checkIn).TotalSeconds) - service)})
+        Next
+        Return rows
+    End Function
+
+    ''' <summary>
+    ''' Copies the listed stored templates to the destination clinic as new templates: clinic
+    ''' hours (1, 2, 10, 17), asset (7, 8, 16), appointment slot (3-6, 11, 12, 19, 20) and
+    ''' nutrition education class (9, 13, 18) templates. Appointment types with no destination type
+    ''' are first created there as copies of the source type under the given name; the slot
+    ''' templates' types are then mapped by the listed types, system-defined ones by name. The
+    ''' import is kept and returned with the copies' IDs.
+    ''' </summary>
+    Public Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport Implements IAppointmentDataService.ImportAppointmentTemplates
+        If Import.SourceClinic Is Nothing OrElse Import.DestinationClinic Is Nothing Then Throw New FaultException("The source and destination clinics are required.")
+        Dim source = If(Table(Of Clinic).Find(Import.SourceClinic.ID), Import.SourceClinic)
+        Dim destination = If(Table(Of Clinic).Find(Import.DestinationClinic.ID), Import.DestinationClinic)
+
+        Dim typeMap As New Dictionary(Of Integer, Integer)
+        For Each mapping In If(Import.AppointmentTemplateImportAppointmentTypes, New List(Of AppointmentTemplateImportAppointmentType))
+            If Not mapping.DestinationAppointmentTypeID.HasValue Then
+                Dim sourceType = Table(Of AppointmentType).Find(mapping.SourceAppointmentTypeID)
+                If sourceType Is Nothing Then Throw New FaultException("Unknown appointment type " & mapping.SourceAppointmentTypeID & ".")
+                Dim newType = CopyOf(sourceType)
+                newType.ID = 0
+                newType.ClinicID = destination.ID
+                If Not String.IsNullOrEmpty(mapping.AppointmentTypeName) Then newType.Name = mapping.AppointmentTypeName
+                mapping.DestinationAppointmentTypeID = Table(Of AppointmentType).Save(newType)
+            End If
+            typeMap(mapping.SourceAppointmentTypeID) = mapping.DestinationAppointmentTypeID.Value
+        Next
+        Dim destinationTypes = Table(Of AppointmentType).Where(Function(t) t.ClinicID = destination.ID)
+        Dim mapType = Function(Type As AppointmentType) As AppointmentType
+                          If Type Is Nothing Then Return Nothing
+                          If typeMap.ContainsKey(Type.ID) Then Return Table(Of AppointmentType).Find(typeMap(Type.ID))
+                          Return destinationTypes.FirstOrDefault(Function(t) t.IsSystemDefined = Type.IsSystemDefined AndAlso String.Equals(t.Name, Type.Name, StringComparison.OrdinalIgnoreCase))
+                      End Function
+
+        For Each entry In If(Import.AppointmentTemplateImportTemplates, New List(Of AppointmentTemplateImportTemplate))
+            Select Case entry.TemplateTypeID
+                Case 1, 2, 10, 17
+                    Dim copy = CopyOf(Table(Of ClinicHoursTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.Clinic = destination
+                    For Each slot In If(copy.ClinicHoursTemplateTimeSlots, New List(Of ClinicHoursTemplateTimeSlot))
+                        slot.ID = 0
+                    Next
+                    entry.DestinationTemplateID = Table(Of ClinicHoursTemplate).Save(copy)
+                Case 7, 8, 16
+                    Dim copy = CopyOf(Table(Of AssetTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.ClinicID = destination.ID
+                    For Each slot In If(copy.TimeSlots, New List(Of AssetTemplateTimeSlot))
+                        slot.ID = 0
+                    Next
+                    entry.DestinationTemplateID = Table(Of AssetTemplate).Save(copy)
+                Case 3, 4, 5, 6, 11, 12, 19, 20
+                    Dim copy = CopyOf(Table(Of AppointmentSlotTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.Clinic = destination
+                    For Each slot In If(copy.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot))
+                        slot.ID = 0
+                        slot.AppointmentSlotTemplate = copy
+                        For Each link In If(slot.AppointmentTypes, New List(Of AppointmentSlotTemplateTimeSlotAppointmentType))
+                            link.ID = 0
+                            link.TimeSlot = slot
+                            Dim mapped = mapType(link.AppointmentType)
+                            If mapped Is Nothing Then Throw New FaultException("Appointment type " & If(link.AppointmentType Is Nothing, "?", link.AppointmentType.Name) & " has no match in the destination clinic.")
+                            link.AppointmentType = mapped
+                        Next
+                        For Each language In If(slot.Languages, New List(Of AppointmentSlotTemplateTimeSlotLanguage))
+                            language.ID = 0
+                            language.TimeSlot = slot
+                        Next
+                    Next
+                    entry.DestinationTemplateID = Table(Of AppointmentSlotTemplate).Save(copy)
+                Case 9, 13, 18
+                    Dim copy = CopyOf(Table(Of NutritionEducationClassTemplate).Find(entry.SourceTemplateID))
+                    copy.ID = 0
+                    copy.ClinicID = destination.ID
+                    entry.DestinationTemplateID = Table(Of NutritionEducationClassTemplate).Save(copy)
+                Case Else
+                    Throw New FaultException("Templates of kind " & entry.TemplateTypeID & " are not imported.")
+            End Select
+        Next
+
+        Import.ID = 0
+        Import.SourceClinic = source
+        Import.DestinationClinic = destination
+        Import.CreatedDate = Date.Now
+        Import.LastModifiedDate = Import.CreatedDate
+        Table(Of AppointmentTemplateImport).Save(Import)
+        Return Import
+    End Function
+
+    ''' <summary>A separate copy of a stored record (its lists too), by a serialization round trip.</summary>
+    Private Shared Function CopyOf(Of T)(Record As T) As T
+        If Record Is Nothing Then Throw New FaultException("The " & GetType(T).Name & " to import is not stored.")
+        Dim serializer As New Runtime.Serialization.DataContractSerializer(GetType(T))
+        Using stream As New IO.MemoryStream()
+            serializer.WriteObject(stream, Record)
+            stream.Position = 0
+            Return CType(serializer.ReadObject(stream), T)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Each stored appointment (in the order asked) gets the first time after SelectedDate on the
+    ''' dates an appointment slot template (apply type 2) was applied to the clinic: a regular time
+    ''' slot of the template for that day offering the appointment type (of the template's staff
+    ''' being the appointment's when UseSameStaff), at the first start, in steps of the
+    ''' appointment's length, where the appointments already there (stored ones and those placed
+    ''' before in this search) leave one of the slot's concurrent places. The new appointment is a
+    ''' copy not saved. The notices list each family's participants with the old and new times.
+    ''' </summary>
+    Public Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As RescheduleInMassResult Implements IAppointmentDataService.GetFirstAvailabilityForRescheduleAppointmentsInMass
+        Dim applied = Table(Of TemplateApplied).Where(Function(t) t.ClinicID = ClinicID AndAlso t.TemplateTypeID = 2).
+            SelectMany(Function(t) If(t.TemplateAppliedDates, New List(Of TemplateAppliedDate)).Where(Function(d) d.AppliedDate.Date > SelectedDate.Date).
+                Select(Function(d) Tuple.Create(d.AppliedDate.Date, Table(Of AppointmentSlotTemplate).Find(t.TemplateID)))).
+            Where(Function(x) x.Item2 IsNot Nothing).OrderBy(Function(x) x.Item1).ToList()
+        Dim placed As New List(Of Appointment)
+        Dim result As New RescheduleInMassResult With {.Appointments = New List(Of Appointment), .RescheduledAppointments = New List(Of Appointment), .PrintFields = New List(Of RescheduleAppointmentPrintField)}
+
+        For Each id In If(AppointmentIDs, New List(Of Integer))
+            Dim original = Table(Of Appointment).Find(id)
+            If original Is Nothing Then Continue For
+            Dim length As TimeSpan = original.ScheduledEndTime - original.ScheduledStartTime
+            Dim found As Appointment = Nothing
+            For Each appliedDay In applied
+                Dim template = appliedDay.Item2
+                If UseSameStaff AndAlso Not Nullable.Equals(template.WICStaffID, original.WICStaffID) Then Continue For
+                Dim dayDate As Date = appliedDay.Item1
+                Dim slots = If(template.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot)).
+                    Where(Function(s) Not s.IsOverbookingSlot AndAlso s.StartTime.HasValue AndAlso s.EndTime.HasValue AndAlso
+                                      (template.AppointmentTemplateDurationTypeID <> 2 OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)) AndAlso
+                                      s.AppointmentTypes IsNot Nothing AndAlso s.AppointmentTypes.Any(Function(l) l.AppointmentTypeID = original.AppointmentTypeID)).
+                    OrderBy(Function(s) s.StartTime.Value)
+                Dim there = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = ClinicID AndAlso a.ScheduledDate.Date = dayDate).
+                    Concat(placed.Where(Function(a) a.ScheduledDate.Date = dayDate)).ToList()
+                For Each slot In slots
+                    Dim places As Integer = Math.Max(1, slot.NumberOfConcurrencySlots.GetValueOrDefault(1))
+                    Dim start As TimeSpan = slot.StartTime.Value
+                    While length > TimeSpan.Zero AndAlso start + length <= slot.EndTime.Value
+                        Dim candidateStart = start
+                        Dim overlapping = there.Where(Function(a) a.ScheduledStartTime < candidateStart + length AndAlso candidateStart < a.ScheduledEndTime).Count()
+                        If overlapping < places Then
+                            found = CopyOf(original)
+                            found.ID = 0
+                            found.ScheduledDate = dayDate
+                            found.StartDate = dayDate
+                            found.EndDate = dayDate
+                            found.ScheduledStartTime = candidateStart
+                            found.ScheduledEndTime = candidateStart + length
+                            If template.WICStaffID.HasValue Then found.WICStaffID = template.WICStaffID
+                            If template.GenericStaffRoleID.HasValue Then found.GenericStaffRoleID = template.GenericStaffRoleID
+                            Exit While
+                        End If
+                        start += length
+                    End While
+                    If found IsNot Nothing Then Exit For
+                Next
+                If found IsNot Nothing Then Exit For
+            Next
+            If found IsNot Nothing Then placed.Add(found)
+            result.Appointments.Add(original)
+            result.RescheduledAppointments.Add(found)
+        Next
+
+        For Each family In result.Appointments.Select(Function(a, i) Tuple.Create(a, result.RescheduledAppointments(i))).GroupBy(Function(p) p.Item1.FamilyID)
+            Dim stored = Table(Of Family).Find(family.Key)
+            Dim guardian = If(stored Is Nothing, Nothing, Table(Of ParentGuardianCareTaker).Find(stored.ParentGuardian1ID))
+            Dim field As New RescheduleAppointmentPrintField With {
+                .FamilyID = family.Key,
+                .ParentGuardianName = If(guardian Is Nothing, Nothing, (guardian.FirstName & " " & guardian.LastName).Trim()),
+                .PreferredMethodOfContact = If(stored Is Nothing, Nothing, stored.PreferredMethodOfContact),
+                .ListofPhones = If(stored Is Nothing OrElse stored.Telephones Is Nothing, New List(Of Phone), stored.Telephones),
+                .EmailAddress = If(stored Is Nothing, Nothing, stored.EmailAddress)}
+            For Each pair In family
+                Dim person = Table(Of Individual).Find(pair.Item1.IndividualID)
+                Dim type = If(pair.Item1.AppointmentType, Table(Of AppointmentType).Find(pair.Item1.AppointmentTypeID))
+                field.RescheduleParticipantAppointmentDetails.Add(New RescheduleParticipantAppointmentDetail With {
+                    .ParticipantID = If(person Is Nothing, pair.Item1.IndividualID.ToString(), If(person.ParticipantID, person.ID.ToString())),
+                    .ParticipantName = If(person Is Nothing, Nothing, person.FullName),
+                    .AppointmentType = If(type Is Nothing, Nothing, type.Name),
+                    .OldScheduledDate = pair.Item1.ScheduledDate.Date,
+                    .OldScheduledTime = pair.Item1.ScheduledStartTime.ToString("hh\:mm") & " - " & pair.Item1.ScheduledEndTime.ToString("hh\:mm"),
+                    .NewScheduledDate = If(pair.Item2 Is Nothing, Nothing, pair.Item2.ScheduledDate.Date),
+                    .NewScheduledTime = If(pair.Item2 Is Nothing, Nothing, pair.Item2.ScheduledStartTime.ToString("hh\:mm") & " - " & pair.Item2.ScheduledEndTime.ToString("hh\:mm"))})
+            Next
+            result.PrintFields.Add(field)
+        Next
+        Return result
     End Function
 
 End Class

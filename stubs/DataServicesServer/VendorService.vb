@@ -728,4 +728,10 @@ Public Class VendorService
         Return Table(Of NTEDataInput).All()
     End Function
 
+    Public Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer Implements IVendorDataService.AddOrUpdateVendorCommunicationTemplate
+        If Template.ID = 0 Then Template.CreatedDate = Date.Now
+        Template.LastModifiedDate = Date.Now
+        Return Table(Of VendorCommunicationTemplate).Save(Template)
+    End Function
+
 End Class

@@ -53,7 +53,7 @@ Namespace Tormevo.Model
         Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied)
 
         <OperationContract()>
-        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean
+        Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As AppointmentModule.TemplateType, DurationType As AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of MasterCalendarConflict)
 
         <OperationContract()>
         Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of MasterCalendarDayClinicHour)))
@@ -333,6 +333,38 @@ Namespace Tormevo.Model
         ''' <summary>The functions performed from FromDate to ToDate (days included; open ends unbounded) at the clinic, or at every clinic of the local agency: count, total and average minutes.</summary>
         <OperationContract()>
         Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of FunctionalStatistics)
+
+        ''' <summary>Keeps an applied template in the clinic's apply history; returns its ID.</summary>
+        <OperationContract()>
+        Function ApplyTemplateOnSelectedDates(Applied As TemplateApplied) As Integer
+
+        ''' <summary>The clinic's nutrition education class templates.</summary>
+        <OperationContract()>
+        Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of NutritionEducationClassTemplate)
+
+        ''' <summary>The calendar entries of a clinic for the appointments export (kinds by bit: 1 appointments, 2 staff events, 4 nutrition education classes).</summary>
+        <OperationContract()>
+        Function GetAppointmentsForExport(ExportType As Integer, ClinicID As Integer, WicStaffID As Integer?, StartDate As Date, EndDate As Date) As List(Of AppointmentICSExport)
+
+        ''' <summary>The workflow timings stored for an appointment, by start.</summary>
+        <OperationContract()>
+        Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming)
+
+        ''' <summary>The appointment types of every clinic.</summary>
+        <OperationContract()>
+        Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType)
+
+        ''' <summary>The workflow report rows of a clinic's (or local agency's) appointments on a date or in a date range.</summary>
+        <OperationContract()>
+        Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport)
+
+        ''' <summary>Copies templates from one clinic to another and records the import.</summary>
+        <OperationContract()>
+        Function ImportAppointmentTemplates(Import As AppointmentTemplateImport) As AppointmentTemplateImport
+
+        ''' <summary>The first available times after a date for appointments rescheduled in mass, with the notices per family.</summary>
+        <OperationContract()>
+        Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As RescheduleInMassResult
 
     End Interface
 

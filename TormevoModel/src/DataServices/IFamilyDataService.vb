@@ -288,6 +288,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function TransferIndividualToNewFamily(IndividualID As Integer) As Integer
 
+        ''' <summary>The nutrition education classes from today on attended by members of the family.</summary>
+        <OperationContract()>
+        Function GetScheduledNutritionEducationClassesForFamily(FamilyID As Integer) As List(Of NutritionEducationClass)
+
+        ''' <summary>The next possible appointment of each member of the family: (individual ID, first date, last date, appointment type ID).</summary>
+        <OperationContract()>
+        Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer))
+
+        ''' <summary>
+        ''' The number of applicants on the call list of the criteria's location, then of those also
+        ''' meeting each named criterion in turn (WICCategory, PriorityLevel, HighRisk, RiskScore,
+        ''' Age): one count more than names.
+        ''' </summary>
+        <OperationContract()>
+        Function GetWaitListParticipationCounts(Criteria As WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -434,6 +434,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAllNTEDataInputs() As List(Of NTEDataInput)
 
+        ''' <summary>Saves a vendor communication template and returns its ID.</summary>
+        <OperationContract()>
+        Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer
+
     End Interface
 
 End Namespace

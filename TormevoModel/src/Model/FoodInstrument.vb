@@ -29,7 +29,6 @@ Namespace Tormevo.Model
         Public Property ParticipationMonthID As Integer
         Public Property PeerGroupID As Integer?
         Public Property PresentmentAmount As Decimal
-        Public Property ReplaceFoodInstrumentDetails As List(Of FoodInstrumentDetail)
         Public Property SerialNumber As Integer
         Public Property SignatureID As Integer?
         Public Property VendorID As Integer?
@@ -95,6 +94,15 @@ Namespace Tormevo.Model
         Public Shared Function IssueFoodInstruments(NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Optional Online As Boolean = Nothing) As List(Of FoodInstrument)
             Return IssueFoodInstruments(0, NewFoodInstruments, Arg2, Online)
         End Function
+
+        ''' <summary>
+        ''' Puts NewDetails on the food instrument in place of OriginalDetails (the details read with
+        ''' it); the result reports a concurrent operation when the stored details changed meanwhile.
+        ''' </summary>
+        Public Shared Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of FoodInstrumentDetail), NewDetails As List(Of FoodInstrumentDetail)) As FoodIssuanceReturnObject
+            Return DataServicesFactory.GetFoodDataService().ReplaceFoodInstrumentDetails(FoodInstrumentID, OriginalDetails, NewDetails)
+        End Function
+
     End Class
 
 End Namespace

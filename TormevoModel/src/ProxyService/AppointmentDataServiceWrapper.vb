@@ -61,8 +61,8 @@ Namespace Tormevo.ProxyService
             Return Service.GetTemplateApplieds(CurrentClinicID)
         End Function
 
-        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Integer) As Boolean Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
-            Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType)
+        Public Function CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID As Integer, TemplateType As Model.AppointmentModule.TemplateType, DurationType As Model.AppointmentModule.AppointmentTemplateDurationType, TemplateID As Integer, StartDate As Date, EndDate As Date, SelectedDates As List(Of Date), IsPreview As Boolean) As List(Of Model.MasterCalendarConflict) Implements Model.IAppointmentDataService.CheckIfWeCanApplyTemplateOnSelectedDates
+            Return Service.CheckIfWeCanApplyTemplateOnSelectedDates(CurrentClinicID, TemplateType, DurationType, TemplateID, StartDate, EndDate, SelectedDates, IsPreview)
         End Function
 
         Public Function GetMasterCalendarDayClinicHoursForSelectedDates(ID As Integer, SelectedDates As List(Of Date)) As List(Of Tuple(Of Date, List(Of Model.MasterCalendarDayClinicHour))) Implements Model.IAppointmentDataService.GetMasterCalendarDayClinicHoursForSelectedDates
@@ -368,6 +368,38 @@ Namespace Tormevo.ProxyService
 
         Public Function GetFunctionalStatistics(FromDate As Date?, ToDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.FunctionalStatistics) Implements Model.IAppointmentDataService.GetFunctionalStatistics
             Return Service.GetFunctionalStatistics(FromDate, ToDate, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function ApplyTemplateOnSelectedDates(Applied As Model.TemplateApplied) As Integer Implements Model.IAppointmentDataService.ApplyTemplateOnSelectedDates
+            Return Service.ApplyTemplateOnSelectedDates(Applied)
+        End Function
+
+        Public Function GetNutritionEducationClassTemplatesByClinicID(ClinicID As Integer) As List(Of Model.NutritionEducationClassTemplate) Implements Model.IAppointmentDataService.GetNutritionEducationClassTemplatesByClinicID
+            Return Service.GetNutritionEducationClassTemplatesByClinicID(ClinicID)
+        End Function
+
+        Public Function GetAppointmentsForExport(ExportType As Integer, ClinicID As Integer, WicStaffID As Integer?, StartDate As Date, EndDate As Date) As List(Of Model.AppointmentICSExport) Implements Model.IAppointmentDataService.GetAppointmentsForExport
+            Return Service.GetAppointmentsForExport(ExportType, ClinicID, WicStaffID, StartDate, EndDate)
+        End Function
+
+        Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of Model.WorkflowTiming) Implements Model.IAppointmentDataService.GetWorkflowTimingsByAppointmentID
+            Return Service.GetWorkflowTimingsByAppointmentID(AppointmentID)
+        End Function
+
+        Public Function GetAllClinicsAppointmentTypes() As List(Of Model.AppointmentType) Implements Model.IAppointmentDataService.GetAllClinicsAppointmentTypes
+            Return Service.GetAllClinicsAppointmentTypes()
+        End Function
+
+        Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.WorkFlowReport) Implements Model.IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
+            Return Service.GetWorkFlowReportsByClinicAgencyDate(SelectedDate, StartDate, EndDate, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function ImportAppointmentTemplates(Import As Model.AppointmentTemplateImport) As Model.AppointmentTemplateImport Implements Model.IAppointmentDataService.ImportAppointmentTemplates
+            Return Service.ImportAppointmentTemplates(Import)
+        End Function
+
+        Public Function GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID As Integer, SelectedDate As Date, UseSameStaff As Boolean, AppointmentIDs As List(Of Integer)) As Model.RescheduleInMassResult Implements Model.IAppointmentDataService.GetFirstAvailabilityForRescheduleAppointmentsInMass
+            Return Service.GetFirstAvailabilityForRescheduleAppointmentsInMass(ClinicID, SelectedDate, UseSameStaff, AppointmentIDs)
         End Function
 
     End Class

@@ -331,6 +331,18 @@ Namespace Tormevo.ProxyService
             Return Service.TransferIndividualToNewFamily(IndividualID)
         End Function
 
+        Public Function GetScheduledNutritionEducationClassesForFamily(FamilyID As Integer) As List(Of Model.NutritionEducationClass) Implements Model.IFamilyDataService.GetScheduledNutritionEducationClassesForFamily
+            Return Service.GetScheduledNutritionEducationClassesForFamily(FamilyID)
+        End Function
+
+        Public Function GetNextPossibleAppointmentsForFamily(FamilyID As Integer, FromDate As Date) As List(Of Tuple(Of Integer, Date, Date, Integer)) Implements Model.IFamilyDataService.GetNextPossibleAppointmentsForFamily
+            Return Service.GetNextPossibleAppointmentsForFamily(FamilyID, FromDate)
+        End Function
+
+        Public Function GetWaitListParticipationCounts(Criteria As Model.WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer) Implements Model.IFamilyDataService.GetWaitListParticipationCounts
+            Return Service.GetWaitListParticipationCounts(Criteria, CriterionNames)
+        End Function
+
     End Class
 
 End Namespace
