@@ -535,7 +535,11 @@ Public Class FamilyService
                                                 End Function).ToList()
                     End If
                 Case "RiskScore"
-                    If Criteria.RiskScore.GetValueOrDefault() > 0 Then Throw Lacks("risk score of an applicant (Certification or Individual)")
+                    If Criteria.RiskScore.GetValueOrDefault() > 0 Then
+                        ' An applicant's risk score: how many risk factors their risk contacts assigned.
+                        entries = entries.Where(Function(c) Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = c.IndividualID).
+                                                    Sum(Function(r) If(r.RiskContactDetails?.Count, 0)) >= Criteria.RiskScore.Value).ToList()
+                    End If
                 Case "Age"
                     If Criteria.AgeInYear.HasValue OrElse Criteria.AgeInMonth.HasValue OrElse Criteria.AgeInDay.HasValue Then
                         entries = entries.Where(Function(c)

@@ -21,17 +21,6 @@ Namespace Tormevo.Model
             Return credentials
         End Function
 
-        ''' <summary>
-        ''' The credentials a WCF client sends: with IncludeLoggedInUser, the signed-in user's name.
-        ''' </summary>
-        Public Function GetClientCredentials(IncludeLoggedInUser As Boolean) As System.ServiceModel.Description.ClientCredentials
-            Dim credentials As New System.ServiceModel.Description.ClientCredentials()
-            If IncludeLoggedInUser AndAlso AppUser.LoggedInUser IsNot Nothing Then
-                credentials.UserName.UserName = AppUser.LoggedInUser.UserName
-            End If
-            Return credentials
-        End Function
-
     End Class
 
 End Namespace

@@ -15,8 +15,6 @@ Namespace Tormevo.Model
         ''' <summary>The clinic whose calendar the template was applied to.</summary>
         Public Property ClinicID As Integer
 
-        ''' <summary>The clinic the template was applied to.</summary>
-        Public Property ClinicID As Integer
         ''' <summary>The applied template (of the kind TemplateTypeID names).</summary>
         Public Property TemplateID As Integer
         ''' <summary>Whether a day or a week template was applied (AppointmentModule.AppointmentTemplateDurationType).</summary>
