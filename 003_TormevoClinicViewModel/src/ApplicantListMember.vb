@@ -1,6 +1,7 @@
 Imports System.Linq
 Imports System.Windows
 Imports Tormevo.Model
+Imports Tormevo.Framework
 
 
 Public Class FamilyAppointmentDetail

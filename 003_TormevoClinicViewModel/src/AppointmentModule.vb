@@ -269,6 +269,11 @@ Public Module AppointmentModule
             m_GenericStaffRoleModel = ObjGenericStaffRole
         End Sub
 
+        ''' <summary>Another row over the same role model.</summary>
+        Public Sub New(ObjGenericStaffRole As GenericStaffRole)
+            m_GenericStaffRoleModel = ObjGenericStaffRole.GenericStaffRoleModel
+        End Sub
+
         Public Property GenericStaffRoleModel As Model.GenericStaffRole
             Get
                 Return m_GenericStaffRoleModel

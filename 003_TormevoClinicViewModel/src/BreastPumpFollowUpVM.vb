@@ -8,7 +8,7 @@ Public Class BreastPumpFollowUpVM
     Implements ISavable
 
 #Region " Private Variable"
-    Private m_ActiveCertDetails As CertificationDetail
+    Private m_ActiveCertDetails As Model.CertificationDetail
     Private m_FollowUpDate As Date?
     Private m_ExpectedReturnDate As Date?
     Private m_BreastPumpIssuanceContact As BreastPumpIssuanceContact

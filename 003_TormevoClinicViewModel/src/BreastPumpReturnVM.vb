@@ -33,7 +33,7 @@ Public Class BreastPumpReturnVM
 
 #Region "Fields"
 
-       Private m_ActiveCertDetails As CertificationDetail
+       Private m_ActiveCertDetails As Model.CertificationDetail
        Private m_ReturnSignature As Signature
        Private m_SerialNumber As String
        Private m_ExpectedReturnDate As Nullable(Of DateTime)

@@ -364,7 +364,7 @@ Public Class ContactPersonVM
             If DirectCast(Me.m_LocalAgencyContactPerson, ModelBase).ID = 0 Then
                 ' A record with ID 0 is new and gets a fresh Person, which replaces any Person
                 ' already attached. Existing records update the Person they already have.
-                m_LocalAgencyContactPerson.Person = New Person()
+                m_LocalAgencyContactPerson.Person = New Model.Person()
             End If
             m_LocalAgencyContactPerson.Person.FirstName = m_FirstName
             m_LocalAgencyContactPerson.Person.LastName = m_LastName
@@ -376,7 +376,7 @@ Public Class ContactPersonVM
 
         ElseIf m_RegionalAreaContactPerson IsNot Nothing Then
             If DirectCast(Me.m_RegionalAreaContactPerson, ModelBase).ID = 0 Then
-                m_RegionalAreaContactPerson.Person = New Person()
+                m_RegionalAreaContactPerson.Person = New Model.Person()
             End If
             m_RegionalAreaContactPerson.Person.FirstName = m_FirstName
             m_RegionalAreaContactPerson.Person.LastName = m_LastName

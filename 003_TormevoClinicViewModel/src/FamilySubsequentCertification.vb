@@ -283,13 +283,13 @@ Public Class SubsequentCertificationEligibleParticipant
         Else
             Dim _child As Model.Child = Individual
             If (_child.WicCategory = WicCategory.Infant) Then
-                If (_child.Gender = Gender.Female) Then
+                If (_child.Gender = Model.Gender.Female) Then
                     m_IsFemaleInfant = True
                 Else
                     m_IsMaleInfant = True
                 End If
             Else
-                If (_child.Gender = Gender.Female) Then
+                If (_child.Gender = Model.Gender.Female) Then
                     m_IsFemaleChild = True
                 Else
                     m_IsMaleChild = True

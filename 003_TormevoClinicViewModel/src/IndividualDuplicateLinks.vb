@@ -219,13 +219,13 @@ Public Class IndividualDuplicateLink
         Else
             Dim c = DirectCast(m_Individual, Child)
             If c.WicCategory = WicCategory.Infant Then
-                If c.Gender = Gender.Female Then
+                If c.Gender = Model.Gender.Female Then
                     m_IsFemaleInfant = True
                 Else
                     m_IsMaleInfant = True
                 End If
             Else
-                If c.Gender = Gender.Female Then
+                If c.Gender = Model.Gender.Female Then
                     m_IsFemaleChild = True
                 Else
                     m_IsMaleChild = True

@@ -1354,7 +1354,7 @@ Public Class WomanAnthropometricContactVM
 
         ' A null MeasurementDate makes the lifted comparison Nothing, which If treats as
         ' False, so a contact without a measurement date never updates the delivery weight.
-        If ((Woman.WicCategory = WicCategory.Breastfeeding) OrElse (m_Woman.WicCategory = WicCategory.Postpartum)) AndAlso (Me.Application.PregnancyID.HasValue) AndAlso (Me.MeasurementDate = m_Application.Pregnancy.DeliveryDate) Then
+        If ((Woman.WicCategory = Model.WicCategory.Breastfeeding) OrElse (m_Woman.WicCategory = Model.WicCategory.Postpartum)) AndAlso (Me.Application.PregnancyID.HasValue) AndAlso (Me.MeasurementDate = m_Application.Pregnancy.DeliveryDate) Then
             m_Application.Pregnancy.UpdatePregnancyWeightAtDelivery(m_Application.PregnancyID.Value, Me.Weight.TotalWeightInGrams)
 
             'TFS 8051 - Update the woman's applicant record total weight @ delivery (that is saved in the Enrollment table and used to print the WIC Food Instrument)
@@ -1730,7 +1730,7 @@ Public Class WomanAnthropometricContactVM
 
     Public ReadOnly Property IsCurrentWeeksGestationVisible() As Boolean
         Get
-            Return Woman.WicCategory = WicCategory.Pregnant
+            Return Woman.WicCategory = Model.WicCategory.Pregnant
 
         End Get
     End Property

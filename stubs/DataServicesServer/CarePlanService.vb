@@ -37,4 +37,14 @@ Public Class CarePlanService
         Table(Of CarePlanGoalAssigned).Remove(ID)
     End Sub
 
+    ''' <summary>Stores a care plan summary statement; returns its ID.</summary>
+    Public Function SaveCarePlanStatement(Statement As CarePlanStatement) As Integer Implements ICarePlanDataService.SaveCarePlanStatement
+        Return Table(Of CarePlanStatement).Save(Statement)
+    End Function
+
+    ''' <summary>The summary statements of that family (FamilyID above 0) or else of that individual, by statement date.</summary>
+    Public Function GetCarePlanStatements(FamilyID As Integer, IndividualID As Integer) As List(Of CarePlanStatement) Implements ICarePlanDataService.GetCarePlanStatements
+        Return Table(Of CarePlanStatement).Where(Function(s) If(FamilyID > 0, s.FamilyID = FamilyID, s.IndividualID = IndividualID)).OrderBy(Function(s) s.StatementDate).ToList()
+    End Function
+
 End Class

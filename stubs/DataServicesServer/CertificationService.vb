@@ -198,4 +198,33 @@ Public Class CertificationService
         Return Table(Of Signature).Save(Signature)
     End Function
 
+    ''' <summary>True when a card of that number and card type association was already issued.</summary>
+    Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements ICertificationDataService.IsCardNumberAlreadyUsed
+        Return Table(Of CardIssuance).Where(Function(c) c.CardTypeAssociationID = CardTypeAssociationID AndAlso String.Equals(c.CardNumber, CardNumber, StringComparison.OrdinalIgnoreCase)).Any()
+    End Function
+
+    ''' <summary>Stores a woman's height and weight contact; returns its ID.</summary>
+    Public Function SaveWomanAnthropometricContact(Contact As WomanAnthropometricContact) As Integer Implements ICertificationDataService.SaveWomanAnthropometricContact
+        Return Table(Of WomanAnthropometricContact).Save(Contact)
+    End Function
+
+    ''' <summary>The stored height and weight contacts of that woman.</summary>
+    Public Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of WomanAnthropometricContact) Implements ICertificationDataService.GetWomanAnthropometricContacts
+        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID)
+    End Function
+
+    ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
+    Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements ICertificationDataService.DeleteWomanAnthropometricContact
+        Table(Of WomanAnthropometricContact).Remove(ID)
+    End Sub
+
+    ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>
+    Public Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean Implements ICertificationDataService.UpdatePregnancyWeightAtDelivery
+        Dim stored = Table(Of Pregnancy).Find(PregnancyID)
+        If stored Is Nothing Then Return False
+        stored.WeightAtDelivery = New Weight With {.Weight = WeightInGrams}
+        Table(Of Pregnancy).Save(stored)
+        Return True
+    End Function
+
 End Class

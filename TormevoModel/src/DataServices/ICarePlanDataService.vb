@@ -35,6 +35,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub DeleteCarePlanGoalAssigned(ID As Integer)
 
+        ''' <summary>Stores a care plan summary statement; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveCarePlanStatement(Statement As CarePlanStatement) As Integer
+
+        ''' <summary>The summary statements of that family (FamilyID above 0) or else of that individual, by statement date.</summary>
+        <OperationContract()>
+        Function GetCarePlanStatements(FamilyID As Integer, IndividualID As Integer) As List(Of CarePlanStatement)
+
     End Interface
 
 End Namespace

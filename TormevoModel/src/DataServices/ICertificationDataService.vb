@@ -137,6 +137,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveSignature(Signature As Signature) As Integer
 
+        ''' <summary>True when a card of that number and card type association was already issued.</summary>
+        <OperationContract()>
+        Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
+
+        ''' <summary>Stores a woman's height and weight contact; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveWomanAnthropometricContact(Contact As WomanAnthropometricContact) As Integer
+
+        ''' <summary>The stored height and weight contacts of that woman.</summary>
+        <OperationContract()>
+        Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of WomanAnthropometricContact)
+
+        ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
+        <OperationContract()>
+        Sub DeleteWomanAnthropometricContact(ID As Integer)
+
+        ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>
+        <OperationContract()>
+        Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean
+
     End Interface
 
 End Namespace

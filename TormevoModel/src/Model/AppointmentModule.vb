@@ -66,13 +66,13 @@ Namespace Tormevo.Model
         ''' A participant's attendance at a nutrition education class.
         ''' </summary>
         Public Enum NutritionEducationStatus
-            NotYetEntered = 1
+            <Framework.Attributes.StringEnumValue("Not Yet Entered")> NotYetEntered = 1
             Attend = 2
-            Attended = 3
+            <Framework.Attributes.StringEnumValue("Attended")> Attended = 3
             Missed = 4
             Reschedule = 5
-            PostponedCancelled = 6
-            PreviousSession = 7
+            <Framework.Attributes.StringEnumValue("Postponed/Cancelled")> PostponedCancelled = 6
+            <Framework.Attributes.StringEnumValue("Previous Session")> PreviousSession = 7
             CompletedAttended = 8
             CompletedBrochure = 9
         End Enum

@@ -10,6 +10,9 @@ Namespace Tormevo.Model
         Public Property QuestionText As String
         Public Property SortOrder As Integer
 
+        ''' <summary>The answers a participant may choose, in display order.</summary>
+        Public Property AssessmentQuestionAnswers As New List(Of AssessmentQuestionAnswer)
+
     End Class
 
 End Namespace

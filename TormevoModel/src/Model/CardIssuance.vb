@@ -11,7 +11,6 @@ Namespace Tormevo.Model
         Public Property FosterIndividual As Individual
         Public Property FosterIndividualID As Integer?
         Public Property InventoryTransaction As Object
-        Public Property IsCardNumberAlreadyUsed As Boolean
         Public Property ParentGuardianCareTaker As ParentGuardianCareTaker
         Public Property ParentGuardianCareTakerID As Integer?
         Public Property Proxy As Proxy
@@ -34,6 +33,7 @@ Namespace Tormevo.Model
             Me.FamilyID = FamilyID
             Me.ClinicID = ClinicID
             Me.IssueDate = Date.Today
+            CardTypeAssociationID = IDCardTypeAssociationID
             If IsFoster Then
                 Me.FosterIndividual = FosterIndividual
                 FosterIndividualID = FosterIndividual.ID
@@ -62,6 +62,17 @@ Namespace Tormevo.Model
                 sum += digit
             Next
             Return sum Mod 10 = 0
+        End Function
+
+        ''' <summary>The card type association of ID cards (as the ID card screens check for duplicates).</summary>
+        Public Const IDCardTypeAssociationID As Integer = 7
+
+        ''' <summary>The kind of card issued (IDCardTypeAssociationID for ID cards).</summary>
+        Public Property CardTypeAssociationID As Integer
+
+        ''' <summary>True when a card of that number and card type association was already issued.</summary>
+        Public Shared Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
+            Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
         End Function
 
     End Class

@@ -12,6 +12,16 @@ Namespace Tormevo.Model
         Public Property StatementDate As Date
         Public Property SummaryStatement As String
 
+        ''' <summary>Stores the statement (a new one, or changes to one stored) and takes its ID.</summary>
+        Public Sub SubmitSummaryStatement(Statement As CarePlanStatement)
+            Statement.ID = DataServicesFactory.GetCarePlanDataService().SaveCarePlanStatement(Statement)
+        End Sub
+
+        ''' <summary>The statements stored for the family (or, with no family, the individual), oldest first.</summary>
+        Public Shared Function GetCarePlanStatements(FamilyID As Integer, IndividualID As Integer) As List(Of CarePlanStatement)
+            Return DataServicesFactory.GetCarePlanDataService().GetCarePlanStatements(FamilyID, IndividualID)
+        End Function
+
     End Class
 
 End Namespace

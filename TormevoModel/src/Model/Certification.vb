@@ -43,6 +43,9 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCertificationDataService().GetCertificationTermination(CertificationID)
         End Function
 
+        ''' <summary>The pregnancy the certification was made for (women only).</summary>
+        Public Property PregnancyID As Integer?
+
     End Class
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class Child
         Inherits Individual
 
-        Public Property Gender As String
+        Public Property Gender As Gender
         Public Property GenderValue As String
         Public Property IsCategorilyEligible As Boolean
         Public Property PregnancyOutcome As PregnancyOutcome

@@ -155,6 +155,15 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+        ''' <summary>
+        ''' A family's appointment or class may be cancelled while someone of the family is alive
+        ''' to attend it (the command parameter is not used).
+        ''' </summary>
+        Public Function AllowCancelAppointment(Param As Object) As Boolean
+            Dim members As IEnumerable(Of Individual) = If(AllIndividuals, New List(Of Individual))
+            Return members.Any(Function(i) Not i.DeceasedDate.HasValue)
+        End Function
+
     End Class
 
 End Namespace

@@ -23,7 +23,7 @@ Namespace Tormevo.Model
         Public Property IndividualRaces As List(Of IndividualRace)
         Public Property WicStatus As WicStatus
         Public Property SSN As String
-        Public Property DietaryAgeCategory As String
+        Public Property DietaryAgeCategory As Lookup.DietaryAgeCategory
         Public Property SpecialNeed As Lookup.SpecialNeed
         Public Property IsHighRisk As Boolean
         Public Property IsPhysicalPresence As Boolean
@@ -34,7 +34,7 @@ Namespace Tormevo.Model
         Public Property IsIndividualNeedsNutritionEducationIndividualAppointment As Appointment
         Public Property FosterCareEntryDate As Date
         Public Property ProofOfFosterCare As Lookup.ProofOfFosterCare
-        Public Property ActiveCertificationDetails As String
+        Public Property ActiveCertificationDetails As CertificationDetail
         Public Property DeceasedDate As Date?
         Public Property FarmersMarketEBANumber As String
         Public Property FosterIncomeContact As IncomeContact
@@ -101,6 +101,51 @@ Namespace Tormevo.Model
         ''' <summary>The individual's dietary contacts, newest first.</summary>
         Public Function GetDietaryContactHistry() As List(Of DietaryContact)
             Return DataServicesFactory.GetFamilyDataservice().GetDietaryContactsByIndividualID(ID).OrderByDescending(Function(d) d.CreatedDate).ToList()
+        End Function
+
+        ''' <summary>Reads the individual's application again as stored.</summary>
+        Public Sub ReloadApplication()
+            Application = DataServicesFactory.GetCertificationDataService().GetApplicationByIndividualID(ID)
+        End Sub
+
+        ''' <summary>
+        ''' Sets the individual's WIC status again from the stored certifications after a change
+        ''' (Action): certified while one runs today, expired when all have ended, pending
+        ''' certification when there is none.
+        ''' </summary>
+        Public Sub ResetCertificationStatus(Action As WICStatusChangeAction)
+            Dim certifications = GetAllPreviousCertificationsForIndividual()
+            Dim today As Date = TormevoDate.Today.Date
+            Dim running = certifications.FirstOrDefault(Function(c) c.StartDate.Date <= today AndAlso today <= c.EndDate.Date)
+            ActiveCertification = running
+            IsCertified = running IsNot Nothing
+            If running IsNot Nothing Then
+                WicStatus = If(running.TemporaryEndDate.HasValue, WicStatus.CertifiedTemped, WicStatus.Certified)
+                IsEverCertified = True
+            ElseIf certifications.Any() Then
+                WicStatus = WicStatus.Expired
+                IsEverCertified = True
+            Else
+                WicStatus = WicStatus.PendingCertification
+            End If
+        End Sub
+
+        ''' <summary>Every certification of the individual, past and current, as stored.</summary>
+        Public Function GetAllPreviousCertificationsForIndividual() As List(Of Certification)
+            Return If(DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(ID), New List(Of Certification))
+        End Function
+
+        ''' <summary>The details of the individual's latest certification (by start date); Nothing when there is none.</summary>
+        Public Function GetRecentCertificationDetails() As CertificationDetail
+            Dim recent = GetAllPreviousCertificationsForIndividual().OrderByDescending(Function(c) c.StartDate).FirstOrDefault()
+            If recent Is Nothing Then Return Nothing
+            Return New CertificationDetail With {.ID = recent.ID, .StartDate = recent.StartDate, .EndDate = recent.EndDate, .IsHighRisk = recent.IsHighRisk,
+                .PriorityLevelID = recent.ctPriorityLevelID, .WICCategoryID = recent.ctWICCategoryID, .UpdatedEndDate = recent.UpdatedEndDate}
+        End Function
+
+        ''' <summary>The banner details of the individual (status, certification, links) as stored.</summary>
+        Public Function GetIndividualHeaderDetails() As IndividualHeaderDetails
+            Return New IndividualHeaderDetails(ID, FamilyID)
         End Function
 
     End Class

@@ -3,6 +3,7 @@ Namespace Tormevo.Model
     ''' Local Agency Contact Person record, as the view models read it.
     ''' </summary>
     Public Class LocalAgencyContactPerson
+        Inherits ModelBase
         Public Property Person As Person
         Public Property PrimaryTelephone As Phone
         Public Property PrimaryTelephoneID As Integer

@@ -47,5 +47,21 @@ Namespace Tormevo.Model
                 [property].SetValue(Me, [property].GetValue(Source))
             Next
         End Sub
+        ''' <summary>The woman of the pregnancy (her individual ID).</summary>
+        Public Property IndividualID As Integer
+
+        ''' <summary>Stores the woman's weight at delivery (in grams) on the pregnancy of that ID, and on this one.</summary>
+        Public Sub UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal)
+            WeightAtDelivery = New Weight With {.Weight = WeightInGrams}
+            DataServicesFactory.GetCertificationDataService().UpdatePregnancyWeightAtDelivery(PregnancyID, WeightInGrams)
+        End Sub
+
+        ''' <summary>The height of the woman's latest measurement that has one; Nothing when she was never measured.</summary>
+        Public Function GetWomanLatestHeight() As Length
+            Dim womanID As Integer = If(Woman IsNot Nothing, Woman.ID, IndividualID)
+            Dim contacts = If(DataServicesFactory.GetCertificationDataService().GetWomanAnthropometricContacts(womanID), New List(Of WomanAnthropometricContact))
+            Return contacts.Where(Function(c) c.Height IsNot Nothing AndAlso c.Height.IsValid).OrderByDescending(Function(c) c.MeasurementDate).Select(Function(c) c.Height).FirstOrDefault()
+        End Function
+
     End Class
 End Namespace

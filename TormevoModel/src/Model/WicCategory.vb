@@ -24,5 +24,6 @@ Namespace Tormevo.Model
         PostPartumWomen = Postpartum
         Postpregnant = Postpartum
         PostPartumNonBreastfeeding = NonBreastfeeding
+        Prenatal = Pregnant
     End Enum
 End Namespace

@@ -37,5 +37,24 @@ Namespace Tormevo.Model
         Public Function GetPregnancyHistory() As List(Of Pregnancy)
             Return GetAllPregnancies(ID)
         End Function
+        ''' <summary>Stores the woman's height and weight contact (new, or changed) and takes its ID.</summary>
+        Public Sub SaveWomanAnthropometricContact(Contact As WomanAnthropometricContact)
+            Contact.IndividualID = ID
+            Contact.ID = DataServicesFactory.GetCertificationDataService().SaveWomanAnthropometricContact(Contact)
+        End Sub
+
+        ''' <summary>The woman's stored height and weight contacts, latest measurement first.</summary>
+        Public Function GetAnthropometricContactHistoryForWoman() As List(Of WomanAnthropometricContactHistoryItem)
+            Dim contacts = If(DataServicesFactory.GetCertificationDataService().GetWomanAnthropometricContacts(ID), New List(Of WomanAnthropometricContact))
+            Return contacts.OrderByDescending(Function(c) c.MeasurementDate).ThenByDescending(Function(c) c.ID).Select(Function(c) New WomanAnthropometricContactHistoryItem With {
+                .Contact = c, .CurrentAnthropometricContact = c, .MeasurementDate = c.MeasurementDate, .ContactDate = c.ContactDate,
+                .WeightInGrams = If(c.Weight Is Nothing, 0D, c.Weight.TotalWeightInGrams), .HeightInCentimeters = If(c.Height Is Nothing, 0D, c.Height.TotalCentimeters)}).ToList()
+        End Function
+
+        ''' <summary>Deletes the woman's stored height and weight contact of that ID.</summary>
+        Public Sub DeleteAnthropometricContactHistoryItem(ContactID As Integer)
+            DataServicesFactory.GetCertificationDataService().DeleteWomanAnthropometricContact(ContactID)
+        End Sub
+
     End Class
 End Namespace

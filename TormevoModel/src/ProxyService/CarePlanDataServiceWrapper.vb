@@ -44,6 +44,14 @@ Namespace Tormevo.ProxyService
             Service.DeleteCarePlanGoalAssigned(ID)
         End Sub
 
+        Public Function SaveCarePlanStatement(Statement As Model.CarePlanStatement) As Integer Implements Model.ICarePlanDataService.SaveCarePlanStatement
+            Return Service.SaveCarePlanStatement(Statement)
+        End Function
+
+        Public Function GetCarePlanStatements(FamilyID As Integer, IndividualID As Integer) As List(Of Model.CarePlanStatement) Implements Model.ICarePlanDataService.GetCarePlanStatements
+            Return Service.GetCarePlanStatements(FamilyID, IndividualID)
+        End Function
+
     End Class
 
 End Namespace

@@ -147,6 +147,26 @@ Namespace Tormevo.ProxyService
             Return Service.SaveSignature(Signature)
         End Function
 
+        Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements Model.ICertificationDataService.IsCardNumberAlreadyUsed
+            Return Service.IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
+        End Function
+
+        Public Function SaveWomanAnthropometricContact(Contact As Model.WomanAnthropometricContact) As Integer Implements Model.ICertificationDataService.SaveWomanAnthropometricContact
+            Return Service.SaveWomanAnthropometricContact(Contact)
+        End Function
+
+        Public Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of Model.WomanAnthropometricContact) Implements Model.ICertificationDataService.GetWomanAnthropometricContacts
+            Return Service.GetWomanAnthropometricContacts(IndividualID)
+        End Function
+
+        Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements Model.ICertificationDataService.DeleteWomanAnthropometricContact
+            Service.DeleteWomanAnthropometricContact(ID)
+        End Sub
+
+        Public Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean Implements Model.ICertificationDataService.UpdatePregnancyWeightAtDelivery
+            Return Service.UpdatePregnancyWeightAtDelivery(PregnancyID, WeightInGrams)
+        End Function
+
     End Class
 
 End Namespace
