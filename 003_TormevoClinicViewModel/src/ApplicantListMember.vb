@@ -1,7 +1,7 @@
 Imports System.Linq
 Imports System.Windows
 Imports Tormevo.Model
-Imports Tormevo.Framework
+Imports Tormevo.Framework.ExtensionMethods
 
 
 Public Class FamilyAppointmentDetail

@@ -256,6 +256,54 @@ Public Class ChildAnthroHistoryItemVM
     End Property
 
 #End Region
+
+
+End Class
+
+''' <summary>
+''' A child's height and weight history row as the detailed care plan prints it: the history row
+''' with its measurement date and the expected weight gain beside the actual one.
+''' </summary>
+Public Class ChildAnthropometricContactHistoryItemVM
+    Inherits ChildAnthroHistoryItemVM
+
+    Public Sub New(ByVal historyItem As Model.ChildAnthropometricContactHistoryItem)
+        MyBase.New(historyItem)
+    End Sub
+
+    Public ReadOnly Property MeasurementDate As Date
+        Get
+            Return HistoryItem.Contact.MeasurementDate
+        End Get
+    End Property
+
+    ''' <summary>The weight gain expected since the previous contact; empty when none is known.</summary>
+    Public ReadOnly Property ExpectedWeightGain As String
+        Get
+            Return FormatWeight(HistoryItem.ExpectedWeightGain)
+        End Get
+    End Property
+
+    ''' <summary>The actual weight gain less the expected one; empty when either is not known.</summary>
+    Public ReadOnly Property DifferencweBetweenWeightGainAndExpected As String
+        Get
+            Dim actual As Model.Weight = HistoryItem.ActualWeightGain
+            Dim expected As Model.Weight = HistoryItem.ExpectedWeightGain
+            If actual Is Nothing OrElse expected Is Nothing Then Return String.Empty
+            Dim grams As Decimal = actual.TotalWeightInGrams - expected.TotalWeightInGrams
+            Dim text As String = FormatWeight(New Model.Weight(Model.MeasurementType.Metric, 0D, Math.Abs(grams)))
+            Return If(grams < 0, "-" & text, text)
+        End Get
+    End Property
+
+    Private Function FormatWeight(ByVal Value As Model.Weight) As String
+        If Value Is Nothing Then Return String.Empty
+        If ShowStandard Then
+            Return String.Format("{0} lb, {1} oz", Value.Pounds, Value.Ounces)
+        End If
+        Return String.Format("{0} k, {1} gm", Value.Kilograms, Value.Grams)
+    End Function
+
 End Class
 
 'NOTE: ChildAnthroHistoryVM is intended to move any anthropoemtric contact recorded on a given day into a collection that RecordWeight form can reference.

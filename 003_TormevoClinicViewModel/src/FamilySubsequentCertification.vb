@@ -263,7 +263,7 @@ Public Class SubsequentCertificationEligibleParticipant
         ' certification detail. If there is none, the period stays Nothing. Other statuses use the
         ' header's period text.
         If m_IndividualDetails.Status = WicStatus.Certified OrElse m_IndividualDetails.Status = WicStatus.CertConflict Then
-            Dim recentCertificationDetail As CertificationDetail = IndividualModel.GetRecentCertificationDetails
+            Dim recentCertificationDetail As Model.CertificationDetail = IndividualModel.GetRecentCertificationDetails
             If recentCertificationDetail IsNot Nothing Then
                 m_CertificaitonPeriod = recentCertificationDetail.StartDate.ToShortDateString() & " - " & recentCertificationDetail.EndDate.ToShortDateString()
             End If

@@ -266,7 +266,7 @@ Partial Public Class GrowthChartVM
             ' category (compared by name) and a latest EDD after the date 14 days before
             ' today; an EDD exactly 14 days ago is excluded. A missing LatestEDD makes the
             ' comparison Nothing, which If treats as false.
-            If Not m_Pregnancy.Woman Is Nothing AndAlso m_Pregnancy.Woman.WicCategory.ToString() = WicCategory.Pregnant.ToString() AndAlso m_Pregnancy.LatestEDD > TormevoDate.Today.AddDays(-14).Date Then
+            If Not m_Pregnancy.Woman Is Nothing AndAlso m_Pregnancy.Woman.WicCategory.ToString() = Model.WicCategory.Pregnant.ToString() AndAlso m_Pregnancy.LatestEDD > TormevoDate.Today.AddDays(-14).Date Then
                 ' AvailableCharts(0) below throws if no configured chart type has TargetCode
                 ' "PR".
                 AvailableCharts = ConfigurationVM.GrowthChartTypes.Where(Function(chartType) chartType.TargetCode = "PR").ToList()

@@ -87,7 +87,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 End If
 
                 '# only do EDD for WIC category Prenatal
-                If (Woman.WicCategory = WicCategory.Prenatal) Then
+                If (Woman.WicCategory = Model.WicCategory.Prenatal) Then
                     If m_WomanPregnancy.LatestEDD Is Nothing = False Then
                         ' GeneralDate shows the date, and adds the time only when the value
                         ' has a time part.
@@ -104,7 +104,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 _gravidpara.Cells.Add(New TableCell(New Paragraph(New Run(_parastr))))
                 ' This uses the same test as the EDD string above. _eddstr is only set in the
                 ' Prenatal case, so the two conditions must stay in step.
-                If (Woman.WicCategory = WicCategory.Prenatal) Then
+                If (Woman.WicCategory = Model.WicCategory.Prenatal) Then
                     _gravidpara.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("EDD:")))))
                     _gravidpara.Cells.Add(New TableCell(New Paragraph(New Run(_eddstr))))
                 End If
@@ -567,7 +567,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                             ' The postpartum smoking row is shown only outside the Prenatal
                             ' category. Drinking has no postpartum figure, so this row carries
                             ' smoking cells only.
-                            If (Woman.WicCategory <> WicCategory.Prenatal) Then
+                            If (Woman.WicCategory <> Model.WicCategory.Prenatal) Then
                                 _cigarettetable.RowGroups(0).Rows.Add(New TableRow())
                                 ' Rows 0 to 2 already exist at this point, so the new row is
                                 ' at index 3.
@@ -595,7 +595,7 @@ Partial Public Class IndividualDetailedCarePlanVM
 
             '########################################################################
             '#### Breastfeed
-            If (Woman.WicCategory = WicCategory.Breastfeeding) Then
+            If (Woman.WicCategory = Model.WicCategory.Breastfeeding) Then
 
                 Dim _breastfeedingframe As New Paragraph
                 _breastfeedingframe.FontSize = 12
@@ -646,7 +646,7 @@ Partial Public Class IndividualDetailedCarePlanVM
             '########################################################################
             '## Postpartum: breastfeeding of the children
 
-            If (Woman.WicCategory = WicCategory.Postpartum) Then
+            If (Woman.WicCategory = Model.WicCategory.Postpartum) Then
 
                 ' The Postpartum section loads its own contact history, which is used both for
                 ' the per-child table and for the complications lists.
@@ -1353,5 +1353,31 @@ Partial Public Class IndividualDetailedCarePlanVM
     End Sub
 
 #End Region
+    ''' <summary>The member's clinical summary (made on first use); the care plan's pregnancy history is kept on it.</summary>
+    Private m_ClinicalSummaryControl As ClinicalSummaryControl
+
+    Private ReadOnly Property m_ClinicalSummary As ClinicalSummaryControl
+        Get
+            If m_ClinicalSummaryControl Is Nothing Then m_ClinicalSummaryControl = New ClinicalSummaryControl(m_Individual)
+            Return m_ClinicalSummaryControl
+        End Get
+    End Property
+
+    ''' <summary>The member's family as stored.</summary>
+    Private ReadOnly Property Family As Model.Family
+        Get
+            If m_Individual.Family IsNot Nothing Then Return m_Individual.Family
+            Return Model.Family.GetFamily(m_Individual.FamilyID)
+        End Get
+    End Property
+
+    ''' <summary>The Clinical heading opens the member's health page: pregnancy for a woman, child health for a child.</summary>
+    Private Sub OnHealthContact(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventAggregatorservice.EventService.GetEvent(Of Events.UpdateCurrentApplicantEvent).Publish(m_Individual)
+        If ParticipantServicesNavigationManager.Current.CurrentIndividual IsNot Nothing Then
+            EventAggregatorservice.EventService.GetEvent(Of Events.ParticipantServicesNavigateAndForwardBackEvent).Publish(CType(If(m_Individual.IsWoman, "PregnancyView", "ChildHealthView"), Events.NavMgrNavigationPayload))
+        End If
+    End Sub
+
 
 End Class

@@ -785,5 +785,23 @@ Partial Public Class IndividualDetailedCarePlanVM
     End Sub
 
 #End Region
+    ''' <summary>The data the member's part of the care plan prints (read on first use).</summary>
+    Private m_CarePlanData As IndividualDetailedCarePlanData
+
+    Private ReadOnly Property m_IndividualDetailedCarePlanData As IndividualDetailedCarePlanData
+        Get
+            If m_CarePlanData Is Nothing Then m_CarePlanData = New IndividualDetailedCarePlanData(m_Individual)
+            Return m_CarePlanData
+        End Get
+    End Property
+
+    ''' <summary>The Anthropometric heading opens the member's height and weight page.</summary>
+    Private Sub EditAnthropometric(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventAggregatorservice.EventService.GetEvent(Of Events.UpdateCurrentApplicantEvent).Publish(m_Individual)
+        If ParticipantServicesNavigationManager.Current.CurrentIndividual IsNot Nothing Then
+            EventAggregatorservice.EventService.GetEvent(Of Events.ParticipantServicesNavigateAndForwardBackEvent).Publish(CType("LabView", Events.NavMgrNavigationPayload))
+        End If
+    End Sub
+
 
 End Class

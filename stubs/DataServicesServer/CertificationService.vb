@@ -210,12 +210,13 @@ Public Class CertificationService
 
     ''' <summary>The stored height and weight contacts of that woman.</summary>
     Public Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of WomanAnthropometricContact) Implements ICertificationDataService.GetWomanAnthropometricContacts
-        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID)
+        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID) _
+            .Concat(Table(Of AnthropometricContact).All().OfType(Of WomanAnthropometricContact)().Where(Function(c) c.IndividualID = IndividualID)).ToList()
     End Function
 
     ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
     Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements ICertificationDataService.DeleteWomanAnthropometricContact
-        Table(Of WomanAnthropometricContact).Remove(ID)
+        If Not Table(Of WomanAnthropometricContact).Remove(ID) AndAlso TypeOf Table(Of AnthropometricContact).Find(ID) Is WomanAnthropometricContact Then Table(Of AnthropometricContact).Remove(ID)
     End Sub
 
     ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>
@@ -225,6 +226,11 @@ Public Class CertificationService
         stored.WeightAtDelivery = New Weight With {.Weight = WeightInGrams}
         Table(Of Pregnancy).Save(stored)
         Return True
+    End Function
+
+    ''' <summary>The stored height and weight contacts of that child (saved with the applications).</summary>
+    Public Function GetChildAnthropometricContacts(ChildID As Integer) As List(Of ChildAnthropometricContact) Implements ICertificationDataService.GetChildAnthropometricContacts
+        Return Table(Of AnthropometricContact).All().OfType(Of ChildAnthropometricContact)().Where(Function(c) c.ChildID = ChildID).ToList()
     End Function
 
 End Class

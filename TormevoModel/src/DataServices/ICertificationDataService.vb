@@ -157,6 +157,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean
 
+        ''' <summary>The stored height and weight contacts of that child (saved with the applications).</summary>
+        <OperationContract()>
+        Function GetChildAnthropometricContacts(ChildID As Integer) As List(Of ChildAnthropometricContact)
+
     End Interface
 
 End Namespace

@@ -31,6 +31,13 @@ Namespace Tormevo.Model
             Return (DateOfBirth.Date.AddYears(1) - DateOfBirth.Date).Days
         End Function
 
+        ''' <summary>Completed years of age.</summary>
+        Public ReadOnly Property AgeInYears As Integer
+            Get
+                Return AgeInMonths \ 12
+            End Get
+        End Property
+
     End Class
 
 End Namespace

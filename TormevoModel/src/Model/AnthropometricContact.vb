@@ -4,6 +4,7 @@ Namespace Tormevo.Model
     ''' A height and weight contact; the base of the woman's.
     ''' </summary>
     <KnownType(GetType(WomanAnthropometricContact))>
+    <KnownType(GetType(ChildAnthropometricContact))>
     Public Class AnthropometricContact
         Inherits ModelBase
 

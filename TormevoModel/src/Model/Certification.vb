@@ -46,6 +46,13 @@ Namespace Tormevo.Model
         ''' <summary>The pregnancy the certification was made for (women only).</summary>
         Public Property PregnancyID As Integer?
 
+        ''' <summary>The individual's certifications as history rows, latest start first.</summary>
+        Public Shared Function GetCertificationHistory(IndividualID As Integer) As List(Of CertificationHistoryItem)
+            Dim certifications = If(DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(IndividualID), New List(Of Certification))
+            Return certifications.OrderByDescending(Function(c) c.StartDate).Select(Function(c) New CertificationHistoryItem With {
+                .CertificationID = c.ID, .StartDate = c.StartDate, .EndDate = c.EndDate, .WicCategory = c.WicCategory, .IsHighRisk = c.IsHighRisk, .PriorityLevelID = c.ctPriorityLevelID}).ToList()
+        End Function
+
     End Class
 
 End Namespace

@@ -32,7 +32,7 @@ Namespace Tormevo.Model
         Public Sub UnlinkPregnancyOutcome(Outcome As PregnancyOutcome)
             If Outcome.ChildID = ID Then
                 Outcome.Child = Nothing
-                Outcome.ChildID = 0
+                Outcome.ChildID = Nothing
             End If
             If PregnancyOutcome Is Outcome Then PregnancyOutcome = Nothing
         End Sub
@@ -40,6 +40,28 @@ Namespace Tormevo.Model
         ''' <summary>The child of that individual ID; Nothing when it is no child.</summary>
         Public Shared Function LoadChild(IndividualID As Integer) As Child
             Return TryCast(Family.GetIndividual(IndividualID), Child)
+        End Function
+
+        ''' <summary>
+        ''' The child's stored height and weight contacts, oldest measurement first, each with the
+        ''' contact before it and the weight gained since that one and since the first.
+        ''' </summary>
+        Public Function GetAnthropometricContactHistory() As List(Of ChildAnthropometricContactHistoryItem)
+            Dim contacts = If(DataServicesFactory.GetCertificationDataService().GetChildAnthropometricContacts(ID), New List(Of ChildAnthropometricContact)) _
+                .OrderBy(Function(c) c.MeasurementDate).ThenBy(Function(c) c.ID).ToList()
+            Dim result As New List(Of ChildAnthropometricContactHistoryItem)
+            For i As Integer = 0 To contacts.Count - 1
+                Dim item As New ChildAnthropometricContactHistoryItem(contacts(i))
+                item.ID = contacts(i).ID
+                If i > 0 Then
+                    item.PreviousChildAnthropometricContact = contacts(i - 1)
+                    item.IncrementalWeightGain = New Weight(MeasurementType.Metric, 0D, Math.Abs(contacts(i).WeightInGrams - contacts(i - 1).WeightInGrams))
+                    item.IsIncrementalWeightGainNegative = contacts(i).WeightInGrams < contacts(i - 1).WeightInGrams
+                End If
+                item.ActualWeightGain = New Weight(MeasurementType.Metric, 0D, Math.Abs(contacts(i).WeightInGrams - contacts(0).WeightInGrams))
+                result.Add(item)
+            Next
+            Return result
         End Function
 
     End Class

@@ -13,7 +13,16 @@ Namespace Tormevo.Model
         Public Property IncrementalWeightGain As Object
         ''' <summary>The incremental gain is kept as a size; this says it was a loss.</summary>
         Public Property IsIncrementalWeightGainNegative As Boolean
-        Public Property PreviousChildAnthropometricContact As String
+        Public Property PreviousChildAnthropometricContact As ChildAnthropometricContact
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A history row over that contact.</summary>
+        Public Sub New(Contact As ChildAnthropometricContact)
+            Me.Contact = Contact
+            CurrentAnthropometricContact = Contact
+        End Sub
 
     End Class
 

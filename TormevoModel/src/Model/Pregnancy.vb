@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property Woman As Woman
-        Public Property LatestEDD As String
+        Public Property LatestEDD As Date?
         Public Property DeliveryDate As Date?
         Public Property WomanMedicalHealthConditions As List(Of WomanMedicalHealthCondition)
         Public Property WomanPregnancyInducedHealthConditions As List(Of WomanPregnancyInducedHealthCondition)
@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property DrinksLastTrimester As Integer?
         Public Property DrinksPrePregnancy As Integer?
         Public Property PrePregnancyWeight As Weight
-        Public Property AgeAtConception As String
+        Public Property AgeAtConception As Age
         Public Property Gravida As Integer?
         Public Property Para As Integer?
         Public Property FirstPrenatalHealthcareVisit As String

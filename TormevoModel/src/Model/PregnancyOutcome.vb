@@ -24,9 +24,9 @@ Namespace Tormevo.Model
         Public Property Child As Child
         Public Property PregnancyBirthResult As Lookup.PregnancyBirthResult
         Public Property Pregnancy As Pregnancy
-        Public Property WeeksGestation As String
+        Public Property WeeksGestation As Integer?
         Public Property DeliveryType As Lookup.DeliveryType
-        Public Property ChildID As Integer
+        Public Property ChildID As Integer?
         Public Property HasSmokerInHouse As Boolean
         Public Property HospitalDischargeDate As Date
         Public Property HospitalDischargeWeight As Weight
@@ -35,5 +35,14 @@ Namespace Tormevo.Model
         Public Property LastSeenByPhysician As String
         Public Property MedicalHome As Lookup.MedicalHome
         Public Property PregnancyID As Integer
+        ''' <summary>The child's medical conditions recorded with the outcome.</summary>
+        Public Property ChildMedicalHealthConditions As New List(Of ChildMedicalHealthCondition)
+
+        ''' <summary>The children the woman bore as multiples (outcomes of a pregnancy with more than one outcome) that are linked to a child.</summary>
+        Public Shared Function GetChildIDsOfMultiples(WomanIndividualID As Integer) As IEnumerable(Of Integer)
+            Return Woman.GetAllPregnancies(WomanIndividualID).Where(Function(p) p.PregnancyOutcomes IsNot Nothing AndAlso p.PregnancyOutcomes.Count > 1) _
+                .SelectMany(Function(p) p.PregnancyOutcomes).Where(Function(o) o.ChildID.HasValue).Select(Function(o) o.ChildID.Value).ToList()
+        End Function
+
     End Class
 End Namespace

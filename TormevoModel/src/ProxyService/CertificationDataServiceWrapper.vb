@@ -167,6 +167,10 @@ Namespace Tormevo.ProxyService
             Return Service.UpdatePregnancyWeightAtDelivery(PregnancyID, WeightInGrams)
         End Function
 
+        Public Function GetChildAnthropometricContacts(ChildID As Integer) As List(Of Model.ChildAnthropometricContact) Implements Model.ICertificationDataService.GetChildAnthropometricContacts
+            Return Service.GetChildAnthropometricContacts(ChildID)
+        End Function
+
     End Class
 
 End Namespace
