@@ -12,4 +12,12 @@ Public Class FamilyGoal
             Return CarePlanGoal.ID
         End Get
     End Property
+    Public Sub New()
+    End Sub
+
+    ''' <summary>The row of that care plan goal, not chosen.</summary>
+    Public Sub New(ByVal Goal As Model.CarePlanGoal)
+        CarePlanGoal = Goal
+    End Sub
+
 End Class

@@ -49,10 +49,10 @@ Public Class FamilyTelephoneValidationRule
 
                 ' The checks run in order and only the first failure is recorded, so
                 ' ErrorMessage holds at most one message despite the &=.
-                If Not Formatting.US.ValidatePhoneNumberFormat(number:=FamilyTele.Number) Then
+                If Not Formatting.US.ValidatePhoneNumberFormat(PhoneNumber:=FamilyTele.Number) Then
                     ErrorMessage &= StringTable.ValidationErrorMessages.PhoneNumber.InvalidFormat
 
-                ElseIf Not Formatting.US.ValidateAreaCodeFormat(number:=FamilyTele.Number) Then
+                ElseIf Not Formatting.US.ValidateAreaCodeFormat(PhoneNumber:=FamilyTele.Number) Then
                     ErrorMessage &= StringTable.ValidationErrorMessages.PhoneNumber.InvalidAreaCode
 
                 ElseIf FamilyTele.IsAutoDial AndAlso FamilyTele.IsDoNotCall Then

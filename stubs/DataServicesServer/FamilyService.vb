@@ -347,4 +347,19 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    ''' <summary>The stored income contact of that ID, with its income and adjunct details; Nothing when there is none.</summary>
+    Public Function GetIncomeContact(IncomeContactID As Integer) As IncomeContact Implements IFamilyDataService.GetIncomeContact
+        Return Table(Of IncomeContact).Find(IncomeContactID)
+    End Function
+
+    ''' <summary>Stores a family assessment contact; returns its ID.</summary>
+    Public Function SaveFamilyAssessmentContact(Contact As FamilyAssessmentContact) As Integer Implements IFamilyDataService.SaveFamilyAssessmentContact
+        Return Table(Of FamilyAssessmentContact).Save(Contact)
+    End Function
+
+    ''' <summary>The stored assessment contacts of that family.</summary>
+    Public Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact) Implements IFamilyDataService.GetFamilyAssessmentContacts
+        Return Table(Of FamilyAssessmentContact).Where(Function(c) c.Family IsNot Nothing AndAlso c.Family.ID = FamilyID)
+    End Function
+
 End Class

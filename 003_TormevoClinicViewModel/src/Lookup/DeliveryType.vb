@@ -20,6 +20,18 @@ Namespace Lookup
             Me.m_LookupBase = DeliveryTypeModel
         End Sub
 
+        ''' <summary>A new model carrying the ID and Name; Nothing converts to Nothing.</summary>
+        Public Shared Widening Operator CType(ByVal ExistingDeliveryType As DeliveryType) As Tormevo.Model.Lookup.DeliveryType
+            If ExistingDeliveryType Is Nothing OrElse ExistingDeliveryType.LookupBaseModel Is Nothing Then Return Nothing
+            Return New Tormevo.Model.Lookup.DeliveryType With {.ID = ExistingDeliveryType.ID, .Name = ExistingDeliveryType.Name}
+        End Operator
+
+        ''' <summary>Wraps the model given; Nothing converts to Nothing.</summary>
+        Public Shared Narrowing Operator CType(ByVal ExistingDeliveryType As Tormevo.Model.Lookup.DeliveryType) As DeliveryType
+            If ExistingDeliveryType Is Nothing Then Return Nothing
+            Return New DeliveryType(ExistingDeliveryType)
+        End Operator
+
     End Class
 
 End Namespace

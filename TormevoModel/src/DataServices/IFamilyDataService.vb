@@ -252,6 +252,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>The stored income contact of that ID, with its income and adjunct details; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetIncomeContact(IncomeContactID As Integer) As IncomeContact
+
+        ''' <summary>Stores a family assessment contact; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFamilyAssessmentContact(Contact As FamilyAssessmentContact) As Integer
+
+        ''' <summary>The stored assessment contacts of that family.</summary>
+        <OperationContract()>
+        Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact)
+
     End Interface
 
 End Namespace

@@ -4,7 +4,7 @@ Namespace Tormevo.Model
     ''' Child social contact record, as the view models read it.
     ''' </summary>
     Public Class ChildSocialContact
-        Inherits ModelBase
+        Inherits SocialContact
 
         Public Property Child As Individual
         Public Property DidMotherUseAlcoholDrugAbuseDuringRecentPregnancy As Boolean?
@@ -18,6 +18,13 @@ Namespace Tormevo.Model
         Public Property TVVideoViewing As Lookup.TVVideoViewing
         Public Property WasMotherWICEligibleButDidNotParticipate As Boolean
         Public Property WasMotherWICParticipantDuringPregnancy As Boolean
+
+        ''' <summary>Copies every value of this contact onto the other (lists and linked records are shared).</summary>
+        Public Sub CopyValuesTo(Target As ChildSocialContact)
+            For Each [property] In GetType(ChildSocialContact).GetProperties().Where(Function(p) p.CanRead AndAlso p.CanWrite)
+                [property].SetValue(Target, [property].GetValue(Me))
+            Next
+        End Sub
 
     End Class
 

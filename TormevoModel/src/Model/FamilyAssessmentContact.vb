@@ -14,6 +14,17 @@ Namespace Tormevo.Model
         Public Property HasAdequateHouseholdFoodStorageAndPreparation As Boolean?
         Public Property HasHouseholdFoodInsecurity As Boolean?
 
+        ''' <summary>Stores the contact (new, or changed) for its family and takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetFamilyDataservice().SaveFamilyAssessmentContact(Me)
+        End Sub
+
+        ''' <summary>The family's stored assessment contacts, latest first.</summary>
+        Public Shared Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact)
+            Return If(DataServicesFactory.GetFamilyDataservice().GetFamilyAssessmentContacts(FamilyID), New List(Of FamilyAssessmentContact)) _
+                .OrderByDescending(Function(c) c.ContactDate).ThenByDescending(Function(c) c.ID).ToList()
+        End Function
+
     End Class
 
 End Namespace

@@ -3,7 +3,8 @@ Namespace Tormevo.Model
     ''' Income Contact record, as the view models read it.
     ''' </summary>
     Public Class IncomeContact
-        Public Property AdjunctDetails As String
+        Inherits ModelBase
+        Public Property AdjunctDetails As New List(Of AdjunctDetail)
         Public Property FamilyCount As Integer
         Public Property IsAdjunctEligible As Boolean?
         Public Property IsIncomeEligible As Boolean?

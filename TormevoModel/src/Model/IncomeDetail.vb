@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property IncomeFrequency As Lookup.IncomeFrequency
-        Public Property HoursPerWeek As String
+        Public Property HoursPerWeek As Integer?
         Public Property Duration As String
         Public Property IncomeProof As Lookup.IncomeProof
         Public Property IncomeSource As Lookup.IncomeSource

@@ -11,7 +11,8 @@ Namespace Tormevo.Model
         Public Property IsHighRisk As Boolean
         Public Property CertificationStartDate As Date?
         Public Property CertificationEndDate As Date?
-        Public Property NextScheduledAppointment As Appointment
+        ''' <summary>When the individual's next appointment is (date and start time), as the banner shows it; Nothing when none is scheduled.</summary>
+        Public Property NextScheduledAppointment As String
         Public Property LinkedIndividuals As List(Of DuplicateIndividualLink)
         Public Property IndividualID As Integer
         Public Sub New()
@@ -34,9 +35,12 @@ Namespace Tormevo.Model
                 CertificationEndDate = recent.EndDate
                 IsHighRisk = recent.IsHighRisk
             End If
-            NextScheduledAppointment = If(DataServicesFactory.GetFamilyDataservice().GetScheduledAppointmentsForFamily(FamilyID), New List(Of Appointment)) _
+            Dim nextAppointment As Appointment = If(DataServicesFactory.GetFamilyDataservice().GetScheduledAppointmentsForFamily(FamilyID), New List(Of Appointment)) _
                 .Where(Function(a) a.IndividualID = IndividualID AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= TormevoDate.Today.Date) _
                 .OrderBy(Function(a) a.ScheduledDate).ThenBy(Function(a) a.ScheduledStartTime).FirstOrDefault()
+            If nextAppointment IsNot Nothing Then
+                NextScheduledAppointment = nextAppointment.ScheduledDate.ToShortDateString() & " " & Date.Today.Add(nextAppointment.ScheduledStartTime).ToShortTimeString()
+            End If
             LinkedIndividuals = DataServicesFactory.GetFamilyDataservice().GetDuplicateIndividualLinksByIndividualID(IndividualID, True)
         End Sub
 

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property Number As String
         Public Property IsPrimary As Boolean
         Public Property IsSMS As Boolean?
-        Public Property Type As String
+        Public Property Type As Lookup.PhoneType
         Public Property CellPhoneCarrier As Lookup.CellPhoneCarrier
         Public Property IsDoNotCall As Boolean
         Public Property IsAutoDial As Boolean

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class Proxy
         Inherits ModelBase
 
-        Public Property AssignedDate As Date
+        Public Property AssignedDate As Date?
         Public Property FirstName As String
         Public Property LastName As String
         Public Property DateOfBirth As Date?

@@ -295,6 +295,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function GetIncomeContact(IncomeContactID As Integer) As Model.IncomeContact Implements Model.IFamilyDataService.GetIncomeContact
+            Return Service.GetIncomeContact(IncomeContactID)
+        End Function
+
+        Public Function SaveFamilyAssessmentContact(Contact As Model.FamilyAssessmentContact) As Integer Implements Model.IFamilyDataService.SaveFamilyAssessmentContact
+            Return Service.SaveFamilyAssessmentContact(Contact)
+        End Function
+
+        Public Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of Model.FamilyAssessmentContact) Implements Model.IFamilyDataService.GetFamilyAssessmentContacts
+            Return Service.GetFamilyAssessmentContacts(FamilyID)
+        End Function
+
     End Class
 
 End Namespace
