@@ -1775,13 +1775,13 @@ Public Class FamilySearch
             ' active scope is dereferenced here, so it must not be Nothing.
             If IsLocationStateWide = True Then
                 vendorId = CType(SelectedStateAgency.ID, Integer)
-                locationId = CType(Location.StateWide, Short)
+                locationId = CType(LocationContext.StateWide, Short)
             ElseIf IsLocationLocalAgency = True Then
                 vendorId = CType(SelectedLocalAgency.ID, Integer)
-                locationId = CType(Location.LocalAgency, Short)
+                locationId = CType(LocationContext.LocalAgency, Short)
             ElseIf IsLocationClinic = True Then
                 vendorId = CType(SelectedClinic.ID, Integer)
-                locationId = CType(Location.Clinic, Short)
+                locationId = CType(LocationContext.Clinic, Short)
             End If
             'Get reuslt if IsParticipant checked only and MedicaidNumber is not null, ignoring SSN
             Dim searchByParticipantMedicaidNbr As Boolean = (IsParticipant AndAlso

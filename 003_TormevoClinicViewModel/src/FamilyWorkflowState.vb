@@ -128,7 +128,7 @@ Public Class FamilyWorkflowState
 				ModelObject.ClinicSummaries = New List(Of ClinicAppointmentSummary)
 			End If
 
-			For Each Clinic In ModelObject.ClinicSummaries.Where(Function(e) VisibleClinicIDs.Contains(e.ClinicID))
+			For Each Clinic As ClinicAppointmentSummary In ModelObject.ClinicSummaries.Where(Function(e) VisibleClinicIDs.Contains(e.ClinicID))
 				ClinicDetails.Add(New ClinicSummary(Clinic))
 			Next
 		End Sub

@@ -914,7 +914,7 @@ Public Class NutritionEducationTopicMaintanace
     End Property
 
     Private Sub OnCancel(Param As Object)
-        Me.EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
+        EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
     Public ReadOnly Property AddOrUpdateNutritionEducationTopicDetailCommand As ICommand
         Get

@@ -211,5 +211,114 @@ Partial Public Class PregnancyPostpartumControlVM
 
 #End Region 'End of Methods
 
+    ''' <summary>The nutrition related conditions not chosen (offered to pick from).</summary>
+    Public Property NutritionRelatedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_NutritionRelatedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_NutritionRelatedCondition = value
+            RaisePropertyChanged("NutritionRelatedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The nutrition related conditions chosen for the pregnancy.</summary>
+    Public Property SelectedNutritionRelatedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedNutritionRelatedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedNutritionRelatedCondition = value
+            RaisePropertyChanged("SelectedNutritionRelatedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The pregnancy induced conditions not chosen (offered to pick from).</summary>
+    Public Property PregnancyInducedHealthConditions As ObservableCollection(Of Object)
+        Get
+            Return m_PregnancyInducedHealthConditions
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_PregnancyInducedHealthConditions = value
+            RaisePropertyChanged("PregnancyInducedHealthConditions")
+        End Set
+    End Property
+
+    ''' <summary>The pregnancy induced conditions chosen for the pregnancy.</summary>
+    Public Property SelectedPregnancyInducedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedPregnancyInducedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedPregnancyInducedCondition = value
+            RaisePropertyChanged("SelectedPregnancyInducedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The labor medications not chosen (offered to pick from).</summary>
+    Public Property LaborMedications As ObservableCollection(Of Object)
+        Get
+            Return m_LaborMedications
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_LaborMedications = value
+            RaisePropertyChanged("LaborMedications")
+        End Set
+    End Property
+
+    ''' <summary>The labor medications chosen for the pregnancy.</summary>
+    Public Property SelectedLaborMedications As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedLaborMedications
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedLaborMedications = value
+            RaisePropertyChanged("SelectedLaborMedications")
+        End Set
+    End Property
+
+    ''' <summary>Takes the pregnancy's stored answers into the page's fields (no validation, no dirty flag).</summary>
+    Private Sub InitializeLocals()
+        m_DeliveryDate = m_PregnancyModel.DeliveryDate
+        m_CigarettePrePregnancy = m_PregnancyModel.CigarettePrePregnancy
+        m_CigaretteLastTrimester = m_PregnancyModel.CigaretteLastTrimester
+        m_CigarettePostpartum = m_PregnancyModel.CigarettePostpartum
+        m_DrinksPrePregnancy = m_PregnancyModel.DrinksPrePregnancy
+        m_DrinksLastTrimester = m_PregnancyModel.DrinksLastTrimester
+        m_Gravida = m_PregnancyModel.Gravida
+        m_Para = m_PregnancyModel.Para
+        m_PrePregnancyWeight = m_PregnancyModel.PrePregnancyWeight
+        m_WeightAtDelivery = m_PregnancyModel.WeightAtDelivery
+        If m_PregnancyModel.WomanMedicalHealthConditions Is Nothing Then m_PregnancyModel.WomanMedicalHealthConditions = New List(Of WomanMedicalHealthCondition)
+        If m_PregnancyModel.WomanPregnancyInducedHealthConditions Is Nothing Then m_PregnancyModel.WomanPregnancyInducedHealthConditions = New List(Of WomanPregnancyInducedHealthCondition)
+        If m_PregnancyModel.PregnancyLaborMedications Is Nothing Then m_PregnancyModel.PregnancyLaborMedications = New List(Of PregnancyLaborMedication)
+        If m_PregnancyModel.PregnancyOutcomes Is Nothing Then m_PregnancyModel.PregnancyOutcomes = New List(Of PregnancyOutcome)
+        If m_PregOutcomeVMs Is Nothing Then m_PregOutcomeVMs = New ObservableCollection(Of PregOutcomeControlVM)
+    End Sub
+
+    ''' <summary>The chosen nutrition related conditions become the pregnancy's medical conditions (their comment threads kept).</summary>
+    Private Sub oc_selectedHealthCondition(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        Dim previous = m_PregnancyModel.WomanMedicalHealthConditions
+        m_PregnancyModel.WomanMedicalHealthConditions = m_SelectedNutritionRelatedCondition.OfType(Of Lookup.HealthConditionVM)().Select(Function(_C) New WomanMedicalHealthCondition With {
+            .HealthCondition = _C.HealthConditionModel,
+            .CommentThreadID = previous.Where(Function(_P) _P.HealthCondition IsNot Nothing AndAlso _P.HealthCondition.ID = _C.HealthConditionModel.ID).Select(Function(_P) _P.CommentThreadID).FirstOrDefault()}).ToList()
+        PageIsDirty = True
+    End Sub
+
+    ''' <summary>The chosen pregnancy induced conditions become the pregnancy's (their comment threads kept).</summary>
+    Private Sub oc_selectedPregInducedHealthCond(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        Dim previous = m_PregnancyModel.WomanPregnancyInducedHealthConditions
+        m_PregnancyModel.WomanPregnancyInducedHealthConditions = m_SelectedPregnancyInducedCondition.OfType(Of Lookup.HealthConditionVM)().Select(Function(_C) New WomanPregnancyInducedHealthCondition With {
+            .HealthCondition = _C.HealthConditionModel,
+            .CommentThreadID = previous.Where(Function(_P) _P.HealthCondition IsNot Nothing AndAlso _P.HealthCondition.ID = _C.HealthConditionModel.ID).Select(Function(_P) _P.CommentThreadID).FirstOrDefault()}).ToList()
+        PageIsDirty = True
+    End Sub
+
+    ''' <summary>The chosen labor medications become the pregnancy's.</summary>
+    Private Sub oc_selectedLaborMedications(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        m_PregnancyModel.PregnancyLaborMedications = m_SelectedLaborMedications.OfType(Of Lookup.LaborMedication)().Select(Function(_M) New PregnancyLaborMedication With {.LaborMedicationID = _M.LaborMedicationModel.ID}).ToList()
+        PageIsDirty = True
+    End Sub
+
 
 End Class

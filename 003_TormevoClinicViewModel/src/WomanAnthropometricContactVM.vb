@@ -181,7 +181,7 @@ Public Class WomanAnthropometricContactVM
     ''' Revalidates in the new unit so range messages show that unit's limits. Zero values are
     ''' skipped so a unit switch does not raise required-value errors on blank fields.
     ''' </summary>
-    Private Sub OnMeasurementStandardChangeEvent()
+    Private Sub OnMeasurementStandardChangeEvent(ByVal IsStandard As Boolean)
 
         RaisePropertyChanged("IsMeasurementStandard")
 

@@ -76,7 +76,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic) Implements IAppointmentDataService.GetNutritionEducationTopics
-        Throw Lacks("NutritionEducationTopic data behind GetNutritionEducationTopics")
+        Return Table(Of NutritionEducationTopic).All()
     End Function
 
     Public Function SaveOrUpdateNutritionEducationClassAttendee(NutritionEducationClassAttendeeList As Object) As Boolean Implements IAppointmentDataService.SaveOrUpdateNutritionEducationClassAttendee
@@ -100,7 +100,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact Implements IAppointmentDataService.GetNutritionEducationContact
-        Throw Lacks("NutritionEducationContact store (it is no ModelBase)")
+        Return Table(Of NutritionEducationContact).Find(NutritionEducationContactID)
     End Function
 
     Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
@@ -116,7 +116,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider) Implements IAppointmentDataService.GetNutritionEducationProviders
-        Throw Lacks("NutritionalEducationProvider data behind GetNutritionEducationProviders")
+        Return Table(Of NutritionalEducationProvider).All()
     End Function
 
     ' Appointments, clinic hours and calendar operations
@@ -340,6 +340,21 @@ Public Class AppointmentService
 
     Public Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport) Implements IAppointmentDataService.GetAppointmentTemplateImportsByDestinationClinicID
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
+    End Function
+
+    ''' <summary>Stores a nutrition education topic; returns its ID.</summary>
+    Public Function SaveNutritionEducationTopic(Topic As NutritionEducationTopic) As Integer Implements IAppointmentDataService.SaveNutritionEducationTopic
+        Return Table(Of NutritionEducationTopic).Save(Topic)
+    End Function
+
+    ''' <summary>Stores an online nutrition education provider; returns its ID.</summary>
+    Public Function SaveNutritionEducationProvider(Provider As NutritionalEducationProvider) As Integer Implements IAppointmentDataService.SaveNutritionEducationProvider
+        Return Table(Of NutritionalEducationProvider).Save(Provider)
+    End Function
+
+    ''' <summary>Stores the nutrition education contacts (with their refusals); returns their IDs in order.</summary>
+    Public Function SaveNutritionEducationContacts(Contacts As List(Of NutritionEducationContact)) As List(Of Integer) Implements IAppointmentDataService.SaveNutritionEducationContacts
+        Return Contacts.Select(Function(c) Table(Of NutritionEducationContact).Save(c)).ToList()
     End Function
 
 End Class

@@ -238,6 +238,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
 
+        ''' <summary>Stores a nutrition education topic; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveNutritionEducationTopic(Topic As NutritionEducationTopic) As Integer
+
+        ''' <summary>Stores an online nutrition education provider; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveNutritionEducationProvider(Provider As NutritionalEducationProvider) As Integer
+
+        ''' <summary>Stores the nutrition education contacts (with their refusals); returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveNutritionEducationContacts(Contacts As List(Of NutritionEducationContact)) As List(Of Integer)
+
     End Interface
 
 End Namespace

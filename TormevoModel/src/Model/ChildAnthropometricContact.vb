@@ -43,6 +43,28 @@ Namespace Tormevo.Model
             End Get
         End Property
 
+        ''' <summary>The birth weight (grams) recorded on the child's pregnancy outcome; Nothing when there is none.</summary>
+        Public ReadOnly Property BirthWeightInGrams As Decimal?
+            Get
+                Dim outcome As PregnancyOutcome = BirthOutcome()
+                Return If(outcome Is Nothing, Nothing, outcome.BirthWeightInGrams)
+            End Get
+        End Property
+
+        ''' <summary>The birth length (centimeters) recorded on the child's pregnancy outcome; Nothing when there is none.</summary>
+        Public ReadOnly Property BirthLengthInCentimeters As Decimal?
+            Get
+                Dim outcome As PregnancyOutcome = BirthOutcome()
+                Return If(outcome Is Nothing, Nothing, outcome.BirthLengthInCentimeters)
+            End Get
+        End Property
+
+        Private Function BirthOutcome() As PregnancyOutcome
+            If ChildID <= 0 Then Return Nothing
+            Dim found As Child = Child.LoadChild(ChildID)
+            Return If(found Is Nothing, Nothing, found.PregnancyOutcome)
+        End Function
+
     End Class
 
 End Namespace

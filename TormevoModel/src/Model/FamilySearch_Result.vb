@@ -16,7 +16,8 @@ Namespace Tormevo.Model
         Public Property LastName As String
         Public Property MiddleName As String
         Public Property Role As Object
-        Public Property WicCategory As WicCategory
+        ''' <summary>The WIC category code of an individual result ("I" infant, "C" child, ...); empty for a family result.</summary>
+        Public Property WicCategory As String
         Public Property WicID As Integer
 
     End Class

@@ -3,7 +3,7 @@ Namespace Tormevo.Model
     ''' Local Agency Family Workflow record, as the view models read it.
     ''' </summary>
     Public Class LocalAgencyFamilyWorkflow
-        Public Property ClinicSummaries As String
+        Public Property ClinicSummaries As List(Of ClinicAppointmentSummary)
         Public Property LocalAgencyID As Integer
         Public Property LocalAgencyName As String
         Public Property ClinicID As Integer

@@ -3,8 +3,9 @@ Namespace Tormevo.Model
     ''' Nutrition Education Contact record, as the view models read it.
     ''' </summary>
     Public Class NutritionEducationContact
+        Inherits ModelBase
         Public Property Individual As Individual
-        Public Property NutritionEducationContactRefusals As List(Of NutritionEducationContactRefusal)
+        Public Property NutritionEducationContactRefusals As New List(Of NutritionEducationContactRefusal)
         Public Property IndividualID As Integer
         Public Property ContactStaffAppUser As AppUser
         Public Property ContactDate As Date
@@ -18,5 +19,13 @@ Namespace Tormevo.Model
         Public Shared Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As Object, ContactDate As Date, R As String) As Object
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContactByIndividualAndDate(IndividualListIds, ContactDate, R)
         End Function
+        ''' <summary>Stores the contacts given (each takes the ID it was stored under).</summary>
+        Public Sub SaveNutrionEducationContact(Contacts As List(Of NutritionEducationContact))
+            Dim ids As List(Of Integer) = DataServicesFactory.GetAppointmentDataService().SaveNutritionEducationContacts(Contacts)
+            For i As Integer = 0 To Math.Min(ids.Count, Contacts.Count) - 1
+                Contacts(i).ID = ids(i)
+            Next
+        End Sub
+
     End Class
 End Namespace

@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property NutritionEducationTopicProviders As List(Of NutritionEducationTopicProvider)
         Public Property Description As String
         Public Property IsActive As Boolean
-        Public Property Type As String
+        Public Property Type As Lookup.NutritionEducationType
         Public Property NutritionEducationTypeID As Integer
         Public Property Clinic As Clinic
         Public Shared Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic
@@ -22,5 +22,12 @@ Namespace Tormevo.Model
         Public Shared Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic)
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationTopics()
         End Function
+        ''' <summary>Stores the topic (new, or changed) with its methods, categories and providers; True when stored.</summary>
+        Public Function SaveOrUpdateNutritionEducationTopic() As Boolean
+            If Type IsNot Nothing Then NutritionEducationTypeID = Type.ID
+            ID = DataServicesFactory.GetAppointmentDataService().SaveNutritionEducationTopic(Me)
+            Return ID > 0
+        End Function
+
     End Class
 End Namespace

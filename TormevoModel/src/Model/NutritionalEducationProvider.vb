@@ -13,5 +13,11 @@ Namespace Tormevo.Model
         Public Shared Function GetNutritionEducationProviders() As List(Of NutritionalEducationProvider)
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationProviders()
         End Function
+        ''' <summary>Stores the provider (new, or changed); True when stored.</summary>
+        Public Function SaveOrUpdateNutritionEducationProvider() As Boolean
+            ID = DataServicesFactory.GetAppointmentDataService().SaveNutritionEducationProvider(Me)
+            Return ID > 0
+        End Function
+
     End Class
 End Namespace

@@ -5,7 +5,8 @@ Namespace Tormevo.Model
     Public Class TimePreference
         Inherits ModelBase
 
-        Public Property TimeValue As String
+        ''' <summary>The hours the preference stands for.</summary>
+        Public Property TimeValue As TimeSlot
         Public Property Clinic As Clinic
         Public Property WicId As String
     End Class

@@ -274,6 +274,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
 
+        Public Function SaveNutritionEducationTopic(Topic As Model.NutritionEducationTopic) As Integer Implements Model.IAppointmentDataService.SaveNutritionEducationTopic
+            Return Service.SaveNutritionEducationTopic(Topic)
+        End Function
+
+        Public Function SaveNutritionEducationProvider(Provider As Model.NutritionalEducationProvider) As Integer Implements Model.IAppointmentDataService.SaveNutritionEducationProvider
+            Return Service.SaveNutritionEducationProvider(Provider)
+        End Function
+
+        Public Function SaveNutritionEducationContacts(Contacts As List(Of Model.NutritionEducationContact)) As List(Of Integer) Implements Model.IAppointmentDataService.SaveNutritionEducationContacts
+            Return Service.SaveNutritionEducationContacts(Contacts)
+        End Function
+
     End Class
 
 End Namespace
