@@ -223,7 +223,7 @@ Public Class CertificationService
     Public Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean Implements ICertificationDataService.UpdatePregnancyWeightAtDelivery
         Dim stored = Table(Of Pregnancy).Find(PregnancyID)
         If stored Is Nothing Then Return False
-        stored.WeightAtDelivery = New Weight With {.Weight = WeightInGrams}
+        stored.WeightAtDelivery = New Weight(MeasurementType.Metric, 0D, WeightInGrams)
         Table(Of Pregnancy).Save(stored)
         Return True
     End Function

@@ -362,4 +362,9 @@ Public Class FamilyService
         Return Table(Of FamilyAssessmentContact).Where(Function(c) c.Family IsNot Nothing AndAlso c.Family.ID = FamilyID)
     End Function
 
+    ''' <summary>Stores an individual (woman or child) of a family; returns its ID.</summary>
+    Public Function SaveIndividual(Individual As Individual) As Integer Implements IFamilyDataService.SaveIndividual
+        Return Table(Of Individual).Save(Individual)
+    End Function
+
 End Class

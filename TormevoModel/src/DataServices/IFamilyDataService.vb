@@ -264,6 +264,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact)
 
+        ''' <summary>Stores an individual (woman or child) of a family; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveIndividual(Individual As Individual) As Integer
+
     End Interface
 
 End Namespace

@@ -2,6 +2,8 @@ Namespace Tormevo.Model
     ''' <summary>
     ''' Individual record, as the view models read it.
     ''' </summary>
+    <KnownType(GetType(Woman))>
+    <KnownType(GetType(Child))>
     Public Class Individual
         Inherits ModelBase
 

@@ -52,7 +52,7 @@ Namespace Tormevo.Model
 
         ''' <summary>Stores the woman's weight at delivery (in grams) on the pregnancy of that ID, and on this one.</summary>
         Public Sub UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal)
-            WeightAtDelivery = New Weight With {.Weight = WeightInGrams}
+            WeightAtDelivery = New Weight(MeasurementType.Metric, 0D, WeightInGrams)
             DataServicesFactory.GetCertificationDataService().UpdatePregnancyWeightAtDelivery(PregnancyID, WeightInGrams)
         End Sub
 

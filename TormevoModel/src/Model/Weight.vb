@@ -40,13 +40,10 @@ Namespace Tormevo.Model
         End Sub
 
         ''' <summary>The weight in grams (0 when not measured).</summary>
-        Public Property Weight As Decimal
+        Public ReadOnly Property Weight As Decimal
             Get
                 Return TotalWeightInGrams
             End Get
-            Set(value As Decimal)
-                SetTotalGrams(value)
-            End Set
         End Property
 
         ''' <summary>A weight was measured.</summary>

@@ -8,12 +8,12 @@ Namespace Tormevo.Model
         Public Property WicCategory As WicCategory
         Public Property AliasName As String
         Public Property MaidenName As String
-        Public Property Education As String
+        Public Property Education As Lookup.EducationLevel
         Public Property MaritalStatus As Lookup.MaritalStatus
         Public Property IsRaceObserved As Boolean?
         Public Property CommentThreadID As Integer?
         Public Property EthnicityID As Integer?
-        Public Property PhysicalPresenceExReason As String
+        Public Property PhysicalPresenceExReason As Lookup.ExceptionReason
         Public Property EducationID As Integer?
         Public Property EmploymentStatus As Lookup.EmploymentStatus
         Public Property MaritalStatusID As Integer?
@@ -55,6 +55,21 @@ Namespace Tormevo.Model
         Public Sub DeleteAnthropometricContactHistoryItem(ContactID As Integer)
             DataServicesFactory.GetCertificationDataService().DeleteWomanAnthropometricContact(ContactID)
         End Sub
+
+        ''' <summary>Copies every value of this woman onto the other (lists and linked records are shared).</summary>
+        Public Sub CopyValuesTo(Target As Woman)
+            For Each [property] In GetType(Woman).GetProperties().Where(Function(p) p.CanRead AndAlso p.CanWrite AndAlso p.GetIndexParameters().Length = 0)
+                [property].SetValue(Target, [property].GetValue(Me))
+            Next
+        End Sub
+
+        ''' <summary>Stores the woman's demographic details (a new woman takes the ID she was stored under); True when stored.</summary>
+        Public Function UpdateWoman() As Boolean
+            If Education IsNot Nothing Then EducationID = Education.ID
+            If PhysicalPresenceExReason IsNot Nothing Then PhysicalPresencelkExceptionReasonID = PhysicalPresenceExReason.ID
+            ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(Me)
+            Return ID > 0
+        End Function
 
     End Class
 End Namespace

@@ -307,6 +307,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetFamilyAssessmentContacts(FamilyID)
         End Function
 
+        Public Function SaveIndividual(Individual As Model.Individual) As Integer Implements Model.IFamilyDataService.SaveIndividual
+            Return Service.SaveIndividual(Individual)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,250 @@
+<Collection("DataServices")>
+Public Class ParticipantsAreaTests
+
+    Private ReadOnly m_Client As ParticipantsAreaClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of ParticipantsAreaClient)()
+    End Sub
+
+    <Fact>
+    Public Sub IssuedIDCardNumberCountsAsUsedOnlyForIDCards()
+        Assert.Equal({True, False, False}, m_Client.CardNumberUsed("6019440000000017"))
+    End Sub
+
+    <Fact>
+    Public Sub SubmittedCarePlanStatementsAreListedForTheirFamilyOnly()
+        Assert.Equal({"Eats well", "Needs iron"}, m_Client.SubmitStatements(8101, 8102, "Eats well", "Needs iron"))
+    End Sub
+
+    <Fact>
+    Public Sub SavedWomanMeasurementsListLatestFirstInTheUnitsEntered()
+        Dim history = m_Client.SaveMeasurements()
+        Assert.Equal({"2026-03-01 150 lb 4 oz", "2026-01-15 140 lb 0 oz"}, history)
+    End Sub
+
+    <Fact>
+    Public Sub DeletedWomanMeasurementLeavesTheHistory()
+        Assert.Equal({2, 1}, m_Client.DeleteMeasurement())
+    End Sub
+
+    <Fact>
+    Public Sub PregnancyTakesTheWomansLatestMeasuredHeight()
+        Assert.Equal(165D, m_Client.LatestHeightCentimeters())
+    End Sub
+
+    <Fact>
+    Public Sub CertificationStatusIsResetFromTheStoredCertifications()
+        Assert.Equal({"Certified", "2026-01-01", "Expired"}, m_Client.ResetStatus())
+    End Sub
+
+    <Fact>
+    Public Sub HeaderDetailsShowTheLatestCertificationAndActiveLinks()
+        Assert.Equal({"Certified", "2026-01-01", "1"}, m_Client.HeaderDetails())
+    End Sub
+
+    <Fact>
+    Public Sub CertificationHistoryListsLatestStartFirst()
+        Assert.Equal({"2025-06-01", "2024-06-01"}, m_Client.CertificationHistoryStarts())
+    End Sub
+
+    <Fact>
+    Public Sub EditedWomanIsStoredAndReadBack()
+        Assert.Equal("Rosa Diaz 3", m_Client.UpdateWoman())
+    End Sub
+
+    <Fact>
+    Public Sub ChildMeasurementsSavedWithApplicationsFormTheHistoryWithGains()
+        Assert.Equal({"3000 0", "4500 1500"}, m_Client.ChildHistory())
+    End Sub
+
+    <Fact>
+    Public Sub OnlyOutcomesOfMultipleBirthsGiveChildrenOfMultiples()
+        Assert.Equal({9302, 9303}, m_Client.ChildrenOfMultiples())
+    End Sub
+
+    <Fact>
+    Public Sub FamilyAssessmentContactsAreListedLatestFirst()
+        Assert.Equal({"True", "False"}, m_Client.FamilyAssessments())
+    End Sub
+
+    <Fact>
+    Public Sub SavedNutritionEducationTopicKeepsItsTypeAndProvider()
+        Assert.Equal("Breastfeeding basics|Online|Learn WIC", m_Client.SaveTopic())
+    End Sub
+
+    <Fact>
+    Public Sub SavedNutritionEducationProviderIsListed()
+        Assert.True(m_Client.SaveProvider("Learn More Online"))
+    End Sub
+
+    <Fact>
+    Public Sub RefusedNutritionEducationContactsAreStoredWithTheirRefusals()
+        Assert.Equal({"Busy", "Busy"}, m_Client.SaveRefusals())
+    End Sub
+
+    <Fact>
+    Public Sub ReloadedApplicationIsTheOneLastStored()
+        Assert.Equal(7, m_Client.ReloadApplication())
+    End Sub
+
+End Class
+
+''' <summary>The participant calls of the tests, made in the client's domain.</summary>
+Public Class ParticipantsAreaClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>Issues an ID card of that number; whether it is used as an ID card, as an EBT card, and another number as an ID card.</summary>
+    Public Function CardNumberUsed(CardNumber As String) As Boolean()
+        Call New CardIssuance().IssueIDCard(CardNumber, 8001, 1, Nothing, False)
+        Return {CardIssuance.IsCardNumberAlreadyUsed(CardNumber, CardIssuance.IDCardTypeAssociationID),
+                CardIssuance.IsCardNumberAlreadyUsed(CardNumber, 1),
+                CardIssuance.IsCardNumberAlreadyUsed(CardNumber & "9", CardIssuance.IDCardTypeAssociationID)}
+    End Function
+
+    ''' <summary>Submits the texts for the family and one for another; returns the family's statements.</summary>
+    Public Function SubmitStatements(FamilyID As Integer, OtherFamilyID As Integer, ParamArray Texts As String()) As String()
+        Dim day As Date = #2026-02-01#
+        For Each entry As String In Texts
+            Dim statement As New CarePlanStatement With {.FamilyID = FamilyID, .SummaryStatement = entry, .StatementDate = day}
+            statement.SubmitSummaryStatement(statement)
+            day = day.AddDays(1)
+        Next
+        Dim other As New CarePlanStatement With {.FamilyID = OtherFamilyID, .SummaryStatement = "Other", .StatementDate = day}
+        other.SubmitSummaryStatement(other)
+        Return CarePlanStatement.GetCarePlanStatements(FamilyID, 0).Select(Function(s) s.SummaryStatement).ToArray()
+    End Function
+
+    ''' <summary>Saves two contacts of a woman in pounds and ounces; returns her history as date and weight.</summary>
+    Public Function SaveMeasurements() As String()
+        Dim woman As New Woman With {.ID = 9101}
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2026-01-15#, .Weight = New Weight(MeasurementType.Standard, 140D)})
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2026-03-01#, .Weight = New Weight(MeasurementType.Standard, 150D, 4D)})
+        Return woman.GetAnthropometricContactHistoryForWoman().Select(Function(h) h.MeasurementDate.ToString("yyyy-MM-dd") & " " & h.Contact.Weight.Pounds & " lb " & h.Contact.Weight.Ounces & " oz").ToArray()
+    End Function
+
+    ''' <summary>Saves two contacts, deletes the first; returns the history counts before and after.</summary>
+    Public Function DeleteMeasurement() As Integer()
+        Dim woman As New Woman With {.ID = 9102}
+        Dim first As New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2026-01-15#}
+        woman.SaveWomanAnthropometricContact(first)
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2026-02-15#})
+        Dim before As Integer = woman.GetAnthropometricContactHistoryForWoman().Count
+        woman.DeleteAnthropometricContactHistoryItem(first.ID)
+        Return {before, woman.GetAnthropometricContactHistoryForWoman().Count}
+    End Function
+
+    ''' <summary>Saves an older measured height, a newer one and a newest contact without height; returns the pregnancy's pre-pregnancy height.</summary>
+    Public Function LatestHeightCentimeters() As Decimal
+        Dim woman As New Woman With {.ID = 9103}
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2025-05-01#, .Height = New Length(MeasurementType.Metric, 160D)})
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2025-09-01#, .Height = New Length(MeasurementType.Metric, 165D)})
+        woman.SaveWomanAnthropometricContact(New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = #2025-12-01#})
+        Return New Pregnancy With {.IndividualID = woman.ID}.GetWomanLatestHeight().TotalCentimeters
+    End Function
+
+    Private Shared Sub StoreCertification(IndividualID As Integer, StartDate As Date, EndDate As Date)
+        DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = IndividualID, .StartDate = StartDate, .EndDate = EndDate})
+    End Sub
+
+    ''' <summary>Status and latest start while a certification runs today; the status once only ended ones are stored.</summary>
+    Public Function ResetStatus() As String()
+        Dim running As New Individual With {.ID = 9201}
+        StoreCertification(running.ID, #2025-01-01#, #2025-06-30#)
+        StoreCertification(running.ID, #2026-01-01#, TormevoDate.Today.AddDays(30))
+        running.ResetCertificationStatus(WICStatusChangeAction.LevelOfCareChange)
+        Dim ended As New Individual With {.ID = 9202}
+        StoreCertification(ended.ID, #2024-01-01#, #2024-12-31#)
+        ended.ResetCertificationStatus(WICStatusChangeAction.RemoveFromFamily)
+        Return {running.WicStatus.ToString(), running.GetRecentCertificationDetails().StartDate.ToString("yyyy-MM-dd"), ended.WicStatus.ToString()}
+    End Function
+
+    ''' <summary>A stored woman with a running certification and an active duplicate link: her banner's status, start and link count.</summary>
+    Public Function HeaderDetails() As String()
+        Dim woman As New Woman With {.FamilyID = 9210, .FirstName = "Ana", .LastName = "Ruiz"}
+        woman.UpdateWoman()
+        StoreCertification(woman.ID, #2026-01-01#, TormevoDate.Today.AddDays(30))
+        DataServicesFactory.GetFamilyDataservice().AddDuplicateIndividualLink(New DuplicateIndividualLink With {.IndividualID = woman.ID, .DuplicateIndividualID = woman.ID + 1000})
+        Dim details = woman.GetIndividualHeaderDetails()
+        Return {details.Status.ToString(), details.CertificationStartDate.Value.ToString("yyyy-MM-dd"), details.LinkedIndividuals.Count.ToString()}
+    End Function
+
+    Public Function CertificationHistoryStarts() As String()
+        StoreCertification(9220, #2024-06-01#, #2025-05-31#)
+        StoreCertification(9220, #2025-06-01#, #2026-05-31#)
+        Return Certification.GetCertificationHistory(9220).Select(Function(h) h.StartDate.ToString("yyyy-MM-dd")).ToArray()
+    End Function
+
+    ''' <summary>Stores a new woman with her education; returns her name and education as read back.</summary>
+    Public Function UpdateWoman() As String
+        Dim woman As New Woman With {.FamilyID = 9230, .FirstName = "Rosa", .LastName = "Diaz", .Education = New Lookup.EducationLevel With {.ID = 3, .Name = "High school"}}
+        Assert.True(woman.UpdateWoman())
+        Dim stored = Woman.LoadWoman(woman.ID)
+        Return stored.FirstName & " " & stored.LastName & " " & stored.EducationID
+    End Function
+
+    ''' <summary>Two measurements of a child saved with applications; each history row's weight and gain since the first, in grams.</summary>
+    Public Function ChildHistory() As String()
+        Dim child As New Child With {.ID = 9240}
+        Call New Application With {.IndividualID = child.ID}.AddOrUpdateAnthropometricContact(New ChildAnthropometricContact With {.ChildID = child.ID, .MeasurementDate = #2026-03-01#, .WeightInGrams = 4500D})
+        Call New Application With {.IndividualID = child.ID}.AddOrUpdateAnthropometricContact(New ChildAnthropometricContact With {.ChildID = child.ID, .MeasurementDate = #2026-01-01#, .WeightInGrams = 3000D})
+        Return child.GetAnthropometricContactHistory().Select(Function(h) CType(h.Contact, ChildAnthropometricContact).WeightInGrams.ToString("0") & " " & CType(h.ActualWeightGain, Weight).TotalWeightInGrams.ToString("0")).ToArray()
+    End Function
+
+    ''' <summary>A woman with a single birth and a twin birth; the children of multiples.</summary>
+    Public Function ChildrenOfMultiples() As Integer()
+        Dim woman As New Woman With {.FamilyID = 9300, .Pregnancies = New List(Of Pregnancy) From {
+            New Pregnancy With {.PregnancyOutcomes = New List(Of PregnancyOutcome) From {New PregnancyOutcome With {.ChildID = 9301}}},
+            New Pregnancy With {.PregnancyOutcomes = New List(Of PregnancyOutcome) From {New PregnancyOutcome With {.ChildID = 9302}, New PregnancyOutcome With {.ChildID = 9303}}}}}
+        woman.UpdateWoman()
+        Return PregnancyOutcome.GetChildIDsOfMultiples(woman.ID).ToArray()
+    End Function
+
+    ''' <summary>Two assessments of a family (and one of another); the family's smoker answers, latest first.</summary>
+    Public Function FamilyAssessments() As String()
+        Dim family As New Family With {.ID = 9400}
+        Dim first As New FamilyAssessmentContact With {.Family = family, .ContactDate = #2026-01-10#, .HasSmokerInHouse = False}
+        first.Save()
+        Dim second As New FamilyAssessmentContact With {.Family = family, .ContactDate = #2026-02-10#, .HasSmokerInHouse = True}
+        second.Save()
+        Call New FamilyAssessmentContact With {.Family = New Family With {.ID = 9401}, .ContactDate = #2026-03-10#}.Save()
+        Return FamilyAssessmentContact.GetFamilyAssessmentContacts(family.ID).Select(Function(c) c.HasSmokerInHouse.ToString()).ToArray()
+    End Function
+
+    ''' <summary>Saves a topic with its type and an online provider; returns subject, type and provider as read back.</summary>
+    Public Function SaveTopic() As String
+        Dim topic As New NutritionEducationTopic With {.Subject = "Breastfeeding basics", .Type = New Lookup.NutritionEducationType With {.ID = 2, .Name = "Online"}}
+        topic.NutritionEducationTopicProviders = New List(Of NutritionEducationTopicProvider) From {
+            New NutritionEducationTopicProvider With {.Provider = New NutritionalEducationProvider With {.Name = "Learn WIC"}, .ExternalCode = "BF1"}}
+        Assert.True(topic.SaveOrUpdateNutritionEducationTopic())
+        Dim stored = NutritionEducationTopic.GetNutritionEducationTopicByID(topic.ID)
+        Return stored.Subject & "|" & stored.Type.Name & "|" & stored.NutritionEducationTopicProviders(0).Provider.Name
+    End Function
+
+    Public Function SaveProvider(Name As String) As Boolean
+        Dim provider As New NutritionalEducationProvider With {.Name = Name, .IsActive = True}
+        Return provider.SaveOrUpdateNutritionEducationProvider() AndAlso NutritionalEducationProvider.GetNutritionEducationProviders().Any(Function(p) p.ID = provider.ID AndAlso p.Name = Name)
+    End Function
+
+    ''' <summary>Refusals for two family members saved in one call; each stored contact's refusal comment.</summary>
+    Public Function SaveRefusals() As String()
+        Dim contacts As New List(Of NutritionEducationContact)
+        For Each individualID In {9501, 9502}
+            Dim contact As New NutritionEducationContact With {.IndividualID = individualID, .ContactDate = #2026-02-02#, .WasNutritionEducationOffered = True}
+            contact.NutritionEducationContactRefusals.Add(New NutritionEducationContactRefusal With {.RefusedDate = #2026-02-02#, .RefusedComment = "Busy"})
+            contacts.Add(contact)
+        Next
+        Call New NutritionEducationContact().SaveNutrionEducationContact(contacts)
+        Return contacts.Select(Function(c) NutritionEducationContact.GetNutritionEducationContact(c.ID).NutritionEducationContactRefusals.Single().RefusedComment).ToArray()
+    End Function
+
+    ''' <summary>Stores an application of an individual, then reloads the individual's; its WIC category ID.</summary>
+    Public Function ReloadApplication() As Integer
+        Dim application As New Application With {.IndividualID = 9601, .WICCategoryID = 7}
+        application.UpdateApplicationAsExpired()
+        Dim individual As New Individual With {.ID = 9601}
+        individual.ReloadApplication()
+        Return individual.Application.WICCategoryID
+    End Function
+
+End Class
