@@ -89,7 +89,7 @@ Public Class NutritionEducationClassSearchCriteria
     ''' Not initialized, so it stays Nothing until assigned.
     ''' </summary>
     Public Property EducationTopicIDs As List(Of Integer)
-    Public Property PreferredTime() As TimeSlot
+    Public Property PreferredTime() As Model.TimeSlot
     Public Property HighRisk As Boolean
     Public Property IncludeOverbookingSlots As Boolean ' DE2277/2053
     Public Property RequiredSpecialNeedIDs As List(Of Integer)

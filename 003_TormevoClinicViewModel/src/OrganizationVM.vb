@@ -118,11 +118,11 @@ Public Class OrganizationVM
 		End Set
 	End Property
 
-	Public Property ContactPerson As Person
+	Public Property ContactPerson As Model.Person
 	Get
 		Return m_Organization.ContactPerson
 	End Get
-	Set(ByVal value As Person)
+	Set(ByVal value As Model.Person)
 		m_Organization.ContactPerson = value
 	End Set
 	End Property

@@ -233,4 +233,9 @@ Public Class CertificationService
         Return Table(Of AnthropometricContact).All().OfType(Of ChildAnthropometricContact)().Where(Function(c) c.ChildID = ChildID).ToList()
     End Function
 
+    ''' <summary>Every stored adjunct program.</summary>
+    Public Function GetAdjunctPrograms() As List(Of AdjunctProgram) Implements ICertificationDataService.GetAdjunctPrograms
+        Return Table(Of AdjunctProgram).All()
+    End Function
+
 End Class

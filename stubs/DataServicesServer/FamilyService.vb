@@ -367,4 +367,10 @@ Public Class FamilyService
         Return Table(Of Individual).Save(Individual)
     End Function
 
+    ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome without a child.</summary>
+    Public Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Woman) Implements IFamilyDataService.GetWomenWithUnlinkedPregnancyOutcomes
+        Return Table(Of Individual).All().OfType(Of Woman)().Where(Function(w) w.Pregnancies IsNot Nothing AndAlso w.Pregnancies.Any(Function(p) p.DeliveryDate.HasValue AndAlso p.DeliveryDate.Value.Date = DeliveryDate.Date AndAlso
+            p.PregnancyOutcomes IsNot Nothing AndAlso p.PregnancyOutcomes.Any(Function(o) Not o.ChildID.HasValue))).ToList()
+    End Function
+
 End Class

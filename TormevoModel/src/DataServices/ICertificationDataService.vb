@@ -161,6 +161,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetChildAnthropometricContacts(ChildID As Integer) As List(Of ChildAnthropometricContact)
 
+        ''' <summary>Every stored adjunct program.</summary>
+        <OperationContract()>
+        Function GetAdjunctPrograms() As List(Of AdjunctProgram)
+
     End Interface
 
 End Namespace

@@ -268,6 +268,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveIndividual(Individual As Individual) As Integer
 
+        ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome without a child.</summary>
+        <OperationContract()>
+        Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Woman)
+
     End Interface
 
 End Namespace

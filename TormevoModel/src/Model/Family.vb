@@ -164,6 +164,17 @@ Namespace Tormevo.Model
             Return members.Any(Function(i) Not i.DeceasedDate.HasValue)
         End Function
 
+        ''' <summary>The adjunct program details of every member, from the family's income contact as stored (or as held, when not stored).</summary>
+        Public Function GetAdjunctDetailsForAllIndividualsInFamily() As List(Of AdjunctDetail)
+            Dim contact As IncomeContact = IncomeContact
+            If IncomeContactID.HasValue Then
+                Dim stored As IncomeContact = DataServicesFactory.GetFamilyDataservice().GetIncomeContact(IncomeContactID.Value)
+                If stored IsNot Nothing Then contact = stored
+            End If
+            If contact Is Nothing OrElse contact.AdjunctDetails Is Nothing Then Return New List(Of AdjunctDetail)
+            Return contact.AdjunctDetails.ToList()
+        End Function
+
     End Class
 
 End Namespace

@@ -25,6 +25,13 @@ Namespace Tormevo.Model
                 .OrderByDescending(Function(c) c.ContactDate).ThenByDescending(Function(c) c.ID).ToList()
         End Function
 
+        ''' <summary>Someone smokes or vapes around the family (the smoking question answered Yes).</summary>
+        Public ReadOnly Property HasCurrentNicotineUse As Boolean
+            Get
+                Return HasSmokerInHouse.GetValueOrDefault()
+            End Get
+        End Property
+
     End Class
 
 End Namespace

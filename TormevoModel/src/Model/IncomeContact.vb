@@ -28,5 +28,10 @@ Namespace Tormevo.Model
         Public Property FamilyIncomeProofVerified As String
         Public Property IncomeEligibleAmount As Decimal
         Public Property ContactStaffAppUser As AppUser
+        ''' <summary>Every adjunct program (Medicaid, SNAP, ...) as stored.</summary>
+        Public Shared Function GetAdjunctPrograms() As List(Of AdjunctProgram)
+            Return If(DataServicesFactory.GetCertificationDataService().GetAdjunctPrograms(), New List(Of AdjunctProgram))
+        End Function
+
     End Class
 End Namespace

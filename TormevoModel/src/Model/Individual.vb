@@ -150,5 +150,11 @@ Namespace Tormevo.Model
             Return New IndividualHeaderDetails(ID, FamilyID)
         End Function
 
+        ''' <summary>Records the individual's death on that date and stores the individual (Category: the WIC category the individual was in).</summary>
+        Public Sub UpdateIndividualDeceasedDate(Deceased As Date, Category As Object)
+            DeceasedDate = Deceased
+            ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(Me)
+        End Sub
+
     End Class
 End Namespace

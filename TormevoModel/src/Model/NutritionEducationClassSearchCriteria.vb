@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property WICStaffID As Integer?
         Public Property LanguageSpokenID As Integer?
         Public Property AppointmentSlotTypeID As Integer?
-        Public Property PreferredTime As DateTime
+        Public Property PreferredTime As TimeSlot
         Public Property SelectedDays As Integer
         Public Property IncludeOverbookingSlots As Boolean
         Public Property ParticipantID As String

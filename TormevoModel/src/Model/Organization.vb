@@ -7,7 +7,7 @@ Namespace Tormevo.Model
 
         Public Property PhysicalAddress As Address
         Public Property MailingAddress As Address
-        Public Property ContactPerson As String
+        Public Property ContactPerson As Person
         Public Property Name As String
         Public Property ContactPersonID As Integer
         Public Property PhysicalAddressID As Integer

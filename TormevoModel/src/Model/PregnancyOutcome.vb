@@ -44,5 +44,26 @@ Namespace Tormevo.Model
                 .SelectMany(Function(p) p.PregnancyOutcomes).Where(Function(o) o.ChildID.HasValue).Select(Function(o) o.ChildID.Value).ToList()
         End Function
 
+        ''' <summary>Whether an online applicant's infant was taken on (asked again when Nothing).</summary>
+        Public Property OnlineApplicantStatus As Lookup.OnlineApplicantStatus
+
+        ''' <summary>
+        ''' Ties the pregnancy's outcomes to the woman: each outcome gets the pregnancy, and an
+        ''' outcome linked to a child gets that child from the family (or as stored).
+        ''' </summary>
+        Public Shared Sub ConnectWoman(Pregnancy As Pregnancy, Family As Family, Woman As Woman)
+            If Pregnancy Is Nothing Then Return
+            Pregnancy.Woman = Woman
+            If Woman IsNot Nothing Then Pregnancy.IndividualID = Woman.ID
+            For Each outcome As PregnancyOutcome In If(Pregnancy.PregnancyOutcomes, New List(Of PregnancyOutcome))
+                outcome.Pregnancy = Pregnancy
+                If Not outcome.ChildID.HasValue Then Continue For
+                Dim childID As Integer = outcome.ChildID.Value
+                Dim member As Individual = If(Family?.AllIndividuals, New List(Of Individual)).FirstOrDefault(Function(i) i.ID = childID)
+                If member Is Nothing Then member = Tormevo.Model.Family.GetIndividual(childID)
+                outcome.Child = TryCast(member, Child)
+            Next
+        End Sub
+
     End Class
 End Namespace

@@ -71,5 +71,10 @@ Namespace Tormevo.Model
             Return ID > 0
         End Function
 
+        ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome not linked to a child.</summary>
+        Public Shared Function GetAllWomanWithPregnancyOutcomesOnDeliveryDateWithNoChildren(DeliveryDate As Date) As List(Of Woman)
+            Return If(DataServicesFactory.GetFamilyDataservice().GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate), New List(Of Woman))
+        End Function
+
     End Class
 End Namespace

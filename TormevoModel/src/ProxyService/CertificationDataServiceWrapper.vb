@@ -171,6 +171,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetChildAnthropometricContacts(ChildID)
         End Function
 
+        Public Function GetAdjunctPrograms() As List(Of Model.AdjunctProgram) Implements Model.ICertificationDataService.GetAdjunctPrograms
+            Return Service.GetAdjunctPrograms()
+        End Function
+
     End Class
 
 End Namespace

@@ -311,6 +311,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveIndividual(Individual)
         End Function
 
+        Public Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Model.Woman) Implements Model.IFamilyDataService.GetWomenWithUnlinkedPregnancyOutcomes
+            Return Service.GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate)
+        End Function
+
     End Class
 
 End Namespace
