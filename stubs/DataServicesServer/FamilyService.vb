@@ -373,4 +373,79 @@ Public Class FamilyService
             p.PregnancyOutcomes IsNot Nothing AndAlso p.PregnancyOutcomes.Any(Function(o) Not o.ChildID.HasValue))).ToList()
     End Function
 
+    ''' <summary>The stored participants (and parents/guardians) matching every criterion given; names match from their start unless exact, a date of birth within 30 days unless exact.</summary>
+    Public Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of FamilySearch_Result) Implements IFamilyDataService.SearchFamilies
+        If IsOnlineApplicantSearch Then Throw Lacks("online applicant flag of Individual")
+        If Not String.IsNullOrWhiteSpace(EBTCardNumber) Then Throw Lacks("EBT card number of a family")
+        If IsCaretaker OrElse IsProxy Then Throw Lacks("link from a caretaker or proxy to the family they act for")
+        Dim results As New List(Of FamilySearch_Result)
+        Dim nameMatches = Function(Value As String, Wanted As String, Exact As Boolean) String.IsNullOrWhiteSpace(Wanted) OrElse
+            (Value IsNot Nothing AndAlso If(Exact, String.Equals(Value.Trim(), Wanted.Trim(), StringComparison.OrdinalIgnoreCase), Value.Trim().StartsWith(Wanted.Trim(), StringComparison.OrdinalIgnoreCase)))
+        Dim digits = Function(Value As String) New String(If(Value, "").Where(AddressOf Char.IsDigit).ToArray())
+        Dim dateMatches = Function(Value As Date?) Not DateOfBirth.HasValue OrElse (Value.HasValue AndAlso
+            If(IsDateOfBirthExact, Value.Value.Date = DateOfBirth.Value.Date, Math.Abs((Value.Value.Date - DateOfBirth.Value.Date).TotalDays) <= 30))
+        Dim familyMatches = Function(Family As Family) As Boolean
+                                If Family Is Nothing Then Return String.IsNullOrWhiteSpace(FamilyWicID) AndAlso String.IsNullOrWhiteSpace(TelephoneNumber) AndAlso LocationID = 0
+                                If Not String.IsNullOrWhiteSpace(FamilyWicID) AndAlso Family.WicId.ToString() <> FamilyWicID.Trim() Then Return False
+                                If Not String.IsNullOrWhiteSpace(TelephoneNumber) AndAlso Not If(Family.Telephones, New List(Of Phone)).Any(Function(p) digits(p.Number) = digits(TelephoneNumber)) Then Return False
+                                Select Case CType(LocationID, LocationContext)
+                                    Case LocationContext.Clinic
+                                        Return Family.ClinicID = LocationEntityID
+                                    Case LocationContext.LocalAgency
+                                        Dim clinic = Table(Of Clinic).Find(Family.ClinicID)
+                                        Return clinic IsNot Nothing AndAlso clinic.LocalAgencyID = LocationEntityID
+                                End Select
+                                Return True
+                            End Function
+        If IsParticipant Then
+            For Each person As Individual In Table(Of Individual).All()
+                Dim family As Family = Table(Of Family).Find(person.FamilyID)
+                If Not (nameMatches(person.FirstName, FirstName, IsFirstNameExact) AndAlso nameMatches(person.LastName, LastName, IsLastNameExact) AndAlso
+                        nameMatches(person.MiddleName, MiddleName, False) AndAlso dateMatches(person.DateOfBirth) AndAlso familyMatches(family)) Then Continue For
+                If Not String.IsNullOrWhiteSpace(ParticipantID) AndAlso Not String.Equals(person.ParticipantID, ParticipantID.Trim(), StringComparison.OrdinalIgnoreCase) Then Continue For
+                If Not String.IsNullOrWhiteSpace(SSN) AndAlso digits(person.SSN) <> digits(SSN) Then Continue For
+                If Not String.IsNullOrWhiteSpace(MedicaidNumber) AndAlso Not String.Equals(person.MedicaidNumber, MedicaidNumber.Trim(), StringComparison.OrdinalIgnoreCase) Then Continue For
+                If Not String.IsNullOrWhiteSpace(AliasName) AndAlso Not (TypeOf person Is Woman AndAlso nameMatches(DirectCast(person, Woman).AliasName, AliasName, False)) Then Continue For
+                If ShowActive AndAlso person.DeceasedDate.HasValue Then Continue For
+                Dim code As String = CategoryCode(person)
+                If Not String.IsNullOrEmpty(WicCategory) AndAlso code <> WicCategory Then Continue For
+                results.Add(New FamilySearch_Result With {.ID = person.ID, .FamilyID = person.FamilyID, .Family = Nothing, .FirstName = person.FirstName, .MiddleName = person.MiddleName,
+                    .LastName = person.LastName, .WicID = If(family Is Nothing, 0, family.WicId), .WicCategory = code, .Role = "I",
+                    .CanNavigateToWoman = person.IsWoman, .CanNavigateToChildOrInfant = person.IsChild, .CanNavigateToFamilyFolder = True})
+            Next
+        End If
+        If IsParentOrGuardian AndAlso String.IsNullOrWhiteSpace(ParticipantID) AndAlso String.IsNullOrWhiteSpace(MedicaidNumber) Then
+            For Each family As Family In Table(Of Family).All().Where(Function(f) f.ParentGuardian1ID > 0)
+                Dim guardian = Table(Of ParentGuardianCareTaker).Find(family.ParentGuardian1ID)
+                If guardian Is Nothing OrElse Not (nameMatches(guardian.FirstName, FirstName, IsFirstNameExact) AndAlso nameMatches(guardian.LastName, LastName, IsLastNameExact) AndAlso
+                        nameMatches(guardian.MiddleName, MiddleName, False) AndAlso dateMatches(guardian.DateOfBirth) AndAlso familyMatches(family)) Then Continue For
+                If Not String.IsNullOrWhiteSpace(SSN) AndAlso digits(guardian.SSN) <> digits(SSN) Then Continue For
+                If Not String.IsNullOrWhiteSpace(AliasName) AndAlso Not nameMatches(guardian.AliasName, AliasName, False) Then Continue For
+                results.Add(New FamilySearch_Result With {.ID = guardian.ID, .FamilyID = family.ID, .FirstName = guardian.FirstName, .MiddleName = guardian.MiddleName,
+                    .LastName = guardian.LastName, .WicID = family.WicId, .WicCategory = String.Empty, .Role = "P", .CanNavigateToFamilyFolder = True})
+            Next
+        End If
+        Return results
+    End Function
+
+    ''' <summary>The FNS participant category code of an individual: P, B, N (women), I (infants), C (children).</summary>
+    Private Shared Function CategoryCode(Person As Individual) As String
+        Dim category As WicCategory? = Nothing
+        If TypeOf Person Is Woman Then category = DirectCast(Person, Woman).WicCategory
+        If TypeOf Person Is Child Then category = DirectCast(Person, Child).WicCategory
+        If Not category.HasValue Then Return String.Empty
+        Select Case category.Value
+            Case WicCategory.Pregnant
+                Return "P"
+            Case WicCategory.Breastfeeding, WicCategory.BreastfeedingPostpartum, WicCategory.PostpartumOrBreastfeeding
+                Return "B"
+            Case WicCategory.NonBreastfeeding, WicCategory.Postpartum, WicCategory.NonNursingPostpartum
+                Return "N"
+            Case WicCategory.Infant, WicCategory.BirthInfant
+                Return "I"
+            Case Else
+                Return "C"
+        End Select
+    End Function
+
 End Class

@@ -84,6 +84,16 @@ Public Class ParticipantsAreaTests
     End Sub
 
     <Fact>
+    Public Sub ParticipantSearchMatchesNamesFromTheirStartUnlessExact()
+        Assert.Equal({"Anabel|Ana", "Ana"}, m_Client.SearchParticipants())
+    End Sub
+
+    <Fact>
+    Public Sub ScannedDocumentsOfAWomanComeFromHerPregnanciesAndTheFamilyIncome()
+        Assert.Equal({"ProofOfPregnancy Ultrasound"}, m_Client.WomanScannedDocuments())
+    End Sub
+
+    <Fact>
     Public Sub ReloadedApplicationIsTheOneLastStored()
         Assert.Equal(7, m_Client.ReloadApplication())
     End Sub
@@ -246,5 +256,23 @@ Public Class ParticipantsAreaClient
         individual.ReloadApplication()
         Return individual.Application.WICCategoryID
     End Function
+    ''' <summary>Two women named Ana... and one other in a family; first names found from their start, then exactly.</summary>
+    Public Function SearchParticipants() As String()
+        For Each name In {"Anabel", "Ana", "Maria"}
+            Call New Woman With {.FamilyID = 9700, .FirstName = name, .LastName = "Quintero", .DateOfBirth = #1990-04-04#}.UpdateWoman()
+        Next
+        Dim search = Function(Exact As Boolean) String.Join("|", FamilySearch_Result.GetSearchResults(False, True, False, False, "Ana", Exact, "quint", False, Nothing, Nothing, False,
+            Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0, 0, False, Nothing, False).Select(Function(r) r.FirstName))
+        Return {search(False), search(True)}
+    End Function
+
+    ''' <summary>A stored woman with a pregnancy's scanned proof; the documents listed for her, by type and title.</summary>
+    Public Function WomanScannedDocuments() As String()
+        Dim woman As New Woman With {.FamilyID = 9800, .FirstName = "Lia", .Pregnancies = New List(Of Pregnancy) From {
+            New Pregnancy With {.ScannedDocuments = New List(Of ScannedDocument) From {New ScannedDocument With {.Title = "Ultrasound"}}}}}
+        woman.UpdateWoman()
+        Return IndividualScannedDocument.GetIndividualScannedDocuments(9800, woman.ID, True).Select(Function(d) d.DocumentType.ToString() & " " & d.ScannedDocument.Title).ToArray()
+    End Function
+
 
 End Class

@@ -272,6 +272,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Woman)
 
+        ''' <summary>The stored participants (and parents/guardians) matching every criterion given; names match from their start unless exact, a date of birth within 30 days unless exact.</summary>
+        <OperationContract()>
+        Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of FamilySearch_Result)
+
     End Interface
 
 End Namespace

@@ -315,6 +315,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate)
         End Function
 
+        Public Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of Model.FamilySearch_Result) Implements Model.IFamilyDataService.SearchFamilies
+            Return Service.SearchFamilies(IsParentOrGuardian, IsParticipant, IsCaretaker, IsProxy, FirstName, IsFirstNameExact, LastName, IsLastNameExact, MiddleName, DateOfBirth, IsDateOfBirthExact, ParticipantID, WicCategory, TelephoneNumber, AliasName, FamilyWicID, SSN, MedicaidNumber, LocationID, LocationEntityID, IsOnlineApplicantSearch, EBTCardNumber, ShowActive)
+        End Function
+
     End Class
 
 End Namespace
