@@ -25,7 +25,7 @@ Public Class PDFLabels
     Private m_MailingLabels As List(Of MailingLabel)
     Private m_LabelType As LabelType
     Private H, W, LRM, TBM, GAP As Single
-    Private DOC_FONT As New Font(iTextSharp.text.Font.FontFamily.COURIER, 10, iTextSharp.text.Font.NORMAL)
+    Private DOC_FONT As New Font(iTextSharp.text.Font.COURIER, 10, iTextSharp.text.Font.NORMAL)
     Private m_StartLabel As Integer = 0
     Private m_Across As Single = 0
     Private m_Down As Single = 0
@@ -177,7 +177,7 @@ End Property
         ' Return labels always use 8 point Courier here, replacing any font given through the Font
         ' property.
         If m_LabelType = LabelType.ReturnLabel Then
-            DOC_FONT = New Font(iTextSharp.text.Font.FontFamily.COURIER, 8, iTextSharp.text.Font.NORMAL)
+            DOC_FONT = New Font(iTextSharp.text.Font.COURIER, 8, iTextSharp.text.Font.NORMAL)
         End If
         cell.FixedHeight = H
         cell.NoWrap = Me.m_NoCellWrap
@@ -219,7 +219,7 @@ End Property
     ''' </summary>
     Public Sub Add(ByVal nt As PdfPTable)
         If m_LabelType = LabelType.ReturnLabel Then
-            DOC_FONT = New Font(iTextSharp.text.Font.FontFamily.COURIER, 8, iTextSharp.text.Font.NORMAL)
+            DOC_FONT = New Font(iTextSharp.text.Font.COURIER, 8, iTextSharp.text.Font.NORMAL)
         End If
 
         Dim c As New PdfPCell(New Phrase(String.Empty, DOC_FONT))
@@ -262,7 +262,7 @@ End Property
 
     Public Sub Add(ByVal s As String)
         If m_LabelType = LabelType.ReturnLabel Then
-            DOC_FONT = New Font(iTextSharp.text.Font.FontFamily.COURIER, 8, iTextSharp.text.Font.NORMAL)
+            DOC_FONT = New Font(iTextSharp.text.Font.COURIER, 8, iTextSharp.text.Font.NORMAL)
         End If
         Dim c As New PdfPCell()
         c = New PdfPCell(New Phrase(s, DOC_FONT))
@@ -298,7 +298,7 @@ End Property
     Public Sub AppendPostnet(ByVal label As String)
 
         If m_LabelType = LabelType.ReturnLabel Then
-            DOC_FONT = New Font(iTextSharp.text.Font.FontFamily.COURIER, 8, iTextSharp.text.Font.NORMAL)
+            DOC_FONT = New Font(iTextSharp.text.Font.COURIER, 8, iTextSharp.text.Font.NORMAL)
         End If
 
         Dim nPT As New PdfPTable(1)

@@ -320,5 +320,41 @@ Partial Public Class PregnancyPostpartumControlVM
         PageIsDirty = True
     End Sub
 
+    ''' <summary>The members of the woman's family who are alive (as stored when the family holds none).</summary>
+    Public ReadOnly Property Individuals As List(Of Individual)
+        Get
+            If m_Family Is Nothing Then Return New List(Of Individual)
+            Return If(m_Family.LivingIndividuals, Model.Family.GetIndividuals(m_Family.ID).Where(Function(_I) Not _I.DeceasedDate.HasValue).ToList())
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The children an outcome of this pregnancy may be linked to: the family's children not
+    ''' linked to another pregnancy's outcome, and those already linked to this one's.
+    ''' </summary>
+    Private Function LoadLinkList() As List(Of Individual)
+        Dim linkedHere As New HashSet(Of Integer)(m_PregnancyModel.PregnancyOutcomes.Where(Function(_O) _O.ChildID.HasValue).Select(Function(_O) _O.ChildID.Value))
+        Return Individuals.OfType(Of Child)().Where(Function(_C) linkedHere.Contains(_C.ID) OrElse _C.PregnancyOutcome Is Nothing OrElse _C.PregnancyOutcome.Pregnancy Is Nothing OrElse _C.PregnancyOutcome.PregnancyID = m_PregnancyModel.ID) _
+            .OrderByDescending(Function(_C) _C.DateOfBirth).Cast(Of Individual)().ToList()
+    End Function
+
+    ''' <summary>
+    ''' Takes the woman's height and weight contact measured on the delivery date (if any): its
+    ''' weight becomes the weight at delivery when the pregnancy has none yet.
+    ''' </summary>
+    Private Sub UpdateWeightAtDelivery()
+        m_WeightAtDeliveryWomanAnthropometricContact = Nothing
+        m_UpdateWeightAtDeliveryWomanAnthropometricContact = False
+        If Not m_DeliveryDate.HasValue Then Return
+        m_WomanAnthropometricHistoryList = m_Woman.GetAnthropometricContactHistoryForWoman()
+        Dim onDelivery As WomanAnthropometricContactHistoryItem = m_WomanAnthropometricHistoryList.FirstOrDefault(Function(_H) _H.MeasurementDate.Date = m_DeliveryDate.Value.Date)
+        If onDelivery Is Nothing Then Return
+        m_WeightAtDeliveryWomanAnthropometricContact = onDelivery.Contact
+        If m_WeightAtDelivery Is Nothing AndAlso onDelivery.Contact.Weight IsNot Nothing AndAlso onDelivery.Contact.Weight.IsValid Then
+            m_WeightAtDelivery = onDelivery.Contact.Weight
+            RaisePropertyChanged("WeightAtDelivery")
+        End If
+    End Sub
+
 
 End Class

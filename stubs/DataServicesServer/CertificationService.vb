@@ -238,4 +238,9 @@ Public Class CertificationService
         Return Table(Of AdjunctProgram).All()
     End Function
 
+    ''' <summary>The expected dates of delivery recorded for that pregnancy.</summary>
+    Public Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory) Implements ICertificationDataService.GetEDDHistory
+        Return Table(Of EDDHistory).Where(Function(h) h.PregnancyID = PregnancyID)
+    End Function
+
 End Class

@@ -448,4 +448,9 @@ Public Class FamilyService
         End Select
     End Function
 
+    ''' <summary>Stores a decision that two participants are not the same person; returns its ID.</summary>
+    Public Function SaveDisassociateParticipant(Disassociation As DisassociateParticipant) As Integer Implements IFamilyDataService.SaveDisassociateParticipant
+        Return Table(Of DisassociateParticipant).Save(Disassociation)
+    End Function
+
 End Class

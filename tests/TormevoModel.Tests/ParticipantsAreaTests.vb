@@ -94,6 +94,11 @@ Public Class ParticipantsAreaTests
     End Sub
 
     <Fact>
+    Public Sub DisassociatedParticipantsAreStored()
+        Assert.True(m_Client.Disassociate() > 0)
+    End Sub
+
+    <Fact>
     Public Sub ReloadedApplicationIsTheOneLastStored()
         Assert.Equal(7, m_Client.ReloadApplication())
     End Sub
@@ -272,6 +277,12 @@ Public Class ParticipantsAreaClient
             New Pregnancy With {.ScannedDocuments = New List(Of ScannedDocument) From {New ScannedDocument With {.Title = "Ultrasound"}}}}}
         woman.UpdateWoman()
         Return IndividualScannedDocument.GetIndividualScannedDocuments(9800, woman.ID, True).Select(Function(d) d.DocumentType.ToString() & " " & d.ScannedDocument.Title).ToArray()
+    End Function
+
+    Public Function Disassociate() As Integer
+        Dim decision As New DisassociateParticipant With {.IndividualID = 9901, .DisassociateOtherStateParticipantID = 77000000001L}
+        decision.AddOrUpdate()
+        Return decision.ID
     End Function
 
 

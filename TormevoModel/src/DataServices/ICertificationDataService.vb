@@ -165,6 +165,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAdjunctPrograms() As List(Of AdjunctProgram)
 
+        ''' <summary>The expected dates of delivery recorded for that pregnancy.</summary>
+        <OperationContract()>
+        Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory)
+
     End Interface
 
 End Namespace

@@ -276,6 +276,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of FamilySearch_Result)
 
+        ''' <summary>Stores a decision that two participants are not the same person; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveDisassociateParticipant(Disassociation As DisassociateParticipant) As Integer
+
     End Interface
 
 End Namespace

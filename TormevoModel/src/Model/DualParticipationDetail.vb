@@ -25,11 +25,13 @@ Namespace Tormevo.Model
         Public Property LocalAgencyID As Integer
         Public Property LocalAgencyName As String
         Public Property ParentGuardianName As String
-        Public Property ParticipantID As Integer
+        Public Property ParticipantID As String
         Public Property ParticipantName As String
-        Public Property ParticipationMonth As ParticipationMonth
+        ''' <summary>The month the dual participation was found in, as shown.</summary>
+        Public Property ParticipationMonth As String
         Public Property Source As String
-        Public Property WICCategory As Lookup.WICCategory
+        ''' <summary>The participant's WIC category code (a CategoryCode of the WIC categories).</summary>
+        Public Property WICCategory As String
 
     End Class
 

@@ -175,6 +175,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAdjunctPrograms()
         End Function
 
+        Public Function GetEDDHistory(PregnancyID As Integer) As List(Of Model.EDDHistory) Implements Model.ICertificationDataService.GetEDDHistory
+            Return Service.GetEDDHistory(PregnancyID)
+        End Function
+
     End Class
 
 End Namespace

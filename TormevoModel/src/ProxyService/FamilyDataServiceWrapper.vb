@@ -319,6 +319,10 @@ Namespace Tormevo.ProxyService
             Return Service.SearchFamilies(IsParentOrGuardian, IsParticipant, IsCaretaker, IsProxy, FirstName, IsFirstNameExact, LastName, IsLastNameExact, MiddleName, DateOfBirth, IsDateOfBirthExact, ParticipantID, WicCategory, TelephoneNumber, AliasName, FamilyWicID, SSN, MedicaidNumber, LocationID, LocationEntityID, IsOnlineApplicantSearch, EBTCardNumber, ShowActive)
         End Function
 
+        Public Function SaveDisassociateParticipant(Disassociation As Model.DisassociateParticipant) As Integer Implements Model.IFamilyDataService.SaveDisassociateParticipant
+            Return Service.SaveDisassociateParticipant(Disassociation)
+        End Function
+
     End Class
 
 End Namespace
