@@ -286,4 +286,5 @@ Public Class ParticipantsAreaClient
     End Function
 
 
+
 End Class

@@ -32,5 +32,23 @@ Namespace Tormevo.Model
         Public Shared Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
             Return DataServicesFactory.GetCertificationDataService().GetRiskContactHistory(IndividualID)
         End Function
+        ''' <summary>
+        ''' The risk factor assigned by default to an individual of that birth date (the WIC
+        ''' category ID is not used by the rule): code 902 past 11 months of age, code 901 from 4
+        ''' to 11 months; Nothing otherwise or when the stored risk factors have no such code.
+        ''' </summary>
+        Public Shared Function GetDefaultRiskFactor(WicCategoryID As Integer, DateOfBirth As Date) As RiskFactor
+            Dim months As Integer = New Age(DateOfBirth).FoodAgeInMonths
+            Dim code As String = Nothing
+            If months > 11 Then
+                code = "902"
+            ElseIf months > 3 Then
+                code = "901"
+            End If
+            If code Is Nothing Then Return Nothing
+            Return If(DataServicesFactory.GetCertificationDataService().GetRiskFactors(), New List(Of RiskFactor)) _
+                .FirstOrDefault(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.Code = code)
+        End Function
+
     End Class
 End Namespace
