@@ -356,5 +356,21 @@ Partial Public Class PregnancyPostpartumControlVM
         End If
     End Sub
 
+    ''' <summary>Rebuilds the outcome rows for the current delivery date and infant/fetus count.</summary>
+    Private Sub RefreshPregnancyOutcomes()
+        If m_PregOutcomeVMs Is Nothing Then m_PregOutcomeVMs = New ObservableCollection(Of PregOutcomeControlVM)
+        m_PregOutcomeVMs.Clear()
+        Dim linkList As List(Of Individual) = LoadLinkList()
+        For I As Integer = 0 To m_PregnancyModel.PregnancyOutcomes.Count - 1
+            Dim outcome As PregnancyOutcome = m_PregnancyModel.PregnancyOutcomes(I)
+            Dim hasLinkedChild As Boolean = outcome.ChildID.HasValue AndAlso outcome.Child IsNot Nothing AndAlso outcome.Child.FamilyID = m_Woman.FamilyID
+            m_PregOutcomeVMs.Add(New PregOutcomeControlVM(m_Application, outcome, I + 1, If(m_InfantFetusCount, m_PregnancyModel.PregnancyOutcomes.Count), m_DeliveryDate, False, linkList, hasLinkedChild) With {
+                .PageIsReadOnly = Me.PageIsReadOnly,
+                .MessageBoxVM = Me.MessageBoxVM
+            })
+        Next
+        RaisePropertyChanged("PregOutcomeVMs")
+    End Sub
+
 
 End Class

@@ -618,4 +618,9 @@ Public Class CommonService
         Return Table(Of ScannedDocument).Save(Document)
     End Function
 
+    ''' <summary>Every configured WIC element threshold.</summary>
+    Public Function GetWICElementThresholds() As List(Of WICElementThreshold) Implements ICommonDataService.GetWICElementThresholds
+        Return Table(Of WICElementThreshold).All()
+    End Function
+
 End Class

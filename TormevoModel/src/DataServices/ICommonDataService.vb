@@ -398,6 +398,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer
 
+        ''' <summary>Every configured WIC element threshold.</summary>
+        <OperationContract()>
+        Function GetWICElementThresholds() As List(Of WICElementThreshold)
+
     End Interface
 
 End Namespace

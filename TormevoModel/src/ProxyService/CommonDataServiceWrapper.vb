@@ -436,6 +436,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function GetWICElementThresholds() As List(Of Model.WICElementThreshold) Implements Model.ICommonDataService.GetWICElementThresholds
+            Return Service.GetWICElementThresholds()
+        End Function
+
     End Class
 
 End Namespace
