@@ -1,7 +1,7 @@
 ''' <summary>
-''' The questions of a family assessment contact (smoking around the family, household food
-''' storage and preparation, household food insecurity): answered on the page or imported from the
-''' telehealth portal, checked and saved for the family.
+''' The questions and answers of a family assessment contact: smoking around the family, household
+''' food storage and preparation, household food insecurity; answered on the page or imported from
+''' the telehealth portal, checked and saved for the family.
 ''' </summary>
 Public Class FamilyAssessmentContactContent
     Inherits ViewModelBase
