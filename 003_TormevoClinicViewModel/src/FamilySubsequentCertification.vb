@@ -263,7 +263,7 @@ Public Class SubsequentCertificationEligibleParticipant
         ' certification detail. If there is none, the period stays Nothing. Other statuses use the
         ' header's period text.
         If m_IndividualDetails.Status = WicStatus.Certified OrElse m_IndividualDetails.Status = WicStatus.CertConflict Then
-            Dim recentCertificationDetail As CertificationDetail = IndividualModel.GetRecentCertificationDetails
+            Dim recentCertificationDetail As Model.CertificationDetail = IndividualModel.GetRecentCertificationDetails
             If recentCertificationDetail IsNot Nothing Then
                 m_CertificaitonPeriod = recentCertificationDetail.StartDate.ToShortDateString() & " - " & recentCertificationDetail.EndDate.ToShortDateString()
             End If
@@ -283,13 +283,13 @@ Public Class SubsequentCertificationEligibleParticipant
         Else
             Dim _child As Model.Child = Individual
             If (_child.WicCategory = WicCategory.Infant) Then
-                If (_child.Gender = Gender.Female) Then
+                If (_child.Gender = Model.Gender.Female) Then
                     m_IsFemaleInfant = True
                 Else
                     m_IsMaleInfant = True
                 End If
             Else
-                If (_child.Gender = Gender.Female) Then
+                If (_child.Gender = Model.Gender.Female) Then
                     m_IsFemaleChild = True
                 Else
                     m_IsMaleChild = True

@@ -211,5 +211,166 @@ Partial Public Class PregnancyPostpartumControlVM
 
 #End Region 'End of Methods
 
+    ''' <summary>The nutrition related conditions not chosen (offered to pick from).</summary>
+    Public Property NutritionRelatedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_NutritionRelatedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_NutritionRelatedCondition = value
+            RaisePropertyChanged("NutritionRelatedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The nutrition related conditions chosen for the pregnancy.</summary>
+    Public Property SelectedNutritionRelatedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedNutritionRelatedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedNutritionRelatedCondition = value
+            RaisePropertyChanged("SelectedNutritionRelatedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The pregnancy induced conditions not chosen (offered to pick from).</summary>
+    Public Property PregnancyInducedHealthConditions As ObservableCollection(Of Object)
+        Get
+            Return m_PregnancyInducedHealthConditions
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_PregnancyInducedHealthConditions = value
+            RaisePropertyChanged("PregnancyInducedHealthConditions")
+        End Set
+    End Property
+
+    ''' <summary>The pregnancy induced conditions chosen for the pregnancy.</summary>
+    Public Property SelectedPregnancyInducedCondition As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedPregnancyInducedCondition
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedPregnancyInducedCondition = value
+            RaisePropertyChanged("SelectedPregnancyInducedCondition")
+        End Set
+    End Property
+
+    ''' <summary>The labor medications not chosen (offered to pick from).</summary>
+    Public Property LaborMedications As ObservableCollection(Of Object)
+        Get
+            Return m_LaborMedications
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_LaborMedications = value
+            RaisePropertyChanged("LaborMedications")
+        End Set
+    End Property
+
+    ''' <summary>The labor medications chosen for the pregnancy.</summary>
+    Public Property SelectedLaborMedications As ObservableCollection(Of Object)
+        Get
+            Return m_SelectedLaborMedications
+        End Get
+        Set(value As ObservableCollection(Of Object))
+            m_SelectedLaborMedications = value
+            RaisePropertyChanged("SelectedLaborMedications")
+        End Set
+    End Property
+
+    ''' <summary>Takes the pregnancy's stored answers into the page's fields (no validation, no dirty flag).</summary>
+    Private Sub InitializeLocals()
+        m_DeliveryDate = m_PregnancyModel.DeliveryDate
+        m_CigarettePrePregnancy = m_PregnancyModel.CigarettePrePregnancy
+        m_CigaretteLastTrimester = m_PregnancyModel.CigaretteLastTrimester
+        m_CigarettePostpartum = m_PregnancyModel.CigarettePostpartum
+        m_DrinksPrePregnancy = m_PregnancyModel.DrinksPrePregnancy
+        m_DrinksLastTrimester = m_PregnancyModel.DrinksLastTrimester
+        m_Gravida = m_PregnancyModel.Gravida
+        m_Para = m_PregnancyModel.Para
+        m_PrePregnancyWeight = m_PregnancyModel.PrePregnancyWeight
+        m_WeightAtDelivery = m_PregnancyModel.WeightAtDelivery
+        If m_PregnancyModel.WomanMedicalHealthConditions Is Nothing Then m_PregnancyModel.WomanMedicalHealthConditions = New List(Of WomanMedicalHealthCondition)
+        If m_PregnancyModel.WomanPregnancyInducedHealthConditions Is Nothing Then m_PregnancyModel.WomanPregnancyInducedHealthConditions = New List(Of WomanPregnancyInducedHealthCondition)
+        If m_PregnancyModel.PregnancyLaborMedications Is Nothing Then m_PregnancyModel.PregnancyLaborMedications = New List(Of PregnancyLaborMedication)
+        If m_PregnancyModel.PregnancyOutcomes Is Nothing Then m_PregnancyModel.PregnancyOutcomes = New List(Of PregnancyOutcome)
+        If m_PregOutcomeVMs Is Nothing Then m_PregOutcomeVMs = New ObservableCollection(Of PregOutcomeControlVM)
+    End Sub
+
+    ''' <summary>The chosen nutrition related conditions become the pregnancy's medical conditions (their comment threads kept).</summary>
+    Private Sub oc_selectedHealthCondition(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        Dim previous = m_PregnancyModel.WomanMedicalHealthConditions
+        m_PregnancyModel.WomanMedicalHealthConditions = m_SelectedNutritionRelatedCondition.OfType(Of Lookup.HealthConditionVM)().Select(Function(_C) New WomanMedicalHealthCondition With {
+            .HealthCondition = _C.HealthConditionModel,
+            .CommentThreadID = previous.Where(Function(_P) _P.HealthCondition IsNot Nothing AndAlso _P.HealthCondition.ID = _C.HealthConditionModel.ID).Select(Function(_P) _P.CommentThreadID).FirstOrDefault()}).ToList()
+        PageIsDirty = True
+    End Sub
+
+    ''' <summary>The chosen pregnancy induced conditions become the pregnancy's (their comment threads kept).</summary>
+    Private Sub oc_selectedPregInducedHealthCond(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        Dim previous = m_PregnancyModel.WomanPregnancyInducedHealthConditions
+        m_PregnancyModel.WomanPregnancyInducedHealthConditions = m_SelectedPregnancyInducedCondition.OfType(Of Lookup.HealthConditionVM)().Select(Function(_C) New WomanPregnancyInducedHealthCondition With {
+            .HealthCondition = _C.HealthConditionModel,
+            .CommentThreadID = previous.Where(Function(_P) _P.HealthCondition IsNot Nothing AndAlso _P.HealthCondition.ID = _C.HealthConditionModel.ID).Select(Function(_P) _P.CommentThreadID).FirstOrDefault()}).ToList()
+        PageIsDirty = True
+    End Sub
+
+    ''' <summary>The chosen labor medications become the pregnancy's.</summary>
+    Private Sub oc_selectedLaborMedications(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        m_PregnancyModel.PregnancyLaborMedications = m_SelectedLaborMedications.OfType(Of Lookup.LaborMedication)().Select(Function(_M) New PregnancyLaborMedication With {.LaborMedicationID = _M.LaborMedicationModel.ID}).ToList()
+        PageIsDirty = True
+    End Sub
+
+    ''' <summary>The members of the woman's family who are alive (as stored when the family holds none).</summary>
+    Public ReadOnly Property Individuals As List(Of Individual)
+        Get
+            If m_Family Is Nothing Then Return New List(Of Individual)
+            Return If(m_Family.LivingIndividuals, Model.Family.GetIndividuals(m_Family.ID).Where(Function(_I) Not _I.DeceasedDate.HasValue).ToList())
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The children an outcome of this pregnancy may be linked to: the family's children not
+    ''' linked to another pregnancy's outcome, and those already linked to this one's.
+    ''' </summary>
+    Private Function LoadLinkList() As List(Of Individual)
+        Dim linkedHere As New HashSet(Of Integer)(m_PregnancyModel.PregnancyOutcomes.Where(Function(_O) _O.ChildID.HasValue).Select(Function(_O) _O.ChildID.Value))
+        Return Individuals.OfType(Of Child)().Where(Function(_C) linkedHere.Contains(_C.ID) OrElse _C.PregnancyOutcome Is Nothing OrElse _C.PregnancyOutcome.Pregnancy Is Nothing OrElse _C.PregnancyOutcome.PregnancyID = m_PregnancyModel.ID) _
+            .OrderByDescending(Function(_C) _C.DateOfBirth).Cast(Of Individual)().ToList()
+    End Function
+
+    ''' <summary>
+    ''' Takes the woman's height and weight contact measured on the delivery date (if any): its
+    ''' weight becomes the weight at delivery when the pregnancy has none yet.
+    ''' </summary>
+    Private Sub UpdateWeightAtDelivery()
+        m_WeightAtDeliveryWomanAnthropometricContact = Nothing
+        m_UpdateWeightAtDeliveryWomanAnthropometricContact = False
+        If Not m_DeliveryDate.HasValue Then Return
+        m_WomanAnthropometricHistoryList = m_Woman.GetAnthropometricContactHistoryForWoman()
+        Dim onDelivery As WomanAnthropometricContactHistoryItem = m_WomanAnthropometricHistoryList.FirstOrDefault(Function(_H) _H.MeasurementDate.Date = m_DeliveryDate.Value.Date)
+        If onDelivery Is Nothing Then Return
+        m_WeightAtDeliveryWomanAnthropometricContact = onDelivery.Contact
+        If m_WeightAtDelivery Is Nothing AndAlso onDelivery.Contact.Weight IsNot Nothing AndAlso onDelivery.Contact.Weight.IsValid Then
+            m_WeightAtDelivery = onDelivery.Contact.Weight
+            RaisePropertyChanged("WeightAtDelivery")
+        End If
+    End Sub
+
+    ''' <summary>Rebuilds the outcome rows for the current delivery date and infant/fetus count.</summary>
+    Private Sub RefreshPregnancyOutcomes()
+        If m_PregOutcomeVMs Is Nothing Then m_PregOutcomeVMs = New ObservableCollection(Of PregOutcomeControlVM)
+        m_PregOutcomeVMs.Clear()
+        Dim linkList As List(Of Individual) = LoadLinkList()
+        For I As Integer = 0 To m_PregnancyModel.PregnancyOutcomes.Count - 1
+            Dim outcome As PregnancyOutcome = m_PregnancyModel.PregnancyOutcomes(I)
+            Dim hasLinkedChild As Boolean = outcome.ChildID.HasValue AndAlso outcome.Child IsNot Nothing AndAlso outcome.Child.FamilyID = m_Woman.FamilyID
+            m_PregOutcomeVMs.Add(New PregOutcomeControlVM(m_Application, outcome, I + 1, If(m_InfantFetusCount, m_PregnancyModel.PregnancyOutcomes.Count), m_DeliveryDate, False, linkList, hasLinkedChild) With {
+                .PageIsReadOnly = Me.PageIsReadOnly,
+                .MessageBoxVM = Me.MessageBoxVM
+            })
+        Next
+        RaisePropertyChanged("PregOutcomeVMs")
+    End Sub
+
 
 End Class

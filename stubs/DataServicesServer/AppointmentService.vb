@@ -865,4 +865,19 @@ Public Class AppointmentService
         Return result
     End Function
 
+    ''' <summary>Stores a nutrition education topic; returns its ID.</summary>
+    Public Function SaveNutritionEducationTopic(Topic As NutritionEducationTopic) As Integer Implements IAppointmentDataService.SaveNutritionEducationTopic
+        Return Table(Of NutritionEducationTopic).Save(Topic)
+    End Function
+
+    ''' <summary>Stores an online nutrition education provider; returns its ID.</summary>
+    Public Function SaveNutritionEducationProvider(Provider As NutritionalEducationProvider) As Integer Implements IAppointmentDataService.SaveNutritionEducationProvider
+        Return Table(Of NutritionalEducationProvider).Save(Provider)
+    End Function
+
+    ''' <summary>Stores the nutrition education contacts (with their refusals); returns their IDs in order.</summary>
+    Public Function SaveNutritionEducationContacts(Contacts As List(Of NutritionEducationContact)) As List(Of Integer) Implements IAppointmentDataService.SaveNutritionEducationContacts
+        Return Contacts.Select(Function(c) Table(Of NutritionEducationContact).Save(c)).ToList()
+    End Function
+
 End Class

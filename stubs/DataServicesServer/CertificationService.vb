@@ -224,4 +224,49 @@ Public Class CertificationService
         Return New AdjunctProgramVerificationResponse With {.Result = 2}
     End Function
 
+    ''' <summary>True when a card of that number and card type association was already issued.</summary>
+    Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements ICertificationDataService.IsCardNumberAlreadyUsed
+        Return Table(Of CardIssuance).Where(Function(c) c.CardTypeAssociationID = CardTypeAssociationID AndAlso String.Equals(c.CardNumber, CardNumber, StringComparison.OrdinalIgnoreCase)).Any()
+    End Function
+
+    ''' <summary>Stores a woman's height and weight contact; returns its ID.</summary>
+    Public Function SaveWomanAnthropometricContact(Contact As WomanAnthropometricContact) As Integer Implements ICertificationDataService.SaveWomanAnthropometricContact
+        Return Table(Of WomanAnthropometricContact).Save(Contact)
+    End Function
+
+    ''' <summary>The stored height and weight contacts of that woman.</summary>
+    Public Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of WomanAnthropometricContact) Implements ICertificationDataService.GetWomanAnthropometricContacts
+        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID) _
+            .Concat(Table(Of AnthropometricContact).All().OfType(Of WomanAnthropometricContact)().Where(Function(c) c.IndividualID = IndividualID)).ToList()
+    End Function
+
+    ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
+    Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements ICertificationDataService.DeleteWomanAnthropometricContact
+        If Not Table(Of WomanAnthropometricContact).Remove(ID) AndAlso TypeOf Table(Of AnthropometricContact).Find(ID) Is WomanAnthropometricContact Then Table(Of AnthropometricContact).Remove(ID)
+    End Sub
+
+    ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>
+    Public Function UpdatePregnancyWeightAtDelivery(PregnancyID As Integer, WeightInGrams As Decimal) As Boolean Implements ICertificationDataService.UpdatePregnancyWeightAtDelivery
+        Dim stored = Table(Of Pregnancy).Find(PregnancyID)
+        If stored Is Nothing Then Return False
+        stored.WeightAtDelivery = New Weight(MeasurementType.Metric, 0D, WeightInGrams)
+        Table(Of Pregnancy).Save(stored)
+        Return True
+    End Function
+
+    ''' <summary>The stored height and weight contacts of that child (saved with the applications).</summary>
+    Public Function GetChildAnthropometricContacts(ChildID As Integer) As List(Of ChildAnthropometricContact) Implements ICertificationDataService.GetChildAnthropometricContacts
+        Return Table(Of AnthropometricContact).All().OfType(Of ChildAnthropometricContact)().Where(Function(c) c.ChildID = ChildID).ToList()
+    End Function
+
+    ''' <summary>Every stored adjunct program.</summary>
+    Public Function GetAdjunctPrograms() As List(Of AdjunctProgram) Implements ICertificationDataService.GetAdjunctPrograms
+        Return Table(Of AdjunctProgram).All()
+    End Function
+
+    ''' <summary>The expected dates of delivery recorded for that pregnancy.</summary>
+    Public Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory) Implements ICertificationDataService.GetEDDHistory
+        Return Table(Of EDDHistory).Where(Function(h) h.PregnancyID = PregnancyID)
+    End Function
+
 End Class

@@ -732,4 +732,9 @@ Public Class CommonService
         Return Table(Of CommunicationFunctionalAreaToCommunicationTemplateFields).Where(Function(l) l.CommunicationFunctionalAreaID = FunctionalAreaID)
     End Function
 
+    ''' <summary>Every configured WIC element threshold.</summary>
+    Public Function GetWICElementThresholds() As List(Of WICElementThreshold) Implements ICommonDataService.GetWICElementThresholds
+        Return Table(Of WICElementThreshold).All()
+    End Function
+
 End Class

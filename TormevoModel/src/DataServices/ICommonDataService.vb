@@ -458,6 +458,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID As Integer) As List(Of CommunicationFunctionalAreaToCommunicationTemplateFields)
 
+        ''' <summary>Every configured WIC element threshold.</summary>
+        <OperationContract()>
+        Function GetWICElementThresholds() As List(Of WICElementThreshold)
+
     End Interface
 
 End Namespace

@@ -304,6 +304,34 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWaitListParticipationCounts(Criteria As WaitOrCallListCriteria, CriterionNames As List(Of String)) As List(Of Integer)
 
+        ''' <summary>The stored income contact of that ID, with its income and adjunct details; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetIncomeContact(IncomeContactID As Integer) As IncomeContact
+
+        ''' <summary>Stores a family assessment contact; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFamilyAssessmentContact(Contact As FamilyAssessmentContact) As Integer
+
+        ''' <summary>The stored assessment contacts of that family.</summary>
+        <OperationContract()>
+        Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact)
+
+        ''' <summary>Stores an individual (woman or child) of a family; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveIndividual(Individual As Individual) As Integer
+
+        ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome without a child.</summary>
+        <OperationContract()>
+        Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Woman)
+
+        ''' <summary>The stored participants (and parents/guardians) matching every criterion given; names match from their start unless exact, a date of birth within 30 days unless exact.</summary>
+        <OperationContract()>
+        Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of FamilySearch_Result)
+
+        ''' <summary>Stores a decision that two participants are not the same person; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveDisassociateParticipant(Disassociation As DisassociateParticipant) As Integer
+
     End Interface
 
 End Namespace

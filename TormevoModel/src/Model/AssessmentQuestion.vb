@@ -19,6 +19,9 @@ Namespace Tormevo.Model
         ''' <summary>True for the questions of the vendor assessment (authorization), not of a participant.</summary>
         Public Property IsVendorAssessment As Boolean
 
+        ''' <summary>The answers a participant may choose, in display order.</summary>
+        Public Property AssessmentQuestionAnswers As New List(Of AssessmentQuestionAnswer)
+
     End Class
 
 End Namespace

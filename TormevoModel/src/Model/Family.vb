@@ -189,6 +189,26 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetNextPossibleAppointmentsForFamily(ID, If(FromDate, Date.Today))
         End Function
 
+        ''' <summary>
+        ''' A family's appointment or class may be cancelled while someone of the family is alive
+        ''' to attend it (the command parameter is not used).
+        ''' </summary>
+        Public Function AllowCancelAppointment(Param As Object) As Boolean
+            Dim members As IEnumerable(Of Individual) = If(AllIndividuals, New List(Of Individual))
+            Return members.Any(Function(i) Not i.DeceasedDate.HasValue)
+        End Function
+
+        ''' <summary>The adjunct program details of every member, from the family's income contact as stored (or as held, when not stored).</summary>
+        Public Function GetAdjunctDetailsForAllIndividualsInFamily() As List(Of AdjunctDetail)
+            Dim contact As IncomeContact = IncomeContact
+            If IncomeContactID.HasValue Then
+                Dim stored As IncomeContact = DataServicesFactory.GetFamilyDataservice().GetIncomeContact(IncomeContactID.Value)
+                If stored IsNot Nothing Then contact = stored
+            End If
+            If contact Is Nothing OrElse contact.AdjunctDetails Is Nothing Then Return New List(Of AdjunctDetail)
+            Return contact.AdjunctDetails.ToList()
+        End Function
+
     End Class
 
 End Namespace

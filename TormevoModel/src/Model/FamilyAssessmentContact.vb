@@ -14,6 +14,24 @@ Namespace Tormevo.Model
         Public Property HasAdequateHouseholdFoodStorageAndPreparation As Boolean?
         Public Property HasHouseholdFoodInsecurity As Boolean?
 
+        ''' <summary>Stores the contact (new, or changed) for its family and takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetFamilyDataservice().SaveFamilyAssessmentContact(Me)
+        End Sub
+
+        ''' <summary>The family's stored assessment contacts, latest first.</summary>
+        Public Shared Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of FamilyAssessmentContact)
+            Return If(DataServicesFactory.GetFamilyDataservice().GetFamilyAssessmentContacts(FamilyID), New List(Of FamilyAssessmentContact)) _
+                .OrderByDescending(Function(c) c.ContactDate).ThenByDescending(Function(c) c.ID).ToList()
+        End Function
+
+        ''' <summary>Someone smokes or vapes around the family (the smoking question answered Yes).</summary>
+        Public ReadOnly Property HasCurrentNicotineUse As Boolean
+            Get
+                Return HasSmokerInHouse.GetValueOrDefault()
+            End Get
+        End Property
+
     End Class
 
 End Namespace

@@ -3,7 +3,8 @@ Namespace Tormevo.Model
     ''' Income Contact record, as the view models read it.
     ''' </summary>
     Public Class IncomeContact
-        Public Property AdjunctDetails As List(Of AdjunctDetail)
+        Inherits ModelBase
+        Public Property AdjunctDetails As New List(Of AdjunctDetail)
         Public Property FamilyCount As Integer
         Public Property IsAdjunctEligible As Boolean?
         Public Property IsIncomeEligible As Boolean?
@@ -27,5 +28,10 @@ Namespace Tormevo.Model
         Public Property FamilyIncomeProofVerified As String
         Public Property IncomeEligibleAmount As Decimal
         Public Property ContactStaffAppUser As AppUser
+        ''' <summary>Every adjunct program (Medicaid, SNAP, ...) as stored.</summary>
+        Public Shared Function GetAdjunctPrograms() As List(Of AdjunctProgram)
+            Return If(DataServicesFactory.GetCertificationDataService().GetAdjunctPrograms(), New List(Of AdjunctProgram))
+        End Function
+
     End Class
 End Namespace

@@ -5,6 +5,7 @@ Namespace Tormevo.Model
     Public Class TimePreference
         Inherits ModelBase
 
+        ''' <summary>The hours the preference stands for.</summary>
         Public Property TimeValue As TimeSlot
         Public Property Clinic As Clinic
         Public Property WicId As String

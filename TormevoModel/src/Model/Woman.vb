@@ -8,12 +8,12 @@ Namespace Tormevo.Model
         Public Property WicCategory As WicCategory
         Public Property AliasName As String
         Public Property MaidenName As String
-        Public Property Education As String
+        Public Property Education As Lookup.EducationLevel
         Public Property MaritalStatus As Lookup.MaritalStatus
         Public Property IsRaceObserved As Boolean?
         Public Property CommentThreadID As Integer?
         Public Property EthnicityID As Integer?
-        Public Property PhysicalPresenceExReason As String
+        Public Property PhysicalPresenceExReason As Lookup.ExceptionReason
         Public Property EducationID As Integer?
         Public Property EmploymentStatus As Lookup.EmploymentStatus
         Public Property MaritalStatusID As Integer?
@@ -37,5 +37,44 @@ Namespace Tormevo.Model
         Public Function GetPregnancyHistory() As List(Of Pregnancy)
             Return GetAllPregnancies(ID)
         End Function
+        ''' <summary>Stores the woman's height and weight contact (new, or changed) and takes its ID.</summary>
+        Public Sub SaveWomanAnthropometricContact(Contact As WomanAnthropometricContact)
+            Contact.IndividualID = ID
+            Contact.ID = DataServicesFactory.GetCertificationDataService().SaveWomanAnthropometricContact(Contact)
+        End Sub
+
+        ''' <summary>The woman's stored height and weight contacts, latest measurement first.</summary>
+        Public Function GetAnthropometricContactHistoryForWoman() As List(Of WomanAnthropometricContactHistoryItem)
+            Dim contacts = If(DataServicesFactory.GetCertificationDataService().GetWomanAnthropometricContacts(ID), New List(Of WomanAnthropometricContact))
+            Return contacts.OrderByDescending(Function(c) c.MeasurementDate).ThenByDescending(Function(c) c.ID).Select(Function(c) New WomanAnthropometricContactHistoryItem With {
+                .Contact = c, .CurrentAnthropometricContact = c, .MeasurementDate = c.MeasurementDate, .ContactDate = c.ContactDate,
+                .WeightInGrams = If(c.Weight Is Nothing, 0D, c.Weight.TotalWeightInGrams), .HeightInCentimeters = If(c.Height Is Nothing, 0D, c.Height.TotalCentimeters)}).ToList()
+        End Function
+
+        ''' <summary>Deletes the woman's stored height and weight contact of that ID.</summary>
+        Public Sub DeleteAnthropometricContactHistoryItem(ContactID As Integer)
+            DataServicesFactory.GetCertificationDataService().DeleteWomanAnthropometricContact(ContactID)
+        End Sub
+
+        ''' <summary>Copies every value of this woman onto the other (lists and linked records are shared).</summary>
+        Public Sub CopyValuesTo(Target As Woman)
+            For Each [property] In GetType(Woman).GetProperties().Where(Function(p) p.CanRead AndAlso p.CanWrite AndAlso p.GetIndexParameters().Length = 0)
+                [property].SetValue(Target, [property].GetValue(Me))
+            Next
+        End Sub
+
+        ''' <summary>Stores the woman's demographic details (a new woman takes the ID she was stored under); True when stored.</summary>
+        Public Function UpdateWoman() As Boolean
+            If Education IsNot Nothing Then EducationID = Education.ID
+            If PhysicalPresenceExReason IsNot Nothing Then PhysicalPresencelkExceptionReasonID = PhysicalPresenceExReason.ID
+            ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(Me)
+            Return ID > 0
+        End Function
+
+        ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome not linked to a child.</summary>
+        Public Shared Function GetAllWomanWithPregnancyOutcomesOnDeliveryDateWithNoChildren(DeliveryDate As Date) As List(Of Woman)
+            Return If(DataServicesFactory.GetFamilyDataservice().GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate), New List(Of Woman))
+        End Function
+
     End Class
 End Namespace

@@ -343,6 +343,34 @@ Namespace Tormevo.ProxyService
             Return Service.GetWaitListParticipationCounts(Criteria, CriterionNames)
         End Function
 
+        Public Function GetIncomeContact(IncomeContactID As Integer) As Model.IncomeContact Implements Model.IFamilyDataService.GetIncomeContact
+            Return Service.GetIncomeContact(IncomeContactID)
+        End Function
+
+        Public Function SaveFamilyAssessmentContact(Contact As Model.FamilyAssessmentContact) As Integer Implements Model.IFamilyDataService.SaveFamilyAssessmentContact
+            Return Service.SaveFamilyAssessmentContact(Contact)
+        End Function
+
+        Public Function GetFamilyAssessmentContacts(FamilyID As Integer) As List(Of Model.FamilyAssessmentContact) Implements Model.IFamilyDataService.GetFamilyAssessmentContacts
+            Return Service.GetFamilyAssessmentContacts(FamilyID)
+        End Function
+
+        Public Function SaveIndividual(Individual As Model.Individual) As Integer Implements Model.IFamilyDataService.SaveIndividual
+            Return Service.SaveIndividual(Individual)
+        End Function
+
+        Public Function GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate As Date) As List(Of Model.Woman) Implements Model.IFamilyDataService.GetWomenWithUnlinkedPregnancyOutcomes
+            Return Service.GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate)
+        End Function
+
+        Public Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of Model.FamilySearch_Result) Implements Model.IFamilyDataService.SearchFamilies
+            Return Service.SearchFamilies(IsParentOrGuardian, IsParticipant, IsCaretaker, IsProxy, FirstName, IsFirstNameExact, LastName, IsLastNameExact, MiddleName, DateOfBirth, IsDateOfBirthExact, ParticipantID, WicCategory, TelephoneNumber, AliasName, FamilyWicID, SSN, MedicaidNumber, LocationID, LocationEntityID, IsOnlineApplicantSearch, EBTCardNumber, ShowActive)
+        End Function
+
+        Public Function SaveDisassociateParticipant(Disassociation As Model.DisassociateParticipant) As Integer Implements Model.IFamilyDataService.SaveDisassociateParticipant
+            Return Service.SaveDisassociateParticipant(Disassociation)
+        End Function
+
     End Class
 
 End Namespace
