@@ -443,7 +443,7 @@ Public Class AddOrEditInventoryTypePopup
         'check to see if any data has changed & warn the user before navigating away
         If PageIsDirty Then
             ' A three-button prompt: Yes saves, No discards, and Cancel keeps the popup open.
-            ShowMessageBox(GeneralCancelMessage, "Confirm Cancel", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AddressOf CancelConfirmation, False)
+            ShowMessageBox(StringTable.GeneralCancelMessage, "Confirm Cancel", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AddressOf CancelConfirmation, False)
         Else
             ShowPopup = False
         End If

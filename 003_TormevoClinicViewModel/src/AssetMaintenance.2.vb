@@ -138,15 +138,15 @@ Public Class AssetMaintenance
 
         ' The current location context picks which clinic or agency ID the assets are loaded
         ' for.
-        Select Case AppUser.LocationContext
+        Select Case Model.AppUser.LocationContext
             Case Model.LocationContext.Clinic
-                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedClinicLocation.ID, LocationContext.Clinic) _
+                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedClinicLocation.ID, Model.LocationContext.Clinic) _
                                                                         Select New AssetVM(_ModelAsset)))
             Case Model.LocationContext.LocalAgency
-                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedLocalAgency.ID, LocationContext.LocalAgency) _
+                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedLocalAgency.ID, Model.LocationContext.LocalAgency) _
                                                                         Select New AssetVM(_ModelAsset)))
             Case Model.LocationContext.StateAgency
-                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedStateAgency.ID, LocationContext.StateAgency) _
+                Me.m_Assets = New ObservableCollection(Of AssetVM)((From _ModelAsset In Model.AppointmentModule.GetAllAssetsByLocationID(Model.AppUser.SelectedStateAgency.ID, Model.LocationContext.StateAgency) _
                                                                         Select New AssetVM(_ModelAsset)))
         End Select
 

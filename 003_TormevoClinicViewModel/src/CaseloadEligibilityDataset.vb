@@ -725,7 +725,7 @@ Public Class CaseloadEligibilityDataset
 
         'Validating file extension
         If Not IO.Path.GetExtension(FilePath).ToLower.Equals(".csv") Then
-            ShowMessageBox(InformationalMessages.InValidFileFormat, "Upload Validation", MessageBoxButton.OK, MessageBoxImage.Error, Nothing, False)
+            ShowMessageBox(StringTable.CaseLoad.PotentialEligible.InformationalMessages.InValidFileFormat, "Upload Validation", MessageBoxButton.OK, MessageBoxImage.Error, Nothing, False)
             FilePath = Nothing
             Exit Sub
         End If

@@ -231,12 +231,12 @@ Public Class CompareForecastModel
             Dim Calculation As New CorrelationCalculation(Actual, Projected)
             Dim Correlation As Decimal = Calculation.Calculate()
             CorrelationList.Add(New Tuple(Of String, Decimal)(ForecastModel.Name, Correlation))
-            Dim CurrentMaxValue As Decimal = ChartingGraphVM(Of DateTime, Decimal).GetMaxValue(Actual, Projected)
+            Dim CurrentMaxValue As Decimal = Global.Tormevo.Clinic.ViewModel.ChartingGraphVM(Of DateTime, Decimal).GetMaxValue(Actual, Projected)
             If (RunningMaxValue < CurrentMaxValue) Then
                 RunningMaxValue = CurrentMaxValue
             End If
 
-            Dim CurrentMinValue As Decimal = ChartingGraphVM(Of DateTime, Decimal).GetMinValue(Actual, Projected)
+            Dim CurrentMinValue As Decimal = Global.Tormevo.Clinic.ViewModel.ChartingGraphVM(Of DateTime, Decimal).GetMinValue(Actual, Projected)
             If (CurrentMinValue < RunningMinValue) Then
                 RunningMinValue = CurrentMinValue
             End If

@@ -10,10 +10,14 @@ Public Class DashboardItem
         m_NavDashboardItem = NavDashboardItem
     End Sub
 
-    Public ReadOnly Property NavDashboardItem As Model.NavDashboardItem
+    Public Property NavDashboardItem As Model.NavDashboardItem
         Get
             Return m_NavDashboardItem
         End Get
+        Set(value As Model.NavDashboardItem)
+            m_NavDashboardItem = value
+            RaisePropertyChanged("NavDashboardItem")
+        End Set
     End Property
 
     ''' <summary>

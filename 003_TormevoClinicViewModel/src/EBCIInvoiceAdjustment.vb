@@ -139,5 +139,12 @@ Public Class EBCIInvoiceAdjustment
 
     Public Event CancelAdjustment()
 
+    ''' <summary>
+    ''' An adjustment can be saved by users with update access to the state agency invoices.
+    ''' </summary>
+    Private Function CanEditStateAgencyInvoice(ByVal Parameter As Object) As Boolean
+        Return SecurityManager.HasUpdateAccess(SystemModules.ManageStateAgencyInvoices, True)
+    End Function
+
 
 End Class

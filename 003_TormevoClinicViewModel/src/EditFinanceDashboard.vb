@@ -78,6 +78,10 @@ Public Class EditFinanceDashboard
     End Property
     Private m_NavDashboardGroups As List(Of NavDashboardGroup)
     Private m_HasSelectedDashboardGroup As Boolean
+    ''' <summary>
+    ''' True while the page is left through the all-navigation links; the page then counts as dirty.
+    ''' </summary>
+    Private m_FromAllNavigationLink As Boolean
     Public Property HasSelectedDashboardGroup As Boolean
         Get
             Return m_HasSelectedDashboardGroup

@@ -26,7 +26,7 @@ Public Class FNS798XmlGenerator
         ' The child data points are rendered in order.
         Dim submissionDataElement As XmlElement = submissionElement.AppendChild(document.CreateElement("submissionData", documentNamespace))
         ' An empty DataPoints list still produces an empty submissionData element.
-        For Each point As DataPoint In form.DataPoints
+        For Each point As Framework.DataPoint In form.DataPoints
             Dim formCellElement As XmlElement = submissionDataElement.AppendChild(document.CreateElement("formCell", documentNamespace))
             Dim formCellIdElement As XmlElement = formCellElement.AppendChild(document.CreateElement("formCellId", documentNamespace))
             ' InnerText escapes markup characters, so identifiers and values are written as

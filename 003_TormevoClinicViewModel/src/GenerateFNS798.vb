@@ -463,7 +463,7 @@ Public Class GenerateFNS798
             If FNS798Reports IsNot Nothing AndAlso FNS798Reports.Count <> 0 Then
                 m_798Model = FNS798Reports(0).FnsReport.ForecastModel
             Else
-                m_798Model = ForecastModel.Get798Model(AppUser.GetStateAgencyID)
+                m_798Model = Model.ForecastModel.Get798Model(AppUser.GetStateAgencyID)
             End If
         End If
 

@@ -95,7 +95,7 @@ Public Class RetrieveTrialAllocation
     Private Sub OnSelectAllocation(ByVal e As Object)
         ' This publishes whatever is currently selected, which is Nothing if no row was chosen.
         ' Subscribers must handle that case. The popup closes afterwards either way.
-        Me.EventAggregatorservice.EventService.GetEvent(Of SelectTrialAllocationButtonClicked).Publish(Me.m_SelectedCaseloadTrialAllocation)
+        EventAggregatorservice.EventService.GetEvent(Of SelectTrialAllocationButtonClicked).Publish(Me.m_SelectedCaseloadTrialAllocation)
         Me.ShowPopup = False
 
     End Sub
@@ -121,4 +121,11 @@ Public Class RetrieveTrialAllocation
     End Property
 
 
+End Class
+
+''' <summary>
+''' Published when a trial allocation is picked in the popup; the payload is the picked allocation (Nothing when none was selected).
+''' </summary>
+Public Class SelectTrialAllocationButtonClicked
+    Inherits Microsoft.Practices.Composite.Presentation.Events.CompositePresentationEvent(Of CaseloadTrialAllocation)
 End Class

@@ -342,4 +342,11 @@ Public Class AppointmentService
         Return Table(Of AppointmentTemplateImport).Where(Function(t) t.DestinationClinic IsNot Nothing AndAlso t.DestinationClinic.ID = DestinationClinicID)
     End Function
 
+    Public Function GetAssetDateConflicts(LocationID As Integer, Context As LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of AssetEndDateConflictDetails) Implements IAppointmentDataService.GetAssetDateConflicts
+        Return Table(Of Appointment).Where(Function(a) a.Assets IsNot Nothing AndAlso a.Assets.Any(Function(x) x.AssetID = AssetID) AndAlso
+                                              (Context <> LocationContext.Clinic OrElse a.ClinicID = LocationID) AndAlso
+                                              ((StartDate.HasValue AndAlso a.ScheduledDate.Date < StartDate.Value.Date) OrElse (EndDate.HasValue AndAlso a.ScheduledDate.Date > EndDate.Value.Date))).
+            Select(Function(a) New AssetEndDateConflictDetails With {.AppointmentID = a.ID, .ScheduledDate = a.ScheduledDate, .ClinicID = a.ClinicID}).ToList()
+    End Function
+
 End Class

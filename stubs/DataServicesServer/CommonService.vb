@@ -587,7 +587,7 @@ Public Class CommonService
             (Filter.StateID = 0 OrElse d.StateID.Equals(Filter.StateID)) AndAlso
             (Filter.LocalAgencyID = 0 OrElse d.LocalAgencyID.Equals(Filter.LocalAgencyID)) AndAlso
             (Filter.ClinicID = 0 OrElse d.ClinicID.Equals(Filter.ClinicID)) AndAlso
-            (Filter.ZipCode Is Nothing OrElse d.ZipCodeID = Filter.ZipCode.ID) AndAlso
+            (String.IsNullOrEmpty(Filter.ZipCode) OrElse d.ZipCode = Filter.ZipCode OrElse (d.ZipCode & d.ZipCodePlus4).Replace("-", "") = Filter.ZipCode) AndAlso
             (String.IsNullOrEmpty(Filter.ZCTA) OrElse d.ZCTA = Filter.ZCTA) AndAlso
             (String.IsNullOrEmpty(Filter.CensusTract) OrElse d.CensusTract = Filter.CensusTract))
     End Function
@@ -616,6 +616,18 @@ Public Class CommonService
 
     Public Function SaveScannedDocument(Document As ScannedDocument) As Integer Implements ICommonDataService.SaveScannedDocument
         Return Table(Of ScannedDocument).Save(Document)
+    End Function
+
+    Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport) Implements ICommonDataService.GetRegionalAreaAssociations
+        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
+        Return Table(Of RegionalAreaClinic).Where(Function(a) clinicIDs.Contains(a.ClinicID) AndAlso a.EffectiveStartDate <= AsOf AndAlso (Not a.EffectiveEndDate.HasValue OrElse a.EffectiveEndDate.Value >= AsOf)).
+            GroupBy(Function(a) a.RegionalAreaID).
+            Select(Function(g)
+                       Dim area = Table(Of RegionalArea).Find(g.Key)
+                       Return New RegionalAreaTransport With {.ID = g.Key, .Name = If(area Is Nothing, Nothing, area.DisplayName), .DisplayName = If(area Is Nothing, Nothing, area.DisplayName),
+                                                             .ClinicIDs = g.Select(Function(a) a.ClinicID).Distinct().ToList()}
+                   End Function).ToList()
     End Function
 
 End Class

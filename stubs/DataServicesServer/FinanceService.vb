@@ -633,4 +633,36 @@ Public Class FinanceService
         Return Table(Of MonthEndClose).Save(Close)
     End Function
 
+    Public Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer) Implements IFinanceDataService.GetCaseloadAlgorithmPlaceholderCounts
+        Throw Lacks("placeholder kinds (local agency or clinic) behind GetCaseloadAlgorithmPlaceholderCounts")
+    End Function
+
+    Public Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal Implements IFinanceDataService.ExecuteCaseloadAlgorithm
+        Throw Lacks("placeholder values behind ExecuteCaseloadAlgorithm")
+    End Function
+
+    Public Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Projection) Implements IFinanceDataService.GetForecastMonthlyProjections
+        Throw Lacks("forecast component rules behind GetForecastMonthlyProjections")
+    End Function
+
+    Public Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastProjectedRebateAmount
+        Throw Lacks("forecast component rules behind GetForecastProjectedRebateAmount")
+    End Function
+
+    Public Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastFoodExpenditure
+        Throw Lacks("forecast component rules behind GetForecastFoodExpenditure")
+    End Function
+
+    Public Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer Implements IFinanceDataService.GetEstimatedRebateInvoicePaymentDayOfMonth
+        Throw Lacks("rebate invoice payment dates behind GetEstimatedRebateInvoicePaymentDayOfMonth")
+    End Function
+
+    Public Function SaveStateAgencyInvoiceAdjustment(Adjustment As StateAgencyInvoiceAdjustment) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceAdjustment
+        Return Table(Of StateAgencyInvoiceAdjustment).Save(Adjustment)
+    End Function
+
+    Public Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of StateAgencyInvoiceAdjustment) Implements IFinanceDataService.GetStateAgencyInvoiceAdjustments
+        Return Table(Of StateAgencyInvoiceAdjustment).Where(Function(a) a.StateAgencyInvoiceID = StateAgencyInvoiceID)
+    End Function
+
 End Class

@@ -126,4 +126,16 @@ Public Class InventoryService
         Return Table(Of InventoryTransferRequest).Save(Request)
     End Function
 
+    Public Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As FoodSubcategoryProduct Implements IInventoryDataService.GetFoodSubcategoryProductByProductID
+        Dim link = Table(Of FoodSubcategoryProduct).Where(Function(l) l.ProductID = ProductID).FirstOrDefault()
+        If link Is Nothing Then Return Nothing
+        link.FoodSubcategory = Table(Of FoodSubcategory).Find(link.FoodSubcategoryID)
+        If link.FoodSubcategory IsNot Nothing Then link.FoodSubcategory.FoodCategory = Table(Of FoodCategory).Find(link.FoodSubcategory.FoodCategoryID)
+        Return link
+    End Function
+
+    Public Function SaveFoodSubcategoryProduct(Link As FoodSubcategoryProduct) As Integer Implements IInventoryDataService.SaveFoodSubcategoryProduct
+        Return Table(Of FoodSubcategoryProduct).Save(Link)
+    End Function
+
 End Class

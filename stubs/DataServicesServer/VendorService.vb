@@ -321,12 +321,12 @@ Public Class VendorService
         Return Table(Of MonitoringVisit).Find(CInt(ID))
     End Function
 
-    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
-        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentageCalCulationDates")
+    Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        Return Table(Of ObligationRedemptionPercentage).All().Select(Function(p) p.CalculationDate.Date).Distinct().OrderByDescending(Function(d) d).ToList()
     End Function
 
-    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
-        Throw Lacks("ObligationRedemptionPercentage data behind GetObligationRedemptionPercentagesbyCalculationDate")
+    Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage) Implements IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Return Table(Of ObligationRedemptionPercentage).Where(Function(p) p.CalculationDate.Date = SelectedCalculationDate.Date)
     End Function
 
     Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
@@ -639,6 +639,10 @@ Public Class VendorService
     Public Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer Implements IVendorDataService.SearchVendorPriceSurveyAndMinimumInventoryDefintion
         Return Table(Of VendorMinimumInventory).Where(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.FoodSubCategoryID = FoodSubcategoryID)) _
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
+    End Function
+
+    Public Function SaveObligationRedemptionPercentage(Percentage As ObligationRedemptionPercentage) As Integer Implements IVendorDataService.SaveObligationRedemptionPercentage
+        Return Table(Of ObligationRedemptionPercentage).Save(Percentage)
     End Function
 
 End Class

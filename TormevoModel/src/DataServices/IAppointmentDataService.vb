@@ -238,6 +238,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID As Integer) As List(Of AppointmentTemplateImport)
 
+        ''' <summary>The appointments using the asset scheduled before StartDate or after EndDate (either may be Nothing); at the clinic LocationID when the context is a clinic.</summary>
+        <OperationContract()>
+        Function GetAssetDateConflicts(LocationID As Integer, Context As LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of AssetEndDateConflictDetails)
+
     End Interface
 
 End Namespace

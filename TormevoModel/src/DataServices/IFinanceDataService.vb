@@ -439,6 +439,38 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveMonthEndClose(Close As MonthEndClose) As Integer
 
+        ''' <summary>How many local agency placeholders (first) and clinic placeholders (second) the algorithm formula holds.</summary>
+        <OperationContract()>
+        Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer)
+
+        ''' <summary>The algorithm formula's value for the fiscal year at the local agency or the clinic.</summary>
+        <OperationContract()>
+        Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal
+
+        ''' <summary>The forecast model's current and projected figures for each participation month from StartDate to EndDate.</summary>
+        <OperationContract()>
+        Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Projection)
+
+        ''' <summary>The rebate amount the forecast model projects for the participation month.</summary>
+        <OperationContract()>
+        Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal
+
+        ''' <summary>The food expenditure the forecast model projects for the participation month.</summary>
+        <OperationContract()>
+        Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal
+
+        ''' <summary>The day of the month on which a rebate invoice's payment is expected to arrive.</summary>
+        <OperationContract()>
+        Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer
+
+        ''' <summary>Stores the state agency invoice adjustment (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoiceAdjustment(Adjustment As StateAgencyInvoiceAdjustment) As Integer
+
+        ''' <summary>The adjustments made to the state agency invoice.</summary>
+        <OperationContract()>
+        Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of StateAgencyInvoiceAdjustment)
+
     End Interface
 
 End Namespace

@@ -92,6 +92,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer
 
+        ''' <summary>The product's food subcategory link, with the subcategory and its food category; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As FoodSubcategoryProduct
+
+        ''' <summary>Stores the product's subcategory link (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodSubcategoryProduct(Link As FoodSubcategoryProduct) As Integer
+
     End Interface
 
 End Namespace

@@ -183,10 +183,10 @@ Namespace Tormevo.Model
         Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
 
         <OperationContract()>
-        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+        Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date)
 
         <OperationContract()>
-        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+        Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage)
 
         <OperationContract()>
         Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
@@ -408,6 +408,10 @@ Namespace Tormevo.Model
         ''' <summary>How many peer groups' minimum inventory or price survey holds that food subcategory.</summary>
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
+
+        ''' <summary>Stores the redemption percentage (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveObligationRedemptionPercentage(Percentage As ObligationRedemptionPercentage) As Integer
 
     End Interface
 

@@ -22,6 +22,16 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+        ''' <summary>The appointments at the location (a clinic ID when the context is a clinic) that use the asset before the new start date.</summary>
+        Public Function CheckCanChangeAssetStartDateByLocation(LocationID As Integer, Context As LocationContext, AssetID As Integer, StartDate As Date) As List(Of AssetEndDateConflictDetails)
+            Return DataServicesFactory.GetAppointmentDataService().GetAssetDateConflicts(LocationID, Context, AssetID, StartDate, Nothing)
+        End Function
+
+        ''' <summary>The appointments at the location (a clinic ID when the context is a clinic) that use the asset after the new end date.</summary>
+        Public Function CheckCanChangeAssetEndDateByLocation(LocationID As Integer, Context As LocationContext, AssetID As Integer, EndDate As Date) As List(Of AssetEndDateConflictDetails)
+            Return DataServicesFactory.GetAppointmentDataService().GetAssetDateConflicts(LocationID, Context, AssetID, Nothing, EndDate)
+        End Function
+
     End Class
 
 End Namespace

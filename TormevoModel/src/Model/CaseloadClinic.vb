@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property CaseloadAmount As Decimal
         Public Property Clinic As Clinic
         Public Property ClinicID As Integer
-        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As String
+        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As List(Of Decimal)
         Public Property CurrentYearMonthlyParticipation As Object
         Public Property FiscalYear As FiscalYear
         Public Property FiscalYearID As Integer

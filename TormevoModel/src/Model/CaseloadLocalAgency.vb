@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property CaseloadAmount As Decimal
-        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As String
+        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As List(Of Decimal)
         Public Property CurrentYearMonthlyParticipation As Object
         Public Property FiscalYear As FiscalYear
         Public Property FiscalYearID As Integer

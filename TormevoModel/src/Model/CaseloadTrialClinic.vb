@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property CalculatedAllocationAmount As Decimal?
         Public Property CalculatedCaseloadAmount As Decimal?
         Public Property CaseloadAmount As Decimal
-        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As String
+        Public Property CurrentYearMonthlyCaseloadSeasonalCoefficient As List(Of Decimal)
         Public Property CurrentYearMonthlyParticipation As Object
         Public Property FiscalYear As FiscalYear
         Public Property IsPublished As Boolean

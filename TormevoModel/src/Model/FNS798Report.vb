@@ -42,6 +42,11 @@ Namespace Tormevo.Model
         Public Shared Sub releaseObject(ComObject As Object)
             If ComObject IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(ComObject) Then Runtime.InteropServices.Marshal.ReleaseComObject(ComObject)
         End Sub
+
+        ''' <summary>Saves the report record (its comment, status...), keeping the stored file content.</summary>
+        Public Sub Save()
+            Save(Nothing)
+        End Sub
     End Class
 
 End Namespace

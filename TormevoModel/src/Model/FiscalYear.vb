@@ -68,6 +68,16 @@ Namespace Tormevo.Model
             Return FiscalYear.ID
         End Function
 
+
+        ''' <summary>The agency fiscal years (the state-specific year type), in start order.</summary>
+        Public Shared Function GetAgency() As List(Of FiscalYear)
+            Return GetFiscalYears(YearTypeEnum.IndianaFY)
+        End Function
+
+        ''' <summary>The calendar years, in start order.</summary>
+        Public Shared Function GetCalendar() As List(Of FiscalYear)
+            Return GetFiscalYears(YearTypeEnum.CFY)
+        End Function
     End Class
 
 End Namespace

@@ -14,6 +14,26 @@ Namespace Tormevo.Model
         Public Shared Function GetAllForecastModels(StateAgencyID As Integer) As List(Of ForecastModel)
             Return DataServicesFactory.GetFinanceDataService().GetAllForecastModels(StateAgencyID)
         End Function
+
+        ''' <summary>The state agency's forecast model used for the FNS-798 report; Nothing when it has none.</summary>
+        Public Shared Function Get798Model(StateAgencyID As Integer) As ForecastModel
+            Return GetAllForecastModels(StateAgencyID).FirstOrDefault(Function(m) m.Is798Model)
+        End Function
+
+        ''' <summary>The model's current and projected figures for each participation month from StartDate to EndDate.</summary>
+        Public Function GetMonthlyProjections(StartDate As Date, EndDate As Date) As IList(Of Projection)
+            Return DataServicesFactory.GetFinanceDataService().GetForecastMonthlyProjections(ID, StartDate, EndDate)
+        End Function
+
+        ''' <summary>The rebate amount the model projects for the participation month.</summary>
+        Public Function GetProjectedRebateAmount(ParticipationMonthID As Integer) As Decimal
+            Return DataServicesFactory.GetFinanceDataService().GetForecastProjectedRebateAmount(ID, ParticipationMonthID)
+        End Function
+
+        ''' <summary>The food expenditure the model projects for the participation month.</summary>
+        Public Function GetFoodExpenditureByMonth(ParticipationMonthID As Integer) As Decimal
+            Return DataServicesFactory.GetFinanceDataService().GetForecastFoodExpenditure(ID, ParticipationMonthID)
+        End Function
     End Class
 
 End Namespace

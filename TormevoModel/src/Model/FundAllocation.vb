@@ -39,6 +39,23 @@ Namespace Tormevo.Model
         Public Shared Function GetLatestAllocationAllClinics(LocalAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As FundAllocation
             Return DataServicesFactory.GetFinanceDataService().GetLatestFundAllocation(FundID, FiscalYearID, LocalAgencyID)
         End Function
+
+        ''' <summary>The latest allocation of the fund for the fiscal year, with the amounts of every clinic.</summary>
+        Public Shared Function GetLatestAllocationAllClinics(FundID As Integer, FiscalYearID As Integer) As FundAllocation
+            Return DataServicesFactory.GetFinanceDataService().GetLatestFundAllocation(FundID, FiscalYearID, Nothing)
+        End Function
+
+        ''' <summary>The local agency's award of the fund for the fiscal year, from the latest allocation, named by the fund; empty when the agency has no amount in it.</summary>
+        Public Shared Function GetBreakdownByFiscalYear(FundID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer) As List(Of Tuple(Of String, Decimal))
+            Dim result As New List(Of Tuple(Of String, Decimal))
+            Dim latest = GetLastestAllocationAllAgencies(FundID, FiscalYearID)
+            If latest Is Nothing OrElse latest.FundAllocationDetails Is Nothing Then Return result
+            Dim detail = latest.FundAllocationDetails.FirstOrDefault(Function(d) d.LocalAgencyID = LocalAgencyID)
+            If detail Is Nothing OrElse Not detail.AllocationAmount.HasValue Then Return result
+            Dim fund = Model.Fund.GetFundByID(FundID)
+            result.Add(Tuple.Create(If(fund Is Nothing, String.Empty, fund.Name), detail.AllocationAmount.Value))
+            Return result
+        End Function
     End Class
 
 End Namespace

@@ -5,10 +5,10 @@ Namespace Tormevo.Model
     Public Class LevelInfo
         Inherits ModelBase
 
-        Public Property Level1 As String
-        Public Property Level2 As String
-        Public Property Level3 As String
-        Public Property Level4 As String
+        Public Property Level1 As Model.Level1
+        Public Property Level2 As Model.Level2
+        Public Property Level3 As Model.Level3
+        Public Property Level4 As Model.Level4
         Public Property LevelInfoString As String
         Public Property Level1ID As Integer?
         Public Property Level2ID As Integer?
@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Property ExpenseRevenueCategory As Lookup.ExpenseRevenueCategory
         Public Property ExpenseRevenueCategoryID As Integer
         Public Property FiscalYearID As Integer
-        Public Property IsExpense As Boolean
+        Public Property IsExpense As Boolean?
 
         ''' <summary>The ID of the code at level 1 to 4.</summary>
         Public Function GetLevelID(Level As Integer) As Integer?
@@ -34,7 +34,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The level codes joined with dashes, skipping the levels not set: the key of a chart row.</summary>
         Public Shared Function GetLevelInfoString(Info As LevelInfo) As String
-            Return String.Join("-", {Info.Level1, Info.Level2, Info.Level3, Info.Level4}.Where(Function(c) Not String.IsNullOrEmpty(c)))
+            Return String.Join("-", New Level() {Info.Level1, Info.Level2, Info.Level3, Info.Level4}.Where(Function(l) l IsNot Nothing AndAlso Not String.IsNullOrEmpty(l.Code)).Select(Function(l) l.Code))
         End Function
 
         Public Shared Function GetLevelInfoByID(ID As Integer) As LevelInfo
@@ -50,7 +50,7 @@ Namespace Tormevo.Model
         End Function
 
         Public Shared Function GetRevenueLevelInfos(FiscalYearID As Integer) As List(Of LevelInfo)
-            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) Not l.IsExpense).ToList()
+            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) Not l.IsExpense.GetValueOrDefault()).ToList()
         End Function
 
         ''' <summary>The current state fiscal year's chart rows that use the code at that level (a LevelInfoLevels value).</summary>
@@ -59,7 +59,7 @@ Namespace Tormevo.Model
         End Function
 
         Public Shared Function GetLevelInfoCountByLevelID(FiscalYearID As Integer, Level As Integer, LevelID As Integer, IsExpense As Boolean, IsRevenue As Boolean) As Integer
-            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) l.GetLevelID(Level).GetValueOrDefault() = LevelID AndAlso If(l.IsExpense, IsExpense, IsRevenue)).Count()
+            Return GetLevelInfosbyFiscalYearId(FiscalYearID).Where(Function(l) l.GetLevelID(Level).GetValueOrDefault() = LevelID AndAlso If(l.IsExpense.GetValueOrDefault(), IsExpense, IsRevenue)).Count()
         End Function
 
         ''' <summary>Puts the replacement code in place of the existing one at that level on the year's expense and/or revenue rows.</summary>

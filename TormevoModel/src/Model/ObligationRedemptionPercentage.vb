@@ -3,18 +3,29 @@ Namespace Tormevo.Model
     ''' Obligation Redemption Percentage record, as the view models read it.
     ''' </summary>
     Public Class ObligationRedemptionPercentage
+        Inherits ModelBase
+
         Public Property RedemptionPercentage As Decimal
         Public Property FICreationStatus As Lookup.FICreationStatus
-        Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of ObligationRedemptionPercentage)
+        Public Shared Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date)
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentageCalCulationDates()
         End Function
 
-        Public Shared Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object
+        Public Shared Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of ObligationRedemptionPercentage)
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
         Public Shared Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Object
             Return DataServicesFactory.GetVendorDataService().CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
+        End Function
+
+        ''' <summary>The day the percentages were calculated; the rows of one calculation share it.</summary>
+        Public Property CalculationDate As Date
+
+        ''' <summary>Stores the percentage (new when its ID is 0); returns its ID.</summary>
+        Public Function Save() As Integer
+            ID = DataServicesFactory.GetVendorDataService().SaveObligationRedemptionPercentage(Me)
+            Return ID
         End Function
     End Class
 End Namespace

@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property CensusTract As String
         Public Property DataElementID As Integer?
         Public Property WICCategoryID As Integer
-        Public Property ZipCode As ZipCode
+        Public Property ZipCode As String
         Public Property PotentialEligibleID As Integer
         ''' <summary>The population of the unit (state, agency, clinic, county, zip code...) in the WIC category.</summary>
         Public Property Count As Integer

@@ -4,7 +4,7 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class PotentialEligibleDetailFilter
         Public Property ExcludedIDs As List(Of Integer)
-        Public Property ZipCode As ZipCode
+        Public Property ZipCode As String
         Public Property PotentialEligibleID As Integer
         Public Property WicCategoryID As Integer
         Public Property LocalAgencyID As Integer

@@ -274,6 +274,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppointmentTemplateImportsByDestinationClinicID(DestinationClinicID)
         End Function
 
+        Public Function GetAssetDateConflicts(LocationID As Integer, Context As Model.LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.AssetEndDateConflictDetails) Implements Model.IAppointmentDataService.GetAssetDateConflicts
+            Return Service.GetAssetDateConflicts(LocationID, Context, AssetID, StartDate, EndDate)
+        End Function
+
     End Class
 
 End Namespace

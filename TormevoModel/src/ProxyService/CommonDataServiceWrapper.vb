@@ -436,6 +436,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of Model.RegionalAreaTransport) Implements Model.ICommonDataService.GetRegionalAreaAssociations
+            Return Service.GetRegionalAreaAssociations(StateAgencyID, AsOf)
+        End Function
+
     End Class
 
 End Namespace

@@ -482,6 +482,38 @@ Namespace Tormevo.ProxyService
             Return Service.SaveMonthEndClose(Close)
         End Function
 
+        Public Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer) Implements Model.IFinanceDataService.GetCaseloadAlgorithmPlaceholderCounts
+            Return Service.GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID)
+        End Function
+
+        Public Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal Implements Model.IFinanceDataService.ExecuteCaseloadAlgorithm
+            Return Service.ExecuteCaseloadAlgorithm(AlgorithmID, FiscalYearID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.Projection) Implements Model.IFinanceDataService.GetForecastMonthlyProjections
+            Return Service.GetForecastMonthlyProjections(ForecastModelID, StartDate, EndDate)
+        End Function
+
+        Public Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements Model.IFinanceDataService.GetForecastProjectedRebateAmount
+            Return Service.GetForecastProjectedRebateAmount(ForecastModelID, ParticipationMonthID)
+        End Function
+
+        Public Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements Model.IFinanceDataService.GetForecastFoodExpenditure
+            Return Service.GetForecastFoodExpenditure(ForecastModelID, ParticipationMonthID)
+        End Function
+
+        Public Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer Implements Model.IFinanceDataService.GetEstimatedRebateInvoicePaymentDayOfMonth
+            Return Service.GetEstimatedRebateInvoicePaymentDayOfMonth()
+        End Function
+
+        Public Function SaveStateAgencyInvoiceAdjustment(Adjustment As Model.StateAgencyInvoiceAdjustment) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoiceAdjustment
+            Return Service.SaveStateAgencyInvoiceAdjustment(Adjustment)
+        End Function
+
+        Public Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of Model.StateAgencyInvoiceAdjustment) Implements Model.IFinanceDataService.GetStateAgencyInvoiceAdjustments
+            Return Service.GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID)
+        End Function
+
     End Class
 
 End Namespace

@@ -100,6 +100,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryTransferRequest(Request)
         End Function
 
+        Public Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As Model.FoodSubcategoryProduct Implements Model.IInventoryDataService.GetFoodSubcategoryProductByProductID
+            Return Service.GetFoodSubcategoryProductByProductID(ProductID)
+        End Function
+
+        Public Function SaveFoodSubcategoryProduct(Link As Model.FoodSubcategoryProduct) As Integer Implements Model.IInventoryDataService.SaveFoodSubcategoryProduct
+            Return Service.SaveFoodSubcategoryProduct(Link)
+        End Function
+
     End Class
 
 End Namespace

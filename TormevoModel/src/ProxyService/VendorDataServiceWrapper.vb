@@ -233,11 +233,11 @@ Namespace Tormevo.ProxyService
             Return Service.GetMonitoringVisitByID(ID)
         End Function
 
-        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
+        Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date) Implements Model.IVendorDataService.GetObligationRedemptionPercentageCalCulationDates
             Return Service.GetObligationRedemptionPercentageCalCulationDates()
         End Function
 
-        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As Object Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
+        Public Function GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate As Date) As List(Of Model.ObligationRedemptionPercentage) Implements Model.IVendorDataService.GetObligationRedemptionPercentagesbyCalculationDate
             Return Service.GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
@@ -476,6 +476,10 @@ Namespace Tormevo.ProxyService
 
         Public Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer Implements Model.IVendorDataService.SearchVendorPriceSurveyAndMinimumInventoryDefintion
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
+        End Function
+
+        Public Function SaveObligationRedemptionPercentage(Percentage As Model.ObligationRedemptionPercentage) As Integer Implements Model.IVendorDataService.SaveObligationRedemptionPercentage
+            Return Service.SaveObligationRedemptionPercentage(Percentage)
         End Function
 
     End Class
