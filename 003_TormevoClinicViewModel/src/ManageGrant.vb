@@ -554,7 +554,7 @@ Public Class ManageGrant
 
         If m_Grant.LetterOfCredits.Count <> 0 Then
             Dim LetterOfCreditVMLists As List(Of LetterOfCreditHelper) = New List(Of LetterOfCreditHelper)
-            For Each loc In m_Grant.LetterOfCredits
+            For Each loc As Model.LetterOfCredit In m_Grant.LetterOfCredits
                 LetterOfCreditVMLists.Add(New LetterOfCreditHelper(loc))
             Next
             m_LetterOfCredits = New ObjectModel.ObservableCollection(Of LetterOfCreditHelper)(LetterOfCreditVMLists)
@@ -828,7 +828,7 @@ Public Class ManageGrant
                 grantAllocationVM.PageIsDirty = False
             Next
 
-            For Each loc In LetterOfCredits
+            For Each loc As LetterOfCreditHelper In LetterOfCredits
                 loc.PageIsDirty = False
             Next
 

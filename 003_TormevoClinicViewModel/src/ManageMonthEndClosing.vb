@@ -77,7 +77,7 @@ Public Class ManageMonthEndClosing
     Public Sub Initialize()
         Dim ClosedMonths = MonthEndClose.GetAllClosedMonths(AppUser.GetStateAgencyID)
         If ClosedMonths IsNot Nothing And ClosedMonths.Count Then
-            For Each month In ClosedMonths
+            For Each month As MonthEndClose In ClosedMonths
                 Dim newHelper As New HelperClosedMonth(month)
                 MonthsClosed.Add(newHelper)
             Next

@@ -198,4 +198,8 @@ Public Class CertificationService
         Return Table(Of Signature).Save(Signature)
     End Function
 
+    Public Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature Implements ICertificationDataService.GetCertificationSignatureByID
+        Return Table(Of CertificationSignature).Find(ID)
+    End Function
+
 End Class

@@ -630,4 +630,17 @@ Public Class CommonService
                    End Function).ToList()
     End Function
 
+    Public Function GetCommunicationResultByID(CommunicationQueueID As Integer) As CommunicationResults Implements ICommonDataService.GetCommunicationResultByID
+        Dim queue = Table(Of CommunicationQueue).Find(CommunicationQueueID)
+        If queue Is Nothing Then Return Nothing
+        Dim document As String = Nothing
+        SentCommunicationDocuments.TryGetValue(queue.ID, document)
+        Dim ways As New List(Of String)
+        If queue.CommunicationSentEmail Then ways.Add("Email")
+        If queue.CommunicationSentMail Then ways.Add("Mail")
+        If queue.CommunicationSentPhone Then ways.Add("Phone")
+        Return New CommunicationResults With {.CommunicationSentDate = queue.CommunicationSentDate, .AutoDialerResponse = queue.AutoDialerCallOutcome,
+                                              .CommunicationResult = If(queue.CommunicationSent, "Sent", "Not Sent"), .SentTo = String.Join(", ", ways), .Content = document}
+    End Function
+
 End Class

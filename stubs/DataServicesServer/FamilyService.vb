@@ -347,4 +347,14 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    Public Function TransferFamilyClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean Implements IFamilyDataService.TransferFamilyClinic
+        Dim family = Table(Of Family).Find(FamilyID)
+        Dim receiving = Table(Of Clinic).Find(ToClinicID)
+        If family Is Nothing OrElse receiving Is Nothing OrElse family.ClinicID <> FromClinicID Then Return False
+        family.ClinicID = ToClinicID
+        family.Clinic = receiving
+        Table(Of Family).Save(family)
+        Return True
+    End Function
+
 End Class

@@ -665,4 +665,20 @@ Public Class FinanceService
         Return Table(Of StateAgencyInvoiceAdjustment).Where(Function(a) a.StateAgencyInvoiceID = StateAgencyInvoiceID)
     End Function
 
+    Public Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal)) Implements IFinanceDataService.GetNSACostForLocalAgencies
+        Throw Lacks("NSA expenditure figures behind GetNSACostForLocalAgencies")
+    End Function
+
+    Public Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal) Implements IFinanceDataService.GetNSACostByLocalAgencyReportingPeriod
+        Throw Lacks("NSA expenditure figures behind GetNSACostByLocalAgencyReportingPeriod")
+    End Function
+
+    Public Function GetFundsExclude() As List(Of Fund) Implements IFinanceDataService.GetFundsExclude
+        Throw Lacks("mark on Fund telling which funds the main year-end closing leaves out, behind GetFundsExclude")
+    End Function
+
+    Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean Implements IFinanceDataService.DoMatchingStateFMAdminFundsExist
+        Throw Lacks("mark telling which state funds match Farmers Market admin, behind DoMatchingStateFMAdminFundsExist")
+    End Function
+
 End Class

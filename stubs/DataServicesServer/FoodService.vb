@@ -569,4 +569,8 @@ Public Class FoodService
         Return Table(Of EBTVoid).Find(ID)
     End Function
 
+    Public Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.GetIndividualIDsWithPendingDelayedSignatureParticipations
+        Return Table(Of DelayedSignatureParticipation).Where(Function(p) Not p.IsDeleted AndAlso Not p.IsDisregarded AndAlso IndividualIDs.Contains(p.IndividualID)).Select(Function(p) p.IndividualID).Distinct().ToList()
+    End Function
+
 End Class

@@ -645,4 +645,12 @@ Public Class VendorService
         Return Table(Of ObligationRedemptionPercentage).Save(Percentage)
     End Function
 
+    Public Function AddVendorWicId(VendorID As Integer, WicId As String) As VendorWICIdHistory Implements IVendorDataService.AddVendorWicId
+        Dim history As New VendorWICIdHistory With {.VendorID = VendorID, .VendorWICId = WicId, .CreatedDate = Date.Now}
+        Table(Of VendorWICIdHistory).Save(history)
+        Dim vendor = Table(Of Vendor).Find(VendorID)
+        If vendor IsNot Nothing Then vendor.WicId = WicId
+        Return history
+    End Function
+
 End Class

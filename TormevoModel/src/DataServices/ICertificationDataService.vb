@@ -137,6 +137,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveSignature(Signature As Signature) As Integer
 
+        ''' <summary>The certification signature of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature
+
     End Interface
 
 End Namespace

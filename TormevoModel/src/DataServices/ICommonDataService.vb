@@ -402,6 +402,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport)
 
+        ''' <summary>What became of the queued communication: when and how it was sent, the dialer's answer and the document sent; Nothing when there is no such communication.</summary>
+        <OperationContract()>
+        Function GetCommunicationResultByID(CommunicationQueueID As Integer) As CommunicationResults
+
     End Interface
 
 End Namespace

@@ -252,6 +252,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>Moves the family to the receiving clinic; False when the family is not at FromClinicID.</summary>
+        <OperationContract()>
+        Function TransferFamilyClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean
+
     End Interface
 
 End Namespace

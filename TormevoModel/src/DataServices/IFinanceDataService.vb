@@ -471,6 +471,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of StateAgencyInvoiceAdjustment)
 
+        ''' <summary>The NSA cost of each local agency for the period: (local agency ID, month key, cost).</summary>
+        <OperationContract()>
+        Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal))
+
+        ''' <summary>For the period: the local agency's NSA cost per participant, the state agency's, and the local agency's total NSA cost.</summary>
+        <OperationContract()>
+        Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal)
+
+        ''' <summary>The funds closed on the year-end closing of other funds (those the main year-end closing leaves out).</summary>
+        <OperationContract()>
+        Function GetFundsExclude() As List(Of Fund)
+
+        ''' <summary>True when the state funds match the federal Farmers Market admin allocations at least by the configured minimum state matching percent, fiscal year by fiscal year.</summary>
+        <OperationContract()>
+        Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean
+
     End Interface
 
 End Namespace

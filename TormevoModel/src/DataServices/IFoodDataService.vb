@@ -453,6 +453,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 
+        ''' <summary>Those of the individuals who have a delayed signature participation still pending (not deleted, not disregarded).</summary>
+        <OperationContract()>
+        Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer)
+
     End Interface
 
 End Namespace

@@ -413,6 +413,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveObligationRedemptionPercentage(Percentage As ObligationRedemptionPercentage) As Integer
 
+        ''' <summary>Gives the vendor the WIC ID: stores it on the vendor and adds it to the vendor's WIC ID history, which it returns.</summary>
+        <OperationContract()>
+        Function AddVendorWicId(VendorID As Integer, WicId As String) As VendorWICIdHistory
+
     End Interface
 
 End Namespace

@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property TemporaryEndDate As Date?
         Public Property TheEffectiveEndDate As Date
-        Public Property WicCategory As WicCategory
+        Public Property WicCategory As Lookup.WICCategory
         Public Property ctPriorityLevelID As Integer
         Public Property ctWICCategoryID As Integer
         Public Property IndividualID As Integer

@@ -12,6 +12,11 @@ Namespace Tormevo.Model
         Public Property Content As String
         Public Property SentTo As String
 
+        ''' <summary>What became of the queued communication of that ID: when and how it was sent, the dialer's answer and the document sent; Nothing when there is no such communication.</summary>
+        Public Shared Function GetCommunicationResultByID(CommunicationQueueID As Integer) As CommunicationResults
+            Return DataServicesFactory.GetCommonDataService().GetCommunicationResultByID(CommunicationQueueID)
+        End Function
+
     End Class
 
 End Namespace

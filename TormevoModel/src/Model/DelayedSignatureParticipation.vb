@@ -22,6 +22,11 @@ Namespace Tormevo.Model
         Public Property ParticipationToFoodInstruments As List(Of DelayedSignatureFoodInstrumentParticipation)
         Public Property ctPriorityLevelID As Integer
 
+        ''' <summary>Those of the individuals who have a delayed signature participation still pending (not deleted, not disregarded).</summary>
+        Public Shared Function GetIndividualIDListWithDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer)
+            Return DataServicesFactory.GetFoodDataService().GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs)
+        End Function
+
     End Class
 
 End Namespace

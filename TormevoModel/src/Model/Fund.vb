@@ -45,6 +45,11 @@ Namespace Tormevo.Model
         Public Shared Function GetBreakdownByFiscalYear(FundID As Integer, FiscalYearID As Integer, StateAgencyID As Integer) As List(Of Tuple(Of String, Decimal))
             Return DataServicesFactory.GetFinanceDataService().GetFundBreakdownByFiscalYear(FundID, FiscalYearID, StateAgencyID)
         End Function
+
+        ''' <summary>The funds closed on the year-end closing of other funds (those the main year-end closing leaves out).</summary>
+        Public Shared Function GetFundsExclude() As List(Of Fund)
+            Return DataServicesFactory.GetFinanceDataService().GetFundsExclude()
+        End Function
     End Class
 
 End Namespace

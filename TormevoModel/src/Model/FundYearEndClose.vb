@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property CommentThreadID As Integer?
         Public Property FiscalYearID As Integer
         Public Property FundID As Integer
-        Public Property IsYearReopen As Boolean
+        Public Property IsYearReopen As Boolean?
         Public Property YearClosedByAppUserID As Integer
         Public Property YearClosedOnDateTime As Date
         Public Property YearReopenByAppUserID As Integer

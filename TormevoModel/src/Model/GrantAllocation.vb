@@ -16,5 +16,10 @@ Namespace Tormevo.Model
         Public Shared Function GetFundAmountByFiscalYear(StateAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As Decimal
             Return DataServicesFactory.GetFinanceDataService().GetFundAmountByFiscalYear(StateAgencyID, FundID, FiscalYearID)
         End Function
+
+        ''' <summary>True when the state funds of the state agency match the federal Farmers Market admin allocations at least by the configured minimum state matching percent, fiscal year by fiscal year.</summary>
+        Public Shared Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().DoMatchingStateFMAdminFundsExist(FederalAllocations, StateAgencyID)
+        End Function
     End Class
 End Namespace

@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property GrantAwardAmount As Decimal
         Public Property GrantAwardAmountChange As String
         Public Property AdministrativeGrantPerPerson As String
-        Public Property ProjectedAverageParticipation As Participation
+        Public Property ProjectedAverageParticipation As Integer?
         Public Property NSABreastfeedingTarget As String
         Public Property AppropriationID As Integer
         Public Property AppropriationTitle As String

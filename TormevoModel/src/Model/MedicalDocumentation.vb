@@ -8,12 +8,12 @@ Namespace Tormevo.Model
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property EffectiveDate As Date
         Public Property ExpirationDate As Date
-        Public Property MedicalReason As String
+        Public Property MedicalReason As MedicalReason
         Public Property ActivityId As Integer
         Public Property ActivityDescription As String
         Public Property IndividualName As String
         Public Property WICStaffNameModified As String
-        Public Property MedicalDocumentationDetails As String
+        Public Property MedicalDocumentationDetails As List(Of MedicalDocumentationDetail)
         Public Shared Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation
             Return DataServicesFactory.GetCertificationDataService().GetMedicalDocumentation(ActivityId)
         End Function

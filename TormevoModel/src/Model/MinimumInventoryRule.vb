@@ -18,7 +18,7 @@ Namespace Tormevo.Model
         Public Property SurveyDefinitionTypeID As Integer
         Public Property UPCID As Integer?
         Public Property MinimumStockingRequirementlkPackageTypeID As Integer?
-        Public Property IsCalculateNTEByPackageType As Lookup.PackageType
+        Public Property IsCalculateNTEByPackageType As Boolean
         Public Property PackageTypeName As String
     End Class
 End Namespace

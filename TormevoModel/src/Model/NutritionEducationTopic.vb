@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property NutritionEducationTopicProviders As List(Of NutritionEducationTopicProvider)
         Public Property Description As String
         Public Property IsActive As Boolean
-        Public Property Type As String
+        Public Property Type As Lookup.NutritionEducationType
         Public Property NutritionEducationTypeID As Integer
         Public Property Clinic As Clinic
         Public Shared Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic

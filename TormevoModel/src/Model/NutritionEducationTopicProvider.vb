@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class NutritionEducationTopicProvider
         Inherits ModelBase
 
-        Public Property Provider As String
+        Public Property Provider As NutritionalEducationProvider
         Public Property ExternalCode As String
         Public Property NutritionEducationTopic As NutritionEducationTopic
         Public Property IsIntegrated As Boolean

@@ -1,7 +1,18 @@
 Namespace Tormevo.Model
     ''' <summary>
-    ''' Participant Transfer record, as the view models read it.
+    ''' Transfer of a family from one clinic to another.
     ''' </summary>
     Public Class ParticipantTransfer
+
+        ''' <summary>Moves the family from its clinic to the receiving clinic; False when the family is not (or no longer) at FromClinicID.</summary>
+        Public Function TransferClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean
+            Return DataServicesFactory.GetFamilyDataservice().TransferFamilyClinic(FamilyID, FromClinicID, ToClinicID, CommentThreadID)
+        End Function
+
+        ''' <summary>The family as stored now.</summary>
+        Public Function GetFamily(FamilyID As Integer) As Family
+            Return Family.GetFamily(FamilyID)
+        End Function
+
     End Class
 End Namespace

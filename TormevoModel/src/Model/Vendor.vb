@@ -143,5 +143,11 @@ Namespace Tormevo.Model
         Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
             Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
         End Function
+
+        ''' <summary>Gives the vendor a new WIC ID (stamp): it becomes the vendor's WicId and is kept in the vendor's WIC ID history.</summary>
+        Public Sub AddNewWicId(NewWicId As String)
+            DataServicesFactory.GetVendorDataservice().AddVendorWicId(ID, NewWicId)
+            WicId = NewWicId
+        End Sub
     End Class
 End Namespace

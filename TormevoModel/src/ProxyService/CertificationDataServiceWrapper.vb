@@ -147,6 +147,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveSignature(Signature)
         End Function
 
+        Public Function GetCertificationSignatureByID(ID As Integer) As Model.CertificationSignature Implements Model.ICertificationDataService.GetCertificationSignatureByID
+            Return Service.GetCertificationSignatureByID(ID)
+        End Function
+
     End Class
 
 End Namespace

@@ -440,6 +440,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetRegionalAreaAssociations(StateAgencyID, AsOf)
         End Function
 
+        Public Function GetCommunicationResultByID(CommunicationQueueID As Integer) As Model.CommunicationResults Implements Model.ICommonDataService.GetCommunicationResultByID
+            Return Service.GetCommunicationResultByID(CommunicationQueueID)
+        End Function
+
     End Class
 
 End Namespace

@@ -295,6 +295,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function TransferFamilyClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean Implements Model.IFamilyDataService.TransferFamilyClinic
+            Return Service.TransferFamilyClinic(FamilyID, FromClinicID, ToClinicID, CommentThreadID)
+        End Function
+
     End Class
 
 End Namespace

@@ -514,6 +514,22 @@ Namespace Tormevo.ProxyService
             Return Service.GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID)
         End Function
 
+        Public Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal)) Implements Model.IFinanceDataService.GetNSACostForLocalAgencies
+            Return Service.GetNSACostForLocalAgencies(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
+
+        Public Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal) Implements Model.IFinanceDataService.GetNSACostByLocalAgencyReportingPeriod
+            Return Service.GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
+
+        Public Function GetFundsExclude() As List(Of Model.Fund) Implements Model.IFinanceDataService.GetFundsExclude
+            Return Service.GetFundsExclude()
+        End Function
+
+        Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of Model.GrantAllocation), StateAgencyID As Integer) As Boolean Implements Model.IFinanceDataService.DoMatchingStateFMAdminFundsExist
+            Return Service.DoMatchingStateFMAdminFundsExist(FederalAllocations, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace

@@ -510,6 +510,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTVoidbyId(ID)
         End Function
 
+        Public Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer) Implements Model.IFoodDataService.GetIndividualIDsWithPendingDelayedSignatureParticipations
+            Return Service.GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs)
+        End Function
+
     End Class
 
 End Namespace

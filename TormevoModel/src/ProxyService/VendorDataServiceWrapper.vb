@@ -482,6 +482,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveObligationRedemptionPercentage(Percentage)
         End Function
 
+        Public Function AddVendorWicId(VendorID As Integer, WicId As String) As Model.VendorWICIdHistory Implements Model.IVendorDataService.AddVendorWicId
+            Return Service.AddVendorWicId(VendorID, WicId)
+        End Function
+
     End Class
 
 End Namespace
