@@ -6,6 +6,19 @@ Public Class InventoryAuditClosePopup
 
     Public Event PopupClosed(ByVal navigateTo As Object)
 
+    ''' <summary>
+    ''' Closes the audit; the popup starts from the audit's completion date, assessment and comment thread.
+    ''' </summary>
+    Public Sub New(InventoryAudit As InventoryAuditVM)
+        Me.InventoryAudit = InventoryAudit
+        CompletedDate = If(InventoryAudit.CompletedDate, Model.TormevoDate.Today)
+        SelectedInventoryAuditAssessment = InventoryAudit.SelectedInventoryAuditAssessment
+        CommentThreadID = InventoryAudit.CommentThreadID
+    End Sub
+
+    ''' <summary>The audit being closed.</summary>
+    Public ReadOnly Property InventoryAudit As InventoryAuditVM
+
     Private m_ShowPopup As Boolean
     Public Property ShowPopup As Boolean
         Get

@@ -203,19 +203,19 @@ Public Class InventoryAuditInvoiceVM
     End Get
   End Property
 
-  Private m_FormulaSupplier As FormulaSupplier
+  Private m_FormulaSupplier As Model.FormulaSupplier
   ''' <summary>
   ''' The FormulaSupplier.
   ''' </summary>
   ''' <value>A FormulaSupplier.</value>
-  Public Property FormulaSupplier As FormulaSupplier
+  Public Property FormulaSupplier As Model.FormulaSupplier
     Get
       ' Resolved against the parent audit's FormulaSuppliers list, using the current
       ' FormulaSupplierID.
       m_FormulaSupplier = ModelBase.EnsureModel(m_FormulaSupplier, FormulaSupplierID, InventoryAudit.FormulaSuppliers)
       Return m_FormulaSupplier
     End Get
-    Set(value As FormulaSupplier)
+    Set(value As Model.FormulaSupplier)
       If m_FormulaSupplier IsNot value Then
         If value Is Nothing Then
           ' Clearing the formula supplier keeps the grocery supplier; assigning one drops the
@@ -229,19 +229,19 @@ Public Class InventoryAuditInvoiceVM
     End Set
   End Property
 
-  Private m_GrocerySupplier As GrocerySupplier
+  Private m_GrocerySupplier As Model.GrocerySupplier
   ''' <summary>
   ''' The GrocerySupplier.
   ''' </summary>
   ''' <value>A GrocerySupplier.</value>
-  Public Property GrocerySupplier As GrocerySupplier
+  Public Property GrocerySupplier As Model.GrocerySupplier
     Get
       ' Resolved against the parent audit's GrocerySuppliers list, using the current
       ' GrocerySupplierID.
       m_GrocerySupplier = ModelBase.EnsureModel(m_GrocerySupplier, GrocerySupplierID, InventoryAudit.GrocerySuppliers)
       Return m_GrocerySupplier
     End Get
-    Set(value As GrocerySupplier)
+    Set(value As Model.GrocerySupplier)
       If m_GrocerySupplier IsNot value Then
         If value Is Nothing Then
           SetSupplier(FormulaSupplier, value)
@@ -295,17 +295,17 @@ Public Class InventoryAuditInvoiceVM
   Public Sub SetSupplierByID(newFormulaSupplierID As Integer?, newGrocerySupplierID As Integer?)
     ' Both IDs are resolved against the parent audit's supplier lists before SetSupplier applies
     ' them.
-    Dim _FormulaSupplier = ModelBase.EnsureModel(Of FormulaSupplier)(Nothing, newFormulaSupplierID, InventoryAudit.FormulaSuppliers)
-    Dim _GrocerySupplier = ModelBase.EnsureModel(Of GrocerySupplier)(Nothing, newGrocerySupplierID, InventoryAudit.GrocerySuppliers)
+    Dim _FormulaSupplier = ModelBase.EnsureModel(Of Model.FormulaSupplier)(Nothing, newFormulaSupplierID, InventoryAudit.FormulaSuppliers)
+    Dim _GrocerySupplier = ModelBase.EnsureModel(Of Model.GrocerySupplier)(Nothing, newGrocerySupplierID, InventoryAudit.GrocerySuppliers)
     SetSupplier(_FormulaSupplier, _GrocerySupplier)
   End Sub
 
-  Public Sub SetSupplier(newFormulaSupplier As FormulaSupplier, newGrocerySupplier As GrocerySupplier)
+  Public Sub SetSupplier(newFormulaSupplier As Model.FormulaSupplier, newGrocerySupplier As Model.GrocerySupplier)
     ' If both suppliers are passed, the formula supplier wins and the grocery supplier is
     ' dropped. If both are Nothing, both IDs and the wholesaler name are cleared.
     If newFormulaSupplier IsNot Nothing Then
       Base.WholeSalerName = newFormulaSupplier.Name
-      Base.FormulaSupplierID = ModelBase.EnsureModelID(Of FormulaSupplier)(newFormulaSupplier)
+      Base.FormulaSupplierID = ModelBase.EnsureModelID(Of Model.FormulaSupplier)(newFormulaSupplier)
       m_FormulaSupplier = newFormulaSupplier
 
       Base.GrocerySupplierID = Nothing
@@ -315,7 +315,7 @@ Public Class InventoryAuditInvoiceVM
       Base.FormulaSupplierID = Nothing
       m_FormulaSupplier = Nothing
 
-      Base.GrocerySupplierID = ModelBase.EnsureModelID(Of GrocerySupplier)(newGrocerySupplier)
+      Base.GrocerySupplierID = ModelBase.EnsureModelID(Of Model.GrocerySupplier)(newGrocerySupplier)
       m_GrocerySupplier = newGrocerySupplier
     Else
       Base.WholeSalerName = Nothing

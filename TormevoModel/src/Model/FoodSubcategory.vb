@@ -129,6 +129,9 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().SearchFoodSubcategoriesByName(CategoryDescription, SubCategoryDescription)
         End Function
 
+
+        ''' <summary>True for a broadband subcategory, which stands for every subcategory of its food category.</summary>
+        Public Property IsBroadband As Boolean
     End Class
 
 End Namespace

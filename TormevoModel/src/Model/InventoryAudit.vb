@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property InventoryAuditAssessment As Lookup.InventoryAuditAssessment
-        Public Property CompletedDate As Date
+        Public Property CompletedDate As Date?
         Public Property CompletedByAppUserID As Integer?
         Public Property InventoryAuditReports As List(Of InventoryAuditReport)
         Public Property CommentThreadID As Integer
@@ -33,6 +33,35 @@ Namespace Tormevo.Model
         ''' <summary>The vendor violations assessed by the audit.</summary>
         Public Function GetAssessedVendorViolations() As List(Of VendorViolation)
             Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations(ID)
+        End Function
+
+        ''' <summary>The audited lines: a UPC, or a food subcategory (a broadband one stands for its whole food category).</summary>
+        Public Property InventoryAuditDetails As List(Of InventoryAuditDetail)
+        ''' <summary>The documents scanned for the audit.</summary>
+        Public Property ScannedDocuments As List(Of ScannedDocument)
+        ''' <summary>The audit's status (an InventoryAuditStatus lookup ID).</summary>
+        Public Property InventoryAuditStatusID As Integer?
+        ''' <summary>Where the audited prices come from (an InventoryAuditDataSources lookup ID).</summary>
+        Public Property InventoryAuditDataSourceID As Integer?
+        ''' <summary>The price factor level used (an InventoryAuditPriceFactorLevels lookup ID).</summary>
+        Public Property InventoryAuditPriceFactorLevelID As Integer?
+
+        ''' <summary>True when none of the rows is for that UPC.</summary>
+        Public Shared Function CanAddUpcByID(UpcID As Integer, Rows As IEnumerable(Of InventoryAuditDetail)) As Boolean
+            Return Rows Is Nothing OrElse Not Rows.Any(Function(r) r.UPCID = UpcID)
+        End Function
+
+        ''' <summary>True when none of the subcategory rows (rows without a UPC) is for that subcategory, nor for a broadband subcategory of its food category.</summary>
+        Public Shared Function CanAddFoodSubCategoryByID(FoodCategoryID As Integer, FoodSubCategoryID As Integer, Rows As IEnumerable(Of InventoryAuditDetail)) As Boolean
+            If Rows Is Nothing Then Return True
+            Return Not Rows.Any(Function(r) r.UPCID = 0 AndAlso (r.FoodSubCategoryID = FoodSubCategoryID OrElse
+                                                                  (r.FoodSubcategory IsNot Nothing AndAlso r.FoodSubcategory.IsBroadband AndAlso r.FoodSubcategory.FoodCategoryID = FoodCategoryID)))
+        End Function
+
+        ''' <summary>True when none of the subcategory rows (rows without a UPC) is in that food category.</summary>
+        Public Shared Function CanAddFoodCategoryByID(FoodCategoryID As Integer, Rows As IEnumerable(Of InventoryAuditDetail)) As Boolean
+            If Rows Is Nothing Then Return True
+            Return Not Rows.Any(Function(r) r.UPCID = 0 AndAlso r.FoodSubcategory IsNot Nothing AndAlso r.FoodSubcategory.FoodCategoryID = FoodCategoryID)
         End Function
     End Class
 End Namespace

@@ -12,7 +12,10 @@ Namespace Tormevo.Model
         Public Property InventoryAuditDetailID As Integer
         Public Property QuantityReceived As Integer
         Public Property WholeSalerName As String
-        Public Property ShallowCopy As Object
+        ''' <summary>A copy of the invoice sharing its referenced records (suppliers, comments).</summary>
+        Public Function ShallowCopy(Of T As InventoryAuditInvoice)() As T
+            Return DirectCast(MemberwiseClone(), T)
+        End Function
 
         Public Property Date2 As Date?
 
