@@ -254,32 +254,72 @@ Public Class FinanceService
         Throw Lacks("MonthEndClose data behind GetClosedParticipationMonthIDs")
     End Function
 
-    Public Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object Implements IFinanceDataService.GetPage
-        Throw Lacks("MedicaidBillingDetail data behind GetPage")
+    Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPage
+        Return SortedMedicaidBillingDetails(SortFields, Filter).Skip(StartRecord).Take(RecordCount).ToList()
     End Function
 
-    Public Function GetRecordCount(Filter As Object) As Object Implements IFinanceDataService.GetRecordCount
-        Throw Lacks("MedicaidBillingDetail data behind GetRecordCount")
+    Public Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer Implements IFinanceDataService.GetRecordCount
+        Return FilteredMedicaidBillingDetails(Filter).Count
     End Function
 
-    Public Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPreviews
-        Throw Lacks("MedicaidBillingDetail data behind GetPreviews")
+    ''' <summary>The billing detail rows that pass the filter: each field given (not Nothing, 0 or empty) must match; the statuses by their lookup ID.</summary>
+    Private Shared Function FilteredMedicaidBillingDetails(Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
+        If Filter Is Nothing Then Return Table(Of MedicaidBillingDetail).All()
+        Return Table(Of MedicaidBillingDetail).Where(Function(d) (Filter.StateAgencyID = 0 OrElse d.StateAgencyID = Filter.StateAgencyID) AndAlso
+            (Filter.Statuses Is Nothing OrElse Filter.Statuses.Count = 0 OrElse Filter.Statuses.Any(Function(st) CInt(st) = d.ctMedicaidBillingDetailStatusID)) AndAlso
+            (Not Filter.lkThirdPartyBillingParty.HasValue OrElse Filter.lkThirdPartyBillingParty.Value = 0 OrElse d.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingParty.Value) AndAlso
+            (Not Filter.BillingFileID.HasValue OrElse Filter.BillingFileID.Value = 0 OrElse d.MedicaidBillingFileID = Filter.BillingFileID.Value) AndAlso
+            (Not Filter.IndividualID.HasValue OrElse Filter.IndividualID.Value = 0 OrElse d.IndividualID = Filter.IndividualID.Value) AndAlso
+            (String.IsNullOrEmpty(Filter.ResponseCode) OrElse String.Equals(d.MedicaidResponseCode, Filter.ResponseCode, StringComparison.OrdinalIgnoreCase)))
+    End Function
+
+    ''' <summary>The filtered rows, ordered by the sort fields (by ID when there are none).</summary>
+    Private Shared Function SortedMedicaidBillingDetails(SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
+        Dim rows As IEnumerable(Of MedicaidBillingDetail) = FilteredMedicaidBillingDetails(Filter)
+        Dim sorted As IOrderedEnumerable(Of MedicaidBillingDetail) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(MedicaidBillingDetail).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of MedicaidBillingDetail, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
+            If sorted Is Nothing Then
+                sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
+            Else
+                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+            End If
+        Next
+        Return If(sorted, rows).ToList()
+    End Function
+
+    Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements IFinanceDataService.GetPreviews
+        ' Page number (from 1) to the names of its first and last rows.
+        Dim rows = SortedMedicaidBillingDetails(SortFields, Filter)
+        Dim previews As New Dictionary(Of Integer, String)
+        If PageSize <= 0 Then Return previews
+        For start As Integer = 0 To rows.Count - 1 Step PageSize
+            Dim page = rows.Skip(start).Take(PageSize).ToList()
+            previews.Add(start \ PageSize + 1, page.First().IndividualName & " - " & page.Last().IndividualName)
+        Next
+        Return previews
     End Function
 
     Public Function SaveStatuses(UpdatedDetails As Object) As Integer Implements IFinanceDataService.SaveStatuses
         Throw Lacks("MedicaidBillingDetail data behind SaveStatuses")
     End Function
 
-    Public Function GetFileDates() As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFileDates
-        Throw Lacks("MedicaidBillingFile data behind GetFileDates")
+    Public Function GetFileDates() As Dictionary(Of Integer, Date) Implements IFinanceDataService.GetFileDates
+        Return Table(Of MedicaidBillingFile).All().ToDictionary(Function(f) f.ID, Function(f) f.FileDate)
     End Function
 
     Public Function GetByID(ID As Integer) As MedicaidBillingFile Implements IFinanceDataService.GetByID
         Return Table(Of MedicaidBillingFile).Find(CInt(ID))
     End Function
 
-    Public Function GetFiltered(Filter As Object) As Object Implements IFinanceDataService.GetFiltered
-        Throw Lacks("MedicaidBillingFile data behind GetFiltered")
+    Public Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFiltered
+        Return Table(Of MedicaidBillingFile).Where(Function(f) (Filter.StateAgencyID = 0 OrElse f.StateAgencyID = Filter.StateAgencyID) AndAlso
+            f.FileDate.Date >= Filter.StartDate.Date AndAlso f.FileDate.Date <= Filter.EndDate.Date AndAlso
+            (Filter.lkThirdPartyBillingPartyID = 0 OrElse f.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingPartyID) AndAlso
+            (Filter.Status = MedicaidBillingFile.ResolutionStatus.NotSet OrElse f.ResolutionStatusID = CInt(Filter.Status)))
     End Function
 
     Public Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory) Implements IFinanceDataService.GetMonthlyTotalWICCategoriesInRange
@@ -679,6 +719,10 @@ Public Class FinanceService
 
     Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean Implements IFinanceDataService.DoMatchingStateFMAdminFundsExist
         Throw Lacks("mark telling which state funds match Farmers Market admin, behind DoMatchingStateFMAdminFundsExist")
+    End Function
+
+    Public Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction) Implements IFinanceDataService.GetUnallocatedTransactionsByFiscalYear
+        Throw Lacks("mark telling which state accounting transactions are still unallocated, behind GetUnallocatedTransactionsByFiscalYear")
     End Function
 
 End Class

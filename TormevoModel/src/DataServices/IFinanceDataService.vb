@@ -146,25 +146,25 @@ Namespace Tormevo.Model
         Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer)
 
         <OperationContract()>
-        Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+        Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
 
         <OperationContract()>
-        Function GetRecordCount(Filter As Object) As Object
+        Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer
 
         <OperationContract()>
-        Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+        Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String)
 
         <OperationContract()>
         Function SaveStatuses(UpdatedDetails As Object) As Integer
 
         <OperationContract()>
-        Function GetFileDates() As List(Of MedicaidBillingFile)
+        Function GetFileDates() As Dictionary(Of Integer, Date)
 
         <OperationContract()>
         Function GetByID(ID As Integer) As MedicaidBillingFile
 
         <OperationContract()>
-        Function GetFiltered(Filter As Object) As Object
+        Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile)
 
         ''' <summary>The state agency's monthly WIC category totals of the months that start within the range.</summary>
         <OperationContract()>
@@ -486,6 +486,10 @@ Namespace Tormevo.Model
         ''' <summary>True when the state funds match the federal Farmers Market admin allocations at least by the configured minimum state matching percent, fiscal year by fiscal year.</summary>
         <OperationContract()>
         Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean
+
+        ''' <summary>The transactions of the pre-transaction category in the fiscal year that are not allocated yet.</summary>
+        <OperationContract()>
+        Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction)
 
     End Interface
 

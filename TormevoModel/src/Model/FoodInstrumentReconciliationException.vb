@@ -26,8 +26,9 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The exceptions dated from StartDate to EndDate, both included.</summary>
-        Public Shared Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of FoodInstrumentReconciliationException)
-            Return DataServicesFactory.GetFoodDataService().GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate)
+        ''' <summary>How many reconciliation exceptions (unmatched food instruments) were raised between the dates.</summary>
+        Public Shared Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate).Count
         End Function
 
     End Class

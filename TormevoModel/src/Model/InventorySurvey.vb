@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property OpenedDate As Date
         Public Property CompletedDate As Date
         Public Property InventorySurveyAssessment As Lookup.InventorySurveyAssessment
-        Public Property SurveyStatus As String
+        Public Property SurveyStatus As Lookup.InventorySurveyStatus
         Public Property CompletedByAppUserID As Integer?
         Public Shared Function GetAppUsersByRole(ID As Integer) As Object
             Return DataServicesFactory.GetInventoryDataService().GetAppUsersByRole(ID)

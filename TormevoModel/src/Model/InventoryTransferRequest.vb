@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property InventoryTransferRequestProducts As New List(Of InventoryTransferRequestProduct)
         Public Property ApprovalAppUserID As Integer
         Public Property CommentThreadID As Integer?
-        Public Property SingleOrMultipleProduct As Product
+        Public Property SingleOrMultipleProduct As String
         Public Property ProductTypeID As Integer
         Public Property ParentInventoryTransferRequestID As Integer
         Public Property ctInventoryTransferRequestSubmitToTypeID As Integer

@@ -22,20 +22,30 @@ Namespace Tormevo.Model
         Public Property RequestedAmount As Decimal
         Public Property PaidAmount As Decimal
         Public Property MedicaidResponseCode As String
-        Public Shared Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object
+        ''' <summary>The rows of the page: RecordCount rows from StartRecord of those the filter finds, in the sort fields' order.</summary>
+        Public Shared Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
             Return DataServicesFactory.GetFinanceDataService().GetPage(StartRecord, RecordCount, SortFields, Filter)
         End Function
 
-        Public Shared Function GetRecordCount(Filter As Object) As Object
+        ''' <summary>How many rows the filter finds.</summary>
+        Public Shared Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer
             Return DataServicesFactory.GetFinanceDataService().GetRecordCount(Filter)
         End Function
 
-        Public Shared Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of MedicaidBillingDetail)
+        ''' <summary>For each page (from 1), the names of its first and last rows.</summary>
+        Public Shared Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String)
             Return DataServicesFactory.GetFinanceDataService().GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
         Public Shared Function SaveStatuses(UpdatedDetails As Object) As Integer
             Return DataServicesFactory.GetFinanceDataService().SaveStatuses(UpdatedDetails)
         End Function
+
+        ''' <summary>The billing file the row was sent in.</summary>
+        Public Property MedicaidBillingFileID As Integer
+        ''' <summary>The party billed.</summary>
+        Public Property ThirdPartyBillingPartyID As Integer
+        ''' <summary>The state agency billing.</summary>
+        Public Property StateAgencyID As Integer
     End Class
 End Namespace

@@ -24,7 +24,7 @@ Namespace Tormevo.Model
         Public Property ReimbursementRequested As String
         Public Property ReimbursementUnresolved As String
         Public Property ReimbursementResolved As String
-        Public Shared Function GetFileDates() As List(Of MedicaidBillingFile)
+        Public Shared Function GetFileDates() As Dictionary(Of Integer, Date)
             Return DataServicesFactory.GetFinanceDataService().GetFileDates()
         End Function
 
@@ -32,8 +32,15 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().GetByID(ID)
         End Function
 
-        Public Shared Function GetFiltered(Filter As Object) As Object
+        Public Shared Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile)
             Return DataServicesFactory.GetFinanceDataService().GetFiltered(Filter)
         End Function
+
+        ''' <summary>The state agency that sent the file.</summary>
+        Public Property StateAgencyID As Integer
+        ''' <summary>The party billed.</summary>
+        Public Property ThirdPartyBillingPartyID As Integer
+        ''' <summary>How far the file's rows are resolved (a ResolutionStatus value).</summary>
+        Public Property ResolutionStatusID As Integer
     End Class
 End Namespace

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property FoodRedeemedCount As Integer
         Public Property FoodVoidedCount As Integer
         Public Property FoodExpiredCount As Integer
-        Public Property FIUnmatched As String
+        Public Property FIUnmatched As Integer?
         Public Property StateAgencyID As Integer
         Public Property IsPreClosureEstimate As Boolean
         Public Property ParticipationCount As Integer

@@ -8,10 +8,10 @@ Namespace Tormevo.Model
         Public Property ProductType As ProductType
         Public Property Item As Item
         Public Property Notes As String
-        Public Property MCHItemID As Integer
+        Public Property MCHItemID As String
         Public Property Active As Boolean
         Public Property ReorderPoint As Integer
-        Public Property LeadTime As DateTime
+        Public Property LeadTime As Integer
         Public Property ProductTypeID As Integer
         Public Property Name As String
         Public Property ManufacturerID As Integer

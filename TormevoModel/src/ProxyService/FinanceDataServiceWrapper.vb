@@ -171,15 +171,15 @@ Namespace Tormevo.ProxyService
             Return Service.GetClosedParticipationMonthIDs(StateAgencyID)
         End Function
 
-        Public Function GetPage(StartRecord As Object, RecordCount As Object, SortFields As Object, Filter As Object) As Object Implements Model.IFinanceDataService.GetPage
+        Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.MedicaidBillingDetailFilter) As List(Of Model.MedicaidBillingDetail) Implements Model.IFinanceDataService.GetPage
             Return Service.GetPage(StartRecord, RecordCount, SortFields, Filter)
         End Function
 
-        Public Function GetRecordCount(Filter As Object) As Object Implements Model.IFinanceDataService.GetRecordCount
+        Public Function GetRecordCount(Filter As Model.MedicaidBillingDetailFilter) As Integer Implements Model.IFinanceDataService.GetRecordCount
             Return Service.GetRecordCount(Filter)
         End Function
 
-        Public Function GetPreviews(PageSize As Object, RecordCount As Object, SortFields As Object, Filter As Object) As List(Of Model.MedicaidBillingDetail) Implements Model.IFinanceDataService.GetPreviews
+        Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements Model.IFinanceDataService.GetPreviews
             Return Service.GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
@@ -187,7 +187,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveStatuses(UpdatedDetails)
         End Function
 
-        Public Function GetFileDates() As List(Of Model.MedicaidBillingFile) Implements Model.IFinanceDataService.GetFileDates
+        Public Function GetFileDates() As Dictionary(Of Integer, Date) Implements Model.IFinanceDataService.GetFileDates
             Return Service.GetFileDates()
         End Function
 
@@ -195,7 +195,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetByID(ID)
         End Function
 
-        Public Function GetFiltered(Filter As Object) As Object Implements Model.IFinanceDataService.GetFiltered
+        Public Function GetFiltered(Filter As Model.MedicaidBillingFileFilter) As List(Of Model.MedicaidBillingFile) Implements Model.IFinanceDataService.GetFiltered
             Return Service.GetFiltered(Filter)
         End Function
 
@@ -528,6 +528,10 @@ Namespace Tormevo.ProxyService
 
         Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of Model.GrantAllocation), StateAgencyID As Integer) As Boolean Implements Model.IFinanceDataService.DoMatchingStateFMAdminFundsExist
             Return Service.DoMatchingStateFMAdminFundsExist(FederalAllocations, StateAgencyID)
+        End Function
+
+        Public Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of Model.StateAccountingUnallocatedTransaction) Implements Model.IFinanceDataService.GetUnallocatedTransactionsByFiscalYear
+            Return Service.GetUnallocatedTransactionsByFiscalYear(CategoryID, FiscalYearID)
         End Function
 
     End Class
