@@ -45,20 +45,27 @@ Public Class CertificationService
         Dim alert = CType(Request.SystemAlertID, SystemAlert)
         Select Case alert
             Case SystemAlert.UpdateCertificationEndDate
-                Return Apply(Of Certification)(Request.CertificationID, Sub(c) c.EndDate = Request.Date1Value, "Certification end date changed to " & Request.Date1Value.ToShortDateString() & ".")
+                Return Apply(Of Certification)(Request.CertificationID, Sub(c) c.EndDate = Request.Date1Value, "Certification end date changed to " & Request.Date1Value.ToShortDateString() & ".",
+                                               Request.IndividualID, Function(c) c.EndDate.ToShortDateString(), Request.Date1Value.ToShortDateString())
             Case SystemAlert.UpdateCustomerDOB
-                Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".")
+                Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".",
+                                            Request.IndividualID, Function(i) i.DateOfBirth.ToShortDateString(), Request.Date1Value.ToShortDateString())
             Case SystemAlert.UpdatePregnancyHistory
-                Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) Table(Of Pregnancy).Remove(p.ID), "Pregnancy deleted.")
+                Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) Table(Of Pregnancy).Remove(p.ID), "Pregnancy deleted.",
+                                           Request.IndividualID, Function(p) "Pregnancy " & p.ID, "Deleted")
             Case Else
                 Throw Lacks("member that " & alert.ToString() & " changes")
         End Select
     End Function
 
-    ''' <summary>Makes the change to the stored record of that ID; fails when there is none.</summary>
-    Private Shared Function Apply(Of T As ModelBase)(ID As Integer, Change As Action(Of T), Done As String) As UpdateDataItemResponse
+    ''' <summary>Makes the change to the stored record of that ID, keeping an audit row of the value before and after; fails when there is none.</summary>
+    Private Shared Function Apply(Of T As ModelBase)(ID As Integer, Change As Action(Of T), Done As String, IndividualID As Integer, Before As Func(Of T, String), After As String) As UpdateDataItemResponse
         Dim row As T = Table(Of T).Find(ID)
-        If row IsNot Nothing Then Change(row)
+        If row IsNot Nothing Then
+            Dim audit As New UpdateDataItemAudit With {.IndividualID = IndividualID, .ValueBeforeChange = Before(row), .ValueAfterChange = After, .CreatedDate = Date.Now}
+            Change(row)
+            Table(Of UpdateDataItemAudit).Save(audit)
+        End If
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
@@ -200,6 +207,10 @@ Public Class CertificationService
 
     Public Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature Implements ICertificationDataService.GetCertificationSignatureByID
         Return Table(Of CertificationSignature).Find(ID)
+    End Function
+
+    Public Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit Implements ICertificationDataService.GetUpdateDataItemAuditByID
+        Return Table(Of UpdateDataItemAudit).Find(ID)
     End Function
 
 End Class

@@ -138,4 +138,8 @@ Public Class InventoryService
         Return Table(Of FoodSubcategoryProduct).Save(Link)
     End Function
 
+    Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult) Implements IInventoryDataService.GetProductInventoryItemSearchResults
+        Throw Lacks("warehouse and inventory status on Item, behind GetProductInventoryItemSearchResults")
+    End Function
+
 End Class

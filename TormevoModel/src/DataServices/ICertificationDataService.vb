@@ -141,6 +141,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature
 
+        ''' <summary>The Update Data Item change of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit
+
     End Interface
 
 End Namespace

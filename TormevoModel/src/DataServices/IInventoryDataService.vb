@@ -100,6 +100,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFoodSubcategoryProduct(Link As FoodSubcategoryProduct) As Integer
 
+        ''' <summary>The product's items at the warehouse, with their inventory status (only those in that status when given).</summary>
+        <OperationContract()>
+        Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult)
+
     End Interface
 
 End Namespace

@@ -43,6 +43,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCertificationDataService().GetCertificationTermination(CertificationID)
         End Function
 
+
+        ''' <summary>The Update Data Item change of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit
+            Return DataServicesFactory.GetCertificationDataService().GetUpdateDataItemAuditByID(ID)
+        End Function
     End Class
 
 End Namespace

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property FiscalYearID As Integer
         Public Property FromStateAccountingTransactionID As Integer
         Public Property FundConversionTypeID As Integer
-        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property ScannedDocuments As List(Of FundConversionToScannedDocument)
         Public Property StateAgencyID As Integer
 
         Public Property ToStateAccountingTransactionID As Integer

@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property AdditionalInfo As String
         Public Property WICStaffCreatedID As String
         Public Property WICStaffNameCreated As String
-        Public Property EBTRedemptionTransactiondetail As EBTRedemptionTransactionDetail
+        Public Property EBTRedemptionTransactiondetail As List(Of EBTRedemptionTransactionDetail)
         Public Property VendorName As String
         Public Property VendorWicId As String
         Public Property LaneNumber As Integer

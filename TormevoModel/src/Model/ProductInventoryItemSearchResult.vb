@@ -19,5 +19,12 @@ Namespace Tormevo.Model
         Public Property ProductID As Integer
         Public Property InventoryStatusName As String
         Public Property IsSerialized As Boolean
+
+        ''' <summary>A product search result for the item's product (its ID is the item's).</summary>
+        Public Function CreateProductInventorySearchResultFromMe() As ProductInventorySearchResult
+            Return New ProductInventorySearchResult With {.ID = ItemID, .ProductID = ProductID, .ProductName = ItemName,
+                                                         .ProductProductTypeIsSerialized = IsSerialized.ToString(),
+                                                         .ItemSearchResults = New List(Of ProductInventoryItemSearchResult) From {Me}}
+        End Function
     End Class
 End Namespace

@@ -16,5 +16,13 @@ Namespace Tormevo.Model
         Public Property QuantityReserved As Integer
         Public Property ProductID As Integer
         Public Property LocationName As String
+
+        ''' <summary>The manufacturer and model of the product, as shown.</summary>
+        Public Property ProductManufacturerModel As String
+
+        ''' <summary>Reads the product's items at the warehouse (those in that inventory status, any when Nothing) into ItemSearchResults.</summary>
+        Public Sub GetItems(InventoryStatusID As Integer?)
+            ItemSearchResults = DataServicesFactory.GetInventoryDataservice().GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)
+        End Sub
     End Class
 End Namespace

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class StateAccountingYearEndConversion
         Inherits ModelBase
 
-        Public Property ScannedDocuments As New List(Of ScannedDocument)
+        Public Property ScannedDocuments As New List(Of YearEndConversionToScannedDocument)
         Public Property CommentThreadID As Integer?
         Public Property CalculatedAmount As Decimal
         Public Property StateAccountingTransactionFromID As Integer
@@ -65,7 +65,7 @@ Namespace Tormevo.Model
                 Save(Helper, Helper.FundID, Helper.MISActualConversion, Helper.TotalConversion, "Forward Spend NSA to MIS", Nothing)}
         End Function
 
-        Private Shared Function Save(Helper As SpendForwardOrBackSpendHelperClass, FundID As Integer, Amount As Decimal, CalculatedAmount As Decimal, Description As String, Documents As List(Of ScannedDocument)) As Integer
+        Private Shared Function Save(Helper As SpendForwardOrBackSpendHelperClass, FundID As Integer, Amount As Decimal, CalculatedAmount As Decimal, Description As String, Documents As List(Of YearEndConversionToScannedDocument)) As Integer
             Dim year As FiscalYear = Helper.FiscalYear
             ' The transactions are dated today, kept within the fiscal year.
             Dim day As Date = If(TormevoDate.Today < year.StartDate, year.StartDate, If(TormevoDate.Today > year.EndDate, year.EndDate, TormevoDate.Today))
@@ -79,7 +79,7 @@ Namespace Tormevo.Model
                 .IsBackSpend = Helper.IsBackSpend, .ReportOn798 = Helper.ReportonFNS, .CommentThreadID = Helper.CommentThreadID,
                 .ConversionByAppUserID = If(Helper.ConversionByAppUserID <> 0, Helper.ConversionByAppUserID, AppUser.LoggedInUserID),
                 .ConversionDateTime = TormevoDateTime.Now,
-                .ScannedDocuments = If(Documents, New List(Of ScannedDocument))}
+                .ScannedDocuments = If(Documents, New List(Of YearEndConversionToScannedDocument))}
             UpdateStateAccYearEndConversion(conversion)
             Return conversion.ID
         End Function
@@ -94,7 +94,7 @@ Namespace Tormevo.Model
         Public Property ReportonFNS As Boolean
         Public Property IsBackSpend As Boolean
         Public Property ConversionByAppUserID As Integer
-        Public Property ScannedDocuments As List(Of ScannedDocument)
+        Public Property ScannedDocuments As List(Of YearEndConversionToScannedDocument)
         Public Property totalBackSpendAmount As Decimal
         Public Property NSAActualConversion As Decimal
         Public Property MISActualConversion As Decimal

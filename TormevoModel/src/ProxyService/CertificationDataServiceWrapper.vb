@@ -151,6 +151,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCertificationSignatureByID(ID)
         End Function
 
+        Public Function GetUpdateDataItemAuditByID(ID As Integer) As Model.UpdateDataItemAudit Implements Model.ICertificationDataService.GetUpdateDataItemAuditByID
+            Return Service.GetUpdateDataItemAuditByID(ID)
+        End Function
+
     End Class
 
 End Namespace

@@ -108,6 +108,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFoodSubcategoryProduct(Link)
         End Function
 
+        Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of Model.ProductInventoryItemSearchResult) Implements Model.IInventoryDataService.GetProductInventoryItemSearchResults
+            Return Service.GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)
+        End Function
+
     End Class
 
 End Namespace
