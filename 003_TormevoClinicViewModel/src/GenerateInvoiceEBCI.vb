@@ -498,7 +498,7 @@ Public Class GenerateInvoiceEBCI
 
 
 			m_StateAccountingPreTransaction.AccountingPreTransactionCategoryID = Nothing
-			m_StateAccountingPreTransaction.AccountingPreTransactionCategoryID = Model.AccountingPreTransactionCategory.StateAgencyInvoice
+			m_StateAccountingPreTransaction.AccountingPreTransactionCategoryID = Model.StateAccountingPreTransaction.AccountingPreTransactionCategory.StateAgencyInvoice
 			m_StateAccountingPreTransaction.Name = "EBCI Invoice"
 			m_StateAccountingPreTransaction.LevelInfoID = levelinfibciexp.ID
 			' The adjustment is not part of this amount. It is saved on its own against the

@@ -400,7 +400,7 @@ Public Class MessageBoxVM
     ''' ShowPopup is set last so the view opens with the text, buttons and handler already in
     ''' place.
     ''' </summary>
-    Public Sub Show(ByVal messageText As String, ByVal messageBoxTitle As String, ByVal button As MessageBoxButton, ByVal icon As MessageBoxImage, ByVal callback As AButtonPressedEventHandler)
+    Public Sub Show(ByVal messageText As String, ByVal messageBoxTitle As String, ByVal button As MessageBoxButton, ByVal icon As MessageBoxImage, Optional ByVal callback As AButtonPressedEventHandler = Nothing)
         ResetProperties()
         Me.MessageText = messageText
         Me.MessageBoxTitle = messageBoxTitle

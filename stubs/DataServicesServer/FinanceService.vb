@@ -725,4 +725,8 @@ Public Class FinanceService
         Throw Lacks("mark telling which state accounting transactions are still unallocated, behind GetUnallocatedTransactionsByFiscalYear")
     End Function
 
+    Public Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal Implements IFinanceDataService.CalculateAGPForTypeIIConversion
+        Throw Lacks("rule for the average grant per participant, behind CalculateAGPForTypeIIConversion")
+    End Function
+
 End Class

@@ -491,6 +491,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction)
 
+        ''' <summary>The average grant per participant (AGP) a type II fund conversion of the state agency works with for the fiscal year.</summary>
+        <OperationContract()>
+        Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal
+
     End Interface
 
 End Namespace

@@ -36,6 +36,12 @@ Namespace Tormevo.Model
         Public Property UnderThresholdPercent As Decimal
         Public Property Version As String
 
+
+        ''' <summary>The local agency's caseload for the fiscal year from its latest version, published or not; 0 when none is saved.</summary>
+        Public Shared Function GetUnpublishedCaseloadAssignment(LocalAgencyID As Integer, FiscalYearID As Integer) As Decimal
+            Dim latest = DataServicesFactory.GetFinanceDataService().GetCaseloadLocalAgencies(0, FiscalYearID, Nothing).Where(Function(c) c.LocalAgencyID = LocalAgencyID).OrderBy(Function(c) c.Version).LastOrDefault()
+            Return If(latest Is Nothing, 0D, latest.CaseloadAmount)
+        End Function
     End Class
 
 End Namespace

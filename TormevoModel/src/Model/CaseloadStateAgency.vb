@@ -12,6 +12,7 @@ Namespace Tormevo.Model
         Public Property StateAgencyID As Integer
         Public Property Version As Integer
 
+
     End Class
 
 End Namespace

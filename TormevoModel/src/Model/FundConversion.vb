@@ -33,6 +33,11 @@ Namespace Tormevo.Model
         Public Sub save()
             ID = DataServicesFactory.GetFinanceDataService().SaveFundConversion(Me)
         End Sub
+
+        ''' <summary>The average grant per participant (AGP) a type II conversion of the state agency works with for the fiscal year.</summary>
+        Public Shared Function CalculateAGPForTYPEIIConversion(FiscalYear As FiscalYear, StateAgencyID As Integer) As Decimal
+            Return DataServicesFactory.GetFinanceDataService().CalculateAGPForTypeIIConversion(FiscalYear.ID, StateAgencyID)
+        End Function
     End Class
 
 End Namespace

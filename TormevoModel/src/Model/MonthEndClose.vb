@@ -18,7 +18,7 @@ Namespace Tormevo.Model
         Public Property IsPreClosureEstimate As Boolean
         Public Property ParticipationCount As Integer
         Public Property FoodIssuedCount As Integer
-        Public Property FoodRedemptionAmountPaid As String
+        Public Property FoodRedemptionAmountPaid As Decimal
         ''' <summary>The participation month this close is for.</summary>
         Public Property ParticipationMonth As ParticipationMonth
 
@@ -46,5 +46,10 @@ Namespace Tormevo.Model
         Public Shared Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer)
             Return DataServicesFactory.GetFinanceDataService().GetClosedParticipationMonthIDs(StateAgencyID)
         End Function
+
+        ''' <summary>Who reopened the month; Nothing while it is not reopened.</summary>
+        Public Property MonthReopenByAppUserID As Integer?
+        ''' <summary>When the month was reopened; Nothing while it is not reopened.</summary>
+        Public Property MonthReopenOnDateTime As Date?
     End Class
 End Namespace

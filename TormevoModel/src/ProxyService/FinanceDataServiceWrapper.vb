@@ -534,6 +534,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetUnallocatedTransactionsByFiscalYear(CategoryID, FiscalYearID)
         End Function
 
+        Public Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFinanceDataService.CalculateAGPForTypeIIConversion
+            Return Service.CalculateAGPForTypeIIConversion(FiscalYearID, StateAgencyID)
+        End Function
+
     End Class
 
 End Namespace
