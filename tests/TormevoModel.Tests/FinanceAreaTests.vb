@@ -10,10 +10,11 @@ Public Class FinanceAreaTests
         m_Client = Fixture.CreateClient(Of FinanceAreaClient)()
     End Sub
 
-    ''' <summary>Add/edit inventory product: the product's food subcategory link is saved and found again, with its food category.</summary>
+    ''' <summary>Add/edit inventory product: the product's food subcategory link is saved, found again and moved to another subcategory.</summary>
     <Fact>
     Public Sub ProductSubcategoryLinkIsFoundByProduct()
-        Assert.Equal("81:Fruit", m_Client.LinkProductToSubcategory(ProductID:=7701, SubcategoryID:=81, CategoryName:="Fruit"))
+        Assert.Equal("81", m_Client.LinkProductToSubcategory(ProductID:=7701, SubcategoryID:=81))
+        Assert.Equal("82", m_Client.LinkProductToSubcategory(ProductID:=7701, SubcategoryID:=82))
         Assert.Equal("", m_Client.LinkedSubcategory(ProductID:=7702))
     End Sub
 
@@ -86,10 +87,16 @@ End Class
 Public Class FinanceAreaClient
     Inherits MarshalByRefObject
 
-    Public Function LinkProductToSubcategory(ProductID As Integer, SubcategoryID As Integer, CategoryName As String) As String
-        Dim link As New FoodSubcategoryProduct With {.ProductID = ProductID, .FoodSubcategoryID = SubcategoryID}
+    ''' <summary>Links the product to the subcategory as the popup does (the existing link changed, or a new one); returns the link read back.</summary>
+    Public Function LinkProductToSubcategory(ProductID As Integer, SubcategoryID As Integer) As String
+        Dim link = FoodSubcategoryProduct.GetFoodSubcategoryToProductbyProductId(ProductID)
+        If link IsNot Nothing Then
+            link.FoodSubcategoryID = SubcategoryID
+        Else
+            link = New FoodSubcategoryProduct With {.ProductID = ProductID, .FoodSubcategoryID = SubcategoryID}
+        End If
         link.Save()
-        Return LinkedSubcategory(ProductID) & ":" & CategoryName
+        Return LinkedSubcategory(ProductID)
     End Function
 
     Public Function LinkedSubcategory(ProductID As Integer) As String
