@@ -740,7 +740,7 @@ Public Class SearchInventoryRequests
 
     Private Sub OnOpenRequest(value As Object)
         ' Expects a selected result; the command's CanExecute checks only access.
-        Dim request As InventoryTransferRequest = Me.SelectedInventoryTransferRequestResult.InventoryTransferRequest
+        Dim request As Model.InventoryTransferRequest = Me.SelectedInventoryTransferRequestResult.InventoryTransferRequest
         ' No source warehouse, as Nothing or 0, opens the request as an order. Any other value
         ' opens it as a transfer by ID.
         If Not request.FromWarehouseID.HasValue OrElse request.FromWarehouseID.Value = 0 Then

@@ -12,7 +12,6 @@ Namespace Tormevo.Model
         Public Property StateAgencyID As Integer
         Public Property Version As Integer
 
-
     End Class
 
 End Namespace

@@ -155,6 +155,18 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+
+        ''' <summary>Creates or updates the EBT benefit account of each request (as the food service's CreateOrUpdateEBA does one at a time).</summary>
+        Public Shared Sub CreateOrUpdateEBA(Requests As List(Of EBTUpdateEBARequest))
+            For Each request In Requests
+                DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(request)
+            Next
+        End Sub
+
+        ''' <summary>Creates or updates the EBT benefit account of the request.</summary>
+        Public Shared Sub CreateOrUpdateEBA(Request As EBTUpdateEBARequest)
+            DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(Request)
+        End Sub
     End Class
 
 End Namespace
