@@ -653,4 +653,13 @@ Public Class VendorService
         Return history
     End Function
 
+    Public Function HasOpenComplianceBuy(VendorID As Integer) As Boolean Implements IVendorDataService.HasOpenComplianceBuy
+        Return Table(Of Investigation).Where(Function(i) i.VendorID = VendorID AndAlso i.ComplianceBuys IsNot Nothing).Any(Function(i) i.ComplianceBuys.Any(Function(c) Not c.CompletedByAppUserID.HasValue))
+    End Function
+
+    Public Function HasOpenInventoryAudit(VendorID As Integer) As Boolean Implements IVendorDataService.HasOpenInventoryAudit
+        Dim investigationIDs = Table(Of Investigation).Where(Function(i) i.VendorID = VendorID).Select(Function(i) i.ID).ToList()
+        Return Table(Of InventoryAudit).Where(Function(a) investigationIDs.Contains(a.InvestigationID)).Any(Function(a) Not a.CompletedByAppUserID.HasValue)
+    End Function
+
 End Class

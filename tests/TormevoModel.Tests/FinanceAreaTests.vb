@@ -73,6 +73,12 @@ Public Class FinanceAreaTests
         Assert.Equal("1|4|False|True", m_Client.SaveAuditWithUpc(UpcID:=4401, StatusID:=4))
     End Sub
 
+    ''' <summary>Inventory audit close: the vendor has an open inventory audit until the audit of its investigation is completed.</summary>
+    <Fact>
+    Public Sub VendorHasOpenAuditUntilItIsCompleted()
+        Assert.Equal("True|False", m_Client.OpenAuditBeforeAndAfterCompletion(VendorID:=9902))
+    End Sub
+
     ''' <summary>Caseload eligibility data set: the detail rows are filtered by the zip code typed (zip, or zip and plus-four).</summary>
     <Fact>
     Public Sub EligibleDetailsAreFilteredByZipCode()
@@ -174,6 +180,17 @@ Public Class FinanceAreaClient
         Dim read = InventoryAudit.GetInventoryAudit(audit.ID)
         Return read.InventoryAuditDetails.Count & "|" & read.InventoryAuditStatusID & "|" &
                InventoryAudit.CanAddUpcByID(UpcID, read.InventoryAuditDetails) & "|" & InventoryAudit.CanAddUpcByID(UpcID + 1, read.InventoryAuditDetails)
+    End Function
+
+    Public Function OpenAuditBeforeAndAfterCompletion(VendorID As Integer) As String
+        Dim investigation = New Investigation With {.VendorID = VendorID, .OpenedDate = Date.Today}.Save()
+        Dim audit As New InventoryAudit With {.InvestigationID = investigation.ID}
+        audit.Save()
+        Dim before = New Vendor With {.ID = VendorID}.HasExistingOpenInventoryAudit
+        audit.CompletedDate = Date.Today
+        audit.CompletedByAppUserID = 1
+        audit.Save()
+        Return before & "|" & New Vendor With {.ID = VendorID}.HasExistingOpenInventoryAudit
     End Function
 
     Public Function SaveZipDataSet() As Integer

@@ -417,6 +417,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddVendorWicId(VendorID As Integer, WicId As String) As VendorWICIdHistory
 
+        ''' <summary>True while one of the vendor's investigations has a compliance buy not completed yet.</summary>
+        <OperationContract()>
+        Function HasOpenComplianceBuy(VendorID As Integer) As Boolean
+
+        ''' <summary>True while one of the vendor's investigations has an inventory audit not completed yet.</summary>
+        <OperationContract()>
+        Function HasOpenInventoryAudit(VendorID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property ctInvestigationAssessmentID As Integer
         Public Property MonitoringVisits As List(Of MonitoringVisit)
         Public Property InventoryAudits As List(Of InventoryAudit)
-        Public Property ComplianceBuys As String
+        Public Property ComplianceBuys As List(Of ComplianceBuy)
         Public Property VendorID As Integer
         Public Property lkInvestigationStatusID As Integer
         ''' <summary>Why a case was opened other than by analysis (2: manual investigation).</summary>

@@ -149,5 +149,19 @@ Namespace Tormevo.Model
             DataServicesFactory.GetVendorDataservice().AddVendorWicId(ID, NewWicId)
             WicId = NewWicId
         End Sub
+
+        ''' <summary>True while one of the vendor's investigations has a compliance buy not completed yet.</summary>
+        Public ReadOnly Property HasExistingOpenComplianceBuy As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().HasOpenComplianceBuy(ID)
+            End Get
+        End Property
+
+        ''' <summary>True while one of the vendor's investigations has an inventory audit not completed yet.</summary>
+        Public ReadOnly Property HasExistingOpenInventoryAudit As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().HasOpenInventoryAudit(ID)
+            End Get
+        End Property
     End Class
 End Namespace

@@ -486,6 +486,14 @@ Namespace Tormevo.ProxyService
             Return Service.AddVendorWicId(VendorID, WicId)
         End Function
 
+        Public Function HasOpenComplianceBuy(VendorID As Integer) As Boolean Implements Model.IVendorDataService.HasOpenComplianceBuy
+            Return Service.HasOpenComplianceBuy(VendorID)
+        End Function
+
+        Public Function HasOpenInventoryAudit(VendorID As Integer) As Boolean Implements Model.IVendorDataService.HasOpenInventoryAudit
+            Return Service.HasOpenInventoryAudit(VendorID)
+        End Function
+
     End Class
 
 End Namespace
