@@ -207,6 +207,21 @@ Public Class ManageFundYearEndClosing
         End Select
     End Sub
 
+    ''' <summary>
+    ''' A fund's year can be closed by users with update access to the fund year-end closing.
+    ''' </summary>
+    Private Function CanManageFundYearEndClosing(ByVal Parameter As Object) As Boolean
+        Return SecurityManager.HasUpdateAccess(PermissionCollections.ManageFundYearEndClosing)
+    End Function
+
+    ''' <summary>
+    ''' The other funds' years can be closed, reopened and viewed by users with update access to
+    ''' the year-end closing of other funds.
+    ''' </summary>
+    Private Function CanManageFundYearEndClosingOtherFunds(ByVal Parameter As Object) As Boolean
+        Return SecurityManager.HasUpdateAccess(PermissionCollections.ManageFundYearEndClosingOtherFunds)
+    End Function
+
     Public ReadOnly Property ViewYearCommand As ICommand
         Get
             Return New RelayCommand(AddressOf OnViewYear, AddressOf CanManageFundYearEndClosingOtherFunds)

@@ -453,6 +453,14 @@ Public Class NewFundConversion
     End Property
     Private m_fundConversion As FundConversionHelperVM
     Private m_FundConversionObj As FundConversion
+    ''' <summary>
+    ''' The conversion can be saved and scanned for unless the page is read-only for the user's
+    ''' permission (AppPermissionCode).
+    ''' </summary>
+    Private Function IsPageEditableBasedOnPermissions() As Boolean
+        Return Not PageIsReadOnly
+    End Function
+
     Public ReadOnly Property OnSaveCommand() As ICommand
         Get
             Return New RelayCommand(AddressOf OnSave, Function() IsPageEditableBasedOnPermissions())

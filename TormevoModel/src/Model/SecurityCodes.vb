@@ -60,4 +60,24 @@ Namespace Tormevo.Model
         DiagnosticIDQuestionnaire
     End Enum
 
+    ''' <summary>Whole finance modules secured by one code.</summary>
+    Public Enum SystemModules
+        ManageStateAgencyInvoices = 987001
+    End Enum
+
+    ''' <summary>Finance closing operations secured one by one.</summary>
+    Public Enum PermissionCollections
+        CloseMonth = 987101
+        ManageFundYearEndClosing
+        ManageFundYearEndClosingOtherFunds
+    End Enum
+
+    ''' <summary>Inventory request forms and searches secured one by one.</summary>
+    Public Enum InventoryFormAction
+        ClinicOrderRequestSearch = 987201
+        ClinicOrderRequestCreate
+        ClinicProductInventorySearch
+        ProductSearch
+    End Enum
+
 End Namespace

@@ -1,0 +1,14 @@
+''' <summary>
+''' Screen that defines an external factor analysis forecast component.
+''' </summary>
+Public Class ExternalFactorAnalysis
+    Inherits ViewModelBase
+
+    ''' <summary>Opens the component for editing.</summary>
+    Public Sub New(ByVal ForecastComponent As Model.ForecastComponentExternalFactor)
+        Me.ForecastComponent = ForecastComponent
+    End Sub
+
+    ''' <summary>The component edited.</summary>
+    Public ReadOnly Property ForecastComponent As Model.ForecastComponentExternalFactor
+End Class
