@@ -45,9 +45,11 @@ Public Class CertificationService
         Dim alert = CType(Request.SystemAlertID, SystemAlert)
         Select Case alert
             Case SystemAlert.UpdateCertificationEndDate
-                Return Apply(Of Certification)(Request.CertificationID, Sub(c) c.EndDate = Request.Date1Value, "Certification end date changed to " & Request.Date1Value.ToShortDateString() & ".")
+                Return Apply(Of Certification)(Request.CertificationID, Sub(c) c.EndDate = Request.Date1Value, "Certification end date changed to " & Request.Date1Value.ToShortDateString() & ".",
+                                               Request.IndividualID, Function(c) c.EndDate.ToShortDateString(), Request.Date1Value.ToShortDateString())
             Case SystemAlert.UpdateCustomerDOB
-                Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".")
+                Return Apply(Of Individual)(Request.IndividualID, Sub(i) i.DateOfBirth = Request.Date1Value, "Date of birth changed to " & Request.Date1Value.ToShortDateString() & ".",
+                                            Request.IndividualID, Function(i) i.DateOfBirth.ToShortDateString(), Request.Date1Value.ToShortDateString())
             Case SystemAlert.UpdatePregnancyHistory
                 Return Apply(Of Pregnancy)(Request.PregnancyID, Sub(p) Table(Of Pregnancy).Remove(p.ID), "Pregnancy deleted.")
             Case SystemAlert.ChangeEstimatedDeliveryDate
@@ -65,10 +67,14 @@ Public Class CertificationService
         End Select
     End Function
 
-    ''' <summary>Makes the change to the stored record of that ID; fails when there is none.</summary>
-    Private Shared Function Apply(Of T As ModelBase)(ID As Integer, Change As Action(Of T), Done As String) As UpdateDataItemResponse
+    ''' <summary>Makes the change to the stored record of that ID, keeping an audit row of the value before and after (when Before is given); fails when there is none.</summary>
+    Private Shared Function Apply(Of T As ModelBase)(ID As Integer, Change As Action(Of T), Done As String, Optional IndividualID As Integer = 0, Optional Before As Func(Of T, String) = Nothing, Optional After As String = Nothing) As UpdateDataItemResponse
         Dim row As T = Table(Of T).Find(ID)
-        If row IsNot Nothing Then Change(row)
+        If row IsNot Nothing Then
+            Dim audit As UpdateDataItemAudit = If(Before Is Nothing, Nothing, New UpdateDataItemAudit With {.IndividualID = IndividualID, .ValueBeforeChange = Before(row), .ValueAfterChange = After, .CreatedDate = Date.Now})
+            Change(row)
+            If audit IsNot Nothing Then Table(Of UpdateDataItemAudit).Save(audit)
+        End If
         Return New UpdateDataItemResponse With {.Success = row IsNot Nothing, .Messages = {If(row Is Nothing, "No " & GetType(T).Name & " " & ID & " found.", Done)}.ToList()}
     End Function
 
@@ -267,6 +273,14 @@ Public Class CertificationService
     ''' <summary>The expected dates of delivery recorded for that pregnancy.</summary>
     Public Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory) Implements ICertificationDataService.GetEDDHistory
         Return Table(Of EDDHistory).Where(Function(h) h.PregnancyID = PregnancyID)
+    End Function
+
+    Public Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature Implements ICertificationDataService.GetCertificationSignatureByID
+        Return Table(Of CertificationSignature).Find(ID)
+    End Function
+
+    Public Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit Implements ICertificationDataService.GetUpdateDataItemAuditByID
+        Return Table(Of UpdateDataItemAudit).Find(ID)
     End Function
 
 End Class

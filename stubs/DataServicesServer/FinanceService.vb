@@ -260,20 +260,50 @@ Public Class FinanceService
     End Function
 
     Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPage
-        Return SortedDetails(Filter, SortFields).Skip(StartRecord).Take(RecordCount).ToList()
+        Return SortedMedicaidBillingDetails(SortFields, Filter).Skip(StartRecord).Take(RecordCount).ToList()
     End Function
 
     Public Function GetRecordCount(Filter As MedicaidBillingDetailFilter) As Integer Implements IFinanceDataService.GetRecordCount
-        Return SortedDetails(Filter, Nothing).Count
+        Return FilteredMedicaidBillingDetails(Filter).Count
+    End Function
+
+    ''' <summary>The billing detail rows that pass the filter: each field given (not Nothing, 0 or empty) must match; the statuses by their lookup ID.</summary>
+    Private Shared Function FilteredMedicaidBillingDetails(Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
+        If Filter Is Nothing Then Return Table(Of MedicaidBillingDetail).All()
+        Return Table(Of MedicaidBillingDetail).Where(Function(d) (Filter.StateAgencyID = 0 OrElse d.StateAgencyID = Filter.StateAgencyID) AndAlso
+            (Filter.Statuses Is Nothing OrElse Filter.Statuses.Count = 0 OrElse Filter.Statuses.Any(Function(st) CInt(st) = d.ctMedicaidBillingDetailStatusID)) AndAlso
+            (Not Filter.lkThirdPartyBillingParty.HasValue OrElse Filter.lkThirdPartyBillingParty.Value = 0 OrElse d.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingParty.Value) AndAlso
+            (Not Filter.BillingFileID.HasValue OrElse Filter.BillingFileID.Value = 0 OrElse d.MedicaidBillingFileID = Filter.BillingFileID.Value) AndAlso
+            (Not Filter.IndividualID.HasValue OrElse Filter.IndividualID.Value = 0 OrElse d.IndividualID = Filter.IndividualID.Value) AndAlso
+            (String.IsNullOrEmpty(Filter.ResponseCode) OrElse String.Equals(d.MedicaidResponseCode, Filter.ResponseCode, StringComparison.OrdinalIgnoreCase)))
+    End Function
+
+    ''' <summary>The filtered rows, ordered by the sort fields (by ID when there are none).</summary>
+    Private Shared Function SortedMedicaidBillingDetails(SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
+        Dim rows As IEnumerable(Of MedicaidBillingDetail) = FilteredMedicaidBillingDetails(Filter)
+        Dim sorted As IOrderedEnumerable(Of MedicaidBillingDetail) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(MedicaidBillingDetail).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of MedicaidBillingDetail, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
+            If sorted Is Nothing Then
+                sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
+            Else
+                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+            End If
+        Next
+        Return If(sorted, rows).ToList()
     End Function
 
     Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements IFinanceDataService.GetPreviews
-        ' For each page (from 0) of PageSize rows, up to RecordCount rows in all: "first - last" individual name.
-        Dim rows = SortedDetails(Filter, SortFields).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
+        ' Page number (from 1) to the names of its first and last rows.
+        Dim rows = SortedMedicaidBillingDetails(SortFields, Filter)
         Dim previews As New Dictionary(Of Integer, String)
-        For page As Integer = 0 To CInt(Math.Ceiling(rows.Count / Math.Max(PageSize, 1))) - 1
-            Dim onPage = rows.Skip(page * PageSize).Take(PageSize).ToList()
-            previews(page) = onPage.First().IndividualName & " - " & onPage.Last().IndividualName
+        If PageSize <= 0 Then Return previews
+        For start As Integer = 0 To rows.Count - 1 Step PageSize
+            Dim page = rows.Skip(start).Take(PageSize).ToList()
+            previews.Add(start \ PageSize + 1, page.First().IndividualName & " - " & page.Last().IndividualName)
         Next
         Return previews
     End Function
@@ -300,10 +330,10 @@ Public Class FinanceService
     End Function
 
     Public Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFiltered
-        Return Table(Of MedicaidBillingFile).Where(Function(f) f.StateAgencyID = Filter.StateAgencyID AndAlso
+        Return Table(Of MedicaidBillingFile).Where(Function(f) (Filter.StateAgencyID = 0 OrElse f.StateAgencyID = Filter.StateAgencyID) AndAlso
             (Not Filter.StartDate.HasValue OrElse f.FileDate.Date >= Filter.StartDate.Value.Date) AndAlso (Not Filter.EndDate.HasValue OrElse f.FileDate.Date <= Filter.EndDate.Value.Date) AndAlso
             (Filter.lkThirdPartyBillingPartyID = 0 OrElse f.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingPartyID) AndAlso
-            (Filter.Status = MedicaidBillingFile.ResolutionStatus.NotSet OrElse String.Equals(f.Status, Filter.Status.ToString(), StringComparison.OrdinalIgnoreCase)))
+            (Filter.Status = MedicaidBillingFile.ResolutionStatus.NotSet OrElse f.ResolutionStatusID = CInt(Filter.Status)))
     End Function
 
     Public Function GetMonthlyTotalWICCategoriesInRange(StateAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of MonthlyTotalWICCategory) Implements IFinanceDataService.GetMonthlyTotalWICCategoriesInRange
@@ -658,29 +688,6 @@ Public Class FinanceService
         Return Table(Of MonthEndClose).Save(Close)
     End Function
 
-    ''' <summary>
-    ''' The billing details the filter finds (state agency; statuses, party, file, individual and response
-    ''' code when given), ordered by the sort fields (properties of MedicaidBillingDetail), else by ID.
-    ''' </summary>
-    Private Shared Function SortedDetails(Filter As MedicaidBillingDetailFilter, SortFields As List(Of SortDescription)) As IEnumerable(Of MedicaidBillingDetail)
-        Dim statuses = If(Filter.Statuses, New List(Of Lookup.MedicaidBillingDetailStatus.Status)).Select(Function(x) x.ToString()).ToList()
-        Dim rows As IEnumerable(Of MedicaidBillingDetail) = Table(Of MedicaidBillingDetail).Where(Function(d) d.StateAgencyID = Filter.StateAgencyID AndAlso
-            (statuses.Count = 0 OrElse statuses.Contains(d.Status)) AndAlso
-            (Not Filter.lkThirdPartyBillingParty.HasValue OrElse d.ThirdPartyBillingPartyID = Filter.lkThirdPartyBillingParty.Value) AndAlso
-            (Filter.BillingFileID = 0 OrElse d.MedicaidBillingFileID = Filter.BillingFileID) AndAlso
-            (Filter.IndividualID = 0 OrElse d.IndividualID = Filter.IndividualID) AndAlso
-            (String.IsNullOrEmpty(Filter.ResponseCode) OrElse String.Equals(d.MedicaidResponseCode, Filter.ResponseCode)))
-        Dim sorted As IOrderedEnumerable(Of MedicaidBillingDetail) = Nothing
-        For Each field In If(SortFields, New List(Of SortDescription))
-            Dim prop = GetType(MedicaidBillingDetail).GetProperty(field.FieldName)
-            If prop Is Nothing Then Continue For
-            Dim key As Func(Of MedicaidBillingDetail, Object) = Function(r) prop.GetValue(r)
-            Dim descending As Boolean = field.Direction = System.ComponentModel.ListSortDirection.Descending
-            sorted = If(sorted Is Nothing, If(descending, rows.OrderByDescending(key), rows.OrderBy(key)), If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key)))
-        Next
-        Return If(sorted, rows)
-    End Function
-
     Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
         Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
         If Not File.Exists(detail) Then
@@ -689,6 +696,88 @@ Public Class FinanceService
         End If
         FileStream = File.ReadAllText(detail)
         Return True
+    End Function
+
+    Public Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer) Implements IFinanceDataService.GetCaseloadAlgorithmPlaceholderCounts
+        Throw Lacks("placeholder kinds (local agency or clinic) behind GetCaseloadAlgorithmPlaceholderCounts")
+    End Function
+
+    Public Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal Implements IFinanceDataService.ExecuteCaseloadAlgorithm
+        Throw Lacks("placeholder values behind ExecuteCaseloadAlgorithm")
+    End Function
+
+    Public Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Projection) Implements IFinanceDataService.GetForecastMonthlyProjections
+        Throw Lacks("forecast component rules behind GetForecastMonthlyProjections")
+    End Function
+
+    Public Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastProjectedRebateAmount
+        Throw Lacks("forecast component rules behind GetForecastProjectedRebateAmount")
+    End Function
+
+    Public Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastFoodExpenditure
+        Throw Lacks("forecast component rules behind GetForecastFoodExpenditure")
+    End Function
+
+    Public Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer Implements IFinanceDataService.GetEstimatedRebateInvoicePaymentDayOfMonth
+        Throw Lacks("rebate invoice payment dates behind GetEstimatedRebateInvoicePaymentDayOfMonth")
+    End Function
+
+    Public Function SaveStateAgencyInvoiceAdjustment(Adjustment As StateAgencyInvoiceAdjustment) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceAdjustment
+        Return Table(Of StateAgencyInvoiceAdjustment).Save(Adjustment)
+    End Function
+
+    Public Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of StateAgencyInvoiceAdjustment) Implements IFinanceDataService.GetStateAgencyInvoiceAdjustments
+        Return Table(Of StateAgencyInvoiceAdjustment).Where(Function(a) a.StateAgencyInvoiceID = StateAgencyInvoiceID)
+    End Function
+
+    Public Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal)) Implements IFinanceDataService.GetNSACostForLocalAgencies
+        Throw Lacks("NSA expenditure figures behind GetNSACostForLocalAgencies")
+    End Function
+
+    Public Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal) Implements IFinanceDataService.GetNSACostByLocalAgencyReportingPeriod
+        Throw Lacks("NSA expenditure figures behind GetNSACostByLocalAgencyReportingPeriod")
+    End Function
+
+    Public Function GetFundsExclude() As List(Of Fund) Implements IFinanceDataService.GetFundsExclude
+        Throw Lacks("mark on Fund telling which funds the main year-end closing leaves out, behind GetFundsExclude")
+    End Function
+
+    Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean Implements IFinanceDataService.DoMatchingStateFMAdminFundsExist
+        Throw Lacks("mark telling which state funds match Farmers Market admin, behind DoMatchingStateFMAdminFundsExist")
+    End Function
+
+    Public Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction) Implements IFinanceDataService.GetUnallocatedTransactionsByFiscalYear
+        Throw Lacks("mark telling which state accounting transactions are still unallocated, behind GetUnallocatedTransactionsByFiscalYear")
+    End Function
+
+    Public Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal Implements IFinanceDataService.CalculateAGPForTypeIIConversion
+        Throw Lacks("rule for the average grant per participant, behind CalculateAGPForTypeIIConversion")
+    End Function
+
+    Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBCICalculationResult
+        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
+        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value) AndAlso f.PaidDate.Date >= StartDate.Date AndAlso f.PaidDate.Date <= EndDate.Date)
+        Dim breakdown = paid.GroupBy(Function(f) f.ParticipationMonthID).Select(Function(g)
+                                                                                  Dim month = Table(Of ParticipationMonth).Find(g.Key)
+                                                                                  Return New FoodInstrumentCostByMonth With {.MonthStartDate = If(month Is Nothing, Date.MinValue, month.StartDate), .FoodCost = g.Sum(Function(f) f.PaidAmount)}
+                                                                              End Function).ToList()
+        Return New EBCICalculationResult With {.RedeemedFoodCost = paid.Sum(Function(f) f.PaidAmount), .FoodInstrumentCount = paid.Count,
+                                               .RebatesInvoiceCost = Table(Of RebateInvoice).Where(Function(r) Not r.IsEBT.GetValueOrDefault() AndAlso r.DateGenerated.Date >= StartDate.Date AndAlso r.DateGenerated.Date <= EndDate.Date).Sum(Function(r) r.NetInvoiceAmount),
+                                               .MonthlyFoodBreakdown = breakdown}
+    End Function
+
+    Public Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBTEBCICalculationResult
+        Dim paid = Table(Of EBTRedemptionTransaction).Where(Function(t) t.StateAgencyID = StateAgencyID AndAlso t.PaidDate.Date >= StartDate.Date AndAlso t.PaidDate.Date <= EndDate.Date)
+        Dim breakdown = paid.GroupBy(Function(t) t.ParticipationMonthID).Select(Function(g)
+                                                                                  Dim month = Table(Of ParticipationMonth).Find(g.Key)
+                                                                                  Return New FoodInstrumentCostByMonth With {.MonthStartDate = If(month Is Nothing, Date.MinValue, month.StartDate), .FoodCost = g.Sum(Function(t) t.PaidAmount)}
+                                                                              End Function).ToList()
+        Return New EBCICalculationResult With {.EBTRedeemedFoodCost = paid.Sum(Function(t) t.PaidAmount),
+                                               .HouseholdCount = paid.Where(Function(t) t.FamilyID.HasValue).Select(Function(t) t.FamilyID.Value).Distinct().Count(),
+                                               .EBTCardCount = paid.Select(Function(t) t.EBTCardInventoryItemID).Distinct().Count(),
+                                               .EBTRebatesInvoiceCost = Table(Of RebateInvoice).Where(Function(r) r.IsEBT.GetValueOrDefault() AndAlso r.DateGenerated.Date >= StartDate.Date AndAlso r.DateGenerated.Date <= EndDate.Date).Sum(Function(r) r.NetInvoiceAmount),
+                                               .EBTMonthlyFoodBreakdown = breakdown}
     End Function
 
 End Class

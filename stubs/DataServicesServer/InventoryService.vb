@@ -136,4 +136,20 @@ Public Class InventoryService
         Return Table(Of InventoryTransferRequest).Save(Request)
     End Function
 
+    Public Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As FoodSubcategoryProduct Implements IInventoryDataService.GetFoodSubcategoryProductByProductID
+        Dim link = Table(Of FoodSubcategoryProduct).Where(Function(l) l.ProductID = ProductID).FirstOrDefault()
+        If link Is Nothing Then Return Nothing
+        link.FoodSubcategory = Table(Of FoodSubcategory).Find(link.FoodSubcategoryID)
+        If link.FoodSubcategory IsNot Nothing Then link.FoodSubcategory.FoodCategory = Table(Of FoodCategory).Find(link.FoodSubcategory.FoodCategoryID)
+        Return link
+    End Function
+
+    Public Function SaveFoodSubcategoryProduct(Link As FoodSubcategoryProduct) As Integer Implements IInventoryDataService.SaveFoodSubcategoryProduct
+        Return Table(Of FoodSubcategoryProduct).Save(Link)
+    End Function
+
+    Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult) Implements IInventoryDataService.GetProductInventoryItemSearchResults
+        Throw Lacks("warehouse and inventory status on Item, behind GetProductInventoryItemSearchResults")
+    End Function
+
 End Class

@@ -734,4 +734,25 @@ Public Class VendorService
         Return Table(Of VendorCommunicationTemplate).Save(Template)
     End Function
 
+    Public Function SaveObligationRedemptionPercentage(Percentage As ObligationRedemptionPercentage) As Integer Implements IVendorDataService.SaveObligationRedemptionPercentage
+        Return Table(Of ObligationRedemptionPercentage).Save(Percentage)
+    End Function
+
+    Public Function AddVendorWicId(VendorID As Integer, WicId As String) As VendorWICIdHistory Implements IVendorDataService.AddVendorWicId
+        Dim history As New VendorWICIdHistory With {.VendorID = VendorID, .VendorWICId = WicId, .CreatedDate = Date.Now}
+        Table(Of VendorWICIdHistory).Save(history)
+        Dim vendor = Table(Of Vendor).Find(VendorID)
+        If vendor IsNot Nothing Then vendor.WicId = WicId
+        Return history
+    End Function
+
+    Public Function HasOpenComplianceBuy(VendorID As Integer) As Boolean Implements IVendorDataService.HasOpenComplianceBuy
+        Return Table(Of Investigation).Where(Function(i) i.VendorID = VendorID AndAlso i.ComplianceBuys IsNot Nothing).Any(Function(i) i.ComplianceBuys.Any(Function(c) Not c.CompletedByAppUserID.HasValue))
+    End Function
+
+    Public Function HasOpenInventoryAudit(VendorID As Integer) As Boolean Implements IVendorDataService.HasOpenInventoryAudit
+        Dim investigationIDs = Table(Of Investigation).Where(Function(i) i.VendorID = VendorID).Select(Function(i) i.ID).ToList()
+        Return Table(Of InventoryAudit).Where(Function(a) investigationIDs.Contains(a.InvestigationID)).Any(Function(a) Not a.CompletedByAppUserID.HasValue)
+    End Function
+
 End Class

@@ -378,6 +378,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveNutritionEducationContacts(Contacts As List(Of NutritionEducationContact)) As List(Of Integer)
 
+        ''' <summary>The appointments using the asset scheduled before StartDate or after EndDate (either may be Nothing); at the clinic LocationID when the context is a clinic.</summary>
+        <OperationContract()>
+        Function GetAssetDateConflicts(LocationID As Integer, Context As LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of AssetEndDateConflictDetails)
+
     End Interface
 
 End Namespace

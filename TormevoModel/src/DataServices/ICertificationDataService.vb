@@ -173,6 +173,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory)
 
+        ''' <summary>The certification signature of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCertificationSignatureByID(ID As Integer) As CertificationSignature
+
+        ''' <summary>The Update Data Item change of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit
+
     End Interface
 
 End Namespace

@@ -462,6 +462,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICElementThresholds() As List(Of WICElementThreshold)
 
+        ''' <summary>The regional areas of the state agency's clinics in effect on that day (started by then, not ended before it), each with its clinics' IDs.</summary>
+        <OperationContract()>
+        Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport)
+
+        ''' <summary>What became of the queued communication: when and how it was sent, the dialer's answer and the document sent; Nothing when there is no such communication.</summary>
+        <OperationContract()>
+        Function GetCommunicationResultByID(CommunicationQueueID As Integer) As CommunicationResults
+
     End Interface
 
 End Namespace

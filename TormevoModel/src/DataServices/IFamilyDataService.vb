@@ -332,6 +332,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveDisassociateParticipant(Disassociation As DisassociateParticipant) As Integer
 
+        ''' <summary>Moves the family to the receiving clinic; False when the family is not at FromClinicID.</summary>
+        <OperationContract()>
+        Function TransferFamilyClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean
+
     End Interface
 
 End Namespace

@@ -446,6 +446,70 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
 
+        ''' <summary>How many local agency placeholders (first) and clinic placeholders (second) the algorithm formula holds.</summary>
+        <OperationContract()>
+        Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer)
+
+        ''' <summary>The algorithm formula's value for the fiscal year at the local agency or the clinic.</summary>
+        <OperationContract()>
+        Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal
+
+        ''' <summary>The forecast model's current and projected figures for each participation month from StartDate to EndDate.</summary>
+        <OperationContract()>
+        Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Projection)
+
+        ''' <summary>The rebate amount the forecast model projects for the participation month.</summary>
+        <OperationContract()>
+        Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal
+
+        ''' <summary>The food expenditure the forecast model projects for the participation month.</summary>
+        <OperationContract()>
+        Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal
+
+        ''' <summary>The day of the month on which a rebate invoice's payment is expected to arrive.</summary>
+        <OperationContract()>
+        Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer
+
+        ''' <summary>Stores the state agency invoice adjustment (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveStateAgencyInvoiceAdjustment(Adjustment As StateAgencyInvoiceAdjustment) As Integer
+
+        ''' <summary>The adjustments made to the state agency invoice.</summary>
+        <OperationContract()>
+        Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of StateAgencyInvoiceAdjustment)
+
+        ''' <summary>The NSA cost of each local agency for the period: (local agency ID, month key, cost).</summary>
+        <OperationContract()>
+        Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal))
+
+        ''' <summary>For the period: the local agency's NSA cost per participant, the state agency's, and the local agency's total NSA cost.</summary>
+        <OperationContract()>
+        Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal)
+
+        ''' <summary>The funds closed on the year-end closing of other funds (those the main year-end closing leaves out).</summary>
+        <OperationContract()>
+        Function GetFundsExclude() As List(Of Fund)
+
+        ''' <summary>True when the state funds match the federal Farmers Market admin allocations at least by the configured minimum state matching percent, fiscal year by fiscal year.</summary>
+        <OperationContract()>
+        Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean
+
+        ''' <summary>The transactions of the pre-transaction category in the fiscal year that are not allocated yet.</summary>
+        <OperationContract()>
+        Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction)
+
+        ''' <summary>The average grant per participant (AGP) a type II fund conversion of the state agency works with for the fiscal year.</summary>
+        <OperationContract()>
+        Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal
+
+        ''' <summary>The invoice figures of the state agency's food instruments paid from StartDate to EndDate: paid cost, count, rebates invoiced (paper) and the paid cost by participation month.</summary>
+        <OperationContract()>
+        Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
+
+        ''' <summary>The invoice figures of the state agency's EBT purchases paid from StartDate to EndDate: paid cost, households, cards, EBT rebates invoiced and the paid cost by participation month.</summary>
+        <OperationContract()>
+        Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
+
     End Interface
 
 End Namespace

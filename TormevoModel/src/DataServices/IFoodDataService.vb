@@ -481,6 +481,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function ReplaceFoodInstrumentDetails(FoodInstrumentID As Integer, OriginalDetails As List(Of FoodInstrumentDetail), NewDetails As List(Of FoodInstrumentDetail)) As FoodIssuanceReturnObject
 
+        ''' <summary>Those of the individuals who have a delayed signature participation still pending (not deleted, not disregarded).</summary>
+        <OperationContract()>
+        Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer)
+
     End Interface
 
 End Namespace

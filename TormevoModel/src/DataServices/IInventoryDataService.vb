@@ -93,6 +93,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer
 
+        ''' <summary>The product's food subcategory link, with the subcategory and its food category; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As FoodSubcategoryProduct
+
+        ''' <summary>Stores the product's subcategory link (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodSubcategoryProduct(Link As FoodSubcategoryProduct) As Integer
+
+        ''' <summary>The product's items at the warehouse, with their inventory status (only those in that status when given).</summary>
+        <OperationContract()>
+        Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult)
+
     End Interface
 
 End Namespace

@@ -438,6 +438,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function AddOrUpdateVendorCommunicationTemplate(Template As VendorCommunicationTemplate) As Integer
 
+        ''' <summary>Stores the redemption percentage (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveObligationRedemptionPercentage(Percentage As ObligationRedemptionPercentage) As Integer
+
+        ''' <summary>Gives the vendor the WIC ID: stores it on the vendor and adds it to the vendor's WIC ID history, which it returns.</summary>
+        <OperationContract()>
+        Function AddVendorWicId(VendorID As Integer, WicId As String) As VendorWICIdHistory
+
+        ''' <summary>True while one of the vendor's investigations has a compliance buy not completed yet.</summary>
+        <OperationContract()>
+        Function HasOpenComplianceBuy(VendorID As Integer) As Boolean
+
+        ''' <summary>True while one of the vendor's investigations has an inventory audit not completed yet.</summary>
+        <OperationContract()>
+        Function HasOpenInventoryAudit(VendorID As Integer) As Boolean
+
     End Interface
 
 End Namespace

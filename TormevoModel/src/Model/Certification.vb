@@ -53,6 +53,11 @@ Namespace Tormevo.Model
                 .CertificationID = c.ID, .StartDate = c.StartDate, .EndDate = c.EndDate, .WicCategory = c.WicCategory, .IsHighRisk = c.IsHighRisk, .PriorityLevelID = c.ctPriorityLevelID}).ToList()
         End Function
 
+
+        ''' <summary>The Update Data Item change of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit
+            Return DataServicesFactory.GetCertificationDataService().GetUpdateDataItemAuditByID(ID)
+        End Function
     End Class
 
 End Namespace

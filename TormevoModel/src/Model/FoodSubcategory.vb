@@ -145,6 +145,9 @@ Namespace Tormevo.Model
                     .FoodSubCategoryDescription = Description, .FoodCategoryDescription = FoodCategory?.Description}}
         End Function
 
+
+        ''' <summary>True for a broadband subcategory, which stands for every subcategory of its food category.</summary>
+        Public Property IsBroadband As Boolean
     End Class
 
 End Namespace

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property OpenedDate As Date
         Public Property CompletedDate As Date
         Public Property InventorySurveyAssessment As Lookup.InventorySurveyAssessment
-        Public Property SurveyStatus As String
+        Public Property SurveyStatus As Lookup.InventorySurveyStatus
         Public Property CompletedByAppUserID As Integer?
         ''' <summary>The users assigned the role of that ID (at any location).</summary>
         Public Shared Function GetAppUsersByRole(ID As Integer) As List(Of AppUser)

@@ -183,5 +183,25 @@ Namespace Tormevo.Model
             Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.CurrentVendorAuthorization.ID).
                 FirstOrDefault(Function(_S) _S.SystemDefinedVendorAuthorizationStepID = SystemStep AndAlso (IncludeFinished OrElse Not _S.IsFinished))
         End Function
+
+        ''' <summary>Gives the vendor a new WIC ID (stamp): it becomes the vendor's WicId and is kept in the vendor's WIC ID history.</summary>
+        Public Sub AddNewWicId(NewWicId As String)
+            DataServicesFactory.GetVendorDataservice().AddVendorWicId(ID, NewWicId)
+            WicId = NewWicId
+        End Sub
+
+        ''' <summary>True while one of the vendor's investigations has a compliance buy not completed yet.</summary>
+        Public ReadOnly Property HasExistingOpenComplianceBuy As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().HasOpenComplianceBuy(ID)
+            End Get
+        End Property
+
+        ''' <summary>True while one of the vendor's investigations has an inventory audit not completed yet.</summary>
+        Public ReadOnly Property HasExistingOpenInventoryAudit As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().HasOpenInventoryAudit(ID)
+            End Get
+        End Property
     End Class
 End Namespace

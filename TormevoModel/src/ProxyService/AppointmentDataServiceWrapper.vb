@@ -414,6 +414,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveNutritionEducationContacts(Contacts)
         End Function
 
+        Public Function GetAssetDateConflicts(LocationID As Integer, Context As Model.LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of Model.AssetEndDateConflictDetails) Implements Model.IAppointmentDataService.GetAssetDateConflicts
+            Return Service.GetAssetDateConflicts(LocationID, Context, AssetID, StartDate, EndDate)
+        End Function
+
     End Class
 
 End Namespace

@@ -183,6 +183,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetEDDHistory(PregnancyID)
         End Function
 
+        Public Function GetCertificationSignatureByID(ID As Integer) As Model.CertificationSignature Implements Model.ICertificationDataService.GetCertificationSignatureByID
+            Return Service.GetCertificationSignatureByID(ID)
+        End Function
+
+        Public Function GetUpdateDataItemAuditByID(ID As Integer) As Model.UpdateDataItemAudit Implements Model.ICertificationDataService.GetUpdateDataItemAuditByID
+            Return Service.GetUpdateDataItemAuditByID(ID)
+        End Function
+
     End Class
 
 End Namespace

@@ -500,6 +500,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICElementThresholds()
         End Function
 
+        Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of Model.RegionalAreaTransport) Implements Model.ICommonDataService.GetRegionalAreaAssociations
+            Return Service.GetRegionalAreaAssociations(StateAgencyID, AsOf)
+        End Function
+
+        Public Function GetCommunicationResultByID(CommunicationQueueID As Integer) As Model.CommunicationResults Implements Model.ICommonDataService.GetCommunicationResultByID
+            Return Service.GetCommunicationResultByID(CommunicationQueueID)
+        End Function
+
     End Class
 
 End Namespace

@@ -486,6 +486,70 @@ Namespace Tormevo.ProxyService
             Return Service.ReadRebateInvoiceDetailFile(FileName, FileStream, ErrorDescription)
         End Function
 
+        Public Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer) Implements Model.IFinanceDataService.GetCaseloadAlgorithmPlaceholderCounts
+            Return Service.GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID)
+        End Function
+
+        Public Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal Implements Model.IFinanceDataService.ExecuteCaseloadAlgorithm
+            Return Service.ExecuteCaseloadAlgorithm(AlgorithmID, FiscalYearID, LocalAgencyID, ClinicID)
+        End Function
+
+        Public Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.Projection) Implements Model.IFinanceDataService.GetForecastMonthlyProjections
+            Return Service.GetForecastMonthlyProjections(ForecastModelID, StartDate, EndDate)
+        End Function
+
+        Public Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements Model.IFinanceDataService.GetForecastProjectedRebateAmount
+            Return Service.GetForecastProjectedRebateAmount(ForecastModelID, ParticipationMonthID)
+        End Function
+
+        Public Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements Model.IFinanceDataService.GetForecastFoodExpenditure
+            Return Service.GetForecastFoodExpenditure(ForecastModelID, ParticipationMonthID)
+        End Function
+
+        Public Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer Implements Model.IFinanceDataService.GetEstimatedRebateInvoicePaymentDayOfMonth
+            Return Service.GetEstimatedRebateInvoicePaymentDayOfMonth()
+        End Function
+
+        Public Function SaveStateAgencyInvoiceAdjustment(Adjustment As Model.StateAgencyInvoiceAdjustment) As Integer Implements Model.IFinanceDataService.SaveStateAgencyInvoiceAdjustment
+            Return Service.SaveStateAgencyInvoiceAdjustment(Adjustment)
+        End Function
+
+        Public Function GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID As Integer) As List(Of Model.StateAgencyInvoiceAdjustment) Implements Model.IFinanceDataService.GetStateAgencyInvoiceAdjustments
+            Return Service.GetStateAgencyInvoiceAdjustments(StateAgencyInvoiceID)
+        End Function
+
+        Public Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal)) Implements Model.IFinanceDataService.GetNSACostForLocalAgencies
+            Return Service.GetNSACostForLocalAgencies(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
+
+        Public Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal) Implements Model.IFinanceDataService.GetNSACostByLocalAgencyReportingPeriod
+            Return Service.GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
+
+        Public Function GetFundsExclude() As List(Of Model.Fund) Implements Model.IFinanceDataService.GetFundsExclude
+            Return Service.GetFundsExclude()
+        End Function
+
+        Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of Model.GrantAllocation), StateAgencyID As Integer) As Boolean Implements Model.IFinanceDataService.DoMatchingStateFMAdminFundsExist
+            Return Service.DoMatchingStateFMAdminFundsExist(FederalAllocations, StateAgencyID)
+        End Function
+
+        Public Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of Model.StateAccountingUnallocatedTransaction) Implements Model.IFinanceDataService.GetUnallocatedTransactionsByFiscalYear
+            Return Service.GetUnallocatedTransactionsByFiscalYear(CategoryID, FiscalYearID)
+        End Function
+
+        Public Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal Implements Model.IFinanceDataService.CalculateAGPForTypeIIConversion
+            Return Service.CalculateAGPForTypeIIConversion(FiscalYearID, StateAgencyID)
+        End Function
+
+        Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As Model.EBCICalculationResult Implements Model.IFinanceDataService.GetEBCICalculationResult
+            Return Service.GetEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
+        End Function
+
+        Public Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As Model.EBCICalculationResult Implements Model.IFinanceDataService.GetEBTEBCICalculationResult
+            Return Service.GetEBTEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
+        End Function
+
     End Class
 
 End Namespace

@@ -100,6 +100,18 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryTransferRequest(Request)
         End Function
 
+        Public Function GetFoodSubcategoryProductByProductID(ProductID As Integer) As Model.FoodSubcategoryProduct Implements Model.IInventoryDataService.GetFoodSubcategoryProductByProductID
+            Return Service.GetFoodSubcategoryProductByProductID(ProductID)
+        End Function
+
+        Public Function SaveFoodSubcategoryProduct(Link As Model.FoodSubcategoryProduct) As Integer Implements Model.IInventoryDataService.SaveFoodSubcategoryProduct
+            Return Service.SaveFoodSubcategoryProduct(Link)
+        End Function
+
+        Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of Model.ProductInventoryItemSearchResult) Implements Model.IInventoryDataService.GetProductInventoryItemSearchResults
+            Return Service.GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)
+        End Function
+
     End Class
 
 End Namespace

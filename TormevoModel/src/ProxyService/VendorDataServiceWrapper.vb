@@ -502,6 +502,22 @@ Namespace Tormevo.ProxyService
             Return Service.AddOrUpdateVendorCommunicationTemplate(Template)
         End Function
 
+        Public Function SaveObligationRedemptionPercentage(Percentage As Model.ObligationRedemptionPercentage) As Integer Implements Model.IVendorDataService.SaveObligationRedemptionPercentage
+            Return Service.SaveObligationRedemptionPercentage(Percentage)
+        End Function
+
+        Public Function AddVendorWicId(VendorID As Integer, WicId As String) As Model.VendorWICIdHistory Implements Model.IVendorDataService.AddVendorWicId
+            Return Service.AddVendorWicId(VendorID, WicId)
+        End Function
+
+        Public Function HasOpenComplianceBuy(VendorID As Integer) As Boolean Implements Model.IVendorDataService.HasOpenComplianceBuy
+            Return Service.HasOpenComplianceBuy(VendorID)
+        End Function
+
+        Public Function HasOpenInventoryAudit(VendorID As Integer) As Boolean Implements Model.IVendorDataService.HasOpenInventoryAudit
+            Return Service.HasOpenInventoryAudit(VendorID)
+        End Function
+
     End Class
 
 End Namespace
