@@ -732,11 +732,6 @@ Public Class CommonService
         Return Table(Of CommunicationFunctionalAreaToCommunicationTemplateFields).Where(Function(l) l.CommunicationFunctionalAreaID = FunctionalAreaID)
     End Function
 
-    ''' <summary>Every configured WIC element threshold.</summary>
-    Public Function GetWICElementThresholds() As List(Of WICElementThreshold) Implements ICommonDataService.GetWICElementThresholds
-        Return Table(Of WICElementThreshold).All()
-    End Function
-
     Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport) Implements ICommonDataService.GetRegionalAreaAssociations
         Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
         Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()

@@ -583,17 +583,19 @@ Public Class FamilyService
 
     ''' <summary>The stored participants (and parents/guardians) matching every criterion given; names match from their start unless exact, a date of birth within 30 days unless exact.</summary>
     Public Function SearchFamilies(IsParentOrGuardian As Boolean, IsParticipant As Boolean, IsCaretaker As Boolean, IsProxy As Boolean, FirstName As String, IsFirstNameExact As Boolean, LastName As String, IsLastNameExact As Boolean, MiddleName As String, DateOfBirth As Date?, IsDateOfBirthExact As Boolean, ParticipantID As String, WicCategory As String, TelephoneNumber As String, AliasName As String, FamilyWicID As String, SSN As String, MedicaidNumber As String, LocationID As Short, LocationEntityID As Integer, IsOnlineApplicantSearch As Boolean, EBTCardNumber As String, ShowActive As Boolean) As List(Of FamilySearch_Result) Implements IFamilyDataService.SearchFamilies
-        If IsOnlineApplicantSearch Then Throw Lacks("online applicant flag of Individual")
-        If Not String.IsNullOrWhiteSpace(EBTCardNumber) Then Throw Lacks("EBT card number of a family")
-        If IsCaretaker OrElse IsProxy Then Throw Lacks("link from a caretaker or proxy to the family they act for")
         Dim results As New List(Of FamilySearch_Result)
+        ' An EBT card number finds the families it was issued to; an online applicant is a woman whose pregnancy came in online.
+        Dim cardFamilies = Table(Of CardIssuance).Where(Function(c) String.Equals(c.CardNumber, If(EBTCardNumber, "").Trim())).Select(Function(c) c.FamilyID).ToList()
+        Dim isOnlineApplicant = Function(Person As Individual) TypeOf Person Is Woman AndAlso DirectCast(Person, Woman).Pregnancies IsNot Nothing AndAlso
+                                    DirectCast(Person, Woman).Pregnancies.Any(Function(p) p.OnlineApplicantStatusID.HasValue)
         Dim nameMatches = Function(Value As String, Wanted As String, Exact As Boolean) String.IsNullOrWhiteSpace(Wanted) OrElse
             (Value IsNot Nothing AndAlso If(Exact, String.Equals(Value.Trim(), Wanted.Trim(), StringComparison.OrdinalIgnoreCase), Value.Trim().StartsWith(Wanted.Trim(), StringComparison.OrdinalIgnoreCase)))
         Dim digits = Function(Value As String) New String(If(Value, "").Where(AddressOf Char.IsDigit).ToArray())
         Dim dateMatches = Function(Value As Date?) Not DateOfBirth.HasValue OrElse (Value.HasValue AndAlso
             If(IsDateOfBirthExact, Value.Value.Date = DateOfBirth.Value.Date, Math.Abs((Value.Value.Date - DateOfBirth.Value.Date).TotalDays) <= 30))
         Dim familyMatches = Function(Family As Family) As Boolean
-                                If Family Is Nothing Then Return String.IsNullOrWhiteSpace(FamilyWicID) AndAlso String.IsNullOrWhiteSpace(TelephoneNumber) AndAlso LocationID = 0
+                                If Family Is Nothing Then Return String.IsNullOrWhiteSpace(FamilyWicID) AndAlso String.IsNullOrWhiteSpace(TelephoneNumber) AndAlso LocationID = 0 AndAlso String.IsNullOrWhiteSpace(EBTCardNumber)
+                                If Not String.IsNullOrWhiteSpace(EBTCardNumber) AndAlso Not cardFamilies.Contains(Family.ID) Then Return False
                                 If Not String.IsNullOrWhiteSpace(FamilyWicID) AndAlso Family.WicId.ToString() <> FamilyWicID.Trim() Then Return False
                                 If Not String.IsNullOrWhiteSpace(TelephoneNumber) AndAlso Not If(Family.Telephones, New List(Of Phone)).Any(Function(p) digits(p.Number) = digits(TelephoneNumber)) Then Return False
                                 Select Case CType(LocationID, LocationContext)
@@ -615,11 +617,12 @@ Public Class FamilyService
                 If Not String.IsNullOrWhiteSpace(MedicaidNumber) AndAlso Not String.Equals(person.MedicaidNumber, MedicaidNumber.Trim(), StringComparison.OrdinalIgnoreCase) Then Continue For
                 If Not String.IsNullOrWhiteSpace(AliasName) AndAlso Not (TypeOf person Is Woman AndAlso nameMatches(DirectCast(person, Woman).AliasName, AliasName, False)) Then Continue For
                 If ShowActive AndAlso person.DeceasedDate.HasValue Then Continue For
+                If IsOnlineApplicantSearch AndAlso Not isOnlineApplicant(person) Then Continue For
                 Dim code As String = CategoryCode(person)
                 If Not String.IsNullOrEmpty(WicCategory) AndAlso code <> WicCategory Then Continue For
                 results.Add(New FamilySearch_Result With {.ID = person.ID, .FamilyID = person.FamilyID, .Family = Nothing, .FirstName = person.FirstName, .MiddleName = person.MiddleName,
                     .LastName = person.LastName, .WicID = If(family Is Nothing, 0, family.WicId), .WicCategory = code, .Role = "I",
-                    .CanNavigateToWoman = person.IsWoman, .CanNavigateToChildOrInfant = person.IsChild, .CanNavigateToFamilyFolder = True})
+                    .CanNavigateToWoman = person.IsWoman, .CanNavigateToChildOrInfant = person.IsChild, .CanNavigateToFamilyFolder = True, .IsOnlineApplicant = isOnlineApplicant(person)})
             Next
         End If
         If IsParentOrGuardian AndAlso String.IsNullOrWhiteSpace(ParticipantID) AndAlso String.IsNullOrWhiteSpace(MedicaidNumber) Then
@@ -631,6 +634,23 @@ Public Class FamilyService
                 If Not String.IsNullOrWhiteSpace(AliasName) AndAlso Not nameMatches(guardian.AliasName, AliasName, False) Then Continue For
                 results.Add(New FamilySearch_Result With {.ID = guardian.ID, .FamilyID = family.ID, .FirstName = guardian.FirstName, .MiddleName = guardian.MiddleName,
                     .LastName = guardian.LastName, .WicID = family.WicId, .WicCategory = String.Empty, .Role = "P", .CanNavigateToFamilyFolder = True})
+            Next
+        End If
+        ' Caretakers and proxies are found through the families they act for, as the family's people ("P").
+        If (IsCaretaker OrElse IsProxy) AndAlso String.IsNullOrWhiteSpace(ParticipantID) AndAlso String.IsNullOrWhiteSpace(MedicaidNumber) Then
+            For Each family As Family In Table(Of Family).All()
+                Dim people As New List(Of Tuple(Of Integer, String, String, String, Date?))
+                If IsCaretaker AndAlso family.CareTaker IsNot Nothing Then people.Add(New Tuple(Of Integer, String, String, String, Date?)(CInt(family.CareTaker.ID), CStr(family.CareTaker.FirstName), CStr(family.CareTaker.MiddleName), CStr(family.CareTaker.LastName), CType(family.CareTaker.DateOfBirth, Date?)))
+                If IsProxy Then
+                    For Each proxy In {family.Proxy1, family.Proxy2}.Where(Function(p) p IsNot Nothing)
+                        people.Add(New Tuple(Of Integer, String, String, String, Date?)(CInt(proxy.ID), CStr(proxy.FirstName), CStr(proxy.MiddleName), CStr(proxy.LastName), CType(proxy.DateOfBirth, Date?)))
+                    Next
+                End If
+                For Each person In people.Where(Function(p) nameMatches(p.Item2, FirstName, IsFirstNameExact) AndAlso nameMatches(p.Item4, LastName, IsLastNameExact) AndAlso
+                                                            nameMatches(p.Item3, MiddleName, False) AndAlso dateMatches(p.Item5) AndAlso familyMatches(family))
+                    results.Add(New FamilySearch_Result With {.ID = person.Item1, .FamilyID = family.ID, .FirstName = person.Item2, .MiddleName = person.Item3,
+                        .LastName = person.Item4, .WicID = family.WicId, .WicCategory = String.Empty, .Role = "P", .CanNavigateToFamilyFolder = True})
+                Next
             Next
         End If
         Return results

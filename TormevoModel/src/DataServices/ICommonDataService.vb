@@ -458,10 +458,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID As Integer) As List(Of CommunicationFunctionalAreaToCommunicationTemplateFields)
 
-        ''' <summary>Every configured WIC element threshold.</summary>
-        <OperationContract()>
-        Function GetWICElementThresholds() As List(Of WICElementThreshold)
-
         ''' <summary>The regional areas of the state agency's clinics in effect on that day (started by then, not ended before it), each with its clinics' IDs.</summary>
         <OperationContract()>
         Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport)

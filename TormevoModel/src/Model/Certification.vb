@@ -50,7 +50,7 @@ Namespace Tormevo.Model
         Public Shared Function GetCertificationHistory(IndividualID As Integer) As List(Of CertificationHistoryItem)
             Dim certifications = If(DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(IndividualID), New List(Of Certification))
             Return certifications.OrderByDescending(Function(c) c.StartDate).Select(Function(c) New CertificationHistoryItem With {
-                .CertificationID = c.ID, .StartDate = c.StartDate, .EndDate = c.EndDate, .WicCategory = c.WicCategory, .IsHighRisk = c.IsHighRisk, .PriorityLevelID = c.ctPriorityLevelID}).ToList()
+                .CertificationID = c.ID, .StartDate = c.StartDate, .EndDate = c.EndDate, .WicCategory = CType(c.ctWICCategoryID, WicCategory), .IsHighRisk = c.IsHighRisk, .PriorityLevelID = c.ctPriorityLevelID}).ToList()
         End Function
 
 

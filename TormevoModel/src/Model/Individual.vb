@@ -164,7 +164,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The individual as the CNDS person registry keeps persons.</summary>
         Public Function ToCndsPerson() As CndsPerson
-            Dim sexCode As String = If(IsWoman, "F", If(TypeOf Me Is Child AndAlso Not String.IsNullOrEmpty(DirectCast(Me, Child).Gender), DirectCast(Me, Child).Gender.Substring(0, 1).ToUpperInvariant(), Nothing))
+            Dim sexCode As String = If(IsWoman, "F", If(TypeOf Me Is Child, DirectCast(Me, Child).Gender.ToString().Substring(0, 1), Nothing))
             Return New CndsPerson With {.IndividualId = ID, .ParticipantId = ParticipantID, .FirstName = FirstName, .LastName = LastName,
                 .MiddleInitial = If(String.IsNullOrEmpty(MiddleName), Nothing, MiddleName.Substring(0, 1)), .NameSuffix = Suffix,
                 .DateOfBirth = If(DateOfBirth = Date.MinValue, CType(Nothing, Date?), DateOfBirth), .SexCode = sexCode, .PrimarySSN = SSN,
@@ -216,39 +216,9 @@ Namespace Tormevo.Model
             Application = DataServicesFactory.GetCertificationDataService().GetApplicationByIndividualID(ID)
         End Sub
 
-        ''' <summary>
-        ''' Sets the individual's WIC status again from the stored certifications after a change
-        ''' (Action): certified while one runs today, expired when all have ended, pending
-        ''' certification when there is none.
-        ''' </summary>
-        Public Sub ResetCertificationStatus(Action As WICStatusChangeAction)
-            Dim certifications = GetAllPreviousCertificationsForIndividual()
-            Dim today As Date = TormevoDate.Today.Date
-            Dim running = certifications.FirstOrDefault(Function(c) c.StartDate.Date <= today AndAlso today <= c.EndDate.Date)
-            ActiveCertification = running
-            IsCertified = running IsNot Nothing
-            If running IsNot Nothing Then
-                WicStatus = If(running.TemporaryEndDate.HasValue, WicStatus.CertifiedTemped, WicStatus.Certified)
-                IsEverCertified = True
-            ElseIf certifications.Any() Then
-                WicStatus = WicStatus.Expired
-                IsEverCertified = True
-            Else
-                WicStatus = WicStatus.PendingCertification
-            End If
-        End Sub
-
         ''' <summary>Every certification of the individual, past and current, as stored.</summary>
         Public Function GetAllPreviousCertificationsForIndividual() As List(Of Certification)
             Return If(DataServicesFactory.GetCertificationDataService().GetCertificationsByIndividualID(ID), New List(Of Certification))
-        End Function
-
-        ''' <summary>The details of the individual's latest certification (by start date); Nothing when there is none.</summary>
-        Public Function GetRecentCertificationDetails() As CertificationDetail
-            Dim recent = GetAllPreviousCertificationsForIndividual().OrderByDescending(Function(c) c.StartDate).FirstOrDefault()
-            If recent Is Nothing Then Return Nothing
-            Return New CertificationDetail With {.ID = recent.ID, .StartDate = recent.StartDate, .EndDate = recent.EndDate, .IsHighRisk = recent.IsHighRisk,
-                .PriorityLevelID = recent.ctPriorityLevelID, .WICCategoryID = recent.ctWICCategoryID, .UpdatedEndDate = recent.UpdatedEndDate}
         End Function
 
         ''' <summary>The banner details of the individual (status, certification, links) as stored.</summary>

@@ -50,11 +50,5 @@ Namespace Tormevo.Model
         Public Property ThirdPartyBillingPartyID As Integer
 
 
-        ''' <summary>The billing file the row was sent in.</summary>
-        Public Property MedicaidBillingFileID As Integer
-        ''' <summary>The party billed.</summary>
-        Public Property ThirdPartyBillingPartyID As Integer
-        ''' <summary>The state agency billing.</summary>
-        Public Property StateAgencyID As Integer
     End Class
 End Namespace

@@ -42,10 +42,6 @@ Namespace Tormevo.Model
         Public Property ThirdPartyBillingPartyID As Integer
 
 
-        ''' <summary>The state agency that sent the file.</summary>
-        Public Property StateAgencyID As Integer
-        ''' <summary>The party billed.</summary>
-        Public Property ThirdPartyBillingPartyID As Integer
         ''' <summary>How far the file's rows are resolved (a ResolutionStatus value).</summary>
         Public Property ResolutionStatusID As Integer
     End Class

@@ -5,7 +5,6 @@ Namespace Tormevo.Model
     Public Class NutritionEducationContact
         Inherits ModelBase
 
-        Inherits ModelBase
         Public Property Individual As Individual
         Public Property NutritionEducationContactRefusals As New List(Of NutritionEducationContactRefusal)
         Public Property IndividualID As Integer

@@ -25,9 +25,6 @@ Namespace Tormevo.Model
         Public Property ctFICreationStatusID As Integer
 
 
-        ''' <summary>The day the percentages were calculated; the rows of one calculation share it.</summary>
-        Public Property CalculationDate As Date
-
         ''' <summary>Stores the percentage (new when its ID is 0); returns its ID.</summary>
         Public Function Save() As Integer
             ID = DataServicesFactory.GetVendorDataService().SaveObligationRedemptionPercentage(Me)

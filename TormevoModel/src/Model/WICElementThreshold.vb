@@ -20,26 +20,3 @@ Namespace Tormevo.Model
     End Class
 
 End Namespace
-
-Namespace Tormevo.Model
-
-    ''' <summary>
-    ''' A configured limit on a WIC data element (e.g. ID 138, the length of a Medicaid number).
-    ''' </summary>
-    Public Class WICElementThreshold
-        Inherits ModelBase
-
-        Public Property Name As String
-        ''' <summary>The limit, as configured.</summary>
-        Public Property Value As Decimal
-
-        ''' <summary>Every configured threshold, as stored.</summary>
-        Public Shared ReadOnly Property WICElementThresholds As List(Of WICElementThreshold)
-            Get
-                Return If(DataServicesFactory.GetCommonDataService().GetWICElementThresholds(), New List(Of WICElementThreshold))
-            End Get
-        End Property
-
-    End Class
-
-End Namespace

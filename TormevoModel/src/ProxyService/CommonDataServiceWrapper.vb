@@ -496,10 +496,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetCommunicationFunctionalAreaToCommunicationTemplateFieldsByFunctionalAreaID(FunctionalAreaID)
         End Function
 
-        Public Function GetWICElementThresholds() As List(Of Model.WICElementThreshold) Implements Model.ICommonDataService.GetWICElementThresholds
-            Return Service.GetWICElementThresholds()
-        End Function
-
         Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of Model.RegionalAreaTransport) Implements Model.ICommonDataService.GetRegionalAreaAssociations
             Return Service.GetRegionalAreaAssociations(StateAgencyID, AsOf)
         End Function
