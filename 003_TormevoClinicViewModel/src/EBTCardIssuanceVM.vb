@@ -69,9 +69,9 @@ Public Class EBTCardIssuanceVM
                 ' When offline or not EBT-enabled, the time shown is the end of the FSDeltaCards
                 ' batch process. It returns Nothing when there are no logs, no such log, or no end
                 ' time.
-                Dim _listOfLogs As IList(Of BatchProcessLog) = BatchProcessGroupFactory.GetOverviewBatchProcessLogs()
+                Dim _listOfLogs As IList(Of Model.BatchProcessLog) = BatchProcessGroupFactory.GetOverviewBatchProcessLogs()
                 If _listOfLogs IsNot Nothing AndAlso _listOfLogs.Count > 0 Then
-                    Dim _overviewBatchProcessLog As BatchProcessLog = _listOfLogs.Where(Function(_log) (_log.BatchProcessID = CType(Model.Enums.BatchProcess.FSDeltaCards, Integer))).FirstOrDefault()
+                    Dim _overviewBatchProcessLog As Model.BatchProcessLog = _listOfLogs.Where(Function(_log) (_log.BatchProcessID = CType(Model.Enums.BatchProcess.FSDeltaCards, Integer))).FirstOrDefault()
                     If _overviewBatchProcessLog IsNot Nothing AndAlso _overviewBatchProcessLog.ProcessEndDateTime.HasValue Then
                         Dim _dateAccurate As String = _overviewBatchProcessLog.ProcessEndDateTime.Value.ToString()
                         Return "Data accurate as of " & _dateAccurate

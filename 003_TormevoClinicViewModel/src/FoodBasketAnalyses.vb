@@ -7,7 +7,7 @@ Imports Tormevo.Model
 Public Class FoodBasketAnalyses
     Inherits ViewModelBase
 
-    Private m_VendorModel As Vendor = New Vendor()
+    Private m_VendorModel As Model.Vendor = New Model.Vendor()
     Private m_Comment As String
     Private m_CurrentRow As Tormevo.Model.FoodBasketAnalyses
     Private m_Rows As Collections.ObjectModel.ObservableCollection(Of Tormevo.Model.FoodBasketAnalyses)

@@ -94,6 +94,13 @@ Partial Public Class PrepareFamilyFoodInstruments
 
     End Sub
 
+    ''' <summary>
+    ''' The whole family, with no member selected (as for a class whose attendees are issued together).
+    ''' </summary>
+    Public Sub New(Family As Family)
+        Me.New(Family, 0)
+    End Sub
+
     Public Sub New(Family As Family, FoodInstrument As FoodInstrument, FoodInstrumentAggregationDetails As List(Of FoodIssuanceAggregation))
         ' 0 means no selected individual, so SelectedIndividual returns Nothing and
         ' IsFosterChildSelected is False.

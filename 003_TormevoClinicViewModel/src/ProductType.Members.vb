@@ -8,4 +8,7 @@ Partial Public Class ProductType
         Return Tormevo.Model.ProductType.GetProductTypesByStatus(IsAll).ConvertAll(Function(t) New ProductType(t))
     End Function
 
+    ''' <summary>The product type of EBT cards in inventory (the EBT card screens look their cards up under 5).</summary>
+    Public Const EBT As Integer = 5
+
 End Class

@@ -349,7 +349,7 @@ Public Class SearchEBTTransactionsByClinic
     ''' </summary>
     ''' <param name="value"></param>
     Private Sub OnCancel(ByVal value As Object)
-        EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
 
 #End Region

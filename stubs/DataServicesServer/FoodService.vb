@@ -119,6 +119,12 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
+    ''' <summary>The EBT host's rejection of the benefit adjustment, with that error code.</summary>
+    Private Shared Function Rejected(ErrorCode As String) As List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest))
+        Return New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {
+            New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Request = New EBTAdjustBenefitsRequest, .Response = Answer(ErrorCode)}}
+    End Function
+
     ''' <summary>The EBT host's answer: a success, or the failure of that error code.</summary>
     Private Shared Function Answer(ErrorCode As String) As EBTResponseMessage
         Return New EBTResponseMessage With {.IsSuccess = ErrorCode Is Nothing, .ErrorCode = ErrorCode}
@@ -127,7 +133,7 @@ Public Class FoodService
     ''' <summary>Keeps the farmers' market food instrument as issued at the clinic when the account exists.</summary>
     Private Shared Function IssueFMBenefits(ClinicID As Integer, AccountNumber As String, FoodInstrument As FarmersMarketFoodInstrument) As FoodIssuanceReturnObject
         If Not EBTAccounts.ContainsKey(If(AccountNumber, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = Rejected("NoAccount")}
         End If
         FoodInstrument.ClinicID = ClinicID
         Table(Of FarmersMarketFoodInstrument).Save(FoodInstrument)
@@ -205,8 +211,25 @@ Public Class FoodService
         Throw Lacks("FoodInstrument data behind CreateFINumberString")
     End Function
 
-    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements IFoodDataService.IssueFoodInstruments
-        Throw Lacks("FoodInstrument data behind IssueFoodInstruments")
+    Public Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
+        Dim issued As New List(Of FoodInstrument)
+        SyncLock GetType(FoodInstrument)
+            Dim serial As Integer = If(StartingSerialNumber > 0, CInt(StartingSerialNumber), Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0).Max() + 1)
+            For Each fi In If(NewFoodInstruments, New List(Of FoodInstrument))
+                fi.ID = 0
+                fi.SerialNumber = serial
+                serial += 1
+                If Not fi.IssuedDate.HasValue Then fi.IssuedDate = Date.Today
+                Table(Of FoodInstrument).Save(fi)
+                For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+                    detail.ID = 0
+                    detail.FoodInstrumentID = fi.ID
+                    Table(Of FoodInstrumentDetail).Save(detail)
+                Next
+                issued.Add(fi)
+            Next
+        End SyncLock
+        Return issued
     End Function
 
     Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements IFoodDataService.CalculateTotalRedemptionAmount
@@ -402,7 +425,7 @@ Public Class FoodService
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = Rejected("NoAccount")}
         End If
         FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
@@ -567,6 +590,15 @@ Public Class FoodService
 
     Public Function GetEBTVoidbyId(ID As Integer) As EBTVoid Implements IFoodDataService.GetEBTVoidbyId
         Return Table(Of EBTVoid).Find(ID)
+    End Function
+
+    Public Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of FoodPrescription) Implements IFoodDataService.GetFoodPrescriptionsByIndividualIDs
+        Dim ids = If(IndividualIDs, New List(Of Integer))
+        Return Table(Of FoodPrescription).Where(Function(p) ids.Contains(p.IndividualID))
+    End Function
+
+    Public Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer Implements IFoodDataService.SaveFoodPrescription
+        Return Table(Of FoodPrescription).Save(Prescription)
     End Function
 
 End Class

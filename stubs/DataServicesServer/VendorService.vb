@@ -641,4 +641,12 @@ Public Class VendorService
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
     End Function
 
+    Public Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of FoodBasketAnalyses) Implements IVendorDataService.GetFoodBasketAnalysesByVendorID
+        Return Table(Of FoodBasketAnalyses).Where(Function(a) a.VendorID = VendorID)
+    End Function
+
+    Public Function GetFoodBasketAnalysis(ID As Integer) As FoodBasketAnalyses Implements IVendorDataService.GetFoodBasketAnalysis
+        Return Table(Of FoodBasketAnalyses).Find(ID)
+    End Function
+
 End Class

@@ -150,7 +150,7 @@ Namespace Tormevo.Model
         Function CreateFINumberString(FoodInstruments As Object) As String
 
         <OperationContract()>
-        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean
+        Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument)
 
         <OperationContract()>
         Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object
@@ -452,6 +452,14 @@ Namespace Tormevo.Model
 
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
+
+        ''' <summary>The food prescriptions (with their details) of those individuals.</summary>
+        <OperationContract()>
+        Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of FoodPrescription)
+
+        ''' <summary>Saves the food prescription with its details (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer
 
     End Interface
 

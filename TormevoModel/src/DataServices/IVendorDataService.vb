@@ -409,6 +409,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>The vendor's food basket analyses.</summary>
+        <OperationContract()>
+        Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of FoodBasketAnalyses)
+
+        ''' <summary>The food basket analysis of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFoodBasketAnalysis(ID As Integer) As FoodBasketAnalyses
+
     End Interface
 
 End Namespace

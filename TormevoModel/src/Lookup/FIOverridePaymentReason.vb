@@ -6,7 +6,8 @@ Namespace Tormevo.Model.Lookup
     Public Class FIOverridePaymentReason
         Inherits LookupBase
 
-        Public Property SelectVendor As Vendor
+        ''' <summary>Whether the override names the vendor to pay (then no amount is entered).</summary>
+        Public Property SelectVendor As Boolean?
 
     End Class
 

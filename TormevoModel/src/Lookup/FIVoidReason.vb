@@ -6,6 +6,11 @@ Namespace Tormevo.Model.Lookup
     Public Class FIVoidReason
         Inherits LookupBase
 
+        ''' <summary>The active void reasons of the configuration, in display order.</summary>
+        Public Shared Function GetActiveFIVoidReasons() As IList(Of FIVoidReason)
+            Return If(Configuration.Current.FIVoidReasons, New List(Of FIVoidReason)).Where(Function(_R) _R.IsActive).OrderBy(Function(_R) _R.DisplayOrder).ToList()
+        End Function
+
     End Class
 
 End Namespace

@@ -235,6 +235,9 @@ Namespace Tormevo.Model
         Public Property WICTaskStatuses As IList(Of Lookup.WICTaskStatus)
         Public Property ZeroIncomeReasons As IList(Of Lookup.ZeroIncomeReason)
 
+        ''' <summary>The reasons a food instrument is voided for.</summary>
+        Public Property FIVoidReasons As IList(Of Lookup.FIVoidReason)
+
     End Class
 
 End Namespace

@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property AllIndividuals As List(Of Individual)
-        Public Property CareTaker As Object
+        Public Property CareTaker As ParentGuardianCareTaker
         Public Property Clinic As Clinic
         Public Property ClinicID As Integer
         Public Property DeceasedIndividuals As List(Of Individual)
@@ -22,7 +22,7 @@ Namespace Tormevo.Model
         Public Property IsInterpreterNeeded As Boolean
         Public Property IsMailingAddressDifferent As Boolean
         Public Property IsSignLanguageInterpreterNeeded As Boolean
-        Public Property IssuanceDay As Object
+        Public Property IssuanceDay As Integer?
         Public Property IssuanceFrequency As Lookup.IssuanceFrequency
         Public Property IssuanceFrequencyID As Integer?
         Public Property LanguageRead As Lookup.LanguageRead
@@ -30,15 +30,15 @@ Namespace Tormevo.Model
         Public Property LivingIndividuals As List(Of Individual)
         Public Property MailingAddress As Address
         Public Property MigrantStatus As Lookup.MigrantStatus
-        Public Property ParentGuardian1 As Object
+        Public Property ParentGuardian1 As ParentGuardianCareTaker
         Public Property ParentGuardian1ID As Integer
-        Public Property ParentGuardian2 As Object
+        Public Property ParentGuardian2 As ParentGuardianCareTaker
         Public Property PhysicalAddress As Address
         Public Property PreferredMethodOfContact As Lookup.PreferredMethodOfContact
         Public Property PreferredMethodOfContactID As Integer?
         Public Property PrimaryTelephone As Object
-        Public Property Proxy1 As Object
-        Public Property Proxy2 As Object
+        Public Property Proxy1 As Proxy
+        Public Property Proxy2 As Proxy
         Public Property ResidenceProof As Lookup.ResidenceProof
         Public Property Telephones As List(Of Phone)
         Public Property VoterRegistration As Lookup.VoterRegistration

@@ -6,6 +6,9 @@ Namespace Tormevo.Model
     Public Class FoodBasketAnalyses
         Inherits ModelBase
 
+        ''' <summary>The vendor whose food basket was analysed.</summary>
+        Public Property VendorID As Integer
+
     End Class
 
 End Namespace

@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property FamilyID As Integer?
         Public Property FirstName As String
         Public Property FirstUseDate As Date?
-        Public Property FoodInstrumentDetails As List(Of FoodInstrumentDetail)
+        Public Property FoodInstrumentDetails As New List(Of FoodInstrumentDetail)
         Public Property FoodInstrumentTypeID As Integer
         Public Property IsExcludedFromNTE As Boolean
         Public Property IsSenttoBank As Boolean
@@ -24,11 +24,11 @@ Namespace Tormevo.Model
         Public Property ManualTemplateID As Integer?
         Public Property MockParticipantID As Integer
         Public Property ObligationAmount As Decimal
-        Public Property PaidAmount As Decimal
-        Public Property PaidDate As Date
+        Public Property PaidAmount As Decimal?
+        Public Property PaidDate As Date?
         Public Property ParticipationMonthID As Integer
         Public Property PeerGroupID As Integer?
-        Public Property PresentmentAmount As Decimal
+        Public Property PresentmentAmount As Decimal?
         Public Property ReplaceFoodInstrumentDetails As List(Of FoodInstrumentDetail)
         Public Property SerialNumber As Integer
         Public Property SignatureID As Integer?
@@ -66,8 +66,17 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Shared Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Optional Online As Object = Nothing) As Boolean
-            Return DataServicesFactory.GetFoodDataService().IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
+        ''' <summary>
+        ''' Issues the new food instruments (with their details) on that server, numbered from the
+        ''' starting serial number (0: the next free numbers); returns them as saved, with IDs and serial numbers.
+        ''' </summary>
+        Public Shared Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().IssueFoodInstruments(ServerID, NewFoodInstruments, StartingSerialNumber, Offline)
+        End Function
+
+        ''' <summary>Issues the new food instruments on the central server (server 1).</summary>
+        Public Shared Function IssueFoodInstruments(NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument)
+            Return IssueFoodInstruments(1, NewFoodInstruments, StartingSerialNumber, Offline)
         End Function
         Public Property PrintDate As Date?
         Public Property IssuedDate As Date?

@@ -25,9 +25,9 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFIReconciliationExceptionBySerialNumber(SerialNumber.ToString())
         End Function
 
-        ''' <summary>The exceptions dated from StartDate to EndDate, both included.</summary>
-        Public Shared Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As List(Of FoodInstrumentReconciliationException)
-            Return DataServicesFactory.GetFoodDataService().GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate)
+        ''' <summary>The number of exceptions (unmatched food instruments) dated from StartDate to EndDate, both included.</summary>
+        Public Shared Function GetFIReconciliationExceptionByExceptionDate(StartDate As Date, EndDate As Date) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetFIReconciliationExceptionByExceptionDate(StartDate, EndDate).Count
         End Function
 
     End Class

@@ -48,6 +48,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFirstMonthBenefitProration(IssuanceDay)
         End Function
 
+        ''' <summary>The proration of the first month's benefits for that day of the month.</summary>
+        Public Shared Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule
+            Return GetFirstMonthBenefitProration(New FamilyIssuanceDay(IssuanceDay))
+        End Function
+
         ''' <summary>The food instrument's details.</summary>
         Public Shared Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail)
             Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentDetails(FoodInstrumentID)
@@ -167,8 +172,7 @@ Namespace Tormevo.Model
             Else
                 Aggregations.Add(New FoodIssuanceAggregation With {.FoodSubCategory = Detail.FoodSubcategory, .Quantity = quantity, .IsOrOptionSelected = IsOrOptionSelected,
                                  .FoodSubCategoryDescription = Detail.FoodSubcategory.Description,
-                                 .UoM = Detail.FoodSubcategory.GetUnitOfMeasureByCategoryCode(),
-                                 .QuantityString = Detail.FoodSubcategory.GetQuantityStringbyCategoryCode(quantity, FirstUseDate, IssueDateTime)})
+                                 .UoM = Detail.FoodSubcategory.GetUnitOfMeasureByCategoryCode()})
             End If
         End Sub
 

@@ -7,12 +7,31 @@ Namespace Tormevo.Model
 
         Public Property AlternateFundingSourceID As Integer
         Public Property FoodCategoryDescription As String
-        Public Property FoodSubCategory As Object
+        Public Property FoodSubCategory As FoodSubcategory
         Public Property FoodSubCategoryDescription As String
         Public Property IsOrOptionSelected As Boolean
         Public Property Quantity As Integer
-        Public Property QuantityString As String
         Public Property UoM As String
+
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>That quantity of the subcategory.</summary>
+        Public Sub New(FoodSubCategory As FoodSubcategory, Quantity As Integer)
+            Me.FoodSubCategory = FoodSubCategory
+            Me.Quantity = Quantity
+            If FoodSubCategory IsNot Nothing Then
+                FoodSubCategoryDescription = FoodSubCategory.Description
+                UoM = FoodSubCategory.GetUnitOfMeasureByCategoryCode()
+            End If
+        End Sub
+
+        ''' <summary>The quantity as its subcategory shows it for an instrument first usable that day and issued then (formula in cans).</summary>
+        Public Function QuantityString(FirstUseDate As Date, IssueDateTime As Date) As String
+            If FoodSubCategory Is Nothing Then Return Quantity.ToString()
+            Return FoodSubCategory.GetQuantityStringbyCategoryCode(Quantity, FirstUseDate, IssueDateTime)
+        End Function
 
     End Class
 

@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property WICStaffNameModified As String
         Public Property OccurrenceDate As Date
         Public Property CardHolder As String
-        Public Property DeactivateReason As Lookup.DeactivateReason
+        Public Property DeactivateReason As String
         Public Property CardNumber As Integer
         Public Property ActivityTypeID As Integer
         Public Property FamilyWICId As String

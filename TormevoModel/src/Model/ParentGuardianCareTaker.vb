@@ -30,5 +30,9 @@ Namespace Tormevo.Model
                 Return If(String.IsNullOrEmpty(MiddleName), FirstName, FirstName & " " & MiddleName.Substring(0, 1))
             End Get
         End Property
+        ''' <summary>The ID of the education level (EducationLevel).</summary>
+        Public Property EducationLevelID As Integer?
+        ''' <summary>The ID of the marital status (MaritalStatus).</summary>
+        Public Property MaritalStatusID As Integer?
     End Class
 End Namespace

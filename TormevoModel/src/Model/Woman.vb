@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property WicCategory As WicCategory
         Public Property AliasName As String
         Public Property MaidenName As String
-        Public Property Education As String
+        Public Property Education As Lookup.EducationLevel
         Public Property MaritalStatus As Lookup.MaritalStatus
         Public Property IsRaceObserved As Boolean?
         Public Property CommentThreadID As Integer?

@@ -180,8 +180,8 @@ Namespace Tormevo.ProxyService
             Return Service.CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As Object, Arg2 As Object, Online As Object) As Boolean Implements Model.IFoodDataService.IssueFoodInstruments
-            Return Service.IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
+        Public Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of Model.FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.IssueFoodInstruments
+            Return Service.IssueFoodInstruments(ServerID, NewFoodInstruments, StartingSerialNumber, Offline)
         End Function
 
         Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Object Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
@@ -508,6 +508,14 @@ Namespace Tormevo.ProxyService
 
         Public Function GetEBTVoidbyId(ID As Integer) As Model.EBTVoid Implements Model.IFoodDataService.GetEBTVoidbyId
             Return Service.GetEBTVoidbyId(ID)
+        End Function
+
+        Public Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of Model.FoodPrescription) Implements Model.IFoodDataService.GetFoodPrescriptionsByIndividualIDs
+            Return Service.GetFoodPrescriptionsByIndividualIDs(IndividualIDs)
+        End Function
+
+        Public Function SaveFoodPrescription(Prescription As Model.FoodPrescription) As Integer Implements Model.IFoodDataService.SaveFoodPrescription
+            Return Service.SaveFoodPrescription(Prescription)
         End Function
 
     End Class

@@ -478,6 +478,14 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of Model.FoodBasketAnalyses) Implements Model.IVendorDataService.GetFoodBasketAnalysesByVendorID
+            Return Service.GetFoodBasketAnalysesByVendorID(VendorID)
+        End Function
+
+        Public Function GetFoodBasketAnalysis(ID As Integer) As Model.FoodBasketAnalyses Implements Model.IVendorDataService.GetFoodBasketAnalysis
+            Return Service.GetFoodBasketAnalysis(ID)
+        End Function
+
     End Class
 
 End Namespace
