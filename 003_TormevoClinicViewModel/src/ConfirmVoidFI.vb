@@ -114,7 +114,7 @@ Public Class ConfirmVoidFI
 
     Private Sub ClosePopup()
         ShowPopup = False
-        If PopupClosed IsNot Nothing Then PopupClosed()
+        If PopupClosed IsNot Nothing Then PopupClosed.Invoke()
     End Sub
 
 End Class

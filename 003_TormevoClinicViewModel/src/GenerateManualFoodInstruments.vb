@@ -753,4 +753,49 @@ Public Class GenerateManualFoodInstruments : Inherits ViewModelBase
         End Get
     End Property
 #End Region
+
+    ''' <summary>
+    ''' Generates a new manual food instrument in place of each of these (reprinted) serial numbers:
+    ''' a copy of the instrument of that number, with its details, numbered from a newly reserved
+    ''' block and saved as created. The originals are the ones the reprint screen marked for
+    ''' generation (the creation status at position 3 of the configuration). Returns the new ones.
+    ''' </summary>
+    Public Function GenerateManualFoodInstruments(ByVal SerialNumbers As List(Of Decimal)) As List(Of FoodInstrument)
+        Dim _Originals As New List(Of FoodInstrument)
+        For Each _SerialNumber As Decimal In If(SerialNumbers, New List(Of Decimal))
+            Dim _Found As List(Of FoodInstrument) = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(_SerialNumber, _SerialNumber, ConfigurationVM.FICreationStatuses(3).ID, Nothing)
+            If _Found IsNot Nothing Then _Originals.AddRange(_Found)
+        Next
+
+        Dim _NewFoodInstruments As New List(Of FoodInstrument)
+        For Each _Original As FoodInstrument In _Originals
+            Dim _NewFI As New FoodInstrument With {.FamilyID = _Original.FamilyID,
+                                                   .FirstUseDate = _Original.FirstUseDate,
+                                                   .LastUseDate = _Original.LastUseDate,
+                                                   .IssuedDate = _Original.IssuedDate,
+                                                   .ClinicID = _Original.ClinicID,
+                                                   .ManualTemplateID = _Original.ManualTemplateID,
+                                                   .PrintName = _Original.PrintName,
+                                                   .FirstName = _Original.FirstName,
+                                                   .LastName = _Original.LastName,
+                                                   .ctFICreationStatusID = Model.Lookup.FICreationStatusEnum.Created,
+                                                   .PrintDate = TormevoDate.Today}
+            Dim _Details As List(Of FoodInstrumentDetail) = If(_Original.FoodInstrumentDetails IsNot Nothing AndAlso _Original.FoodInstrumentDetails.Count > 0,
+                                                               _Original.FoodInstrumentDetails,
+                                                               FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(_Original.ID))
+            For Each _Detail As FoodInstrumentDetail In If(_Details, New List(Of FoodInstrumentDetail))
+                Dim _NewDetail As New FoodInstrumentDetail
+                _Detail.CopyTo(_NewDetail)
+                _NewFI.FoodInstrumentDetails.Add(_NewDetail)
+            Next
+            _NewFoodInstruments.Add(_NewFI)
+        Next
+
+        If _NewFoodInstruments.Count = 0 Then Return _NewFoodInstruments
+        Dim _ServerID As Integer = If(DisconnectedParameters.Online, 1, DisconnectedParameters.DisconnectedServerID)
+        Dim _StartingSerialNumber As Decimal = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(_ServerID, _NewFoodInstruments.Count)
+        SaveFoodInstruments(_NewFoodInstruments, _StartingSerialNumber)
+        Return _NewFoodInstruments
+    End Function
+
 End Class

@@ -173,7 +173,7 @@ Partial Public Class PrepareFamilyFoodInstruments
             If foodCount > 0 Then
                 If FiIndividual.IsChild AndAlso FiIndividual.GetWICCategory = WicCategory.InfantCategory Then
                     Dim calc As New FoodClassificationCalculation(FiIndividual, Cert, FDTS)
-                    Dim ageCategory As Lookup.FoodAgeCategory = calc.DetermineAgeCategory
+                    Dim ageCategory As Model.Lookup.FoodAgeCategory = calc.DetermineAgeCategory
                     Dim fc As FoodClassification = DataServicesFactory.GetFoodDataService.GetFoodClassification(WicCategory.InfantCategory, ageCategory.ID, 2, False)
                     If fc IsNot Nothing Then
                         p.FoodClassificationID = fc.ID
@@ -541,6 +541,109 @@ Partial Public Class PrepareFamilyFoodInstruments
             Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
+#End Region
+
+
+#Region " Issue "
+
+    Private Function CanExecutePreview(ByVal param As Object) As Boolean
+        Return CanPreview
+    End Function
+
+    Private Function CanExecuteIssue(ByVal param As Object) As Boolean
+        Return Not PageIsReadOnly AndAlso CanIssue
+    End Function
+
+    Private Function CanBeginFormulaWizard(ByVal param As Object) As Boolean
+        Return Not PageIsReadOnly AndAlso ShowFormulaWizard
+    End Function
+
+    Private Sub OnIssue(ByVal param As Object)
+        IssueFoodInstruments()
+    End Sub
+
+    ''' <summary>
+    ''' Issues the benefits queued to issue. A replacement or formula-return issuance goes through
+    ''' IssueReplacementFoodInstruments. Otherwise the distributed food instruments are issued on
+    ''' this server (saved and numbered), printed and given today's print date; then the issuance
+    ''' completes as a signed one. Returns False when nothing was distributed.
+    ''' </summary>
+    Public Function IssueFoodInstruments() As Boolean
+        If m_ReplacementIssuance OrElse m_FormulaReturnIsssuance Then
+            Return IssueReplacementFoodInstruments()
+        End If
+
+        Dim DistributedFoodInstruments = CreateDistributedFoodInstruments(FoodInstrumentsToIssue, Model.Lookup.FICreationStatusEnum.Issued)
+        If DistributedFoodInstruments Is Nothing OrElse DistributedFoodInstruments.Count < 1 Then
+            Return ShowNoBenefitsMessage()
+        End If
+
+        Dim IssueFoodInstrumentsParams As New Model.FoodIssuanceParameter With {.ClinicID = Model.Clinic.Current.ID}
+        IssueFoodInstrumentsParams.FoodInstrumentsNormal.AddRange(DistributedFoodInstruments)
+        Dim IssuanceParams As New List(Of Model.FoodIssuanceParameter) From {IssueFoodInstrumentsParams}
+
+        Dim ServerID = If(DisconnectedParameters.Online, 1, DisconnectedParameters.DisconnectedServerID)
+        FoodIssuanceReturnObjects = Model.FoodIssuanceParameter.ReplacementIssuance(ServerID, IssuanceParams)
+        PopulateIDsAndSerialNumbers(FoodIssuanceReturnObjects, IssuanceParams, Nothing, Nothing, DistributedFoodInstruments, Nothing)
+
+        Dim MyCheckProcess As New CheckProcess
+        MyCheckProcess.PrintFoodInstrumentsAndCashValueVouchers(DistributedFoodInstruments, m_Family, Model.Clinic.Current)
+        FoodInstrument.UpdatePrintDates(DistributedFoodInstruments)
+
+        SignatureSaved()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Copies the IDs and serial numbers the issuance gave the saved instruments onto the
+    ''' distributed instruments, in the order they were sent; the inventory transactions of a
+    ''' formula return are added to that list when one is given.
+    ''' </summary>
+    Private Sub PopulateIDsAndSerialNumbers(ByVal IssuanceReturnObjects As List(Of FoodIssuanceReturnObject),
+                                            ByVal IssuanceParams As List(Of Model.FoodIssuanceParameter),
+                                            ByVal FormulaWarehouseFoodInstruments As List(Of FoodInstrument),
+                                            ByVal LocalInventoryFoodInstruments As List(Of FoodInstrument),
+                                            ByVal DistributedFoodInstruments As List(Of FoodInstrument),
+                                            ByVal InventoryTransactionIDs As List(Of Integer))
+        If IssuanceReturnObjects Is Nothing OrElse DistributedFoodInstruments Is Nothing Then Return
+        Dim Saved As List(Of FoodInstrument) = IssuanceReturnObjects.Where(Function(_R) _R IsNot Nothing AndAlso _R.IssuedFoodInstruments IsNot Nothing).SelectMany(Function(_R) _R.IssuedFoodInstruments).ToList()
+        For Index As Integer = 0 To Math.Min(Saved.Count, DistributedFoodInstruments.Count) - 1
+            DistributedFoodInstruments(Index).ID = Saved(Index).ID
+            DistributedFoodInstruments(Index).SerialNumber = Saved(Index).SerialNumber
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected member's next certification due notice (communication type 11, template
+    ''' 26) for printing; once it is printed it is logged as sent by mail.
+    ''' </summary>
+    Private Sub OnPrintNextCertificationDueNoticeCommand(ByVal param As Object)
+        Dim CT As Model.CommunicationType = Model.CommunicationType.GetCommunicationTypeByID(11)
+        Dim Templates As List(Of CommunicationTemplate) = CommunicationTemplate.GetCommunicationTemplatesByTemplateEnumID(26, CT.ID)
+        Dim Template As CommunicationTemplate = Nothing
+        Select Case CT.TemplateManagerID
+            Case 1
+                Template = Templates.Where(Function(_temp) (Not _temp.LocalAgencyID.HasValue) And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+            Case 2
+                Template = Templates.Where(Function(_temp) _temp.LocalAgencyID = AppUser.SelectedLocalAgency.ID And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+            Case 3
+                Template = Templates.Where(Function(_temp) _temp.ClinicID = AppUser.SelectedClinicLocation.ID).FirstOrDefault
+        End Select
+        Dim Queue As New CommunicationQueue With {.IndividualID = m_SelectedIndividualID,
+                                                  .FamilyID = m_Family.ID,
+                                                  .CommunicationTypeID = CT.ID,
+                                                  .TemplateEnumID = 26,
+                                                  .ctCommunicationTemplateTypeID = 1,
+                                                  .ClinicID = AppUser.SelectedClinicLocation.ID,
+                                                  .CommunicationSent = False}
+        m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(Queue, Template, Nothing, Nothing, Nothing)
+        Dim Reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(New System.IO.StringReader(m_DocumentXAML))
+        Dim Document As System.Windows.Documents.FlowDocument = TryCast(System.Windows.Markup.XamlReader.Load(Reader), System.Windows.Documents.FlowDocument)
+        GetPrintPreviewTemplates = New PrintPreviewTemplate(Document)
+        AddHandler GetPrintPreviewTemplates.NotificationPrinted, AddressOf OnNextCertificationDueNoticePrinted
+        GetPrintPreviewTemplates.ShowPopup = True
+    End Sub
+
 #End Region
 
 End Class

@@ -831,7 +831,7 @@ Public Class PrepareFarmersMarketFoodInstruments
 
         Dim itemCount As Integer = 0
         Dim _famId As Integer = ParticipantServicesNavigationManager.Current.CurrentFamily.ID
-        Dim _itemsCurrentlyIssued As List(Of ProductInventoryItemSearchResult) = ProductItemIssuance.GetItemsCurrentlyIssued(_famId)
+        Dim _itemsCurrentlyIssued As List(Of Model.ProductInventoryItemSearchResult) = ProductItemIssuance.GetItemsCurrentlyIssued(_famId)
         If (_itemsCurrentlyIssued IsNot Nothing) Then
 
             Dim _periodIssuances As List(Of ProductItemIssuance) = ProductItemIssuance.GetCurrentProductItemIssuancesForFamily(_famId)

@@ -210,4 +210,13 @@ Public Class ReplaceEBTFarmersMarketCardControl
 
 #End Region
 
+    Private ReadOnly m_ConfigurationVM As New ConfigurationVM
+
+    ''' <summary>The configuration whose lookups (deactivation reasons) the popup lists.</summary>
+    Public ReadOnly Property ConfigurationVM As ConfigurationVM
+        Get
+            Return m_ConfigurationVM
+        End Get
+    End Property
+
 End Class

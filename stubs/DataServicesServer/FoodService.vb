@@ -214,7 +214,7 @@ Public Class FoodService
     Public Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
         Dim issued As New List(Of FoodInstrument)
         SyncLock GetType(FoodInstrument)
-            Dim serial As Integer = If(StartingSerialNumber > 0, CInt(StartingSerialNumber), Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0).Max() + 1)
+            Dim serial As Decimal = If(StartingSerialNumber > 0, StartingSerialNumber, Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0).Max() + 1)
             For Each fi In If(NewFoodInstruments, New List(Of FoodInstrument))
                 fi.ID = 0
                 fi.SerialNumber = serial
@@ -381,7 +381,9 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Object, EndingSerialNumber As Object, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
-        Throw Lacks("FoodInstrument serial number and creation status")
+        Dim first As Decimal = Convert.ToDecimal(StartingSerialNumber), last As Decimal = Convert.ToDecimal(EndingSerialNumber)
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.SerialNumber >= first AndAlso fi.SerialNumber <= last AndAlso fi.ctFICreationStatusID = FICreationStatusID).
+            OrderBy(Function(fi) fi.SerialNumber).ToList()
     End Function
 
     Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.SaveOrUpdateFoodInstrumentsList
@@ -599,6 +601,57 @@ Public Class FoodService
 
     Public Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer Implements IFoodDataService.SaveFoodPrescription
         Return Table(Of FoodPrescription).Save(Prescription)
+    End Function
+
+    Public Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As FoodDistributionRuleMaximumQuantityPerFI) As Integer Implements IFoodDataService.SaveFoodDistributionRuleMaximumQuantityPerFI
+        Return Table(Of FoodDistributionRuleMaximumQuantityPerFI).Save(Rule)
+    End Function
+
+    Public Function SaveMaximumQuantityPerFI(Maximum As Lookup.MaximumQuantityPerFI) As Integer Implements IFoodDataService.SaveMaximumQuantityPerFI
+        Return Table(Of Lookup.MaximumQuantityPerFI).Save(Maximum)
+    End Function
+
+    Public Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of FoodPurchaseSize) Implements IFoodDataService.GetFoodPurchaseSizes
+        Return Table(Of FoodPurchaseSize).Where(Function(s) s.FoodSubcategoryID = FoodSubcategoryID)
+    End Function
+
+    Public Function SaveFoodPurchaseSize(PurchaseSize As FoodPurchaseSize) As Integer Implements IFoodDataService.SaveFoodPurchaseSize
+        Return Table(Of FoodPurchaseSize).Save(PurchaseSize)
+    End Function
+
+    Public Function DeleteFoodPurchaseSize(ID As Integer) As Boolean Implements IFoodDataService.DeleteFoodPurchaseSize
+        Return Table(Of FoodPurchaseSize).Remove(ID)
+    End Function
+
+    Public Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of FoodSubcategoryAuthorization) Implements IFoodDataService.GetFoodSubcategoryAuthorizations
+        Return Table(Of FoodSubcategoryAuthorization).Where(Function(a) a.FoodSubcategoryID = FoodSubcategoryID AndAlso a.FoodCategoryID = FoodCategoryID)
+    End Function
+
+    Public Function SaveFoodSubcategoryAuthorization(Authorization As FoodSubcategoryAuthorization) As Integer Implements IFoodDataService.SaveFoodSubcategoryAuthorization
+        Return Table(Of FoodSubcategoryAuthorization).Save(Authorization)
+    End Function
+
+    Public Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean Implements IFoodDataService.DeleteFoodSubcategoryAuthorization
+        Return Table(Of FoodSubcategoryAuthorization).Remove(ID)
+    End Function
+
+    Public Function SaveFoods(Foods As List(Of Food)) As Boolean Implements IFoodDataService.SaveFoods
+        For Each f In If(Foods, New List(Of Food))
+            Table(Of Food).Save(f)
+        Next
+        Return True
+    End Function
+
+    Private Shared ReadOnly s_SerialNumberLock As New Object
+    ''' <summary>The last serial number handed out by ReserveFoodInstrumentSerialNumbers.</summary>
+    Private Shared s_LastReservedSerialNumber As Decimal
+
+    Public Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal Implements IFoodDataService.ReserveFoodInstrumentSerialNumbers
+        SyncLock s_SerialNumberLock
+            Dim lastUsed As Decimal = Math.Max(s_LastReservedSerialNumber, Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0D).Max())
+            s_LastReservedSerialNumber = lastUsed + Math.Max(Count, 0)
+            Return lastUsed + 1
+        End SyncLock
     End Function
 
 End Class

@@ -461,6 +461,46 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer
 
+        ''' <summary>Saves the maximum-quantity-per-food-instrument rule of a subcategory (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As FoodDistributionRuleMaximumQuantityPerFI) As Integer
+
+        ''' <summary>Saves the maximum quantity per food instrument (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMaximumQuantityPerFI(Maximum As Lookup.MaximumQuantityPerFI) As Integer
+
+        ''' <summary>The purchase sizes of the food subcategory.</summary>
+        <OperationContract()>
+        Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of FoodPurchaseSize)
+
+        ''' <summary>Saves the purchase size (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodPurchaseSize(PurchaseSize As FoodPurchaseSize) As Integer
+
+        ''' <summary>Deletes the purchase size; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteFoodPurchaseSize(ID As Integer) As Boolean
+
+        ''' <summary>The authorization timeframes of the food subcategory (of that category).</summary>
+        <OperationContract()>
+        Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of FoodSubcategoryAuthorization)
+
+        ''' <summary>Saves the authorization timeframe (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodSubcategoryAuthorization(Authorization As FoodSubcategoryAuthorization) As Integer
+
+        ''' <summary>Deletes the authorization timeframe; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean
+
+        ''' <summary>Saves the foods (their quantities per food package).</summary>
+        <OperationContract()>
+        Function SaveFoods(Foods As List(Of Food)) As Boolean
+
+        ''' <summary>Reserves a block of that many food instrument serial numbers on the server; returns the first.</summary>
+        <OperationContract()>
+        Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal
+
     End Interface
 
 End Namespace

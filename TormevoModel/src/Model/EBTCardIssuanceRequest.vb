@@ -35,6 +35,16 @@ Namespace Tormevo.Model
         Public Property ParentGuardianCareTakerID As Integer?
         ''' <summary>The proxy who holds the card; Nothing for none.</summary>
         Public Property ProxyID As Integer?
+        ''' <summary>Issues that card to the account of the mock (compliance buy) participant.</summary>
+        Public Sub New(CardNumber As String, Clinic As Clinic, Participant As MockParticipant)
+            Me.CardNumber = CardNumber
+            ClinicID = If(Clinic Is Nothing, 0, Clinic.ID)
+            If Participant IsNot Nothing Then
+                FamilyID = Participant.FamilyID
+                FamilyIdentifier = Participant.FamilyIdentifier
+            End If
+        End Sub
+
     End Class
 
 End Namespace

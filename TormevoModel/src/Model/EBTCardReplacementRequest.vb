@@ -44,6 +44,19 @@ Namespace Tormevo.Model
         Public Property ParentGuardianCareTakerID As Integer?
         ''' <summary>The proxy who holds the card; Nothing for none.</summary>
         Public Property ProxyID As Integer?
+        ''' <summary>Replaces the card of the mock (compliance buy) participant's issuance by the new card.</summary>
+        Public Sub New(CardNumber As String, NewCardNumber As String, Clinic As Clinic, Participant As MockParticipant, CardIssuanceID As Integer, DeactivateReasonID As Short)
+            Me.CardNumber = CardNumber
+            Me.NewCardNumber = NewCardNumber
+            Me.CardIssuanceID = CardIssuanceID
+            Me.DeactivateReasonID = DeactivateReasonID
+            ClinicID = If(Clinic Is Nothing, 0, Clinic.ID)
+            If Participant IsNot Nothing Then
+                FamilyID = Participant.FamilyID
+                FamilyIdentifier = Participant.FamilyIdentifier
+            End If
+        End Sub
+
     End Class
 
 End Namespace

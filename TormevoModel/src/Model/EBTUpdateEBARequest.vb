@@ -41,6 +41,15 @@ Namespace Tormevo.Model
             If Family IsNot Nothing Then Return Family.WicId.ToString()
             Return Nothing
         End Function
+        ''' <summary>The account of the mock (compliance buy) participant.</summary>
+        Public Sub New(Clinic As Clinic, Participant As MockParticipant)
+            ClinicID = If(Clinic Is Nothing, 0, Clinic.ID)
+            If Participant IsNot Nothing Then
+                FamilyID = Participant.FamilyID
+                FamilyIdentifier = Participant.FamilyIdentifier
+            End If
+        End Sub
+
     End Class
 
 End Namespace

@@ -65,6 +65,11 @@ Namespace Tormevo.Model
         Public Shared Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
             Return DataServicesFactory.GetFoodDataService().GetAllAllowableFood(FoodClassificationID)
         End Function
+        ''' <summary>Saves the foods (their quantities per food package).</summary>
+        Public Sub UpdateFoodDetails(Foods As List(Of Food))
+            DataServicesFactory.GetFoodDataService().SaveFoods(Foods)
+        End Sub
+
     End Class
 
 End Namespace

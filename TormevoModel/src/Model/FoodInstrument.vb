@@ -30,7 +30,7 @@ Namespace Tormevo.Model
         Public Property PeerGroupID As Integer?
         Public Property PresentmentAmount As Decimal?
         Public Property ReplaceFoodInstrumentDetails As List(Of FoodInstrumentDetail)
-        Public Property SerialNumber As Integer
+        Public Property SerialNumber As Decimal
         Public Property SignatureID As Integer?
         Public Property VendorID As Integer?
         Public Property ctFICreationStatusID As Integer
@@ -89,7 +89,7 @@ Namespace Tormevo.Model
 
         ''' <summary>Saves the food instrument on the server, with the serial number when one is given.</summary>
         Public Sub Save(ServerID As Integer, Optional SerialNumber As Decimal? = Nothing)
-            If SerialNumber.HasValue Then Me.SerialNumber = CInt(SerialNumber.Value)
+            If SerialNumber.HasValue Then Me.SerialNumber = SerialNumber.Value
             ID = DataServicesFactory.GetFoodDataService().SaveFoodInstrument(ServerID, Me)
         End Sub
 

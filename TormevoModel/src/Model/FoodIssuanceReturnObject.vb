@@ -32,6 +32,9 @@ Namespace Tormevo.Model
                 SelectMany(Function(r) r.EBTResponses).ToList()
         End Function
 
+        ''' <summary>The food instruments the issuance saved, with their IDs and serial numbers, in the order sent.</summary>
+        Public Property IssuedFoodInstruments As List(Of FoodInstrument)
+
     End Class
 
 End Namespace

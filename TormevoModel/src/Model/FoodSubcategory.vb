@@ -26,12 +26,12 @@ Namespace Tormevo.Model
         Public Property FoodCategory As FoodCategory
         Public Property FoodCategoryID As Integer
         Public Property FoodDistributionRule As Lookup.FoodDistributionRule
-        Public Property FoodDistributionRuleMaximumQuantityPerFI As String
+        Public Property FoodDistributionRuleMaximumQuantityPerFI As FoodDistributionRuleMaximumQuantityPerFI
         Public Property IsExcessFrontLoaded As Boolean
-        Public Property MaximumQuantityPerFI As String
+        Public Property MaximumQuantityPerFI As Decimal?
         Public Property MilkSubstitutionRate As Decimal
         Public Property MinimumProratedQuantity As Integer
-        Public Property ProrationType As String
+        Public Property ProrationType As ProrationType
         Public Property ReconstitutedFluidOuncesPerCan As Decimal
         Public Property ShortenedDescription As String
         Public Property SubcategoryCode As String

@@ -518,6 +518,46 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFoodPrescription(Prescription)
         End Function
 
+        Public Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As Model.FoodDistributionRuleMaximumQuantityPerFI) As Integer Implements Model.IFoodDataService.SaveFoodDistributionRuleMaximumQuantityPerFI
+            Return Service.SaveFoodDistributionRuleMaximumQuantityPerFI(Rule)
+        End Function
+
+        Public Function SaveMaximumQuantityPerFI(Maximum As Model.Lookup.MaximumQuantityPerFI) As Integer Implements Model.IFoodDataService.SaveMaximumQuantityPerFI
+            Return Service.SaveMaximumQuantityPerFI(Maximum)
+        End Function
+
+        Public Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of Model.FoodPurchaseSize) Implements Model.IFoodDataService.GetFoodPurchaseSizes
+            Return Service.GetFoodPurchaseSizes(FoodSubcategoryID)
+        End Function
+
+        Public Function SaveFoodPurchaseSize(PurchaseSize As Model.FoodPurchaseSize) As Integer Implements Model.IFoodDataService.SaveFoodPurchaseSize
+            Return Service.SaveFoodPurchaseSize(PurchaseSize)
+        End Function
+
+        Public Function DeleteFoodPurchaseSize(ID As Integer) As Boolean Implements Model.IFoodDataService.DeleteFoodPurchaseSize
+            Return Service.DeleteFoodPurchaseSize(ID)
+        End Function
+
+        Public Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of Model.FoodSubcategoryAuthorization) Implements Model.IFoodDataService.GetFoodSubcategoryAuthorizations
+            Return Service.GetFoodSubcategoryAuthorizations(FoodCategoryID, FoodSubcategoryID)
+        End Function
+
+        Public Function SaveFoodSubcategoryAuthorization(Authorization As Model.FoodSubcategoryAuthorization) As Integer Implements Model.IFoodDataService.SaveFoodSubcategoryAuthorization
+            Return Service.SaveFoodSubcategoryAuthorization(Authorization)
+        End Function
+
+        Public Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean Implements Model.IFoodDataService.DeleteFoodSubcategoryAuthorization
+            Return Service.DeleteFoodSubcategoryAuthorization(ID)
+        End Function
+
+        Public Function SaveFoods(Foods As List(Of Model.Food)) As Boolean Implements Model.IFoodDataService.SaveFoods
+            Return Service.SaveFoods(Foods)
+        End Function
+
+        Public Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal Implements Model.IFoodDataService.ReserveFoodInstrumentSerialNumbers
+            Return Service.ReserveFoodInstrumentSerialNumbers(ServerID, Count)
+        End Function
+
     End Class
 
 End Namespace
