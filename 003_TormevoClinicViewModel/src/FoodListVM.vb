@@ -85,7 +85,7 @@ Public Class FoodListVM
             End If
         End Set
     End Property
-    Public ReadOnly Property UnitOfMeasure As Lookup.UnitOfMeasure
+    Public ReadOnly Property UnitOfMeasure As Model.Lookup.UnitOfMeasure
         Get
             Return m_Food.GetFoodSubcategory.UnitOfMeasure
         End Get

@@ -272,7 +272,7 @@ Public Class RiskContactHistoryItemVM
         m_CertificationEndDate = RiskContactTuple.Item3
         ' Single throws unless exactly one configured category has this ID, so the category list
         ' must already be loaded.
-        m_CertificationWICCategory = ConfigurationVM.WicCategories.Where(Function(_Category As WicCategory) _Category.ID = RiskContactTuple.Item4).Single
+        m_CertificationWICCategory = ConfigurationVM.WicCategories.Where(Function(_Category As Lookup.WicCategory) _Category.ID = RiskContactTuple.Item4).Single
     End Sub
 #End Region
 

@@ -198,4 +198,8 @@ Public Class CertificationService
         Return Table(Of Signature).Save(Signature)
     End Function
 
+    Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements ICertificationDataService.IsCardNumberAlreadyUsed
+        Return Table(Of CardIssuance).Where(Function(c) c.CardTypeAssociationID = CardTypeAssociationID AndAlso String.Equals(c.CardNumber, CardNumber, StringComparison.OrdinalIgnoreCase)).Any()
+    End Function
+
 End Class

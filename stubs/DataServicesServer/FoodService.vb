@@ -272,8 +272,8 @@ Public Class FoodService
         Throw Lacks("Food data behind GetFoodsForAllSubcategories")
     End Function
 
-    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements IFoodDataService.GetFoodsByFoodClassificationID
-        Throw Lacks("Food data behind GetFoodsByFoodClassificationID")
+    Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetFoodsByFoodClassificationID
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID)
     End Function
 
     Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
@@ -652,6 +652,48 @@ Public Class FoodService
             s_LastReservedSerialNumber = lastUsed + Math.Max(Count, 0)
             Return lastUsed + 1
         End SyncLock
+    End Function
+
+    Public Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer) Implements IFoodDataService.SaveDelayedSignatureFoodInstrumentParticipations
+        Dim ids As New List(Of Integer)
+        For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation))
+            If entry.FoodInstrument Is Nothing Then entry.FoodInstrument = Table(Of FoodInstrument).Find(entry.FoodInstrumentID)
+            ids.Add(Table(Of DelayedSignatureFoodInstrumentParticipation).Save(entry))
+        Next
+        Return ids
+    End Function
+
+    Public Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of DelayedSignatureFMFoodInstrumentFMParticipation) Implements IFoodDataService.GetDelayedSignatureFMFoodInstrumentFMParticipations
+        Return Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Where(
+            Function(e)
+                Dim fi = If(e.FarmersMarketFoodInstrument, Table(Of FarmersMarketFoodInstrument).Find(e.FarmersMarketFoodInstrumentID))
+                Dim individual = If(e.DelayedSignatureFarmersMarketParticipation Is Nothing, If(fi Is Nothing, 0, fi.IndividualID), e.DelayedSignatureFarmersMarketParticipation.IndividualID)
+                Return (Not FamilyID.HasValue OrElse (fi IsNot Nothing AndAlso fi.FamilyID = FamilyID.Value)) AndAlso
+                       (Not IndividualID.HasValue OrElse individual = IndividualID.Value) AndAlso
+                       (Not ClinicID.HasValue OrElse (fi IsNot Nothing AndAlso fi.ClinicID = ClinicID.Value))
+            End Function)
+    End Function
+
+    Public Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean Implements IFoodDataService.SaveDelayedSignatureFMFoodInstrumentFMParticipations
+        For Each entry In If(Entries, New List(Of DelayedSignatureFMFoodInstrumentFMParticipation))
+            If entry.FarmersMarketFoodInstrument Is Nothing Then entry.FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(entry.FarmersMarketFoodInstrumentID)
+            Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Save(entry)
+        Next
+        Return True
+    End Function
+
+    Public Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of DelayedSignatureFarmersMarketParticipation)) As Boolean Implements IFoodDataService.SaveDelayedSignatureFarmersMarketParticipations
+        For Each participation In If(Participations, New List(Of DelayedSignatureFarmersMarketParticipation))
+            Dim entries = If(participation.FarmersMarketParticipationToFarmersMarketFoodInstruments, New List(Of DelayedSignatureFMFoodInstrumentFMParticipation))
+            participation.FarmersMarketParticipationToFarmersMarketFoodInstruments = Nothing
+            Table(Of DelayedSignatureFarmersMarketParticipation).Save(participation)
+            For Each entry In entries
+                entry.DelayedSignatureFarmersMarketParticipation = participation
+                If entry.FarmersMarketFoodInstrument Is Nothing Then entry.FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(entry.FarmersMarketFoodInstrumentID)
+                Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Save(entry)
+            Next
+        Next
+        Return True
     End Function
 
 End Class

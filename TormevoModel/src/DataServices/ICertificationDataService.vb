@@ -137,6 +137,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveSignature(Signature As Signature) As Integer
 
+        ''' <summary>Whether a card of that kind was already issued with that number.</summary>
+        <OperationContract()>
+        Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -183,7 +183,7 @@ Namespace Tormevo.Model
         Function GetFoodsForAllSubcategories() As List(Of Food)
 
         <OperationContract()>
-        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+        Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food)
 
         <OperationContract()>
         Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As Object) As List(Of FoodSubcategory)
@@ -500,6 +500,22 @@ Namespace Tormevo.Model
         ''' <summary>Reserves a block of that many food instrument serial numbers on the server; returns the first.</summary>
         <OperationContract()>
         Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal
+
+        ''' <summary>Saves the delayed-signature entries (new when ID is 0); returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer)
+
+        ''' <summary>The farmers' market delayed-signature entries of the family's, the individual's or the clinic's food instruments (each filter given).</summary>
+        <OperationContract()>
+        Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)
+
+        ''' <summary>Saves the farmers' market delayed-signature entries (new when ID is 0).</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean
+
+        ''' <summary>Saves the farmers' market participations waiting for a signature, with their food instrument entries.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of DelayedSignatureFarmersMarketParticipation)) As Boolean
 
     End Interface
 

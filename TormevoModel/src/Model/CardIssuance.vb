@@ -11,7 +11,6 @@ Namespace Tormevo.Model
         Public Property FosterIndividual As Individual
         Public Property FosterIndividualID As Integer?
         Public Property InventoryTransaction As Object
-        Public Property IsCardNumberAlreadyUsed As Boolean
         Public Property ParentGuardianCareTaker As ParentGuardianCareTaker
         Public Property ParentGuardianCareTakerID As Integer?
         Public Property Proxy As Proxy
@@ -38,6 +37,7 @@ Namespace Tormevo.Model
                 Me.FosterIndividual = FosterIndividual
                 FosterIndividualID = FosterIndividual.ID
             End If
+            CardTypeAssociationID = IDCardTypeAssociationID
             ID = DataServicesFactory.GetCertificationDataService().SaveCardIssuance(Me)
             Return Me
         End Function
@@ -62,6 +62,17 @@ Namespace Tormevo.Model
                 sum += digit
             Next
             Return sum Mod 10 = 0
+        End Function
+
+        ''' <summary>The card type of the ID cards (7, as the ID card screens check their numbers).</summary>
+        Public Const IDCardTypeAssociationID As Integer = 7
+
+        ''' <summary>The kind of card issued (7 an ID card; 1 an EBT card).</summary>
+        Public Property CardTypeAssociationID As Integer
+
+        ''' <summary>Whether a card of that kind was already issued with that number.</summary>
+        Public Shared Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
+            Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
         End Function
 
     End Class

@@ -33,6 +33,19 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID)
         End Function
 
+
+        ''' <summary>Saves the entries (the food instrument each now names, with its participation).</summary>
+        Public Shared Function SaveorUpdatedelayedSignatureParticipationtoFoodinstruments(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As Boolean
+            Dim toSave = If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Select(Function(e) New DelayedSignatureFoodInstrumentParticipation With {
+                .ID = e.ID, .FoodInstrumentID = e.FoodInstrumentID,
+                .FoodInstrument = If(e.FoodInstrument IsNot Nothing AndAlso e.FoodInstrument.ID = e.FoodInstrumentID, e.FoodInstrument, Nothing),
+                .DelayedSignatureParticipation = If(e.DelayedSignatureParticipation Is Nothing, Nothing, e.DelayedSignatureParticipation.WithoutEntries())}).ToList()
+            Dim saved = DataServicesFactory.GetFoodDataService().SaveDelayedSignatureFoodInstrumentParticipations(toSave)
+            For i As Integer = 0 To Math.Min(saved.Count, Entries.Count) - 1
+                Entries(i).ID = saved(i)
+            Next
+            Return True
+        End Function
     End Class
 
 End Namespace

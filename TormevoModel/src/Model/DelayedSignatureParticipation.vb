@@ -22,6 +22,42 @@ Namespace Tormevo.Model
         Public Property ParticipationToFoodInstruments As List(Of DelayedSignatureFoodInstrumentParticipation)
         Public Property ctPriorityLevelID As Integer
 
+
+        ''' <summary>
+        ''' The participations the delayed-signature entries belong to, each once (by ID, or the same object
+        ''' when unsaved), each holding its entries in ParticipationToFoodInstruments.
+        ''' </summary>
+        Public Shared Function CreateDelayedSignatureParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureParticipation)
+            Dim result As New List(Of DelayedSignatureParticipation)
+            For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Where(Function(e) e IsNot Nothing AndAlso e.DelayedSignatureParticipation IsNot Nothing)
+                Dim participation = entry.DelayedSignatureParticipation
+                Dim existing = result.FirstOrDefault(Function(p) p Is participation OrElse (p.ID <> 0 AndAlso p.ID = participation.ID))
+                If existing Is Nothing Then
+                    existing = participation
+                    existing.ParticipationToFoodInstruments = New List(Of DelayedSignatureFoodInstrumentParticipation)
+                    result.Add(existing)
+                End If
+                existing.ParticipationToFoodInstruments.Add(entry)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The family's participations still waiting for a signature whose food instruments have that creation
+        ''' status and were issued at that clinic.
+        ''' </summary>
+        Public Shared Function GetDelayedSignatureParticipationsbyFamilyIdandCreationStatus(FamilyID As Integer, CreationStatus As Lookup.FICreationStatusEnum, ClinicID As Integer) As List(Of DelayedSignatureParticipation)
+            Dim entries = DelayedSignatureFoodInstrumentParticipation.GetDelayedSignatureFoodInstrumentParticipations(FamilyID).
+                Where(Function(e) e.FoodInstrument IsNot Nothing AndAlso e.FoodInstrument.ctFICreationStatusID = CInt(CreationStatus) AndAlso e.FoodInstrument.ClinicID.GetValueOrDefault() = ClinicID).ToList()
+            Return CreateDelayedSignatureParticipations(entries)
+        End Function
+
+        ''' <summary>This participation without its entries (what an entry saved with it carries).</summary>
+        Public Function WithoutEntries() As DelayedSignatureParticipation
+            Dim copy = DirectCast(MemberwiseClone(), DelayedSignatureParticipation)
+            copy.ParticipationToFoodInstruments = Nothing
+            Return copy
+        End Function
     End Class
 
 End Namespace

@@ -42,7 +42,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFoodsForAllSubcategories()
         End Function
 
-        Public Shared Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object
+        Public Shared Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Food)
             Return DataServicesFactory.GetFoodDataService().GetFoodsByFoodClassificationID(FoodClassificationID)
         End Function
 

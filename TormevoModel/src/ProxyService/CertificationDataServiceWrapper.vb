@@ -147,6 +147,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveSignature(Signature)
         End Function
 
+        Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements Model.ICertificationDataService.IsCardNumberAlreadyUsed
+            Return Service.IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
+        End Function
+
     End Class
 
 End Namespace

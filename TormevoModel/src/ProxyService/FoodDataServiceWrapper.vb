@@ -224,7 +224,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodsForAllSubcategories()
         End Function
 
-        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As Object Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
+        Public Function GetFoodsByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.Food) Implements Model.IFoodDataService.GetFoodsByFoodClassificationID
             Return Service.GetFoodsByFoodClassificationID(FoodClassificationID)
         End Function
 
@@ -556,6 +556,22 @@ Namespace Tormevo.ProxyService
 
         Public Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal Implements Model.IFoodDataService.ReserveFoodInstrumentSerialNumbers
             Return Service.ReserveFoodInstrumentSerialNumbers(ServerID, Count)
+        End Function
+
+        Public Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of Model.DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer) Implements Model.IFoodDataService.SaveDelayedSignatureFoodInstrumentParticipations
+            Return Service.SaveDelayedSignatureFoodInstrumentParticipations(Entries)
+        End Function
+
+        Public Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of Model.DelayedSignatureFMFoodInstrumentFMParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFMFoodInstrumentFMParticipations
+            Return Service.GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID, IndividualID, ClinicID)
+        End Function
+
+        Public Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of Model.DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean Implements Model.IFoodDataService.SaveDelayedSignatureFMFoodInstrumentFMParticipations
+            Return Service.SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries)
+        End Function
+
+        Public Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of Model.DelayedSignatureFarmersMarketParticipation)) As Boolean Implements Model.IFoodDataService.SaveDelayedSignatureFarmersMarketParticipations
+            Return Service.SaveDelayedSignatureFarmersMarketParticipations(Participations)
         End Function
 
     End Class
