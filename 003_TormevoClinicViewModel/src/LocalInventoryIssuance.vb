@@ -25,7 +25,7 @@ Public Class LocalInventoryIssuance : Inherits ViewModelBase
 #Region "Model Properties"
 
         Private m_FoodSubCategory As FoodSubcategory
-        Private m_Product As Product
+        Private m_Product As Model.Product
         Private m_Warehouse As Warehouse
         Public ItemID As Integer
 

@@ -1241,3 +1241,16 @@ Public Class ManageBreastPumpIssuanceQuestions
 #End Region
 
 End Class
+
+''' <summary>
+''' Filtering a list by an element type the caller names (Where(Of T)), as the question screens do.
+''' </summary>
+Public Module TypedWhereExtensions
+
+    ''' <summary>The items of type T that match.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function Where(Of T)(ByVal Source As IEnumerable, ByVal Predicate As Func(Of T, Boolean)) As IEnumerable(Of T)
+        Return Source.OfType(Of T)().Where(Predicate)
+    End Function
+
+End Module

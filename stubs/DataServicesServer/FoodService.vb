@@ -696,4 +696,9 @@ Public Class FoodService
         Return True
     End Function
 
+    Public Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer Implements IFoodDataService.SaveDelayedSignatureParticipation
+        Participation.ParticipationToFoodInstruments = Nothing
+        Return Table(Of DelayedSignatureParticipation).Save(Participation)
+    End Function
+
 End Class

@@ -517,6 +517,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of DelayedSignatureFarmersMarketParticipation)) As Boolean
 
+        ''' <summary>Saves the participation waiting for a signature (without its entries; new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer
+
     End Interface
 
 End Namespace

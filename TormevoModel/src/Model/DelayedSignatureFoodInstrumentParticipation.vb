@@ -36,6 +36,10 @@ Namespace Tormevo.Model
 
         ''' <summary>Saves the entries (the food instrument each now names, with its participation).</summary>
         Public Shared Function SaveorUpdatedelayedSignatureParticipationtoFoodinstruments(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As Boolean
+            ' A new participation is saved once, so every entry of it names the same record.
+            For Each participation In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Select(Function(e) e.DelayedSignatureParticipation).Where(Function(p) p IsNot Nothing AndAlso p.ID = 0).Distinct().ToList()
+                participation.ID = DataServicesFactory.GetFoodDataService().SaveDelayedSignatureParticipation(participation.WithoutEntries())
+            Next
             Dim toSave = If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Select(Function(e) New DelayedSignatureFoodInstrumentParticipation With {
                 .ID = e.ID, .FoodInstrumentID = e.FoodInstrumentID,
                 .FoodInstrument = If(e.FoodInstrument IsNot Nothing AndAlso e.FoodInstrument.ID = e.FoodInstrumentID, e.FoodInstrument, Nothing),

@@ -574,6 +574,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveDelayedSignatureFarmersMarketParticipations(Participations)
         End Function
 
+        Public Function SaveDelayedSignatureParticipation(Participation As Model.DelayedSignatureParticipation) As Integer Implements Model.IFoodDataService.SaveDelayedSignatureParticipation
+            Return Service.SaveDelayedSignatureParticipation(Participation)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,196 @@
+''' <summary>
+''' The food screens' jobs through the model (prescriptions, issuance, manual instruments, approved
+''' foods, ID and EBT cards, delayed signatures, class attendance) against the data-services stand-in.
+''' </summary>
+<Collection("DataServices")>
+Public Class FoodAreaTests
+
+    Private ReadOnly m_Client As FoodAreaClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of FoodAreaClient)()
+    End Sub
+
+    <Fact>
+    Public Sub PrescribeFoodSavesAndThePrescriptionInEffectIsTheLatestBeforeTheDay()
+        Assert.Equal("10|2", m_Client.SavePrescriptionsAndReadInEffect(77001))
+    End Sub
+
+    <Fact>
+    Public Sub IssuedFoodInstrumentsAreNumberedInOrderAndKeepTheirDetails()
+        Assert.Equal("1|3", m_Client.IssueTwoInstruments(77002))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInstrumentsTakeAReservedSerialBlockAndAreFoundByRangeAndStatus()
+        Assert.Equal("3|77003", m_Client.ReserveAndFindByRange(77003))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseSizesAreAddedToTheirSubcategoryAndDeleted()
+        Assert.Equal("Gallon", m_Client.AddTwoPurchaseSizesDeleteOne(77004))
+    End Sub
+
+    <Fact>
+    Public Sub AuthorizationTimeframesAreSavedUnderTheirCategoryAndDeleted()
+        Assert.Equal("1|0", m_Client.SaveAndDeleteAuthorization(77005, 77006))
+    End Sub
+
+    <Fact>
+    Public Sub AnIssuedIDCardNumberCountsAsUsedForIDCardsOnly()
+        Assert.Equal("False True False", m_Client.IssueIDCardAndCheckNumber("77007000"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEBTCardIsIssuedToTheAccountTheFamilysRequestOpened()
+        Assert.Equal("True True", m_Client.OpenAccountAndIssueCard(77008))
+    End Sub
+
+    <Fact>
+    Public Sub FarmersMarketDelayedSignaturesAreSavedAndGroupedByParticipation()
+        Assert.Equal("1|2|77009", m_Client.InsertAndGroupFarmersMarketDelayedSignatures(77009))
+    End Sub
+
+    <Fact>
+    Public Sub DelayedSignatureParticipationsAreFoundByFamilyStatusAndClinic()
+        Assert.Equal("1|2", m_Client.SaveAndFindDelayedSignatureParticipations(77010))
+    End Sub
+
+    <Fact>
+    Public Sub EveryClassAttendeeIsQueuedForTheNutritionEducationCommunication()
+        Assert.Equal("True|77011 77012", m_Client.QueueNutritionEducationAttendees(77013))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovedFoodDetailsAreSavedAndFoundByTheirFoodPackage()
+        Assert.Equal("4 6", m_Client.SaveFoodsAndReadByClassification(77014))
+    End Sub
+
+End Class
+
+''' <summary>The food calls of the tests, made in the client's domain.</summary>
+Public Class FoodAreaClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>Saves prescriptions 10 and 2 days old; answers the age (days) of the one in effect 5 days ago and today.</summary>
+    Public Function SavePrescriptionsAndReadInEffect(IndividualID As Integer) As String
+        For Each age In {10, 2}
+            Dim prescription As New FoodPrescription With {.IndividualID = IndividualID, .FoodClassificationID = 1, .PrescriptionDate = Date.Today.AddDays(-age)}
+            prescription.FoodPrescriptionDetails.Add(New FoodPrescriptionDetail With {.FoodSubcategoryID = 5, .Quantity = 2})
+            prescription.Save()
+        Next
+        Dim fiveDaysAgo = FoodPrescription.GetFoodPrescription(IndividualID, Date.Today.AddDays(-5))
+        Dim today = FoodPrescription.GetFoodPrescriptions(New List(Of Integer) From {IndividualID}, New List(Of Date) From {Date.Today}).Single().Item2
+        Return (Date.Today - fiveDaysAgo.PrescriptionDate).Days & "|" & (Date.Today - today.PrescriptionDate).Days
+    End Function
+
+    ''' <summary>Issues two instruments for the family; answers the serial step between them and the second one's saved detail quantity.</summary>
+    Public Function IssueTwoInstruments(FamilyID As Integer) As String
+        Dim first As New FoodInstrument With {.FamilyID = FamilyID, .ctFICreationStatusID = 1}
+        Dim second As New FoodInstrument With {.FamilyID = FamilyID, .ctFICreationStatusID = 1}
+        second.FoodInstrumentDetails.Add(New FoodInstrumentDetail With {.FoodSubcategoryID = 8, .Quantity = 3})
+        Dim issued = FoodInstrument.IssueFoodInstruments(New List(Of FoodInstrument) From {first, second}, 0D, False)
+        Dim details = FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(issued(1).ID)
+        Return (issued(1).SerialNumber - issued(0).SerialNumber) & "|" & details.Single().Quantity
+    End Function
+
+    ''' <summary>Reserves 3 then 1 serial numbers, saves an instrument under the second; answers the step between the blocks and the family found by range and status.</summary>
+    Public Function ReserveAndFindByRange(FamilyID As Integer) As String
+        Dim firstBlock = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, 3)
+        Dim secondBlock = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, 1)
+        Dim instrument As New FoodInstrument With {.FamilyID = FamilyID, .ctFICreationStatusID = 6}
+        instrument.Save(1, secondBlock)
+        Dim found = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(secondBlock, secondBlock, 6, Nothing)
+        Return (secondBlock - firstBlock) & "|" & found.Single().FamilyID
+    End Function
+
+    ''' <summary>Adds "Quart" and "Gallon" to the subcategory, deletes "Quart"; answers the names left.</summary>
+    Public Function AddTwoPurchaseSizesDeleteOne(FoodSubcategoryID As Integer) As String
+        Dim size As New FoodPurchaseSize With {.Name = "Quart", .ConversionFactor = 0.25D}
+        size.AddFoodPurchaseSize(FoodSubcategoryID)
+        Dim quartID = size.ID
+        size.Name = "Gallon"
+        size.ConversionFactor = 1D
+        size.AddFoodPurchaseSize(FoodSubcategoryID)
+        Dim quart As New FoodPurchaseSize With {.ID = quartID}
+        quart.DeleteFoodPurchaseSize()
+        Return String.Join(" ", New FoodPurchaseSize().GetPurchaseSizes(FoodSubcategoryID).Select(Function(s) s.Name))
+    End Function
+
+    ''' <summary>Saves a timeframe, counts the subcategory's timeframes, deletes it and counts again.</summary>
+    Public Function SaveAndDeleteAuthorization(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As String
+        Dim authorization As New FoodSubcategoryAuthorization With {.FoodSubcategoryID = FoodSubcategoryID, .StartDate = Date.Today}
+        Dim id = FoodSubcategoryAuthorization.SaveAuthorization(authorization, FoodCategoryID)
+        Dim saved = FoodSubcategoryAuthorization.GetAuthorizations(FoodCategoryID, FoodSubcategoryID).Count
+        FoodSubcategoryAuthorization.DeleteAuthorization(id, FoodCategoryID)
+        Return saved & "|" & FoodSubcategoryAuthorization.GetAuthorizations(FoodCategoryID, FoodSubcategoryID).Count
+    End Function
+
+    ''' <summary>Answers whether the number is used (as an ID card) before and after issuing it, and as an EBT card after.</summary>
+    Public Function IssueIDCardAndCheckNumber(CardNumber As String) As String
+        Dim before = CardIssuance.IsCardNumberAlreadyUsed(CardNumber, 7)
+        Call New CardIssuance().IssueIDCard(CardNumber, 77007, 1, Nothing, False)
+        Return before & " " & CardIssuance.IsCardNumberAlreadyUsed(CardNumber, 7) & " " & CardIssuance.IsCardNumberAlreadyUsed(CardNumber, 1)
+    End Function
+
+    ''' <summary>Opens the family's EBT account and issues a card to it; answers both successes.</summary>
+    Public Function OpenAccountAndIssueCard(WicId As Integer) As String
+        Dim family As New Family With {.ID = WicId, .WicId = WicId}
+        Dim parent As New ParentGuardianCareTaker With {.ID = 1, .FirstName = "Ann"}
+        Dim service = DataServicesFactory.GetFoodDataService()
+        Dim opened = service.CreateOrUpdateEBA(New EBTUpdateEBARequest(New Clinic With {.ID = 1}, family, Nothing, parent, Nothing))
+        Dim issued = service.IssueEBTCard(New EBTCardIssuanceRequest("6001" & WicId, New Clinic With {.ID = 1}, family, Nothing, parent, Nothing))
+        Return opened.IsSuccess & " " & issued.IsSuccess
+    End Function
+
+    ''' <summary>Inserts one participation covering two instruments; answers participations, entries and the participant after reading the family's entries back.</summary>
+    Public Function InsertAndGroupFarmersMarketDelayedSignatures(FamilyID As Integer) As String
+        Dim participation As New FarmersMarketParticipation With {.IndividualID = FamilyID}
+        Dim waiting = DelayedSignatureFarmersMarketParticipation.CreateDelayedSignatureFarmersMarketParticipation(participation, New FarmersMarketFoodInstrument With {.ID = 1, .FamilyID = FamilyID})
+        waiting.FarmersMarketParticipationToFarmersMarketFoodInstruments.Add(New DelayedSignatureFMFoodInstrumentFMParticipation With {.FarmersMarketFoodInstrumentID = 2, .FarmersMarketFoodInstrument = New FarmersMarketFoodInstrument With {.ID = 2, .FamilyID = FamilyID}})
+        DelayedSignatureFarmersMarketParticipation.InsertParticipations(New List(Of DelayedSignatureFarmersMarketParticipation) From {waiting})
+        Dim entries = DelayedSignatureFMFoodInstrumentFMParticipation.GetDelayedSignatureFarmersMarketFoodInstrumentParticipationsByFamilyID(FamilyID)
+        Dim grouped = DelayedSignatureFarmersMarketParticipation.CreateDelayedSignatureFarmersMarketParticipations(entries)
+        Return grouped.Count & "|" & grouped.Single().FarmersMarketParticipationToFarmersMarketFoodInstruments.Count & "|" & grouped.Single().IndividualID
+    End Function
+
+    ''' <summary>
+    ''' Saves two entries of one participation on created instruments and one on an issued instrument at
+    ''' clinic 5; answers the created participations found and their entries.
+    ''' </summary>
+    Public Function SaveAndFindDelayedSignatureParticipations(FamilyID As Integer) As String
+        Dim created = FoodInstrument.IssueFoodInstruments(New List(Of FoodInstrument) From {
+            New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 5, .ctFICreationStatusID = 1},
+            New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 5, .ctFICreationStatusID = 1},
+            New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 5, .ctFICreationStatusID = 2}}, 0D, False)
+        Dim participation As New DelayedSignatureParticipation With {.IndividualID = FamilyID}
+        Dim issuedParticipation As New DelayedSignatureParticipation With {.IndividualID = FamilyID + 1}
+        DelayedSignatureFoodInstrumentParticipation.SaveorUpdatedelayedSignatureParticipationtoFoodinstruments(New List(Of DelayedSignatureFoodInstrumentParticipation) From {
+            New DelayedSignatureFoodInstrumentParticipation With {.FoodInstrumentID = created(0).ID, .DelayedSignatureParticipation = participation},
+            New DelayedSignatureFoodInstrumentParticipation With {.FoodInstrumentID = created(1).ID, .DelayedSignatureParticipation = participation},
+            New DelayedSignatureFoodInstrumentParticipation With {.FoodInstrumentID = created(2).ID, .DelayedSignatureParticipation = issuedParticipation}})
+        Dim found = DelayedSignatureParticipation.GetDelayedSignatureParticipationsbyFamilyIdandCreationStatus(FamilyID, Lookup.FICreationStatusEnum.Created, 5)
+        Return found.Count & "|" & found.Single().ParticipationToFoodInstruments.Count
+    End Function
+
+    ''' <summary>Queues two attendees of the class; answers the outcome and the individuals queued about the class.</summary>
+    Public Function QueueNutritionEducationAttendees(ClassID As Integer) As String
+        Dim attendees As New List(Of NutritionEducationClassAttendee) From {
+            New NutritionEducationClassAttendee With {.FamilyID = 1, .IndividualID = 77011, .NutritionEducationClassID = ClassID},
+            New NutritionEducationClassAttendee With {.FamilyID = 1, .IndividualID = 77012, .NutritionEducationClassID = ClassID}}
+        Dim queued = CommunicationQueue.AddOrUpdateNutritionEducationToCommunicationQueue(attendees)
+        Dim aboutClass = DataServicesFactory.GetCommonDataService().GetUnsentCommunicationQueue().Where(Function(q) q.ParentID = ClassID).Select(Function(q) q.IndividualID)
+        Return queued & "|" & String.Join(" ", aboutClass)
+    End Function
+
+    ''' <summary>Saves two foods of the food package and one of another; answers the package's maximum quantities.</summary>
+    Public Function SaveFoodsAndReadByClassification(FoodClassificationID As Integer) As String
+        Dim foods As New List(Of Food) From {
+            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 1, .MaximumQuantity = 4},
+            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 2, .MaximumQuantity = 6},
+            New Food With {.FoodClassificationID = FoodClassificationID + 1, .FoodSubcategoryID = 1, .MaximumQuantity = 9}}
+        Call New Food().UpdateFoodDetails(foods)
+        Return String.Join(" ", Food.GetFoodsByFoodClassificationID(FoodClassificationID).Select(Function(f) f.MaximumQuantity))
+    End Function
+
+End Class
