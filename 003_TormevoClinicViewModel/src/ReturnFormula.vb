@@ -68,7 +68,7 @@ Partial Public Class ReturnFormula
                 If SelectedFoodCategory IsNot Nothing Then  'this will indirectly check for On-Hand.  Only if needed.
                     '20211101-Inventory & Warehouse Clean Up
                     ' Get product for food subcategory.
-                    Dim p As Product = FoodIssuance.GetProductbyFoodSubcategoryID(Me.SelectedFoodSubCategory.FoodSubCategory.ID)
+                    Dim p As Model.Product = FoodIssuance.GetProductbyFoodSubcategoryID(Me.SelectedFoodSubCategory.FoodSubCategory.ID)
 
                     '20211101-Inventory & Warehouse Clean Up
                     ' We really shouldn't need to call the database every time to get a warehouse,
@@ -731,9 +731,174 @@ Partial Public Class ReturnFormula
         End Set
     End Property
 
-        Public Property SelectedFormulaWizard As Object
+        Public Property SelectedFormulaWizard As FormulaWizard
 
-        Public Property ReturnedChecksList As Object
+        Public Property ReturnedChecksList As New List(Of ReturnedCheck)
 
-        Public Property ClinicInventoryWarehouse As Object
+        Public Property ClinicInventoryWarehouse As Warehouse
+
+#Region " Return entries "
+
+    Private m_SelectedFoodCategory As FoodCategory
+    Private m_SelectedFoodCategorytoReplace As FoodCategory
+
+    ''' <summary>The number of cans returned to the clinic's stock.</summary>
+    Public Property Quantity As Integer?
+        Get
+            Return m_Quantity
+        End Get
+        Set(value As Integer?)
+            m_Quantity = value
+            RaisePropertyChanged("Quantity")
+        End Set
+    End Property
+
+    ''' <summary>The number of returned cans exchanged on the family's EBT benefits.</summary>
+    Public Property QuantityOfEBTToExchange As Integer?
+        Get
+            Return m_QuantityOfEBTToExchange
+        End Get
+        Set(value As Integer?)
+            m_QuantityOfEBTToExchange = value
+            Validate("QuantityOfEBTToExchange")
+            RaisePropertyChanged("QuantityOfEBTToExchange")
+        End Set
+    End Property
+
+    Public Property TotalCansReturned As Integer
+        Get
+            Return m_TotalCansReturned
+        End Get
+        Set(value As Integer)
+            m_TotalCansReturned = value
+            Validate("TotalCansReturned")
+            RaisePropertyChanged("TotalCansReturned")
+        End Set
+    End Property
+
+    ''' <summary>The food category of the formula returned.</summary>
+    Public Property SelectedFoodCategory As FoodCategory
+        Get
+            Return m_SelectedFoodCategory
+        End Get
+        Set(value As FoodCategory)
+            m_SelectedFoodCategory = value
+            Validate("SelectedFoodCategory")
+            RaisePropertyChanged("SelectedFoodCategory")
+        End Set
+    End Property
+
+    ''' <summary>The food category of the formula given in its place.</summary>
+    Public Property SelectedFoodCategorytoReplace As FoodCategory
+        Get
+            Return m_SelectedFoodCategorytoReplace
+        End Get
+        Set(value As FoodCategory)
+            m_SelectedFoodCategorytoReplace = value
+            Validate("SelectedFoodCategorytoReplace")
+            RaisePropertyChanged("SelectedFoodCategorytoReplace")
+        End Set
+    End Property
+
+    ''' <summary>Formula is only added: none is returned, a replacement formula is given.</summary>
+    Private ReadOnly Property IsAddFormula As Boolean
+        Get
+            Return SelectedFoodSubCategory Is Nothing AndAlso SelectedFoodSubCategorytoReplace IsNot Nothing
+        End Get
+    End Property
+
+    ''' <summary>The same formula is given again in a larger amount than returned.</summary>
+    Private ReadOnly Property IsIncreaseFormula As Boolean
+        Get
+            Return SelectedFoodSubCategory IsNot Nothing AndAlso SelectedFoodSubCategorytoReplace IsNot Nothing AndAlso
+                SelectedFoodSubCategory.FoodSubCategory IsNot Nothing AndAlso SelectedFoodSubCategorytoReplace.FoodSubCategory IsNot Nothing AndAlso
+                SelectedFoodSubCategory.FoodSubCategory.ID = SelectedFoodSubCategorytoReplace.FoodSubCategory.ID AndAlso
+                TotalReplacedCans > TotalCansReturned
+        End Get
+    End Property
+
+    ''' <summary>The return gives the family more formula this month: an added or an increased formula.</summary>
+    Private Function IsRecordedAsMidMonthIncrease() As Boolean
+        Return IsAddFormula OrElse IsIncreaseFormula
+    End Function
+
+    ''' <summary>Answering No to the missing-quantity prompt leaves the return as entered.</summary>
+    Private Sub DoNothing(ByVal param As Object)
+        IsPageLoading = False
+    End Sub
+
+    ''' <summary>Clears the entries so another return can be made.</summary>
+    Private Sub ClearScreen()
+        m_SelectedFoodCategory = Nothing
+        m_SelectedFoodCategorytoReplace = Nothing
+        m_SelectedFoodSubCategory = Nothing
+        m_SelectedFoodSubCategorytoReplace = Nothing
+        m_Quantity = Nothing
+        m_QuantityOfEBTToExchange = Nothing
+        m_TotalCansReturned = 0
+        m_ReplacedFICans = 0
+        m_ReplacedInventoryCans = 0
+        m_ReplacedWarehouseCans = 0
+        ReturnedChecksList = New List(Of ReturnedCheck)
+        m_ReturnedFormula = Nothing
+        ClearAllValidationErrors()
+        PageIsDirty = False
+        RaisePropertyChanged("SelectedFoodCategory", "SelectedFoodCategorytoReplace", "SelectedFoodSubCategory", "SelectedFoodSubCategorytoReplace",
+                             "Quantity", "QuantityOfEBTToExchange", "TotalCansReturned", "ReplacedFICans", "ReplacedInventoryCans", "ReplacedWarehouseCans", "ReturnedChecksList")
+    End Sub
+
+    ''' <summary>
+    ''' The family's food instrument of the current issuance month (from the family's issuance day;
+    ''' the 1st when it has none). When it has none: a new, unsaved one for that month when
+    ''' CreateWhenNone, else Nothing.
+    ''' </summary>
+    Private Function DetermineFoodInstrumentForCurrentPeriod(ByVal CreateWhenNone As Boolean) As FoodInstrument
+        Dim issuanceFrom As Date, issuanceTo As Date
+        Dim issuanceDay As New FamilyIssuanceDay(m_Family.IssuanceDay.GetValueOrDefault(1))
+        issuanceDay.DetermineCurrentMonthIssuanceDays(issuanceFrom, issuanceTo)
+        Dim current As FoodInstrument = DataServicesFactory.GetFoodDataService().GetMostRecentFIbyFamilyID(m_Family.ID, issuanceFrom, issuanceTo)
+        If current Is Nothing AndAlso CreateWhenNone Then
+            current = New FoodInstrument With {.FamilyID = m_Family.ID, .FirstUseDate = issuanceFrom, .LastUseDate = issuanceTo, .ClinicID = Model.Clinic.Current.ID}
+        End If
+        Return current
+    End Function
+
+    ''' <summary>A product for the formula (food subcategory), saved, so returned cans can be stocked.</summary>
+    Private Function CreateProduct(ByVal FoodSubcategory As FoodSubcategory) As Model.Product
+        Dim product As New Model.Product With {.Name = FoodSubcategory.Description, .Active = True, .FoodSubcategoryID = FoodSubcategory.ID}
+        product.Save()
+        Return product
+    End Function
+
+    ''' <summary>An inventory item of the formula's product, saved, for the returned cans stocked at that warehouse.</summary>
+    Private Function CreateInventoryItem(ByVal FoodSubcategory As FoodSubcategory, ByVal Product As Model.Product, ByVal WarehouseID As Integer) As Model.Item
+        Dim item As New Model.Item With {.Name = FoodSubcategory.Description, .ProductID = Product.ID, .Product = Product}
+        item.Save()
+        Return item
+    End Function
+
+    ''' <summary>
+    ''' Checks one entry: some formula is returned or given, the subcategory of a chosen category
+    ''' is chosen, and no count is negative.
+    ''' </summary>
+    Private Sub Validate(ByVal propertyName As String)
+        ClearValidationErrors(propertyName)
+        Select Case propertyName
+            Case "TotalCansReturned"
+                If m_TotalCansReturned < 0 Then AddValidationError(propertyName, "The cans returned can't be fewer than zero", MessageType.Erratum)
+            Case "QuantityOfEBTToExchange"
+                If m_QuantityOfEBTToExchange.HasValue AndAlso m_QuantityOfEBTToExchange.Value < 0 Then AddValidationError(propertyName, "The cans exchanged can't be fewer than zero", MessageType.Erratum)
+            Case "SelectedFoodCategory"
+                If m_SelectedFoodCategory Is Nothing AndAlso m_SelectedFoodCategorytoReplace Is Nothing Then AddValidationError(propertyName, "Select the formula returned or the formula given in its place", MessageType.Erratum)
+            Case "SelectedFoodSubCategory"
+                If m_SelectedFoodCategory IsNot Nothing AndAlso m_SelectedFoodSubCategory Is Nothing Then AddValidationError(propertyName, "Select the formula returned", MessageType.Erratum)
+            Case "SelectedFoodCategorytoReplace"
+                If m_SelectedFoodSubCategorytoReplace IsNot Nothing AndAlso m_SelectedFoodCategorytoReplace Is Nothing Then AddValidationError(propertyName, "Select the category of the formula given", MessageType.Erratum)
+            Case "SelectedFoodSubCategorytoReplace"
+                If m_SelectedFoodCategorytoReplace IsNot Nothing AndAlso m_SelectedFoodSubCategorytoReplace Is Nothing Then AddValidationError(propertyName, "Select the formula given in its place", MessageType.Erratum)
+        End Select
+    End Sub
+
+#End Region
+
 End Class

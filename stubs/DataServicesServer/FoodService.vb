@@ -19,7 +19,7 @@ Public Class FoodService
     End Function
 
     Public Function GetProductByFoodSubCategoryID(FoodSubcategoryID As Integer) As Product Implements IFoodDataService.GetProductByFoodSubCategoryID
-        Throw Lacks("link from Product to its food subcategories")
+        Return Table(Of Product).Where(Function(p) p.FoodSubcategoryID = FoodSubcategoryID).FirstOrDefault()
     End Function
 
     Public Function GetMostRecentFIbyFamilyID(FamilyID As Integer, RangeFrom As Date, RangeTo As Date) As FoodInstrument Implements IFoodDataService.GetMostRecentFIbyFamilyID
@@ -699,6 +699,33 @@ Public Class FoodService
     Public Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer Implements IFoodDataService.SaveDelayedSignatureParticipation
         Participation.ParticipationToFoodInstruments = Nothing
         Return Table(Of DelayedSignatureParticipation).Save(Participation)
+    End Function
+
+    Public Function GetReturnedFormula(ID As Integer) As ReturnedFormula Implements IFoodDataService.GetReturnedFormula
+        Dim found = Table(Of ReturnedFormula).Find(ID)
+        If found Is Nothing Then Return Nothing
+        For Each issued In If(found.ReturnedFormulaIssuedFoodInstruments, New List(Of ReturnedFormulaIssuedFoodInstrument))
+            If issued.FoodInstrument Is Nothing Then issued.FoodInstrument = Table(Of FoodInstrument).Find(issued.FoodInstrumentID)
+        Next
+        For Each voided In If(found.ReturnedFormulaVoidFoodInstruments, New List(Of ReturnedFormulaVoidFoodInstrument))
+            If voided.FoodInstrument Is Nothing Then voided.FoodInstrument = Table(Of FoodInstrument).Find(voided.FoodInstrumentID)
+        Next
+        Return found
+    End Function
+
+    Public Function SaveReturnedFormula(Returned As ReturnedFormula, MidMonthIncrease As MidMonthIssuedFormula) As Integer Implements IFoodDataService.SaveReturnedFormula
+        If MidMonthIncrease IsNot Nothing Then
+            Table(Of MidMonthIssuedFormula).Save(MidMonthIncrease)
+            Returned.IncreasedFormulaIssuance = MidMonthIncrease
+        End If
+        Return Table(Of ReturnedFormula).Save(Returned)
+    End Function
+
+    Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements IFoodDataService.GetReturnedFoodSubCategoryDescription
+        Dim returned = Table(Of ReturnedFormula).Where(Function(r) r.ReturnedInventoryTransactionID = ReturnedInventoryTransactionID).FirstOrDefault()
+        If returned Is Nothing Then Return Nothing
+        Dim subcategory = Table(Of FoodSubcategory).Find(returned.FoodSubcategoryID)
+        Return If(subcategory IsNot Nothing, subcategory.Description, returned.FoodSubCategoryDescription)
     End Function
 
 End Class

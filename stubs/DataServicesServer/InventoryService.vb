@@ -88,7 +88,7 @@ Public Class InventoryService
         stock.QuantityOnHand += OnHandChange
         stock.QuantityReserved += ReservedChange
         Table(Of ProductInventory).Save(stock)
-        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now}
+        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .Quantity = OnHandChange}
         Table(Of InventoryTransaction).Save(posted)
         Return posted
     End Function
@@ -124,6 +124,16 @@ Public Class InventoryService
             Table(Of InventoryTransferRequestProduct).Save(line)
         Next
         Return Table(Of InventoryTransferRequest).Save(Request)
+    End Function
+
+    Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail
+        Dim posted = Table(Of InventoryTransaction).Find(InventoryTransactionID)
+        If posted Is Nothing Then Return Nothing
+        Return New InventoryTransactionDetail With {.ID = posted.ID, .InventoryTransactionID = posted.ID, .ItemID = posted.ItemID, .Quantity = Math.Abs(posted.Quantity)}
+    End Function
+
+    Public Function SaveItem(Item As Item) As Integer Implements IInventoryDataService.SaveItem
+        Return Table(Of Item).Save(Item)
     End Function
 
 End Class

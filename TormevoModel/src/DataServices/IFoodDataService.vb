@@ -521,6 +521,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer
 
+        ''' <summary>The formula return of that ID with its issued and voided food instruments; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetReturnedFormula(ID As Integer) As ReturnedFormula
+
+        ''' <summary>Saves the formula return (new when ID is 0) with the mid-month formula increase it made, if any; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveReturnedFormula(Returned As ReturnedFormula, MidMonthIncrease As MidMonthIssuedFormula) As Integer
+
+        ''' <summary>The description of the formula a return sent back to inventory by that inventory transaction; Nothing when no return names it.</summary>
+        <OperationContract()>
+        Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String
+
     End Interface
 
 End Namespace

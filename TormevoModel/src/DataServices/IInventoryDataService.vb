@@ -92,6 +92,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer
 
+        ''' <summary>What that inventory transaction moved (item and units); Nothing when there is no such transaction.</summary>
+        <OperationContract()>
+        Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail
+
+        ''' <summary>Saves the inventory item (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveItem(Item As Item) As Integer
+
     End Interface
 
 End Namespace

@@ -43,5 +43,10 @@ Namespace Tormevo.Model
         Private Function HasSerialNumber(Number As String) As Boolean
             Return Not String.IsNullOrEmpty(Number) AndAlso (Number = SerialNumber OrElse Number = WICSerialNumber OrElse Number = ManufacturerSerialNumber)
         End Function
+        ''' <summary>Adds the item, or updates it when it has an ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetInventoryDataservice().SaveItem(Me)
+        End Sub
+
     End Class
 End Namespace

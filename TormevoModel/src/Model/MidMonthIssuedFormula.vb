@@ -3,6 +3,7 @@ Namespace Tormevo.Model
     ''' Mid Month Issued Formula record, as the view models read it.
     ''' </summary>
     Public Class MidMonthIssuedFormula
+        Inherits ModelBase
         Public Property OriginalFoodSubcategoryID As Integer
         Public Property IncreasedReconstitutedFluidOunce As String
         Public Property FamilyID As Integer

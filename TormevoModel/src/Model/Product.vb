@@ -36,5 +36,8 @@ Namespace Tormevo.Model
         Public Sub Save()
             ID = DataServicesFactory.GetInventoryDataService().SaveProduct(Me)
         End Sub
+        ''' <summary>The food subcategory (formula) the product stocks; Nothing for other products.</summary>
+        Public Property FoodSubcategoryID As Integer?
+
     End Class
 End Namespace

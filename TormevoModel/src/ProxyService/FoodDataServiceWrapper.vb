@@ -578,6 +578,18 @@ Namespace Tormevo.ProxyService
             Return Service.SaveDelayedSignatureParticipation(Participation)
         End Function
 
+        Public Function GetReturnedFormula(ID As Integer) As Model.ReturnedFormula Implements Model.IFoodDataService.GetReturnedFormula
+            Return Service.GetReturnedFormula(ID)
+        End Function
+
+        Public Function SaveReturnedFormula(Returned As Model.ReturnedFormula, MidMonthIncrease As Model.MidMonthIssuedFormula) As Integer Implements Model.IFoodDataService.SaveReturnedFormula
+            Return Service.SaveReturnedFormula(Returned, MidMonthIncrease)
+        End Function
+
+        Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements Model.IFoodDataService.GetReturnedFoodSubCategoryDescription
+            Return Service.GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID)
+        End Function
+
     End Class
 
 End Namespace

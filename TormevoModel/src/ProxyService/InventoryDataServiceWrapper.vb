@@ -100,6 +100,14 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryTransferRequest(Request)
         End Function
 
+        Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As Model.InventoryTransactionDetail Implements Model.IInventoryDataService.GetInventoryTransactionDetail
+            Return Service.GetInventoryTransactionDetail(InventoryTransactionID)
+        End Function
+
+        Public Function SaveItem(Item As Model.Item) As Integer Implements Model.IInventoryDataService.SaveItem
+            Return Service.SaveItem(Item)
+        End Function
+
     End Class
 
 End Namespace
