@@ -72,7 +72,7 @@ Public Class LocalInventoryIssuance : Inherits ViewModelBase
             End Set
         End Property
 
-        Public ReadOnly Property Product As Product
+        Public ReadOnly Property Product As Model.Product
             Get
                 Return m_Product
             End Get

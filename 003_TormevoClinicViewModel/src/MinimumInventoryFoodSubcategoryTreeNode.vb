@@ -5,6 +5,22 @@ Public Class MinimumInventoryFoodSubcategoryTreeNode
     Inherits ViewModelBase
 
     Public Event GridNeedsUpdate()
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>The node of that food subcategory in the tree of the root screen.</summary>
+    Public Sub New(FoodSubcategoryModel As FoodSubcategory, RootViewModel As ViewModelBase)
+        Me.FoodSubcategoryModel = FoodSubcategoryModel
+        Me.RootViewModel = RootViewModel
+        If FoodSubcategoryModel IsNot Nothing Then
+            FoodSubcategoryId = FoodSubcategoryModel.ID
+            Description = FoodSubcategoryModel.Description
+        End If
+    End Sub
+
+    ''' <summary>The screen whose tree holds the node.</summary>
+    Public Property RootViewModel As ViewModelBase
         Public Property InventorySubcategoryDefinitions As List(Of MinimumInventoryFoodSubcategoryTreeNodeDefinition)
 
         Public Property FoodSubcategoryId As Integer

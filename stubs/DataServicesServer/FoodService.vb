@@ -296,7 +296,7 @@ Public Class FoodService
         Throw Lacks("Food data behind GetAllAllowableFood")
     End Function
 
-    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+    Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As List(Of FormulaIssued) Implements IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
         Throw Lacks("FormulaIssued data behind GetIssuedFormulaFromInventoryOrWarehouse")
     End Function
 
@@ -726,6 +726,23 @@ Public Class FoodService
         If returned Is Nothing Then Return Nothing
         Dim subcategory = Table(Of FoodSubcategory).Find(returned.FoodSubcategoryID)
         Return If(subcategory IsNot Nothing, subcategory.Description, returned.FoodSubCategoryDescription)
+    End Function
+
+    Public Function SaveEBTBenefitReconciliationException(Exception As Lookup.EBTBenefitReconciliationException) As Integer Implements IFoodDataService.SaveEBTBenefitReconciliationException
+        Return Table(Of Lookup.EBTBenefitReconciliationException).Save(Exception)
+    End Function
+
+    Public Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of EBTBenefitActivity) Implements IFoodDataService.GetEBTBenefitActivities
+        Dim activities As New List(Of EBTBenefitActivity)
+        For Each fi In Table(Of FoodInstrument).Where(Function(f) f.IssuedFormat = FoodInstrumentIssuedFormat.EBT AndAlso f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= StartDate.Date AndAlso f.IssuedDate.Value.Date <= EndDate.Date)
+            activities.Add(New EBTBenefitActivity With {.FoodInstrument = fi, .ActivityDate = fi.IssuedDate.Value,
+                .Details = If(fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Count > 0, fi.FoodInstrumentDetails, Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = fi.ID))})
+        Next
+        For Each void In Table(Of EBTVoid).Where(Function(v) v.FirstUseDate.Date >= StartDate.Date AndAlso v.FirstUseDate.Date <= EndDate.Date)
+            activities.Add(New EBTBenefitActivity With {.IsVoid = True, .ActivityDate = void.FirstUseDate,
+                .Details = void.EBTVoidDetails.Select(Function(d) New FoodInstrumentDetail With {.FoodSubcategoryID = d.FoodSubcategoryID, .Quantity = d.Quantity}).ToList()})
+        Next
+        Return activities
     End Function
 
 End Class

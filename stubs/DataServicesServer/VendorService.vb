@@ -649,4 +649,12 @@ Public Class VendorService
         Return Table(Of FoodBasketAnalyses).Find(ID)
     End Function
 
+    Public Function GetPeerGroupAssignments(VendorID As Integer) As List(Of PeerGroupAssignment) Implements IVendorDataService.GetPeerGroupAssignments
+        Return Table(Of PeerGroupAssignment).Where(Function(a) a.VendorID = VendorID)
+    End Function
+
+    Public Function SavePeerGroupAssignment(Assignment As PeerGroupAssignment) As Integer Implements IVendorDataService.SavePeerGroupAssignment
+        Return Table(Of PeerGroupAssignment).Save(Assignment)
+    End Function
+
 End Class

@@ -201,7 +201,7 @@ Namespace Tormevo.Model
         Function GetAllAllowableFood(FoodClassificationID As Integer) As Object
 
         <OperationContract()>
-        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object
+        Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As List(Of FormulaIssued)
 
         <OperationContract()>
         Function GetAllManualTemplateTypes() As List(Of ManualTemplate)
@@ -532,6 +532,14 @@ Namespace Tormevo.Model
         ''' <summary>The description of the formula a return sent back to inventory by that inventory transaction; Nothing when no return names it.</summary>
         <OperationContract()>
         Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String
+
+        ''' <summary>Saves the EBT benefit reconciliation exception (its outcome); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveEBTBenefitReconciliationException(Exception As Lookup.EBTBenefitReconciliationException) As Integer
+
+        ''' <summary>The EBT benefit activities from StartDate to EndDate (both included): food instruments issued as EBT, and EBT voids by their first use date.</summary>
+        <OperationContract()>
+        Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of EBTBenefitActivity)
 
     End Interface
 

@@ -417,6 +417,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFoodBasketAnalysis(ID As Integer) As FoodBasketAnalyses
 
+        ''' <summary>The vendor's peer group assignments.</summary>
+        <OperationContract()>
+        Function GetPeerGroupAssignments(VendorID As Integer) As List(Of PeerGroupAssignment)
+
+        ''' <summary>Saves the vendor's peer group assignment (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SavePeerGroupAssignment(Assignment As PeerGroupAssignment) As Integer
+
     End Interface
 
 End Namespace

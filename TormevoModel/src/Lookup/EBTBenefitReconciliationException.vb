@@ -10,9 +10,15 @@ Namespace Tormevo.Model.Lookup
 
         Public Property lkEBTBenefitReconciliationExceptionOutcomeID As Integer?
 
-        Public Property FoodInstrument As Object
+        Public Property FoodInstrument As FoodInstrument
 
-        Public Property EBTVoidTransaction As Object
+        Public Property EBTVoidTransaction As EBTVoidTransaction
+
+        ''' <summary>Saves the exception with its outcome; a new one takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetFoodDataService().SaveEBTBenefitReconciliationException(Me)
+        End Sub
+
     End Class
 
 End Namespace

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class EBTBenefitReconciliationExceptionHelperClass
 
-        Public Property EBTBenefitActivity As Object
+        Public Property EBTBenefitActivity As EBTBenefitActivity
         Public Property EBTBenefitReconciliationException As Lookup.EBTBenefitReconciliationException
         Public Property FamilyID As Integer
         Public Property ParentGurardianName As String

@@ -155,6 +155,11 @@ Namespace Tormevo.Model
             Return ID
         End Function
 
+        ''' <summary>Opens or updates the EBT account (EBA) the request names; answers the EBT host's response.</summary>
+        Public Shared Function CreateOrUpdateEBA(Request As EBTUpdateEBARequest) As EBTResponseMessage
+            Return DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(Request)
+        End Function
+
     End Class
 
 End Namespace

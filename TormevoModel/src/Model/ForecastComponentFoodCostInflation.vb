@@ -27,6 +27,16 @@ Namespace Tormevo.Model
         Public Shared Function DeleteForecastComponentFoodCostInflation(ID As Integer) As Boolean
             Return DataServicesFactory.GetFinanceDataService().DeleteForecastComponentFoodCostInflation(ID)
         End Function
+
+        ''' <summary>
+        ''' The overall food cost inflation rate estimated from the components defined so far: the average of
+        ''' their overall rates (0 while there are none).
+        ''' </summary>
+        Public Shared Function GetEstimatedOverallInflationRate() As Decimal
+            Dim components = GetAllFoodCostInflationForecastComponents()
+            If components Is Nothing OrElse components.Count = 0 Then Return 0D
+            Return components.Average(Function(c) c.OverallInflationRate)
+        End Function
     End Class
 
 End Namespace

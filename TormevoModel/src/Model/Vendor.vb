@@ -143,5 +143,13 @@ Namespace Tormevo.Model
         Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
             Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
         End Function
+        ''' <summary>The vendor's peer group assignment in effect today (the latest started); Nothing when there is none.</summary>
+        Public Shared Function GetCurrentPeerGroupAssignment(VendorID As Integer) As PeerGroupAssignment
+            Dim today As Date = TormevoDate.Today
+            Return DataServicesFactory.GetVendorDataservice().GetPeerGroupAssignments(VendorID).
+                Where(Function(a) a.StartDate.Date <= today AndAlso (Not a.EndDate.HasValue OrElse a.EndDate.Value.Date >= today)).
+                OrderByDescending(Function(a) a.StartDate).FirstOrDefault()
+        End Function
+
     End Class
 End Namespace

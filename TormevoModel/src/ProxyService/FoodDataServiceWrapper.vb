@@ -248,7 +248,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetAllAllowableFood(FoodClassificationID)
         End Function
 
-        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As Object Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
+        Public Function GetIssuedFormulaFromInventoryOrWarehouse(ClinicID As Integer, LocalAgencyID As Integer, StateAgencyID As Integer, FamilyWICID As Integer, StartDate As Date, EndDate As Date, IsIncludeFormulaWareHouse As Object) As List(Of Model.FormulaIssued) Implements Model.IFoodDataService.GetIssuedFormulaFromInventoryOrWarehouse
             Return Service.GetIssuedFormulaFromInventoryOrWarehouse(ClinicID, LocalAgencyID, StateAgencyID, FamilyWICID, StartDate, EndDate, IsIncludeFormulaWareHouse)
         End Function
 
@@ -588,6 +588,14 @@ Namespace Tormevo.ProxyService
 
         Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements Model.IFoodDataService.GetReturnedFoodSubCategoryDescription
             Return Service.GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID)
+        End Function
+
+        Public Function SaveEBTBenefitReconciliationException(Exception As Model.Lookup.EBTBenefitReconciliationException) As Integer Implements Model.IFoodDataService.SaveEBTBenefitReconciliationException
+            Return Service.SaveEBTBenefitReconciliationException(Exception)
+        End Function
+
+        Public Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of Model.EBTBenefitActivity) Implements Model.IFoodDataService.GetEBTBenefitActivities
+            Return Service.GetEBTBenefitActivities(StartDate, EndDate)
         End Function
 
     End Class

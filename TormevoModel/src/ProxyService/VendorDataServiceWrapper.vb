@@ -486,6 +486,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetFoodBasketAnalysis(ID)
         End Function
 
+        Public Function GetPeerGroupAssignments(VendorID As Integer) As List(Of Model.PeerGroupAssignment) Implements Model.IVendorDataService.GetPeerGroupAssignments
+            Return Service.GetPeerGroupAssignments(VendorID)
+        End Function
+
+        Public Function SavePeerGroupAssignment(Assignment As Model.PeerGroupAssignment) As Integer Implements Model.IVendorDataService.SavePeerGroupAssignment
+            Return Service.SavePeerGroupAssignment(Assignment)
+        End Function
+
     End Class
 
 End Namespace
