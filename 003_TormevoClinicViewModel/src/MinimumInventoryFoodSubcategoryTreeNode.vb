@@ -10,7 +10,7 @@ Public Class MinimumInventoryFoodSubcategoryTreeNode
     End Sub
 
     ''' <summary>The node of that food subcategory in the tree of the root screen.</summary>
-    Public Sub New(FoodSubcategoryModel As FoodSubcategory, RootViewModel As ViewModelBase)
+    Public Sub New(FoodSubcategoryModel As Model.FoodSubcategory, RootViewModel As ViewModelBase)
         Me.FoodSubcategoryModel = FoodSubcategoryModel
         Me.RootViewModel = RootViewModel
         If FoodSubcategoryModel IsNot Nothing Then

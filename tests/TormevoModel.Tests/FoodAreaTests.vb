@@ -66,6 +66,26 @@ Public Class FoodAreaTests
         Assert.Equal("4 6", m_Client.SaveFoodsAndReadByClassification(77014))
     End Sub
 
+    <Fact>
+    Public Sub AFormulaReturnIsReadBackWithTheFormulaAndCansReturnedToInventory()
+        Assert.Equal("Soy formula 77015|Soy formula 77015|4", m_Client.SaveAndReadReturnedFormula(77015))
+    End Sub
+
+    <Fact>
+    Public Sub AFormulaProductCreatedOnReturnIsFoundByItsSubcategory()
+        Assert.Equal("Formula 77016", m_Client.SaveAndFindFormulaProduct(77016))
+    End Sub
+
+    <Fact>
+    Public Sub TheVendorsCurrentPeerGroupIsTheAssignmentInEffectToday()
+        Assert.Equal("77018", m_Client.AssignAndReadCurrentPeerGroup(77017))
+    End Sub
+
+    <Fact>
+    Public Sub MonthEndSumsEBTBenefitsIssuedBySubcategory()
+        Assert.Equal("5|Milk 77019", m_Client.IssueEBTAndSummarizeMonth(77019))
+    End Sub
+
 End Class
 
 ''' <summary>The food calls of the tests, made in the client's domain.</summary>
@@ -191,6 +211,57 @@ Public Class FoodAreaClient
             New Food With {.FoodClassificationID = FoodClassificationID + 1, .FoodSubcategoryID = 1, .MaximumQuantity = 9}}
         Call New Food().UpdateFoodDetails(foods)
         Return String.Join(" ", Food.GetFoodsByFoodClassificationID(FoodClassificationID).Select(Function(f) f.MaximumQuantity))
+    End Function
+
+    ''' <summary>
+    ''' Saves a subcategory and a return of it whose 4 cans went back to stock; answers the subcategory
+    ''' read back with the return, the description found by the inventory transaction and the cans it moved.
+    ''' </summary>
+    Public Function SaveAndReadReturnedFormula(Seed As Integer) As String
+        Dim subcategory As New FoodSubcategory With {.Description = "Soy formula " & Seed, .IsFormula = True}
+        subcategory.SaveFoodSubcategory()
+        Dim warehouse As New Warehouse With {.ID = Seed}
+        Dim returned = warehouse.FormulaReturn(0, 0, 4)
+        Dim formula As New ReturnedFormula With {.FoodSubcategoryID = subcategory.ID, .IndividualID = Seed, .ReturnedInventoryTransactionID = returned.ID}
+        Dim id = ReturnedFormula.AddReturnedFormula(formula, Nothing)
+        Dim readBack = ReturnedFormula.GetReturnedFormula(id)
+        Dim detail = InventoryTransactionDetail.GetInventoryTransactionDetailByInventoryTransactionID(readBack.ReturnedInventoryTransactionID.Value)
+        Return FoodSubcategory.GetFoodSubcategory(readBack.FoodSubcategoryID).Description & "|" &
+            ReturnedFormula.GetReturnedFoodSubCategoryDescription(returned.ID) & "|" & detail.Quantity
+    End Function
+
+    ''' <summary>Saves a product for the subcategory; answers the name of the product found by it.</summary>
+    Public Function SaveAndFindFormulaProduct(FoodSubcategoryID As Integer) As String
+        Dim product As New Product With {.Name = "Formula " & FoodSubcategoryID, .FoodSubcategoryID = FoodSubcategoryID, .Active = True}
+        product.Save()
+        Return FoodIssuance.GetProductbyFoodSubcategoryID(FoodSubcategoryID).Name
+    End Function
+
+    ''' <summary>Assigns the vendor to a past (ended) and a current peer group; answers the current one.</summary>
+    Public Function AssignAndReadCurrentPeerGroup(VendorID As Integer) As String
+        Call New PeerGroupAssignment With {.VendorID = VendorID, .PeerGroupID = 1, .StartDate = Date.Today.AddYears(-2), .EndDate = Date.Today.AddYears(-1)}.Save()
+        Call New PeerGroupAssignment With {.VendorID = VendorID, .PeerGroupID = VendorID + 1, .StartDate = Date.Today.AddYears(-1).AddDays(1)}.Save()
+        Return Vendor.GetCurrentPeerGroupAssignment(VendorID).PeerGroupID.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Issues 2 and 3 of a subcategory as EBT in a month of its own; answers the month's issued quantity
+    ''' and its subcategory.
+    ''' </summary>
+    Public Function IssueEBTAndSummarizeMonth(Seed As Integer) As String
+        Dim subcategory As New FoodSubcategory With {.Description = "Milk " & Seed, .FoodCategoryID = Seed}
+        subcategory.SaveFoodSubcategory()
+        Dim monthStart As New Date(2100 + (Seed Mod 100), 1, 1)
+        Dim instruments As New List(Of FoodInstrument)
+        For Each quantity In {2, 3}
+            Dim fi As New FoodInstrument With {.IssuedFormat = FoodInstrumentIssuedFormat.EBT, .IssuedDate = monthStart.AddDays(3), .ctFICreationStatusID = 2}
+            fi.FoodInstrumentDetails.Add(New FoodInstrumentDetail With {.FoodSubcategoryID = subcategory.ID, .Quantity = quantity})
+            instruments.Add(fi)
+        Next
+        FoodInstrument.IssueFoodInstruments(instruments, 0D, False)
+        Dim issued As New List(Of CatHelper), voided As New List(Of CatHelper)
+        EBTBenefitActivity.GetEBTBenefitActivityDetails(issued, voided, New ParticipationMonth With {.StartDate = monthStart, .EndDate = monthStart.AddMonths(1).AddDays(-1)}, 1)
+        Return issued.Single().CatQuantity & "|" & issued.Single().SubCats.Single().FoodSubCategory.Description
     End Function
 
 End Class
