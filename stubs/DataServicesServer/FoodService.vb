@@ -736,10 +736,11 @@ Public Class FoodService
         Dim activities As New List(Of EBTBenefitActivity)
         For Each fi In Table(Of FoodInstrument).Where(Function(f) f.IssuedFormat = FoodInstrumentIssuedFormat.EBT AndAlso f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= StartDate.Date AndAlso f.IssuedDate.Value.Date <= EndDate.Date)
             activities.Add(New EBTBenefitActivity With {.FoodInstrument = fi, .ActivityDate = fi.IssuedDate.Value,
+                .FirstUseDate = fi.FirstUseDate.GetValueOrDefault(), .LastUseDate = fi.LastUseDate.GetValueOrDefault(),
                 .Details = If(fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Count > 0, fi.FoodInstrumentDetails, Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = fi.ID))})
         Next
         For Each void In Table(Of EBTVoid).Where(Function(v) v.FirstUseDate.Date >= StartDate.Date AndAlso v.FirstUseDate.Date <= EndDate.Date)
-            activities.Add(New EBTBenefitActivity With {.IsVoid = True, .ActivityDate = void.FirstUseDate,
+            activities.Add(New EBTBenefitActivity With {.IsVoid = True, .ActivityDate = void.FirstUseDate, .FirstUseDate = void.FirstUseDate,
                 .Details = void.EBTVoidDetails.Select(Function(d) New FoodInstrumentDetail With {.FoodSubcategoryID = d.FoodSubcategoryID, .Quantity = d.Quantity}).ToList()})
         Next
         Return activities

@@ -12,6 +12,10 @@ Namespace Tormevo.Model
         ''' <summary>True for benefits voided, False for benefits issued.</summary>
         Public Property IsVoid As Boolean
         Public Property ActivityDate As Date
+        ''' <summary>The first day the benefits can be used.</summary>
+        Public Property FirstUseDate As Date
+        ''' <summary>The last day the benefits can be used.</summary>
+        Public Property LastUseDate As Date
         ''' <summary>The foods and quantities the activity moved.</summary>
         Public Property Details As New List(Of FoodInstrumentDetail)
 
