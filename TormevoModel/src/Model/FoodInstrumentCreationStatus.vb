@@ -8,6 +8,8 @@ Namespace Tormevo.Model
         Created = 1
         Printed = 2
         Sent = 3
+        ''' <summary>Created with no inventory update yet (the manual food instruments are created with it).</summary>
+        InventoryNotUpdated = Created
     End Enum
 
 End Namespace

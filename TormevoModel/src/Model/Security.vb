@@ -30,6 +30,12 @@ Namespace Tormevo.Model.Security
         DashBoard_FarmersMarketDelayedSignatureList = 975401
     End Enum
 
+    ''' <summary>Checked by SearchApprovedFoodVM (viewing, and changing, the food categories and subcategories).</summary>
+    Public Enum ApplicationFeature
+        FoodCategoriesSubcategories = 975501
+        FoodCategoriesSubcategoriesModify
+    End Enum
+
     ''' <summary>
     ''' Access checks for screens that reach them through the model: the user's level for a permission
     ''' (1 view, 2 update) from AppUser, with the same system-configuration and offline-clinic rules as

@@ -1,0 +1,15 @@
+Namespace Tormevo.Model
+
+    ''' <summary>
+    ''' IDs of the inventory transaction types (ctTransactionTypeID) the food screens post: food
+    ''' issued from a local inventory to a participant, moved to a local agency's inventory, and
+    ''' special milk issued for a local agency. Deployment is InventoryTransactionTypeEnum's.
+    ''' </summary>
+    Public Enum TransactionTypes
+        Deployment = InventoryTransactionTypeEnum.Deployment
+        FoodLocalIssuance = 20
+        FoodLocalTransfer = 21
+        FoodMilkSpecial = 22
+    End Enum
+
+End Namespace
