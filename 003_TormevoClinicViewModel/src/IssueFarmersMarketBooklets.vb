@@ -21,6 +21,30 @@ Public Class IssueFarmersMarketBooklets
     Private m_Items As IList(Of Item)
     Private m_Family As Family
 
+    Public Event OnPopupClose()
+
+    ''' <summary>
+    ''' Hands the family's farmers' market food instruments out as booklets: one row per booklet
+    ''' reserved in the clinic's warehouse (Items), signed for under the participations.
+    ''' </summary>
+    Public Sub New(ByVal FarmersMarketFIToIssue As List(Of FarmersMarketFoodInstrument),
+                   ByVal FMParticipations As List(Of FarmersMarketParticipation),
+                   ByVal Warehouse As Warehouse,
+                   ByVal Items As IList(Of Item))
+        m_FarmersMarketFIToIssue = FarmersMarketFIToIssue
+        m_FMParticipations = FMParticipations
+        m_Warehouse = Warehouse
+        m_Items = Items
+        If FarmersMarketFIToIssue IsNot Nothing Then
+            Dim familyID = FarmersMarketFIToIssue.Where(Function(_FI) _FI.FamilyID.HasValue).Select(Function(_FI) _FI.FamilyID.Value).FirstOrDefault()
+            If familyID <> 0 Then m_Family = Tormevo.Model.Family.GetFamily(familyID)
+        End If
+        For Each _Item In If(Items, New List(Of Item))
+            FMBooklet.Add(New IssueFMBookletsHelperVM(_Item))
+        Next
+    End Sub
+
+
     Public Property Items As IList(Of Item)
         Get
             If m_Items Is Nothing Then
@@ -257,6 +281,7 @@ Public Class IssueFarmersMarketBooklets
             Item.ReturnWarehouseSerializedItems(m_Warehouse.ID, FMBooklet.Select(Function(fm) fm.GetModel()).ToList())
         End If
         ShowPopup = False
+        RaiseEvent OnPopupClose()
     End Sub
 End Class
 ''' <summary>

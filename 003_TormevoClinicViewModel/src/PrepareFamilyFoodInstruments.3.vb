@@ -284,7 +284,7 @@ Partial Public Class PrepareFamilyFoodInstruments
                 ' after it. For example, a last use on the 29th moves a start of the 31st back to
                 ' the 30th.
                 If mostRecentFoodInstrument.LastUseDate.Value < rangeFrom Then
-                    rangeFrom = DateAdd(DateInterval.Day, 1, mostRecentFoodInstrument.LastUseDate)
+                    rangeFrom = DateAdd(DateInterval.Day, 1, mostRecentFoodInstrument.LastUseDate.Value)
                 End If
             End If
 

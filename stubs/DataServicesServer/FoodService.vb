@@ -746,4 +746,22 @@ Public Class FoodService
         Return activities
     End Function
 
+    Public Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject Implements IFoodDataService.SaveFarmersMarketFIAndParticipations
+        Dim result As New FarmersMarketIssuanceReturnObject
+        For Each entry In If(Entries, New List(Of FarmersMarketFIAndParticipation))
+            Dim instrumentIDs = If(entry.FMFoodInstruments, New List(Of FarmersMarketFoodInstrument)).Select(Function(i) Table(Of FarmersMarketFoodInstrument).Save(i)).ToList()
+            result.FarmersMarketFoodInstrumentIDs.AddRange(instrumentIDs)
+            If entry.Participation Is Nothing Then Continue For
+            Dim participationID = Table(Of FarmersMarketParticipation).Save(entry.Participation)
+            Dim links = If(entry.Participation.ParticipationToFarmersMarketFoodInstruments, New List(Of FarmersMarketFoodInstrumentParticipation))
+            For i As Integer = 0 To links.Count - 1
+                links(i).FarmersMarketParticipationID = participationID
+                If i < instrumentIDs.Count Then links(i).FarmersMarketFoodInstrumentID = instrumentIDs(i)
+                Table(Of FarmersMarketFoodInstrumentParticipation).Save(links(i))
+            Next
+            result.FarmersMarketParticipationIDs.Add(participationID)
+        Next
+        Return result
+    End Function
+
 End Class

@@ -136,4 +136,8 @@ Public Class InventoryService
         Return Table(Of Item).Save(Item)
     End Function
 
+    Public Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Item) Implements IInventoryDataService.GetItemsByWarehouseID
+        Return Table(Of Item).Where(Function(i) i.WarehouseID.HasValue AndAlso i.WarehouseID.Value = WarehouseID)
+    End Function
+
 End Class

@@ -541,6 +541,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of EBTBenefitActivity)
 
+        ''' <summary>Saves each participation with its farmers' market food instruments (the links name them); the IDs come back in the order sent.</summary>
+        <OperationContract()>
+        Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject
+
     End Interface
 
 End Namespace

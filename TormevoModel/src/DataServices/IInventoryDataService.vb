@@ -100,6 +100,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveItem(Item As Item) As Integer
 
+        ''' <summary>The serialized items held in that warehouse.</summary>
+        <OperationContract()>
+        Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Item)
+
     End Interface
 
 End Namespace

@@ -46,6 +46,21 @@ Namespace Tormevo.Model
         Public Property SignatureID As Integer?
         Public Property SignatureParentGuardianCareTakerID As Integer?
         Public Property SignatureProxyID As Integer?
+
+        ''' <summary>
+        ''' Whether the booklets went to the family: every item is one of the product's, and each has an
+        ''' issue (a transaction taking it out of stock) on record.
+        ''' </summary>
+        Public Shared Function IsFarmersMarketBookletsIssuanceSuccessful(FamilyID As Integer, WarehouseID As Integer, ProductID As Integer, ItemIDs As List(Of Integer)) As Boolean
+            If ItemIDs Is Nothing OrElse ItemIDs.Count = 0 Then Return False
+            For Each itemID In ItemIDs
+                Dim booklet = Item.GetItem(itemID)
+                If booklet Is Nothing OrElse booklet.ProductID <> ProductID Then Return False
+                Dim issued = If(InventoryTransaction.GetInventoryTransactionByItemID(itemID), New List(Of InventoryTransaction))
+                If Not issued.Any(Function(t) t.Quantity < 0) Then Return False
+            Next
+            Return True
+        End Function
     End Class
 
 End Namespace

@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property IsMedicaid As Boolean
         Public Property IsMigrant As Boolean
         Public Property IsMilitary As Boolean
-        Public Property ParticipationToFarmersMarketFoodInstruments As List(Of FarmersMarketFoodInstrument)
+        Public Property ParticipationToFarmersMarketFoodInstruments As New List(Of FarmersMarketFoodInstrumentParticipation)
         Public Property PriorityLevelID As Integer
 
 

@@ -48,5 +48,49 @@ Namespace Tormevo.Model
             ID = DataServicesFactory.GetInventoryDataservice().SaveItem(Me)
         End Sub
 
+
+        ''' <summary>The warehouse holding the serialized item; Nothing once it has been issued.</summary>
+        Public Property WarehouseID As Integer?
+        ''' <summary>The item is held back for an issuance in progress (a farmers' market booklet waiting for its signature).</summary>
+        Public Property IsReserved As Boolean
+
+        ''' <summary>The farmers' market booklets (items of farmers' market products) held in the warehouse, reserved or not.</summary>
+        Public Shared Function GetAllAvailableFarmersMarketBookletSerialNumbers(WarehouseID As Integer) As List(Of Item)
+            Dim bookletProductIDs = Product.GetProducts(ProductTypeEnum.FarmersMarket).Select(Function(p) p.ID).ToList()
+            Return DataServicesFactory.GetInventoryDataservice().GetItemsByWarehouseID(WarehouseID).
+                Where(Function(i) bookletProductIDs.Contains(i.ProductID)).OrderBy(Function(i) i.WICSerialNumber).ThenBy(Function(i) i.ID).ToList()
+        End Function
+
+        ''' <summary>
+        ''' Reserves up to Count of the warehouse's farmers' market booklets not reserved yet (in serial
+        ''' number order) and returns them; fewer come back when the warehouse holds fewer.
+        ''' </summary>
+        Public Shared Function GetAvailableSerialNumbersCount(WarehouseID As Integer, Count As Integer) As List(Of Item)
+            Dim reserved = GetAllAvailableFarmersMarketBookletSerialNumbers(WarehouseID).Where(Function(i) Not i.IsReserved).Take(Math.Max(Count, 0)).ToList()
+            For Each booklet In reserved
+                booklet.IsReserved = True
+                booklet.Save()
+            Next
+            Return reserved
+        End Function
+
+        ''' <summary>The booklets were handed out: their reservation ends and they leave the warehouse.</summary>
+        Public Shared Sub LowerWarehouseReservationCounts(WarehouseID As Integer, Items As List(Of Item))
+            For Each booklet In If(Items, New List(Of Item)).Where(Function(i) i IsNot Nothing)
+                booklet.IsReserved = False
+                booklet.WarehouseID = Nothing
+                booklet.Save()
+            Next
+        End Sub
+
+        ''' <summary>The booklets were not handed out: they go back to the warehouse unreserved.</summary>
+        Public Shared Sub ReturnWarehouseSerializedItems(WarehouseID As Integer, Items As List(Of Item))
+            For Each booklet In If(Items, New List(Of Item)).Where(Function(i) i IsNot Nothing)
+                booklet.IsReserved = False
+                booklet.WarehouseID = WarehouseID
+                booklet.Save()
+            Next
+        End Sub
+
     End Class
 End Namespace

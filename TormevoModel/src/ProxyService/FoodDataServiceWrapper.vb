@@ -598,6 +598,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTBenefitActivities(StartDate, EndDate)
         End Function
 
+        Public Function SaveFarmersMarketFIAndParticipations(Entries As List(Of Model.FarmersMarketFIAndParticipation)) As Model.FarmersMarketIssuanceReturnObject Implements Model.IFoodDataService.SaveFarmersMarketFIAndParticipations
+            Return Service.SaveFarmersMarketFIAndParticipations(Entries)
+        End Function
+
     End Class
 
 End Namespace

@@ -108,6 +108,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveItem(Item)
         End Function
 
+        Public Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Model.Item) Implements Model.IInventoryDataService.GetItemsByWarehouseID
+            Return Service.GetItemsByWarehouseID(WarehouseID)
+        End Function
+
     End Class
 
 End Namespace
