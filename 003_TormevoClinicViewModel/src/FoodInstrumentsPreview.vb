@@ -39,4 +39,21 @@ Public Class FoodInstrumentsPreview
         End Set
     End Property
 
+
+    ''' <summary>
+    ''' The food distribution rules applied to the instruments' benefits, aggregated per first day to
+    ''' use (FoodIssuance.ApplyFoodDistributionRulesAndAggregateBenefits).
+    ''' </summary>
+    Public Shared Function ApplyFoodDistributionRulesAndAggregateBenefits(FoodInstruments As IList(Of FoodInstrumentIssuancePreviewHelper)) As List(Of Tuple(Of Date, List(Of Model.FoodIssuanceAggregation)))
+        Dim benefits = If(FoodInstruments, New List(Of FoodInstrumentIssuancePreviewHelper)).Select(Function(_FI) New Tuple(Of Date, List(Of Model.FoodIssuanceAggregation))(_FI.FDTU, _FI.FoodIssuanceAggregationList.Select(Function(_A) New Model.FoodIssuanceAggregation With {
+            .FoodSubCategory = _A.FoodIssuanceAggregation.FoodSubCategory,
+            .Quantity = CInt(_A.Quantity),
+            .AlternateFundingSourceID = _A.FoodIssuanceAggregation.AlternateFundingSourceID,
+            .IsOrOptionSelected = _A.FoodIssuanceAggregation.IsOrOptionSelected,
+            .FoodCategoryDescription = _A.FoodIssuanceAggregation.FoodCategoryDescription,
+            .FoodSubCategoryDescription = _A.FoodIssuanceAggregation.FoodSubCategoryDescription,
+            .UoM = _A.FoodIssuanceAggregation.UoM}).ToList())).ToList()
+        Return Model.FoodIssuance.ApplyFoodDistributionRulesAndAggregateBenefits(benefits)
+    End Function
+
 End Class

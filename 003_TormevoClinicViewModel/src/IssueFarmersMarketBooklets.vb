@@ -18,7 +18,7 @@ Public Class IssueFarmersMarketBooklets
     Private m_FMParticipations As List(Of FarmersMarketParticipation)
     Private m_FMBooklet As ObservableCollection(Of IssueFMBookletsHelperVM)
     Private m_Warehouse As Warehouse
-    Private m_Items As IList(Of Item)
+    Private m_Items As IList(Of Model.Item)
     Private m_Family As Family
 
     Public Event OnPopupClose()
@@ -30,7 +30,7 @@ Public Class IssueFarmersMarketBooklets
     Public Sub New(ByVal FarmersMarketFIToIssue As List(Of FarmersMarketFoodInstrument),
                    ByVal FMParticipations As List(Of FarmersMarketParticipation),
                    ByVal Warehouse As Warehouse,
-                   ByVal Items As IList(Of Item))
+                   ByVal Items As IList(Of Model.Item))
         m_FarmersMarketFIToIssue = FarmersMarketFIToIssue
         m_FMParticipations = FMParticipations
         m_Warehouse = Warehouse
@@ -39,20 +39,20 @@ Public Class IssueFarmersMarketBooklets
             Dim familyID = FarmersMarketFIToIssue.Where(Function(_FI) _FI.FamilyID.HasValue).Select(Function(_FI) _FI.FamilyID.Value).FirstOrDefault()
             If familyID <> 0 Then m_Family = Tormevo.Model.Family.GetFamily(familyID)
         End If
-        For Each _Item In If(Items, New List(Of Item))
+        For Each _Item In If(Items, New List(Of Model.Item))
             FMBooklet.Add(New IssueFMBookletsHelperVM(_Item))
         Next
     End Sub
 
 
-    Public Property Items As IList(Of Item)
+    Public Property Items As IList(Of Model.Item)
         Get
             If m_Items Is Nothing Then
-                m_Items = New List(Of Item)
+                m_Items = New List(Of Model.Item)
             End If
             Return m_Items
         End Get
-        Set(value As IList(Of Item))
+        Set(value As IList(Of Model.Item))
             m_Items = value
         End Set
     End Property
@@ -116,7 +116,7 @@ Public Class IssueFarmersMarketBooklets
     Public Overrides Sub CheckPreSaveValidation()
         ' When IsFMChecks is off, no booklet row is checked or validated here.
         If SystemConfiguration.Current.IsFMChecks Then
-            Dim lAvailableFMSerialNumbers = Item.GetAllAvailableFarmersMarketBookletSerialNumbers(m_Warehouse.ID)
+            Dim lAvailableFMSerialNumbers = Model.Item.GetAllAvailableFarmersMarketBookletSerialNumbers(m_Warehouse.ID)
             ' A missing or empty stock list marks every booklet unavailable, so each row then
             ' reports an error.
             If lAvailableFMSerialNumbers IsNot Nothing AndAlso lAvailableFMSerialNumbers.Count <> 0 Then
@@ -170,7 +170,7 @@ Public Class IssueFarmersMarketBooklets
         If SystemConfiguration.Current.IsFMChecks Then
             ' Asks for as many serialized booklets as there are coupons to issue; the result
             ' replaces Items.
-            m_Items = Item.GetAvailableSerialNumbersCount(m_Warehouse.ID, m_FarmersMarketFIToIssue.Count)
+            m_Items = Model.Item.GetAvailableSerialNumbersCount(m_Warehouse.ID, m_FarmersMarketFIToIssue.Count)
             ' Fewer booklets than coupons means the pending coupons are deleted; otherwise the
             ' user is told the booklets changed.
             If m_Items.Count < m_FarmersMarketFIToIssue.Count Then
@@ -205,7 +205,7 @@ Public Class IssueFarmersMarketBooklets
         Dim isSuccessful As Boolean = FarmersMarketFoodInstrument.IsFarmersMarketBookletsIssuanceSuccessful(Family.ID, m_Warehouse.ID, m_productId, m_itemIDs)
         If isSuccessful AndAlso SystemConfiguration.Current.IsFMBooklets AndAlso FMBooklet IsNot Nothing AndAlso FMBooklet.Any() Then
             ' Reservation counts are lowered only after issuance reports success.
-            Item.LowerWarehouseReservationCounts(m_Warehouse.ID, FMBooklet.Select(Function(fm) fm.GetModel()).ToList())
+            Model.Item.LowerWarehouseReservationCounts(m_Warehouse.ID, FMBooklet.Select(Function(fm) fm.GetModel()).ToList())
 
         End If
 
@@ -278,7 +278,7 @@ Public Class IssueFarmersMarketBooklets
         ' reserved booklets to the warehouse.
         If m_FarmersMarketFIToIssue IsNot Nothing AndAlso m_FarmersMarketFIToIssue.Count > 0 Then FarmersMarketFoodInstrument.DeleteFMFoodinstruments(m_FarmersMarketFIToIssue)
         If SystemConfiguration.Current.IsFMBooklets AndAlso FMBooklet IsNot Nothing AndAlso FMBooklet.Any() Then
-            Item.ReturnWarehouseSerializedItems(m_Warehouse.ID, FMBooklet.Select(Function(fm) fm.GetModel()).ToList())
+            Model.Item.ReturnWarehouseSerializedItems(m_Warehouse.ID, FMBooklet.Select(Function(fm) fm.GetModel()).ToList())
         End If
         ShowPopup = False
         RaiseEvent OnPopupClose()
@@ -290,7 +290,7 @@ End Class
 Public Class IssueFMBookletsHelperVM
     Inherits ViewModelBase
 
-    Private m_item As Item
+    Private m_item As Model.Item
     Private m_SerialNr As String
     Private m_ItemID As Integer
     Private m_IsSelected As Boolean
@@ -299,7 +299,7 @@ Public Class IssueFMBookletsHelperVM
     ''' <summary>
     ''' The item is read at once, so it must not be Nothing.
     ''' </summary>
-    Public Sub New(ByVal item As Item)
+    Public Sub New(ByVal item As Model.Item)
         m_item = item
         m_SerialNr = m_item.WICSerialNumber
         m_ItemID = m_item.ID
@@ -365,7 +365,7 @@ Public Class IssueFMBookletsHelperVM
 
     End Sub
 
-    Public Function GetModel() As Item
+    Public Function GetModel() As Model.Item
         Return m_item
     End Function
 End Class

@@ -547,7 +547,7 @@ Public Class PrepareFarmersMarketFoodInstruments
 
                 _warehouse = Model.Warehouse.GetWarehouseByClinicID(Model.Clinic.Current.ID)
                 ' Get the list of available serial numbers 
-                _SerialNumbers = Item.GetAvailableSerialNumbersCount(_warehouse.ID, _RequiredBookletCount)
+                _SerialNumbers = Model.Item.GetAvailableSerialNumbersCount(_warehouse.ID, _RequiredBookletCount)
 
                 ' If the clinic warehouse lacks enough serial numbers for every booklet in
                 ' every period, the issuance stops before any record is saved.

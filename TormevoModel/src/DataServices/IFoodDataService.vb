@@ -545,6 +545,21 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject
 
+        ''' <summary>The IDs of the clinic's food instruments with formula from its inventory (or the CAP warehouse) not yet signed for.</summary>
+        <OperationContract()>
+        Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer)
+
+
+
+        ''' <summary>Replaces the alternating quantities of the food classification with these.</summary>
+        <OperationContract()>
+        Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
+
+        ''' <summary>The alternating quantities of the food classification.</summary>
+        <OperationContract()>
+        Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
+
+
     End Interface
 
 End Namespace

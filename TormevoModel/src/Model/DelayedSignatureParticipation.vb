@@ -58,6 +58,18 @@ Namespace Tormevo.Model
             copy.ParticipationToFoodInstruments = Nothing
             Return copy
         End Function
+
+        ''' <summary>The entries of those participations, each pointing at the one participation object of its ID.</summary>
+        Public Shared Function CreateDelayedSignatureParticipationToFIs(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Dim result As New List(Of DelayedSignatureFoodInstrumentParticipation)
+            For Each participation In CreateDelayedSignatureParticipations(Entries)
+                For Each entry In participation.ParticipationToFoodInstruments
+                    entry.DelayedSignatureParticipation = participation
+                    result.Add(entry)
+                Next
+            Next
+            Return result
+        End Function
     End Class
 
 End Namespace

@@ -176,6 +176,33 @@ Namespace Tormevo.Model
             End If
         End Sub
 
+
+        ''' <summary>
+        ''' The benefits of each first day to use (Item1) aggregated, one row per food subcategory,
+        ''' alternate funding source and or-option choice with the quantities summed, and the food
+        ''' distribution rule applied: no row holds more than its subcategory's maximum quantity per
+        ''' food instrument (the rule's, else the subcategory's own; no maximum leaves the sum).
+        ''' </summary>
+        Public Shared Function ApplyFoodDistributionRulesAndAggregateBenefits(Benefits As List(Of Tuple(Of Date, List(Of FoodIssuanceAggregation)))) As List(Of Tuple(Of Date, List(Of FoodIssuanceAggregation)))
+            Dim result As New List(Of Tuple(Of Date, List(Of FoodIssuanceAggregation)))
+            For Each benefitDate In If(Benefits, New List(Of Tuple(Of Date, List(Of FoodIssuanceAggregation)))).GroupBy(Function(b) b.Item1)
+                Dim rows = benefitDate.SelectMany(Function(b) If(b.Item2, New List(Of FoodIssuanceAggregation))).Where(Function(a) a IsNot Nothing AndAlso a.FoodSubCategory IsNot Nothing).
+                    GroupBy(Function(a) New With {Key a.FoodSubCategory.ID, Key a.AlternateFundingSourceID, Key a.IsOrOptionSelected}).
+                    Select(Function(g)
+                               Dim first = g.First()
+                               Dim quantity As Integer = g.Sum(Function(a) a.Quantity)
+                               Dim maximum As Decimal? = If(first.FoodSubCategory.FoodDistributionRuleMaximumQuantityPerFI?.MaximumQuantityPerFI IsNot Nothing,
+                                                            first.FoodSubCategory.FoodDistributionRuleMaximumQuantityPerFI.MaximumQuantityPerFI.MaximumQuantity,
+                                                            first.FoodSubCategory.MaximumQuantityPerFI)
+                               If maximum.HasValue AndAlso maximum.Value > 0 AndAlso quantity > maximum.Value Then quantity = CInt(Math.Floor(maximum.Value))
+                               Return New FoodIssuanceAggregation With {.FoodSubCategory = first.FoodSubCategory, .Quantity = quantity,
+                                   .AlternateFundingSourceID = first.AlternateFundingSourceID, .IsOrOptionSelected = first.IsOrOptionSelected,
+                                   .FoodCategoryDescription = first.FoodCategoryDescription, .FoodSubCategoryDescription = first.FoodSubCategoryDescription, .UoM = first.UoM}
+                           End Function).ToList()
+                result.Add(New Tuple(Of Date, List(Of FoodIssuanceAggregation))(benefitDate.Key, rows))
+            Next
+            Return result
+        End Function
     End Class
 
 End Namespace

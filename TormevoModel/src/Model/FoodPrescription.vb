@@ -67,6 +67,33 @@ Namespace Tormevo.Model
             Return ID > 0 AndAlso FoodClassificationID > 0 AndAlso FoodPrescriptionDetails IsNot Nothing AndAlso FoodPrescriptionDetails.Any(Function(d) d.Quantity > 0)
         End Function
 
+
+        ''' <summary>A copy of the prescription with copies of its details (the food subcategories themselves are shared).</summary>
+        Public Function CopyWithDetails() As FoodPrescription
+            Dim copy = DirectCast(MemberwiseClone(), FoodPrescription)
+            copy.FoodPrescriptionDetails = If(FoodPrescriptionDetails, New List(Of FoodPrescriptionDetail)).Select(Function(d) d.CopyDetail()).ToList()
+            Return copy
+        End Function
+
+        ''' <summary>
+        ''' Whether a postpartum or breastfeeding woman's infant (her latest delivery on or before the
+        ''' first day to use) is six months old or more by that day while the woman's prescription
+        ''' still gives food (some quantity above zero) under a food package whose food age category
+        ''' ends before the infant's age in months: the package of a mother of a younger infant.
+        ''' </summary>
+        Public Shared Function IsMomOf6MonthOldAndIsPrescribedTooMuchFood(Woman As Individual, FirstDayToUse As Date, Prescription As FoodPrescription, Certification As Certification) As Boolean
+            If Woman Is Nothing OrElse Prescription Is Nothing Then Return False
+            If Prescription.FoodPrescriptionDetails Is Nothing OrElse Not Prescription.FoodPrescriptionDetails.Any(Function(d) d.Quantity > 0) Then Return False
+            If Certification IsNot Nothing AndAlso (Certification.WicCategory = WicCategory.Pregnant OrElse Certification.WicCategory = WicCategory.Infant OrElse Certification.WicCategory = WicCategory.Child) Then Return False
+            Dim deliveries = Model.Woman.GetAllPregnancies(Woman.ID).Where(Function(p) p.DeliveryDate.HasValue AndAlso p.DeliveryDate.Value.Date <= FirstDayToUse.Date).Select(Function(p) p.DeliveryDate.Value.Date).ToList()
+            If deliveries.Count = 0 Then Return False
+            Dim delivered = deliveries.Max()
+            Dim infantAgeInMonths = (FirstDayToUse.Year - delivered.Year) * 12 + FirstDayToUse.Month - delivered.Month - If(FirstDayToUse.Day < delivered.Day, 1, 0)
+            If infantAgeInMonths < 6 Then Return False
+            Dim classification = FoodClassification.GetByID(Prescription.FoodClassificationID)
+            If classification Is Nothing OrElse classification.FoodAgeCategory Is Nothing Then Return False
+            Return classification.FoodAgeCategory.HighValue < infantAgeInMonths
+        End Function
     End Class
 
 End Namespace

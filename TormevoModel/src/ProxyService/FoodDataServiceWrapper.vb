@@ -602,6 +602,18 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFarmersMarketFIAndParticipations(Entries)
         End Function
 
+        Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements Model.IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+            Return Service.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID, CAPWarehouse)
+        End Function
+
+        Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of Model.FoodAlternatingQuantity)) Implements Model.IFoodDataService.SaveAlternatingQuantityDefinition
+            Service.SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
+        End Sub
+
+        Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+            Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
+        End Function
+
     End Class
 
 End Namespace
