@@ -4,6 +4,23 @@
 Public Class ConfirmVoidFarmersMarketFI
     Inherits ViewModelBase
 
+    Private m_FarmersMarketFoodInstruments As ObjectModel.ObservableCollection(Of FarmersMarketFoodInstrumentsVM)
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>Asks to confirm voiding these farmers market food instruments.</summary>
+    Public Sub New(ByVal FarmersMarketFoodInstruments As ObjectModel.ObservableCollection(Of FarmersMarketFoodInstrumentsVM))
+        m_FarmersMarketFoodInstruments = FarmersMarketFoodInstruments
+    End Sub
+
+    ''' <summary>The farmers market food instruments to void.</summary>
+    Public ReadOnly Property FarmersMarketFoodInstruments As ObjectModel.ObservableCollection(Of FarmersMarketFoodInstrumentsVM)
+        Get
+            Return m_FarmersMarketFoodInstruments
+        End Get
+    End Property
+
     Private m_ConfirmationMessage As String
     Public Property ConfirmationMessage As String
         Get

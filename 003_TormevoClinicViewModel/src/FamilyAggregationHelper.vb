@@ -8,8 +8,8 @@ Public Class FamilyAggregationHelper
 
     Private m_Participations As IList(Of Model.Participation)
     Private m_DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation)
-    Private ReadOnly m_ParticipationMonths As IList(Of Model.ParticipationMonth)
-    Private ReadOnly m_FoodPrescriptions As List(Of Tuple(Of DateTime, Model.FoodPrescription))
+    Private m_ParticipationMonths As IList(Of Model.ParticipationMonth)
+    Private m_FoodPrescriptions As List(Of Tuple(Of DateTime, Model.FoodPrescription))
     Private m_IsAttended As Boolean
     Private m_IsSelected As Boolean
 
@@ -99,6 +99,25 @@ Public Class FamilyAggregationHelper
 
     Public Sub Update(DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation))
         m_DelayedSignatureParticipations = DelayedSignatureParticipations
+        UpdateFamilyIssuanceAggregation()
+    End Sub
+
+    ''' <summary>
+    ''' The family's issuance day changed: the group takes the newly prepared food instruments, their
+    ''' participation months, the first month's proration and the prescriptions in effect on them,
+    ''' and each member is prepared again.
+    ''' </summary>
+    Public Sub Update(PreparedFoodInstruments As IList(Of FoodInstrumentIssuancePreviewHelper),
+                      ParticipationMonths As IList(Of Model.ParticipationMonth),
+                      FirstBenefitProration As Model.ProrationRule,
+                      FoodPrescriptions As List(Of Tuple(Of DateTime, Model.FoodPrescription)))
+        Me.PreparedFoodInstruments = PreparedFoodInstruments.ToList()
+        m_ParticipationMonths = ParticipationMonths
+        m_FoodPrescriptions = FoodPrescriptions
+        EndIssuanceMonthIndex = Math.Max(0, Me.PreparedFoodInstruments.Count - 1)
+        For Each member In FoodIssuanceMembers
+            member.Update(PreparedFoodInstruments, ParticipationMonths, FirstBenefitProration)
+        Next
         UpdateFamilyIssuanceAggregation()
     End Sub
 

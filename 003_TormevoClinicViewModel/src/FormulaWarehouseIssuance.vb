@@ -91,4 +91,9 @@ Public Class FormulaWarehouseIssuance
         RaisePropertyChanged("Formulas")
         RaisePropertyChanged("IssuanceSummary")
     End Sub
+
+    ''' <summary>The warehouse order for the formula of the voucher, for the family (one order a voucher).</summary>
+    Public Function CreateFormulaOrder(FoodInstrument As Model.FoodInstrument, FamilyID As Integer) As Model.FormulaOrder
+        Return New Model.FormulaOrder(FoodInstrument, FamilyID)
+    End Function
 End Class

@@ -618,4 +618,8 @@ Public Class CommonService
         Return Table(Of ScannedDocument).Save(Document)
     End Function
 
+    Public Function GetIssuedReasons() As List(Of Tormevo.ProxyService.IssuedReason) Implements ICommonDataService.GetIssuedReasons
+        Return Table(Of Tormevo.ProxyService.IssuedReason).All()
+    End Function
+
 End Class

@@ -360,8 +360,8 @@ Public Class FoodService
         Throw Lacks("FarmersMarketSeason dates by clinic")
     End Function
 
-    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
-        Throw Lacks("farmers' market state eligibility")
+    Public Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.Year = Date.Today.Year).FirstOrDefault()
     End Function
 
     Public Function GetFarmersMarketFundsUsed(Clinic As Object, LocalAgencyID As Integer, StateAgencyID As Integer) As Decimal Implements IFoodDataService.GetFarmersMarketFundsUsed
@@ -785,5 +785,43 @@ Public Class FoodService
         Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
     End Function
 
+
+    Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibility
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.FiscalYearID = FiscalYearID AndAlso e.StateAgencyID = StateAgencyID).LastOrDefault()
+    End Function
+
+    Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of FoodCostReport) Implements IFoodDataService.GetLocalAgencyClinicsFoodCost
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).ToList()
+        Return Table(Of FoodInstrument).Where(Function(f) f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value) AndAlso f.FirstUseDate.HasValue AndAlso
+                                                  f.FirstUseDate.Value.Date >= StartDate.Date AndAlso f.FirstUseDate.Value.Date <= EndDate.Date).
+            GroupBy(Function(f) f.ClinicID.Value).
+            Select(Function(g) New FoodCostReport With {.ClinicID = g.Key, .FoodCost = g.Sum(Function(f) f.PaidAmount.GetValueOrDefault()),
+                                                        .ParticipantCount = g.Where(Function(f) f.FamilyID.HasValue).Select(Function(f) f.FamilyID.Value).Distinct().Count()}).ToList()
+    End Function
+
+    Public Function SaveEBTRedemptionOverride(Override As EBTRedemptionOverride) As Integer Implements IFoodDataService.SaveEBTRedemptionOverride
+        Dim detail = Table(Of EBTRedemptionTransactionDetail).Find(Override.EBTRedemptionTransactionDetailID)
+        If detail IsNot Nothing Then
+            detail.PaidAmount = Override.TotalPayment
+            Table(Of EBTRedemptionTransactionDetail).Save(detail)
+        End If
+        Return Table(Of EBTRedemptionOverride).Save(Override)
+    End Function
+
+    Public Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of FarmersMarketVendor) Implements IFoodDataService.GetFarmersMarketVendors
+        Return Table(Of FarmersMarketVendor).Where(Function(v) v.FarmersMarketSeasonID = FarmersMarketSeasonID)
+    End Function
+
+    Public Sub SaveFarmersMarketVendors(Vendors As List(Of FarmersMarketVendor)) Implements IFoodDataService.SaveFarmersMarketVendors
+        For Each vendor In If(Vendors, New List(Of FarmersMarketVendor))
+            Dim id = Table(Of FarmersMarketVendor).Save(vendor)
+            Dim sameFarmer = Table(Of FarmersMarketVendor).Where(Function(v) v.FarmerStamp = vendor.FarmerStamp AndAlso v.FarmerID <> 0).FirstOrDefault()
+            Dim sameMarket = Table(Of FarmersMarketVendor).Where(Function(v) v.MarketStamp = vendor.MarketStamp AndAlso v.MarketID <> 0).FirstOrDefault()
+            vendor.ID = id
+            vendor.FarmerID = If(sameFarmer Is Nothing, id, sameFarmer.FarmerID)
+            vendor.MarketID = If(sameMarket Is Nothing, id, sameMarket.MarketID)
+            Table(Of FarmersMarketVendor).Save(vendor)
+        Next
+    End Sub
 
 End Class

@@ -398,6 +398,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer
 
+        ''' <summary>The card issue reasons, active or not.</summary>
+        <OperationContract()>
+        Function GetIssuedReasons() As List(Of ProxyService.IssuedReason)
+
     End Interface
 
 End Namespace

@@ -264,7 +264,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The state's farmers' market eligibility for this year.</summary>
         <OperationContract()>
-        Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+        Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility
 
         ''' <summary>The farmers' market funds issued so far.</summary>
         <OperationContract()>
@@ -559,6 +559,26 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
 
+
+        ''' <summary>The state agency's farmers' market rules for the fiscal year; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
+
+        ''' <summary>For each clinic of the local agency, the food cost (amounts paid) of its food instruments whose first day to use falls in the period, and the families they went to.</summary>
+        <OperationContract()>
+        Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of FoodCostReport)
+
+        ''' <summary>Saves the payment override of a redeemed item (new when ID is 0) and pays the item its TotalPayment; returns the override's ID.</summary>
+        <OperationContract()>
+        Function SaveEBTRedemptionOverride(Override As EBTRedemptionOverride) As Integer
+
+        ''' <summary>The farmers and markets of the farmers' market season.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of FarmersMarketVendor)
+
+        ''' <summary>Saves the farmers and markets (new when ID is 0); a farmer's (market's) records share the ID of its stamp's first record.</summary>
+        <OperationContract()>
+        Sub SaveFarmersMarketVendors(Vendors As List(Of FarmersMarketVendor))
 
     End Interface
 

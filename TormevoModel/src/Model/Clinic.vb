@@ -177,6 +177,34 @@ Namespace Tormevo.Model
             Return GetClinicsFromCache().Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).DefaultIfEmpty(0).Min()
         End Function
 
+
+        ''' <summary>
+        ''' The food cost of each clinic of the clinic's local agency in the reporting period: the
+        ''' current month to date, else the fiscal year (all of it, or one calendar month of it, 1 to
+        ''' 12; 13 or 0 is the whole year). No fiscal year (and not month to date) gives no rows.
+        ''' </summary>
+        Public Shared Function GetLocalAgencyAllClinicsFoodCostByReportingPeriod(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, Month As Integer, ShowForAllMonths As Boolean, ClinicID As Integer) As List(Of FoodCostReport)
+            Dim startDate, endDate As Date
+            If CurrentMonthToDate Then
+                endDate = TormevoDate.Today
+                startDate = New Date(endDate.Year, endDate.Month, 1)
+            ElseIf FiscalYear Is Nothing Then
+                Return New List(Of FoodCostReport)
+            ElseIf ShowForAllMonths OrElse Month < 1 OrElse Month > 12 Then
+                startDate = FiscalYear.StartDate
+                endDate = FiscalYear.EndDate
+            Else
+                Dim monthStart = New Date(FiscalYear.StartDate.Year, FiscalYear.StartDate.Month, 1)
+                While monthStart.Month <> Month AndAlso monthStart <= FiscalYear.EndDate
+                    monthStart = monthStart.AddMonths(1)
+                End While
+                startDate = monthStart
+                endDate = monthStart.AddMonths(1).AddDays(-1)
+            End If
+            Dim agencyClinic = GetClinic(ClinicID)
+            If agencyClinic Is Nothing Then Return New List(Of FoodCostReport)
+            Return DataServicesFactory.GetFoodDataService().GetLocalAgencyClinicsFoodCost(agencyClinic.LocalAgencyID, startDate, endDate)
+        End Function
     End Class
 
 End Namespace

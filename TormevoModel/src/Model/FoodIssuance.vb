@@ -89,7 +89,7 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The state's farmers' market eligibility for this year.</summary>
-        Public Shared Function GetFarmersMarketStateEligibilityforCurrentYear() As Object
+        Public Shared Function GetFarmersMarketStateEligibilityforCurrentYear() As FarmersMarketStateEligibility
             Return DataServicesFactory.GetFoodDataService().GetFarmersMarketStateEligibilityforCurrentYear()
         End Function
 

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property ClinicID As Integer
         Public Property FoodInstrumentsFormulaWarehouse As List(Of Object)
         Public Property FoodInstrumentsLocalInventory As List(Of Object)
-        Public Property FormulaOrderFormulaWarehouse As List(Of Object)
+        Public Property FormulaOrderFormulaWarehouse As New List(Of FormulaOrder)
         Public Property ProductIssuanceLocalInventory As List(Of Object)
         Public Property FoodInstrumentsNormal As New List(Of FoodInstrument)
         Public Property ParticipationIDs As List(Of Integer)

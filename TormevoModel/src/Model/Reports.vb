@@ -5,10 +5,11 @@ Namespace Tormevo.Model
     Public Class Reports
         Inherits ModelBase
 
+        ''' <summary>Reports the screens find by name (Reports.Name is the member's string value).</summary>
         Public Enum ReportName
-            GenerateInvoiceEBCI
-            ManualFoodInstrumentFIs
-            State_Level_EBT_EBCI_Report
+            <Framework.Attributes.StringEnumValue("Generate Invoice EBCI")> GenerateInvoiceEBCI
+            <Framework.Attributes.StringEnumValue("Manual Food Instrument FIs")> ManualFoodInstrumentFIs
+            <Framework.Attributes.StringEnumValue("State Level EBT EBCI Report")> State_Level_EBT_EBCI_Report
         End Enum
         Public Property IsActive As Boolean
         Public Property Name As String

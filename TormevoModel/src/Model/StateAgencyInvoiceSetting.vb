@@ -18,5 +18,11 @@ Namespace Tormevo.Model
         Public Sub Save()
             ID = DataServicesFactory.GetFinanceDataService().SaveStateAgencyInvoiceSetting(Me)
         End Sub
+
+        ''' <summary>Saves the settings; given an invoice, they are made that invoice's settings first.</summary>
+        Public Sub Save(Invoice As StateAgencyInvoice)
+            If Invoice IsNot Nothing Then StateAgencyInvoiceID = Invoice.ID
+            Save()
+        End Sub
     End Class
 End Namespace

@@ -436,6 +436,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function GetIssuedReasons() As List(Of ProxyService.IssuedReason) Implements Model.ICommonDataService.GetIssuedReasons
+            Return Service.GetIssuedReasons()
+        End Function
+
     End Class
 
 End Namespace

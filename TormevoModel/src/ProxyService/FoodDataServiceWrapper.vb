@@ -312,7 +312,7 @@ Namespace Tormevo.ProxyService
             Return Service.DetermineIfClinicIsInAFarmersMarketSeason(ClinicID)
         End Function
 
-        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Object Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
+        Public Function GetFarmersMarketStateEligibilityforCurrentYear() As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibilityforCurrentYear
             Return Service.GetFarmersMarketStateEligibilityforCurrentYear()
         End Function
 
@@ -613,6 +613,26 @@ Namespace Tormevo.ProxyService
         Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
             Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
         End Function
+
+        Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibility
+            Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
+        End Function
+
+        Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.FoodCostReport) Implements Model.IFoodDataService.GetLocalAgencyClinicsFoodCost
+            Return Service.GetLocalAgencyClinicsFoodCost(LocalAgencyID, StartDate, EndDate)
+        End Function
+
+        Public Function SaveEBTRedemptionOverride(Override As Model.EBTRedemptionOverride) As Integer Implements Model.IFoodDataService.SaveEBTRedemptionOverride
+            Return Service.SaveEBTRedemptionOverride(Override)
+        End Function
+
+        Public Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of Model.FarmersMarketVendor) Implements Model.IFoodDataService.GetFarmersMarketVendors
+            Return Service.GetFarmersMarketVendors(FarmersMarketSeasonID)
+        End Function
+
+        Public Sub SaveFarmersMarketVendors(Vendors As List(Of Model.FarmersMarketVendor)) Implements Model.IFoodDataService.SaveFarmersMarketVendors
+            Service.SaveFarmersMarketVendors(Vendors)
+        End Sub
 
     End Class
 
