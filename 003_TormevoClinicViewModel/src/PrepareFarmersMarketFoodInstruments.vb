@@ -547,7 +547,7 @@ Public Class PrepareFarmersMarketFoodInstruments
 
                 _warehouse = Model.Warehouse.GetWarehouseByClinicID(Model.Clinic.Current.ID)
                 ' Get the list of available serial numbers 
-                _SerialNumbers = Item.GetAvailableSerialNumbersCount(_warehouse.ID, _RequiredBookletCount)
+                _SerialNumbers = Model.Item.GetAvailableSerialNumbersCount(_warehouse.ID, _RequiredBookletCount)
 
                 ' If the clinic warehouse lacks enough serial numbers for every booklet in
                 ' every period, the issuance stops before any record is saved.
@@ -831,7 +831,7 @@ Public Class PrepareFarmersMarketFoodInstruments
 
         Dim itemCount As Integer = 0
         Dim _famId As Integer = ParticipantServicesNavigationManager.Current.CurrentFamily.ID
-        Dim _itemsCurrentlyIssued As List(Of ProductInventoryItemSearchResult) = ProductItemIssuance.GetItemsCurrentlyIssued(_famId)
+        Dim _itemsCurrentlyIssued As List(Of Model.ProductInventoryItemSearchResult) = ProductItemIssuance.GetItemsCurrentlyIssued(_famId)
         If (_itemsCurrentlyIssued IsNot Nothing) Then
 
             Dim _periodIssuances As List(Of ProductItemIssuance) = ProductItemIssuance.GetCurrentProductItemIssuancesForFamily(_famId)

@@ -757,4 +757,8 @@ Public Class CommonService
                                               .CommunicationResult = If(queue.CommunicationSent, "Sent", "Not Sent"), .SentTo = String.Join(", ", ways), .Content = document}
     End Function
 
+    Public Function GetIssuedReasons() As List(Of Tormevo.ProxyService.IssuedReason) Implements ICommonDataService.GetIssuedReasons
+        Return Table(Of Tormevo.ProxyService.IssuedReason).All()
+    End Function
+
 End Class

@@ -147,6 +147,12 @@ Public Class FoodService
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
+    ''' <summary>The EBT host's rejection of the benefit adjustment, with that error code.</summary>
+    Private Shared Function Rejected(ErrorCode As String) As List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest))
+        Return New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {
+            New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Request = New EBTAdjustBenefitsRequest, .Response = Answer(ErrorCode)}}
+    End Function
+
     ''' <summary>The EBT host's answer: a success, or the failure of that error code.</summary>
     Private Shared Function Answer(ErrorCode As String) As EBTResponseMessage
         Return New EBTResponseMessage With {.IsSuccess = ErrorCode Is Nothing, .ErrorCode = ErrorCode}
@@ -155,7 +161,7 @@ Public Class FoodService
     ''' <summary>Keeps the farmers' market food instrument as issued at the clinic when the account exists.</summary>
     Private Shared Function IssueFMBenefits(ClinicID As Integer, AccountNumber As String, FoodInstrument As FarmersMarketFoodInstrument) As FoodIssuanceReturnObject
         If Not EBTAccounts.ContainsKey(If(AccountNumber, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = Rejected("NoAccount")}
         End If
         FoodInstrument.ClinicID = ClinicID
         Table(Of FarmersMarketFoodInstrument).Save(FoodInstrument)
@@ -263,15 +269,26 @@ Public Class FoodService
         Return String.Join(", ", FoodInstruments.Select(Function(f) f.SerialNumber).OrderBy(Function(n) n))
     End Function
 
-    Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
-        ' Keeps the new instruments as issued today, each numbered after the last serial number when it has none; answers them.
-        For Each instrument In NewFoodInstruments
-            If instrument.SerialNumber = 0 Then instrument.SerialNumber = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
-            If Not instrument.IssuedDate.HasValue Then instrument.IssuedDate = Date.Today
-            instrument.IsOnline = Online
-            Table(Of FoodInstrument).Save(instrument)
-        Next
-        Return NewFoodInstruments
+    Public Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.IssueFoodInstruments
+        Dim issued As New List(Of FoodInstrument)
+        SyncLock GetType(FoodInstrument)
+            Dim serial As Decimal = If(StartingSerialNumber > 0, StartingSerialNumber, Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0).Max() + 1)
+            For Each fi In If(NewFoodInstruments, New List(Of FoodInstrument))
+                fi.ID = 0
+                fi.SerialNumber = serial
+                serial += 1
+                If Not fi.IssuedDate.HasValue Then fi.IssuedDate = Date.Today
+                fi.IsOnline = Not Offline
+                Table(Of FoodInstrument).Save(fi)
+                For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+                    detail.ID = 0
+                    detail.FoodInstrumentID = fi.ID
+                    Table(Of FoodInstrumentDetail).Save(detail)
+                Next
+                issued.Add(fi)
+            Next
+        End SyncLock
+        Return issued
     End Function
 
     Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements IFoodDataService.CalculateTotalRedemptionAmount
@@ -539,7 +556,7 @@ Public Class FoodService
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = Answer("NoAccount")}}}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = Rejected("NoAccount")}
         End If
         FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
@@ -809,5 +826,235 @@ Public Class FoodService
     Public Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer) Implements IFoodDataService.GetIndividualIDsWithPendingDelayedSignatureParticipations
         Return Table(Of DelayedSignatureParticipation).Where(Function(p) Not p.IsDeleted AndAlso Not p.IsDisregarded AndAlso IndividualIDs.Contains(p.IndividualID)).Select(Function(p) p.IndividualID).Distinct().ToList()
     End Function
+
+    Public Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of FoodPrescription) Implements IFoodDataService.GetFoodPrescriptionsByIndividualIDs
+        Dim ids = If(IndividualIDs, New List(Of Integer))
+        Return Table(Of FoodPrescription).Where(Function(p) ids.Contains(p.IndividualID))
+    End Function
+
+    Public Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer Implements IFoodDataService.SaveFoodPrescription
+        Return Table(Of FoodPrescription).Save(Prescription)
+    End Function
+
+    Public Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As FoodDistributionRuleMaximumQuantityPerFI) As Integer Implements IFoodDataService.SaveFoodDistributionRuleMaximumQuantityPerFI
+        Return Table(Of FoodDistributionRuleMaximumQuantityPerFI).Save(Rule)
+    End Function
+
+    Public Function SaveMaximumQuantityPerFI(Maximum As Lookup.MaximumQuantityPerFI) As Integer Implements IFoodDataService.SaveMaximumQuantityPerFI
+        Return Table(Of Lookup.MaximumQuantityPerFI).Save(Maximum)
+    End Function
+
+    Public Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of FoodPurchaseSize) Implements IFoodDataService.GetFoodPurchaseSizes
+        Return Table(Of FoodPurchaseSize).Where(Function(s) s.FoodSubcategoryID = FoodSubcategoryID)
+    End Function
+
+    Public Function SaveFoodPurchaseSize(PurchaseSize As FoodPurchaseSize) As Integer Implements IFoodDataService.SaveFoodPurchaseSize
+        Return Table(Of FoodPurchaseSize).Save(PurchaseSize)
+    End Function
+
+    Public Function DeleteFoodPurchaseSize(ID As Integer) As Boolean Implements IFoodDataService.DeleteFoodPurchaseSize
+        Return Table(Of FoodPurchaseSize).Remove(ID)
+    End Function
+
+    Public Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of FoodSubcategoryAuthorization) Implements IFoodDataService.GetFoodSubcategoryAuthorizations
+        Return Table(Of FoodSubcategoryAuthorization).Where(Function(a) a.FoodSubcategoryID = FoodSubcategoryID AndAlso a.FoodCategoryID = FoodCategoryID)
+    End Function
+
+    Public Function SaveFoodSubcategoryAuthorization(Authorization As FoodSubcategoryAuthorization) As Integer Implements IFoodDataService.SaveFoodSubcategoryAuthorization
+        Return Table(Of FoodSubcategoryAuthorization).Save(Authorization)
+    End Function
+
+    Public Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean Implements IFoodDataService.DeleteFoodSubcategoryAuthorization
+        Return Table(Of FoodSubcategoryAuthorization).Remove(ID)
+    End Function
+
+    Public Function SaveFoods(Foods As List(Of Food)) As Boolean Implements IFoodDataService.SaveFoods
+        For Each f In If(Foods, New List(Of Food))
+            Table(Of Food).Save(f)
+        Next
+        Return True
+    End Function
+
+    Private Shared ReadOnly s_SerialNumberLock As New Object
+    ''' <summary>The last serial number handed out by ReserveFoodInstrumentSerialNumbers.</summary>
+    Private Shared s_LastReservedSerialNumber As Decimal
+
+    Public Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal Implements IFoodDataService.ReserveFoodInstrumentSerialNumbers
+        SyncLock s_SerialNumberLock
+            Dim lastUsed As Decimal = Math.Max(s_LastReservedSerialNumber, Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0D).Max())
+            s_LastReservedSerialNumber = lastUsed + Math.Max(Count, 0)
+            Return lastUsed + 1
+        End SyncLock
+    End Function
+
+    Public Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer) Implements IFoodDataService.SaveDelayedSignatureFoodInstrumentParticipations
+        Dim ids As New List(Of Integer)
+        For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation))
+            If entry.FoodInstrument Is Nothing Then entry.FoodInstrument = Table(Of FoodInstrument).Find(entry.FoodInstrumentID)
+            ids.Add(Table(Of DelayedSignatureFoodInstrumentParticipation).Save(entry))
+        Next
+        Return ids
+    End Function
+
+    Public Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of DelayedSignatureFMFoodInstrumentFMParticipation) Implements IFoodDataService.GetDelayedSignatureFMFoodInstrumentFMParticipations
+        Return Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Where(
+            Function(e)
+                Dim fi = If(e.FarmersMarketFoodInstrument, Table(Of FarmersMarketFoodInstrument).Find(e.FarmersMarketFoodInstrumentID))
+                Dim individual = If(e.DelayedSignatureFarmersMarketParticipation Is Nothing, If(fi Is Nothing, 0, fi.IndividualID), e.DelayedSignatureFarmersMarketParticipation.IndividualID)
+                Return (Not FamilyID.HasValue OrElse (fi IsNot Nothing AndAlso fi.FamilyID = FamilyID.Value)) AndAlso
+                       (Not IndividualID.HasValue OrElse individual = IndividualID.Value) AndAlso
+                       (Not ClinicID.HasValue OrElse (fi IsNot Nothing AndAlso fi.ClinicID = ClinicID.Value))
+            End Function)
+    End Function
+
+    Public Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean Implements IFoodDataService.SaveDelayedSignatureFMFoodInstrumentFMParticipations
+        For Each entry In If(Entries, New List(Of DelayedSignatureFMFoodInstrumentFMParticipation))
+            If entry.FarmersMarketFoodInstrument Is Nothing Then entry.FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(entry.FarmersMarketFoodInstrumentID)
+            Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Save(entry)
+        Next
+        Return True
+    End Function
+
+    Public Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of DelayedSignatureFarmersMarketParticipation)) As Boolean Implements IFoodDataService.SaveDelayedSignatureFarmersMarketParticipations
+        For Each participation In If(Participations, New List(Of DelayedSignatureFarmersMarketParticipation))
+            Dim entries = If(participation.FarmersMarketParticipationToFarmersMarketFoodInstruments, New List(Of DelayedSignatureFMFoodInstrumentFMParticipation))
+            participation.FarmersMarketParticipationToFarmersMarketFoodInstruments = Nothing
+            Table(Of DelayedSignatureFarmersMarketParticipation).Save(participation)
+            For Each entry In entries
+                entry.DelayedSignatureFarmersMarketParticipation = participation
+                If entry.FarmersMarketFoodInstrument Is Nothing Then entry.FarmersMarketFoodInstrument = Table(Of FarmersMarketFoodInstrument).Find(entry.FarmersMarketFoodInstrumentID)
+                Table(Of DelayedSignatureFMFoodInstrumentFMParticipation).Save(entry)
+            Next
+        Next
+        Return True
+    End Function
+
+    Public Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer Implements IFoodDataService.SaveDelayedSignatureParticipation
+        Participation.ParticipationToFoodInstruments = Nothing
+        Return Table(Of DelayedSignatureParticipation).Save(Participation)
+    End Function
+
+    Public Function GetReturnedFormula(ID As Integer) As ReturnedFormula Implements IFoodDataService.GetReturnedFormula
+        Dim found = Table(Of ReturnedFormula).Find(ID)
+        If found Is Nothing Then Return Nothing
+        For Each issued In If(found.ReturnedFormulaIssuedFoodInstruments, New List(Of ReturnedFormulaIssuedFoodInstrument))
+            If issued.FoodInstrument Is Nothing Then issued.FoodInstrument = Table(Of FoodInstrument).Find(issued.FoodInstrumentID)
+        Next
+        For Each voided In If(found.ReturnedFormulaVoidFoodInstruments, New List(Of ReturnedFormulaVoidFoodInstrument))
+            If voided.FoodInstrument Is Nothing Then voided.FoodInstrument = Table(Of FoodInstrument).Find(voided.FoodInstrumentID)
+        Next
+        Return found
+    End Function
+
+    Public Function SaveReturnedFormula(Returned As ReturnedFormula, MidMonthIncrease As MidMonthIssuedFormula) As Integer Implements IFoodDataService.SaveReturnedFormula
+        If MidMonthIncrease IsNot Nothing Then
+            Table(Of MidMonthIssuedFormula).Save(MidMonthIncrease)
+            Returned.IncreasedFormulaIssuance = MidMonthIncrease
+        End If
+        Return Table(Of ReturnedFormula).Save(Returned)
+    End Function
+
+    Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements IFoodDataService.GetReturnedFoodSubCategoryDescription
+        Dim returned = Table(Of ReturnedFormula).Where(Function(r) r.ReturnedInventoryTransactionID = ReturnedInventoryTransactionID).FirstOrDefault()
+        If returned Is Nothing Then Return Nothing
+        Dim subcategory = Table(Of FoodSubcategory).Find(returned.FoodSubcategoryID)
+        Return If(subcategory IsNot Nothing, subcategory.Description, returned.FoodSubCategoryDescription)
+    End Function
+
+    Public Function SaveEBTBenefitReconciliationException(Exception As Lookup.EBTBenefitReconciliationException) As Integer Implements IFoodDataService.SaveEBTBenefitReconciliationException
+        Return Table(Of Lookup.EBTBenefitReconciliationException).Save(Exception)
+    End Function
+
+    Public Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of EBTBenefitActivity) Implements IFoodDataService.GetEBTBenefitActivities
+        Dim activities As New List(Of EBTBenefitActivity)
+        For Each fi In Table(Of FoodInstrument).Where(Function(f) f.IssuedFormat = FoodInstrumentIssuedFormat.EBT AndAlso f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= StartDate.Date AndAlso f.IssuedDate.Value.Date <= EndDate.Date)
+            activities.Add(New EBTBenefitActivity With {.FoodInstrument = fi, .ActivityDate = fi.IssuedDate.Value,
+                .FirstUseDate = fi.FirstUseDate.GetValueOrDefault(), .LastUseDate = fi.LastUseDate.GetValueOrDefault(),
+                .Details = If(fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Count > 0, fi.FoodInstrumentDetails, Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = fi.ID))})
+        Next
+        For Each void In Table(Of EBTVoid).Where(Function(v) v.FirstUseDate.Date >= StartDate.Date AndAlso v.FirstUseDate.Date <= EndDate.Date)
+            activities.Add(New EBTBenefitActivity With {.IsVoid = True, .ActivityDate = void.FirstUseDate, .FirstUseDate = void.FirstUseDate,
+                .Details = void.EBTVoidDetails.Select(Function(d) New FoodInstrumentDetail With {.FoodSubcategoryID = d.FoodSubcategoryID, .Quantity = d.Quantity}).ToList()})
+        Next
+        Return activities
+    End Function
+
+    Public Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject Implements IFoodDataService.SaveFarmersMarketFIAndParticipations
+        Dim result As New FarmersMarketIssuanceReturnObject
+        For Each entry In If(Entries, New List(Of FarmersMarketFIAndParticipation))
+            Dim instrumentIDs = If(entry.FMFoodInstruments, New List(Of FarmersMarketFoodInstrument)).Select(Function(i) Table(Of FarmersMarketFoodInstrument).Save(i)).ToList()
+            result.FarmersMarketFoodInstrumentIDs.AddRange(instrumentIDs)
+            If entry.Participation Is Nothing Then Continue For
+            Dim participationID = Table(Of FarmersMarketParticipation).Save(entry.Participation)
+            Dim links = If(entry.Participation.ParticipationToFarmersMarketFoodInstruments, New List(Of FarmersMarketFoodInstrumentParticipation))
+            For i As Integer = 0 To links.Count - 1
+                links(i).FarmersMarketParticipationID = participationID
+                If i < instrumentIDs.Count Then links(i).FarmersMarketFoodInstrumentID = instrumentIDs(i)
+                Table(Of FarmersMarketFoodInstrumentParticipation).Save(links(i))
+            Next
+            result.FarmersMarketParticipationIDs.Add(participationID)
+        Next
+        Return result
+    End Function
+
+    Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+        Return Table(Of FormulaInventoryFoodInstrument).Where(Function(f) f.ClinicID = ClinicID AndAlso f.IsCAPWarehouse = CAPWarehouse).
+            Where(Function(f) Not If(Table(Of FoodInstrument).Find(f.FoodInstrumentID)?.SignatureID, 0) > 0).Select(Function(f) f.FoodInstrumentID).Distinct().ToList()
+    End Function
+
+
+    Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity)) Implements IFoodDataService.SaveAlternatingQuantityDefinition
+        For Each kept In Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+            Table(Of FoodAlternatingQuantity).Remove(kept.ID)
+        Next
+        For Each quantity In Quantities
+            quantity.ID = 0
+            quantity.FoodClassificationID = FoodClassificationID
+            Table(Of FoodAlternatingQuantity).Save(quantity)
+        Next
+    End Sub
+
+    Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity) Implements IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+        Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+    End Function
+
+
+    Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibility
+        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.FiscalYearID = FiscalYearID AndAlso e.StateAgencyID = StateAgencyID).LastOrDefault()
+    End Function
+
+    Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of FoodCostReport) Implements IFoodDataService.GetLocalAgencyClinicsFoodCost
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).ToList()
+        Return Table(Of FoodInstrument).Where(Function(f) f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value) AndAlso f.FirstUseDate.HasValue AndAlso
+                                                  f.FirstUseDate.Value.Date >= StartDate.Date AndAlso f.FirstUseDate.Value.Date <= EndDate.Date).
+            GroupBy(Function(f) f.ClinicID.Value).
+            Select(Function(g) New FoodCostReport With {.ClinicID = g.Key, .FoodCost = g.Sum(Function(f) f.PaidAmount.GetValueOrDefault()),
+                                                        .ParticipantCount = g.Where(Function(f) f.FamilyID.HasValue).Select(Function(f) f.FamilyID.Value).Distinct().Count()}).ToList()
+    End Function
+
+    Public Function SaveEBTRedemptionOverride(Override As EBTRedemptionOverride) As Integer Implements IFoodDataService.SaveEBTRedemptionOverride
+        Dim detail = Table(Of EBTRedemptionTransactionDetail).Find(Override.EBTRedemptionTransactionDetailID)
+        If detail IsNot Nothing Then
+            detail.PaidAmount = Override.TotalPayment
+            Table(Of EBTRedemptionTransactionDetail).Save(detail)
+        End If
+        Return Table(Of EBTRedemptionOverride).Save(Override)
+    End Function
+
+    Public Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of FarmersMarketVendor) Implements IFoodDataService.GetFarmersMarketVendors
+        Return Table(Of FarmersMarketVendor).Where(Function(v) v.FarmersMarketSeasonID = FarmersMarketSeasonID)
+    End Function
+
+    Public Sub SaveFarmersMarketVendors(Vendors As List(Of FarmersMarketVendor)) Implements IFoodDataService.SaveFarmersMarketVendors
+        For Each vendor In If(Vendors, New List(Of FarmersMarketVendor))
+            Dim id = Table(Of FarmersMarketVendor).Save(vendor)
+            Dim sameFarmer = Table(Of FarmersMarketVendor).Where(Function(v) v.FarmerStamp = vendor.FarmerStamp AndAlso v.FarmerID <> 0).FirstOrDefault()
+            Dim sameMarket = Table(Of FarmersMarketVendor).Where(Function(v) v.MarketStamp = vendor.MarketStamp AndAlso v.MarketID <> 0).FirstOrDefault()
+            vendor.ID = id
+            vendor.FarmerID = If(sameFarmer Is Nothing, id, sameFarmer.FarmerID)
+            vendor.MarketID = If(sameMarket Is Nothing, id, sameMarket.MarketID)
+            Table(Of FarmersMarketVendor).Save(vendor)
+        Next
+    End Sub
 
 End Class

@@ -98,7 +98,7 @@ Public Class InventoryService
         stock.QuantityOnHand += OnHandChange
         stock.QuantityReserved += ReservedChange
         Table(Of ProductInventory).Save(stock)
-        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .FamilyID = FamilyID, .ReservedChange = ReservedChange}
+        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .FamilyID = FamilyID, .ReservedChange = ReservedChange, .Quantity = OnHandChange}
         Table(Of InventoryTransaction).Save(posted)
         Return posted
     End Function
@@ -150,6 +150,20 @@ Public Class InventoryService
 
     Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult) Implements IInventoryDataService.GetProductInventoryItemSearchResults
         Throw Lacks("warehouse and inventory status on Item, behind GetProductInventoryItemSearchResults")
+    End Function
+
+    Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail
+        Dim posted = Table(Of InventoryTransaction).Find(InventoryTransactionID)
+        If posted Is Nothing Then Return Nothing
+        Return New InventoryTransactionDetail With {.ID = posted.ID, .InventoryTransactionID = posted.ID, .ItemID = posted.ItemID, .Quantity = Math.Abs(posted.Quantity)}
+    End Function
+
+    Public Function SaveItem(Item As Item) As Integer Implements IInventoryDataService.SaveItem
+        Return Table(Of Item).Save(Item)
+    End Function
+
+    Public Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Item) Implements IInventoryDataService.GetItemsByWarehouseID
+        Return Table(Of Item).Where(Function(i) i.WarehouseID.HasValue AndAlso i.WarehouseID.Value = WarehouseID)
     End Function
 
 End Class

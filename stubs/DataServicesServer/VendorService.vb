@@ -755,4 +755,20 @@ Public Class VendorService
         Return Table(Of InventoryAudit).Where(Function(a) investigationIDs.Contains(a.InvestigationID)).Any(Function(a) Not a.CompletedByAppUserID.HasValue)
     End Function
 
+    Public Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of FoodBasketAnalyses) Implements IVendorDataService.GetFoodBasketAnalysesByVendorID
+        Return Table(Of FoodBasketAnalyses).Where(Function(a) a.VendorID = VendorID)
+    End Function
+
+    Public Function GetFoodBasketAnalysis(ID As Integer) As FoodBasketAnalyses Implements IVendorDataService.GetFoodBasketAnalysis
+        Return Table(Of FoodBasketAnalyses).Find(ID)
+    End Function
+
+    Public Function GetPeerGroupAssignments(VendorID As Integer) As List(Of PeerGroupAssignment) Implements IVendorDataService.GetPeerGroupAssignments
+        Return Table(Of PeerGroupAssignment).Where(Function(a) a.VendorID = VendorID)
+    End Function
+
+    Public Function SavePeerGroupAssignment(Assignment As PeerGroupAssignment) As Integer Implements IVendorDataService.SavePeerGroupAssignment
+        Return Table(Of PeerGroupAssignment).Save(Assignment)
+    End Function
+
 End Class

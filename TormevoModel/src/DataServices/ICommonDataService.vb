@@ -466,6 +466,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetCommunicationResultByID(CommunicationQueueID As Integer) As CommunicationResults
 
+        ''' <summary>The card issue reasons, active or not.</summary>
+        <OperationContract()>
+        Function GetIssuedReasons() As List(Of ProxyService.IssuedReason)
+
     End Interface
 
 End Namespace

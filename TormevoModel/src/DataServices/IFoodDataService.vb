@@ -150,7 +150,7 @@ Namespace Tormevo.Model
         Function CreateFINumberString(FoodInstruments As List(Of FoodInstrument)) As String
 
         <OperationContract()>
-        Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of FoodInstrument)
+        Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of FoodInstrument)
 
         <OperationContract()>
         Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal
@@ -484,6 +484,133 @@ Namespace Tormevo.Model
         ''' <summary>Those of the individuals who have a delayed signature participation still pending (not deleted, not disregarded).</summary>
         <OperationContract()>
         Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer)
+
+        ''' <summary>The food prescriptions (with their details) of those individuals.</summary>
+        <OperationContract()>
+        Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of FoodPrescription)
+
+        ''' <summary>Saves the food prescription with its details (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodPrescription(Prescription As FoodPrescription) As Integer
+
+        ''' <summary>Saves the maximum-quantity-per-food-instrument rule of a subcategory (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As FoodDistributionRuleMaximumQuantityPerFI) As Integer
+
+        ''' <summary>Saves the maximum quantity per food instrument (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMaximumQuantityPerFI(Maximum As Lookup.MaximumQuantityPerFI) As Integer
+
+        ''' <summary>The purchase sizes of the food subcategory.</summary>
+        <OperationContract()>
+        Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of FoodPurchaseSize)
+
+        ''' <summary>Saves the purchase size (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodPurchaseSize(PurchaseSize As FoodPurchaseSize) As Integer
+
+        ''' <summary>Deletes the purchase size; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteFoodPurchaseSize(ID As Integer) As Boolean
+
+        ''' <summary>The authorization timeframes of the food subcategory (of that category).</summary>
+        <OperationContract()>
+        Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of FoodSubcategoryAuthorization)
+
+        ''' <summary>Saves the authorization timeframe (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFoodSubcategoryAuthorization(Authorization As FoodSubcategoryAuthorization) As Integer
+
+        ''' <summary>Deletes the authorization timeframe; False when there was none.</summary>
+        <OperationContract()>
+        Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean
+
+        ''' <summary>Saves the foods (their quantities per food package).</summary>
+        <OperationContract()>
+        Function SaveFoods(Foods As List(Of Food)) As Boolean
+
+        ''' <summary>Reserves a block of that many food instrument serial numbers on the server; returns the first.</summary>
+        <OperationContract()>
+        Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal
+
+        ''' <summary>Saves the delayed-signature entries (new when ID is 0); returns their IDs in order.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer)
+
+        ''' <summary>The farmers' market delayed-signature entries of the family's, the individual's or the clinic's food instruments (each filter given).</summary>
+        <OperationContract()>
+        Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)
+
+        ''' <summary>Saves the farmers' market delayed-signature entries (new when ID is 0).</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean
+
+        ''' <summary>Saves the farmers' market participations waiting for a signature, with their food instrument entries.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of DelayedSignatureFarmersMarketParticipation)) As Boolean
+
+        ''' <summary>Saves the participation waiting for a signature (without its entries; new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveDelayedSignatureParticipation(Participation As DelayedSignatureParticipation) As Integer
+
+        ''' <summary>The formula return of that ID with its issued and voided food instruments; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetReturnedFormula(ID As Integer) As ReturnedFormula
+
+        ''' <summary>Saves the formula return (new when ID is 0) with the mid-month formula increase it made, if any; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveReturnedFormula(Returned As ReturnedFormula, MidMonthIncrease As MidMonthIssuedFormula) As Integer
+
+        ''' <summary>The description of the formula a return sent back to inventory by that inventory transaction; Nothing when no return names it.</summary>
+        <OperationContract()>
+        Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String
+
+        ''' <summary>Saves the EBT benefit reconciliation exception (its outcome); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveEBTBenefitReconciliationException(Exception As Lookup.EBTBenefitReconciliationException) As Integer
+
+        ''' <summary>The EBT benefit activities from StartDate to EndDate (both included): food instruments issued as EBT, and EBT voids by their first use date.</summary>
+        <OperationContract()>
+        Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of EBTBenefitActivity)
+
+        ''' <summary>Saves each participation with its farmers' market food instruments (the links name them); the IDs come back in the order sent.</summary>
+        <OperationContract()>
+        Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject
+
+        ''' <summary>The IDs of the clinic's food instruments with formula from its inventory (or the CAP warehouse) not yet signed for.</summary>
+        <OperationContract()>
+        Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer)
+
+
+
+        ''' <summary>Replaces the alternating quantities of the food classification with these.</summary>
+        <OperationContract()>
+        Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
+
+        ''' <summary>The alternating quantities of the food classification.</summary>
+        <OperationContract()>
+        Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
+
+
+        ''' <summary>The state agency's farmers' market rules for the fiscal year; Nothing when none are kept.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
+
+        ''' <summary>For each clinic of the local agency, the food cost (amounts paid) of its food instruments whose first day to use falls in the period, and the families they went to.</summary>
+        <OperationContract()>
+        Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of FoodCostReport)
+
+        ''' <summary>Saves the payment override of a redeemed item (new when ID is 0) and pays the item its TotalPayment; returns the override's ID.</summary>
+        <OperationContract()>
+        Function SaveEBTRedemptionOverride(Override As EBTRedemptionOverride) As Integer
+
+        ''' <summary>The farmers and markets of the farmers' market season.</summary>
+        <OperationContract()>
+        Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of FarmersMarketVendor)
+
+        ''' <summary>Saves the farmers and markets (new when ID is 0); a farmer's (market's) records share the ID of its stamp's first record.</summary>
+        <OperationContract()>
+        Sub SaveFarmersMarketVendors(Vendors As List(Of FarmersMarketVendor))
 
     End Interface
 

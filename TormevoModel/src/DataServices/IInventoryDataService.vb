@@ -105,6 +105,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult)
 
+        ''' <summary>What that inventory transaction moved (item and units); Nothing when there is no such transaction.</summary>
+        <OperationContract()>
+        Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail
+
+        ''' <summary>Saves the inventory item (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveItem(Item As Item) As Integer
+
+        ''' <summary>The serialized items held in that warehouse.</summary>
+        <OperationContract()>
+        Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Item)
+
     End Interface
 
 End Namespace

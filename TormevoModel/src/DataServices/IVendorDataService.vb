@@ -454,6 +454,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function HasOpenInventoryAudit(VendorID As Integer) As Boolean
 
+        ''' <summary>The vendor's food basket analyses.</summary>
+        <OperationContract()>
+        Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of FoodBasketAnalyses)
+
+        ''' <summary>The food basket analysis of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetFoodBasketAnalysis(ID As Integer) As FoodBasketAnalyses
+
+        ''' <summary>The vendor's peer group assignments.</summary>
+        <OperationContract()>
+        Function GetPeerGroupAssignments(VendorID As Integer) As List(Of PeerGroupAssignment)
+
+        ''' <summary>Saves the vendor's peer group assignment (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SavePeerGroupAssignment(Assignment As PeerGroupAssignment) As Integer
+
     End Interface
 
 End Namespace

@@ -38,6 +38,7 @@ Namespace Tormevo.Model
                 Me.FosterIndividual = FosterIndividual
                 FosterIndividualID = FosterIndividual.ID
             End If
+            CardTypeAssociationID = IDCardTypeAssociationID
             ID = DataServicesFactory.GetCertificationDataService().SaveCardIssuance(Me)
             Return Me
         End Function
@@ -71,6 +72,17 @@ Namespace Tormevo.Model
         Public Property CardTypeAssociationID As Integer
 
         ''' <summary>True when a card of that number and card type association was already issued.</summary>
+        Public Shared Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
+            Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
+        End Function
+
+        ''' <summary>The card type of the ID cards (7, as the ID card screens check their numbers).</summary>
+        Public Const IDCardTypeAssociationID As Integer = 7
+
+        ''' <summary>The kind of card issued (7 an ID card; 1 an EBT card).</summary>
+        Public Property CardTypeAssociationID As Integer
+
+        ''' <summary>Whether a card of that kind was already issued with that number.</summary>
         Public Shared Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
             Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
         End Function

@@ -51,6 +51,54 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs)
         End Function
 
+
+        ''' <summary>
+        ''' The participations the delayed-signature entries belong to, each once (by ID, or the same object
+        ''' when unsaved), each holding its entries in ParticipationToFoodInstruments.
+        ''' </summary>
+        Public Shared Function CreateDelayedSignatureParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureParticipation)
+            Dim result As New List(Of DelayedSignatureParticipation)
+            For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Where(Function(e) e IsNot Nothing AndAlso e.DelayedSignatureParticipation IsNot Nothing)
+                Dim participation = entry.DelayedSignatureParticipation
+                Dim existing = result.FirstOrDefault(Function(p) p Is participation OrElse (p.ID <> 0 AndAlso p.ID = participation.ID))
+                If existing Is Nothing Then
+                    existing = participation
+                    existing.ParticipationToFoodInstruments = New List(Of DelayedSignatureFoodInstrumentParticipation)
+                    result.Add(existing)
+                End If
+                existing.ParticipationToFoodInstruments.Add(entry)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The family's participations still waiting for a signature whose food instruments have that creation
+        ''' status and were issued at that clinic.
+        ''' </summary>
+        Public Shared Function GetDelayedSignatureParticipationsbyFamilyIdandCreationStatus(FamilyID As Integer, CreationStatus As Lookup.FICreationStatusEnum, ClinicID As Integer) As List(Of DelayedSignatureParticipation)
+            Dim entries = DelayedSignatureFoodInstrumentParticipation.GetDelayedSignatureFoodInstrumentParticipations(FamilyID).
+                Where(Function(e) e.FoodInstrument IsNot Nothing AndAlso e.FoodInstrument.ctFICreationStatusID = CInt(CreationStatus) AndAlso e.FoodInstrument.ClinicID.GetValueOrDefault() = ClinicID).ToList()
+            Return CreateDelayedSignatureParticipations(entries)
+        End Function
+
+        ''' <summary>This participation without its entries (what an entry saved with it carries).</summary>
+        Public Function WithoutEntries() As DelayedSignatureParticipation
+            Dim copy = DirectCast(MemberwiseClone(), DelayedSignatureParticipation)
+            copy.ParticipationToFoodInstruments = Nothing
+            Return copy
+        End Function
+
+        ''' <summary>The entries of those participations, each pointing at the one participation object of its ID.</summary>
+        Public Shared Function CreateDelayedSignatureParticipationToFIs(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
+            Dim result As New List(Of DelayedSignatureFoodInstrumentParticipation)
+            For Each participation In CreateDelayedSignatureParticipations(Entries)
+                For Each entry In participation.ParticipationToFoodInstruments
+                    entry.DelayedSignatureParticipation = participation
+                    result.Add(entry)
+                Next
+            Next
+            Return result
+        End Function
     End Class
 
 End Namespace

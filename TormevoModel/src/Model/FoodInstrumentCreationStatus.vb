@@ -10,6 +10,9 @@ Namespace Tormevo.Model
         Sent = 3
         ''' <summary>Printed vouchers whose inventory update is still to be confirmed.</summary>
         Pending = 4
+
+        ''' <summary>Created with no inventory update yet (the manual food instruments are created with it).</summary>
+        InventoryNotUpdated = Created
     End Enum
 
 End Namespace

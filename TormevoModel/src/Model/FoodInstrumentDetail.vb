@@ -25,6 +25,21 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetCheckImage(FoodInstrument.SerialNumber)
         End Function
 
+        ''' <summary>Copies what this detail prescribes (not its ID or instrument) into the other detail.</summary>
+        Public Sub CopyTo(Target As FoodInstrumentDetail)
+            Target.AlternateFundingSourceID = AlternateFundingSourceID
+            Target.FoodSubCategoryDescription = FoodSubCategoryDescription
+            Target.FoodSubcategory = FoodSubcategory
+            Target.FoodSubcategoryID = FoodSubcategoryID
+            Target.IsOrOptionSelected = IsOrOptionSelected
+            Target.Quantity = Quantity
+        End Sub
+
+        ''' <summary>The details of the food instrument.</summary>
+        Public Shared Function GetFoodInstrumentDetailsByFoodInstrument(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail)
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentDetails(FoodInstrumentID)
+        End Function
+
     End Class
 
 End Namespace

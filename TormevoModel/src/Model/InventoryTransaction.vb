@@ -28,5 +28,8 @@ Namespace Tormevo.Model
         ''' <summary>How the transaction changed the reserved quantity: a reservation adds, its release subtracts.</summary>
         Public Property ReservedChange As Integer
 
+        ''' <summary>How many units the transaction moved on hand (negative when they left the warehouse).</summary>
+        Public Property Quantity As Integer
+
     End Class
 End Namespace

@@ -504,6 +504,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetCommunicationResultByID(CommunicationQueueID)
         End Function
 
+        Public Function GetIssuedReasons() As List(Of ProxyService.IssuedReason) Implements Model.ICommonDataService.GetIssuedReasons
+            Return Service.GetIssuedReasons()
+        End Function
+
     End Class
 
 End Namespace

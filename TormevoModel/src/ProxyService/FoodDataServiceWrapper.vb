@@ -180,8 +180,8 @@ Namespace Tormevo.ProxyService
             Return Service.CreateFINumberString(FoodInstruments)
         End Function
 
-        Public Function IssueFoodInstruments(DisconnectedServerID As Integer, NewFoodInstruments As List(Of Model.FoodInstrument), Arg2 As Integer, Online As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.IssueFoodInstruments
-            Return Service.IssueFoodInstruments(DisconnectedServerID, NewFoodInstruments, Arg2, Online)
+        Public Function IssueFoodInstruments(ServerID As Integer, NewFoodInstruments As List(Of Model.FoodInstrument), StartingSerialNumber As Decimal, Offline As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.IssueFoodInstruments
+            Return Service.IssueFoodInstruments(ServerID, NewFoodInstruments, StartingSerialNumber, Offline)
         End Function
 
         Public Function CalculateTotalRedemptionAmount(GetStateAgencyID As Integer, ID As Integer) As Decimal Implements Model.IFoodDataService.CalculateTotalRedemptionAmount
@@ -541,6 +541,130 @@ Namespace Tormevo.ProxyService
         Public Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer) Implements Model.IFoodDataService.GetIndividualIDsWithPendingDelayedSignatureParticipations
             Return Service.GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs)
         End Function
+
+        Public Function GetFoodPrescriptionsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of Model.FoodPrescription) Implements Model.IFoodDataService.GetFoodPrescriptionsByIndividualIDs
+            Return Service.GetFoodPrescriptionsByIndividualIDs(IndividualIDs)
+        End Function
+
+        Public Function SaveFoodPrescription(Prescription As Model.FoodPrescription) As Integer Implements Model.IFoodDataService.SaveFoodPrescription
+            Return Service.SaveFoodPrescription(Prescription)
+        End Function
+
+        Public Function SaveFoodDistributionRuleMaximumQuantityPerFI(Rule As Model.FoodDistributionRuleMaximumQuantityPerFI) As Integer Implements Model.IFoodDataService.SaveFoodDistributionRuleMaximumQuantityPerFI
+            Return Service.SaveFoodDistributionRuleMaximumQuantityPerFI(Rule)
+        End Function
+
+        Public Function SaveMaximumQuantityPerFI(Maximum As Model.Lookup.MaximumQuantityPerFI) As Integer Implements Model.IFoodDataService.SaveMaximumQuantityPerFI
+            Return Service.SaveMaximumQuantityPerFI(Maximum)
+        End Function
+
+        Public Function GetFoodPurchaseSizes(FoodSubcategoryID As Integer) As List(Of Model.FoodPurchaseSize) Implements Model.IFoodDataService.GetFoodPurchaseSizes
+            Return Service.GetFoodPurchaseSizes(FoodSubcategoryID)
+        End Function
+
+        Public Function SaveFoodPurchaseSize(PurchaseSize As Model.FoodPurchaseSize) As Integer Implements Model.IFoodDataService.SaveFoodPurchaseSize
+            Return Service.SaveFoodPurchaseSize(PurchaseSize)
+        End Function
+
+        Public Function DeleteFoodPurchaseSize(ID As Integer) As Boolean Implements Model.IFoodDataService.DeleteFoodPurchaseSize
+            Return Service.DeleteFoodPurchaseSize(ID)
+        End Function
+
+        Public Function GetFoodSubcategoryAuthorizations(FoodCategoryID As Integer, FoodSubcategoryID As Integer) As List(Of Model.FoodSubcategoryAuthorization) Implements Model.IFoodDataService.GetFoodSubcategoryAuthorizations
+            Return Service.GetFoodSubcategoryAuthorizations(FoodCategoryID, FoodSubcategoryID)
+        End Function
+
+        Public Function SaveFoodSubcategoryAuthorization(Authorization As Model.FoodSubcategoryAuthorization) As Integer Implements Model.IFoodDataService.SaveFoodSubcategoryAuthorization
+            Return Service.SaveFoodSubcategoryAuthorization(Authorization)
+        End Function
+
+        Public Function DeleteFoodSubcategoryAuthorization(ID As Integer) As Boolean Implements Model.IFoodDataService.DeleteFoodSubcategoryAuthorization
+            Return Service.DeleteFoodSubcategoryAuthorization(ID)
+        End Function
+
+        Public Function SaveFoods(Foods As List(Of Model.Food)) As Boolean Implements Model.IFoodDataService.SaveFoods
+            Return Service.SaveFoods(Foods)
+        End Function
+
+        Public Function ReserveFoodInstrumentSerialNumbers(ServerID As Integer, Count As Integer) As Decimal Implements Model.IFoodDataService.ReserveFoodInstrumentSerialNumbers
+            Return Service.ReserveFoodInstrumentSerialNumbers(ServerID, Count)
+        End Function
+
+        Public Function SaveDelayedSignatureFoodInstrumentParticipations(Entries As List(Of Model.DelayedSignatureFoodInstrumentParticipation)) As List(Of Integer) Implements Model.IFoodDataService.SaveDelayedSignatureFoodInstrumentParticipations
+            Return Service.SaveDelayedSignatureFoodInstrumentParticipations(Entries)
+        End Function
+
+        Public Function GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID As Integer?, IndividualID As Integer?, ClinicID As Integer?) As List(Of Model.DelayedSignatureFMFoodInstrumentFMParticipation) Implements Model.IFoodDataService.GetDelayedSignatureFMFoodInstrumentFMParticipations
+            Return Service.GetDelayedSignatureFMFoodInstrumentFMParticipations(FamilyID, IndividualID, ClinicID)
+        End Function
+
+        Public Function SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries As List(Of Model.DelayedSignatureFMFoodInstrumentFMParticipation)) As Boolean Implements Model.IFoodDataService.SaveDelayedSignatureFMFoodInstrumentFMParticipations
+            Return Service.SaveDelayedSignatureFMFoodInstrumentFMParticipations(Entries)
+        End Function
+
+        Public Function SaveDelayedSignatureFarmersMarketParticipations(Participations As List(Of Model.DelayedSignatureFarmersMarketParticipation)) As Boolean Implements Model.IFoodDataService.SaveDelayedSignatureFarmersMarketParticipations
+            Return Service.SaveDelayedSignatureFarmersMarketParticipations(Participations)
+        End Function
+
+        Public Function SaveDelayedSignatureParticipation(Participation As Model.DelayedSignatureParticipation) As Integer Implements Model.IFoodDataService.SaveDelayedSignatureParticipation
+            Return Service.SaveDelayedSignatureParticipation(Participation)
+        End Function
+
+        Public Function GetReturnedFormula(ID As Integer) As Model.ReturnedFormula Implements Model.IFoodDataService.GetReturnedFormula
+            Return Service.GetReturnedFormula(ID)
+        End Function
+
+        Public Function SaveReturnedFormula(Returned As Model.ReturnedFormula, MidMonthIncrease As Model.MidMonthIssuedFormula) As Integer Implements Model.IFoodDataService.SaveReturnedFormula
+            Return Service.SaveReturnedFormula(Returned, MidMonthIncrease)
+        End Function
+
+        Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements Model.IFoodDataService.GetReturnedFoodSubCategoryDescription
+            Return Service.GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID)
+        End Function
+
+        Public Function SaveEBTBenefitReconciliationException(Exception As Model.Lookup.EBTBenefitReconciliationException) As Integer Implements Model.IFoodDataService.SaveEBTBenefitReconciliationException
+            Return Service.SaveEBTBenefitReconciliationException(Exception)
+        End Function
+
+        Public Function GetEBTBenefitActivities(StartDate As Date, EndDate As Date) As List(Of Model.EBTBenefitActivity) Implements Model.IFoodDataService.GetEBTBenefitActivities
+            Return Service.GetEBTBenefitActivities(StartDate, EndDate)
+        End Function
+
+        Public Function SaveFarmersMarketFIAndParticipations(Entries As List(Of Model.FarmersMarketFIAndParticipation)) As Model.FarmersMarketIssuanceReturnObject Implements Model.IFoodDataService.SaveFarmersMarketFIAndParticipations
+            Return Service.SaveFarmersMarketFIAndParticipations(Entries)
+        End Function
+
+        Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements Model.IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
+            Return Service.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID, CAPWarehouse)
+        End Function
+
+        Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of Model.FoodAlternatingQuantity)) Implements Model.IFoodDataService.SaveAlternatingQuantityDefinition
+            Service.SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
+        End Sub
+
+        Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
+            Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
+        End Function
+
+        Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibility
+            Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
+        End Function
+
+        Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.FoodCostReport) Implements Model.IFoodDataService.GetLocalAgencyClinicsFoodCost
+            Return Service.GetLocalAgencyClinicsFoodCost(LocalAgencyID, StartDate, EndDate)
+        End Function
+
+        Public Function SaveEBTRedemptionOverride(Override As Model.EBTRedemptionOverride) As Integer Implements Model.IFoodDataService.SaveEBTRedemptionOverride
+            Return Service.SaveEBTRedemptionOverride(Override)
+        End Function
+
+        Public Function GetFarmersMarketVendors(FarmersMarketSeasonID As Integer) As List(Of Model.FarmersMarketVendor) Implements Model.IFoodDataService.GetFarmersMarketVendors
+            Return Service.GetFarmersMarketVendors(FarmersMarketSeasonID)
+        End Function
+
+        Public Sub SaveFarmersMarketVendors(Vendors As List(Of Model.FarmersMarketVendor)) Implements Model.IFoodDataService.SaveFarmersMarketVendors
+            Service.SaveFarmersMarketVendors(Vendors)
+        End Sub
 
     End Class
 

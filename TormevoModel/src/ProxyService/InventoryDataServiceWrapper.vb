@@ -112,6 +112,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)
         End Function
 
+        Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As Model.InventoryTransactionDetail Implements Model.IInventoryDataService.GetInventoryTransactionDetail
+            Return Service.GetInventoryTransactionDetail(InventoryTransactionID)
+        End Function
+
+        Public Function SaveItem(Item As Model.Item) As Integer Implements Model.IInventoryDataService.SaveItem
+            Return Service.SaveItem(Item)
+        End Function
+
+        Public Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Model.Item) Implements Model.IInventoryDataService.GetItemsByWarehouseID
+            Return Service.GetItemsByWarehouseID(WarehouseID)
+        End Function
+
     End Class
 
 End Namespace

@@ -518,6 +518,22 @@ Namespace Tormevo.ProxyService
             Return Service.HasOpenInventoryAudit(VendorID)
         End Function
 
+        Public Function GetFoodBasketAnalysesByVendorID(VendorID As Integer) As List(Of Model.FoodBasketAnalyses) Implements Model.IVendorDataService.GetFoodBasketAnalysesByVendorID
+            Return Service.GetFoodBasketAnalysesByVendorID(VendorID)
+        End Function
+
+        Public Function GetFoodBasketAnalysis(ID As Integer) As Model.FoodBasketAnalyses Implements Model.IVendorDataService.GetFoodBasketAnalysis
+            Return Service.GetFoodBasketAnalysis(ID)
+        End Function
+
+        Public Function GetPeerGroupAssignments(VendorID As Integer) As List(Of Model.PeerGroupAssignment) Implements Model.IVendorDataService.GetPeerGroupAssignments
+            Return Service.GetPeerGroupAssignments(VendorID)
+        End Function
+
+        Public Function SavePeerGroupAssignment(Assignment As Model.PeerGroupAssignment) As Integer Implements Model.IVendorDataService.SavePeerGroupAssignment
+            Return Service.SavePeerGroupAssignment(Assignment)
+        End Function
+
     End Class
 
 End Namespace
