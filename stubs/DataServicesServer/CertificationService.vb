@@ -283,8 +283,4 @@ Public Class CertificationService
         Return Table(Of UpdateDataItemAudit).Find(ID)
     End Function
 
-    Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements ICertificationDataService.IsCardNumberAlreadyUsed
-        Return Table(Of CardIssuance).Where(Function(c) c.CardTypeAssociationID = CardTypeAssociationID AndAlso String.Equals(c.CardNumber, CardNumber, StringComparison.OrdinalIgnoreCase)).Any()
-    End Function
-
 End Class

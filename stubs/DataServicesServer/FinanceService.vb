@@ -757,32 +757,6 @@ Public Class FinanceService
     Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBCICalculationResult
         Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
         Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
-        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value) AndAlso f.PaidDate.Date >= StartDate.Date AndAlso f.PaidDate.Date <= EndDate.Date)
-        Dim breakdown = paid.GroupBy(Function(f) f.ParticipationMonthID).Select(Function(g)
-                                                                                  Dim month = Table(Of ParticipationMonth).Find(g.Key)
-                                                                                  Return New FoodInstrumentCostByMonth With {.MonthStartDate = If(month Is Nothing, Date.MinValue, month.StartDate), .FoodCost = g.Sum(Function(f) f.PaidAmount)}
-                                                                              End Function).ToList()
-        Return New EBCICalculationResult With {.RedeemedFoodCost = paid.Sum(Function(f) f.PaidAmount), .FoodInstrumentCount = paid.Count,
-                                               .RebatesInvoiceCost = Table(Of RebateInvoice).Where(Function(r) Not r.IsEBT.GetValueOrDefault() AndAlso r.DateGenerated.Date >= StartDate.Date AndAlso r.DateGenerated.Date <= EndDate.Date).Sum(Function(r) r.NetInvoiceAmount),
-                                               .MonthlyFoodBreakdown = breakdown}
-    End Function
-
-    Public Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBTEBCICalculationResult
-        Dim paid = Table(Of EBTRedemptionTransaction).Where(Function(t) t.StateAgencyID = StateAgencyID AndAlso t.PaidDate.Date >= StartDate.Date AndAlso t.PaidDate.Date <= EndDate.Date)
-        Dim breakdown = paid.GroupBy(Function(t) t.ParticipationMonthID).Select(Function(g)
-                                                                                  Dim month = Table(Of ParticipationMonth).Find(g.Key)
-                                                                                  Return New FoodInstrumentCostByMonth With {.MonthStartDate = If(month Is Nothing, Date.MinValue, month.StartDate), .FoodCost = g.Sum(Function(t) t.PaidAmount)}
-                                                                              End Function).ToList()
-        Return New EBCICalculationResult With {.EBTRedeemedFoodCost = paid.Sum(Function(t) t.PaidAmount),
-                                               .HouseholdCount = paid.Where(Function(t) t.FamilyID.HasValue).Select(Function(t) t.FamilyID.Value).Distinct().Count(),
-                                               .EBTCardCount = paid.Select(Function(t) t.EBTCardInventoryItemID).Distinct().Count(),
-                                               .EBTRebatesInvoiceCost = Table(Of RebateInvoice).Where(Function(r) r.IsEBT.GetValueOrDefault() AndAlso r.DateGenerated.Date >= StartDate.Date AndAlso r.DateGenerated.Date <= EndDate.Date).Sum(Function(r) r.NetInvoiceAmount),
-                                               .EBTMonthlyFoodBreakdown = breakdown}
-    End Function
-
-    Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBCICalculationResult
-        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
-        Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
         Dim paid = Table(Of FoodInstrument).Where(Function(f) f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value) AndAlso f.PaidDate.HasValue AndAlso f.PaidDate.Value.Date >= StartDate.Date AndAlso f.PaidDate.Value.Date <= EndDate.Date)
         Dim breakdown = paid.GroupBy(Function(f) f.ParticipationMonthID).Select(Function(g)
                                                                                   Dim month = Table(Of ParticipationMonth).Find(g.Key)

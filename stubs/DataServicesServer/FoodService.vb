@@ -997,31 +997,7 @@ Public Class FoodService
         Return result
     End Function
 
-    Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
-        Return Table(Of FormulaInventoryFoodInstrument).Where(Function(f) f.ClinicID = ClinicID AndAlso f.IsCAPWarehouse = CAPWarehouse).
-            Where(Function(f) Not If(Table(Of FoodInstrument).Find(f.FoodInstrumentID)?.SignatureID, 0) > 0).Select(Function(f) f.FoodInstrumentID).Distinct().ToList()
-    End Function
 
-
-    Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity)) Implements IFoodDataService.SaveAlternatingQuantityDefinition
-        For Each kept In Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
-            Table(Of FoodAlternatingQuantity).Remove(kept.ID)
-        Next
-        For Each quantity In Quantities
-            quantity.ID = 0
-            quantity.FoodClassificationID = FoodClassificationID
-            Table(Of FoodAlternatingQuantity).Save(quantity)
-        Next
-    End Sub
-
-    Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity) Implements IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
-        Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
-    End Function
-
-
-    Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility Implements IFoodDataService.GetFarmersMarketStateEligibility
-        Return Table(Of FarmersMarketStateEligibility).Where(Function(e) e.FiscalYearID = FiscalYearID AndAlso e.StateAgencyID = StateAgencyID).LastOrDefault()
-    End Function
 
     Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of FoodCostReport) Implements IFoodDataService.GetLocalAgencyClinicsFoodCost
         Dim clinicIDs = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = LocalAgencyID).Select(Function(c) c.ID).ToList()

@@ -181,10 +181,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetUpdateDataItemAuditByID(ID As Integer) As UpdateDataItemAudit
 
-        ''' <summary>Whether a card of that kind was already issued with that number.</summary>
-        <OperationContract()>
-        Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
-
     End Interface
 
 End Namespace

@@ -510,14 +510,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
 
-        ''' <summary>The invoice figures of the state agency's food instruments paid from StartDate to EndDate: paid cost, count, rebates invoiced (paper) and the paid cost by participation month.</summary>
-        <OperationContract()>
-        Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
-
-        ''' <summary>The invoice figures of the state agency's EBT purchases paid from StartDate to EndDate: paid cost, households, cards, EBT rebates invoiced and the paid cost by participation month.</summary>
-        <OperationContract()>
-        Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
-
     End Interface
 
 End Namespace

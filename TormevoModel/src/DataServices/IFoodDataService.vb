@@ -577,24 +577,8 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveFarmersMarketFIAndParticipations(Entries As List(Of FarmersMarketFIAndParticipation)) As FarmersMarketIssuanceReturnObject
 
-        ''' <summary>The IDs of the clinic's food instruments with formula from its inventory (or the CAP warehouse) not yet signed for.</summary>
-        <OperationContract()>
-        Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer)
 
 
-
-        ''' <summary>Replaces the alternating quantities of the food classification with these.</summary>
-        <OperationContract()>
-        Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
-
-        ''' <summary>The alternating quantities of the food classification.</summary>
-        <OperationContract()>
-        Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
-
-
-        ''' <summary>The state agency's farmers' market rules for the fiscal year; Nothing when none are kept.</summary>
-        <OperationContract()>
-        Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As FarmersMarketStateEligibility
 
         ''' <summary>For each clinic of the local agency, the food cost (amounts paid) of its food instruments whose first day to use falls in the period, and the families they went to.</summary>
         <OperationContract()>

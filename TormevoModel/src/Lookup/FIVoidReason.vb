@@ -11,11 +11,6 @@ Namespace Tormevo.Model.Lookup
             Return Configuration.Current.FIVoidReasons.Where(Function(_R) _R.IsActive).OrderBy(Function(_R) _R.DisplayOrder).ToList()
         End Function
 
-        ''' <summary>The active void reasons of the configuration, in display order.</summary>
-        Public Shared Function GetActiveFIVoidReasons() As IList(Of FIVoidReason)
-            Return If(Configuration.Current.FIVoidReasons, New List(Of FIVoidReason)).Where(Function(_R) _R.IsActive).OrderBy(Function(_R) _R.DisplayOrder).ToList()
-        End Function
-
     End Class
 
 End Namespace

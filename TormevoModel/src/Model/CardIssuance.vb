@@ -76,17 +76,6 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
         End Function
 
-        ''' <summary>The card type of the ID cards (7, as the ID card screens check their numbers).</summary>
-        Public Const IDCardTypeAssociationID As Integer = 7
-
-        ''' <summary>The kind of card issued (7 an ID card; 1 an EBT card).</summary>
-        Public Property CardTypeAssociationID As Integer
-
-        ''' <summary>Whether a card of that kind was already issued with that number.</summary>
-        Public Shared Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean
-            Return DataServicesFactory.GetCertificationDataService().IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
-        End Function
-
     End Class
 
 End Namespace

@@ -59,21 +59,6 @@ Namespace Tormevo.Model
             Return _Queued
         End Function
 
-        ''' <summary>
-        ''' Queues a communication about the nutrition education class for each attendee (family and
-        ''' individual, at the current clinic, about that class); True when every one was queued.
-        ''' </summary>
-        Public Shared Function AddOrUpdateNutritionEducationToCommunicationQueue(Attendees As List(Of NutritionEducationClassAttendee)) As Boolean
-            Dim allQueued As Boolean = True
-            For Each attendee In If(Attendees, New List(Of NutritionEducationClassAttendee))
-                Dim queue As New CommunicationQueue With {.FamilyID = attendee.FamilyID,
-                                                          .IndividualID = attendee.IndividualID,
-                                                          .ParentID = attendee.NutritionEducationClassID,
-                                                          .ClinicID = If(Clinic.Current Is Nothing, CType(Nothing, Integer?), Clinic.Current.ID)}
-                allQueued = AddOrUpdateToCommunicationQueue(queue) > 0 AndAlso allQueued
-            Next
-            Return allQueued
-        End Function
     End Class
 
 End Namespace

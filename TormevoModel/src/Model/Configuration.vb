@@ -240,9 +240,6 @@ Namespace Tormevo.Model
         ''' <summary>The report categories of the reports menu.</summary>
         Public Property ReportCategories As IList(Of ctReportCategory)
 
-        ''' <summary>The reasons a food instrument is voided for.</summary>
-        Public Property FIVoidReasons As IList(Of Lookup.FIVoidReason)
-
     End Class
 
 End Namespace

@@ -53,25 +53,6 @@ Namespace Tormevo.Model
 
 
         ''' <summary>
-        ''' The participations the delayed-signature entries belong to, each once (by ID, or the same object
-        ''' when unsaved), each holding its entries in ParticipationToFoodInstruments.
-        ''' </summary>
-        Public Shared Function CreateDelayedSignatureParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureParticipation)
-            Dim result As New List(Of DelayedSignatureParticipation)
-            For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Where(Function(e) e IsNot Nothing AndAlso e.DelayedSignatureParticipation IsNot Nothing)
-                Dim participation = entry.DelayedSignatureParticipation
-                Dim existing = result.FirstOrDefault(Function(p) p Is participation OrElse (p.ID <> 0 AndAlso p.ID = participation.ID))
-                If existing Is Nothing Then
-                    existing = participation
-                    existing.ParticipationToFoodInstruments = New List(Of DelayedSignatureFoodInstrumentParticipation)
-                    result.Add(existing)
-                End If
-                existing.ParticipationToFoodInstruments.Add(entry)
-            Next
-            Return result
-        End Function
-
-        ''' <summary>
         ''' The family's participations still waiting for a signature whose food instruments have that creation
         ''' status and were issued at that clinic.
         ''' </summary>
@@ -88,17 +69,6 @@ Namespace Tormevo.Model
             Return copy
         End Function
 
-        ''' <summary>The entries of those participations, each pointing at the one participation object of its ID.</summary>
-        Public Shared Function CreateDelayedSignatureParticipationToFIs(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
-            Dim result As New List(Of DelayedSignatureFoodInstrumentParticipation)
-            For Each participation In CreateDelayedSignatureParticipations(Entries)
-                For Each entry In participation.ParticipationToFoodInstruments
-                    entry.DelayedSignatureParticipation = participation
-                    result.Add(entry)
-                Next
-            Next
-            Return result
-        End Function
     End Class
 
 End Namespace

@@ -36,27 +36,6 @@ Namespace Tormevo.Model
         Public Property IncludeCardDeactivations As Boolean
 
 
-        Public Sub New()
-        End Sub
-
-        ''' <summary>The cards of the family (not those of its foster children).</summary>
-        Public Sub New(Family As Family, IncludeIssuances As Boolean, IncludeDeactivations As Boolean)
-            FamilyID = If(Family Is Nothing, CType(Nothing, Integer?), Family.ID)
-            Me.IncludeIssuances = IncludeIssuances
-            Me.IncludeDeactivations = IncludeDeactivations
-        End Sub
-
-        ''' <summary>The cards of the foster child.</summary>
-        Public Sub New(FosterIndividual As Individual, IncludeIssuances As Boolean, IncludeDeactivations As Boolean)
-            FosterIndividualID = If(FosterIndividual Is Nothing, CType(Nothing, Integer?), FosterIndividual.ID)
-            Me.IncludeIssuances = IncludeIssuances
-            Me.IncludeDeactivations = IncludeDeactivations
-        End Sub
-
-        ''' <summary>The family whose cards are asked for; Nothing for a foster child's.</summary>
-        Public Property FamilyID As Integer?
-        ''' <summary>The foster child whose cards are asked for; Nothing for a family's.</summary>
-        Public Property FosterIndividualID As Integer?
         ''' <summary>Whether the card issuances are asked for.</summary>
         Public Property IncludeIssuances As Boolean
         ''' <summary>Whether the card deactivations are asked for.</summary>

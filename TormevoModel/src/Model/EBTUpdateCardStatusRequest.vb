@@ -29,25 +29,6 @@ Namespace Tormevo.Model
         Public Property DeactivateReasonID As Short
 
 
-        Public Sub New()
-        End Sub
-
-        ''' <summary>Deactivates the card of that issuance for that reason.</summary>
-        Public Sub New(CardNumber As String, Clinic As Clinic, CardIssuanceID As Integer, DeactivateReasonID As Short)
-            Me.CardNumber = CardNumber
-            ClinicID = If(Clinic Is Nothing, 0, Clinic.ID)
-            Me.CardIssuanceID = CardIssuanceID
-            Me.DeactivateReasonID = DeactivateReasonID
-        End Sub
-
-        ''' <summary>The number of the card.</summary>
-        Public Property CardNumber As String
-        ''' <summary>The clinic that sends the request.</summary>
-        Public Property ClinicID As Integer
-        ''' <summary>The issuance of the card.</summary>
-        Public Property CardIssuanceID As Integer
-        ''' <summary>Why the card is deactivated.</summary>
-        Public Property DeactivateReasonID As Short
     End Class
 
 End Namespace

@@ -217,11 +217,6 @@ Namespace Tormevo.Model
             Next
         End Sub
 
-        ''' <summary>Creates or updates the EBT benefit account of the request.</summary>
-        Public Shared Sub CreateOrUpdateEBA(Request As EBTUpdateEBARequest)
-            DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(Request)
-        End Sub
-
         ''' <summary>Opens or updates the EBT account (EBA) the request names; answers the EBT host's response.</summary>
         Public Shared Function CreateOrUpdateEBA(Request As EBTUpdateEBARequest) As EBTResponseMessage
             Return DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(Request)

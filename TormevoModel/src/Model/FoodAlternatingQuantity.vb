@@ -22,16 +22,6 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
         End Function
 
-        ''' <summary>Makes these quantities, and only these, the alternating quantities of the food classification.</summary>
-        Public Shared Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity))
-            DataServicesFactory.GetFoodDataService().SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
-        End Sub
-
-        ''' <summary>The alternating quantities of the food classification.</summary>
-        Public Shared Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity)
-            Return DataServicesFactory.GetFoodDataService().GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
-        End Function
-
 
         ''' <summary>
         ''' Alternates the prescribed quantities month by month: where a prescription's food

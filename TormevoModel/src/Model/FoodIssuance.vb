@@ -48,11 +48,6 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetFirstMonthBenefitProration(IssuanceDay)
         End Function
 
-        ''' <summary>The proration of the first month's benefits for that day of the month.</summary>
-        Public Shared Function GetFirstMonthBenefitProration(IssuanceDay As Integer) As ProrationRule
-            Return GetFirstMonthBenefitProration(New FamilyIssuanceDay(IssuanceDay))
-        End Function
-
         ''' <summary>The food instrument's details.</summary>
         Public Shared Function GetFoodInstrumentDetails(FoodInstrumentID As Integer) As List(Of FoodInstrumentDetail)
             Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentDetails(FoodInstrumentID)

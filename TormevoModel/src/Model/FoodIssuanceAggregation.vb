@@ -33,12 +33,6 @@ Namespace Tormevo.Model
             End If
         End Sub
 
-        ''' <summary>The quantity as its subcategory shows it for an instrument first usable that day and issued then (formula in cans).</summary>
-        Public Function QuantityString(FirstUseDate As Date, IssueDateTime As Date) As String
-            If FoodSubCategory Is Nothing Then Return Quantity.ToString()
-            Return FoodSubCategory.GetQuantityStringbyCategoryCode(Quantity, FirstUseDate, IssueDateTime)
-        End Function
-
     End Class
 
 End Namespace

@@ -24,13 +24,6 @@ Namespace Tormevo.Model
             Return If(AutomaticallyVoidedFoodInstruments Is Nothing, 0, AutomaticallyVoidedFoodInstruments.Count)
         End Function
 
-        ''' <summary>The error code of the first adjustment the EBT host rejected; Nothing when none was rejected.</summary>
-        Public Function GetEBTErrorCode() As String
-            If EBTResponses Is Nothing Then Return Nothing
-            Dim rejected = EBTResponses.FirstOrDefault(Function(p) p.IsUnrecoverableFailure())
-            Return If(rejected Is Nothing, Nothing, rejected.Response.ErrorCode)
-        End Function
-
         ''' <summary>The benefit adjustments and answers of all the issuances, in order.</summary>
         Public Shared Function GetEBTAdjustBenefitResponses(ReturnObjects As IEnumerable(Of FoodIssuanceReturnObject)) As List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest))
             Return If(ReturnObjects, Enumerable.Empty(Of FoodIssuanceReturnObject)()).

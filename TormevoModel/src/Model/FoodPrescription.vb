@@ -84,7 +84,7 @@ Namespace Tormevo.Model
         Public Shared Function IsMomOf6MonthOldAndIsPrescribedTooMuchFood(Woman As Individual, FirstDayToUse As Date, Prescription As FoodPrescription, Certification As Certification) As Boolean
             If Woman Is Nothing OrElse Prescription Is Nothing Then Return False
             If Prescription.FoodPrescriptionDetails Is Nothing OrElse Not Prescription.FoodPrescriptionDetails.Any(Function(d) d.Quantity > 0) Then Return False
-            If Certification IsNot Nothing AndAlso (Certification.WicCategory = WicCategory.Pregnant OrElse Certification.WicCategory = WicCategory.Infant OrElse Certification.WicCategory = WicCategory.Child) Then Return False
+            If Certification IsNot Nothing AndAlso (Certification.ctWICCategoryID = WicCategory.Pregnant OrElse Certification.ctWICCategoryID = WicCategory.Infant OrElse Certification.ctWICCategoryID = WicCategory.Child) Then Return False
             Dim deliveries = Model.Woman.GetAllPregnancies(Woman.ID).Where(Function(p) p.DeliveryDate.HasValue AndAlso p.DeliveryDate.Value.Date <= FirstDayToUse.Date).Select(Function(p) p.DeliveryDate.Value.Date).ToList()
             If deliveries.Count = 0 Then Return False
             Dim delivered = deliveries.Max()

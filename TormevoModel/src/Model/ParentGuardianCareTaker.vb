@@ -35,9 +35,5 @@ Namespace Tormevo.Model
         ''' <summary>The ID of MaritalStatus.</summary>
         Public Property MaritalStatusID As Integer?
 
-        ''' <summary>The ID of the education level (EducationLevel).</summary>
-        Public Property EducationLevelID As Integer?
-        ''' <summary>The ID of the marital status (MaritalStatus).</summary>
-        Public Property MaritalStatusID As Integer?
     End Class
 End Namespace

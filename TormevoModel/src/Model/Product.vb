@@ -39,8 +39,5 @@ Namespace Tormevo.Model
         ''' <summary>The food subcategory the product is the inventory item of (formula, breast pumps).</summary>
         Public Property FoodSubcategoryID As Integer?
 
-        ''' <summary>The food subcategory (formula) the product stocks; Nothing for other products.</summary>
-        Public Property FoodSubcategoryID As Integer?
-
     End Class
 End Namespace

@@ -191,10 +191,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetUpdateDataItemAuditByID(ID)
         End Function
 
-        Public Function IsCardNumberAlreadyUsed(CardNumber As String, CardTypeAssociationID As Integer) As Boolean Implements Model.ICertificationDataService.IsCardNumberAlreadyUsed
-            Return Service.IsCardNumberAlreadyUsed(CardNumber, CardTypeAssociationID)
-        End Function
-
     End Class
 
 End Namespace

@@ -550,14 +550,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
         End Function
 
-        Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As Model.EBCICalculationResult Implements Model.IFinanceDataService.GetEBCICalculationResult
-            Return Service.GetEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
-        End Function
-
-        Public Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As Model.EBCICalculationResult Implements Model.IFinanceDataService.GetEBTEBCICalculationResult
-            Return Service.GetEBTEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
-        End Function
-
     End Class
 
 End Namespace

@@ -634,22 +634,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveFarmersMarketFIAndParticipations(Entries)
         End Function
 
-        Public Function GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID As Integer, CAPWarehouse As Boolean) As List(Of Integer) Implements Model.IFoodDataService.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending
-            Return Service.GetFormulaInventoryFoodInstrumentIDsWithSignaturePending(ClinicID, CAPWarehouse)
-        End Function
-
-        Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of Model.FoodAlternatingQuantity)) Implements Model.IFoodDataService.SaveAlternatingQuantityDefinition
-            Service.SaveAlternatingQuantityDefinition(FoodClassificationID, Quantities)
-        End Sub
-
-        Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of Model.FoodAlternatingQuantity) Implements Model.IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
-            Return Service.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
-        End Function
-
-        Public Function GetFarmersMarketStateEligibility(FiscalYearID As Integer, StateAgencyID As Integer) As Model.FarmersMarketStateEligibility Implements Model.IFoodDataService.GetFarmersMarketStateEligibility
-            Return Service.GetFarmersMarketStateEligibility(FiscalYearID, StateAgencyID)
-        End Function
-
         Public Function GetLocalAgencyClinicsFoodCost(LocalAgencyID As Integer, StartDate As Date, EndDate As Date) As List(Of Model.FoodCostReport) Implements Model.IFoodDataService.GetLocalAgencyClinicsFoodCost
             Return Service.GetLocalAgencyClinicsFoodCost(LocalAgencyID, StartDate, EndDate)
         End Function
