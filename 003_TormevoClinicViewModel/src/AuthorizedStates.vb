@@ -86,7 +86,7 @@ Public Class AuthorizedStates
         ' ToList makes a new list, so sorting it leaves Configuration.Current.AddressStates in its
         ' original order.
         Dim AllStates = (From _Item In Configuration.Current.AddressStates Select _Item).ToList
-        AllStates.Sort(Function(x As Lookup.State, y As Lookup.State)
+        AllStates.Sort(Function(x As Model.Lookup.State, y As Model.Lookup.State)
 
                            If x.Name = y.Name Then
                                Return 0

@@ -597,7 +597,7 @@ Public Class CaseFileSearch
         navPayload = New Events.NavMgrNavigationPayload()
         navPayload.View = "CaseFile"
         navPayload.ViewModel = CaseFile
-        Events.EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
 
     End Sub
     Private Sub OnClear(ByVal NavigateTo As Object)
@@ -740,7 +740,7 @@ Public Class CaseFileSearch
         Dim navPayload As Events.NavMgrNavigationPayload = New Events.NavMgrNavigationPayload()
         navPayload.View = "CaseFile"
         navPayload.ViewModel = ViewModelCaseFile
-        Events.EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
     End Sub
     Private Sub OnNewCaseFile(ByVal NavigateTo As Object)
         ' Popup form to create case file with case file number being generated automatically.
@@ -827,7 +827,7 @@ Public Class CaseFileSearch
         navPayload.View = "CaseFile"
         navPayload.ViewModel = CaseFile
 
-        Events.EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(navPayload)
 
     End Sub
     Private Sub OnSelectButtonPressed(ByVal _staff As Tormevo.Model.AppUser)

@@ -402,7 +402,7 @@ Public Class CaseInvestigation
 		' A reason is the only required field; civil rights and investigators are optional, and an
 		' empty selection saves with no investigator rows.
 		If Me.CaseInvestigationReason Is Nothing Then
-			Me.AddValidationError("CaseInvestigation", StringTable.CaseFile.ValidationErrorMessages.InvestigationReason, Message.MessageType.Erratum)
+			Me.AddValidationError("CaseInvestigation", StringTable.CaseFile.ValidationErrorMessages.InvestigationReason, MessageType.Erratum)
 		End If
 
 		If Me.ValidationErrors.Count = 0 Then

@@ -680,7 +680,7 @@ Public Class CustomerServiceIssueAssignmentPopup
     ''' </summary>
     Public Sub SelectDefaultChoices()
         ' Use whatever the current clinic is, else use the first one.
-        Dim currentlySelectedClinic As Clinic = Model.Clinic.Current
+        Dim currentlySelectedClinic As Model.Clinic = Model.Clinic.Current
         If currentlySelectedClinic IsNot Nothing Then
             ' Wraps the current clinic in a new view model rather than taking the instance from
             ' the user's list.
@@ -721,7 +721,7 @@ Public Class CustomerServiceIssueAssignmentPopup
     End Function
     Private Function ConvertToClinicVM(Clinics As IList(Of Model.Clinic)) As List(Of ClinicVM)
         Dim ListResult As New List(Of ClinicVM)
-        For Each Clinic In Clinics
+        For Each Clinic As Model.Clinic In Clinics
             Dim lClinicVM As New ClinicVM
             lClinicVM.Clinic = Clinic
             ListResult.Add(lClinicVM)

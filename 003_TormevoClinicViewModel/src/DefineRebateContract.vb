@@ -55,7 +55,7 @@ Public Class DefineRebateContract
         ContractStartDate = TormevoDate.Today
         ContractEndDate = TormevoDate.AddMonths(12)
         PageIsDirty = False
-        MessageBoxVM = New Services.MessageBoxVM
+        MessageBoxVM = New MessageBoxVM
     End Sub
 
     ''' <summary>
@@ -67,7 +67,7 @@ Public Class DefineRebateContract
         m_rebateContractsList = _rebateContractsList
         ' Sets initial values on the page
         InitializetoModify(_rebateContract)
-        MessageBoxVM = New Services.MessageBoxVM
+        MessageBoxVM = New MessageBoxVM
     End Sub
 
     Public Sub New(ByVal forecastComponentRebateContractchange As ForecastComponentRebateContractChange)
@@ -76,7 +76,7 @@ Public Class DefineRebateContract
         ' existing change is loaded below, InitializetoModify resets the flag to False.
         PageIsDirty = True
         ForecastComponentRebateContractChangeVM = New ForecastComponentRebateContractChangeHelperClass
-        MessageBoxVM = New Services.MessageBoxVM
+        MessageBoxVM = New MessageBoxVM
         ForecastComponentRebateContractChangeVM.MessageBoxVM = Me.MessageBoxVM
         AddHandler ForecastComponentRebateContractChangeVM.ForecastComponentRebateContractChangeNameCaptured, AddressOf RebateContractchangeForecastComponentNameCaptured
         m_IsForecastComponentRebateContractChangeRelated = True

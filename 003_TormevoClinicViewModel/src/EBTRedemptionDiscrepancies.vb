@@ -158,7 +158,7 @@ Public Class EBTRedemptionDiscrepancies
 
     Private Sub OnCancel(ByVal Param As Object)
         ' Asks the navigation manager to go back, with no payload.
-        Me.EventAggregatorService.EventService.GetEvent(Of NavigationManagerNavigateBackEvent)().Publish(Nothing)
+        EventAggregatorService.EventService.GetEvent(Of NavigationManagerNavigateBackEvent)().Publish(Nothing)
     End Sub
 
     Private Function GetPage(ByVal startRecord As Integer, ByVal recordCount As Integer, ByVal sortFields As List(Of SortDescription), filter As EBTRedemptionDiscrepancySearchObject) As IEnumerable

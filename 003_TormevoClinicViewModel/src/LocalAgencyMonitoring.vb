@@ -8,7 +8,7 @@ Imports Microsoft.Practices.Composite.Presentation.Events
 
 Partial Public Class LocalAgencyMonitoring
     Inherits ViewModelBase
-    ' ISavable is not implemented: the save routine (Save/Validate) of this screen is not in the sources.
+    Implements ISavable
 
 #Region "Member Variables"
     Private m_MonitoringToScan As Tormevo.Model.ClinicMonitoring = New Tormevo.Model.ClinicMonitoring
@@ -628,6 +628,232 @@ Partial Public Class LocalAgencyMonitoring
         EventAggregatorservice.EventService.GetEvent(Of ScheduledEndDateChanged).Unsubscribe(AddressOf OnScheduledEndDateChanged)
         EventAggregatorservice.EventService.GetEvent(Of OnSiteSelfChanged).Unsubscribe(AddressOf OnOnSiteSelfChanged)
     End Sub
+#End Region
+
+#Region "Save and Validate"
+    Public Event SelectedClinicChanged As SelectedClinicChangedEventHandler
+
+    ''' <summary>
+    ''' The monitoring records of the selected local agency in the selected fiscal year, one row per
+    ''' clinic monitoring.
+    ''' </summary>
+    Public ReadOnly Property GroupedClinicMonitoring As ObservableCollection(Of ClinicMonitoring)
+        Get
+            Return m_GroupedClinicMonitoring
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The task rows of the selected functional area.
+    ''' </summary>
+    Public ReadOnly Property GroupedMonitoringTasks As ObservableCollection(Of MonitoringTasks)
+        Get
+            Return m_GroupedMonitoringTasks
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Checks the selected clinic's schedule: both dates given, the end not before the start, both
+    ''' in the selected fiscal year, the end time not before the start time, and on-site or self
+    ''' monitoring checked. Shows the summary when anything fails.
+    ''' </summary>
+    Public Function Validate() As Boolean Implements ISavable.Validate
+        ClearAllValidationErrors()
+        If m_SelectedClinicMonitoring IsNot Nothing Then
+            Validate("ScheduledStartDate")
+            Validate("ScheduledEndDate")
+            ValidateSelectedEndTime()
+            If Not m_SelectedClinicMonitoring.ClinicMonitoringModel.IsOnSiteMonitoring AndAlso Not m_SelectedClinicMonitoring.ClinicMonitoringModel.IsSelfMonitoring Then
+                AddValidationError("IsOnSiteMonitoring", StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.OnsiteSelfMonitoring, MessageType.Erratum)
+            End If
+        End If
+        UpdateValidationErrorSummary()
+        Return IsValid
+    End Function
+
+    ''' <summary>
+    ''' Stores the selected clinic's monitoring record (its schedule, ranges and monitoring type)
+    ''' through the model; the page is clean afterwards.
+    ''' </summary>
+    Public Function Save() As Boolean Implements ISavable.Save
+        If m_SelectedClinicMonitoring Is Nothing Then Return False
+        Dim _model As Tormevo.Model.ClinicMonitoring = m_SelectedClinicMonitoring.ClinicMonitoringModel
+        _model.IsSchedule = _model.ScheduledStartDate.HasValue
+        _model.ID = Tormevo.Model.LocalAgencyMonitoring.AddOrUpdateClinicMonitoring(_model)
+        PageIsDirty = False
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Validates, then saves when valid.
+    ''' </summary>
+    Private Sub SavePage()
+        If Validate() AndAlso Save() Then
+            ClearAllValidationErrors()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Checks one scheduled date of the selected clinic: required, in the selected fiscal year,
+    ''' and for the end date, not before the start date.
+    ''' </summary>
+    Private Sub Validate(ByVal PropertyName As String)
+        If m_SelectedClinicMonitoring Is Nothing Then Return
+        ClearValidationErrors(PropertyName)
+        Dim _start As Date? = m_SelectedClinicMonitoring.ScheduledStartDate
+        Dim _end As Date? = m_SelectedClinicMonitoring.ScheduledEndDate
+        Select Case PropertyName
+            Case "ScheduledStartDate"
+                If Not _start.HasValue Then
+                    AddValidationError(PropertyName, StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoringStartDateRequired, MessageType.Erratum)
+                ElseIf FiscalYearOf(_start.Value) <> m_SelectedFiscalYear Then
+                    AddValidationError(PropertyName, StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoringStartDateFiscalYear, MessageType.Erratum)
+                End If
+            Case "ScheduledEndDate"
+                If Not _end.HasValue Then
+                    AddValidationError(PropertyName, StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoringEndDateRequired, MessageType.Erratum)
+                ElseIf _start.HasValue AndAlso _end.Value < _start.Value Then
+                    AddValidationError(PropertyName, StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoringEndDateBeforeStartDate, MessageType.Erratum)
+                ElseIf FiscalYearOf(_end.Value) <> m_SelectedFiscalYear Then
+                    AddValidationError(PropertyName, StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoringEndDateFiscalYear, MessageType.Erratum)
+                End If
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' On a one-day schedule the end time may not be before the start time.
+    ''' </summary>
+    Private Sub ValidateSelectedEndTime()
+        ClearValidationErrors("SelectedScheduledEndTime")
+        If m_SelectedClinicMonitoring Is Nothing Then Return
+        If m_SelectedScheduledStartTime.HasValue AndAlso m_SelectedScheduledEndTime.HasValue AndAlso
+           Nullable.Equals(m_SelectedClinicMonitoring.ScheduledStartDate, m_SelectedClinicMonitoring.ScheduledEndDate) AndAlso
+           m_SelectedScheduledEndTime.Value < m_SelectedScheduledStartTime.Value Then
+            AddValidationError("SelectedScheduledEndTime", StringTable.Operations.LocalAgencyMonitoring.ValidationErrorMessages.MonitoredEndTime, MessageType.Erratum)
+        End If
+    End Sub
+
+    Private Sub UpdateValidationErrorSummary()
+        If Me.ValidationErrors.Count > 0 Then
+            Me.IsValidationErrorSummaryVisible = False
+            Me.IsValidationErrorSummaryVisible = True
+        Else
+            Me.IsValidationErrorSummaryVisible = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The federal fiscal year of a date: it begins on October 1st.
+    ''' </summary>
+    Private Shared Function FiscalYearOf(ByVal Value As Date) As Integer
+        Return If(Value.Month >= 10, Value.Year + 1, Value.Year)
+    End Function
+#End Region
+
+#Region "Loading"
+    ''' <summary>
+    ''' Loads the local agencies and the functional areas and selects the current fiscal year,
+    ''' which fills the self and on-site lists.
+    ''' </summary>
+    Private Sub Initialize()
+        LocalAgencyList = LocalAgency.GetAllLocalAgencies()
+        m_FunctionalAreaList = Tormevo.Model.LocalAgencyMonitoring.GetAllMonitoringFunctionalAreas().Where(Function(_fa) _fa.IsActive.GetValueOrDefault).ToList()
+        m_FunctionalAreaMonitorList = New ObservableCollection(Of FunctionalAreas)(m_FunctionalAreaList.Select(Function(_fa) New FunctionalAreas With {.ID = _fa.ID, .Name = _fa.Name}))
+        SelectedFiscalYear = FiscalYearOf(Date.Today)
+    End Sub
+
+    ''' <summary>
+    ''' Fills the self and on-site lists with the local agencies that have a self or an on-site
+    ''' monitoring scheduled in the selected fiscal year.
+    ''' </summary>
+    Private Sub OnSelectedFiscalYearChanged()
+        Dim _self As New ObservableCollection(Of LocalAgencyMonitoringList)
+        Dim _onSite As New ObservableCollection(Of LocalAgencyMonitoringList)
+        For Each _agency As LocalAgency In m_LocalAgencyList
+            Dim _monitorings As List(Of Tormevo.Model.ClinicMonitoring) = MonitoringsInFiscalYear(_agency.ID)
+            If _monitorings.Any(Function(_m) _m.IsSelfMonitoring) Then
+                _self.Add(New LocalAgencyMonitoringList With {.LocalAgencyName = _agency.LocalAgencyName, .MonitoringType = "Self"})
+            End If
+            If _monitorings.Any(Function(_m) _m.IsOnSiteMonitoring) Then
+                _onSite.Add(New LocalAgencyMonitoringList With {.LocalAgencyName = _agency.LocalAgencyName, .MonitoringType = "On-Site"})
+            End If
+        Next
+        LocalAgencySelfList = _self
+        LocalAgencyOnSiteList = _onSite
+        If m_SelectedLocalAgency IsNot Nothing Then OnSelectedLocalAgencyChanged()
+    End Sub
+
+    ''' <summary>
+    ''' Lists the selected local agency's monitoring records of the selected fiscal year.
+    ''' </summary>
+    Private Sub OnSelectedLocalAgencyChanged()
+        m_GroupedClinicMonitoring.Clear()
+        If m_SelectedLocalAgency Is Nothing Then
+            LocalAgencyName = Nothing
+            Return
+        End If
+        LocalAgencyName = m_SelectedLocalAgency.LocalAgencyName
+        Dim _agency As LocalAgency = m_LocalAgencyList.FirstOrDefault(Function(_la) _la.LocalAgencyName = m_SelectedLocalAgency.LocalAgencyName)
+        If _agency Is Nothing Then Return
+        For Each _m As Tormevo.Model.ClinicMonitoring In MonitoringsInFiscalYear(_agency.ID)
+            Dim _row As New ClinicMonitoring(_m)
+            _row.LocalAgencyOrClinic = _agency.LocalAgencyName
+            _row.FFY = m_SelectedFiscalYear.ToString()
+            m_GroupedClinicMonitoring.Add(_row)
+        Next
+        RaisePropertyChanged("GroupedClinicMonitoring")
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected clinic's schedule; the time and range setters write through to its model.
+    ''' </summary>
+    Private Sub OnSelectedClinicChanged()
+        If m_SelectedClinicMonitoring Is Nothing Then Return
+        m_ClinicMonitor = m_SelectedClinicMonitoring.ClinicMonitoringModel
+        m_SelectedScheduledStartTime = m_SelectedClinicMonitoring.MonitoringStartTime
+        m_SelectedScheduledEndTime = m_SelectedClinicMonitoring.MonitoringEndTime
+        m_SelectedStartTime = m_ClinicMonitor.ScheduledStartTime
+        m_SelectedEndTime = m_ClinicMonitor.ScheduledEndTime
+        RaisePropertyChanged("ScheduledStartDate", "ScheduledEndDate", "SelectedScheduledStartTime", "SelectedScheduledEndTime", "SelectedStartTime", "SelectedEndTime")
+        ClearAllValidationErrors()
+        UpdateValidationErrorSummary()
+    End Sub
+
+    ''' <summary>
+    ''' Lists the tasks of the selected functional area.
+    ''' </summary>
+    Private Sub OnSelectedFunctionalAreaChanged()
+        m_GroupedMonitoringTasks.Clear()
+        If m_SelectedFunctionalArea Is Nothing Then Return
+        MonitoringTasksPopupTitle = m_SelectedFunctionalArea.Name
+        MonitoringTasks = Tormevo.Model.LocalAgencyMonitoring.GetClinicTaskListByFunctionalArea(m_SelectedFunctionalArea.ID)
+        For Each _task As ClinicMonitoringTask In m_MonitoringTasks
+            m_GroupedMonitoringTasks.Add(New MonitoringTasks With {.TaskName = CStr(_task.Name), .TaskDescription = _task.Description,
+                                                                   .MonitoringFunctionalAreaID = m_SelectedFunctionalArea.ID,
+                                                                   .FunctionalAreaName = m_SelectedFunctionalArea.Name})
+        Next
+        RaisePropertyChanged("GroupedMonitoringTasks")
+    End Sub
+
+    Private Sub OnScheduledStartDateChanged(ByVal Changed As Boolean)
+        PageIsDirty = True
+        RaisePropertyChanged("ScheduledStartDate")
+    End Sub
+
+    Private Sub OnScheduledEndDateChanged(ByVal Changed As Boolean)
+        PageIsDirty = True
+        RaisePropertyChanged("ScheduledEndDate")
+    End Sub
+
+    Private Sub OnOnSiteSelfChanged(ByVal Changed As Boolean)
+        PageIsDirty = True
+        ClearValidationErrors("IsOnSiteMonitoring")
+    End Sub
+
+    Private Function MonitoringsInFiscalYear(ByVal LocalAgencyID As Integer) As List(Of Tormevo.Model.ClinicMonitoring)
+        Return Tormevo.Model.LocalAgencyMonitoring.GetClinicMonitoringByLocalAgencyID(LocalAgencyID).
+            Where(Function(_m) _m.ScheduledStartDate.HasValue AndAlso FiscalYearOf(_m.ScheduledStartDate.Value) = m_SelectedFiscalYear).ToList()
+    End Function
 #End Region
 
 End Class

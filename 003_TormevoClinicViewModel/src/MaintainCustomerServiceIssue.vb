@@ -57,10 +57,10 @@ Public Class MaintainCustomerServiceIssue
     Private m_ReRunSearchFlag As Boolean = False
     Private m_SelectedReportedByFamily As Family
     Private m_SelectedReportedByWICStaff As AppUserVM
-    Private m_SelectedReportedByVendor As Vendor
+    Private m_SelectedReportedByVendor As Model.Vendor
     Private m_SelectedReportedAboutFamily As Family
     Private m_SelectedReportedAboutWICStaff As AppUserVM
-    Private m_SelectedReportedAboutVendor As Vendor
+    Private m_SelectedReportedAboutVendor As Model.Vendor
     Private m_AllLocalAgencies As IList(Of LocalAgency)
     Private m_AllClinics As IList(Of Model.Clinic)
     Private m_AllRoles As IList(Of AppRole)
@@ -380,7 +380,7 @@ Public Class MaintainCustomerServiceIssue
         Get
             If m_AllClinicsForUser Is Nothing Then
 
-                Dim clinicList As IList(Of Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(True, Nothing)
+                Dim clinicList As IList(Of Model.Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(True, Nothing)
                 Me.m_AllClinicsForUser = ConvertToClinicVM(clinicList)
             End If
             Return Me.m_AllClinicsForUser
@@ -390,7 +390,7 @@ Public Class MaintainCustomerServiceIssue
     Public ReadOnly Property ClinicsForUser As List(Of ClinicVM)
         Get
             If (Me.m_ClinicsForUser Is Nothing) Then
-                Dim clinicList As IList(Of Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(Me.CanViewAllLocalAgencies, True)
+                Dim clinicList As IList(Of Model.Clinic) = AppUser.LoggedInUser.GetVendorAvailableLocalClinics(Me.CanViewAllLocalAgencies, True)
                 Me.m_ClinicsForUser = ConvertToClinicVM(clinicList)
                 ' Same single-item auto-selection as LocalAgenciesForUser, for clinics.
                 If Me.m_ClinicsForUser.Count = 1 Then
@@ -1380,7 +1380,7 @@ Public Class MaintainCustomerServiceIssue
         filter.RecordsPerPage = recordCount
 
         ' Set the sort order.
-        filter.Sort = SortDescription.GetSortString(sortFields)
+        filter.Sort = Model.SortDescription.GetSortString(sortFields)
 
         ' The search for customer services runs on the current thread.
         Dim customerServices As List(Of CustomerServiceIssue) = CustomerServiceIssue.SearchCustomerServiceIssue(filter)

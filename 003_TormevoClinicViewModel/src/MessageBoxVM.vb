@@ -470,6 +470,55 @@ Public Class MessageBoxVM
         m_PassedParameter = passedParam
     End Sub
 #End Region 'Command Methods
+
+    ''' <summary>
+    ''' The button a save prompt was answered with, as a callback taking it reads it: YesSave is the
+    ''' Yes button, CancelDoNotSave the No button, OK the OK button. A pressed-button event's
+    ''' arguments convert to it, so such a callback can be passed as an AButtonPressedEventHandler.
+    ''' </summary>
+    Public NotInheritable Class ButtonPressed
+        Private ReadOnly m_Result As MessageBoxResult
+
+        Private Sub New(ByVal result As MessageBoxResult)
+            m_Result = result
+        End Sub
+
+        Public Shared ReadOnly Property OK As ButtonPressed
+            Get
+                Return New ButtonPressed(MessageBoxResult.Ok)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property YesSave As ButtonPressed
+            Get
+                Return New ButtonPressed(MessageBoxResult.Yes)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property CancelDoNotSave As ButtonPressed
+            Get
+                Return New ButtonPressed(MessageBoxResult.No)
+            End Get
+        End Property
+
+        Public ReadOnly Property Result As MessageBoxResult
+            Get
+                Return m_Result
+            End Get
+        End Property
+
+        Public Shared Widening Operator CType(ByVal e As MessageBoxButtonPressedEventArgs) As ButtonPressed
+            Return New ButtonPressed(e.Result)
+        End Operator
+
+        Public Shared Operator =(ByVal left As ButtonPressed, ByVal right As ButtonPressed) As Boolean
+            Return left.m_Result = right.m_Result
+        End Operator
+
+        Public Shared Operator <>(ByVal left As ButtonPressed, ByVal right As ButtonPressed) As Boolean
+            Return left.m_Result <> right.m_Result
+        End Operator
+    End Class
 End Class
 
 

@@ -247,7 +247,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
         m_FunctionalAreaList = New ObservableCollection(Of MonitoringFunctionalArea)(Model.LocalAgencyMonitoring.GetAllMonitoringFunctionalAreas().Where(Function(_fa) _fa.IsActive.GetValueOrDefault))
         m_AddorUpdateBtn = "Add"
         m_IsMonitoringTaskInAddMode = True
-        HelpLink = Tormevo.Common.Constants.Help.Maintain_Functional_Areas
+        HelpLink = Help.Maintain_Functional_Areas
     End Sub
 
     Private Sub OnSave(param As Object)

@@ -78,6 +78,11 @@ Public Class VendorAlerts
     End Property
 
     Private m_IsShowActive As Boolean
+    ''' <summary>
+    ''' The business-logic value passed with the alert commands' access checks; while True the
+    ''' vendor overview permission alone decides.
+    ''' </summary>
+    Private m_ThrowAccessCodeExceptions As Boolean = True
     Public Property IsShowActive() As Boolean
         Get
             Return m_IsShowActive

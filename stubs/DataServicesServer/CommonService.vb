@@ -618,4 +618,8 @@ Public Class CommonService
         Return Table(Of ScannedDocument).Save(Document)
     End Function
 
+    Public Function SaveClinicMonitoring(Monitoring As ClinicMonitoring) As Integer Implements ICommonDataService.SaveClinicMonitoring
+        Return Table(Of ClinicMonitoring).Save(Monitoring)
+    End Function
+
 End Class

@@ -234,7 +234,7 @@ Public Class VendorService
                       (Not f.HighRisk OrElse v.IsHighRisk)
                 Order By v.Name
                 Select New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .WicID = v.WicId, .Name = v.Name, .LocalAgencyID = v.LocalAgencyID, .Parent = v.VendorParent?.Name,
-                                                    .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress, .SNAPID = v.VendorSNAPId}).ToList()
+                                                    .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress?.GetFullAddress(), .LocalAgency = v.LocalAgency?.LocalAgencyName, .SNAPID = v.VendorSNAPId}).ToList()
     End Function
 
     Public Function SaveVendorOperation(Operation As VendorOperation) As Integer Implements IVendorDataService.SaveVendorOperation

@@ -398,6 +398,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveScannedDocument(Document As ScannedDocument) As Integer
 
+        ''' <summary>Saves the clinic's monitoring record (a new one when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveClinicMonitoring(Monitoring As ClinicMonitoring) As Integer
+
     End Interface
 
 End Namespace

@@ -37,5 +37,10 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCommonDataservice().DeleteClinicMonitoringTask(ID)
         End Function
 
+        ''' <summary>Stores the clinic's monitoring record (schedule, dates, on-site or self monitoring); returns its ID.</summary>
+        Public Shared Function AddOrUpdateClinicMonitoring(Monitoring As ClinicMonitoring) As Integer
+            Return DataServicesFactory.GetCommonDataservice().SaveClinicMonitoring(Monitoring)
+        End Function
+
     End Class
 End Namespace

@@ -7,6 +7,6 @@ Namespace Tormevo.Model
 
         Public Property Name As String
         Public Property Description As String
-        Public Property IsActive As Boolean
+        Public Property IsActive As Boolean?
     End Class
 End Namespace

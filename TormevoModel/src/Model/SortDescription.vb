@@ -13,5 +13,13 @@ Namespace Tormevo.Model
             Me.FieldName = FieldName
             Me.Direction = Direction
         End Sub
+        ''' <summary>
+        ''' The fields as an ORDER BY list: "Name ASC, WicID DESC"; empty when there are none.
+        ''' </summary>
+        Public Shared Function GetSortString(SortFields As IEnumerable(Of SortDescription)) As String
+            If SortFields Is Nothing Then Return String.Empty
+            Return String.Join(", ", SortFields.Select(Function(f) f.FieldName & If(f.Direction = ListSortDirection.Descending, " DESC", " ASC")))
+        End Function
+
     End Class
 End Namespace

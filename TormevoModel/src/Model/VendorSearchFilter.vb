@@ -6,7 +6,7 @@ Namespace Tormevo.Model
         Public Property Probationable As String
         Public Property StartRow As Integer
         Public Property RecordsPerPage As Integer
-        Public Property SortFields As String
+        Public Property SortFields As List(Of SortDescription)
         Public Property VendorName As String
         Public Property LocalAgencyIDs As List(Of Integer)
         Public Property PeerGroupIDs As List(Of Integer)

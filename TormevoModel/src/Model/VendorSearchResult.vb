@@ -7,13 +7,13 @@ Namespace Tormevo.Model
 
         Public Property WicID As String
         Public Property Name As String
-        Public Property PeerGroup As PeerGroup
-        Public Property LocalAgency As LocalAgency
+        Public Property PeerGroup As String
+        Public Property LocalAgency As String
         Public Property Parent As String
         Public Property GeographicAreaName As String
         Public Property StatusDisplay As String
         Public Property IsEligibleForPriceSurveyCascade As Boolean
-        Public Property FullAddress As Address
+        Public Property FullAddress As String
         Public Property ContactName As String
         Public Property ContactFirstName As String
         Public Property ContactLastName As String

@@ -436,6 +436,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveScannedDocument(Document)
         End Function
 
+        Public Function SaveClinicMonitoring(Monitoring As Model.ClinicMonitoring) As Integer Implements Model.ICommonDataService.SaveClinicMonitoring
+            Return Service.SaveClinicMonitoring(Monitoring)
+        End Function
+
     End Class
 
 End Namespace
