@@ -616,4 +616,37 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
         AddHandler VendorOwnerVM.CancelButtonPressed, AddressOf OnCancelOwnerPopup
     End Sub
 
+
+    ''' <summary>A new corporation may be added with update access to corporations on an editable page.</summary>
+    Private Function CanNavToVendorParent() As Boolean
+        Return SecurityManager.HasUpdateAccess(Model.SecurityPermission.VENDOR_PARENT_UPDATE, Not PageIsReadOnly)
+    End Function
+
+    ''' <summary>The selected corporation may be opened once one (other than 0) is selected.</summary>
+    Private Function CanNavToEditVendorParent() As Boolean
+        Return SelectedVendorParent.GetValueOrDefault() <> 0 AndAlso SecurityManager.HasAccess(Model.SecurityPermission.VENDOR_PARENT_UPDATE)
+    End Function
+
+    ''' <summary>The corporation's existing vendors may be listed once a corporation is selected.</summary>
+    Private Function CanNavToExistingCorporationsPopup() As Boolean
+        Return SelectedVendorParent.HasValue AndAlso m_PhysicalAddressVM IsNot Nothing AndAlso m_PhysicalAddressVM.State IsNot Nothing
+    End Function
+
+    ''' <summary>Sunday's hours may be copied to the other days on an editable page.</summary>
+    Private Function OnCopySundayHoursOfOperation() As Boolean
+        Return Not PageIsReadOnly AndAlso SundayHoursOfOperation IsNot Nothing
+    End Function
+
+    ''' <summary>Monday's hours may be copied to the other days on an editable page.</summary>
+    Private Function OnCopyMondayHoursOfOperation() As Boolean
+        Return Not PageIsReadOnly AndAlso MondayHoursOfOperation IsNot Nothing
+    End Function
+
+    ''' <summary>The copy buttons may be shown or hidden on an editable page.</summary>
+    Private ReadOnly Property CanChangeIsCopyVisible As Boolean
+        Get
+            Return Not PageIsReadOnly
+        End Get
+    End Property
+
 End Class

@@ -496,4 +496,27 @@ Partial Public Class Vendor
 
     End Sub
 
+
+    ''' <summary>The authorized-states popup of the vendor's operation; set when the popup opens.</summary>
+    Public Property AuthorizedStates As AuthorizedStates
+        Get
+            Return m_AuthorizedStates
+        End Get
+        Set(value As AuthorizedStates)
+            m_AuthorizedStates = value
+            RaisePropertyChanged("AuthorizedStates")
+        End Set
+    End Property
+
+    ''' <summary>The popup listing the corporation's existing vendors; set when the popup opens.</summary>
+    Public Property VendorExistingCorporationsPopup As VendorExistingCorporationsPopup
+        Get
+            Return m_ExistingCorporationsPopup
+        End Get
+        Set(value As VendorExistingCorporationsPopup)
+            m_ExistingCorporationsPopup = value
+            RaisePropertyChanged("VendorExistingCorporationsPopup")
+        End Set
+    End Property
+
 End Class

@@ -380,6 +380,13 @@ Public Class VendorDuplicateOwnerFound
         SelectedOwner = DuplicateSearchResults(0)
     End Sub
 
+    ''' <summary>
+    ''' The model's duplicate owners, each shown as a DuplicateOwner row; the first is preselected.
+    ''' </summary>
+    Public Sub New(ByVal Results As List(Of Model.DuplicateOwner))
+        Me.New(Results.ConvertAll(Function(o) New DuplicateOwner(o)))
+    End Sub
+
 #Region "Bindable Properties - Business Objects"
     Private m_DuplicateSearchResults As List(Of DuplicateOwner)
     Public Property DuplicateSearchResults As List(Of DuplicateOwner)

@@ -835,9 +835,9 @@ Public Class VendorFolder
             Dim l_Vendor As Model.Vendor = Model.Vendor.GetVendor(VendorShell.CurrentVendor.ID)
 
             Dim l_VendorAuthorization As VendorAuthorization = VendorAuthorization.GetVendorAuthorization(VendorAuthorizationID)
-            Dim l_VendorAuthorizationSteps As List(Of VendorAuthorizationStep) = VendorAuthorization.GetVendorAuthorizationSteps(VendorAuthorizationID)
+            Dim l_VendorAuthorizationSteps As List(Of Model.VendorAuthorizationStep) = VendorAuthorization.GetVendorAuthorizationSteps(VendorAuthorizationID)
 
-            Dim signStep As VendorAuthorizationStep = l_VendorAuthorizationSteps.FirstOrDefault(Function(AuthStep) AuthStep.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault = 15)
+            Dim signStep As Model.VendorAuthorizationStep = l_VendorAuthorizationSteps.FirstOrDefault(Function(AuthStep) AuthStep.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault = 15)
             Me.VendorApplicationAuthorizationPopup = New VendorApplicationAuthorizationPopup(l_VendorAuthorization, l_Step, l_Vendor, l_VendorAuthorizationSteps)
             Me.VendorApplicationAuthorizationPopup.PageIsReadOnly = True
             Me.VendorApplicationAuthorizationPopup.ShowPopup = True

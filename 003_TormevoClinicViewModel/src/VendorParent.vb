@@ -1243,4 +1243,13 @@ Public Class VendorParent
     ''' </summary>
     Public Property DoNotShowVendorHeader As Boolean Implements IOverrideShowVendorHeader.DoNotShowVendorHeader
 
+
+    ''' <summary>
+    ''' The phone types (Phone.PhoneTypeID) of the corporation's office telephone and fax: an office
+    ''' telephone is type 2 and a fax type 5, as the outreach organization screens store them.
+    ''' </summary>
+    Private Enum PhoneType
+        Office = 2
+        Fax = 5
+    End Enum
 End Class

@@ -112,12 +112,12 @@ Public Class VendorPreScreen
         End Set
     End Property
 
-    Private m_VendorParents As List(Of VendorParent)
-    Public Property VendorParents() As List(Of VendorParent)
+    Private m_VendorParents As List(Of Model.VendorParent)
+    Public Property VendorParents() As List(Of Model.VendorParent)
         Get
             Return m_VendorParents
         End Get
-        Set(ByVal value As List(Of VendorParent))
+        Set(ByVal value As List(Of Model.VendorParent))
             m_VendorParents = value
         End Set
     End Property
@@ -273,7 +273,7 @@ Public Class VendorPreScreen
 
         HelpLink = Help.New_Vendor
         LocalAgencies = Tormevo.Model.Vendor.GetLocalAgencies()  'from workstation db only 
-        VendorParents = VendorParent.GetvendorParentAll.ToList 'from workstation db only 
+        VendorParents = Model.VendorParent.GetvendorParentAll.ToList 'from workstation db only 
 
         If SystemConfiguration.Current.IsEBTEnabled Then
             ' Fixed at construction from the EBT setting. Later changes to that setting are not

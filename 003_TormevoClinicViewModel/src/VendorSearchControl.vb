@@ -342,7 +342,7 @@ Public Class VendorSearchControl
        Get
            If m_VendorStatuses Is Nothing Then
                Dim allStatuses = Tormevo.Model.Configuration.Current.VendorAuthorizationStatuses
-               Dim newStatuses = allStatuses.Where(Function(status As Lookup.VendorAuthorizationStatus)
+               Dim newStatuses = allStatuses.Where(Function(status As Model.Lookup.VendorAuthorizationStatus)
                                                        ' Status ID 6 is never offered, so it can never
                                                        ' appear in VendorStatusIDs.
                                                        Return status.ID <> 6
@@ -494,22 +494,22 @@ Public Class VendorSearchControl
 
 #Region " Data Grid's Filtering Properties - Corporate Parent "
 
-   Private m_CorporateParentFilter As VendorParent
-   Public Property CorporateParentFilter As VendorParent
+   Private m_CorporateParentFilter As Model.VendorParent
+   Public Property CorporateParentFilter As Model.VendorParent
 	Get
 		Return m_CorporateParentFilter
 	End Get
-	Set(ByVal value As VendorParent)
+	Set(ByVal value As Model.VendorParent)
 		m_CorporateParentFilter = value
 		RaisePropertyChanged("CorporateParentFilter")
 	End Set
 End Property
 
-Private m_CorporateParents As IList(Of VendorParent)
-Public ReadOnly Property CorporateParents() As IList(Of VendorParent)
+Private m_CorporateParents As IList(Of Model.VendorParent)
+Public ReadOnly Property CorporateParents() As IList(Of Model.VendorParent)
 	Get
 		If m_CorporateParents Is Nothing Then
-			m_CorporateParents = VendorParent.GetvendorParentAll()
+			m_CorporateParents = Model.VendorParent.GetvendorParentAll()
 		End If
 		Return m_CorporateParents
 	End Get

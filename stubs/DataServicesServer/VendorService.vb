@@ -641,4 +641,43 @@ Public Class VendorService
             .Select(Function(m) m.PeerGroupID).Distinct().Count()
     End Function
 
+    Public Function FindDuplicateOwners(FirstName As String, LastName As String) As List(Of DuplicateOwner) Implements IVendorDataService.FindDuplicateOwners
+        Dim owners = Table(Of VendorOwner).Where(Function(o) String.Equals(If(o.Person?.FirstName, o.FirstName), FirstName, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                            String.Equals(If(o.Person?.LastName, o.LastName), LastName, StringComparison.OrdinalIgnoreCase))
+        Return owners.Select(Function(o)
+                                 Dim vendor = Table(Of Vendor).Where(Function(v) v.VendorOwners IsNot Nothing AndAlso v.VendorOwners.Any(Function(vo) vo.ID = o.ID)).FirstOrDefault()
+                                 Return New DuplicateOwner With {.ID = o.ID, .FirstName = If(o.Person?.FirstName, o.FirstName), .LastName = If(o.Person?.LastName, o.LastName),
+                                                                 .PhoneNumber = If(o.Phone?.Number, o.PhoneNumber), .VendorID = If(vendor Is Nothing, 0, vendor.ID), .VendorName = vendor?.Name}
+                             End Function).ToList()
+    End Function
+
+    Public Function GetVendorOwner(ID As Integer) As VendorOwner Implements IVendorDataService.GetVendorOwner
+        Return Table(Of VendorOwner).Find(ID)
+    End Function
+
+    Public Function GetVendorViolation(ID As Integer) As VendorViolation Implements IVendorDataService.GetVendorViolation
+        Return Table(Of VendorViolation).Find(ID)
+    End Function
+
+    Public Function SaveVendorAppealHearing(Hearing As VendorAppealHearing) As Integer Implements IVendorDataService.SaveVendorAppealHearing
+        Return Table(Of VendorAppealHearing).Save(Hearing)
+    End Function
+
+    Public Function SaveVendorRepresentative(Representative As VendorRepresentative) As Integer Implements IVendorDataService.SaveVendorRepresentative
+        Return Table(Of VendorRepresentative).Save(Representative)
+    End Function
+
+    Public Sub SaveVendorAuthorizationStep([Step] As VendorAuthorizationStep) Implements IVendorDataService.SaveVendorAuthorizationStep
+        Dim auth = Table(Of VendorAuthorization).Find([Step].VendorAuthorizationID)
+        If auth Is Nothing Then Throw New FaultException("No vendor authorization " & [Step].VendorAuthorizationID & ".")
+        If auth.VendorAuthorizationSteps Is Nothing Then auth.VendorAuthorizationSteps = New List(Of VendorAuthorizationStep)
+        auth.VendorAuthorizationSteps.RemoveAll(Function(s) s.VendorAuthorizationStepID = [Step].VendorAuthorizationStepID)
+        auth.VendorAuthorizationSteps.Add([Step])
+        Table(Of VendorAuthorization).Save(auth)
+    End Sub
+
+    Public Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean Implements IVendorDataService.UPCExistsInMinimumInventoryDefinition
+        Return Table(Of VendorMinimumInventory).All().Any(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.UPCID = UPCID))
+    End Function
+
 End Class

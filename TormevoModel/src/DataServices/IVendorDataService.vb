@@ -409,6 +409,32 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID As Integer) As Integer
 
+        ''' <summary>The stored owners of that first and last name (any case), each with the vendor that lists it.</summary>
+        <OperationContract()>
+        Function FindDuplicateOwners(FirstName As String, LastName As String) As List(Of DuplicateOwner)
+
+        <OperationContract()>
+        Function GetVendorOwner(ID As Integer) As VendorOwner
+
+        <OperationContract()>
+        Function GetVendorViolation(ID As Integer) As VendorViolation
+
+        ''' <summary>Saves the appeal hearing (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorAppealHearing(Hearing As VendorAppealHearing) As Integer
+
+        ''' <summary>Saves the vendor representative (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorRepresentative(Representative As VendorRepresentative) As Integer
+
+        ''' <summary>Stores the step in its authorization's checklist in place of the step of the same VendorAuthorizationStepID.</summary>
+        <OperationContract()>
+        Sub SaveVendorAuthorizationStep([Step] As VendorAuthorizationStep)
+
+        ''' <summary>Whether any peer group's minimum inventory lists this UPC.</summary>
+        <OperationContract()>
+        Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean
+
     End Interface
 
 End Namespace

@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class FoodInstrumentOverpayment
         Inherits ModelBase
 
-        Public Property AmountOverPS As String
+        Public Property AmountOverPS As Decimal?
         Public Property CommunicationSent As String
         Public Property EmailSent As String
         Public Property IsSelected As Boolean

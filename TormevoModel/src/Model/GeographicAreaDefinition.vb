@@ -3,8 +3,8 @@ Namespace Tormevo.Model
     ''' Geographic Area Definition record, as the view models read it.
     ''' </summary>
     Public Class GeographicAreaDefinition
-        Public Property CountyID As Integer
-        Public Property ZipCodeID As Integer
+        Public Property CountyID As Integer?
+        Public Property ZipCodeID As Integer?
         Public Property GeographicAreaID As Integer
         ''' <summary>The zip code of ZipCodeID, for areas defined by zip code.</summary>
         Public Property ZipCode As String

@@ -24,7 +24,7 @@ Namespace Tormevo.Model
         Public Property CanApplyToSubcat1 As Boolean
         Public Property FoodSubcategoryPricingTierID As Integer?
         Public Property PackageType As Lookup.PackageType
-        Public Property IsRequiredForPriceSurvey As PriceSurvey
+        Public Property IsRequiredForPriceSurvey As Boolean?
         Public Property FoodSubcategoryID As Integer
         Public Property UPCAndDescription As String
         Public Property ctUnitOfMeasureID As Integer?
@@ -149,6 +149,11 @@ Namespace Tormevo.Model
                 If answer.ID <= 0 Then Return False
             Next
             Return True
+        End Function
+
+        ''' <summary>Whether any peer group's minimum inventory lists this UPC.</summary>
+        Public Shared Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean
+            Return DataServicesFactory.GetVendorDataservice().UPCExistsInMinimumInventoryDefinition(UPCID)
         End Function
     End Class
 End Namespace

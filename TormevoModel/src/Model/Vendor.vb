@@ -17,10 +17,9 @@ Namespace Tormevo.Model
         Public Property LocalAgencyID As Integer
         Public Property IsReAuthorizing As Boolean
         Public Property IsCorporate As Boolean
-        Public Property DuplicateSNAPIDCheck As String
         Public Property Confirmation As String
         Public Property MailingAddress As Address
-        Public Property DoNotContact As String
+        Public Property DoNotContact As Boolean?
         Public Property VendorParent As VendorParent
         Public Property CommentThreadID As Integer?
         Public Property IsHighRisk As Boolean
@@ -143,5 +142,12 @@ Namespace Tormevo.Model
         Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
             Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
         End Function
+
+        ''' <summary>The other vendor that already has this vendor's SNAP ID; Nothing when there is none.</summary>
+        Public Function DuplicateSNAPIDCheck() As Vendor
+            Dim other = GetVendorBySNAPID(VendorSNAPId)
+            Return If(other IsNot Nothing AndAlso other.ID <> ID, other, Nothing)
+        End Function
+
     End Class
 End Namespace

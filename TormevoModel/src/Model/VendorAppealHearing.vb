@@ -15,5 +15,11 @@ Namespace Tormevo.Model
         Public Property OfficerFirstName As String
         Public Property OfficerID As String
         Public Property Location As String
+
+        ''' <summary>Stores the hearing (a new one when ID is 0) and keeps the ID it was stored under.</summary>
+        Public Shared Function Save(Hearing As VendorAppealHearing) As Integer
+            Hearing.ID = DataServicesFactory.GetVendorDataservice().SaveVendorAppealHearing(Hearing)
+            Return Hearing.ID
+        End Function
     End Class
 End Namespace

@@ -18,8 +18,8 @@ Namespace Tormevo.Model
         Public Property IsAuthorizedByOtherStates As Boolean
         Public Property HasScanningCapability As Boolean
         Public Property HasWICScanningCapability As Boolean
-        Public Property FormulaSupplierID As Integer
-        Public Property GrocerySupplierID As Integer
+        Public Property FormulaSupplierID As Integer?
+        Public Property GrocerySupplierID As Integer?
         Public Property SalesYear As String
         Public Property SecondaryGrocerySupplier As GrocerySupplier
         Public Property Percent50InveInvoAvail As Boolean?

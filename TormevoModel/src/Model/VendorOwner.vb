@@ -18,5 +18,15 @@ Namespace Tormevo.Model
         Public Property PhoneNumber As String
         Public Property ResidentialAddress As Address
         Public Property IsCorporate As Boolean
+
+        ''' <summary>The stored owners of that first and last name, each with the vendor that lists it.</summary>
+        Public Shared Function FindDuplicates(FirstName As String, LastName As String) As List(Of DuplicateOwner)
+            Return DataServicesFactory.GetVendorDataservice().FindDuplicateOwners(FirstName, LastName)
+        End Function
+
+        ''' <summary>The owner of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetOwner(ID As Integer) As VendorOwner
+            Return DataServicesFactory.GetVendorDataservice().GetVendorOwner(ID)
+        End Function
     End Class
 End Namespace

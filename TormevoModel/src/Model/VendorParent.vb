@@ -7,12 +7,12 @@ Namespace Tormevo.Model
 
         Public Property MailingAddress As Address
         Public Property PhysicalAddress As Address
-        Public Property OfficeFax As String
-        Public Property OfficePhone As String
+        Public Property OfficeFax As Phone
+        Public Property OfficePhone As Phone
         Public Property Name As String
         Public Property FederalTaxId As String
-        Public Property OfficePhoneID As Integer
-        Public Property OfficeFaxNumberID As Integer
+        Public Property OfficePhoneID As Integer?
+        Public Property OfficeFaxNumberID As Integer?
         Public Property OfficeEmailAddress As String
         Public Property CorporateBankInfoes As List(Of CorporateBankInfo)
         Public Property VendorContactPersons As List(Of VendorContactPerson)

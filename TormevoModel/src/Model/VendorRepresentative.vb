@@ -12,5 +12,11 @@ Namespace Tormevo.Model
         Public Property LastName As String
         Public Property FirstName As String
         Public Property VendorToVendorRepresentatives As String
+
+        ''' <summary>Stores the representative (a new one when ID is 0) and keeps the ID it was stored under.</summary>
+        Public Shared Function Save(Representative As VendorRepresentative) As Integer
+            Representative.ID = DataServicesFactory.GetVendorDataservice().SaveVendorRepresentative(Representative)
+            Return Representative.ID
+        End Function
     End Class
 End Namespace

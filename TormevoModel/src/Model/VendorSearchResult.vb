@@ -19,9 +19,9 @@ Namespace Tormevo.Model
         Public Property ContactLastName As String
         Public Property ContactTitle As String
         Public Property ContactEmailAddress As String
-        Public Property DoNotContact As String
+        Public Property DoNotContact As Boolean?
         Public Property IsReadOnly As Boolean
-        Public Property LocalAgencyID As Integer
+        Public Property LocalAgencyID As Integer?
         Public Property VendorID As Integer
         Public Property EventID As Integer
         Public Property Attended As Boolean

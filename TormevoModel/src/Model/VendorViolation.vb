@@ -15,5 +15,10 @@ Namespace Tormevo.Model
         Public Property OverrideByUserId As Integer
         Public Property [Date] As Date
         Public Property InvestigationID As Integer?
+
+        ''' <summary>The vendor violation of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetVendorViolation(ID As Integer) As VendorViolation
+            Return DataServicesFactory.GetVendorDataservice().GetVendorViolation(ID)
+        End Function
     End Class
 End Namespace

@@ -478,6 +478,34 @@ Namespace Tormevo.ProxyService
             Return Service.SearchVendorPriceSurveyAndMinimumInventoryDefintion(FoodSubcategoryID)
         End Function
 
+        Public Function FindDuplicateOwners(FirstName As String, LastName As String) As List(Of Model.DuplicateOwner) Implements Model.IVendorDataService.FindDuplicateOwners
+            Return Service.FindDuplicateOwners(FirstName, LastName)
+        End Function
+
+        Public Function GetVendorOwner(ID As Integer) As Model.VendorOwner Implements Model.IVendorDataService.GetVendorOwner
+            Return Service.GetVendorOwner(ID)
+        End Function
+
+        Public Function GetVendorViolation(ID As Integer) As Model.VendorViolation Implements Model.IVendorDataService.GetVendorViolation
+            Return Service.GetVendorViolation(ID)
+        End Function
+
+        Public Function SaveVendorAppealHearing(Hearing As Model.VendorAppealHearing) As Integer Implements Model.IVendorDataService.SaveVendorAppealHearing
+            Return Service.SaveVendorAppealHearing(Hearing)
+        End Function
+
+        Public Function SaveVendorRepresentative(Representative As Model.VendorRepresentative) As Integer Implements Model.IVendorDataService.SaveVendorRepresentative
+            Return Service.SaveVendorRepresentative(Representative)
+        End Function
+
+        Public Sub SaveVendorAuthorizationStep([Step] As Model.VendorAuthorizationStep) Implements Model.IVendorDataService.SaveVendorAuthorizationStep
+            Service.SaveVendorAuthorizationStep([Step])
+        End Sub
+
+        Public Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean Implements Model.IVendorDataService.UPCExistsInMinimumInventoryDefinition
+            Return Service.UPCExistsInMinimumInventoryDefinition(UPCID)
+        End Function
+
     End Class
 
 End Namespace
