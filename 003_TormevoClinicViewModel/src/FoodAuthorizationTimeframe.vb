@@ -486,7 +486,7 @@ Public Class FoodAuthorizationTimeframe
                 End If
 
                 'Is the Food Subcategory associated with a Product and therefore an Inventory depository?
-                Dim objProduct As Product = FoodIssuance.GetProductbyFoodSubcategoryID(m_FoodSubcategoryID)
+                Dim objProduct As Model.Product = FoodIssuance.GetProductbyFoodSubcategoryID(m_FoodSubcategoryID)
 
                 If (objProduct IsNot Nothing) Then
                     strBuilder &= "The Food Subcategory is associated to the Inventory Product: " & objProduct.Name

@@ -53,7 +53,7 @@ Public Class SendAuthorizationPacket
 
         ' The step is read again by its ID, and that copy is changed and saved, so
         ' AuthorizationStep itself is left as it was.
-        Dim updatedStep As VendorAuthorizationStep = VendorAuthorization.GetVendorAuthorizationStep(AuthorizationStep.VendorAuthorizationStepID)
+        Dim updatedStep As Model.VendorAuthorizationStep = VendorAuthorization.GetVendorAuthorizationStep(AuthorizationStep.VendorAuthorizationStepID)
 
         updatedStep.CompletedByAppUserID = AppUser.LoggedInUser.ID
         updatedStep.CompletedDatetime = TormevoDateTime.Now
@@ -62,7 +62,7 @@ Public Class SendAuthorizationPacket
         ' The reload flag is always set to True here, before the update runs, rather than taken
         ' from the update result.
         VendorNavigationManager.Current.ReloadNavPanel = True
-        VendorAuthorizationStep.UpdateVendorAuthorizationStep(updatedStep)
+        Model.VendorAuthorizationStep.UpdateVendorAuthorizationStep(updatedStep)
         Dim eventArgs As New Clinic.ViewModel.Events.StatusMessageEventArgs(StringTable.VendorAuthorization.InformationalMessages.AuthorizationPacketSuccess,
                                                                           Clinic.ViewModel.Events.StatusMessageTypeEnum.Informational)
         EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.ShowStatusMessageBoxEvent)().Publish(eventArgs)

@@ -94,7 +94,7 @@ Partial Public Class Vendor
 
             modelperson.Title = contact.Title
             modelperson.IsPrimary = contact.IsPrimaryContact
-            modelperson.Person = New Person
+            modelperson.Person = New Model.Person
             modelperson.Person.ID = contact.PersonID
             modelperson.Person.FirstName = contact.FirstName
             modelperson.Person.LastName = contact.LastName
@@ -127,7 +127,7 @@ Partial Public Class Vendor
         For Each owner In VendorOwners
             Dim modelVendorOwner As New Model.VendorOwner
             modelVendorOwner.ID = owner.ID
-            modelVendorOwner.Person = New Person
+            modelVendorOwner.Person = New Model.Person
             modelVendorOwner.Person.ID = owner.PersonID
             modelVendorOwner.Person.FirstName = owner.FirstName
             modelVendorOwner.Person.LastName = owner.LastName
@@ -163,7 +163,7 @@ Partial Public Class Vendor
         For Each owner In InActiveVendorOwners
             Dim modelVendorOwner As New Model.VendorOwner
             modelVendorOwner.ID = owner.ID
-            modelVendorOwner.Person = New Person
+            modelVendorOwner.Person = New Model.Person
             modelVendorOwner.Person.ID = owner.PersonID
             modelVendorOwner.Person.FirstName = owner.FirstName
             modelVendorOwner.Person.LastName = owner.LastName

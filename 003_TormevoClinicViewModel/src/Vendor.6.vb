@@ -325,4 +325,26 @@ Partial Public Class Vendor
 
     End Sub
 
+
+    ''' <summary>The store type of the vendor record, as its model keeps it.</summary>
+    Public ReadOnly Property StoreTypeId As Integer
+        Get
+            Return m_VendorModel.StoreTypeId
+        End Get
+    End Property
+
+    ''' <summary>The ownership type of the vendor record, as its model keeps it.</summary>
+    Public ReadOnly Property OwnershipTypeId As Integer
+        Get
+            Return m_VendorModel.OwnershipTypeId
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A change of the chosen assessment answers is an unsaved change of the vendor.
+    ''' </summary>
+    Private Sub OnQuestionFlowDocumentReaderPropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
+        If e.PropertyName = "SelectedAnswers" Then PageIsDirty = True
+    End Sub
+
 End Class

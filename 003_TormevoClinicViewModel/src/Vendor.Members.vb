@@ -15,10 +15,14 @@ Partial Public Class Vendor
         End Set
     End Property
 
-    Public ReadOnly Property QuestionList As QuestionFlowDocumentReader
+    Public Property QuestionList As QuestionFlowDocumentReader
         Get
             Return m_QuestionList
         End Get
+        Set(value As QuestionFlowDocumentReader)
+            m_QuestionList = value
+            RaisePropertyChanged("QuestionList")
+        End Set
     End Property
 
     Public Property Probationable As Boolean

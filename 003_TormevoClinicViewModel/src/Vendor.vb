@@ -715,11 +715,11 @@ Partial Public Class Vendor
         End Set
     End Property
 
-    Public Property GeographicArea As GeographicArea
+    Public Property GeographicArea As Model.GeographicArea
         Get
             Return m_GeographicArea
         End Get
-        Set(value As GeographicArea)
+        Set(value As Model.GeographicArea)
             m_GeographicArea = value
             RaisePropertyChanged("GeographicArea")
         End Set

@@ -36,22 +36,31 @@ Public Class VendorContactPerson
         If Model.Phone IsNot Nothing Then m_Phone = Model.Phone.Number
     End Sub
 
-    Public ReadOnly Property ID As Integer
+    Public Property ID As Integer
         Get
             Return VendorContactPersonModel.ID
         End Get
+        Set(value As Integer)
+            VendorContactPersonModel.ID = value
+        End Set
     End Property
 
-    Public ReadOnly Property PersonID As Integer
+    Public Property PersonID As Integer
         Get
             Return VendorContactPersonModel.PersonID
         End Get
+        Set(value As Integer)
+            VendorContactPersonModel.PersonID = value
+        End Set
     End Property
 
-    Public ReadOnly Property PhoneID As Integer
+    Public Property PhoneID As Integer
         Get
             Return VendorContactPersonModel.PhoneID
         End Get
+        Set(value As Integer)
+            VendorContactPersonModel.PhoneID = value
+        End Set
     End Property
 
     ''' <summary>Matches an unsaved contact with its row, as PersonID does a saved one.</summary>

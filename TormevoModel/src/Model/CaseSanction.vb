@@ -7,10 +7,10 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property CaseFileID As Integer
-        Public Property ClaimDueDate As Date
-        Public Property EstTermDate As Date
-        Public Property NotificationDate As Date
-        Public Property TotalClaimAmount As Decimal
+        Public Property ClaimDueDate As Date?
+        Public Property EstTermDate As String
+        Public Property NotificationDate As Date?
+        Public Property TotalClaimAmount As Decimal?
         Public Property ctSanctionTermID As Integer
         Public Property ctSanctionTypeID As Integer
         Public Property CommentThreadID As Integer?

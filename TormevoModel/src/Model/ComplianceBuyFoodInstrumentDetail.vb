@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property ItemCost As Decimal?
         Public Property MaximumQuantity As Integer
         Public Property ReceiptQuantity As Integer?
-        Public Property UnitOfMeasure As Lookup.UnitOfMeasure
+        Public Property UnitOfMeasure As String
 
     End Class
 

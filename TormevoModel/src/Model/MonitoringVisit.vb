@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property MonitoringVisitAssessment As Lookup.MonitoringVisitAssessment
         Public Property CompletedDate As Date
         Public Property CompletedByAppUserID As Integer?
-        Public Property ctMonitoringVisitAssessmentID As Integer
+        Public Property ctMonitoringVisitAssessmentID As Integer?
         Public Property VendorID As Integer
         Public Property DateOfVisit As Date
         Public Property lkMonitoringVisitStatusID As Integer

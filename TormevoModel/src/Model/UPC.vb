@@ -16,7 +16,7 @@ Namespace Tormevo.Model
         Public Property PackageUnitOfMeasure As Lookup.UnitOfMeasure
         Public Property FoodSubcategoryPricingTier As FoodSubcategoryPricingTier
         Public Property IsGeneric As Boolean
-        Public Property CodeLength As Length
+        Public Property CodeLength As Integer
         Public Property Manufacturer As Manufacturer
         Public Property ManufacturerID As Integer?
         Public Property IsRebateItem As Boolean
