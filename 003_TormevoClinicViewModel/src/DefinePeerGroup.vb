@@ -14,4 +14,17 @@ Public Class DefinePeerGroup
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
+
+    ''' <summary>Defines a new peer group of the name typed on the peer groups screen.</summary>
+    Public Sub New(ByVal Name As String)
+        Me.New(New Model.PeerGroup With {.Name = Name})
+    End Sub
+
+    ''' <summary>Edits that peer group.</summary>
+    Public Sub New(ByVal PeerGroup As Model.PeerGroup)
+        Me.PeerGroup = PeerGroup
+    End Sub
+
+    ''' <summary>The peer group defined or edited here.</summary>
+    Public Property PeerGroup As Model.PeerGroup
 End Class

@@ -17,4 +17,15 @@ Public Class VendorPortalAddUserPopup
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
+
+    ''' <summary>Adds a vendor portal user for that vendor or corporation (whichever is given).</summary>
+    Public Sub New(ByVal VendorID As Integer?, ByVal VendorParentID As Integer?)
+        Me.VendorID = VendorID
+        Me.VendorParentID = VendorParentID
+    End Sub
+
+    ''' <summary>The vendor the new user belongs to; Nothing for a corporation's user.</summary>
+    Public Property VendorID As Integer?
+    ''' <summary>The corporation the new user belongs to; Nothing for a vendor's user.</summary>
+    Public Property VendorParentID As Integer?
 End Class

@@ -17,4 +17,12 @@ Public Class VendorPortalUserPasswordResetPopup
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
+
+    ''' <summary>Resets the password of the vendor portal user of that ID.</summary>
+    Public Sub New(ByVal AppUserID As Integer)
+        Me.AppUserID = AppUserID
+    End Sub
+
+    ''' <summary>The vendor portal user whose password is reset.</summary>
+    Public Property AppUserID As Integer
 End Class

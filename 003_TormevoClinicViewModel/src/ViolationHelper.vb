@@ -84,11 +84,11 @@ Public Class ViolationHelper
     ''' ToList builds a new list on each read, so adding or removing items on it leaves the model
     ''' unchanged. Assign the property to replace the penalties.
     ''' </summary>
-    Public Property Penalties As List(Of ViolationPenalty)
+    Public Property Penalties As List(Of Model.ViolationPenalty)
         Get
             Return Me.m_ViolationModel.ViolationPenalties.ToList()
         End Get
-        Set(value As List(Of ViolationPenalty))
+        Set(value As List(Of Model.ViolationPenalty))
             Me.m_ViolationModel.ViolationPenalties = value
         End Set
     End Property

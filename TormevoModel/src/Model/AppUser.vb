@@ -36,7 +36,7 @@ Namespace Tormevo.Model
         Public Property InactivatedByAppUserID As Integer
         Public Property InactivationReason As String
         Public Property InactiveDate As Date
-        Public Property InternalAuthentication As Boolean
+        Public Property InternalAuthentication As Boolean?
         Public Property IsAccountLocked As Boolean
         Public Property IsActive As Boolean
         Public Property IsArchived As Boolean
