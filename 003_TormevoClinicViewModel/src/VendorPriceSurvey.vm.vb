@@ -895,4 +895,12 @@ Partial Public Class VendorPriceSurvey
 
 #End Region
 
+
+    ''' <summary>
+    ''' The vendor price survey screen over that survey; it is editable until its own state makes it
+    ''' read-only.
+    ''' </summary>
+    Public Sub New(ByVal PriceSurvey As PriceSurveyVM)
+        MyBase.New(PriceSurvey, False)
+    End Sub
 End Class

@@ -680,4 +680,123 @@ Public Class VendorService
         Return Table(Of VendorMinimumInventory).All().Any(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.UPCID = UPCID))
     End Function
 
+    Public Function GetSanctionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionFilter) As List(Of Sanction) Implements IVendorDataService.GetSanctionPage
+        Return SortedPage(FindSanctions(Filter), SortFields, StartRecord, RecordCount)
+    End Function
+
+    Public Function GetSanctionCount(Filter As SanctionFilter) As Integer Implements IVendorDataService.GetSanctionCount
+        Return FindSanctions(Filter).Count
+    End Function
+
+    Public Function GetSanctionTransactionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionTransactionFilter) As List(Of SanctionTransaction) Implements IVendorDataService.GetSanctionTransactionPage
+        Return SortedPage(FindSanctionPayments(Filter), SortFields, StartRecord, RecordCount)
+    End Function
+
+    Public Function GetSanctionTransactionCount(Filter As SanctionTransactionFilter) As Integer Implements IVendorDataService.GetSanctionTransactionCount
+        Return FindSanctionPayments(Filter).Count
+    End Function
+
+    Public Sub LinkSanctionPayment(StateAccountingPreTransactionID As Integer, PaymentID As Integer) Implements IVendorDataService.LinkSanctionPayment
+        Dim sanction = Table(Of Sanction).Where(Function(s) s.StateAccountingPreTransactionID = StateAccountingPreTransactionID).FirstOrDefault()
+        If sanction Is Nothing Then Throw New FaultException("No sanction of state accounting pre-transaction " & StateAccountingPreTransactionID & ".")
+        Dim payment = Table(Of SanctionTransaction).Find(PaymentID)
+        If payment Is Nothing Then Throw New FaultException("No sanction payment " & PaymentID & ".")
+        payment.SanctionID = sanction.ID
+        sanction.BalanceDue -= payment.TransactionAmount
+        AddSanctionHistory(sanction, payment, -payment.TransactionAmount)
+    End Sub
+
+    Public Sub UnlinkSanctionPayment(PaymentID As Integer) Implements IVendorDataService.UnlinkSanctionPayment
+        Dim payment = Table(Of SanctionTransaction).Find(PaymentID)
+        If payment Is Nothing Then Throw New FaultException("No sanction payment " & PaymentID & ".")
+        Dim sanction = Table(Of Sanction).Find(payment.SanctionID)
+        If sanction IsNot Nothing Then
+            sanction.BalanceDue += payment.TransactionAmount
+            sanction.TransactionHistory?.RemoveAll(Function(h) h.ID = PaymentID)
+        End If
+        payment.SanctionID = 0
+    End Sub
+
+    Public Function SaveSanctionTransaction(Transaction As SanctionToPayment) As Integer Implements IVendorDataService.SaveSanctionTransaction
+        Dim sanction = Table(Of Sanction).Find(Transaction.SanctionID)
+        If sanction Is Nothing Then Throw New FaultException("No sanction " & Transaction.SanctionID & ".")
+        Dim stored As New SanctionTransaction With {.ID = Transaction.ID, .SanctionID = Transaction.SanctionID, .lkSanctionTransactionTypeID = Transaction.lkSanctionTransactionTypeID,
+                                                    .TransactionDate = Transaction.TransactionDate, .TransactionAmount = Transaction.TransactionAmount,
+                                                    .AdjustmentAmount = Transaction.AdjustmentAmount, .AdjustmentDate = Transaction.AdjustmentDate,
+                                                    .IsPayment = Transaction.IsPayment, .IsClaimed = Transaction.IsClaimed, .Description = Transaction.Description}
+        Table(Of SanctionTransaction).Save(stored)
+        sanction.BalanceDue += stored.AdjustmentAmount
+        AddSanctionHistory(sanction, stored, stored.AdjustmentAmount)
+        Return stored.ID
+    End Function
+
+    Public Sub DeleteSanctionTransaction(TransactionID As Integer) Implements IVendorDataService.DeleteSanctionTransaction
+        Dim transaction = Table(Of SanctionTransaction).Find(TransactionID)
+        If transaction Is Nothing OrElse transaction.TransactionDeleted Then Return
+        transaction.TransactionDeleted = True
+        Dim sanction = Table(Of Sanction).Find(transaction.SanctionID)
+        If sanction IsNot Nothing Then
+            sanction.BalanceDue -= transaction.AdjustmentAmount
+            sanction.TransactionHistory?.RemoveAll(Function(h) h.ID = TransactionID)
+        End If
+    End Sub
+
+    Public Sub SaveSanctionScannedDocuments(Documents As List(Of SanctionScannedDocument)) Implements IVendorDataService.SaveSanctionScannedDocuments
+        For Each document In If(Documents, New List(Of SanctionScannedDocument))
+            Table(Of ScannedDocument).Save(document)
+            Dim sanction = Table(Of Sanction).Find(document.SanctionID)
+            If sanction IsNot Nothing Then sanction.HasScannedDocuments = True
+        Next
+    End Sub
+
+    Public Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer) Implements IVendorDataService.SaveSanctionCommentThread
+        Dim sanction = Table(Of Sanction).Find(SanctionID)
+        If sanction Is Nothing Then Throw New FaultException("No sanction " & SanctionID & ".")
+        sanction.CommentThreadID = CommentThreadID
+    End Sub
+
+    ''' <summary>The sanctions of the filter's type (vendor or participant) and name; only those still owing unless ViewAll.</summary>
+    Private Shared Function FindSanctions(Filter As SanctionFilter) As List(Of Sanction)
+        Dim f = If(Filter, New SanctionFilter)
+        Dim nameParts = {f.VendorName, f.FirstName, f.LastName}.Where(Function(p) Not String.IsNullOrEmpty(p)).ToList()
+        Return Table(Of Sanction).Where(Function(s) (s.VendorID.HasValue = (f.SanctionType = Sanction.SanctionType.Vendor)) AndAlso
+                                                    (f.ViewAll OrElse s.BalanceDue <> 0) AndAlso
+                                                    nameParts.All(Function(p) s.Name IsNot Nothing AndAlso s.Name.IndexOf(p, StringComparison.OrdinalIgnoreCase) >= 0))
+    End Function
+
+    ''' <summary>The payments not deleted, of that date and case number when given; only those not yet applied unless ViewAll.</summary>
+    Private Shared Function FindSanctionPayments(Filter As SanctionTransactionFilter) As List(Of SanctionTransaction)
+        Dim f = If(Filter, New SanctionTransactionFilter)
+        Return Table(Of SanctionTransaction).Where(Function(t) t.IsPayment AndAlso Not t.TransactionDeleted AndAlso
+                                                               (f.ViewAll OrElse t.SanctionID = 0) AndAlso
+                                                               (Not f.TransactionDate.HasValue OrElse t.TransactionDate.Date = f.TransactionDate.Value.Date) AndAlso
+                                                               (String.IsNullOrEmpty(f.CaseNumber) OrElse If(Table(Of Sanction).Find(t.SanctionID)?.CaseNumber, "") = f.CaseNumber))
+    End Function
+
+    Private Shared Sub AddSanctionHistory(Sanction As Sanction, Transaction As SanctionTransaction, Amount As Decimal)
+        If Sanction.TransactionHistory Is Nothing Then Sanction.TransactionHistory = New List(Of SanctionTransactionHistory)
+        Sanction.TransactionHistory.Add(New SanctionTransactionHistory With {.ID = Transaction.ID, .SanctionID = Sanction.ID, .TransactionAmount = Amount,
+                                                                             .TransactionDate = Transaction.TransactionDate, .AdjustmentAmount = Transaction.AdjustmentAmount,
+                                                                             .AdjustmentDate = Transaction.AdjustmentDate, .IsPayment = Transaction.IsPayment,
+                                                                             .lkSanctionTransactionTypeID = Transaction.lkSanctionTransactionTypeID, .Description = Transaction.Description})
+    End Sub
+
+    ''' <summary>The rows ordered by the sort fields (property names), then the page from StartRecord (counting from 0).</summary>
+    Private Shared Function SortedPage(Of T)(Rows As IEnumerable(Of T), SortFields As List(Of SortDescription), StartRecord As Integer, RecordCount As Integer) As List(Of T)
+        Dim sorted As IOrderedEnumerable(Of T) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(T).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of T, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
+            If sorted Is Nothing Then
+                sorted = If(descending, Rows.OrderByDescending(key), Rows.OrderBy(key))
+            Else
+                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+            End If
+        Next
+        If sorted IsNot Nothing Then Rows = sorted
+        Return Rows.Skip(StartRecord).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
+    End Function
+
 End Class

@@ -435,6 +435,43 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean
 
+        ''' <summary>A page (StartRecord counts from 0) of the sanctions the filter finds, ordered by the sort fields.</summary>
+        <OperationContract()>
+        Function GetSanctionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionFilter) As List(Of Sanction)
+
+        <OperationContract()>
+        Function GetSanctionCount(Filter As SanctionFilter) As Integer
+
+        ''' <summary>A page (StartRecord counts from 0) of the sanction payments the filter finds, ordered by the sort fields.</summary>
+        <OperationContract()>
+        Function GetSanctionTransactionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionTransactionFilter) As List(Of SanctionTransaction)
+
+        <OperationContract()>
+        Function GetSanctionTransactionCount(Filter As SanctionTransactionFilter) As Integer
+
+        ''' <summary>Applies the payment to the sanction of that state accounting pre-transaction: lowers its balance and records it in its history.</summary>
+        <OperationContract()>
+        Sub LinkSanctionPayment(StateAccountingPreTransactionID As Integer, PaymentID As Integer)
+
+        ''' <summary>Takes the payment off the sanction it was applied to, restoring the balance.</summary>
+        <OperationContract()>
+        Sub UnlinkSanctionPayment(PaymentID As Integer)
+
+        ''' <summary>Stores an adjustment of a sanction (the amount is signed and added to its balance); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveSanctionTransaction(Transaction As SanctionToPayment) As Integer
+
+        ''' <summary>Marks the adjustment deleted and takes its amount off the sanction's balance.</summary>
+        <OperationContract()>
+        Sub DeleteSanctionTransaction(TransactionID As Integer)
+
+        ''' <summary>Stores the sanctions' scanned documents; each sanction then has scanned documents.</summary>
+        <OperationContract()>
+        Sub SaveSanctionScannedDocuments(Documents As List(Of SanctionScannedDocument))
+
+        <OperationContract()>
+        Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer)
+
     End Interface
 
 End Namespace

@@ -8,7 +8,7 @@ Namespace Tormevo.Model
         Public Property ParentID As Integer?
         Public Property LocationType As String
         Public Property LinkText As String
-        Public Property NavModuleID As Integer
+        Public Property NavModuleID As Integer?
         Public Property DisplayOrder As Integer
         Public Property AllowDisconnected As Boolean
         Public Property NavModule As Lookup.NavModule

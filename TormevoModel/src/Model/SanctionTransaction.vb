@@ -15,5 +15,14 @@ Namespace Tormevo.Model
         Public Property TransactionDeleted As Boolean
         Public Property IsClaimed As Boolean
         Public Property Description As String
+
+        ''' <summary>A page (StartRecord counts from 0) of the sanction payments the filter finds.</summary>
+        Public Shared Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionTransactionFilter) As List(Of SanctionTransaction)
+            Return DataServicesFactory.GetVendorDataservice().GetSanctionTransactionPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Shared Function GetRecordCount(Filter As SanctionTransactionFilter) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetSanctionTransactionCount(Filter)
+        End Function
     End Class
 End Namespace

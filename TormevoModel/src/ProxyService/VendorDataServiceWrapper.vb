@@ -506,6 +506,46 @@ Namespace Tormevo.ProxyService
             Return Service.UPCExistsInMinimumInventoryDefinition(UPCID)
         End Function
 
+        Public Function GetSanctionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.SanctionFilter) As List(Of Model.Sanction) Implements Model.IVendorDataService.GetSanctionPage
+            Return Service.GetSanctionPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetSanctionCount(Filter As Model.SanctionFilter) As Integer Implements Model.IVendorDataService.GetSanctionCount
+            Return Service.GetSanctionCount(Filter)
+        End Function
+
+        Public Function GetSanctionTransactionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.SanctionTransactionFilter) As List(Of Model.SanctionTransaction) Implements Model.IVendorDataService.GetSanctionTransactionPage
+            Return Service.GetSanctionTransactionPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetSanctionTransactionCount(Filter As Model.SanctionTransactionFilter) As Integer Implements Model.IVendorDataService.GetSanctionTransactionCount
+            Return Service.GetSanctionTransactionCount(Filter)
+        End Function
+
+        Public Sub LinkSanctionPayment(StateAccountingPreTransactionID As Integer, PaymentID As Integer) Implements Model.IVendorDataService.LinkSanctionPayment
+            Service.LinkSanctionPayment(StateAccountingPreTransactionID, PaymentID)
+        End Sub
+
+        Public Sub UnlinkSanctionPayment(PaymentID As Integer) Implements Model.IVendorDataService.UnlinkSanctionPayment
+            Service.UnlinkSanctionPayment(PaymentID)
+        End Sub
+
+        Public Function SaveSanctionTransaction(Transaction As Model.SanctionToPayment) As Integer Implements Model.IVendorDataService.SaveSanctionTransaction
+            Return Service.SaveSanctionTransaction(Transaction)
+        End Function
+
+        Public Sub DeleteSanctionTransaction(TransactionID As Integer) Implements Model.IVendorDataService.DeleteSanctionTransaction
+            Service.DeleteSanctionTransaction(TransactionID)
+        End Sub
+
+        Public Sub SaveSanctionScannedDocuments(Documents As List(Of Model.SanctionScannedDocument)) Implements Model.IVendorDataService.SaveSanctionScannedDocuments
+            Service.SaveSanctionScannedDocuments(Documents)
+        End Sub
+
+        Public Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer) Implements Model.IVendorDataService.SaveSanctionCommentThread
+            Service.SaveSanctionCommentThread(SanctionID, CommentThreadID)
+        End Sub
+
     End Class
 
 End Namespace
