@@ -28,7 +28,7 @@ Public Class VendorFoodInstrumentGeneration
     Private m_FictionalParticipant As FictionalParticipant
     Private m_IsEditExistingParticipant As Boolean
     Private m_MockParticipantModel As MockParticipant
-    Private m_CurrentVendorModel As Vendor
+    Private m_CurrentVendorModel As Model.Vendor
     Private m_StartingSerialNumber As Int64
     Private m_EndingSerialNumber As Int64
     Private m_StandardPackageCount As Integer
@@ -56,7 +56,7 @@ Public Class VendorFoodInstrumentGeneration
     Private m_EBTErrorCode As String = "0000"
     'scase 18264
     Private m_EBTResponse As New FoodIssuanceReturnObject
-    Private m_CurrentVendor As Vendor
+    Private m_CurrentVendor As Model.Vendor
 
     ''' <summary>
     ''' Each entry is participant ID, card issuance ID, card number and issue date, in that
@@ -101,7 +101,7 @@ Public Class VendorFoodInstrumentGeneration
         m_MessageBoxVM = New MessageBoxVM
         MyBase.MessageBoxVM = m_MessageBoxVM
     End Sub
-    Public Sub New(Vendor As Vendor, IsEducationalBuy As Boolean)
+    Public Sub New(Vendor As Model.Vendor, IsEducationalBuy As Boolean)
         MyBase.New()
 
         If IsEducationalBuy Then HelpLink = Help.Educational_Buy
@@ -370,11 +370,11 @@ Public Class VendorFoodInstrumentGeneration
             RaisePropertyChanged("FictionalParticipantModel")
         End Set
     End Property
-    Public Property CurrentVendorModel As Vendor
+    Public Property CurrentVendorModel As Model.Vendor
         Get
             Return m_CurrentVendorModel
         End Get
-        Set(value As Vendor)
+        Set(value As Model.Vendor)
             m_CurrentVendorModel = value
         End Set
     End Property
@@ -877,7 +877,7 @@ Public Class VendorFoodInstrumentGeneration
     ''' </summary>
     Private Function CreateEBTUpdateEBARequest(IsIssueCard As Boolean) As EBTUpdateEBARequest
         If IsIssueCard Then
-            Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+            Dim participantClinic As Model.Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
             Return New EBTUpdateEBARequest(participantClinic, SelectedFictionalParticipant)
         Else
@@ -886,13 +886,13 @@ Public Class VendorFoodInstrumentGeneration
     End Function
 
     Private Function CreateEBTCardIssuanceRequest() As EBTCardIssuanceRequest
-        Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+        Dim participantClinic As Model.Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
         Return New EBTCardIssuanceRequest(IssueNewIDCard.CardNumber, participantClinic, SelectedFictionalParticipant)
     End Function
     Private Function CreateEBTCardReplacementRequest() As EBTCardReplacementRequest
         Dim latestCardIssuance = CardIssuance.GetLatestMockParticipantCardIssuance(SelectedFictionalParticipant)
-        Dim participantClinic As Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
+        Dim participantClinic As Model.Clinic = Model.Clinic.GetClinic(SelectedFictionalParticipant.ClinicID)
 
         ' A replacement needs the latest card issuance ID and the deactivation reason chosen
         ' in the popup. latestCardIssuance is expected to exist because a replacement is
