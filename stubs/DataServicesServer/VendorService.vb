@@ -755,22 +755,22 @@ Public Class VendorService
         sanction.CommentThreadID = CommentThreadID
     End Sub
 
-    ''' <summary>The sanctions of the filter's type (vendor or participant) and name; only those still owing unless ViewAll.</summary>
+    ''' <summary>The sanctions of the filter's type (vendor or participant), name and case number; only those still owing unless ViewAll.</summary>
     Private Shared Function FindSanctions(Filter As SanctionFilter) As List(Of Sanction)
         Dim f = If(Filter, New SanctionFilter)
         Dim nameParts = {f.VendorName, f.FirstName, f.LastName}.Where(Function(p) Not String.IsNullOrEmpty(p)).ToList()
         Return Table(Of Sanction).Where(Function(s) (s.VendorID.HasValue = (f.SanctionType = Sanction.SanctionType.Vendor)) AndAlso
                                                     (f.ViewAll OrElse s.BalanceDue <> 0) AndAlso
+                                                    (String.IsNullOrEmpty(f.CaseNumber) OrElse s.CaseNumber = f.CaseNumber) AndAlso
                                                     nameParts.All(Function(p) s.Name IsNot Nothing AndAlso s.Name.IndexOf(p, StringComparison.OrdinalIgnoreCase) >= 0))
     End Function
 
-    ''' <summary>The payments not deleted, of that date and case number when given; only those not yet applied unless ViewAll.</summary>
+    ''' <summary>The payments not deleted, of that date when given; only those not yet applied unless ViewAll.</summary>
     Private Shared Function FindSanctionPayments(Filter As SanctionTransactionFilter) As List(Of SanctionTransaction)
         Dim f = If(Filter, New SanctionTransactionFilter)
         Return Table(Of SanctionTransaction).Where(Function(t) t.IsPayment AndAlso Not t.TransactionDeleted AndAlso
                                                                (f.ViewAll OrElse t.SanctionID = 0) AndAlso
-                                                               (Not f.TransactionDate.HasValue OrElse t.TransactionDate.Date = f.TransactionDate.Value.Date) AndAlso
-                                                               (String.IsNullOrEmpty(f.CaseNumber) OrElse If(Table(Of Sanction).Find(t.SanctionID)?.CaseNumber, "") = f.CaseNumber))
+                                                               (Not f.TransactionDate.HasValue OrElse t.TransactionDate.Date = f.TransactionDate.Value.Date))
     End Function
 
     Private Shared Sub AddSanctionHistory(Sanction As Sanction, Transaction As SanctionTransaction, Amount As Decimal)
