@@ -67,11 +67,11 @@ Public Class InvestigationActionSelect
         End Set
     End Property
 
-    Public Property VendorInvestigation As VendorInvestigation
+    Public Property VendorInvestigation As Model.VendorInvestigation
         Get
             Return m_VendorInvestigation
         End Get
-        Set(ByVal value As VendorInvestigation)
+        Set(ByVal value As Model.VendorInvestigation)
             m_VendorInvestigation = value
         End Set
     End Property
@@ -124,7 +124,7 @@ Public Class InvestigationActionSelect
     ''' Constructor.
     ''' </summary>
     ''' <param name="VendorInvestigation">The vendor investigation holding the investigation data.</param>
-    Public Sub New(ByRef VendorInvestigation As VendorInvestigation)
+    Public Sub New(ByRef VendorInvestigation As Model.VendorInvestigation)
         m_VendorInvestigation = VendorInvestigation
         m_InvestigationID = VendorInvestigation.ID
         Me.Initialize()
@@ -215,12 +215,12 @@ Public Class InvestigationActionSelect
         ' from the investigation.
         m_VendorID = VendorShell.CurrentVendor.ID
         m_Vendor = VendorShell.CurrentVendor
-        Dim _VendorInvestigation As New VendorInvestigation
+        Dim _VendorInvestigation As New Model.VendorInvestigation
         ' The investigation is reloaded by ID, and m_VendorInvestigation is replaced with a new
         ' object built from it. The object passed to the constructor supplies only its ID, and the
         ' caller's reference is never reassigned despite ByRef.
         Dim modelInvestigation As Investigation = DataServicesFactory.GetVendorDataservice.GetInvestigation(m_InvestigationID)
-        Dim _invest As New VendorInvestigation
+        Dim _invest As New Model.VendorInvestigation
         _invest.ID = modelInvestigation.ID
         _invest.VendorID = modelInvestigation.VendorID
         _invest.OpenDate = modelInvestigation.OpenedDate

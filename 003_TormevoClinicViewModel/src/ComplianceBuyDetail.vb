@@ -690,16 +690,16 @@ Public Class ComplianceBuyDetail
         Dim iCount As Integer = 0
         ' Only the branch for the active mode runs, so += and = give the same result here.
         If RedeemedEBTs = True Then
-            Me.EBTRedemptionTransactionDetails = ComplianceBuy.SearchForRedeemedEBTTransactionDetails(Me.VendorID, Me.StartingDate, Me.EndingDate)
+            Me.EBTRedemptionTransactionDetails = Model.ComplianceBuy.SearchForRedeemedEBTTransactionDetails(Me.VendorID, Me.StartingDate, Me.EndingDate)
             iCount += Me.EBTRedemptionTransactionDetails.Count
         ElseIf NonRedeemedEBTs = True Then
-            Me.EBTNonRedemptionTransactionDetails = ComplianceBuy.SearchForNonRedeemedEBTTransactionDetails(Me.VendorID, Me.StartingDate, Me.EndingDate)
+            Me.EBTNonRedemptionTransactionDetails = Model.ComplianceBuy.SearchForNonRedeemedEBTTransactionDetails(Me.VendorID, Me.StartingDate, Me.EndingDate)
             iCount += Me.EBTNonRedemptionTransactionDetails.Count
         ElseIf RedeemedFIs = True Then
-            Me.RedeemedFoodInstruments = ComplianceBuy.SearchForRedeemedFoodInstruments(Me.VendorID, Me.StartingDate, Me.EndingDate)
+            Me.RedeemedFoodInstruments = Model.ComplianceBuy.SearchForRedeemedFoodInstruments(Me.VendorID, Me.StartingDate, Me.EndingDate)
             iCount = Me.RedeemedFoodInstruments.Count
         ElseIf NonRedeemedFIs = True Then
-            Me.NonRedeemedFoodInstruments = ComplianceBuy.SearchForNonRedeemedFoodInstruments(Me.VendorID, Me.StartingDate, Me.EndingDate)
+            Me.NonRedeemedFoodInstruments = Model.ComplianceBuy.SearchForNonRedeemedFoodInstruments(Me.VendorID, Me.StartingDate, Me.EndingDate)
             iCount = Me.NonRedeemedFoodInstruments.Count
         End If
         ' For example, 12 rows post "12 records found.", and 0 rows post the no-results

@@ -416,10 +416,10 @@ Public Class RePrintComplianceBuyFoodInstruments
             Dim StartingAndEndingSerialNumbers As String
 
             If DisconnectedParameters.Online Then
-                StartingAndEndingSerialNumbers = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(tempFoodInstrumentList1, False)
+                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(tempFoodInstrumentList1, False)
             Else
                 ' When disconnected, generation runs against the disconnected server ID.
-                StartingAndEndingSerialNumbers = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, tempFoodInstrumentList1, False)
+                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, tempFoodInstrumentList1, False)
             End If
 
             ' The generator returns "start-end". First and Last are used, so "1200-1215" gives

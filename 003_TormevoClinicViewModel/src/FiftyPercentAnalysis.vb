@@ -10,7 +10,7 @@ Imports Microsoft.Practices.Composite.Presentation.Events
 Public Class FiftyPercentAnalysis
     Inherits ViewModelBase
     Public Event OKButtonPressed()
-    Private m_VendorAuthorization As VendorAuthorization
+    Private m_VendorAuthorization As Model.VendorAuthorization
     Private m_Comment As String
     Private m_IsAnalysisDone As Boolean?
     Private m_Is50PercentVendor As Boolean?
@@ -128,7 +128,7 @@ Public Class FiftyPercentAnalysis
             VendorShell.CurrentVendor.CurrentVendorOperation.Save()
             ' The step update returns a tuple, and its first item decides whether the navigation
             ' panel reloads.
-            VendorNavigationManager.Current.ReloadNavPanel = VendorAuthorization.UpdateVendorAuthorizationStep(m_VendorAuthorization, VendorAuthorization.SystemVendorAuthorizationSteps.fiftypercentanalysis, Comment).Item1
+            VendorNavigationManager.Current.ReloadNavPanel = Model.VendorAuthorization.UpdateVendorAuthorizationStep(m_VendorAuthorization, Model.VendorAuthorization.SystemVendorAuthorizationSteps.fiftypercentanalysis, Comment).Item1
 
             Dim eventArgs As New Clinic.ViewModel.Events.StatusMessageEventArgs(StringTable.VendorAuthorization.InformationalMessages.FiftyPercentAnalysisSuccess,
                                                                                      Clinic.ViewModel.Events.StatusMessageTypeEnum.Informational)
@@ -152,7 +152,7 @@ Public Class FiftyPercentAnalysis
             m_VendorAuthorization = VendorShell.CurrentVendor.ReauthorizationVendorAuthorization
         End If
     End Sub
-    Public Sub New(VendorAuthorization As VendorAuthorization)
+    Public Sub New(VendorAuthorization As Model.VendorAuthorization)
         HelpLink = Help.FiftyPercent_Vendor_Analysis
 
         m_VendorAuthorization = VendorAuthorization

@@ -538,16 +538,16 @@ Public Class InventoryAudit
 
         WICTask.ClearTask(criteria)
 
-        Dim violations As List(Of VendorViolation) = DataServicesFactory.GetVendorDataservice().GetVendorViolationsByInvestigation(InvestigationID)
+        Dim violations As List(Of Model.VendorViolation) = DataServicesFactory.GetVendorDataservice().GetVendorViolationsByInvestigation(InvestigationID)
         ' Both disqualification outcomes open the same screen with the same arguments. Every
         ' other outcome, and an investigation with no violations, ends at the summary popup.
         If violations.Count > 0 Then
-            Select Case VendorViolation.GetNavigationAfterVendorViolationAssessment(violations)
-                Case VendorViolation.NavigateAfterVendorViolationAssessment.DisqualificationIllegalCompliance
+            Select Case Model.VendorViolation.GetNavigationAfterVendorViolationAssessment(violations)
+                Case Model.VendorViolation.NavigateAfterVendorViolationAssessment.DisqualificationIllegalCompliance
                     Dim navigatePayload As New NavMgrNavigationPayload() With {.View = "VendorDisqualificationManagement",
                                                                               .ViewModel = New VendorDisqualificationManagement(VendorShell.CurrentVendor.ID, True, InvestigationID)}
                     EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(navigatePayload)
-                Case VendorViolation.NavigateAfterVendorViolationAssessment.DisqualificationEBTRetailerBuy
+                Case Model.VendorViolation.NavigateAfterVendorViolationAssessment.DisqualificationEBTRetailerBuy
                     Dim navigatePayload As New NavMgrNavigationPayload() With {.View = "VendorDisqualificationManagement",
                                                                              .ViewModel = New VendorDisqualificationManagement(VendorShell.CurrentVendor.ID, True, InvestigationID)}
                     EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(navigatePayload)

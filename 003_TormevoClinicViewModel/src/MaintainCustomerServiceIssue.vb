@@ -1186,7 +1186,7 @@ Public Class MaintainCustomerServiceIssue
                     ' Uses the user already loaded on the issue when there is one, and fetches by
                     ' CreatedByAppUserID only otherwise. CreatedBy stays unset when no person is
                     ' found.
-                    Dim AppUserRes As AppUser = If(issue.CreatedByAppUser, ComplianceBuy.GetPersonByID(issue.CreatedByAppUserID))
+                    Dim AppUserRes As AppUser = If(issue.CreatedByAppUser, Model.ComplianceBuy.GetPersonByID(issue.CreatedByAppUserID))
                     If AppUserRes IsNot Nothing AndAlso AppUserRes.Person IsNot Nothing Then
                         .CreatedBy = AppUserRes.Person.FullName
                     End If

@@ -53,7 +53,7 @@ Public Class SendAuthorizationPacket
 
         ' The step is read again by its ID, and that copy is changed and saved, so
         ' AuthorizationStep itself is left as it was.
-        Dim updatedStep As Model.VendorAuthorizationStep = VendorAuthorization.GetVendorAuthorizationStep(AuthorizationStep.VendorAuthorizationStepID)
+        Dim updatedStep As Model.VendorAuthorizationStep = Model.VendorAuthorization.GetVendorAuthorizationStep(AuthorizationStep.VendorAuthorizationStepID)
 
         updatedStep.CompletedByAppUserID = AppUser.LoggedInUser.ID
         updatedStep.CompletedDatetime = TormevoDateTime.Now

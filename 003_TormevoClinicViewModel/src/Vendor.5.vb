@@ -344,7 +344,7 @@ Partial Public Class Vendor
         End If
 
         Dim questions As List(Of AssessmentQuestion) = Nothing
-        questions = VendorAuthorization.GetVendorAssessmentQuestions()
+        questions = Model.VendorAuthorization.GetVendorAssessmentQuestions()
         ' Count() is used as a Boolean, so any non-zero count passes. With no questions,
         ' m_QuestionList stays as it was and no handler is attached.
         If Not questions Is Nothing AndAlso questions.Count() Then

@@ -299,7 +299,7 @@ Partial Public Class Vendor
             ' Questions are prepared only when an authorization is being modified. If no
             ' questions come back, m_QuestionList keeps its previous reader.
             Dim questions As List(Of AssessmentQuestion) = Nothing
-            questions = VendorAuthorization.GetVendorAssessmentQuestions()
+            questions = Model.VendorAuthorization.GetVendorAssessmentQuestions()
 
             If questions IsNot Nothing AndAlso questions.Count <> 0 Then
                 ' Existing answers are passed only when there is at least one. Otherwise the

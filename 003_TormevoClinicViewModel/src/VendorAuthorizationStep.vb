@@ -122,4 +122,11 @@ Public Class VendorAuthorizationStep
             RaisePropertyChanged("IsFinished")
         End Set
     End Property
+
+    ''' <summary>True when the step is one of the system-defined steps (not one a user defined).</summary>
+    Public ReadOnly Property IsSystemDefined As Boolean
+        Get
+            Return m_Step.SystemDefinedVendorAuthorizationStepID.HasValue OrElse m_Step.SystemDefinedVendorAuthorizationStep IsNot Nothing
+        End Get
+    End Property
 End Class

@@ -427,7 +427,7 @@ Public Class VendorCommunicationIndividualPopup
 #Region "CheckVendorContactInfo"
   Private Sub CheckVendorContactInfo(ByVal CommunicationVendor As Tormevo.Model.Vendor)
     Me.m_VendorAddress = New Tormevo.Model.Address
-    Me.m_VendorAddress.State = New Lookup.State
+    Me.m_VendorAddress.State = New Model.Lookup.State
 
     With CommunicationVendor
 
@@ -531,7 +531,7 @@ Public Class VendorCommunicationIndividualPopup
       ' exists. A parent with an email but no mailing address gets neither.
       If .VendorParent.MailingAddress IsNot Nothing Then
         m_ParentAddress = New Tormevo.Model.Address
-        m_ParentAddress.State = New Lookup.State
+        m_ParentAddress.State = New Model.Lookup.State
         m_ParentAddress.StreetAddress1 = .VendorParent.MailingAddress.StreetAddress1
         m_ParentAddress.StreetAddress2 = .VendorParent.MailingAddress.StreetAddress2
         m_ParentAddress.City = .VendorParent.MailingAddress.City
@@ -801,7 +801,7 @@ Public Class VendorCommunicationIndividualPopup
     If vpayload.Count > 0 Then
       For Each p In vpayload
         ' Each recipient gets a separate email built from its own payload dictionary.
-        VendorCommunication.EmailVendorCommunication(SelectedTemplate, p, MessageSubject, p.Address, SentByEmailAddress, True)
+        Model.VendorCommunication.EmailVendorCommunication(SelectedTemplate, p, MessageSubject, p.Address, SentByEmailAddress, True)
       Next
     Else
       AddValidationError("DoEmail", "No email contacts are available for this vendor (Communication Preference: " & m_CommunicationPreference & ")", MessageType.Erratum)
@@ -872,7 +872,7 @@ Public Class VendorCommunicationIndividualPopup
 
     If vpayload.Count > 0 Then
       For Each p In vpayload
-        VendorCommunication.PrintVendorCommunication(SelectedTemplate, p, MessageSubject, True)
+        Model.VendorCommunication.PrintVendorCommunication(SelectedTemplate, p, MessageSubject, True)
       Next
     Else
       AddValidationError("DoPrint", "No print contacts are available for this vendor (Communication Preference: " & m_CommunicationPreference & ")", MessageType.Erratum)

@@ -796,7 +796,7 @@ Public Class VendorFolder
     End Sub
 
     Private Sub OnVendorCommunicationStatusClicked(VendorCommunicationID As Integer)
-        Dim L_VendorCommunication As VendorCommunication = VendorCommunication.GetVendorCommunication(VendorCommunicationID)
+        Dim L_VendorCommunication As Model.VendorCommunication = Model.VendorCommunication.GetVendorCommunication(VendorCommunicationID)
         Me.VendorCommunicationStatusUpdate = New VendorCommunicationStatusUpdate(L_VendorCommunication)
         Me.VendorCommunicationStatusUpdate.ShowPopup = True
         AddHandler Me.VendorCommunicationStatusUpdate.OkButtonPressed, AddressOf OnVendorCommunicationStatusUpdateOkPressed
@@ -834,8 +834,8 @@ Public Class VendorFolder
         Else
             Dim l_Vendor As Model.Vendor = Model.Vendor.GetVendor(VendorShell.CurrentVendor.ID)
 
-            Dim l_VendorAuthorization As VendorAuthorization = VendorAuthorization.GetVendorAuthorization(VendorAuthorizationID)
-            Dim l_VendorAuthorizationSteps As List(Of Model.VendorAuthorizationStep) = VendorAuthorization.GetVendorAuthorizationSteps(VendorAuthorizationID)
+            Dim l_VendorAuthorization As Model.VendorAuthorization = Model.VendorAuthorization.GetVendorAuthorization(VendorAuthorizationID)
+            Dim l_VendorAuthorizationSteps As List(Of Model.VendorAuthorizationStep) = Model.VendorAuthorization.GetVendorAuthorizationSteps(VendorAuthorizationID)
 
             Dim signStep As Model.VendorAuthorizationStep = l_VendorAuthorizationSteps.FirstOrDefault(Function(AuthStep) AuthStep.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault = 15)
             Me.VendorApplicationAuthorizationPopup = New VendorApplicationAuthorizationPopup(l_VendorAuthorization, l_Step, l_Vendor, l_VendorAuthorizationSteps)

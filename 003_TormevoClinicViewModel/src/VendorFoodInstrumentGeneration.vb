@@ -1820,9 +1820,9 @@ Public Class VendorFoodInstrumentGeneration
         Dim SerialNumer As String = String.Empty
         If FoodInstrumentList.Any Then
             If Not DisconnectedParameters.Online Then
-                SerialNumer = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, FoodInstrumentList.ToList(), IsEBTEnabled)
+                SerialNumer = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, FoodInstrumentList.ToList(), IsEBTEnabled)
             Else
-                SerialNumer = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(FoodInstrumentList.ToList(), IsEBTEnabled)
+                SerialNumer = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(FoodInstrumentList.ToList(), IsEBTEnabled)
             End If
 
         End If

@@ -10,7 +10,7 @@ Public Class VendorMandatoryTrainingCompletionPopup
 
   Public Sub New(StaffEventID As Integer, VendorAttendees As List(Of VendorSearchResult))
     m_StaffEventID = StaffEventID
-    Dim _Vendors As List(Of MandatoryTrainingVendor) = VendorViolation.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID)
+    Dim _Vendors As List(Of MandatoryTrainingVendor) = Model.VendorViolation.GetVendorsWithOutstandingMandatoryTrainingByTrainingEvent(StaffEventID)
     ' The WIC ID is looked up among the attendees by vendor ID. A vendor who is not an attendee
     ' gets Nothing. Each item keeps its own VendorViolationID.
     Vendors = New ObjectModel.ObservableCollection(Of VendorMandatoryTrainingVendorItem)(_Vendors.ConvertAll(Function(x) New VendorMandatoryTrainingVendorItem With {.VendorID = x.VendorID, .VendorWICID = (From vendor In VendorAttendees Where vendor.ID = x.VendorID Select vendor.WicID).FirstOrDefault, .VendorName = x.VendorName, .VendorViolationID = x.VendorViolationID, .ViolationDescription = x.ViolationDescription, .ViolationIdentifier = x.ViolationIdentifier}))
@@ -68,7 +68,7 @@ Public Class VendorMandatoryTrainingCompletionPopup
     ' fails, earlier saves remain and the popup stays open.
     For Each _Item As VendorMandatoryTrainingVendorItem In Vendors
       If _Item.IsCompleted Then
-        Dim _VendorViolation As VendorViolation = VendorViolation.GetVendorViolation(_Item.VendorViolationID)
+        Dim _VendorViolation As Model.VendorViolation = Model.VendorViolation.GetVendorViolation(_Item.VendorViolationID)
         _VendorViolation.StaffEventID = m_StaffEventID
         _VendorViolation.Save()
       End If

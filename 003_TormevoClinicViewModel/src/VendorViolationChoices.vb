@@ -439,7 +439,7 @@ Public Class VendorViolationChoices
                             .ViewModel = BPVM
                               })
                     Case TriggeringEvent.TriggeringEventType.MV
-                        Dim Invest As New VendorInvestigation()
+                        Dim Invest As New Model.VendorInvestigation()
                         Dim MVVM As New VendorMonitoringVisit(Me.m_AssessingViolations.ViolationTriggeringEvent.TriggeringEventId, Invest)
 
                         EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)().Publish(New Events.NavMgrNavigationPayload() With {

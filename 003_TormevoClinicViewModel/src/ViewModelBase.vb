@@ -568,6 +568,13 @@ Public Class ViewModelBase
         RaisePropertyChanged("ValidationErrorSummary", "ValidationErrors", "IsValidationErrorSummaryVisible", "ErrorMessages", "WarningMessages", "InformationalMessages", "IsErrorsSeperatorVisible", "IsInformationSeperatorVisible")
     End Sub
 
+    ''' <summary>
+    ''' Clears the errors of every property on the ViewModel.
+    ''' </summary>
+    Public Sub ClearValidationErrors()
+        ClearAllValidationErrors()
+    End Sub
+
 
     Public Sub AddValidationError(ByVal PropertyName As String, ByVal ExceptionThrown As Exception)
         Dim PropertyThatThrewException As PropertyInfo = FindProperty(Me.GetType, PropertyName)
