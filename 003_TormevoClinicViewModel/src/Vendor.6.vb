@@ -299,7 +299,7 @@ Partial Public Class Vendor
             ' Questions are prepared only when an authorization is being modified. If no
             ' questions come back, m_QuestionList keeps its previous reader.
             Dim questions As List(Of AssessmentQuestion) = Nothing
-            questions = VendorAuthorization.GetVendorAssessmentQuestions()
+            questions = Model.VendorAuthorization.GetVendorAssessmentQuestions()
 
             If questions IsNot Nothing AndAlso questions.Count <> 0 Then
                 ' Existing answers are passed only when there is at least one. Otherwise the
@@ -323,6 +323,28 @@ Partial Public Class Vendor
         ' never assigned through a setter.
         RaisePropertyChanged("SNAPID")
 
+    End Sub
+
+
+    ''' <summary>The store type of the vendor record, as its model keeps it.</summary>
+    Public ReadOnly Property StoreTypeId As Integer
+        Get
+            Return m_VendorModel.StoreTypeId
+        End Get
+    End Property
+
+    ''' <summary>The ownership type of the vendor record, as its model keeps it.</summary>
+    Public ReadOnly Property OwnershipTypeId As Integer
+        Get
+            Return m_VendorModel.OwnershipTypeId
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A change of the chosen assessment answers is an unsaved change of the vendor.
+    ''' </summary>
+    Private Sub OnQuestionFlowDocumentReaderPropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
+        If e.PropertyName = "SelectedAnswers" Then PageIsDirty = True
     End Sub
 
 End Class

@@ -78,6 +78,11 @@ Public Class VendorAlerts
     End Property
 
     Private m_IsShowActive As Boolean
+    ''' <summary>
+    ''' The business-logic value passed with the alert commands' access checks; while True the
+    ''' vendor overview permission alone decides.
+    ''' </summary>
+    Private m_ThrowAccessCodeExceptions As Boolean = True
     Public Property IsShowActive() As Boolean
         Get
             Return m_IsShowActive
@@ -373,6 +378,13 @@ Public Class VendorDuplicateOwnerFound
     Public Sub New(ByVal Results As List(Of DuplicateOwner))
         DuplicateSearchResults = Results
         SelectedOwner = DuplicateSearchResults(0)
+    End Sub
+
+    ''' <summary>
+    ''' The model's duplicate owners, each shown as a DuplicateOwner row; the first is preselected.
+    ''' </summary>
+    Public Sub New(ByVal Results As List(Of Model.DuplicateOwner))
+        Me.New(Results.ConvertAll(Function(o) New DuplicateOwner(o)))
     End Sub
 
 #Region "Bindable Properties - Business Objects"

@@ -761,4 +761,8 @@ Public Class CommonService
         Return Table(Of Tormevo.ProxyService.IssuedReason).All()
     End Function
 
+    Public Function SaveClinicMonitoring(Monitoring As ClinicMonitoring) As Integer Implements ICommonDataService.SaveClinicMonitoring
+        Return Table(Of ClinicMonitoring).Save(Monitoring)
+    End Function
+
 End Class

@@ -36,5 +36,10 @@ Namespace Tormevo.Model
         ''' <summary>The investigation action (monitoring visit, inventory audit or compliance buy) that found the violation.</summary>
         Public Property InvestigationActionID As Integer?
 
+
+        ''' <summary>The vendor violation of that ID; Nothing when there is none.</summary>
+        Public Shared Function GetVendorViolation(ID As Integer) As VendorViolation
+            Return DataServicesFactory.GetVendorDataservice().GetVendorViolation(ID)
+        End Function
     End Class
 End Namespace

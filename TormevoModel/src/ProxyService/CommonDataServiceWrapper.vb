@@ -508,6 +508,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetIssuedReasons()
         End Function
 
+        Public Function SaveClinicMonitoring(Monitoring As Model.ClinicMonitoring) As Integer Implements Model.ICommonDataService.SaveClinicMonitoring
+            Return Service.SaveClinicMonitoring(Monitoring)
+        End Function
+
     End Class
 
 End Namespace

@@ -534,6 +534,74 @@ Namespace Tormevo.ProxyService
             Return Service.SavePeerGroupAssignment(Assignment)
         End Function
 
+        Public Function FindDuplicateOwners(FirstName As String, LastName As String) As List(Of Model.DuplicateOwner) Implements Model.IVendorDataService.FindDuplicateOwners
+            Return Service.FindDuplicateOwners(FirstName, LastName)
+        End Function
+
+        Public Function GetVendorOwner(ID As Integer) As Model.VendorOwner Implements Model.IVendorDataService.GetVendorOwner
+            Return Service.GetVendorOwner(ID)
+        End Function
+
+        Public Function GetVendorViolation(ID As Integer) As Model.VendorViolation Implements Model.IVendorDataService.GetVendorViolation
+            Return Service.GetVendorViolation(ID)
+        End Function
+
+        Public Function SaveVendorAppealHearing(Hearing As Model.VendorAppealHearing) As Integer Implements Model.IVendorDataService.SaveVendorAppealHearing
+            Return Service.SaveVendorAppealHearing(Hearing)
+        End Function
+
+        Public Function SaveVendorRepresentative(Representative As Model.VendorRepresentative) As Integer Implements Model.IVendorDataService.SaveVendorRepresentative
+            Return Service.SaveVendorRepresentative(Representative)
+        End Function
+
+        Public Sub SaveVendorAuthorizationStep([Step] As Model.VendorAuthorizationStep) Implements Model.IVendorDataService.SaveVendorAuthorizationStep
+            Service.SaveVendorAuthorizationStep([Step])
+        End Sub
+
+        Public Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean Implements Model.IVendorDataService.UPCExistsInMinimumInventoryDefinition
+            Return Service.UPCExistsInMinimumInventoryDefinition(UPCID)
+        End Function
+
+        Public Function GetSanctionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.SanctionFilter) As List(Of Model.Sanction) Implements Model.IVendorDataService.GetSanctionPage
+            Return Service.GetSanctionPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetSanctionCount(Filter As Model.SanctionFilter) As Integer Implements Model.IVendorDataService.GetSanctionCount
+            Return Service.GetSanctionCount(Filter)
+        End Function
+
+        Public Function GetSanctionTransactionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of Model.SortDescription), Filter As Model.SanctionTransactionFilter) As List(Of Model.SanctionTransaction) Implements Model.IVendorDataService.GetSanctionTransactionPage
+            Return Service.GetSanctionTransactionPage(StartRecord, RecordCount, SortFields, Filter)
+        End Function
+
+        Public Function GetSanctionTransactionCount(Filter As Model.SanctionTransactionFilter) As Integer Implements Model.IVendorDataService.GetSanctionTransactionCount
+            Return Service.GetSanctionTransactionCount(Filter)
+        End Function
+
+        Public Sub LinkSanctionPayment(StateAccountingPreTransactionID As Integer, PaymentID As Integer) Implements Model.IVendorDataService.LinkSanctionPayment
+            Service.LinkSanctionPayment(StateAccountingPreTransactionID, PaymentID)
+        End Sub
+
+        Public Sub UnlinkSanctionPayment(PaymentID As Integer) Implements Model.IVendorDataService.UnlinkSanctionPayment
+            Service.UnlinkSanctionPayment(PaymentID)
+        End Sub
+
+        Public Function SaveSanctionTransaction(Transaction As Model.SanctionToPayment) As Integer Implements Model.IVendorDataService.SaveSanctionTransaction
+            Return Service.SaveSanctionTransaction(Transaction)
+        End Function
+
+        Public Sub DeleteSanctionTransaction(TransactionID As Integer) Implements Model.IVendorDataService.DeleteSanctionTransaction
+            Service.DeleteSanctionTransaction(TransactionID)
+        End Sub
+
+        Public Sub SaveSanctionScannedDocuments(Documents As List(Of Model.SanctionScannedDocument)) Implements Model.IVendorDataService.SaveSanctionScannedDocuments
+            Service.SaveSanctionScannedDocuments(Documents)
+        End Sub
+
+        Public Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer) Implements Model.IVendorDataService.SaveSanctionCommentThread
+            Service.SaveSanctionCommentThread(SanctionID, CommentThreadID)
+        End Sub
+
     End Class
 
 End Namespace
