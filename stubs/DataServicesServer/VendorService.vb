@@ -785,10 +785,6 @@ Public Class VendorService
         Return Table(Of VendorOwner).Find(ID)
     End Function
 
-    Public Function GetVendorViolation(ID As Integer) As VendorViolation Implements IVendorDataService.GetVendorViolation
-        Return Table(Of VendorViolation).Find(ID)
-    End Function
-
     Public Function SaveVendorAppealHearing(Hearing As VendorAppealHearing) As Integer Implements IVendorDataService.SaveVendorAppealHearing
         Return Table(Of VendorAppealHearing).Save(Hearing)
     End Function

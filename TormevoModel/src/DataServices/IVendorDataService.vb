@@ -477,9 +477,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorOwner(ID As Integer) As VendorOwner
 
-        <OperationContract()>
-        Function GetVendorViolation(ID As Integer) As VendorViolation
-
         ''' <summary>Saves the appeal hearing (new when ID is 0); returns its ID.</summary>
         <OperationContract()>
         Function SaveVendorAppealHearing(Hearing As VendorAppealHearing) As Integer

@@ -222,16 +222,6 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().CreateOrUpdateEBA(Request)
         End Function
 
-        ''' <summary>
-        ''' The WIC staff users (AppUserTypeID 2) whose user name, first name and last name start
-        ''' with those given (in any case; an empty one matches all).
-        ''' </summary>
-        Public Shared Function LookupWICStaff(UserName As String, FirstName As String, LastName As String) As List(Of AppUser)
-            Dim filter As New AppUserSearchFilter With {.FirstName = FirstName, .LastName = LastName, .SelectedAppUserTypeID = 2}
-            Return DataServicesFactory.GetSecurityDataservice().GetUsersByCriteria(filter).
-                Where(Function(_U) String.IsNullOrEmpty(UserName) OrElse If(_U.UserName, "").StartsWith(UserName, StringComparison.OrdinalIgnoreCase)).ToList()
-        End Function
-
     End Class
 
 End Namespace

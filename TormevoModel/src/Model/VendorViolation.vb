@@ -37,9 +37,5 @@ Namespace Tormevo.Model
         Public Property InvestigationActionID As Integer?
 
 
-        ''' <summary>The vendor violation of that ID; Nothing when there is none.</summary>
-        Public Shared Function GetVendorViolation(ID As Integer) As VendorViolation
-            Return DataServicesFactory.GetVendorDataservice().GetVendorViolation(ID)
-        End Function
     End Class
 End Namespace

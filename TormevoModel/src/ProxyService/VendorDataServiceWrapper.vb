@@ -542,10 +542,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorOwner(ID)
         End Function
 
-        Public Function GetVendorViolation(ID As Integer) As Model.VendorViolation Implements Model.IVendorDataService.GetVendorViolation
-            Return Service.GetVendorViolation(ID)
-        End Function
-
         Public Function SaveVendorAppealHearing(Hearing As Model.VendorAppealHearing) As Integer Implements Model.IVendorDataService.SaveVendorAppealHearing
             Return Service.SaveVendorAppealHearing(Hearing)
         End Function
