@@ -9,29 +9,6 @@ Public Class PregnancyHistoryItemView
     ''' <summary>The birth weight as the summary prints it (pounds and ounces).</summary>
     Public Property BirthWeight As String
     Public Property BirthResults As String
-
-    Public Sub New()
-    End Sub
-
-    ''' <summary>
-    ''' The row of an earlier pregnancy: its delivery date, and from its first outcome the weeks of
-    ''' gestation, the birth weight and the birth result; outcomes beyond the first are listed in
-    ''' BirthResults too.
-    ''' </summary>
-    Public Sub New(ByVal Pregnancy As Tormevo.Model.Pregnancy)
-        If Pregnancy.DeliveryDate.HasValue Then DeliveryDate = Pregnancy.DeliveryDate.Value.ToShortDateString()
-        Dim _Outcomes = If(Pregnancy.PregnancyOutcomes, New List(Of Tormevo.Model.PregnancyOutcome))
-        Dim _First = _Outcomes.FirstOrDefault()
-        If _First IsNot Nothing Then
-            Dim _Weeks As Integer
-            If Integer.TryParse(_First.WeeksGestation, _Weeks) Then WeeksGestation = _Weeks
-            If _First.BirthWeight IsNot Nothing Then
-                BirthWeight = String.Format("{0} lb {1} oz", CInt(Math.Floor(_First.BirthWeight.Pounds)), _First.BirthWeight.Ounces)
-            End If
-        End If
-        BirthResults = String.Join(", ", _Outcomes.Where(Function(_Outcome) _Outcome.PregnancyBirthResult IsNot Nothing).Select(Function(_Outcome) _Outcome.PregnancyBirthResult.Name))
-    End Sub
-
     Public Sub New()
     End Sub
 
