@@ -1,5 +1,6 @@
 Imports System.Windows.Input
 Imports Tormevo.Model
+Imports Tormevo.Clinic.ViewModel.Events
 
 ''' <summary>
 ''' Screen that confirms overriding the payment of one redeemed food item: the user picks the

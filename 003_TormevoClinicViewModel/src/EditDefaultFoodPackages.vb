@@ -1,5 +1,6 @@
 Imports System.Windows.Input
 Imports Tormevo.Model
+Imports Tormevo.Clinic.ViewModel.Events
 
 ''' <summary>
 ''' Screen that edits one food package of a food basket (its forecast food prescription): the share

@@ -15,6 +15,9 @@ Namespace Tormevo.Model
         Public Property ApSearchStatus As String
         Public Property ApSearchTermReasonCode As String
 
+        ''' <summary>The reason the card holder's card was issued for (an issue reason's ReasonText).</summary>
+        Public Property ApSearchIssueReasonDescription As String
+
     End Class
 
 End Namespace
