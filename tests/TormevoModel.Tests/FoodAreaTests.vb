@@ -86,6 +86,31 @@ Public Class FoodAreaTests
         Assert.Equal("5|Milk 77019", m_Client.IssueEBTAndSummarizeMonth(77019))
     End Sub
 
+    <Fact>
+    Public Sub AFullQuantityAlternatesBetweenTheMonthsOfItsFoodPackage()
+        Assert.Equal("5/4 3/4", m_Client.AlternateFullQuantities(77020))
+    End Sub
+
+    <Fact>
+    Public Sub FarmersMarketBookletsAreReservedHandedOutAndReturnedToTheWarehouse()
+        Assert.Equal("2|2|77021-2 77021-3", m_Client.ReserveIssueAndReturnBooklets(77021))
+    End Sub
+
+    <Fact>
+    Public Sub AFarmersMarketIssuanceSavesItsInstrumentsAndLinksTheParticipationToThem()
+        Assert.Equal("True|10", m_Client.SaveFarmersMarketIssuance(77022))
+    End Sub
+
+    <Fact>
+    Public Sub FarmersAndMarketsAreFoundByNameInTheirSeason()
+        Assert.Equal("2|True|Main St Oak Park", m_Client.SaveAndSearchFarmers(77023))
+    End Sub
+
+    <Fact>
+    Public Sub BenefitsAreAggregatedPerDayAndCappedByTheMaximumPerInstrument()
+        Assert.Equal("3 2|1", m_Client.AggregateAndCapBenefits(77024))
+    End Sub
+
 End Class
 
 ''' <summary>The food calls of the tests, made in the client's domain.</summary>
@@ -262,6 +287,92 @@ Public Class FoodAreaClient
         Dim issued As New List(Of CatHelper), voided As New List(Of CatHelper)
         EBTBenefitActivity.GetEBTBenefitActivityDetails(issued, voided, New ParticipationMonth With {.StartDate = monthStart, .EndDate = monthStart.AddMonths(1).AddDays(-1)}, 1)
         Return issued.Single().CatQuantity & "|" & issued.Single().SubCats.Single().FoodSubCategory.Description
+    End Function
+
+    ''' <summary>
+    ''' Defines subcategory 3 of the food package as alternating 5 and 3 at the full 4, prescribes 4 of
+    ''' it and of subcategory 9; answers both quantities in the January and the February benefit month.
+    ''' </summary>
+    Public Function AlternateFullQuantities(Seed As Integer) As String
+        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(Seed, New List(Of FoodAlternatingQuantity) From {
+            New FoodAlternatingQuantity With {.FoodSubcategoryID = 3, .MaximumQuantity = 4, .Month1Quantity = 5, .Month2Quantity = 3}})
+        Dim prescription As New FoodPrescription With {.IndividualID = Seed, .FoodClassificationID = Seed, .PrescriptionDate = New Date(2000, 1, 1)}
+        prescription.FoodPrescriptionDetails.Add(New FoodPrescriptionDetail With {.FoodSubcategoryID = 3, .Quantity = 4})
+        prescription.FoodPrescriptionDetails.Add(New FoodPrescriptionDetail With {.FoodSubcategoryID = 9, .Quantity = 4})
+        prescription.Save()
+        Dim prescriptions = FoodPrescription.GetFoodPrescriptions(New List(Of Integer) From {Seed}, New List(Of Date) From {New Date(2030, 1, 1), New Date(2030, 2, 1)})
+        FoodAlternatingQuantity.ApplyAlternatingQuantityRules(prescriptions, New List(Of Date) From {New Date(2030, 1, 31), New Date(2030, 2, 28)})
+        Return String.Join(" ", prescriptions.Select(Function(p) p.Item2.FoodPrescriptionDetails(0).Quantity & "/" & p.Item2.FoodPrescriptionDetails(1).Quantity))
+    End Function
+
+    ''' <summary>
+    ''' Puts three booklets in the warehouse, reserves two, hands the first out and returns the second;
+    ''' answers the reserved count, the booklets left in the warehouse and those reserved next.
+    ''' </summary>
+    Public Function ReserveIssueAndReturnBooklets(Seed As Integer) As String
+        Dim product As New Product With {.Name = "Booklet " & Seed, .ProductTypeID = ProductTypeEnum.FarmersMarket, .Active = True}
+        product.Save()
+        For n As Integer = 1 To 3
+            Call New Item With {.ProductID = product.ID, .WICSerialNumber = Seed & "-" & n, .WarehouseID = Seed}.Save()
+        Next
+        Dim reserved = Item.GetAvailableSerialNumbersCount(Seed, 2)
+        Item.LowerWarehouseReservationCounts(Seed, New List(Of Item) From {reserved(0)})
+        Item.ReturnWarehouseSerializedItems(Seed, New List(Of Item) From {reserved(1)})
+        Dim inWarehouse = Item.GetAllAvailableFarmersMarketBookletSerialNumbers(Seed).Count
+        Dim again = Item.GetAvailableSerialNumbersCount(Seed, 5)
+        Return reserved.Count & "|" & inWarehouse & "|" & String.Join(" ", again.Select(Function(i) i.WICSerialNumber))
+    End Function
+
+    ''' <summary>
+    ''' Saves a participation with two $5 instruments; answers whether its links name the saved
+    ''' instruments and participation, and what the family's instruments are worth.
+    ''' </summary>
+    Public Function SaveFarmersMarketIssuance(FamilyID As Integer) As String
+        Dim instruments As New List(Of FarmersMarketFoodInstrument) From {
+            New FarmersMarketFoodInstrument With {.FamilyID = FamilyID, .ObligationAmount = 5D},
+            New FarmersMarketFoodInstrument With {.FamilyID = FamilyID, .ObligationAmount = 5D}}
+        Dim participation As New FarmersMarketParticipation With {.IndividualID = FamilyID}
+        participation.ParticipationToFarmersMarketFoodInstruments.Add(New FarmersMarketFoodInstrumentParticipation)
+        participation.ParticipationToFarmersMarketFoodInstruments.Add(New FarmersMarketFoodInstrumentParticipation)
+        Dim saved = FarmersMarketFIAndParticipation.SaveData(New List(Of FarmersMarketFIAndParticipation) From {
+            New FarmersMarketFIAndParticipation With {.FMFoodInstruments = instruments, .Participation = participation}})
+        FarmersMarketFIAndParticipation.PopulateIDs(saved, instruments, New List(Of FarmersMarketParticipation) From {participation})
+        Dim links = participation.ParticipationToFarmersMarketFoodInstruments
+        Dim linked = participation.ID > 0 AndAlso instruments(0).ID > 0 AndAlso instruments(0).ID <> instruments(1).ID AndAlso
+            links(0).FarmersMarketFoodInstrumentID = instruments(0).ID AndAlso links(1).FarmersMarketFoodInstrumentID = instruments(1).ID AndAlso
+            links.All(Function(l) l.FarmersMarketParticipationID = participation.ID)
+        Return linked & "|" & FarmersMarketFoodInstrument.GetFarmersMarketFoodInstrumentsByFamily(FamilyID).Sum(Function(f) f.ObligationAmount.GetValueOrDefault())
+    End Function
+
+    ''' <summary>
+    ''' Saves a farmer at two markets and another farmer in the season, and the first farmer in the next
+    ''' season; answers the rows found for "smith", whether they share the farmer, and their markets.
+    ''' </summary>
+    Public Function SaveAndSearchFarmers(SeasonID As Integer) As String
+        Dim vendors As New List(Of FarmersMarketVendor) From {
+            New FarmersMarketVendor With {.FarmersMarketSeasonID = SeasonID, .FarmerName = "Ann Smith", .FarmerStamp = "S" & SeasonID, .MarketName = "Oak Park", .MarketStamp = "M2" & SeasonID},
+            New FarmersMarketVendor With {.FarmersMarketSeasonID = SeasonID, .FarmerName = "Ann Smith", .FarmerStamp = "S" & SeasonID, .MarketName = "Main St", .MarketStamp = "M1" & SeasonID},
+            New FarmersMarketVendor With {.FarmersMarketSeasonID = SeasonID, .FarmerName = "Bob Jones", .FarmerStamp = "J" & SeasonID, .MarketName = "Main St", .MarketStamp = "M1" & SeasonID},
+            New FarmersMarketVendor With {.FarmersMarketSeasonID = SeasonID + 1, .FarmerName = "Ann Smith", .FarmerStamp = "S" & SeasonID, .MarketName = "Elm Row", .MarketStamp = "M3" & SeasonID}}
+        DataServicesFactory.GetFoodDataService().SaveFarmersMarketVendors(vendors)
+        Dim found = FarmersMarketVendor.GetFarmersMarketInfoByCriteria("smith", "", SeasonID)
+        Return found.Count & "|" & (found(0).FarmerID = found(1).FarmerID) & "|" & String.Join(" ", found.Select(Function(r) r.MarketName))
+    End Function
+
+    ''' <summary>
+    ''' Aggregates 2 and 2 of a subcategory capped at 3 per instrument and 1 and 1 of one without a cap on
+    ''' one day, and 1 of the first on the next day; answers the first day's quantities and the next day's.
+    ''' </summary>
+    Public Function AggregateAndCapBenefits(Seed As Integer) As String
+        Dim capped As New FoodSubcategory With {.ID = Seed, .MaximumQuantityPerFI = 3D}
+        Dim uncapped As New FoodSubcategory With {.ID = Seed + 1}
+        Dim day = New Date(2030, 3, 1)
+        Dim benefits As New List(Of Tuple(Of Date, List(Of FoodIssuanceAggregation))) From {
+            Tuple.Create(day, New List(Of FoodIssuanceAggregation) From {New FoodIssuanceAggregation(capped, 2), New FoodIssuanceAggregation(uncapped, 1)}),
+            Tuple.Create(day, New List(Of FoodIssuanceAggregation) From {New FoodIssuanceAggregation(capped, 2), New FoodIssuanceAggregation(uncapped, 1)}),
+            Tuple.Create(day.AddMonths(1), New List(Of FoodIssuanceAggregation) From {New FoodIssuanceAggregation(capped, 1)})}
+        Dim result = FoodIssuance.ApplyFoodDistributionRulesAndAggregateBenefits(benefits)
+        Return String.Join(" ", result(0).Item2.Select(Function(a) a.Quantity)) & "|" & String.Join(" ", result(1).Item2.Select(Function(a) a.Quantity))
     End Function
 
 End Class
