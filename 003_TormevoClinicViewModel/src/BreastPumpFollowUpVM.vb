@@ -198,7 +198,7 @@ Public Class BreastPumpFollowUpVM
                                                          Order By x.IssuedDate Descending).FirstOrDefault()
             If Not bpContact Is Nothing Then
                 m_BreastPumpIssuanceContact = bpContact
-                Dim transType As TransactionType = m_BreastPumpIssuanceContact.InventoryTransaction.TransactionType
+                Dim transType As Model.Lookup.TransactionType = m_BreastPumpIssuanceContact.InventoryTransaction.TransactionType
                 m_SerialNumber = m_BreastPumpIssuanceContact.InventoryTransaction.Item.WICSerialNumber
                 If (bpContact.FollowUpDate.HasValue) Then Me.m_FollowUpDate = bpContact.FollowUpDate
                 If (bpContact.ExpectedReturnDate.HasValue) Then Me.m_ExpectedReturnDate = bpContact.ExpectedReturnDate

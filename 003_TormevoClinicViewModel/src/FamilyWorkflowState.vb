@@ -35,7 +35,7 @@ Public Class FamilyWorkflowState
 		''' Shared, so the clinic list is fetched once for the user logged in when this type is
 		''' first used. Refresh does not fetch it again.
 		''' </summary>
-		Private Shared Property VisibleClinicIDs As IList(Of Integer) = AppUser.GetClinicIDsByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, AppPermissionCode.ViewFamilyWorkflowState)
+		Private Shared Property VisibleClinicIDs As IList(Of Integer) = AppUser.GetClinicIDsByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, Model.AppPermissionCode.ViewFamilyWorkflowState)
 		Private Property ModelObject As LocalAgencyFamilyWorkflow
 		Private Property ClinicDetails As List(Of ClinicSummary) = New List(Of ClinicSummary)
 
@@ -315,10 +315,10 @@ Public Class FamilyWorkflowState
 	Public Sub New()
 		' Handle rows being expanded/collapsed so that we can change our own expanded/collapsed appearance.
 		AddHandler LocalAgencyActivity.ExpandedRowChanged, AddressOf OnExpandedRowChanged
-		Dim _States As IList(Of StateAgency) = AppUser.GetStateAgenciesByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, AppPermissionCode.ViewFamilyWorkflowState)
+		Dim _States As IList(Of StateAgency) = AppUser.GetStateAgenciesByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, Model.AppPermissionCode.ViewFamilyWorkflowState)
 		' True only if the state agencies the user may view include this user's state agency.
 		IsStateVisible = _States.Select(Function(e) e.ID).Contains(StateID)
-		VisibleLocalAgencyIDs = AppUser.GetLocalAgenciesByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, AppPermissionCode.ViewFamilyWorkflowState).Select(Function(e) e.ID).ToArray()
+		VisibleLocalAgencyIDs = AppUser.GetLocalAgenciesByAppUserAppPermissionCode(AppUser.LoggedInUser.ID, Model.AppPermissionCode.ViewFamilyWorkflowState).Select(Function(e) e.ID).ToArray()
 
 		Initialize()
 	End Sub

@@ -237,7 +237,7 @@ Public Class HighRiskIndication
         Get
             ' A new command is built on each get. Save is enabled only with update access to
             ' the High Risk Indication node.
-            Return New RelayCommand(AddressOf OnSaveSettings, Function() SecurityManager.HasUpdateAccess(TormevoNode.High_Risk_Indication))
+            Return New RelayCommand(AddressOf OnSaveSettings, Function() SecurityManager.HasUpdateAccess(AccessControl.TormevoNode.High_Risk_Indication))
         End Get
     End Property
 

@@ -508,6 +508,30 @@ Partial Public Class PregnancyPostpartumControlVM
         End Set
     End Property
 
+    ''' <summary>
+    ''' Checks Gravida against its configured range (WICElement.Gravida): outside the absolute range is
+    ''' an error, outside the normal range a warning, each with its bounds.
+    ''' </summary>
+    Private Sub GravidaWICElementValidation()
+        WICElementRangeCheck("Gravida", WICElement.Gravida, Gravida, StringTable.Pregnancy.ValidationErrorMessages.GravidaOutOfrange_Impossible, StringTable.Pregnancy.ValidationErrorMessages.GravidaOutOfrange_Implausable)
+    End Sub
+
+    ''' <summary>Checks Para against its configured range (WICElement.Para), as Gravida is checked.</summary>
+    Private Sub ParaWICElementValidation()
+        WICElementRangeCheck("Para", WICElement.Para, Para, StringTable.Pregnancy.ValidationErrorMessages.ParaOutOfrange_Impossible, StringTable.Pregnancy.ValidationErrorMessages.ParaOutOfrange_Implausable)
+    End Sub
+
+    Private Sub WICElementRangeCheck(PropertyName As String, Element As WICElement, Value As Integer?, ImpossibleMessage As String, ImplausibleMessage As String)
+        If Not Value.HasValue Then Return
+        Dim validation = WICElementRangeValidation.Validate(Element, Value.Value)
+        Select Case validation.Result
+            Case WICElementValidationResult.IllegalBelowRange, WICElementValidationResult.IllegalAboveRange
+                AddValidationError(PropertyName, String.Format(ImpossibleMessage, validation.AbsoluteMinValue, validation.AbsoluteMaxValue), MessageType.Erratum)
+            Case WICElementValidationResult.BelowRange, WICElementValidationResult.AboveRange
+                AddValidationError(PropertyName, String.Format(ImplausibleMessage, validation.MinValue, validation.MaxValue), MessageType.Warning)
+        End Select
+    End Sub
+
     Public Property Para As Integer?
         Get
             Return m_Para

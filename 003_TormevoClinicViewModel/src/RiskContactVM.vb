@@ -21,6 +21,40 @@ Public Class RiskContactVM
         Me.New(ParticipantServicesNavigationManager.Current.CurrentApplication)
     End Sub
 
+    ''' <summary>
+    ''' Opens the risk page of the application's individual: its risk contact (or a new one dated
+    ''' today), the history and the presumptive risk factor; then, off the UI thread, the system
+    ''' risk factors are recomputed (an unlocked contact drops its earlier system factors first) and
+    ''' the assigned, available and drop-down lists are built, and the popup takes the lists.
+    ''' </summary>
+    Public Sub New(ByVal _Application As Application)
+        m_Application = _Application
+        m_Individual = _Application.Individual
+        m_ScanningDialogsVM = New ScanningDialogsControlVM()
+        m_AssignedRiskContactDetailsList = New ThreadSafeObservableCollection(Of RiskContactDetailVM)
+        m_AvailableRiskContactDetailsList = New ThreadSafeObservableCollection(Of RiskContactDetailVM)
+        m_DropDownAvailableRiskCodeList = New ThreadSafeObservableCollection(Of RiskCode)
+        m_SelectedAvailableRiskContactDetailList = New ThreadSafeObservableCollection(Of RiskContactDetailVM)
+        m_SysAssignedRiskFactorList = New List(Of RiskFactor)
+        m_SysSuggestedAssignedRiskFactorList = New List(Of RiskFactor)
+
+        InitializeRiskContactHistory()
+        Initialize()
+        If m_RiskContact.RiskContactDetails Is Nothing Then m_RiskContact.RiskContactDetails = New List(Of RiskContactDetail)
+        GetPresumptiveRiskFactor()
+
+        StartAsynchronousTasksWithCallBack(New Action() {
+            Sub()
+                If Not m_RiskContact.IsLockedAfterCertification Then
+                    RemovePreviouslyAssignedSysRiskFactors()
+                    ComputeSystemAssignedRiskFactors()
+                End If
+                InitializeAssignedRiskContactDetails()
+                InitializeAvailableRiskContactDetails()
+                InitializeDropDownAvailableRiskFactorList()
+            End Sub}, AddressOf AsyncInitCompleteCallBack)
+    End Sub
+
 
     Private Sub AsyncInitCompleteCallBack()
         SelectRiskFactorsVM.DropDownAvailableRiskCodeList = Me.DropDownAvailableRiskCodeList

@@ -272,7 +272,7 @@ Public Class SearchOtherIncome : Inherits ViewModelBase
     ''' </summary>
     Private Sub GetAllTransactionsforOtherIncomes()
         If FundSelection.SelectedAgency.AgencyType = FundSelector.Agency.AgencyTypeEnum.Local Then
-            Dim pretransaction = StateAccountingPreTransaction.GetTransactionsByDate(AccountingPreTransactionCategory.Income, AccountingStdLevel1.LCA, FundSelection.SelectedAgency.ID, TormevoDate.Today.AddYears(-2), TormevoDate.Today)
+            Dim pretransaction = StateAccountingPreTransaction.GetTransactionsByDate(StateAccountingPreTransaction.AccountingPreTransactionCategory.Income, AccountingStdLevel1.LCA, FundSelection.SelectedAgency.ID, TormevoDate.Today.AddYears(-2), TormevoDate.Today)
             If pretransaction IsNot Nothing And pretransaction.Count <> 0 Then
                 TransactionsforOtherIncomes.Clear()
                 For Each Transaction In pretransaction
@@ -288,7 +288,7 @@ Public Class SearchOtherIncome : Inherits ViewModelBase
 
         ElseIf FundSelection.SelectedAgency.AgencyType = FundSelector.Agency.AgencyTypeEnum.State Then
 
-            Dim pretransaction = StateAccountingPreTransaction.GetTransactionsByDate(AccountingPreTransactionCategory.Income, AccountingStdLevel1.ACF, FundSelection.SelectedAgency.ID, TormevoDate.Today.AddYears(-2), TormevoDate.Today)
+            Dim pretransaction = StateAccountingPreTransaction.GetTransactionsByDate(StateAccountingPreTransaction.AccountingPreTransactionCategory.Income, AccountingStdLevel1.ACF, FundSelection.SelectedAgency.ID, TormevoDate.Today.AddYears(-2), TormevoDate.Today)
             If pretransaction IsNot Nothing And pretransaction.Count <> 0 Then
                 TransactionsforOtherIncomes.Clear()
                 For Each Transaction In pretransaction

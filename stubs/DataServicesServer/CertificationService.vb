@@ -114,8 +114,22 @@ Public Class CertificationService
         Return id
     End Function
 
-    Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact) Implements ICertificationDataService.GetRiskContactHistory
-        Return Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate).ToList()
+    ' Each contact with the certification it belongs to: the latest one of the individual started
+    ' on or before the contact date, else the first one after it; with none, the contact date twice
+    ' and the individual's own WIC category.
+    Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of Tuple(Of RiskContact, Date, Date, Integer)) Implements ICertificationDataService.GetRiskContactHistory
+        Dim certifications = Table(Of Certification).Where(Function(c) c.IndividualID = IndividualID OrElse (c.Individual IsNot Nothing AndAlso c.Individual.ID = IndividualID)).OrderBy(Function(c) c.StartDate).ToList()
+        Dim result As New List(Of Tuple(Of RiskContact, Date, Date, Integer))
+        For Each contact In Table(Of RiskContact).Where(Function(r) r.Individual IsNot Nothing AndAlso r.Individual.ID = IndividualID).OrderBy(Function(r) r.ContactDate)
+            Dim certification = If(certifications.LastOrDefault(Function(c) c.StartDate <= contact.ContactDate), certifications.FirstOrDefault())
+            If certification IsNot Nothing Then
+                result.Add(Tuple.Create(contact, certification.StartDate, certification.EndDate, certification.ctWICCategoryID))
+            Else
+                Dim categoryID As Integer = If(TypeOf contact.Individual Is Woman OrElse TypeOf contact.Individual Is Child, CInt(contact.Individual.GetWICCategory()), 0)
+                result.Add(Tuple.Create(contact, contact.ContactDate, contact.ContactDate, categoryID))
+            End If
+        Next
+        Return result
     End Function
 
     Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact) Implements ICertificationDataService.GetBreastPumpIssuanceContacts
@@ -242,5 +256,20 @@ Public Class CertificationService
     Public Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory) Implements ICertificationDataService.GetEDDHistory
         Return Table(Of EDDHistory).Where(Function(h) h.PregnancyID = PregnancyID)
     End Function
+
+    ' The immunization registry: the immunizations recorded in it, kept here.
+    Private Shared ReadOnly ImmunizationRegistry As New System.Collections.Concurrent.ConcurrentQueue(Of ImmunizationHistoryItem)
+
+    Public Function CheckImmunizationStatus(IndividualID As Integer, UserName As String, ClinicID As Integer) As Tuple(Of String, String) Implements ICertificationDataService.CheckImmunizationStatus
+        Return Tuple.Create(If(ImmunizationRegistry.Any(Function(i) i.IndividualID = IndividualID), "Y", "N"), CType(Nothing, String))
+    End Function
+
+    Public Function GetImmunizationHistory(IndividualID As Integer, UserName As String, ClinicID As Integer) As List(Of ImmunizationHistoryItem) Implements ICertificationDataService.GetImmunizationHistory
+        Return ImmunizationRegistry.Where(Function(i) i.IndividualID = IndividualID).OrderByDescending(Function(i) i.StartDateAndTime).ToList()
+    End Function
+
+    Public Sub AddImmunizationHistoryItem(Item As ImmunizationHistoryItem) Implements ICertificationDataService.AddImmunizationHistoryItem
+        ImmunizationRegistry.Enqueue(Item)
+    End Sub
 
 End Class

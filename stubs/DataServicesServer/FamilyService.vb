@@ -453,4 +453,73 @@ Public Class FamilyService
         Return Table(Of DisassociateParticipant).Save(Disassociation)
     End Function
 
+    ' The CNDS person registry: the persons kept in the store, each under a CNDS ID of nine digits
+    ' and a check letter made from its record ID.
+    Private Shared Function CndsID(RecordID As Integer) As String
+        Dim digits = RecordID.ToString("D9")
+        Return digits & ChrW(AscW("A"c) + digits.Sum(Function(c) AscW(c) - AscW("0"c)) Mod 26)
+    End Function
+
+    Public Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse Implements IFamilyDataService.CreatePersonInCnds
+        If String.IsNullOrEmpty(Person.FirstName) OrElse String.IsNullOrEmpty(Person.LastName) OrElse Not Person.DateOfBirth.HasValue Then
+            Return New CreateCndsPersonResponse With {.IsSuccess = False, .Message = "The registry needs a first name, a last name and a date of birth."}
+        End If
+        Person.ID = 0
+        Dim id = Table(Of CndsPerson).Save(Person)
+        Person.ParticipantId = CndsID(id)
+        Return New CreateCndsPersonResponse With {.IsSuccess = True, .CreatedPerson = Person}
+    End Function
+
+    Public Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse Implements IFamilyDataService.SearchPersonInCnds
+        Dim matches = Table(Of CndsPerson).Where(Function(p) String.Equals(p.FirstName, Person.FirstName, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                 String.Equals(p.LastName, Person.LastName, StringComparison.OrdinalIgnoreCase) AndAlso Nullable.Equals(p.DateOfBirth, Person.DateOfBirth))
+        Return New SearchCndsPersonResponse With {.IsSuccess = True, .MatchingPersons = New ObjectModel.ObservableCollection(Of CndsPerson)(matches)}
+    End Function
+
+    Public Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse Implements IFamilyDataService.LookupPersonByCndsId
+        Return New CreateCndsPersonResponse With {.IsSuccess = True,
+            .CreatedPerson = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, CndsID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()}
+    End Function
+
+    Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse Implements IFamilyDataService.MergePersonInCnds
+        Dim source = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, FromParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        Dim target = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, ToParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        If source Is Nothing OrElse target Is Nothing Then
+            Return New MergeCndsPersonResponse With {.IsSuccess = False, .Message = "The registry holds no person with CNDS ID " & If(source Is Nothing, FromParticipantID, ToParticipantID) & "."}
+        End If
+        Table(Of CndsPerson).Remove(source.ID)
+        target.IndividualId = IndividualID
+        Return New MergeCndsPersonResponse With {.IsSuccess = True}
+    End Function
+
+    Public Function UpdatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse Implements IFamilyDataService.UpdatePersonInCnds
+        Dim kept = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, Person.ParticipantId, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        If kept Is Nothing Then
+            Return New CreateCndsPersonResponse With {.IsSuccess = False, .Message = "The registry holds no person with CNDS ID " & Person.ParticipantId & "."}
+        End If
+        Person.ID = kept.ID
+        Table(Of CndsPerson).Save(Person)
+        Return New CreateCndsPersonResponse With {.IsSuccess = True, .CreatedPerson = Person}
+    End Function
+
+    Public Function SearchDualParticipations(LocalAgencyID As Integer) As List(Of DualParticipationMatch) Implements IFamilyDataService.SearchDualParticipations
+        Dim rows = Table(Of DualParticipationDetail).All()
+        Dim disassociated = Table(Of DisassociateParticipant).All()
+        Dim result As New List(Of DualParticipationMatch)
+        For i = 0 To rows.Count - 1
+            For j = i + 1 To rows.Count - 1
+                Dim a = rows(i)
+                Dim b = rows(j)
+                If a.IndividualID = b.IndividualID OrElse Not String.Equals(a.ParticipantName, b.ParticipantName, StringComparison.OrdinalIgnoreCase) OrElse a.DateofBirth <> b.DateofBirth Then Continue For
+                If LocalAgencyID > 0 AndAlso a.LocalAgencyID <> LocalAgencyID AndAlso b.LocalAgencyID <> LocalAgencyID Then Continue For
+                If disassociated.Any(Function(d) (d.IndividualID = a.IndividualID AndAlso (d.DisassociateIndividualID.GetValueOrDefault() = b.IndividualID OrElse d.DisassociateOtherStateParticipantID.GetValueOrDefault() = b.IndividualID)) OrElse
+                                         (d.IndividualID = b.IndividualID AndAlso (d.DisassociateIndividualID.GetValueOrDefault() = a.IndividualID OrElse d.DisassociateOtherStateParticipantID.GetValueOrDefault() = a.IndividualID))) Then Continue For
+                Dim overlap = a.CertificationStartDate.HasValue AndAlso a.CertificationEndDate.HasValue AndAlso b.CertificationStartDate.HasValue AndAlso b.CertificationEndDate.HasValue AndAlso
+                              a.CertificationStartDate.Value <= b.CertificationEndDate.Value AndAlso b.CertificationStartDate.Value <= a.CertificationEndDate.Value
+                result.Add(New DualParticipationMatch With {.Participant1 = a, .Participant2 = b, .IsDualParticipation = overlap})
+            Next
+        Next
+        Return result
+    End Function
+
 End Class

@@ -126,4 +126,10 @@ Public Class InventoryService
         Return Table(Of InventoryTransferRequest).Save(Request)
     End Function
 
+    Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail
+        Dim posted = Table(Of InventoryTransaction).Find(InventoryTransactionID)
+        If posted Is Nothing Then Return Nothing
+        Return New InventoryTransactionDetail With {.ID = posted.ID, .InventoryTransactionID = posted.ID, .ItemID = posted.ItemID, .Quantity = Math.Abs(posted.Quantity)}
+    End Function
+
 End Class

@@ -80,7 +80,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The individual's risk contacts, oldest first.</summary>
         <OperationContract()>
-        Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
+        Function GetRiskContactHistory(IndividualID As Integer) As List(Of Tuple(Of RiskContact, Date, Date, Integer))
         ''' <summary>The breast pumps issued to the individual.</summary>
         <OperationContract()>
         Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact)
@@ -168,6 +168,18 @@ Namespace Tormevo.Model
         ''' <summary>The expected dates of delivery recorded for that pregnancy.</summary>
         <OperationContract()>
         Function GetEDDHistory(PregnancyID As Integer) As List(Of EDDHistory)
+
+        ''' <summary>The immunization registry's answer whether the individual is up to date ("Y"/"N"), or Nothing and the message.</summary>
+        <OperationContract()>
+        Function CheckImmunizationStatus(IndividualID As Integer, UserName As String, ClinicID As Integer) As Tuple(Of String, String)
+
+        ''' <summary>The immunization registry's records of the individual, newest first.</summary>
+        <OperationContract()>
+        Function GetImmunizationHistory(IndividualID As Integer, UserName As String, ClinicID As Integer) As List(Of ImmunizationHistoryItem)
+
+        ''' <summary>Records an immunization in the immunization registry.</summary>
+        <OperationContract()>
+        Sub AddImmunizationHistoryItem(Item As ImmunizationHistoryItem)
 
     End Interface
 

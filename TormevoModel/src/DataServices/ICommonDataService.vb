@@ -402,6 +402,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICElementThresholds() As List(Of WICElementThreshold)
 
+        ''' <summary>Keeps the demographic data of a Phalcon request (the Phalcon message text) for the participant it names; returns the error text, empty when it was kept.</summary>
+        <OperationContract()>
+        Function CallSavePhalconData(PhalconData As String) As String
+
     End Interface
 
 End Namespace

@@ -92,6 +92,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer
 
+        ''' <summary>What that inventory transaction moved (item and units); Nothing when there is no such transaction.</summary>
+        <OperationContract()>
+        Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail
+
     End Interface
 
 End Namespace

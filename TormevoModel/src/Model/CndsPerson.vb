@@ -7,7 +7,7 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         Public Property IndividualId As Integer
-        Public Property ParticipantId As Integer
+        Public Property ParticipantId As String
         Public Property FirstName As String
         Public Property MiddleInitial As String
         Public Property LastName As String

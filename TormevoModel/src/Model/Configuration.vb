@@ -235,6 +235,9 @@ Namespace Tormevo.Model
         Public Property WICTaskStatuses As IList(Of Lookup.WICTaskStatus)
         Public Property ZeroIncomeReasons As IList(Of Lookup.ZeroIncomeReason)
 
+        ''' <summary>The comparison operators the nutrition assessment questions offer.</summary>
+        Public Property Operators As IList(Of Lookup.Operator)
+
     End Class
 
 End Namespace

@@ -33,6 +33,25 @@ Namespace Tormevo.Model
         ''' <summary>The participant's WIC category code (a CategoryCode of the WIC categories).</summary>
         Public Property WICCategory As String
 
+        ''' <summary>
+        ''' The pairs of participant records that may be one person taking part twice: the same name and
+        ''' date of birth on two individuals, at least one of them in that local agency (any agency for
+        ''' 0), leaving out pairs already disassociated.
+        ''' </summary>
+        Public Shared Function SearchDualParticipations(LocalAgencyID As Integer) As List(Of DualParticipationMatch)
+            Return If(DataServicesFactory.GetFamilyDataservice().SearchDualParticipations(LocalAgencyID), New List(Of DualParticipationMatch))
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' Two participant records found alike; IsDualParticipation when their certification periods
+    ''' overlap (both take part at the same time).
+    ''' </summary>
+    Public Class DualParticipationMatch
+        Public Property Participant1 As DualParticipationDetail
+        Public Property Participant2 As DualParticipationDetail
+        Public Property IsDualParticipation As Boolean
     End Class
 
 End Namespace

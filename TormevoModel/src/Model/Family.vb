@@ -175,6 +175,30 @@ Namespace Tormevo.Model
             Return contact.AdjunctDetails.ToList()
         End Function
 
+        ''' <summary>
+        ''' Sends each individual's demographic data to Phalcon, one message per individual: lines of
+        ''' Name=Value (participant ID, Phalcon ID and CHR number from the maps by participant ID when
+        ''' given, name, date of birth, clinic and the sending user). Returns the error texts of the
+        ''' messages Phalcon did not keep (empty when all were kept).
+        ''' </summary>
+        Public Shared Function SendIndividualDataToPhalcon(UserName As String, Individuals As List(Of Individual), ClinicID As Integer, MapOfPhalconIdsByParticipantIds As Dictionary(Of String, String), MapOfCHRNumbersByParticipantId As Dictionary(Of String, String)) As List(Of String)
+            Dim errors As New List(Of String)
+            For Each person In Individuals
+                Dim phalconID As String = Nothing
+                Dim chrNumber As String = Nothing
+                If MapOfPhalconIdsByParticipantIds IsNot Nothing AndAlso person.ParticipantID IsNot Nothing Then MapOfPhalconIdsByParticipantIds.TryGetValue(person.ParticipantID, phalconID)
+                If MapOfCHRNumbersByParticipantId IsNot Nothing AndAlso person.ParticipantID IsNot Nothing Then MapOfCHRNumbersByParticipantId.TryGetValue(person.ParticipantID, chrNumber)
+                Dim message = String.Join(Environment.NewLine, {
+                    "ParticipantID=" & person.ParticipantID, "PhalconID=" & phalconID, "CHRNumber=" & chrNumber,
+                    "FirstName=" & person.FirstName, "MiddleName=" & person.MiddleName, "LastName=" & person.LastName,
+                    "DateOfBirth=" & If(person.DateOfBirth = Date.MinValue, String.Empty, person.DateOfBirth.ToString("yyyy-MM-dd")),
+                    "ClinicID=" & ClinicID.ToString(), "UserName=" & UserName})
+                Dim result = DataServicesFactory.GetCommonDataservice().CallSavePhalconData(message)
+                If Not String.IsNullOrEmpty(result) Then errors.Add(result)
+            Next
+            Return errors
+        End Function
+
     End Class
 
 End Namespace

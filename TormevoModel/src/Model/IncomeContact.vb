@@ -33,5 +33,17 @@ Namespace Tormevo.Model
             Return If(DataServicesFactory.GetCertificationDataService().GetAdjunctPrograms(), New List(Of AdjunctProgram))
         End Function
 
+        ''' <summary>
+        ''' The individual's WIC category changed to NewCategory: the adjunct participations recorded
+        ''' for the individual no longer prove the family's eligibility and are taken out, and the
+        ''' adjunct eligibility is set from the remaining eligible ones. True when the contact then
+        ''' proves no eligibility at all (neither adjunct nor income), so a new one must be taken.
+        ''' </summary>
+        Public Function ReCalculateIncomeOnWICCategoryChange(IndividualID As Integer, NewCategory As WicCategory) As Boolean
+            AdjunctDetails.RemoveAll(Function(d) d.IndividualID = IndividualID)
+            IsAdjunctEligible = AdjunctDetails.Any(Function(d) d.IsEligible)
+            Return Not IsAdjunctEligible.Value AndAlso Not IsIncomeEligible.GetValueOrDefault()
+        End Function
+
     End Class
 End Namespace

@@ -156,5 +156,85 @@ Namespace Tormevo.Model
             ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(Me)
         End Sub
 
+        ''' <summary>The individual as the CNDS person registry keeps persons.</summary>
+        Public Function ToCndsPerson() As CndsPerson
+            Dim sexCode As String = If(IsWoman, "F", If(TypeOf Me Is Child, DirectCast(Me, Child).Gender.ToString().Substring(0, 1).ToUpperInvariant(), Nothing))
+            Return New CndsPerson With {.IndividualId = ID, .ParticipantId = ParticipantID, .FirstName = FirstName, .LastName = LastName,
+                .MiddleInitial = If(String.IsNullOrEmpty(MiddleName), Nothing, MiddleName.Substring(0, 1)), .NameSuffix = Suffix,
+                .DateOfBirth = If(DateOfBirth = Date.MinValue, CType(Nothing, Date?), DateOfBirth), .SexCode = sexCode, .PrimarySSN = SSN,
+                .RaceCodes = If(IndividualRaces Is Nothing, Nothing, String.Concat(IndividualRaces.Where(Function(r) r.Race IsNot Nothing).Select(Function(r) r.Race.ID.ToString()))),
+                .Ethnicity = If(Ethnicity Is Nothing, Nothing, Ethnicity.ID.ToString()), .EthnicityName = Ethnicity?.Name}
+        End Function
+
+        ''' <summary>Registers the individual as a new person in the CNDS registry; the answer holds the person created, with its CNDS ID.</summary>
+        Public Function CreatePersonInCnds() As CreateCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().CreatePersonInCnds(ToCndsPerson())
+        End Function
+
+        ''' <summary>The registry persons with the individual's first and last name and date of birth.</summary>
+        Public Function SearchPersonInCnds() As SearchCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().SearchPersonInCnds(ToCndsPerson())
+        End Function
+
+        ''' <summary>The registry person of that CNDS ID (none found is still a success, with no person).</summary>
+        Public Shared Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().LookupPersonByCndsId(CndsID)
+        End Function
+
+        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID, for the individual.</summary>
+        Public Shared Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
+        End Function
+
+        ''' <summary>The registry person of the individual's CNDS ID (its participant ID).</summary>
+        Public Function LookupPersonInCnds() As CreateCndsPersonResponse
+            Return LookupPersonByCndsId(ParticipantID)
+        End Function
+
+        ''' <summary>Sends the individual's name, birth date and other values to its registry person; the answer holds the person as the registry now keeps it.</summary>
+        Public Function UpdatePersonInCnds() As CreateCndsPersonResponse
+            Return DataServicesFactory.GetFamilyDataservice().UpdatePersonInCnds(ToCndsPerson())
+        End Function
+
+        ''' <summary>The family's issuance date in that month: the issuance day, or the month's last day when the month is shorter.</summary>
+        Public Shared Function GetIssuanceDateInMonth(FamilyIssuanceDay As Integer, Month As Date) As Date
+            Dim day = Math.Max(1, Math.Min(FamilyIssuanceDay, Date.DaysInMonth(Month.Year, Month.Month)))
+            Return New Date(Month.Year, Month.Month, day)
+        End Function
+
+        ''' <summary>
+        ''' The individual's food issuance status for this month and the next two: each month's
+        ''' issuance date (the family's issuance day) with "Eligible" when it falls within the
+        ''' certification (start to end; no end is open), else "Not certified".
+        ''' </summary>
+        Public Shared Function GetIndividualsFutureIssuanceStatus(IndividualID As Integer, FamilyIssuanceDay As Integer, CertificationStartDate As Date, CertificationEndDate As Date?) As List(Of IndividualFutureIssuanceStatus)
+            Dim result As New List(Of IndividualFutureIssuanceStatus)
+            Dim firstOfMonth = New Date(TormevoDate.Today.Year, TormevoDate.Today.Month, 1)
+            For i = 0 To 2
+                Dim issuanceDate = GetIssuanceDateInMonth(FamilyIssuanceDay, firstOfMonth.AddMonths(i))
+                Dim certified = issuanceDate >= CertificationStartDate.Date AndAlso (Not CertificationEndDate.HasValue OrElse issuanceDate <= CertificationEndDate.Value.Date)
+                result.Add(New IndividualFutureIssuanceStatus With {.MonthDescription = issuanceDate.ToString("MMMM yyyy"), .StatusDescription = If(certified, "Eligible", "Not certified")})
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The next day food is issued to the individual: the family's issuance day from today on,
+        ''' within the active certification; Nothing without an issuance day, a certification, or such
+        ''' a day before the certification ends.
+        ''' </summary>
+        Public Function GetNextFoodIssuanceDate() As Date?
+            If Family Is Nothing OrElse Family.IssuanceDay Is Nothing OrElse ActiveCertification Is Nothing Then Return Nothing
+            Dim issuanceDay As Integer
+            If Not Integer.TryParse(Family.IssuanceDay.ToString(), issuanceDay) OrElse issuanceDay < 1 Then Return Nothing
+            Dim today = TormevoDate.Today.Date
+            Dim candidate = GetIssuanceDateInMonth(issuanceDay, today)
+            If candidate < today Then candidate = GetIssuanceDateInMonth(issuanceDay, today.AddMonths(1))
+            If candidate < ActiveCertification.StartDate.Date Then candidate = GetIssuanceDateInMonth(issuanceDay, ActiveCertification.StartDate)
+            If candidate < ActiveCertification.StartDate.Date Then candidate = GetIssuanceDateInMonth(issuanceDay, ActiveCertification.StartDate.AddMonths(1))
+            If candidate > ActiveCertification.EndDate.Date Then Return Nothing
+            Return candidate
+        End Function
+
     End Class
 End Namespace

@@ -22,5 +22,8 @@ Namespace Tormevo.Model
         Public Shared Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
             Return DataServicesFactory.GetInventoryDataService().GetInventoryTransaction(ID)
         End Function
+        ''' <summary>How many units the transaction moved on hand (negative when they left the warehouse).</summary>
+        Public Property Quantity As Integer
+
     End Class
 End Namespace

@@ -5,10 +5,10 @@ Namespace Tormevo.Model
     Public Class LevelInfo
         Inherits ModelBase
 
-        Public Property Level1 As String
-        Public Property Level2 As String
-        Public Property Level3 As String
-        Public Property Level4 As String
+        Public Property Level1 As Model.Level1
+        Public Property Level2 As Model.Level2
+        Public Property Level3 As Model.Level3
+        Public Property Level4 As Model.Level4
         Public Property LevelInfoString As String
         Public Property Level1ID As Integer?
         Public Property Level2ID As Integer?
@@ -34,7 +34,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The level codes joined with dashes, skipping the levels not set: the key of a chart row.</summary>
         Public Shared Function GetLevelInfoString(Info As LevelInfo) As String
-            Return String.Join("-", {Info.Level1, Info.Level2, Info.Level3, Info.Level4}.Where(Function(c) Not String.IsNullOrEmpty(c)))
+            Return String.Join("-", New Level() {Info.Level1, Info.Level2, Info.Level3, Info.Level4}.Where(Function(l) l IsNot Nothing AndAlso Not String.IsNullOrEmpty(l.Code)).Select(Function(l) l.Code))
         End Function
 
         Public Shared Function GetLevelInfoByID(ID As Integer) As LevelInfo

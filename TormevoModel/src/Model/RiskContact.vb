@@ -28,8 +28,11 @@ Namespace Tormevo.Model
             ID = DataServicesFactory.GetCertificationDataService().SaveRiskContact(Me)
         End Sub
 
-        ''' <summary>The individual's risk contacts, oldest first.</summary>
-        Public Shared Function GetRiskContactHistory(IndividualID As Integer) As List(Of RiskContact)
+        ''' <summary>
+        ''' The individual's risk contacts, oldest first, each with the start and end date and the WIC
+        ''' category ID of the certification it belongs to.
+        ''' </summary>
+        Public Shared Function GetRiskContactHistory(IndividualID As Integer) As List(Of Tuple(Of RiskContact, Date, Date, Integer))
             Return DataServicesFactory.GetCertificationDataService().GetRiskContactHistory(IndividualID)
         End Function
         ''' <summary>
@@ -48,6 +51,20 @@ Namespace Tormevo.Model
             If code Is Nothing Then Return Nothing
             Return If(DataServicesFactory.GetCertificationDataService().GetRiskFactors(), New List(Of RiskFactor)) _
                 .FirstOrDefault(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.Code = code)
+        End Function
+
+        ''' <summary>
+        ''' The risk factors that can be assigned by hand to an individual (the WIC category ID and the
+        ''' birth date are not used by the rule): those whose risk code is active.
+        ''' </summary>
+        Public Shared Function GetAvailableRiskCode(WicCategoryID As Integer, IndividualID As Integer, DateOfBirth As Date) As List(Of RiskFactor)
+            Return If(DataServicesFactory.GetCertificationDataService().GetRiskFactors(), New List(Of RiskFactor)) _
+                .Where(Function(f) f.RiskCode IsNot Nothing AndAlso f.RiskCode.IsActive).ToList()
+        End Function
+
+        ''' <summary>The risk factor that makes a pregnant woman presumptively eligible; Nothing when none is kept.</summary>
+        Public Shared Function GetPresumptiveRiskFactor() As RiskFactor
+            Return If(DataServicesFactory.GetCertificationDataService().GetRiskFactors(), New List(Of RiskFactor)).FirstOrDefault(Function(f) f.IsPresumptive)
         End Function
 
     End Class

@@ -12,6 +12,10 @@ Namespace Tormevo.Model
         AnthroWeightKilograms
         ''' <summary>A woman's age, in months.</summary>
         WomanAgeRange
+        ''' <summary>A woman's number of pregnancies.</summary>
+        Gravida
+        ''' <summary>A woman's number of births.</summary>
+        Para
     End Enum
 
     ''' <summary>

@@ -76,5 +76,14 @@ Namespace Tormevo.Model
             Return If(DataServicesFactory.GetFamilyDataservice().GetWomenWithUnlinkedPregnancyOutcomes(DeliveryDate), New List(Of Woman))
         End Function
 
+        ''' <summary>
+        ''' True when the woman was once certified on the presumptive risk factor: one of her risk
+        ''' contacts that a certification used holds it.
+        ''' </summary>
+        Public Function WasEverPresumptivelyCertified() As Boolean
+            Return RiskContact.GetRiskContactHistory(ID).Any(Function(h) h.Item1.IsLockedAfterCertification AndAlso h.Item1.RiskContactDetails IsNot Nothing AndAlso
+                h.Item1.RiskContactDetails.Any(Function(d) d.RiskFactor IsNot Nothing AndAlso d.RiskFactor.IsPresumptive))
+        End Function
+
     End Class
 End Namespace

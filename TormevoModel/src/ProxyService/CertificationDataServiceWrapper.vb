@@ -87,7 +87,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveRiskContact(Contact)
         End Function
 
-        Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of Model.RiskContact) Implements Model.ICertificationDataService.GetRiskContactHistory
+        Public Function GetRiskContactHistory(IndividualID As Integer) As List(Of Tuple(Of Model.RiskContact, Date, Date, Integer)) Implements Model.ICertificationDataService.GetRiskContactHistory
             Return Service.GetRiskContactHistory(IndividualID)
         End Function
 
@@ -178,6 +178,18 @@ Namespace Tormevo.ProxyService
         Public Function GetEDDHistory(PregnancyID As Integer) As List(Of Model.EDDHistory) Implements Model.ICertificationDataService.GetEDDHistory
             Return Service.GetEDDHistory(PregnancyID)
         End Function
+
+        Public Function CheckImmunizationStatus(IndividualID As Integer, UserName As String, ClinicID As Integer) As Tuple(Of String, String) Implements Model.ICertificationDataService.CheckImmunizationStatus
+            Return Service.CheckImmunizationStatus(IndividualID, UserName, ClinicID)
+        End Function
+
+        Public Function GetImmunizationHistory(IndividualID As Integer, UserName As String, ClinicID As Integer) As List(Of Model.ImmunizationHistoryItem) Implements Model.ICertificationDataService.GetImmunizationHistory
+            Return Service.GetImmunizationHistory(IndividualID, UserName, ClinicID)
+        End Function
+
+        Public Sub AddImmunizationHistoryItem(Item As Model.ImmunizationHistoryItem) Implements Model.ICertificationDataService.AddImmunizationHistoryItem
+            Service.AddImmunizationHistoryItem(Item)
+        End Sub
 
     End Class
 

@@ -440,6 +440,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICElementThresholds()
         End Function
 
+        Public Function CallSavePhalconData(PhalconData As String) As String Implements Model.ICommonDataService.CallSavePhalconData
+            Return Service.CallSavePhalconData(PhalconData)
+        End Function
+
     End Class
 
 End Namespace

@@ -100,6 +100,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryTransferRequest(Request)
         End Function
 
+        Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As Model.InventoryTransactionDetail Implements Model.IInventoryDataService.GetInventoryTransactionDetail
+            Return Service.GetInventoryTransactionDetail(InventoryTransactionID)
+        End Function
+
     End Class
 
 End Namespace
