@@ -17,7 +17,7 @@ Public Class FamilyWorkFlowData
     Dim m_SelectedClinic As ClinicStatisticsVM
     Dim m_ClinicStatistics As List(Of WorkflowStatistics)
     Dim m_IsUserSelection As Boolean = False
-    Dim m_AppointmentTypes As List(Of AppointmentType)
+    Dim m_AppointmentTypes As List(Of Model.AppointmentType)
     Public Sub New()
         IsExact = True
         ' The user's agency and clinic ids are read once here and limit every query.

@@ -103,6 +103,41 @@ Public Class ParticipantsAreaTests
         Assert.Equal(7, m_Client.ReloadApplication())
     End Sub
 
+    <Fact>
+    Public Sub RiskContactHistoryCarriesTheCertificationItBelongsTo()
+        Assert.Equal("2026-01-01 2026-12-31 2", m_Client.RiskContactCertification())
+    End Sub
+
+    <Fact>
+    Public Sub WomanCertifiedOnThePresumptiveRiskFactorWasPresumptivelyCertified()
+        Assert.Equal({True, False}, m_Client.PresumptivelyCertified())
+    End Sub
+
+    <Fact>
+    Public Sub UpdatedPersonIsWhatTheCndsRegistryLooksUp()
+        Assert.Equal("Marisol", m_Client.UpdateCndsPerson())
+    End Sub
+
+    <Fact>
+    Public Sub ImmunizationRegistryAnswersFromItsRecords()
+        Assert.Equal({"Y", "N", "1"}, m_Client.ImmunizationStatus())
+    End Sub
+
+    <Fact>
+    Public Sub IndividualDataSentToPhalconIsKept()
+        Assert.Equal(0, m_Client.SendToPhalcon())
+    End Sub
+
+    <Fact>
+    Public Sub ExpiredApplicantsFamilyAccountGoesNotCertified()
+        Assert.Equal({"True", "2"}, m_Client.InactivateEBA())
+    End Sub
+
+    <Fact>
+    Public Sub MedianWeightAtBirthIsTheFiftiethPercentile()
+        Assert.Equal(50.0, m_Client.BirthWeightPercentile())
+    End Sub
+
 End Class
 
 ''' <summary>The participant calls of the tests, made in the client's domain.</summary>
@@ -286,5 +321,63 @@ Public Class ParticipantsAreaClient
     End Function
 
 
+
+    ''' <summary>A risk contact saved in a certification's period; its history row's certification start, end and WIC category.</summary>
+    Public Function RiskContactCertification() As String
+        DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = 9950, .StartDate = #2026-01-01#, .EndDate = #2026-12-31#, .ctWICCategoryID = 2})
+        Call New RiskContact With {.Individual = New Individual With {.ID = 9950}, .ContactDate = #2026-02-01#, .RiskContactDetails = New List(Of RiskContactDetail)}.SaveRiskContact()
+        Dim row = RiskContact.GetRiskContactHistory(9950).Single()
+        Return row.Item2.ToString("yyyy-MM-dd") & " " & row.Item3.ToString("yyyy-MM-dd") & " " & row.Item4
+    End Function
+
+    ''' <summary>One woman certified on a contact holding the presumptive factor, one whose such contact was never certified.</summary>
+    Public Function PresumptivelyCertified() As Boolean()
+        Dim presumptive As New RiskFactor With {.ID = 9960, .IsPresumptive = True, .RiskCode = New RiskCode With {.Code = "PE"}}
+        For Each pair In {Tuple.Create(9961, True), Tuple.Create(9962, False)}
+            Call New RiskContact With {.Individual = New Individual With {.ID = pair.Item1}, .ContactDate = #2026-02-01#, .IsLockedAfterCertification = pair.Item2,
+                .RiskContactDetails = New List(Of RiskContactDetail) From {New RiskContactDetail With {.RiskFactor = presumptive, .RiskFactorID = presumptive.ID}}}.SaveRiskContact()
+        Next
+        Return {New Woman With {.ID = 9961}.WasEverPresumptivelyCertified(), New Woman With {.ID = 9962}.WasEverPresumptivelyCertified()}
+    End Function
+
+    ''' <summary>A person registered in CNDS, renamed and updated there; the first name the registry then gives for its CNDS ID.</summary>
+    Public Function UpdateCndsPerson() As String
+        Dim woman As New Woman With {.ID = 9970, .FirstName = "Marisa", .LastName = "Ortega", .DateOfBirth = #1992-05-05#}
+        Dim created = woman.CreatePersonInCnds()
+        Assert.True(created.IsSuccess)
+        woman.ParticipantID = created.CreatedPerson.ParticipantId
+        woman.FirstName = "Marisol"
+        Assert.True(woman.UpdatePersonInCnds().IsSuccess)
+        Return woman.LookupPersonInCnds().CreatedPerson.FirstName
+    End Function
+
+    ''' <summary>An immunization recorded for one individual: the registry's answer for them and for another, and their record count.</summary>
+    Public Function ImmunizationStatus() As String()
+        ImmunizationHistoryItem.AddToImmunizationRegistry(New ImmunizationHistoryItem With {.IndividualID = 9980, .CVXCode = "08", .StartDateAndTime = #2026-01-10#})
+        Dim contact As New ImmunizationContact
+        Dim errorMessage As String = Nothing
+        Return {contact.CheckImmunizationStatus(New Individual With {.ID = 9980}, "staff", 1).Item1,
+                contact.CheckImmunizationStatus(New Individual With {.ID = 9981}, "staff", 1).Item1,
+                ImmunizationHistoryItem.GetImmunizationHistory(New Individual With {.ID = 9980}, "staff", 1, errorMessage).Count.ToString()}
+    End Function
+
+    ''' <summary>A woman's data sent to Phalcon with her Phalcon ID; the number of messages not kept.</summary>
+    Public Function SendToPhalcon() As Integer
+        Dim woman As New Woman With {.ID = 9990, .ParticipantID = "P9990", .FirstName = "Ines", .LastName = "Vega", .DateOfBirth = #1991-01-01#}
+        Return Family.SendIndividualDataToPhalcon("staff", New List(Of Individual) From {woman}, 1,
+            New Dictionary(Of String, String) From {{"P9990", "PH-1"}}, New Dictionary(Of String, String) From {{"P9990", "CHR-1"}}).Count
+    End Function
+
+    ''' <summary>The EBT account update for an expired applicant alone in a family: whether it was sent, and the household status sent.</summary>
+    Public Function InactivateEBA() As String()
+        Dim response = CertificationTermination.InactivateEBA(New Family With {.ID = 9995, .WicId = 99950}, New Individual With {.ID = 9996}, 1)
+        Return {response.IsSuccessfullyCommunicated.ToString(), response.Requests.Single().HouseholdStatusID.ToString()}
+    End Function
+
+    ''' <summary>The percentile of a boy's median weight at birth on the weight-for-age reference.</summary>
+    Public Function BirthWeightPercentile() As Double
+        Dim atBirth = GrowthChartStatistics.Current.Nearest(GrowthIndicator.WeightForAge, Gender.Male, 0)
+        Return atBirth.Percentile(atBirth.M)
+    End Function
 
 End Class

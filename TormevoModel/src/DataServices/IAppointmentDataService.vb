@@ -250,6 +250,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveNutritionEducationContacts(Contacts As List(Of NutritionEducationContact)) As List(Of Integer)
 
+        ''' <summary>The workflow timings stored for an appointment, by start.</summary>
+        <OperationContract()>
+        Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming)
+
+        ''' <summary>The appointment types of every clinic.</summary>
+        <OperationContract()>
+        Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType)
+
+        ''' <summary>The workflow report rows of a clinic's (or local agency's) appointments on a date or in a date range.</summary>
+        <OperationContract()>
+        Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport)
+
     End Interface
 
 End Namespace

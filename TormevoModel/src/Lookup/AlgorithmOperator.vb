@@ -13,6 +13,8 @@ Namespace Tormevo.Model.Lookup
 
     ''' <summary>The comparisons an algorithm operator stands for.</summary>
     Public Enum AlgorithmOperatorName
+        ''' <summary>Not set: no comparison.</summary>
+        None = 0
         Equal = 1
         NotEqual = 2
         GreaterThan = 3

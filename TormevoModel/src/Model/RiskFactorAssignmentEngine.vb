@@ -2,6 +2,8 @@ Namespace Tormevo.Model
 
     ''' <summary>The kinds of risk factors the assignment engine assigns, one Assign... method each.</summary>
     Public Enum RiskFactorCategory
+        ''' <summary>A factor the engine does not assign (assigned by hand only).</summary>
+        None = 0
         Anthropometric = 1
         BioChemical = 2
         ClinicalOrMedical = 3
@@ -14,6 +16,8 @@ Namespace Tormevo.Model
 
     ''' <summary>What a risk factor's assignment threshold is compared with.</summary>
     Public Enum RiskMeasure
+        ''' <summary>No measure: the threshold is never passed.</summary>
+        None = 0
         ''' <summary>The individual's completed months of age today.</summary>
         AgeInMonths = 1
         ''' <summary>The body mass index of the individual's latest height and weight.</summary>
@@ -70,6 +74,7 @@ Namespace Tormevo.Model
 
         ''' <summary>The individual's value of the measure; Nothing when it has none (no birth date, no height and weight).</summary>
         Public Shared Function GetMeasuredValue(Individual As Individual, Measure As RiskMeasure) As Decimal?
+            If Measure = RiskMeasure.None Then Return Nothing
             If Measure = RiskMeasure.AgeInMonths Then
                 If Individual.DateOfBirth = Date.MinValue Then Return Nothing
                 Return New Age(Individual.DateOfBirth, TormevoDate.Today.Date).AgeInMonths
@@ -106,7 +111,8 @@ Namespace Tormevo.Model
             If Individual Is Nothing Then Return assigned
             Dim measured As New Dictionary(Of RiskMeasure, Decimal?)
             For Each factor In If(DataServicesFactory.GetCertificationDataService().GetRiskFactors(), New List(Of RiskFactor))
-                If factor.RiskFactorCategory <> Category OrElse factor.AssignmentThreshold Is Nothing OrElse factor.AssignmentThreshold.Operator Is Nothing Then Continue For
+                If factor.RiskFactorCategory <> Category OrElse factor.AssignmentThreshold Is Nothing OrElse factor.AssignmentThreshold.Operator Is Nothing OrElse
+                   factor.AssignmentThreshold.Operator.OperatorNameEnum = Lookup.AlgorithmOperatorName.None Then Continue For
                 If factor.RiskCode IsNot Nothing AndAlso Not factor.RiskCode.IsActive Then Continue For
                 Dim measure = factor.AssignmentThreshold.Measure
                 If Not measured.ContainsKey(measure) Then measured(measure) = GetMeasuredValue(Individual, measure)

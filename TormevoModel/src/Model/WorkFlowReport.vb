@@ -8,8 +8,10 @@ Namespace Tormevo.Model
         Public Property FamilyName As String
         Public Property IndividualName As String
         Public Property StartTime As DateTime
-        Public Property TotalWaitTime As DateTime
-        Public Property TotalServiceTime As DateTime
+        ''' <summary>Seconds between check-in and check-out not spent in a function.</summary>
+        Public Property TotalWaitTime As Long
+        ''' <summary>Seconds spent in the functions of the visit.</summary>
+        Public Property TotalServiceTime As Long
         Public Property AppointmentTypeID As Integer
         Public Property CheckInDateTime As Date
         Public Property CheckOutDateTime As Date?

@@ -3,9 +3,12 @@ Namespace Tormevo.Model
     ''' Workflow Statistics record, as the view models read it.
     ''' </summary>
     Public Class WorkflowStatistics
-        Public Property AverageTotalAppointmentTime As DateTime
-        Public Property AverageTotalWaitTime As DateTime
-        Public Property AverageTotalServiceTime As DateTime
+        ''' <summary>Average minutes from check-in to check-out.</summary>
+        Public Property AverageTotalAppointmentTime As Double
+        ''' <summary>Average seconds of waiting between the functions of a visit.</summary>
+        Public Property AverageTotalWaitTime As Double
+        ''' <summary>Average seconds spent in the functions of a visit.</summary>
+        Public Property AverageTotalServiceTime As Double
         Public Property LocalAgencyName As String
         Public Property LocalAgencyID As Integer
         Public Property ClinicName As String
