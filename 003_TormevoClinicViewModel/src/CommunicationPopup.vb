@@ -88,7 +88,7 @@ Public Class CommunicationPopup
             m_SelectedTemplateName = value
             ' Assigning the name also replaces SelectedTemplate, which recomputes
             ' TemplateEmailOK and EmailAvailable from the looked-up template.
-            SelectedTemplate = VendorCommunication.GetCommunicationTemplateByName(m_SelectedTemplateName)
+            SelectedTemplate = Model.VendorCommunication.GetCommunicationTemplateByName(m_SelectedTemplateName)
             RaisePropertyChanged("SelectedTemplateName")
         End Set
     End Property
@@ -298,7 +298,7 @@ Public Class CommunicationPopup
     Public Sub New(ByVal Staff As AppUser,
                    ByVal TemplateType As CommunicationTemplateType,
                    ByVal CustomDataDictionary As Dictionary(Of String, String))
-        Templates = VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
+        Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
         If Templates.Count = 1 Then
             SelectedTemplate = Templates(0)
         End If
@@ -314,7 +314,7 @@ Public Class CommunicationPopup
     Public Sub New(ByVal Family As Family,
                    ByVal TemplateType As CommunicationTemplateType,
                    ByVal CustomDataDictionary As Dictionary(Of String, String))
-        Templates = VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
+        Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
         If Templates.Count = 1 Then
             SelectedTemplate = Templates(0)
         End If

@@ -801,7 +801,7 @@ Public Class VendorCommunicationIndividualPopup
     If vpayload.Count > 0 Then
       For Each p In vpayload
         ' Each recipient gets a separate email built from its own payload dictionary.
-        VendorCommunication.EmailVendorCommunication(SelectedTemplate, p, MessageSubject, p.Address, SentByEmailAddress, True)
+        Model.VendorCommunication.EmailVendorCommunication(SelectedTemplate, p, MessageSubject, p.Address, SentByEmailAddress, True)
       Next
     Else
       AddValidationError("DoEmail", "No email contacts are available for this vendor (Communication Preference: " & m_CommunicationPreference & ")", MessageType.Erratum)
@@ -872,7 +872,7 @@ Public Class VendorCommunicationIndividualPopup
 
     If vpayload.Count > 0 Then
       For Each p In vpayload
-        VendorCommunication.PrintVendorCommunication(SelectedTemplate, p, MessageSubject, True)
+        Model.VendorCommunication.PrintVendorCommunication(SelectedTemplate, p, MessageSubject, True)
       Next
     Else
       AddValidationError("DoPrint", "No print contacts are available for this vendor (Communication Preference: " & m_CommunicationPreference & ")", MessageType.Erratum)

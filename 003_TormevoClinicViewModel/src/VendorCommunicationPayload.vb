@@ -185,7 +185,7 @@ Public Class EmailVendorCommunicationType
     Public Overrides Function SendCommunication(ByVal VendorPayLoad As VendorCommunicationPayload) As Boolean
         ' The payload itself is passed along with its own template, subject, address and
         ' sender.
-        Return VendorCommunication.EmailVendorCommunication(VendorPayLoad.Template, VendorPayLoad, VendorPayLoad.Subject, VendorPayLoad.Address, VendorPayLoad.FromEmailAddress, True)
+        Return Model.VendorCommunication.EmailVendorCommunication(VendorPayLoad.Template, VendorPayLoad, VendorPayLoad.Subject, VendorPayLoad.Address, VendorPayLoad.FromEmailAddress, True)
     End Function
 End Class
 
@@ -193,6 +193,6 @@ Public Class PrintVendorCommunicationType
     Inherits VendorCommunicationType
     Public Overrides Function SendCommunication(ByVal Payload As VendorCommunicationPayload) As Boolean
         ' Printing ignores Address and FromEmailAddress.
-        Return VendorCommunication.PrintVendorCommunication(Payload.Template, Payload, Payload.Subject, True)
+        Return Model.VendorCommunication.PrintVendorCommunication(Payload.Template, Payload, Payload.Subject, True)
     End Function
 End Class

@@ -114,7 +114,7 @@ Public Class VendorCommunicationPriceSurveyOverPayment
             ' The first template of the type is cached. If none exists, the lookup is repeated
             ' on every read.
             If m_PrintTemplate Is Nothing Then
-                m_PrintTemplate = VendorCommunication.GetCommunicationTemplatesByType(CommunicationTemplateType.PriceSurveyOverpayment).FirstOrDefault()
+                m_PrintTemplate = Model.VendorCommunication.GetCommunicationTemplatesByType(CommunicationTemplateType.PriceSurveyOverpayment).FirstOrDefault()
 
             End If
 
@@ -128,7 +128,7 @@ Public Class VendorCommunicationPriceSurveyOverPayment
     Public Property EmailTemplate As VendorCommunicationTemplate
         Get
             If m_EmailTemplate Is Nothing Then
-                m_EmailTemplate = VendorCommunication.GetCommunicationTemplatesByType(CommunicationTemplateType.PriceSurveyOverpaymentEmail).FirstOrDefault()
+                m_EmailTemplate = Model.VendorCommunication.GetCommunicationTemplatesByType(CommunicationTemplateType.PriceSurveyOverpaymentEmail).FirstOrDefault()
             End If
 
             Return m_EmailTemplate
@@ -495,7 +495,7 @@ Public Class VendorCommunicationPriceSurveyOverPayment
                 vcp = CreatePayload(Overpayment, IsCorporate, IsEmail)
 
                 If (vcp.DeliveryType = CommunicationDeliveryType.Print) Then
-                    Dim pdfBin As Byte() = VendorCommunication.GetPDFFromDocumentGenerationDataService(vcp.Template.Location, vcp.DataDictionary)
+                    Dim pdfBin As Byte() = Model.VendorCommunication.GetPDFFromDocumentGenerationDataService(vcp.Template.Location, vcp.DataDictionary)
 
                     ' An empty or missing generated letter is skipped without error, leaving
                     ' the table as the first page.

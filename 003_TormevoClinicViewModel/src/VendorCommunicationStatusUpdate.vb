@@ -10,8 +10,8 @@ Public Class VendorCommunicationStatusUpdate
 	Inherits ViewModelBase
 	Public Event OkButtonPressed()
 	
-	Private m_VendorComm As VendorCommunication
-	Public Sub New(ByVal VendorComm As VendorCommunication)
+	Private m_VendorComm As Model.VendorCommunication
+	Public Sub New(ByVal VendorComm As Model.VendorCommunication)
 		m_VendorComm = VendorComm
 		' A message with no status starts on None's text, so the selection begins on an entry of
 		' StatusList.

@@ -34,7 +34,7 @@ Public Class VendorCommunicationTemplates
             m_SelectedTemplateType = value
             ' Every assignment reloads Templates for the chosen type, and the ID is read first, so
             ' the value must not be Nothing.
-            Templates = VendorCommunication.GetCommunicationTemplatesByType(m_SelectedTemplateType.ID)
+            Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(m_SelectedTemplateType.ID)
             RaisePropertyChanged("SelectedTemplateType")
         End Set
     End Property
@@ -317,11 +317,11 @@ Public Class VendorCommunicationTemplates
                 If Result = True Then
                     ' On success the record is saved again and then reloaded by name to pick up
                     ' the new modified date and user.
-                    VendorCommunication.AddOrUpdateVendorCommunicationTemplate(m_SelectedTemplate)
+                    Model.VendorCommunication.AddOrUpdateVendorCommunicationTemplate(m_SelectedTemplate)
                     PostStatusMessage("Template Update Complete")
                     ' This assigns the field, not the property, so the setter's label logic is
                     ' repeated below.
-                    m_SelectedTemplate = VendorCommunication.GetCommunicationTemplateByName(m_SelectedTemplate.Name)
+                    m_SelectedTemplate = Model.VendorCommunication.GetCommunicationTemplateByName(m_SelectedTemplate.Name)
                     LastModifiedDate = "Last Modified:" & vbNewLine + m_SelectedTemplate.LastModifiedDate.ToShortDateString
                     LastModifiedName = "Modified By:" & vbNewLine + AppUser.GetUser(m_SelectedTemplate.LastModifiedByAppUserID).FullName
                 Else
@@ -361,7 +361,7 @@ Public Class VendorCommunicationTemplates
         If Validate() Then
 
             Dim ExistingTemplates As List(Of VendorCommunicationTemplate)
-            ExistingTemplates = VendorCommunication.GetCommunicationTemplatesByType(m_SelectedNewTemplateType.ID)
+            ExistingTemplates = Model.VendorCommunication.GetCommunicationTemplatesByType(m_SelectedNewTemplateType.ID)
             ' Names compare case-insensitively after trimming, within the selected type only. For
             ' example, " Welcome " matches "WELCOME".
             If ExistingTemplates.Where(Function(_T) _T.Name.ToUpper().Trim() = NewTemplateName.ToUpper().Trim()).Count() > 0 Then
@@ -390,7 +390,7 @@ Public Class VendorCommunicationTemplates
                     ' New templates start active and not print-only.
                     NewTemplate.PrintOnly = False
                     NewTemplate.IsActive = True
-                    VendorCommunication.AddOrUpdateVendorCommunicationTemplate(NewTemplate)
+                    Model.VendorCommunication.AddOrUpdateVendorCommunicationTemplate(NewTemplate)
 
                     PostStatusMessage("Template Upload Complete")
 

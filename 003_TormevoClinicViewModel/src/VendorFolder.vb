@@ -796,7 +796,7 @@ Public Class VendorFolder
     End Sub
 
     Private Sub OnVendorCommunicationStatusClicked(VendorCommunicationID As Integer)
-        Dim L_VendorCommunication As VendorCommunication = VendorCommunication.GetVendorCommunication(VendorCommunicationID)
+        Dim L_VendorCommunication As Model.VendorCommunication = Model.VendorCommunication.GetVendorCommunication(VendorCommunicationID)
         Me.VendorCommunicationStatusUpdate = New VendorCommunicationStatusUpdate(L_VendorCommunication)
         Me.VendorCommunicationStatusUpdate.ShowPopup = True
         AddHandler Me.VendorCommunicationStatusUpdate.OkButtonPressed, AddressOf OnVendorCommunicationStatusUpdateOkPressed
