@@ -240,6 +240,9 @@ Namespace Tormevo.Model
         ''' <summary>The report categories of the reports menu.</summary>
         Public Property ReportCategories As IList(Of ctReportCategory)
 
+        ''' <summary>The comparison operators the nutrition assessment questions offer.</summary>
+        Public Property Operators As IList(Of Lookup.Operator)
+
     End Class
 
 End Namespace
