@@ -887,43 +887,4 @@ Public Class AppointmentService
             Select(Function(a) New AssetEndDateConflictDetails With {.AppointmentID = a.ID, .ScheduledDate = a.ScheduledDate, .ClinicID = a.ClinicID}).ToList()
     End Function
 
-    Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming) Implements IAppointmentDataService.GetWorkflowTimingsByAppointmentID
-        Return Table(Of WorkflowTiming).Where(Function(w) w.AppointmentID = AppointmentID).OrderBy(Function(w) w.NavPageStartDateTime).ToList()
-    End Function
-
-    Public Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType) Implements IAppointmentDataService.GetAllClinicsAppointmentTypes
-        Return Table(Of AppointmentType).All()
-    End Function
-
-    ''' <summary>
-    ''' The stored appointments of the clinic (or of the local agency's clinics) on the date or in
-    ''' the range that have workflow timings: check-in is the first start, check-out the last end,
-    ''' service the seconds inside the functions and wait the rest.
-    ''' </summary>
-    Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport) Implements IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
-        Dim first As Date = If(SelectedDate, If(StartDate, Date.MinValue)).Date
-        Dim last As Date = If(SelectedDate, If(EndDate, Date.MaxValue.Date)).Date
-        Dim clinicIDs As List(Of Integer)
-        If ClinicID.HasValue Then
-            clinicIDs = New List(Of Integer) From {ClinicID.Value}
-        Else
-            clinicIDs = Table(Of Clinic).Where(Function(c) Not LocalAgencyID.HasValue OrElse c.LocalAgencyID = LocalAgencyID.Value).Select(Function(c) c.ID).ToList()
-        End If
-        Dim rows As New List(Of WorkFlowReport)
-        For Each a In Table(Of Appointment).Where(Function(x) clinicIDs.Contains(x.ClinicID) AndAlso x.ScheduledDate.Date >= first AndAlso x.ScheduledDate.Date <= last)
-            Dim timings = GetWorkflowTimingsByAppointmentID(a.ID)
-            If timings.Count = 0 Then Continue For
-            Dim checkIn = timings.Min(Function(w) w.NavPageStartDateTime)
-            Dim checkOut = timings.Max(Function(w) w.NavPageEndDateTime)
-            Dim service = CLng(timings.Sum(Function(w) (w.NavPageEndDateTime - w.NavPageStartDateTime).TotalSeconds))
-            Dim person = If(a.Individual, Table(Of Individual).Find(a.IndividualID))
-            rows.Add(New WorkFlowReport With {.AppointmentID = a.ID, .AppointmentTypeID = a.AppointmentTypeID,
-                     .IndividualName = If(person Is Nothing, Nothing, person.FullName),
-                     .FamilyName = If(person Is Nothing, Nothing, person.LastName),
-                     .StartTime = checkIn, .CheckInDateTime = checkIn, .CheckOutDateTime = checkOut,
-                     .TotalServiceTime = service, .TotalWaitTime = Math.Max(0L, CLng((checkOut - checkIn).TotalSeconds) - service)})
-        Next
-        Return rows
-    End Function
-
 End Class

@@ -765,10 +765,4 @@ Public Class CommonService
         Return Table(Of ClinicMonitoring).Save(Monitoring)
     End Function
 
-    Public Function CallSavePhalconData(PhalconData As String) As String Implements ICommonDataService.CallSavePhalconData
-        If String.IsNullOrWhiteSpace(PhalconData) Then Return "The Phalcon request carries no demographic data."
-        Table(Of PhalconMessage).Save(New PhalconMessage With {.Source = "TORMEVO", .Text = PhalconData})
-        Return String.Empty
-    End Function
-
 End Class

@@ -693,42 +693,6 @@ Public Class FamilyService
 
     ' The CNDS person registry: the persons kept in the store, each under a CNDS ID of nine digits
     ' and a check letter made from its record ID.
-    Private Shared Function CndsID(RecordID As Integer) As String
-        Dim digits = RecordID.ToString("D9")
-        Return digits & ChrW(AscW("A"c) + digits.Sum(Function(c) AscW(c) - AscW("0"c)) Mod 26)
-    End Function
-
-    Public Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse Implements IFamilyDataService.CreatePersonInCnds
-        If String.IsNullOrEmpty(Person.FirstName) OrElse String.IsNullOrEmpty(Person.LastName) OrElse Not Person.DateOfBirth.HasValue Then
-            Return New CreateCndsPersonResponse With {.IsSuccess = False, .Message = "The registry needs a first name, a last name and a date of birth."}
-        End If
-        Person.ID = 0
-        Dim id = Table(Of CndsPerson).Save(Person)
-        Person.ParticipantId = CndsID(id)
-        Return New CreateCndsPersonResponse With {.IsSuccess = True, .CreatedPerson = Person}
-    End Function
-
-    Public Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse Implements IFamilyDataService.SearchPersonInCnds
-        Dim matches = Table(Of CndsPerson).Where(Function(p) String.Equals(p.FirstName, Person.FirstName, StringComparison.OrdinalIgnoreCase) AndAlso
-                                                 String.Equals(p.LastName, Person.LastName, StringComparison.OrdinalIgnoreCase) AndAlso Nullable.Equals(p.DateOfBirth, Person.DateOfBirth))
-        Return New SearchCndsPersonResponse With {.IsSuccess = True, .MatchingPersons = New ObjectModel.ObservableCollection(Of CndsPerson)(matches)}
-    End Function
-
-    Public Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse Implements IFamilyDataService.LookupPersonByCndsId
-        Return New CreateCndsPersonResponse With {.IsSuccess = True,
-            .CreatedPerson = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, CndsID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()}
-    End Function
-
-    Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse Implements IFamilyDataService.MergePersonInCnds
-        Dim source = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, FromParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
-        Dim target = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, ToParticipantID, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
-        If source Is Nothing OrElse target Is Nothing Then
-            Return New MergeCndsPersonResponse With {.IsSuccess = False, .Message = "The registry holds no person with CNDS ID " & If(source Is Nothing, FromParticipantID, ToParticipantID) & "."}
-        End If
-        Table(Of CndsPerson).Remove(source.ID)
-        target.IndividualId = IndividualID
-        Return New MergeCndsPersonResponse With {.IsSuccess = True}
-    End Function
 
     Public Function UpdatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse Implements IFamilyDataService.UpdatePersonInCnds
         Dim kept = Table(Of CndsPerson).Where(Function(p) String.Equals(p.ParticipantId, Person.ParticipantId, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()

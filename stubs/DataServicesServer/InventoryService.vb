@@ -166,10 +166,4 @@ Public Class InventoryService
         Return Table(Of Item).Where(Function(i) i.WarehouseID.HasValue AndAlso i.WarehouseID.Value = WarehouseID)
     End Function
 
-    Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail
-        Dim posted = Table(Of InventoryTransaction).Find(InventoryTransactionID)
-        If posted Is Nothing Then Return Nothing
-        Return New InventoryTransactionDetail With {.ID = posted.ID, .InventoryTransactionID = posted.ID, .ItemID = posted.ItemID, .Quantity = Math.Abs(posted.Quantity)}
-    End Function
-
 End Class

@@ -382,18 +382,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAssetDateConflicts(LocationID As Integer, Context As LocationContext, AssetID As Integer, StartDate As Date?, EndDate As Date?) As List(Of AssetEndDateConflictDetails)
 
-        ''' <summary>The workflow timings stored for an appointment, by start.</summary>
-        <OperationContract()>
-        Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of WorkflowTiming)
-
-        ''' <summary>The appointment types of every clinic.</summary>
-        <OperationContract()>
-        Function GetAllClinicsAppointmentTypes() As List(Of AppointmentType)
-
-        ''' <summary>The workflow report rows of a clinic's (or local agency's) appointments on a date or in a date range.</summary>
-        <OperationContract()>
-        Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of WorkFlowReport)
-
     End Interface
 
 End Namespace

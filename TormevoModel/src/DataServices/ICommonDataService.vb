@@ -474,10 +474,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveClinicMonitoring(Monitoring As ClinicMonitoring) As Integer
 
-        ''' <summary>Keeps the demographic data of a Phalcon request (the Phalcon message text) for the participant it names; returns the error text, empty when it was kept.</summary>
-        <OperationContract()>
-        Function CallSavePhalconData(PhalconData As String) As String
-
     End Interface
 
 End Namespace

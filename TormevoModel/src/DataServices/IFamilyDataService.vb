@@ -336,22 +336,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function TransferFamilyClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean
 
-        ''' <summary>Registers the person in the CNDS registry, giving it a new CNDS ID.</summary>
-        <OperationContract()>
-        Function CreatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse
-
-        ''' <summary>The registry persons with the person's first and last name and date of birth.</summary>
-        <OperationContract()>
-        Function SearchPersonInCnds(Person As CndsPerson) As SearchCndsPersonResponse
-
-        ''' <summary>The registry person of that CNDS ID.</summary>
-        <OperationContract()>
-        Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
-
-        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID.</summary>
-        <OperationContract()>
-        Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
-
         ''' <summary>Updates the registry person of the person's CNDS ID with its values; the answer holds the person kept.</summary>
         <OperationContract()>
         Function UpdatePersonInCnds(Person As CndsPerson) As CreateCndsPersonResponse

@@ -117,10 +117,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetItemsByWarehouseID(WarehouseID As Integer) As List(Of Item)
 
-        ''' <summary>What that inventory transaction moved (item and units); Nothing when there is no such transaction.</summary>
-        <OperationContract()>
-        Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail
-
     End Interface
 
 End Namespace

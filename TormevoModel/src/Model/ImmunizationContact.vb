@@ -27,16 +27,6 @@ Namespace Tormevo.Model
             <Framework.Attributes.StringEnumValue("Refer")> Refer = 6
         End Enum
 
-        ''' <summary>Immunization statuses (ctImmunizationStatusID), each with the name the status lookup shows.</summary>
-        Public Enum ImmunizationStatusEnum
-            <Framework.Attributes.StringEnumValue("Unknown")> Unknown = 1
-            <Framework.Attributes.StringEnumValue("Up-to-Date")> UpToDate = 2
-            <Framework.Attributes.StringEnumValue("Not-Up-to-Date")> NotUpToDate = 3
-            <Framework.Attributes.StringEnumValue("Allow")> Allow = 4
-            <Framework.Attributes.StringEnumValue("Defer")> Defer = 5
-            <Framework.Attributes.StringEnumValue("Refer")> Refer = 6
-        End Enum
-
         ''' <summary>
         ''' Asks the immunization registry whether the individual is up to date: Item1 is its answer
         ''' ("Y" records kept, "N" none), or Nothing when the registry could not answer, with the

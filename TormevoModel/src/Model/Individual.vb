@@ -232,36 +232,6 @@ Namespace Tormevo.Model
             ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(Me)
         End Sub
 
-        ''' <summary>The individual as the CNDS person registry keeps persons.</summary>
-        Public Function ToCndsPerson() As CndsPerson
-            Dim sexCode As String = If(IsWoman, "F", If(TypeOf Me Is Child, DirectCast(Me, Child).Gender.ToString().Substring(0, 1).ToUpperInvariant(), Nothing))
-            Return New CndsPerson With {.IndividualId = ID, .ParticipantId = ParticipantID, .FirstName = FirstName, .LastName = LastName,
-                .MiddleInitial = If(String.IsNullOrEmpty(MiddleName), Nothing, MiddleName.Substring(0, 1)), .NameSuffix = Suffix,
-                .DateOfBirth = If(DateOfBirth = Date.MinValue, CType(Nothing, Date?), DateOfBirth), .SexCode = sexCode, .PrimarySSN = SSN,
-                .RaceCodes = If(IndividualRaces Is Nothing, Nothing, String.Concat(IndividualRaces.Where(Function(r) r.Race IsNot Nothing).Select(Function(r) r.Race.ID.ToString()))),
-                .Ethnicity = If(Ethnicity Is Nothing, Nothing, Ethnicity.ID.ToString()), .EthnicityName = Ethnicity?.Name}
-        End Function
-
-        ''' <summary>Registers the individual as a new person in the CNDS registry; the answer holds the person created, with its CNDS ID.</summary>
-        Public Function CreatePersonInCnds() As CreateCndsPersonResponse
-            Return DataServicesFactory.GetFamilyDataservice().CreatePersonInCnds(ToCndsPerson())
-        End Function
-
-        ''' <summary>The registry persons with the individual's first and last name and date of birth.</summary>
-        Public Function SearchPersonInCnds() As SearchCndsPersonResponse
-            Return DataServicesFactory.GetFamilyDataservice().SearchPersonInCnds(ToCndsPerson())
-        End Function
-
-        ''' <summary>The registry person of that CNDS ID (none found is still a success, with no person).</summary>
-        Public Shared Function LookupPersonByCndsId(CndsID As String) As CreateCndsPersonResponse
-            Return DataServicesFactory.GetFamilyDataservice().LookupPersonByCndsId(CndsID)
-        End Function
-
-        ''' <summary>Merges the registry person of FromParticipantID into the one of ToParticipantID, for the individual.</summary>
-        Public Shared Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As MergeCndsPersonResponse
-            Return DataServicesFactory.GetFamilyDataservice().MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
-        End Function
-
         ''' <summary>The registry person of the individual's CNDS ID (its participant ID).</summary>
         Public Function LookupPersonInCnds() As CreateCndsPersonResponse
             Return LookupPersonByCndsId(ParticipantID)

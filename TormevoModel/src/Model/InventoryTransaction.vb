@@ -31,8 +31,5 @@ Namespace Tormevo.Model
         ''' <summary>How many units the transaction moved on hand (negative when they left the warehouse).</summary>
         Public Property Quantity As Integer
 
-        ''' <summary>How many units the transaction moved on hand (negative when they left the warehouse).</summary>
-        Public Property Quantity As Integer
-
     End Class
 End Namespace

@@ -10,24 +10,8 @@ Namespace Tormevo.Model
         FoodLocalIssuance = 20
         FoodLocalTransfer = 21
         FoodMilkSpecial = 22
-    End Enum
-
-End Namespace
-
-Namespace Tormevo.Model
-
-    ''' <summary>
-    ''' IDs of the inventory transaction types (ctTransactionTypeID) the food screens post: food
-    ''' issued from a local inventory to a participant, moved to a local agency's inventory, and
-    ''' special milk issued for a local agency. Deployment is InventoryTransactionTypeEnum's.
-    ''' </summary>
-    Public Enum TransactionTypes
-        Deployment = InventoryTransactionTypeEnum.Deployment
-        FoodLocalIssuance = 20
-        FoodLocalTransfer = 21
-        FoodMilkSpecial = 22
-        ''' <summary>A breast pump issued (deployed) to a participant.</summary>
-        Breast_Pump_Issuance = InventoryTransactionTypeEnum.Deployment
+        ''' <summary>A breast pump issued to a participant (as Warehouse.IssueItemFromInventory posts it).</summary>
+        Breast_Pump_Issuance = 6
     End Enum
 
     ''' <summary>Product type IDs (ProductTypeID) the participant screens name, as ProductTypeEnum numbers them.</summary>

@@ -418,18 +418,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetAssetDateConflicts(LocationID, Context, AssetID, StartDate, EndDate)
         End Function
 
-        Public Function GetWorkflowTimingsByAppointmentID(AppointmentID As Integer) As List(Of Model.WorkflowTiming) Implements Model.IAppointmentDataService.GetWorkflowTimingsByAppointmentID
-            Return Service.GetWorkflowTimingsByAppointmentID(AppointmentID)
-        End Function
-
-        Public Function GetAllClinicsAppointmentTypes() As List(Of Model.AppointmentType) Implements Model.IAppointmentDataService.GetAllClinicsAppointmentTypes
-            Return Service.GetAllClinicsAppointmentTypes()
-        End Function
-
-        Public Function GetWorkFlowReportsByClinicAgencyDate(SelectedDate As Date?, StartDate As Date?, EndDate As Date?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.WorkFlowReport) Implements Model.IAppointmentDataService.GetWorkFlowReportsByClinicAgencyDate
-            Return Service.GetWorkFlowReportsByClinicAgencyDate(SelectedDate, StartDate, EndDate, LocalAgencyID, ClinicID)
-        End Function
-
     End Class
 
 End Namespace

@@ -512,10 +512,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveClinicMonitoring(Monitoring)
         End Function
 
-        Public Function CallSavePhalconData(PhalconData As String) As String Implements Model.ICommonDataService.CallSavePhalconData
-            Return Service.CallSavePhalconData(PhalconData)
-        End Function
-
     End Class
 
 End Namespace

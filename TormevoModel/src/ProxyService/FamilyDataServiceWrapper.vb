@@ -375,22 +375,6 @@ Namespace Tormevo.ProxyService
             Return Service.TransferFamilyClinic(FamilyID, FromClinicID, ToClinicID, CommentThreadID)
         End Function
 
-        Public Function CreatePersonInCnds(Person As Model.CndsPerson) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.CreatePersonInCnds
-            Return Service.CreatePersonInCnds(Person)
-        End Function
-
-        Public Function SearchPersonInCnds(Person As Model.CndsPerson) As Model.SearchCndsPersonResponse Implements Model.IFamilyDataService.SearchPersonInCnds
-            Return Service.SearchPersonInCnds(Person)
-        End Function
-
-        Public Function LookupPersonByCndsId(CndsID As String) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.LookupPersonByCndsId
-            Return Service.LookupPersonByCndsId(CndsID)
-        End Function
-
-        Public Function MergePersonInCnds(FromParticipantID As String, ToParticipantID As String, IndividualID As Integer) As Model.MergeCndsPersonResponse Implements Model.IFamilyDataService.MergePersonInCnds
-            Return Service.MergePersonInCnds(FromParticipantID, ToParticipantID, IndividualID)
-        End Function
-
         Public Function UpdatePersonInCnds(Person As Model.CndsPerson) As Model.CreateCndsPersonResponse Implements Model.IFamilyDataService.UpdatePersonInCnds
             Return Service.UpdatePersonInCnds(Person)
         End Function

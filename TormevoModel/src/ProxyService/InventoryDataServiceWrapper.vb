@@ -124,10 +124,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetItemsByWarehouseID(WarehouseID)
         End Function
 
-        Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As Model.InventoryTransactionDetail Implements Model.IInventoryDataService.GetInventoryTransactionDetail
-            Return Service.GetInventoryTransactionDetail(InventoryTransactionID)
-        End Function
-
     End Class
 
 End Namespace
