@@ -674,27 +674,46 @@ Public Class FinanceService
     End Function
 
     Public Function GetCaseloadAlgorithmPlaceholderCounts(AlgorithmID As Integer) As List(Of Integer) Implements IFinanceDataService.GetCaseloadAlgorithmPlaceholderCounts
-        Throw Lacks("placeholder kinds (local agency or clinic) behind GetCaseloadAlgorithmPlaceholderCounts")
+        Dim placeholders = PlaceholderItems(AlgorithmID)
+        Return New List(Of Integer) From {placeholders.Where(Function(i) Not i.IsClinicPlaceholder).Count(), placeholders.Where(Function(i) i.IsClinicPlaceholder).Count()}
     End Function
 
     Public Function ExecuteCaseloadAlgorithm(AlgorithmID As Integer, FiscalYearID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As Decimal Implements IFinanceDataService.ExecuteCaseloadAlgorithm
-        Throw Lacks("placeholder values behind ExecuteCaseloadAlgorithm")
+        ' Each placeholder stands for the saved caseload amount of the fiscal year: the local agency's
+        ' (LocalAgencyID given) or the clinic's (ClinicID given).
+        Dim value As Decimal
+        If LocalAgencyID.HasValue Then
+            value = Table(Of CaseloadLocalAgency).Where(Function(c) c.LocalAgencyID = LocalAgencyID.Value AndAlso c.FiscalYearID = FiscalYearID).Sum(Function(c) c.CaseloadAmount)
+        Else
+            value = Table(Of CaseloadClinic).Where(Function(c) c.ClinicID = ClinicID.GetValueOrDefault() AndAlso c.FiscalYearID = FiscalYearID).Sum(Function(c) c.CaseloadAmount)
+        End If
+        Dim algorithm = Table(Of Algorithm).Find(AlgorithmID)
+        If algorithm Is Nothing OrElse algorithm.AlgorithmStack Is Nothing OrElse algorithm.AlgorithmStack.Count = 0 Then Throw New FaultException("No formula is saved for algorithm " & AlgorithmID & ".")
+        Return New FormulaEvaluator(algorithm.AlgorithmStack.OrderBy(Function(i) i.StackOrder).ToList(), value).Evaluate()
     End Function
 
     Public Function GetForecastMonthlyProjections(ForecastModelID As Integer, StartDate As Date, EndDate As Date) As List(Of Projection) Implements IFinanceDataService.GetForecastMonthlyProjections
-        Throw Lacks("forecast component rules behind GetForecastMonthlyProjections")
+        Dim model = Table(Of ForecastModel).Find(ForecastModelID)
+        Dim months = Table(Of ParticipationMonth).Where(Function(m) m.EndDate.Date >= StartDate.Date AndAlso m.StartDate.Date <= EndDate.Date).OrderBy(Function(m) m.StartDate).ToList()
+        Return months.Select(Function(m) ForecastProjection(model, m)).ToList()
     End Function
 
     Public Function GetForecastProjectedRebateAmount(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastProjectedRebateAmount
-        Throw Lacks("forecast component rules behind GetForecastProjectedRebateAmount")
+        Return ForecastProjection(Table(Of ForecastModel).Find(ForecastModelID), Table(Of ParticipationMonth).Find(ParticipationMonthID)).Projected.Rebates
     End Function
 
     Public Function GetForecastFoodExpenditure(ForecastModelID As Integer, ParticipationMonthID As Integer) As Decimal Implements IFinanceDataService.GetForecastFoodExpenditure
-        Throw Lacks("forecast component rules behind GetForecastFoodExpenditure")
+        Return ForecastProjection(Table(Of ForecastModel).Find(ForecastModelID), Table(Of ParticipationMonth).Find(ParticipationMonthID)).Projected.FoodExpenditures
     End Function
 
     Public Function GetEstimatedRebateInvoicePaymentDayOfMonth() As Integer Implements IFinanceDataService.GetEstimatedRebateInvoicePaymentDayOfMonth
-        Throw Lacks("rebate invoice payment dates behind GetEstimatedRebateInvoicePaymentDayOfMonth")
+        ' The day of the month on which most paid rebate invoices were paid (the earlier day on a tie);
+        ' 0 (no day) while no invoice is paid.
+        Dim paidDays = Table(Of RebateInvoice).Where(Function(i) i.StateAccountingPreTransactionID.HasValue).
+            Select(Function(i) Table(Of StateAccountingPreTransaction).Find(i.StateAccountingPreTransactionID.Value)).
+            Where(Function(t) t IsNot Nothing).Select(Function(t) t.StartDate.Day).ToList()
+        If paidDays.Count = 0 Then Return 0
+        Return paidDays.GroupBy(Function(d) d).OrderByDescending(Function(g) g.Count()).ThenBy(Function(g) g.Key).First().Key
     End Function
 
     Public Function SaveStateAgencyInvoiceAdjustment(Adjustment As StateAgencyInvoiceAdjustment) As Integer Implements IFinanceDataService.SaveStateAgencyInvoiceAdjustment
@@ -706,27 +725,59 @@ Public Class FinanceService
     End Function
 
     Public Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal)) Implements IFinanceDataService.GetNSACostForLocalAgencies
-        Throw Lacks("NSA expenditure figures behind GetNSACostForLocalAgencies")
+        Dim period = NSAPeriod(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths)
+        Return NSAExpenditures(period, LocalAgencyID).
+            GroupBy(Function(t) Tuple.Create(t.LocalAgencyID.Value, t.TransactionDateTime.Month)).
+            OrderBy(Function(g) g.Key.Item1).ThenBy(Function(g) g.Key.Item2).
+            Select(Function(g) Tuple.Create(g.Key.Item1, g.Key.Item2, g.Sum(Function(t) t.TransactionAmount))).ToList()
     End Function
 
     Public Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal) Implements IFinanceDataService.GetNSACostByLocalAgencyReportingPeriod
-        Throw Lacks("NSA expenditure figures behind GetNSACostByLocalAgencyReportingPeriod")
+        Dim period = NSAPeriod(CurrentMonthToDate, FiscalYearID, ReportingMonth, ShowForAllMonths)
+        Dim agency = Table(Of LocalAgency).Find(LocalAgencyID)
+        Dim stateAgencyIDs = Table(Of LocalAgency).Where(Function(l) agency Is Nothing OrElse l.StateAgencyID = agency.StateAgencyID).Select(Function(l) l.ID).ToList()
+        Dim localCost = NSAExpenditures(period, LocalAgencyID).Sum(Function(t) t.TransactionAmount)
+        Dim stateCost = NSAExpenditures(period, 0).Where(Function(t) stateAgencyIDs.Contains(t.LocalAgencyID.Value)).Sum(Function(t) t.TransactionAmount)
+        Dim localParticipants = ParticipationsOf(period.Item1, period.Item2, New List(Of Integer) From {LocalAgencyID}).Count
+        Dim stateParticipants = ParticipationsOf(period.Item1, period.Item2, stateAgencyIDs).Count
+        Return Tuple.Create(If(localParticipants = 0, 0D, localCost / localParticipants), If(stateParticipants = 0, 0D, stateCost / stateParticipants), localCost)
     End Function
 
     Public Function GetFundsExclude() As List(Of Fund) Implements IFinanceDataService.GetFundsExclude
-        Throw Lacks("mark on Fund telling which funds the main year-end closing leaves out, behind GetFundsExclude")
+        Return Table(Of Fund).Where(Function(f) f.IsExcludedFromYearEndClose)
     End Function
 
     Public Function DoMatchingStateFMAdminFundsExist(FederalAllocations As List(Of GrantAllocation), StateAgencyID As Integer) As Boolean Implements IFinanceDataService.DoMatchingStateFMAdminFundsExist
-        Throw Lacks("mark telling which state funds match Farmers Market admin, behind DoMatchingStateFMAdminFundsExist")
+        ' The state (grant type 2) allocations of the agency in the same funds must reach the configured
+        ' percent of the federal allocations, fiscal year by fiscal year.
+        Dim configuration = Table(Of SystemConfiguration).All().FirstOrDefault()
+        Dim percent = If(configuration Is Nothing, 0D, configuration.MinStateMatchingFMAdminPercent)
+        Dim fundIDs = FederalAllocations.Select(Function(a) a.FundID).Distinct().ToList()
+        Dim stateAllocations = Table(Of Grant).Where(Function(g) g.StateAgencyID = StateAgencyID AndAlso g.GrantTypeID = 2 AndAlso Not g.IsDeleted).
+            SelectMany(Function(g) g.GrantAllocations).Where(Function(a) fundIDs.Contains(a.FundID)).ToList()
+        Return FederalAllocations.GroupBy(Function(a) a.FiscalYearID).All(
+            Function(g) stateAllocations.Where(Function(a) a.FiscalYearID = g.Key).Sum(Function(a) a.AllocationAmount.GetValueOrDefault()) >=
+                        g.Sum(Function(a) a.AllocationAmount.GetValueOrDefault()) * percent / 100D)
     End Function
 
     Public Function GetUnallocatedTransactionsByFiscalYear(CategoryID As Integer, FiscalYearID As Integer) As List(Of StateAccountingUnallocatedTransaction) Implements IFinanceDataService.GetUnallocatedTransactionsByFiscalYear
-        Throw Lacks("mark telling which state accounting transactions are still unallocated, behind GetUnallocatedTransactionsByFiscalYear")
+        Dim year = Table(Of FiscalYear).Find(FiscalYearID)
+        If year Is Nothing Then Return New List(Of StateAccountingUnallocatedTransaction)
+        Return Table(Of StateAccountingPreTransaction).Where(Function(t) t.AccountingPreTransactionCategoryID.GetValueOrDefault() = CategoryID AndAlso Not t.IsAllocated AndAlso
+                                                                t.StartDate.Date >= year.StartDate.Date AndAlso t.StartDate.Date <= year.EndDate.Date).
+            Select(Function(t) New StateAccountingUnallocatedTransaction With {.TransactionAmount = t.Amount}).ToList()
     End Function
 
     Public Function CalculateAGPForTypeIIConversion(FiscalYearID As Integer, StateAgencyID As Integer) As Decimal Implements IFinanceDataService.CalculateAGPForTypeIIConversion
-        Throw Lacks("rule for the average grant per participant, behind CalculateAGPForTypeIIConversion")
+        ' AGP = the state agency's NSA grant allocations of the fiscal year / its participations in the
+        ' fiscal year's participation months (a grant per participant-month); 0 without participations.
+        Dim year = Table(Of FiscalYear).Find(FiscalYearID)
+        If year Is Nothing Then Return 0D
+        Dim nsaFundIDs = GetAllFundIDsByExpenseRevenueCategory(ExpenseRevenueCategoriesEnum.NSA)
+        Dim grantAmount = nsaFundIDs.Sum(Function(f) GetFundAmountByFiscalYear(StateAgencyID, f, FiscalYearID))
+        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
+        Dim participations = ParticipationsOf(year.StartDate, year.EndDate, agencyIDs).Count
+        Return If(participations = 0, 0D, grantAmount / participations)
     End Function
 
     Public Function GetEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult Implements IFinanceDataService.GetEBCICalculationResult
@@ -753,6 +804,90 @@ Public Class FinanceService
                                                .EBTCardCount = paid.Select(Function(t) t.EBTCardInventoryItemID).Distinct().Count(),
                                                .EBTRebatesInvoiceCost = Table(Of RebateInvoice).Where(Function(r) r.IsEBT.GetValueOrDefault() AndAlso r.DateGenerated.Date >= StartDate.Date AndAlso r.DateGenerated.Date <= EndDate.Date).Sum(Function(r) r.NetInvoiceAmount),
                                                .EBTMonthlyFoodBreakdown = breakdown}
+    End Function
+
+    ''' <summary>The placeholder items of the algorithm's saved formula.</summary>
+    Private Shared Function PlaceholderItems(AlgorithmID As Integer) As List(Of AlgorithmStack)
+        Dim algorithm = Table(Of Algorithm).Find(AlgorithmID)
+        If algorithm Is Nothing OrElse algorithm.AlgorithmStack Is Nothing Then Return New List(Of AlgorithmStack)
+        Return algorithm.AlgorithmStack.Where(Function(i) i.ctAlgorithmPlaceholderID.HasValue).ToList()
+    End Function
+
+    ''' <summary>The non-deleted participations of the months starting from StartDate to EndDate whose family's clinic belongs to one of the local agencies.</summary>
+    Private Shared Function ParticipationsOf(StartDate As Date, EndDate As Date, LocalAgencyIDs As List(Of Integer)) As List(Of Participation)
+        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date >= StartDate.Date AndAlso m.StartDate.Date <= EndDate.Date).Select(Function(m) m.ID).ToList()
+        Return Table(Of Participation).Where(Function(p) Not p.IsDeleted AndAlso monthIDs.Contains(p.ParticipationMonthID) AndAlso LocalAgencyIDs.Contains(LocalAgencyOfIndividual(p.IndividualID)))
+    End Function
+
+    ''' <summary>The local agency of the individual's family's clinic; 0 when there is none.</summary>
+    Private Shared Function LocalAgencyOfIndividual(IndividualID As Integer) As Integer
+        Dim person = Table(Of Individual).Find(IndividualID)
+        Dim family = If(person Is Nothing, Nothing, Table(Of Family).Find(person.FamilyID))
+        Dim clinic = If(family Is Nothing, Nothing, Table(Of Clinic).Find(family.ClinicID))
+        Return If(clinic Is Nothing, 0, clinic.LocalAgencyID)
+    End Function
+
+    ''' <summary>
+    ''' The NSA report period: the current month to date; else the reporting month (1 to 12) of the fiscal
+    ''' year; else (all months, or no month chosen) the whole fiscal year (every date without one).
+    ''' </summary>
+    Private Shared Function NSAPeriod(CurrentMonthToDate As Boolean, FiscalYearID As Integer, ReportingMonth As Integer, ShowForAllMonths As Boolean) As Tuple(Of Date, Date)
+        If CurrentMonthToDate Then Return Tuple.Create(New Date(Date.Today.Year, Date.Today.Month, 1), Date.Today)
+        Dim year = Table(Of FiscalYear).Find(FiscalYearID)
+        If year Is Nothing Then Return Tuple.Create(Date.MinValue, Date.MaxValue.Date)
+        Dim first = year.StartDate.Date
+        Dim last = year.EndDate.Date
+        If ShowForAllMonths OrElse ReportingMonth < 1 OrElse ReportingMonth > 12 Then Return Tuple.Create(first, last)
+        Dim monthStart = New Date(first.Year, first.Month, 1)
+        While monthStart <= last AndAlso monthStart.Month <> ReportingMonth
+            monthStart = monthStart.AddMonths(1)
+        End While
+        Dim monthEnd = monthStart.AddMonths(1).AddDays(-1)
+        Return Tuple.Create(If(monthStart < first, first, monthStart), If(monthEnd > last, last, monthEnd))
+    End Function
+
+    ''' <summary>The NSA expenditures (transactions under an NSA expense/revenue category code) of the local agency (every local agency when 0) in the period.</summary>
+    Private Shared Function NSAExpenditures(Period As Tuple(Of Date, Date), LocalAgencyID As Integer) As List(Of StateAccountingTransaction)
+        Dim nsaCodes = Table(Of LevelInfo).Where(Function(l) l.ExpenseRevenueCategoryID = ExpenseRevenueCategoriesEnum.NSA).Select(Function(l) l.ID).ToList()
+        Return Table(Of StateAccountingTransaction).Where(Function(t) t.LocalAgencyID.HasValue AndAlso (LocalAgencyID = 0 OrElse t.LocalAgencyID.Value = LocalAgencyID) AndAlso
+                                                              nsaCodes.Contains(t.LevelInfoID) AndAlso t.TransactionDateTime.Date >= Period.Item1 AndAlso t.TransactionDateTime.Date <= Period.Item2)
+    End Function
+
+    ''' <summary>
+    ''' The forecast model's figures for the month. Current: the saved participations, paid food
+    ''' instruments (food expenditures) of the model's state agency and the rebate invoices of the
+    ''' month's redemptions. Projected: the saved caseload of the local agencies for the fiscal year
+    ''' holding the month, as participants, at the current food expenditure and rebate per participant.
+    ''' </summary>
+    Private Shared Function ForecastProjection(Model As ForecastModel, Month As ParticipationMonth) As Projection
+        If Model Is Nothing Then Throw New FaultException("No such forecast model is saved.")
+        If Month Is Nothing Then Throw New FaultException("No such participation month is saved.")
+        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = Model.StateAgencyID).Select(Function(l) l.ID).ToList()
+        Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
+        Dim participants = ParticipationsOf(Month.StartDate, Month.StartDate, agencyIDs).Count
+        Dim expenditures = Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = Month.ID AndAlso f.ClinicID.HasValue AndAlso clinicIDs.Contains(f.ClinicID.Value)).Sum(Function(f) f.PaidAmount)
+        Dim rebates = Table(Of RebateInvoice).Where(Function(i) i.LastRedemptionDate.Date >= Month.StartDate.Date AndAlso i.LastRedemptionDate.Date <= Month.EndDate.Date).Sum(Function(i) i.NetInvoiceAmount)
+        Dim expenditurePer = If(participants = 0, 0D, expenditures / participants)
+        Dim rebatePer = If(participants = 0, 0D, rebates / participants)
+        Dim current = ProjectionFigures(participants, expenditurePer, rebatePer)
+        Dim caseload = Table(Of CaseloadLocalAgency).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID) AndAlso InFiscalYear(c.FiscalYearID, Month.StartDate)).Sum(Function(c) c.CaseloadAmount)
+        Dim projected = ProjectionFigures(CInt(caseload), expenditurePer, rebatePer)
+        Return New Projection With {.ParticipationMonth = Month, .MonthDescription = Month.Description, .Current = current, .Projected = projected,
+                                    .IsMonthClosed = Table(Of MonthEndClose).Where(Function(c) c.ParticipationMonthID = Month.ID AndAlso c.StateAgencyID = Model.StateAgencyID AndAlso Not c.IsMonthReopen).Any(),
+                                    .AdditionalParticipants = projected.NumberOfParticipants - current.NumberOfParticipants,
+                                    .Variation = projected.SpendingLevel - current.SpendingLevel}
+    End Function
+
+    Private Shared Function InFiscalYear(FiscalYearID As Integer, Day As Date) As Boolean
+        Dim year = Table(Of FiscalYear).Find(FiscalYearID)
+        Return year IsNot Nothing AndAlso year.StartDate.Date <= Day.Date AndAlso year.EndDate.Date >= Day.Date
+    End Function
+
+    Private Shared Function ProjectionFigures(Participants As Integer, ExpenditurePerParticipant As Decimal, RebatePerParticipant As Decimal) As ProjectionDetail
+        Dim expenditures = Participants * ExpenditurePerParticipant
+        Dim rebates = Participants * RebatePerParticipant
+        Return New ProjectionDetail With {.NumberOfParticipants = Participants, .FoodExpenditures = expenditures, .Rebates = rebates, .FoodCost = expenditures - rebates,
+                                          .CostPerParticipant = ExpenditurePerParticipant - RebatePerParticipant, .SpendingLevel = expenditures - rebates}
     End Function
 
 End Class

@@ -139,7 +139,13 @@ Public Class InventoryService
     End Function
 
     Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult) Implements IInventoryDataService.GetProductInventoryItemSearchResults
-        Throw Lacks("warehouse and inventory status on Item, behind GetProductInventoryItemSearchResults")
+        Dim product = Table(Of Product).Find(ProductID)
+        Dim type = If(product Is Nothing, Nothing, Table(Of ProductType).Find(product.ProductTypeID))
+        ' Each saved item is one unit of the product: one row of quantity 1.
+        Return Table(Of Item).Where(Function(i) i.ProductID = ProductID AndAlso i.WarehouseID = WarehouseID AndAlso (Not InventoryStatusID.HasValue OrElse i.InventoryStatusID = InventoryStatusID.Value)).
+            Select(Function(i) New ProductInventoryItemSearchResult With {.ItemID = i.ID, .ItemName = i.Name, .WICSerialNumber = i.WICSerialNumber, .ManufacturerSerialNumber = i.ManufacturerSerialNumber,
+                                                                          .ManufacturerExpirationDate = i.ManufacturerExpirationDate, .InventoryStatusID = i.InventoryStatusID, .InventoryStatusDate = i.InventoryStatusDate,
+                                                                          .InventoryStatusQuantity = 1, .ProductID = i.ProductID, .IsSerialized = type IsNot Nothing AndAlso type.IsSerialized}).ToList()
     End Function
 
 End Class

@@ -12,6 +12,9 @@ Namespace Tormevo.Model
         Public Property ctAlgorithmOperatorID As Integer?
         Public Property ctAlgorithmPlaceholderID As Integer?
 
+        ''' <summary>For a placeholder item: True when it stands for a clinic's figure, False for a local agency's.</summary>
+        Public Property IsClinicPlaceholder As Boolean
+
     End Class
 
 End Namespace

@@ -50,6 +50,9 @@ Namespace Tormevo.Model
         Public Shared Function GetFundsExclude() As List(Of Fund)
             Return DataServicesFactory.GetFinanceDataService().GetFundsExclude()
         End Function
+
+        ''' <summary>True for a fund the main year-end closing leaves out: it is closed on the year-end closing of other funds.</summary>
+        Public Property IsExcludedFromYearEndClose As Boolean
     End Class
 
 End Namespace

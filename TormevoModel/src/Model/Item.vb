@@ -43,5 +43,14 @@ Namespace Tormevo.Model
         Private Function HasSerialNumber(Number As String) As Boolean
             Return Not String.IsNullOrEmpty(Number) AndAlso (Number = SerialNumber OrElse Number = WICSerialNumber OrElse Number = ManufacturerSerialNumber)
         End Function
+
+        ''' <summary>The warehouse the item is kept at.</summary>
+        Public Property WarehouseID As Integer
+
+        ''' <summary>The item's current inventory status.</summary>
+        Public Property InventoryStatusID As Integer
+
+        ''' <summary>When the item took its current inventory status.</summary>
+        Public Property InventoryStatusDate As Date
     End Class
 End Namespace

@@ -63,5 +63,8 @@ Namespace Tormevo.Model
             Dim codes = LevelInfo.GetLevelInfosbyFiscalYearId(FiscalYearID).Select(Function(l) l.ID).ToList()
             Return GetInRange(Date.MinValue, Date.MaxValue).Where(Function(t) t.AccountingPreTransactionCategoryID.GetValueOrDefault() = AccountingPreTransactionCategory.Income AndAlso t.StateAgencyID.GetValueOrDefault() = StateAgencyID AndAlso codes.Contains(t.LevelInfoID)).Sum(Function(t) t.Amount)
         End Function
+
+        ''' <summary>True once the transaction's amount is allocated to its funds.</summary>
+        Public Property IsAllocated As Boolean
     End Class
 End Namespace
