@@ -18,6 +18,7 @@ Public Class FederalFinancialreportSF425
     Private m_SelectedRPEndDate As KeyValuePair(Of DateTime, String)?
     Private m_SelectedReportType As KeyValuePair(Of Integer, String)?
     Private m_RPEndDates As Dictionary(Of DateTime, String)
+    Private m_FederalFinancialReportSF425 As Tormevo.Model.FederalFinancialReportSF425
 #End Region
 
 #Region "Init"

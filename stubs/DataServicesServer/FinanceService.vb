@@ -890,4 +890,14 @@ Public Class FinanceService
                                           .CostPerParticipant = ExpenditurePerParticipant - RebatePerParticipant, .SpendingLevel = expenditures - rebates}
     End Function
 
+    Public Function SaveFederalFinancialReportSF425(Report As FederalFinancialReportSF425, Content As Byte(), IsAttachment As Boolean) As Integer Implements IFinanceDataService.SaveFederalFinancialReportSF425
+        Dim id = Table(Of FederalFinancialReportSF425).Save(Report)
+        If Content IsNot Nothing Then SF425Reports(Tuple.Create(id, IsAttachment)) = Content
+        Return id
+    End Function
+
+    Public Function GetFNS798ReportsByFileName(FileName As String) As List(Of FNS798Report) Implements IFinanceDataService.GetFNS798ReportsByFileName
+        Return Table(Of FNS798Report).Where(Function(r) String.Equals(r.Filename, FileName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
 End Class

@@ -22,6 +22,9 @@ Friend Module Store
     ''' <summary>FNS-798 report files by (ParticipationMonthID, FileName).</summary>
     Friend ReadOnly Fns798Reports As New ConcurrentDictionary(Of Tuple(Of Integer, String), Byte())
 
+    ''' <summary>SF-425 report files by (report ID, whether it is the SF-425A attachment).</summary>
+    Friend ReadOnly SF425Reports As New ConcurrentDictionary(Of Tuple(Of Integer, Boolean), Byte())
+
     ''' <summary>Individual IDs by participant ID.</summary>
     Friend ReadOnly IndividualIDs As New ConcurrentDictionary(Of String, Integer)
 

@@ -16,6 +16,7 @@ namespace Microsoft.Office.Interop.Excel
     public interface Workbooks
     {
         Workbook Open(string Filename);
+        Workbook Add();
     }
 
     public interface Workbook
@@ -29,11 +30,22 @@ namespace Microsoft.Office.Interop.Excel
     public interface Sheets
     {
         object this[object Index] { get; }
+        int Count { get; }
+        object Add();
     }
 
     public interface Worksheet
     {
         PageSetup PageSetup { get; }
+        string Name { get; set; }
+        Range Cells { get; }
+    }
+
+    /// <summary>Cells of a worksheet: Cells[row, column] is the cell (a Range) at that place.</summary>
+    public interface Range
+    {
+        object this[object RowIndex, object ColumnIndex] { get; }
+        object Value { get; set; }
     }
 
     public interface PageSetup

@@ -503,6 +503,14 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTEBCICalculationResult(StartDate As Date, EndDate As Date, StateAgencyID As Integer, ParticipationMonthID As Integer) As EBCICalculationResult
 
+        ''' <summary>Saves the SF-425 report record with the content of its file (its SF-425A attachment's when IsAttachment); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFederalFinancialReportSF425(Report As FederalFinancialReportSF425, Content As Byte(), IsAttachment As Boolean) As Integer
+
+        ''' <summary>The saved FNS-798 reports whose file has that name (in any case).</summary>
+        <OperationContract()>
+        Function GetFNS798ReportsByFileName(FileName As String) As List(Of FNS798Report)
+
     End Interface
 
 End Namespace

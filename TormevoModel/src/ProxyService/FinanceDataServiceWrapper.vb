@@ -546,6 +546,14 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTEBCICalculationResult(StartDate, EndDate, StateAgencyID, ParticipationMonthID)
         End Function
 
+        Public Function SaveFederalFinancialReportSF425(Report As Model.FederalFinancialReportSF425, Content As Byte(), IsAttachment As Boolean) As Integer Implements Model.IFinanceDataService.SaveFederalFinancialReportSF425
+            Return Service.SaveFederalFinancialReportSF425(Report, Content, IsAttachment)
+        End Function
+
+        Public Function GetFNS798ReportsByFileName(FileName As String) As List(Of Model.FNS798Report) Implements Model.IFinanceDataService.GetFNS798ReportsByFileName
+            Return Service.GetFNS798ReportsByFileName(FileName)
+        End Function
+
     End Class
 
 End Namespace
