@@ -5,6 +5,14 @@ Public Class GenerateInvoiceEBCI
 
 #Region " Members "
 
+	''' <summary>
+	''' The permission codes the screen hands to its popups. The settings popup is secured by 50001, as the
+	''' EBT invoice screen secures the same popup.
+	''' </summary>
+	Private Shadows Enum AppPermissionCode
+		ViewConfigRequirementsEBCI = 50001
+	End Enum
+
 	Private m_StateAgencyInvoiceSetting As StateAgencyInvoiceSetting
 	Private m_ConfigRequirementsEBCI As ConfigRequirementsEBCI = New ConfigRequirementsEBCI(False)
 	Private m_EBCIInvoiceAdjustment As EBCIInvoiceAdjustment = New EBCIInvoiceAdjustment

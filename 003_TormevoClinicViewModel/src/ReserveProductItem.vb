@@ -20,6 +20,11 @@ Public Class ReserveProductItem
 
 #Region "Private Members"
 
+    ''' <summary>
+    ''' The business-logic value the commands hand to the access checks: True, so the user's access
+    ''' level alone decides, and a user without it meets the default access-not-granted state.
+    ''' </summary>
+    Private Const DefaultAccessNotGrantedMessage As Boolean = True
     Private m_ProductItemTobeDeleted As ProductInventoryItemSearchResult
     Private m_CheckedProductItems As Dictionary(Of String, ProductInventoryItemSearchResult)
     Private m_CheckedProductItemsToBeReserved As ObservableCollection(Of ProductInventoryItemSearchResult)

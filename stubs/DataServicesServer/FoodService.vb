@@ -573,4 +573,14 @@ Public Class FoodService
         Return Table(Of DelayedSignatureParticipation).Where(Function(p) Not p.IsDeleted AndAlso Not p.IsDisregarded AndAlso IndividualIDs.Contains(p.IndividualID)).Select(Function(p) p.IndividualID).Distinct().ToList()
     End Function
 
+    Public Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String)) Implements IFoodDataService.GetEBTRedemptionTransactionDetails
+        Dim transaction = Table(Of EBTRedemptionTransaction).Find(EBTRedemptionTransactionID)
+        If transaction Is Nothing Then Return Nothing
+        If transaction.EBTRedemptionTransactionDetails Is Nothing Then transaction.EBTRedemptionTransactionDetails = Table(Of EBTRedemptionTransactionDetail).Where(Function(d) d.EBTRedemptionTransactionID = EBTRedemptionTransactionID)
+        Dim holder = Table(Of Individual).Find(transaction.IndividualID)
+        Dim card = Table(Of Item).Find(transaction.EBTCardInventoryItemID)
+        Return Tuple.Create(transaction, Tuple.Create(If(holder Is Nothing, String.Empty, holder.FirstName), If(holder Is Nothing, String.Empty, holder.LastName),
+                                                      If(card Is Nothing, String.Empty, If(card.SerialNumber, card.WICSerialNumber))))
+    End Function
+
 End Class

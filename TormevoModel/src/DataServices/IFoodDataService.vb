@@ -457,6 +457,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs As List(Of Integer)) As List(Of Integer)
 
+        ''' <summary>The EBT redemption transaction with its detail lines, the card holder's first and last name, and the card's number; Nothing when there is no such transaction.</summary>
+        <OperationContract()>
+        Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String))
+
     End Interface
 
 End Namespace

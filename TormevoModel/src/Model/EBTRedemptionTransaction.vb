@@ -59,6 +59,11 @@ Namespace Tormevo.Model
         Public Shared Function GetAllEBTTransactionCountForVendorView(Filter As Object) As Object
             Return DataServicesFactory.GetFoodDataService().GetAllEBTTransactionCountForVendorView(Filter)
         End Function
+
+        ''' <summary>The transaction of that ID with its detail lines (Item1), the card holder's first and last name and the card's number (Item2).</summary>
+        Public Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String))
+            Return DataServicesFactory.GetFoodDataService().GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID)
+        End Function
     End Class
 
 End Namespace

@@ -5,10 +5,11 @@ Namespace Tormevo.Model
     Public Class Reports
         Inherits ModelBase
 
+        ''' <summary>The reports the screens open by name; each one's StringValue is the name the report is kept under.</summary>
         Public Enum ReportName
-            GenerateInvoiceEBCI
-            ManualFoodInstrumentFIs
-            State_Level_EBT_EBCI_Report
+            <Framework.Attributes.StringEnumValue("GenerateInvoiceEBCI")> GenerateInvoiceEBCI
+            <Framework.Attributes.StringEnumValue("ManualFoodInstrumentFIs")> ManualFoodInstrumentFIs
+            <Framework.Attributes.StringEnumValue("State_Level_EBT_EBCI_Report")> State_Level_EBT_EBCI_Report
         End Enum
         Public Property IsActive As Boolean
         Public Property Name As String

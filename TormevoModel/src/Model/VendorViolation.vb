@@ -15,5 +15,32 @@ Namespace Tormevo.Model
         Public Property OverrideByUserId As Integer
         Public Property [Date] As Date
         Public Property InvestigationID As Integer?
+
+        ''' <summary>Where the screens go once an investigation's violations are assessed.</summary>
+        Public Enum NavigateAfterVendorViolationAssessment
+            ''' <summary>No violation disqualifies the vendor: the investigation summary.</summary>
+            None = 0
+            ''' <summary>A violation found by compliance buys disqualifies the vendor.</summary>
+            DisqualificationIllegalCompliance = 1
+            ''' <summary>A violation of an EBT retailer buy disqualifies the vendor.</summary>
+            DisqualificationEBTRetailerBuy = 2
+        End Enum
+
+        ''' <summary>
+        ''' Where to go after the violations are assessed: a disqualification when an assessed violation
+        ''' has a penalty that disqualifies (a disqualification period, required or given, or a permanent
+        ''' disqualification); of an EBT retailer buy when that violation's category names EBT, else of
+        ''' illegal compliance. None otherwise.
+        ''' </summary>
+        Public Shared Function GetNavigationAfterVendorViolationAssessment(Violations As List(Of VendorViolation)) As NavigateAfterVendorViolationAssessment
+            Dim disqualifying = Violations.Where(Function(v) v.IsAssessed AndAlso v.Violation IsNot Nothing AndAlso v.Violation.ViolationPenalties IsNot Nothing AndAlso
+                                                    v.Violation.ViolationPenalties.Any(Function(p) p.DisqualificationPeriodRequired OrElse p.DisqualificationPeriod.GetValueOrDefault() > 0 OrElse
+                                                                                                  Not String.IsNullOrEmpty(p.PermanentDisqualification))).ToList()
+            If disqualifying.Count = 0 Then Return NavigateAfterVendorViolationAssessment.None
+            If disqualifying.Any(Function(v) v.Violation.Category IsNot Nothing AndAlso v.Violation.Category.IndexOf("EBT", StringComparison.OrdinalIgnoreCase) >= 0) Then
+                Return NavigateAfterVendorViolationAssessment.DisqualificationEBTRetailerBuy
+            End If
+            Return NavigateAfterVendorViolationAssessment.DisqualificationIllegalCompliance
+        End Function
     End Class
 End Namespace

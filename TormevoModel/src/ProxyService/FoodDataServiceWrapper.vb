@@ -514,6 +514,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetIndividualIDsWithPendingDelayedSignatureParticipations(IndividualIDs)
         End Function
 
+        Public Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of Model.EBTRedemptionTransaction, Tuple(Of String, String, String)) Implements Model.IFoodDataService.GetEBTRedemptionTransactionDetails
+            Return Service.GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID)
+        End Function
+
     End Class
 
 End Namespace
