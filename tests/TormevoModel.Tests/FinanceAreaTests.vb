@@ -87,6 +87,54 @@ Public Class FinanceAreaTests
         Assert.Equal({20}, m_Client.CountsForZip(id, "462021234"))
     End Sub
 
+    ''' <summary>Caseload allocation: a formula's placeholders are counted by kind and worked out over the saved caseload of the agency.</summary>
+    <Fact>
+    Public Sub CaseloadFormulaRunsOverTheSavedCaseload()
+        Assert.Equal("1|0|130", m_Client.RunCaseloadFormula(LocalAgencyID:=7711, FiscalYearID:=7712))
+    End Sub
+
+    ''' <summary>Year-end closing: the unallocated transactions are those of the category in the fiscal year not allocated yet.</summary>
+    <Fact>
+    Public Sub UnallocatedTransactionsOfTheCategoryAndYear()
+        Assert.Equal({40D}, m_Client.UnallocatedAmounts(2043))
+    End Sub
+
+    ''' <summary>Manage grant: state Farmers Market admin funds match the federal ones when they reach the configured percent.</summary>
+    <Fact>
+    Public Sub StateFMAdminFundsMatchAtTheConfiguredPercent()
+        Assert.Equal("True|False", m_Client.MatchingStateFunds(StateAgencyID:=7721, FundID:=7722, FiscalYearID:=7723))
+    End Sub
+
+    ''' <summary>Local agency NSA charts: the agency's NSA expenditures are summed by month of the fiscal year.</summary>
+    <Fact>
+    Public Sub NSACostIsSummedByMonth()
+        Assert.Equal("7731:10=150|7731:11=70", m_Client.NSACostByMonth(LocalAgencyID:=7731, EndYear:=2041))
+    End Sub
+
+    ''' <summary>Federal financial report SF-425: the fund's grants, the federal funds authorized and the expenditures of the period.</summary>
+    <Fact>
+    Public Sub SF425FiguresComeFromTheSavedGrantsAndSpending()
+        Assert.Equal("2|False|1500|200|1300", m_Client.SF425Figures(StateAgencyID:=7741, FundID:=7742, EndYear:=2042))
+    End Sub
+
+    ''' <summary>Caseload eligibility data set: an uploaded CSV file is saved as a data set with its rows.</summary>
+    <Fact>
+    Public Sub UploadedCsvBecomesADataSetWithItsRows()
+        Assert.Equal("True|12|34", m_Client.UploadEligibleCsv())
+    End Sub
+
+    ''' <summary>Generate FNS-798: an uploaded report file replaces the content of the saved report of that name.</summary>
+    <Fact>
+    Public Sub UploadedFNS798FileReplacesTheSavedReportsContent()
+        Assert.Equal("File was imported successfully.|edited|True", m_Client.UploadFNS798(ParticipationMonthID:=7751))
+    End Sub
+
+    ''' <summary>Inventory audit: an assessed violation with a disqualifying penalty leads to a disqualification.</summary>
+    <Fact>
+    Public Sub DisqualifyingViolationLeadsToDisqualification()
+        Assert.Equal("DisqualificationIllegalCompliance|None", m_Client.NavigationAfterAssessment())
+    End Sub
+
 End Class
 
 ''' <summary>The calls of FinanceAreaTests, made in the client's domain.</summary>
@@ -204,6 +252,124 @@ Public Class FinanceAreaClient
 
     Public Function CountsForZip(ID As Integer, Zip As String) As Integer()
         Return PotentialEligibleDetail.GetPage(0, 10, Nothing, New PotentialEligibleDetailFilter With {.PotentialEligibleID = ID, .ZipCode = Zip}).Select(Function(d) d.Count).ToArray()
+    End Function
+
+    ''' <summary>Saves the agency's caseload and the formula "placeholder * 2 + 10"; returns agency placeholders | clinic placeholders | value.</summary>
+    Public Function RunCaseloadFormula(LocalAgencyID As Integer, FiscalYearID As Integer) As String
+        CaseloadLocalAgency.SaveList(New List(Of CaseloadLocalAgency) From {New CaseloadLocalAgency With {.LocalAgencyID = LocalAgencyID, .FiscalYearID = FiscalYearID, .CaseloadAmount = 60D}})
+        Dim formula As New Algorithm With {.Name = "Double", .ctAlgorithmDomainID = 1, .AlgorithmStack = New List(Of AlgorithmStack) From {
+            New AlgorithmStack With {.StackOrder = 0, .ctAlgorithmPlaceholderID = 1},
+            New AlgorithmStack With {.StackOrder = 1, .ctAlgorithmOperatorID = 3},
+            New AlgorithmStack With {.StackOrder = 2, .Operand = 2D},
+            New AlgorithmStack With {.StackOrder = 3, .ctAlgorithmOperatorID = 1},
+            New AlgorithmStack With {.StackOrder = 4, .Operand = 10D}}}
+        formula.Save()
+        Dim calculation As New CaseloadAlgorithm(formula.ID)
+        Return calculation.CountOfAgencyPlaceholders & "|" & calculation.CountOfClinicPlaceholders & "|" & calculation.Execute(FiscalYearID, LocalAgencyID, Nothing)
+    End Function
+
+    ''' <summary>Saves transactions in and out of the fiscal year ending in EndYear, allocated or not, of two categories; returns the unallocated state warrant amounts.</summary>
+    Public Function UnallocatedAmounts(EndYear As Integer) As Decimal()
+        Dim year As New FiscalYear With {.YearTypeID = YearTypeEnum.FFY, .StartDate = New Date(EndYear - 1, 10, 1), .EndDate = New Date(EndYear, 9, 30)}
+        FiscalYear.SaveOrUpdateFiscalYear(year)
+        Dim warrant = CInt(StateAccountingPreTransaction.AccountingPreTransactionCategory.StateWarrant)
+        Call New StateAccountingPreTransaction With {.AccountingPreTransactionCategoryID = warrant, .Amount = 40D, .StartDate = New Date(EndYear, 1, 5)}.Save()
+        Call New StateAccountingPreTransaction With {.AccountingPreTransactionCategoryID = warrant, .Amount = 50D, .StartDate = New Date(EndYear, 1, 6), .IsAllocated = True}.Save()
+        Call New StateAccountingPreTransaction With {.AccountingPreTransactionCategoryID = warrant, .Amount = 60D, .StartDate = New Date(EndYear, 11, 1)}.Save()
+        Call New StateAccountingPreTransaction With {.AccountingPreTransactionCategoryID = CInt(StateAccountingPreTransaction.AccountingPreTransactionCategory.USDA), .Amount = 70D, .StartDate = New Date(EndYear, 1, 7)}.Save()
+        Return StateAccountingUnallocatedTransaction.GetUnallocatedTransactionsByFiscalYear(StateAccountingPreTransaction.AccountingPreTransactionCategory.StateWarrant, year).Select(Function(t) t.TransactionAmount).ToArray()
+    End Function
+
+    ''' <summary>With 50% configured and a state grant of 600 in the fund: matches 1000 federal | matches 1400 federal.</summary>
+    Public Function MatchingStateFunds(StateAgencyID As Integer, FundID As Integer, FiscalYearID As Integer) As String
+        Dim configuration = SystemConfiguration.Current
+        Dim percent = configuration.MinStateMatchingFMAdminPercent
+        configuration.MinStateMatchingFMAdminPercent = 50D
+        configuration.Save()
+        Try
+            DataServicesFactory.GetFinanceDataService().SaveGrant(New Grant With {.StateAgencyID = StateAgencyID, .GrantTypeID = 2, .GrantTitle = "State FM admin",
+                .GrantAllocations = New List(Of GrantAllocation) From {New GrantAllocation With {.FundID = FundID, .FiscalYearID = FiscalYearID, .AllocationAmount = 600D}}})
+            Dim federal = Function(amount As Decimal) New List(Of GrantAllocation) From {New GrantAllocation With {.FundID = FundID, .FiscalYearID = FiscalYearID, .AllocationAmount = amount}}
+            Return GrantAllocation.DoMatchingStateFMAdminFundsExist(federal(1000D), StateAgencyID) & "|" & GrantAllocation.DoMatchingStateFMAdminFundsExist(federal(1400D), StateAgencyID)
+        Finally
+            configuration.MinStateMatchingFMAdminPercent = percent
+            configuration.Save()
+        End Try
+    End Function
+
+    ''' <summary>Saves NSA and food expenditures of the agency in the fiscal year ending in EndYear (and one after it); returns agency:month=cost lines.</summary>
+    Public Function NSACostByMonth(LocalAgencyID As Integer, EndYear As Integer) As String
+        Dim year As New FiscalYear With {.YearTypeID = YearTypeEnum.FFY, .StartDate = New Date(EndYear - 1, 10, 1), .EndDate = New Date(EndYear, 9, 30)}
+        FiscalYear.SaveOrUpdateFiscalYear(year)
+        Dim nsa As New LevelInfo With {.FiscalYearID = year.ID, .ExpenseRevenueCategoryID = ExpenseRevenueCategoriesEnum.NSA, .IsExpense = True}
+        nsa.Save()
+        Dim food As New LevelInfo With {.FiscalYearID = year.ID, .ExpenseRevenueCategoryID = ExpenseRevenueCategoriesEnum.Food, .IsExpense = True}
+        food.Save()
+        For Each t In {Tuple.Create(nsa.ID, New Date(EndYear - 1, 10, 3), 100D), Tuple.Create(nsa.ID, New Date(EndYear - 1, 10, 20), 50D),
+                       Tuple.Create(nsa.ID, New Date(EndYear - 1, 11, 2), 70D), Tuple.Create(food.ID, New Date(EndYear - 1, 11, 2), 900D),
+                       Tuple.Create(nsa.ID, New Date(EndYear, 10, 2), 500D)}
+            Call New StateAccountingTransaction With {.LocalAgencyID = LocalAgencyID, .LevelInfoID = t.Item1, .TransactionDateTime = t.Item2, .TransactionAmount = t.Item3}.SaveTransaction()
+        Next
+        Return String.Join("|", LocalAgency.GetNSACostForLocalAgencies(False, year, 13, True, LocalAgencyID).Select(Function(c) c.Item1 & ":" & c.Item2 & "=" & c.Item3.ToString("0")))
+    End Function
+
+    ''' <summary>Saves two grants of the fund and year and the fund's spending; returns grants | single award | authorized | expenditures | unobligated.</summary>
+    Public Function SF425Figures(StateAgencyID As Integer, FundID As Integer, EndYear As Integer) As String
+        Dim year As New FiscalYear With {.YearTypeID = YearTypeEnum.FFY, .StartDate = New Date(EndYear - 1, 10, 1), .EndDate = New Date(EndYear, 9, 30)}
+        FiscalYear.SaveOrUpdateFiscalYear(year)
+        For Each amount In {1000D, 500D}
+            DataServicesFactory.GetFinanceDataService().SaveGrant(New Grant With {.StateAgencyID = StateAgencyID, .GrantTypeID = 1, .GrantTitle = "Federal " & amount,
+                .GrantStartDate = year.StartDate, .GrantEndDate = year.EndDate,
+                .GrantAllocations = New List(Of GrantAllocation) From {New GrantAllocation With {.FundID = FundID, .FiscalYearID = year.ID, .AllocationAmount = amount}}})
+        Next
+        Call New StateAccountingTransaction With {.StateAgencyID = StateAgencyID, .FundID = FundID, .TransactionDateTime = New Date(EndYear - 1, 12, 1), .TransactionAmount = 200D}.SaveTransaction()
+        Call New StateAccountingTransaction With {.StateAgencyID = StateAgencyID, .FundID = FundID, .TransactionDateTime = New Date(EndYear, 11, 1), .TransactionAmount = 999D}.SaveTransaction()
+        Dim report As New FederalFinancialReportSF425(StateAgencyID, FundID, year, FederalFinancialReportSF425.ReportTypeEnum.Final, Date.MinValue)
+        Return report.GrantsInfo.Count & "|" & report.IsSingleAwardReport & "|" & report.TotalFederalFundsAuthorized.ToString("0") & "|" &
+               report.FederalShareOfExpenditures.ToString("0") & "|" & report.UnobligatedBalance.ToString("0")
+    End Function
+
+    ''' <summary>Uploads a CSV file of two rows; returns the result | the rows' counts as stored under the new data set.</summary>
+    Public Function UploadEligibleCsv() As String
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "eligible_" & Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllText(path, "ZipCode,WICCategoryID,Count" & vbCrLf & "46301,1,12" & vbCrLf & "46302,2,34" & vbCrLf)
+        Try
+            Dim data As New PotentialEligible With {.PotentialEligibleTypeID = 5}
+            Dim message As String = Nothing
+            Dim result = data.ProcessPotentialEligibleData(path, message)
+            Dim counts = PotentialEligibleDetail.GetPage(0, 10, Nothing, New PotentialEligibleDetailFilter With {.PotentialEligibleID = data.ID}).Select(Function(d) d.Count)
+            Return result & "|" & String.Join("|", counts)
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Function
+
+    ''' <summary>Saves a report named as a file, uploads an edited file of that name; returns the message | the stored content | imported.</summary>
+    Public Function UploadFNS798(ParticipationMonthID As Integer) As String
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim name = "fns798_" & ParticipationMonthID & ".xls"
+        Dim report As New FNS798Report With {.ParticipationMonthID = ParticipationMonthID, .Filename = name, .GeneratedDate = Date.Now}
+        report.Save(Text.Encoding.ASCII.GetBytes("generated"))
+        Dim path = IO.Path.Combine(folder, name)
+        IO.File.WriteAllText(path, "edited")
+        Try
+            Dim message = FNS798Report.Report798.Upload798Report(path)
+            Dim stored = Text.Encoding.ASCII.GetString(DataServicesFactory.GetFinanceDataService().GetFNS798Report(ParticipationMonthID, name))
+            Return message & "|" & stored & "|" & FNS798Report.GetFNS798ReportByParticipationMonthID(ParticipationMonthID).Single().IsImported
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Function
+
+    ''' <summary>The navigation after an assessed disqualifying violation | after an assessed violation with a fine only.</summary>
+    Public Function NavigationAfterAssessment() As String
+        Dim disqualifying As New VendorViolation With {.IsAssessed = True, .Violation = New Violation With {.Category = "Compliance",
+            .ViolationPenalties = New List(Of ViolationPenalty) From {New ViolationPenalty With {.DisqualificationPeriod = 12}}}}
+        Dim fined As New VendorViolation With {.IsAssessed = True, .Violation = New Violation With {.Category = "Compliance",
+            .ViolationPenalties = New List(Of ViolationPenalty) From {New ViolationPenalty With {.Fine = 100D}}}}
+        Return VendorViolation.GetNavigationAfterVendorViolationAssessment(New List(Of VendorViolation) From {disqualifying, fined}).ToString() & "|" &
+               VendorViolation.GetNavigationAfterVendorViolationAssessment(New List(Of VendorViolation) From {fined}).ToString()
     End Function
 
 End Class
