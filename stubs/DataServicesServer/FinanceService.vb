@@ -234,8 +234,11 @@ Public Class FinanceService
 
     ' --- end b8 ---
     ' Food-benefit and M-O operations
-    Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
-        Throw Lacks("MonthEndClose data behind GetMonthEndCloseByParticipationMonth")
+    Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
+        ' The latest close record of the state agency's participation month; Nothing while it has none.
+        Dim close = Table(Of MonthEndClose).Where(Function(c) c.ParticipationMonthID = ID AndAlso c.StateAgencyID = StateAgencyID).LastOrDefault()
+        If close IsNot Nothing Then close.ParticipationMonth = Table(Of ParticipationMonth).Find(close.ParticipationMonthID)
+        Return close
     End Function
 
     Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetFoodBenefitDetails
@@ -243,15 +246,19 @@ Public Class FinanceService
     End Function
 
     Public Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetLastClosedMonth
-        Return Table(Of MonthEndClose).Find(CInt(GetStateAgencyID))
+        ' The state agency's closed (not reopened) month that starts last; Nothing while none is closed.
+        Return GetAllClosedMonths(GetStateAgencyID).OrderBy(Function(c) MonthStart(c.ParticipationMonthID)).LastOrDefault()
     End Function
 
     Public Function GetAllClosedMonths(GetStateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetAllClosedMonths
-        Throw Lacks("MonthEndClose data behind GetAllClosedMonths")
+        ' The state agency's month close records that are not reopened.
+        Dim closes = Table(Of MonthEndClose).Where(Function(c) c.StateAgencyID = GetStateAgencyID AndAlso Not c.IsMonthReopen)
+        closes.ForEach(Sub(c) c.ParticipationMonth = Table(Of ParticipationMonth).Find(c.ParticipationMonthID))
+        Return closes
     End Function
 
     Public Function GetClosedParticipationMonthIDs(StateAgencyID As Integer) As List(Of Integer) Implements IFinanceDataService.GetClosedParticipationMonthIDs
-        Throw Lacks("MonthEndClose data behind GetClosedParticipationMonthIDs")
+        Return GetAllClosedMonths(StateAgencyID).Select(Function(c) c.ParticipationMonthID).Distinct().ToList()
     End Function
 
     Public Function GetPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail) Implements IFinanceDataService.GetPage
@@ -303,8 +310,19 @@ Public Class FinanceService
         Return previews
     End Function
 
-    Public Function SaveStatuses(UpdatedDetails As Object) As Integer Implements IFinanceDataService.SaveStatuses
-        Throw Lacks("MedicaidBillingDetail data behind SaveStatuses")
+    Public Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer Implements IFinanceDataService.SaveStatuses
+        ' Each saved billing row of the dictionary takes its new status; returns how many were updated.
+        Dim updated = 0
+        For Each change In UpdatedDetails
+            Dim detail = Table(Of MedicaidBillingDetail).Find(change.Key)
+            If detail Is Nothing Then Continue For
+            detail.ctMedicaidBillingDetailStatusID = CInt(change.Value)
+            detail.Status = change.Value.ToString()
+            detail.OriginalStatus = detail.Status
+            Table(Of MedicaidBillingDetail).Save(detail)
+            updated += 1
+        Next
+        Return updated
     End Function
 
     Public Function GetFileDates() As Dictionary(Of Integer, Date) Implements IFinanceDataService.GetFileDates
@@ -898,6 +916,12 @@ Public Class FinanceService
 
     Public Function GetFNS798ReportsByFileName(FileName As String) As List(Of FNS798Report) Implements IFinanceDataService.GetFNS798ReportsByFileName
         Return Table(Of FNS798Report).Where(Function(r) String.Equals(r.Filename, FileName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>The start of the participation month (Date.MinValue when it is not saved).</summary>
+    Private Shared Function MonthStart(ParticipationMonthID As Integer) As Date
+        Dim month = Table(Of ParticipationMonth).Find(ParticipationMonthID)
+        Return If(month Is Nothing, Date.MinValue, month.StartDate)
     End Function
 
 End Class

@@ -135,6 +135,12 @@ Public Class FinanceAreaTests
         Assert.Equal("DisqualificationIllegalCompliance|None", m_Client.NavigationAfterAssessment())
     End Sub
 
+    ''' <summary>Month-end closing: the agency's closed months are those closed and not reopened.</summary>
+    <Fact>
+    Public Sub ClosedMonthsLeaveOutReopenedOnes()
+        Assert.Equal("7761|7761|False", m_Client.ClosedMonths(StateAgencyID:=7760))
+    End Sub
+
 End Class
 
 ''' <summary>The calls of FinanceAreaTests, made in the client's domain.</summary>
@@ -370,6 +376,18 @@ Public Class FinanceAreaClient
             .ViolationPenalties = New List(Of ViolationPenalty) From {New ViolationPenalty With {.Fine = 100D}}}}
         Return VendorViolation.GetNavigationAfterVendorViolationAssessment(New List(Of VendorViolation) From {disqualifying, fined}).ToString() & "|" &
                VendorViolation.GetNavigationAfterVendorViolationAssessment(New List(Of VendorViolation) From {fined}).ToString()
+    End Function
+
+    ''' <summary>Closes months 7761 and 7762 of the agency, reopens 7762; returns the closed months' IDs | the closed IDs | is 7762's close still closed.</summary>
+    Public Function ClosedMonths(StateAgencyID As Integer) As String
+        Call New MonthEndClose With {.StateAgencyID = StateAgencyID, .ParticipationMonthID = 7761, .MonthClosedOnDateTime = Date.Now}.Save()
+        Dim reopened As New MonthEndClose With {.StateAgencyID = StateAgencyID, .ParticipationMonthID = 7762, .MonthClosedOnDateTime = Date.Now}
+        reopened.ID = reopened.Save()
+        reopened.IsMonthReopen = True
+        reopened.Save()
+        Return String.Join(",", MonthEndClose.GetAllClosedMonths(StateAgencyID).Select(Function(c) c.ParticipationMonthID)) & "|" &
+               String.Join(",", MonthEndClose.GetClosedParticipationMonthIDs(StateAgencyID)) & "|" &
+               Not MonthEndClose.GetMonthEndCloseByParticipationMonth(7762, StateAgencyID).IsMonthReopen
     End Function
 
 End Class

@@ -131,7 +131,7 @@ Namespace Tormevo.Model
         ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
-        Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+        Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose
 
         <OperationContract()>
         Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Object, StateAgencyID As Integer) As List(Of MonthEndClose)
@@ -155,7 +155,7 @@ Namespace Tormevo.Model
         Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String)
 
         <OperationContract()>
-        Function SaveStatuses(UpdatedDetails As Object) As Integer
+        Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer
 
         <OperationContract()>
         Function GetFileDates() As Dictionary(Of Integer, Date)

@@ -37,7 +37,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
-        Public Shared Function SaveStatuses(UpdatedDetails As Object) As Integer
+        Public Shared Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Lookup.MedicaidBillingDetailStatus.Status)) As Integer
             Return DataServicesFactory.GetFinanceDataService().SaveStatuses(UpdatedDetails)
         End Function
 

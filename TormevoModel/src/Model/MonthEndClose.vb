@@ -27,7 +27,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().SaveMonthEndClose(Me)
         End Function
 
-        Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object
+        Public Shared Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose
             Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 

@@ -151,7 +151,7 @@ Namespace Tormevo.ProxyService
 
         ' --- end b8 ---
         ' Food-benefit and M-O operations
-        Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Object Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
+        Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Model.MonthEndClose Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
             Return Service.GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 
@@ -183,7 +183,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetPreviews(PageSize, RecordCount, SortFields, Filter)
         End Function
 
-        Public Function SaveStatuses(UpdatedDetails As Object) As Integer Implements Model.IFinanceDataService.SaveStatuses
+        Public Function SaveStatuses(UpdatedDetails As Dictionary(Of Integer, Model.Lookup.MedicaidBillingDetailStatus.Status)) As Integer Implements Model.IFinanceDataService.SaveStatuses
             Return Service.SaveStatuses(UpdatedDetails)
         End Function
 
