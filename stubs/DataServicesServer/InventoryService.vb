@@ -28,7 +28,19 @@ Public Class InventoryService
     End Function
 
     Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
-        Throw Lacks("InventoryTransferRequest data behind SearchInventoryTransferRequests")
+        ' The requests to and from the warehouses, in the status and of the product type (0: any);
+        ' the fourth argument, which the search screen leaves empty, filters nothing.
+        Dim requests = Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId) AndAlso
+                                                                    (FromLocationWarehouseId = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId) AndAlso
+                                                                    (StatusId = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId) AndAlso
+                                                                    (ProductTypeId = 0 OrElse r.ProductTypeID = ProductTypeId))
+        For Each request In requests
+            request.FromWarehouse = If(request.FromWarehouseID.HasValue, Table(Of Warehouse).Find(request.FromWarehouseID.Value), Nothing)
+            If [Enum].IsDefined(GetType(InventoryTransferRequestStatus), request.ctInventoryTransferRequestStatusID) Then
+                request.InventoryTransferRequestStatusName = Tormevo.Framework.ExtensionMethods.StringValue(CType(request.ctInventoryTransferRequestStatusID, InventoryTransferRequestStatus))
+            End If
+        Next
+        Return requests.Select(Function(r) New InventoryTransferRequestResult With {.InventoryTransferRequest = r}).ToList()
     End Function
 
     Public Function GetAllMCHProductInventory() As Object Implements IInventoryDataService.GetAllMCHProductInventory

@@ -141,6 +141,12 @@ Public Class FinanceAreaTests
         Assert.Equal("7761|7761|False", m_Client.ClosedMonths(StateAgencyID:=7760))
     End Sub
 
+    ''' <summary>Search inventory requests: the requests to the warehouse in the status chosen, with the status's name.</summary>
+    <Fact>
+    Public Sub TransferRequestsAreFoundByWarehouseAndStatus()
+        Assert.Equal("Approved", m_Client.SearchTransferRequests(ToWarehouseID:=7771))
+    End Sub
+
 End Class
 
 ''' <summary>The calls of FinanceAreaTests, made in the client's domain.</summary>
@@ -388,6 +394,14 @@ Public Class FinanceAreaClient
         Return String.Join(",", MonthEndClose.GetAllClosedMonths(StateAgencyID).Select(Function(c) c.ParticipationMonthID)) & "|" &
                String.Join(",", MonthEndClose.GetClosedParticipationMonthIDs(StateAgencyID)) & "|" &
                Not MonthEndClose.GetMonthEndCloseByParticipationMonth(7762, StateAgencyID).IsMonthReopen
+    End Function
+
+    ''' <summary>Saves an approved and a new request to the warehouse and an approved one elsewhere; returns the status names of the approved requests to it.</summary>
+    Public Function SearchTransferRequests(ToWarehouseID As Integer) As String
+        For Each request In {Tuple.Create(ToWarehouseID, 2), Tuple.Create(ToWarehouseID, 1), Tuple.Create(ToWarehouseID + 1, 2)}
+            Call New InventoryTransferRequest With {.ToWarehouseID = request.Item1, .ctInventoryTransferRequestStatusID = request.Item2, .RequestDate = Date.Today}.Save()
+        Next
+        Return String.Join(",", InventoryTransferRequest.SearchInventoryTransferRequests(ToWarehouseID, 0, InventoryTransferRequestStatus.Approved, Nothing, 0).Select(Function(r) r.InventoryTransferRequest.InventoryTransferRequestStatusName))
     End Function
 
 End Class

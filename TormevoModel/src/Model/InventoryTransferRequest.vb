@@ -27,7 +27,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetInventoryDataService().SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
         End Function
 
-        Public Property FromWarehouse As Object
+        Public Property FromWarehouse As Warehouse
 
         ''' <summary>Adds the request with its products and items, or updates it when it has an ID.</summary>
         Public Sub Save()
