@@ -16,7 +16,13 @@ Public Class InventoryService
     End Function
 
     Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction) Implements IInventoryDataService.GetInventoryTransactionByItemID
-        Throw Lacks("InventoryTransaction data behind GetInventoryTransactionByItemID")
+        ' The item's saved transactions, oldest first, each with its item and its type (by its type ID).
+        Dim transactions = Table(Of InventoryTransaction).Where(Function(t) t.ItemID = ItemID)
+        For Each transaction In transactions
+            transaction.Item = Table(Of Item).Find(transaction.ItemID)
+            If transaction.TransactionType Is Nothing Then transaction.TransactionType = New Lookup.TransactionType With {.ID = transaction.ctTransactionTypeID}
+        Next
+        Return transactions.OrderBy(Function(t) t.TransactionDatetime).ToList()
     End Function
 
     Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Object Implements IInventoryDataService.GetCurrentlyReservedFamilyID

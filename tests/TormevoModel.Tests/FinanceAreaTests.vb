@@ -147,6 +147,12 @@ Public Class FinanceAreaTests
         Assert.Equal("Approved", m_Client.SearchTransferRequests(ToWarehouseID:=7771))
     End Sub
 
+    ''' <summary>Breast pump and transfer screens: an item's inventory transactions come back in order, with their types.</summary>
+    <Fact>
+    Public Sub ItemTransactionsComeBackInOrderWithTheirTypes()
+        Assert.Equal("10,6", m_Client.ItemTransactionTypes(WarehouseID:=7781, ItemID:=7782))
+    End Sub
+
 End Class
 
 ''' <summary>The calls of FinanceAreaTests, made in the client's domain.</summary>
@@ -402,6 +408,14 @@ Public Class FinanceAreaClient
             Call New InventoryTransferRequest With {.ToWarehouseID = request.Item1, .ctInventoryTransferRequestStatusID = request.Item2, .RequestDate = Date.Today}.Save()
         Next
         Return String.Join(",", InventoryTransferRequest.SearchInventoryTransferRequests(ToWarehouseID, 0, InventoryTransferRequestStatus.Approved, Nothing, 0).Select(Function(r) r.InventoryTransferRequest.InventoryTransferRequestStatusName))
+    End Function
+
+    ''' <summary>Takes the item into the warehouse (type 10) and issues it to a family; returns the types of the item's transactions.</summary>
+    Public Function ItemTransactionTypes(WarehouseID As Integer, ItemID As Integer) As String
+        Dim store As New Warehouse With {.ID = WarehouseID}
+        store.ReturnBreastPumpToInventory(New Lookup.TransactionType With {.ID = 10}, New Item With {.ID = ItemID}, 1, False, Date.Today)
+        store.IssueItemFromInventory(ItemID, 1, 5, 0, Date.Today, Nothing)
+        Return String.Join(",", InventoryTransaction.GetInventoryTransactionByItemID(ItemID).Select(Function(t) t.TransactionType.ID))
     End Function
 
 End Class
