@@ -18,7 +18,13 @@ Public Class InventoryService
     End Function
 
     Public Function GetInventoryTransactionByItemID(ItemID As Integer) As IList(Of InventoryTransaction) Implements IInventoryDataService.GetInventoryTransactionByItemID
-        Return Table(Of InventoryTransaction).Where(Function(t) t.ItemID = ItemID)
+        ' The item's saved transactions, oldest first, each with its item and its type (by its type ID).
+        Dim transactions = Table(Of InventoryTransaction).Where(Function(t) t.ItemID = ItemID)
+        For Each transaction In transactions
+            transaction.Item = Table(Of Item).Find(transaction.ItemID)
+            If transaction.TransactionType Is Nothing Then transaction.TransactionType = New Lookup.TransactionType With {.ID = transaction.ctTransactionTypeID}
+        Next
+        Return transactions.OrderBy(Function(t) t.TransactionDatetime).ToList()
     End Function
 
     Public Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer Implements IInventoryDataService.GetCurrentlyReservedFamilyID
@@ -33,12 +39,19 @@ Public Class InventoryService
     End Function
 
     Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
-        ' 0 (or Nothing) asks for any; Arg3 is the family the request is for.
-        Return Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId) AndAlso
-            (FromLocationWarehouseId = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId) AndAlso
-            (StatusId = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId) AndAlso (ProductTypeId = 0 OrElse r.ProductTypeID = ProductTypeId) AndAlso
-            (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value)).
-            Select(Function(r) New InventoryTransferRequestResult With {.InventoryTransferRequest = r}).ToList()
+        ' The requests to and from the warehouses, in the status and of the product type (0: any);
+        ' Arg3, when given, is the family the request is for.
+        Dim requests = Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId) AndAlso
+                                                                    (FromLocationWarehouseId = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId) AndAlso
+                                                                    (StatusId = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId) AndAlso
+                                                                    (ProductTypeId = 0 OrElse r.ProductTypeID = ProductTypeId) AndAlso (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value))
+        For Each request In requests
+            request.FromWarehouse = If(request.FromWarehouseID.HasValue, Table(Of Warehouse).Find(request.FromWarehouseID.Value), Nothing)
+            If [Enum].IsDefined(GetType(InventoryTransferRequestStatus), request.ctInventoryTransferRequestStatusID) Then
+                request.InventoryTransferRequestStatusName = Tormevo.Framework.ExtensionMethods.StringValue(CType(request.ctInventoryTransferRequestStatusID, InventoryTransferRequestStatus))
+            End If
+        Next
+        Return requests.Select(Function(r) New InventoryTransferRequestResult With {.InventoryTransferRequest = r}).ToList()
     End Function
 
     Public Function GetAllMCHProductInventory() As List(Of MCHProductInventory) Implements IInventoryDataService.GetAllMCHProductInventory
@@ -149,7 +162,13 @@ Public Class InventoryService
     End Function
 
     Public Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult) Implements IInventoryDataService.GetProductInventoryItemSearchResults
-        Throw Lacks("warehouse and inventory status on Item, behind GetProductInventoryItemSearchResults")
+        Dim product = Table(Of Product).Find(ProductID)
+        Dim type = If(product Is Nothing, Nothing, Table(Of ProductType).Find(product.ProductTypeID))
+        ' Each saved item is one unit of the product: one row of quantity 1.
+        Return Table(Of Item).Where(Function(i) i.ProductID = ProductID AndAlso i.WarehouseID = WarehouseID AndAlso (Not InventoryStatusID.HasValue OrElse i.InventoryStatusID = InventoryStatusID.Value)).
+            Select(Function(i) New ProductInventoryItemSearchResult With {.ItemID = i.ID, .ItemName = i.Name, .WICSerialNumber = i.WICSerialNumber, .ManufacturerSerialNumber = i.ManufacturerSerialNumber,
+                                                                          .ManufacturerExpirationDate = i.ManufacturerExpirationDate, .InventoryStatusID = i.InventoryStatusID, .InventoryStatusDate = i.InventoryStatusDate,
+                                                                          .InventoryStatusQuantity = 1, .ProductID = i.ProductID, .IsSerialized = type IsNot Nothing AndAlso type.IsSerialized}).ToList()
     End Function
 
     Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail

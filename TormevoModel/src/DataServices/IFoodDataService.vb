@@ -596,6 +596,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveFarmersMarketVendors(Vendors As List(Of FarmersMarketVendor))
 
+        ''' <summary>The EBT redemption transaction with its detail lines, the card holder's first and last name, and the card's number; Nothing when there is no such transaction.</summary>
+        <OperationContract()>
+        Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String))
+
     End Interface
 
 End Namespace

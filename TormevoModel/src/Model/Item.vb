@@ -92,5 +92,14 @@ Namespace Tormevo.Model
             Next
         End Sub
 
+
+        ''' <summary>The warehouse the item is kept at.</summary>
+        Public Property WarehouseID As Integer
+
+        ''' <summary>The item's current inventory status.</summary>
+        Public Property InventoryStatusID As Integer
+
+        ''' <summary>When the item took its current inventory status.</summary>
+        Public Property InventoryStatusDate As Date
     End Class
 End Namespace

@@ -6,6 +6,8 @@ Namespace Tormevo.Model
         Inherits ModelBase
 
         ''' <summary>Reports the screens find by name (Reports.Name is the member's string value).</summary>
+
+        ''' <summary>The reports the screens open by name; each one's StringValue is the name the report is kept under.</summary>
         Public Enum ReportName
             <Framework.Attributes.StringEnumValue("Generate Invoice EBCI")> GenerateInvoiceEBCI
             <Framework.Attributes.StringEnumValue("Manual Food Instrument FIs")> ManualFoodInstrumentFIs

@@ -650,6 +650,10 @@ Namespace Tormevo.ProxyService
             Service.SaveFarmersMarketVendors(Vendors)
         End Sub
 
+        Public Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of Model.EBTRedemptionTransaction, Tuple(Of String, String, String)) Implements Model.IFoodDataService.GetEBTRedemptionTransactionDetails
+            Return Service.GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID)
+        End Function
+
     End Class
 
 End Namespace
