@@ -165,7 +165,7 @@ Public Class InventoryService
         Dim product = Table(Of Product).Find(ProductID)
         Dim type = If(product Is Nothing, Nothing, Table(Of ProductType).Find(product.ProductTypeID))
         ' Each saved item is one unit of the product: one row of quantity 1.
-        Return Table(Of Item).Where(Function(i) i.ProductID = ProductID AndAlso i.WarehouseID = WarehouseID AndAlso (Not InventoryStatusID.HasValue OrElse i.InventoryStatusID = InventoryStatusID.Value)).
+        Return Table(Of Item).Where(Function(i) i.ProductID = ProductID AndAlso i.WarehouseID.GetValueOrDefault() = WarehouseID AndAlso (Not InventoryStatusID.HasValue OrElse i.InventoryStatusID = InventoryStatusID.Value)).
             Select(Function(i) New ProductInventoryItemSearchResult With {.ItemID = i.ID, .ItemName = i.Name, .WICSerialNumber = i.WICSerialNumber, .ManufacturerSerialNumber = i.ManufacturerSerialNumber,
                                                                           .ManufacturerExpirationDate = i.ManufacturerExpirationDate, .InventoryStatusID = i.InventoryStatusID, .InventoryStatusDate = i.InventoryStatusDate,
                                                                           .InventoryStatusQuantity = 1, .ProductID = i.ProductID, .IsSerialized = type IsNot Nothing AndAlso type.IsSerialized}).ToList()

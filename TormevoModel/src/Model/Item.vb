@@ -93,9 +93,6 @@ Namespace Tormevo.Model
         End Sub
 
 
-        ''' <summary>The warehouse the item is kept at.</summary>
-        Public Property WarehouseID As Integer
-
         ''' <summary>The item's current inventory status.</summary>
         Public Property InventoryStatusID As Integer
 

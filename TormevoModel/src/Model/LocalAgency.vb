@@ -91,6 +91,16 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetAppointmentDataService().GetAppointmentsCountByCustomDateRange(FromDate, ToDate, ClinicIDs)
         End Function
 
+
+        ''' <summary>The NSA cost of each local agency for the month to date, the fiscal year's reporting month or (ShowForAllMonths) all its months: (local agency ID, month key, cost).</summary>
+        Public Shared Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal))
+            Return DataServicesFactory.GetFinanceDataService().GetNSACostForLocalAgencies(CurrentMonthToDate, If(FiscalYear Is Nothing, 0, FiscalYear.ID), ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
+
+        ''' <summary>For the same period: the local agency's NSA cost per participant, the state agency's, and the local agency's total NSA cost.</summary>
+        Public Shared Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal)
+            Return DataServicesFactory.GetFinanceDataService().GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate, If(FiscalYear Is Nothing, 0, FiscalYear.ID), ReportingMonth, ShowForAllMonths, LocalAgencyID)
+        End Function
     End Class
 
     ''' <summary>An address of a local agency (its physical or mailing address).</summary>
@@ -103,15 +113,5 @@ Namespace Tormevo.Model
     Public Class LocalAgencyTelephone
         Public Property PhoneID As Integer
         Public Property Phone As Phone
-
-        ''' <summary>The NSA cost of each local agency for the month to date, the fiscal year's reporting month or (ShowForAllMonths) all its months: (local agency ID, month key, cost).</summary>
-        Public Shared Function GetNSACostForLocalAgencies(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As List(Of Tuple(Of Integer, Integer, Decimal))
-            Return DataServicesFactory.GetFinanceDataService().GetNSACostForLocalAgencies(CurrentMonthToDate, If(FiscalYear Is Nothing, 0, FiscalYear.ID), ReportingMonth, ShowForAllMonths, LocalAgencyID)
-        End Function
-
-        ''' <summary>For the same period: the local agency's NSA cost per participant, the state agency's, and the local agency's total NSA cost.</summary>
-        Public Shared Function GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate As Boolean, FiscalYear As FiscalYear, ReportingMonth As Integer, ShowForAllMonths As Boolean, LocalAgencyID As Integer) As Tuple(Of Decimal, Decimal, Decimal)
-            Return DataServicesFactory.GetFinanceDataService().GetNSACostByLocalAgencyReportingPeriod(CurrentMonthToDate, If(FiscalYear Is Nothing, 0, FiscalYear.ID), ReportingMonth, ShowForAllMonths, LocalAgencyID)
-        End Function
     End Class
 End Namespace

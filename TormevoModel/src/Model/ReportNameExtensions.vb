@@ -14,21 +14,3 @@ Namespace Tormevo.Model
     End Module
 
 End Namespace
-
-Imports System.Runtime.CompilerServices
-
-Namespace Tormevo.Model
-    ''' <summary>
-    ''' The name a report is kept under, for the screens that import Tormevo.Model without the
-    ''' framework's enum extensions.
-    ''' </summary>
-    Public Module ReportNameExtensions
-
-        ''' <summary>The name the report is kept under (the member's StringEnumValue).</summary>
-        <Extension()>
-        Public Function StringValue(ByVal Value As Reports.ReportName) As String
-            Return Framework.ExtensionMethods.StringValue(Value)
-        End Function
-
-    End Module
-End Namespace
