@@ -275,8 +275,11 @@ Public Class FoodService
             Dim serial As Decimal = If(StartingSerialNumber > 0, StartingSerialNumber, Table(Of FoodInstrument).All().Select(Function(fi) fi.SerialNumber).DefaultIfEmpty(0).Max() + 1)
             For Each fi In If(NewFoodInstruments, New List(Of FoodInstrument))
                 fi.ID = 0
-                fi.SerialNumber = serial
-                serial += 1
+                ' An instrument that comes numbered keeps its number; the others are numbered in turn.
+                If fi.SerialNumber = 0 Then
+                    fi.SerialNumber = serial
+                    serial += 1
+                End If
                 If Not fi.IssuedDate.HasValue Then fi.IssuedDate = Date.Today
                 fi.IsOnline = Not Offline
                 Table(Of FoodInstrument).Save(fi)

@@ -27,13 +27,13 @@ Friend Module Seed
 
     ''' <summary>A shared method of the store's table of that row type (Table or LookupTable).</summary>
     Private Function TableMethod(RowType As Type, Name As String) As MethodInfo
-        Dim table As Type = If(GetType(ModelBase).IsAssignableFrom(RowType), GetType(Table(Of )), GetType(LookupTable(Of )))
+        Dim table As Type = If(GetType(Lookup.LookupBase).IsAssignableFrom(RowType), GetType(LookupTable(Of )), GetType(Table(Of )))
         Return table.MakeGenericType(RowType).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Static)
     End Function
 
     Private Function Value(Target As Type, Text As String) As Object
         Dim underlying As Type = If(Nullable.GetUnderlyingType(Target), Target)
-        If GetType(ModelBase).IsAssignableFrom(underlying) OrElse GetType(Lookup.LookupBase).IsAssignableFrom(underlying) Then Return TableMethod(underlying, "Find").Invoke(Nothing, {Integer.Parse(Text, CultureInfo.InvariantCulture)})
+        If GetType(ModelBase).IsAssignableFrom(underlying) Then Return TableMethod(underlying, "Find").Invoke(Nothing, {Integer.Parse(Text, CultureInfo.InvariantCulture)})
         If underlying.IsGenericType AndAlso underlying.GetGenericTypeDefinition() Is GetType(List(Of )) Then
             Dim item As Type = underlying.GetGenericArguments()(0)
             Dim list As IList = CType(Activator.CreateInstance(underlying), IList)

@@ -19,12 +19,12 @@ Public Class AppointmentOperationsClient
     Inherits MarshalByRefObject
 
     ''' <summary>
-    ''' The seeded topics and providers as the maintenance screens read them, then a contact detail saved and saved again
+    ''' The seeded topics and providers (the first ones stored; other tests add more) as the maintenance screens read them, then a contact detail saved and saved again
     ''' under its ID: "topics|providers|the update kept the ID".
     ''' </summary>
     Public Function TopicsProvidersAndDetailUpdate() As String
-        Dim topics = String.Join(",", NutritionEducationTopic.GetNutritionEducationTopics().Select(Function(t) t.Subject))
-        Dim providers = String.Join(",", NutritionalEducationProvider.GetNutritionEducationProviders().Select(Function(p) p.Name))
+        Dim topics = String.Join(",", NutritionEducationTopic.GetNutritionEducationTopics().OrderBy(Function(t) t.ID).Take(3).Select(Function(t) t.Subject))
+        Dim providers = String.Join(",", NutritionalEducationProvider.GetNutritionEducationProviders().OrderBy(Function(p) p.ID).Take(1).Select(Function(p) p.Name))
         Dim detail As New NutritionEducationContactDetail With {.NutritionEducationContactID = 4401, .CompletionDate = Date.Today}
         Dim id As Integer = NutritionEducationContactDetail.SaveOrUpdateNutritionEducationContactDetail(detail, 0)
         Dim again As Integer = NutritionEducationContactDetail.SaveOrUpdateNutritionEducationContactDetail(New NutritionEducationContactDetail With {.NutritionEducationContactID = 4401}, id)

@@ -23,27 +23,34 @@ Namespace Tormevo.Model
         Public Property ctPriorityLevelID As Integer
 
         ''' <summary>
-        ''' The participations of the entries, once each (by ID), each holding its entries in
-        ''' ParticipationToFoodInstruments.
+        ''' The participations the delayed-signature entries belong to, each once (by ID, or the same object
+        ''' when unsaved), each holding its entries in ParticipationToFoodInstruments.
         ''' </summary>
         Public Shared Function CreateDelayedSignatureParticipations(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureParticipation)
-            Dim participations As New List(Of DelayedSignatureParticipation)
-            For Each entries In Entries.Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing).GroupBy(Function(e) e.DelayedSignatureParticipation.ID)
-                Dim participation = entries.First().DelayedSignatureParticipation
-                participation.ParticipationToFoodInstruments = entries.ToList()
-                participations.Add(participation)
+            Dim result As New List(Of DelayedSignatureParticipation)
+            For Each entry In If(Entries, New List(Of DelayedSignatureFoodInstrumentParticipation)).Where(Function(e) e IsNot Nothing AndAlso e.DelayedSignatureParticipation IsNot Nothing)
+                Dim participation = entry.DelayedSignatureParticipation
+                Dim existing = result.FirstOrDefault(Function(p) p Is participation OrElse (p.ID <> 0 AndAlso p.ID = participation.ID))
+                If existing Is Nothing Then
+                    existing = participation
+                    existing.ParticipationToFoodInstruments = New List(Of DelayedSignatureFoodInstrumentParticipation)
+                    result.Add(existing)
+                End If
+                existing.ParticipationToFoodInstruments.Add(entry)
             Next
-            Return participations
+            Return result
         End Function
 
         ''' <summary>The entries of those participations, each pointing at the one participation object of its ID.</summary>
         Public Shared Function CreateDelayedSignatureParticipationToFIs(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
-            Dim participations = CreateDelayedSignatureParticipations(Entries).ToDictionary(Function(p) p.ID)
-            Return Entries.Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing).
-                Select(Function(e)
-                           e.DelayedSignatureParticipation = participations(e.DelayedSignatureParticipation.ID)
-                           Return e
-                       End Function).ToList()
+            Dim result As New List(Of DelayedSignatureFoodInstrumentParticipation)
+            For Each participation In CreateDelayedSignatureParticipations(Entries)
+                For Each entry In participation.ParticipationToFoodInstruments
+                    entry.DelayedSignatureParticipation = participation
+                    result.Add(entry)
+                Next
+            Next
+            Return result
         End Function
 
         ''' <summary>Those of the individuals who have a delayed signature participation still pending (not deleted, not disregarded).</summary>

@@ -150,15 +150,25 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>
-        ''' Sets the individual's WIC status back after the change: a removal from the family or a
-        ''' system determination of non-certifiability leaves the individual not certified, pending a
-        ''' new certification; a level of care change keeps the status. The status is saved.
+        ''' Sets the individual's WIC status again from the stored certifications after a change
+        ''' (Action): certified while one runs today, expired when all have ended, pending
+        ''' certification when there is none. The status is saved.
         ''' </summary>
         Public Sub ResetCertificationStatus(Action As WICStatusChangeAction)
-            If Action = WICStatusChangeAction.LevelOfCareChange Then Return
-            WicStatus = WicStatus.PendingCertification
-            IsCertified = False
-            ActiveCertification = Nothing
+            Dim certifications = GetAllPreviousCertificationsForIndividual()
+            Dim today As Date = TormevoDate.Today.Date
+            Dim running = certifications.FirstOrDefault(Function(c) c.StartDate.Date <= today AndAlso today <= c.EndDate.Date)
+            ActiveCertification = running
+            IsCertified = running IsNot Nothing
+            If running IsNot Nothing Then
+                WicStatus = If(running.TemporaryEndDate.HasValue, WicStatus.CertifiedTemped, WicStatus.Certified)
+                IsEverCertified = True
+            ElseIf certifications.Any() Then
+                WicStatus = WicStatus.Expired
+                IsEverCertified = True
+            Else
+                WicStatus = WicStatus.PendingCertification
+            End If
             DataServicesFactory.GetFamilyDataservice().UpdateIndividualWicStatus(ID, WicStatus)
         End Sub
 
