@@ -162,16 +162,16 @@ Partial Public Class Vendor
 
 
             If IsNothing(.SNAPSalesActual) = False Then
-                Me.VendorOperations.SNAPSalesActual = Math.Round(.SNAPSalesActual, 2, MidpointRounding.AwayFromZero)
+                Me.VendorOperations.SNAPSalesActual = Math.Round(.SNAPSalesActual.GetValueOrDefault(), 2, MidpointRounding.AwayFromZero)
             End If
             If IsNothing(.SNAPSalesProjected) = False Then
-                Me.VendorOperations.SNAPSalesProjected = Math.Round(.SNAPSalesProjected, 2, MidpointRounding.AwayFromZero)
+                Me.VendorOperations.SNAPSalesProjected = Math.Round(.SNAPSalesProjected.GetValueOrDefault(), 2, MidpointRounding.AwayFromZero)
             End If
             If IsNothing(.FoodSalesActual) = False Then
-                Me.VendorOperations.FoodSalesActual = Math.Round(.FoodSalesActual, 2, MidpointRounding.AwayFromZero)
+                Me.VendorOperations.FoodSalesActual = Math.Round(.FoodSalesActual.GetValueOrDefault(), 2, MidpointRounding.AwayFromZero)
             End If
             If IsNothing(.FoodSalesProjected) = False Then
-                Me.VendorOperations.FoodSalesProjected = Math.Round(.FoodSalesProjected, 2, MidpointRounding.AwayFromZero)
+                Me.VendorOperations.FoodSalesProjected = Math.Round(.FoodSalesProjected.GetValueOrDefault(), 2, MidpointRounding.AwayFromZero)
             End If
 
             Me.IsActualVisible = True

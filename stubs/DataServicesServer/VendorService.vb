@@ -799,4 +799,116 @@ Public Class VendorService
         Return Rows.Skip(StartRecord).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
     End Function
 
+    Public Function GetVendorCommunication(ID As Integer) As VendorCommunication Implements IVendorDataService.GetVendorCommunication
+        Return Table(Of VendorCommunication).Find(ID)
+    End Function
+
+    Public Function SaveVendorCommunication(Communication As VendorCommunication) As Integer Implements IVendorDataService.SaveVendorCommunication
+        Return Table(Of VendorCommunication).Save(Communication)
+    End Function
+
+    Public Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String) Implements IVendorDataService.UpdateVendorCommunicationStatus
+        Dim communication = Table(Of VendorCommunication).Find(ID)
+        If communication Is Nothing Then Throw New FaultException("No vendor communication " & ID & ".")
+        communication.Status = Status
+        Table(Of VendorCommunication).Save(communication)
+    End Sub
+
+    Public Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing) Implements IVendorDataService.GetVendorAppealHearings
+        Return Table(Of VendorAppealHearing).Where(Function(h) h.VendorID = VendorID)
+    End Function
+
+    Public Function BeginVendorReauthorization(VendorID As Integer) As VendorAuthorization Implements IVendorDataService.BeginVendorReauthorization
+        Dim vendor = Table(Of Vendor).Find(VendorID)
+        If vendor Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        Dim authorization As New VendorAuthorization With {.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress,
+                                                           .EffectiveDate = Date.Today, .VendorAuthorizationSteps = New List(Of VendorAuthorizationStep)}
+        Table(Of VendorAuthorization).Save(authorization)
+        vendor.ReauthorizationVendorAuthorization = authorization
+        vendor.IsReAuthorizing = True
+        Table(Of Vendor).Save(vendor)
+        Return authorization
+    End Function
+
+    Public Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer Implements IVendorDataService.GetOpenMonitoringVisitCount
+        Return Table(Of MonitoringVisit).Where(Function(m) m.VendorID = VendorID AndAlso (m.ClosedByAppUserID = 0 OrElse m.ReopenedDate > m.CompletedDate)).Count
+    End Function
+
+    Public Function GetUniqueParticipantsServed(VendorID As Integer) As Integer Implements IVendorDataService.GetUniqueParticipantsServed
+        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.FamilyID.HasValue).Select(Function(f) f.FamilyID.Value).Distinct().Count()
+    End Function
+
+    Public Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment Implements IVendorDataService.GetCurrentPeerGroupAssignment
+        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.VendorID = VendorID AndAlso Not a.EndDate.HasValue).OrderByDescending(Function(a) a.EffectiveDate).FirstOrDefault()
+    End Function
+
+    Public Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer Implements IVendorDataService.GetCountOfAllAuthorizedVendors
+        Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
+        Return Table(Of Vendor).Where(Function(v) agencies.Contains(v.LocalAgencyID) AndAlso v.CurrentVendorAuthorization IsNot Nothing AndAlso
+                                           v.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized).Count
+    End Function
+
+    Public Sub SaveVendorPeerGroupAssignments(Assignments As List(Of VendorPeerGroupAssignment)) Implements IVendorDataService.SaveVendorPeerGroupAssignments
+        For Each assignment In Assignments
+            Dim vendorID = assignment.VendorID
+            For Each current In Table(Of VendorPeerGroupAssignment).Where(Function(a) a.VendorID = vendorID AndAlso Not a.EndDate.HasValue)
+                current.EndDate = assignment.EffectiveDate.AddDays(-1)
+                Table(Of VendorPeerGroupAssignment).Save(current)
+            Next
+            Table(Of VendorPeerGroupAssignment).Save(assignment)
+        Next
+    End Sub
+
+    Public Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer Implements IVendorDataService.GetVendorCountByPeerGroup
+        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue).Select(Function(a) a.VendorID).Distinct().Count()
+    End Function
+
+    Public Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolationsForMonitorVisit
+        Return Table(Of VendorViolation).Where(Function(v) v.IsAssessed AndAlso v.MonitoringVisitID.GetValueOrDefault() = MonitoringVisitID)
+    End Function
+
+    Public Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer) Implements IVendorDataService.DeleteVendorViolationForMonitorVisit
+        Dim violation = Table(Of VendorViolation).Find(VendorViolationID)
+        If violation Is Nothing OrElse violation.MonitoringVisitID.GetValueOrDefault() <> MonitoringVisitID Then Throw New FaultException("Monitoring visit " & MonitoringVisitID & " found no vendor violation " & VendorViolationID & ".")
+        Table(Of VendorViolation).Remove(VendorViolationID)
+    End Sub
+
+    Public Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer Implements IVendorDataService.GetTotalCurrentSanctionPoints
+        Dim total As Integer = 0
+        For Each group In Table(Of VendorViolation).Where(Function(v) v.VendorID = VendorID AndAlso v.IsAssessed).GroupBy(Function(v) v.ViolationID)
+            Dim violation = Table(Of Violation).Find(group.Key)
+            If violation Is Nothing OrElse violation.ViolationPenalties Is Nothing OrElse violation.ViolationPenalties.Count = 0 Then Continue For
+            Dim penalties = violation.ViolationPenalties.OrderBy(Function(p) p.Occurrence).ToList()
+            Dim occurrence As Integer = 0
+            For Each vendorViolation In group.OrderBy(Function(v) v.[Date])
+                occurrence += 1
+                If vendorViolation.[Date].AddMonths(violation.ReviewPeriod) < Date.Today Then Continue For
+                Dim penalty = If(penalties.FirstOrDefault(Function(p) p.Occurrence = occurrence), penalties.Last())
+                total += penalty.SanctionPoints.GetValueOrDefault()
+            Next
+        Next
+        Return total
+    End Function
+
+    Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
+        Dim result As New List(Of VendorTrainingComplianceSearchResult)
+        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID))
+            Dim vendorID = v.ID
+            Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
+                            Let e = Table(Of StaffEvent).Find(h.StaffEventID)
+                            Where e IsNot Nothing
+                            Select e.ScheduledDate.Date).ToList()
+            Dim owed = (From vv In Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.StaffEventID = 0)
+                        Let violation = Table(Of Violation).Find(vv.ViolationID)
+                        Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
+                        Select vv.[Date].Date).ToList()
+            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID)
+            result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
+                .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
+                .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
+                .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName)})
+        Next
+        Return result
+    End Function
+
 End Class

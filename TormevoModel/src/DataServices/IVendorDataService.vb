@@ -472,6 +472,66 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer)
 
+        ''' <summary>The vendor communication of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetVendorCommunication(ID As Integer) As VendorCommunication
+
+        ''' <summary>Stores a vendor communication sent (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorCommunication(Communication As VendorCommunication) As Integer
+
+        ''' <summary>Stores the status of the vendor communication of that ID.</summary>
+        <OperationContract()>
+        Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String)
+
+        ''' <summary>The appeal hearings of that vendor.</summary>
+        <OperationContract()>
+        Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing)
+
+        ''' <summary>Starts the vendor's reauthorization: stores a new authorization in approval as its reauthorization authorization, marks the vendor reauthorizing and returns the authorization.</summary>
+        <OperationContract()>
+        Function BeginVendorReauthorization(VendorID As Integer) As VendorAuthorization
+
+        ''' <summary>How many of the vendor's monitoring visits are open (never closed, or reopened since they were closed).</summary>
+        <OperationContract()>
+        Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer
+
+        ''' <summary>How many families redeemed food instruments at that vendor.</summary>
+        <OperationContract()>
+        Function GetUniqueParticipantsServed(VendorID As Integer) As Integer
+
+        ''' <summary>The vendor's current peer group assignment (the one without an end date); Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment
+
+        ''' <summary>How many vendors of the state agency's local agencies are authorized (their current authorization's status is Authorized).</summary>
+        <OperationContract()>
+        Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer
+
+        ''' <summary>Stores the new peer group assignments; each ends the vendor's current assignment the day before it takes effect.</summary>
+        <OperationContract()>
+        Sub SaveVendorPeerGroupAssignments(Assignments As List(Of VendorPeerGroupAssignment))
+
+        ''' <summary>How many vendors are currently assigned to that peer group.</summary>
+        <OperationContract()>
+        Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer
+
+        ''' <summary>The assessed vendor violations that monitoring visit found.</summary>
+        <OperationContract()>
+        Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation)
+
+        ''' <summary>Deletes the vendor violation of that ID when that monitoring visit found it.</summary>
+        <OperationContract()>
+        Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer)
+
+        ''' <summary>The vendor's current sanction points: for each assessed violation still within its violation's review period (months), the sanction points of the penalty for that occurrence of the violation (the last penalty once the occurrences run out).</summary>
+        <OperationContract()>
+        Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer
+
+        ''' <summary>Every vendor's (or the local agencies' vendors') training compliance.</summary>
+        <OperationContract()>
+        Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
+
     End Interface
 
 End Namespace

@@ -45,5 +45,10 @@ Namespace Tormevo.Model
         Public Sub DeletePeerGroup(Group As PeerGroup)
             DataServicesFactory.GetVendorDataservice().DeletePeerGroup(Group.ID)
         End Sub
+
+        ''' <summary>How many vendors are currently assigned to that peer group.</summary>
+        Public Shared Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetVendorCountByPeerGroup(PeerGroupID)
+        End Function
     End Class
 End Namespace

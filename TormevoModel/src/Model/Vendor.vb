@@ -149,5 +149,86 @@ Namespace Tormevo.Model
             Return If(other IsNot Nothing AndAlso other.ID <> ID, other, Nothing)
         End Function
 
+
+        ''' <summary>Days before its current authorization expires from which an authorized vendor can be reauthorized.</summary>
+        Public Const ReauthorizationWindowDays As Integer = 180
+
+        ''' <summary>
+        ''' True when none of the vendor's appeals is still waiting for its outcome (every appeal
+        ''' hearing of the vendor has one), so the vendor can reapply.
+        ''' </summary>
+        Public ReadOnly Property IsCompletelyAppealed As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().GetVendorAppealHearings(ID).All(Function(_Hearing) _Hearing.HearingOutcome IsNot Nothing)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' True when a disqualified vendor can reapply: its disqualification (its current
+        ''' authorization) has ended and none of its appeals is still waiting.
+        ''' </summary>
+        Public ReadOnly Property IsDisqualifiedReapplyEnabled As Boolean
+            Get
+                Return CurrentVendorAuthorization IsNot Nothing AndAlso CurrentVendorAuthorization.ExpirationDate < Date.Today AndAlso IsCompletelyAppealed
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' True when an authorized vendor that is not reauthorizing yet can start its
+        ''' reauthorization: its current authorization expires within ReauthorizationWindowDays.
+        ''' </summary>
+        Public ReadOnly Property IsAuthorizeReauthorizeEnabled As Boolean
+            Get
+                Return Not IsReAuthorizing AndAlso CurrentVendorAuthorization IsNot Nothing AndAlso
+                    CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized AndAlso
+                    CurrentVendorAuthorization.ExpirationDate <= Date.Today.AddDays(ReauthorizationWindowDays)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Starts the vendor's reauthorization: a new authorization, in approval, becomes its
+        ''' reauthorization authorization and the vendor is reauthorizing.
+        ''' </summary>
+        Public Sub BeginReauthorization()
+            ReauthorizationVendorAuthorization = DataServicesFactory.GetVendorDataservice().BeginVendorReauthorization(ID)
+            IsReAuthorizing = True
+        End Sub
+
+        ''' <summary>True when one of the vendor's monitoring visits is not closed yet.</summary>
+        Public ReadOnly Property HasExistingOpenMonitoringVisit As Boolean
+            Get
+                Return DataServicesFactory.GetVendorDataservice().GetOpenMonitoringVisitCount(ID) > 0
+            End Get
+        End Property
+
+        ''' <summary>How many participants (families) redeemed food instruments at that vendor.</summary>
+        Public Shared Function GetUniqueParticipantsServed(VendorID As Integer) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetUniqueParticipantsServed(VendorID)
+        End Function
+
+        ''' <summary>The vendor's current peer group assignment; Nothing when it has none.</summary>
+        Public Shared Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment
+            Return DataServicesFactory.GetVendorDataservice().GetCurrentPeerGroupAssignment(VendorID)
+        End Function
+
+        ''' <summary>How many vendors of the state agency's local agencies are authorized.</summary>
+        Public Shared Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetCountOfAllAuthorizedVendors(StateAgencyID)
+        End Function
+
+        ''' <summary>
+        ''' Moves each vendor of the evaluation whose suggested (or next best) peer group was chosen
+        ''' to that peer group from today on. True once stored.
+        ''' </summary>
+        Public Shared Function MassPeerGroupUpdate(Evaluations As List(Of MassPeerGroupEvalItem)) As Boolean
+            Dim _Assignments = (From _Item In Evaluations
+                                Where _Item.SelectedSuggested OrElse _Item.SelectedNextBest
+                                Select New VendorPeerGroupAssignment With {.VendorID = _Item.VendorID,
+                                                                           .PeerGroupID = If(_Item.SelectedSuggested, _Item.SuggestedPeerGroupID, _Item.NextBestPeerGroupID),
+                                                                           .EffectiveDate = Date.Today,
+                                                                           .AssignedByAppUserID = AppUser.LoggedInUserID}).ToList()
+            DataServicesFactory.GetVendorDataservice().SaveVendorPeerGroupAssignments(_Assignments)
+            Return True
+        End Function
     End Class
 End Namespace

@@ -21,5 +21,8 @@ Namespace Tormevo.Model
             Hearing.ID = DataServicesFactory.GetVendorDataservice().SaveVendorAppealHearing(Hearing)
             Return Hearing.ID
         End Function
+
+        ''' <summary>The vendor whose appeal the hearing is for.</summary>
+        Public Property VendorID As Integer
     End Class
 End Namespace

@@ -20,5 +20,26 @@ Namespace Tormevo.Model
         Public Shared Function GetVendorViolation(ID As Integer) As VendorViolation
             Return DataServicesFactory.GetVendorDataservice().GetVendorViolation(ID)
         End Function
+
+        ''' <summary>The monitoring visit that found the violation; Nothing when none did.</summary>
+        Public Property MonitoringVisitID As Integer?
+
+        ''' <summary>The assessed vendor violations that monitoring visit found.</summary>
+        Public Shared Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation)
+            Return DataServicesFactory.GetVendorDataservice().GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID)
+        End Function
+
+        ''' <summary>Deletes the vendor violation of that ID found by that monitoring visit.</summary>
+        Public Shared Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer)
+            DataServicesFactory.GetVendorDataservice().DeleteVendorViolationForMonitorVisit(MonitoringVisitID, VendorViolationID)
+        End Sub
+
+        ''' <summary>
+        ''' The vendor's current sanction points: for each assessed violation still within its
+        ''' violation's review period (months), the points of the penalty for that occurrence.
+        ''' </summary>
+        Public Shared Function GetTotalCurrentSantionPoints(VendorID As Integer) As Integer
+            Return DataServicesFactory.GetVendorDataservice().GetTotalCurrentSanctionPoints(VendorID)
+        End Function
     End Class
 End Namespace

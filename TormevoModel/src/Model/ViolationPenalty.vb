@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property ViolationID As Integer
         Public Property AdministrativeFineRequired As Boolean
         Public Property WarningLetter As String
-        Public Property MandatoryTraining As String
+        Public Property MandatoryTraining As Boolean?
         Public Property PermanentDisqualification As String
         Public Property AllowCMP As Boolean
         Public Property SanctionRequired As Boolean

@@ -546,6 +546,66 @@ Namespace Tormevo.ProxyService
             Service.SaveSanctionCommentThread(SanctionID, CommentThreadID)
         End Sub
 
+        Public Function GetVendorCommunication(ID As Integer) As Model.VendorCommunication Implements Model.IVendorDataService.GetVendorCommunication
+            Return Service.GetVendorCommunication(ID)
+        End Function
+
+        Public Function SaveVendorCommunication(Communication As Model.VendorCommunication) As Integer Implements Model.IVendorDataService.SaveVendorCommunication
+            Return Service.SaveVendorCommunication(Communication)
+        End Function
+
+        Public Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String) Implements Model.IVendorDataService.UpdateVendorCommunicationStatus
+            Service.UpdateVendorCommunicationStatus(ID, Status)
+        End Sub
+
+        Public Function GetVendorAppealHearings(VendorID As Integer) As List(Of Model.VendorAppealHearing) Implements Model.IVendorDataService.GetVendorAppealHearings
+            Return Service.GetVendorAppealHearings(VendorID)
+        End Function
+
+        Public Function BeginVendorReauthorization(VendorID As Integer) As Model.VendorAuthorization Implements Model.IVendorDataService.BeginVendorReauthorization
+            Return Service.BeginVendorReauthorization(VendorID)
+        End Function
+
+        Public Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetOpenMonitoringVisitCount
+            Return Service.GetOpenMonitoringVisitCount(VendorID)
+        End Function
+
+        Public Function GetUniqueParticipantsServed(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetUniqueParticipantsServed
+            Return Service.GetUniqueParticipantsServed(VendorID)
+        End Function
+
+        Public Function GetCurrentPeerGroupAssignment(VendorID As Integer) As Model.VendorPeerGroupAssignment Implements Model.IVendorDataService.GetCurrentPeerGroupAssignment
+            Return Service.GetCurrentPeerGroupAssignment(VendorID)
+        End Function
+
+        Public Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer Implements Model.IVendorDataService.GetCountOfAllAuthorizedVendors
+            Return Service.GetCountOfAllAuthorizedVendors(StateAgencyID)
+        End Function
+
+        Public Sub SaveVendorPeerGroupAssignments(Assignments As List(Of Model.VendorPeerGroupAssignment)) Implements Model.IVendorDataService.SaveVendorPeerGroupAssignments
+            Service.SaveVendorPeerGroupAssignments(Assignments)
+        End Sub
+
+        Public Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer Implements Model.IVendorDataService.GetVendorCountByPeerGroup
+            Return Service.GetVendorCountByPeerGroup(PeerGroupID)
+        End Function
+
+        Public Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolationsForMonitorVisit
+            Return Service.GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID)
+        End Function
+
+        Public Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer) Implements Model.IVendorDataService.DeleteVendorViolationForMonitorVisit
+            Service.DeleteVendorViolationForMonitorVisit(MonitoringVisitID, VendorViolationID)
+        End Sub
+
+        Public Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetTotalCurrentSanctionPoints
+            Return Service.GetTotalCurrentSanctionPoints(VendorID)
+        End Function
+
+        Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of Model.VendorTrainingComplianceSearchResult) Implements Model.IVendorDataService.VendorTrainingComplianceSearch
+            Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
+        End Function
+
     End Class
 
 End Namespace
