@@ -125,7 +125,7 @@ Public Class FoodAuthorizationTimeframe
         If m_IsNewMode Then
             ' Loading this list makes a SelectedRegionalArea required in Validate. Edit mode
             ' leaves the list as Nothing.
-            m_AllRegionalAreas = RegionalArea.GetRegionalAreaAssociations(1, TormevoDate.Today)
+            m_AllRegionalAreas = Model.RegionalArea.GetRegionalAreaAssociations(1, TormevoDate.Today)
 
             m_CanChangeStartDate = True
             ' When future authorizations exist, the start stays at Date.MinValue and no validation

@@ -7,6 +7,17 @@ Public Class ProductSearchForRebateContract
 
     Public Event OnAddClicked(ByVal productdetails As ProductDetailsVM)
 
+    ''' <summary>A search for products of a rebate contract running from StartDate to EndDate.</summary>
+    Public Sub New(ByVal StartDate As Date, ByVal EndDate As Date)
+        Me.StartDate = StartDate
+        Me.EndDate = EndDate
+    End Sub
+
+    ''' <summary>First day of the rebate contract the products are searched for.</summary>
+    Public Property StartDate As Date
+    ''' <summary>Last day of the rebate contract the products are searched for.</summary>
+    Public Property EndDate As Date
+
     Private m_ShowPopup As Boolean
     Public Property ShowPopup As Boolean
         Get

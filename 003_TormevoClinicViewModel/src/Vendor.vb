@@ -1083,4 +1083,26 @@ Partial Public Class Vendor
 #End Region
 
 
+    ''' <summary>A vendor screen for a new vendor.</summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' A vendor screen for the new vendor that pre-screen describes: its name, IDs, store type,
+    ''' physical address, phone, fax and local agency are taken over.
+    ''' </summary>
+    Public Sub New(ByVal PreScreen As VendorPreScreen)
+        Me.New()
+        m_Name = PreScreen.Name
+        m_SNAPID = PreScreen.SNAPID
+        m_FederalTaxID = PreScreen.FederalTaxID
+        m_StateTaxID = PreScreen.StateTaxID
+        m_FoodPermitNumber = PreScreen.FoodPermitNumber
+        m_StoreType = PreScreen.StoreType
+        m_PhysicalAddressVM = PreScreen.PhysicalAddress
+        m_Phone = PreScreen.Phone
+        m_Fax = PreScreen.Fax
+        m_SelectedLocalAgency = PreScreen.SelectedLocalAgency
+    End Sub
+
 End Class

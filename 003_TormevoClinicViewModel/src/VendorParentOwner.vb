@@ -20,6 +20,13 @@ Public Class VendorParentOwner
         m_Owner = Owner
     End Sub
 
+    ''' <summary>The popup over that owner record of the corporation.</summary>
+    Public Sub New(Owner As ViewModelBase, VendorParentOwnerModel As Model.VendorParentOwner)
+        Me.New(Owner)
+        Me.VendorParentOwnerModel = VendorParentOwnerModel
+        GetResidentialAddress()
+    End Sub
+
     Public Property VendorParentOwnerModel As Model.VendorParentOwner = New Model.VendorParentOwner()
     Public Property ResidentialAddress As New AddressControlVM()
     ''' <summary>The address as it was when the popup opened.</summary>

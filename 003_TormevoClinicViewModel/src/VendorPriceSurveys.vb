@@ -15,7 +15,7 @@ Public Class VendorPriceSurveys
 
 #Region "Class level variables"
 
-    Private m_VendorModel As New Vendor
+    Private m_VendorModel As New Model.Vendor
     Private m_CurrentPriceSurvey As PriceSurveySearchResult
     Private m_UnsubmittedPriceSurvey As PriceSurveySearchResult
     Private m_NoCurrentPriceSurveyMessage As String

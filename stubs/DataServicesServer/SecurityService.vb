@@ -181,4 +181,13 @@ Public Class SecurityService
         Return Table(Of StaffEducation).Remove(ID)
     End Function
 
+    Public Function GetExternalUserProfile(UserName As String) As UserProfileResponse Implements ISecurityDataService.GetExternalUserProfile
+        Dim user = UserNamed(UserName)
+        If user Is Nothing Then Return Nothing
+        Return New UserProfileResponse With {.UserName = user.UserName, .GUID = user.GUID, .IsActive = user.IsActive,
+                                             .FirstName = If(user.Person Is Nothing, Nothing, user.Person.FirstName),
+                                             .LastName = If(user.Person Is Nothing, Nothing, user.Person.LastName),
+                                             .EmailAddress = If(user.Person Is Nothing, Nothing, user.Person.EmailAddress)}
+    End Function
+
 End Class

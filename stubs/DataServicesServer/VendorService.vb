@@ -911,4 +911,43 @@ Public Class VendorService
         Return result
     End Function
 
+    Public Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult) Implements IVendorDataService.SearchPriceSurveys
+        If Search.DaysSinceLastFoodBasketAnalysis > 0 Then Throw Lacks("food basket analysis dates (DaysSinceLastFoodBasketAnalysis)")
+        Dim surveys = Table(Of PriceSurvey).Where(Function(s) Not s.IsDeleted)
+        Dim standing = Function(s As PriceSurvey) As PriceSurvey.PriceSurveyStatusesDisplay
+                           If s.PriceSurveyStatus IsNot Nothing AndAlso s.PriceSurveyStatus.Name IsNot Nothing AndAlso s.PriceSurveyStatus.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0 Then Return PriceSurvey.PriceSurveyStatusesDisplay.Denied
+                           If s.PriceSurveyStatusID < PriceSurvey.SubmittedStatusID Then Return PriceSurvey.PriceSurveyStatusesDisplay.NotSubmitted
+                           If s.EffectiveDate.Date > Date.Today Then Return PriceSurvey.PriceSurveyStatusesDisplay.Pending
+                           Dim latest = surveys.Where(Function(o) o.VendorID = s.VendorID AndAlso o.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID AndAlso o.EffectiveDate.Date <= Date.Today AndAlso
+                                                                  Not (o.PriceSurveyStatus IsNot Nothing AndAlso o.PriceSurveyStatus.Name IsNot Nothing AndAlso o.PriceSurveyStatus.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0)).
+                                                OrderByDescending(Function(o) o.EffectiveDate).FirstOrDefault()
+                           Return If(latest IsNot Nothing AndAlso latest.ID = s.ID, PriceSurvey.PriceSurveyStatusesDisplay.Active, PriceSurvey.PriceSurveyStatusesDisplay.Inactive)
+                       End Function
+        Dim results As New List(Of PriceSurveySearchResult)
+        For Each s In surveys
+            Dim vendor = Table(Of Vendor).Find(s.VendorID)
+            If vendor Is Nothing Then Continue For
+            If Search.VendorID <> 0 AndAlso s.VendorID <> Search.VendorID Then Continue For
+            If Not String.IsNullOrEmpty(Search.VendorWicId) AndAlso vendor.WicId <> Search.VendorWicId Then Continue For
+            If Search.LocalAgencyIds IsNot Nothing AndAlso Not Search.LocalAgencyIds.Contains(vendor.LocalAgencyID) Then Continue For
+            If Search.VendorAuthorizationStatusId <> 0 AndAlso (vendor.CurrentVendorAuthorization Is Nothing OrElse vendor.CurrentVendorAuthorization.VendorAuthorizationStatusID <> Search.VendorAuthorizationStatusId) Then Continue For
+            If Search.PeerGroupId <> 0 AndAlso s.PeerGroupID.GetValueOrDefault() <> Search.PeerGroupId Then Continue For
+            If Search.StoreTypeId <> 0 AndAlso vendor.VendorStoreTypeID <> Search.StoreTypeId Then Continue For
+            If Search.EffectiveDateFrom <> Date.MinValue AndAlso s.EffectiveDate.Date < Search.EffectiveDateFrom.Date Then Continue For
+            If Search.EffectiveDateTo <> Date.MinValue AndAlso s.EffectiveDate.Date > Search.EffectiveDateTo.Date Then Continue For
+            If Search.SurveyDateFrom <> Date.MinValue AndAlso s.SurveyDate.Date < Search.SurveyDateFrom.Date Then Continue For
+            If Search.SurveyDateTo <> Date.MinValue AndAlso s.SurveyDate.Date > Search.SurveyDateTo.Date Then Continue For
+            If Search.DaysSinceLastPriceSurveySubmittal > 0 AndAlso (Date.Today - s.SurveyDate.Date).Days < Search.DaysSinceLastPriceSurveySubmittal Then Continue For
+            Dim display = standing(s)
+            If Search.PriceSurveyStatusDisplayValue <> PriceSurvey.PriceSurveyStatusesDisplay.All AndAlso display <> Search.PriceSurveyStatusDisplayValue Then Continue For
+            results.Add(New PriceSurveySearchResult With {.ID = s.ID, .VendorID = s.VendorID, .SurveyDate = s.SurveyDate, .EffectiveDate = s.EffectiveDate,
+                .ExpirationDate = s.ExpirationDate, .PriceSurveyStatusID = s.PriceSurveyStatusID, .PriceSurveyStatus = s.PriceSurveyStatus,
+                .UploadFilename = s.UploadFilename, .PriceSurveyUpcs = s.PriceSurveyUpcs, .IsVendorSubmitted = s.IsVendorSubmitted,
+                .IsVendorSubmittedDisplay = If(s.IsVendorSubmitted, "Yes", "No"), .VendorWicId = vendor.WicId, .VendorName = vendor.Name,
+                .VendorStoreTypeId = vendor.VendorStoreTypeID, .VendorParentName = If(vendor.VendorParent Is Nothing, Nothing, vendor.VendorParent.Name),
+                .PriceSurveyStatusDisplay = Tormevo.Framework.ExtensionMethods.StringValue(display)})
+        Next
+        Return results
+    End Function
+
 End Class

@@ -129,6 +129,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function DeleteStaffEducation(ID As Integer) As Boolean
 
+        ''' <summary>The profile the external sign-in service keeps for that user name; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetExternalUserProfile(UserName As String) As UserProfileResponse
+
     End Interface
 
 End Namespace

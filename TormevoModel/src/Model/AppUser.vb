@@ -51,6 +51,20 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property UserName As String
 
+
+        ''' <summary>
+        ''' The user's profile at the external sign-in service: (the profile, True when found, the
+        ''' error text when not found, True when the profile is active). With RequireGUID, a profile
+        ''' kept under another GUID is not the user's.
+        ''' </summary>
+        Public Shared Function GetExternalUserProfileInformation(UserName As String, GUID As String, RequireGUID As Boolean) As Tuple(Of UserProfileResponse, Boolean, String, Boolean)
+            Dim _Profile = DataServicesFactory.GetSecurityDataservice().GetExternalUserProfile(UserName)
+            If _Profile IsNot Nothing AndAlso RequireGUID AndAlso Not String.Equals(_Profile.GUID, GUID, StringComparison.OrdinalIgnoreCase) Then _Profile = Nothing
+            If _Profile Is Nothing Then
+                Return Tuple.Create(CType(Nothing, UserProfileResponse), False, "No external profile was found for " & UserName & ".", False)
+            End If
+            Return Tuple.Create(_Profile, True, CType(Nothing, String), _Profile.IsActive)
+        End Function
     End Class
 
 End Namespace

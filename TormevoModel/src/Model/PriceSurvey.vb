@@ -84,5 +84,27 @@ Namespace Tormevo.Model
             Survey.ID = DataServicesFactory.GetVendorDataservice().SavePriceSurvey(Survey)
             Return Survey
         End Function
+
+        ''' <summary>
+        ''' How the price survey search shows a survey's standing (PriceSurveySearch.PriceSurveyStatusDisplayValue;
+        ''' All searches every survey).
+        ''' </summary>
+        Public Enum PriceSurveyStatusesDisplay
+            <Tormevo.Framework.Attributes.StringEnumValue("All")> All = 0
+            <Tormevo.Framework.Attributes.StringEnumValue("Active")> Active = 1
+            <Tormevo.Framework.Attributes.StringEnumValue("Pending")> Pending = 2
+            <Tormevo.Framework.Attributes.StringEnumValue("Not Submitted")> NotSubmitted = 3
+            <Tormevo.Framework.Attributes.StringEnumValue("Denied")> Denied = 4
+            <Tormevo.Framework.Attributes.StringEnumValue("Inactive")> Inactive = 5
+        End Enum
+
+        ''' <summary>
+        ''' The price surveys (not deleted) the search finds: of that vendor, WIC ID, local agencies,
+        ''' authorization status, peer group and store type, effective and surveyed within the dates
+        ''' given (MinValue for no bound), surveyed at least that many days ago, and of that standing.
+        ''' </summary>
+        Public Shared Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchPriceSurveys(Search)
+        End Function
     End Class
 End Namespace

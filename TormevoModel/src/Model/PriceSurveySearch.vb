@@ -6,13 +6,13 @@ Namespace Tormevo.Model
         Public Property LocalAgencyIds As List(Of Integer)
         Public Property VendorID As Integer
         Public Property VendorWicId As String
-        Public Property EffectiveDateFrom As String
-        Public Property EffectiveDateTo As String
-        Public Property SurveyDateFrom As String
-        Public Property SurveyDateTo As String
-        Public Property DaysSinceLastFoodBasketAnalysis As String
-        Public Property DaysSinceLastPriceSurveySubmittal As String
-        Public Property PriceSurveyStatusDisplayValue As String
+        Public Property EffectiveDateFrom As Date
+        Public Property EffectiveDateTo As Date
+        Public Property SurveyDateFrom As Date
+        Public Property SurveyDateTo As Date
+        Public Property DaysSinceLastFoodBasketAnalysis As Integer
+        Public Property DaysSinceLastPriceSurveySubmittal As Integer
+        Public Property PriceSurveyStatusDisplayValue As Integer
         Public Property VendorAuthorizationStatusId As Integer
         Public Property PeerGroupId As Integer
         Public Property StoreTypeId As Integer

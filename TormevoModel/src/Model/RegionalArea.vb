@@ -17,5 +17,10 @@ Namespace Tormevo.Model
                 Where(Function(a) a.EffectiveStartDate <= AsOf AndAlso (Not a.EffectiveEndDate.HasValue OrElse a.EffectiveEndDate.Value >= AsOf)).
                 OrderByDescending(Function(a) a.EffectiveStartDate).FirstOrDefault()
         End Function
+
+        ''' <summary>The regional areas of the state agency's clinics in effect on that day, each with the IDs of its clinics.</summary>
+        Public Shared Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport)
+            Return DataServicesFactory.GetCommonDataservice().GetRegionalAreaAssociations(StateAgencyID, AsOf)
+        End Function
     End Class
 End Namespace

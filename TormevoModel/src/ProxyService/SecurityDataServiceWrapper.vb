@@ -145,6 +145,10 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteStaffEducation(ID)
         End Function
 
+        Public Function GetExternalUserProfile(UserName As String) As Model.UserProfileResponse Implements Model.ISecurityDataService.GetExternalUserProfile
+            Return Service.GetExternalUserProfile(UserName)
+        End Function
+
     End Class
 
 End Namespace

@@ -606,6 +606,10 @@ Namespace Tormevo.ProxyService
             Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
         End Function
 
+        Public Function SearchPriceSurveys(Search As Model.PriceSurveySearch) As List(Of Model.PriceSurveySearchResult) Implements Model.IVendorDataService.SearchPriceSurveys
+            Return Service.SearchPriceSurveys(Search)
+        End Function
+
     End Class
 
 End Namespace
