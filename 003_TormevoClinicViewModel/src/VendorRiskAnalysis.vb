@@ -2365,7 +2365,7 @@ Public Class VendorRiskAnalysis
 
         ' Items are appended to the existing list, so this is meant to run once. A second call
         ' would duplicate every area.
-        For Each _GeoAreaModel As GeographicArea In _GeographicAreas
+        For Each _GeoAreaModel As Model.GeographicArea In _GeographicAreas
             _GeographicArea = New GeographicAreaFilterItem()
             _GeographicArea.ID = _GeoAreaModel.ID
             _GeographicArea.Name = _GeoAreaModel.Name

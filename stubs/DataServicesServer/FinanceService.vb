@@ -633,4 +633,9 @@ Public Class FinanceService
         Return Table(Of MonthEndClose).Save(Close)
     End Function
 
+    Public Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of RebateContractSubcatData) Implements IFinanceDataService.SearchRebateContractsForSubcategory
+        Return Table(Of RebateContract).Where(Function(c) c.RebateContractDetails IsNot Nothing AndAlso c.RebateContractDetails.Any(Function(d) d.FoodSubcategoryID = FoodSubcategoryID)).
+            Select(Function(c) New RebateContractSubcatData With {.RebateContractID = c.ID, .ContractId = c.ContractId, .ContractStartDate = c.ContractStartDate, .ContractEndDate = c.ContractEndDate}).ToList()
+    End Function
+
 End Class

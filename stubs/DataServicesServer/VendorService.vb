@@ -950,4 +950,68 @@ Public Class VendorService
         Return results
     End Function
 
+    Public Function SaveVendorRiskAnalysisFISetting(Setting As VendorRiskAnalysisFISetting) As Integer Implements IVendorDataService.SaveVendorRiskAnalysisFISetting
+        Dim id = Table(Of VendorRiskAnalysisFISetting).Save(Setting)
+        If Setting.VendorRiskAnalysisFISettingsToFoodInstrumentTypes IsNot Nothing Then Setting.VendorRiskAnalysisFISettingsToFoodInstrumentTypes.ForEach(Sub(t) t.VendorRiskAnalysisFISettingsID = id)
+        Return id
+    End Function
+
+    Public Function GetVendorRiskAnalysisFITypes() As List(Of VendorRiskAnalysisFIType) Implements IVendorDataService.GetVendorRiskAnalysisFITypes
+        Return Table(Of VendorRiskAnalysisFIType).All()
+    End Function
+
+    Public Function GetCurrentVendorRiskAnalysisFISetting() As VendorRiskAnalysisFISetting Implements IVendorDataService.GetCurrentVendorRiskAnalysisFISetting
+        Return Table(Of VendorRiskAnalysisFISetting).Where(Function(s) s.EffectiveDate.Date <= Date.Today).OrderByDescending(Function(s) s.EffectiveDate).ThenByDescending(Function(s) s.ID).FirstOrDefault()
+    End Function
+
+    Public Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis) Implements IVendorDataService.RunVendorRiskAnalysis
+        If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 Then Throw Lacks("geographic area of a vendor (VendorHighRiskAnalysisFilter.GeographicAreaIDs)")
+        If Filter.FormulaSupplierIDs IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Count > 0 Then Throw Lacks("formula suppliers of a vendor (VendorHighRiskAnalysisFilter.FormulaSupplierIDs)")
+        Dim settings = If(Filter.Settings, New VendorRiskAnalysisSetting())
+        Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = Filter.StateID).Select(Function(l) l.ID).ToList()
+        Dim score = Function(active As Boolean, threshold As Decimal?, weight As Decimal?, value As Decimal) As Decimal
+                        Return If(active AndAlso threshold.HasValue AndAlso value >= threshold.Value, weight.GetValueOrDefault(), 0D)
+                    End Function
+        Dim rows As New List(Of VendorToVendorRiskAnalysis)
+        For Each v In Table(Of Vendor).Where(Function(x) agencies.Contains(x.LocalAgencyID))
+            Dim vendorID = v.ID
+            Dim statusID = If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
+            If Filter.ExcludeVendorStatusIDs IsNot Nothing AndAlso Filter.ExcludeVendorStatusIDs.Contains(statusID) Then Continue For
+            If Filter.StoreTypeIDs IsNot Nothing AndAlso Filter.StoreTypeIDs.Count > 0 AndAlso Not Filter.StoreTypeIDs.Contains(v.VendorStoreTypeID) Then Continue For
+            If Filter.PeerGroupIDs IsNot Nothing AndAlso Filter.PeerGroupIDs.Count > 0 Then
+                Dim assignment = GetCurrentPeerGroupAssignment(vendorID)
+                If assignment Is Nothing OrElse Not Filter.PeerGroupIDs.Contains(assignment.PeerGroupID) Then Continue For
+            End If
+            Dim violations = Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.IsAssessed AndAlso x.[Date].Date >= Filter.StartDate.Date AndAlso x.[Date].Date <= Filter.EndDate.Date).Count
+            Dim investigations = Table(Of Investigation).Where(Function(x) x.VendorID = vendorID)
+            Dim opened = investigations.Where(Function(x) x.OpenedDate.Date >= Filter.StartDate.Date AndAlso x.OpenedDate.Date <= Filter.EndDate.Date).Count
+            Dim total = score(settings.VendorWithSanctionsActive, settings.VendorWithSanctionsThreshold, settings.VendorWithSanctionsWeight, violations) +
+                        score(settings.RecordedInvestigationsActive, settings.RecordedInvestigationsThreshold, settings.RecordedInvestigationsWeight, opened)
+            rows.Add(New VendorToVendorRiskAnalysis With {.VendorID = vendorID, .Name = v.Name, .TotalHighRiskAssessment = total,
+                .HighRiskFlag = settings.TotalRiskScoreThreshold.HasValue AndAlso total >= settings.TotalRiskScoreThreshold.Value,
+                .UnderInvestigation = investigations.Any(Function(x) x.ClosedDate = Date.MinValue)})
+        Next
+        Return rows
+    End Function
+
+    Public Function SaveVendorRiskAnalysis(Analysis As VendorRiskAnalysis) As Integer Implements IVendorDataService.SaveVendorRiskAnalysis
+        Dim id = Table(Of VendorRiskAnalysis).Save(Analysis)
+        For Each row In If(Analysis.VendorToVendorRiskAnalysis, New List(Of VendorToVendorRiskAnalysis))
+            row.VendorRiskAnalysisID = id
+            Table(Of VendorToVendorRiskAnalysis).Save(row)
+        Next
+        Return id
+    End Function
+
+    Public Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer) Implements IVendorDataService.CreateRiskAnalysisInvestigations
+        For Each vendorID In VendorIDs
+            Dim id = vendorID
+            Table(Of Investigation).Save(New Investigation With {.VendorID = id, .OpenedDate = Date.Today, .VendorRiskAnalysisID = VendorRiskAnalysisID, .CreatedByAppUserID = OpenedByAppUserID})
+            For Each row In Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = id)
+                row.UnderInvestigation = True
+                Table(Of VendorToVendorRiskAnalysis).Save(row)
+            Next
+        Next
+    End Sub
+
 End Class

@@ -439,6 +439,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveMonthEndClose(Close As MonthEndClose) As Integer
 
+        ''' <summary>The rebate contracts with a detail for that food subcategory, each with its contract number and period.</summary>
+        <OperationContract()>
+        Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of RebateContractSubcatData)
+
     End Interface
 
 End Namespace

@@ -536,6 +536,30 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult)
 
+        ''' <summary>Stores the risk analysis food-instrument setting (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorRiskAnalysisFISetting(Setting As VendorRiskAnalysisFISetting) As Integer
+
+        ''' <summary>Every food instrument type of the risk analysis, with the food subcategories each holds.</summary>
+        <OperationContract()>
+        Function GetVendorRiskAnalysisFITypes() As List(Of VendorRiskAnalysisFIType)
+
+        ''' <summary>The food-instrument setting in effect today (the latest one that took effect); Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCurrentVendorRiskAnalysisFISetting() As VendorRiskAnalysisFISetting
+
+        ''' <summary>Scores the vendors the filter selects (the state agency's vendors, of the peer groups and store types chosen, none of the excluded statuses). A vendor earns an indicator's weight when the indicator is active and its value reaches the threshold; the indicators the store can measure are VendorWithSanctions (assessed violations dated within the period) and RecordedInvestigations (investigations opened within the period). A vendor with an investigation not closed is under investigation.</summary>
+        <OperationContract()>
+        Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis)
+
+        ''' <summary>Stores the risk analysis (new when ID is 0) with its vendor rows, each row linked to it; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorRiskAnalysis(Analysis As VendorRiskAnalysis) As Integer
+
+        ''' <summary>Opens an investigation of each of those vendors from the risk analysis (opened today by that user); the vendors' rows of the analysis are then under investigation.</summary>
+        <OperationContract()>
+        Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer)
+
     End Interface
 
 End Namespace

@@ -13,6 +13,11 @@ Namespace Tormevo.Model
         Public Property PaidDate As Date?
         Public Property PresentmentAmount As Decimal?
 
+
+        ''' <summary>The food instrument overpaid.</summary>
+        Public Property FoodInstrumentID As Integer
+        ''' <summary>The serial number of the food instrument overpaid.</summary>
+        Public Property SerialNumber As Integer
     End Class
 
 End Namespace

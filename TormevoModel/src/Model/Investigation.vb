@@ -50,5 +50,8 @@ Namespace Tormevo.Model
             ID = DataServicesFactory.GetVendorDataservice().SaveInvestigation(Me)
             Return Me
         End Function
+
+        ''' <summary>The risk analysis the investigation was opened from; Nothing when not opened from one.</summary>
+        Public Property VendorRiskAnalysisID As Integer?
     End Class
 End Namespace

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class VendorRiskAnalysisFIType
         Inherits ModelBase
 
-        Public Property Details As String
+        Public Property Details As List(Of VendorRiskAnalysisFITypeDetail)
         Public Property Selected As Boolean
     End Class
 End Namespace

@@ -482,6 +482,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveMonthEndClose(Close)
         End Function
 
+        Public Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of Model.RebateContractSubcatData) Implements Model.IFinanceDataService.SearchRebateContractsForSubcategory
+            Return Service.SearchRebateContractsForSubcategory(FoodSubcategoryID)
+        End Function
+
     End Class
 
 End Namespace

@@ -610,6 +610,30 @@ Namespace Tormevo.ProxyService
             Return Service.SearchPriceSurveys(Search)
         End Function
 
+        Public Function SaveVendorRiskAnalysisFISetting(Setting As Model.VendorRiskAnalysisFISetting) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysisFISetting
+            Return Service.SaveVendorRiskAnalysisFISetting(Setting)
+        End Function
+
+        Public Function GetVendorRiskAnalysisFITypes() As List(Of Model.VendorRiskAnalysisFIType) Implements Model.IVendorDataService.GetVendorRiskAnalysisFITypes
+            Return Service.GetVendorRiskAnalysisFITypes()
+        End Function
+
+        Public Function GetCurrentVendorRiskAnalysisFISetting() As Model.VendorRiskAnalysisFISetting Implements Model.IVendorDataService.GetCurrentVendorRiskAnalysisFISetting
+            Return Service.GetCurrentVendorRiskAnalysisFISetting()
+        End Function
+
+        Public Function RunVendorRiskAnalysis(Filter As Model.VendorHighRiskAnalysisFilter) As List(Of Model.VendorToVendorRiskAnalysis) Implements Model.IVendorDataService.RunVendorRiskAnalysis
+            Return Service.RunVendorRiskAnalysis(Filter)
+        End Function
+
+        Public Function SaveVendorRiskAnalysis(Analysis As Model.VendorRiskAnalysis) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysis
+            Return Service.SaveVendorRiskAnalysis(Analysis)
+        End Function
+
+        Public Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer) Implements Model.IVendorDataService.CreateRiskAnalysisInvestigations
+            Service.CreateRiskAnalysisInvestigations(VendorRiskAnalysisID, VendorIDs, OpenedByAppUserID)
+        End Sub
+
     End Class
 
 End Namespace
