@@ -224,4 +224,17 @@ Public Class PriceSurveyVM
         End If
         SavePriceSurvey(Survey, Survey.VendorIDsToCascade IsNot Nothing AndAlso Survey.VendorIDsToCascade.Count > 0, False)
     End Sub
+    ''' <summary>
+    ''' That survey (an uploaded or copied one, not yet stored) ready for editing: marked
+    ''' vendor-submitted when IsVendorSubmitted, and with an empty list of vendors to cascade to
+    ''' when IsCascade (Nothing otherwise).
+    ''' </summary>
+    Public Shared Function PreparePriceSurvey(Survey As Model.PriceSurvey, IsCascade As Boolean, IsVendorSubmitted As Boolean) As PriceSurveyVM
+        If IsVendorSubmitted Then Survey.IsVendorSubmitted = True
+        If Survey.PriceSurveyUpcs Is Nothing Then Survey.PriceSurveyUpcs = New List(Of Model.PriceSurveyUpc)
+        Dim Prepared As New PriceSurveyVM(Survey)
+        Prepared.VendorIDsToCascade = If(IsCascade, New List(Of Integer), Nothing)
+        Return Prepared
+    End Function
+
 End Class

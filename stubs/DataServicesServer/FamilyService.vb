@@ -347,4 +347,8 @@ Public Class FamilyService
         Return Table(Of Individual).Where(Function(i) FamilyIDs.Contains(i.FamilyID) AndAlso CertifiedIDs.Contains(i.ID))
     End Function
 
+    Public Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal Implements IFamilyDataService.GetRedeemedFoodCostsByFamily
+        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = FamilyID AndAlso f.PaidAmount <> 0D).Sum(Function(f) f.PaidAmount)
+    End Function
+
 End Class

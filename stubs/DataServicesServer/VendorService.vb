@@ -1014,4 +1014,52 @@ Public Class VendorService
         Next
     End Sub
 
+    Public Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem) Implements IVendorDataService.GetMassPeerGroupEvalList
+        Dim setting = Table(Of PeerGroupCriteriaSetting).All().OrderByDescending(Function(s) s.EffectiveDate).FirstOrDefault()
+        Dim criteria = Table(Of PeerGroupCriteria).All()
+        Dim inRange = Function(value As Decimal, min As Decimal, max As Decimal) value >= min AndAlso (max = 0D OrElse value <= max)
+        Dim result As New List(Of MassPeerGroupEvalItem)
+        For Each v In Table(Of Vendor).All()
+            Dim vendorID = v.ID
+            Dim operation = v.CurrentVendorOperation
+            Dim sales = If(operation Is Nothing, 0D, operation.ActualTotalSales.GetValueOrDefault())
+            Dim snapSales = If(operation Is Nothing, 0D, operation.ActualSNAPSales.GetValueOrDefault())
+            Dim served = GetUniqueParticipantsServed(vendorID)
+            Dim current = GetCurrentPeerGroupAssignment(vendorID)
+            Dim ranked = (From c In criteria
+                          Let met = If(setting Is Nothing, 0,
+                                       If(setting.SalesVolumeActive AndAlso inRange(sales, c.SalesVolumeMinRange, c.SalesVolumeMaxRange), 1, 0) +
+                                       If(setting.SNAPSalesActive AndAlso inRange(snapSales, c.SNAPSalesMinRange, c.SNAPSalesMaxRange), 1, 0) +
+                                       If(setting.UniqueParticipantsServedActive AndAlso inRange(served, c.UniqueParticipantsServedMinRange, c.UniqueParticipantsServedMaxRange), 1, 0) +
+                                       If(setting.StoreTypeActive AndAlso c.StoreTypes IsNot Nothing AndAlso c.StoreTypes.Contains(v.VendorStoreTypeID), 1, 0) +
+                                       If(setting.HasScannersActive AndAlso operation IsNot Nothing AndAlso c.HasScanners.HasValue AndAlso c.HasScanners.Value = operation.HasScanningCapability, 1, 0) +
+                                       If(setting.HasWICScannersActive AndAlso operation IsNot Nothing AndAlso c.HasWICScanners.HasValue AndAlso c.HasWICScanners.Value = operation.HasWICScanningCapability, 1, 0))
+                          Order By met Descending, c.PeerGroupID
+                          Select c.PeerGroupID).Distinct().ToList()
+            Dim groupName = Function(id As Integer) As String
+                             Dim group = Table(Of PeerGroup).Find(id)
+                             Return If(group Is Nothing, Nothing, group.Name)
+                         End Function
+            Dim item As New MassPeerGroupEvalItem With {.VendorID = vendorID, .WicID = v.WicId, .VendorName = v.Name,
+                .ParentOwner = If(v.VendorParent Is Nothing, Nothing, v.VendorParent.Name), .VendorsAnnualSales = sales, .VendorsNumberOfParticipantsServed = served,
+                .Applicant = v.CurrentVendorAuthorization IsNot Nothing AndAlso v.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress,
+                .Enabled = True}
+            If current IsNot Nothing Then
+                item.CurrentPeerGroupID = current.PeerGroupID
+                item.CurrentPeerGroupName = groupName(current.PeerGroupID)
+                item.PeerGroupChangeDate = current.EffectiveDate
+            End If
+            If ranked.Count > 0 Then
+                item.SuggestedPeerGroupID = ranked(0)
+                item.SuggestedPeerGroupName = groupName(ranked(0))
+            End If
+            If ranked.Count > 1 Then
+                item.NextBestPeerGroupID = ranked(1)
+                item.NextBestPeerGroupName = groupName(ranked(1))
+            End If
+            result.Add(item)
+        Next
+        Return result
+    End Function
+
 End Class

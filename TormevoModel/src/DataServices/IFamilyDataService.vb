@@ -252,6 +252,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetParticipantsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of Individual)
 
+        ''' <summary>What the family's redeemed (paid) food instruments cost.</summary>
+        <OperationContract()>
+        Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal
+
     End Interface
 
 End Namespace

@@ -560,6 +560,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer)
 
+        ''' <summary>The peer group evaluation of every vendor: its current peer group, its sales and participants served, and the peer groups whose criteria it meets most (suggested) and next most (next best). A criterion counts when the active criteria setting uses it: sales volume, SNAP sales, unique participants served, store type, scanners and WIC scanners.</summary>
+        <OperationContract()>
+        Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem)
+
     End Interface
 
 End Namespace

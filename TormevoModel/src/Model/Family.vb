@@ -165,6 +165,15 @@ Namespace Tormevo.Model
                 Where(Function(_U) String.IsNullOrEmpty(UserName) OrElse If(_U.UserName, "").StartsWith(UserName, StringComparison.OrdinalIgnoreCase)).ToList()
         End Function
 
+
+        ''' <summary>
+        ''' What the family's redeemed food instruments cost (the sum of their paid amounts). The
+        ''' individuals are the family members the costs are for; their food instruments are the
+        ''' family's.
+        ''' </summary>
+        Public Shared Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal
+            Return DataServicesFactory.GetFamilyDataservice().GetRedeemedFoodCostsByFamily(FamilyID, IndividualIDs)
+        End Function
     End Class
 
 End Namespace

@@ -230,5 +230,13 @@ Namespace Tormevo.Model
             DataServicesFactory.GetVendorDataservice().SaveVendorPeerGroupAssignments(_Assignments)
             Return True
         End Function
+
+        ''' <summary>
+        ''' The peer group evaluation of every vendor: its current peer group and the peer groups
+        ''' whose criteria (those the active criteria setting uses) it meets best and next best.
+        ''' </summary>
+        Public Shared Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem)
+            Return DataServicesFactory.GetVendorDataservice().GetMassPeerGroupEvalList()
+        End Function
     End Class
 End Namespace

@@ -295,6 +295,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetParticipantsByClinicIDList(Month, Year, ClinicIDs)
         End Function
 
+        Public Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal Implements Model.IFamilyDataService.GetRedeemedFoodCostsByFamily
+            Return Service.GetRedeemedFoodCostsByFamily(FamilyID, IndividualIDs)
+        End Function
+
     End Class
 
 End Namespace

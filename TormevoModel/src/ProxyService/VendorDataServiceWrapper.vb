@@ -634,6 +634,10 @@ Namespace Tormevo.ProxyService
             Service.CreateRiskAnalysisInvestigations(VendorRiskAnalysisID, VendorIDs, OpenedByAppUserID)
         End Sub
 
+        Public Function GetMassPeerGroupEvalList() As List(Of Model.MassPeerGroupEvalItem) Implements Model.IVendorDataService.GetMassPeerGroupEvalList
+            Return Service.GetMassPeerGroupEvalList()
+        End Function
+
     End Class
 
 End Namespace
