@@ -43,6 +43,66 @@ Public Class VendorsAreaTests
         Assert.Contains("Rita Repp", m_Client.RepresentativeNames())
     End Sub
 
+    <Fact>
+    Public Sub VendorCommunicationStatusUpdateKeepsTheStatusAndTheArchive()
+        Dim id = m_Client.SaveEmailedCommunication(8840, "Dear Corner Grocer")
+        m_Client.UpdateCommunicationStatus(id, "Delivered")
+        Assert.Equal(Tuple.Create("Delivered", "Dear Corner Grocer"), m_Client.CommunicationStatusAndText(id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorBeginReauthorizationGivesTheVendorAnAuthorizationInApproval()
+        Dim id = m_Client.SaveVendor("Reauthorizing Grocer", 0)
+        m_Client.BeginReauthorization(id)
+        Assert.Equal(Tuple.Create(True, 3), m_Client.Reauthorization(id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorIsCompletelyAppealedOnceEveryHearingHasAnOutcome()
+        Dim id = m_Client.SaveVendor("Appealing Grocer", 0)
+        Dim hearingID = m_Client.SaveAppealHearing(id, False)
+        Assert.False(m_Client.IsCompletelyAppealed(id))
+        m_Client.SaveAppealHearing(id, True, hearingID)
+        Assert.True(m_Client.IsCompletelyAppealed(id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorMassPeerGroupUpdateMovesTheVendorToTheChosenPeerGroup()
+        Dim id = m_Client.SaveVendor("Peer Grocer", 0)
+        m_Client.MassPeerGroupUpdate(id, 8851, 8852, True)
+        Assert.Equal(Tuple.Create(8851, 1, 0), m_Client.PeerGroupAssignment(id, 8851, 8852))
+        m_Client.MassPeerGroupUpdate(id, 8851, 8852, False)
+        Assert.Equal(Tuple.Create(8852, 0, 1), m_Client.PeerGroupAssignment(id, 8851, 8852))
+    End Sub
+
+    <Fact>
+    Public Sub PriceSurveySearchFindsTheVendorsActiveAndPendingSurveys()
+        Dim id = m_Client.SaveVendor("Surveyed Grocer", 0)
+        m_Client.SavePriceSurvey(id, Date.Today.AddDays(-10))
+        m_Client.SavePriceSurvey(id, Date.Today.AddDays(20))
+        Assert.Equal({"Active"}, m_Client.SearchPriceSurveys(id, PriceSurvey.PriceSurveyStatusesDisplay.Active))
+        Assert.Equal({"Active", "Pending"}, m_Client.SearchPriceSurveys(id, PriceSurvey.PriceSurveyStatusesDisplay.All))
+    End Sub
+
+    <Fact>
+    Public Sub VendorRiskAnalysisInvestigationsPutTheSavedRowsUnderInvestigation()
+        Dim id = m_Client.SaveVendor("Risky Grocer", 0)
+        Dim analysisID = m_Client.SaveRiskAnalysisAndInvestigate(id)
+        Assert.True(m_Client.IsRowUnderInvestigation(analysisID, id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorRiskAnalysisFISettingSaveIsTheCurrentSetting()
+        m_Client.SaveFISetting({8861, 8862})
+        Assert.Equal({8861, 8862}, m_Client.CurrentFITypeIDs())
+    End Sub
+
+    <Fact>
+    Public Sub RebateContractSubcatDataFindsTheContractsOfTheSubcategory()
+        m_Client.SaveRebateContract("RC-8870", 8870)
+        Assert.Equal({"RC-8870"}, m_Client.ContractsForSubcategory(8870))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -114,6 +174,103 @@ Public Class VendorsAreaClient
     ''' <summary>The representatives as VendorRepresentative's screen lists them.</summary>
     Public Function RepresentativeNames() As String()
         Return DataServicesFactory.GetVendorDataservice().GetAllRepresentatives().Select(Function(r) r.FirstName & " " & r.LastName).ToArray()
+    End Function
+
+    ''' <summary>Stores a vendor communication e-mailed with that text (as EmailVendorCommunication archives it); returns its ID.</summary>
+    Public Function SaveEmailedCommunication(VendorID As Integer, Text As String) As Integer
+        Return DataServicesFactory.GetVendorDataservice().SaveVendorCommunication(New VendorCommunication With {.VendorID = VendorID, .DeliveryTypeID = VendorCommunication.EmailDeliveryTypeID,
+                                                                                                           .ArchiveText = Text, .Status = "None", .SentDate = Date.Now})
+    End Function
+
+    ''' <summary>Sets the communication's status as VendorCommunicationStatusUpdate does.</summary>
+    Public Sub UpdateCommunicationStatus(ID As Integer, Status As String)
+        Dim communication = VendorCommunication.GetVendorCommunication(ID)
+        communication.Status = Status
+        communication.UpdateStatus()
+    End Sub
+
+    Public Function CommunicationStatusAndText(ID As Integer) As Tuple(Of String, String)
+        Return Tuple.Create(VendorCommunication.GetVendorCommunication(ID).Status, VendorCommunication.GetArchiveTextFile(ID))
+    End Function
+
+    Public Function SaveVendor(Name As String, LocalAgencyID As Integer) As Integer
+        Dim v As New Vendor With {.Name = Name, .LocalAgencyID = LocalAgencyID}
+        v.Save(1, New Address With {.StreetAddress1 = "2 Main St", .ZipCode = "00002"}, New VendorOperation(), New List(Of HoursOfOperation),
+               New List(Of VendorOwner), Nothing, Nothing, False, False, Nothing)
+        Return v.ID
+    End Function
+
+    Public Sub BeginReauthorization(VendorID As Integer)
+        Vendor.GetVendor(VendorID).BeginReauthorization()
+    End Sub
+
+    Public Function Reauthorization(VendorID As Integer) As Tuple(Of Boolean, Integer)
+        Dim v = Vendor.GetVendor(VendorID)
+        Return Tuple.Create(v.IsReAuthorizing, v.ReauthorizationVendorAuthorization.VendorAuthorizationStatusID)
+    End Function
+
+    Public Function SaveAppealHearing(VendorID As Integer, Decided As Boolean, Optional ID As Integer = 0) As Integer
+        Return VendorAppealHearing.Save(New VendorAppealHearing With {.ID = ID, .VendorID = VendorID, .RequestedDate = Date.Today,
+                                                                      .HearingOutcome = If(Decided, New Lookup.HearingOutcome With {.ID = 1, .Name = "Upheld"}, Nothing)})
+    End Function
+
+    Public Function IsCompletelyAppealed(VendorID As Integer) As Boolean
+        Return Vendor.GetVendor(VendorID).IsCompletelyAppealed
+    End Function
+
+    ''' <summary>Saves the evaluation with the suggested (or else the next best) peer group chosen, as PeerGroupEvaluation does.</summary>
+    Public Sub MassPeerGroupUpdate(VendorID As Integer, SuggestedPeerGroupID As Integer, NextBestPeerGroupID As Integer, ChooseSuggested As Boolean)
+        Vendor.MassPeerGroupUpdate(New List(Of MassPeerGroupEvalItem) From {New MassPeerGroupEvalItem With {.VendorID = VendorID,
+            .SuggestedPeerGroupID = SuggestedPeerGroupID, .NextBestPeerGroupID = NextBestPeerGroupID, .SelectedSuggested = ChooseSuggested, .SelectedNextBest = Not ChooseSuggested}})
+    End Sub
+
+    ''' <summary>(the vendor's current peer group, vendors in the first group, vendors in the second).</summary>
+    Public Function PeerGroupAssignment(VendorID As Integer, FirstPeerGroupID As Integer, SecondPeerGroupID As Integer) As Tuple(Of Integer, Integer, Integer)
+        Return Tuple.Create(Vendor.GetCurrentPeerGroupAssignment(VendorID).PeerGroupID, PeerGroup.GetVendorCountByPeerGroup(FirstPeerGroupID), PeerGroup.GetVendorCountByPeerGroup(SecondPeerGroupID))
+    End Function
+
+    Public Sub SavePriceSurvey(VendorID As Integer, EffectiveDate As Date)
+        PriceSurvey.SavePriceSurvey(New PriceSurvey With {.VendorID = VendorID, .SurveyDate = Date.Today, .EffectiveDate = EffectiveDate, .PriceSurveyStatusID = PriceSurvey.SubmittedStatusID})
+    End Sub
+
+    ''' <summary>The standings of the vendor's surveys the search finds, in effective-date order.</summary>
+    Public Function SearchPriceSurveys(VendorID As Integer, Standing As PriceSurvey.PriceSurveyStatusesDisplay) As String()
+        Return PriceSurvey.SearchPriceSurveys(New PriceSurveySearch With {.VendorID = VendorID, .PriceSurveyStatusDisplayValue = Standing}).
+            OrderBy(Function(r) r.EffectiveDate).Select(Function(r) r.PriceSurveyStatusDisplay).ToArray()
+    End Function
+
+    ''' <summary>Saves an analysis of the vendor and creates its investigation, as VendorRiskAnalysis does; returns the analysis ID.</summary>
+    Public Function SaveRiskAnalysisAndInvestigate(VendorID As Integer) As Integer
+        Dim analysis As New VendorRiskAnalysis With {.AnalysisDate = Date.Today,
+            .VendorToVendorRiskAnalysis = New List(Of VendorToVendorRiskAnalysis) From {New VendorToVendorRiskAnalysis With {.VendorID = VendorID}}}
+        analysis.SaveRiskAnalysis()
+        analysis.CreateInvestigations(New List(Of Integer) From {VendorID})
+        Return analysis.ID
+    End Function
+
+    Public Function IsRowUnderInvestigation(VendorRiskAnalysisID As Integer, VendorID As Integer) As Boolean
+        Return VendorRiskAnalysis.GetVendorToVendorRiskAnalysisByRiskAnalysisID(VendorRiskAnalysisID, VendorID).UnderInvestigation
+    End Function
+
+    Public Sub SaveFISetting(FoodInstrumentTypeIDs As Integer())
+        Dim setting As New VendorRiskAnalysisFISetting With {.EffectiveDate = Date.Today}
+        For Each typeID In FoodInstrumentTypeIDs
+            setting.VendorRiskAnalysisFISettingsToFoodInstrumentTypes.Add(New VendorRiskAnalysisFISettingsToFoodInstrumentType With {.FoodInstrumentTypeID = typeID})
+        Next
+        setting.Save()
+    End Sub
+
+    Public Function CurrentFITypeIDs() As Integer()
+        Return VendorRiskAnalysis.GetCurrentFITypeSettings().VendorRiskAnalysisFISettingsToFoodInstrumentTypes.Select(Function(t) t.FoodInstrumentTypeID).ToArray()
+    End Function
+
+    Public Sub SaveRebateContract(ContractNumber As String, FoodSubcategoryID As Integer)
+        RebateContract.SaveOrUpdateRebateContract(New RebateContract With {.ContractId = ContractNumber, .ContractStartDate = Date.Today, .ContractEndDate = Date.Today.AddYears(1),
+            .RebateContractDetails = New List(Of RebateContractDetail) From {New RebateContractDetail With {.FoodSubcategoryID = FoodSubcategoryID}}})
+    End Sub
+
+    Public Function ContractsForSubcategory(FoodSubcategoryID As Integer) As String()
+        Return RebateContractSubcatData.SearchRebateContractsForSubcategory(FoodSubcategoryID).Select(Function(c) c.ContractId).ToArray()
     End Function
 
 End Class
