@@ -638,4 +638,20 @@ Public Class FinanceService
             Select(Function(c) New RebateContractSubcatData With {.RebateContractID = c.ID, .ContractId = c.ContractId, .ContractStartDate = c.ContractStartDate, .ContractEndDate = c.ContractEndDate}).ToList()
     End Function
 
+    Public Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of RebateInvoiceAdjustment) Implements IFinanceDataService.GetRebateInvoiceAdjustments
+        Return Table(Of RebateInvoiceAdjustment).Where(Function(a) a.RebateInvoiceID = RebateInvoiceID)
+    End Function
+
+    Public Function SaveRebateInvoiceAdjustment(Adjustment As RebateInvoiceAdjustment) As Integer Implements IFinanceDataService.SaveRebateInvoiceAdjustment
+        Return Table(Of RebateInvoiceAdjustment).Save(Adjustment)
+    End Function
+
+    Public Function SaveRebateInvoice(Invoice As RebateInvoice) As Integer Implements IFinanceDataService.SaveRebateInvoice
+        Return Table(Of RebateInvoice).Save(Invoice)
+    End Function
+
+    Public Function GetRebateConfigurations() As List(Of RebateConfiguration) Implements IFinanceDataService.GetRebateConfigurations
+        Return Table(Of RebateConfiguration).All()
+    End Function
+
 End Class

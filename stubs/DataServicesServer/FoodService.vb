@@ -569,4 +569,14 @@ Public Class FoodService
         Return Table(Of EBTVoid).Find(ID)
     End Function
 
+    Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements IFoodDataService.GetCheckImage
+        Dim folder = If(ConfigurationManager.AppSettings("CheckImageDirectory"), "")
+        Dim side = Function(name As String) As Byte()
+                       If Not Directory.Exists(folder) Then Return Nothing
+                       Dim found = Directory.GetFiles(folder, SerialNumber & "_" & name & ".*").FirstOrDefault()
+                       Return If(found Is Nothing, Nothing, File.ReadAllBytes(found))
+                   End Function
+        Return Tuple.Create(side("front"), side("back"))
+    End Function
+
 End Class

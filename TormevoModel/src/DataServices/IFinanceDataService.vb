@@ -443,6 +443,22 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of RebateContractSubcatData)
 
+        ''' <summary>The adjustments of that rebate invoice.</summary>
+        <OperationContract()>
+        Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of RebateInvoiceAdjustment)
+
+        ''' <summary>Stores a rebate invoice adjustment (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRebateInvoiceAdjustment(Adjustment As RebateInvoiceAdjustment) As Integer
+
+        ''' <summary>Stores a rebate invoice (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRebateInvoice(Invoice As RebateInvoice) As Integer
+
+        ''' <summary>Which report prints each formula supplier's rebate invoices.</summary>
+        <OperationContract()>
+        Function GetRebateConfigurations() As List(Of RebateConfiguration)
+
     End Interface
 
 End Namespace

@@ -453,6 +453,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTVoidbyId(ID As Integer) As EBTVoid
 
+        ''' <summary>The front and back images of the redeemed check of that serial number.</summary>
+        <OperationContract()>
+        Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte())
+
     End Interface
 
 End Namespace

@@ -15,6 +15,11 @@ Namespace Tormevo.Model
         Public Property Quantity As Integer
         Public Property QuantityString As String
 
+
+        ''' <summary>The images of the redeemed check (front, back); an item is Nothing when the bank sent no such image.</summary>
+        Public Shared Function GetCheckImage(FoodInstrument As FoodInstrument) As Tuple(Of Byte(), Byte())
+            Return DataServicesFactory.GetFoodDataService().GetCheckImage(FoodInstrument.SerialNumber)
+        End Function
     End Class
 
 End Namespace

@@ -5,11 +5,23 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class FoodInstrumentOverpayment
         Inherits ModelBase
+        Implements ComponentModel.INotifyPropertyChanged
 
         Public Property AmountOverPS As Decimal?
         Public Property CommunicationSent As String
         Public Property EmailSent As String
+        Private m_IsSelected As Boolean
+        ''' <summary>Ticked to be sent; a change is told to PropertyChanged listeners.</summary>
         Public Property IsSelected As Boolean
+            Get
+                Return m_IsSelected
+            End Get
+            Set(value As Boolean)
+                If m_IsSelected = value Then Return
+                m_IsSelected = value
+                RaiseEvent PropertyChanged(Me, New ComponentModel.PropertyChangedEventArgs("IsSelected"))
+            End Set
+        End Property
         Public Property PaidDate As Date?
         Public Property PresentmentAmount As Decimal?
 
@@ -18,6 +30,13 @@ Namespace Tormevo.Model
         Public Property FoodInstrumentID As Integer
         ''' <summary>The serial number of the food instrument overpaid.</summary>
         Public Property SerialNumber As Integer
+
+        Public Event PropertyChanged As ComponentModel.PropertyChangedEventHandler Implements ComponentModel.INotifyPropertyChanged.PropertyChanged
+
+        ''' <summary>The food instrument overpaid (found by its serial number); Nothing when there is none.</summary>
+        Public Function GetFoodInstrument() As FoodInstrument
+            Return TryCast(DataServicesFactory.GetFoodDataService().GetFoodInstrumentBySerialNumber(SerialNumber), FoodInstrument)
+        End Function
     End Class
 
 End Namespace

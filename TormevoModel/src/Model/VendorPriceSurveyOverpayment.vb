@@ -28,5 +28,19 @@ Namespace Tormevo.Model
         Public Property ParentCity As String
         Public Property ParentMailingStateAbbreviation As String
         Public Property ParentZipCode As ZipCode
+
+        ''' <summary>True when the vendor (or its parent) has an e-mail address to send the overpayment notice to.</summary>
+        Public ReadOnly Property EmailEnabled As Boolean
+            Get
+                Return Not String.IsNullOrEmpty(ContactEmailAddress) OrElse Not String.IsNullOrEmpty(ParentEmailAddress)
+            End Get
+        End Property
+
+        ''' <summary>True when the vendor (or its parent) has a mailing address to print the overpayment notice for.</summary>
+        Public ReadOnly Property PrintEnabled As Boolean
+            Get
+                Return MailingAddress1 IsNot Nothing OrElse ParentAddress1 IsNot Nothing
+            End Get
+        End Property
     End Class
 End Namespace

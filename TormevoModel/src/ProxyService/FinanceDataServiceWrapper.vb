@@ -486,6 +486,22 @@ Namespace Tormevo.ProxyService
             Return Service.SearchRebateContractsForSubcategory(FoodSubcategoryID)
         End Function
 
+        Public Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of Model.RebateInvoiceAdjustment) Implements Model.IFinanceDataService.GetRebateInvoiceAdjustments
+            Return Service.GetRebateInvoiceAdjustments(RebateInvoiceID)
+        End Function
+
+        Public Function SaveRebateInvoiceAdjustment(Adjustment As Model.RebateInvoiceAdjustment) As Integer Implements Model.IFinanceDataService.SaveRebateInvoiceAdjustment
+            Return Service.SaveRebateInvoiceAdjustment(Adjustment)
+        End Function
+
+        Public Function SaveRebateInvoice(Invoice As Model.RebateInvoice) As Integer Implements Model.IFinanceDataService.SaveRebateInvoice
+            Return Service.SaveRebateInvoice(Invoice)
+        End Function
+
+        Public Function GetRebateConfigurations() As List(Of Model.RebateConfiguration) Implements Model.IFinanceDataService.GetRebateConfigurations
+            Return Service.GetRebateConfigurations()
+        End Function
+
     End Class
 
 End Namespace

@@ -510,6 +510,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTVoidbyId(ID)
         End Function
 
+        Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements Model.IFoodDataService.GetCheckImage
+            Return Service.GetCheckImage(SerialNumber)
+        End Function
+
     End Class
 
 End Namespace
