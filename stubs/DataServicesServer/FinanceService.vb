@@ -654,4 +654,40 @@ Public Class FinanceService
         Return Table(Of RebateConfiguration).All()
     End Function
 
+    Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
+        Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
+        If Not File.Exists(detail) Then
+            ErrorDescription = "Rebate invoice detail file not found: " & FileName
+            Return False
+        End If
+        FileStream = File.ReadAllText(detail)
+        Return True
+    End Function
+
+    Public Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail) Implements IFinanceDataService.GetRebateInvoicePurchaseDetails
+        Return Table(Of RebateInvoicePurchaseDetail).Where(Function(d) d.RebateInvoiceID = RebateInvoiceID)
+    End Function
+
+    Public Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of RebateInvoicePurchaseDetail) Implements IFinanceDataService.CalculateRebateInvoicePurchaseDetails
+        Dim contract = Table(Of RebateContract).Where(Function(c) c.FormulaSupplierID = FormulaSupplierID AndAlso String.Equals(c.ContractId, ContractId, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        If contract Is Nothing OrElse contract.RebateContractDetails Is Nothing Then Return New List(Of RebateInvoicePurchaseDetail)
+        Dim inPeriod = Function(d As Date) (Not LastInvoiceDate.HasValue OrElse d.Date > LastInvoiceDate.Value.Date) AndAlso d.Date <= LastRedemptionDate.Date
+        Dim result As New List(Of RebateInvoicePurchaseDetail)
+        For Each detail In contract.RebateContractDetails
+            Dim d = detail
+            Dim cans As Decimal
+            If IsEBT Then
+                cans = Table(Of EBTRedemptionTransaction).Where(Function(t) inPeriod(t.PaidDate) AndAlso t.EBTRedemptionTransactionDetails IsNot Nothing).
+                    SelectMany(Function(t) t.EBTRedemptionTransactionDetails).
+                    Where(Function(x) If(d.UPCID <> 0, x.UPCID = d.UPCID, x.BenefitFoodSubcategoryID = d.FoodSubcategoryID)).Sum(Function(x) CDec(x.PaidQuantity))
+            Else
+                cans = Table(Of FoodInstrument).Where(Function(f) f.PaidAmount <> 0D AndAlso inPeriod(f.PaidDate) AndAlso f.FoodInstrumentDetails IsNot Nothing).
+                    SelectMany(Function(f) f.FoodInstrumentDetails).Where(Function(x) x.FoodSubcategoryID = d.FoodSubcategoryID).Sum(Function(x) CDec(x.Quantity))
+            End If
+            result.Add(New RebateInvoicePurchaseDetail With {.UPCID = d.UPCID, .FoodSubcategoryID = d.FoodSubcategoryID, .EffectiveDate = d.EffectiveStartDate,
+                                                             .RebateAmount = d.RebateAmount, .FormulaCans = cans, .AlgorithmID = If(d.AlgorithmID = 0, CType(Nothing, Integer?), d.AlgorithmID)})
+        Next
+        Return result
+    End Function
+
 End Class

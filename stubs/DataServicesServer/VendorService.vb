@@ -1062,4 +1062,49 @@ Public Class VendorService
         Return result
     End Function
 
+    Public Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As FoodInstrument Implements IVendorDataService.GetOverpaidFoodInstrument
+        Return Table(Of FoodInstrument).Find(FoodInstrumentID)
+    End Function
+
+    Public Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of FoodInstrumentOverpaymentComm)) Implements IVendorDataService.SaveFoodInstrumentOverpaymentComms
+        Notices.ForEach(Sub(n) Table(Of FoodInstrumentOverpaymentComm).Save(n))
+    End Sub
+
+    Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment) Implements IVendorDataService.GetVendorFoodInstrumentOverpayments
+        Dim result As New List(Of VendorPriceSurveyOverpayment)
+        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.VendorID.HasValue AndAlso f.PaidAmount <> 0D AndAlso
+                                                         (Not StartDate.HasValue OrElse f.PaidDate.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse f.PaidDate.Date <= EndDate.Value.Date))
+        For Each byVendor In paid.GroupBy(Function(f) f.VendorID.Value)
+            Dim vendor = Table(Of Vendor).Find(byVendor.Key)
+            If vendor Is Nothing Then Continue For
+            Dim surveys = Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendor.ID AndAlso Not s.IsDeleted AndAlso s.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID)
+            Dim items As New List(Of FoodInstrumentOverpayment)
+            For Each fi In byVendor
+                Dim paidDate = fi.PaidDate
+                Dim survey = surveys.Where(Function(s) s.EffectiveDate.Date <= paidDate.Date).OrderByDescending(Function(s) s.EffectiveDate).FirstOrDefault()
+                If survey Is Nothing OrElse survey.PriceSurveyUpcs Is Nothing Then Continue For
+                Dim value As Decimal = 0D
+                For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+                    Dim subcategoryID = detail.FoodSubcategoryID
+                    Dim prices = survey.PriceSurveyUpcs.Where(Function(u) u.FoodSubcategoryID = subcategoryID AndAlso u.SurveyPrice.HasValue).Select(Function(u) u.SurveyPrice.Value).ToList()
+                    If prices.Count > 0 Then value += detail.Quantity * prices.Max()
+                Next
+                If fi.PaidAmount <= value Then Continue For
+                Dim fiID = fi.ID
+                Dim notices = Table(Of FoodInstrumentOverpaymentComm).Where(Function(n) n.FoodInstrumentID = fiID)
+                items.Add(New FoodInstrumentOverpayment With {.ID = fi.ID, .FoodInstrumentID = fi.ID, .SerialNumber = fi.SerialNumber, .PaidDate = fi.PaidDate,
+                                                               .PresentmentAmount = fi.PaidAmount, .AmountOverPS = fi.PaidAmount - value,
+                                                               .CommunicationSent = If(notices.Any(Function(n) n.IsPrinted), "Yes", "No"),
+                                                               .EmailSent = If(notices.Any(Function(n) n.IsEmailed), "Yes", "No")})
+            Next
+            If items.Count = 0 Then Continue For
+            result.Add(New VendorPriceSurveyOverpayment With {.ID = vendor.ID, .Vendor = vendor, .Name = vendor.Name, .WicID = vendor.WicId,
+                                                              .ContactEmailAddress = vendor.ContactEmailAddress, .ParentEmailAddress = vendor.ParentEmailAddress,
+                                                              .MailingAddress1 = vendor.MailingAddress, .ctCommunicationPreferenceID = vendor.ctCommunicationPreferenceID.GetValueOrDefault(),
+                                                              .StatusDisplay = vendor.StatusDisplay, .FoodInstrumentOverpaymentList = items,
+                                                              .Overpayment = items.Sum(Function(i) i.AmountOverPS.GetValueOrDefault())})
+        Next
+        Return result
+    End Function
+
 End Class

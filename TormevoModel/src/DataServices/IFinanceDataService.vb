@@ -459,6 +459,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateConfigurations() As List(Of RebateConfiguration)
 
+        ''' <summary>Reads the rebate invoice detail file of that name; False with the reason when it can't be read.</summary>
+        <OperationContract()>
+        Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
+
+        ''' <summary>The purchase details stored with that rebate invoice.</summary>
+        <OperationContract()>
+        Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail)
+
+        ''' <summary>For each detail of the supplier's rebate contract (by contract number), the cans of its food subcategory (or UPC, when it names one) redeemed after LastInvoiceDate up to LastRedemptionDate, from EBT redemptions when IsEBT and from paid food instruments otherwise, with the contract's rebate per can.</summary>
+        <OperationContract()>
+        Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of RebateInvoicePurchaseDetail)
+
     End Interface
 
 End Namespace

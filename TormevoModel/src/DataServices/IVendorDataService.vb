@@ -564,6 +564,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem)
 
+        ''' <summary>The food instrument of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As FoodInstrument
+
+        ''' <summary>Stores the overpayment notices sent.</summary>
+        <OperationContract()>
+        Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of FoodInstrumentOverpaymentComm))
+
+        ''' <summary>The vendors overpaid for food instruments paid within the dates (either end open when Nothing). A food instrument is overpaid by what it was paid above its price-survey value: each of its food subcategories' quantity times the highest price the vendor's price survey in effect on the paid date lists for that subcategory. Each overpaid instrument says whether a notice was printed or e-mailed for it.</summary>
+        <OperationContract()>
+        Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment)
+
     End Interface
 
 End Namespace

@@ -33,9 +33,9 @@ Namespace Tormevo.Model
 
         Public Event PropertyChanged As ComponentModel.PropertyChangedEventHandler Implements ComponentModel.INotifyPropertyChanged.PropertyChanged
 
-        ''' <summary>The food instrument overpaid (found by its serial number); Nothing when there is none.</summary>
+        ''' <summary>The food instrument overpaid; Nothing when there is none.</summary>
         Public Function GetFoodInstrument() As FoodInstrument
-            Return TryCast(DataServicesFactory.GetFoodDataService().GetFoodInstrumentBySerialNumber(SerialNumber), FoodInstrument)
+            Return DataServicesFactory.GetVendorDataservice().GetOverpaidFoodInstrument(FoodInstrumentID)
         End Function
     End Class
 

@@ -42,5 +42,13 @@ Namespace Tormevo.Model
                 Return MailingAddress1 IsNot Nothing OrElse ParentAddress1 IsNot Nothing
             End Get
         End Property
+
+        ''' <summary>
+        ''' The vendors overpaid for food instruments paid from StartDate through EndDate (either end
+        ''' open when Nothing): each with its overpaid food instruments and the total overpaid.
+        ''' </summary>
+        Public Shared Function GetVendorFoodInstrumentOverpayment(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment)
+            Return DataServicesFactory.GetVendorDataservice().GetVendorFoodInstrumentOverpayments(StartDate, EndDate)
+        End Function
     End Class
 End Namespace

@@ -638,6 +638,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetMassPeerGroupEvalList()
         End Function
 
+        Public Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As Model.FoodInstrument Implements Model.IVendorDataService.GetOverpaidFoodInstrument
+            Return Service.GetOverpaidFoodInstrument(FoodInstrumentID)
+        End Function
+
+        Public Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of Model.FoodInstrumentOverpaymentComm)) Implements Model.IVendorDataService.SaveFoodInstrumentOverpaymentComms
+            Service.SaveFoodInstrumentOverpaymentComms(Notices)
+        End Sub
+
+        Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of Model.VendorPriceSurveyOverpayment) Implements Model.IVendorDataService.GetVendorFoodInstrumentOverpayments
+            Return Service.GetVendorFoodInstrumentOverpayments(StartDate, EndDate)
+        End Function
+
     End Class
 
 End Namespace
