@@ -237,4 +237,19 @@ Public Class PriceSurveyVM
         Return Prepared
     End Function
 
+    ''' <summary>
+    ''' Price survey lines for the UPCs of that food subcategory that the peer group's minimum
+    ''' inventory for price surveys lists (none when the peer group has none). The survey's
+    ''' creation date does not pick another inventory: the current one is the one surveyed.
+    ''' </summary>
+    Public Shared Function GetUPCs(PeerGroupID As Integer, CreatedDate As Date, FoodSubcategoryID As Integer) As List(Of Model.PriceSurveyUpc)
+        Dim Inventory As Model.VendorMinimumInventory = Model.VendorMinimumInventory.GetCurrentVendorMinimumInventoryForPriceSurvey(PeerGroupID)
+        If Inventory Is Nothing OrElse Inventory.VendorMinimumInventoryDetails Is Nothing Then Return New List(Of Model.PriceSurveyUpc)
+        Return (From Detail In Inventory.VendorMinimumInventoryDetails
+                Where Detail.FoodSubCategoryID = FoodSubcategoryID AndAlso Detail.UPCID.HasValue
+                Let Upc = Model.UPC.GetUpc(Detail.UPCID.Value)
+                Where Upc IsNot Nothing
+                Select New Model.PriceSurveyUpc With {.UpcCode = Upc.Code, .FoodSubcategoryID = FoodSubcategoryID}).ToList()
+    End Function
+
 End Class

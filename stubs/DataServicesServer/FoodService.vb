@@ -127,7 +127,7 @@ Public Class FoodService
     ''' <summary>Keeps the farmers' market food instrument as issued at the clinic when the account exists.</summary>
     Private Shared Function IssueFMBenefits(ClinicID As Integer, AccountNumber As String, FoodInstrument As FarmersMarketFoodInstrument) As FoodIssuanceReturnObject
         If Not EBTAccounts.ContainsKey(If(AccountNumber, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = New EBTResponseMessage With {.ErrorCode = "NoAccount"}}}}
         End If
         FoodInstrument.ClinicID = ClinicID
         Table(Of FarmersMarketFoodInstrument).Save(FoodInstrument)
@@ -197,7 +197,7 @@ Public Class FoodService
         Throw Lacks("FoodInstrument data behind GetIssuedOrPreviouslyIssuedFoodInstrumentCount")
     End Function
 
-    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+    Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
         Throw Lacks("FoodInstrument data behind IssueEBTFoodBenefitsByMockParticipantIdentifier")
     End Function
 
@@ -402,7 +402,7 @@ Public Class FoodService
 
     Public Function IssueEBTFoodBenefits(LocationID As Integer, FamilyWicID As String, FoodInstruments As List(Of FoodInstrument), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject Implements IFoodDataService.IssueEBTFoodBenefits
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
-            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = "NoAccount"}
+            Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = New List(Of EBTRequestResponsePair(Of EBTAdjustBenefitsRequest)) From {New EBTRequestResponsePair(Of EBTAdjustBenefitsRequest) With {.Response = New EBTResponseMessage With {.ErrorCode = "NoAccount"}}}}
         End If
         FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}

@@ -349,16 +349,24 @@ Public Class VendorService
         Throw Lacks("NTERule data behind GetNteRule")
     End Function
 
-    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
-        Throw Lacks("MockParticipant data behind GetMockParticipantsActiveCardDetails")
+    Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date)) Implements IVendorDataService.GetMockParticipantsActiveCardDetails
+        ' For each fictional participant of that kind with an active card (its family's latest card issuance not deactivated):
+        ' (participant ID, card issuance ID, card number, when the card was issued).
+        Dim deactivated = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing).Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim details As New List(Of Tuple(Of Integer, Integer, String, Date))
+        For Each participant In Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy = IsEducationalBuy)
+            Dim card = Table(Of CardIssuance).Where(Function(c) c.FamilyID = participant.FamilyID AndAlso Not c.FosterIndividualID.HasValue).LastOrDefault()
+            If card IsNot Nothing AndAlso Not deactivated.Contains(card.ID) Then details.Add(Tuple.Create(participant.ID, card.ID, card.CardNumber, If(card.IssueDate = Date.MinValue, card.CreatedDate, card.IssueDate)))
+        Next
+        Return details
     End Function
 
     Public Function GetEducationalBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetEducationalBuyParticipants
-        Throw Lacks("MockParticipant data behind GetEducationalBuyParticipants")
+        Return Table(Of MockParticipant).Where(Function(m) m.IsEducationalBuy)
     End Function
 
     Public Function GetComplianceBuyParticipants() As List(Of MockParticipant) Implements IVendorDataService.GetComplianceBuyParticipants
-        Throw Lacks("MockParticipant data behind GetComplianceBuyParticipants")
+        Return Table(Of MockParticipant).Where(Function(m) Not m.IsEducationalBuy)
     End Function
 
     ' Appointments, clinic hours and calendar operations
@@ -1103,6 +1111,107 @@ Public Class VendorService
                                                               .MailingAddress1 = vendor.MailingAddress, .ctCommunicationPreferenceID = vendor.ctCommunicationPreferenceID.GetValueOrDefault(),
                                                               .StatusDisplay = vendor.StatusDisplay, .FoodInstrumentOverpaymentList = items,
                                                               .Overpayment = items.Sum(Function(i) i.AmountOverPS.GetValueOrDefault())})
+        Next
+        Return result
+    End Function
+
+    Public Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of ComplianceBuySearchResult) Implements IVendorDataService.SearchComplianceBuyItems
+        Dim within = Function(d As Date) (Not StartDate.HasValue OrElse d.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse d.Date <= EndDate.Value.Date)
+        Dim participantName = Function(id As Integer) As String
+                                  Dim participant = Table(Of MockParticipant).Find(id)
+                                  Return If(participant Is Nothing, Nothing, participant.FullName)
+                              End Function
+        If IsEBT Then
+            Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.MockParticipantID <> 0 AndAlso (Not VendorID.HasValue OrElse t.VendorID = VendorID.Value) AndAlso
+                                                                within(t.EBTTransactionDateTime) AndAlso (t.PaidAmount <> 0D) = Redeemed).
+                Select(Function(t) New ComplianceBuySearchResult With {.ID = t.ID, .MockParticipantID = t.MockParticipantID, .MockParticipantName = participantName(t.MockParticipantID),
+                                                                       .RedeemedDate = If(Redeemed, CType(t.PaidDate, Date?), Nothing), .Amount = t.PaidAmount,
+                                                                       .FirstUseDate = t.FirstUseDate, .LastUseDate = t.LastUseDate}).ToList()
+        End If
+        Dim candidates = Table(Of FoodInstrument).Where(Function(f) f.MockParticipantID <> 0)
+        If Redeemed Then
+            candidates = candidates.Where(Function(f) f.PaidAmount <> 0D AndAlso (Not VendorID.HasValue OrElse f.VendorID.GetValueOrDefault() = VendorID.Value) AndAlso within(f.PaidDate)).ToList()
+        Else
+            candidates = candidates.Where(Function(f) f.PaidAmount = 0D AndAlso (Not EndDate.HasValue OrElse Not f.FirstUseDate.HasValue OrElse f.FirstUseDate.Value.Date <= EndDate.Value.Date) AndAlso
+                                                       (Not StartDate.HasValue OrElse Not f.LastUseDate.HasValue OrElse f.LastUseDate.Value.Date >= StartDate.Value.Date)).ToList()
+        End If
+        Return candidates.Select(Function(f) New ComplianceBuySearchResult With {.ID = f.ID, .MockParticipantID = f.MockParticipantID, .MockParticipantName = participantName(f.MockParticipantID),
+                                                                                .SerialNumber = f.SerialNumber, .RedeemedDate = If(Redeemed, CType(f.PaidDate, Date?), Nothing),
+                                                                                .Amount = If(Redeemed, f.PaidAmount, f.ObligationAmount), .FirstUseDate = f.FirstUseDate, .LastUseDate = f.LastUseDate}).ToList()
+    End Function
+
+    Public Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date)) Implements IVendorDataService.GetMockParticipantDatesToSpend
+        Return Table(Of FoodInstrument).Where(Function(f) f.MockParticipantID = MockParticipantID AndAlso f.FirstUseDate.HasValue AndAlso f.LastUseDate.HasValue AndAlso f.LastUseDate.Value.Date >= Date.Today).
+            Select(Function(f) Tuple.Create(f.FirstUseDate.Value.Date, f.LastUseDate.Value.Date)).Distinct().OrderBy(Function(t) t.Item1).ToList()
+    End Function
+
+    Public Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As CardIssuance Implements IVendorDataService.GetLatestMockParticipantCardIssuance
+        Dim participant = Table(Of MockParticipant).Find(MockParticipantID)
+        If participant Is Nothing Then Return Nothing
+        Dim deactivated = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing).Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim card = Table(Of CardIssuance).Where(Function(c) c.FamilyID = participant.FamilyID AndAlso Not c.FosterIndividualID.HasValue).LastOrDefault()
+        Return If(card IsNot Nothing AndAlso Not deactivated.Contains(card.ID), card, Nothing)
+    End Function
+
+    Public Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As CardIssuance Implements IVendorDataService.IssueMockParticipantCard
+        Dim participant = Table(Of MockParticipant).Find(MockParticipantID)
+        If participant Is Nothing Then Throw New FaultException("No mock participant " & MockParticipantID & ".")
+        If Not Table(Of Product).Where(Function(p) p.ProductTypeID = ProductTypeID AndAlso p.Active).Any() Then Return Nothing
+        Dim issuance As New CardIssuance With {.CardNumber = CardNumber, .FamilyID = participant.FamilyID, .ClinicID = participant.ClinicID, .IssueDate = Date.Today,
+                                               .CardHolderName = participant.FullName, .CreatedByAppUserID = IssuedByAppUserID}
+        Table(Of CardIssuance).Save(issuance)
+        Return issuance
+    End Function
+
+    Public Function GetUpcPriceSurveyStatistics(UPCID As Integer) As UpcPriceSurveyStatistics Implements IVendorDataService.GetUpcPriceSurveyStatistics
+        Dim upc = Table(Of UPC).Find(UPCID)
+        If upc Is Nothing Then Throw New FaultException("No UPC " & UPCID & ".")
+        Dim upcsByCode = Table(Of UPC).All().Where(Function(u) u.Code IsNot Nothing).GroupBy(Function(u) u.Code).ToDictionary(Function(g) g.Key, Function(g) g.First())
+        Dim surveys = Table(Of PriceSurvey).Where(Function(s) Not s.IsDeleted AndAlso s.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID)
+        Dim lines = surveys.Where(Function(s) s.PriceSurveyUpcs IsNot Nothing).SelectMany(Function(s) s.PriceSurveyUpcs.Select(Function(l) Tuple.Create(s.ID, l))).ToList()
+        Dim perUnit = Function(l As PriceSurveyUpc) As Decimal?
+                          Dim lineUpc As UPC = Nothing
+                          If l.UpcCode Is Nothing OrElse Not upcsByCode.TryGetValue(l.UpcCode, lineUpc) OrElse Not l.SurveyPrice.HasValue OrElse lineUpc.PackageSize.GetValueOrDefault() <= 0 Then Return Nothing
+                          Return l.SurveyPrice.Value / lineUpc.PackageSize.Value
+                      End Function
+        Dim average = Function(values As IEnumerable(Of Decimal?)) As Decimal?
+                          Dim known = values.Where(Function(v) v.HasValue).Select(Function(v) v.Value).ToList()
+                          Return If(known.Count = 0, CType(Nothing, Decimal?), known.Average())
+                      End Function
+        Dim own = lines.Where(Function(t) t.Item2.UpcCode = upc.Code).ToList()
+        Dim categoryID = If(upc.FoodSubcategory Is Nothing, CType(Nothing, Integer?), upc.FoodSubcategory.FoodCategoryID)
+        Dim others = lines.Where(Function(t) t.Item2.UpcCode <> upc.Code).ToList()
+        Dim subcategoryOf = Function(l As PriceSurveyUpc) As FoodSubcategory
+                                Return Table(Of FoodSubcategory).Find(l.FoodSubcategoryID)
+                            End Function
+        Dim detail = Table(Of RebateContract).All().Where(Function(c) c.RebateContractDetails IsNot Nothing).SelectMany(Function(c) c.RebateContractDetails).
+            Where(Function(d) d.UPCID = UPCID).OrderByDescending(Function(d) d.EffectiveStartDate).FirstOrDefault()
+        Return New UpcPriceSurveyStatistics With {
+            .NumberOfPriceSurveysSubmitted = surveys.Count,
+            .NumberOfPriceSurveysWithUpc = own.Select(Function(t) t.Item1).Distinct().Count(),
+            .NumberOfPriceSurveysContainingUpcPrice = own.Where(Function(t) t.Item2.SurveyPrice.HasValue).Select(Function(t) t.Item1).Distinct().Count(),
+            .AveragePrice = average(own.Select(Function(t) t.Item2.SurveyPrice)),
+            .AveragePricePerUnit = average(own.Select(Function(t) perUnit(t.Item2))),
+            .AveragePricePerUnitOfOtherItemsInSubcategory = average(others.Where(Function(t) t.Item2.FoodSubcategoryID = upc.FoodSubcategoryID).Select(Function(t) perUnit(t.Item2))),
+            .AveragePricePerUnitOfOtherItemsInCategory = If(categoryID.HasValue, average(others.Where(Function(t)
+                                                                                                          Dim subcategory = subcategoryOf(t.Item2)
+                                                                                                          Return subcategory IsNot Nothing AndAlso subcategory.FoodCategoryID = categoryID.Value
+                                                                                                      End Function).Select(Function(t) perUnit(t.Item2))), Nothing),
+            .WholesalePrice = If(detail Is Nothing, CType(Nothing, Decimal?), detail.WholeSaleAmount)}
+    End Function
+
+    Public Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult) Implements IVendorDataService.GetPriceSurveyCascadeVendors
+        Dim vendorIDs = Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue AndAlso a.VendorID <> VendorID).Select(Function(a) a.VendorID).Distinct().ToList()
+        Dim result As New List(Of VendorSearchResult)
+        For Each id In vendorIDs
+            Dim vendorID2 = id
+            Dim v = Table(Of Vendor).Find(vendorID2)
+            If v Is Nothing Then Continue For
+            Dim hasSurvey = EffectiveDate.HasValue AndAlso Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendorID2 AndAlso Not s.IsDeleted AndAlso s.EffectiveDate.Date = EffectiveDate.Value.Date).Any()
+            Dim address = v.CurrentPhysicalAddress
+            result.Add(New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .Name = v.Name, .WicID = v.WicId, .SNAPID = v.VendorSNAPId, .IsEligibleForPriceSurveyCascade = Not hasSurvey,
+                                                    .Address1 = If(address Is Nothing, Nothing, address.StreetAddress1), .City = If(address Is Nothing, Nothing, address.City),
+                                                    .StateName = If(address Is Nothing OrElse address.State Is Nothing, Nothing, address.State.Name), .ZipCode = If(address Is Nothing, Nothing, address.ZipCode)})
         Next
         Return result
     End Function

@@ -103,6 +103,19 @@ Public Class VendorsAreaTests
         Assert.Equal({"RC-8870"}, m_Client.ContractsForSubcategory(8870))
     End Sub
 
+    <Fact>
+    Public Sub RebateInvoiceNumbersFollowTheInvoicesOfTheMonth()
+        Dim first = m_Client.SaveRebateInvoice(#2026-03-15#)
+        Assert.Equal("202603-01", first)
+        Assert.Equal("202603-02", m_Client.SaveRebateInvoice(#2026-03-31#))
+    End Sub
+
+    <Fact>
+    Public Sub RebateInvoiceAdjustmentSaveIsTheInvoicesAdjustment()
+        m_Client.SaveRebateInvoiceAdjustment(8880, 12.5D)
+        Assert.Equal(12.5D, m_Client.RebateInvoiceAdjustmentAmount(8880))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -271,6 +284,20 @@ Public Class VendorsAreaClient
 
     Public Function ContractsForSubcategory(FoodSubcategoryID As Integer) As String()
         Return RebateContractSubcatData.SearchRebateContractsForSubcategory(FoodSubcategoryID).Select(Function(c) c.ContractId).ToArray()
+    End Function
+
+    ''' <summary>Saves an invoice numbered as PreviewRebateInvoice numbers it; returns its number.</summary>
+    Public Function SaveRebateInvoice(LastRedemptionDate As Date) As String
+        Dim invoice As New RebateInvoice With {.LastRedemptionDate = LastRedemptionDate, .InvoiceNumber = RebateInvoice.GetNextRebateContractInvoiceNumber(LastRedemptionDate)}
+        Return RebateInvoice.SaveOrUpdateRebateInvoice(invoice, Nothing, False).InvoiceNumber
+    End Function
+
+    Public Sub SaveRebateInvoiceAdjustment(RebateInvoiceID As Integer, Amount As Decimal)
+        RebateInvoiceAdjustment.SaveRebateInvoiceAdjustment(New RebateInvoiceAdjustment With {.RebateInvoiceID = RebateInvoiceID, .Amount = Amount, .AdjustmentDate = Date.Today})
+    End Sub
+
+    Public Function RebateInvoiceAdjustmentAmount(RebateInvoiceID As Integer) As Decimal
+        Return RebateInvoiceAdjustment.GetRebateInvoiceAdjustmentByRebateInvoiceID(RebateInvoiceID).Amount
     End Function
 
 End Class

@@ -144,7 +144,7 @@ Namespace Tormevo.Model
         Function GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID As Integer) As Object
 
         <OperationContract()>
-        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+        Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject
 
         <OperationContract()>
         Function CreateFINumberString(FoodInstruments As Object) As String

@@ -204,7 +204,7 @@ Namespace Tormevo.Model
         Function GetNteRule(NTERuleSetID As Integer) As Object
 
         <OperationContract()>
-        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+        Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date))
 
         <OperationContract()>
         Function GetEducationalBuyParticipants() As List(Of MockParticipant)
@@ -575,6 +575,30 @@ Namespace Tormevo.Model
         ''' <summary>The vendors overpaid for food instruments paid within the dates (either end open when Nothing). A food instrument is overpaid by what it was paid above its price-survey value: each of its food subcategories' quantity times the highest price the vendor's price survey in effect on the paid date lists for that subcategory. Each overpaid instrument says whether a notice was printed or e-mailed for it.</summary>
         <OperationContract()>
         Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment)
+
+        ''' <summary>The compliance buy items of mock participants: with IsEBT their EBT redemption transactions at the vendor dated within the dates (either end open when Nothing), paid ones when Redeemed and unpaid ones otherwise; without IsEBT their food instruments, when Redeemed those paid by the vendor within the dates, otherwise those not paid whose use period overlaps the dates.</summary>
+        <OperationContract()>
+        Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of ComplianceBuySearchResult)
+
+        ''' <summary>The (first, last) days to spend of the mock participant's food instruments not expired yet (last day today or later), each pair once, earliest first.</summary>
+        <OperationContract()>
+        Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date))
+
+        ''' <summary>The mock participant household's latest card issuance that is not deactivated; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As CardIssuance
+
+        ''' <summary>Issues the card of that number to the mock participant's household at its clinic when an active product of that product type exists (Nothing otherwise); returns the card issuance stored.</summary>
+        <OperationContract()>
+        Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As CardIssuance
+
+        ''' <summary>What the submitted (not deleted) price surveys say about the UPC of that ID: the surveys, those listing it and those pricing it; its average price and price per unit (price over package size); the average price per unit of the other UPCs of its subcategory and of its food category; and the wholesale price of the latest rebate contract detail of the UPC.</summary>
+        <OperationContract()>
+        Function GetUpcPriceSurveyStatistics(UPCID As Integer) As UpcPriceSurveyStatistics
+
+        ''' <summary>The vendors currently assigned to that peer group other than that vendor, each eligible for the cascade unless it already has a survey (not deleted) taking effect on that date.</summary>
+        <OperationContract()>
+        Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult)
 
     End Interface
 

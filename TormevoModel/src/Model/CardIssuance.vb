@@ -64,6 +64,23 @@ Namespace Tormevo.Model
             Return sum Mod 10 = 0
         End Function
 
+
+        ''' <summary>
+        ''' The mock participant household's latest card issuance not deactivated, with its card
+        ''' number; Nothing when the household has no active card.
+        ''' </summary>
+        Public Shared Function GetLatestMockParticipantCardIssuance(Participant As MockParticipant) As Tuple(Of String, CardIssuance)
+            Dim _Issuance = DataServicesFactory.GetVendorDataservice().GetLatestMockParticipantCardIssuance(Participant.ID)
+            Return If(_Issuance Is Nothing, Nothing, Tuple.Create(_Issuance.CardNumber, _Issuance))
+        End Function
+
+        ''' <summary>
+        ''' Issues the card of that number (a product of that type) to the mock participant's
+        ''' household at its clinic; Nothing when no active product of that type is in inventory.
+        ''' </summary>
+        Public Function IssueCardForMockParticipant(CardNumber As String, Participant As MockParticipant, ProductType As ProductTypes) As CardIssuance
+            Return DataServicesFactory.GetVendorDataservice().IssueMockParticipantCard(CardNumber, Participant.ID, ProductType, AppUser.LoggedInUserID)
+        End Function
     End Class
 
 End Namespace

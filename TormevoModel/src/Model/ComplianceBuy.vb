@@ -59,6 +59,26 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataService().GenerateFoodInstrumentForComplianceBuy(ServerID, FoodInstruments, IsEBTEnabled)
         End Function
 
+
+        ''' <summary>The EBT redemption transactions of mock participants paid to the vendor within the dates (either end open when Nothing).</summary>
+        Public Shared Function SearchForRedeemedEBTTransactionDetails(VendorID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuySearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchComplianceBuyItems(VendorID, StartDate, EndDate, True, True)
+        End Function
+
+        ''' <summary>The EBT transactions of mock participants at the vendor within the dates that were not paid.</summary>
+        Public Shared Function SearchForNonRedeemedEBTTransactionDetails(VendorID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuySearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchComplianceBuyItems(VendorID, StartDate, EndDate, False, True)
+        End Function
+
+        ''' <summary>The food instruments of mock participants redeemed at the vendor within the dates.</summary>
+        Public Shared Function SearchForRedeemedFoodInstruments(VendorID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuySearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchComplianceBuyItems(VendorID, StartDate, EndDate, True, False)
+        End Function
+
+        ''' <summary>The food instruments of mock participants usable within the dates and not redeemed.</summary>
+        Public Shared Function SearchForNonRedeemedFoodInstruments(VendorID As Integer?, StartDate As Date?, EndDate As Date?) As List(Of ComplianceBuySearchResult)
+            Return DataServicesFactory.GetVendorDataservice().SearchComplianceBuyItems(VendorID, StartDate, EndDate, False, False)
+        End Function
     End Class
 
 End Namespace

@@ -24,6 +24,18 @@ Namespace Tormevo.Model
             Return Pairs.Select(Function(p) p.Response).ToList()
         End Function
 
+        ''' <summary>The requests of a list of pairs whose request type the caller names.</summary>
+        <System.Runtime.CompilerServices.Extension()>
+        Public Function GetRequests(Of T)(Pairs As IList) As List(Of T)
+            Return Pairs.Cast(Of EBTRequestResponsePair(Of T))().GetRequests()
+        End Function
+
+        ''' <summary>The responses of a list of pairs whose request type the caller names.</summary>
+        <System.Runtime.CompilerServices.Extension()>
+        Public Function GetResponses(Of T)(Pairs As IList) As List(Of EBTResponseMessage)
+            Return Pairs.Cast(Of EBTRequestResponsePair(Of T))().GetResponses()
+        End Function
+
     End Module
 
 End Namespace

@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property FoodSubcategoryID As Integer
         Public Property InitialQuantity As Integer?
         Public Property MaximumQuantity As Integer
-        Public Property MedicalDocumentationQuantity As Integer
+        Public Property MedicalDocumentationQuantity As Integer?
 
         ''' <summary>A copy that the food package screen edits, leaving this food as it was.</summary>
         Public Function Clone() As Food

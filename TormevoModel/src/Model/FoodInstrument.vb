@@ -58,7 +58,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
         End Function
 
-        Public Shared Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean
+        Public Shared Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of FoodInstrument), CashValue As Integer) As FoodIssuanceReturnObject
             Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
         End Function
 

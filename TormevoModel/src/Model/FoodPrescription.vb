@@ -24,6 +24,20 @@ Namespace Tormevo.Model
             Return Subcategory IsNot Nothing AndAlso Subcategory.CanSubstituteForCash
         End Function
 
+
+        ''' <summary>
+        ''' How much milk the default food package of that food classification prescribes: the
+        ''' initial quantities of its milk foods added up.
+        ''' </summary>
+        Public Shared Function DetermineMilkQuantityForDefaultPrescription(FoodClassificationID As Integer) As Decimal
+            Return Food.GetFoodsForAllSubcategories().
+                Where(Function(_F) _F.FoodClassificationID = FoodClassificationID AndAlso _F.InitialQuantity.GetValueOrDefault() > 0).
+                Where(Function(_F)
+                          Dim _Subcategory = _F.GetFoodSubcategory()
+                          Return _Subcategory IsNot Nothing AndAlso _Subcategory.IsMilk
+                      End Function).
+                Sum(Function(_F) CDec(_F.InitialQuantity.GetValueOrDefault()))
+        End Function
     End Class
 
 End Namespace

@@ -12,6 +12,22 @@ Namespace Tormevo.Model
         Public Property Quantity As Integer
         Public Property ctAlternateFundingSouceID As Integer?
 
+
+        ''' <summary>
+        ''' The amount added to a food subcategory's ID to name its or-option (the subcategory offered a
+        ''' second time, bought under its or-option) in the prescription and issuance lists.
+        ''' </summary>
+        Public Const OrOptionFoodSubcategoryIDOffset As Integer = 1000000
+
+        ''' <summary>The food subcategory's own ID: an or-option's ID less the offset, any other ID as it is.</summary>
+        Public Shared Function ConvertFoodSubcategoryIDBack(FoodSubcategoryID As Integer) As Integer
+            Return If(IsOrOptionUtilized(FoodSubcategoryID), FoodSubcategoryID - OrOptionFoodSubcategoryIDOffset, FoodSubcategoryID)
+        End Function
+
+        ''' <summary>Whether the ID names a subcategory's or-option (it carries the offset).</summary>
+        Public Shared Function IsOrOptionUtilized(FoodSubcategoryID As Integer) As Boolean
+            Return FoodSubcategoryID >= OrOptionFoodSubcategoryIDOffset
+        End Function
     End Class
 
 End Namespace

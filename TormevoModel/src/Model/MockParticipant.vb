@@ -35,7 +35,7 @@ Namespace Tormevo.Model
         Public Property ExpirationDate As Date
         Public Property FoodInstrumentTypeID As Integer
         Public Property IsExcludedFromNTE As Boolean
-        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of MockParticipant)
+        Public Shared Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date))
             Return DataServicesFactory.GetVendorDataService().GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 
@@ -45,6 +45,14 @@ Namespace Tormevo.Model
 
         Public Shared Function GetComplianceBuyParticipants() As List(Of MockParticipant)
             Return DataServicesFactory.GetVendorDataService().GetComplianceBuyParticipants()
+        End Function
+        ''' <summary>True for a fictional participant of educational buys, False for one of compliance buys.</summary>
+        Public Property IsEducationalBuy As Boolean
+
+
+        ''' <summary>The (first, last) days to spend of the participant's food instruments not expired yet, each pair once, earliest first.</summary>
+        Public Function GetDatesToSpendForUnExpiredIssuedFoodInstruments() As List(Of Tuple(Of Date, Date))
+            Return DataServicesFactory.GetVendorDataservice().GetMockParticipantDatesToSpend(ID)
         End Function
     End Class
 End Namespace

@@ -106,5 +106,13 @@ Namespace Tormevo.Model
         Public Shared Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult)
             Return DataServicesFactory.GetVendorDataservice().SearchPriceSurveys(Search)
         End Function
+
+        ''' <summary>
+        ''' The other vendors of that peer group a survey of the vendor can be cascaded to, each
+        ''' eligible unless it already has a survey (not deleted) taking effect on that date.
+        ''' </summary>
+        Public Shared Function GetCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult)
+            Return DataServicesFactory.GetVendorDataservice().GetPriceSurveyCascadeVendors(PeerGroupID, VendorID, EffectiveDate)
+        End Function
     End Class
 End Namespace

@@ -155,5 +155,23 @@ Namespace Tormevo.Model
         Public Shared Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean
             Return DataServicesFactory.GetVendorDataservice().UPCExistsInMinimumInventoryDefinition(UPCID)
         End Function
+
+        ''' <summary>
+        ''' What the submitted price surveys statewide say about this UPC (see UpcPriceSurveyStatistics);
+        ''' the per-unit prices divide by each UPC's package size.
+        ''' </summary>
+        Public Sub GetPriceSurveyData(ByRef NumPriceSurveysSubmitted As Integer, ByRef NumPriceSurveysContainingUpcPrice As Integer, ByRef StatewideAvgOfUPCPrice As Decimal?,
+                                      ByRef StatewideAvgPerUnitOfUPCPrice As Decimal?, ByRef StatewideAvgPerUnitForAllOtherItemsInCategory As Decimal?,
+                                      ByRef StatewideAvgPerUnitForAllOtherItemsInSubcategory As Decimal?, ByRef WholesalePrice As Decimal?, ByRef NumberOfPriceSurveysWithUPC As Integer)
+            Dim _Statistics = DataServicesFactory.GetVendorDataservice().GetUpcPriceSurveyStatistics(ID)
+            NumPriceSurveysSubmitted = _Statistics.NumberOfPriceSurveysSubmitted
+            NumPriceSurveysContainingUpcPrice = _Statistics.NumberOfPriceSurveysContainingUpcPrice
+            StatewideAvgOfUPCPrice = _Statistics.AveragePrice
+            StatewideAvgPerUnitOfUPCPrice = _Statistics.AveragePricePerUnit
+            StatewideAvgPerUnitForAllOtherItemsInCategory = _Statistics.AveragePricePerUnitOfOtherItemsInCategory
+            StatewideAvgPerUnitForAllOtherItemsInSubcategory = _Statistics.AveragePricePerUnitOfOtherItemsInSubcategory
+            WholesalePrice = _Statistics.WholesalePrice
+            NumberOfPriceSurveysWithUPC = _Statistics.NumberOfPriceSurveysWithUpc
+        End Sub
     End Class
 End Namespace

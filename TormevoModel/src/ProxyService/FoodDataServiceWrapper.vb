@@ -172,7 +172,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetIssuedOrPreviouslyIssuedFoodInstrumentCount(ID)
         End Function
 
-        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As Object, ToList As Object, CashValue As Object) As Boolean Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
+        Public Function IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID As Integer, ID As Integer, FamilyIdentifier As String, ToList As List(Of Model.FoodInstrument), CashValue As Integer) As Model.FoodIssuanceReturnObject Implements Model.IFoodDataService.IssueEBTFoodBenefitsByMockParticipantIdentifier
             Return Service.IssueEBTFoodBenefitsByMockParticipantIdentifier(ServerID, ID, FamilyIdentifier, ToList, CashValue)
         End Function
 

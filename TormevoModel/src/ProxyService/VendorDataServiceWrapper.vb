@@ -261,7 +261,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetNteRule(NTERuleSetID)
         End Function
 
-        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Object) As List(Of Model.MockParticipant) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
+        Public Function GetMockParticipantsActiveCardDetails(IsEducationalBuy As Boolean) As List(Of Tuple(Of Integer, Integer, String, Date)) Implements Model.IVendorDataService.GetMockParticipantsActiveCardDetails
             Return Service.GetMockParticipantsActiveCardDetails(IsEducationalBuy)
         End Function
 
@@ -648,6 +648,30 @@ Namespace Tormevo.ProxyService
 
         Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of Model.VendorPriceSurveyOverpayment) Implements Model.IVendorDataService.GetVendorFoodInstrumentOverpayments
             Return Service.GetVendorFoodInstrumentOverpayments(StartDate, EndDate)
+        End Function
+
+        Public Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of Model.ComplianceBuySearchResult) Implements Model.IVendorDataService.SearchComplianceBuyItems
+            Return Service.SearchComplianceBuyItems(VendorID, StartDate, EndDate, Redeemed, IsEBT)
+        End Function
+
+        Public Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date)) Implements Model.IVendorDataService.GetMockParticipantDatesToSpend
+            Return Service.GetMockParticipantDatesToSpend(MockParticipantID)
+        End Function
+
+        Public Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As Model.CardIssuance Implements Model.IVendorDataService.GetLatestMockParticipantCardIssuance
+            Return Service.GetLatestMockParticipantCardIssuance(MockParticipantID)
+        End Function
+
+        Public Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As Model.CardIssuance Implements Model.IVendorDataService.IssueMockParticipantCard
+            Return Service.IssueMockParticipantCard(CardNumber, MockParticipantID, ProductTypeID, IssuedByAppUserID)
+        End Function
+
+        Public Function GetUpcPriceSurveyStatistics(UPCID As Integer) As Model.UpcPriceSurveyStatistics Implements Model.IVendorDataService.GetUpcPriceSurveyStatistics
+            Return Service.GetUpcPriceSurveyStatistics(UPCID)
+        End Function
+
+        Public Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of Model.VendorSearchResult) Implements Model.IVendorDataService.GetPriceSurveyCascadeVendors
+            Return Service.GetPriceSurveyCascadeVendors(PeerGroupID, VendorID, EffectiveDate)
         End Function
 
     End Class
