@@ -451,6 +451,11 @@ Public Class MonitoringVisitDocumentPrint
         Initialize()
     End Sub
 
+    ''' <summary>Prints the price survey that price survey screen edits.</summary>
+    Public Sub New(ByVal PriceSurvey As PriceSurveyVM)
+        Me.New(PriceSurvey.PriceSurvey)
+    End Sub
+
     Public Sub New(ByVal VendorID As Integer, ByVal MonitoringVisit As Tormevo.Model.MonitoringVisit)
         m_MonitoringVisit = MonitoringVisit
         ' The VendorID argument is used only to look up the current price survey. It is not

@@ -690,4 +690,17 @@ Public Class FinanceService
         Return result
     End Function
 
+    Public Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean Implements IFinanceDataService.ChangePrescriptionsForRebateContract
+        Dim prescriptions = Table(Of FoodPrescription).Where(Function(p) p.PrescriptionDate.Date >= PriorEffectiveDate.Date).Select(Function(p) p.ID).ToList()
+        For Each pair In If(FoodSubcategories, New List(Of Tuple(Of Integer, Integer)))
+            Dim prior = pair.Item1
+            For Each detail In Table(Of FoodPrescriptionDetail).Where(Function(d) d.FoodSubcategoryID = prior AndAlso prescriptions.Contains(d.FoodPrescriptionID))
+                detail.FoodSubcategoryID = pair.Item2
+                detail.FoodSubcategory = Nothing
+                Table(Of FoodPrescriptionDetail).Save(detail)
+            Next
+        Next
+        Return True
+    End Function
+
 End Class

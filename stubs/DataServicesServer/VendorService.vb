@@ -84,7 +84,7 @@ Public Class VendorService
                 Where training IsNot Nothing AndAlso vendor IsNot Nothing AndAlso
                       (Not c.StartEventDate.HasValue OrElse training.ScheduledDate >= c.StartEventDate.Value) AndAlso
                       (Not c.EndEventDate.HasValue OrElse training.ScheduledDate <= c.EndEventDate.Value) AndAlso
-                      (c.VendorLocalAgencyIDs Is Nothing OrElse c.VendorLocalAgencyIDs.Contains(vendor.LocalAgencyID)) AndAlso
+                      (c.VendorLocalAgencyIDs Is Nothing OrElse c.VendorLocalAgencyIDs.Contains(vendor.LocalAgencyID.GetValueOrDefault())) AndAlso
                       (Not c.EventTypeID.HasValue OrElse training.ctTrainingEventTypeID = c.EventTypeID.Value) AndAlso
                       (Not c.TrainerID.HasValue OrElse (training.StaffEventStaffs IsNot Nothing AndAlso training.StaffEventStaffs.Any(Function(s) s.WICStaffID = c.TrainerID.Value))) AndAlso
                       (c.VendorWICID Is Nothing OrElse vendor.WicId = c.VendorWICID) AndAlso
@@ -98,7 +98,7 @@ Public Class VendorService
                     .Trainer = If(training.StaffEventStaffs Is Nothing, Nothing, String.Join(", ", training.StaffEventStaffs.Select(Function(s) s.WICStaff?.Name))),
                     .VendorWICID = vendor.WicId,
                     .VendorName = vendor.Name,
-                    .VendorLocalAgency = Table(Of LocalAgency).Find(vendor.LocalAgencyID)?.DisplayName,
+                    .VendorLocalAgency = Table(Of LocalAgency).Find(vendor.LocalAgencyID.GetValueOrDefault())?.DisplayName,
                     .VendorCorporation = vendor.VendorParent?.Name,
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
@@ -229,7 +229,7 @@ Public Class VendorService
                 Where (String.IsNullOrEmpty(f.VendorName) OrElse (v.Name IsNot Nothing AndAlso v.Name.IndexOf(f.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
                       (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
                       (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
-                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID)) AndAlso
+                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID.GetValueOrDefault())) AndAlso
                       (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
                       (Not f.HighRisk OrElse v.IsHighRisk)
                 Order By v.Name
@@ -852,7 +852,7 @@ Public Class VendorService
 
     Public Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer Implements IVendorDataService.GetCountOfAllAuthorizedVendors
         Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
-        Return Table(Of Vendor).Where(Function(v) agencies.Contains(v.LocalAgencyID) AndAlso v.CurrentVendorAuthorization IsNot Nothing AndAlso
+        Return Table(Of Vendor).Where(Function(v) agencies.Contains(v.LocalAgencyID.GetValueOrDefault()) AndAlso v.CurrentVendorAuthorization IsNot Nothing AndAlso
                                            v.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized).Count
     End Function
 
@@ -900,7 +900,7 @@ Public Class VendorService
 
     Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
         Dim result As New List(Of VendorTrainingComplianceSearchResult)
-        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID))
+        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID.GetValueOrDefault()))
             Dim vendorID = v.ID
             Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
                             Let e = Table(Of StaffEvent).Find(h.StaffEventID)
@@ -910,7 +910,7 @@ Public Class VendorService
                         Let violation = Table(Of Violation).Find(vv.ViolationID)
                         Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
                         Select vv.[Date].Date).ToList()
-            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID)
+            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID.GetValueOrDefault())
             result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
                 .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
                 .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
@@ -937,7 +937,7 @@ Public Class VendorService
             If vendor Is Nothing Then Continue For
             If Search.VendorID <> 0 AndAlso s.VendorID <> Search.VendorID Then Continue For
             If Not String.IsNullOrEmpty(Search.VendorWicId) AndAlso vendor.WicId <> Search.VendorWicId Then Continue For
-            If Search.LocalAgencyIds IsNot Nothing AndAlso Not Search.LocalAgencyIds.Contains(vendor.LocalAgencyID) Then Continue For
+            If Search.LocalAgencyIds IsNot Nothing AndAlso Not Search.LocalAgencyIds.Contains(vendor.LocalAgencyID.GetValueOrDefault()) Then Continue For
             If Search.VendorAuthorizationStatusId <> 0 AndAlso (vendor.CurrentVendorAuthorization Is Nothing OrElse vendor.CurrentVendorAuthorization.VendorAuthorizationStatusID <> Search.VendorAuthorizationStatusId) Then Continue For
             If Search.PeerGroupId <> 0 AndAlso s.PeerGroupID.GetValueOrDefault() <> Search.PeerGroupId Then Continue For
             If Search.StoreTypeId <> 0 AndAlso vendor.VendorStoreTypeID <> Search.StoreTypeId Then Continue For
@@ -981,7 +981,7 @@ Public Class VendorService
                         Return If(active AndAlso threshold.HasValue AndAlso value >= threshold.Value, weight.GetValueOrDefault(), 0D)
                     End Function
         Dim rows As New List(Of VendorToVendorRiskAnalysis)
-        For Each v In Table(Of Vendor).Where(Function(x) agencies.Contains(x.LocalAgencyID))
+        For Each v In Table(Of Vendor).Where(Function(x) agencies.Contains(x.LocalAgencyID.GetValueOrDefault()))
             Dim vendorID = v.ID
             Dim statusID = If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
             If Filter.ExcludeVendorStatusIDs IsNot Nothing AndAlso Filter.ExcludeVendorStatusIDs.Contains(statusID) Then Continue For
@@ -1214,6 +1214,37 @@ Public Class VendorService
                                                     .StateName = If(address Is Nothing OrElse address.State Is Nothing, Nothing, address.State.Name), .ZipCode = If(address Is Nothing, Nothing, address.ZipCode)})
         Next
         Return result
+    End Function
+
+    Public Function GetUPCsByCodes(Codes As List(Of String)) As List(Of UPC) Implements IVendorDataService.GetUPCsByCodes
+        Return Table(Of UPC).Where(Function(u) u.Code IsNot Nothing AndAlso Codes.Contains(u.Code))
+    End Function
+
+    Public Sub ApplySanctionDisqualifications(AsOf As Date) Implements IVendorDataService.ApplySanctionDisqualifications
+        For Each individualID In SanctionedIndividualIDsInForce(AsOf)
+            Dim individual = Table(Of Individual).Find(individualID)
+            If individual Is Nothing OrElse individual.IsSanctionDisqualified Then Continue For
+            individual.IsSanctionDisqualified = True
+            Table(Of Individual).Save(individual)
+        Next
+    End Sub
+
+    Public Sub RemoveEndedSanctionDisqualifications(AsOf As Date) Implements IVendorDataService.RemoveEndedSanctionDisqualifications
+        Dim inForce = SanctionedIndividualIDsInForce(AsOf)
+        For Each individual In Table(Of Individual).Where(Function(i) i.IsSanctionDisqualified AndAlso Not inForce.Contains(i.ID))
+            individual.IsSanctionDisqualified = False
+            Table(Of Individual).Save(individual)
+        Next
+    End Sub
+
+    ''' <summary>The individuals named in case sanctions in force on that day: notified by then and not past the estimated term date (when it is a date).</summary>
+    Private Function SanctionedIndividualIDsInForce(AsOf As Date) As List(Of Integer)
+        Dim termEnded = Function(s As CaseSanction) As Boolean
+                            Dim term As Date
+                            Return Date.TryParse(s.EstTermDate, term) AndAlso term.Date < AsOf.Date
+                        End Function
+        Dim sanctions = Table(Of CaseSanction).Where(Function(s) s.NotificationDate.HasValue AndAlso s.NotificationDate.Value.Date <= AsOf.Date AndAlso Not termEnded(s)).Select(Function(s) s.ID).ToList()
+        Return Table(Of SanctionedIndividual).Where(Function(i) sanctions.Contains(i.CaseSanctionID)).Select(Function(i) i.IndividualID).Distinct().ToList()
     End Function
 
 End Class

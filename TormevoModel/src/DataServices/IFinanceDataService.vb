@@ -471,6 +471,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of RebateInvoicePurchaseDetail)
 
+        ''' <summary>In every food prescription made on or after PriorEffectiveDate, each detail of a prior food subcategory of the pairs (prior, new) gets the new subcategory (the change counting from NewEffectiveDate); True once stored.</summary>
+        <OperationContract()>
+        Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean
+
     End Interface
 
 End Namespace

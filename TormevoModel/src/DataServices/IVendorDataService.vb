@@ -600,6 +600,18 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult)
 
+        ''' <summary>The UPCs kept under those codes.</summary>
+        <OperationContract()>
+        Function GetUPCsByCodes(Codes As List(Of String)) As List(Of UPC)
+
+        ''' <summary>Disqualifies every individual named in a case sanction in force on that day (notified by then and not past its estimated term date, when it has one).</summary>
+        <OperationContract()>
+        Sub ApplySanctionDisqualifications(AsOf As Date)
+
+        ''' <summary>Takes the disqualification off every disqualified individual no case sanction in force on that day names.</summary>
+        <OperationContract()>
+        Sub RemoveEndedSanctionDisqualifications(AsOf As Date)
+
     End Interface
 
 End Namespace

@@ -19,6 +19,20 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().SaveCaseSanction(CaseSanction)
         End Function
 
+
+        ''' <summary>
+        ''' Runs the disqualification of sanctioned individuals: every individual named in a case
+        ''' sanction in force (notified by today and not past its estimated term date) is
+        ''' disqualified.
+        ''' </summary>
+        Public Shared Sub SetIndividualDQTest()
+            DataServicesFactory.GetVendorDataservice().ApplySanctionDisqualifications(Date.Today)
+        End Sub
+
+        ''' <summary>Takes the disqualification off every individual no case sanction in force names any more.</summary>
+        Public Shared Sub RemoveIndividualDQStatus()
+            DataServicesFactory.GetVendorDataservice().RemoveEndedSanctionDisqualifications(Date.Today)
+        End Sub
     End Class
 
 End Namespace

@@ -28,6 +28,9 @@ Namespace Tormevo.Model
         Public Shared Function IsOrOptionUtilized(FoodSubcategoryID As Integer) As Boolean
             Return FoodSubcategoryID >= OrOptionFoodSubcategoryIDOffset
         End Function
+
+        ''' <summary>The food prescription the detail belongs to.</summary>
+        Public Property FoodPrescriptionID As Integer
     End Class
 
 End Namespace

@@ -103,5 +103,8 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFamilyDataservice().GetDietaryContactsByIndividualID(ID).OrderByDescending(Function(d) d.CreatedDate).ToList()
         End Function
 
+
+        ''' <summary>True while a case sanction the individual is named in disqualifies the individual from WIC.</summary>
+        Public Property IsSanctionDisqualified As Boolean
     End Class
 End Namespace

@@ -22,6 +22,8 @@ Namespace Tormevo.Model
             TooManyFuturePriceSurveys
             DuplicateEffectiveDate
             MissingMinimumInventory
+            ''' <summary>An uploaded price survey file that can't be read (see ConvertUploadedFileToPriceSurvey).</summary>
+            InvalidUploadFile
         End Enum
 
         ''' <summary>The IDs of the configured price survey statuses that deny the survey (their name says "Denied").</summary>
@@ -113,6 +115,48 @@ Namespace Tormevo.Model
         ''' </summary>
         Public Shared Function GetCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult)
             Return DataServicesFactory.GetVendorDataservice().GetPriceSurveyCascadeVendors(PeerGroupID, VendorID, EffectiveDate)
+        End Function
+
+        ''' <summary>What reading the uploaded file found (lines read and lines skipped), shown before the survey opens.</summary>
+        Public Property PostUploadMessage As String
+
+        ''' <summary>
+        ''' A new survey for the vendor, dated today, from an uploaded price survey file: text lines
+        ''' "UPC code,price" (a first line that has no price, such as a heading, and blank lines are
+        ''' skipped). A line of a UPC that is not kept is skipped and counted; a line whose price is
+        ''' not a number (or is negative) makes the file invalid (PriceSurveyValidationException).
+        ''' </summary>
+        Public Shared Function ConvertUploadedFileToPriceSurvey(File As IO.Stream, VendorID As Integer) As PriceSurvey
+            Dim _Lines As New List(Of Tuple(Of Integer, String, Decimal))
+            Using _Reader As New IO.StreamReader(File)
+                Dim _Number As Integer = 0
+                While Not _Reader.EndOfStream
+                    Dim _Line = _Reader.ReadLine()
+                    _Number += 1
+                    If String.IsNullOrWhiteSpace(_Line) Then Continue While
+                    Dim _Fields = _Line.Split(","c)
+                    Dim _Price As Decimal
+                    Dim _IsPrice = _Fields.Length >= 2 AndAlso Decimal.TryParse(_Fields(1).Trim().TrimStart("$"c), Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, _Price) AndAlso _Price >= 0D
+                    If Not _IsPrice Then
+                        If _Number = 1 Then Continue While
+                        Throw New ValidationExceptions.PriceSurveyValidationException(PriceSurveySubmissionRule.InvalidUploadFile, "Line " & _Number & " has no valid price: " & _Line)
+                    End If
+                    _Lines.Add(Tuple.Create(_Number, _Fields(0).Trim(), _Price))
+                End While
+            End Using
+            Dim _Upcs = DataServicesFactory.GetVendorDataservice().GetUPCsByCodes(_Lines.Select(Function(_L) _L.Item2).Distinct().ToList())
+            Dim _Survey As New PriceSurvey With {.VendorID = VendorID, .SurveyDate = Date.Today, .IsVendorSubmitted = True, .PriceSurveyUpcs = New List(Of PriceSurveyUpc)}
+            Dim _Skipped As Integer = 0
+            For Each _Line In _Lines
+                Dim _Upc = _Upcs.FirstOrDefault(Function(_U) _U.Code = _Line.Item2)
+                If _Upc Is Nothing Then
+                    _Skipped += 1
+                Else
+                    _Survey.PriceSurveyUpcs.Add(New PriceSurveyUpc With {.UpcCode = _Upc.Code, .FoodSubcategoryID = _Upc.FoodSubcategoryID, .SurveyPrice = _Line.Item3})
+                End If
+            Next
+            _Survey.PostUploadMessage = String.Format("{0} UPC prices read; {1} lines of UPCs not kept were skipped.", _Survey.PriceSurveyUpcs.Count, _Skipped)
+            Return _Survey
         End Function
     End Class
 End Namespace

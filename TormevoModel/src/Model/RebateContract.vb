@@ -35,5 +35,15 @@ Namespace Tormevo.Model
         Public Shared Function SaveOrUpdateRebateContract(Contract As RebateContract) As RebateContract
             Return DataServicesFactory.GetFinanceDataService().SaveRebateContract(Contract)
         End Function
+
+        ''' <summary>
+        ''' Moves the food prescriptions to the new rebate contract's formulas: in every food
+        ''' prescription made on or after PriorEffectiveDate (the prior contract's start), each
+        ''' detail of a prior food subcategory of the pairs (prior, new) gets the new subcategory,
+        ''' from NewEffectiveDate on. True once stored.
+        ''' </summary>
+        Public Shared Function ChangePrescriptionsBasedOnNewRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean
+            Return DataServicesFactory.GetFinanceDataService().ChangePrescriptionsForRebateContract(PriorEffectiveDate, NewEffectiveDate, FoodSubcategories)
+        End Function
     End Class
 End Namespace

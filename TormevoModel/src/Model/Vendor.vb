@@ -14,7 +14,7 @@ Namespace Tormevo.Model
         Public Property CurrentPhysicalAddress As Address
         Public Property VendorContactPersons As List(Of VendorContactPerson)
         Public Property VendorSNAPId As String
-        Public Property LocalAgencyID As Integer
+        Public Property LocalAgencyID As Integer?
         Public Property IsReAuthorizing As Boolean
         Public Property IsCorporate As Boolean
         Public Property Confirmation As String

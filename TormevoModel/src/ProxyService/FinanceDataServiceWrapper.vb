@@ -514,6 +514,10 @@ Namespace Tormevo.ProxyService
             Return Service.CalculateRebateInvoicePurchaseDetails(LastInvoiceDate, LastRedemptionDate, FormulaSupplierID, IsEBT, ContractId)
         End Function
 
+        Public Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean Implements Model.IFinanceDataService.ChangePrescriptionsForRebateContract
+            Return Service.ChangePrescriptionsForRebateContract(PriorEffectiveDate, NewEffectiveDate, FoodSubcategories)
+        End Function
+
     End Class
 
 End Namespace

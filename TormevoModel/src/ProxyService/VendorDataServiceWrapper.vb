@@ -674,6 +674,18 @@ Namespace Tormevo.ProxyService
             Return Service.GetPriceSurveyCascadeVendors(PeerGroupID, VendorID, EffectiveDate)
         End Function
 
+        Public Function GetUPCsByCodes(Codes As List(Of String)) As List(Of Model.UPC) Implements Model.IVendorDataService.GetUPCsByCodes
+            Return Service.GetUPCsByCodes(Codes)
+        End Function
+
+        Public Sub ApplySanctionDisqualifications(AsOf As Date) Implements Model.IVendorDataService.ApplySanctionDisqualifications
+            Service.ApplySanctionDisqualifications(AsOf)
+        End Sub
+
+        Public Sub RemoveEndedSanctionDisqualifications(AsOf As Date) Implements Model.IVendorDataService.RemoveEndedSanctionDisqualifications
+            Service.RemoveEndedSanctionDisqualifications(AsOf)
+        End Sub
+
     End Class
 
 End Namespace
