@@ -934,4 +934,74 @@ Public Class FinanceService
         Return If(month Is Nothing, Date.MinValue, month.StartDate)
     End Function
 
+    Public Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of RebateContractSubcatData) Implements IFinanceDataService.SearchRebateContractsForSubcategory
+        Return Table(Of RebateContract).Where(Function(c) c.RebateContractDetails IsNot Nothing AndAlso c.RebateContractDetails.Any(Function(d) d.FoodSubcategoryID = FoodSubcategoryID)).
+            Select(Function(c) New RebateContractSubcatData With {.RebateContractID = c.ID, .ContractId = c.ContractId, .ContractStartDate = c.ContractStartDate, .ContractEndDate = c.ContractEndDate}).ToList()
+    End Function
+
+    Public Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of RebateInvoiceAdjustment) Implements IFinanceDataService.GetRebateInvoiceAdjustments
+        Return Table(Of RebateInvoiceAdjustment).Where(Function(a) a.RebateInvoiceID = RebateInvoiceID)
+    End Function
+
+    Public Function SaveRebateInvoiceAdjustment(Adjustment As RebateInvoiceAdjustment) As Integer Implements IFinanceDataService.SaveRebateInvoiceAdjustment
+        Return Table(Of RebateInvoiceAdjustment).Save(Adjustment)
+    End Function
+
+    Public Function SaveRebateInvoice(Invoice As RebateInvoice) As Integer Implements IFinanceDataService.SaveRebateInvoice
+        Return Table(Of RebateInvoice).Save(Invoice)
+    End Function
+
+    Public Function GetRebateConfigurations() As List(Of RebateConfiguration) Implements IFinanceDataService.GetRebateConfigurations
+        Return Table(Of RebateConfiguration).All()
+    End Function
+
+    Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
+        Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
+        If Not File.Exists(detail) Then
+            ErrorDescription = "Rebate invoice detail file not found: " & FileName
+            Return False
+        End If
+        FileStream = File.ReadAllText(detail)
+        Return True
+    End Function
+
+    Public Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail) Implements IFinanceDataService.GetRebateInvoicePurchaseDetails
+        Return Table(Of RebateInvoicePurchaseDetail).Where(Function(d) d.RebateInvoiceID = RebateInvoiceID)
+    End Function
+
+    Public Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of RebateInvoicePurchaseDetail) Implements IFinanceDataService.CalculateRebateInvoicePurchaseDetails
+        Dim contract = Table(Of RebateContract).Where(Function(c) c.FormulaSupplierID = FormulaSupplierID AndAlso String.Equals(c.ContractId, ContractId, StringComparison.OrdinalIgnoreCase)).FirstOrDefault()
+        If contract Is Nothing OrElse contract.RebateContractDetails Is Nothing Then Return New List(Of RebateInvoicePurchaseDetail)
+        Dim inPeriod = Function(d As Date) (Not LastInvoiceDate.HasValue OrElse d.Date > LastInvoiceDate.Value.Date) AndAlso d.Date <= LastRedemptionDate.Date
+        Dim result As New List(Of RebateInvoicePurchaseDetail)
+        For Each detail In contract.RebateContractDetails
+            Dim d = detail
+            Dim cans As Decimal
+            If IsEBT Then
+                cans = Table(Of EBTRedemptionTransaction).Where(Function(t) inPeriod(t.PaidDate) AndAlso t.EBTRedemptionTransactionDetails IsNot Nothing).
+                    SelectMany(Function(t) t.EBTRedemptionTransactionDetails).
+                    Where(Function(x) If(d.UPCID <> 0, x.UPCID = d.UPCID, x.BenefitFoodSubcategoryID = d.FoodSubcategoryID)).Sum(Function(x) CDec(x.PaidQuantity))
+            Else
+                cans = Table(Of FoodInstrument).Where(Function(f) f.PaidAmount <> 0D AndAlso inPeriod(f.PaidDate) AndAlso f.FoodInstrumentDetails IsNot Nothing).
+                    SelectMany(Function(f) f.FoodInstrumentDetails).Where(Function(x) x.FoodSubcategoryID = d.FoodSubcategoryID).Sum(Function(x) CDec(x.Quantity))
+            End If
+            result.Add(New RebateInvoicePurchaseDetail With {.UPCID = d.UPCID, .FoodSubcategoryID = d.FoodSubcategoryID, .EffectiveDate = d.EffectiveStartDate,
+                                                             .RebateAmount = d.RebateAmount, .FormulaCans = cans, .AlgorithmID = If(d.AlgorithmID = 0, CType(Nothing, Integer?), d.AlgorithmID)})
+        Next
+        Return result
+    End Function
+
+    Public Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean Implements IFinanceDataService.ChangePrescriptionsForRebateContract
+        Dim prescriptions = Table(Of FoodPrescription).Where(Function(p) p.PrescriptionDate.Date >= PriorEffectiveDate.Date).Select(Function(p) p.ID).ToList()
+        For Each pair In If(FoodSubcategories, New List(Of Tuple(Of Integer, Integer)))
+            Dim prior = pair.Item1
+            For Each detail In Table(Of FoodPrescriptionDetail).Where(Function(d) d.FoodSubcategoryID = prior AndAlso prescriptions.Contains(d.FoodPrescriptionID))
+                detail.FoodSubcategoryID = pair.Item2
+                detail.FoodSubcategory = Nothing
+                Table(Of FoodPrescriptionDetail).Save(detail)
+            Next
+        Next
+        Return True
+    End Function
+
 End Class

@@ -83,7 +83,7 @@ Public Class VendorService
                 Where training IsNot Nothing AndAlso vendor IsNot Nothing AndAlso
                       (Not c.StartEventDate.HasValue OrElse training.ScheduledDate >= c.StartEventDate.Value) AndAlso
                       (Not c.EndEventDate.HasValue OrElse training.ScheduledDate <= c.EndEventDate.Value) AndAlso
-                      (c.VendorLocalAgencyIDs Is Nothing OrElse c.VendorLocalAgencyIDs.Contains(vendor.LocalAgencyID)) AndAlso
+                      (c.VendorLocalAgencyIDs Is Nothing OrElse c.VendorLocalAgencyIDs.Contains(vendor.LocalAgencyID.GetValueOrDefault())) AndAlso
                       (Not c.EventTypeID.HasValue OrElse training.ctTrainingEventTypeID = c.EventTypeID.Value) AndAlso
                       (Not c.TrainerID.HasValue OrElse (training.StaffEventStaffs IsNot Nothing AndAlso training.StaffEventStaffs.Any(Function(s) s.WICStaffID = c.TrainerID.Value))) AndAlso
                       (c.VendorWICID Is Nothing OrElse vendor.WicId = c.VendorWICID) AndAlso
@@ -100,7 +100,7 @@ Public Class VendorService
                     .Trainer = If(training.StaffEventStaffs Is Nothing, Nothing, String.Join(", ", training.StaffEventStaffs.Select(Function(s) s.WICStaff?.Name))),
                     .VendorWICID = vendor.WicId,
                     .VendorName = vendor.Name,
-                    .VendorLocalAgency = Table(Of LocalAgency).Find(vendor.LocalAgencyID)?.DisplayName,
+                    .VendorLocalAgency = Table(Of LocalAgency).Find(vendor.LocalAgencyID.GetValueOrDefault())?.DisplayName,
                     .VendorCorporation = vendor.VendorParent?.Name,
                     .Status = If(history.Attended, "Attended", If(history.Registered, "Registered", Nothing))}).ToList()
     End Function
@@ -249,7 +249,7 @@ Public Class VendorService
                 Where (String.IsNullOrEmpty(f.VendorName) OrElse (v.Name IsNot Nothing AndAlso v.Name.IndexOf(f.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
                       (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
                       (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
-                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID)) AndAlso
+                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID.GetValueOrDefault())) AndAlso
                       (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
                       (Not f.HighRisk OrElse v.IsHighRisk)
                 Order By v.Name
@@ -923,6 +923,446 @@ Public Class VendorService
         Next
         If sorted IsNot Nothing Then Rows = sorted
         Return Rows.Skip(StartRecord).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
+    End Function
+
+    Public Function GetVendorCommunication(ID As Integer) As VendorCommunication Implements IVendorDataService.GetVendorCommunication
+        Return Table(Of VendorCommunication).Find(ID)
+    End Function
+
+    Public Function SaveVendorCommunication(Communication As VendorCommunication) As Integer Implements IVendorDataService.SaveVendorCommunication
+        Return Table(Of VendorCommunication).Save(Communication)
+    End Function
+
+    Public Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String) Implements IVendorDataService.UpdateVendorCommunicationStatus
+        Dim communication = Table(Of VendorCommunication).Find(ID)
+        If communication Is Nothing Then Throw New FaultException("No vendor communication " & ID & ".")
+        communication.Status = Status
+        Table(Of VendorCommunication).Save(communication)
+    End Sub
+
+    Public Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing) Implements IVendorDataService.GetVendorAppealHearings
+        Return Table(Of VendorAppealHearing).Where(Function(h) h.VendorID = VendorID)
+    End Function
+
+    Public Function BeginVendorReauthorization(VendorID As Integer) As VendorAuthorization Implements IVendorDataService.BeginVendorReauthorization
+        Dim vendor = Table(Of Vendor).Find(VendorID)
+        If vendor Is Nothing Then Throw New FaultException("No vendor " & VendorID & ".")
+        Dim authorization As New VendorAuthorization With {.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress,
+                                                           .EffectiveDate = Date.Today, .VendorAuthorizationSteps = New List(Of VendorAuthorizationStep)}
+        Table(Of VendorAuthorization).Save(authorization)
+        vendor.ReauthorizationVendorAuthorization = authorization
+        vendor.IsReAuthorizing = True
+        Table(Of Vendor).Save(vendor)
+        Return authorization
+    End Function
+
+    Public Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer Implements IVendorDataService.GetOpenMonitoringVisitCount
+        Return Table(Of MonitoringVisit).Where(Function(m) m.VendorID = VendorID AndAlso (m.ClosedByAppUserID = 0 OrElse m.ReopenedDate > m.CompletedDate)).Count
+    End Function
+
+    Public Function GetUniqueParticipantsServed(VendorID As Integer) As Integer Implements IVendorDataService.GetUniqueParticipantsServed
+        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.FamilyID.HasValue).Select(Function(f) f.FamilyID.Value).Distinct().Count()
+    End Function
+
+    Public Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment Implements IVendorDataService.GetCurrentPeerGroupAssignment
+        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.VendorID = VendorID AndAlso Not a.EndDate.HasValue).OrderByDescending(Function(a) a.EffectiveDate).FirstOrDefault()
+    End Function
+
+    Public Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer Implements IVendorDataService.GetCountOfAllAuthorizedVendors
+        Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
+        Return Table(Of Vendor).Where(Function(v) agencies.Contains(v.LocalAgencyID.GetValueOrDefault()) AndAlso v.CurrentVendorAuthorization IsNot Nothing AndAlso
+                                           v.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized).Count
+    End Function
+
+    Public Sub SaveVendorPeerGroupAssignments(Assignments As List(Of VendorPeerGroupAssignment)) Implements IVendorDataService.SaveVendorPeerGroupAssignments
+        For Each assignment In Assignments
+            Dim vendorID = assignment.VendorID
+            For Each current In Table(Of VendorPeerGroupAssignment).Where(Function(a) a.VendorID = vendorID AndAlso Not a.EndDate.HasValue)
+                current.EndDate = assignment.EffectiveDate.AddDays(-1)
+                Table(Of VendorPeerGroupAssignment).Save(current)
+            Next
+            Table(Of VendorPeerGroupAssignment).Save(assignment)
+        Next
+    End Sub
+
+    Public Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer Implements IVendorDataService.GetVendorCountByPeerGroup
+        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue).Select(Function(a) a.VendorID).Distinct().Count()
+    End Function
+
+    Public Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolationsForMonitorVisit
+        Return Table(Of VendorViolation).Where(Function(v) v.IsAssessed AndAlso v.MonitoringVisitID.GetValueOrDefault() = MonitoringVisitID)
+    End Function
+
+    Public Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer) Implements IVendorDataService.DeleteVendorViolationForMonitorVisit
+        Dim violation = Table(Of VendorViolation).Find(VendorViolationID)
+        If violation Is Nothing OrElse violation.MonitoringVisitID.GetValueOrDefault() <> MonitoringVisitID Then Throw New FaultException("Monitoring visit " & MonitoringVisitID & " found no vendor violation " & VendorViolationID & ".")
+        Table(Of VendorViolation).Remove(VendorViolationID)
+    End Sub
+
+    Public Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer Implements IVendorDataService.GetTotalCurrentSanctionPoints
+        Dim total As Integer = 0
+        For Each group In Table(Of VendorViolation).Where(Function(v) v.VendorID = VendorID AndAlso v.IsAssessed).GroupBy(Function(v) v.ViolationID)
+            Dim violation = Table(Of Violation).Find(group.Key)
+            If violation Is Nothing OrElse violation.ViolationPenalties Is Nothing OrElse violation.ViolationPenalties.Count = 0 Then Continue For
+            Dim penalties = violation.ViolationPenalties.OrderBy(Function(p) p.Occurrence).ToList()
+            Dim occurrence As Integer = 0
+            For Each vendorViolation In group.OrderBy(Function(v) v.[Date])
+                occurrence += 1
+                If vendorViolation.[Date].AddMonths(violation.ReviewPeriod) < Date.Today Then Continue For
+                Dim penalty = If(penalties.FirstOrDefault(Function(p) p.Occurrence = occurrence), penalties.Last())
+                total += penalty.SanctionPoints.GetValueOrDefault()
+            Next
+        Next
+        Return total
+    End Function
+
+    Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
+        Dim result As New List(Of VendorTrainingComplianceSearchResult)
+        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID.GetValueOrDefault()))
+            Dim vendorID = v.ID
+            Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
+                            Let e = Table(Of StaffEvent).Find(h.StaffEventID)
+                            Where e IsNot Nothing
+                            Select e.ScheduledDate.Date).ToList()
+            Dim owed = (From vv In Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.StaffEventID = 0)
+                        Let violation = Table(Of Violation).Find(vv.ViolationID)
+                        Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
+                        Select vv.[Date].Date).ToList()
+            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID.GetValueOrDefault())
+            result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
+                .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
+                .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
+                .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName)})
+        Next
+        Return result
+    End Function
+
+    Public Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult) Implements IVendorDataService.SearchPriceSurveys
+        If Search.DaysSinceLastFoodBasketAnalysis > 0 Then Throw Lacks("food basket analysis dates (DaysSinceLastFoodBasketAnalysis)")
+        Dim surveys = Table(Of PriceSurvey).Where(Function(s) Not s.IsDeleted)
+        Dim standing = Function(s As PriceSurvey) As PriceSurvey.PriceSurveyStatusesDisplay
+                           If s.PriceSurveyStatus IsNot Nothing AndAlso s.PriceSurveyStatus.Name IsNot Nothing AndAlso s.PriceSurveyStatus.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0 Then Return PriceSurvey.PriceSurveyStatusesDisplay.Denied
+                           If s.PriceSurveyStatusID < PriceSurvey.SubmittedStatusID Then Return PriceSurvey.PriceSurveyStatusesDisplay.NotSubmitted
+                           If s.EffectiveDate.Date > Date.Today Then Return PriceSurvey.PriceSurveyStatusesDisplay.Pending
+                           Dim latest = surveys.Where(Function(o) o.VendorID = s.VendorID AndAlso o.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID AndAlso o.EffectiveDate.Date <= Date.Today AndAlso
+                                                                  Not (o.PriceSurveyStatus IsNot Nothing AndAlso o.PriceSurveyStatus.Name IsNot Nothing AndAlso o.PriceSurveyStatus.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0)).
+                                                OrderByDescending(Function(o) o.EffectiveDate).FirstOrDefault()
+                           Return If(latest IsNot Nothing AndAlso latest.ID = s.ID, PriceSurvey.PriceSurveyStatusesDisplay.Active, PriceSurvey.PriceSurveyStatusesDisplay.Inactive)
+                       End Function
+        Dim results As New List(Of PriceSurveySearchResult)
+        For Each s In surveys
+            Dim vendor = Table(Of Vendor).Find(s.VendorID)
+            If vendor Is Nothing Then Continue For
+            If Search.VendorID <> 0 AndAlso s.VendorID <> Search.VendorID Then Continue For
+            If Not String.IsNullOrEmpty(Search.VendorWicId) AndAlso vendor.WicId <> Search.VendorWicId Then Continue For
+            If Search.LocalAgencyIds IsNot Nothing AndAlso Not Search.LocalAgencyIds.Contains(vendor.LocalAgencyID.GetValueOrDefault()) Then Continue For
+            If Search.VendorAuthorizationStatusId <> 0 AndAlso (vendor.CurrentVendorAuthorization Is Nothing OrElse vendor.CurrentVendorAuthorization.VendorAuthorizationStatusID <> Search.VendorAuthorizationStatusId) Then Continue For
+            If Search.PeerGroupId <> 0 AndAlso s.PeerGroupID.GetValueOrDefault() <> Search.PeerGroupId Then Continue For
+            If Search.StoreTypeId <> 0 AndAlso vendor.VendorStoreTypeID <> Search.StoreTypeId Then Continue For
+            If Search.EffectiveDateFrom <> Date.MinValue AndAlso s.EffectiveDate.Date < Search.EffectiveDateFrom.Date Then Continue For
+            If Search.EffectiveDateTo <> Date.MinValue AndAlso s.EffectiveDate.Date > Search.EffectiveDateTo.Date Then Continue For
+            If Search.SurveyDateFrom <> Date.MinValue AndAlso s.SurveyDate.Date < Search.SurveyDateFrom.Date Then Continue For
+            If Search.SurveyDateTo <> Date.MinValue AndAlso s.SurveyDate.Date > Search.SurveyDateTo.Date Then Continue For
+            If Search.DaysSinceLastPriceSurveySubmittal > 0 AndAlso (Date.Today - s.SurveyDate.Date).Days < Search.DaysSinceLastPriceSurveySubmittal Then Continue For
+            Dim display = standing(s)
+            If Search.PriceSurveyStatusDisplayValue <> PriceSurvey.PriceSurveyStatusesDisplay.All AndAlso display <> Search.PriceSurveyStatusDisplayValue Then Continue For
+            results.Add(New PriceSurveySearchResult With {.ID = s.ID, .VendorID = s.VendorID, .SurveyDate = s.SurveyDate, .EffectiveDate = s.EffectiveDate,
+                .ExpirationDate = s.ExpirationDate, .PriceSurveyStatusID = s.PriceSurveyStatusID, .PriceSurveyStatus = s.PriceSurveyStatus,
+                .UploadFilename = s.UploadFilename, .PriceSurveyUpcs = s.PriceSurveyUpcs, .IsVendorSubmitted = s.IsVendorSubmitted,
+                .IsVendorSubmittedDisplay = If(s.IsVendorSubmitted, "Yes", "No"), .VendorWicId = vendor.WicId, .VendorName = vendor.Name,
+                .VendorStoreTypeId = vendor.VendorStoreTypeID, .VendorParentName = If(vendor.VendorParent Is Nothing, Nothing, vendor.VendorParent.Name),
+                .PriceSurveyStatusDisplay = Tormevo.Framework.ExtensionMethods.StringValue(display)})
+        Next
+        Return results
+    End Function
+
+    Public Function SaveVendorRiskAnalysisFISetting(Setting As VendorRiskAnalysisFISetting) As Integer Implements IVendorDataService.SaveVendorRiskAnalysisFISetting
+        Dim id = Table(Of VendorRiskAnalysisFISetting).Save(Setting)
+        If Setting.VendorRiskAnalysisFISettingsToFoodInstrumentTypes IsNot Nothing Then Setting.VendorRiskAnalysisFISettingsToFoodInstrumentTypes.ForEach(Sub(t) t.VendorRiskAnalysisFISettingsID = id)
+        Return id
+    End Function
+
+    Public Function GetVendorRiskAnalysisFITypes() As List(Of VendorRiskAnalysisFIType) Implements IVendorDataService.GetVendorRiskAnalysisFITypes
+        Return Table(Of VendorRiskAnalysisFIType).All()
+    End Function
+
+    Public Function GetCurrentVendorRiskAnalysisFISetting() As VendorRiskAnalysisFISetting Implements IVendorDataService.GetCurrentVendorRiskAnalysisFISetting
+        Return Table(Of VendorRiskAnalysisFISetting).Where(Function(s) s.EffectiveDate.Date <= Date.Today).OrderByDescending(Function(s) s.EffectiveDate).ThenByDescending(Function(s) s.ID).FirstOrDefault()
+    End Function
+
+    Public Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis) Implements IVendorDataService.RunVendorRiskAnalysis
+        If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 Then Throw Lacks("geographic area of a vendor (VendorHighRiskAnalysisFilter.GeographicAreaIDs)")
+        If Filter.FormulaSupplierIDs IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Count > 0 Then Throw Lacks("formula suppliers of a vendor (VendorHighRiskAnalysisFilter.FormulaSupplierIDs)")
+        Dim settings = If(Filter.Settings, New VendorRiskAnalysisSetting())
+        Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = Filter.StateID).Select(Function(l) l.ID).ToList()
+        Dim score = Function(active As Boolean, threshold As Decimal?, weight As Decimal?, value As Decimal) As Decimal
+                        Return If(active AndAlso threshold.HasValue AndAlso value >= threshold.Value, weight.GetValueOrDefault(), 0D)
+                    End Function
+        Dim rows As New List(Of VendorToVendorRiskAnalysis)
+        For Each v In Table(Of Vendor).Where(Function(x) agencies.Contains(x.LocalAgencyID.GetValueOrDefault()))
+            Dim vendorID = v.ID
+            Dim statusID = If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
+            If Filter.ExcludeVendorStatusIDs IsNot Nothing AndAlso Filter.ExcludeVendorStatusIDs.Contains(statusID) Then Continue For
+            If Filter.StoreTypeIDs IsNot Nothing AndAlso Filter.StoreTypeIDs.Count > 0 AndAlso Not Filter.StoreTypeIDs.Contains(v.VendorStoreTypeID) Then Continue For
+            If Filter.PeerGroupIDs IsNot Nothing AndAlso Filter.PeerGroupIDs.Count > 0 Then
+                Dim assignment = GetCurrentPeerGroupAssignment(vendorID)
+                If assignment Is Nothing OrElse Not Filter.PeerGroupIDs.Contains(assignment.PeerGroupID) Then Continue For
+            End If
+            Dim violations = Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.IsAssessed AndAlso x.[Date].Date >= Filter.StartDate.Date AndAlso x.[Date].Date <= Filter.EndDate.Date).Count
+            Dim investigations = Table(Of Investigation).Where(Function(x) x.VendorID = vendorID)
+            Dim opened = investigations.Where(Function(x) x.OpenedDate.Date >= Filter.StartDate.Date AndAlso x.OpenedDate.Date <= Filter.EndDate.Date).Count
+            Dim total = score(settings.VendorWithSanctionsActive, settings.VendorWithSanctionsThreshold, settings.VendorWithSanctionsWeight, violations) +
+                        score(settings.RecordedInvestigationsActive, settings.RecordedInvestigationsThreshold, settings.RecordedInvestigationsWeight, opened)
+            rows.Add(New VendorToVendorRiskAnalysis With {.VendorID = vendorID, .Name = v.Name, .TotalHighRiskAssessment = total,
+                .HighRiskFlag = settings.TotalRiskScoreThreshold.HasValue AndAlso total >= settings.TotalRiskScoreThreshold.Value,
+                .UnderInvestigation = investigations.Any(Function(x) x.ClosedDate = Date.MinValue)})
+        Next
+        Return rows
+    End Function
+
+    Public Function SaveVendorRiskAnalysis(Analysis As VendorRiskAnalysis) As Integer Implements IVendorDataService.SaveVendorRiskAnalysis
+        Dim id = Table(Of VendorRiskAnalysis).Save(Analysis)
+        For Each row In If(Analysis.VendorToVendorRiskAnalysis, New List(Of VendorToVendorRiskAnalysis))
+            row.VendorRiskAnalysisID = id
+            Table(Of VendorToVendorRiskAnalysis).Save(row)
+        Next
+        Return id
+    End Function
+
+    Public Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer) Implements IVendorDataService.CreateRiskAnalysisInvestigations
+        For Each vendorID In VendorIDs
+            Dim id = vendorID
+            Table(Of Investigation).Save(New Investigation With {.VendorID = id, .OpenedDate = Date.Today, .VendorRiskAnalysisID = VendorRiskAnalysisID, .CreatedByAppUserID = OpenedByAppUserID})
+            For Each row In Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = id)
+                row.UnderInvestigation = True
+                Table(Of VendorToVendorRiskAnalysis).Save(row)
+            Next
+        Next
+    End Sub
+
+    Public Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem) Implements IVendorDataService.GetMassPeerGroupEvalList
+        Dim setting = Table(Of PeerGroupCriteriaSetting).All().OrderByDescending(Function(s) s.EffectiveDate).FirstOrDefault()
+        Dim criteria = Table(Of PeerGroupCriteria).All()
+        Dim inRange = Function(value As Decimal, min As Decimal, max As Decimal) value >= min AndAlso (max = 0D OrElse value <= max)
+        Dim result As New List(Of MassPeerGroupEvalItem)
+        For Each v In Table(Of Vendor).All()
+            Dim vendorID = v.ID
+            Dim operation = v.CurrentVendorOperation
+            Dim sales = If(operation Is Nothing, 0D, operation.ActualTotalSales.GetValueOrDefault())
+            Dim snapSales = If(operation Is Nothing, 0D, operation.ActualSNAPSales.GetValueOrDefault())
+            Dim served = GetUniqueParticipantsServed(vendorID)
+            Dim current = GetCurrentPeerGroupAssignment(vendorID)
+            Dim ranked = (From c In criteria
+                          Let met = If(setting Is Nothing, 0,
+                                       If(setting.SalesVolumeActive AndAlso inRange(sales, c.SalesVolumeMinRange, c.SalesVolumeMaxRange), 1, 0) +
+                                       If(setting.SNAPSalesActive AndAlso inRange(snapSales, c.SNAPSalesMinRange, c.SNAPSalesMaxRange), 1, 0) +
+                                       If(setting.UniqueParticipantsServedActive AndAlso inRange(served, c.UniqueParticipantsServedMinRange, c.UniqueParticipantsServedMaxRange), 1, 0) +
+                                       If(setting.StoreTypeActive AndAlso c.StoreTypes IsNot Nothing AndAlso c.StoreTypes.Contains(v.VendorStoreTypeID), 1, 0) +
+                                       If(setting.HasScannersActive AndAlso operation IsNot Nothing AndAlso c.HasScanners.HasValue AndAlso c.HasScanners.Value = operation.HasScanningCapability, 1, 0) +
+                                       If(setting.HasWICScannersActive AndAlso operation IsNot Nothing AndAlso c.HasWICScanners.HasValue AndAlso c.HasWICScanners.Value = operation.HasWICScanningCapability, 1, 0))
+                          Order By met Descending, c.PeerGroupID
+                          Select c.PeerGroupID).Distinct().ToList()
+            Dim groupName = Function(id As Integer) As String
+                             Dim group = Table(Of PeerGroup).Find(id)
+                             Return If(group Is Nothing, Nothing, group.Name)
+                         End Function
+            Dim item As New MassPeerGroupEvalItem With {.VendorID = vendorID, .WicID = v.WicId, .VendorName = v.Name,
+                .ParentOwner = If(v.VendorParent Is Nothing, Nothing, v.VendorParent.Name), .VendorsAnnualSales = sales, .VendorsNumberOfParticipantsServed = served,
+                .Applicant = v.CurrentVendorAuthorization IsNot Nothing AndAlso v.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress,
+                .Enabled = True}
+            If current IsNot Nothing Then
+                item.CurrentPeerGroupID = current.PeerGroupID
+                item.CurrentPeerGroupName = groupName(current.PeerGroupID)
+                item.PeerGroupChangeDate = current.EffectiveDate
+            End If
+            If ranked.Count > 0 Then
+                item.SuggestedPeerGroupID = ranked(0)
+                item.SuggestedPeerGroupName = groupName(ranked(0))
+            End If
+            If ranked.Count > 1 Then
+                item.NextBestPeerGroupID = ranked(1)
+                item.NextBestPeerGroupName = groupName(ranked(1))
+            End If
+            result.Add(item)
+        Next
+        Return result
+    End Function
+
+    Public Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As FoodInstrument Implements IVendorDataService.GetOverpaidFoodInstrument
+        Return Table(Of FoodInstrument).Find(FoodInstrumentID)
+    End Function
+
+    Public Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of FoodInstrumentOverpaymentComm)) Implements IVendorDataService.SaveFoodInstrumentOverpaymentComms
+        Notices.ForEach(Sub(n) Table(Of FoodInstrumentOverpaymentComm).Save(n))
+    End Sub
+
+    Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment) Implements IVendorDataService.GetVendorFoodInstrumentOverpayments
+        Dim result As New List(Of VendorPriceSurveyOverpayment)
+        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.VendorID.HasValue AndAlso f.PaidAmount <> 0D AndAlso
+                                                         (Not StartDate.HasValue OrElse f.PaidDate.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse f.PaidDate.Date <= EndDate.Value.Date))
+        For Each byVendor In paid.GroupBy(Function(f) f.VendorID.Value)
+            Dim vendor = Table(Of Vendor).Find(byVendor.Key)
+            If vendor Is Nothing Then Continue For
+            Dim surveys = Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendor.ID AndAlso Not s.IsDeleted AndAlso s.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID)
+            Dim items As New List(Of FoodInstrumentOverpayment)
+            For Each fi In byVendor
+                Dim paidDate = fi.PaidDate
+                Dim survey = surveys.Where(Function(s) s.EffectiveDate.Date <= paidDate.Date).OrderByDescending(Function(s) s.EffectiveDate).FirstOrDefault()
+                If survey Is Nothing OrElse survey.PriceSurveyUpcs Is Nothing Then Continue For
+                Dim value As Decimal = 0D
+                For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+                    Dim subcategoryID = detail.FoodSubcategoryID
+                    Dim prices = survey.PriceSurveyUpcs.Where(Function(u) u.FoodSubcategoryID = subcategoryID AndAlso u.SurveyPrice.HasValue).Select(Function(u) u.SurveyPrice.Value).ToList()
+                    If prices.Count > 0 Then value += detail.Quantity * prices.Max()
+                Next
+                If fi.PaidAmount <= value Then Continue For
+                Dim fiID = fi.ID
+                Dim notices = Table(Of FoodInstrumentOverpaymentComm).Where(Function(n) n.FoodInstrumentID = fiID)
+                items.Add(New FoodInstrumentOverpayment With {.ID = fi.ID, .FoodInstrumentID = fi.ID, .SerialNumber = fi.SerialNumber, .PaidDate = fi.PaidDate,
+                                                               .PresentmentAmount = fi.PaidAmount, .AmountOverPS = fi.PaidAmount - value,
+                                                               .CommunicationSent = If(notices.Any(Function(n) n.IsPrinted), "Yes", "No"),
+                                                               .EmailSent = If(notices.Any(Function(n) n.IsEmailed), "Yes", "No")})
+            Next
+            If items.Count = 0 Then Continue For
+            result.Add(New VendorPriceSurveyOverpayment With {.ID = vendor.ID, .Vendor = vendor, .Name = vendor.Name, .WicID = vendor.WicId,
+                                                              .ContactEmailAddress = vendor.ContactEmailAddress, .ParentEmailAddress = vendor.ParentEmailAddress,
+                                                              .MailingAddress1 = vendor.MailingAddress, .ctCommunicationPreferenceID = vendor.ctCommunicationPreferenceID.GetValueOrDefault(),
+                                                              .StatusDisplay = vendor.StatusDisplay, .FoodInstrumentOverpaymentList = items,
+                                                              .Overpayment = items.Sum(Function(i) i.AmountOverPS.GetValueOrDefault())})
+        Next
+        Return result
+    End Function
+
+    Public Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of ComplianceBuySearchResult) Implements IVendorDataService.SearchComplianceBuyItems
+        Dim within = Function(d As Date) (Not StartDate.HasValue OrElse d.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse d.Date <= EndDate.Value.Date)
+        Dim participantName = Function(id As Integer) As String
+                                  Dim participant = Table(Of MockParticipant).Find(id)
+                                  Return If(participant Is Nothing, Nothing, participant.FullName)
+                              End Function
+        If IsEBT Then
+            Return Table(Of EBTRedemptionTransaction).Where(Function(t) t.MockParticipantID <> 0 AndAlso (Not VendorID.HasValue OrElse t.VendorID = VendorID.Value) AndAlso
+                                                                within(t.EBTTransactionDateTime) AndAlso (t.PaidAmount <> 0D) = Redeemed).
+                Select(Function(t) New ComplianceBuySearchResult With {.ID = t.ID, .MockParticipantID = t.MockParticipantID, .MockParticipantName = participantName(t.MockParticipantID),
+                                                                       .RedeemedDate = If(Redeemed, CType(t.PaidDate, Date?), Nothing), .Amount = t.PaidAmount,
+                                                                       .FirstUseDate = t.FirstUseDate, .LastUseDate = t.LastUseDate}).ToList()
+        End If
+        Dim candidates = Table(Of FoodInstrument).Where(Function(f) f.MockParticipantID <> 0)
+        If Redeemed Then
+            candidates = candidates.Where(Function(f) f.PaidAmount <> 0D AndAlso (Not VendorID.HasValue OrElse f.VendorID.GetValueOrDefault() = VendorID.Value) AndAlso within(f.PaidDate)).ToList()
+        Else
+            candidates = candidates.Where(Function(f) f.PaidAmount = 0D AndAlso (Not EndDate.HasValue OrElse Not f.FirstUseDate.HasValue OrElse f.FirstUseDate.Value.Date <= EndDate.Value.Date) AndAlso
+                                                       (Not StartDate.HasValue OrElse Not f.LastUseDate.HasValue OrElse f.LastUseDate.Value.Date >= StartDate.Value.Date)).ToList()
+        End If
+        Return candidates.Select(Function(f) New ComplianceBuySearchResult With {.ID = f.ID, .MockParticipantID = f.MockParticipantID, .MockParticipantName = participantName(f.MockParticipantID),
+                                                                                .SerialNumber = f.SerialNumber, .RedeemedDate = If(Redeemed, CType(f.PaidDate, Date?), Nothing),
+                                                                                .Amount = If(Redeemed, f.PaidAmount, f.ObligationAmount), .FirstUseDate = f.FirstUseDate, .LastUseDate = f.LastUseDate}).ToList()
+    End Function
+
+    Public Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date)) Implements IVendorDataService.GetMockParticipantDatesToSpend
+        Return Table(Of FoodInstrument).Where(Function(f) f.MockParticipantID = MockParticipantID AndAlso f.FirstUseDate.HasValue AndAlso f.LastUseDate.HasValue AndAlso f.LastUseDate.Value.Date >= Date.Today).
+            Select(Function(f) Tuple.Create(f.FirstUseDate.Value.Date, f.LastUseDate.Value.Date)).Distinct().OrderBy(Function(t) t.Item1).ToList()
+    End Function
+
+    Public Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As CardIssuance Implements IVendorDataService.GetLatestMockParticipantCardIssuance
+        Dim participant = Table(Of MockParticipant).Find(MockParticipantID)
+        If participant Is Nothing Then Return Nothing
+        Dim deactivated = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing).Select(Function(d) d.CardIssuance.ID).ToList()
+        Dim card = Table(Of CardIssuance).Where(Function(c) c.FamilyID = participant.FamilyID AndAlso Not c.FosterIndividualID.HasValue).LastOrDefault()
+        Return If(card IsNot Nothing AndAlso Not deactivated.Contains(card.ID), card, Nothing)
+    End Function
+
+    Public Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As CardIssuance Implements IVendorDataService.IssueMockParticipantCard
+        Dim participant = Table(Of MockParticipant).Find(MockParticipantID)
+        If participant Is Nothing Then Throw New FaultException("No mock participant " & MockParticipantID & ".")
+        If Not Table(Of Product).Where(Function(p) p.ProductTypeID = ProductTypeID AndAlso p.Active).Any() Then Return Nothing
+        Dim issuance As New CardIssuance With {.CardNumber = CardNumber, .FamilyID = participant.FamilyID, .ClinicID = participant.ClinicID, .IssueDate = Date.Today,
+                                               .CardHolderName = participant.FullName, .CreatedByAppUserID = IssuedByAppUserID}
+        Table(Of CardIssuance).Save(issuance)
+        Return issuance
+    End Function
+
+    Public Function GetUpcPriceSurveyStatistics(UPCID As Integer) As UpcPriceSurveyStatistics Implements IVendorDataService.GetUpcPriceSurveyStatistics
+        Dim upc = Table(Of UPC).Find(UPCID)
+        If upc Is Nothing Then Throw New FaultException("No UPC " & UPCID & ".")
+        Dim upcsByCode = Table(Of UPC).All().Where(Function(u) u.Code IsNot Nothing).GroupBy(Function(u) u.Code).ToDictionary(Function(g) g.Key, Function(g) g.First())
+        Dim surveys = Table(Of PriceSurvey).Where(Function(s) Not s.IsDeleted AndAlso s.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID)
+        Dim lines = surveys.Where(Function(s) s.PriceSurveyUpcs IsNot Nothing).SelectMany(Function(s) s.PriceSurveyUpcs.Select(Function(l) Tuple.Create(s.ID, l))).ToList()
+        Dim perUnit = Function(l As PriceSurveyUpc) As Decimal?
+                          Dim lineUpc As UPC = Nothing
+                          If l.UpcCode Is Nothing OrElse Not upcsByCode.TryGetValue(l.UpcCode, lineUpc) OrElse Not l.SurveyPrice.HasValue OrElse lineUpc.PackageSize.GetValueOrDefault() <= 0 Then Return Nothing
+                          Return l.SurveyPrice.Value / lineUpc.PackageSize.Value
+                      End Function
+        Dim average = Function(values As IEnumerable(Of Decimal?)) As Decimal?
+                          Dim known = values.Where(Function(v) v.HasValue).Select(Function(v) v.Value).ToList()
+                          Return If(known.Count = 0, CType(Nothing, Decimal?), known.Average())
+                      End Function
+        Dim own = lines.Where(Function(t) t.Item2.UpcCode = upc.Code).ToList()
+        Dim categoryID = If(upc.FoodSubcategory Is Nothing, CType(Nothing, Integer?), upc.FoodSubcategory.FoodCategoryID)
+        Dim others = lines.Where(Function(t) t.Item2.UpcCode <> upc.Code).ToList()
+        Dim subcategoryOf = Function(l As PriceSurveyUpc) As FoodSubcategory
+                                Return Table(Of FoodSubcategory).Find(l.FoodSubcategoryID)
+                            End Function
+        Dim detail = Table(Of RebateContract).All().Where(Function(c) c.RebateContractDetails IsNot Nothing).SelectMany(Function(c) c.RebateContractDetails).
+            Where(Function(d) d.UPCID = UPCID).OrderByDescending(Function(d) d.EffectiveStartDate).FirstOrDefault()
+        Return New UpcPriceSurveyStatistics With {
+            .NumberOfPriceSurveysSubmitted = surveys.Count,
+            .NumberOfPriceSurveysWithUpc = own.Select(Function(t) t.Item1).Distinct().Count(),
+            .NumberOfPriceSurveysContainingUpcPrice = own.Where(Function(t) t.Item2.SurveyPrice.HasValue).Select(Function(t) t.Item1).Distinct().Count(),
+            .AveragePrice = average(own.Select(Function(t) t.Item2.SurveyPrice)),
+            .AveragePricePerUnit = average(own.Select(Function(t) perUnit(t.Item2))),
+            .AveragePricePerUnitOfOtherItemsInSubcategory = average(others.Where(Function(t) t.Item2.FoodSubcategoryID = upc.FoodSubcategoryID).Select(Function(t) perUnit(t.Item2))),
+            .AveragePricePerUnitOfOtherItemsInCategory = If(categoryID.HasValue, average(others.Where(Function(t)
+                                                                                                          Dim subcategory = subcategoryOf(t.Item2)
+                                                                                                          Return subcategory IsNot Nothing AndAlso subcategory.FoodCategoryID = categoryID.Value
+                                                                                                      End Function).Select(Function(t) perUnit(t.Item2))), Nothing),
+            .WholesalePrice = If(detail Is Nothing, CType(Nothing, Decimal?), detail.WholeSaleAmount)}
+    End Function
+
+    Public Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult) Implements IVendorDataService.GetPriceSurveyCascadeVendors
+        Dim vendorIDs = Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue AndAlso a.VendorID <> VendorID).Select(Function(a) a.VendorID).Distinct().ToList()
+        Dim result As New List(Of VendorSearchResult)
+        For Each id In vendorIDs
+            Dim vendorID2 = id
+            Dim v = Table(Of Vendor).Find(vendorID2)
+            If v Is Nothing Then Continue For
+            Dim hasSurvey = EffectiveDate.HasValue AndAlso Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendorID2 AndAlso Not s.IsDeleted AndAlso s.EffectiveDate.Date = EffectiveDate.Value.Date).Any()
+            Dim address = v.CurrentPhysicalAddress
+            result.Add(New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .Name = v.Name, .WicID = v.WicId, .SNAPID = v.VendorSNAPId, .IsEligibleForPriceSurveyCascade = Not hasSurvey,
+                                                    .Address1 = If(address Is Nothing, Nothing, address.StreetAddress1), .City = If(address Is Nothing, Nothing, address.City),
+                                                    .StateName = If(address Is Nothing OrElse address.State Is Nothing, Nothing, address.State.Name), .ZipCode = If(address Is Nothing, Nothing, address.ZipCode)})
+        Next
+        Return result
+    End Function
+
+    Public Function GetUPCsByCodes(Codes As List(Of String)) As List(Of UPC) Implements IVendorDataService.GetUPCsByCodes
+        Return Table(Of UPC).Where(Function(u) u.Code IsNot Nothing AndAlso Codes.Contains(u.Code))
+    End Function
+
+    Public Sub ApplySanctionDisqualifications(AsOf As Date) Implements IVendorDataService.ApplySanctionDisqualifications
+        For Each individualID In SanctionedIndividualIDsInForce(AsOf)
+            Dim individual = Table(Of Individual).Find(individualID)
+            If individual Is Nothing OrElse individual.IsSanctionDisqualified Then Continue For
+            individual.IsSanctionDisqualified = True
+            Table(Of Individual).Save(individual)
+        Next
+    End Sub
+
+    Public Sub RemoveEndedSanctionDisqualifications(AsOf As Date) Implements IVendorDataService.RemoveEndedSanctionDisqualifications
+        Dim inForce = SanctionedIndividualIDsInForce(AsOf)
+        For Each individual In Table(Of Individual).Where(Function(i) i.IsSanctionDisqualified AndAlso Not inForce.Contains(i.ID))
+            individual.IsSanctionDisqualified = False
+            Table(Of Individual).Save(individual)
+        Next
+    End Sub
+
+    ''' <summary>The individuals named in case sanctions in force on that day: notified by then and not past the estimated term date (when it is a date).</summary>
+    Private Function SanctionedIndividualIDsInForce(AsOf As Date) As List(Of Integer)
+        Dim termEnded = Function(s As CaseSanction) As Boolean
+                            Dim term As Date
+                            Return Date.TryParse(s.EstTermDate, term) AndAlso term.Date < AsOf.Date
+                        End Function
+        Dim sanctions = Table(Of CaseSanction).Where(Function(s) s.NotificationDate.HasValue AndAlso s.NotificationDate.Value.Date <= AsOf.Date AndAlso Not termEnded(s)).Select(Function(s) s.ID).ToList()
+        Return Table(Of SanctionedIndividual).Where(Function(i) sanctions.Contains(i.CaseSanctionID)).Select(Function(i) i.IndividualID).Distinct().ToList()
     End Function
 
 End Class

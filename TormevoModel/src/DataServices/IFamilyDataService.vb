@@ -344,6 +344,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SearchDualParticipations(LocalAgencyID As Integer) As List(Of DualParticipationMatch)
 
+        ''' <summary>What the family's redeemed (paid) food instruments cost.</summary>
+        <OperationContract()>
+        Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal
+
     End Interface
 
 End Namespace

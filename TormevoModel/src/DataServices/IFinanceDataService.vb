@@ -518,6 +518,42 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetFNS798ReportsByFileName(FileName As String) As List(Of FNS798Report)
 
+        ''' <summary>The rebate contracts with a detail for that food subcategory, each with its contract number and period.</summary>
+        <OperationContract()>
+        Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of RebateContractSubcatData)
+
+        ''' <summary>The adjustments of that rebate invoice.</summary>
+        <OperationContract()>
+        Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of RebateInvoiceAdjustment)
+
+        ''' <summary>Stores a rebate invoice adjustment (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRebateInvoiceAdjustment(Adjustment As RebateInvoiceAdjustment) As Integer
+
+        ''' <summary>Stores a rebate invoice (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveRebateInvoice(Invoice As RebateInvoice) As Integer
+
+        ''' <summary>Which report prints each formula supplier's rebate invoices.</summary>
+        <OperationContract()>
+        Function GetRebateConfigurations() As List(Of RebateConfiguration)
+
+        ''' <summary>Reads the rebate invoice detail file of that name; False with the reason when it can't be read.</summary>
+        <OperationContract()>
+        Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
+
+        ''' <summary>The purchase details stored with that rebate invoice.</summary>
+        <OperationContract()>
+        Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail)
+
+        ''' <summary>For each detail of the supplier's rebate contract (by contract number), the cans of its food subcategory (or UPC, when it names one) redeemed after LastInvoiceDate up to LastRedemptionDate, from EBT redemptions when IsEBT and from paid food instruments otherwise, with the contract's rebate per can.</summary>
+        <OperationContract()>
+        Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of RebateInvoicePurchaseDetail)
+
+        ''' <summary>In every food prescription made on or after PriorEffectiveDate, each detail of a prior food subcategory of the pairs (prior, new) gets the new subcategory (the change counting from NewEffectiveDate); True once stored.</summary>
+        <OperationContract()>
+        Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean
+
     End Interface
 
 End Namespace

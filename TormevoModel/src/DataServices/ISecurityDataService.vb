@@ -145,6 +145,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetAppUserToFamilyByAppUserID(AppUserID As Integer) As Integer
 
+        ''' <summary>The profile the external sign-in service keeps for that user name; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetExternalUserProfile(UserName As String) As UserProfileResponse
+
     End Interface
 
 End Namespace

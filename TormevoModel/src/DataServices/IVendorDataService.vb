@@ -530,6 +530,146 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveSanctionCommentThread(SanctionID As Integer, CommentThreadID As Integer)
 
+        ''' <summary>The vendor communication of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetVendorCommunication(ID As Integer) As VendorCommunication
+
+        ''' <summary>Stores a vendor communication sent (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorCommunication(Communication As VendorCommunication) As Integer
+
+        ''' <summary>Stores the status of the vendor communication of that ID.</summary>
+        <OperationContract()>
+        Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String)
+
+        ''' <summary>The appeal hearings of that vendor.</summary>
+        <OperationContract()>
+        Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing)
+
+        ''' <summary>Starts the vendor's reauthorization: stores a new authorization in approval as its reauthorization authorization, marks the vendor reauthorizing and returns the authorization.</summary>
+        <OperationContract()>
+        Function BeginVendorReauthorization(VendorID As Integer) As VendorAuthorization
+
+        ''' <summary>How many of the vendor's monitoring visits are open (never closed, or reopened since they were closed).</summary>
+        <OperationContract()>
+        Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer
+
+        ''' <summary>How many families redeemed food instruments at that vendor.</summary>
+        <OperationContract()>
+        Function GetUniqueParticipantsServed(VendorID As Integer) As Integer
+
+        ''' <summary>The vendor's current peer group assignment (the one without an end date); Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment
+
+        ''' <summary>How many vendors of the state agency's local agencies are authorized (their current authorization's status is Authorized).</summary>
+        <OperationContract()>
+        Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer
+
+        ''' <summary>Stores the new peer group assignments; each ends the vendor's current assignment the day before it takes effect.</summary>
+        <OperationContract()>
+        Sub SaveVendorPeerGroupAssignments(Assignments As List(Of VendorPeerGroupAssignment))
+
+        ''' <summary>How many vendors are currently assigned to that peer group.</summary>
+        <OperationContract()>
+        Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer
+
+        ''' <summary>The assessed vendor violations that monitoring visit found.</summary>
+        <OperationContract()>
+        Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation)
+
+        ''' <summary>Deletes the vendor violation of that ID when that monitoring visit found it.</summary>
+        <OperationContract()>
+        Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer)
+
+        ''' <summary>The vendor's current sanction points: for each assessed violation still within its violation's review period (months), the sanction points of the penalty for that occurrence of the violation (the last penalty once the occurrences run out).</summary>
+        <OperationContract()>
+        Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer
+
+        ''' <summary>Every vendor's (or the local agencies' vendors') training compliance.</summary>
+        <OperationContract()>
+        Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
+
+        ''' <summary>The price surveys (not deleted) the search finds, each with its vendor and its standing (PriceSurvey.PriceSurveyStatusesDisplay): Denied when its status is a denied one, Not Submitted before it is submitted, Pending before it takes effect, Active for the vendor's latest survey in effect, Inactive otherwise.</summary>
+        <OperationContract()>
+        Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult)
+
+        ''' <summary>Stores the risk analysis food-instrument setting (new when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorRiskAnalysisFISetting(Setting As VendorRiskAnalysisFISetting) As Integer
+
+        ''' <summary>Every food instrument type of the risk analysis, with the food subcategories each holds.</summary>
+        <OperationContract()>
+        Function GetVendorRiskAnalysisFITypes() As List(Of VendorRiskAnalysisFIType)
+
+        ''' <summary>The food-instrument setting in effect today (the latest one that took effect); Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetCurrentVendorRiskAnalysisFISetting() As VendorRiskAnalysisFISetting
+
+        ''' <summary>Scores the vendors the filter selects (the state agency's vendors, of the peer groups and store types chosen, none of the excluded statuses). A vendor earns an indicator's weight when the indicator is active and its value reaches the threshold; the indicators the store can measure are VendorWithSanctions (assessed violations dated within the period) and RecordedInvestigations (investigations opened within the period). A vendor with an investigation not closed is under investigation.</summary>
+        <OperationContract()>
+        Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis)
+
+        ''' <summary>Stores the risk analysis (new when ID is 0) with its vendor rows, each row linked to it; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorRiskAnalysis(Analysis As VendorRiskAnalysis) As Integer
+
+        ''' <summary>Opens an investigation of each of those vendors from the risk analysis (opened today by that user); the vendors' rows of the analysis are then under investigation.</summary>
+        <OperationContract()>
+        Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer)
+
+        ''' <summary>The peer group evaluation of every vendor: its current peer group, its sales and participants served, and the peer groups whose criteria it meets most (suggested) and next most (next best). A criterion counts when the active criteria setting uses it: sales volume, SNAP sales, unique participants served, store type, scanners and WIC scanners.</summary>
+        <OperationContract()>
+        Function GetMassPeerGroupEvalList() As List(Of MassPeerGroupEvalItem)
+
+        ''' <summary>The food instrument of that ID; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As FoodInstrument
+
+        ''' <summary>Stores the overpayment notices sent.</summary>
+        <OperationContract()>
+        Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of FoodInstrumentOverpaymentComm))
+
+        ''' <summary>The vendors overpaid for food instruments paid within the dates (either end open when Nothing). A food instrument is overpaid by what it was paid above its price-survey value: each of its food subcategories' quantity times the highest price the vendor's price survey in effect on the paid date lists for that subcategory. Each overpaid instrument says whether a notice was printed or e-mailed for it.</summary>
+        <OperationContract()>
+        Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment)
+
+        ''' <summary>The compliance buy items of mock participants: with IsEBT their EBT redemption transactions at the vendor dated within the dates (either end open when Nothing), paid ones when Redeemed and unpaid ones otherwise; without IsEBT their food instruments, when Redeemed those paid by the vendor within the dates, otherwise those not paid whose use period overlaps the dates.</summary>
+        <OperationContract()>
+        Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of ComplianceBuySearchResult)
+
+        ''' <summary>The (first, last) days to spend of the mock participant's food instruments not expired yet (last day today or later), each pair once, earliest first.</summary>
+        <OperationContract()>
+        Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date))
+
+        ''' <summary>The mock participant household's latest card issuance that is not deactivated; Nothing when it has none.</summary>
+        <OperationContract()>
+        Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As CardIssuance
+
+        ''' <summary>Issues the card of that number to the mock participant's household at its clinic when an active product of that product type exists (Nothing otherwise); returns the card issuance stored.</summary>
+        <OperationContract()>
+        Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As CardIssuance
+
+        ''' <summary>What the submitted (not deleted) price surveys say about the UPC of that ID: the surveys, those listing it and those pricing it; its average price and price per unit (price over package size); the average price per unit of the other UPCs of its subcategory and of its food category; and the wholesale price of the latest rebate contract detail of the UPC.</summary>
+        <OperationContract()>
+        Function GetUpcPriceSurveyStatistics(UPCID As Integer) As UpcPriceSurveyStatistics
+
+        ''' <summary>The vendors currently assigned to that peer group other than that vendor, each eligible for the cascade unless it already has a survey (not deleted) taking effect on that date.</summary>
+        <OperationContract()>
+        Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult)
+
+        ''' <summary>The UPCs kept under those codes.</summary>
+        <OperationContract()>
+        Function GetUPCsByCodes(Codes As List(Of String)) As List(Of UPC)
+
+        ''' <summary>Disqualifies every individual named in a case sanction in force on that day (notified by then and not past its estimated term date, when it has one).</summary>
+        <OperationContract()>
+        Sub ApplySanctionDisqualifications(AsOf As Date)
+
+        ''' <summary>Takes the disqualification off every disqualified individual no case sanction in force on that day names.</summary>
+        <OperationContract()>
+        Sub RemoveEndedSanctionDisqualifications(AsOf As Date)
+
     End Interface
 
 End Namespace

@@ -246,6 +246,15 @@ Namespace Tormevo.Model
             Return errors
         End Function
 
+
+        ''' <summary>
+        ''' What the family's redeemed food instruments cost (the sum of their paid amounts). The
+        ''' individuals are the family members the costs are for; their food instruments are the
+        ''' family's.
+        ''' </summary>
+        Public Shared Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal
+            Return DataServicesFactory.GetFamilyDataservice().GetRedeemedFoodCostsByFamily(FamilyID, IndividualIDs)
+        End Function
     End Class
 
 End Namespace

@@ -94,6 +94,20 @@ Namespace Tormevo.Model
             If classification Is Nothing OrElse classification.FoodAgeCategory Is Nothing Then Return False
             Return classification.FoodAgeCategory.HighValue < infantAgeInMonths
         End Function
+
+        ''' <summary>
+        ''' How much milk the default food package of that food classification prescribes: the
+        ''' initial quantities of its milk foods added up.
+        ''' </summary>
+        Public Shared Function DetermineMilkQuantityForDefaultPrescription(FoodClassificationID As Integer) As Decimal
+            Return Food.GetFoodsForAllSubcategories().
+                Where(Function(_F) _F.FoodClassificationID = FoodClassificationID AndAlso _F.InitialQuantity.GetValueOrDefault() > 0).
+                Where(Function(_F)
+                          Dim _Subcategory = _F.GetFoodSubcategory()
+                          Return _Subcategory IsNot Nothing AndAlso _Subcategory.IsMilk
+                      End Function).
+                Sum(Function(_F) CDec(_F.InitialQuantity.GetValueOrDefault()))
+        End Function
     End Class
 
 End Namespace

@@ -292,5 +292,8 @@ Namespace Tormevo.Model
             Return candidate
         End Function
 
+
+        ''' <summary>True while a case sanction the individual is named in disqualifies the individual from WIC.</summary>
+        Public Property IsSanctionDisqualified As Boolean
     End Class
 End Namespace

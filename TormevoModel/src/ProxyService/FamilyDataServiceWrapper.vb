@@ -383,6 +383,10 @@ Namespace Tormevo.ProxyService
             Return Service.SearchDualParticipations(LocalAgencyID)
         End Function
 
+        Public Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal Implements Model.IFamilyDataService.GetRedeemedFoodCostsByFamily
+            Return Service.GetRedeemedFoodCostsByFamily(FamilyID, IndividualIDs)
+        End Function
+
     End Class
 
 End Namespace

@@ -558,6 +558,42 @@ Namespace Tormevo.ProxyService
             Return Service.GetFNS798ReportsByFileName(FileName)
         End Function
 
+        Public Function SearchRebateContractsForSubcategory(FoodSubcategoryID As Integer) As List(Of Model.RebateContractSubcatData) Implements Model.IFinanceDataService.SearchRebateContractsForSubcategory
+            Return Service.SearchRebateContractsForSubcategory(FoodSubcategoryID)
+        End Function
+
+        Public Function GetRebateInvoiceAdjustments(RebateInvoiceID As Integer) As List(Of Model.RebateInvoiceAdjustment) Implements Model.IFinanceDataService.GetRebateInvoiceAdjustments
+            Return Service.GetRebateInvoiceAdjustments(RebateInvoiceID)
+        End Function
+
+        Public Function SaveRebateInvoiceAdjustment(Adjustment As Model.RebateInvoiceAdjustment) As Integer Implements Model.IFinanceDataService.SaveRebateInvoiceAdjustment
+            Return Service.SaveRebateInvoiceAdjustment(Adjustment)
+        End Function
+
+        Public Function SaveRebateInvoice(Invoice As Model.RebateInvoice) As Integer Implements Model.IFinanceDataService.SaveRebateInvoice
+            Return Service.SaveRebateInvoice(Invoice)
+        End Function
+
+        Public Function GetRebateConfigurations() As List(Of Model.RebateConfiguration) Implements Model.IFinanceDataService.GetRebateConfigurations
+            Return Service.GetRebateConfigurations()
+        End Function
+
+        Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements Model.IFinanceDataService.ReadRebateInvoiceDetailFile
+            Return Service.ReadRebateInvoiceDetailFile(FileName, FileStream, ErrorDescription)
+        End Function
+
+        Public Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of Model.RebateInvoicePurchaseDetail) Implements Model.IFinanceDataService.GetRebateInvoicePurchaseDetails
+            Return Service.GetRebateInvoicePurchaseDetails(RebateInvoiceID)
+        End Function
+
+        Public Function CalculateRebateInvoicePurchaseDetails(LastInvoiceDate As Date?, LastRedemptionDate As Date, FormulaSupplierID As Integer, IsEBT As Boolean, ContractId As String) As List(Of Model.RebateInvoicePurchaseDetail) Implements Model.IFinanceDataService.CalculateRebateInvoicePurchaseDetails
+            Return Service.CalculateRebateInvoicePurchaseDetails(LastInvoiceDate, LastRedemptionDate, FormulaSupplierID, IsEBT, ContractId)
+        End Function
+
+        Public Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean Implements Model.IFinanceDataService.ChangePrescriptionsForRebateContract
+            Return Service.ChangePrescriptionsForRebateContract(PriorEffectiveDate, NewEffectiveDate, FoodSubcategories)
+        End Function
+
     End Class
 
 End Namespace

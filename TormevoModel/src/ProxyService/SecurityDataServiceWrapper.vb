@@ -161,6 +161,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetAppUserToFamilyByAppUserID(AppUserID)
         End Function
 
+        Public Function GetExternalUserProfile(UserName As String) As Model.UserProfileResponse Implements Model.ISecurityDataService.GetExternalUserProfile
+            Return Service.GetExternalUserProfile(UserName)
+        End Function
+
     End Class
 
 End Namespace

@@ -598,6 +598,146 @@ Namespace Tormevo.ProxyService
             Service.SaveSanctionCommentThread(SanctionID, CommentThreadID)
         End Sub
 
+        Public Function GetVendorCommunication(ID As Integer) As Model.VendorCommunication Implements Model.IVendorDataService.GetVendorCommunication
+            Return Service.GetVendorCommunication(ID)
+        End Function
+
+        Public Function SaveVendorCommunication(Communication As Model.VendorCommunication) As Integer Implements Model.IVendorDataService.SaveVendorCommunication
+            Return Service.SaveVendorCommunication(Communication)
+        End Function
+
+        Public Sub UpdateVendorCommunicationStatus(ID As Integer, Status As String) Implements Model.IVendorDataService.UpdateVendorCommunicationStatus
+            Service.UpdateVendorCommunicationStatus(ID, Status)
+        End Sub
+
+        Public Function GetVendorAppealHearings(VendorID As Integer) As List(Of Model.VendorAppealHearing) Implements Model.IVendorDataService.GetVendorAppealHearings
+            Return Service.GetVendorAppealHearings(VendorID)
+        End Function
+
+        Public Function BeginVendorReauthorization(VendorID As Integer) As Model.VendorAuthorization Implements Model.IVendorDataService.BeginVendorReauthorization
+            Return Service.BeginVendorReauthorization(VendorID)
+        End Function
+
+        Public Function GetOpenMonitoringVisitCount(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetOpenMonitoringVisitCount
+            Return Service.GetOpenMonitoringVisitCount(VendorID)
+        End Function
+
+        Public Function GetUniqueParticipantsServed(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetUniqueParticipantsServed
+            Return Service.GetUniqueParticipantsServed(VendorID)
+        End Function
+
+        Public Function GetCurrentPeerGroupAssignment(VendorID As Integer) As Model.VendorPeerGroupAssignment Implements Model.IVendorDataService.GetCurrentPeerGroupAssignment
+            Return Service.GetCurrentPeerGroupAssignment(VendorID)
+        End Function
+
+        Public Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer Implements Model.IVendorDataService.GetCountOfAllAuthorizedVendors
+            Return Service.GetCountOfAllAuthorizedVendors(StateAgencyID)
+        End Function
+
+        Public Sub SaveVendorPeerGroupAssignments(Assignments As List(Of Model.VendorPeerGroupAssignment)) Implements Model.IVendorDataService.SaveVendorPeerGroupAssignments
+            Service.SaveVendorPeerGroupAssignments(Assignments)
+        End Sub
+
+        Public Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer Implements Model.IVendorDataService.GetVendorCountByPeerGroup
+            Return Service.GetVendorCountByPeerGroup(PeerGroupID)
+        End Function
+
+        Public Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of Model.VendorViolation) Implements Model.IVendorDataService.GetAssessedVendorViolationsForMonitorVisit
+            Return Service.GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID)
+        End Function
+
+        Public Sub DeleteVendorViolationForMonitorVisit(MonitoringVisitID As Integer, VendorViolationID As Integer) Implements Model.IVendorDataService.DeleteVendorViolationForMonitorVisit
+            Service.DeleteVendorViolationForMonitorVisit(MonitoringVisitID, VendorViolationID)
+        End Sub
+
+        Public Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer Implements Model.IVendorDataService.GetTotalCurrentSanctionPoints
+            Return Service.GetTotalCurrentSanctionPoints(VendorID)
+        End Function
+
+        Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of Model.VendorTrainingComplianceSearchResult) Implements Model.IVendorDataService.VendorTrainingComplianceSearch
+            Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
+        End Function
+
+        Public Function SearchPriceSurveys(Search As Model.PriceSurveySearch) As List(Of Model.PriceSurveySearchResult) Implements Model.IVendorDataService.SearchPriceSurveys
+            Return Service.SearchPriceSurveys(Search)
+        End Function
+
+        Public Function SaveVendorRiskAnalysisFISetting(Setting As Model.VendorRiskAnalysisFISetting) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysisFISetting
+            Return Service.SaveVendorRiskAnalysisFISetting(Setting)
+        End Function
+
+        Public Function GetVendorRiskAnalysisFITypes() As List(Of Model.VendorRiskAnalysisFIType) Implements Model.IVendorDataService.GetVendorRiskAnalysisFITypes
+            Return Service.GetVendorRiskAnalysisFITypes()
+        End Function
+
+        Public Function GetCurrentVendorRiskAnalysisFISetting() As Model.VendorRiskAnalysisFISetting Implements Model.IVendorDataService.GetCurrentVendorRiskAnalysisFISetting
+            Return Service.GetCurrentVendorRiskAnalysisFISetting()
+        End Function
+
+        Public Function RunVendorRiskAnalysis(Filter As Model.VendorHighRiskAnalysisFilter) As List(Of Model.VendorToVendorRiskAnalysis) Implements Model.IVendorDataService.RunVendorRiskAnalysis
+            Return Service.RunVendorRiskAnalysis(Filter)
+        End Function
+
+        Public Function SaveVendorRiskAnalysis(Analysis As Model.VendorRiskAnalysis) As Integer Implements Model.IVendorDataService.SaveVendorRiskAnalysis
+            Return Service.SaveVendorRiskAnalysis(Analysis)
+        End Function
+
+        Public Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer) Implements Model.IVendorDataService.CreateRiskAnalysisInvestigations
+            Service.CreateRiskAnalysisInvestigations(VendorRiskAnalysisID, VendorIDs, OpenedByAppUserID)
+        End Sub
+
+        Public Function GetMassPeerGroupEvalList() As List(Of Model.MassPeerGroupEvalItem) Implements Model.IVendorDataService.GetMassPeerGroupEvalList
+            Return Service.GetMassPeerGroupEvalList()
+        End Function
+
+        Public Function GetOverpaidFoodInstrument(FoodInstrumentID As Integer) As Model.FoodInstrument Implements Model.IVendorDataService.GetOverpaidFoodInstrument
+            Return Service.GetOverpaidFoodInstrument(FoodInstrumentID)
+        End Function
+
+        Public Sub SaveFoodInstrumentOverpaymentComms(Notices As List(Of Model.FoodInstrumentOverpaymentComm)) Implements Model.IVendorDataService.SaveFoodInstrumentOverpaymentComms
+            Service.SaveFoodInstrumentOverpaymentComms(Notices)
+        End Sub
+
+        Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of Model.VendorPriceSurveyOverpayment) Implements Model.IVendorDataService.GetVendorFoodInstrumentOverpayments
+            Return Service.GetVendorFoodInstrumentOverpayments(StartDate, EndDate)
+        End Function
+
+        Public Function SearchComplianceBuyItems(VendorID As Integer?, StartDate As Date?, EndDate As Date?, Redeemed As Boolean, IsEBT As Boolean) As List(Of Model.ComplianceBuySearchResult) Implements Model.IVendorDataService.SearchComplianceBuyItems
+            Return Service.SearchComplianceBuyItems(VendorID, StartDate, EndDate, Redeemed, IsEBT)
+        End Function
+
+        Public Function GetMockParticipantDatesToSpend(MockParticipantID As Integer) As List(Of Tuple(Of Date, Date)) Implements Model.IVendorDataService.GetMockParticipantDatesToSpend
+            Return Service.GetMockParticipantDatesToSpend(MockParticipantID)
+        End Function
+
+        Public Function GetLatestMockParticipantCardIssuance(MockParticipantID As Integer) As Model.CardIssuance Implements Model.IVendorDataService.GetLatestMockParticipantCardIssuance
+            Return Service.GetLatestMockParticipantCardIssuance(MockParticipantID)
+        End Function
+
+        Public Function IssueMockParticipantCard(CardNumber As String, MockParticipantID As Integer, ProductTypeID As Integer, IssuedByAppUserID As Integer) As Model.CardIssuance Implements Model.IVendorDataService.IssueMockParticipantCard
+            Return Service.IssueMockParticipantCard(CardNumber, MockParticipantID, ProductTypeID, IssuedByAppUserID)
+        End Function
+
+        Public Function GetUpcPriceSurveyStatistics(UPCID As Integer) As Model.UpcPriceSurveyStatistics Implements Model.IVendorDataService.GetUpcPriceSurveyStatistics
+            Return Service.GetUpcPriceSurveyStatistics(UPCID)
+        End Function
+
+        Public Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of Model.VendorSearchResult) Implements Model.IVendorDataService.GetPriceSurveyCascadeVendors
+            Return Service.GetPriceSurveyCascadeVendors(PeerGroupID, VendorID, EffectiveDate)
+        End Function
+
+        Public Function GetUPCsByCodes(Codes As List(Of String)) As List(Of Model.UPC) Implements Model.IVendorDataService.GetUPCsByCodes
+            Return Service.GetUPCsByCodes(Codes)
+        End Function
+
+        Public Sub ApplySanctionDisqualifications(AsOf As Date) Implements Model.IVendorDataService.ApplySanctionDisqualifications
+            Service.ApplySanctionDisqualifications(AsOf)
+        End Sub
+
+        Public Sub RemoveEndedSanctionDisqualifications(AsOf As Date) Implements Model.IVendorDataService.RemoveEndedSanctionDisqualifications
+            Service.RemoveEndedSanctionDisqualifications(AsOf)
+        End Sub
+
     End Class
 
 End Namespace
