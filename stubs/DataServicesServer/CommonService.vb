@@ -765,16 +765,4 @@ Public Class CommonService
         Return Table(Of ClinicMonitoring).Save(Monitoring)
     End Function
 
-    Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport) Implements ICommonDataService.GetRegionalAreaAssociations
-        Dim agencyIDs = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = StateAgencyID).Select(Function(l) l.ID).ToList()
-        Dim clinicIDs = Table(Of Clinic).Where(Function(c) agencyIDs.Contains(c.LocalAgencyID)).Select(Function(c) c.ID).ToList()
-        Return Table(Of RegionalAreaClinic).Where(Function(a) clinicIDs.Contains(a.ClinicID) AndAlso a.EffectiveStartDate <= AsOf AndAlso (Not a.EffectiveEndDate.HasValue OrElse a.EffectiveEndDate.Value >= AsOf)).
-            GroupBy(Function(a) a.RegionalAreaID).
-            Select(Function(g)
-                       Dim area = Table(Of RegionalArea).Find(g.Key)
-                       Return New RegionalAreaTransport With {.ID = g.Key, .Name = If(area Is Nothing, Nothing, area.DisplayName), .DisplayName = If(area Is Nothing, Nothing, area.DisplayName),
-                                                             .ClinicIDs = g.Select(Function(a) a.ClinicID).Distinct().ToList()}
-                   End Function).ToList()
-    End Function
-
 End Class

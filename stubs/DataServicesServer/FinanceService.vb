@@ -955,16 +955,6 @@ Public Class FinanceService
         Return Table(Of RebateConfiguration).All()
     End Function
 
-    Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements IFinanceDataService.ReadRebateInvoiceDetailFile
-        Dim detail As String = Path.Combine(If(ConfigurationManager.AppSettings("RebateInvoiceDirectory"), ""), Path.GetFileName(FileName))
-        If Not File.Exists(detail) Then
-            ErrorDescription = "Rebate invoice detail file not found: " & FileName
-            Return False
-        End If
-        FileStream = File.ReadAllText(detail)
-        Return True
-    End Function
-
     Public Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail) Implements IFinanceDataService.GetRebateInvoicePurchaseDetails
         Return Table(Of RebateInvoicePurchaseDetail).Where(Function(d) d.RebateInvoiceID = RebateInvoiceID)
     End Function

@@ -1046,14 +1046,4 @@ Public Class FoodService
                                                       If(card Is Nothing, String.Empty, If(card.SerialNumber, card.WICSerialNumber))))
     End Function
 
-    Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements IFoodDataService.GetCheckImage
-        Dim folder = If(ConfigurationManager.AppSettings("CheckImageDirectory"), "")
-        Dim side = Function(name As String) As Byte()
-                       If Not Directory.Exists(folder) Then Return Nothing
-                       Dim found = Directory.GetFiles(folder, SerialNumber & "_" & name & ".*").FirstOrDefault()
-                       Return If(found Is Nothing, Nothing, File.ReadAllBytes(found))
-                   End Function
-        Return Tuple.Create(side("front"), side("back"))
-    End Function
-
 End Class

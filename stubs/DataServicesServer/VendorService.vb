@@ -764,7 +764,10 @@ Public Class VendorService
     End Function
 
     Public Function GetPeerGroupAssignments(VendorID As Integer) As List(Of PeerGroupAssignment) Implements IVendorDataService.GetPeerGroupAssignments
-        Return Table(Of PeerGroupAssignment).Where(Function(a) a.VendorID = VendorID)
+        ' The vendor's assignments, with those the mass peer group update made (from their effective date).
+        Return Table(Of PeerGroupAssignment).Where(Function(a) a.VendorID = VendorID).Concat(
+            Table(Of VendorPeerGroupAssignment).Where(Function(a) a.VendorID = VendorID).
+                Select(Function(a) New PeerGroupAssignment With {.VendorID = a.VendorID, .PeerGroupID = a.PeerGroupID, .StartDate = a.EffectiveDate, .EndDate = a.EndDate})).ToList()
     End Function
 
     Public Function SavePeerGroupAssignment(Assignment As PeerGroupAssignment) As Integer Implements IVendorDataService.SavePeerGroupAssignment
@@ -1016,30 +1019,13 @@ Public Class VendorService
         Return total
     End Function
 
-    Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
-        Dim result As New List(Of VendorTrainingComplianceSearchResult)
-        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID.GetValueOrDefault()))
-            Dim vendorID = v.ID
-            Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
-                            Let e = Table(Of StaffEvent).Find(h.StaffEventID)
-                            Where e IsNot Nothing
-                            Select e.ScheduledDate.Date).ToList()
-            Dim owed = (From vv In Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.StaffEventID = 0)
-                        Let violation = Table(Of Violation).Find(vv.ViolationID)
-                        Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
-                        Select vv.[Date].Date).ToList()
-            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID.GetValueOrDefault())
-            result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
-                .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
-                .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
-                .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName)})
-        Next
-        Return result
-    End Function
-
     Public Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult) Implements IVendorDataService.SearchPriceSurveys
-        If Search.DaysSinceLastFoodBasketAnalysis > 0 Then Throw Lacks("food basket analysis dates (DaysSinceLastFoodBasketAnalysis)")
         Dim surveys = Table(Of PriceSurvey).Where(Function(s) Not s.IsDeleted)
+        If Search.DaysSinceLastFoodBasketAnalysis > 0 Then
+            ' Only the vendors whose last food basket analysis (when it was made) is at least that many days old, or who never had one.
+            Dim since As Date = Date.Today.AddDays(-Search.DaysSinceLastFoodBasketAnalysis)
+            surveys = surveys.Where(Function(s) Not Table(Of FoodBasketAnalyses).Where(Function(a) a.VendorID = s.VendorID).Any(Function(a) a.CreatedDate.Date > since)).ToList()
+        End If
         Dim standing = Function(s As PriceSurvey) As PriceSurvey.PriceSurveyStatusesDisplay
                            If s.PriceSurveyStatus IsNot Nothing AndAlso s.PriceSurveyStatus.Name IsNot Nothing AndAlso s.PriceSurveyStatus.Name.IndexOf("Denied", StringComparison.OrdinalIgnoreCase) >= 0 Then Return PriceSurvey.PriceSurveyStatusesDisplay.Denied
                            If s.PriceSurveyStatusID < PriceSurvey.SubmittedStatusID Then Return PriceSurvey.PriceSurveyStatusesDisplay.NotSubmitted
@@ -1091,8 +1077,10 @@ Public Class VendorService
     End Function
 
     Public Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis) Implements IVendorDataService.RunVendorRiskAnalysis
-        If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 Then Throw Lacks("geographic area of a vendor (VendorHighRiskAnalysisFilter.GeographicAreaIDs)")
-        If Filter.FormulaSupplierIDs IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Count > 0 Then Throw Lacks("formula suppliers of a vendor (VendorHighRiskAnalysisFilter.FormulaSupplierIDs)")
+        ' A vendor is in a geographic area when its store's ZIP code or county is one of the area's.
+        Dim areaDefinitions = If(Filter.GeographicAreaIDs, New List(Of Integer)).SelectMany(Function(id) If(Table(Of GeographicArea).Find(id)?.GeographicAreaDefinitions, New List(Of GeographicAreaDefinition))).ToList()
+        Dim inAreas = Function(v As Vendor) v.CurrentPhysicalAddress IsNot Nothing AndAlso areaDefinitions.Any(Function(d) (Not String.IsNullOrEmpty(d.ZipCode) AndAlso d.ZipCode = v.CurrentPhysicalAddress.ZipCode) OrElse
+                                                                                                       (d.CountyID.HasValue AndAlso d.CountyID = v.CurrentPhysicalAddress.CountyID))
         Dim settings = If(Filter.Settings, New VendorRiskAnalysisSetting())
         Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = Filter.StateID).Select(Function(l) l.ID).ToList()
         Dim score = Function(active As Boolean, threshold As Decimal?, weight As Decimal?, value As Decimal) As Decimal
@@ -1104,6 +1092,9 @@ Public Class VendorService
             Dim statusID = If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
             If Filter.ExcludeVendorStatusIDs IsNot Nothing AndAlso Filter.ExcludeVendorStatusIDs.Contains(statusID) Then Continue For
             If Filter.StoreTypeIDs IsNot Nothing AndAlso Filter.StoreTypeIDs.Count > 0 AndAlso Not Filter.StoreTypeIDs.Contains(v.VendorStoreTypeID) Then Continue For
+            If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 AndAlso Not inAreas(v) Then Continue For
+            If Filter.FormulaSupplierIDs IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Count > 0 AndAlso
+                Not (v.CurrentVendorOperation IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Contains(v.CurrentVendorOperation.FormulaSupplierID.GetValueOrDefault())) Then Continue For
             If Filter.PeerGroupIDs IsNot Nothing AndAlso Filter.PeerGroupIDs.Count > 0 Then
                 Dim assignment = GetCurrentPeerGroupAssignment(vendorID)
                 If assignment Is Nothing OrElse Not Filter.PeerGroupIDs.Contains(assignment.PeerGroupID) Then Continue For
@@ -1198,15 +1189,15 @@ Public Class VendorService
 
     Public Function GetVendorFoodInstrumentOverpayments(StartDate As Date?, EndDate As Date?) As List(Of VendorPriceSurveyOverpayment) Implements IVendorDataService.GetVendorFoodInstrumentOverpayments
         Dim result As New List(Of VendorPriceSurveyOverpayment)
-        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.VendorID.HasValue AndAlso f.PaidAmount <> 0D AndAlso
-                                                         (Not StartDate.HasValue OrElse f.PaidDate.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse f.PaidDate.Date <= EndDate.Value.Date))
+        Dim paid = Table(Of FoodInstrument).Where(Function(f) f.VendorID.HasValue AndAlso f.PaidAmount.GetValueOrDefault() <> 0D AndAlso f.PaidDate.HasValue AndAlso
+                                                         (Not StartDate.HasValue OrElse f.PaidDate.Value.Date >= StartDate.Value.Date) AndAlso (Not EndDate.HasValue OrElse f.PaidDate.Value.Date <= EndDate.Value.Date))
         For Each byVendor In paid.GroupBy(Function(f) f.VendorID.Value)
             Dim vendor = Table(Of Vendor).Find(byVendor.Key)
             If vendor Is Nothing Then Continue For
             Dim surveys = Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendor.ID AndAlso Not s.IsDeleted AndAlso s.PriceSurveyStatusID >= PriceSurvey.SubmittedStatusID)
             Dim items As New List(Of FoodInstrumentOverpayment)
             For Each fi In byVendor
-                Dim paidDate = fi.PaidDate
+                Dim paidDate = fi.PaidDate.Value
                 Dim survey = surveys.Where(Function(s) s.EffectiveDate.Date <= paidDate.Date).OrderByDescending(Function(s) s.EffectiveDate).FirstOrDefault()
                 If survey Is Nothing OrElse survey.PriceSurveyUpcs Is Nothing Then Continue For
                 Dim value As Decimal = 0D

@@ -474,10 +474,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveClinicMonitoring(Monitoring As ClinicMonitoring) As Integer
 
-        ''' <summary>The regional areas of the state agency's clinics in effect on that day (started by then, not ended before it), each with its clinics' IDs.</summary>
-        <OperationContract()>
-        Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of RegionalAreaTransport)
-
     End Interface
 
 End Namespace

@@ -538,10 +538,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetRebateConfigurations() As List(Of RebateConfiguration)
 
-        ''' <summary>Reads the rebate invoice detail file of that name; False with the reason when it can't be read.</summary>
-        <OperationContract()>
-        Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean
-
         ''' <summary>The purchase details stored with that rebate invoice.</summary>
         <OperationContract()>
         Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of RebateInvoicePurchaseDetail)

@@ -600,10 +600,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String))
 
-        ''' <summary>The front and back images of the redeemed check of that serial number.</summary>
-        <OperationContract()>
-        Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte())
-
     End Interface
 
 End Namespace

@@ -586,10 +586,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetTotalCurrentSanctionPoints(VendorID As Integer) As Integer
 
-        ''' <summary>Every vendor's (or the local agencies' vendors') training compliance.</summary>
-        <OperationContract()>
-        Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult)
-
         ''' <summary>The price surveys (not deleted) the search finds, each with its vendor and its standing (PriceSurvey.PriceSurveyStatusesDisplay): Denied when its status is a denied one, Not Submitted before it is submitted, Pending before it takes effect, Active for the vendor's latest survey in effect, Inactive otherwise.</summary>
         <OperationContract()>
         Function SearchPriceSurveys(Search As PriceSurveySearch) As List(Of PriceSurveySearchResult)

@@ -51,18 +51,6 @@ Namespace Tormevo.Model
         End Sub
 
 
-        Public Sub New()
-        End Sub
-
-        ''' <summary>An account update for the mock participant's household at that clinic (certified, as a fictional participant of a compliance or educational buy is).</summary>
-        Public Sub New(Clinic As Clinic, Participant As MockParticipant)
-            Me.ClinicID = If(Clinic Is Nothing, 0, Clinic.ID)
-            Me.FamilyIdentifier = Participant.FamilyIdentifier
-            Me.HouseholdStatusID = Enums.HouseholdStatus.CERTIFIED
-        End Sub
-
-        ''' <summary>The clinic asking.</summary>
-        Public Property ClinicID As Integer
     End Class
 
 End Namespace

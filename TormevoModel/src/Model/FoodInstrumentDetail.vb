@@ -41,10 +41,6 @@ Namespace Tormevo.Model
         End Function
 
 
-        ''' <summary>The images of the redeemed check (front, back); an item is Nothing when the bank sent no such image.</summary>
-        Public Shared Function GetCheckImage(FoodInstrument As FoodInstrument) As Tuple(Of Byte(), Byte())
-            Return DataServicesFactory.GetFoodDataService().GetCheckImage(FoodInstrument.SerialNumber)
-        End Function
     End Class
 
 End Namespace

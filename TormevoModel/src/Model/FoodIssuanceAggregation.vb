@@ -34,9 +34,6 @@ Namespace Tormevo.Model
         End Sub
 
 
-        Public Sub New()
-        End Sub
-
         ''' <summary>That quantity of the food subcategory (cash value in cents, so whole), described as the subcategory is.</summary>
         Public Sub New(FoodSubCategory As FoodSubcategory, Quantity As Decimal)
             Me.FoodSubCategory = FoodSubCategory

@@ -37,24 +37,6 @@ Namespace Tormevo.Model
             Return DirectCast(MemberwiseClone(), FoodPrescriptionDetail)
         End Function
 
-        ''' <summary>
-        ''' The amount added to a food subcategory's ID to name its or-option (the subcategory offered a
-        ''' second time, bought under its or-option) in the prescription and issuance lists.
-        ''' </summary>
-        Public Const OrOptionFoodSubcategoryIDOffset As Integer = 1000000
-
-        ''' <summary>The food subcategory's own ID: an or-option's ID less the offset, any other ID as it is.</summary>
-        Public Shared Function ConvertFoodSubcategoryIDBack(FoodSubcategoryID As Integer) As Integer
-            Return If(IsOrOptionUtilized(FoodSubcategoryID), FoodSubcategoryID - OrOptionFoodSubcategoryIDOffset, FoodSubcategoryID)
-        End Function
-
-        ''' <summary>Whether the ID names a subcategory's or-option (it carries the offset).</summary>
-        Public Shared Function IsOrOptionUtilized(FoodSubcategoryID As Integer) As Boolean
-            Return FoodSubcategoryID >= OrOptionFoodSubcategoryIDOffset
-        End Function
-
-        ''' <summary>The food prescription the detail belongs to.</summary>
-        Public Property FoodPrescriptionID As Integer
     End Class
 
 End Namespace

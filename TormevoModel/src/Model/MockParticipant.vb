@@ -49,9 +49,6 @@ Namespace Tormevo.Model
         ''' <summary>True for a fictional participant of educational buys, False for one of compliance buys.</summary>
         Public Property IsEducationalBuy As Boolean
 
-        ''' <summary>True for a fictional participant of educational buys, False for one of compliance buys.</summary>
-        Public Property IsEducationalBuy As Boolean
-
 
         ''' <summary>The (first, last) days to spend of the participant's food instruments not expired yet, each pair once, earliest first.</summary>
         Public Function GetDatesToSpendForUnExpiredIssuedFoodInstruments() As List(Of Tuple(Of Date, Date))

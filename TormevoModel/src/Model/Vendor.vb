@@ -275,11 +275,6 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().GetUniqueParticipantsServed(VendorID)
         End Function
 
-        ''' <summary>The vendor's current peer group assignment; Nothing when it has none.</summary>
-        Public Shared Function GetCurrentPeerGroupAssignment(VendorID As Integer) As VendorPeerGroupAssignment
-            Return DataServicesFactory.GetVendorDataservice().GetCurrentPeerGroupAssignment(VendorID)
-        End Function
-
         ''' <summary>How many vendors of the state agency's local agencies are authorized.</summary>
         Public Shared Function GetCountOfAllAuthorizedVendors(StateAgencyID As Integer) As Integer
             Return DataServicesFactory.GetVendorDataservice().GetCountOfAllAuthorizedVendors(StateAgencyID)

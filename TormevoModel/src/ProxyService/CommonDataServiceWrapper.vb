@@ -512,10 +512,6 @@ Namespace Tormevo.ProxyService
             Return Service.SaveClinicMonitoring(Monitoring)
         End Function
 
-        Public Function GetRegionalAreaAssociations(StateAgencyID As Integer, AsOf As Date) As List(Of Model.RegionalAreaTransport) Implements Model.ICommonDataService.GetRegionalAreaAssociations
-            Return Service.GetRegionalAreaAssociations(StateAgencyID, AsOf)
-        End Function
-
     End Class
 
 End Namespace

@@ -578,10 +578,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetRebateConfigurations()
         End Function
 
-        Public Function ReadRebateInvoiceDetailFile(FileName As String, ByRef FileStream As String, ByRef ErrorDescription As String) As Boolean Implements Model.IFinanceDataService.ReadRebateInvoiceDetailFile
-            Return Service.ReadRebateInvoiceDetailFile(FileName, FileStream, ErrorDescription)
-        End Function
-
         Public Function GetRebateInvoicePurchaseDetails(RebateInvoiceID As Integer) As List(Of Model.RebateInvoicePurchaseDetail) Implements Model.IFinanceDataService.GetRebateInvoicePurchaseDetails
             Return Service.GetRebateInvoicePurchaseDetails(RebateInvoiceID)
         End Function

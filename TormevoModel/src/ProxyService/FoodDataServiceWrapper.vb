@@ -654,10 +654,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID)
         End Function
 
-        Public Function GetCheckImage(SerialNumber As Integer) As Tuple(Of Byte(), Byte()) Implements Model.IFoodDataService.GetCheckImage
-            Return Service.GetCheckImage(SerialNumber)
-        End Function
-
     End Class
 
 End Namespace

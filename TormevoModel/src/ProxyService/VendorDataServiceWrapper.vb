@@ -654,10 +654,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetTotalCurrentSanctionPoints(VendorID)
         End Function
 
-        Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of Model.VendorTrainingComplianceSearchResult) Implements Model.IVendorDataService.VendorTrainingComplianceSearch
-            Return Service.VendorTrainingComplianceSearch(LocalAgencyIDs)
-        End Function
-
         Public Function SearchPriceSurveys(Search As Model.PriceSurveySearch) As List(Of Model.PriceSurveySearchResult) Implements Model.IVendorDataService.SearchPriceSurveys
             Return Service.SearchPriceSurveys(Search)
         End Function
