@@ -705,7 +705,7 @@ Public Class VendorService
 
     Public Function VendorTrainingComplianceSearch(LocalAgencyIDs As List(Of Integer)) As List(Of VendorTrainingComplianceSearchResult) Implements IVendorDataService.VendorTrainingComplianceSearch
         Dim result As New List(Of VendorTrainingComplianceSearchResult)
-        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID))
+        For Each v In Table(Of Vendor).Where(Function(x) LocalAgencyIDs Is Nothing OrElse LocalAgencyIDs.Contains(x.LocalAgencyID.GetValueOrDefault()))
             Dim vendorID = v.ID
             Dim attended = (From h In Table(Of VendorTrainingEventHistory).Where(Function(x) x.VendorID = vendorID AndAlso x.Attended)
                             Let e = Table(Of StaffEvent).Find(h.StaffEventID)
@@ -715,7 +715,7 @@ Public Class VendorService
                         Let violation = Table(Of Violation).Find(vv.ViolationID)
                         Where violation IsNot Nothing AndAlso violation.ViolationPenalties IsNot Nothing AndAlso violation.ViolationPenalties.Any(Function(p) p.MandatoryTraining.GetValueOrDefault())
                         Select vv.[Date].Date).ToList()
-            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID)
+            Dim agency = Table(Of LocalAgency).Find(v.LocalAgencyID.GetValueOrDefault())
             result.Add(New VendorTrainingComplianceSearchResult With {.VendorID = v.ID, .Name = v.Name, .HasNeverAttended = attended.Count = 0,
                 .AnnualDaysDue = If(attended.Count = 0, CType(Nothing, Integer?), (attended.Max().AddYears(1) - Date.Today).Days),
                 .MandatoryDaysDue = If(owed.Count = 0, CType(Nothing, Integer?), (Date.Today - owed.Min()).Days),
