@@ -63,7 +63,7 @@ Public Class FamilyAppointmentDetail
         If m_IndividualDetails IsNot Nothing Then
             m_Status = m_IndividualDetails.Status.ToString()
             If m_IndividualDetails.IsCertified Then
-                m_CertificaitonPeriod = m_IndividualDetails.CertificationStartDate.ToShortDateString() & " - " & m_IndividualDetails.CertificationEndDate.ToShortDateString()
+                m_CertificaitonPeriod = m_IndividualDetails.CertificationStartDate.GetValueOrDefault().ToShortDateString() & " - " & m_IndividualDetails.CertificationEndDate.GetValueOrDefault().ToShortDateString()
             End If
             If m_IndividualDetails.NextFoodIssuanceDate.HasValue Then
                 m_NextFoodIssuanceDate = m_IndividualDetails.NextFoodIssuanceDate.Value.ToShortDateString()

@@ -454,9 +454,9 @@ Public Module ApplyOptionsXmlExtensions
         Return Elements.Attributes(Name).Select(Function(_Attribute) _Attribute.Value).FirstOrDefault()
     End Function
 
-    ''' <summary>The items of an untyped sequence as a list of T (the apply options read from the XML).</summary>
+    ''' <summary>The apply options read from the XML as a list of T (the form the loaders call, naming the type).</summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Function ToList(Of T)(Items As IEnumerable) As List(Of T)
+    Public Function ToList(Of T)(Items As IEnumerable(Of MultiSelectionOptions)) As List(Of T)
         Return Items.Cast(Of T)().ToList()
     End Function
 

@@ -605,10 +605,7 @@ Public Class MaintainGoalsVM
               If Ind.IsWoman Then
                 Dim LocalWoman As Woman = Ind
                 For Each WicCategoryID As WicCategory In newGoal.WicCategory
-                  ' WIC categories are compared by reference with Is, so a category loaded as a
-                  ' separate object with the same ID will not match and the goal stays disabled
-                  ' for that woman.
-                  If LocalWoman.WicCategory Is WicCategoryID Then
+                  If LocalWoman.WicCategory = WicCategoryID Then
                     .IsEnabled = True
                     Exit For
                   End If
@@ -618,7 +615,7 @@ Public Class MaintainGoalsVM
                 ' individual throws when the goal has WIC categories.
                 Dim LocalChild As Child = Ind
                 For Each WicCategoryID As WicCategory In newGoal.WicCategory
-                  If LocalChild.WicCategory Is WicCategoryID Then
+                  If LocalChild.WicCategory = WicCategoryID Then
                     .IsEnabled = True
                     Exit For
                   End If

@@ -295,7 +295,7 @@ Public Class PrintLabels
 			Try
 
 				Dim isoStore As IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
-				Dim pd As PrintDialog = Model.VendorCommunication.GetPrintDialog()
+				Dim pd As PrintDialog = VendorCommunication.GetPrintDialog()
 				If IsNothing(pd) Then
 					' With no print dialog, Exit Try skips opening the PDF. PrintSucces stays
 					' True, so the success message below is still posted.

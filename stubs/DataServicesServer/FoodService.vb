@@ -380,7 +380,7 @@ Public Class FoodService
 
     Public Function GetDefaultFoodPrescription(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetDefaultFoodPrescription
         ' The classification's foods given by default: those with an initial quantity.
-        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.InitialQuantity.GetValueOrDefault() > 0)
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.InitialQuantity > 0)
     End Function
 
     Public Function GetAllAllowableFood(FoodClassificationID As Integer) As List(Of Food) Implements IFoodDataService.GetAllAllowableFood

@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property FoodCategoryID As Integer
         Public Property FoodClassificationID As Integer
         Public Property FoodSubcategoryID As Integer
-        Public Property InitialQuantity As Integer?
+        Public Property InitialQuantity As Decimal
         Public Property MaximumQuantity As Integer
         Public Property MedicalDocumentationQuantity As Integer?
 

@@ -101,12 +101,12 @@ Namespace Tormevo.Model
         ''' </summary>
         Public Shared Function DetermineMilkQuantityForDefaultPrescription(FoodClassificationID As Integer) As Decimal
             Return Food.GetFoodsForAllSubcategories().
-                Where(Function(_F) _F.FoodClassificationID = FoodClassificationID AndAlso _F.InitialQuantity.GetValueOrDefault() > 0).
+                Where(Function(_F) _F.FoodClassificationID = FoodClassificationID AndAlso _F.InitialQuantity > 0).
                 Where(Function(_F)
                           Dim _Subcategory = _F.GetFoodSubcategory()
                           Return _Subcategory IsNot Nothing AndAlso _Subcategory.IsMilk
                       End Function).
-                Sum(Function(_F) CDec(_F.InitialQuantity.GetValueOrDefault()))
+                Sum(Function(_F) CDec(_F.InitialQuantity))
         End Function
     End Class
 
