@@ -77,7 +77,7 @@ namespace Tormevo.Clinic.App.Tests
         public (bool Completed, bool Failed, Exception Exception, string Output) Check(string dataServicesAddress, string earlierOutput)
         {
             var config = Path.GetTempFileName();
-            var appConfig = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Tormevo.Clinic.App.dll.config");
+            var appConfig = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Tormevo.Clinic.App.exe.config");
             File.WriteAllText(config, File.ReadAllText(appConfig).Replace("http://localhost:8731/TormevoServices/", dataServicesAddress));
             var domain = AppDomain.CreateDomain("version-check", null, new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config });
             domains.Add((domain, config));
