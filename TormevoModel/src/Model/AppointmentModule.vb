@@ -23,15 +23,17 @@ Namespace Tormevo.Model
         ''' The kinds of template kept by the template screens.
         ''' </summary>
         Public Enum TemplateType
-            HoursOfOperation = 1
+            ' The import screen tags its rows with the first four below and picks them by the template
+            ' names further down, so each carries the same text as the name it is picked by.
+            <Tormevo.Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperation = 1
             ClinicHoursTemplate = 2
-            NumberBased = 3
+            <Tormevo.Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBased = 3
             NumberBasedAppointmentTemplates = 4
             ResourceBased = 5
             ResourceBasedAppointmentTemplates = 6
             Asset = 7
-            AssetType = 8
-            NEClass = 9
+            <Tormevo.Framework.Attributes.StringEnumValue("Asset Template")> AssetType = 8
+            <Tormevo.Framework.Attributes.StringEnumValue("Non-Employee Template")> NEClass = 9
             ' The names below carry the text the template import and history lists show and compare.
             <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = 10
             <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = 11
