@@ -149,7 +149,13 @@ Public Class CertificationService
     End Function
 
     Public Function GetBreastPumpIssuanceContacts(IndividualID As Integer) As List(Of BreastPumpIssuanceContact) Implements ICertificationDataService.GetBreastPumpIssuanceContacts
-        Return Table(Of BreastPumpIssuanceContact).Where(Function(c) c.IndividualID = IndividualID)
+        ' Each with its inventory transaction (and the transaction's item and type), as the return and follow-up screens read it.
+        Dim contacts = Table(Of BreastPumpIssuanceContact).Where(Function(c) c.IndividualID = IndividualID)
+        For Each contact In contacts.Where(Function(c) c.InventoryTransactionID <> 0)
+            Dim transaction = Table(Of InventoryTransaction).Find(contact.InventoryTransactionID)
+            If transaction IsNot Nothing Then contact.InventoryTransaction = New InventoryService().GetInventoryTransactionByItemID(transaction.ItemID).First(Function(t) t.ID = transaction.ID)
+        Next
+        Return contacts
     End Function
 
     Public Function SaveBreastPumpIssuanceContact(Contact As BreastPumpIssuanceContact) As Integer Implements ICertificationDataService.SaveBreastPumpIssuanceContact

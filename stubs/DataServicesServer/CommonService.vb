@@ -7,7 +7,7 @@ Public Class CommonService
     Implements ICommonDataService
 
     Public Function GetAllCheckoutedClinicIDs() As String Implements ICommonDataService.GetAllCheckoutedClinicIDs
-        Return String.Join(",", CheckOuts.Keys.OrderBy(Function(id) id))
+        Return String.Join(",", New DataSyncService().GetCheckouts().SelectMany(Function(c) If(c.ClinicCheckouts, New List(Of ClinicCheckout))).Select(Function(cc) cc.ClinicID).Distinct().OrderBy(Function(id) id))
     End Function
 
     Public Function IsServerAvailable(Server As String, Port As Integer, Timeout As Integer) As Boolean Implements ICommonDataService.IsServerAvailable
@@ -239,7 +239,7 @@ Public Class CommonService
         Return Table(Of News).Remove(ID)
     End Function
 
-    Public Function GetNewsbyId(NewsId As Integer) As Object Implements ICommonDataService.GetNewsbyId
+    Public Function GetNewsbyId(NewsId As Integer) As News Implements ICommonDataService.GetNewsbyId
         Return Table(Of News).Find(NewsId)
     End Function
 
@@ -270,9 +270,7 @@ Public Class CommonService
     End Function
 
     Public Function GetPrintLabelTypes() As List(Of Lookup.PrintLabelType) Implements ICommonDataService.GetPrintLabelTypes
-        SyncLock PrintLabelTypes
-            Return PrintLabelTypes.ToList()
-        End SyncLock
+        Return LookupTable(Of Lookup.PrintLabelType).All()
     End Function
 
     Public Function GetCommunicationTypesByClinicID(ClinicID As Integer) As List(Of CommunicationType) Implements ICommonDataService.GetCommunicationTypesByClinicID
@@ -632,21 +630,7 @@ Public Class CommonService
     End Function
 
     Public Function GetPotentialEligibleDetailPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As PotentialEligibleDetailFilter) As List(Of PotentialEligibleDetail) Implements ICommonDataService.GetPotentialEligibleDetailPage
-        Dim rows As IEnumerable(Of PotentialEligibleDetail) = FilteredPotentialEligibleDetails(Filter)
-        Dim sorted As IOrderedEnumerable(Of PotentialEligibleDetail) = Nothing
-        For Each field In If(SortFields, New List(Of SortDescription))
-            Dim prop = GetType(PotentialEligibleDetail).GetProperty(field.FieldName)
-            If prop Is Nothing Then Continue For
-            Dim key As Func(Of PotentialEligibleDetail, Object) = Function(d) prop.GetValue(d)
-            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
-            If sorted Is Nothing Then
-                sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
-            Else
-                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
-            End If
-        Next
-        If sorted IsNot Nothing Then rows = sorted
-        Return rows.Skip(StartRecord).Take(RecordCount).ToList()
+        Return SortedBy(FilteredPotentialEligibleDetails(Filter), SortFields).Skip(StartRecord).Take(RecordCount).ToList()
     End Function
 
     Public Function GetPotentialEligibleDetailCount(Filter As PotentialEligibleDetailFilter) As Integer Implements ICommonDataService.GetPotentialEligibleDetailCount
@@ -707,10 +691,27 @@ Public Class CommonService
         Return ReferenceTableSettings.ToString()
     End Function
 
+    ''' <summary>
+    ''' The table's records as last saved; a code table not saved yet (lkState: Lookup.State, without its lk or ct prefix)
+    ''' gives its lookup rows, a column for each of its plain properties.
+    ''' </summary>
     Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements ICommonDataService.GetReferenceTableRecords
         Dim kept As DataTable = Nothing
         If ReferenceTables.TryGetValue(TableName, kept) Then Return kept.Copy()
-        Return New DataTable(TableName)
+        Dim records As New DataTable(TableName)
+        Dim lookupName = If(TableName.StartsWith("lk", StringComparison.OrdinalIgnoreCase) OrElse TableName.StartsWith("ct", StringComparison.OrdinalIgnoreCase), TableName.Substring(2), TableName)
+        Dim lookupType = GetType(Lookup.LookupBase).Assembly.GetType("Tormevo.Model.Lookup." & lookupName, False, True)
+        If lookupType Is Nothing OrElse Not GetType(Lookup.LookupBase).IsAssignableFrom(lookupType) Then Return records
+        Dim columns = lookupType.GetProperties().Where(Function(p) p.CanRead AndAlso p.GetIndexParameters().Length = 0 AndAlso
+                                                           (If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType).IsPrimitive OrElse {GetType(String), GetType(Date), GetType(Decimal)}.Contains(If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)))).
+                                                     OrderBy(Function(p) p.Name <> ReferenceTable.IDColumnName).ToList()
+        columns.ForEach(Sub(p) records.Columns.Add(p.Name, If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)))
+        Dim rows = CType(GetType(LookupTable(Of )).MakeGenericType(lookupType).GetMethod("All", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing), IEnumerable)
+        For Each row In rows
+            records.Rows.Add(columns.Select(Function(p) If(p.GetValue(row), DBNull.Value)).ToArray())
+        Next
+        records.AcceptChanges()
+        Return records
     End Function
 
     Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements ICommonDataService.SaveReferenceTableRecords

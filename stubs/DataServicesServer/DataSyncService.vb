@@ -7,10 +7,10 @@ Public Class DataSyncService
     Public Sub CanConnect() Implements IDataSyncDataService.CanConnect
     End Sub
 
+    ''' <summary>The open check-out that holds the clinic: the machine it went to and when; Nothing when the clinic is not checked out.</summary>
     Public Function GetCheckOutInfo(ClinicID As Integer) As Tormevo.Framework.DataSyncCheckOutInfo Implements IDataSyncDataService.GetCheckOutInfo
-        Dim info As Tormevo.Framework.DataSyncCheckOutInfo = Nothing
-        CheckOuts.TryGetValue(ClinicID, info)
-        Return info
+        Dim checkout = GetCheckouts().LastOrDefault(Function(c) c.ClinicCheckouts IsNot Nothing AndAlso c.ClinicCheckouts.Any(Function(cc) cc.ClinicID = ClinicID))
+        Return If(checkout Is Nothing, Nothing, New Tormevo.Framework.DataSyncCheckOutInfo With {.Username = checkout.MachineName, .CheckoutDate = checkout.CheckOutDate})
     End Function
 
     ' Forced check-in

@@ -240,9 +240,21 @@ Public Class FinanceService
                   New MonthEndClose With {.ParticipationMonthID = ID, .StateAgencyID = StateAgencyID, .ParticipationMonth = Table(Of ParticipationMonth).Find(ID)})
     End Function
 
-    Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose) Implements IFinanceDataService.GetFoodBenefitDetails
-        ' The state agency's closes of the month.
-        Return Table(Of MonthEndClose).Where(Function(c) Month IsNot Nothing AndAlso c.ParticipationMonthID = Month.ID AndAlso c.StateAgencyID = StateAgencyID)
+    Public Function GetFoodBenefitDetails(Month As ParticipationMonth, StateAgencyID As Integer) As List(Of List(Of CatHelper)) Implements IFinanceDataService.GetFoodBenefitDetails
+        ' The food instruments of the state agency's month, issued, voided and redeemed (paid), each summed by food category.
+        Dim instruments = FoodService.MonthInstruments(Month.ID, StateAgencyID)
+        Return {instruments, instruments.Where(AddressOf FoodService.IsVoided), instruments.Where(Function(f) f.PaidAmount.GetValueOrDefault() <> 0)}.
+            Select(AddressOf SummarizeByCategory).ToList()
+    End Function
+
+    ''' <summary>The instruments' foods by food category and subcategory: CatQuantity counts the instruments, DecimalCatQuantity sums the quantities.</summary>
+    Private Shared Function SummarizeByCategory(Instruments As IEnumerable(Of FoodInstrument)) As List(Of CatHelper)
+        Dim lines = Instruments.SelectMany(Function(f) f.FoodInstrumentDetails.Select(Function(d) New With {.Instrument = f.ID, .Subcategory = If(d.FoodSubcategory, Table(Of FoodSubcategory).Find(d.FoodSubcategoryID)), d.Quantity})).
+            Where(Function(l) l.Subcategory IsNot Nothing).ToList()
+        Return lines.GroupBy(Function(l) l.Subcategory.FoodCategoryID).Select(Function(c) New CatHelper With {
+            .CategoryName = Table(Of FoodCategory).Find(c.Key)?.Description, .CatQuantity = c.Select(Function(l) l.Instrument).Distinct().Count(),
+            .DecimalCatQuantity = c.Sum(Function(l) l.Quantity), .DisplayOfCatQuantity = c.Sum(Function(l) l.Quantity).ToString(),
+            .SubCats = c.GroupBy(Function(l) l.Subcategory.ID).Select(Function(s) New SubcatHelper With {.FoodSubCategory = s.First().Subcategory, .DisplayOfSubCatQuantity = s.Sum(Function(l) l.Quantity).ToString()}).ToList()}).ToList()
     End Function
 
     Public Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetLastClosedMonth
@@ -281,20 +293,7 @@ Public Class FinanceService
 
     ''' <summary>The filtered rows, ordered by the sort fields (by ID when there are none).</summary>
     Private Shared Function SortedMedicaidBillingDetails(SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As List(Of MedicaidBillingDetail)
-        Dim rows As IEnumerable(Of MedicaidBillingDetail) = FilteredMedicaidBillingDetails(Filter)
-        Dim sorted As IOrderedEnumerable(Of MedicaidBillingDetail) = Nothing
-        For Each field In If(SortFields, New List(Of SortDescription))
-            Dim prop = GetType(MedicaidBillingDetail).GetProperty(field.FieldName)
-            If prop Is Nothing Then Continue For
-            Dim key As Func(Of MedicaidBillingDetail, Object) = Function(r) prop.GetValue(r)
-            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
-            If sorted Is Nothing Then
-                sorted = If(descending, rows.OrderByDescending(key), rows.OrderBy(key))
-            Else
-                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
-            End If
-        Next
-        Return If(sorted, rows).ToList()
+        Return SortedBy(FilteredMedicaidBillingDetails(Filter), SortFields)
     End Function
 
     Public Function GetPreviews(PageSize As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As MedicaidBillingDetailFilter) As Dictionary(Of Integer, String) Implements IFinanceDataService.GetPreviews

@@ -762,11 +762,11 @@ Public Class FoodService
     End Function
 
     ''' <summary>The food instruments of the participation month issued in the state agency's clinics.</summary>
-    Private Shared Function MonthInstruments(ParticipationMonthID As Integer, StateAgencyID As Integer) As List(Of FoodInstrument)
+    Friend Shared Function MonthInstruments(ParticipationMonthID As Integer, StateAgencyID As Integer) As List(Of FoodInstrument)
         Return Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = ParticipationMonthID AndAlso StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)
     End Function
 
-    Private Shared Function IsVoided(Instrument As FoodInstrument) As Boolean
+    Friend Shared Function IsVoided(Instrument As FoodInstrument) As Boolean
         Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = Instrument.ID).Any()
     End Function
 

@@ -38,13 +38,13 @@ Public Class InventoryService
         Return Table(Of InventoryTransaction).Find(CInt(ID))
     End Function
 
-    Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
-        ' The requests to and from the warehouses, in the status and of the product type (0: any);
+    Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
+        ' The requests to and from the warehouses, in the status and of the product type (Nothing or 0: any);
         ' Arg3, when given, is the family the request is for.
-        Dim requests = Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId) AndAlso
-                                                                    (FromLocationWarehouseId = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId) AndAlso
-                                                                    (StatusId = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId) AndAlso
-                                                                    (ProductTypeId = 0 OrElse r.ProductTypeID = ProductTypeId) AndAlso (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value))
+        Dim requests = Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId.GetValueOrDefault() = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId.Value) AndAlso
+                                                                    (FromLocationWarehouseId.GetValueOrDefault() = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId.Value) AndAlso
+                                                                    (StatusId.GetValueOrDefault() = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId.Value) AndAlso
+                                                                    (ProductTypeId.GetValueOrDefault() = 0 OrElse r.ProductTypeID = ProductTypeId.Value) AndAlso (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value))
         For Each request In requests
             request.FromWarehouse = If(request.FromWarehouseID.HasValue, Table(Of Warehouse).Find(request.FromWarehouseID.Value), Nothing)
             If [Enum].IsDefined(GetType(InventoryTransferRequestStatus), request.ctInventoryTransferRequestStatusID) Then
@@ -111,7 +111,13 @@ Public Class InventoryService
         stock.QuantityOnHand += OnHandChange
         stock.QuantityReserved += ReservedChange
         Table(Of ProductInventory).Save(stock)
-        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .FamilyID = FamilyID, .ReservedChange = ReservedChange, .Quantity = OnHandChange}
+        ' An item put on hand is in this warehouse from now on.
+        Dim moved = If(ItemID <> 0 AndAlso OnHandChange > 0, Table(Of Item).Find(ItemID), Nothing)
+        If moved IsNot Nothing Then
+            moved.WarehouseID = WarehouseID
+            Table(Of Item).Save(moved)
+        End If
+        Dim posted As New InventoryTransaction With {.ItemID = ItemID, .WarehouseID = WarehouseID, .ctTransactionTypeID = ctTransactionTypeID, .TransactionDatetime = Date.Now, .FamilyID = FamilyID, .ReservedChange = ReservedChange, .Quantity = OnHandChange}
         Table(Of InventoryTransaction).Save(posted)
         Return posted
     End Function

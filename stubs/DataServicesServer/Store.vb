@@ -4,9 +4,6 @@
 ''' </summary>
 Friend Module Store
 
-    ''' <summary>Checked-out clinics by clinic ID.</summary>
-    Friend ReadOnly CheckOuts As New ConcurrentDictionary(Of Integer, Tormevo.Framework.DataSyncCheckOutInfo)
-
     ''' <summary>Successful sign-ins: user ID, user name and when.</summary>
     Friend ReadOnly Logins As New ConcurrentQueue(Of Tuple(Of Integer, String, Date))
 

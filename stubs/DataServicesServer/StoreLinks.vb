@@ -28,4 +28,21 @@ Friend Module StoreLinks
         Return If(individual Is Nothing, 0, StateAgencyIDOfFamily(individual.FamilyID))
     End Function
 
+    ''' <summary>The rows ordered by the sort fields (property names of the row type; unknown names are passed over).</summary>
+    Friend Function SortedBy(Of T)(Rows As IEnumerable(Of T), SortFields As List(Of SortDescription)) As List(Of T)
+        Dim sorted As IOrderedEnumerable(Of T) = Nothing
+        For Each field In If(SortFields, New List(Of SortDescription))
+            Dim prop = GetType(T).GetProperty(field.FieldName)
+            If prop Is Nothing Then Continue For
+            Dim key As Func(Of T, Object) = Function(r) prop.GetValue(r)
+            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
+            If sorted Is Nothing Then
+                sorted = If(descending, Rows.OrderByDescending(key), Rows.OrderBy(key))
+            Else
+                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
+            End If
+        Next
+        Return If(sorted, Rows).ToList()
+    End Function
+
 End Module

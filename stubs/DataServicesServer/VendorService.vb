@@ -242,19 +242,51 @@ Public Class VendorService
         Return Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = VendorID).FirstOrDefault()
     End Function
 
-    ''' <summary>The vendors the search filter finds (StartRow counts from 1), by name.</summary>
+    ''' <summary>
+    ''' The vendors the search filter finds (StartRow counts from 1), in the sort fields' order (by name when none):
+    ''' each text given is part of the vendor's (digits only for the phone), each list given holds the vendor's value
+    ''' (status: its current authorization's; peer group: its assignment in effect today), each flag set must hold.
+    ''' </summary>
     Private Shared Function FindVendors(Filter As VendorSearchFilter) As List(Of VendorSearchResult)
         Dim f = Filter
-        Return (From v In Table(Of Vendor).All()
-                Where (String.IsNullOrEmpty(f.VendorName) OrElse (v.Name IsNot Nothing AndAlso v.Name.IndexOf(f.VendorName, StringComparison.OrdinalIgnoreCase) >= 0)) AndAlso
-                      (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
-                      (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
-                      (f.LocalAgencyIDs Is Nothing OrElse f.LocalAgencyIDs.Count = 0 OrElse f.LocalAgencyIDs.Contains(v.LocalAgencyID.GetValueOrDefault())) AndAlso
-                      (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
-                      (Not f.HighRisk OrElse v.IsHighRisk)
-                Order By v.Name
-                Select New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .WicID = v.WicId, .Name = v.Name, .LocalAgencyID = v.LocalAgencyID, .Parent = v.VendorParent?.Name,
-                                                    .StatusDisplay = v.StatusDisplay, .FullAddress = v.CurrentPhysicalAddress?.GetFullAddress(), .LocalAgency = v.LocalAgency?.LocalAgencyName, .SNAPID = v.VendorSNAPId}).ToList()
+        Dim has = Function(value As String, part As String) String.IsNullOrEmpty(part) OrElse (value IsNot Nothing AndAlso value.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
+        Dim digits = Function(text As String) New String(If(text, "").Where(AddressOf Char.IsDigit).ToArray())
+        Dim any = Function(ids As List(Of Integer), id As Integer) ids Is Nothing OrElse ids.Count = 0 OrElse ids.Contains(id)
+        Dim statusOf = Function(v As Vendor) If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
+        Dim ownerNames = Function(v As Vendor) If(v.VendorOwners, New List(Of VendorOwner)).Concat(If(v.VendorToVendorOwners, New List(Of VendorToVendorOwner)).Select(Function(o) o.VendorOwner)).
+                                                   Where(Function(o) o IsNot Nothing).Select(Function(o) If(Table(Of VendorOwner).Find(o.ID), o).LastName)
+        Dim peerGroupOf = Function(v As Vendor) If(New VendorService().GetPeerGroupAssignments(v.ID).Where(Function(a) a.StartDate.Date <= Date.Today AndAlso (Not a.EndDate.HasValue OrElse a.EndDate.Value.Date >= Date.Today)).
+                                                       OrderByDescending(Function(a) a.StartDate).FirstOrDefault()?.PeerGroupID, 0)
+        Dim found = From v In Table(Of Vendor).All()
+                    Where has(v.Name, f.VendorName) AndAlso
+                          (String.IsNullOrEmpty(f.VendorWicId) OrElse v.WicId = f.VendorWicId) AndAlso
+                          (String.IsNullOrEmpty(f.SNAPID) OrElse v.VendorSNAPId = f.SNAPID) AndAlso
+                          (String.IsNullOrEmpty(f.VendorAppID) OrElse v.ApplicationId.ToString() = f.VendorAppID) AndAlso
+                          any(f.LocalAgencyIDs, v.LocalAgencyID.GetValueOrDefault()) AndAlso
+                          any(f.VendorStatusIDs, statusOf(v)) AndAlso
+                          any(f.StoreTypeIDs, v.VendorStoreTypeID) AndAlso
+                          any(f.PeerGroupIDs, peerGroupOf(v)) AndAlso
+                          (f.GeographicAreaIDs Is Nothing OrElse f.GeographicAreaIDs.Count = 0 OrElse InGeographicAreas(v, f.GeographicAreaIDs)) AndAlso
+                          (Not f.VendorParentID.HasValue OrElse v.VendorParentID = f.VendorParentID) AndAlso
+                          (Not f.HighRisk OrElse v.IsHighRisk) AndAlso
+                          (Not f.HasOpenInvestigation OrElse Table(Of Investigation).Where(Function(i) i.VendorID = v.ID AndAlso i.ClosedDate = Date.MinValue).Any()) AndAlso
+                          (Not f.OpenMonitoringVisit OrElse New VendorService().GetOpenMonitoringVisitCount(v.ID) > 0) AndAlso
+                          (String.IsNullOrEmpty(f.Probationable) OrElse v.Probationable = CBool(f.Probationable)) AndAlso
+                          (String.IsNullOrEmpty(digits(f.Phone)) OrElse digits(v.Phone?.Number).Contains(digits(f.Phone))) AndAlso
+                          has(v.CurrentPhysicalAddress?.GetFullAddress(), f.Address) AndAlso
+                          (String.IsNullOrEmpty(f.OwnerLastName) OrElse ownerNames(v).Any(Function(n) has(n, f.OwnerLastName)))
+                    Order By v.Name
+                    Select New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .WicID = v.WicId, .Name = v.Name, .LocalAgencyID = v.LocalAgencyID, .Parent = v.VendorParent?.Name,
+                                                        .StatusDisplay = LookupTable(Of Lookup.VendorAuthorizationStatus).Find(statusOf(v))?.Name, .FullAddress = v.CurrentPhysicalAddress?.GetFullAddress(),
+                                                        .LocalAgency = v.LocalAgency?.LocalAgencyName, .SNAPID = v.VendorSNAPId}
+        Return SortedBy(found, f.SortFields)
+    End Function
+
+    ''' <summary>Whether the vendor's store is in one of the geographic areas: its ZIP code or county is one of an area's.</summary>
+    Private Shared Function InGeographicAreas(v As Vendor, GeographicAreaIDs As List(Of Integer)) As Boolean
+        Dim address = v.CurrentPhysicalAddress
+        Return address IsNot Nothing AndAlso GeographicAreaIDs.SelectMany(Function(id) If(Table(Of GeographicArea).Find(id)?.GeographicAreaDefinitions, New List(Of GeographicAreaDefinition))).
+            Any(Function(d) (Not String.IsNullOrEmpty(d.ZipCode) AndAlso d.ZipCode = address.ZipCode) OrElse (d.CountyID.HasValue AndAlso d.CountyID.Value = address.CountyID.GetValueOrDefault()))
     End Function
 
     Public Function SaveVendorOperation(Operation As VendorOperation) As Integer Implements IVendorDataService.SaveVendorOperation
@@ -615,6 +647,12 @@ Public Class VendorService
 
     Public Function SaveVendorHighRisk(HighRisk As VendorHighRisk) As VendorHighRisk Implements IVendorDataService.SaveVendorHighRisk
         Table(Of VendorHighRisk).Save(HighRisk)
+        ' The vendor is high risk while one of its records is in force (begun, not expired or removed).
+        Dim vendor = Table(Of Vendor).Find(HighRisk.VendorID)
+        If vendor IsNot Nothing Then
+            vendor.IsHighRisk = Table(Of VendorHighRisk).Where(Function(h) h.VendorID = vendor.ID AndAlso h.EffectiveDate <= Date.Now AndAlso (h.ExpirationDate = Date.MinValue OrElse h.ExpirationDate > Date.Now)).Any()
+            Table(Of Vendor).Save(vendor)
+        End If
         Return HighRisk
     End Function
 
@@ -1077,10 +1115,6 @@ Public Class VendorService
     End Function
 
     Public Function RunVendorRiskAnalysis(Filter As VendorHighRiskAnalysisFilter) As List(Of VendorToVendorRiskAnalysis) Implements IVendorDataService.RunVendorRiskAnalysis
-        ' A vendor is in a geographic area when its store's ZIP code or county is one of the area's.
-        Dim areaDefinitions = If(Filter.GeographicAreaIDs, New List(Of Integer)).SelectMany(Function(id) If(Table(Of GeographicArea).Find(id)?.GeographicAreaDefinitions, New List(Of GeographicAreaDefinition))).ToList()
-        Dim inAreas = Function(v As Vendor) v.CurrentPhysicalAddress IsNot Nothing AndAlso areaDefinitions.Any(Function(d) (Not String.IsNullOrEmpty(d.ZipCode) AndAlso d.ZipCode = v.CurrentPhysicalAddress.ZipCode) OrElse
-                                                                                                       (d.CountyID.HasValue AndAlso d.CountyID = v.CurrentPhysicalAddress.CountyID))
         Dim settings = If(Filter.Settings, New VendorRiskAnalysisSetting())
         Dim agencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = Filter.StateID).Select(Function(l) l.ID).ToList()
         Dim score = Function(active As Boolean, threshold As Decimal?, weight As Decimal?, value As Decimal) As Decimal
@@ -1092,23 +1126,94 @@ Public Class VendorService
             Dim statusID = If(v.CurrentVendorAuthorization Is Nothing, 0, v.CurrentVendorAuthorization.VendorAuthorizationStatusID)
             If Filter.ExcludeVendorStatusIDs IsNot Nothing AndAlso Filter.ExcludeVendorStatusIDs.Contains(statusID) Then Continue For
             If Filter.StoreTypeIDs IsNot Nothing AndAlso Filter.StoreTypeIDs.Count > 0 AndAlso Not Filter.StoreTypeIDs.Contains(v.VendorStoreTypeID) Then Continue For
-            If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 AndAlso Not inAreas(v) Then Continue For
+            If Filter.GeographicAreaIDs IsNot Nothing AndAlso Filter.GeographicAreaIDs.Count > 0 AndAlso Not InGeographicAreas(v, Filter.GeographicAreaIDs) Then Continue For
             If Filter.FormulaSupplierIDs IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Count > 0 AndAlso
                 Not (v.CurrentVendorOperation IsNot Nothing AndAlso Filter.FormulaSupplierIDs.Contains(v.CurrentVendorOperation.FormulaSupplierID.GetValueOrDefault())) Then Continue For
             If Filter.PeerGroupIDs IsNot Nothing AndAlso Filter.PeerGroupIDs.Count > 0 Then
                 Dim assignment = GetCurrentPeerGroupAssignment(vendorID)
                 If assignment Is Nothing OrElse Not Filter.PeerGroupIDs.Contains(assignment.PeerGroupID) Then Continue For
             End If
-            Dim violations = Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.IsAssessed AndAlso x.[Date].Date >= Filter.StartDate.Date AndAlso x.[Date].Date <= Filter.EndDate.Date).Count
             Dim investigations = Table(Of Investigation).Where(Function(x) x.VendorID = vendorID)
-            Dim opened = investigations.Where(Function(x) x.OpenedDate.Date >= Filter.StartDate.Date AndAlso x.OpenedDate.Date <= Filter.EndDate.Date).Count
-            Dim total = score(settings.VendorWithSanctionsActive, settings.VendorWithSanctionsThreshold, settings.VendorWithSanctionsWeight, violations) +
-                        score(settings.RecordedInvestigationsActive, settings.RecordedInvestigationsThreshold, settings.RecordedInvestigationsWeight, opened)
+            Dim total = RiskIndicatorValues(v, Filter, settings, investigations).Sum(Function(i) score(i.Item1, i.Item2, i.Item3, i.Item4))
             rows.Add(New VendorToVendorRiskAnalysis With {.VendorID = vendorID, .Name = v.Name, .TotalHighRiskAssessment = total,
                 .HighRiskFlag = settings.TotalRiskScoreThreshold.HasValue AndAlso total >= settings.TotalRiskScoreThreshold.Value,
                 .UnderInvestigation = investigations.Any(Function(x) x.ClosedDate = Date.MinValue)})
         Next
         Return rows
+    End Function
+
+    ''' <summary>
+    ''' Each risk indicator of the settings (active, threshold, weight) with the vendor's value over the analysis period, from
+    ''' the stored records: violations, investigations, monitoring visits, complaints, trainings, audits, the food instruments
+    ''' paid to the vendor (amounts in dollars, shares in percent) and its owners' and corporation's other vendors.
+    ''' </summary>
+    Private Shared Function RiskIndicatorValues(v As Vendor, Filter As VendorHighRiskAnalysisFilter, s As VendorRiskAnalysisSetting, Investigations As List(Of Investigation)) As List(Of Tuple(Of Boolean, Decimal?, Decimal?, Decimal))
+        Dim vendorID = v.ID
+        Dim inPeriod = Function(d As Date?) d.HasValue AndAlso d.Value.Date >= Filter.StartDate.Date AndAlso d.Value.Date <= Filter.EndDate.Date
+        Dim percent = Function(part As Decimal, whole As Decimal) If(whole = 0D, 0D, part * 100D / whole)
+        Dim paidIn = Function(id As Integer) Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = id AndAlso f.PaidAmount.GetValueOrDefault() <> 0D AndAlso inPeriod(f.PaidDate))
+        Dim paid = paidIn(vendorID)
+        Dim volume = paid.Sum(Function(f) f.PaidAmount.Value)
+        Dim average = If(paid.Count = 0, 0D, volume / paid.Count)
+        Dim operation = v.CurrentVendorOperation
+        Dim totalSales = If(operation Is Nothing, 0D, operation.ActualTotalSales.GetValueOrDefault())
+        Dim snapSales = If(operation Is Nothing, 0D, operation.ActualSNAPSales.GetValueOrDefault())
+        Dim zip = v.CurrentPhysicalAddress?.ZipCode
+        Dim familyZip = Function(f As FoodInstrument) If(f.FamilyID.HasValue, Table(Of Family).Find(f.FamilyID.Value)?.PhysicalAddress?.ZipCode, Nothing)
+        Dim outside = paid.Where(Function(f) familyZip(f) IsNot Nothing AndAlso familyZip(f) <> zip).ToList()
+        Dim areaVolume = Table(Of Vendor).Where(Function(o) o.CurrentPhysicalAddress?.ZipCode = zip).Sum(Function(o) paidIn(o.ID).Sum(Function(f) f.PaidAmount.Value))
+        Dim peerGroupID = If(New VendorService().GetCurrentPeerGroupAssignment(vendorID)?.PeerGroupID, 0)
+        Dim peers = Table(Of VendorPeerGroupAssignment).Where(Function(a) peerGroupID <> 0 AndAlso a.PeerGroupID = peerGroupID AndAlso Not a.EndDate.HasValue).SelectMany(Function(a) paidIn(a.VendorID)).ToList()
+        Dim peerAverage = If(peers.Count = 0, 0D, peers.Average(Function(f) f.PaidAmount.Value))
+        Dim middle = Filter.StartDate.Date.AddDays((Filter.EndDate.Date - Filter.StartDate.Date).TotalDays / 2)
+        Dim firstHalf = paid.Where(Function(f) f.PaidDate.Value.Date < middle).Sum(Function(f) f.PaidAmount.Value)
+        Dim change = percent(volume - 2 * firstHalf, firstHalf)
+        Dim serials = paid.Select(Function(f) f.SerialNumber).OrderBy(Function(n) n).ToList()
+        Dim sameMostCommonPrice = If(paid.Count = 0, 0, paid.GroupBy(Function(f) f.PaidAmount.Value).Max(Function(g) g.Count()))
+        Dim deviation = If(paid.Count = 0, 0D, CDec(Math.Sqrt(paid.Average(Function(f) CDbl((f.PaidAmount.Value - average) ^ 2)))))
+        Dim belowMaximum = If(paid.Count = 0, 0D, paid.Average(Function(f) percent(f.ObligationAmount - f.PaidAmount.Value, f.ObligationAmount)))
+        Dim formula = paid.Where(Function(f) f.FoodInstrumentDetails.Any(Function(d) If(d.FoodSubcategory, Table(Of FoodSubcategory).Find(d.FoodSubcategoryID))?.IsFormula = True)).ToList()
+        Dim formulaAverage = If(formula.Count = 0, 0D, formula.Average(Function(f) f.PaidAmount.Value))
+        Dim ownerIDs = If(v.VendorOwners, New List(Of VendorOwner)).Select(Function(o) o.ID).ToList()
+        Dim violators = Table(Of VendorViolation).Where(Function(x) x.IsAssessed AndAlso x.VendorID <> vendorID).Select(Function(x) x.VendorID).Distinct().Select(Function(id) Table(Of Vendor).Find(id)).Where(Function(o) o IsNot Nothing).ToList()
+        Dim trainings = Table(Of VendorTrainingEventHistory).Where(Function(t) t.VendorID = vendorID AndAlso t.Registered AndAlso Not t.Attended)
+        Dim audits = Investigations.SelectMany(Function(i) If(i.InventoryAudits, New List(Of InventoryAudit))).Concat(Table(Of InventoryAudit).Where(Function(a) Investigations.Any(Function(i) i.ID = a.InvestigationID))).Select(Function(a) a.ID).Distinct().Count()
+        Dim value = Function(active As Boolean, threshold As Decimal?, weight As Decimal?, measured As Decimal) Tuple.Create(active, threshold, weight, measured)
+        Return New List(Of Tuple(Of Boolean, Decimal?, Decimal?, Decimal)) From {
+            value(s.VendorWithSanctionsActive, s.VendorWithSanctionsThreshold, s.VendorWithSanctionsWeight, Table(Of VendorViolation).Where(Function(x) x.VendorID = vendorID AndAlso x.IsAssessed AndAlso inPeriod(x.[Date])).Count),
+            value(s.RecordedInvestigationsActive, s.RecordedInvestigationsThreshold, s.RecordedInvestigationsWeight, Investigations.Where(Function(x) inPeriod(x.OpenedDate)).Count),
+            value(s.MonitorVisitIssuesActive, s.MonitorVisitIssuesThreshold, s.MonitorVisitIssuesWeight, Table(Of MonitoringVisit).Where(Function(m) m.VendorID = vendorID AndAlso m.ctMonitoringVisitAssessmentID.HasValue AndAlso inPeriod(m.DateOfVisit)).Count),
+            value(s.MultipleParticipantComplaintsActive, s.MultipleParticipantComplaintsThreshold, s.MultipleParticipantComplaintsWeight, Table(Of CustomerServiceIssue).Where(Function(c) If(c.CustomerServiceIssueComplainee?.VendorID, 0) = vendorID AndAlso inPeriod(c.IncidentDate)).Count),
+            value(s.MissedTrainingActive, s.MissedTrainingThreshold, s.MissedTrainingWeight, trainings.Count),
+            value(s.OccurencesWithInsufficientInventoryActive, s.OccurencesWithInsufficientInventoryThreshold, s.OccurencesWithInsufficientInventoryWeight, audits),
+            value(s.NewVendorActive, s.NewVendorThreshold, s.NewVendorWeight, If(v.CurrentVendorAuthorization IsNot Nothing AndAlso inPeriod(v.CurrentVendorAuthorization.EffectiveDate), 1, 0)),
+            value(s.RandomlySelectedActive, s.RandomlySelectedThreshold, s.RandomlySelectedWeight, New Random().Next(1, 101)),
+            value(s.VolumeOfWICBusinessActive, s.VolumeOfWICBusinessThreshold, s.VolumeOfWICBusinessWeight, volume),
+            value(s.HighVolumeOfWICBusinessActive, s.HighVolumeOfWICBusinessThreshold, s.HighVolumeOfWICBusinessWeight, volume),
+            value(s.LowVolumeOfWICBusinessActive, s.LowVolumeOfWICBusinessThreshold, s.LowVolumeOfWICBusinessWeight, If(volume <= s.LowVolumeOfWICBusinessThreshold.GetValueOrDefault(), Decimal.MaxValue, 0D)),
+            value(s.HighWICToTotalSalesRatioActive, s.HighWICToTotalSalesRatioThreshold, s.HighWICToTotalSalesRatioWeight, percent(volume, totalSales)),
+            value(s.HighWICToSNAPRatioActive, s.HighWICToSNAPRatioThreshold, s.HighWICToSNAPRatioWeight, percent(volume, snapSales)),
+            value(s.HighWICPlusSNAPToTotalSalesRatioActive, s.HighWICPlusSNAPToTotalSalesRatioThreshold, s.HighWICPlusSNAPToTotalSalesRatioWeight, percent(volume + snapSales, totalSales)),
+            value(s.HighPercentOfGeographicAreasWICBusinessActive, s.HighPercentOfGeographicAreasWICBusinessThreshold, s.HighPercentOfGeographicAreasWICBusinessWeight, percent(volume, areaVolume)),
+            value(s.CountOfSalesOutsideServiceAreaActive, s.CountOfSalesOutsideServiceAreaThreshold, s.CountOfSalesOutsideServiceAreaWeight, outside.Count),
+            value(s.TotalSalesOutsideServiceAreaActive, s.TotalSalesOutsideServiceAreaThreshold, s.TotalSalesOutsideServiceAreaWeight, outside.Sum(Function(f) f.PaidAmount.Value)),
+            value(s.HighPercentOfManualFoodInstrumentsActive, s.HighPercentOfManualFoodInstrumentsThreshold, s.HighPercentOfManualFoodInstrumentsWeight, percent(paid.Where(Function(f) f.ManualTemplateID.HasValue).Count, paid.Count)),
+            value(s.HighPercentOfHighPricedChecksActive, s.HighPercentOfHighPricedChecksThreshold, s.HighPercentOfHighPricedChecksWeight, percent(paid.Where(Function(f) f.PaidAmount.Value >= f.ObligationAmount).Count, paid.Count)),
+            value(s.RedeemedPriceHigherThanListPriceActive, s.RedeemedPriceHigherThanListPriceThreshold, s.RedeemedPriceHigherThanListPriceWeight, paid.Where(Function(f) f.PresentmentAmount.GetValueOrDefault() > f.ObligationAmount).Count),
+            value(s.ExcessiveNumberOfCheckErrosActive, s.ExcessiveNumberOfCheckErrosThreshold, s.ExcessiveNumberOfCheckErrosWeight, Table(Of FoodInstrumentReconciliationException).Where(Function(e) e.PresentedVendorWicId.ToString() = v.WicId AndAlso inPeriod(e.ExceptionDate)).Count),
+            value(s.ConsecutiveCheckNumbersActive, s.ConsecutiveCheckNumbersThreshold, s.ConsecutiveCheckNumbersWeight, Enumerable.Range(1, Math.Max(serials.Count - 1, 0)).Where(Function(i) serials(i) = serials(i - 1) + 1).Count),
+            value(s.HighAverageinPeerGroupActive, s.HighAverageinPeerGroupThreshold, s.HighAverageinPeerGroupWeight, percent(average, peerAverage)),
+            value(s.HighShelfPricesInPeerGroupActive, s.HighShelfPricesInPeerGroupThreshold, s.HighShelfPricesInPeerGroupWeight, percent(average - peerAverage, peerAverage)),
+            value(s.HighAverageComparedToMARActive, s.HighAverageComparedToMARThreshold, s.HighAverageComparedToMARWeight, percent(volume, paid.Sum(Function(f) f.ObligationAmount))),
+            value(s.HighPercentAtSamePriceActive, s.HighPercentAtSamePriceThreshold, s.HighPercentAtSamePriceWeight, percent(sameMostCommonPrice, paid.Count)),
+            value(s.LowVarianceInPriceActive, s.LowVarianceInPriceThreshold, s.LowVarianceInPriceWeight, If(paid.Count = 0, 0D, 100D - percent(deviation, average))),
+            value(s.LowVarianceComparedToMaxPriceActive, s.LowVarianceComparedToMaxPriceThreshold, s.LowVarianceComparedToMaxPriceWeight, If(paid.Count = 0, 0D, 100D - belowMaximum)),
+            value(s.HighVarianceInFormulaPriceActive, s.HighVarianceInFormulaPriceThreshold, s.HighVarianceInFormulaPriceWeight, If(formula.Count = 0, 0D, percent(formula.Max(Function(f) f.PaidAmount.Value) - formula.Min(Function(f) f.PaidAmount.Value), formulaAverage))),
+            value(s.InappropriateVolumeChangeActive, s.InappropriateVolumeChangeThreshold, s.InappropriateVolumeChangeWeight, Math.Abs(change)),
+            value(s.HighIncreaseInVolumeOverTimeActive, s.HighIncreaseInVolumeOverTimeThreshold, s.HighIncreaseInVolumeOverTimeWeight, change),
+            value(s.HighHealthRiskRedemptionActive, s.HighHealthRiskRedemptionThreshold, s.HighHealthRiskRedemptionWeight, paid.Where(Function(f) f.FamilyID.HasValue AndAlso Table(Of Individual).Where(Function(i) i.FamilyID = f.FamilyID.Value AndAlso i.IsHighRisk).Any()).Count),
+            value(s.OwnershipsWithKnownViolatorsActive, s.OwnershipsWithKnownViolatorsThreshold, s.OwnershipsWithKnownViolatorsWeight, violators.Where(Function(o) If(o.VendorOwners, New List(Of VendorOwner)).Any(Function(vo) ownerIDs.Contains(vo.ID))).Count),
+            value(s.AssociationsWithKnownViolatorsActive, s.AssociationsWithKnownViolatorsThreshold, s.AssociationsWithKnownViolatorsWeight, violators.Where(Function(o) v.VendorParentID.HasValue AndAlso o.VendorParentID.GetValueOrDefault() = v.VendorParentID.Value).Count)}
     End Function
 
     Public Function SaveVendorRiskAnalysis(Analysis As VendorRiskAnalysis) As Integer Implements IVendorDataService.SaveVendorRiskAnalysis

@@ -72,6 +72,31 @@ Public Class AdminAreaTests
         Assert.Contains("Your WIC ID is ADM-5501 at clinic 17, &lt;Unknown Field&gt;.", m_Client.FamilyMailMerge("ADM-5501", 17))
     End Sub
 
+
+    ''' <summary>Maintain news: a saved news item opens for editing (typed as the screen assigns it).</summary>
+    <Fact>
+    Public Sub NewsItemOpensForEditing()
+        Assert.Equal("Clinic closed 3301", m_Client.SavedNewsTitle("Clinic closed 3301"))
+    End Sub
+
+    ''' <summary>Print labels: the label sheets come from their code table (seeded).</summary>
+    <Fact>
+    Public Sub LabelSheetsComeFromTheirCodeTable()
+        Assert.Contains("3x10", m_Client.LabelSheets())
+    End Sub
+
+    ''' <summary>Data sync and the clinic list: a checked-out clinic is reported with its machine; a checked-in one is not.</summary>
+    <Fact>
+    Public Sub CheckedOutClinicIsReported()
+        Assert.Equal("True LAPTOP-3302 False", m_Client.CheckOutClinic(ClinicID:=3302, MachineName:="LAPTOP-3302"))
+    End Sub
+
+    ''' <summary>Reference tables: a seeded code table not edited yet comes back with its rows and columns.</summary>
+    <Fact>
+    Public Sub SeededCodeTableComesBackAsAReferenceTable()
+        Assert.Equal("ID Colorado CO", m_Client.ReferenceTableFirstRow("lkState"))
+    End Sub
+
 End Class
 
 ''' <summary>The administration calls of the tests, made in the client's domain.</summary>
@@ -244,6 +269,34 @@ Public Class AdminAreaClient
         Dim template As New CommunicationTemplate With {.Subject = "Reminder"}
         CommunicationTemplate.AddOrUpdateCommunicationTemplate(template, New CommunicationTemplateContent With {.Content = "Your WIC ID is <Wic Id> at clinic <FamilyClinicID>, <Unknown Field>."})
         Return CommunicationModule.FamilyCommunicationMailMerge(New CommunicationQueue With {.FamilyID = family.ID}, template)
+    End Function
+
+    Public Function SavedNewsTitle(Title As String) As String
+        Dim id = DataServicesFactory.GetCommonDataService().SaveNews(New News With {.Title = Title, .ExpirationDate = Date.Today.AddDays(7)})
+        Dim item As News = News.GetNewsbyId(id)
+        Return item.Title
+    End Function
+
+    Public Function LabelSheets() As String
+        Return String.Join(";", DataServicesFactory.GetCommonDataService().GetPrintLabelTypes().Select(Function(t) t.LabelsAcross & "x" & t.LabelsDown))
+    End Function
+
+    ''' <summary>Checks the clinic out to the machine, then in: "reported while out, machine, reported after check-in".</summary>
+    Public Function CheckOutClinic(ClinicID As Integer, MachineName As String) As String
+        Dim checkout As New Checkout With {.MachineName = MachineName, .CheckOutDate = Date.Now, .ClinicCheckouts = New List(Of ClinicCheckout) From {New ClinicCheckout With {.ClinicID = ClinicID}}}
+        DataServicesFactory.GetDataSyncDataservice().SaveCheckouts(New List(Of Checkout) From {checkout})
+        Dim reported = DataServicesFactory.GetCommonDataService().GetAllCheckoutedClinicIDs().Split(","c).Contains(ClinicID.ToString())
+        Dim machine = DataServicesFactory.GetDataSyncDataservice().GetCheckOutInfo(ClinicID).Username
+        Dim open = Checkout.GetAllCheckouts(MachineName).Single()
+        open.CheckInDate = Date.Now
+        Checkout.ForceCheckIn(New List(Of Checkout) From {open})
+        Return reported & " " & machine & " " & DataServicesFactory.GetCommonDataService().GetAllCheckoutedClinicIDs().Split(","c).Contains(ClinicID.ToString())
+    End Function
+
+    ''' <summary>The first column's name, then the first row's name and abbreviation.</summary>
+    Public Function ReferenceTableFirstRow(TableName As String) As String
+        Dim records = ReferenceTable.GetRecordsForTable(TableName)
+        Return records.Columns(0).ColumnName & " " & CStr(records.Rows(0)("Name")) & " " & CStr(records.Rows(0)("Abbreviation"))
     End Function
 
 End Class

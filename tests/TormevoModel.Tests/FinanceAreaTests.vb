@@ -150,7 +150,33 @@ Public Class FinanceAreaTests
     ''' <summary>Breast pump and transfer screens: an item's inventory transactions come back in order, with their types.</summary>
     <Fact>
     Public Sub ItemTransactionsComeBackInOrderWithTheirTypes()
-        Assert.Equal("10,6", m_Client.ItemTransactionTypes(WarehouseID:=7781, ItemID:=7782))
+        Assert.Equal("10,7", m_Client.ItemTransactionTypes(WarehouseID:=7781, ItemID:=7782))
+    End Sub
+
+
+    ''' <summary>Request search: no status or product type picked (Nothing) finds the requests of every status.</summary>
+    <Fact>
+    Public Sub TransferRequestSearchWithNothingPickedFindsEveryStatus()
+        Assert.Equal("Approved,Request New", m_Client.SearchTransferRequestsWithNothingPicked(ToWarehouseID:=3171))
+    End Sub
+
+    ''' <summary>Breast pump return: the loan contact carries its issuance transaction (the type the return screen reads, the warehouse, the item).</summary>
+    <Fact>
+    Public Sub BreastPumpContactCarriesItsIssuanceTransaction()
+        Assert.Equal("7 3172 BP-3173", m_Client.IssueBreastPumpAndReadContact(WarehouseID:=3172, ItemID:=3173, IndividualID:=3174))
+    End Sub
+
+    ''' <summary>Issuing the item to the family that reserved it releases the reservation; a transfer puts the item in the other warehouse.</summary>
+    <Fact>
+    Public Sub IssuingAReservedItemReleasesItAndATransferMovesIt()
+        Assert.Equal(0, m_Client.ReserveThenIssue(WarehouseID:=3175, ItemID:=3176, FamilyID:=3177))
+        Assert.Equal(3179, m_Client.TransferItem(FromWarehouseID:=3178, ToWarehouseID:=3179, ItemID:=3180))
+    End Sub
+
+    ''' <summary>Month-end close: the month's food benefits come back issued and redeemed, by food category.</summary>
+    <Fact>
+    Public Sub MonthEndCloseListsTheMonthsBenefitsByCategory()
+        Assert.Equal("2 5|0|1 2", m_Client.MonthBenefitSummaries(ParticipationMonthID:=3181, SubcategoryID:=3182))
     End Sub
 
 End Class
@@ -416,6 +442,55 @@ Public Class FinanceAreaClient
         store.ReturnBreastPumpToInventory(New Lookup.TransactionType With {.ID = 10}, New Item With {.ID = ItemID}, 1, False, Date.Today)
         store.IssueItemFromInventory(ItemID, 1, 5, 0, Date.Today, Nothing)
         Return String.Join(",", InventoryTransaction.GetInventoryTransactionByItemID(ItemID).Select(Function(t) t.TransactionType.ID))
+    End Function
+
+    Public Function SearchTransferRequestsWithNothingPicked(ToWarehouseID As Integer) As String
+        Call New InventoryTransferRequest With {.ToWarehouseID = ToWarehouseID, .ctInventoryTransferRequestStatusID = 2, .RequestDate = Date.Today}.Save()
+        Call New InventoryTransferRequest With {.ToWarehouseID = ToWarehouseID, .ctInventoryTransferRequestStatusID = 1, .RequestDate = Date.Today}.Save()
+        Dim noneChosen As Integer? = Nothing
+        Return String.Join(",", InventoryTransferRequest.SearchInventoryTransferRequests(ToWarehouseID, 0, noneChosen, Nothing, noneChosen).Select(Function(r) r.InventoryTransferRequest.InventoryTransferRequestStatusName))
+    End Function
+
+    Private Shared Function StockedItem(WarehouseID As Integer, ItemID As Integer) As Warehouse
+        DataServicesFactory.GetInventoryDataService().SaveItem(New Item With {.ID = ItemID, .WICSerialNumber = "BP-" & ItemID, .WarehouseID = WarehouseID})
+        Dim store As New Warehouse With {.ID = WarehouseID}
+        store.TransferIn(ItemID, 1)
+        Return store
+    End Function
+
+    ''' <summary>Issues the item as a loan, keeps the contact with the transaction's ID and reads it back: "type warehouse serial".</summary>
+    Public Function IssueBreastPumpAndReadContact(WarehouseID As Integer, ItemID As Integer, IndividualID As Integer) As String
+        Dim issued = StockedItem(WarehouseID, ItemID).IssueItemFromInventory(ItemID, 1, 0, 0, Date.Today, Nothing)
+        Call New BreastPumpIssuanceContact With {.ProductTypeID = ProductTypes.Breast_Pump, .InventoryTransactionID = issued.ID, .IssuedDate = Date.Today}.AddorUpdateBreastPumpIssuanceContact(IndividualID)
+        Dim loan = BreastPumpIssuanceContact.GetBreastPumpIssuanceContact(IndividualID).Single(Function(c) c.InventoryTransaction.ctTransactionTypeID = TransactionTypes.Breast_Pump_Issuance)
+        Return loan.InventoryTransaction.ctTransactionTypeID & " " & loan.InventoryTransaction.WarehouseID & " " & loan.InventoryTransaction.Item.WICSerialNumber
+    End Function
+
+    ''' <summary>Reserves the item for the family and issues it to them; returns the family still holding a reservation on it (0: none).</summary>
+    Public Function ReserveThenIssue(WarehouseID As Integer, ItemID As Integer, FamilyID As Integer) As Integer
+        Dim store = StockedItem(WarehouseID, ItemID)
+        store.ReserveItemFromInventory(ItemID, 1, FamilyID, 0, False)
+        store.IssueItemFromInventory(ItemID, 1, FamilyID, 0, Date.Today, Nothing)
+        Return InventoryTransaction.GetCurrentlyReservedFamilyID(ItemID)
+    End Function
+
+    ''' <summary>Sends the item out of one warehouse into the other (as the transfer screen does); returns the item's warehouse.</summary>
+    Public Function TransferItem(FromWarehouseID As Integer, ToWarehouseID As Integer, ItemID As Integer) As Integer
+        StockedItem(FromWarehouseID, ItemID).TransferOut(ItemID, 1, ToWarehouseID)
+        Call New Warehouse With {.ID = ToWarehouseID}.TransferIn(ItemID, 1)
+        Return Item.GetItem(ItemID).WarehouseID.Value
+    End Function
+
+    ''' <summary>Two instruments of the month (quantities 2 and 3), one paid: "issued count quantity|voided count|redeemed count quantity".</summary>
+    Public Function MonthBenefitSummaries(ParticipationMonthID As Integer, SubcategoryID As Integer) As String
+        DataServicesFactory.GetFoodDataService().SaveFoodSubcategory(New FoodSubcategory With {.ID = SubcategoryID, .FoodCategoryID = SubcategoryID, .Description = "Milk"})
+        For Each quantity In {2, 3}
+            DataServicesFactory.GetFoodDataService().SaveFoodInstrument(0, New FoodInstrument With {.ClinicID = 1, .ParticipationMonthID = ParticipationMonthID, .PaidAmount = If(quantity = 2, 9.5D, CType(Nothing, Decimal?)),
+                .FoodInstrumentDetails = New List(Of FoodInstrumentDetail) From {New FoodInstrumentDetail With {.FoodSubcategoryID = SubcategoryID, .Quantity = quantity}}})
+        Next
+        Dim issued As New List(Of CatHelper), voided As New List(Of CatHelper), redeemed As New List(Of CatHelper)
+        MonthEndClose.GetFoodBenefitDetails(issued, voided, redeemed, New ParticipationMonth With {.ID = ParticipationMonthID}, 1)
+        Return issued.Sum(Function(c) c.CatQuantity) & " " & issued.Sum(Function(c) c.DecimalCatQuantity) & "|" & voided.Count & "|" & redeemed.Sum(Function(c) c.CatQuantity) & " " & redeemed.Sum(Function(c) c.DecimalCatQuantity)
     End Function
 
 End Class

@@ -116,6 +116,28 @@ Public Class VendorsAreaTests
         Assert.Equal(12.5D, m_Client.RebateInvoiceAdjustmentAmount(8880))
     End Sub
 
+
+    ''' <summary>Vendor search: status, owner's last name, phone, address and application ID each narrow the search; a high-risk record makes the vendor high risk.</summary>
+    <Fact>
+    Public Sub VendorSearchAppliesEachFilterAndFindsHighRiskVendors()
+        Dim id = m_Client.SaveSearchableVendor("Filtered Foods 3201", "Quill3201", "(303) 555-3201", "3201 Elm St", Disqualified:=True)
+        m_Client.SaveSearchableVendor("Filtered Foods 3201 Too", "Other3201", "(303) 555-9999", "1 Oak St", Disqualified:=False)
+        Assert.Equal({id}, m_Client.FindVendors("Filtered Foods 3201", Status:=8))
+        Assert.Equal({id}, m_Client.FindVendors("Filtered Foods 3201", OwnerLastName:="quill3201"))
+        Assert.Equal({id}, m_Client.FindVendors("Filtered Foods 3201", Phone:="555-3201"))
+        Assert.Equal({id}, m_Client.FindVendors("Filtered Foods 3201", Address:="Elm"))
+        Assert.Equal("Disqualified", m_Client.StatusShown(id))
+        Assert.Empty(m_Client.FindVendors("Filtered Foods 3201", HighRisk:=True))
+        m_Client.MarkHighRisk(id)
+        Assert.Equal({id}, m_Client.FindVendors("Filtered Foods 3201", HighRisk:=True))
+    End Sub
+
+    ''' <summary>Vendor risk analysis: an indicator beyond sanctions and investigations (participant complaints) scores from the stored complaints.</summary>
+    <Fact>
+    Public Sub RiskAnalysisScoresParticipantComplaints()
+        Assert.Equal("4 True", m_Client.ComplaintRiskScore("Complained About 3202"))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -298,6 +320,42 @@ Public Class VendorsAreaClient
 
     Public Function RebateInvoiceAdjustmentAmount(RebateInvoiceID As Integer) As Decimal
         Return RebateInvoiceAdjustment.GetRebateInvoiceAdjustmentByRebateInvoiceID(RebateInvoiceID).Amount
+    End Function
+
+    ''' <summary>A vendor of the seeded local agency with an owner, a phone and an address; disqualified or authorized.</summary>
+    Public Function SaveSearchableVendor(Name As String, OwnerLastName As String, Phone As String, Street As String, Disqualified As Boolean) As Integer
+        Dim v As New Vendor With {.Name = Name, .LocalAgencyID = 1, .Phone = New Phone With {.Number = Phone},
+                                  .CurrentVendorAuthorization = New VendorAuthorization With {.VendorAuthorizationStatusID = If(Disqualified, 8, 1)}}
+        v.Save(1, New Address With {.StreetAddress1 = Street, .ZipCode = "80202"}, New VendorOperation(), New List(Of HoursOfOperation),
+               New List(Of VendorOwner) From {New VendorOwner With {.FirstName = "Pat", .LastName = OwnerLastName}}, Nothing, Nothing, False, False, Nothing)
+        Return v.ID
+    End Function
+
+    Public Function FindVendors(Name As String, Optional Status As Integer = 0, Optional OwnerLastName As String = Nothing, Optional Phone As String = Nothing,
+                                Optional Address As String = Nothing, Optional HighRisk As Boolean = False) As Integer()
+        Return Vendor.SearchVendors(New VendorSearchFilter With {.VendorName = Name, .VendorStatusIDs = If(Status = 0, New List(Of Integer), New List(Of Integer) From {Status}),
+            .OwnerLastName = OwnerLastName, .Phone = Phone, .Address = Address, .HighRisk = HighRisk, .StartRow = 1, .RecordsPerPage = 100}).Select(Function(r) r.VendorID).ToArray()
+    End Function
+
+    Public Function StatusShown(VendorID As Integer) As String
+        Return Vendor.SearchVendors(New VendorSearchFilter With {.VendorName = Vendor.GetVendor(VendorID).Name, .StartRow = 1, .RecordsPerPage = 1}).Single().StatusDisplay
+    End Function
+
+    ''' <summary>Marks the vendor high risk as the high-risk indication popup does.</summary>
+    Public Sub MarkHighRisk(VendorID As Integer)
+        VendorHighRisk.InsertOrUpdateHighRisk(New VendorHighRisk With {.VendorID = VendorID, .EffectiveDate = Date.Now.AddMinutes(-1), .ExpirationDate = Date.Today.AddDays(30), .AssignmentComment = "Complaints"})
+    End Sub
+
+    ''' <summary>Two complaints about a new vendor, then an analysis weighing complaints (2 or more: 4) with a total threshold of 3: "score flagged".</summary>
+    Public Function ComplaintRiskScore(Name As String) As String
+        Dim id = SaveSearchableVendor(Name, "Any", "", "2 Elm St", Disqualified:=False)
+        For i = 1 To 2
+            DataServicesFactory.GetCommonDataService().InsertOrUpdateCustomerServiceIssue(New CustomerServiceIssue With {.IncidentDate = Date.Today, .Description = "Overcharged",
+                .CustomerServiceIssueComplainee = New CustomerServiceIssueParty With {.IsComplaintee = True, .VendorID = id}})
+        Next
+        Dim settings As New VendorRiskAnalysisSetting With {.MultipleParticipantComplaintsActive = True, .MultipleParticipantComplaintsThreshold = 2, .MultipleParticipantComplaintsWeight = 4, .TotalRiskScoreThreshold = 3}
+        Dim row = VendorRiskAnalysis.RunAnalysis(New VendorHighRiskAnalysisFilter With {.StateID = 1, .StartDate = Date.Today.AddDays(-7), .EndDate = Date.Today, .Settings = settings}).Single(Function(r) r.VendorID = id)
+        Return row.TotalHighRiskAssessment.ToString("0") & " " & row.HighRiskFlag
     End Function
 
 End Class

@@ -145,7 +145,7 @@ Namespace Tormevo.Model
         Function DeleteNewsbyId(ID As Integer) As Boolean
 
         <OperationContract()>
-        Function GetNewsbyId(NewsId As Integer) As Object
+        Function GetNewsbyId(NewsId As Integer) As News
 
         <OperationContract()>
         Function SearchOutreachCampaigns(SearchCriteria As OutreachCampaignSearchCriteria) As List(Of OutreachCampaign)

@@ -134,7 +134,7 @@ Namespace Tormevo.Model
         Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose
 
         <OperationContract()>
-        Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose)
+        Function GetFoodBenefitDetails(Month As ParticipationMonth, StateAgencyID As Integer) As List(Of List(Of CatHelper))
 
         <OperationContract()>
         Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose

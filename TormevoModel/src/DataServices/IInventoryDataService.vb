@@ -25,7 +25,7 @@ Namespace Tormevo.Model
         Function GetInventoryTransaction(ID As Integer) As InventoryTransaction
 
         <OperationContract()>
-        Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of InventoryTransferRequestResult)
+        Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult)
 
         <OperationContract()>
         Function GetAllMCHProductInventory() As List(Of MCHProductInventory)

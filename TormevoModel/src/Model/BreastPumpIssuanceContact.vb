@@ -11,7 +11,7 @@ Namespace Tormevo.Model
         Public Property FollowUpCommentThreadID As Integer?
         Public Property FollowUpDate As Date?
         Public Property IndividualID As Integer
-        Public Property InventoryTransaction As Object
+        Public Property InventoryTransaction As InventoryTransaction
         Public Property InventoryTransactionID As Integer
         Public Property IssuanceCommentThreadID As Integer
         Public Property IssuanceReason As Object

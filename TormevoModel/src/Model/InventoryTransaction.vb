@@ -15,6 +15,9 @@ Namespace Tormevo.Model
 
         Public Property ctTransactionTypeID As Integer
 
+        ''' <summary>The warehouse the transaction was posted in.</summary>
+        Public Property WarehouseID As Integer
+
         Public Shared Function GetCurrentlyReservedFamilyID(ID As Integer) As Integer
             Return DataServicesFactory.GetInventoryDataService().GetCurrentlyReservedFamilyID(ID)
         End Function

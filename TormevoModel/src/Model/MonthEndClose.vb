@@ -31,9 +31,13 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 
-        Public Shared Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As ParticipationMonth, StateAgencyID As Integer) As List(Of MonthEndClose)
-            Return DataServicesFactory.GetFinanceDataService().GetFoodBenefitDetails(EnrollmentOrExtensions, Lostorbconvert, PurchaseCategoryList, Month, StateAgencyID)
-        End Function
+        ''' <summary>Fills the summaries of the food benefits issued, voided and redeemed in the state agency's month, one row a food category.</summary>
+        Public Shared Sub GetFoodBenefitDetails(EnrollmentOrExtensions As List(Of CatHelper), Lostorbconvert As List(Of CatHelper), PurchaseCategoryList As List(Of CatHelper), Month As ParticipationMonth, StateAgencyID As Integer)
+            Dim Summaries = DataServicesFactory.GetFinanceDataService().GetFoodBenefitDetails(Month, StateAgencyID)
+            EnrollmentOrExtensions.AddRange(Summaries(0))
+            Lostorbconvert.AddRange(Summaries(1))
+            PurchaseCategoryList.AddRange(Summaries(2))
+        End Sub
 
         Public Shared Function GetLastClosedMonth(GetStateAgencyID As Integer) As MonthEndClose
             Return DataServicesFactory.GetFinanceDataService().GetLastClosedMonth(GetStateAgencyID)

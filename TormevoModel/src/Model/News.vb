@@ -18,7 +18,7 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCommonDataService().DeleteNewsbyId(ID)
         End Function
 
-        Public Shared Function GetNewsbyId(NewsId As Integer) As Object
+        Public Shared Function GetNewsbyId(NewsId As Integer) As News
             Return DataServicesFactory.GetCommonDataService().GetNewsbyId(NewsId)
         End Function
 

@@ -10,8 +10,8 @@ Namespace Tormevo.Model
         FoodLocalIssuance = 20
         FoodLocalTransfer = 21
         FoodMilkSpecial = 22
-        ''' <summary>A breast pump issued to a participant (as Warehouse.IssueItemFromInventory posts it).</summary>
-        Breast_Pump_Issuance = 6
+        ''' <summary>A breast pump issued to a participant (as Warehouse.IssueItemFromInventory posts it and the return screen reads it).</summary>
+        Breast_Pump_Issuance = InventoryTransactionTypeEnum.Deployment
     End Enum
 
     ''' <summary>Product type IDs (ProductTypeID) the participant screens name, as ProductTypeEnum numbers them.</summary>

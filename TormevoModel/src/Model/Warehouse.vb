@@ -57,9 +57,10 @@ Namespace Tormevo.Model
             Return Post(ProductID, 0, -Quantity, 0, TransactionTypeID, 0) IsNot Nothing
         End Function
 
-        ''' <summary>Issues the item to the family (transaction type Breast Pump Issuance, 6, or the item's own).</summary>
+        ''' <summary>Issues the item to the family (transaction type Breast Pump Issuance); the family's reservation of it is released.</summary>
         Public Function IssueItemFromInventory(ItemID As Integer, Quantity As Integer, FamilyID As Integer, CommentThreadID As Integer, IssuedDate As Date?, ExpectedReturnDate As Date?) As InventoryTransaction
-            Return Post(0, ItemID, -Quantity, 0, IssuanceTransactionTypeID, FamilyID)
+            Dim Released As Integer = If(FamilyID <> 0 AndAlso InventoryTransaction.GetCurrentlyReservedFamilyID(ItemID) = FamilyID, -Quantity, 0)
+            Return Post(0, ItemID, -Quantity, Released, IssuanceTransactionTypeID, FamilyID)
         End Function
 
         ''' <summary>
@@ -97,8 +98,8 @@ Namespace Tormevo.Model
             Return Post(ProductID, ItemID, Quantity, 0, FormulaReturnTransactionTypeID, 0)
         End Function
 
-        ' Guessed transaction type IDs (7 is the breast pump return, as the return screen reads it).
-        Private Const IssuanceTransactionTypeID As Integer = 6
+        ' Guessed transaction type IDs (the issuance is the one the breast pump screens read).
+        Private Const IssuanceTransactionTypeID As Integer = TransactionTypes.Breast_Pump_Issuance
         Private Const ReserveTransactionTypeID As Integer = 8
         Private Const TransferOutTransactionTypeID As Integer = 9
         Private Const TransferInTransactionTypeID As Integer = 10

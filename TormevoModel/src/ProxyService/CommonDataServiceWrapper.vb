@@ -170,7 +170,7 @@ Namespace Tormevo.ProxyService
             Return Service.DeleteNewsbyId(ID)
         End Function
 
-        Public Function GetNewsbyId(NewsId As Integer) As Object Implements Model.ICommonDataService.GetNewsbyId
+        Public Function GetNewsbyId(NewsId As Integer) As Model.News Implements Model.ICommonDataService.GetNewsbyId
             Return Service.GetNewsbyId(NewsId)
         End Function
 

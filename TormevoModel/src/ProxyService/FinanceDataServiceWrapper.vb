@@ -155,8 +155,8 @@ Namespace Tormevo.ProxyService
             Return Service.GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
         End Function
 
-        Public Function GetFoodBenefitDetails(EnrollmentOrExtensions As Object, Lostorbconvert As Object, PurchaseCategoryList As Object, Month As Model.ParticipationMonth, StateAgencyID As Integer) As List(Of Model.MonthEndClose) Implements Model.IFinanceDataService.GetFoodBenefitDetails
-            Return Service.GetFoodBenefitDetails(EnrollmentOrExtensions, Lostorbconvert, PurchaseCategoryList, Month, StateAgencyID)
+        Public Function GetFoodBenefitDetails(Month As Model.ParticipationMonth, StateAgencyID As Integer) As List(Of List(Of Model.CatHelper)) Implements Model.IFinanceDataService.GetFoodBenefitDetails
+            Return Service.GetFoodBenefitDetails(Month, StateAgencyID)
         End Function
 
         Public Function GetLastClosedMonth(GetStateAgencyID As Integer) As Model.MonthEndClose Implements Model.IFinanceDataService.GetLastClosedMonth

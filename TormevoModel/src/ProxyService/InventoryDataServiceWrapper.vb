@@ -32,7 +32,7 @@ Namespace Tormevo.ProxyService
             Return Service.GetInventoryTransaction(ID)
         End Function
 
-        Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer, FromLocationWarehouseId As Integer, StatusId As Integer, Arg3 As Integer?, ProductTypeId As Integer) As List(Of Model.InventoryTransferRequestResult) Implements Model.IInventoryDataService.SearchInventoryTransferRequests
+        Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of Model.InventoryTransferRequestResult) Implements Model.IInventoryDataService.SearchInventoryTransferRequests
             Return Service.SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
         End Function
 
