@@ -640,4 +640,20 @@ Partial Public Class ImportTemplates
 
 #End Region
 
+    ''' <summary>
+    ''' The imports made into the destination clinic, shown as a popup (ImportTemplateHistory.ShowHistoryPopup).
+    ''' </summary>
+    Public Property ImportTemplateHistoryVM As ImportTemplateHistory
+
+    Public ReadOnly Property ImportHistoryCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnImportHistory, Function(_O) SelectedDestinationClinic IsNot Nothing)
+        End Get
+    End Property
+
+    Private Sub OnImportHistory(Obj As Object)
+        ImportTemplateHistoryVM = New ImportTemplateHistory(SelectedDestinationClinic.ID) With {.ShowHistoryPopup = True}
+        RaisePropertyChanged("ImportTemplateHistoryVM")
+    End Sub
+
 End Class

@@ -101,8 +101,19 @@ Public Class ManageMonthEndClosing
     End Property
 
     Private Sub OnCloseNextMonth(Obj As Object)
-
+        Dim _ViewModel As New MonthEndClosing(New ManageYearEndClosing.YearAndMonthHelper(NextMonthToClose(), Nothing))
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "MonthEndClosing", .ViewModel = _ViewModel})
     End Sub
+
+    ''' <summary>
+    ''' The participation month after the last one closed for the user's state agency; with none
+    ''' closed yet, the month before the current one.
+    ''' </summary>
+    Public Shared Function NextMonthToClose() As ParticipationMonth
+        Dim LastClosed = MonthEndClose.GetLastClosedMonth(AppUser.GetStateAgencyID)
+        Dim Day = If(LastClosed Is Nothing OrElse LastClosed.ParticipationMonth Is Nothing, TormevoDate.Today.AddMonths(-1), LastClosed.ParticipationMonth.StartDate.AddMonths(1))
+        Return ParticipationMonth.GetParticipationMonth(Day)
+    End Function
 
     Private Sub OnCancel(Obj As Object)
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)

@@ -524,6 +524,34 @@ Partial Public Class Menu
                  .ViewModel = New ReportsMainMenu(ReportsMainMenu.ReportCategoryEnum.Administration)})
                 Exit Sub
 
+            ' The pages whose view models are made for the clinic, agency or month at hand.
+            Case "AppointmentSlotTemplateManagement"
+                Dim Configuration = If(Model.Clinic.Current Is Nothing, Nothing, Model.Clinic.Current.Configuration)
+                Dim TemplateOption = If(Configuration IsNot Nothing AndAlso Configuration.UsesResourceBasedTemplates, Tormevo.Model.AppointmentModule.TemplateType.ResourceBased, Tormevo.Model.AppointmentModule.TemplateType.NumberBased)
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(
+                    New NavMgrNavigationPayload() With {.View = "AppointmentSlotTemplateManagement", .ViewModel = New AppointmentSlotTemplateManagement(TemplateOption)})
+                Exit Sub
+
+            Case "CompareForecastModel"
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(
+                    New NavMgrNavigationPayload() With {.View = "CompareForecastModel", .ViewModel = New CompareForecastModel(ForecastModel.GetAllForecastModels(Tormevo.Model.AppUser.GetStateAgencyID()))})
+                Exit Sub
+
+            Case "EBTMonthEndClose"
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(
+                    New NavMgrNavigationPayload() With {.View = "EBTMonthEndClose", .ViewModel = New EBTMonthEndClose(ManageMonthEndClosing.NextMonthToClose())})
+                Exit Sub
+
+            Case "YearEndClosing"
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(
+                    New NavMgrNavigationPayload() With {.View = "YearEndClosing", .ViewModel = New YearEndClosing(FiscalYear.GetCurrent(YearTypeEnum.FFY))})
+                Exit Sub
+
+            Case "AppUserSearch"
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(
+                    New NavMgrNavigationPayload() With {.View = "AppUserSearch", .ViewModel = New AppUserSearch() With {.SearchMode = AppUserSearchMode.ManageUser}})
+                Exit Sub
+
 
         End Select
 

@@ -16,4 +16,16 @@ Public Class SearchProductInventory
         End If
         RaisePropertyChanged("SelectedProductItems")
     End Sub
+
+    ''' <summary>Reserves the selected items for a family (ReserveProductItem).</summary>
+    Public ReadOnly Property ReserveCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnReserve, Function(_O) SelectedProductItems.Count > 0)
+        End Get
+    End Property
+
+    Private Sub OnReserve(Obj As Object)
+        Dim _Items = Enumerable.Range(0, SelectedProductItems.Count).ToDictionary(Function(_N) CStr(_N), Function(_N) SelectedProductItems(_N))
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "ReserveProductItem", .ViewModel = New ReserveProductItem(_Items)})
+    End Sub
 End Class
