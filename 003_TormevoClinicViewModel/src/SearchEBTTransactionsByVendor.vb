@@ -200,6 +200,27 @@ Public Class SearchEBTTransactionsByVendor
         End Get
     End Property
 
+    ''' <summary>
+    ''' The food item details of a purchase line (an EBTPurchaseDetail of PurchasesJournalTransaction),
+    ''' with the peer group's mean and maximum price, shown as a popup.
+    ''' </summary>
+    Public Property FoodItemInformationOverrideToolVM As FoodItemInformationOverrideTool
+
+    Public ReadOnly Property FoodItemDetailsCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnFoodItemDetails)
+        End Get
+    End Property
+
+    Private Sub OnFoodItemDetails(ByVal Obj As Object)
+        Dim _Detail = EBTRedemptionTransactionDetail.GetEBTRedemptionTransactionDetail(DirectCast(Obj, EBTPurchaseDetail).ID)
+        Dim _Transaction = EBTRedemptionTransaction.GetEBTRedemptionTransactionByID(_Detail.EBTRedemptionTransactionID)
+        Dim _Prices = NTEStats.GetNteStats(_Detail.UPCID, _Transaction.PeerGroupID, _Transaction.EBTTransactionDateTime)
+        FoodItemInformationOverrideToolVM = New FoodItemInformationOverrideTool(_Detail, If(_Prices Is Nothing, CType(Nothing, Decimal?), _Prices.MeanPrice),
+                                                                                If(_Prices Is Nothing, CType(Nothing, Decimal?), _Prices.MaximumPrice)) With {.ShowPopup = True}
+        RaisePropertyChanged("FoodItemInformationOverrideToolVM")
+    End Sub
+
 #End Region
 
 #Region "Public Methods"
