@@ -360,6 +360,23 @@ Partial Public Class ImportTemplates
 
 #Region "Clinics, Validation and Import"
 
+    ''' <summary>The active clinics, to choose the source and the destination clinic from.</summary>
+    Public ReadOnly Property Clinics As List(Of Model.Clinic) = Model.Clinic.GetAllClinics(False)
+
+    ''' <summary>Imports the selected templates and appointment types into the destination clinic.</summary>
+    Public ReadOnly Property ImportCommand As ICommand
+        Get
+            Return New RelayCommand(Sub(_O) ImportingTemplatesDestinationSelectedClininc())
+        End Get
+    End Property
+
+    ''' <summary>Goes on with the import once the user-defined appointment types are mapped (the mapping popup).</summary>
+    Public ReadOnly Property ContinueImportCommand As ICommand
+        Get
+            Return New RelayCommand(Sub(_O) ContinueSave())
+        End Get
+    End Property
+
     ''' <summary>The clinic whose templates are listed for import.</summary>
     Public Property SelectedSourceClinic As Model.Clinic
         Get

@@ -42,6 +42,34 @@ Partial Public Class PrescribeFood
 															 .Individual = If(Application Is Nothing, Nothing, Application.Individual),
 															 .PrescriptionDate = TormevoDate.Today}
 		End If
+		Dim infant As Model.Child = TryCast(If(Application Is Nothing, Nothing, Application.Individual), Model.Child)
+		If infant IsNot Nothing Then
+			Dim family As Model.Family = ParticipantServicesNavigationManager.Current.CurrentFamily
+			m_InfantFormulaCalculator = New InfantFormulaCalculator(infant, Model.Certification.GetCertificationsByIndividual(infant.ID, CType(Application.WICCategoryID, Model.WicCategory), TormevoDate.Today).FirstOrDefault(),
+																	If(family Is Nothing, 0, family.IssuanceDay.GetValueOrDefault()))
+			CalculateInfantFormulas()
+		End If
+	End Sub
+
+	Private m_InfantFormulaCalculator As InfantFormulaCalculator
+
+	''' <summary>
+	''' For an infant applicant: the months and cans of each formula prescribed (one calculation
+	''' per formula); Nothing for any other applicant.
+	''' </summary>
+	Public ReadOnly Property InfantFormulaCalculator As InfantFormulaCalculator
+		Get
+			Return m_InfantFormulaCalculator
+		End Get
+	End Property
+
+	''' <summary>Calculates the formulas of the prescription again, from their quantities as they stand.</summary>
+	Private Sub CalculateInfantFormulas()
+		If m_InfantFormulaCalculator Is Nothing Then Return
+		m_InfantFormulaCalculator.ClearFormulas()
+		For Each detail In m_FoodPrescription.FoodPrescriptionDetails.Where(Function(_D) _D.FoodSubcategory IsNot Nothing AndAlso _D.FoodSubcategory.IsFormula)
+			m_InfantFormulaCalculator.Calculate(detail.FoodSubcategory, detail.Quantity, Nothing, 0)
+		Next
 	End Sub
 
 	Public ReadOnly Property Application As Model.Application
@@ -84,6 +112,7 @@ Partial Public Class PrescribeFood
 		If Not Validate() Then Return False
 		m_FoodPrescription.Save()
 		If m_FoodPrescription.ID = 0 Then Return False
+		CalculateInfantFormulas()
 		PageIsDirty = False
 		Return True
 	End Function

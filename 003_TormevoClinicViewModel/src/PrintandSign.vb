@@ -218,6 +218,25 @@ Public Class PrintandSign
         End Get
     End Property
 
+    ''' <summary>
+    ''' Voids the instruments of this print that the user picks and prints them again
+    ''' (VoidandPrintFoodInstruments), for the same process.
+    ''' </summary>
+    Public ReadOnly Property VoidandPrintCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnVoidandPrint)
+        End Get
+    End Property
+
+    Private Sub OnVoidandPrint(Obj As Object)
+        Dim _Family As Model.Family = If(m_Family, ParticipantServicesNavigationManager.Current.CurrentFamily)
+        Dim _ViewModel As VoidandPrintFoodInstruments = If(m_FarmersMarketFoodInstruments IsNot Nothing,
+            New VoidandPrintFoodInstruments(m_FarmersMarketFoodInstruments, m_FarmersMarketParticipations, m_DelayedSignatureFarmersMarketParticipations, m_ProcessType),
+            New VoidandPrintFoodInstruments(If(_Family Is Nothing, Nothing, _Family.IssuanceDay), m_FoodInstruments, m_DelayedSignatureParticipations, m_FoodInstrumentsFromInventory, m_ProcessType))
+        ShowPopup = False
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "VoidandPrintFoodInstruments", .ViewModel = _ViewModel})
+    End Sub
+
     Private m_ShowPopup As Boolean
     Public Property ShowPopup As Boolean
         Get

@@ -28,6 +28,12 @@ Imports Tormevo.Logging
 Partial Public Class ReturnFormula
     Inherits ViewModelBase
 
+    ''' <summary>Returns formula for the family and participant open in the participant folder.</summary>
+    Public Sub New()
+        m_Family = ParticipantServicesNavigationManager.Current.CurrentFamily
+        m_SelectedIndividual = ParticipantServicesNavigationManager.Current.CurrentIndividual
+    End Sub
+
 End Class
 
 #Region "Helper Classes"
