@@ -306,4 +306,29 @@ Partial Public Class ManageCommunicationQueue
     End Function
 #End Region
 
+    ''' <summary>
+    ''' Previews the selected communication: one to be e-mailed (preferred contact 2) in the e-mail
+    ''' screen (SendEmailPopup), which can send it; one to be printed as its print preview.
+    ''' </summary>
+    Public ReadOnly Property PreviewCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnPreview, Function(_O) IsPreviewButtonEnabled)
+        End Get
+    End Property
+
+    Private Sub OnPreview(Obj As Object)
+        Dim _Communication As ParticipantCommunication = m_SelectedFilteredMassParticipantCommunications
+        If _Communication.PreferredID = 2 Then
+            Dim _Family As Model.Family = GetCommunicationFamily(_Communication)
+            EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "SendEmailPopup",
+                .ViewModel = New SendEmailPopup(_Communication.GetCommunicationTemplate(2), If(_Family Is Nothing, Nothing, _Family.EmailAddress), SentByEmailAddress, _Communication)})
+        ElseIf MailMerge(_Communication, _Communication.GetCommunicationTemplate(1)) Then
+            PrintPreview = New PrintPreviewTemplate(m_fd) With {.ShowPopup = True}
+            RaisePropertyChanged("PrintPreview")
+        End If
+    End Sub
+
+    ''' <summary>The print preview of the selected communication.</summary>
+    Public Property PrintPreview As PrintPreviewTemplate
+
 End Class
