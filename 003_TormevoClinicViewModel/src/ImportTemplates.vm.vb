@@ -370,6 +370,53 @@ Partial Public Class ImportTemplates
         End Get
     End Property
 
+    ''' <summary>Lists the disabled templates of the checked kinds too.</summary>
+    Public Property IsCheckShowAll As Boolean
+        Get
+            Return m_IsCheckShowAll
+        End Get
+        Set(value As Boolean)
+            m_IsCheckShowAll = value
+            GetTemplateDataShowAllChecked()
+            RaisePropertyChanged("IsCheckShowAll")
+        End Set
+    End Property
+
+    ''' <summary>Every listed template row is selected; setting it selects (or clears) them all.</summary>
+    Public Property IsCheckSelectAll As Boolean
+        Get
+            Return m_IsCheckSelectAll
+        End Get
+        Set(value As Boolean)
+            For Each _Item In If(m_TemplatesVM, New ObservableCollection(Of ImportTemplateItems))
+                _Item.Selected = value
+            Next
+            m_IsCheckSelectAll = value
+            RaisePropertyChanged("IsCheckSelectAll")
+        End Set
+    End Property
+
+    ''' <summary>Ticks (or clears) every appointment type of the source clinic.</summary>
+    Public Property AppointmentSelectAllChecked As Boolean
+        Get
+            Return m_AppointmentSelectAllChecked
+        End Get
+        Set(value As Boolean)
+            For Each _Type In If(m_SelectedAppointmentTypeList, New List(Of AppointmentTypes))
+                _Type.Checked = value
+            Next
+            m_AppointmentSelectAllChecked = value
+            RaisePropertyChanged("AppointmentSelectAllChecked")
+        End Set
+    End Property
+
+    ''' <summary>The appointment types are shown once a source clinic's are loaded.</summary>
+    Public ReadOnly Property AppointmentTypeVisiable As Boolean
+        Get
+            Return m_AppointmentTypeVisiable
+        End Get
+    End Property
+
     ''' <summary>Goes on with the import once the user-defined appointment types are mapped (the mapping popup).</summary>
     Public ReadOnly Property ContinueImportCommand As ICommand
         Get
