@@ -163,8 +163,17 @@ namespace Tormevo.Clinic.App
 
                     }
 
-                    // Inject legacy shell into window
-                    LoadLegacyShell();
+                    // Inject legacy shell into window. When the shell already shows (its login view model
+                    // read no claims when it was made), a new login view model reads them.
+                    if (MainFrame.Content != null)
+                    {
+                        Tormevo.Clinic.ViewModel.EventAggregatorservice.EventService.GetEvent<Tormevo.Clinic.ViewModel.Events.NavigateEvent>().Publish(
+                            new Tormevo.Clinic.ViewModel.NavigationPayload { Destination = "LoginView", DataContext = new Tormevo.Clinic.ViewModel.LoginVM() });
+                    }
+                    else
+                    {
+                        LoadLegacyShell();
+                    }
                 }
             }
             catch (Exception ex)

@@ -29,6 +29,10 @@ Public Class NavigationManager
 
     Private Shared ReadOnly m_SyncLock As New Object
     Private Shared m_Current As NavigationManager
+    ''' <summary>
+    ''' Every manager made (this one and those of the modules), whose menus ClearSharedCache forgets.
+    ''' </summary>
+    Private Shared ReadOnly m_Managers As New List(Of NavigationManager)
 
     ''' <summary>
     ''' The manager of the pages outside the participant and vendor modules.
@@ -90,7 +94,8 @@ Public Class NavigationManager
     End Sub
 
     ''' <summary>
-    ''' Forgets the pages and history of the signed-in user, so the next user starts afresh.
+    ''' Forgets the pages, menus and history of the signed-in user, so the next user starts afresh
+    ''' (the shell builds the menus again at the next sign-in).
     ''' </summary>
     Public Shared Sub ClearSharedCache()
         SyncLock m_SyncLock
@@ -101,6 +106,12 @@ Public Class NavigationManager
             m_HistoryIndex = -1
             m_DirtyPages.Clear()
             m_PendingNavigation = Nothing
+            For Each _Manager In m_Managers
+                _Manager.m_ModuleNavPageDictionary = Nothing
+                _Manager.TopMenuItems = Nothing
+                _Manager.LeftNavPanelMenuItems = Nothing
+                _Manager.StaticMenuItems = Nothing
+            Next
         End SyncLock
     End Sub
 
@@ -128,6 +139,9 @@ Public Class NavigationManager
     Private m_ModuleNavPageDictionary As Dictionary(Of String, Model.NavPage)
 
     Protected Sub New()
+        SyncLock m_SyncLock
+            m_Managers.Add(Me)
+        End SyncLock
     End Sub
 
     Protected Overridable Sub Initialize()
@@ -161,9 +175,13 @@ Public Class NavigationManager
         LeftNavPanelMenuItems = ModuleNavPageDictionary.Values.Where(Function(_P) Not _P.ParentID.HasValue).OrderBy(Function(_P) _P.DisplayOrder).Select(Function(_P) New NavMenuItem With {.NavPage = _P}).ToList()
     End Sub
 
+    ''' <summary>
+    ''' Works out which pages the user may open and tells the menu (StaticMenuItemsUpdateEvent).
+    ''' </summary>
     Public Sub UpdateStaticMenuItemsAccessibility()
         LoadNavPages()
         StaticMenuItems = m_AllNavPages.ToDictionary(Function(_P) _P.ID, Function(_P) m_AllAvailNavPages.Contains(_P))
+        EventAggregatorservice.EventService.GetEvent(Of Events.StaticMenuItemsUpdateEvent).Publish(StaticMenuItems)
     End Sub
 
     ''' <summary>
@@ -317,6 +335,12 @@ Public Class NavigationManager
                     Dim Page As Model.NavPage = Nothing
                     If NavPageIDDictionary.TryGetValue(_ID, Page) AndAlso Page IsNot Nothing Then Navigate(Page.View)
                 End Sub, Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread, True)
+            ' A user signed out for inactivity (ViewModelBase.AutoLogOff) goes to the login view, whose new
+            ' view model (the shell makes it, as for Menu's Logout) logs the user off; nobody is there to
+            ' answer the save question.
+            .GetEvent(Of Events.ApplicationTimeOutNavigateEvent).Subscribe(
+                Sub(_P) Navigate(_P.View, _P.ViewModel, Nothing, True, Nothing, Nothing, True),
+                Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread, True)
         End With
     End Sub
 

@@ -117,6 +117,14 @@ Public Class Shell
         EventAggregatorservice.EventService.GetEvent(Of LoginSuccessfull)() _
                      .Subscribe(AddressOf OnLoginSuccessful)
         FloatingWindows = New Collections.ObjectModel.ObservableCollection(Of FloatingWindowWrapper)()
+
+        ' The shell's own parts, made here so they hear their events from the start (and live as long
+        ' as the shell): the menu (menu update events), the status line and its history
+        ' (ShowStatusMessageBoxEvent, which PostStatusMessage publishes) and the help window.
+        m_Menu = New Menu()
+        m_StatusMessageBoxVM = New StatusMessageBoxViewModel()
+        m_StatusMessageHistoryVM = New StatusMessageHistoryViewModel()
+        m_HelpWindowVM = New WicHelpWindowVM()
         Updater.Start()
 
     End Sub
@@ -745,5 +753,97 @@ Public Class Shell
 
 #End Region
 
+#Region "Menu, status messages, help and Save"
+
+    Private ReadOnly m_Menu As Menu
+    Private ReadOnly m_StatusMessageBoxVM As StatusMessageBoxViewModel
+    Private ReadOnly m_StatusMessageHistoryVM As StatusMessageHistoryViewModel
+    Private ReadOnly m_HelpWindowVM As WicHelpWindowVM
+    Private m_IsHelpWindowVisible As Boolean
+
+    ''' <summary>
+    ''' The main menu: the pages the user may open (StaticMenuItems), the participant services and
+    ''' vendor menus, Logout and the help link.
+    ''' </summary>
+    Public ReadOnly Property Menu As Menu
+        Get
+            Return m_Menu
+        End Get
+    End Property
+
+    ''' <summary>The status line: the latest message posted.</summary>
+    Public ReadOnly Property StatusMessageBoxVM As StatusMessageBoxViewModel
+        Get
+            Return m_StatusMessageBoxVM
+        End Get
+    End Property
+
+    ''' <summary>Every status message posted since the start (or the last clear).</summary>
+    Public ReadOnly Property StatusMessageHistoryVM As StatusMessageHistoryViewModel
+        Get
+            Return m_StatusMessageHistoryVM
+        End Get
+    End Property
+
+    Public ReadOnly Property HelpWindowVM As WicHelpWindowVM
+        Get
+            Return m_HelpWindowVM
+        End Get
+    End Property
+
+    Public Property IsHelpWindowVisible As Boolean
+        Get
+            Return m_IsHelpWindowVisible
+        End Get
+        Set(value As Boolean)
+            m_IsHelpWindowVisible = value
+            RaisePropertyChanged("IsHelpWindowVisible")
+        End Set
+    End Property
+
+    ''' <summary>The view model of the page the shell shows.</summary>
+    Public ReadOnly Property ContentViewModel As ViewModelBase
+        Get
+            If ShellNavigationPayload Is Nothing Then Return Nothing
+            Return TryCast(ShellNavigationPayload.DataContext, ViewModelBase)
+        End Get
+    End Property
+
+    ''' <summary>Opens the help of the current page (its HelpLink), else the help index of the menu.</summary>
+    Public ReadOnly Property HelpCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnHelp)
+        End Get
+    End Property
+
+    Public ReadOnly Property CloseHelpCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(Sub(_P) IsHelpWindowVisible = False)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Validates and saves the current page through ISavable, as NavigationManager does on leaving a
+    ''' dirty page; only a page that is ISavable can be saved here.
+    ''' </summary>
+    Public ReadOnly Property SaveCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnSave, Function(_P) TypeOf ContentViewModel Is ISavable)
+        End Get
+    End Property
+
+    Private Sub OnHelp(Param As Object)
+        Dim Page As ViewModelBase = ContentViewModel
+        Dim HelpPage As String = If(Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.HelpLink), Page.HelpLink, m_Menu.HelpLink)
+        m_HelpWindowVM.WicHelpUri = WrapperHelper.GetOfflineHelpServerURI(HelpPage)
+        IsHelpWindowVisible = True
+    End Sub
+
+    Private Sub OnSave(Param As Object)
+        Dim Savable = TryCast(ContentViewModel, ISavable)
+        If Savable IsNot Nothing AndAlso Savable.Validate() Then Savable.Save()
+    End Sub
+
+#End Region
 
 End Class

@@ -62,14 +62,14 @@ Public Class SecurityService
     End Function
 
     ''' <summary>
-    ''' Names match exactly or by their start; type IDs none means any. When any level is asked
-    ''' for, the user must hold a role at one of the asked levels (the state agency, or one of the
-    ''' local agencies or clinics chosen).
+    ''' The user ID (the user name) and the first and last names (the user's or the person's) match
+    ''' exactly or by their start; type IDs none means any. When any level is asked for, the user
+    ''' must hold a role at one of the asked levels (the state agency, or one of the local agencies
+    ''' or clinics chosen).
     ''' </summary>
     Public Function GetUsersByCriteria(Filter As AppUserSearchFilter) As List(Of AppUser) Implements ISecurityDataService.GetUsersByCriteria
         Dim matches = Function(value As String, wanted As String, exact As Boolean) String.IsNullOrEmpty(wanted) OrElse
             If(exact, String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase), If(value, "").StartsWith(wanted, StringComparison.OrdinalIgnoreCase))
-        Dim userID As Integer = CInt(Val(Filter.UserID))
         Dim typeIDs = If(Filter.ManageableAppUserTypeIDs, New List(Of Integer))
         Dim roleUserIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.AppRoleID = Filter.SelectedAppRoleID).Select(Function(r) r.AppUserID).ToList()
         Dim anyLevel As Boolean = Filter.GetStateUsers OrElse Filter.GetLocalAgencyUsers OrElse Filter.GetClinicUsers
@@ -78,10 +78,10 @@ Public Class SecurityService
                                                                      If r.LocalAgencyID.HasValue Then Return Filter.GetLocalAgencyUsers AndAlso If(Filter.SelectedLocalAgencyIds, New List(Of Integer)).Contains(r.LocalAgencyID.Value)
                                                                      Return Filter.GetStateUsers AndAlso r.StateAgencyID.GetValueOrDefault() = Filter.SelectedStateAgencyId
                                                                  End Function).Select(Function(r) r.AppUserID).ToList()
-        Return Table(Of AppUser).Where(Function(u) matches(u.FirstName, Filter.FirstName, Filter.IsFirstNameExact) AndAlso
-            matches(u.LastName, Filter.LastName, Filter.IsLastNameExact) AndAlso
+        Return Table(Of AppUser).Where(Function(u) (matches(u.FirstName, Filter.FirstName, Filter.IsFirstNameExact) OrElse matches(u.Person?.FirstName, Filter.FirstName, Filter.IsFirstNameExact)) AndAlso
+            (matches(u.LastName, Filter.LastName, Filter.IsLastNameExact) OrElse matches(u.Person?.LastName, Filter.LastName, Filter.IsLastNameExact)) AndAlso
             matches(If(u.EmailAddress, u.Person?.EmailAddress), Filter.EmailAddress, False) AndAlso
-            (userID = 0 OrElse u.ID = userID) AndAlso
+            matches(u.UserName, Filter.UserID, Filter.IsUserIDExact) AndAlso
             (Not Filter.ActiveUsersOnly OrElse u.IsActive) AndAlso
             (Not Filter.ArchivedUsersOnly OrElse u.IsArchived) AndAlso
             (Not Filter.LockedUsersOnly OrElse u.IsAccountLocked) AndAlso
@@ -112,9 +112,10 @@ Public Class SecurityService
     End Function
 
     Public Function GetAppUserAppRoleClinicsByLocation(StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of AppUserAppRoleClinic) Implements ISecurityDataService.GetAppUserAppRoleClinicsByLocation
-        If ClinicID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) a.ClinicID = ClinicID.Value)
-        If LocalAgencyID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso a.LocalAgencyID = LocalAgencyID.Value)
-        Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso Not a.LocalAgencyID.HasValue AndAlso a.StateAgencyID = StateAgencyID.GetValueOrDefault())
+        ' Assignments keep only the IDs of their level: a clinic's has no agency IDs, an agency's no clinic ID.
+        If ClinicID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) a.ClinicID.HasValue AndAlso a.ClinicID.Value = ClinicID.Value)
+        If LocalAgencyID.HasValue Then Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso a.LocalAgencyID.HasValue AndAlso a.LocalAgencyID.Value = LocalAgencyID.Value)
+        Return Table(Of AppUserAppRoleClinic).Where(Function(a) Not a.ClinicID.HasValue AndAlso Not a.LocalAgencyID.HasValue AndAlso a.StateAgencyID.GetValueOrDefault() = StateAgencyID.GetValueOrDefault())
     End Function
 
     Public Function SaveAppUserAppRoleClinics(AppUserAppRoleClinics As List(Of AppUserAppRoleClinic)) As List(Of Integer) Implements ISecurityDataService.SaveAppUserAppRoleClinics

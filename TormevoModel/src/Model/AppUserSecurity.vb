@@ -294,14 +294,14 @@ Namespace Tormevo.Model
             User.DefaultLocalAgency = User.LocalAgencies.FirstOrDefault(Function(l) l.ID = User.DefaultLocalAgencyID.GetValueOrDefault())
             User.DefaultStateAgency = User.StateAgencies.FirstOrDefault(Function(s) s.ID = User.DefaultStateAgencyID.GetValueOrDefault())
             Dim count As Integer = locations.Item4.Count + locations.Item5.Count + locations.Item6.Count
+            ' A user with one location works there whether or not it is saved as the default
+            ' (GetWorkLocation takes it), so the sign-in goes on to it as for a default one.
             If count = 0 Then
                 LocationStatus = AssociatedLocationStatus.NoLocationsAssociated
             ElseIf count > 1 Then
                 LocationStatus = AssociatedLocationStatus.MULTIPLE_ASSOCIATED_LOCATIONS
-            ElseIf User.DefaultClinic IsNot Nothing OrElse User.DefaultLocalAgency IsNot Nothing OrElse User.DefaultStateAgency IsNot Nothing Then
-                LocationStatus = AssociatedLocationStatus.ONLY_ONE_ASSOCIATED_LOCATION_SET_AS_DEFAULT
             Else
-                LocationStatus = AssociatedLocationStatus.ONLY_ONE_ASSOCIATED_LOCATION_NOT_SET_AS_DEFAULT
+                LocationStatus = AssociatedLocationStatus.ONLY_ONE_ASSOCIATED_LOCATION_SET_AS_DEFAULT
             End If
             Return ReturnCode.Success
         End Function
@@ -389,19 +389,32 @@ Namespace Tormevo.Model
             StateAgencyIDs = locations.Item6
         End Sub
 
-        ''' <summary>Selects the signed-in user's default work location (or the only one) and its level.</summary>
+        ''' <summary>
+        ''' Selects the signed-in user's default work location and its level; with no default, the one
+        ''' location assigned to the user (a clinic, a local agency or a state agency).
+        ''' </summary>
         Public Shared Sub GetWorkLocation()
             Dim user As AppUser = LoggedInUser
-            If user.DefaultClinic IsNot Nothing OrElse (user.DefaultLocalAgency Is Nothing AndAlso user.DefaultStateAgency Is Nothing AndAlso user.Clinics.Count = 1) Then
-                Dim clinic As Clinic = If(user.DefaultClinic, user.Clinics(0))
-                Dim local As LocalAgency = user.LocalAgencies.FirstOrDefault(Function(l) l.ID = clinic.LocalAgencyID)
-                user.SetSelectedWorkLocation(clinic, local, If(local Is Nothing, Nothing, user.StateAgencies.FirstOrDefault(Function(s) s.ID = local.StateAgencyID)))
+            Dim defaultClinic As Clinic = user.DefaultClinic
+            Dim defaultLocal As LocalAgency = user.DefaultLocalAgency
+            Dim defaultState As StateAgency = user.DefaultStateAgency
+            If defaultClinic Is Nothing AndAlso defaultLocal Is Nothing AndAlso defaultState Is Nothing Then
+                Dim locations = GetLoggedInUserLocations(user.ID, True)
+                If locations.Item4.Count + locations.Item5.Count + locations.Item6.Count = 1 Then
+                    defaultClinic = user.Clinics.FirstOrDefault(Function(c) locations.Item4.Contains(c.ID))
+                    defaultLocal = user.LocalAgencies.FirstOrDefault(Function(l) locations.Item5.Contains(l.ID))
+                    defaultState = user.StateAgencies.FirstOrDefault(Function(s) locations.Item6.Contains(s.ID))
+                End If
+            End If
+            If defaultClinic IsNot Nothing Then
+                Dim local As LocalAgency = user.LocalAgencies.FirstOrDefault(Function(l) l.ID = defaultClinic.LocalAgencyID)
+                user.SetSelectedWorkLocation(defaultClinic, local, If(local Is Nothing, Nothing, user.StateAgencies.FirstOrDefault(Function(s) s.ID = local.StateAgencyID)))
                 LocationContext = LocationContext.Clinic
-            ElseIf user.DefaultLocalAgency IsNot Nothing Then
-                user.SetSelectedWorkLocation(Nothing, user.DefaultLocalAgency, user.StateAgencies.FirstOrDefault(Function(s) s.ID = user.DefaultLocalAgency.StateAgencyID))
+            ElseIf defaultLocal IsNot Nothing Then
+                user.SetSelectedWorkLocation(Nothing, defaultLocal, user.StateAgencies.FirstOrDefault(Function(s) s.ID = defaultLocal.StateAgencyID))
                 LocationContext = LocationContext.Local
-            ElseIf user.DefaultStateAgency IsNot Nothing Then
-                user.SetSelectedWorkLocation(Nothing, Nothing, user.DefaultStateAgency)
+            ElseIf defaultState IsNot Nothing Then
+                user.SetSelectedWorkLocation(Nothing, Nothing, defaultState)
                 LocationContext = LocationContext.State
             End If
         End Sub

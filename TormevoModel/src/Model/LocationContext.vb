@@ -7,11 +7,13 @@ Namespace Tormevo.Model
         State
         Local
         Clinic
-        StateAgency
-        LocalAgency
-        StateLevelContext
-        LocalAgencyLevelContext
-        ClinicLevelContext
+        ' The level a user works at is one value under each of its names: the location screens set
+        ' StateAgency/LocalAgency, the sign-in and the shell read State/Local.
+        StateAgency = State
+        LocalAgency = Local
+        StateLevelContext = State
+        LocalAgencyLevelContext = Local
+        ClinicLevelContext = Clinic
         BusinessUnit
         Region
         Vendor

@@ -54,7 +54,15 @@ Partial Public Class ShellPage
         End With
 
         AddHandler Loaded, AddressOf OnLoaded
+        AddHandler ShellViewModel.FloatingWindows.CollectionChanged, AddressOf OnFloatingWindowsChanged
     End Sub
+
+    ''' <summary>003's Shell, this page's DataContext.</summary>
+    Private ReadOnly Property ShellViewModel As VM.Shell
+        Get
+            Return DirectCast(DataContext, VM.Shell)
+        End Get
+    End Property
 
     ''' <summary>
     ''' The start-up view model asks for the login view before MainWindow loads this page; a page that has
@@ -71,7 +79,11 @@ Partial Public Class ShellPage
         If Payload Is Nothing OrElse String.IsNullOrEmpty(Payload.Destination) Then Return
 
         Dim DataContext As Object = Payload.DataContext
-        If DataContext Is Nothing Then DataContext = CreateViewModel(Payload.Destination)
+        If DataContext Is Nothing Then
+            DataContext = CreateViewModel(Payload.Destination)
+            ' The shell's payload names the page's view model from now on (Shell.ContentViewModel: Save, help).
+            Payload.DataContext = DataContext
+        End If
 
         Dim View As FrameworkElement = FindView(Payload.Destination)
         If View Is Nothing Then
@@ -81,6 +93,42 @@ Partial Public Class ShellPage
         ContentHost.DataContext = DataContext
         View.DataContext = DataContext
         ContentHost.Content = View
+    End Sub
+
+    ''' <summary>
+    ''' Shell.FloatingWindows (NavigationManagerFloatingWindowEvent): each is a window beside the shell showing the view
+    ''' of its ViewName with its DataContext; closing it closes the floating window (NavigationManagerFloatingWindowCloseEvent).
+    ''' </summary>
+    Private ReadOnly m_FloatingWindows As New Dictionary(Of VM.FloatingWindowWrapper, Window)
+
+    Private Sub OnFloatingWindowsChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
+        For Each Wrapper In m_FloatingWindows.Keys.Where(Function(_W) Not ShellViewModel.FloatingWindows.Contains(_W)).ToList()
+            Dim Closing As Window = m_FloatingWindows(Wrapper)
+            m_FloatingWindows.Remove(Wrapper)
+            Closing.Close()
+        Next
+        For Each Wrapper In ShellViewModel.FloatingWindows.Where(Function(_W) Not m_FloatingWindows.ContainsKey(_W)).ToList()
+            Dim Floating As New Window With {.Title = Wrapper.Key, .Owner = Window.GetWindow(Me), .ShowInTaskbar = False}
+            If Wrapper.Width > 0 Then Floating.Width = Wrapper.Width
+            If Wrapper.Height > 0 Then Floating.Height = Wrapper.Height
+            Dim Shown As VM.FloatingWindowWrapper = Wrapper
+            ShowFloatingWindowView(Floating, Shown)
+            AddHandler Shown.FloatingWindowViewAndDataContextChangedEvent, Sub(_W) ShowFloatingWindowView(Floating, _W)
+            AddHandler Floating.Closed, Sub()
+                                            If m_FloatingWindows.Remove(Shown) Then
+                                                VM.EventAggregatorservice.EventService.GetEvent(Of VM.Events.NavigationManagerFloatingWindowCloseEvent)().Publish(Shown.Key)
+                                            End If
+                                        End Sub
+            m_FloatingWindows.Add(Wrapper, Floating)
+            Floating.Show()
+        Next
+    End Sub
+
+    Private Shared Sub ShowFloatingWindowView(Floating As Window, Wrapper As VM.FloatingWindowWrapper)
+        Dim View As FrameworkElement = If(String.IsNullOrEmpty(Wrapper.ViewName), Nothing, FindView(Wrapper.ViewName))
+        If View Is Nothing Then View = New TextBlock With {.Text = String.Format(CStr(Floating.TryFindResource("Shell.NoView")), Wrapper.ViewName), .Margin = New Thickness(12)}
+        View.DataContext = Wrapper.DataContext
+        Floating.Content = View
     End Sub
 
     ''' <summary>
