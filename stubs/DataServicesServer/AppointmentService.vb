@@ -316,14 +316,21 @@ Public Class AppointmentService
     End Function
 
     Public Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer) Implements IAppointmentDataService.AddOrUpdateAppointments
+        ' All or none: the batch is saved only when none of its appointments overlaps a booked one or another of the batch.
         Dim conflicts As New List(Of Integer)
+        Dim booked As List(Of Appointment) = Table(Of Appointment).Where(Function(a) Not a.IsCancelled)
         For Each appointment In Appointments
             Dim candidate As Appointment = appointment
-            Dim overlaps As Boolean = Table(Of Appointment).Where(Function(a) a.ID <> candidate.ID AndAlso Not a.IsCancelled AndAlso a.ClinicID = candidate.ClinicID AndAlso
-                                                                       a.ScheduledDate.Date = candidate.ScheduledDate.Date AndAlso candidate.WICStaffID.HasValue AndAlso Nullable.Equals(a.WICStaffID, candidate.WICStaffID) AndAlso
-                                                                       a.ScheduledStartTime < candidate.ScheduledEndTime AndAlso candidate.ScheduledStartTime < a.ScheduledEndTime).Any()
-            If overlaps Then conflicts.Add(candidate.ID) Else Table(Of Appointment).Save(candidate)
+            Dim overlaps As Boolean = booked.Any(Function(a) Not ReferenceEquals(a, candidate) AndAlso (a.ID = 0 OrElse a.ID <> candidate.ID) AndAlso a.ClinicID = candidate.ClinicID AndAlso
+                                                     a.ScheduledDate.Date = candidate.ScheduledDate.Date AndAlso candidate.WICStaffID.HasValue AndAlso Nullable.Equals(a.WICStaffID, candidate.WICStaffID) AndAlso
+                                                     a.ScheduledStartTime < candidate.ScheduledEndTime AndAlso candidate.ScheduledStartTime < a.ScheduledEndTime)
+            If overlaps Then
+                conflicts.Add(candidate.ID)
+            ElseIf Not candidate.IsCancelled Then
+                booked.Add(candidate)
+            End If
         Next
+        If conflicts.Count = 0 Then Appointments.ForEach(Sub(a) Table(Of Appointment).Save(a))
         Return conflicts
     End Function
 

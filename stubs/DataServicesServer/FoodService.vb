@@ -515,6 +515,12 @@ Public Class FoodService
         Return printed.Count > 0
     End Function
 
+    Public Function GetFoodInstrumentsByFamily(FamilyID As Integer, IncludeVoided As Boolean) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsByFamily
+        Dim voided = Table(Of FoodInstrumentVoid).All().Select(Function(v) v.FoodInstrumentID).ToList()
+        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = FamilyID AndAlso (IncludeVoided OrElse Not voided.Contains(f.ID))).
+            OrderBy(Function(f) f.SerialNumber).ToList()
+    End Function
+
     Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements IFoodDataService.VoidSelectedFoodInstruments
         ' Voids each instrument on that day for that reason (lookup FIVoidReason ID); False when one is unknown.
         For Each id In FoodInstrumentIDs

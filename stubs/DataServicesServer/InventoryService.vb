@@ -139,6 +139,12 @@ Public Class InventoryService
         Return Table(Of ProductType).Save(Type)
     End Function
 
+    Public Function GetInventoryTransferRequest(ID As Integer) As InventoryTransferRequest Implements IInventoryDataService.GetInventoryTransferRequest
+        Dim request As InventoryTransferRequest = Table(Of InventoryTransferRequest).Find(ID)
+        If request IsNot Nothing AndAlso request.FromWarehouseID.HasValue Then request.FromWarehouse = Table(Of Warehouse).Find(request.FromWarehouseID.Value)
+        Return request
+    End Function
+
     Public Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer Implements IInventoryDataService.SaveInventoryTransferRequest
         For Each line In Request.InventoryTransferRequestProducts
             For Each item In line.InventoryTransferRequestItems

@@ -201,7 +201,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetClinicRoomsWithDetails(ClinicID As Integer, StartTime As Date, EndTime As Date) As List(Of ClinicRoom)
 
-        ''' <summary>Saves the appointments that fit; returns the IDs of those that overlap another booked appointment of the same staff member on the same day, which are left unsaved.</summary>
+        ''' <summary>Saves the appointments when none overlaps another booked appointment (or another of them) of the same staff member on the same day; else saves none and returns the IDs of those that overlap.</summary>
         <OperationContract()>
         Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer)
         ''' <summary>Every navigation page, marked Selected when the appointment type uses it.</summary>

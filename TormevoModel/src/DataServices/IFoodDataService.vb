@@ -294,6 +294,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber As Long, EndingSerialNumber As Long) As Boolean
 
+        ''' <summary>The food instruments issued to the family, without those voided unless IncludeVoided.</summary>
+        <OperationContract()>
+        Function GetFoodInstrumentsByFamily(FamilyID As Integer, IncludeVoided As Boolean) As List(Of FoodInstrument)
+
         ''' <summary>Voids the food instruments.</summary>
         <OperationContract()>
         Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean

@@ -89,6 +89,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveProductType(Type As ProductType) As Integer
 
+        ''' <summary>The transfer request with its product lines and items and its source warehouse; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetInventoryTransferRequest(ID As Integer) As InventoryTransferRequest
+
         ''' <summary>Stores the transfer request with its product lines and items (new when its ID is 0) and returns its ID.</summary>
         <OperationContract()>
         Function SaveInventoryTransferRequest(Request As InventoryTransferRequest) As Integer

@@ -58,8 +58,8 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>
-        ''' Saves the appointments; returns the IDs of those left unsaved because they overlap another
-        ''' booked appointment of the same staff member.
+        ''' Saves the appointments, all or none: returns the IDs of those that overlap another booked
+        ''' appointment of the same staff member, and then none is saved.
         ''' </summary>
         Public Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer)
             Return Service.AddOrUpdateAppointments(Appointments, MarkCalendarSlotsAsAvailable, MarkAssetSlotsAsAvailable)

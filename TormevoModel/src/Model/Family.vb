@@ -150,6 +150,23 @@ Namespace Tormevo.Model
             Save()
         End Sub
 
+        ''' <summary>
+        ''' Saves the family, then each of the individuals given as one of its members (a new one takes the ID
+        ''' it was stored under); the family then lists them with its other members. True once all are saved.
+        ''' </summary>
+        Public Function SaveFamilyAndIndividuals(Individuals As List(Of Individual)) As Boolean
+            If Save() <= 0 Then Return False
+            For Each member In Individuals
+                member.FamilyID = ID
+                member.ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(member)
+                If member.ID <= 0 Then Return False
+            Next
+            Dim others = If(AllIndividuals, New List(Of Individual)).Where(Function(_I) Not Individuals.Any(Function(_N) _N.ID = _I.ID))
+            AllIndividuals = others.Concat(Individuals).ToList()
+            LivingIndividuals = AllIndividuals.Where(Function(_I) Not _I.DeceasedDate.HasValue).ToList()
+            Return True
+        End Function
+
         Private Function Save() As Integer
             ID = DataServicesFactory.GetFamilyDataservice().SaveFamily(Me)
             Return ID

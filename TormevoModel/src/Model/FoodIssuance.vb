@@ -123,6 +123,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
         End Function
 
+        ''' <summary>The food instruments issued to the family, without those voided unless IncludeVoided.</summary>
+        Public Shared Function GetFoodInstrumentsByFamily(FamilyID As Integer, IncludeVoided As Boolean) As List(Of FoodInstrument)
+            Return DataServicesFactory.GetFoodDataService().GetFoodInstrumentsByFamily(FamilyID, IncludeVoided)
+        End Function
+
         ''' <summary>Voids the food instruments.</summary>
         Public Shared Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean
             Return DataServicesFactory.GetFoodDataService().VoidSelectedFoodInstruments(ClinicID, FoodInstrumentIDs, VoidReason, VoidDate)

@@ -344,6 +344,10 @@ Namespace Tormevo.ProxyService
             Return Service.UpdateFoodInstrumentFICreationStatustoPending(StartingSerialNumber, EndingSerialNumber)
         End Function
 
+        Public Function GetFoodInstrumentsByFamily(FamilyID As Integer, IncludeVoided As Boolean) As List(Of Model.FoodInstrument) Implements Model.IFoodDataService.GetFoodInstrumentsByFamily
+            Return Service.GetFoodInstrumentsByFamily(FamilyID, IncludeVoided)
+        End Function
+
         Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements Model.IFoodDataService.VoidSelectedFoodInstruments
             Return Service.VoidSelectedFoodInstruments(ClinicID, FoodInstrumentIDs, VoidReason, VoidDate)
         End Function

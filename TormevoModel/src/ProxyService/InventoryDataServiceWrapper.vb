@@ -96,6 +96,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveProductType(Type)
         End Function
 
+        Public Function GetInventoryTransferRequest(ID As Integer) As Model.InventoryTransferRequest Implements Model.IInventoryDataService.GetInventoryTransferRequest
+            Return Service.GetInventoryTransferRequest(ID)
+        End Function
+
         Public Function SaveInventoryTransferRequest(Request As Model.InventoryTransferRequest) As Integer Implements Model.IInventoryDataService.SaveInventoryTransferRequest
             Return Service.SaveInventoryTransferRequest(Request)
         End Function
