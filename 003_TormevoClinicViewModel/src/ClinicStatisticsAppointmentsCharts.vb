@@ -20,4 +20,8 @@ Public Class ClinicStatisticsAppointmentsCharts
             Return m_ClinicID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        LoadAppointmentsChart()
+    End Sub
 End Class

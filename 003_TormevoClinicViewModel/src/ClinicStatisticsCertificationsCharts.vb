@@ -20,4 +20,8 @@ Public Class ClinicStatisticsCertificationsCharts
             Return m_ClinicID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        LoadCertificationsChart()
+    End Sub
 End Class

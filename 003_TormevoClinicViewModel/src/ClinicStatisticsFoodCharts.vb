@@ -20,4 +20,16 @@ Public Class ClinicStatisticsFoodCharts
             Return m_ClinicID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        StartChart("Total Food Cost By Clinic", "Clinics", "Total Food Cost")
+        AllClinicsFoodCost = Model.Clinic.GetLocalAgencyAllClinicsFoodCostByReportingPeriod(CurrentMonthToDate, ReportingFiscalYear, ReportingMonth, ShowForAllMonths, m_ClinicID)
+        For Each foodCostItem In AllClinicsFoodCost
+            AddClinicPoint(foodCostItem.ClinicID, Convert.ToDouble(foodCostItem.FoodCost.GetValueOrDefault()), "Total Food Cost")
+        Next
+        RaisePropertyChanged("AllClinicsFoodCost")
+    End Sub
+
+    ''' <summary>The food cost of each clinic of the clinic's local agency in the reporting period.</summary>
+    Public Property AllClinicsFoodCost As List(Of Model.FoodCostReport) = New List(Of Model.FoodCostReport)
 End Class

@@ -20,4 +20,12 @@ Public Class ClinicStatisticsSpaceCharts
             Return m_ClinicID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        ' The space of a clinic is counted in the rooms it has to see participants in.
+        StartChart("Clinic Space", "Clinics", "Rooms")
+        For Each _ID In ClinicIDs
+            AddClinicPoint(_ID, Model.ClinicRoom.GetByClinicID(_ID).Count, "Rooms")
+        Next
+    End Sub
 End Class

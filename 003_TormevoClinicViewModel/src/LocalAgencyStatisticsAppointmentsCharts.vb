@@ -20,4 +20,8 @@ Public Class LocalAgencyStatisticsAppointmentsCharts
             Return m_LocalAgencyID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        LoadAppointmentsChart()
+    End Sub
 End Class

@@ -20,4 +20,8 @@ Public Class LocalAgencyStatisticsCertificationsCharts
             Return m_LocalAgencyID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        LoadCertificationsChart()
+    End Sub
 End Class

@@ -20,4 +20,17 @@ Public Class LocalAgencyStatisticsStaffCharts
             Return m_LocalAgencyID
         End Get
     End Property
+
+    Protected Overrides Sub LoadStatistics()
+        ' The staff of the agency's clinics by category: how many hold each role at them.
+        StartChart("Staff By Category", "Roles", "Staff")
+        Dim roleNames As Dictionary(Of Integer, String) = Model.AppRole.GetAllAppRoles().ToDictionary(Function(_R) _R.ID, Function(_R) _R.Name)
+        Dim assignments = ClinicIDs.SelectMany(Function(_ID) Model.AppUserAppRoleClinic.GetAppUserAppRoleClinicsByClinic(_ID)).ToList()
+        For Each role In assignments.GroupBy(Function(_A) _A.AppRoleID).OrderBy(Function(_G) _G.Key)
+            Dim staff As Integer = role.Select(Function(_A) _A.AppUserID).Distinct().Count()
+            Demo.Series1.Add(New SelectedChartsData With {.DependantValue = staff, .IndependantValue = If(roleNames.ContainsKey(role.Key), roleNames(role.Key), role.Key.ToString()),
+                                                         .ToolTip = If(roleNames.ContainsKey(role.Key), roleNames(role.Key), Nothing), .DataPointToolTip = "Staff"})
+            Demo.XMax = Math.Max(Demo.XMax, staff)
+        Next
+    End Sub
 End Class
