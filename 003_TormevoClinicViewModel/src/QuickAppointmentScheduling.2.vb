@@ -10,6 +10,7 @@ Partial Public Class QuickAppointmentScheduling
         Me.Family = Family
         Me.Appointments = AppointmentsToBeScheduled
         Me.ClinicCalendarData = ClinicCalendarData
+        ProposeAppointments()
     End Sub
 
     ''' <summary>Books what the search criteria find for the family; NewRequestID is the telehealth request being answered.</summary>
@@ -17,6 +18,7 @@ Partial Public Class QuickAppointmentScheduling
         Me.Family = Family
         Me.Criteria = Criteria
         Me.NewRequestID = NewRequestID
+        ProposeAppointments()
     End Sub
 
     ''' <summary>Moves the family's appointments to what the search criteria find.</summary>
@@ -24,6 +26,7 @@ Partial Public Class QuickAppointmentScheduling
         Me.Family = Family
         Me.Appointments = AppointmentsToBeRescheduled
         Me.Criteria = Criteria
+        ProposeAppointments()
     End Sub
 
     Public Property Family As Model.Family

@@ -141,7 +141,11 @@ Public Class InventoryService
 
     Public Function GetInventoryTransferRequest(ID As Integer) As InventoryTransferRequest Implements IInventoryDataService.GetInventoryTransferRequest
         Dim request As InventoryTransferRequest = Table(Of InventoryTransferRequest).Find(ID)
-        If request IsNot Nothing AndAlso request.FromWarehouseID.HasValue Then request.FromWarehouse = Table(Of Warehouse).Find(request.FromWarehouseID.Value)
+        If request Is Nothing Then Return Nothing
+        If request.FromWarehouseID.HasValue Then request.FromWarehouse = Table(Of Warehouse).Find(request.FromWarehouseID.Value)
+        If [Enum].IsDefined(GetType(InventoryTransferRequestStatus), request.ctInventoryTransferRequestStatusID) Then
+            request.InventoryTransferRequestStatusName = Tormevo.Framework.ExtensionMethods.StringValue(CType(request.ctInventoryTransferRequestStatusID, InventoryTransferRequestStatus))
+        End If
         Return request
     End Function
 
