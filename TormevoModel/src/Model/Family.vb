@@ -161,9 +161,11 @@ Namespace Tormevo.Model
                 member.ID = DataServicesFactory.GetFamilyDataservice().SaveIndividual(member)
                 If member.ID <= 0 Then Return False
             Next
-            Dim others = If(AllIndividuals, New List(Of Individual)).Where(Function(_I) Not Individuals.Any(Function(_N) _N.ID = _I.ID))
-            AllIndividuals = others.Concat(Individuals).ToList()
-            LivingIndividuals = AllIndividuals.Where(Function(_I) Not _I.DeceasedDate.HasValue).ToList()
+            If Individuals.Count > 0 Then
+                AllIndividuals = If(AllIndividuals, New List(Of Individual)).Where(Function(_I) Not Individuals.Any(Function(_N) _N.ID = _I.ID)).Concat(Individuals).ToList()
+                LivingIndividuals = If(LivingIndividuals, New List(Of Individual)).Where(Function(_I) Not Individuals.Any(Function(_N) _N.ID = _I.ID)).
+                    Concat(Individuals.Where(Function(_I) Not _I.DeceasedDate.HasValue)).ToList()
+            End If
             Return True
         End Function
 
