@@ -51,7 +51,7 @@ Public Class FamilyVM
     ''' <summary>Stores the family's basic information.</summary>
     Public ReadOnly Property SaveCommand As ICommand
         Get
-            Return New RelayCommand(AddressOf OnSave, Function(param) m_Family IsNot Nothing AndAlso (IsBasicInfoUpdated OrElse PageIsDirty) AndAlso Not PageIsReadOnly)
+            Return New RelayCommand(AddressOf OnSave, Function(param) m_Family IsNot Nothing AndAlso Not PageIsReadOnly)
         End Get
     End Property
 
