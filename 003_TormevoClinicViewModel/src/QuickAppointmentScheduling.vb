@@ -66,6 +66,7 @@ Partial Public Class QuickAppointmentScheduling
             ProposedAppointments = New ObservableCollection(Of Model.Appointment)(If(Appointments, New List(Of Model.Appointment)))
             Return
         End If
+        ' Until a time is found, each appointment wanted holds its length in ScheduledEndTime.
         Dim wanted As New List(Of Model.Appointment)
         If Appointments IsNot Nothing AndAlso Appointments.Count > 0 Then
             wanted.AddRange(Appointments.Select(Function(_A) New Model.Appointment With {.ID = _A.ID, .FamilyID = _A.FamilyID, .IndividualID = _A.IndividualID, .AppointmentTypeID = _A.AppointmentTypeID,
