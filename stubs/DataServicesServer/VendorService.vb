@@ -792,6 +792,73 @@ Public Class VendorService
         Return Table(Of VendorAppealHearing).Save(Hearing)
     End Function
 
+    Public Function SavePeerGroup(Group As PeerGroup, Criteria As PeerGroupCriteria) As Integer Implements IVendorDataService.SavePeerGroup
+        Table(Of PeerGroup).Save(Group)
+        For Each old In Table(Of PeerGroupCriteria).Where(Function(c) c.PeerGroupID = Group.ID)
+            Table(Of PeerGroupCriteria).Remove(old.ID)
+        Next
+        If Criteria IsNot Nothing Then
+            Criteria.ID = 0
+            Criteria.PeerGroupID = Group.ID
+            Table(Of PeerGroupCriteria).Save(Criteria)
+        End If
+        Return Group.ID
+    End Function
+
+    Public Function SaveMonitoringVisit(Visit As MonitoringVisit) As Integer Implements IVendorDataService.SaveMonitoringVisit
+        Return Table(Of MonitoringVisit).Save(Visit)
+    End Function
+
+    Public Function GetComplianceBuy(ID As Integer) As ComplianceBuy Implements IVendorDataService.GetComplianceBuy
+        Return Table(Of ComplianceBuy).Find(ID)
+    End Function
+
+    Public Function SaveComplianceBuy(Buy As ComplianceBuy) As Integer Implements IVendorDataService.SaveComplianceBuy
+        Dim previous = Table(Of ComplianceBuy).Find(Buy.ID)
+        If previous IsNot Nothing AndAlso previous.ComplianceBuyDetails IsNot Nothing Then
+            For Each detail In previous.ComplianceBuyDetails
+                Table(Of ComplianceBuyDetail).Remove(detail.ID)
+            Next
+        End If
+        If Buy.ComplianceBuyDetails IsNot Nothing Then
+            For Each detail In Buy.ComplianceBuyDetails
+                Table(Of ComplianceBuyDetail).Save(detail)
+            Next
+        End If
+        Table(Of ComplianceBuy).Save(Buy)
+        Dim investigation = Table(Of Investigation).Find(Buy.InvestigationID)
+        If investigation IsNot Nothing Then
+            If investigation.ComplianceBuys Is Nothing Then investigation.ComplianceBuys = New List(Of ComplianceBuy)
+            investigation.ComplianceBuys.RemoveAll(Function(c) c.ID = Buy.ID)
+            investigation.ComplianceBuys.Add(Buy)
+            Table(Of Investigation).Save(investigation)
+        End If
+        Return Buy.ID
+    End Function
+
+    Public Function GetVendorDisqualification(ID As Integer) As VendorDisqualification Implements IVendorDataService.GetVendorDisqualification
+        Return Table(Of VendorDisqualification).Find(ID)
+    End Function
+
+    Public Function GetVendorDisqualifications(VendorID As Integer) As List(Of VendorDisqualification) Implements IVendorDataService.GetVendorDisqualifications
+        Return Table(Of VendorDisqualification).Where(Function(d) d.VendorID = VendorID)
+    End Function
+
+    Public Function SaveVendorDisqualification(Disqualification As VendorDisqualification) As Integer Implements IVendorDataService.SaveVendorDisqualification
+        Dim vendor = Table(Of Vendor).Find(Disqualification.VendorID)
+        If vendor Is Nothing Then Throw New FaultException("No vendor " & Disqualification.VendorID & ".")
+        Dim authorization = vendor.CurrentVendorAuthorization
+        If authorization IsNot Nothing Then
+            authorization = If(Table(Of VendorAuthorization).Find(authorization.ID), authorization)
+            authorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Disqualified
+            authorization.ExpirationDate = If(Disqualification.IsPermanent OrElse Not Disqualification.EndDate.HasValue, Date.MaxValue.Date, Disqualification.EndDate.Value)
+            Table(Of VendorAuthorization).Save(authorization)
+            vendor.CurrentVendorAuthorization = authorization
+            Disqualification.VendorAuthorizationID = authorization.ID
+        End If
+        Return Table(Of VendorDisqualification).Save(Disqualification)
+    End Function
+
     Public Function SaveVendorRepresentative(Representative As VendorRepresentative) As Integer Implements IVendorDataService.SaveVendorRepresentative
         Return Table(Of VendorRepresentative).Save(Representative)
     End Function
@@ -989,7 +1056,10 @@ Public Class VendorService
     End Sub
 
     Public Function GetVendorCountByPeerGroup(PeerGroupID As Integer) As Integer Implements IVendorDataService.GetVendorCountByPeerGroup
-        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue).Select(Function(a) a.VendorID).Distinct().Count()
+        ' The vendors whose current assignment (the mass update's or one made on the vendor's screen) is to that group.
+        Return Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue).Select(Function(a) a.VendorID).
+            Union(Table(Of PeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso a.StartDate.Date <= Date.Today AndAlso
+                                                                   (Not a.EndDate.HasValue OrElse a.EndDate.Value.Date >= Date.Today)).Select(Function(a) a.VendorID)).Distinct().Count()
     End Function
 
     Public Function GetAssessedVendorViolationsForMonitorVisit(MonitoringVisitID As Integer) As List(Of VendorViolation) Implements IVendorDataService.GetAssessedVendorViolationsForMonitorVisit

@@ -116,6 +116,22 @@ Public Class VendorsAreaTests
         Assert.Equal(12.5D, m_Client.RebateInvoiceAdjustmentAmount(8880))
     End Sub
 
+    <Fact>
+    Public Sub DefinePeerGroupAndPeerGroupAssignmentPutTheVendorInTheNewGroup()
+        Dim groupID = m_Client.DefinePeerGroup("Corner Stores 4001", 3D)
+        Assert.Equal(Tuple.Create("Corner Stores 4001", 3D), m_Client.PeerGroupWithRegisters(groupID))
+        Dim id = m_Client.SaveVendor("Assigned Grocer", 0)
+        m_Client.AssignPeerGroup(id, groupID)
+        Assert.Equal(Tuple.Create(groupID, 1), m_Client.CurrentPeerGroupAndCount(id, groupID))
+    End Sub
+
+    <Fact>
+    Public Sub VendorAppealSavesTheNewHearingOfTheVendor()
+        Dim id = m_Client.SaveVendor("Appealed Grocer", 0)
+        Dim hearingID = m_Client.SaveAppealHearing(id, "Hale", "Courthouse 4")
+        Assert.Equal({Tuple.Create(hearingID, "Hale", "Courthouse 4")}, m_Client.AppealHearings(id))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -298,6 +314,37 @@ Public Class VendorsAreaClient
 
     Public Function RebateInvoiceAdjustmentAmount(RebateInvoiceID As Integer) As Decimal
         Return RebateInvoiceAdjustment.GetRebateInvoiceAdjustmentByRebateInvoiceID(RebateInvoiceID).Amount
+    End Function
+
+    ''' <summary>Defines a peer group of vendors with at least that many registers, as DefinePeerGroup saves it; returns its ID.</summary>
+    Public Function DefinePeerGroup(Name As String, MinRegisters As Decimal) As Integer
+        Return PeerGroup.SavePeerGroup(New PeerGroup With {.Name = Name}, New PeerGroupCriteria With {.NumberOfRegistersMinRange = MinRegisters, .NumberOfRegistersMaxRange = 99D})
+    End Function
+
+    Public Function PeerGroupWithRegisters(PeerGroupID As Integer) As Tuple(Of String, Decimal)
+        Return Tuple.Create(PeerGroup.GetAllPeerGroups().Single(Function(g) g.ID = PeerGroupID).Name,
+                            PeerGroup.GetCriteriaForAllPeerGroups().Single(Function(c) c.PeerGroupID = PeerGroupID).NumberOfRegistersMinRange)
+    End Function
+
+    ''' <summary>Assigns the vendor to the group from today on, as PeerGroupAssignment saves it.</summary>
+    Public Sub AssignPeerGroup(VendorID As Integer, PeerGroupID As Integer)
+        Dim assignment As New PeerGroupAssignment With {.VendorID = VendorID, .PeerGroupID = PeerGroupID, .StartDate = Date.Today}
+        assignment.Save()
+    End Sub
+
+    ''' <summary>(the vendor's current peer group, how many vendors that group has).</summary>
+    Public Function CurrentPeerGroupAndCount(VendorID As Integer, PeerGroupID As Integer) As Tuple(Of Integer, Integer)
+        Return Tuple.Create(Vendor.GetCurrentPeerGroupAssignment(VendorID).PeerGroupID, PeerGroup.GetVendorCountByPeerGroup(PeerGroupID))
+    End Function
+
+    ''' <summary>Stores a new hearing of the vendor as VendorAppeal stores the one its popup hands over; returns its ID.</summary>
+    Public Function SaveAppealHearing(VendorID As Integer, OfficerLastName As String, Location As String) As Integer
+        Return VendorAppealHearing.Save(New VendorAppealHearing With {.VendorID = VendorID, .RequestedDate = Date.Today, .ScheduledDate = Date.Today,
+                                                                      .OfficerLastName = OfficerLastName, .OfficerFirstName = "Judge", .OfficerID = "A-1", .Location = Location})
+    End Function
+
+    Public Function AppealHearings(VendorID As Integer) As Tuple(Of Integer, String, String)()
+        Return VendorAppealHearing.GetVendorAppealHearings(VendorID).Select(Function(h) Tuple.Create(h.ID, h.OfficerLastName, h.Location)).ToArray()
     End Function
 
 End Class

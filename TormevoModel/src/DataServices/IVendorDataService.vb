@@ -546,6 +546,33 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing)
 
+        ''' <summary>Stores the peer group (a new one when ID is 0) with its criteria, which replace those of the group (none when Nothing); returns the group's ID.</summary>
+        <OperationContract()>
+        Function SavePeerGroup(Group As PeerGroup, Criteria As PeerGroupCriteria) As Integer
+
+        ''' <summary>Stores the monitoring visit (a new one when ID is 0); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMonitoringVisit(Visit As MonitoringVisit) As Integer
+
+        ''' <summary>The compliance buy of that ID with its details; Nothing when there is none.</summary>
+        <OperationContract()>
+        Function GetComplianceBuy(ID As Integer) As ComplianceBuy
+
+        ''' <summary>Stores the compliance buy (a new one when ID is 0) with its details, in its investigation when it has one; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveComplianceBuy(Buy As ComplianceBuy) As Integer
+
+        <OperationContract()>
+        Function GetVendorDisqualification(ID As Integer) As VendorDisqualification
+
+        ''' <summary>The disqualifications of that vendor.</summary>
+        <OperationContract()>
+        Function GetVendorDisqualifications(VendorID As Integer) As List(Of VendorDisqualification)
+
+        ''' <summary>Stores the disqualification (a new one when ID is 0) and disqualifies the vendor's current authorization until its end date (for good when permanent); returns its ID.</summary>
+        <OperationContract()>
+        Function SaveVendorDisqualification(Disqualification As VendorDisqualification) As Integer
+
         ''' <summary>Starts the vendor's reauthorization: stores a new authorization in approval as its reauthorization authorization, marks the vendor reauthorizing and returns the authorization.</summary>
         <OperationContract()>
         Function BeginVendorReauthorization(VendorID As Integer) As VendorAuthorization

@@ -11,6 +11,23 @@ Namespace Tormevo.Model
         Public Property CompletedDate As Date
         Public Property CompletedByAppUserID As Integer?
         Public Property CommentThreadID As Integer
+        ''' <summary>The investigation the buy belongs to; 0 when it belongs to none.</summary>
+        Public Property InvestigationID As Integer
+        Public Property VendorID As Integer
+        ''' <summary>The mock participant whose food instruments were used; Nothing until chosen.</summary>
+        Public Property MockParticipantID As Integer?
+        Public Property BuyDate As Date
+        ''' <summary>The food instruments used at the buy, with what the receipt says.</summary>
+        Public Property ComplianceBuyDetails As List(Of ComplianceBuyDetail)
+
+        Public Shared Function GetComplianceBuy(ID As Integer) As ComplianceBuy
+            Return DataServicesFactory.GetVendorDataservice().GetComplianceBuy(ID)
+        End Function
+
+        ''' <summary>Stores the buy with its details (in its investigation, when it has one); a new buy takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetVendorDataservice().SaveComplianceBuy(Me)
+        End Sub
 
         ''' <summary>The comments of the buy's comment thread.</summary>
         Public Function GetComments() As List(Of Comment)

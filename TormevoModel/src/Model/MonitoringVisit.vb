@@ -29,6 +29,11 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataService().GetAssessedVendorViolations(ID)
         End Function
 
+        ''' <summary>Stores the visit (a new one when ID is 0); a new visit takes its ID.</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetVendorDataService().SaveMonitoringVisit(Me)
+        End Sub
+
         Public Shared Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit
             Return DataServicesFactory.GetVendorDataService().GetMonitoringVisitByID(ID)
         End Function

@@ -42,6 +42,13 @@ Namespace Tormevo.Model
             Return GetPeerGroup(Criteria.PeerGroupID)?.Name
         End Function
 
+        ''' <summary>Stores the peer group (a new one when ID is 0) with its criteria, which replace those it had; the group takes its ID, which is returned.</summary>
+        Public Shared Function SavePeerGroup(Group As PeerGroup, Criteria As PeerGroupCriteria) As Integer
+            Group.ID = DataServicesFactory.GetVendorDataservice().SavePeerGroup(Group, Criteria)
+            If Criteria IsNot Nothing Then Criteria.PeerGroupID = Group.ID
+            Return Group.ID
+        End Function
+
         Public Sub DeletePeerGroup(Group As PeerGroup)
             DataServicesFactory.GetVendorDataservice().DeletePeerGroup(Group.ID)
         End Sub

@@ -22,6 +22,11 @@ Namespace Tormevo.Model
             Return Hearing.ID
         End Function
 
+        ''' <summary>The appeal hearings of that vendor.</summary>
+        Public Shared Function GetVendorAppealHearings(VendorID As Integer) As List(Of VendorAppealHearing)
+            Return DataServicesFactory.GetVendorDataservice().GetVendorAppealHearings(VendorID)
+        End Function
+
         ''' <summary>The vendor whose appeal the hearing is for.</summary>
         Public Property VendorID As Integer
     End Class

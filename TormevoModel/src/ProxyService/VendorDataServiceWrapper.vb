@@ -614,6 +614,34 @@ Namespace Tormevo.ProxyService
             Return Service.GetVendorAppealHearings(VendorID)
         End Function
 
+        Public Function SavePeerGroup(Group As Model.PeerGroup, Criteria As Model.PeerGroupCriteria) As Integer Implements Model.IVendorDataService.SavePeerGroup
+            Return Service.SavePeerGroup(Group, Criteria)
+        End Function
+
+        Public Function SaveMonitoringVisit(Visit As Model.MonitoringVisit) As Integer Implements Model.IVendorDataService.SaveMonitoringVisit
+            Return Service.SaveMonitoringVisit(Visit)
+        End Function
+
+        Public Function GetComplianceBuy(ID As Integer) As Model.ComplianceBuy Implements Model.IVendorDataService.GetComplianceBuy
+            Return Service.GetComplianceBuy(ID)
+        End Function
+
+        Public Function SaveComplianceBuy(Buy As Model.ComplianceBuy) As Integer Implements Model.IVendorDataService.SaveComplianceBuy
+            Return Service.SaveComplianceBuy(Buy)
+        End Function
+
+        Public Function GetVendorDisqualification(ID As Integer) As Model.VendorDisqualification Implements Model.IVendorDataService.GetVendorDisqualification
+            Return Service.GetVendorDisqualification(ID)
+        End Function
+
+        Public Function GetVendorDisqualifications(VendorID As Integer) As List(Of Model.VendorDisqualification) Implements Model.IVendorDataService.GetVendorDisqualifications
+            Return Service.GetVendorDisqualifications(VendorID)
+        End Function
+
+        Public Function SaveVendorDisqualification(Disqualification As Model.VendorDisqualification) As Integer Implements Model.IVendorDataService.SaveVendorDisqualification
+            Return Service.SaveVendorDisqualification(Disqualification)
+        End Function
+
         Public Function BeginVendorReauthorization(VendorID As Integer) As Model.VendorAuthorization Implements Model.IVendorDataService.BeginVendorReauthorization
             Return Service.BeginVendorReauthorization(VendorID)
         End Function
