@@ -132,6 +132,31 @@ Public Class VendorsAreaTests
         Assert.Equal({Tuple.Create(hearingID, "Hale", "Courthouse 4")}, m_Client.AppealHearings(id))
     End Sub
 
+    <Fact>
+    Public Sub VendorMonitoringVisitSavesTheAuthorizationsVisitAndItsClosing()
+        Dim id = m_Client.SaveVendor("Visited Grocer", 0)
+        Dim visitID = m_Client.SaveMonitoringVisit(id)
+        Assert.Equal(Tuple.Create(True, visitID), m_Client.OpenVisitAndAuthorizationVisit(id))
+        m_Client.CloseMonitoringVisit(visitID)
+        Assert.Equal(Tuple.Create(False, visitID), m_Client.OpenVisitAndAuthorizationVisit(id))
+    End Sub
+
+    <Fact>
+    Public Sub ComplianceBuySavedInTheOpenInvestigationStaysOpenUntilCompleted()
+        Dim id = m_Client.SaveVendor("Bought Grocer", 0)
+        Dim buyID = m_Client.SaveComplianceBuy(id, 12.5D)
+        Assert.Equal(Tuple.Create(True, 12.5D), m_Client.OpenBuyAndReceiptTotal(id, buyID))
+        m_Client.CompleteComplianceBuy(buyID)
+        Assert.Equal(Tuple.Create(False, 12.5D), m_Client.OpenBuyAndReceiptTotal(id, buyID))
+    End Sub
+
+    <Fact>
+    Public Sub VendorDisqualificationDisqualifiesTheVendorsAuthorizationUntilItsEnd()
+        Dim id = m_Client.SaveVendor("Disqualified Grocer", 0)
+        m_Client.Disqualify(id, 6)
+        Assert.Equal(Tuple.Create(8, Date.Today.AddMonths(6), 1), m_Client.AuthorizationStatusEndAndDisqualifications(id))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -345,6 +370,65 @@ Public Class VendorsAreaClient
 
     Public Function AppealHearings(VendorID As Integer) As Tuple(Of Integer, String, String)()
         Return VendorAppealHearing.GetVendorAppealHearings(VendorID).Select(Function(h) Tuple.Create(h.ID, h.OfficerLastName, h.Location)).ToArray()
+    End Function
+
+    ''' <summary>Saves a new visit to the vendor for its authorization, as VendorMonitoringVisit does; returns its ID.</summary>
+    Public Function SaveMonitoringVisit(VendorID As Integer) As Integer
+        Dim visit As New MonitoringVisit With {.VendorID = VendorID, .DateOfVisit = Date.Today}
+        visit.Save()
+        Dim authorization = VendorAuthorization.GetVendorAuthorization(Vendor.GetVendor(VendorID).CurrentVendorAuthorization.ID)
+        authorization.VendorMonitoringVisitID = visit.ID
+        VendorAuthorization.UpdateVendorAuthorization(authorization)
+        Return visit.ID
+    End Function
+
+    ''' <summary>Stores the visit as MonitoringVisitClosure closes it.</summary>
+    Public Sub CloseMonitoringVisit(ID As Integer)
+        Dim visit = MonitoringVisit.GetMonitoringVisitByID(ID)
+        visit.CompletedDate = Date.Now
+        visit.ctMonitoringVisitAssessmentID = 1
+        visit.ClosedByAppUserID = 1
+        visit.Save()
+    End Sub
+
+    ''' <summary>(whether the vendor has an open visit, its authorization's visit).</summary>
+    Public Function OpenVisitAndAuthorizationVisit(VendorID As Integer) As Tuple(Of Boolean, Integer)
+        Dim v = Vendor.GetVendor(VendorID)
+        Return Tuple.Create(v.HasExistingOpenMonitoringVisit, VendorAuthorization.GetVendorAuthorization(v.CurrentVendorAuthorization.ID).VendorMonitoringVisitID)
+    End Function
+
+    ''' <summary>Saves a buy with one food instrument in the vendor's open investigation, as ComplianceBuy does; returns its ID.</summary>
+    Public Function SaveComplianceBuy(VendorID As Integer, ReceiptTotal As Decimal) As Integer
+        Dim opened As New Investigation With {.VendorID = VendorID, .OpenedDate = Date.Today, .lkInvestigationStatusID = 1}
+        opened.Save()
+        Dim buy As New ComplianceBuy With {.VendorID = VendorID, .BuyDate = Date.Today, .InvestigationID = Investigation.GetExistingOpenInvestigation(VendorID).ID,
+                                           .ComplianceBuyDetails = New List(Of ComplianceBuyDetail) From {New ComplianceBuyDetail With {.FoodInstrumentID = 4001, .ReceiptTotalAmount = ReceiptTotal}}}
+        buy.Save()
+        Return buy.ID
+    End Function
+
+    Public Sub CompleteComplianceBuy(ID As Integer)
+        Dim buy = ComplianceBuy.GetComplianceBuy(ID)
+        buy.CompletedDate = Date.Now
+        buy.CompletedByAppUserID = 1
+        buy.Save()
+    End Sub
+
+    ''' <summary>(whether the vendor has an open compliance buy, the buy's receipt total).</summary>
+    Public Function OpenBuyAndReceiptTotal(VendorID As Integer, ID As Integer) As Tuple(Of Boolean, Decimal)
+        Return Tuple.Create(Vendor.GetVendor(VendorID).HasExistingOpenComplianceBuy, ComplianceBuy.GetComplianceBuy(ID).ComplianceBuyDetails.Sum(Function(d) d.ReceiptTotalAmount))
+    End Function
+
+    ''' <summary>Disqualifies the vendor from today for that many months, as VendorDisqualificationManagement does.</summary>
+    Public Sub Disqualify(VendorID As Integer, Months As Integer)
+        Dim disqualification As New VendorDisqualification With {.VendorID = VendorID, .DisqualificationDate = Date.Today, .EndDate = Date.Today.AddMonths(Months), .Reason = "Overcharging"}
+        disqualification.Save()
+    End Sub
+
+    ''' <summary>(the vendor's authorization status, its end, how many disqualifications it has).</summary>
+    Public Function AuthorizationStatusEndAndDisqualifications(VendorID As Integer) As Tuple(Of Integer, Date, Integer)
+        Dim authorization = Vendor.GetVendor(VendorID).CurrentVendorAuthorization
+        Return Tuple.Create(authorization.VendorAuthorizationStatusID, authorization.ExpirationDate, VendorDisqualification.GetVendorDisqualifications(VendorID).Count)
     End Function
 
 End Class
