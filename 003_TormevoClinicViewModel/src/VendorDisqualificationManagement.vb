@@ -58,6 +58,10 @@ Public Class VendorDisqualificationManagement
         Set(value As Model.VendorDisqualification)
             m_Disqualification = value
             RaisePropertyChanged("Disqualification")
+            RaisePropertyChanged("CanEdit")
+            RaisePropertyChanged("DisqualificationDate")
+            RaisePropertyChanged("IsPermanent")
+            RaisePropertyChanged("Reason")
         End Set
     End Property
 
