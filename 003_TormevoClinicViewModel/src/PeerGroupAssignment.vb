@@ -11,6 +11,8 @@ Public Class PeerGroupAssignment
         PeerGroups = Model.PeerGroup.GetPeerGroupsExcludingMAR()
         StartDate = Model.TormevoDate.Today
         If Vendor IsNot Nothing Then
+            Dim evaluation = Model.Vendor.GetMassPeerGroupEvalList().FirstOrDefault(Function(e) e.VendorID = Vendor.ID)
+            If evaluation IsNot Nothing AndAlso evaluation.SuggestedPeerGroupID <> 0 Then m_SuggestedPeerGroupID = evaluation.SuggestedPeerGroupID
             CurrentAssignment = Model.Vendor.GetCurrentPeerGroupAssignment(Vendor.ID)
             If CurrentAssignment IsNot Nothing Then SelectedPeerGroup = PeerGroups.FirstOrDefault(Function(g) g.ID = CurrentAssignment.PeerGroupID)
         End If
@@ -63,6 +65,63 @@ Public Class PeerGroupAssignment
             PageIsDirty = True
             ClearValidationErrors("SelectedPeerGroup")
             RaisePropertyChanged("SelectedPeerGroup")
+            RaisePropertyChanged("IsManualOverride")
+        End Set
+    End Property
+
+    Private m_SuggestedPeerGroupID As Integer?
+    ''' <summary>The peer group whose criteria the vendor meets best; Nothing when none is suggested.</summary>
+    Public ReadOnly Property SuggestedPeerGroupName As String
+        Get
+            If Not m_SuggestedPeerGroupID.HasValue Then Return Nothing
+            Return PeerGroups.FirstOrDefault(Function(g) g.ID = m_SuggestedPeerGroupID.Value)?.Name
+        End Get
+    End Property
+
+    ''' <summary>True when the selected group is not the suggested one: the assignment then needs an override reason.</summary>
+    Public ReadOnly Property IsManualOverride As Boolean
+        Get
+            Return m_SuggestedPeerGroupID.HasValue AndAlso SelectedPeerGroup IsNot Nothing AndAlso SelectedPeerGroup.ID <> m_SuggestedPeerGroupID.Value
+        End Get
+    End Property
+
+    Public ReadOnly Property OverrideReasons As IList(Of Lookup.PeerGroupAssignmentManualOverrideReason)
+        Get
+            Return ConfigurationVM.OverrideReasons
+        End Get
+    End Property
+
+    Private m_SelectedOverrideReason As Lookup.PeerGroupAssignmentManualOverrideReason
+    Public Property SelectedOverrideReason As Lookup.PeerGroupAssignmentManualOverrideReason
+        Get
+            Return m_SelectedOverrideReason
+        End Get
+        Set(value As Lookup.PeerGroupAssignmentManualOverrideReason)
+            m_SelectedOverrideReason = value
+            PageIsDirty = True
+            ClearValidationErrors("SelectedOverrideReason")
+            RaisePropertyChanged("SelectedOverrideReason")
+            RaisePropertyChanged("IsOtherOverrideReason")
+        End Set
+    End Property
+
+    ''' <summary>True when the override reason chosen is "Other", which must be written out.</summary>
+    Public ReadOnly Property IsOtherOverrideReason As Boolean
+        Get
+            Return SelectedOverrideReason IsNot Nothing AndAlso String.Equals(If(SelectedOverrideReason.Name, "").Trim(), "Other", StringComparison.OrdinalIgnoreCase)
+        End Get
+    End Property
+
+    Private m_OtherOverrideReason As String
+    Public Property OtherOverrideReason As String
+        Get
+            Return m_OtherOverrideReason
+        End Get
+        Set(value As String)
+            m_OtherOverrideReason = value
+            PageIsDirty = True
+            ClearValidationErrors("OtherOverrideReason")
+            RaisePropertyChanged("OtherOverrideReason")
         End Set
     End Property
 
@@ -92,7 +151,11 @@ Public Class PeerGroupAssignment
     Private Sub OnSave(ByVal param As Object)
         ClearAllValidationErrors()
         If SelectedPeerGroup Is Nothing Then
-            AddValidationError("SelectedPeerGroup", StringTable.Vendor.ValidationErrorMessages.PeerGroupName, MessageType.Erratum)
+            AddValidationError("SelectedPeerGroup", StringTable.Vendor.ValidationErrorMessages.SelectPeerGroup, MessageType.Erratum)
+        ElseIf IsManualOverride AndAlso (SelectedOverrideReason Is Nothing OrElse (IsOtherOverrideReason AndAlso String.IsNullOrWhiteSpace(OtherOverrideReason))) Then
+            AddValidationError("SelectedOverrideReason", StringTable.Vendor.ValidationErrorMessages.OtherOverrideReason, MessageType.Erratum)
+        End If
+        If Not IsValid Then
             IsValidationErrorSummaryVisible = True
             Return
         End If
@@ -108,10 +171,12 @@ Public Class PeerGroupAssignment
         End If
         assignment.PeerGroupID = SelectedPeerGroup.ID
         assignment.StartDate = StartDate.Date
+        assignment.ManualOverrideReasonID = If(IsManualOverride, SelectedOverrideReason.ID, CType(Nothing, Integer?))
+        assignment.OtherOverrideReason = If(IsManualOverride AndAlso IsOtherOverrideReason, OtherOverrideReason, Nothing)
         assignment.Save()
         CurrentAssignment = Model.Vendor.GetCurrentPeerGroupAssignment(Vendor.ID)
         PageIsDirty = False
-        PostStatusMessage(String.Format(StringTable.VendorPeerGroup.PromptMessages.PeerGroupUpdated, SelectedPeerGroup.Name))
+        PostStatusMessage(StringTable.VendorAuthorization.InformationalMessages.PeerGroupAssignmentSuccess)
 
         If AuthorizationStep IsNot Nothing AndAlso Not AuthorizationStep.IsFinished Then
             AuthorizationStep.IsFinished = True

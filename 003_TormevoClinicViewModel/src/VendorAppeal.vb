@@ -121,7 +121,6 @@ Public Class VendorAppeal
         VendorAppealID = Model.VendorAppealHearing.Save(hearing.VendorAppealHearingModel)
         IsNewAppeal = False
         hearing.PageIsDirty = False
-        PostStatusMessage(StringTable.VendorAppeal.InformationalMessages.SaveSuccess)
         OnHearingSaved()
     End Sub
 
