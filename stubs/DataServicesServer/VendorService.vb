@@ -1020,6 +1020,17 @@ Public Class VendorService
         Dim authorization As New VendorAuthorization With {.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress,
                                                            .EffectiveDate = Date.Today, .VendorAuthorizationSteps = New List(Of VendorAuthorizationStep)}
         Table(Of VendorAuthorization).Save(authorization)
+        ' The reauthorization goes through the checklist of the current authorization again: its steps, not finished yet.
+        Dim current = If(vendor.CurrentVendorAuthorization Is Nothing, Nothing, Table(Of VendorAuthorization).Find(vendor.CurrentVendorAuthorization.ID))
+        If current IsNot Nothing AndAlso current.VendorAuthorizationSteps IsNot Nothing Then
+            Dim lastStepID = Table(Of VendorAuthorization).All().Where(Function(a) a.VendorAuthorizationSteps IsNot Nothing).SelectMany(Function(a) a.VendorAuthorizationSteps).Select(Function(s) s.VendorAuthorizationStepID).DefaultIfEmpty(0).Max()
+            For Each [step] In current.VendorAuthorizationSteps
+                lastStepID += 1
+                authorization.VendorAuthorizationSteps.Add(New VendorAuthorizationStep With {.VendorAuthorizationStepID = lastStepID, .VendorAuthorizationID = authorization.ID,
+                    .SystemDefinedVendorAuthorizationStepID = [step].SystemDefinedVendorAuthorizationStepID, .SystemDefinedVendorAuthorizationStep = [step].SystemDefinedVendorAuthorizationStep,
+                    .UserDefinedVendorAuthorizationStep = [step].UserDefinedVendorAuthorizationStep})
+            Next
+        End If
         vendor.ReauthorizationVendorAuthorization = authorization
         vendor.IsReAuthorizing = True
         Table(Of Vendor).Save(vendor)

@@ -157,6 +157,16 @@ Public Class VendorsAreaTests
         Assert.Equal(Tuple.Create(8, Date.Today.AddMonths(6), 1), m_Client.AuthorizationStatusEndAndDisqualifications(id))
     End Sub
 
+    <Fact>
+    Public Sub VendorAuthorizationChecklistOfTheReauthorizationCompletesItsStep()
+        Dim id = m_Client.SaveVendor("Checklisted Grocer", 0)
+        m_Client.AddBankingStep(id, 4090)
+        m_Client.BeginReauthorization(id)
+        Assert.Equal({Tuple.Create(2, False, CType(Nothing, String))}, m_Client.ReauthorizationChecklist(id))
+        Assert.True(m_Client.CompleteReauthorizationBankingStep(id, "bank verified"))
+        Assert.Equal({Tuple.Create(2, True, "bank verified")}, m_Client.ReauthorizationChecklist(id))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor-area calls of the tests, made in the client's domain.</summary>
@@ -429,6 +439,23 @@ Public Class VendorsAreaClient
     Public Function AuthorizationStatusEndAndDisqualifications(VendorID As Integer) As Tuple(Of Integer, Date, Integer)
         Dim authorization = Vendor.GetVendor(VendorID).CurrentVendorAuthorization
         Return Tuple.Create(authorization.VendorAuthorizationStatusID, authorization.ExpirationDate, VendorDisqualification.GetVendorDisqualifications(VendorID).Count)
+    End Function
+
+    ''' <summary>Gives the vendor's current authorization a Banking step of that ID.</summary>
+    Public Sub AddBankingStep(VendorID As Integer, StepID As Integer)
+        VendorAuthorizationStep.UpdateVendorAuthorizationStep(New VendorAuthorizationStep With {.VendorAuthorizationID = Vendor.GetVendor(VendorID).CurrentVendorAuthorization.ID,
+            .VendorAuthorizationStepID = StepID, .SystemDefinedVendorAuthorizationStepID = VendorAuthorization.SystemVendorAuthorizationSteps.Banking})
+    End Sub
+
+    ''' <summary>The checklist VendorAuthorization shows while the vendor is reauthorizing: (system step, finished, comment) of each step.</summary>
+    Public Function ReauthorizationChecklist(VendorID As Integer) As Tuple(Of Integer, Boolean, String)()
+        Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID).
+            Select(Function(s) Tuple.Create(s.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault(), s.IsFinished, s.Comment)).ToArray()
+    End Function
+
+    ''' <summary>Completes the Banking step of the reauthorization's checklist as VendorAuthorization does; True when a step was finished.</summary>
+    Public Function CompleteReauthorizationBankingStep(VendorID As Integer, Comment As String) As Boolean
+        Return VendorAuthorization.UpdateVendorAuthorizationStep(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID, VendorAuthorization.SystemVendorAuthorizationSteps.Banking, Comment).Item1
     End Function
 
 End Class
