@@ -16,10 +16,14 @@ Public Class VendorMonitoringVisit
         Initialize()
     End Sub
 
-    ''' <summary>A new monitoring visit made for the vendor authorization of that ID.</summary>
+    ''' <summary>The monitoring visit of the vendor authorization of that ID: the one it has, else a new one made for it.</summary>
     Public Sub New(ByVal VendorAuthorizationID As Integer)
         Me.VendorAuthorizationID = VendorAuthorizationID
-        MonitoringVisitModel = New Model.MonitoringVisit()
+        If VendorAuthorizationID > 0 Then
+            Dim authorization = Model.VendorAuthorization.GetVendorAuthorization(VendorAuthorizationID)
+            If authorization IsNot Nothing AndAlso authorization.VendorMonitoringVisitID > 0 Then MonitoringVisitModel = Model.MonitoringVisit.GetMonitoringVisitByID(authorization.VendorMonitoringVisitID)
+        End If
+        If MonitoringVisitModel Is Nothing Then MonitoringVisitModel = New Model.MonitoringVisit()
         Initialize()
     End Sub
 
