@@ -136,6 +136,55 @@ Public Class VendorsAreaTests
     <Fact>
     Public Sub RiskAnalysisScoresParticipantComplaints()
         Assert.Equal("4 True", m_Client.ComplaintRiskScore("Complained About 3202"))
+    <Fact>
+    Public Sub DefinePeerGroupAndPeerGroupAssignmentPutTheVendorInTheNewGroup()
+        Dim groupID = m_Client.DefinePeerGroup("Corner Stores 4001", 3D)
+        Assert.Equal(Tuple.Create("Corner Stores 4001", 3D), m_Client.PeerGroupWithRegisters(groupID))
+        Dim id = m_Client.SaveVendor("Assigned Grocer", 0)
+        m_Client.AssignPeerGroup(id, groupID)
+        Assert.Equal(Tuple.Create(groupID, 1), m_Client.CurrentPeerGroupAndCount(id, groupID))
+    End Sub
+
+    <Fact>
+    Public Sub VendorAppealSavesTheNewHearingOfTheVendor()
+        Dim id = m_Client.SaveVendor("Appealed Grocer", 0)
+        Dim hearingID = m_Client.SaveAppealHearing(id, "Hale", "Courthouse 4")
+        Assert.Equal({Tuple.Create(hearingID, "Hale", "Courthouse 4")}, m_Client.AppealHearings(id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorMonitoringVisitSavesTheAuthorizationsVisitAndItsClosing()
+        Dim id = m_Client.SaveVendor("Visited Grocer", 0)
+        Dim visitID = m_Client.SaveMonitoringVisit(id)
+        Assert.Equal(Tuple.Create(True, visitID), m_Client.OpenVisitAndAuthorizationVisit(id))
+        m_Client.CloseMonitoringVisit(visitID)
+        Assert.Equal(Tuple.Create(False, visitID), m_Client.OpenVisitAndAuthorizationVisit(id))
+    End Sub
+
+    <Fact>
+    Public Sub ComplianceBuySavedInTheOpenInvestigationStaysOpenUntilCompleted()
+        Dim id = m_Client.SaveVendor("Bought Grocer", 0)
+        Dim buyID = m_Client.SaveComplianceBuy(id, 12.5D)
+        Assert.Equal(Tuple.Create(True, 12.5D), m_Client.OpenBuyAndReceiptTotal(id, buyID))
+        m_Client.CompleteComplianceBuy(buyID)
+        Assert.Equal(Tuple.Create(False, 12.5D), m_Client.OpenBuyAndReceiptTotal(id, buyID))
+    End Sub
+
+    <Fact>
+    Public Sub VendorDisqualificationDisqualifiesTheVendorsAuthorizationUntilItsEnd()
+        Dim id = m_Client.SaveVendor("Disqualified Grocer", 0)
+        m_Client.Disqualify(id, 6)
+        Assert.Equal(Tuple.Create(8, Date.Today.AddMonths(6), 1), m_Client.AuthorizationStatusEndAndDisqualifications(id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorAuthorizationChecklistOfTheReauthorizationCompletesItsStep()
+        Dim id = m_Client.SaveVendor("Checklisted Grocer", 0)
+        m_Client.AddBankingStep(id, 4090)
+        m_Client.BeginReauthorization(id)
+        Assert.Equal({Tuple.Create(2, False, CType(Nothing, String))}, m_Client.ReauthorizationChecklist(id))
+        Assert.True(m_Client.CompleteReauthorizationBankingStep(id, "bank verified"))
+        Assert.Equal({Tuple.Create(2, True, "bank verified")}, m_Client.ReauthorizationChecklist(id))
     End Sub
 
 End Class
@@ -356,6 +405,111 @@ Public Class VendorsAreaClient
         Dim settings As New VendorRiskAnalysisSetting With {.MultipleParticipantComplaintsActive = True, .MultipleParticipantComplaintsThreshold = 2, .MultipleParticipantComplaintsWeight = 4, .TotalRiskScoreThreshold = 3}
         Dim row = VendorRiskAnalysis.RunAnalysis(New VendorHighRiskAnalysisFilter With {.StateID = 1, .StartDate = Date.Today.AddDays(-7), .EndDate = Date.Today, .Settings = settings}).Single(Function(r) r.VendorID = id)
         Return row.TotalHighRiskAssessment.ToString("0") & " " & row.HighRiskFlag
+    ''' <summary>Defines a peer group of vendors with at least that many registers, as DefinePeerGroup saves it; returns its ID.</summary>
+    Public Function DefinePeerGroup(Name As String, MinRegisters As Decimal) As Integer
+        Return PeerGroup.SavePeerGroup(New PeerGroup With {.Name = Name}, New PeerGroupCriteria With {.NumberOfRegistersMinRange = MinRegisters, .NumberOfRegistersMaxRange = 99D})
+    End Function
+
+    Public Function PeerGroupWithRegisters(PeerGroupID As Integer) As Tuple(Of String, Decimal)
+        Return Tuple.Create(PeerGroup.GetAllPeerGroups().Single(Function(g) g.ID = PeerGroupID).Name,
+                            PeerGroup.GetCriteriaForAllPeerGroups().Single(Function(c) c.PeerGroupID = PeerGroupID).NumberOfRegistersMinRange)
+    End Function
+
+    ''' <summary>Assigns the vendor to the group from today on, as PeerGroupAssignment saves it.</summary>
+    Public Sub AssignPeerGroup(VendorID As Integer, PeerGroupID As Integer)
+        Dim assignment As New PeerGroupAssignment With {.VendorID = VendorID, .PeerGroupID = PeerGroupID, .StartDate = Date.Today}
+        assignment.Save()
+    End Sub
+
+    ''' <summary>(the vendor's current peer group, how many vendors that group has).</summary>
+    Public Function CurrentPeerGroupAndCount(VendorID As Integer, PeerGroupID As Integer) As Tuple(Of Integer, Integer)
+        Return Tuple.Create(Vendor.GetCurrentPeerGroupAssignment(VendorID).PeerGroupID, PeerGroup.GetVendorCountByPeerGroup(PeerGroupID))
+    End Function
+
+    ''' <summary>Stores a new hearing of the vendor as VendorAppeal stores the one its popup hands over; returns its ID.</summary>
+    Public Function SaveAppealHearing(VendorID As Integer, OfficerLastName As String, Location As String) As Integer
+        Return VendorAppealHearing.Save(New VendorAppealHearing With {.VendorID = VendorID, .RequestedDate = Date.Today, .ScheduledDate = Date.Today,
+                                                                      .OfficerLastName = OfficerLastName, .OfficerFirstName = "Judge", .OfficerID = "A-1", .Location = Location})
+    End Function
+
+    Public Function AppealHearings(VendorID As Integer) As Tuple(Of Integer, String, String)()
+        Return VendorAppealHearing.GetVendorAppealHearings(VendorID).Select(Function(h) Tuple.Create(h.ID, h.OfficerLastName, h.Location)).ToArray()
+    End Function
+
+    ''' <summary>Saves a new visit to the vendor for its authorization, as VendorMonitoringVisit does; returns its ID.</summary>
+    Public Function SaveMonitoringVisit(VendorID As Integer) As Integer
+        Dim visit As New MonitoringVisit With {.VendorID = VendorID, .DateOfVisit = Date.Today}
+        visit.Save()
+        Dim authorization = VendorAuthorization.GetVendorAuthorization(Vendor.GetVendor(VendorID).CurrentVendorAuthorization.ID)
+        authorization.VendorMonitoringVisitID = visit.ID
+        VendorAuthorization.UpdateVendorAuthorization(authorization)
+        Return visit.ID
+    End Function
+
+    ''' <summary>Stores the visit as MonitoringVisitClosure closes it.</summary>
+    Public Sub CloseMonitoringVisit(ID As Integer)
+        Dim visit = MonitoringVisit.GetMonitoringVisitByID(ID)
+        visit.CompletedDate = Date.Now
+        visit.ctMonitoringVisitAssessmentID = 1
+        visit.ClosedByAppUserID = 1
+        visit.Save()
+    End Sub
+
+    ''' <summary>(whether the vendor has an open visit, its authorization's visit).</summary>
+    Public Function OpenVisitAndAuthorizationVisit(VendorID As Integer) As Tuple(Of Boolean, Integer)
+        Dim v = Vendor.GetVendor(VendorID)
+        Return Tuple.Create(v.HasExistingOpenMonitoringVisit, VendorAuthorization.GetVendorAuthorization(v.CurrentVendorAuthorization.ID).VendorMonitoringVisitID)
+    End Function
+
+    ''' <summary>Saves a buy with one food instrument in the vendor's open investigation, as ComplianceBuy does; returns its ID.</summary>
+    Public Function SaveComplianceBuy(VendorID As Integer, ReceiptTotal As Decimal) As Integer
+        Dim opened As New Investigation With {.VendorID = VendorID, .OpenedDate = Date.Today, .lkInvestigationStatusID = 1}
+        opened.Save()
+        Dim buy As New ComplianceBuy With {.VendorID = VendorID, .BuyDate = Date.Today, .InvestigationID = Investigation.GetExistingOpenInvestigation(VendorID).ID,
+                                           .ComplianceBuyDetails = New List(Of ComplianceBuyDetail) From {New ComplianceBuyDetail With {.FoodInstrumentID = 4001, .ReceiptTotalAmount = ReceiptTotal}}}
+        buy.Save()
+        Return buy.ID
+    End Function
+
+    Public Sub CompleteComplianceBuy(ID As Integer)
+        Dim buy = ComplianceBuy.GetComplianceBuy(ID)
+        buy.CompletedDate = Date.Now
+        buy.CompletedByAppUserID = 1
+        buy.Save()
+    End Sub
+
+    ''' <summary>(whether the vendor has an open compliance buy, the buy's receipt total).</summary>
+    Public Function OpenBuyAndReceiptTotal(VendorID As Integer, ID As Integer) As Tuple(Of Boolean, Decimal)
+        Return Tuple.Create(Vendor.GetVendor(VendorID).HasExistingOpenComplianceBuy, ComplianceBuy.GetComplianceBuy(ID).ComplianceBuyDetails.Sum(Function(d) d.ReceiptTotalAmount))
+    End Function
+
+    ''' <summary>Disqualifies the vendor from today for that many months, as VendorDisqualificationManagement does.</summary>
+    Public Sub Disqualify(VendorID As Integer, Months As Integer)
+        Dim disqualification As New VendorDisqualification With {.VendorID = VendorID, .DisqualificationDate = Date.Today, .EndDate = Date.Today.AddMonths(Months), .Reason = "Overcharging"}
+        disqualification.Save()
+    End Sub
+
+    ''' <summary>(the vendor's authorization status, its end, how many disqualifications it has).</summary>
+    Public Function AuthorizationStatusEndAndDisqualifications(VendorID As Integer) As Tuple(Of Integer, Date, Integer)
+        Dim authorization = Vendor.GetVendor(VendorID).CurrentVendorAuthorization
+        Return Tuple.Create(authorization.VendorAuthorizationStatusID, authorization.ExpirationDate, VendorDisqualification.GetVendorDisqualifications(VendorID).Count)
+    End Function
+
+    ''' <summary>Gives the vendor's current authorization a Banking step of that ID.</summary>
+    Public Sub AddBankingStep(VendorID As Integer, StepID As Integer)
+        VendorAuthorizationStep.UpdateVendorAuthorizationStep(New VendorAuthorizationStep With {.VendorAuthorizationID = Vendor.GetVendor(VendorID).CurrentVendorAuthorization.ID,
+            .VendorAuthorizationStepID = StepID, .SystemDefinedVendorAuthorizationStepID = VendorAuthorization.SystemVendorAuthorizationSteps.Banking})
+    End Sub
+
+    ''' <summary>The checklist VendorAuthorization shows while the vendor is reauthorizing: (system step, finished, comment) of each step.</summary>
+    Public Function ReauthorizationChecklist(VendorID As Integer) As Tuple(Of Integer, Boolean, String)()
+        Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID).
+            Select(Function(s) Tuple.Create(s.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault(), s.IsFinished, s.Comment)).ToArray()
+    End Function
+
+    ''' <summary>Completes the Banking step of the reauthorization's checklist as VendorAuthorization does; True when a step was finished.</summary>
+    Public Function CompleteReauthorizationBankingStep(VendorID As Integer, Comment As String) As Boolean
+        Return VendorAuthorization.UpdateVendorAuthorizationStep(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID, VendorAuthorization.SystemVendorAuthorizationSteps.Banking, Comment).Item1
     End Function
 
 End Class
