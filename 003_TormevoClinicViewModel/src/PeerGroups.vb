@@ -250,7 +250,7 @@ Public Class PeerGroups
     Private Sub OnNavToCriteriaSettings(ByVal param As Object)
         Dim NavEvent As Events.VendorServicesNavigateEvent = EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)()
         Dim CriteriaSetting As New PeerGroupCriteriaSettings(m_Settings)
-        NavEvent.Publish("PeerGroupCriteriaSettings")
+        NavEvent.Publish(New Events.NavMgrNavigationPayload With {.View = "PeerGroupCriteriaSettings", .ViewModel = CriteriaSetting})
 
         PageIsDirty = False
 

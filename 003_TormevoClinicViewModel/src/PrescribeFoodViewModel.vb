@@ -28,6 +28,11 @@ Partial Public Class PrescribeFood
 	Private m_Application As Model.Application
 	Private m_FoodPrescription As Model.FoodPrescription
 
+	''' <summary>Prescribes food for the applicant of the current application (ParticipantServicesNavigationManager.CurrentApplication).</summary>
+	Public Sub New()
+		Me.New(ParticipantServicesNavigationManager.Current.CurrentApplication)
+	End Sub
+
 	''' <summary>
 	''' Prescribes food for the applicant of the application: the prescription in effect today is
 	''' edited, or a new one dated today when the applicant has none.

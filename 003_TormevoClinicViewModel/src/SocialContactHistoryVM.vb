@@ -8,6 +8,11 @@ Public Class SocialContactHistoryVM
     Private ReadOnly m_ScanningDialogsVM As ScanningDialogsControlVM
     Private m_SocialContacts As List(Of Model.SocialContact)
 
+    ''' <summary>The history of the current application's individual (ParticipantServicesNavigationManager.CurrentApplication), as the page opened by name.</summary>
+    Public Sub New()
+        Me.New(ParticipantServicesNavigationManager.Current.CurrentApplication, Nothing)
+    End Sub
+
     ''' <summary>The history of the application's individual; ScanningDialogsVM (may be Nothing) shows their scans.</summary>
     Public Sub New(ByVal Application As Model.Application, ByVal ScanningDialogsVM As ScanningDialogsControlVM)
         m_Application = Application

@@ -15,6 +15,11 @@ Public Class VendorAuthorizationPrintoutPopup
 
 #Region " Constructors "
 
+    ''' <summary>The authorizations of the current vendor (the page opened by name).</summary>
+    Public Sub New()
+        Me.New(If(VendorShell.CurrentVendor Is Nothing, CType(Nothing, Integer?), VendorShell.CurrentVendor.ID))
+    End Sub
+
     Public Sub New(VendorID As Integer?)
 
         MyBase.New()

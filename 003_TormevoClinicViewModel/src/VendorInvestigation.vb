@@ -5,6 +5,16 @@
 Public Class VendorInvestigation
     Inherits ViewModelBase
 
+    ''' <summary>
+    ''' The page opened by name (the vendor menu's Open Investigation): the current vendor's open investigation, or a
+    ''' new one of that vendor when none is open.
+    ''' </summary>
+    Public Sub New()
+        Me.New(If(VendorShell.CurrentVendor Is Nothing, Nothing,
+                  If(Model.Investigation.GetExistingOpenInvestigation(VendorShell.CurrentVendor.ID),
+                     New Model.Investigation With {.VendorID = VendorShell.CurrentVendor.ID})))
+    End Sub
+
     ''' <summary>Shows that investigation.</summary>
     Public Sub New(ByVal Investigation As Model.Investigation)
         Me.Investigation = Investigation

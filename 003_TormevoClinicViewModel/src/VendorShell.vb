@@ -67,9 +67,9 @@ Public NotInheritable Class VendorShell
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)().Publish(Parameter)
     End Sub
 
-    ''' <summary>Opens the vendor investigation screen; the ID goes as its view model until 003 has a VendorInvestigation view model.</summary>
+    ''' <summary>Opens the vendor investigation screen on the investigation of that ID (on none when no ID is given).</summary>
     Public Shared Sub RedirectToInvestigation(InvestigationID As Integer?)
-        Navigate("VendorInvestigation", InvestigationID)
+        Navigate("VendorInvestigation", New VendorInvestigation(If(InvestigationID.HasValue, Model.Investigation.GetInvestigation(InvestigationID.Value), Nothing)))
     End Sub
 
     ''' <summary>Starts assessing violations for the investigation, triggered by Base.</summary>
@@ -79,11 +79,12 @@ Public NotInheritable Class VendorShell
     End Sub
 
     Public Shared Sub RedirectToVendorTrainingEventDetails(Meeting As Object)
-        Navigate("VendorTrainingEventDetails", Meeting)
+        Navigate("VendorTrainingEventDetails", New VendorTrainingEventDetails(CType(Meeting, Meeting)))
     End Sub
 
+    ''' <summary>Opens the food basket analysis; 003 has no view model for it, so the shell shows that its view is not written yet.</summary>
     Public Shared Sub RedirectToFoodBasketAnalysis(FoodBasketAnalysisID As Integer?)
-        Navigate("FoodBasketAnalysis", FoodBasketAnalysisID)
+        Navigate("FoodBasketAnalysis")
     End Sub
 
     ''' <summary>Opens the food basket analyses; False when the current vendor has no peer group assignment to analyse.</summary>
