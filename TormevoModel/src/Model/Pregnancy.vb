@@ -41,10 +41,10 @@ Namespace Tormevo.Model
             Return New List(Of DictionaryEntry) From {New DictionaryEntry(0, "0"), New DictionaryEntry(10, "1-10"), New DictionaryEntry(20, "11-20"), New DictionaryEntry(21, "21+")}.AsReadOnly()
         End Function
 
-        ''' <summary>Copies every value of the other pregnancy onto this one.</summary>
-        Public Sub CopyValues(Source As Pregnancy)
+        ''' <summary>Copies every value of this pregnancy onto Target (the working copy a page edits).</summary>
+        Public Sub CopyValues(Target As Pregnancy)
             For Each [property] In GetType(Pregnancy).GetProperties().Where(Function(_P) _P.CanRead AndAlso _P.CanWrite)
-                [property].SetValue(Me, [property].GetValue(Source))
+                [property].SetValue(Target, [property].GetValue(Me))
             Next
         End Sub
         ''' <summary>The woman of the pregnancy (her individual ID).</summary>
