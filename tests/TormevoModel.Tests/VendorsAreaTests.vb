@@ -136,6 +136,8 @@ Public Class VendorsAreaTests
     <Fact>
     Public Sub RiskAnalysisScoresParticipantComplaints()
         Assert.Equal("4 True", m_Client.ComplaintRiskScore("Complained About 3202"))
+    End Sub
+
     <Fact>
     Public Sub DefinePeerGroupAndPeerGroupAssignmentPutTheVendorInTheNewGroup()
         Dim groupID = m_Client.DefinePeerGroup("Corner Stores 4001", 3D)
@@ -405,6 +407,8 @@ Public Class VendorsAreaClient
         Dim settings As New VendorRiskAnalysisSetting With {.MultipleParticipantComplaintsActive = True, .MultipleParticipantComplaintsThreshold = 2, .MultipleParticipantComplaintsWeight = 4, .TotalRiskScoreThreshold = 3}
         Dim row = VendorRiskAnalysis.RunAnalysis(New VendorHighRiskAnalysisFilter With {.StateID = 1, .StartDate = Date.Today.AddDays(-7), .EndDate = Date.Today, .Settings = settings}).Single(Function(r) r.VendorID = id)
         Return row.TotalHighRiskAssessment.ToString("0") & " " & row.HighRiskFlag
+    End Function
+
     ''' <summary>Defines a peer group of vendors with at least that many registers, as DefinePeerGroup saves it; returns its ID.</summary>
     Public Function DefinePeerGroup(Name As String, MinRegisters As Decimal) As Integer
         Return PeerGroup.SavePeerGroup(New PeerGroup With {.Name = Name}, New PeerGroupCriteria With {.NumberOfRegistersMinRange = MinRegisters, .NumberOfRegistersMaxRange = 99D})
