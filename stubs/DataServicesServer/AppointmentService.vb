@@ -577,8 +577,36 @@ Public Class AppointmentService
                        .AverageFunctionTime = g.Average(Function(t) (t.EndTime - t.StartTime).TotalMinutes)}).ToList()
     End Function
 
+    ''' <summary>
+    ''' Keeps the applied template in the clinic's history; an appointment slot template (type 2) also
+    ''' puts its slots on the clinic's calendar on each applied date (a week template those of the
+    ''' date's weekday), one calendar slot per concurrent place, every quarter hour free.
+    ''' </summary>
     Public Function ApplyTemplateOnSelectedDates(Applied As TemplateApplied) As Integer Implements IAppointmentDataService.ApplyTemplateOnSelectedDates
         Applied.AppliedDateTime = Date.Now
+        Dim template = If(Applied.TemplateTypeID = 2, Table(Of AppointmentSlotTemplate).Find(Applied.TemplateID), Nothing)
+        If template IsNot Nothing Then
+            For Each appliedDate In If(Applied.TemplateAppliedDates, New List(Of TemplateAppliedDate))
+                Dim dayDate As Date = appliedDate.AppliedDate.Date
+                Dim day = Table(Of MasterCalendarDay).Where(Function(d) d.ClinicID = Applied.ClinicID AndAlso d.ScheduledDate.Date = dayDate).FirstOrDefault()
+                If day Is Nothing Then
+                    day = New MasterCalendarDay With {.ClinicID = Applied.ClinicID, .ScheduledDate = dayDate}
+                    Table(Of MasterCalendarDay).Save(day)
+                End If
+                For Each slot In If(template.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot)).Where(Function(s) s.StartTime.HasValue AndAlso s.EndTime.HasValue AndAlso
+                                                                                                        (template.AppointmentTemplateDurationTypeID <> 2 OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)))
+                    For place = 1 To Math.Max(1, slot.NumberOfConcurrencySlots.GetValueOrDefault(1))
+                        Table(Of MasterCalendarSlot).Save(New MasterCalendarSlot With {
+                            .MasterCalendarDay = day, .MasterCalendarDayID = day.ID, .StartTime = slot.StartTime.Value, .EndTime = slot.EndTime.Value, .IsOverbooking = slot.IsOverbookingSlot,
+                            .WICStaffID = template.WICStaffID, .GenericStaffRoleID = template.GenericStaffRoleID, .CanHandleHighRisk = template.CanHandleHighRisk, .CanBeBookedOnline = slot.CanBeBookedOnline,
+                            .IntervalMinutes = MasterCalendarSlot.BitMinutes, .AvailabilityBits = New Byte(CInt(Math.Ceiling((slot.EndTime.Value - slot.StartTime.Value).TotalMinutes / MasterCalendarSlot.BitMinutes)) - 1) {},
+                            .AppointmentTypes = If(slot.AppointmentTypes, New List(Of AppointmentSlotTemplateTimeSlotAppointmentType)).Select(Function(t) New MasterCalendarSlotAppointmentType With {.AppointmentTypeID = t.AppointmentTypeID, .AppointmentType = t.AppointmentType}).ToList(),
+                            .Languages = If(slot.Languages, New List(Of AppointmentSlotTemplateTimeSlotLanguage)).Select(Function(l) New MasterCalendarSlotLanguage With {.lkLanguageSpokenID = l.lkLanguageSpokenID}).ToList(),
+                            .Appointments = New List(Of Appointment)})
+                    Next
+                Next
+            Next
+        End If
         Return Table(Of TemplateApplied).Save(Applied)
     End Function
 

@@ -25,7 +25,13 @@ Public Class FamilyService
 
 
     Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
-        Return Table(Of Family).Find(FamilyID)
+        ' The family with its stored individuals; the living ones are those with no deceased date.
+        Dim family = Table(Of Family).Find(FamilyID)
+        If family Is Nothing Then Return Nothing
+        family.AllIndividuals = GetIndividuals(FamilyID)
+        family.LivingIndividuals = family.AllIndividuals.Where(Function(i) Not i.DeceasedDate.HasValue).ToList()
+        family.DeceasedIndividuals = family.AllIndividuals.Where(Function(i) i.DeceasedDate.HasValue).ToList()
+        Return family
     End Function
 
     Public Function SaveFamily(Family As Family) As Integer Implements IFamilyDataService.SaveFamily
@@ -705,7 +711,7 @@ Public Class FamilyService
     End Function
 
     Public Function SearchDualParticipations(LocalAgencyID As Integer) As List(Of DualParticipationMatch) Implements IFamilyDataService.SearchDualParticipations
-        Dim rows = Table(Of DualParticipationDetail).All()
+        Dim rows = DualParticipationRows()
         Dim disassociated = Table(Of DisassociateParticipant).All()
         Dim result As New List(Of DualParticipationMatch)
         For i = 0 To rows.Count - 1
@@ -722,6 +728,28 @@ Public Class FamilyService
             Next
         Next
         Return result
+    End Function
+
+    ''' <summary>
+    ''' A row for each stored individual: the name, birth date, family, clinic and local agency, and the
+    ''' latest certification (its period and WIC category).
+    ''' </summary>
+    Private Shared Function DualParticipationRows() As List(Of DualParticipationDetail)
+        Return Table(Of Individual).All().Select(Function(person)
+            Dim family = Table(Of Family).Find(person.FamilyID)
+            Dim clinic = If(family Is Nothing, Nothing, Table(Of Clinic).Find(family.ClinicID))
+            Dim agency = If(clinic Is Nothing, Nothing, Table(Of LocalAgency).Find(clinic.LocalAgencyID))
+            Dim guardian = If(family Is Nothing, Nothing, If(family.ParentGuardian1, Table(Of ParentGuardianCareTaker).Find(family.ParentGuardian1ID)))
+            Dim latest = Table(Of Certification).Where(Function(c) c.IndividualID = person.ID).OrderByDescending(Function(c) c.StartDate).FirstOrDefault()
+            Return New DualParticipationDetail With {
+                .IndividualID = person.ID, .ParticipantID = person.ParticipantID, .ParticipantName = person.FullName,
+                .DateofBirth = person.DateOfBirth.ToString("yyyy-MM-dd"), .Gender = If(TypeOf person Is Child, DirectCast(person, Child).Gender.ToString(), If(TypeOf person Is Woman, "Female", Nothing)),
+                .FamilyWicID = person.FamilyID, .ParentGuardianName = If(guardian Is Nothing, Nothing, guardian.FullName),
+                .ClinicAlternateID = If(clinic Is Nothing, 0, clinic.AlternateId), .ClinicName = If(clinic Is Nothing, Nothing, clinic.ClinicName),
+                .LocalAgencyID = If(clinic Is Nothing, 0, clinic.LocalAgencyID), .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName),
+                .CertificationStartDate = If(latest Is Nothing, CType(Nothing, Date?), latest.StartDate), .CertificationEndDate = If(latest Is Nothing, CType(Nothing, Date?), latest.EndDate),
+                .WICCategory = If(latest Is Nothing, Nothing, If(latest.WicCategory, LookupTable(Of Lookup.WICCategory).Find(latest.ctWICCategoryID))?.CategoryCode)}
+        End Function).ToList()
     End Function
 
     Public Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal Implements IFamilyDataService.GetRedeemedFoodCostsByFamily

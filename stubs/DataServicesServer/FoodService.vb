@@ -57,6 +57,20 @@ Public Class FoodService
     Public Function IssueEBTCard(Request As EBTCardIssuanceRequest) As EBTResponseMessage Implements IFoodDataService.IssueEBTCard
         If Not EBTAccounts.ContainsKey(If(Request.FamilyIdentifier, "")) Then Return Answer("NoAccount")
         EBTCards(Request.FamilyIdentifier) = Date.Now
+        ' The issued card is kept for the card lists: a farmers' market card when the identifier is a
+        ' stored FMNP account, else an EBT card; the foster child's own when the holder is a foster child.
+        Dim holder = If(Request.IndividualID.HasValue, Table(Of Individual).Find(Request.IndividualID.Value), Nothing)
+        Dim fosterID = If(holder IsNot Nothing AndAlso holder.IsFosterChild, Request.IndividualID, Nothing)
+        Dim guardian = If(Request.ParentGuardianCareTakerID.HasValue, New FamilyService().GetParentGuardianCareTaker(Request.ParentGuardianCareTakerID.Value), Nothing)
+        Dim proxy = If(Request.ProxyID.HasValue, Table(Of Proxy).Find(Request.ProxyID.Value), Nothing)
+        Dim holderName = If(guardian IsNot Nothing, guardian.FullName, If(proxy IsNot Nothing, proxy.FirstName & " " & proxy.LastName, If(holder Is Nothing, Nothing, holder.FullName)))
+        If Table(Of FarmersMarketEBANumber).Where(Function(n) String.Equals(n.FMNPAccountNumber, Request.FamilyIdentifier, StringComparison.OrdinalIgnoreCase)).Any() Then
+            Table(Of FarmersMarketCardIssuance).Save(New FarmersMarketCardIssuance With {.CardNumber = Request.CardNumber, .FamilyID = Request.FamilyID, .FosterIndividualID = fosterID, .CardHolderName = holderName,
+                                                                                  .ParentGuardianCareTaker = guardian, .ParentGuardianCareTakerID = Request.ParentGuardianCareTakerID, .Proxy = proxy, .CreatedDate = Date.Now})
+        Else
+            Table(Of CardIssuance).Save(New CardIssuance With {.CardNumber = Request.CardNumber, .FamilyID = Request.FamilyID, .FosterIndividualID = fosterID, .CardHolderName = holderName, .ClinicID = Request.ClinicID, .IssueDate = Date.Today, .CardTypeAssociationID = 1,
+                                                               .ParentGuardianCareTaker = guardian, .ParentGuardianCareTakerID = Request.ParentGuardianCareTakerID, .Proxy = proxy, .ProxyID = Request.ProxyID, .CreatedDate = Date.Now})
+        End If
         Return Answer(Nothing)
     End Function
 
@@ -100,8 +114,8 @@ Public Class FoodService
     End Function
 
     Public Function GetCardIssuances(Filter As EBTCardIssuanceFilter) As CardIssuanceHistory(Of CardIssuance, CardDeactivation) Implements IFoodDataService.GetCardIssuances
-        ' The family's (or foster child's) cards: those still active with their numbers, and the deactivations.
-        Dim issued = Table(Of CardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID))
+        ' The family's (or foster child's) EBT cards (not its ID cards): those still active with their numbers, and the deactivations.
+        Dim issued = Table(Of CardIssuance).Where(Function(i) i.FamilyID = Filter.FamilyID AndAlso Nullable.Equals(i.FosterIndividualID, Filter.FosterIndividualID) AndAlso i.CardTypeAssociationID <> CardIssuance.IDCardTypeAssociationID)
         Dim issuedIDs = issued.Select(Function(i) i.ID).ToList()
         Dim deactivations = Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso issuedIDs.Contains(d.CardIssuance.ID))
         Dim deactivatedIDs = deactivations.Select(Function(d) d.CardIssuance.ID).ToList()

@@ -111,6 +111,16 @@ Public Class FoodAreaTests
         Assert.Equal("3 2|1", m_Client.AggregateAndCapBenefits(77024))
     End Sub
 
+
+    <Fact>
+    Public Sub IssuedEBTCardIsListedWithItsHolderAndAFarmersMarketCardAmongTheMarketCards()
+        Assert.Equal("600162030 Ann Lee|600262030", m_Client.IssueAndListCards(62030))
+    End Sub
+
+    <Fact>
+    Public Sub VoidAndPaymentOverrideReasonsAreSeeded()
+        Assert.Equal("True|True", m_Client.SeededReasons())
+    End Sub
 End Class
 
 ''' <summary>The food calls of the tests, made in the client's domain.</summary>
@@ -375,4 +385,32 @@ Public Class FoodAreaClient
         Return String.Join(" ", result(0).Item2.Select(Function(a) a.Quantity)) & "|" & String.Join(" ", result(1).Item2.Select(Function(a) a.Quantity))
     End Function
 
+
+    ''' <summary>
+    ''' Issues an EBT card to the family's account and a card to its farmers' market (FMNP) account, as the
+    ''' card screens do; the EBT cards listed (number and holder), then the market cards listed.
+    ''' </summary>
+    Public Function IssueAndListCards(FamilyID As Integer) As String
+        Dim service = DataServicesFactory.GetFoodDataService()
+        Dim parent As New ParentGuardianCareTaker With {.ID = FamilyID, .FirstName = "Ann", .LastName = "Lee"}
+        Dim family As New Family With {.ID = FamilyID, .WicId = FamilyID.ToString(), .ParentGuardian1 = parent, .ParentGuardian1ID = parent.ID}
+        DataServicesFactory.GetFamilyDataservice().SaveFamily(family)
+        service.CreateOrUpdateEBA(New EBTUpdateEBARequest(New Clinic With {.ID = 1}, family, Nothing, parent, Nothing))
+        Assert.True(service.IssueEBTCard(New EBTCardIssuanceRequest("6001" & FamilyID, New Clinic With {.ID = 1}, family, Nothing, parent, Nothing)).IsSuccess)
+        service.SaveFarmersMarketEBANumber(New FarmersMarketEBANumber With {.FamilyID = FamilyID, .FMNPAccountNumber = "FM" & FamilyID})
+        Dim market As New Family With {.ID = FamilyID, .WicId = "FM" & FamilyID}
+        service.CreateOrUpdateEBA(New EBTUpdateEBARequest(New Clinic With {.ID = 1}, market, Nothing, parent, Nothing))
+        Dim request As New EBTCardIssuanceRequest("6002" & FamilyID, New Clinic With {.ID = 1}, market, Nothing, parent, Nothing) With {.FamilyIdentifier = "FM" & FamilyID}
+        Assert.True(service.IssueEBTCard(request).IsSuccess)
+        Dim cards = service.GetCardIssuances(New EBTCardIssuanceFilter(family, True, True)).CardIssuances.Select(Function(c) c.Item2.CardNumber & " " & c.Item2.CardHolderName)
+        Dim marketCards = service.GetFarmersMarketCardIssuances(New EBTCardIssuanceFilter(market, True, True)).CardIssuances.Select(Function(c) c.Item2.CardNumber)
+        Return String.Join(",", cards) & "|" & String.Join(",", marketCards)
+    End Function
+
+    ''' <summary>Whether the void screen offers the seeded void reasons and the override screen reasons that say whether a vendor is named.</summary>
+    Public Function SeededReasons() As String
+        Dim voidReasons = Lookup.FIVoidReason.GetActiveFIVoidReasons().Select(Function(r) r.Name).ToList()
+        Return (voidReasons.Contains("Lost") AndAlso voidReasons.Contains("Issued in error")).ToString() & "|" &
+               Tormevo.Model.Configuration.Current.FIOverridePaymentReasons.Any(Function(r) r.SelectVendor.GetValueOrDefault()).ToString()
+    End Function
 End Class

@@ -138,6 +138,21 @@ Public Class ParticipantsAreaTests
         Assert.Equal(50.0, m_Client.BirthWeightPercentile())
     End Sub
 
+
+    <Fact>
+    Public Sub OpenedFamilyCarriesItsIndividualsAndTheLivingOnesByFullName()
+        Assert.Equal({"2", "Ana Maria Ruiz"}, m_Client.FamilyMembers(62001))
+    End Sub
+
+    <Fact>
+    Public Sub TheSameWomanInTwoFamiliesIsFoundAsADualParticipation()
+        Assert.Equal("Lucia Perezgrande|Denver East Clinic|True", m_Client.DualParticipation(62010))
+    End Sub
+
+    <Fact>
+    Public Sub SeededRiskFactorsFillThePickerAndTheSecondClinicTakesATransfer()
+        Assert.Equal({"True", "503", "True"}, m_Client.SeededRiskFactorsAndTransfer(62020))
+    End Sub
 End Class
 
 ''' <summary>The participant calls of the tests, made in the client's domain.</summary>
@@ -380,4 +395,35 @@ Public Class ParticipantsAreaClient
         Return atBirth.Percentile(atBirth.M)
     End Function
 
+
+    ''' <summary>A family with a living and a deceased woman, opened as the family screen opens it: its member count and the living members' full names.</summary>
+    Public Function FamilyMembers(FamilyID As Integer) As String()
+        DataServicesFactory.GetFamilyDataservice().SaveFamily(New Family With {.ID = FamilyID, .ClinicID = 1})
+        Call New Woman With {.FamilyID = FamilyID, .FirstName = "Ana", .MiddleName = "Maria", .LastName = "Ruiz"}.UpdateWoman()
+        Call New Woman With {.FamilyID = FamilyID, .FirstName = "Eva", .LastName = "Ruiz", .DeceasedDate = #2025-01-01#}.UpdateWoman()
+        Dim opened As Family = Family.GetFamily(FamilyID)
+        Return {opened.AllIndividuals.Count.ToString()}.Concat(opened.LivingIndividuals.Select(Function(i) i.FullName)).ToArray()
+    End Function
+
+    ''' <summary>One woman (same name and birth date) certified in a family at each seeded clinic; the pair found: first name, second clinic, whether both take part at once.</summary>
+    Public Function DualParticipation(FirstFamilyID As Integer) As String
+        Dim ids As New List(Of Integer)
+        For Each pair In {Tuple.Create(FirstFamilyID, 1), Tuple.Create(FirstFamilyID + 1, 2001)}
+            DataServicesFactory.GetFamilyDataservice().SaveFamily(New Family With {.ID = pair.Item1, .ClinicID = pair.Item2})
+            Dim woman As New Woman With {.FamilyID = pair.Item1, .FirstName = "Lucia", .LastName = "Perezgrande", .DateOfBirth = #1993-03-03#}
+            woman.UpdateWoman()
+            DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = woman.ID, .StartDate = #2026-01-01#, .EndDate = #2026-06-30#})
+            ids.Add(woman.ID)
+        Next
+        Dim match = DualParticipationDetail.SearchDualParticipations(1).Single(Function(m) ids.Contains(m.Participant1.IndividualID) AndAlso ids.Contains(m.Participant2.IndividualID))
+        Return match.Participant1.ParticipantName & "|" & match.Participant2.ClinicName & "|" & match.IsDualParticipation
+    End Function
+
+    ''' <summary>Whether the risk-factor picker offers a seeded factor with its priority, the presumptive factor's code, and whether a family moves to the second clinic.</summary>
+    Public Function SeededRiskFactorsAndTransfer(FamilyID As Integer) As String()
+        DataServicesFactory.GetFamilyDataservice().SaveFamily(New Family With {.ID = FamilyID, .ClinicID = 1})
+        Return {RiskContact.GetAvailableRiskCode(0, 0, #2020-01-01#).Any(Function(f) f.RiskCode.Code = "201" AndAlso f.PriorityLevel IsNot Nothing).ToString(),
+                RiskContact.GetPresumptiveRiskFactor().RiskCode.Code,
+                New ParticipantTransfer().TransferClinic(FamilyID, 1, 2001, Nothing).ToString()}
+    End Function
 End Class

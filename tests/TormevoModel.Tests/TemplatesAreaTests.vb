@@ -99,6 +99,16 @@ Public Class TemplatesAreaTests
                      m_Client.RescheduleInMass(89, New Date(2034, 1, 31), {first, second}))
     End Sub
 
+
+    <Fact>
+    Public Sub TemplateNameCheckReadsTheClinicsNumberAndResourceBasedTemplates()
+        Assert.Equal({True, False, False}, m_Client.TemplateNameTaken(62040))
+    End Sub
+
+    <Fact>
+    Public Sub ApplyingASlotTemplatePutsItsSlotsOnTheCalendarForTheAvailabilitySearch()
+        Assert.Equal({"3 09:00:00-11:00:00"}, m_Client.AppliedSlots(62041, 17))
+    End Sub
 End Class
 
 Public Class TemplatesClient
@@ -255,4 +265,20 @@ Public Class TemplatesClient
             Concat(notices.Select(Function(n) n.FamilyID & ":" & n.RescheduleParticipantAppointmentDetails.Count)).ToArray()
     End Function
 
+
+    ''' <summary>A number-based template saved at the clinic; whether its name is taken among the number-based, the resource-based, and another name among the number-based.</summary>
+    Public Function TemplateNameTaken(ClinicID As Integer) As Boolean()
+        SaveSlotTemplate(ClinicID, "Morning Clinic", True, 1, True)
+        Return {AppointmentModule.CheckIfTemplateNameIsAlreadyExists("morning clinic", AppointmentModule.TemplateType.NumberBasedAppointmentTemplates, ClinicID),
+                AppointmentModule.CheckIfTemplateNameIsAlreadyExists("morning clinic", AppointmentModule.TemplateType.ResourceBasedAppointmentTemplates, ClinicID),
+                AppointmentModule.CheckIfTemplateNameIsAlreadyExists("evening clinic", AppointmentModule.TemplateType.NumberBasedAppointmentTemplates, ClinicID)}
+    End Function
+
+    ''' <summary>A day template with a 9 to 11 slot of the type applied in 3 days; the slots the availability search finds, as "day offset start-end".</summary>
+    Public Function AppliedSlots(ClinicID As Integer, AppointmentTypeID As Integer) As String()
+        ApplySlotTemplate(ClinicID, SaveSlotTemplateWithSlot(ClinicID, AppointmentTypeID, 9, 11), Date.Today.AddDays(3))
+        Dim criteria As New AppointmentAvailabilitySearchCriteria With {.ClinicID = ClinicID, .StartDate = Date.Today, .EndDate = Date.Today.AddDays(10),
+            .AppointmentTypeSearchFilters = New List(Of AppointmentTypeSearchFilter) From {New AppointmentTypeSearchFilter With {.AppointmentTypeID = AppointmentTypeID}}}
+        Return AppointmentModule.SearchAppointmentsForAvailability(criteria).SelectMany(Function(d) d.MasterCalendarSlots.Select(Function(s) (d.ScheduledDate.Date - Date.Today).Days & " " & s.StartTime.ToString() & "-" & s.EndTime.ToString())).ToArray()
+    End Function
 End Class

@@ -113,6 +113,10 @@ Namespace Tormevo.Model
                     templates = GetAllClinicHoursTemplatesList(ClinicID)
                 Case TemplateType.Asset, TemplateType.AssetTemplate
                     templates = GetAllAssetTemplatesList(ClinicID)
+                Case TemplateType.Number, TemplateType.NumberBased, TemplateType.NumberBasedAppointmentTemplates, TemplateType.NumberBasedAppointmentTemplate, TemplateType.NumbersTemplate
+                    templates = GetAllNumberBasedAppointmentTemplates(ClinicID)
+                Case TemplateType.Resource, TemplateType.ResourceBased, TemplateType.ResourceBasedAppointmentTemplates, TemplateType.ResourceBasedAppointmentTemplate
+                    templates = GetAllResourceBasedAppointmentTemplates(ClinicID)
                 Case Else
                     Throw New NotSupportedException("No template list is kept for " & Type.ToString() & ".")
             End Select

@@ -9,7 +9,12 @@ Namespace Tormevo.Model
 
         Public Property Family As Family
         Public Property Application As Application
-        Public Property FullName As String
+        ''' <summary>"First Middle Last", made from the names.</summary>
+        Public ReadOnly Property FullName As String
+            Get
+                Return FormatName(FirstName, MiddleName, LastName)
+            End Get
+        End Property
         Public Property IsFosterChild As Boolean
         Public Property IsWoman As Boolean
         Public Property DateOfBirth As Date
