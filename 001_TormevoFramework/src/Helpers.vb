@@ -58,6 +58,8 @@ Public Class WrappedGeneric(Of T)
     RaiseEvent PropertyChanged(Me, args)
   End Sub
 
+  Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
+
 End Class
 
 Public MustInherit Class AbstractWeakList(Of T)

@@ -9,5 +9,7 @@ Public Interface INotifyPropertyChangedRecursive
     ''' </summary>
     Sub RaisePropertyChanged(ParamArray PropertyNames() As String)
     Sub OnPropertyChanged(args As PropertyChangedEventArgs)
+    ''' <summary>The ID of the comment thread kept about the object; Nothing when there is none.</summary>
+    Property CommentThreadID As Integer?
 
 End Interface

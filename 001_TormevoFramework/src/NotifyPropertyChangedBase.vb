@@ -21,4 +21,5 @@ Public MustInherit Class NotifyPropertyChangedBase
         RaiseEvent PropertyChanged(Me, args)
     End Sub
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
 End Class

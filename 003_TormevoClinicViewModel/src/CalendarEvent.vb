@@ -338,7 +338,7 @@ Public Class CalendarEvent
     ''' <summary>
     ''' ID of the comments thread.
     ''' </summary>
-    Public Property CommentThreadID As Integer?
+    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
         Get
             Return m_CommentThreadID
         End Get
@@ -588,6 +588,11 @@ Public Class CalendarEventSubType
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' ID of the comments thread.
+    ''' </summary>
+    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
 
 #Region " Property Change Notification "
     Public Event PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged

@@ -111,6 +111,18 @@ Public Class FamilyAppointmentEvent
 
     Private m_CommentThreadID As Integer?
 
+    ''' <summary>
+    ''' ID of the comments thread.
+    ''' </summary>
+    Public Property CommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
+        Get
+            Return m_CommentThreadID
+        End Get
+        Set(value As Integer?)
+            m_CommentThreadID = value
+        End Set
+    End Property
+
 
     ''' <summary>
     ''' Gets or sets the equality comparer to use.

@@ -56,4 +56,10 @@ Public MustInherit Class NotifyPropertyChangedBase
         RaiseEvent PropertyChanged(Me, args)
     End Sub
 
+    ''' <summary>
+    ''' The comment thread of the object as INotifyPropertyChangedRecursive gives it; private under its own
+    ''' name, so the screens' own CommentThreadID properties and names stay as they are.
+    ''' </summary>
+    Private Property RecursiveCommentThreadID As Integer? Implements INotifyPropertyChangedRecursive.CommentThreadID
+
 End Class
