@@ -28,16 +28,18 @@ Namespace Tormevo.Model
             <Tormevo.Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperation = 1
             ClinicHoursTemplate = 2
             <Tormevo.Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBased = 3
-            NumberBasedAppointmentTemplates = 4
+            <Tormevo.Framework.Attributes.StringEnumValue("Number")> NumberBasedAppointmentTemplates = 4
             ResourceBased = 5
-            ResourceBasedAppointmentTemplates = 6
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource")> ResourceBasedAppointmentTemplates = 6
             Asset = 7
             <Tormevo.Framework.Attributes.StringEnumValue("Asset Template")> AssetType = 8
             <Tormevo.Framework.Attributes.StringEnumValue("Non-Employee Template")> NEClass = 9
             ' The names below carry the text the template import and history lists show and compare.
             <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = 10
-            <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = 11
-            <Tormevo.Framework.Attributes.StringEnumValue("Resource")> Resource = 12
+            ' The slot template screens pass NumberBasedAppointmentTemplates and ResourceBasedAppointmentTemplates to the
+            ' template lists, which pick the templates by Number and Resource: each pair is one kind.
+            <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = NumberBasedAppointmentTemplates
+            <Tormevo.Framework.Attributes.StringEnumValue("Resource")> Resource = ResourceBasedAppointmentTemplates
             <Tormevo.Framework.Attributes.StringEnumValue("Nutrition Education Class")> NutritionEducationClass = 13
             <Tormevo.Framework.Attributes.StringEnumValue("Days Template")> DaysTemplate = 14
             <Tormevo.Framework.Attributes.StringEnumValue("Numbers Template")> NumbersTemplate = 15
