@@ -16,7 +16,8 @@ Public Class FamilyService
     End Function
 
     Public Function GetMultipleFamilies(FamilyIDs As List(Of Integer)) As List(Of Family) Implements IFamilyDataService.GetMultipleFamilies
-        Return Table(Of Family).Where(Function(f) FamilyIDs.Contains(f.ID))
+        ' Each as GetFamily gives it, with its individuals.
+        Return Table(Of Family).Where(Function(f) FamilyIDs.Contains(f.ID)).Select(Function(f) GetFamily(f.ID)).ToList()
     End Function
 
     Public Sub SaveCndsTxHistory(Record As CndsTransactionHistory) Implements IFamilyDataService.SaveCndsTxHistory

@@ -141,7 +141,7 @@ Public Class ParticipantsAreaTests
 
     <Fact>
     Public Sub OpenedFamilyCarriesItsIndividualsAndTheLivingOnesByFullName()
-        Assert.Equal({"2", "Ana Maria Ruiz"}, m_Client.FamilyMembers(62001))
+        Assert.Equal({"2", "Ana Maria Ruiz", "1"}, m_Client.FamilyMembers(62001))
     End Sub
 
     <Fact>
@@ -396,13 +396,14 @@ Public Class ParticipantsAreaClient
     End Function
 
 
-    ''' <summary>A family with a living and a deceased woman, opened as the family screen opens it: its member count and the living members' full names.</summary>
+    ''' <summary>A family with a living and a deceased woman, opened as the family screen opens it: its member count and the living members' full names, then the living count of the family as the dashboards' cache reads it.</summary>
     Public Function FamilyMembers(FamilyID As Integer) As String()
         DataServicesFactory.GetFamilyDataservice().SaveFamily(New Family With {.ID = FamilyID, .ClinicID = 1})
         Call New Woman With {.FamilyID = FamilyID, .FirstName = "Ana", .MiddleName = "Maria", .LastName = "Ruiz"}.UpdateWoman()
         Call New Woman With {.FamilyID = FamilyID, .FirstName = "Eva", .LastName = "Ruiz", .DeceasedDate = #2025-01-01#}.UpdateWoman()
         Dim opened As Family = Family.GetFamily(FamilyID)
-        Return {opened.AllIndividuals.Count.ToString()}.Concat(opened.LivingIndividuals.Select(Function(i) i.FullName)).ToArray()
+        Dim cached As Family = Cache.Retrieve(Of Family)(FamilyID)
+        Return {opened.AllIndividuals.Count.ToString()}.Concat(opened.LivingIndividuals.Select(Function(i) i.FullName)).Concat({cached.LivingIndividuals.Count.ToString()}).ToArray()
     End Function
 
     ''' <summary>One woman (same name and birth date) certified in a family at each seeded clinic; the pair found: first name, second clinic, whether both take part at once.</summary>
