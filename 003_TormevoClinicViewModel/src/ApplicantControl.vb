@@ -242,7 +242,6 @@ Public Class ApplicantControl
         Dim individual As Model.Individual = member.IndividualModel
         individual.IsChild = TypeOf individual Is Model.Child
         individual.IsWoman = Not individual.IsChild
-        individual.FullName = Model.Individual.FormatName(individual.FirstName, individual.MiddleName, individual.LastName)
         m_Individuals.Add(member)
         FirstName = Nothing
         MiddleName = Nothing

@@ -26,7 +26,7 @@ Namespace Tormevo.Model
             ' The import screen tags its rows with the first four below and picks them by the template
             ' names further down, so each carries the same text as the name it is picked by.
             <Tormevo.Framework.Attributes.StringEnumValue("Hours of Operation Template")> HoursOfOperation = 1
-            ClinicHoursTemplate = 2
+            <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHoursTemplate = 2
             <Tormevo.Framework.Attributes.StringEnumValue("Number Based Appointment Template")> NumberBased = 3
             <Tormevo.Framework.Attributes.StringEnumValue("Number")> NumberBasedAppointmentTemplates = 4
             ResourceBased = 5
@@ -35,9 +35,10 @@ Namespace Tormevo.Model
             <Tormevo.Framework.Attributes.StringEnumValue("Asset Template")> AssetType = 8
             <Tormevo.Framework.Attributes.StringEnumValue("Non-Employee Template")> NEClass = 9
             ' The names below carry the text the template import and history lists show and compare.
-            <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = 10
-            ' The slot template screens pass NumberBasedAppointmentTemplates and ResourceBasedAppointmentTemplates to the
-            ' template lists, which pick the templates by Number and Resource: each pair is one kind.
+            ' The clinic hours and slot template screens pass ClinicHoursTemplate, NumberBasedAppointmentTemplates and
+            ' ResourceBasedAppointmentTemplates to the template lists, which pick the templates by ClinicHours, Number and
+            ' Resource: each pair is one kind.
+            <Tormevo.Framework.Attributes.StringEnumValue("Clinic Hours")> ClinicHours = ClinicHoursTemplate
             <Tormevo.Framework.Attributes.StringEnumValue("Number")> Number = NumberBasedAppointmentTemplates
             <Tormevo.Framework.Attributes.StringEnumValue("Resource")> Resource = ResourceBasedAppointmentTemplates
             <Tormevo.Framework.Attributes.StringEnumValue("Nutrition Education Class")> NutritionEducationClass = 13
