@@ -15,6 +15,11 @@ Public Class ApplicantVM
     Private ReadOnly m_Parent As ViewModelBase
     Private ReadOnly m_ApplicantControlVM As ApplicantControl
 
+    ''' <summary>A new applicant as a page of its own (the menu and FamilySearch's add open the view by name).</summary>
+    Public Sub New()
+        Me.New(CType(Nothing, ViewModelBase))
+    End Sub
+
     ''' <summary>A new family, from the screen (dashboard or calendar) that shows it as a popup.</summary>
     Public Sub New(Parent As ViewModelBase)
         m_Parent = Parent

@@ -22,6 +22,11 @@ Public Class VendorCommunication
         Me.VendorIDs = If(VendorIDs, New List(Of Integer))
     End Sub
 
+    ''' <summary>An individual communication to the current vendor (the vendor menus open the view by name once a vendor is current).</summary>
+    Public Sub New()
+        Me.New(VendorShell.CurrentVendor.ID, Model.CommunicationTemplateType.Individual)
+    End Sub
+
     ''' <summary>A communication of that template type to one vendor, about the records given.</summary>
     Public Sub New(ByVal VendorID As Integer, ByVal TemplateType As Model.CommunicationTemplateType,
                    Optional ByVal VendorAuthorizationStepID As Integer? = Nothing, Optional ByVal VendorPriceSurveyID As Integer? = Nothing,
