@@ -219,9 +219,9 @@ Public Class CommonService
     End Function
 
     Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
-        ' Each page comes with its module, found by NavModuleID.
+        ' Each page comes with its module, found by NavModuleID (a page of no module, such as the shell's fixed entries, has none).
         Dim pages = Table(Of NavPage).All()
-        For Each page In pages.Where(Function(p) p.NavModule Is Nothing)
+        For Each page In pages.Where(Function(p) p.NavModule Is Nothing AndAlso p.NavModuleID.HasValue)
             page.NavModule = LookupTable(Of Lookup.NavModule).Find(page.NavModuleID)
         Next
         Return pages
