@@ -10,6 +10,11 @@ Public Class CreateAndMaintainClinic
     Private m_OpenedFromLocalAgency As Boolean
     Private m_OpenedFromRegionalArea As Boolean
 
+    ''' <summary>A new clinic (clinic lookup's add opens the view by name).</summary>
+    Public Sub New()
+        Me.New(New Tormevo.Model.Clinic(), False, False)
+    End Sub
+
     Public Sub New(Clinic As Tormevo.Model.Clinic, OpenedFromLocalAgency As Boolean, OpenedFromRegionalArea As Boolean)
         m_Clinic = Clinic
         m_OpenedFromLocalAgency = OpenedFromLocalAgency

@@ -4,6 +4,11 @@
 Public Class DefineParticipationGrowthForecastComponent
     Inherits ViewModelBase
 
+    ''' <summary>A new component (MaintainForecastComponents' add opens the view by name).</summary>
+    Public Sub New()
+        Me.New(New Model.ForecastComponentParticipationGrowth())
+    End Sub
+
     ''' <summary>Opens the component for editing.</summary>
     Public Sub New(ByVal ForecastComponent As Model.ForecastComponentParticipationGrowth)
         Me.ForecastComponent = ForecastComponent

@@ -4,6 +4,11 @@
 Public Class ExternalFactorAnalysis
     Inherits ViewModelBase
 
+    ''' <summary>A new component (MaintainForecastComponents' add opens the view by name).</summary>
+    Public Sub New()
+        Me.New(New Model.ForecastComponentExternalFactor())
+    End Sub
+
     ''' <summary>Opens the component for editing.</summary>
     Public Sub New(ByVal ForecastComponent As Model.ForecastComponentExternalFactor)
         Me.ForecastComponent = ForecastComponent

@@ -7,6 +7,11 @@ Public Class LocalAgencyDetails
     Private m_LocalAgency As Tormevo.Model.LocalAgency
     Private m_LocalAgencyStaffFTE As ObservableCollection(Of AppUserAppRoleClinicVM)
 
+    ''' <summary>A new local agency (the local agency search's add opens the view by name).</summary>
+    Public Sub New()
+        Me.New(New Tormevo.Model.LocalAgency())
+    End Sub
+
     Public Sub New(LocalAgency As Tormevo.Model.LocalAgency)
         m_LocalAgency = LocalAgency
         OnRefreshAllLocalAgencyStaffFTEList()

@@ -9,6 +9,11 @@ Public Class OutreachCampaignDetail
 
     Private m_Campaign As Model.OutreachCampaign
 
+    ''' <summary>A new campaign (the campaign management's add opens the view by name).</summary>
+    Public Sub New()
+        Me.New(Nothing, False)
+    End Sub
+
     ''' <summary>The campaign (a new one when Nothing); IsReadOnly opens it for viewing only.</summary>
     Public Sub New(ByVal Campaign As Model.OutreachCampaign, ByVal IsReadOnly As Boolean)
         m_Campaign = If(Campaign, New Model.OutreachCampaign())
