@@ -133,7 +133,7 @@ Partial Public Class QuickAppointmentScheduling
             RaiseEvent BookAppointmentsFailed("unexpected")
             Return
         End Try
-        If conflicts IsNot Nothing AndAlso conflicts.Count > 0 Then
+        If conflicts IsNot Nothing AndAlso conflicts.Contains(-1) Then
             RaiseEvent BookAppointmentsFailed("concurrency")
             Return
         End If

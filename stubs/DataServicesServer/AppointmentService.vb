@@ -316,7 +316,8 @@ Public Class AppointmentService
     End Function
 
     Public Function AddOrUpdateAppointments(Appointments As List(Of Appointment), MarkCalendarSlotsAsAvailable As Boolean, MarkAssetSlotsAsAvailable As Boolean) As List(Of Integer) Implements IAppointmentDataService.AddOrUpdateAppointments
-        ' All or none: the batch is saved only when none of its appointments overlaps a booked one or another of the batch.
+        ' All or none: the batch is saved only when none of its appointments overlaps a booked one or another of the batch;
+        ' each that does is answered with -1, which the screens read as a concurrency conflict.
         Dim conflicts As New List(Of Integer)
         Dim booked As List(Of Appointment) = Table(Of Appointment).Where(Function(a) Not a.IsCancelled)
         For Each appointment In Appointments
@@ -325,7 +326,7 @@ Public Class AppointmentService
                                                      a.ScheduledDate.Date = candidate.ScheduledDate.Date AndAlso candidate.WICStaffID.HasValue AndAlso Nullable.Equals(a.WICStaffID, candidate.WICStaffID) AndAlso
                                                      a.ScheduledStartTime < candidate.ScheduledEndTime AndAlso candidate.ScheduledStartTime < a.ScheduledEndTime)
             If overlaps Then
-                conflicts.Add(candidate.ID)
+                conflicts.Add(-1)
             ElseIf Not candidate.IsCancelled Then
                 booked.Add(candidate)
             End If

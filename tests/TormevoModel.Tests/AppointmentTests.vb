@@ -31,7 +31,7 @@ Public Class AppointmentTests
     <Fact>
     Public Sub AppointmentOverlappingTheSameStaffMembersBookingIsNotSaved()
         Assert.Empty(m_Client.Book(500, 9, 10))
-        Assert.Equal({501}, m_Client.Book(501, 9.5, 10.5))
+        Assert.Equal({-1}, m_Client.Book(501, 9.5, 10.5))
         Assert.Empty(m_Client.Book(502, 10, 11))
     End Sub
 
