@@ -1017,20 +1017,7 @@ Public Class VendorService
 
     ''' <summary>The rows ordered by the sort fields (property names), then the page from StartRecord (counting from 0).</summary>
     Private Shared Function SortedPage(Of T)(Rows As IEnumerable(Of T), SortFields As List(Of SortDescription), StartRecord As Integer, RecordCount As Integer) As List(Of T)
-        Dim sorted As IOrderedEnumerable(Of T) = Nothing
-        For Each field In If(SortFields, New List(Of SortDescription))
-            Dim prop = GetType(T).GetProperty(field.FieldName)
-            If prop Is Nothing Then Continue For
-            Dim key As Func(Of T, Object) = Function(r) prop.GetValue(r)
-            Dim descending As Boolean = field.Direction = ComponentModel.ListSortDirection.Descending
-            If sorted Is Nothing Then
-                sorted = If(descending, Rows.OrderByDescending(key), Rows.OrderBy(key))
-            Else
-                sorted = If(descending, sorted.ThenByDescending(key), sorted.ThenBy(key))
-            End If
-        Next
-        If sorted IsNot Nothing Then Rows = sorted
-        Return Rows.Skip(StartRecord).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
+        Return SortedBy(Rows, SortFields).Skip(StartRecord).Take(If(RecordCount > 0, RecordCount, Integer.MaxValue)).ToList()
     End Function
 
     Public Function GetVendorCommunication(ID As Integer) As VendorCommunication Implements IVendorDataService.GetVendorCommunication
