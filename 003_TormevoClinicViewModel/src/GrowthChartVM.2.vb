@@ -134,7 +134,7 @@ Partial Public Class GrowthChartVM
                 End If
 
                 'Make sure to show N/A for head circumference percentile if value isn't provided.
-                If Not Contacts(i).Contact.HeadCircumferenceInCentimeters.HasValue Then
+                If Not CType(Contacts(i).Contact, ChildAnthropometricContact).HeadCircumferenceInCentimeters.HasValue Then
                     cgi.HCToAgePercentile = "N/A"
                 End If
 
