@@ -10,8 +10,7 @@ Partial Public Class GrowthChartVM
 
     ''' <summary>
     ''' The growth chart of the participant open in Participant Services: a child's contacts with the
-    ''' charts for his age, or a woman's contacts since the last menstrual period of her latest
-    ''' pregnancy with the weight gain chart.
+    ''' charts for his age, or the contacts of a woman's latest pregnancy with the weight gain chart.
     ''' </summary>
     Public Sub New()
         Dim individual As Individual = ParticipantServicesNavigationManager.Current.CurrentIndividual
@@ -26,7 +25,7 @@ Partial Public Class GrowthChartVM
             m_Pregnancy = woman.GetPregnancyHistory().Where(Function(p) p.LatestEDD.HasValue AndAlso Not String.IsNullOrEmpty(p.LMP)).OrderByDescending(Function(p) p.LatestEDD).FirstOrDefault()
             If m_Pregnancy IsNot Nothing Then
                 If m_Pregnancy.Woman Is Nothing Then m_Pregnancy.Woman = woman
-                WomanContacts = woman.GetAnthropometricContactHistoryForWoman().Where(Function(c) c.MeasurementDate >= CDate(m_Pregnancy.LMP)).ToList()
+                WomanContacts = m_Pregnancy.GetAnthropometricContactHistory()
                 SetAvailableWomanChartList()
             End If
             SetVisibility(If(SelectedChart IsNot Nothing, VisibilitySetting.WomanContacts, VisibilitySetting.WomanNoContacts))

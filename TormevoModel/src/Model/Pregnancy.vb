@@ -63,5 +63,29 @@ Namespace Tormevo.Model
             Return contacts.Where(Function(c) c.Height IsNot Nothing AndAlso c.Height.IsValid).OrderByDescending(Function(c) c.MeasurementDate).Select(Function(c) c.Height).FirstOrDefault()
         End Function
 
+        ''' <summary>
+        ''' The woman's height and weight contacts of this pregnancy (measured on or after the LMP),
+        ''' latest first, as the growth chart shows them: her age, the completed weeks of gestation and
+        ''' the weight gained since the pre-pregnancy weight (a height or weight not measured, the
+        ''' pre-pregnancy one too, as an empty one).
+        ''' </summary>
+        Public Function GetAnthropometricContactHistory() As List(Of WomanAnthropometricContactHistoryItem)
+            Dim lmpDate As Date = CDate(LMP)
+            If PrePregnancyWeight Is Nothing Then PrePregnancyWeight = New Weight()
+            Dim history = Woman.GetAnthropometricContactHistoryForWoman().Where(Function(h) h.MeasurementDate >= lmpDate).ToList()
+            For Each historyItem In history
+                Dim contact = historyItem.Contact
+                If contact.Height Is Nothing Then contact.Height = New Length()
+                If contact.Weight Is Nothing Then contact.Weight = New Weight()
+                Dim age As New Age(Woman.DateOfBirth, contact.MeasurementDate)
+                contact.AgeAtMeasurementDisplay = age.AgeInYears & " Years and " & (age.AgeInMonths - age.AgeInYears * 12) & " Months"
+                contact.CurrentWeeksGestation = Math.Floor((contact.MeasurementDate - lmpDate).TotalDays / 7)
+                Dim gain As Decimal = contact.Weight.TotalWeightInGrams - PrePregnancyWeight.TotalWeightInGrams
+                contact.TotalWeightGain = New Weight(MeasurementType.Metric, 0D, Math.Abs(gain))
+                contact.IsTotalWeightGainNegative = gain < 0
+            Next
+            Return history
+        End Function
+
     End Class
 End Namespace
