@@ -237,6 +237,96 @@ Public Class PrintandSign
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "VoidandPrintFoodInstruments", .ViewModel = _ViewModel})
     End Sub
 
+    ''' <summary>The popup's title, for farmers' market or WIC food instruments.</summary>
+    Public ReadOnly Property Title As String
+        Get
+            Return If(m_FarmersMarketFoodInstruments IsNot Nothing, StringTable.Food.FarmersMarket.FoodInstrument.PromptMessages.FMFoodInstrumentPrintandSignTitle, StringTable.Food.FoodInstrument.PromptMessages.FoodInstrumentPrintandSignTitle)
+        End Get
+    End Property
+
+    Private m_SignatureVM As SignatureVM
+    ''' <summary>Takes the family's signature for the instruments; once taken, it is saved with them (OnSave).</summary>
+    Public ReadOnly Property SignatureVM As SignatureVM
+        Get
+            If m_SignatureVM Is Nothing Then
+                m_SignatureVM = New SignatureVM(New Model.Signature, MessageBoxVM) With {.PopupTitle = Title}
+                AddHandler m_SignatureVM.SaveButtonPressed, AddressOf OnSave
+            End If
+            Return m_SignatureVM
+        End Get
+    End Property
+
+    ''' <summary>The WIC instruments of this print, those with formula from the inventory or the CAP warehouse included.</summary>
+    Private Function PrintedFoodInstruments() As List(Of Model.FoodInstrument)
+        Return {m_FoodInstruments, m_FoodInstrumentsFromInventory, m_FoodInstrumentsFromCAPWarehouse}.Where(Function(_List) _List IsNot Nothing).SelectMany(Function(_List) _List).ToList()
+    End Function
+
+    ''' <summary>Prints the instruments (farmers' market checks, or WIC checks and cash value vouchers with their print date).</summary>
+    Public ReadOnly Property PrintCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnPrint)
+        End Get
+    End Property
+
+    Private Sub OnPrint(Obj As Object)
+        If m_FarmersMarketFoodInstruments IsNot Nothing Then
+            Call New CheckProcess().PrepareFarmersMarketFoodInstrumentsandPrint(m_FarmersMarketFoodInstruments, Model.Clinic.Current)
+        Else
+            Dim _FoodInstruments As List(Of Model.FoodInstrument) = PrintedFoodInstruments()
+            Call New CheckProcess().PrintFoodInstrumentsAndCashValueVouchers(_FoodInstruments, If(m_Family, Model.Family.GetFamily(m_FamilyID)), Model.Clinic.Current)
+            Model.FoodInstrument.UpdatePrintDates(_FoodInstruments)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The signature was taken: its file and record are saved (as IssueFarmersMarketBooklets does), the
+    ''' instruments are signed with it, and the caller is told (SaveButtonPressed).
+    ''' </summary>
+    Private Sub OnSave()
+        Dim _Signature As Model.Signature = m_SignatureVM.Signature
+        If Not Services.FileService.Current.SaveFile(_Signature) Then
+            PostStatusMessage(If(String.IsNullOrEmpty(_Signature.LocalFilePath), StringTable.Food.FoodInstrument.ValidationErrorMessages.SignatureRequired, StringTable.Signature.ErrorMessages.SignatureNotSaved), Events.StatusMessageTypeEnum.Warning)
+            Exit Sub
+        End If
+        _Signature.Save()
+        If m_FarmersMarketFoodInstruments IsNot Nothing Then
+            For Each _FMFI In m_FarmersMarketFoodInstruments
+                _FMFI.SignatureID = _Signature.ID
+                _FMFI.AddOrUpdate()
+            Next
+        Else
+            Model.FoodIssuance.SignFoodInstruments(_Signature.ID, PrintedFoodInstruments(), m_DelayedSignatureParticipations)
+        End If
+        ShowPopup = False
+        RaiseEvent SaveButtonPressed()
+    End Sub
+
+    ''' <summary>Leaves the instruments waiting for the signature (SaveLaterButtonClicked).</summary>
+    Public ReadOnly Property SignLaterCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(Sub(Obj)
+                                        ShowPopup = False
+                                        RaiseEvent SaveLaterButtonClicked()
+                                    End Sub)
+        End Get
+    End Property
+
+    ''' <summary>Retries the failed EBT issuance (RetryEBTClicked); only when there is an EBT error.</summary>
+    Public ReadOnly Property RetryEBTCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(Sub(Obj)
+                                        ShowPopup = False
+                                        RaiseEvent RetryEBTClicked()
+                                    End Sub, Function(Obj) HasEBTError)
+        End Get
+    End Property
+
+    Public ReadOnly Property CancelCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(Sub(Obj) ShowPopup = False)
+        End Get
+    End Property
+
     Private m_ShowPopup As Boolean
     Public Property ShowPopup As Boolean
         Get

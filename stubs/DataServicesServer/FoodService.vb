@@ -957,6 +957,20 @@ Public Class FoodService
         Return Table(Of DelayedSignatureParticipation).Save(Participation)
     End Function
 
+    Public Function SignFoodInstruments(SignatureID As Integer, FoodInstrumentIDs As List(Of Integer), Participations As List(Of DelayedSignatureParticipation)) As Boolean Implements IFoodDataService.SignFoodInstruments
+        For Each instrument In Table(Of FoodInstrument).Where(Function(f) FoodInstrumentIDs IsNot Nothing AndAlso FoodInstrumentIDs.Contains(f.ID))
+            instrument.SignatureID = SignatureID
+        Next
+        ' Each participation is counted now; the stored one that waited is done with.
+        For Each waited In If(Participations, New List(Of DelayedSignatureParticipation))
+            Table(Of Participation).Save(New Participation With {.IndividualID = waited.IndividualID, .ParticipationMonthID = waited.ParticipationMonthID, .OperationalParticipationMonthID = waited.OperationalParticipationMonthID,
+                                                                 .IsFoster = waited.IsFoster, .IsDisregarded = waited.IsDisregarded, .FoodClassificationID = waited.FoodClassificationID})
+            Dim stored = Table(Of DelayedSignatureParticipation).Find(waited.ID)
+            If stored IsNot Nothing Then stored.IsDeleted = True
+        Next
+        Return True
+    End Function
+
     Public Function GetReturnedFormula(ID As Integer) As ReturnedFormula Implements IFoodDataService.GetReturnedFormula
         Dim found = Table(Of ReturnedFormula).Find(ID)
         If found Is Nothing Then Return Nothing

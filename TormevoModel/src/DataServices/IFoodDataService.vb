@@ -604,6 +604,13 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID As Integer) As Tuple(Of EBTRedemptionTransaction, Tuple(Of String, String, String))
 
+        ''' <summary>
+        ''' Records the signature taken for the food instruments: each names it, and each participation
+        ''' that waited for it is counted (a stored one no longer waits).
+        ''' </summary>
+        <OperationContract()>
+        Function SignFoodInstruments(SignatureID As Integer, FoodInstrumentIDs As List(Of Integer), Participations As List(Of DelayedSignatureParticipation)) As Boolean
+
     End Interface
 
 End Namespace

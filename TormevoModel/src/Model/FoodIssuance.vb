@@ -143,6 +143,15 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFoodDataService().DeterminePreviousEBTIssuanceFailures(FoodInstrumentIDs)
         End Function
 
+        ''' <summary>
+        ''' Records the signature taken for the food instruments: they are no longer waiting for one,
+        ''' and the participations that waited for it are counted.
+        ''' </summary>
+        Public Shared Function SignFoodInstruments(SignatureID As Integer, FoodInstruments As IEnumerable(Of FoodInstrument), Participations As IEnumerable(Of DelayedSignatureParticipation)) As Boolean
+            Return DataServicesFactory.GetFoodDataService().SignFoodInstruments(SignatureID, If(FoodInstruments, Enumerable.Empty(Of FoodInstrument)()).Select(Function(fi) fi.ID).Distinct().ToList(),
+                                                                               If(Participations, Enumerable.Empty(Of DelayedSignatureParticipation)()).Select(Function(p) p.WithoutEntries()).ToList())
+        End Function
+
         ''' <summary>For each individual with delayed-signature food instruments, the individual and those food instruments.</summary>
         Public Shared Function CreateFoodInstrumentsForEachFamilyAggregation(Individuals As IEnumerable(Of Individual), Participations As IEnumerable(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of Tuple(Of Individual, List(Of FoodInstrument)))
             Dim result As New List(Of Tuple(Of Individual, List(Of FoodInstrument)))

@@ -658,6 +658,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionDetails(EBTRedemptionTransactionID)
         End Function
 
+        Public Function SignFoodInstruments(SignatureID As Integer, FoodInstrumentIDs As List(Of Integer), Participations As List(Of Model.DelayedSignatureParticipation)) As Boolean Implements Model.IFoodDataService.SignFoodInstruments
+            Return Service.SignFoodInstruments(SignatureID, FoodInstrumentIDs, Participations)
+        End Function
+
     End Class
 
 End Namespace
