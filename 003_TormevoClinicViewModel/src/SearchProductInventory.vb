@@ -28,4 +28,11 @@ Public Class SearchProductInventory
         Dim _Items = Enumerable.Range(0, SelectedProductItems.Count).ToDictionary(Function(_N) CStr(_N), Function(_N) SelectedProductItems(_N))
         EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "ReserveProductItem", .ViewModel = New ReserveProductItem(_Items)})
     End Sub
+
+    ''' <summary>Returns the items issued to a family (ReturnProductItem).</summary>
+    Public ReadOnly Property ReturnCommand As ICommand
+        Get
+            Return New RelayCommand(Sub(_O) EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "ReturnProductItem", .ViewModel = New ReturnProductItem()}))
+        End Get
+    End Property
 End Class

@@ -70,6 +70,10 @@ Public Class InventoryService
         Return Table(Of InventoryAudit).Save(InventoryAudit)
     End Function
 
+    Public Function SaveProductItemIssuance(Issuance As ProductItemIssuance) As Integer Implements IInventoryDataService.SaveProductItemIssuance
+        Return Table(Of ProductItemIssuance).Save(Issuance)
+    End Function
+
     Public Function GetProductItemIssuance(ID As Integer) As ProductItemIssuance Implements IInventoryDataService.GetProductItemIssuance
         Return Table(Of ProductItemIssuance).Find(ID)
     End Function

@@ -46,6 +46,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetProductItemIssuance(ID As Integer) As ProductItemIssuance
 
+        ''' <summary>Adds the item issuance, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveProductItemIssuance(Issuance As ProductItemIssuance) As Integer
+
         ''' <summary>The items issued to the family.</summary>
         <OperationContract()>
         Function GetProductItemIssuancesForFamily(FamilyID As Integer) As List(Of ProductItemIssuance)

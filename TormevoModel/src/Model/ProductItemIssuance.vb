@@ -14,6 +14,11 @@ Namespace Tormevo.Model
         Public Property IssuedDate As Date
         Public Property ItemID As Integer
 
+        ''' <summary>Adds the issuance, or updates it when it has an ID (the return screen sets ActualReturnDate).</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetInventoryDataservice().SaveProductItemIssuance(Me)
+        End Sub
+
         Public Shared Function GetProductItemIssuance(ID As Integer) As ProductItemIssuance
             Return DataServicesFactory.GetInventoryDataservice().GetProductItemIssuance(ID)
         End Function

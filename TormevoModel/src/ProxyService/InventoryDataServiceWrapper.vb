@@ -52,6 +52,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveInventoryAudit(InventoryAudit)
         End Function
 
+        Public Function SaveProductItemIssuance(Issuance As Model.ProductItemIssuance) As Integer Implements Model.IInventoryDataService.SaveProductItemIssuance
+            Return Service.SaveProductItemIssuance(Issuance)
+        End Function
+
         Public Function GetProductItemIssuance(ID As Integer) As Model.ProductItemIssuance Implements Model.IInventoryDataService.GetProductItemIssuance
             Return Service.GetProductItemIssuance(ID)
         End Function
