@@ -162,8 +162,14 @@ Public Class CommonService
         Return config
     End Function
 
+    ''' <summary>The clinic with its working days and default hours of operation (empty lists when none are kept).</summary>
     Public Function GetClinic(ClinicID As Integer) As Clinic Implements ICommonDataService.GetClinic
-        Return Table(Of Clinic).Find(ClinicID)
+        Dim found = Table(Of Clinic).Find(ClinicID)
+        If found IsNot Nothing Then
+            If found.WorkingDays Is Nothing Then found.WorkingDays = New List(Of DayOfWeek)
+            If found.DefaultHoursOfOperation Is Nothing Then found.DefaultHoursOfOperation = New List(Of ClinicDefaultHoursOfOperation)
+        End If
+        Return found
     End Function
 
     Public Function GetClinics() As List(Of Clinic) Implements ICommonDataService.GetClinics
