@@ -9,7 +9,7 @@ Public Class LocalAgencyAnalysisTests
 
     <Fact>
     Public Sub IssuanceClinicsComeWithTheirWorkingDaysAndHours()
-        Assert.Equal("1 True 0", m_Client.IssuanceOutsideHours(New Date(2031, 3, 3, 20, 0, 0)))
+        Assert.Equal("1 True 0", m_Client.IssuanceOutsideHours(New Date(2033, 5, 2, 20, 0, 0)))
     End Sub
 
 End Class
