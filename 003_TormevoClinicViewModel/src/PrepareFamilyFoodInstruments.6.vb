@@ -565,8 +565,9 @@ Partial Public Class PrepareFamilyFoodInstruments
     ''' <summary>
     ''' Issues the benefits queued to issue. A replacement or formula-return issuance goes through
     ''' IssueReplacementFoodInstruments. Otherwise the distributed food instruments are issued on
-    ''' this server (saved and numbered), printed and given today's print date; then the issuance
-    ''' completes as a signed one. Returns False when nothing was distributed.
+    ''' this server (saved and numbered), printed and given today's print date; then the print-and-sign
+    ''' popup takes the signature when the page asks for one (PromptForSignature), else the issuance
+    ''' completes at once. Returns False when nothing was distributed.
     ''' </summary>
     Public Function IssueFoodInstruments() As Boolean
         If m_ReplacementIssuance OrElse m_FormulaReturnIsssuance Then
@@ -590,7 +591,15 @@ Partial Public Class PrepareFamilyFoodInstruments
         MyCheckProcess.PrintFoodInstrumentsAndCashValueVouchers(DistributedFoodInstruments, m_Family, Model.Clinic.Current)
         FoodInstrument.UpdatePrintDates(DistributedFoodInstruments)
 
-        SignatureSaved()
+        If m_PromptForSignature Then
+            ' The signature is taken, or put off, in the print-and-sign popup, as for a replacement issuance.
+            PrintandSignVM = New PrintandSign(DistributedFoodInstruments, IssueFoodInstrumentsParams.ParticipationsTemporaryStorage, New List(Of FoodInstrument), New List(Of FoodInstrument), IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage)
+            AddHandler m_PrintandSign.SaveButtonPressed, AddressOf SignatureSaved
+            AddHandler m_PrintandSign.SaveLaterButtonClicked, AddressOf OnSignLater
+            m_PrintandSign.ShowPopup = True
+        Else
+            SignatureSaved()
+        End If
         Return True
     End Function
 

@@ -75,13 +75,25 @@ Public Class FoodService
     End Function
 
     Public Function ReplaceEBTCard(Request As EBTCardReplacementRequest) As EBTResponseMessage Implements IFoodDataService.ReplaceEBTCard
-        If Not EBTCards.ContainsKey(If(Request.FamilyIdentifier, "")) Then Return Answer("NoCard")
+        ' The old card's issuance is deactivated for the reason given, and the new card is kept for the same holder.
+        Dim old As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
+        If Not EBTCards.ContainsKey(If(Request.FamilyIdentifier, "")) OrElse old Is Nothing Then Return Answer("NoCard")
         EBTCards(Request.FamilyIdentifier) = Date.Now
+        UpdateEBTCardStatus(New EBTUpdateCardStatusRequest With {.CardNumber = Request.CardNumber, .CardIssuanceID = old.ID, .DeactivateReasonID = Request.DeactivateReasonID})
+        Table(Of CardIssuance).Save(New CardIssuance With {.CardNumber = Request.NewCardNumber, .FamilyID = old.FamilyID, .FosterIndividualID = old.FosterIndividualID, .CardHolderName = old.CardHolderName, .ClinicID = Request.ClinicID, .IssueDate = Date.Today,
+                                                           .CardTypeAssociationID = old.CardTypeAssociationID, .ParentGuardianCareTaker = old.ParentGuardianCareTaker, .ParentGuardianCareTakerID = old.ParentGuardianCareTakerID, .Proxy = old.Proxy, .ProxyID = old.ProxyID, .CreatedDate = Date.Now})
         Return Answer(Nothing)
     End Function
 
     Public Function ReplaceEBTFarmersMarketCard(Request As EBTCardReplacementRequest) As EBTResponseMessage Implements IFoodDataService.ReplaceEBTFarmersMarketCard
-        Return ReplaceEBTCard(Request)
+        ' As ReplaceEBTCard, for the farmers' market card of that issuance.
+        Dim old As FarmersMarketCardIssuance = Table(Of FarmersMarketCardIssuance).Find(Request.CardIssuanceID)
+        If Not EBTCards.ContainsKey(If(Request.FamilyIdentifier, "")) OrElse old Is Nothing Then Return Answer("NoCard")
+        EBTCards(Request.FamilyIdentifier) = Date.Now
+        UpdateEBTFarmersMarketCardStatus(New EBTUpdateCardStatusRequest With {.CardNumber = Request.CardNumber, .CardIssuanceID = old.ID, .DeactivateReasonID = Request.DeactivateReasonID})
+        Table(Of FarmersMarketCardIssuance).Save(New FarmersMarketCardIssuance With {.CardNumber = Request.NewCardNumber, .FamilyID = old.FamilyID, .FosterIndividualID = old.FosterIndividualID, .CardHolderName = old.CardHolderName,
+                                                                              .ParentGuardianCareTaker = old.ParentGuardianCareTaker, .ParentGuardianCareTakerID = old.ParentGuardianCareTakerID, .Proxy = old.Proxy, .CreatedDate = Date.Now})
+        Return Answer(Nothing)
     End Function
 
     Public Function UnlockEBTCardPIN(Request As EBTUnlockPINRequest) As EBTResponseMessage Implements IFoodDataService.UnlockEBTCardPIN
@@ -295,6 +307,9 @@ Public Class FoodService
                     serial += 1
                 End If
                 If Not fi.IssuedDate.HasValue Then fi.IssuedDate = Date.Today
+                ' An instrument counts in the participation month of its first day to use (its issue day when it has none).
+                Dim firstDay As Date = If(fi.FirstUseDate, fi.IssuedDate.Value).Date
+                If fi.ParticipationMonthID = 0 Then fi.ParticipationMonthID = If(Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= firstDay AndAlso firstDay <= m.EndDate.Date).FirstOrDefault()?.ID, 0)
                 fi.IsOnline = Not Offline
                 Table(Of FoodInstrument).Save(fi)
                 For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
@@ -458,11 +473,11 @@ Public Class FoodService
     End Function
 
     Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsExpired
-        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount = 0 AndAlso (f.IsExpired OrElse f.ExpirationDate.Date < Date.Today) AndAlso Not IsVoided(f)).Count
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount.GetValueOrDefault() = 0 AndAlso (f.IsExpired OrElse f.ExpirationDate.Date < Date.Today) AndAlso Not IsVoided(f)).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsRedeemed
-        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount <> 0).Count
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount.GetValueOrDefault() <> 0).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsVoided(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsVoided
@@ -505,7 +520,10 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodInstrumentVoid(FoodInstrumentID As Integer) As FoodInstrumentVoid Implements IFoodDataService.GetFoodInstrumentVoid
-        Return Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = FoodInstrumentID).LastOrDefault()
+        ' The instrument's void, with the reason it was voided for.
+        Dim void As FoodInstrumentVoid = Table(Of FoodInstrumentVoid).Where(Function(v) v.FoodInstrumentID = FoodInstrumentID).LastOrDefault()
+        If void IsNot Nothing Then void.FIVoidReason = LookupTable(Of Lookup.FIVoidReason).Find(void.lkFIVoidReasonID)
+        Return void
     End Function
 
     Public Function GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber As Long, EndingSerialNumber As Long, FICreationStatusID As Integer, IsOnline As Boolean?) As List(Of FoodInstrument) Implements IFoodDataService.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus
@@ -756,10 +774,10 @@ Public Class FoodService
         Return (Not Subcategory.StartDate.HasValue OrElse Subcategory.StartDate.Value.Date <= Day.Date) AndAlso (Not Subcategory.EndDate.HasValue OrElse Subcategory.EndDate.Value.Date >= Day.Date)
     End Function
 
-    ''' <summary>The journal row of an EBT redemption: when, the family, the vendor, the amount paid.</summary>
+    ''' <summary>The journal row of an EBT redemption, a purchase (activity type 305): when, the family, the vendor, the amount paid.</summary>
     Private Shared Function JournalRow(Transaction As EBTRedemptionTransaction) As JournalTransactionHistory
         Dim vendor As Vendor = Table(Of Vendor).Find(Transaction.VendorID)
-        Return New JournalTransactionHistory With {.ActivityId = Transaction.ID, .OccurrenceDate = Transaction.EBTTransactionDateTime,
+        Return New JournalTransactionHistory With {.ActivityId = Transaction.ID, .ActivityTypeID = JournalActivityTypes.Purchases, .OccurrenceDate = Transaction.EBTTransactionDateTime,
             .ActivityDescription = "EBT redemption " & Transaction.PaidAmount.ToString("C"), .FamilyWICId = Transaction.FamilyWicID.ToString(),
             .VendorName = vendor?.Name, .VendorWicId = If(vendor Is Nothing, Nothing, CStr(vendor.WicId))}
     End Function
