@@ -26,7 +26,7 @@ Public Class FoodIssuanceJoinsTests
     ''' <summary>Prepare food instruments, Issue: the issued instrument's foods show in its month's benefit summary.</summary>
     <Fact>
     Public Sub IssuedInstrumentAppearsInItsMonthsBenefitSummary()
-        Assert.Equal("3", m_Client.IssueAndSummarize(SubcategoryID:=27301))
+        Assert.Equal("3", m_Client.IssueAndSummarize())
     End Sub
 
     ''' <summary>Search EBT transactions by vendor: a redemption row carries the purchases type and opens its purchase lines.</summary>
@@ -69,9 +69,9 @@ Public Class FoodIssuanceJoinsClient
         Return FoodIssuance.GetTotalFoodInstrumentsExpired(ParticipationMonthID, 1)
     End Function
 
-    ''' <summary>Issues an instrument (3 of the subcategory) first usable in March 2027 as the issuance does; its quantity in March's summary of benefits issued.</summary>
-    Public Function IssueAndSummarize(SubcategoryID As Integer) As String
-        DataServicesFactory.GetFoodDataService().SaveFoodSubcategory(New FoodSubcategory With {.ID = SubcategoryID, .FoodCategoryID = SubcategoryID, .Description = "Cheese"})
+    ''' <summary>Issues an instrument (3 of a new subcategory) first usable in March 2027 as the issuance does; its quantity in March's summary of benefits issued.</summary>
+    Public Function IssueAndSummarize() As String
+        Dim SubcategoryID = DataServicesFactory.GetFoodDataService().SaveFoodSubcategory(New FoodSubcategory With {.FoodCategoryID = 27301, .Description = "Cheese"})
         Dim parameter As New FoodIssuanceParameter With {.ClinicID = 1}
         parameter.FoodInstrumentsNormal.Add(New FoodInstrument With {.ClinicID = 1, .FirstUseDate = #3/10/2027#, .LastUseDate = #4/9/2027#, .IssuedDate = Date.Now,
             .FoodInstrumentDetails = New List(Of FoodInstrumentDetail) From {New FoodInstrumentDetail With {.FoodSubcategoryID = SubcategoryID, .Quantity = 3}}})
