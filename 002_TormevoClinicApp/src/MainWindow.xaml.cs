@@ -164,11 +164,14 @@ namespace Tormevo.Clinic.App
                     }
 
                     // Inject legacy shell into window. When the shell already shows (its login view model
-                    // read no claims when it was made), a new login view model reads them.
+                    // read no claims when it was made), a new login view model reads them: one that signed
+                    // the user in has navigated on itself, the login view shows only when nobody is signed in.
                     if (MainFrame.Content != null)
                     {
-                        Tormevo.Clinic.ViewModel.EventAggregatorservice.EventService.GetEvent<Tormevo.Clinic.ViewModel.Events.NavigateEvent>().Publish(
-                            new Tormevo.Clinic.ViewModel.NavigationPayload { Destination = "LoginView", DataContext = new Tormevo.Clinic.ViewModel.LoginVM() });
+                        var login = new Tormevo.Clinic.ViewModel.LoginVM();
+                        if (Tormevo.Model.AppUser.LoggedInUser == null)
+                            Tormevo.Clinic.ViewModel.EventAggregatorservice.EventService.GetEvent<Tormevo.Clinic.ViewModel.Events.NavigateEvent>().Publish(
+                                new Tormevo.Clinic.ViewModel.NavigationPayload { Destination = "LoginView", DataContext = login });
                     }
                     else
                     {

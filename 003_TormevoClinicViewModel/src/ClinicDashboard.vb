@@ -732,6 +732,8 @@ Public Class ClinicDashboard
         Dim _Family As Family = Cache.Retrieve(Of Family)(familyID)
 
         If Not _Family Is Nothing Then
+            ' The family is the current family of the participant pages opened below.
+            EventService.GetEvent(Of UpdateCurrentFamilyEvent).Publish(_Family)
 
             Dim _SelectedIndividual As Individual = Nothing
             If _Family.AllIndividuals.Count > 0 Then

@@ -1278,6 +1278,9 @@ Public Class FamilySearch
                                 Where _Item.ID = m_SelectedPerson.ID).FirstOrDefault()
         End If
 
+        ' The chosen person's family is the current family, whichever member becomes the applicant below.
+        EventAggregatorservice.EventService.GetEvent(Of UpdateCurrentFamilyEvent)().Publish(m_SelectedPerson.Family)
+
         If Not selectedIndividual Is Nothing Then
 
             EventAggregatorservice.EventService.GetEvent(Of UpdateCurrentApplicantEvent)().Publish(selectedIndividual)

@@ -316,6 +316,9 @@ Public Class NavigationManager
                 m_HistoryIndex = m_History.Count - 1
             End If
         End SyncLock
+        ' A Participant Services page shows in the family folder (Shells.FamilySummary), which keeps the current applicant,
+        ' whichever manager or event opens it (also back and forward).
+        If ParticipantServicesNavigationManager.Current.ModuleNavPageDictionary.ContainsKey(Page.View) Then Shell = Shells.FamilySummary
         If Publish Then EventAggregatorservice.EventService.GetEvent(Of Events.NavigateEvent).Publish(New NavigationPayload With {.Destination = Page.View, .DataContext = Page.ViewModel, .Shell = Shell})
     End Sub
 

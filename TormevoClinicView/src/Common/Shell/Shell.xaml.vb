@@ -71,7 +71,12 @@ Partial Public Class ShellPage
     Private Sub OnLoaded(sender As Object, e As RoutedEventArgs)
         If ContentHost.Content IsNot Nothing Then Return
         Dim Start As VM.NavigationPayload = VM.Shell.CurrentPayLoad
-        If Start Is Nothing Then Start = New VM.NavigationPayload With {.Destination = "LoginView", .DataContext = New VM.LoginVM()}
+        If Start Is Nothing Then
+            ' A login view model that signed the user in (single sign-on) has navigated on itself.
+            Dim Login As New VM.LoginVM()
+            If Tormevo.Model.AppUser.LoggedInUser IsNot Nothing Then Return
+            Start = New VM.NavigationPayload With {.Destination = "LoginView", .DataContext = Login}
+        End If
         VM.EventAggregatorservice.EventService.GetEvent(Of VM.Events.NavigateEvent)().Publish(Start)
     End Sub
 
