@@ -18,6 +18,7 @@ Public Class EditDashboard
     Private m_SelectedDashboardGroup As DashboardUnit
     Private m_NavDashboardGroups As List(Of NavDashboardGroup)
     Private Property m_DeleteDashboardGroups As New List(Of DashboardUnit)
+    Private m_EditDashboardLink As EditDashboardLink
 
     Public Sub New()
         Me.Initialize()
@@ -149,6 +150,40 @@ Public Class EditDashboard
             Return New RelayCommand(AddressOf OnSaveDashboardItems)
         End Get
     End Property
+
+    ''' <summary>The add dashboard link popup, once Add link has opened it.</summary>
+    Public Property EditDashboardLink As EditDashboardLink
+        Get
+            Return m_EditDashboardLink
+        End Get
+        Set(value As EditDashboardLink)
+            m_EditDashboardLink = value
+            Me.RaisePropertyChanged("EditDashboardLink")
+        End Set
+    End Property
+
+    ''' <summary>Adds a link to the selected group through the EditDashboardLink popup.</summary>
+    Public ReadOnly Property AddDashboardLinkCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnAddDashboardLink, Function() HasSelectedDashboardGroup AndAlso Not Me.PageIsReadOnly)
+        End Get
+    End Property
+
+    Private Sub OnAddDashboardLink(param As Object)
+        EditDashboardLink = New EditDashboardLink With {.PageTitle = StringTable.Dashboard.InformationMessages.AddDashboardLink, .MessageBoxVM = Me.MessageBoxVM, .ShowPopup = True}
+        AddHandler EditDashboardLink.SaveButtonPressed, AddressOf OnDashboardLinkSaved
+    End Sub
+
+    ''' <summary>The new link joins the selected group; it is stored with the group on save.</summary>
+    Private Sub OnDashboardLinkSaved()
+        Dim _Link = EditDashboardLink
+        Dim _Item As New NavDashboardItem With {.Title = _Link.Description, .DisplayOrder = _Link.DisplayOrder.GetValueOrDefault(), .Tooltip = _Link.ToolTip,
+            .IsExternalCommand = _Link.IsExternalNavCommand, .ExternalNavCommand = _Link.ExternalNavCommand,
+            .AppPermission = If(_Link.AppPermissionVM Is Nothing, Nothing, _Link.AppPermissionVM.AppPermission)}
+        SelectedDashboardGroup.DashboardLinks.Add(New DashboardItem(_Item) With {.PageIsDirty = True})
+        SelectedDashboardGroup.PageIsDirty = True
+        Me.PageIsDirty = True
+    End Sub
 
     Public ReadOnly Property BPCancelCommand As ICommand
         Get

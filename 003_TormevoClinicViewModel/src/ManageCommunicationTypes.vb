@@ -8,6 +8,7 @@ Public Class ManageCommunicationTypes
     Inherits ViewModelBase
 
     Private m_CommunicationTypes As ObservableCollection(Of Model.CommunicationType)
+    Private m_AddCommunicationTypePopup As AddCommunicationTypePopup
 
     Public Sub New()
         CommunicationTypes = New ObservableCollection(Of Model.CommunicationType)(
@@ -23,5 +24,26 @@ Public Class ManageCommunicationTypes
             RaisePropertyChanged("CommunicationTypes")
         End Set
     End Property
+
+    ''' <summary>The add communication type popup, once Add has opened it.</summary>
+    Public Property AddCommunicationTypePopup As AddCommunicationTypePopup
+        Get
+            Return m_AddCommunicationTypePopup
+        End Get
+        Set(value As AddCommunicationTypePopup)
+            m_AddCommunicationTypePopup = value
+            RaisePropertyChanged("AddCommunicationTypePopup")
+        End Set
+    End Property
+
+    Public ReadOnly Property AddCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnAdd)
+        End Get
+    End Property
+
+    Private Sub OnAdd(param As Object)
+        AddCommunicationTypePopup = New AddCommunicationTypePopup With {.ShowPopup = True}
+    End Sub
 
 End Class

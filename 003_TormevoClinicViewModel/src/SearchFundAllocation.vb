@@ -16,6 +16,7 @@ Public Class SearchFundAllocation
     Private m_SelectedVersion As Integer
     Private m_FundAllocationDetails As IEnumerable(Of FundAllocationDetailSearchResult)
     Private m_AuditDetails As AuditDetails
+    Private m_FundBreakdownByGrant As FundBreakdownByGrant
 #End Region
 
 #Region "Constructor"
@@ -116,9 +117,35 @@ Public Class SearchFundAllocation
         End Set
     End Property
 
+    ''' <summary>The breakdown by grant of the selected fund, once Breakdown has opened it.</summary>
+    Public Property FundBreakdownByGrant() As FundBreakdownByGrant
+        Get
+            Return m_FundBreakdownByGrant
+        End Get
+        Private Set(value As FundBreakdownByGrant)
+            m_FundBreakdownByGrant = value
+            RaisePropertyChanged("FundBreakdownByGrant")
+        End Set
+    End Property
+
 #End Region
 
 #Region "Commands"
+
+    ''' <summary>
+    ''' Shows what each grant put into the selected fund for the selected fiscal year and agency,
+    ''' read from the state agency's fund or from the local agency's fund allocation.
+    ''' </summary>
+    Public ReadOnly Property BreakdownCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnBreakdown, Function() FundSelector.SelectedFundID <> 0 AndAlso FundSelector.SelectedAgency IsNot Nothing AndAlso FundSelector.SelectedFiscalYear IsNot Nothing)
+        End Get
+    End Property
+
+    Private Sub OnBreakdown(o As Object)
+        FundBreakdownByGrant = New FundBreakdownByGrant(FundSelector.SelectedFundID, FundSelector.SelectedFiscalYear.ID, FundSelector.SelectedAgency.ID,
+            FundSelector.SelectedAgency.AgencyType = FundSelector.Agency.AgencyTypeEnum.State) With {.FundName = FundSelector.SelectedFundName, .ShowPopup = True}
+    End Sub
 
     Public ReadOnly Property CancelCommand As ICommand
         Get

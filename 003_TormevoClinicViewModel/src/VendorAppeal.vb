@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Screen of a vendor's appeal of a sanction or a disqualification: the current vendor's appeal
-''' hearings, each shown and saved in the VendorAppealHearing popup.
+''' hearings, each shown and saved in the VendorAppealHearing popup. A representative acting for
+''' the vendor is added through the VendorRepresentative popup.
 ''' </summary>
 Public Class VendorAppeal
     Inherits ViewModelBase
@@ -65,6 +66,24 @@ Public Class VendorAppeal
         End Set
     End Property
 
+    Private m_VendorRepresentative As VendorRepresentative
+    ''' <summary>The popup of the representative being added.</summary>
+    Public Property VendorRepresentative As VendorRepresentative
+        Get
+            Return m_VendorRepresentative
+        End Get
+        Set(value As VendorRepresentative)
+            m_VendorRepresentative = value
+            RaisePropertyChanged("VendorRepresentative")
+        End Set
+    End Property
+
+    Public ReadOnly Property AddRepresentativeCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnAddRepresentative, Function() Vendor IsNot Nothing)
+        End Get
+    End Property
+
     Public ReadOnly Property AddHearingCommand As System.Windows.Input.ICommand
         Get
             Return New RelayCommand(AddressOf OnAddHearing, Function() Vendor IsNot Nothing)
@@ -84,6 +103,20 @@ Public Class VendorAppeal
         Else
             Hearings = Model.VendorAppealHearing.GetVendorAppealHearings(Vendor.ID).OrderByDescending(Function(h) h.RequestedDate).ToList()
         End If
+    End Sub
+
+    Private Sub OnAddRepresentative(ByVal param As Object)
+        VendorRepresentative = New VendorRepresentative With {.MessageBoxVM = Me.MessageBoxVM, .ShowPopup = True}
+        AddHandler VendorRepresentative.SaveButtonPressed, AddressOf OnRepresentativeSaved
+    End Sub
+
+    ''' <summary>The popup has stored the representative: it is linked to the current vendor and stored again.</summary>
+    Private Sub OnRepresentativeSaved(ByVal Email As String)
+        Dim representative = VendorRepresentative.VendorRepresentativeModel
+        representative.VendorToVendorRepresentatives = New List(Of Model.VendorToVendorRepresentative) From {
+            New Model.VendorToVendorRepresentative With {.VendorID = Vendor.ID, .VendorRepresentativeID = representative.ID}}
+        Model.VendorRepresentative.Save(representative)
+        PostStatusMessage(StringTable.VendorAppeal.ValidationErrorMessages.DuplicateRepresentative)
     End Sub
 
     Private Sub OnAddHearing(ByVal param As Object)

@@ -14,10 +14,20 @@ Namespace Tormevo.Model
         Public Property DateOpened As Date
         Public Property WICID As Integer
         Public Property CaseSanctions As List(Of CaseSanction)
+        Public Property CaseFileFinalAssessmentID As Integer?
+        Public Property Comments As String
 
         ''' <summary>Opens a new case file today for that WIC ID, by the signed-in user; returns it numbered.</summary>
         Public Shared Function CreateCaseFile(WICID As Integer) As CaseFile
             Return DataServicesFactory.GetVendorDataservice().SaveCaseFile(New CaseFile With {.WICID = WICID, .DateOpened = Date.Today, .AppUserID = AppUser.LoggedInUserID})
+        End Function
+
+        ''' <summary>Closes the case file today with its final assessment and closing comments; returns it as stored.</summary>
+        Public Function Close(FinalAssessmentID As Integer, ClosingComments As String) As CaseFile
+            DateClosed = Date.Today
+            CaseFileFinalAssessmentID = FinalAssessmentID
+            Comments = ClosingComments
+            Return DataServicesFactory.GetVendorDataservice().SaveCaseFile(Me)
         End Function
 
         Public Shared Function GetCaseFile(ID As Integer) As CaseFile
