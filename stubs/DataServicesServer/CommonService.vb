@@ -233,8 +233,14 @@ Public Class CommonService
         Return pages
     End Function
 
+    ''' <summary>Every dashboard group with its links (as the edit dashboard screens show and save them).</summary>
     Public Function GetAllNavDashboardGroups() As List(Of NavDashboardGroup) Implements ICommonDataService.GetAllNavDashboardGroups
-        Return Table(Of NavDashboardGroup).All()
+        Dim groups = Table(Of NavDashboardGroup).All()
+        For Each g In groups
+            Dim groupID = g.ID
+            g.NavDashboardItems = Table(Of NavDashboardItem).Where(Function(i) i.NavDashboardGroupID = groupID).OrderBy(Function(i) i.DisplayOrder).ToList()
+        Next
+        Return groups
     End Function
 
     Public Function GetOrganization(OrganizationID As Integer) As Organization Implements ICommonDataService.GetOrganization
@@ -492,12 +498,7 @@ Public Class CommonService
     ''' every user at every location sees every group.
     ''' </summary>
     Public Function GetNavDashboardGroupsForUser(AppUserID As Integer, StateAgencyID As Integer?, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of NavDashboardGroup) Implements ICommonDataService.GetNavDashboardGroupsForUser
-        Dim groups = Table(Of NavDashboardGroup).All()
-        For Each g In groups
-            Dim groupID = g.ID
-            g.NavDashboardItems = Table(Of NavDashboardItem).Where(Function(i) i.NavDashboardGroupID = groupID).OrderBy(Function(i) i.DisplayOrder).ToList()
-        Next
-        Return groups
+        Return GetAllNavDashboardGroups()
     End Function
 
     Public Function SaveNavDashboardGroup(Group As NavDashboardGroup) As Integer Implements ICommonDataService.SaveNavDashboardGroup

@@ -499,8 +499,13 @@ Public Class FinanceService
         Return Table(Of FundConversion).Find(ID)
     End Function
 
+    ''' <summary>The conversions of the fiscal year and state agency, each with the transaction it converted into.</summary>
     Public Function GetFundConversionsByFiscalYearAndStateAgency(FiscalYearID As Integer, StateAgencyID As Integer) As List(Of FundConversion) Implements IFinanceDataService.GetFundConversionsByFiscalYearAndStateAgency
-        Return Table(Of FundConversion).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID)
+        Dim conversions = Table(Of FundConversion).Where(Function(c) c.FiscalYearID = FiscalYearID AndAlso c.StateAgencyID = StateAgencyID)
+        For Each c In conversions
+            c.ToStateAccountingTransaction = Table(Of StateAccountingTransaction).Find(c.ToStateAccountingTransactionID)
+        Next
+        Return conversions
     End Function
 
     Public Function SaveFundConversion(Conversion As FundConversion) As Integer Implements IFinanceDataService.SaveFundConversion
