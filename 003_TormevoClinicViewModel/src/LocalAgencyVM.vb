@@ -239,8 +239,8 @@ Public Class RegionalAreaVM
             Return 0
         End Get
         Set(value As Integer)
-            ' Setters need a regional area, and the parameterless constructor leaves it
-            ' Nothing.
+            ' Setters need a regional area, which the parameterless constructor leaves
+            ' Nothing away from a clinic in one.
             m_RegionalArea.ID = value
         End Set
     End Property
@@ -375,7 +375,15 @@ Public Class RegionalAreaVM
         End Set
     End Property
 
+    ''' <summary>
+    ''' The regional area of the clinic signed in at, in effect today ("Maintain regional areas" of
+    ''' the menu); none away from a clinic or when the clinic is in none.
+    ''' </summary>
     Sub New()
+        If Tormevo.Model.AppUser.SelectedClinicLocation IsNot Nothing Then
+            m_RegionalArea = Tormevo.Model.RegionalArea.GetRegionalAreaAssociations(Tormevo.Model.AppUser.SelectedStateAgency.ID, Tormevo.Model.TormevoDate.Today).
+                FirstOrDefault(Function(_Area) _Area.ClinicIDs.Contains(Tormevo.Model.AppUser.SelectedClinicLocation.ID))
+        End If
     End Sub
 
     Private m_RegionalArea As Tormevo.Model.RegionalAreaTransport

@@ -248,6 +248,13 @@ Public Class NutritionEducationContactRefusalVM
 #Region "Construtor"
 
     ''' <summary>
+    ''' The nutrition education page of the family open in Participant Services: its living members.
+    ''' </summary>
+    Public Sub New()
+        Me.New(ParticipantServicesNavigationManager.Current.CurrentFamily.LivingIndividuals)
+    End Sub
+
+    ''' <summary>
     ''' individuals must not be Nothing, because Select on Nothing throws ArgumentNullException.
     ''' </summary>
     Public Sub New(individuals As List(Of Individual))

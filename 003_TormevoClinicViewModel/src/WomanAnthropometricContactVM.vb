@@ -75,6 +75,15 @@ Public Class WomanAnthropometricContactVM
 #Region " Constructor "
 
     ''' <summary>
+    ''' The measurements of the woman open in Participant Services (her current application), with
+    ''' her stored history in the grid.
+    ''' </summary>
+    Public Sub New()
+        Me.New(ParticipantServicesNavigationManager.Current.CurrentApplication, New List(Of WomanAnthropometricContactHistoryItem))
+        RefreshHistory()
+    End Sub
+
+    ''' <summary>
     ''' HistoryList is the woman's stored measurement history. It drives the duplicate-date
     ''' check, today's-contact lookup and the same-day deferral check.
     ''' </summary>
