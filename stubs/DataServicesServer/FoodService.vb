@@ -226,8 +226,10 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodSubcategories(ID As Integer) As List(Of FoodSubcategory) Implements IFoodDataService.GetFoodSubcategories
-        ' Every subcategory of the category (ID) or, for 0, of every category, active or not.
-        Return Table(Of FoodSubcategory).Where(Function(s) ID = 0 OrElse s.FoodCategoryID = ID)
+        ' Every subcategory of the category (ID) or, for 0, of every category, active or not, with its category.
+        Dim subcategories = Table(Of FoodSubcategory).Where(Function(s) ID = 0 OrElse s.FoodCategoryID = ID)
+        subcategories.ForEach(Sub(s) s.FoodCategory = Table(Of FoodCategory).Find(s.FoodCategoryID))
+        Return subcategories
     End Function
 
     Public Function GetOverrideHistory(ID As Integer) As List(Of FoodInstrumentOverrideWithVendor) Implements IFoodDataService.GetOverrideHistory

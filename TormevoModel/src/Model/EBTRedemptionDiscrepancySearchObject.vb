@@ -9,7 +9,7 @@ Namespace Tormevo.Model
         Public Property FamilyWicID As Integer
         Public Property ID As Integer
         Public Property MockParticipantID As Integer?
-        Public Property RedemptionTransaction As Object
+        Public Property RedemptionTransaction As EBTRedemptionTransaction
 
     End Class
 
