@@ -411,6 +411,13 @@ Public Class VendorFolder
         End Set
     End Property
 
+    ''' <summary>The folder's left panel (VendorShell.AuthorizationNavigationBar): each item opens its page.</summary>
+    Public ReadOnly Property NavigationBar As VendorAuthorizationNavigationBarGroupVM
+        Get
+            Return VendorShell.AuthorizationNavigationBar
+        End Get
+    End Property
+
     Public Property VendorApplicationAuthorizationPopup As VendorApplicationAuthorizationPopup
         Get
             Return m_VendorApplicationAuthorizationPopup

@@ -9,10 +9,22 @@ Public NotInheritable Class VendorShell
     End Sub
 
     Shared Sub New()
-        EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Subscribe(Sub(v) CurrentVendor = v, True)
+        EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Subscribe(AddressOf OnCurrentVendorChanged, True)
+    End Sub
+
+    ''' <summary>The left panel of the vendor's folder is built again for the vendor opened (or reloaded).</summary>
+    Private Shared Sub OnCurrentVendorChanged(Vendor As Model.Vendor)
+        CurrentVendor = Vendor
+        VendorNavigationManager.Current.ReloadNavPanel = True
     End Sub
 
     Public Shared Property CurrentVendor As Model.Vendor
+
+    ''' <summary>
+    ''' The vendor folder's left panel: it takes the items VendorNavigationManager builds for the open vendor
+    ''' (VendorAuthorizationUpdateLeftNavPanelEvent, which it holds by a weak reference, so it is kept here).
+    ''' </summary>
+    Public Shared ReadOnly Property AuthorizationNavigationBar As New VendorAuthorizationNavigationBarGroupVM
 
     ''' <summary>Set by a screen whose outcome the vendor is to be told of; the navigation bar then offers the communication.</summary>
     Public Shared Property NotifyVendor As Boolean

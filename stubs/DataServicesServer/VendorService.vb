@@ -12,8 +12,37 @@ Public Class VendorService
         Return content
     End Function
 
+    ''' <summary>The vendor with its operation and authorizations as last saved (each is also saved on its own), each authorization with its status.</summary>
     Public Function GetVendor(ID As Integer) As Vendor Implements IVendorDataService.GetVendor
-        Return Table(Of Vendor).Find(ID)
+        Dim vendor = Table(Of Vendor).Find(ID)
+        If vendor Is Nothing Then Return Nothing
+        If vendor.CurrentVendorOperation IsNot Nothing Then vendor.CurrentVendorOperation = If(Table(Of VendorOperation).Find(vendor.CurrentVendorOperation.ID), vendor.CurrentVendorOperation)
+        vendor.CurrentVendorAuthorization = StoredAuthorization(vendor.CurrentVendorAuthorization)
+        vendor.ReauthorizationVendorAuthorization = StoredAuthorization(vendor.ReauthorizationVendorAuthorization)
+        Return vendor
+    End Function
+
+    ''' <summary>The authorization as last saved, its status filled from the status table; Nothing for none.</summary>
+    Private Shared Function StoredAuthorization(Authorization As VendorAuthorization) As VendorAuthorization
+        If Authorization Is Nothing Then Return Nothing
+        Dim stored = If(Table(Of VendorAuthorization).Find(Authorization.ID), Authorization)
+        stored.VendorAuthorizationStatus = LookupTable(Of Lookup.VendorAuthorizationStatus).Find(stored.VendorAuthorizationStatusID)
+        Return stored
+    End Function
+
+    ''' <summary>The checklist of a new authorization: a step, not finished, for each active system-defined step, then each active user-defined one.</summary>
+    Private Shared Function NewChecklist(VendorAuthorizationID As Integer) As List(Of VendorAuthorizationStep)
+        Dim lastStepID = Table(Of VendorAuthorization).All().Where(Function(a) a.VendorAuthorizationSteps IsNot Nothing).SelectMany(Function(a) a.VendorAuthorizationSteps).Select(Function(s) s.VendorAuthorizationStepID).DefaultIfEmpty(0).Max()
+        Dim steps = LookupTable(Of Lookup.SystemDefinedVendorAuthorizationStep).All().Where(Function(s) s.IsActive).
+            Select(Function(s) New VendorAuthorizationStep With {.SystemDefinedVendorAuthorizationStepID = s.ID, .SystemDefinedVendorAuthorizationStep = s}).
+            Concat(LookupTable(Of Lookup.UserDefinedVendorAuthorizationStep).All().Where(Function(s) s.IsActive).
+            Select(Function(s) New VendorAuthorizationStep With {.UserDefinedVendorAuthorizationStep = s})).ToList()
+        For Each [step] In steps
+            lastStepID += 1
+            [step].VendorAuthorizationStepID = lastStepID
+            [step].VendorAuthorizationID = VendorAuthorizationID
+        Next
+        Return steps
     End Function
 
     Public Function SearchVendorByID(VendorWicId As String, UseLike As Boolean) As List(Of Vendor) Implements IVendorDataService.SearchVendorByID
@@ -220,8 +249,14 @@ Public Class VendorService
         Dim authorization = Vendor.CurrentVendorAuthorization
         If authorization IsNot Nothing Then
             If authorization.AssessmentAnswers IsNot Nothing Then authorization.AssessmentAnswers.ForEach(Sub(a) Table(Of AssessmentAnswer).Save(a))
+            ' A new authorization is a new application with its checklist; a stored one keeps the checklist as its step saves left it.
+            Dim stored = Table(Of VendorAuthorization).Find(authorization.ID)
+            If stored Is Nothing AndAlso authorization.VendorAuthorizationStatusID = 0 Then authorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress
             Table(Of VendorAuthorization).Save(authorization)
+            authorization.VendorAuthorizationSteps = If(stored Is Nothing, NewChecklist(authorization.ID), stored.VendorAuthorizationSteps)
         End If
+        ' A new vendor gets the next application ID.
+        If Vendor.ID = 0 Then Vendor.ApplicationId = Table(Of Vendor).All().Select(Function(v) v.ApplicationId).DefaultIfEmpty(0).Max() + 1
         Table(Of Vendor).Save(Vendor)
         Return Vendor
     End Function
@@ -334,7 +369,7 @@ Public Class VendorService
     End Function
 
     Public Function GetVendorAuthorization(ID As Integer) As VendorAuthorization Implements IVendorDataService.GetVendorAuthorization
-        Return Table(Of VendorAuthorization).Find(ID)
+        Return StoredAuthorization(Table(Of VendorAuthorization).Find(ID))
     End Function
 
     Public Sub SaveVendorAuthorization(Authorization As VendorAuthorization) Implements IVendorDataService.SaveVendorAuthorization

@@ -182,7 +182,6 @@ Public Class VendorsAreaTests
     <Fact>
     Public Sub VendorAuthorizationChecklistOfTheReauthorizationCompletesItsStep()
         Dim id = m_Client.SaveVendor("Checklisted Grocer", 0)
-        m_Client.AddBankingStep(id, 4090)
         m_Client.BeginReauthorization(id)
         Assert.Equal({Tuple.Create(2, False, CType(Nothing, String))}, m_Client.ReauthorizationChecklist(id))
         Assert.True(m_Client.CompleteReauthorizationBankingStep(id, "bank verified"))
@@ -500,14 +499,10 @@ Public Class VendorsAreaClient
     End Function
 
     ''' <summary>Gives the vendor's current authorization a Banking step of that ID.</summary>
-    Public Sub AddBankingStep(VendorID As Integer, StepID As Integer)
-        VendorAuthorizationStep.UpdateVendorAuthorizationStep(New VendorAuthorizationStep With {.VendorAuthorizationID = Vendor.GetVendor(VendorID).CurrentVendorAuthorization.ID,
-            .VendorAuthorizationStepID = StepID, .SystemDefinedVendorAuthorizationStepID = VendorAuthorization.SystemVendorAuthorizationSteps.Banking})
-    End Sub
-
-    ''' <summary>The checklist VendorAuthorization shows while the vendor is reauthorizing: (system step, finished, comment) of each step.</summary>
+    ''' <summary>The Banking step of the checklist VendorAuthorization shows while the vendor is reauthorizing: (system step, finished, comment).</summary>
     Public Function ReauthorizationChecklist(VendorID As Integer) As Tuple(Of Integer, Boolean, String)()
         Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID).
+            Where(Function(s) s.SystemDefinedVendorAuthorizationStepID = VendorAuthorization.SystemVendorAuthorizationSteps.Banking).
             Select(Function(s) Tuple.Create(s.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault(), s.IsFinished, s.Comment)).ToArray()
     End Function
 

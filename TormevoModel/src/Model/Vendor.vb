@@ -152,6 +152,7 @@ Namespace Tormevo.Model
             CurrentVendorAuthorization.AssessmentAnswers = AssessmentAnswers
             Dim saved = DataServicesFactory.GetVendorDataservice().SaveVendor(Me, HoursOfOperations)
             ID = saved.ID
+            ApplicationId = saved.ApplicationId
             If Operation IsNot Nothing Then Operation.ID = saved.CurrentVendorOperation.ID
             CurrentVendorAuthorization.ID = saved.CurrentVendorAuthorization.ID
             For i = 0 To If(Owners?.Count, 0) - 1

@@ -20,8 +20,9 @@ Namespace Tormevo.Model
             End Get
         End Property
 
-        ''' <summary>Stores the step (comment, completion, finished flag) in its authorization's checklist.</summary>
+        ''' <summary>Stores the step (comment, completion, finished flag) in its authorization's checklist; a step given its completion date is finished.</summary>
         Public Shared Sub UpdateVendorAuthorizationStep([Step] As VendorAuthorizationStep)
+            If [Step].CompletedDatetime.HasValue Then [Step].IsFinished = True
             DataServicesFactory.GetVendorDataservice().SaveVendorAuthorizationStep([Step])
         End Sub
     End Class
