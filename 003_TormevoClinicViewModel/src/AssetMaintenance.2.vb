@@ -9,7 +9,7 @@ Imports System.Windows.Input
 ''' </summary>
 ''' 
 
-Public Class AssetMaintenance
+Partial Public Class AssetMaintenance
     Inherits ViewModelBase
 
     Public Property Assets As ObservableCollection(Of AssetVM)
@@ -152,6 +152,8 @@ Public Class AssetMaintenance
 
         ' This is set after the assets are loaded.
         Me.ListenforErrorChanges = True
+        InitializeElements()
+        RunFieldSecurity()
 
     End Sub
 

@@ -11,14 +11,13 @@ Imports System.Transactions
 ''' View model for the asset list. It holds the selected asset, the details view model, and the
 ''' conflicts found when an asset is deleted.
 ''' </summary>
-Public Class AssetMaintenance
+Partial Public Class AssetMaintenance
     Inherits ViewModelBase
 
 #Region "Class Variables"
     Private m_AssetList As List(Of AssetVM)
     Private m_EndDateConflicts As List(Of AssetEndDateConflictDetails)
     Private WithEvents m_AssetDetailsVM As AssetDetails
-    Private m_SelectedAsset As AssetVM
 #End Region
 #Region "Properties"
 
@@ -61,28 +60,6 @@ Public Class AssetMaintenance
             Return (m_EndDateConflicts.Count > 0)
         End Get
     End Property
-
-    ''' <summary>
-    ''' The setter raises no change notification. Code that replaces the selection raises
-    ''' "SelectedAsset" itself, as SelectAssetAfterFilter does.
-    ''' </summary>
-    Public Property SelectedAsset() As AssetVM
-        Get
-            Return m_SelectedAsset
-        End Get
-        Set(ByVal value As AssetVM)
-            m_SelectedAsset = value
-        End Set
-    End Property
-
-#End Region
-
-#Region "Constructor"
-
-    Public Sub New()
-        InitializeElements()
-        RunFieldSecurity()
-    End Sub
 
 #End Region
 
@@ -157,18 +134,6 @@ Public Class AssetMaintenance
 
 #End Region
 
-    Public Function CheckIfAssetNameIsAlreadyUsed(newName As String, newID As Integer) As Boolean
-        Dim asset As Asset = New Asset
-        If (AppUser.LocationContext = LocationContext.BusinessUnit) Then
-            asset.LocalAgencyID = AppUser.SelectedLocalAgency.ID
-        ElseIf (AppUser.LocationContext = LocationContext.StateLocation) Then
-            asset.StateAgencyID = AppUser.SelectedStateAgency.ID
-        Else
-            asset.ClinicID = AppUser.SelectedClinicLocation.ID
-        End If
-        Return asset.CheckIfAssetNameIsAlreadyUsed(newName, newID)
-    End Function
-
     ''' <summary>
     ''' Loads only the assets owned by the current location context.
     ''' </summary>
@@ -181,13 +146,14 @@ Public Class AssetMaintenance
         Else
             asset.ClinicID = AppUser.SelectedClinicLocation.ID
         End If
-        AssetList = asset.GetAssetList
+        AssetList = asset.GetAssetList.ConvertAll(Function(_Asset) New AssetVM(_Asset))
         ' The list is replaced, so the selection is looked up again by ID. It becomes Nothing
         ' if that asset is no longer listed.
         If (Not m_SelectedAsset Is Nothing) Then
             m_SelectedAsset = AssetList.Where(Function(a) a.ID = m_SelectedAsset.ID).FirstOrDefault()
         End If
-        RaisePropertyChanged("AssetList")
+        Assets = New ObservableCollection(Of AssetVM)(AssetList)
+        RaisePropertyChanged("AssetList", "ShowAssets")
     End Sub
 
     Private Sub OnDeleteAssetConfirmationwithheader(ByVal Param As MessageBoxButtonPressedEventArgs)

@@ -111,7 +111,7 @@ Public Class ManageMonthEndClosing
     ''' </summary>
     Public Shared Function NextMonthToClose() As ParticipationMonth
         Dim LastClosed = MonthEndClose.GetLastClosedMonth(AppUser.GetStateAgencyID)
-        Dim Day = If(LastClosed Is Nothing OrElse LastClosed.ParticipationMonth Is Nothing, TormevoDate.Today.AddMonths(-1), LastClosed.ParticipationMonth.StartDate.AddMonths(1))
+        Dim Day = If(LastClosed Is Nothing, TormevoDate.Today.AddMonths(-1), ParticipationMonth.GetParticipationMonth(LastClosed.ParticipationMonthID).StartDate.AddMonths(1))
         Return ParticipationMonth.GetParticipationMonth(Day)
     End Function
 

@@ -29,6 +29,20 @@ Partial Public Class StringTable
         End Get
     End Property
 
+    ''' <summary>Title of the asset delete prompt.</summary>
+    Public Shared ReadOnly Property DeleteAssetConfirmation() As String
+        Get
+            Return "Delete Asset"
+        End Get
+    End Property
+
+    ''' <summary>The asset delete prompt: *asset* is replaced by the asset's name.</summary>
+    Public Shared ReadOnly Property DeleteAssetMessage() As String
+        Get
+            Return "Do you want to delete the asset *asset*? Appointments that use it from today on will be listed."
+        End Get
+    End Property
+
     Public Shared ReadOnly Property GeneralCancelMessage() As String
         Get
             Return "Do you want to SAVE your changes before continuing?"

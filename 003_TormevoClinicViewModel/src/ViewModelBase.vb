@@ -904,6 +904,10 @@ Public Class ViewModelBase
         Me.MessageBoxVM.IsApplicationModal = isAppModal
         m_MessageBoxVM.Show(messageText, messageBoxTitle, button, icon, passedParam, callback)
     End Sub
+    ''' <summary>The message box under its header (the title).</summary>
+    Public Sub ShowHeaderedMessageBox(ByVal header As String, ByVal messageText As String, ByVal button As MessageBoxButton, ByVal icon As MessageBoxImage, ByVal callback As MessageBoxVM.AButtonPressedEventHandler)
+        ShowMessageBox(messageText, header, button, icon, callback)
+    End Sub
 #End Region
 
 #Region "Status Message"

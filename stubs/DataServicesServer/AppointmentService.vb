@@ -358,6 +358,10 @@ Public Class AppointmentService
         Return Table(Of Asset).Save(Asset)
     End Function
 
+    Public Sub DeleteAsset(ID As Integer) Implements IAppointmentDataService.DeleteAsset
+        Table(Of Asset).Remove(ID)
+    End Sub
+
     Public Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer Implements IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
         Return Table(Of AppointmentSlotTemplate).Save(Template)
     End Function

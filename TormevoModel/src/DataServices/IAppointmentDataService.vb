@@ -220,6 +220,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function SaveAsset(Asset As Asset) As Integer
 
+        ''' <summary>Removes the asset.</summary>
+        <OperationContract()>
+        Sub DeleteAsset(ID As Integer)
+
         ''' <summary>Stores the appointment slot template with its time slots; returns its ID.</summary>
         <OperationContract()>
         Function AddOrUpdateAppointmentSlotTemplate(Template As AppointmentSlotTemplate) As Integer

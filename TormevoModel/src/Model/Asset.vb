@@ -32,6 +32,23 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetAppointmentDataService().GetAssetDateConflicts(LocationID, Context, AssetID, Nothing, EndDate)
         End Function
 
+        ''' <summary>The assets of the location this asset names (its clinic, else its local agency, else its state agency).</summary>
+        Public Function GetAssetList() As List(Of Asset)
+            If ClinicID <> 0 Then Return AppointmentModule.GetAllAssetsByLocationID(ClinicID, LocationContext.Clinic)
+            If LocalAgencyID <> 0 Then Return AppointmentModule.GetAllAssetsByLocationID(LocalAgencyID, LocationContext.LocalAgency)
+            Return AppointmentModule.GetAllAssetsByLocationID(StateAgencyID, LocationContext.StateAgency)
+        End Function
+
+        ''' <summary>The appointments at the location (a clinic ID when the context is a clinic) that use the asset from today on, which deleting it leaves without it.</summary>
+        Public Function CheckCanDeleteAsset(LocationID As Integer, Context As LocationContext, AssetID As Integer) As List(Of AssetEndDateConflictDetails)
+            Return CheckCanChangeAssetEndDateByLocation(LocationID, Context, AssetID, TormevoDate.Today.AddDays(-1))
+        End Function
+
+        ''' <summary>Removes the asset.</summary>
+        Public Sub DeleteAsset()
+            DataServicesFactory.GetAppointmentDataService().DeleteAsset(ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -254,6 +254,10 @@ Namespace Tormevo.ProxyService
             Return Service.SaveAsset(Asset)
         End Function
 
+        Public Sub DeleteAsset(ID As Integer) Implements Model.IAppointmentDataService.DeleteAsset
+            Service.DeleteAsset(ID)
+        End Sub
+
         Public Function AddOrUpdateAppointmentSlotTemplate(Template As Model.AppointmentSlotTemplate) As Integer Implements Model.IAppointmentDataService.AddOrUpdateAppointmentSlotTemplate
             Return Service.AddOrUpdateAppointmentSlotTemplate(Template)
         End Function
