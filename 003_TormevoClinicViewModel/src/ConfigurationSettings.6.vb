@@ -3,6 +3,25 @@ Imports Tormevo.Model
 
 Partial Public Class ConfigurationSettings
     Inherits ViewModelBase
+    Implements ISavable
+
+    ''' <summary>The shell's Save: checks every validated setting; True when none is in error.</summary>
+    Public Function Validate() As Boolean Implements ISavable.Validate
+        For Each _Setting In {NameOf(SecurityPermissionsGracePeriodMinutes), NameOf(PlaceCAPOrderInAdvanceDays), NameOf(MaximumNumberOfLinesAllowedPerCheck),
+                              NameOf(VendorPortalApplicationSubmittedMessage), NameOf(VendorPortalAppUploadVendorForms), NameOf(VendorPortalAppInstructionUploadVendorForms)}
+            Validate(_Setting)
+        Next
+        IsValidationErrorSummaryVisible = Not IsValid
+        Return IsValid
+    End Function
+
+    ''' <summary>Copies the page's values to the system configuration and stores it.</summary>
+    Public Function Save() As Boolean Implements ISavable.Save
+        CopyValuesToModel()
+        SystemConfiguration.Current.Save()
+        PageIsDirty = False
+        Return True
+    End Function
 
     ''' <summary>
     ''' Copies the updated system configuration values to the model system configuration.

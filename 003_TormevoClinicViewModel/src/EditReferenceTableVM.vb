@@ -37,7 +37,25 @@ Public Class EditReferenceTableVM
         MyBase.New()
         Me.ListenforErrorChanges = True
         HelpLink = Help.Edit_Reference_Tables
+        ReferenceTables = ReferenceTable.GetReferenceTables()
+        If ReferenceTables.Count > 0 Then SelectedReferenceTable = ReferenceTables(0)
     End Sub
+
+    ''' <summary>The reference tables to choose from.</summary>
+    Public ReadOnly Property ReferenceTables As List(Of ReferenceTable)
+
+    ''' <summary>The table chosen to edit: it becomes the current table and its records are loaded, as the save's reload does.</summary>
+    Public Property SelectedReferenceTable As ReferenceTable
+        Get
+            Return CurrentReferenceTable
+        End Get
+        Set(value As ReferenceTable)
+            CurrentReferenceTable = value
+            TableName = value.TableName
+            ItemList = ReferenceTable.GetRecordsForTable(TableName)
+            RaisePropertyChanged("SelectedReferenceTable", "PageIsReadOnly", "IsAddNewEnabled")
+        End Set
+    End Property
 
 #Region " Public Members "
     Public Property CurrentReferenceTable As ReferenceTable

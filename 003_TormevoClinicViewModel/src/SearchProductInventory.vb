@@ -4,6 +4,26 @@
 Public Class SearchProductInventory
     Inherits ViewModelBase
 
+    ''' <summary>The products of the current warehouse, each with its items to tick.</summary>
+    Public ReadOnly Property SearchResults As New ObservableCollection(Of ProductInventorySearchResult)
+
+    ''' <summary>Lists the current warehouse's inventory with the items of each product.</summary>
+    Public ReadOnly Property SearchCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnSearch)
+        End Get
+    End Property
+
+    Private Sub OnSearch(Obj As Object)
+        SearchResults.Clear()
+        SelectedProductItems.Clear()
+        For Each _Result In Model.ProductInventorySearchResult.SearchWarehouseInventory(Model.Warehouse.GetLoggedInWarehouse().ID)
+            Dim _Row As New ProductInventorySearchResult(_Result, Me)
+            _Row.GetItems(Nothing)
+            SearchResults.Add(_Row)
+        Next
+    End Sub
+
     ''' <summary>The items selected in the results.</summary>
     Public ReadOnly Property SelectedProductItems As New ObservableCollection(Of ProductInventoryItemSearchResult)
 

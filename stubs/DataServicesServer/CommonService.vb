@@ -172,6 +172,10 @@ Public Class CommonService
         Return found
     End Function
 
+    Public Function SaveClinic(Clinic As Clinic) As Integer Implements ICommonDataService.SaveClinic
+        Return Table(Of Clinic).Save(Clinic)
+    End Function
+
     Public Function GetClinics() As List(Of Clinic) Implements ICommonDataService.GetClinics
         Return Table(Of Clinic).All()
     End Function
@@ -718,6 +722,14 @@ Public Class CommonService
         Next
         records.AcceptChanges()
         Return records
+    End Function
+
+    Public Function GetReferenceTables() As List(Of ReferenceTable) Implements ICommonDataService.GetReferenceTables
+        ' The code tables that hold rows and the tables saved through the editor; the stand-in keeps the edits and new rows of any of them.
+        Dim codeTables = GetType(Lookup.LookupBase).Assembly.GetTypes().Where(Function(t) t.Namespace = "Tormevo.Model.Lookup" AndAlso Not t.IsAbstract AndAlso GetType(Lookup.LookupBase).IsAssignableFrom(t) AndAlso
+            CType(GetType(LookupTable(Of )).MakeGenericType(t).GetMethod("All", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing), IList).Count > 0)
+        Return codeTables.Select(Function(t) t.Name).Union(ReferenceTables.Keys, StringComparer.OrdinalIgnoreCase).OrderBy(Function(n) n).
+            Select(Function(n) New ReferenceTable With {.TableName = n, .IsAllowAdd = True}).ToList()
     End Function
 
     Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements ICommonDataService.SaveReferenceTableRecords

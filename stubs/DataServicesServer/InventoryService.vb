@@ -191,6 +191,18 @@ Public Class InventoryService
                                                                           .InventoryStatusQuantity = 1, .ProductID = i.ProductID, .IsSerialized = type IsNot Nothing AndAlso type.IsSerialized}).ToList()
     End Function
 
+    Public Function SearchProductInventory(WarehouseID As Integer) As List(Of ProductInventorySearchResult) Implements IInventoryDataService.SearchProductInventory
+        Dim location = Table(Of Warehouse).Find(WarehouseID)
+        Return Table(Of ProductInventory).Where(Function(p) p.WarehouseID = WarehouseID).Select(
+            Function(p)
+                Dim product = Table(Of Product).Find(p.ProductID)
+                Dim type = If(product Is Nothing, Nothing, Table(Of ProductType).Find(product.ProductTypeID))
+                Return New ProductInventorySearchResult With {.ID = p.ID, .ProductID = p.ProductID, .WarehouseID = WarehouseID, .QuantityOnHand = p.QuantityOnHand,
+                    .QuantityReserved = p.QuantityReserved, .ProductName = product?.Name, .ReorderPoint = If(product?.ReorderPoint, 0), .ProductManufacturerModel = product?.ManufacturerModel,
+                    .ProductProductTypeName = type?.Name, .ProductProductTypeIsSerialized = (type IsNot Nothing AndAlso type.IsSerialized).ToString(), .LocationName = location?.Name}
+            End Function).ToList()
+    End Function
+
     Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail Implements IInventoryDataService.GetInventoryTransactionDetail
         Dim posted = Table(Of InventoryTransaction).Find(InventoryTransactionID)
         If posted Is Nothing Then Return Nothing

@@ -102,6 +102,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetClinic(ClinicID As Integer) As Clinic
 
+        ''' <summary>Adds the clinic, or updates it when it has an ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveClinic(Clinic As Clinic) As Integer
+
         <OperationContract()>
         Function GetClinics() As List(Of Clinic)
 
@@ -441,6 +445,10 @@ Namespace Tormevo.Model
         ''' <summary>Every record of the reference table of that name.</summary>
         <OperationContract()>
         Function GetReferenceTableRecords(TableName As String) As DataTable
+
+        ''' <summary>The reference tables the editor can open, by name.</summary>
+        <OperationContract()>
+        Function GetReferenceTables() As List(Of ReferenceTable)
 
         ''' <summary>Keeps the records of the reference table named by the table's TableName.</summary>
         <OperationContract()>

@@ -113,6 +113,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetProductInventoryItemSearchResults(WarehouseID As Integer, ProductID As Integer, InventoryStatusID As Integer?) As List(Of ProductInventoryItemSearchResult)
 
+        ''' <summary>The warehouse's stock: one result per product, with the product's name and type and the warehouse's name.</summary>
+        <OperationContract()>
+        Function SearchProductInventory(WarehouseID As Integer) As List(Of ProductInventorySearchResult)
+
         ''' <summary>What that inventory transaction moved (item and units); Nothing when there is no such transaction.</summary>
         <OperationContract()>
         Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As InventoryTransactionDetail

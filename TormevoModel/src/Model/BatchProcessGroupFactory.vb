@@ -21,7 +21,8 @@ Namespace Tormevo.Model
         ''' <summary>The batch group with every log it ever wrote; an empty group when it never ran.</summary>
         Public Function GetAllLogsProcessGroup(BatchGroup As Lookup.BatchGroups) As BatchProcessGroup
             Return If(DataServicesFactory.GetCommonDataservice().GetBatchProcessGroups().FirstOrDefault(Function(g) g.BatchGroupID.GetValueOrDefault() = BatchGroup),
-                      New BatchProcessGroup With {.BatchGroupID = BatchGroup, .BatchProcessLogs = New List(Of BatchProcessLog)})
+                      New BatchProcessGroup With {.BatchGroupID = BatchGroup, .BatchProcessLogs = New List(Of BatchProcessLog),
+                                                                          .BatchProcessHistoryItems = New List(Of BatchProcessGroup.BatchProcessHistoryItem)})
         End Function
 
         ''' <summary>The latest log of each batch process.</summary>

@@ -42,6 +42,12 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCommonDataservice().GetClinic(ClinicID)
         End Function
 
+        ''' <summary>Adds the clinic, or updates it when it has an ID; returns its ID.</summary>
+        Public Function Save() As Integer
+            ID = DataServicesFactory.GetCommonDataservice().SaveClinic(Me)
+            Return ID
+        End Function
+
         Public Shared Function GetClinicByID(ClinicID As Integer) As Clinic
             Return GetClinic(ClinicID)
         End Function

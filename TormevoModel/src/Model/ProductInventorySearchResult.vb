@@ -20,6 +20,11 @@ Namespace Tormevo.Model
         ''' <summary>The manufacturer and model of the product, as shown.</summary>
         Public Property ProductManufacturerModel As String
 
+        ''' <summary>The warehouse's stock, one result per product; GetItems reads each one's items.</summary>
+        Public Shared Function SearchWarehouseInventory(WarehouseID As Integer) As List(Of ProductInventorySearchResult)
+            Return DataServicesFactory.GetInventoryDataservice().SearchProductInventory(WarehouseID)
+        End Function
+
         ''' <summary>Reads the product's items at the warehouse (those in that inventory status, any when Nothing) into ItemSearchResults.</summary>
         Public Sub GetItems(InventoryStatusID As Integer?)
             ItemSearchResults = DataServicesFactory.GetInventoryDataservice().GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)

@@ -8,6 +8,13 @@ Namespace Tormevo.Model
         Public Property IsStatic As Boolean
         Public Property IsAllowAdd As Boolean
         Public Property DataType As String
+        ''' <summary>The name of the table (GetRecordsForTable reads its records).</summary>
+        Public Property TableName As String
+
+        ''' <summary>The reference tables the editor can open, by name.</summary>
+        Public Shared Function GetReferenceTables() As List(Of ReferenceTable)
+            Return DataServicesFactory.GetCommonDataservice().GetReferenceTables()
+        End Function
 
         ''' <summary>Suffix of a foreign key column and the name of a table's own key column.</summary>
         Public Shared ReadOnly Property IDColumnName As String = "ID"

@@ -81,17 +81,23 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>
-        ''' Sends the item out of this warehouse towards the other one. The transfer screen takes the item
-        ''' into ToWarehouseID itself (TransferIn) and saves the transfer request that names it.
+        ''' Sends the item out of this warehouse towards the other one, with the quantity a family holds
+        ''' reserved. The transfer screen takes the item into ToWarehouseID itself (TransferIn) and saves the
+        ''' transfer request that names it.
         ''' </summary>
         Public Sub TransferOut(ItemID As Integer, Quantity As Integer, ToWarehouseID As Integer?)
-            Post(0, ItemID, -Quantity, 0, TransferOutTransactionTypeID, 0)
+            Post(0, ItemID, -Quantity, -ReservedQuantity(ItemID, Quantity), TransferOutTransactionTypeID, 0)
         End Sub
 
-        ''' <summary>Receives the item into this warehouse.</summary>
+        ''' <summary>Receives the item into this warehouse, still reserved when a family holds it.</summary>
         Public Sub TransferIn(ItemID As Integer, Quantity As Integer)
-            Post(0, ItemID, Quantity, 0, TransferInTransactionTypeID, 0)
+            Post(0, ItemID, Quantity, ReservedQuantity(ItemID, Quantity), TransferInTransactionTypeID, 0)
         End Sub
+
+        ''' <summary>The quantity when a family holds a reservation on the item (it keeps it across warehouses), else 0.</summary>
+        Private Shared Function ReservedQuantity(ItemID As Integer, Quantity As Integer) As Integer
+            Return If(InventoryTransaction.GetCurrentlyReservedFamilyID(ItemID) <> 0, Quantity, 0)
+        End Function
 
         ''' <summary>Puts returned formula cans of the product's item back in stock.</summary>
         Public Function FormulaReturn(ProductID As Integer, ItemID As Integer, Quantity As Integer) As InventoryTransaction

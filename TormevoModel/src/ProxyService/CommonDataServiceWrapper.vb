@@ -116,6 +116,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetClinic(ClinicID)
         End Function
 
+        Public Function SaveClinic(Clinic As Model.Clinic) As Integer Implements Model.ICommonDataService.SaveClinic
+            Return Service.SaveClinic(Clinic)
+        End Function
+
         Public Function GetClinics() As List(Of Model.Clinic) Implements Model.ICommonDataService.GetClinics
             Return Service.GetClinics()
         End Function
@@ -478,6 +482,10 @@ Namespace Tormevo.ProxyService
 
         Public Function GetReferenceTableRecords(TableName As String) As DataTable Implements Model.ICommonDataService.GetReferenceTableRecords
             Return Service.GetReferenceTableRecords(TableName)
+        End Function
+
+        Public Function GetReferenceTables() As List(Of Model.ReferenceTable) Implements Model.ICommonDataService.GetReferenceTables
+            Return Service.GetReferenceTables()
         End Function
 
         Public Function SaveReferenceTableRecords(Table As DataTable) As Boolean Implements Model.ICommonDataService.SaveReferenceTableRecords

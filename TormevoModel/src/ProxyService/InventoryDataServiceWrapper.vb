@@ -120,6 +120,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetProductInventoryItemSearchResults(WarehouseID, ProductID, InventoryStatusID)
         End Function
 
+        Public Function SearchProductInventory(WarehouseID As Integer) As List(Of Model.ProductInventorySearchResult) Implements Model.IInventoryDataService.SearchProductInventory
+            Return Service.SearchProductInventory(WarehouseID)
+        End Function
+
         Public Function GetInventoryTransactionDetail(InventoryTransactionID As Integer) As Model.InventoryTransactionDetail Implements Model.IInventoryDataService.GetInventoryTransactionDetail
             Return Service.GetInventoryTransactionDetail(InventoryTransactionID)
         End Function
