@@ -21,7 +21,12 @@ Friend Module Seed
                 If prop Is Nothing Then Throw New InvalidDataException(rowType.Name & " has no " & attribute.Name.LocalName & " (" & FileName & ")")
                 prop.SetValue(row, Value(prop.PropertyType, attribute.Value))
             Next
-            TableMethod(rowType, "Save").Invoke(Nothing, {row})
+            ' A holiday has no ID: it is kept in the store's holiday list.
+            If TypeOf row Is Holiday Then
+                Holidays.Add(DirectCast(row, Holiday))
+            Else
+                TableMethod(rowType, "Save").Invoke(Nothing, {row})
+            End If
         Next
     End Sub
 

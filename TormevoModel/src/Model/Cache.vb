@@ -18,6 +18,8 @@ Namespace Tormevo.Model
             AddLoader(Of Application)(Function(ID) DataServicesFactory.GetCertificationDataService().GetApplicationByIndividualID(ID))
             AddLoader(Of List(Of NavPage))(Function(ID) NavPage.GetNavPages().ToList())
             AddLoader(Of List(Of FoodSubcategory))(Function(ID) FoodSubcategory.GetFoodSubcategories(ID))
+            ' A clinic's holidays are kept under the clinic's ID.
+            AddLoader(Of List(Of Holiday))(Function(ID) AppointmentModule.GetAllClinicHolidays(ID))
         End Sub
 
         Private Sub New()
