@@ -91,7 +91,7 @@ Public Class DataServicesClient
     End Function
 
     Public Function CurrentFiscalYear(YearType As YearTypeEnum, Description As String, Saved As YearTypeEnum) As String
-        FiscalYear.SaveOrUpdateFiscalYear(New FiscalYear With {.Description = Description, .YearTypeID = Saved, .StartDate = Date.Today.AddMonths(-6), .EndDate = Date.Today.AddMonths(6)})
+        FiscalYear.SaveOrUpdateFiscalYear(New FiscalYear With {.Description = Description, .YearTypeID = Saved, .StartDate = Date.Today.AddYears(-1), .EndDate = Date.Today.AddMonths(6)})
         Return FiscalYear.GetCurrent(YearType)?.Description
     End Function
 
