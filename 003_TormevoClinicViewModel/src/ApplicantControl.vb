@@ -235,13 +235,19 @@ Public Class ApplicantControl
         End Select
     End Sub
 
-    ''' <summary>Adds the participant entered to the list (a child for the child categories, else a woman) and clears the entry.</summary>
+    ''' <summary>Adds the participant entered to the list (an infant or a child as a child of that category, else a woman) and clears the entry.</summary>
     Private Sub AddEnteredParticipant()
-        Dim member As New ApplicantListMemberVM(m_FirstName.Trim(), m_LastName.Trim(), m_MiddleName, Nothing, m_SelectedWicCategory, m_SelectedGender, Nothing, m_DateOfBirth,
+        ' The member's constructor makes a child for the child categories Child1_4 and Child5 only.
+        Dim isChild = {Model.WicCategory.Infant, Model.WicCategory.Child, Model.WicCategory.Child1_4, Model.WicCategory.Child5}.Contains(m_SelectedWicCategory)
+        Dim member As New ApplicantListMemberVM(m_FirstName.Trim(), m_LastName.Trim(), m_MiddleName, Nothing, If(isChild, Model.WicCategory.Child1_4, m_SelectedWicCategory), m_SelectedGender, Nothing, m_DateOfBirth,
                                                 Nothing, m_IsFoster, Nothing, Nothing)
         Dim individual As Model.Individual = member.IndividualModel
         individual.IsChild = TypeOf individual Is Model.Child
         individual.IsWoman = Not individual.IsChild
+        If isChild Then
+            DirectCast(individual, Model.Child).WicCategory = If(m_SelectedWicCategory = Model.WicCategory.Infant, Model.WicCategory.Infant, Model.WicCategory.Child)
+            member.Initialize(individual) ' the row shows the child's category
+        End If
         m_Individuals.Add(member)
         FirstName = Nothing
         MiddleName = Nothing

@@ -213,7 +213,7 @@ Public Class CertificationService
     End Sub
 
     Public Function GetApplicationByIndividualID(IndividualID As Integer) As Application Implements ICertificationDataService.GetApplicationByIndividualID
-        Return Table(Of Application).Where(Function(a) a.IndividualID = IndividualID).LastOrDefault()
+        Return LinkApplication(IndividualID)
     End Function
 
     Public Function GetCertificationReportsByClinicIDList(Month As Integer, Year As Integer, ClinicIDs As List(Of Integer)) As List(Of CertificationReport) Implements ICertificationDataService.GetCertificationReportsByClinicIDList

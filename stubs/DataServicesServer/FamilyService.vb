@@ -40,11 +40,16 @@ Public Class FamilyService
     End Function
 
     Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
-        Return Table(Of Individual).Find(IndividualID)
+        ' With its family and its application.
+        Dim individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return Nothing
+        individual.Family = Table(Of Family).Find(individual.FamilyID)
+        LinkApplication(IndividualID)
+        Return individual
     End Function
 
     Public Function GetIndividuals(FamilyID As Integer) As List(Of Individual) Implements IFamilyDataService.GetIndividuals
-        Return Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID)
+        Return Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) GetIndividual(i.ID)).ToList()
     End Function
 
     Public Function GetParticipantComments(FamilyID As Integer, IndividualID As Integer, IsFosterChild As Boolean, IsChild As Boolean, CommentType As ParticipantCommentType) As Dictionary(Of ParticipantCommentType, List(Of CommentThread)) Implements IFamilyDataService.GetParticipantComments
@@ -81,8 +86,7 @@ Public Class FamilyService
     End Function
 
     Public Function SaveDietaryContact(Contact As DietaryContact) As Integer Implements IFamilyDataService.SaveDietaryContact
-        Table(Of DietaryContact).Save(Contact)
-        Return 1
+        Return Table(Of DietaryContact).Save(Contact)
     End Function
 
     Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion) Implements IFamilyDataService.GetAssessmentQuestions

@@ -28,6 +28,19 @@ Friend Module StoreLinks
         Return If(individual Is Nothing, 0, StateAgencyIDOfFamily(individual.FamilyID))
     End Function
 
+    ''' <summary>
+    ''' The individual's application (the last stored; Nothing when none is kept), linked both ways with the
+    ''' stored individual, as the screens read an individual's Application and an application's Individual.
+    ''' </summary>
+    Friend Function LinkApplication(IndividualID As Integer) As Application
+        Dim application = Table(Of Application).Where(Function(a) a.IndividualID = IndividualID).LastOrDefault()
+        Dim individual As Individual = Table(Of Individual).Find(IndividualID)
+        If individual Is Nothing Then Return application
+        individual.Application = application
+        If application IsNot Nothing Then application.Individual = individual
+        Return application
+    End Function
+
     ''' <summary>The rows ordered by the sort fields (property names of the row type; unknown names are passed over).</summary>
     Friend Function SortedBy(Of T)(Rows As IEnumerable(Of T), SortFields As List(Of SortDescription)) As List(Of T)
         Dim sorted As IOrderedEnumerable(Of T) = Nothing

@@ -55,7 +55,7 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetDietaryContactsByIndividualID(IndividualID As Integer) As List(Of DietaryContact)
 
-        ''' <summary>Saves the dietary contact with its answers and practices (ID 0 when new); returns the rows saved.</summary>
+        ''' <summary>Saves the dietary contact with its answers and practices (ID 0 when new); returns its ID.</summary>
         <OperationContract()>
         Function SaveDietaryContact(Contact As DietaryContact) As Integer
 

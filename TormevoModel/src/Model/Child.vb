@@ -8,7 +8,12 @@ Namespace Tormevo.Model
 
         Public Property Gender As Gender
         Public Property GenderValue As String
-        Public Property IsCategorilyEligible As Boolean
+        ''' <summary>Whether the child's age puts it in a WIC category (infant or child): younger than five, as children are served up to their fifth birthday.</summary>
+        Public ReadOnly Property IsCategorilyEligible As Boolean
+            Get
+                Return TormevoDate.Today.Date < DateOfBirth.AddYears(5)
+            End Get
+        End Property
         Public Property PregnancyOutcome As PregnancyOutcome
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property WicCategory As WicCategory

@@ -27,9 +27,11 @@ Namespace Tormevo.Model
             InappropriateNutritionPractices.Add(Practice)
         End Sub
 
-        ''' <summary>Saves the contact with its assessment answers; returns the rows saved.</summary>
+        ''' <summary>Saves the contact (of its individual) with its assessment answers; takes and returns the ID it is stored under.</summary>
         Public Function AddorUpdateDietaryContactWithAssessmentAnswers() As Integer
-            Return DataServicesFactory.GetFamilyDataservice().SaveDietaryContact(Me)
+            If Individual IsNot Nothing Then IndividualID = Individual.ID
+            ID = DataServicesFactory.GetFamilyDataservice().SaveDietaryContact(Me)
+            Return ID
         End Function
 
         Public Function GetAssessmentQuestions(Category As WicCategory, DietaryAgeCategoryID As Integer) As List(Of AssessmentQuestion)

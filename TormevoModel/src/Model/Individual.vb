@@ -141,6 +141,7 @@ Namespace Tormevo.Model
                 Me.Family = Family
                 FamilyID = Family.ID
             End If
+            saved.Individual = Me
             Application = saved
             Return saved
         End Function
@@ -229,6 +230,7 @@ Namespace Tormevo.Model
         ''' <summary>Reads the individual's application again as stored.</summary>
         Public Sub ReloadApplication()
             Application = DataServicesFactory.GetCertificationDataService().GetApplicationByIndividualID(ID)
+            If Application IsNot Nothing Then Application.Individual = Me
         End Sub
 
         ''' <summary>Every certification of the individual, past and current, as stored.</summary>

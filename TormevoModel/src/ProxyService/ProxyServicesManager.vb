@@ -29,8 +29,38 @@ Namespace Tormevo.ProxyService
         End Function
 
         Public Shared Function CreateClient(Of T As Class)(ServiceName As String) As DataServiceClient(Of T)
-            Return New DataServiceClient(Of T)(CreateBinding(), New EndpointAddress(New Uri(ServicesAddress, ServiceName)))
+            Dim client As New DataServiceClient(Of T)(CreateBinding(), New EndpointAddress(New Uri(ServicesAddress, ServiceName)))
+            KeepObjectReferences(client.Endpoint)
+            Return client
         End Function
+
+        ''' <summary>
+        ''' Has both sides of the endpoint send each record once and point at it again where the graph
+        ''' meets it again (as IsReference does), so records that hold each other (an individual and
+        ''' its application) are sent whole.
+        ''' </summary>
+        Public Shared Sub KeepObjectReferences(Endpoint As Description.ServiceEndpoint)
+            For Each operation In Endpoint.Contract.Operations
+                operation.Behaviors.Remove(Of Description.DataContractSerializerOperationBehavior)()
+                operation.Behaviors.Add(New ReferenceKeepingBehavior(operation))
+            Next
+        End Sub
+
+        Private Class ReferenceKeepingBehavior
+            Inherits Description.DataContractSerializerOperationBehavior
+
+            Public Sub New(Operation As Description.OperationDescription)
+                MyBase.New(Operation)
+            End Sub
+
+            Public Overrides Function CreateSerializer(Type As Type, Name As String, Ns As String, KnownTypes As IList(Of Type)) As XmlObjectSerializer
+                Return New DataContractSerializer(Type, Name, Ns, KnownTypes, Integer.MaxValue, False, True, Nothing)
+            End Function
+
+            Public Overrides Function CreateSerializer(Type As Type, Name As Xml.XmlDictionaryString, Ns As Xml.XmlDictionaryString, KnownTypes As IList(Of Type)) As XmlObjectSerializer
+                Return New DataContractSerializer(Type, Name, Ns, KnownTypes, Integer.MaxValue, False, True, Nothing)
+            End Function
+        End Class
 
     End Class
 
