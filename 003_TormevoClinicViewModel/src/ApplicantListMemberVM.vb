@@ -274,8 +274,7 @@ Public Class ApplicantListMemberVM
         'Create New Individual
         If (WICCategory = WicCategory.Child1_4 OrElse WICCategory = WicCategory.Child5) Then
             m_Individual = New Child With {.Gender = Gender, .IsFosterChild = IsFosterChild, .ProofOfFosterCare = ProofOfFosterCare, .FosterCareEntryDate = FosterCareEntryDate}
-            ' The enum name is compared with "F", so any other gender name displays as Male.
-            OutGender = If(Gender.ToString = "F", "Female", "Male")
+            OutGender = If(Gender = Gender.Female, "Female", "Male")
         Else
             m_Individual = New Woman With {.WicCategory = WICCategory}
         End If
