@@ -150,6 +150,37 @@ Public Class ComplianceBuy
         End Get
     End Property
 
+    ''' <summary>The popup searching the mock participant's food instruments used at the vendor, to add to the buy.</summary>
+    Public Property AddItemsPopup As ComplianceBuyAddItemsPopup
+
+    Public ReadOnly Property AddItemsCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(AddressOf OnAddItems, Function() Not IsCompleted AndAlso Vendor IsNot Nothing)
+        End Get
+    End Property
+
+    Private Sub OnAddItems(ByVal param As Object)
+        AddItemsPopup = New ComplianceBuyAddItemsPopup(ComplianceBuyAddItemsPopup.ComplianceBuyAddItemsPopupModeEnum.FoodInstruments, Nothing, ComplianceBuyModel.MockParticipantID)
+        If AddItemsPopup.InformedHasMissingMockParticipantData() Then Return
+        AddHandler AddItemsPopup.PopupClosed, AddressOf OnItemsAdded
+        AddItemsPopup.ShowPopup = True
+        RaisePropertyChanged("AddItemsPopup")
+    End Sub
+
+    ''' <summary>The ticked food instruments join the buy with their receipt totals (of the popup's mock participant).</summary>
+    Private Sub OnItemsAdded(ByVal value As Object)
+        Dim _ParticipantID As Integer = AddItemsPopup.MockParticipant.ID
+        If SelectedMockParticipant Is Nothing OrElse SelectedMockParticipant.ID <> _ParticipantID Then
+            SelectedMockParticipant = MockParticipants.FirstOrDefault(Function(m) m.ID = _ParticipantID)
+        End If
+        For Each _Item In AddItemsPopup.Items.Where(Function(_I) _I.IsSelected)
+            Dim _Detail = AvailableFoodInstruments.FirstOrDefault(Function(a) a.FoodInstrumentID = _Item.FoodInstrumentID)
+            If _Detail Is Nothing Then Continue For
+            _Detail.ReceiptTotalAmount = _Item.ReceiptTotalAmount.GetValueOrDefault()
+            OnAddFoodInstrument(_Detail)
+        Next
+    End Sub
+
     Private Sub LoadAvailableFoodInstruments()
         If SelectedMockParticipant Is Nothing Then
             AvailableFoodInstruments = New ObservableCollection(Of Model.ComplianceBuyDetail)

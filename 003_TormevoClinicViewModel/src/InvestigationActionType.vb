@@ -3,6 +3,6 @@
 ''' </summary>
 Public Enum InvestigationActionType
 
-    InventoryAudit = 1
-    ComplianceBuy = 2
+    <Framework.Attributes.StringEnumValue("Inventory Audit")> InventoryAudit = 1
+    <Framework.Attributes.StringEnumValue("Compliance Buy")> ComplianceBuy = 2
 End Enum

@@ -331,4 +331,32 @@ Partial Public Class ManageCommunicationQueue
     ''' <summary>The print preview of the selected communication.</summary>
     Public Property PrintPreview As PrintPreviewTemplate
 
+    ''' <summary>The attachments of the selected communication to be e-mailed.</summary>
+    Public Property QueueAttachments As ManageCommunicationQueueAttachments
+
+    Public ReadOnly Property AttachmentsCommand As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnAttachments, Function(_O) IsAttachmentsButtonEnabled)
+        End Get
+    End Property
+
+    Private Sub OnAttachments(Obj As Object)
+        QueueAttachments = New ManageCommunicationQueueAttachments(m_Attachments) With {.ShowPopup = True}
+        AddHandler QueueAttachments.OKButtonPressed, AddressOf OnAttachmentsOK
+        RaisePropertyChanged("QueueAttachments")
+    End Sub
+
+    ''' <summary>
+    ''' The files listed become the selected communication's attachments, e-mailed with it: those it
+    ''' had keep their content, an added file is read from its path.
+    ''' </summary>
+    Private Sub OnAttachmentsOK(_Attachments As ObservableCollection(Of ManageCommunicationAttachment))
+        Dim _Communication As ParticipantCommunication = m_SelectedFilteredMassParticipantCommunications
+        _Communication.Attachments = New ObservableCollection(Of Model.AttachmentsList)(_Attachments.Select(Function(_A)
+            Dim _Name As String = IO.Path.GetFileName(_A.Attachment)
+            Return If(_Communication.Attachments.FirstOrDefault(Function(_L) _L.Name = _Name),
+                      New Model.AttachmentsList With {.Name = _Name, .Content = IO.File.ReadAllBytes(_A.Attachment)})
+        End Function))
+    End Sub
+
 End Class

@@ -563,6 +563,8 @@ Public Class VendorService
     End Function
 
     Public Function SaveInvestigation(Investigation As Investigation) As Integer Implements IVendorDataService.SaveInvestigation
+        ' A case saved with its closed date (InvestigationClosePopup) is closed (status 2): no longer the vendor's open case.
+        If Investigation.ClosedDate <> Date.MinValue Then Investigation.lkInvestigationStatusID = 2
         Return Table(Of Investigation).Save(Investigation)
     End Function
 
