@@ -347,14 +347,16 @@ Partial Public Class ManageCommunicationQueue
     End Sub
 
     ''' <summary>
-    ''' The files listed become the selected communication's attachments, e-mailed with it: those it
-    ''' had keep their content, an added file is read from its path.
+    ''' The files listed become the selected communication's attachments, e-mailed with it: one a
+    ''' queued communication has (the list keeps those of the communications selected before) keeps
+    ''' its content, an added file is read from its path.
     ''' </summary>
     Private Sub OnAttachmentsOK(_Attachments As ObservableCollection(Of ManageCommunicationAttachment))
         Dim _Communication As ParticipantCommunication = m_SelectedFilteredMassParticipantCommunications
+        Dim _Queued = m_MassParticipantCommunications.SelectMany(Function(_C) _C.Attachments).ToList()
         _Communication.Attachments = New ObservableCollection(Of Model.AttachmentsList)(_Attachments.Select(Function(_A)
             Dim _Name As String = IO.Path.GetFileName(_A.Attachment)
-            Return If(_Communication.Attachments.FirstOrDefault(Function(_L) _L.Name = _Name),
+            Return If(_Queued.FirstOrDefault(Function(_L) _L.Name = _Name),
                       New Model.AttachmentsList With {.Name = _Name, .Content = IO.File.ReadAllBytes(_A.Attachment)})
         End Function))
     End Sub
