@@ -30,7 +30,7 @@ Partial Public Class Vendor
         Me.FoodPermitNumber = Me.m_VendorModel.FoodPermitNumber
         Me.FederalTaxID = Me.m_VendorModel.FederalTaxId
         ' Single throws unless exactly one configured store type has this ID.
-        Me.StoreType = ConfigurationVM.VendorStoreTypes.Where(Function(d) d.ID = m_VendorModel.StoreTypeID).Single()
+        Me.StoreType = ConfigurationVM.VendorStoreTypes.Where(Function(d) d.ID = m_VendorModel.VendorStoreTypeID).Single()
 
         ' A SNAP ID is required for every store type except one named "Pharmacy", and also when no
         ' store type is set.

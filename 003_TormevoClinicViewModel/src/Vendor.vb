@@ -1083,16 +1083,39 @@ Partial Public Class Vendor
 #End Region
 
 
-    ''' <summary>A vendor screen for a new vendor.</summary>
+    ''' <summary>
+    ''' A vendor screen for a new vendor: the local agencies are loaded; the contacts, owners, operation, the seven
+    ''' days of hours and the comments that the save copies start empty.
+    ''' </summary>
     Public Sub New()
+        m_LocalAgencies = Tormevo.Model.Vendor.GetLocalAgencies()
+        m_VendorContacts = New ObservableCollection(Of VendorContactPerson)
+        m_VendorOwners = New ObservableCollection(Of VendorOwner)
+        m_InActiveVendorOwners = New ObservableCollection(Of VendorOwner)
+        m_VendorToVendorOwnersModel = New List(Of VendorToVendorOwner)
+        m_VendorOperations = New VendorOperations
+        m_VendorOperationModel = New Tormevo.Model.VendorOperation
+        m_VendorHoursOfOperations = New List(Of HoursOfOperation)
+        m_ThreadedCommentsVM = New ThreadedComments()
+        SundayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Sunday)
+        MondayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Monday)
+        TuesdayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Tuesday)
+        WednesdayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Wednesday)
+        ThursdayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Thursday)
+        FridayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Friday)
+        SaturdayHoursOfOperation = New VendorHoursOfOperation(VendorHoursOfOperation.DayOfWeek.Saturday)
     End Sub
 
     ''' <summary>
-    ''' A vendor screen for the new vendor that pre-screen describes: its name, IDs, store type,
+    ''' A vendor screen for the new vendor that pre-screen describes: its model vendor is saved, with a new
+    ''' authorization (which the save makes a new application with its checklist); its name, IDs, store type,
     ''' physical address, phone, fax and local agency are taken over.
     ''' </summary>
     Public Sub New(ByVal PreScreen As VendorPreScreen)
         Me.New()
+        m_VendorModel = PreScreen.VendorModel
+        m_VendorModel.CurrentVendorAuthorization = New Tormevo.Model.VendorAuthorization
+        m_VendorAuthorizationToModify = m_VendorModel.CurrentVendorAuthorization
         m_Name = PreScreen.Name
         m_SNAPID = PreScreen.SNAPID
         m_FederalTaxID = PreScreen.FederalTaxID
@@ -1103,6 +1126,21 @@ Partial Public Class Vendor
         m_Phone = PreScreen.Phone
         m_Fax = PreScreen.Fax
         m_SelectedLocalAgency = PreScreen.SelectedLocalAgency
+    End Sub
+
+    ''' <summary>
+    ''' A vendor screen for a saved vendor, editing that authorization of it: the vendor, its operation and hours
+    ''' and its comments are loaded.
+    ''' </summary>
+    Public Sub New(ByVal VendorModel As Tormevo.Model.Vendor, ByVal Authorization As Tormevo.Model.VendorAuthorization)
+        Me.New()
+        m_VendorModel = VendorModel
+        m_VendorAuthorizationToModify = Authorization
+        m_VendorStatus = VendorModel.VendorStatus
+        If VendorModel.CurrentVendorOperation IsNot Nothing Then m_VendorOperationModel = VendorModel.CurrentVendorOperation
+        m_VendorHoursOfOperations = VendorModel.GetHoursOfOperation(m_VendorOperationModel.ID)
+        If VendorModel.CommentThreadID.HasValue Then m_ThreadedCommentsVM = New ThreadedComments(New CommentThread With {.ID = VendorModel.CommentThreadID.Value})
+        SetValues()
     End Sub
 
 End Class

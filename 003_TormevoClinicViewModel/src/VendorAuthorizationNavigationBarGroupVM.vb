@@ -159,6 +159,13 @@ Public Class VendorAuthorizationNavigationBarGroupVM
 
 							EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = navItem.View, .ViewModel = vm})
 
+						Case "VendorApplication"
+							m_CurrentNavItem = navItem
+							' The application of the open vendor, for the authorization whose checklist is shown.
+							Dim myVendor As Tormevo.Model.Vendor = VendorShell.CurrentVendor
+							Dim vm = New Vendor(myVendor, If(myVendor.IsReAuthorizing, myVendor.ReauthorizationVendorAuthorization, myVendor.CurrentVendorAuthorization))
+							EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = navItem.View, .ViewModel = vm})
+
 						Case "VendorMonitoringVisit"
 							m_CurrentNavItem = navItem
 							' if we are re-authorizing use that vendorauth.id instead of currentvendorauthorization.id

@@ -273,6 +273,7 @@ Public Class VendorPreScreen
 
         HelpLink = Help.New_Vendor
         LocalAgencies = Tormevo.Model.Vendor.GetLocalAgencies()  'from workstation db only 
+        StoreTypes = ConfigurationVM.VendorStoreTypes.ToList()
         VendorParents = Model.VendorParent.GetvendorParentAll.ToList 'from workstation db only 
 
         If SystemConfiguration.Current.IsEBTEnabled Then

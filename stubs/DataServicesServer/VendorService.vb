@@ -30,8 +30,11 @@ Public Class VendorService
         Return stored
     End Function
 
-    ''' <summary>The checklist of a new authorization: a step, not finished, for each active system-defined step, then each active user-defined one.</summary>
-    Private Shared Function NewChecklist(VendorAuthorizationID As Integer) As List(Of VendorAuthorizationStep)
+    ''' <summary>
+    ''' The checklist of a new authorization: a step for each active system-defined step, then each active user-defined one;
+    ''' not finished, except a system step that the authorization came with finished (as UpdateVendorAuthorizationStep gives it).
+    ''' </summary>
+    Private Shared Function NewChecklist(VendorAuthorizationID As Integer, Given As List(Of VendorAuthorizationStep)) As List(Of VendorAuthorizationStep)
         Dim lastStepID = Table(Of VendorAuthorization).All().Where(Function(a) a.VendorAuthorizationSteps IsNot Nothing).SelectMany(Function(a) a.VendorAuthorizationSteps).Select(Function(s) s.VendorAuthorizationStepID).DefaultIfEmpty(0).Max()
         Dim steps = LookupTable(Of Lookup.SystemDefinedVendorAuthorizationStep).All().Where(Function(s) s.IsActive).
             Select(Function(s) New VendorAuthorizationStep With {.SystemDefinedVendorAuthorizationStepID = s.ID, .SystemDefinedVendorAuthorizationStep = s}).
@@ -41,6 +44,8 @@ Public Class VendorService
             lastStepID += 1
             [step].VendorAuthorizationStepID = lastStepID
             [step].VendorAuthorizationID = VendorAuthorizationID
+            Dim finished = Given?.FirstOrDefault(Function(g) g.IsFinished AndAlso g.SystemDefinedVendorAuthorizationStepID.HasValue AndAlso g.SystemDefinedVendorAuthorizationStepID = [step].SystemDefinedVendorAuthorizationStepID)
+            If finished IsNot Nothing Then [step].IsFinished = True : [step].CompletedDatetime = finished.CompletedDatetime : [step].Comment = finished.Comment
         Next
         Return steps
     End Function
@@ -253,7 +258,7 @@ Public Class VendorService
             Dim stored = Table(Of VendorAuthorization).Find(authorization.ID)
             If stored Is Nothing AndAlso authorization.VendorAuthorizationStatusID = 0 Then authorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.ApprovalInProgress
             Table(Of VendorAuthorization).Save(authorization)
-            authorization.VendorAuthorizationSteps = If(stored Is Nothing, NewChecklist(authorization.ID), stored.VendorAuthorizationSteps)
+            authorization.VendorAuthorizationSteps = If(stored Is Nothing, NewChecklist(authorization.ID, authorization.VendorAuthorizationSteps), stored.VendorAuthorizationSteps)
         End If
         ' A new vendor gets the next application ID.
         If Vendor.ID = 0 Then Vendor.ApplicationId = Table(Of Vendor).All().Select(Function(v) v.ApplicationId).DefaultIfEmpty(0).Max() + 1
@@ -372,7 +377,9 @@ Public Class VendorService
         Return StoredAuthorization(Table(Of VendorAuthorization).Find(ID))
     End Function
 
+    ''' <summary>Stores the authorization; a status object given (as VendorCheckItemFinishPopup approves) sets its status ID.</summary>
     Public Sub SaveVendorAuthorization(Authorization As VendorAuthorization) Implements IVendorDataService.SaveVendorAuthorization
+        If Authorization.VendorAuthorizationStatus IsNot Nothing Then Authorization.VendorAuthorizationStatusID = Authorization.VendorAuthorizationStatus.ID
         Table(Of VendorAuthorization).Save(Authorization)
     End Sub
 

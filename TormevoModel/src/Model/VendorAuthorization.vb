@@ -48,7 +48,17 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().GetVendorAssessmentQuestions()
         End Function
 
+        ''' <summary>
+        ''' Marks that system step of the authorization finished. An authorization not saved yet (a new vendor's) carries
+        ''' the step, finished, to its save, whose new checklist then has it finished.
+        ''' </summary>
         Public Shared Function UpdateVendorAuthorizationStep(Authorization As VendorAuthorization, SystemStep As SystemVendorAuthorizationSteps, Comment As String) As Tuple(Of Boolean, VendorAuthorizationStep)
+            If Authorization.ID = 0 Then
+                Dim finished As New VendorAuthorizationStep With {.SystemDefinedVendorAuthorizationStepID = SystemStep, .IsFinished = True, .CompletedDatetime = Date.Now, .Comment = Comment}
+                Authorization.VendorAuthorizationSteps = If(Authorization.VendorAuthorizationSteps, New List(Of VendorAuthorizationStep))
+                Authorization.VendorAuthorizationSteps.Add(finished)
+                Return Tuple.Create(True, finished)
+            End If
             Return UpdateVendorAuthorizationStep(Authorization.ID, SystemStep, Comment)
         End Function
 
