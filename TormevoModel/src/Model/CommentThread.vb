@@ -6,7 +6,8 @@ Namespace Tormevo.Model
     Public Class CommentThread
         Inherits ModelBase
 
-        Public Property Comments As List(Of Comment)
+        ''' <summary>The thread's comments; none for a new thread (the comments screen lists them before saving it).</summary>
+        Public Property Comments As New List(Of Comment)
         Public Property DisplayComment As String
 
         ''' <summary>Saves the thread; returns its ID (0 when it was not saved).</summary>
