@@ -475,7 +475,8 @@ Public Class FoodService
     End Function
 
     Public Function GetTotalFoodInstrumentsExpired(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsExpired
-        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount.GetValueOrDefault() = 0 AndAlso (f.IsExpired OrElse f.ExpirationDate.Date < Date.Today) AndAlso Not IsVoided(f)).Count
+        ' Past its expiration date, or its last day to use where no expiration date is set (Date.MinValue).
+        Return MonthInstruments(ParticipationMonthID, StateAgencyID).Where(Function(f) f.PaidAmount.GetValueOrDefault() = 0 AndAlso (f.IsExpired OrElse If(f.ExpirationDate = Date.MinValue, f.LastUseDate, f.ExpirationDate).GetValueOrDefault(Date.MaxValue).Date < Date.Today) AndAlso Not IsVoided(f)).Count
     End Function
 
     Public Function GetTotalFoodInstrumentsRedeemed(ParticipationMonthID As Integer, StateAgencyID As Integer) As Integer Implements IFoodDataService.GetTotalFoodInstrumentsRedeemed

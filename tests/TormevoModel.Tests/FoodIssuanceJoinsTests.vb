@@ -17,7 +17,7 @@ Public Class FoodIssuanceJoinsTests
         Assert.Equal("600227101|600127101", m_Client.ReplaceCard(FamilyID:=27101))
     End Sub
 
-    ''' <summary>EBT month-end close: an unpaid expired instrument of the open month is counted, a paid one is not.</summary>
+    ''' <summary>EBT month-end close: an unpaid expired instrument of the open month is counted, a paid one and one still usable are not.</summary>
     <Fact>
     Public Sub UnpaidInstrumentOfOpenMonthIsCounted()
         Assert.Equal(1, m_Client.ExpiredCount(ParticipationMonthID:=27201))
@@ -61,11 +61,12 @@ Public Class FoodIssuanceJoinsClient
         Return String.Join(",", cards.CardIssuances.Select(Function(c) c.Item1)) & "|" & String.Join(",", cards.CardDeactivations.Select(Function(d) d.CardNumberAsReturnedByEBTSystem))
     End Function
 
-    ''' <summary>Two expired instruments of the month, one unpaid and one paid: the expired count of the close.</summary>
+    ''' <summary>Two expired instruments of the month, one unpaid and one paid, and an unpaid one still usable: the expired count of the close.</summary>
     Public Function ExpiredCount(ParticipationMonthID As Integer) As Integer
         For Each paid In {CType(Nothing, Decimal?), 5D}
             DataServicesFactory.GetFoodDataService().SaveFoodInstrument(1, New FoodInstrument With {.ClinicID = 1, .ParticipationMonthID = ParticipationMonthID, .PaidAmount = paid, .IsExpired = True})
         Next
+        DataServicesFactory.GetFoodDataService().SaveFoodInstrument(1, New FoodInstrument With {.ClinicID = 1, .ParticipationMonthID = ParticipationMonthID, .LastUseDate = Date.Today.AddDays(10)})
         Return FoodIssuance.GetTotalFoodInstrumentsExpired(ParticipationMonthID, 1)
     End Function
 
