@@ -274,7 +274,7 @@ Public Class ApplicantListMemberVM
         'Create New Individual
         If (WICCategory = WicCategory.Child1_4 OrElse WICCategory = WicCategory.Child5) Then
             m_Individual = New Child With {.Gender = Gender, .IsFosterChild = IsFosterChild, .ProofOfFosterCare = ProofOfFosterCare, .FosterCareEntryDate = FosterCareEntryDate}
-            OutGender = If(Gender = Gender.Female, "Female", "Male")
+            OutGender = If(Gender.ToString = "Female", "Female", "Male")
         Else
             m_Individual = New Woman With {.WicCategory = WICCategory}
         End If

@@ -146,14 +146,15 @@ Partial Public Class AssetMaintenance
         Else
             asset.ClinicID = AppUser.SelectedClinicLocation.ID
         End If
-        AssetList = asset.GetAssetList.ConvertAll(Function(_Asset) New AssetVM(_Asset))
+        AssetList = asset.GetAssetList
         ' The list is replaced, so the selection is looked up again by ID. It becomes Nothing
         ' if that asset is no longer listed.
         If (Not m_SelectedAsset Is Nothing) Then
             m_SelectedAsset = AssetList.Where(Function(a) a.ID = m_SelectedAsset.ID).FirstOrDefault()
         End If
         Assets = New ObservableCollection(Of AssetVM)(AssetList)
-        RaisePropertyChanged("AssetList", "ShowAssets")
+        RaisePropertyChanged("ShowAssets")
+        RaisePropertyChanged("AssetList")
     End Sub
 
     Private Sub OnDeleteAssetConfirmationwithheader(ByVal Param As MessageBoxButtonPressedEventArgs)
@@ -221,5 +222,15 @@ Partial Public Class AssetMaintenance
 #End Region
 
 End Class
+
+Module AssetListExtensions
+
+    ''' <summary>The assets of the location the asset names, as rows of the asset list.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function GetAssetList(Asset As Asset) As List(Of AssetVM)
+        Return Asset.GetAssets().ConvertAll(Function(_Asset) New AssetVM(_Asset))
+    End Function
+
+End Module
 
 #End Region

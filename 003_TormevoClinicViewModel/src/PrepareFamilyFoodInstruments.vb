@@ -271,10 +271,7 @@ Partial Public Class PrepareFamilyFoodInstruments
         End Set
     End Property
 
-    Public Property PromptForSignature As Boolean
-        Get
-            Return m_PromptForSignature
-        End Get
+    Public WriteOnly Property PromptForSignature As Boolean
         Set(value As Boolean)
             m_PromptForSignature = value
         End Set

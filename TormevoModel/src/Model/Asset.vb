@@ -33,7 +33,7 @@ Namespace Tormevo.Model
         End Function
 
         ''' <summary>The assets of the location this asset names (its clinic, else its local agency, else its state agency).</summary>
-        Public Function GetAssetList() As List(Of Asset)
+        Public Function GetAssets() As List(Of Asset)
             If ClinicID <> 0 Then Return AppointmentModule.GetAllAssetsByLocationID(ClinicID, LocationContext.Clinic)
             If LocalAgencyID <> 0 Then Return AppointmentModule.GetAllAssetsByLocationID(LocalAgencyID, LocationContext.LocalAgency)
             Return AppointmentModule.GetAllAssetsByLocationID(StateAgencyID, LocationContext.StateAgency)
