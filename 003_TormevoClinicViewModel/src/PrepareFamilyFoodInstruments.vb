@@ -271,7 +271,10 @@ Partial Public Class PrepareFamilyFoodInstruments
         End Set
     End Property
 
-    Public WriteOnly Property PromptForSignature As Boolean
+    Public Property PromptForSignature As Boolean
+        Get
+            Return m_PromptForSignature
+        End Get
         Set(value As Boolean)
             m_PromptForSignature = value
         End Set
