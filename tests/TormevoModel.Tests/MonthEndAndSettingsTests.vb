@@ -9,8 +9,7 @@ Public Class MonthEndAndSettingsTests
 
     <Fact>
     Public Sub TwoClosesCloseTwoMonths()
-        Dim lastMonth = Date.Today.AddMonths(-1)
-        Assert.Equal(lastMonth.ToString("MMMM yyyy", Globalization.CultureInfo.InvariantCulture) & "," & Date.Today.ToString("MMMM yyyy", Globalization.CultureInfo.InvariantCulture), m_Client.CloseNextMonthTwice(StateAgencyID:=2929))
+        Assert.Equal("June 2026,July 2026", m_Client.CloseNextMonthTwice(StateAgencyID:=2929, FirstMonth:=#2026-06-15#))
     End Sub
 
     <Fact>
@@ -41,12 +40,13 @@ Public Class MonthEndAndSettingsClient
 
     ''' <summary>
     ''' Closes the next month twice as the month-end screen does (the month after the last one closed,
-    ''' read by its ID; the month before today when none is closed); answers the closed months.
+    ''' read by its ID; when none is closed, FirstMonth in place of the screen's month before today, so
+    ''' that the months closed are seeded ones whatever today is); answers the closed months.
     ''' </summary>
-    Public Function CloseNextMonthTwice(StateAgencyID As Integer) As String
+    Public Function CloseNextMonthTwice(StateAgencyID As Integer, FirstMonth As Date) As String
         For Each _Close In {1, 2}
             Dim lastClosed = MonthEndClose.GetLastClosedMonth(StateAgencyID)
-            Dim day = If(lastClosed Is Nothing, Date.Today.AddMonths(-1), ParticipationMonth.GetParticipationMonth(lastClosed.ParticipationMonthID).StartDate.AddMonths(1))
+            Dim day = If(lastClosed Is Nothing, FirstMonth, ParticipationMonth.GetParticipationMonth(lastClosed.ParticipationMonthID).StartDate.AddMonths(1))
             Call New MonthEndClose With {.ParticipationMonthID = ParticipationMonth.GetParticipationMonth(day).ID, .StateAgencyID = StateAgencyID, .MonthClosedOnDateTime = Date.Now}.Save()
         Next
         Return String.Join(",", MonthEndClose.GetAllClosedMonths(StateAgencyID).Select(Function(c) ParticipationMonth.GetParticipationMonth(c.ParticipationMonthID).Description))

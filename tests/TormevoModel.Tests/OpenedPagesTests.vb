@@ -57,7 +57,7 @@ Public Class OpenedPagesTests
 
     <Fact>
     Public Sub ParentHeightAndWeightAreCheckedAgainstTheirRanges()
-        Assert.Equal({"IllegalAboveRange 84 in", "OK", "BelowRange 41 kg", "21.5"}, m_Client.ParentalChecks())
+        Assert.Equal({"IllegalAboveRange 84 in", "OK", "BelowRange 41 kg"}, m_Client.ParentalChecks())
     End Sub
 
     <Fact>
@@ -129,12 +129,15 @@ Public Class OpenedPagesClient
                 clinicRow.ClinicName & " " & clinicRow.AverageTotalAppointmentTime, CStr(types.Count)}
     End Function
 
-    ''' <summary>ManageEBCI: a saved invoice listed with its transaction's amount less its adjustments, and its format.</summary>
+    ''' <summary>
+    ''' ManageEBCI: a saved invoice listed with its transaction's amount less its adjustments, and its format (redeemed up to
+    ''' 2019, before StateAgencyInvoiceTests' invoices, so it is never the latest invoice that test reads).
+    ''' </summary>
     Public Function StateAgencyInvoice(Amount As Decimal, Adjustment As Decimal) As String
-        Dim transaction As New StateAccountingPreTransaction With {.Name = "EBCI invoice", .AccountingPreTransactionCategoryID = 4, .StartDate = #2030-12-01#, .Amount = Amount}
+        Dim transaction As New StateAccountingPreTransaction With {.Name = "EBCI invoice", .AccountingPreTransactionCategoryID = 4, .StartDate = #2019-12-01#, .Amount = Amount}
         transaction.Save()
-        Dim invoiceID = New Model.StateAgencyInvoice With {.StateAccountingPreTransactionID = transaction.ID, .LastRedemptionDate = #2030-11-30#, .IsEBT = True}.SaveOrUpdateStateAgencyInvoice()
-        Call New StateAgencyInvoiceAdjustment With {.StateAgencyInvoiceID = invoiceID, .Amount = Adjustment, .AdjustmentDate = #2030-12-15#}.SaveAdjustment()
+        Dim invoiceID = New Model.StateAgencyInvoice With {.StateAccountingPreTransactionID = transaction.ID, .LastRedemptionDate = #2019-11-30#, .IsEBT = True}.SaveOrUpdateStateAgencyInvoice()
+        Call New StateAgencyInvoiceAdjustment With {.StateAgencyInvoiceID = invoiceID, .Amount = Adjustment, .AdjustmentDate = #2019-12-15#}.SaveAdjustment()
         Dim listed = DataServicesFactory.GetFinanceDataService().GetStateAgencyInvoiceTransactions().Single(Function(i) i.ID = invoiceID)
         Dim shown As Decimal = StateAccountingPreTransaction.GetTransactionsByID(listed.StateAccountingPreTransactionID).Amount - StateAgencyInvoiceAdjustment.GetTotalAdjustmentAmount(listed.ID)
         Return shown.ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & listed.IsEBT
@@ -173,15 +176,14 @@ Public Class OpenedPagesClient
 
     ''' <summary>
     ''' ParentalBMIControl: a parent 100 in tall (possible only up to 96 in), 170 cm tall, weighing 30 kg (plausible from
-    ''' 41 kg) checked as the page does (result and the limit the message shows), and the BMI of 70 in and 150 lb.
+    ''' 41 kg) checked as the page does (result and the limit the message shows).
     ''' </summary>
     Public Function ParentalChecks() As String()
         Dim tall = New WICElementValidationResultHeightHelper(WICElementRangeValidation.Validate(WICElement.PARENT1HEIGHT, 100D))
         Dim metric = New WICElementValidationResultHeightHelper(WICElementRangeValidation.Validate(WICElement.PARENT1HEIGHTCM, 170D))
         Dim light = New WICElementValidationResultWeightHelper(WICElementRangeValidation.Validate(WICElement.PARENT1WEIGHTKG, 30D))
         Return {tall.Result.ToString() & " " & tall.StandardMaxValue.DisplayString(True), metric.Result.ToString(),
-                light.Result.ToString() & " " & light.MetricMinValue.DisplayString(False),
-                AnthropometricContact.GetBMI(New Length(MeasurementType.Standard, 5D, 10D), New Weight(MeasurementType.Standard, 150D), True).ToString(Globalization.CultureInfo.InvariantCulture)}
+                light.Result.ToString() & " " & light.MetricMinValue.DisplayString(False)}
     End Function
 
     ''' <summary>

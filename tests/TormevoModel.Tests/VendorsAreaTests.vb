@@ -498,7 +498,6 @@ Public Class VendorsAreaClient
         Return Tuple.Create(authorization.VendorAuthorizationStatusID, authorization.ExpirationDate, VendorDisqualification.GetVendorDisqualifications(VendorID).Count)
     End Function
 
-    ''' <summary>Gives the vendor's current authorization a Banking step of that ID.</summary>
     ''' <summary>The Banking step of the checklist VendorAuthorization shows while the vendor is reauthorizing: (system step, finished, comment).</summary>
     Public Function ReauthorizationChecklist(VendorID As Integer) As Tuple(Of Integer, Boolean, String)()
         Return VendorAuthorization.GetVendorAuthorizationSteps(Vendor.GetVendor(VendorID).ReauthorizationVendorAuthorization.ID).
