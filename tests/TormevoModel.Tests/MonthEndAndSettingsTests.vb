@@ -32,6 +32,16 @@ Public Class MonthEndAndSettingsTests
         Assert.Contains("2026-12-25 Christmas Day", m_Client.ClinicHolidays(ClinicID:=1))
     End Sub
 
+    <Fact>
+    Public Sub ClinicSavedThenMaintainedReadsBackOnce()
+        Assert.Equal("Clinic 29 renamed|1", m_Client.SaveAndMaintainClinic("Clinic 29"))
+    End Sub
+
+    <Fact>
+    Public Sub DeletedAssetLeavesTheLocationsList()
+        Assert.Equal("Room 29 B", m_Client.DeleteFirstOfTwoAssets(ClinicID:=2929))
+    End Sub
+
 End Class
 
 ''' <summary>The model calls of the month-end, inventory, reference table and calendar screens, made in the client's domain.</summary>
@@ -86,6 +96,23 @@ Public Class MonthEndAndSettingsClient
     ''' <summary>The clinic's holidays as the master calendar search reads them (from the cache): "yyyy-MM-dd name".</summary>
     Public Function ClinicHolidays(ClinicID As Integer) As List(Of String)
         Return Cache.RetrieveList(Of Holiday)(ClinicID).Select(Function(h) h.HolidayDate.ToString("yyyy-MM-dd") & " " & h.Name).ToList()
+    End Function
+
+    ''' <summary>Saves a new clinic as the clinic screen does, renames and saves it again: "name read back|clinics of that ID".</summary>
+    Public Function SaveAndMaintainClinic(Name As String) As String
+        Dim added As New Clinic With {.ClinicName = Name, .DisplayName = Name, .LocalAgencyID = 1}
+        added.Save()
+        added.ClinicName = Name & " renamed"
+        added.Save()
+        Return Clinic.GetClinic(added.ID).ClinicName & "|" & Clinic.GetClinicsByLocalAgencyIDs({1}).Where(Function(c) c.ID = added.ID).Count()
+    End Function
+
+    ''' <summary>Saves two assets of the clinic and deletes the first as the asset screen does: the names its list shows then.</summary>
+    Public Function DeleteFirstOfTwoAssets(ClinicID As Integer) As String
+        Dim assets = {"Room 29 A", "Room 29 B"}.Select(Function(n) New Asset With {.Name = n, .ClinicID = ClinicID, .StartDate = Date.Today}).ToList()
+        assets.ForEach(Sub(a) a.SaveAssetDetails())
+        assets(0).DeleteAsset()
+        Return String.Join(",", New Asset With {.ClinicID = ClinicID}.GetAssets().Select(Function(a) a.Name))
     End Function
 
     Private Shared Function NewItem(Name As String, SerialNumber As String) As Item
