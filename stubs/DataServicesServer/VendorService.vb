@@ -377,10 +377,17 @@ Public Class VendorService
         Return StoredAuthorization(Table(Of VendorAuthorization).Find(ID))
     End Function
 
-    ''' <summary>Stores the authorization; a status object given (as VendorCheckItemFinishPopup approves) sets its status ID.</summary>
+    ''' <summary>
+    ''' Stores the authorization; a status object given (as VendorCheckItemFinishPopup approves) sets its status ID.
+    ''' The vendor holding it holds it as stored, as the vendor searches read it.
+    ''' </summary>
     Public Sub SaveVendorAuthorization(Authorization As VendorAuthorization) Implements IVendorDataService.SaveVendorAuthorization
         If Authorization.VendorAuthorizationStatus IsNot Nothing Then Authorization.VendorAuthorizationStatusID = Authorization.VendorAuthorizationStatus.ID
         Table(Of VendorAuthorization).Save(Authorization)
+        For Each v In Table(Of Vendor).All()
+            If v.CurrentVendorAuthorization?.ID = Authorization.ID Then v.CurrentVendorAuthorization = Authorization
+            If v.ReauthorizationVendorAuthorization?.ID = Authorization.ID Then v.ReauthorizationVendorAuthorization = Authorization
+        Next
     End Sub
 
     Public Function GetVendorAuthorizationStep(VendorAuthorizationStepID As Integer) As VendorAuthorizationStep Implements IVendorDataService.GetVendorAuthorizationStep

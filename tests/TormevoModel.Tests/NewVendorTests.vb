@@ -17,6 +17,11 @@ Public Class NewVendorTests
         Assert.Equal("1 Authorized", m_Client.Approve())
     End Sub
 
+    <Fact>
+    Public Sub ApprovedVendorIsFoundAuthorized()
+        Assert.Equal("Authorized", m_Client.ApproveAndSearch())
+    End Sub
+
 End Class
 
 ''' <summary>The model calls of the vendor pre-screen's new vendor and of the checklist's approval, made in the client's domain.</summary>
@@ -45,6 +50,17 @@ Public Class NewVendorClient
 
     ''' <summary>The vendor approved as VendorCheckItemFinishPopup.OnFinishOk approves it on step 15, as read back.</summary>
     Public Function Approve() As String
+        Dim back = Vendor.GetVendor(ApprovedVendor().ID).CurrentVendorAuthorization
+        Return back.VendorAuthorizationStatusID & " " & back.VendorAuthorizationStatus.Name
+    End Function
+
+    ''' <summary>The vendor approved as in Approve, as the vendor search lists it next.</summary>
+    Public Function ApproveAndSearch() As String
+        Dim vendor = ApprovedVendor()
+        Return Vendor.SearchVendors(New VendorSearchFilter With {.VendorName = vendor.Name, .StartRow = 1}).Single().StatusDisplay
+    End Function
+
+    Private Shared Function ApprovedVendor() As Vendor
         Dim vendor As New Vendor With {.Name = "Approved Market " & Guid.NewGuid().ToString()}
         vendor.Save(0, New Address, New VendorOperation, New List(Of HoursOfOperation), New List(Of VendorOwner), New List(Of VendorToVendorOwner),
                     Nothing, False, False, New List(Of AssessmentAnswer))
@@ -54,9 +70,7 @@ Public Class NewVendorClient
         auth.EffectiveDate = TormevoDate.Today
         auth.ExpirationDate = DateAdd(DateInterval.Year, 3, TormevoDate.Today)
         VendorAuthorization.UpdateVendorAuthorization(auth)
-
-        Dim back = Vendor.GetVendor(vendor.ID).CurrentVendorAuthorization
-        Return back.VendorAuthorizationStatusID & " " & back.VendorAuthorizationStatus.Name
+        Return vendor
     End Function
 
 End Class
