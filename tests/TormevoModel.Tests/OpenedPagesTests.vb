@@ -31,6 +31,11 @@ Public Class OpenedPagesTests
     End Sub
 
     <Fact>
+    Public Sub AppointmentStatisticsNameTheSeededVisitsType()
+        Assert.Contains("401 Certification", m_Client.AppointmentStatistics(#2026-06-10#, ClinicID:=1))
+    End Sub
+
+    <Fact>
     Public Sub StateAgencyInvoicesShowTheirAmountLessAdjustments()
         Assert.Equal("425.00 True", m_Client.StateAgencyInvoice(500D, 75D))
     End Sub
@@ -127,6 +132,13 @@ Public Class OpenedPagesClient
         Dim types = WorkflowTiming.GetWorkFlowSummaryByAppointmentTypeAndClinic(Day, Nothing, Nothing, clinicRow.ClinicID)
         Return {agency.LocalAgencyName & " " & agency.AverageTotalAppointmentTime & " " & agency.AverageTotalWaitTime & " " & agency.AverageTotalServiceTime,
                 clinicRow.ClinicName & " " & clinicRow.AverageTotalAppointmentTime, CStr(types.Count)}
+    End Function
+
+    ''' <summary>AppointmentStatisticsVM.Initialize: the clinic's appointments of the day with workflow timings, each with its type's name as the page looks it up.</summary>
+    Public Function AppointmentStatistics(Day As Date, ClinicID As Integer) As String()
+        Dim types = WorkflowTiming.GetAllAppointmentTypes()
+        Return WorkflowTiming.GetAppointmentsByClinicAgencyDate(Day, Nothing, Nothing, Nothing, ClinicID).
+            Select(Function(_R) _R.AppointmentID & " " & types.Where(Function(x) x.ID = _R.AppointmentTypeID).FirstOrDefault().Name).ToArray()
     End Function
 
     ''' <summary>ManageEBCI: a saved invoice listed with its transaction's amount less its adjustments, and its format.</summary>
