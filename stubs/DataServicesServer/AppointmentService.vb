@@ -135,9 +135,11 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationContactByIndividualAndDate(IndividualListIds As List(Of Integer), ContactDate As Date, R As String) As List(Of NutritionEducationContact) Implements IAppointmentDataService.GetNutritionEducationContactByIndividualAndDate
-        ' The individuals' contacts of that day; R ("R") asks for those holding refusals only.
+        ' The individuals' contacts of that day; R ("R") asks for those holding refusals or class details (the refusal page's
+        ' "already refused or took a class today" checks).
         Return Table(Of NutritionEducationContact).Where(Function(c) IndividualListIds.Contains(c.IndividualID) AndAlso c.ContactDate.Date = ContactDate.Date AndAlso
-            (R <> "R" OrElse (c.NutritionEducationContactRefusals IsNot Nothing AndAlso c.NutritionEducationContactRefusals.Count > 0)))
+            (R <> "R" OrElse (c.NutritionEducationContactRefusals IsNot Nothing AndAlso c.NutritionEducationContactRefusals.Count > 0) OrElse
+             (c.NutritionEducationContactDetails IsNot Nothing AndAlso c.NutritionEducationContactDetails.Count > 0)))
     End Function
 
     Public Function GetAllNTEAlgorithms() As List(Of NTEAlgorithm) Implements IAppointmentDataService.GetAllNTEAlgorithms

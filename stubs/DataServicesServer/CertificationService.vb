@@ -177,7 +177,12 @@ Public Class CertificationService
     Public Function SaveApplication(Application As Application) As Application Implements ICertificationDataService.SaveApplication
         If Application.DietaryContact IsNot Nothing Then Application.DietaryContactID = Table(Of DietaryContact).Save(Application.DietaryContact)
         If Application.RiskContact IsNot Nothing Then Application.RiskContactID = Table(Of RiskContact).Save(Application.RiskContact)
-        If Application.AnthropometricContact IsNot Nothing Then Application.AnthropometricContactID = Table(Of AnthropometricContact).Save(Application.AnthropometricContact)
+        ' A woman's contact is kept in the table her measurements are read from (GetWomanAnthropometricContacts), once.
+        If TypeOf Application.AnthropometricContact Is WomanAnthropometricContact Then
+            Application.AnthropometricContactID = Table(Of WomanAnthropometricContact).Save(CType(Application.AnthropometricContact, WomanAnthropometricContact))
+        ElseIf Application.AnthropometricContact IsNot Nothing Then
+            Application.AnthropometricContactID = Table(Of AnthropometricContact).Save(Application.AnthropometricContact)
+        End If
         Table(Of Application).Save(Application)
         Return Application
     End Function
@@ -262,13 +267,12 @@ Public Class CertificationService
 
     ''' <summary>The stored height and weight contacts of that woman.</summary>
     Public Function GetWomanAnthropometricContacts(IndividualID As Integer) As List(Of WomanAnthropometricContact) Implements ICertificationDataService.GetWomanAnthropometricContacts
-        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID) _
-            .Concat(Table(Of AnthropometricContact).All().OfType(Of WomanAnthropometricContact)().Where(Function(c) c.IndividualID = IndividualID)).ToList()
+        Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID)
     End Function
 
     ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
     Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements ICertificationDataService.DeleteWomanAnthropometricContact
-        If Not Table(Of WomanAnthropometricContact).Remove(ID) AndAlso TypeOf Table(Of AnthropometricContact).Find(ID) Is WomanAnthropometricContact Then Table(Of AnthropometricContact).Remove(ID)
+        Table(Of WomanAnthropometricContact).Remove(ID)
     End Sub
 
     ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>

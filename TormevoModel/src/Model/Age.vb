@@ -38,6 +38,11 @@ Namespace Tormevo.Model
             End Get
         End Property
 
+        ''' <summary>The age as the screens show it (the growth chart's age at conception), e.g. "2 Years and 3 Months".</summary>
+        Public Overrides Function ToString() As String
+            Return AgeInYears & " Years and " & (AgeInMonths - AgeInYears * 12) & " Months"
+        End Function
+
     End Class
 
 End Namespace

@@ -12,7 +12,7 @@ Namespace Tormevo.Model
         Public Property ContactDate As Date
         Public Property WasNutritionEducationOffered As Boolean
         Public Property IsHighRisk As Boolean
-        Public Property NutritionEducationContactDetails As List(Of NutritionEducationContactDetail)
+        Public Property NutritionEducationContactDetails As New List(Of NutritionEducationContactDetail)
         Public Shared Function GetNutritionEducationContact(NutritionEducationContactID As Integer) As NutritionEducationContact
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationContact(NutritionEducationContactID)
         End Function
