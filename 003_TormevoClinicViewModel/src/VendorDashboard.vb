@@ -141,6 +141,19 @@ Public Class VendorDashboard
         EventService.GetEvent(Of NavigationManagerNavigateEvent)().Publish("ProcessDashboard")
     End Sub
 
+    ''' <summary>Opens the page of a dashboard link (a DashboardItem): the page its permission opens.</summary>
+    Public ReadOnly Property NavigateDashboardItemCommand() As ICommand
+        Get
+            Return New RelayCommand(AddressOf OnNavigateDashboardItem)
+        End Get
+    End Property
+
+    Private Sub OnNavigateDashboardItem(Value As Object)
+        Dim Item = TryCast(Value, DashboardItem)
+        If Item Is Nothing OrElse Item.NavDashboardItem.AppPermission Is Nothing OrElse Not Item.NavDashboardItem.AppPermission.NavPageID.HasValue Then Return
+        EventService.GetEvent(Of VendorServicesNavigateByIDEvent).Publish(Item.NavDashboardItem.AppPermission.NavPageID.Value)
+    End Sub
+
 #End Region
 
 
