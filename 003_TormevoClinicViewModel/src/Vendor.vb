@@ -1084,12 +1084,16 @@ Partial Public Class Vendor
 
 
     ''' <summary>
-    ''' A vendor screen for a new vendor: the local agencies and corporate parents are loaded; the contacts, owners,
-    ''' operation, the seven days of hours and the comments that the save copies start empty.
+    ''' A vendor screen for a new vendor: the local agencies, corporate parents and formula and grocery suppliers are
+    ''' loaded; the contacts, owners, operation, the seven days of hours and the comments that the save copies start empty.
     ''' </summary>
     Public Sub New()
         m_LocalAgencies = Tormevo.Model.Vendor.GetLocalAgencies()
         m_VendorParents = Model.VendorParent.GetvendorParentAll.ToList
+        m_FormulaSuppliers = New ObservableCollection(Of FormulaSupplierVM)
+        m_GrocerySuppliers = New ObservableCollection(Of GrocerySupplierVM)
+        GetAllFormulaSupplier()
+        GetAllGrocerySupplier()
         m_VendorContacts = New ObservableCollection(Of VendorContactPerson)
         m_VendorOwners = New ObservableCollection(Of VendorOwner)
         m_InActiveVendorOwners = New ObservableCollection(Of VendorOwner)

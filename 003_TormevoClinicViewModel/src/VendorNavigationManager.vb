@@ -193,6 +193,9 @@ Public Class VendorNavigationManager
                 If Not VendorShell.CanNavigateToVendorCommunication Then
                     Return
                 End If
+            ' Named alone (the vendor folder's "application info"), it is the open vendor's application, as the left panel opens it.
+            Case "VendorApplication"
+                If payload.ViewModel Is Nothing Then payload.ViewModel = New Vendor(VendorShell.CurrentVendor, If(VendorShell.CurrentVendor.IsReAuthorizing, VendorShell.CurrentVendor.ReauthorizationVendorAuthorization, VendorShell.CurrentVendor.CurrentVendorAuthorization))
         End Select
 
         StartAsynchronousTasksOnNonUIThread(Sub() Navigate(payload.View, payload.ViewModel, Nothing, True, Nothing, Nothing, payload.IgnoreDirtyPageMessage))

@@ -260,9 +260,11 @@ Public Class VendorService
             Table(Of VendorAuthorization).Save(authorization)
             authorization.VendorAuthorizationSteps = If(stored Is Nothing, NewChecklist(authorization.ID, authorization.VendorAuthorizationSteps), stored.VendorAuthorizationSteps)
         End If
-        ' A new vendor gets the next application ID.
+        ' A new vendor gets the next application ID, and its history the application.
+        Dim isNew = Vendor.ID = 0
         If Vendor.ID = 0 Then Vendor.ApplicationId = Table(Of Vendor).All().Select(Function(v) v.ApplicationId).DefaultIfEmpty(0).Max() + 1
         Table(Of Vendor).Save(Vendor)
+        If isNew Then RecordVendorEvent(Vendor.ID, VendorEventType.Application, "Application " & Vendor.ApplicationId & " received")
         Return Vendor
     End Function
 
@@ -333,11 +335,18 @@ Public Class VendorService
         Return Table(Of VendorOperation).Save(Operation)
     End Function
 
-    Public Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent) Implements IVendorDataService.GetVendorEvents
-        Return Table(Of VendorEvent).Where(Function(e) e.VendorID = VendorID AndAlso e.EventType = EventType AndAlso
+    ''' <summary>The vendor's recorded events of that type (of every type when Nothing) from StartDate through the day EndDate.</summary>
+    Public Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType?, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent) Implements IVendorDataService.GetVendorEvents
+        Return Table(Of VendorEvent).Where(Function(e) e.VendorID = VendorID AndAlso (Not EventType.HasValue OrElse e.EventType = EventType.Value) AndAlso
                                                        (Not StartDate.HasValue OrElse e.EventDate >= StartDate.Value) AndAlso
-                                                       (Not EndDate.HasValue OrElse e.EventDate <= EndDate.Value))
+                                                       (Not EndDate.HasValue OrElse e.EventDate.Date <= EndDate.Value))
     End Function
+
+    ''' <summary>Records an event in the vendor's history (what GetVendorEvents lists), dated now.</summary>
+    Private Shared Sub RecordVendorEvent(VendorID As Integer, EventType As VendorEventType, Description As String)
+        Table(Of VendorEvent).Save(New VendorEvent With {.VendorID = VendorID, .EventType = EventType, .EventTypeString = Tormevo.Framework.ExtensionMethods.StringValue(EventType),
+                                                         .EventDate = Date.Now, .ShortDescription = Description, .LongDescription = Description})
+    End Sub
 
     Public Function GetVendorParent(ID As Integer) As VendorParent Implements IVendorDataService.GetVendorParent
         Return Table(Of VendorParent).Find(ID)
@@ -749,6 +758,7 @@ Public Class VendorService
     End Function
 
     Public Function SaveVendorBankInfo(Info As VendorBankInfo) As Integer Implements IVendorDataService.SaveVendorBankInfo
+        RecordVendorEvent(Info.VendorID, VendorEventType.BankingPaymentInfo, "Bank information saved: " & Info.BankName)
         Return Table(Of VendorBankInfo).Save(Info)
     End Function
 

@@ -143,7 +143,7 @@ Namespace Tormevo.Model
         Function SaveVendorOperation(Operation As VendorOperation) As Integer
 
         <OperationContract()>
-        Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+        Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType?, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
 
         <OperationContract()>
         Function GetVendorParent(ID As Integer) As VendorParent

@@ -169,8 +169,8 @@ Namespace Tormevo.Model
             Next
         End Sub
 
-        ''' <summary>The vendor's events of that type dated from StartDate through EndDate (either end open when not given).</summary>
-        Public Function GetVendorEventHistory(EventType As VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
+        ''' <summary>The vendor's events of that type (of every type when Nothing) dated from StartDate through EndDate (either end open when not given).</summary>
+        Public Function GetVendorEventHistory(EventType As VendorEventType?, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent)
             Return DataServicesFactory.GetVendorDataservice().GetVendorEvents(ID, EventType, StartDate, EndDate)
         End Function
 

@@ -172,7 +172,7 @@ Namespace Tormevo.ProxyService
             Return Service.SaveVendorOperation(Operation)
         End Function
 
-        Public Function GetVendorEvents(VendorID As Integer, EventType As Model.VendorEventType, StartDate As Date?, EndDate As Date?) As List(Of Model.VendorEvent) Implements Model.IVendorDataService.GetVendorEvents
+        Public Function GetVendorEvents(VendorID As Integer, EventType As Model.VendorEventType?, StartDate As Date?, EndDate As Date?) As List(Of Model.VendorEvent) Implements Model.IVendorDataService.GetVendorEvents
             Return Service.GetVendorEvents(VendorID, EventType, StartDate, EndDate)
         End Function
 
