@@ -580,6 +580,23 @@ Partial Public Class LocalAgencyMonitoring
 
         End Set
     End Property
+    ''' <summary>The S.W.O.T. analysis popup of the selected monitoring; its Save and Cancel close it.</summary>
+    Public Property SWOTPopup() As LocalAgencyMonitoringSWOT
+        Get
+            Return m_SWOTPopup
+        End Get
+        Set(value As LocalAgencyMonitoringSWOT)
+            m_SWOTPopup = value
+            RaisePropertyChanged("SWOTPopup")
+        End Set
+    End Property
+    ''' <summary>Opens the S.W.O.T. analysis of the selected monitoring's local agency monitoring.</summary>
+    Public ReadOnly Property SWOTCommand As System.Windows.Input.ICommand
+        Get
+            Return New RelayCommand(Sub(o) SWOTPopup = New LocalAgencyMonitoringSWOT(m_SelectedClinicMonitoring.LocalAgencyMonitoringID, LocalAgencyName) With {.ShowPopup = True},
+                                    Function(o) m_SelectedClinicMonitoring IsNot Nothing)
+        End Get
+    End Property
 
     Public ReadOnly Property NavPageIsReadOnly As Boolean
         Get

@@ -381,7 +381,8 @@ Public Class AppointmentService
             Case LocationContext.Local, LocationContext.LocalAgency, LocationContext.LocalAgencyLevelContext
                 Return Holidays.Where(Function(h) h.LocalAgencyID.GetValueOrDefault() = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
             Case Else
-                Return Holidays.Where(Function(h) h.StateAgencyID = LocationID).OrderBy(Function(h) h.HolidayDate).ToList()
+                ' The state's own holidays: rows of no clinic and no local agency.
+                Return Holidays.Where(Function(h) h.StateAgencyID = LocationID AndAlso Not h.ClinicID.HasValue AndAlso Not h.LocalAgencyID.HasValue).OrderBy(Function(h) h.HolidayDate).ToList()
         End Select
     End Function
 
