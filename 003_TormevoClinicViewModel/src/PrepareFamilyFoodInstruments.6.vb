@@ -592,7 +592,11 @@ Partial Public Class PrepareFamilyFoodInstruments
         FoodInstrument.UpdatePrintDates(DistributedFoodInstruments)
 
         If m_PromptForSignature Then
-            ' The signature is taken, or put off, in the print-and-sign popup, as for a replacement issuance.
+            ' The signature is taken, or put off, in the print-and-sign popup, as for a replacement issuance;
+            ' signing counts the participations of each family aggregation's members in the months issued.
+            For Each FamilyAggregation As FamilyAggregationHelper In FamilyAggregations
+                IssueFoodInstrumentsParams.ParticipationsTemporaryStorage.AddRange(CreateParticipations(DistributedFoodInstruments, FamilyAggregation))
+            Next
             PrintandSignVM = New PrintandSign(DistributedFoodInstruments, IssueFoodInstrumentsParams.ParticipationsTemporaryStorage, New List(Of FoodInstrument), New List(Of FoodInstrument), IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage)
             AddHandler m_PrintandSign.SaveButtonPressed, AddressOf SignatureSaved
             AddHandler m_PrintandSign.SaveLaterButtonClicked, AddressOf OnSignLater

@@ -247,12 +247,17 @@ Public Class FinanceService
             Select(AddressOf SummarizeByCategory).ToList()
     End Function
 
-    ''' <summary>The instruments' foods by food category and subcategory: CatQuantity counts the instruments, DecimalCatQuantity sums the quantities.</summary>
+    ''' <summary>
+    ''' The instruments' foods by food category and subcategory: CatQuantity counts the instruments whose first food is of
+    ''' the category (each instrument in one category, so the categories add up to the instruments, as the close saves
+    ''' them), DecimalCatQuantity sums the quantities.
+    ''' </summary>
     Private Shared Function SummarizeByCategory(Instruments As IEnumerable(Of FoodInstrument)) As List(Of CatHelper)
         Dim lines = Instruments.SelectMany(Function(f) f.FoodInstrumentDetails.Select(Function(d) New With {.Instrument = f.ID, .Subcategory = If(d.FoodSubcategory, Table(Of FoodSubcategory).Find(d.FoodSubcategoryID)), d.Quantity})).
             Where(Function(l) l.Subcategory IsNot Nothing).ToList()
+        Dim firstCategory = lines.GroupBy(Function(l) l.Instrument).ToDictionary(Function(i) i.Key, Function(i) i.First().Subcategory.FoodCategoryID)
         Return lines.GroupBy(Function(l) l.Subcategory.FoodCategoryID).Select(Function(c) New CatHelper With {
-            .CategoryName = Table(Of FoodCategory).Find(c.Key)?.Description, .CatQuantity = c.Select(Function(l) l.Instrument).Distinct().Count(),
+            .CategoryName = Table(Of FoodCategory).Find(c.Key)?.Description, .CatQuantity = c.Select(Function(l) l.Instrument).Distinct().Count(Function(i) firstCategory(i) = c.Key),
             .DecimalCatQuantity = c.Sum(Function(l) l.Quantity), .DisplayOfCatQuantity = c.Sum(Function(l) l.Quantity).ToString(),
             .SubCats = c.GroupBy(Function(l) l.Subcategory.ID).Select(Function(s) New SubcatHelper With {.FoodSubCategory = s.First().Subcategory, .DisplayOfSubCatQuantity = s.Sum(Function(l) l.Quantity).ToString()}).ToList()}).ToList()
     End Function

@@ -1,0 +1,103 @@
+''' <summary>
+''' Month-end close counts, the participations of a signed issuance and the void reasons the code names by ID,
+''' through the model's business objects against the stand-in.
+''' </summary>
+<Collection("DataServices")>
+Public Class MonthEndCountAndParticipationsTests
+
+    Private ReadOnly m_Client As MonthEndCountAndParticipationsClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of MonthEndCountAndParticipationsClient)()
+    End Sub
+
+    ''' <summary>EBT month-end close: four instruments with foods of two categories, one paid and one voided, close as 4 issued, 1 redeemed, 1 voided.</summary>
+    <Fact>
+    Public Sub InstrumentsOfTwoCategoriesAreCountedOnce()
+        Assert.Equal("4|1|1", m_Client.CloseMonthOfTwoCategoryInstruments(ParticipationMonthID:=33501))
+    End Sub
+
+    ''' <summary>Prepare food instruments, Issue, then the print-and-sign popup's Save: each member issued for the month has its participation.</summary>
+    <Fact>
+    Public Sub IssuedAndSignedFamilyHasItsParticipations()
+        Assert.Equal("Eve,Tom", m_Client.IssueAndSign(LastName:="Issued33", FoodClassificationID:=33601))
+    End Sub
+
+    ''' <summary>Void and reprint (reason 2) and formula return (reason 3): the voided instrument's details read the reason.</summary>
+    <Theory>
+    <InlineData(VoidReasonType.ToPrintNewFI, "Replaced by a new instrument")>
+    <InlineData(VoidReasonType.FormulaReturn, "Formula returned")>
+    Public Sub InstrumentVoidedForACodedReasonReadsIt(Reason As VoidReasonType, Name As String)
+        Assert.Equal(Name, m_Client.VoidAndReadReason(FamilyID:=33700 + Reason, Reason:=Reason))
+    End Sub
+
+End Class
+
+''' <summary>The calls of MonthEndCountAndParticipationsTests, made in the client's domain.</summary>
+Public Class MonthEndCountAndParticipationsClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>
+    ''' Four instruments of the month, each with a milk and a cereal food, the first paid and the second voided; counts and
+    ''' closes the month as the month-end close screen does (the sums of the summaries' CatQuantity): the saved
+    ''' "issued|redeemed|voided" counts.
+    ''' </summary>
+    Public Function CloseMonthOfTwoCategoryInstruments(ParticipationMonthID As Integer) As String
+        Dim service = DataServicesFactory.GetFoodDataService()
+        Dim milk = service.SaveFoodSubcategory(New FoodSubcategory With {.FoodCategoryID = 401, .Description = "Milk 335"})
+        Dim cereal = service.SaveFoodSubcategory(New FoodSubcategory With {.FoodCategoryID = 402, .Description = "Cereal 335"})
+        Dim instruments = Enumerable.Range(0, 4).Select(Function(i) New FoodInstrument With {.ClinicID = 1, .ParticipationMonthID = ParticipationMonthID, .PaidAmount = If(i = 0, 12.5D, CType(Nothing, Decimal?)),
+            .FoodInstrumentDetails = New List(Of FoodInstrumentDetail) From {New FoodInstrumentDetail With {.FoodSubcategoryID = milk, .Quantity = 2}, New FoodInstrumentDetail With {.FoodSubcategoryID = cereal, .Quantity = 1}}}).ToList()
+        instruments.ForEach(Sub(f) f.Save(1))
+        FoodIssuance.VoidSelectedFoodInstruments(1, New List(Of Integer) From {instruments(1).ID}, 2001, Date.Today)
+
+        Dim issued As New List(Of CatHelper), voided As New List(Of CatHelper), redeemed As New List(Of CatHelper)
+        MonthEndClose.GetFoodBenefitDetails(issued, voided, redeemed, New ParticipationMonth With {.ID = ParticipationMonthID}, 1)
+        Call New MonthEndClose With {.ParticipationMonthID = ParticipationMonthID, .StateAgencyID = 1, .MonthClosedOnDateTime = Date.Now,
+            .FoodIssuedCount = CInt(issued.Sum(Function(e) e.CatQuantity)), .FoodRedeemedCount = CInt(redeemed.Sum(Function(e) e.CatQuantity)), .FoodVoidedCount = CInt(voided.Sum(Function(e) e.CatQuantity))}.Save()
+        Dim closed = MonthEndClose.GetMonthEndCloseByParticipationMonth(ParticipationMonthID, 1)
+        Return closed.FoodIssuedCount & "|" & closed.FoodRedeemedCount & "|" & closed.FoodVoidedCount
+    End Function
+
+    ''' <summary>
+    ''' Issues this month's instrument to a new family of a woman and a child as Prepare Food Instruments' Issue does, fills
+    ''' the issuance's participations as its CreateParticipations does (each member issued for the month, with the food
+    ''' classification of the member's prescription; no certification, so counted in the month issued) and signs as the
+    ''' print-and-sign popup does: the first names of the members with a participation this month.
+    ''' </summary>
+    Public Function IssueAndSign(LastName As String, FoodClassificationID As Integer) As String
+        Dim members As New List(Of Individual) From {
+            New Woman With {.FirstName = "Eve", .LastName = LastName, .DateOfBirth = #1991-03-04#, .IsWoman = True},
+            New Child With {.FirstName = "Tom", .LastName = LastName, .DateOfBirth = #2024-05-06#, .IsChild = True}}
+        Dim created As New Family With {.ClinicID = 1}
+        Assert.True(created.SaveFamilyAndIndividuals(members))
+        Dim family = Tormevo.Model.Family.GetFamily(created.ID)
+        Dim month = ParticipationMonth.GetParticipationMonth(Date.Today)
+
+        Dim parameter As New FoodIssuanceParameter With {.ClinicID = 1}
+        parameter.FoodInstrumentsNormal.Add(New FoodInstrument With {.FamilyID = family.ID, .ClinicID = 1, .FirstUseDate = month.StartDate, .LastUseDate = month.EndDate, .IssuedDate = Date.Now})
+        Dim issued = FoodIssuanceParameter.ReplacementIssuance(1, New List(Of FoodIssuanceParameter) From {parameter}).Single().IssuedFoodInstruments
+
+        For Each member In members
+            parameter.ParticipationsTemporaryStorage.Add(New DelayedSignatureParticipation With {.OperationalParticipationMonthID = month.ID, .ParticipationMonthID = month.ID,
+                .IndividualID = member.ID, .ClinicID = family.ClinicID, .FamilyCountyID = Participation.DetermineCountyID(family, 0), .IsMedicaid = Participation.DetermineMedicaid(member, Nothing, family),
+                .ctPriorityLevelID = Tormevo.Model.Configuration.Current.PriorityLevels.Item(0).ID, .FoodClassificationID = FoodClassificationID})
+        Next
+        Participation.DisregardSecondParticipationInMonth(parameter.ParticipationsTemporaryStorage, FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID))
+
+        Dim signature As New Signature With {.LocalFilePath = "Signature_" & family.ID & ".png", .DateTimeCaptured = Date.Now}
+        signature.Save()
+        FoodIssuance.SignFoodInstruments(signature.ID, issued, parameter.ParticipationsTemporaryStorage)
+        Dim counted = FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID).Select(Function(p) p.IndividualID).ToList()
+        Return String.Join(",", members.Where(Function(m) counted.Contains(m.ID)).Select(Function(m) m.FirstName))
+    End Function
+
+    ''' <summary>Voids an instrument of the family for the reason the screen passes; the void reason the details screen reads.</summary>
+    Public Function VoidAndReadReason(FamilyID As Integer, Reason As VoidReasonType) As String
+        Dim instrument As New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 1, .IssuedDate = Date.Today}
+        instrument.Save(1)
+        FoodIssuance.VoidSelectedFoodInstruments(1, New List(Of Integer) From {instrument.ID}, Reason, Date.Today)
+        Return FoodIssuance.GetFoodInstrumentVoid(instrument.ID).FIVoidReason.Name
+    End Function
+
+End Class
