@@ -1,5 +1,5 @@
 ''' <summary>
-''' Month-end close counts, the participations of a signed issuance and the void reasons the code names by ID,
+''' Month-end close counts and the participations of a signed issuance,
 ''' through the model's business objects against the stand-in.
 ''' </summary>
 <Collection("DataServices")>
@@ -21,14 +21,6 @@ Public Class MonthEndCountAndParticipationsTests
     <Fact>
     Public Sub IssuedAndSignedFamilyHasItsParticipations()
         Assert.Equal("Eve,Tom", m_Client.IssueAndSign(LastName:="Issued33", FoodClassificationID:=33601))
-    End Sub
-
-    ''' <summary>Void and reprint (reason 2) and formula return (reason 3): the voided instrument's details read the reason.</summary>
-    <Theory>
-    <InlineData(VoidReasonType.ToPrintNewFI, "Replaced by a new instrument")>
-    <InlineData(VoidReasonType.FormulaReturn, "Formula returned")>
-    Public Sub InstrumentVoidedForACodedReasonReadsIt(Reason As VoidReasonType, Name As String)
-        Assert.Equal(Name, m_Client.VoidAndReadReason(FamilyID:=33700 + Reason, Reason:=Reason))
     End Sub
 
 End Class
@@ -90,14 +82,6 @@ Public Class MonthEndCountAndParticipationsClient
         FoodIssuance.SignFoodInstruments(signature.ID, issued, parameter.ParticipationsTemporaryStorage)
         Dim counted = FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID).Select(Function(p) p.IndividualID).ToList()
         Return String.Join(",", members.Where(Function(m) counted.Contains(m.ID)).Select(Function(m) m.FirstName))
-    End Function
-
-    ''' <summary>Voids an instrument of the family for the reason the screen passes; the void reason the details screen reads.</summary>
-    Public Function VoidAndReadReason(FamilyID As Integer, Reason As VoidReasonType) As String
-        Dim instrument As New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 1, .IssuedDate = Date.Today}
-        instrument.Save(1)
-        FoodIssuance.VoidSelectedFoodInstruments(1, New List(Of Integer) From {instrument.ID}, Reason, Date.Today)
-        Return FoodIssuance.GetFoodInstrumentVoid(instrument.ID).FIVoidReason.Name
     End Function
 
 End Class

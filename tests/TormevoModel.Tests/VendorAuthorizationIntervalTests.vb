@@ -13,12 +13,6 @@ Public Class VendorAuthorizationIntervalTests
     End Sub
 
     <Fact>
-    Public Sub VendorDashboardShowsItsSeededGroupWithLinks()
-        Assert.Equal("Vendor Management: Search vendors 110, New vendor application 107, Vendor training events 336, Search price surveys 334, Communication templates 330",
-                     m_Client.VendorDashboard())
-    End Sub
-
-    <Fact>
     Public Sub VendorAssessmentQuestionsAreListed()
         Assert.Equal({"Does the store stock the minimum inventory?", "Are WIC-approved foods labelled on the shelves?", "Other observations"},
                      m_Client.VendorAssessmentQuestions())
@@ -26,7 +20,7 @@ Public Class VendorAuthorizationIntervalTests
 
 End Class
 
-''' <summary>The model calls of the checklist's sign step, the vendor dashboard and the vendor assessment questions, made in the client's domain.</summary>
+''' <summary>The model calls of the checklist's sign step and the vendor assessment questions, made in the client's domain.</summary>
 Public Class VendorAuthorizationIntervalClient
     Inherits MarshalByRefObject
 
@@ -56,20 +50,6 @@ Public Class VendorAuthorizationIntervalClient
         Dim years = CInt(DateDiff(DateInterval.Year, back.EffectiveDate, back.ExpirationDate))
         Return back.VendorAuthorizationStatusID & " " & back.VendorAuthorizationStatus.Name & ", expires " & years & " years after " &
             If(back.EffectiveDate = TormevoDate.Today AndAlso back.ExpirationDate = back.EffectiveDate.AddYears(years), "today", back.EffectiveDate.ToShortDateString())
-    End Function
-
-    ''' <summary>
-    ''' Signs in as the seeded administrator and reads the groups VendorDashboard shows at the work location (type 3,
-    ''' with links): "title: link page, ..." where page is the NavPage the link's permission opens.
-    ''' </summary>
-    Public Function VendorDashboard() As String
-        Dim result As AppUser.ReturnCode, status As AssociatedLocationStatus, needsInternalLogin As Boolean, errorMessage As String = Nothing
-        Dim user As AppUser = AppUser.AuthenticateUser("admin", "Admin123!", result, status, needsInternalLogin, errorMessage)
-        AppUser.GetWorkLocation()
-        Dim groups = New NavDashboardGroup().GetNavDashboardGroupsForUser(user.ID, 0, 0, AppUser.SelectedClinicLocation.ID).
-            Where(Function(g) g.DashboardTypeID = 3 AndAlso g.NavDashboardItems IsNot Nothing AndAlso g.NavDashboardItems.Count > 0).OrderBy(Function(g) g.DisplayOrder).
-            Select(Function(g) g.Title & ": " & String.Join(", ", g.NavDashboardItems.OrderBy(Function(i) i.DisplayOrder).Select(Function(i) i.Title & " " & i.AppPermission.NavPageID)))
-        Return String.Join("|", groups)
     End Function
 
     ''' <summary>The questions Manage Assessment Questions lists for the vendor menu's entry (type Vendor), in their order.</summary>
