@@ -13,6 +13,11 @@ Public Class VendorHistoryAndSuppliersTests
     End Sub
 
     <Fact>
+    Public Sub HistoryListsTheVendorsVisitAndBuyByTheirRecordsIDs()
+        Assert.Equal("Application False|Compliance Buy True|Monitoring Visit True/Monitoring Visit True", m_Client.VisitAndBuyHistory())
+    End Sub
+
+    <Fact>
     Public Sub SupplierListsAreReadAndASupplierAdded()
         Assert.Equal("Valley Formula Distributors True, Other Source True|Northside Grocery Wholesale True, Other Source True|formula added|grocery added", m_Client.ReadAndAddSuppliers())
     End Sub
@@ -36,6 +41,26 @@ Public Class VendorHistoryAndSuppliersClient
 
         Dim history = Vendor.GetVendor(saved.ID).GetVendorEventHistory(Nothing, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today)
         Return String.Join("|", history.Select(Function(_E) _E.EventTypeString).OrderBy(Function(_T) _T))
+    End Function
+
+    ''' <summary>
+    ''' A new vendor's monitoring visit and compliance buy saved as VendorMonitoringVisit and ComplianceBuy save them; the vendor's
+    ''' history as the folder loads it on "All" (VendorFolder.vb:694), then of the monitoring visit type: each event's type and whether its
+    ''' ID is that of the record it opens (VendorEvent.OnNavigate).
+    ''' </summary>
+    Public Function VisitAndBuyHistory() As String
+        Dim saved As New Vendor With {.Name = "Visited Market " & Guid.NewGuid().ToString()}
+        saved.Save(0, New Address, New VendorOperation, New List(Of HoursOfOperation), New List(Of VendorOwner), New List(Of VendorToVendorOwner),
+                   New List(Of VendorOperationToState), False, False, New List(Of AssessmentAnswer))
+        Dim visit As New MonitoringVisit With {.VendorID = saved.ID, .DateOfVisit = Date.Today}
+        visit.Save()
+        Dim buy As New ComplianceBuy With {.VendorID = saved.ID, .BuyDate = Date.Today, .ComplianceBuyDetails = New List(Of ComplianceBuyDetail)}
+        buy.Save()
+
+        Dim opens = Function(_E As VendorEvent) _E.EventTypeString & " " & (_E.ID = If(_E.EventType = VendorEventType.MonitoringVisit, visit.ID, If(_E.EventType = VendorEventType.ComplianceBuy, buy.ID, -1)))
+        Dim stored = Vendor.GetVendor(saved.ID)
+        Return String.Join("|", stored.GetVendorEventHistory(Nothing, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today).Select(opens).OrderBy(Function(_T) _T)) & "/" &
+               String.Join("|", stored.GetVendorEventHistory(VendorEventType.MonitoringVisit, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today).Select(opens))
     End Function
 
     ''' <summary>
