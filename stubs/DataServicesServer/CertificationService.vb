@@ -270,9 +270,17 @@ Public Class CertificationService
         Return Table(Of WomanAnthropometricContact).Where(Function(c) c.IndividualID = IndividualID)
     End Function
 
-    ''' <summary>Deletes the woman's height and weight contact of that ID.</summary>
+    ''' <summary>
+    ''' Deletes the woman's height and weight contact of that ID; the applications that held it no longer do,
+    ''' as the database's foreign key sets their reference to null.
+    ''' </summary>
     Public Sub DeleteWomanAnthropometricContact(ID As Integer) Implements ICertificationDataService.DeleteWomanAnthropometricContact
         Table(Of WomanAnthropometricContact).Remove(ID)
+        ' A child's contact is kept in another table under its own IDs, so only a woman's is matched.
+        For Each holder In Table(Of Application).Where(Function(a) a.AnthropometricContactID = ID AndAlso TypeOf a.AnthropometricContact Is WomanAnthropometricContact)
+            holder.AnthropometricContactID = 0
+            holder.AnthropometricContact = Nothing
+        Next
     End Sub
 
     ''' <summary>Sets the weight at delivery (grams) of the stored pregnancy; False when there is none.</summary>

@@ -17,6 +17,11 @@ Public Class MeasurementsAndNutritionEducationTests
     End Sub
 
     <Fact>
+    Public Sub DeletedMeasurementLeavesTheApplication()
+        Assert.Equal("0 True", m_Client.ApplicationMeasurementAfterDelete())
+    End Sub
+
+    <Fact>
     Public Sub FamilyRefusalSavedTwiceTheSameDayIsCheckedWithoutError()
         Assert.Equal("2 refused, 0 took a class", m_Client.SecondFamilyRefusalCheck())
     End Sub
@@ -52,6 +57,20 @@ Public Class MeasurementsAndNutritionEducationClient
         Dim history = woman.GetAnthropometricContactHistoryForWoman()
         woman.DeleteAnthropometricContactHistoryItem(history.First().Contact.ID)
         Return history.Count & " " & woman.GetAnthropometricContactHistoryForWoman().Count
+    End Function
+
+    ''' <summary>
+    ''' WomanAnthropometricContactVM.OnSave of today's measurement (on the woman, then on her application), OnDeleteHistory
+    ''' of it, and the application as the page's Application property reads it again: its contact ID and whether it holds none.
+    ''' </summary>
+    Public Function ApplicationMeasurementAfterDelete() As String
+        Dim woman As New Woman With {.ID = 9476}
+        Dim contact As New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = TormevoDate.Today, .ContactDate = TormevoDate.Today, .Weight = New Weight(MeasurementType.Metric, 60D)}
+        woman.SaveWomanAnthropometricContact(contact)
+        Call New Application With {.IndividualID = woman.ID}.AddOrUpdateAnthropometricContact(contact)
+        woman.DeleteAnthropometricContactHistoryItem(contact.ID)
+        Dim reread = Cache.Retrieve(Of Application)(woman.ID)
+        Return reread.AnthropometricContactID & " " & (reread.AnthropometricContact Is Nothing)
     End Function
 
     ''' <summary>The family's refusal as SaveFamilyRefusal stores it (one contact with one refusal per member).</summary>
