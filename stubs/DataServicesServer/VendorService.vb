@@ -338,23 +338,26 @@ Public Class VendorService
     ''' <summary>
     ''' The vendor's events of that type (of every type when Nothing) from StartDate through the day EndDate: those recorded, and, as a view
     ''' over the tables of the records that the history opens (VendorEvent.OnNavigate), one for each stored record of the vendor, with the
-    ''' record's ID (a risk analysis: the analysis's) and date.
+    ''' record's ID (a risk analysis: the analysis's) and date. Such an event's EventTypeString is the folder's group of it (a visit is
+    ''' Monitoring, a termination Authorization, a risk analysis Risk): the folder filters and attaches its open handlers by group, and
+    ''' a type filter keeps the events of that type or group.
     ''' </summary>
     Public Function GetVendorEvents(VendorID As Integer, EventType As VendorEventType?, StartDate As Date?, EndDate As Date?) As List(Of VendorEvent) Implements IVendorDataService.GetVendorEvents
-        Dim kinds As (EventType As VendorEventType, Rows As IEnumerable(Of (ID As Integer, VendorID As Integer, EventDate As Date)))() = {
-            (VendorEventType.MonitoringVisit, Table(Of MonitoringVisit).All().Select(Function(r) (r.ID, r.VendorID, r.DateOfVisit))),
-            (VendorEventType.ComplianceBuy, Table(Of ComplianceBuy).All().Select(Function(r) (r.ID, r.VendorID, r.BuyDate))),
-            (VendorEventType.Investigation, Table(Of Investigation).All().Select(Function(r) (r.ID, r.VendorID, r.OpenedDate))),
-            (VendorEventType.CommunicationTracking, Table(Of VendorCommunication).All().Select(Function(r) (r.ID, r.VendorID, r.SentDate))),
-            (VendorEventType.VendorAppeal, Table(Of VendorAppealHearing).All().Select(Function(r) (r.ID, r.VendorID, r.RequestedDate))),
-            (VendorEventType.DisqualifiedStatusChange, Table(Of VendorDisqualification).All().Select(Function(r) (r.ID, r.VendorID, r.DisqualificationDate))),
-            (VendorEventType.PriceSurvey, Table(Of PriceSurvey).Where(Function(r) Not r.IsDeleted).Select(Function(r) (r.ID, r.VendorID, r.SurveyDate))),
-            (VendorEventType.Violation, Table(Of VendorViolation).All().Select(Function(r) (r.ID, r.VendorID, r.[Date]))),
-            (VendorEventType.Termination, Table(Of VendorTermination).All().Select(Function(r) (r.ID, r.VendorID, r.EffectiveTerminationDate))),
-            (VendorEventType.VendorRiskAnalysis, Table(Of VendorToVendorRiskAnalysis).All().Select(Function(r) (r.VendorRiskAnalysisID, r.VendorID, If(Table(Of VendorRiskAnalysis).Find(r.VendorRiskAnalysisID)?.AnalysisDate, Date.MinValue))))}
+        Dim kinds As (EventType As VendorEventType, Category As VendorEventType, Rows As IEnumerable(Of (ID As Integer, VendorID As Integer, EventDate As Date)))() = {
+            (VendorEventType.MonitoringVisit, VendorEventType.Monitoring, Table(Of MonitoringVisit).All().Select(Function(r) (r.ID, r.VendorID, r.DateOfVisit))),
+            (VendorEventType.ComplianceBuy, VendorEventType.Purchase, Table(Of ComplianceBuy).All().Select(Function(r) (r.ID, r.VendorID, r.BuyDate))),
+            (VendorEventType.Investigation, VendorEventType.Investigation, Table(Of Investigation).All().Select(Function(r) (r.ID, r.VendorID, r.OpenedDate))),
+            (VendorEventType.CommunicationTracking, VendorEventType.Communication, Table(Of VendorCommunication).All().Select(Function(r) (r.ID, r.VendorID, r.SentDate))),
+            (VendorEventType.VendorAppeal, VendorEventType.VendorAppeal, Table(Of VendorAppealHearing).All().Select(Function(r) (r.ID, r.VendorID, r.RequestedDate))),
+            (VendorEventType.DisqualifiedStatusChange, VendorEventType.Disqualification, Table(Of VendorDisqualification).All().Select(Function(r) (r.ID, r.VendorID, r.DisqualificationDate))),
+            (VendorEventType.PriceSurvey, VendorEventType.PriceSurveys, Table(Of PriceSurvey).Where(Function(r) Not r.IsDeleted).Select(Function(r) (r.ID, r.VendorID, r.SurveyDate))),
+            (VendorEventType.Violation, VendorEventType.Violation, Table(Of VendorViolation).All().Select(Function(r) (r.ID, r.VendorID, r.[Date]))),
+            (VendorEventType.Termination, VendorEventType.Authorization, Table(Of VendorTermination).All().Select(Function(r) (r.ID, r.VendorID, r.EffectiveTerminationDate))),
+            (VendorEventType.VendorRiskAnalysis, VendorEventType.Risk, Table(Of VendorToVendorRiskAnalysis).All().Select(Function(r) (r.VendorRiskAnalysisID, r.VendorID, If(Table(Of VendorRiskAnalysis).Find(r.VendorRiskAnalysisID)?.AnalysisDate, Date.MinValue))))}
         Dim records = kinds.SelectMany(Function(k) k.Rows.Where(Function(r) r.VendorID = VendorID).Select(Function(r) New VendorEvent With {.ID = r.ID, .VendorID = VendorID, .EventType = k.EventType, .EventDate = r.EventDate,
-                                           .EventTypeString = Tormevo.Framework.ExtensionMethods.StringValue(k.EventType), .ShortDescription = Tormevo.Framework.ExtensionMethods.StringValue(k.EventType)}))
-        Return Table(Of VendorEvent).All().Concat(records).Where(Function(e) e.VendorID = VendorID AndAlso (Not EventType.HasValue OrElse e.EventType = EventType.Value) AndAlso
+                                           .EventTypeString = Tormevo.Framework.ExtensionMethods.StringValue(k.Category), .ShortDescription = Tormevo.Framework.ExtensionMethods.StringValue(k.EventType)}))
+        Return Table(Of VendorEvent).All().Concat(records).Where(Function(e) e.VendorID = VendorID AndAlso (Not EventType.HasValue OrElse e.EventType = EventType.Value OrElse
+                                                                  e.EventTypeString = Tormevo.Framework.ExtensionMethods.StringValue(EventType.Value)) AndAlso
                                                                  (Not StartDate.HasValue OrElse e.EventDate >= StartDate.Value) AndAlso
                                                                  (Not EndDate.HasValue OrElse e.EventDate.Date <= EndDate.Value)).ToList()
     End Function

@@ -18,7 +18,7 @@ Public Class MeasurementsAndNutritionEducationTests
 
     <Fact>
     Public Sub DeletedMeasurementLeavesTheApplication()
-        Assert.Equal("0 True", m_Client.ApplicationMeasurementAfterDelete())
+        Assert.Equal("0 True True", m_Client.ApplicationMeasurementAfterDelete())
     End Sub
 
     <Fact>
@@ -61,16 +61,19 @@ Public Class MeasurementsAndNutritionEducationClient
 
     ''' <summary>
     ''' WomanAnthropometricContactVM.OnSave of today's measurement (on the woman, then on her application), OnDeleteHistory
-    ''' of it, and the application as the page's Application property reads it again: its contact ID and whether it holds none.
+    ''' of it, and the application as the page's Application property reads it (cached before the delete; its contact ID
+    ''' and whether it holds none) and as the open participant holds it (whether it holds none).
     ''' </summary>
     Public Function ApplicationMeasurementAfterDelete() As String
         Dim woman As New Woman With {.ID = 9476}
         Dim contact As New WomanAnthropometricContact(woman.ID) With {.MeasurementDate = TormevoDate.Today, .ContactDate = TormevoDate.Today, .Weight = New Weight(MeasurementType.Metric, 60D)}
         woman.SaveWomanAnthropometricContact(contact)
-        Call New Application With {.IndividualID = woman.ID}.AddOrUpdateAnthropometricContact(contact)
+        woman.Application = New Application With {.IndividualID = woman.ID, .Individual = woman}
+        woman.Application.AddOrUpdateAnthropometricContact(contact)
+        Cache.Retrieve(Of Application)(woman.ID)
         woman.DeleteAnthropometricContactHistoryItem(contact.ID)
         Dim reread = Cache.Retrieve(Of Application)(woman.ID)
-        Return reread.AnthropometricContactID & " " & (reread.AnthropometricContact Is Nothing)
+        Return reread.AnthropometricContactID & " " & (reread.AnthropometricContact Is Nothing) & " " & (woman.Application.AnthropometricContact Is Nothing)
     End Function
 
     ''' <summary>The family's refusal as SaveFamilyRefusal stores it (one contact with one refusal per member).</summary>

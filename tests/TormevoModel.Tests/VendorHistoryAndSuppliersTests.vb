@@ -14,7 +14,7 @@ Public Class VendorHistoryAndSuppliersTests
 
     <Fact>
     Public Sub HistoryListsTheVendorsVisitAndBuyByTheirRecordsIDs()
-        Assert.Equal("Application False|Compliance Buy True|Monitoring Visit True/Monitoring Visit True", m_Client.VisitAndBuyHistory())
+        Assert.Equal("Application False|Monitoring True|Purchase True/Monitoring True", m_Client.VisitAndBuyHistory())
     End Sub
 
     <Fact>
@@ -45,8 +45,8 @@ Public Class VendorHistoryAndSuppliersClient
 
     ''' <summary>
     ''' A new vendor's monitoring visit and compliance buy saved as VendorMonitoringVisit and ComplianceBuy save them; the vendor's
-    ''' history as the folder loads it on "All" (VendorFolder.vb:694), then of the monitoring visit type: each event's type and whether its
-    ''' ID is that of the record it opens (VendorEvent.OnNavigate).
+    ''' history as the folder loads it on "All" (VendorFolder.vb:694), then on "Monitoring": each event's group, which the folder attaches
+    ''' its handlers by, and whether its ID is that of the record it opens (VendorEvent.OnNavigate).
     ''' </summary>
     Public Function VisitAndBuyHistory() As String
         Dim saved As New Vendor With {.Name = "Visited Market " & Guid.NewGuid().ToString()}
@@ -60,7 +60,7 @@ Public Class VendorHistoryAndSuppliersClient
         Dim opens = Function(_E As VendorEvent) _E.EventTypeString & " " & (_E.ID = If(_E.EventType = VendorEventType.MonitoringVisit, visit.ID, If(_E.EventType = VendorEventType.ComplianceBuy, buy.ID, -1)))
         Dim stored = Vendor.GetVendor(saved.ID)
         Return String.Join("|", stored.GetVendorEventHistory(Nothing, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today).Select(opens).OrderBy(Function(_T) _T)) & "/" &
-               String.Join("|", stored.GetVendorEventHistory(VendorEventType.MonitoringVisit, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today).Select(opens))
+               String.Join("|", stored.GetVendorEventHistory(VendorEventType.Monitoring, DateAdd(DateInterval.Year, -1, Date.Today), Date.Today).Select(opens))
     End Function
 
     ''' <summary>

@@ -54,6 +54,12 @@ Namespace Tormevo.Model
         ''' <summary>Deletes the woman's stored height and weight contact of that ID.</summary>
         Public Sub DeleteAnthropometricContactHistoryItem(ContactID As Integer)
             DataServicesFactory.GetCertificationDataService().DeleteWomanAnthropometricContact(ContactID)
+            ' Her loaded and cached application let go of it too, as the stored one does.
+            Cache.Remove(GetType(Application), ID)
+            If Application IsNot Nothing AndAlso Application.AnthropometricContactID = ContactID Then
+                Application.AnthropometricContactID = 0
+                Application.AnthropometricContact = Nothing
+            End If
         End Sub
 
         ''' <summary>Copies every value of this woman onto the other (lists and linked records are shared).</summary>
