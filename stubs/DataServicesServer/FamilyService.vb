@@ -26,8 +26,8 @@ Public Class FamilyService
 
 
     Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
-        ' The family with its stored individuals; the living ones are those with no deceased date.
-        Dim family = Table(Of Family).Find(FamilyID)
+        ' The family with its clinic and its stored individuals; the living ones are those with no deceased date.
+        Dim family = LinkClinic(Table(Of Family).Find(FamilyID))
         If family Is Nothing Then Return Nothing
         family.AllIndividuals = GetIndividuals(FamilyID)
         family.LivingIndividuals = family.AllIndividuals.Where(Function(i) Not i.DeceasedDate.HasValue).ToList()
@@ -40,10 +40,10 @@ Public Class FamilyService
     End Function
 
     Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
-        ' With its family and its application.
+        ' With its family (and the family's clinic) and its application.
         Dim individual = Table(Of Individual).Find(IndividualID)
         If individual Is Nothing Then Return Nothing
-        individual.Family = Table(Of Family).Find(individual.FamilyID)
+        individual.Family = LinkClinic(Table(Of Family).Find(individual.FamilyID))
         LinkApplication(IndividualID)
         Return individual
     End Function
@@ -697,7 +697,7 @@ Public Class FamilyService
         Dim receiving = Table(Of Clinic).Find(ToClinicID)
         If family Is Nothing OrElse receiving Is Nothing OrElse family.ClinicID <> FromClinicID Then Return False
         family.ClinicID = ToClinicID
-        family.Clinic = receiving
+        LinkClinic(family)
         Table(Of Family).Save(family)
         Return True
     End Function

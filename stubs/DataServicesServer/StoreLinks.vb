@@ -29,6 +29,28 @@ Friend Module StoreLinks
     End Function
 
     ''' <summary>
+    ''' The family (Nothing passes) with its clinic, the clinic with its local agency and that with its state agency,
+    ''' as a read of the family joins them. The clinic, agency and state agency are copies of the stored rows, so
+    ''' those rows (and every other answer of them) stay without the links.
+    ''' </summary>
+    Friend Function LinkClinic(Family As Family) As Family
+        If Family Is Nothing Then Return Nothing
+        Dim clinic = CopyOf(Table(Of Clinic).Find(Family.ClinicID))
+        If clinic IsNot Nothing Then
+            clinic.LocalAgency = CopyOf(Table(Of LocalAgency).Find(clinic.LocalAgencyID))
+            If clinic.LocalAgency IsNot Nothing Then clinic.LocalAgency.StateAgency = CopyOf(Table(Of StateAgency).Find(clinic.LocalAgency.StateAgencyID))
+        End If
+        Family.Clinic = clinic
+        Return Family
+    End Function
+
+    ''' <summary>A shallow copy of the stored row (its lists shared); Nothing for Nothing.</summary>
+    Private Function CopyOf(Of T As ModelBase)(Row As T) As T
+        If Row Is Nothing Then Return Nothing
+        Return DirectCast(GetType(Object).GetMethod("MemberwiseClone", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Row, Nothing), T)
+    End Function
+
+    ''' <summary>
     ''' The individual's application (the last stored; Nothing when none is kept), linked both ways with the
     ''' stored individual, as the screens read an individual's Application and an application's Individual.
     ''' </summary>

@@ -12,9 +12,15 @@ Public Class FamilyOperationsTests
         Assert.Equal({"Own health note", "Family health note"}, m_Client.HealthComments(7301, 7302))
     End Sub
 
+    ''' <summary>The transfer screen opens on a read family only with its clinic, the clinic's local agency and that one's state agency.</summary>
+    <Fact>
+    Public Sub ReadFamilyHasItsClinicAndAgencies()
+        Assert.Equal("Denver East Clinic|Denver Local Agency|Colorado State WIC Agency", m_Client.ClinicChain(ClinicID:=2001))
+    End Sub
+
 End Class
 
-''' <summary>The participant comment calls of the tests, made in the client's domain.</summary>
+''' <summary>The participant comment and family read calls of the tests, made in the client's domain.</summary>
 Public Class FamilyOperationsClient
     Inherits MarshalByRefObject
 
@@ -33,6 +39,14 @@ Public Class FamilyOperationsClient
         save(IndividualID, ParticipantCommentType.Income, "Income note")
         Dim comments = Family.GetParticipantComments(FamilyID, IndividualID, False, True, ParticipantCommentType.Health)
         Return comments(ParticipantCommentType.Health).SelectMany(Function(t) t.Comments).Select(Function(c) c.PlainText).ToArray()
+    End Function
+
+    ''' <summary>Saves a family of the clinic and reads it back as the transfer screen reads it: its clinic's, agency's and state agency's names.</summary>
+    Public Function ClinicChain(ClinicID As Integer) As String
+        Dim created As New Family With {.ClinicID = ClinicID}
+        Assert.True(created.SaveFamilyAndIndividuals(New List(Of Individual)))
+        Dim clinic = Family.GetFamily(created.ID).Clinic
+        Return clinic.DisplayName & "|" & clinic.LocalAgency.DisplayName & "|" & clinic.LocalAgency.StateAgency.StateAgencyName
     End Function
 
 End Class
