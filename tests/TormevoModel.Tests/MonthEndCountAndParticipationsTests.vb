@@ -20,7 +20,7 @@ Public Class MonthEndCountAndParticipationsTests
     ''' <summary>Prepare food instruments, Issue, then the print-and-sign popup's Save: each member issued for the month has its participation.</summary>
     <Fact>
     Public Sub IssuedAndSignedFamilyHasItsParticipations()
-        Assert.Equal("Eve,Tom", m_Client.IssueAndSign(LastName:="Issued33", FoodClassificationID:=33601))
+        Assert.Equal("Eve,Tom", m_Client.IssueAndSign(LastName:="Issued33", FoodClassificationIDs:={2, 21}))
     End Sub
 
 End Class
@@ -53,11 +53,12 @@ Public Class MonthEndCountAndParticipationsClient
 
     ''' <summary>
     ''' Issues this month's instrument to a new family of a woman and a child as Prepare Food Instruments' Issue does, fills
-    ''' the issuance's participations as its CreateParticipations does (each member issued for the month, with the food
-    ''' classification of the member's prescription; no certification, so counted in the month issued) and signs as the
-    ''' print-and-sign popup does: the first names of the members with a participation this month.
+    ''' the issuance's participations as its CreateParticipations does (each member issued for the month at the family's
+    ''' clinic, with the food package of the member's prescription, FoodClassificationIDs in member order, read by ID; no
+    ''' certification, so counted in the month issued) and signs as the print-and-sign popup does: the first names of the
+    ''' members with a participation this month.
     ''' </summary>
-    Public Function IssueAndSign(LastName As String, FoodClassificationID As Integer) As String
+    Public Function IssueAndSign(LastName As String, FoodClassificationIDs As Integer()) As String
         Dim members As New List(Of Individual) From {
             New Woman With {.FirstName = "Eve", .LastName = LastName, .DateOfBirth = #1991-03-04#, .IsWoman = True},
             New Child With {.FirstName = "Tom", .LastName = LastName, .DateOfBirth = #2024-05-06#, .IsChild = True}}
@@ -71,9 +72,10 @@ Public Class MonthEndCountAndParticipationsClient
         Dim issued = FoodIssuanceParameter.ReplacementIssuance(1, New List(Of FoodIssuanceParameter) From {parameter}).Single().IssuedFoodInstruments
 
         For Each member In members
+            Dim package = FoodClassification.GetByID(FoodClassificationIDs(members.IndexOf(member)))
             parameter.ParticipationsTemporaryStorage.Add(New DelayedSignatureParticipation With {.OperationalParticipationMonthID = month.ID, .ParticipationMonthID = month.ID,
-                .IndividualID = member.ID, .ClinicID = family.ClinicID, .FamilyCountyID = Participation.DetermineCountyID(family, 0), .IsMedicaid = Participation.DetermineMedicaid(member, Nothing, family),
-                .ctPriorityLevelID = Tormevo.Model.Configuration.Current.PriorityLevels.Item(0).ID, .FoodClassificationID = FoodClassificationID})
+                .IndividualID = member.ID, .ClinicID = family.Clinic.ID, .FamilyCountyID = Participation.DetermineCountyID(family, 0), .IsMedicaid = Participation.DetermineMedicaid(member, Nothing, family),
+                .ctPriorityLevelID = Tormevo.Model.Configuration.Current.PriorityLevels.Item(0).ID, .FoodClassificationID = package.ID})
         Next
         Participation.DisregardSecondParticipationInMonth(parameter.ParticipationsTemporaryStorage, FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID))
 
