@@ -6,7 +6,8 @@ Imports System.Reflection
 ''' file shipped beside the server (SeedData.xml). Each element is one row, named by its type under
 ''' Tormevo.Model (e.g. "Clinic", "Lookup.NavModule"), each attribute one of its properties. A property
 ''' that holds a saved record (or code-table row) takes that record's ID; a list of saved records takes their IDs, apart by
-''' spaces, or "*" for every row of that type saved before it.
+''' spaces, or "*" for every row of that type saved before it. A child element is an item of the row's list of
+''' its type (e.g. the food instrument types of a VendorRiskAnalysisFISetting), its attributes set the same way.
 ''' </summary>
 Friend Module Seed
 
@@ -15,11 +16,10 @@ Friend Module Seed
         Dim model As Assembly = GetType(ModelBase).Assembly
         For Each element As XElement In XDocument.Load(FileName).Root.Elements()
             Dim rowType As Type = model.GetType("Tormevo.Model." & element.Name.LocalName, True)
-            Dim row As Object = Activator.CreateInstance(rowType)
-            For Each attribute As XAttribute In element.Attributes()
-                Dim prop As PropertyInfo = rowType.GetProperty(attribute.Name.LocalName)
-                If prop Is Nothing Then Throw New InvalidDataException(rowType.Name & " has no " & attribute.Name.LocalName & " (" & FileName & ")")
-                prop.SetValue(row, Value(prop.PropertyType, attribute.Value))
+            Dim row As Object = Fill(Activator.CreateInstance(rowType), element, FileName)
+            For Each child As XElement In element.Elements()
+                Dim list As PropertyInfo = rowType.GetProperties().Single(Function(p) p.PropertyType.IsGenericType AndAlso p.PropertyType.GetGenericArguments()(0).Name = child.Name.LocalName)
+                CType(list.GetValue(row), IList).Add(Fill(Activator.CreateInstance(list.PropertyType.GetGenericArguments()(0)), child, FileName))
             Next
             ' A holiday has no ID: it is kept in the store's holiday list.
             If TypeOf row Is Holiday Then
@@ -29,6 +29,16 @@ Friend Module Seed
             End If
         Next
     End Sub
+
+    ''' <summary>Sets each attribute of the element on the row's property of that name; returns the row.</summary>
+    Private Function Fill(Row As Object, Element As XElement, FileName As String) As Object
+        For Each attribute As XAttribute In Element.Attributes()
+            Dim prop As PropertyInfo = Row.GetType().GetProperty(attribute.Name.LocalName)
+            If prop Is Nothing Then Throw New InvalidDataException(Row.GetType().Name & " has no " & attribute.Name.LocalName & " (" & FileName & ")")
+            prop.SetValue(Row, Value(prop.PropertyType, attribute.Value))
+        Next
+        Return Row
+    End Function
 
     ''' <summary>A shared method of the store's table of that row type (Table or LookupTable).</summary>
     Private Function TableMethod(RowType As Type, Name As String) As MethodInfo

@@ -1377,7 +1377,8 @@ Public Class VendorService
     Public Sub CreateRiskAnalysisInvestigations(VendorRiskAnalysisID As Integer, VendorIDs As List(Of Integer), OpenedByAppUserID As Integer) Implements IVendorDataService.CreateRiskAnalysisInvestigations
         For Each vendorID In VendorIDs
             Dim id = vendorID
-            Table(Of Investigation).Save(New Investigation With {.VendorID = id, .OpenedDate = Date.Today, .VendorRiskAnalysisID = VendorRiskAnalysisID, .CreatedByAppUserID = OpenedByAppUserID})
+            ' Opened: status 1, the open case Investigation.GetExistingOpenInvestigation finds (a compliance buy joins it).
+            Table(Of Investigation).Save(New Investigation With {.VendorID = id, .OpenedDate = Date.Today, .VendorRiskAnalysisID = VendorRiskAnalysisID, .CreatedByAppUserID = OpenedByAppUserID, .lkInvestigationStatusID = 1})
             For Each row In Table(Of VendorToVendorRiskAnalysis).Where(Function(r) r.VendorRiskAnalysisID = VendorRiskAnalysisID AndAlso r.VendorID = id)
                 row.UnderInvestigation = True
                 Table(Of VendorToVendorRiskAnalysis).Save(row)

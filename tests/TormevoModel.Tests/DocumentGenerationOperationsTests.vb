@@ -53,7 +53,7 @@ Public Class DocumentGenerationOperationsClient
     End Function
 
     ''' <summary>A minimal .docx: word/document.xml with one paragraph a string.</summary>
-    Private Shared Function WordDocument(Paragraphs As String()) As Byte()
+    Friend Shared Function WordDocument(Paragraphs As String()) As Byte()
         Dim w As XNamespace = "http://schemas.openxmlformats.org/wordprocessingml/2006/main"
         Dim body As New XElement(w + "body", Paragraphs.Select(Function(p) New XElement(w + "p", New XElement(w + "r", New XElement(w + "t", p)))))
         Using buffer As New MemoryStream()

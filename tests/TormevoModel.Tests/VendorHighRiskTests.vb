@@ -18,6 +18,11 @@ Public Class VendorHighRiskTests
         Assert.Empty(m_Client.CurrentIDs(8801))
     End Sub
 
+    <Fact>
+    Public Sub HighRiskIndicatedWithASeededReasonReopensWithIt()
+        Assert.Equal({"Participant complaints"}, m_Client.IndicateWithFirstReason(8802))
+    End Sub
+
 End Class
 
 ''' <summary>The vendor high risk calls of the tests, made in the client's domain.</summary>
@@ -37,6 +42,17 @@ Public Class VendorHighRiskClient
     Public Function SaveReasons(HighRiskID As Integer, ParamArray LookupIDs As Integer()) As Integer()
         VendorHighRiskReason.InsertOrUpdateHighRiskReasons(LookupIDs.Select(Function(l) New VendorHighRiskReason With {.VendorHighRiskID = HighRiskID, .lkVendorHighRiskReasonID = l}).ToList())
         Return VendorHighRiskReason.GetHighRiskReasonsByHighRiskID(HighRiskID).Select(Function(r) r.lkVendorHighRiskReasonID).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Marks the vendor high risk as HighRiskIndication saves it, with the first reason of the page's list (Configuration's
+    ''' VendorHighRiskReasons; the page refuses none); answers the reasons the page moves to its chosen list on reopening.
+    ''' </summary>
+    Public Function IndicateWithFirstReason(VendorID As Integer) As String()
+        Dim reasons = Configuration.Current.VendorHighRiskReasons
+        SaveReasons(Indicate(VendorID), reasons.First().ID)
+        Dim stored = VendorHighRiskReason.GetHighRiskReasonsByHighRiskID(VendorHighRisk.GetCurrentHighRisksByVendor(VendorID)(0).ID)
+        Return reasons.Where(Function(r) stored.Any(Function(s) s.lkVendorHighRiskReasonID = r.ID)).Select(Function(r) r.Name).ToArray()
     End Function
 
     ''' <summary>Ends the record now, as HighRiskRemoval does.</summary>

@@ -23,6 +23,11 @@ Public Class WarehouseAndViolationTests
         Assert.True(m_Client.IsListedAtAll(id))
     End Sub
 
+    <Fact>
+    Public Sub ViolationDefinedWithASeededTypeReopensWithIt()
+        Assert.Equal("Federal", m_Client.DefineViolation())
+    End Sub
+
 End Class
 
 ''' <summary>The calls of WarehouseAndViolationTests, made in the client's domain.</summary>
@@ -42,6 +47,17 @@ Public Class WarehouseAndViolationClient
 
     Public Function SaveViolation() As Integer
         Return New Violation With {.ShortDescription = "Overcharge", .IsActive = True}.Save()
+    End Function
+
+    ''' <summary>
+    ''' Defines a violation as ViolationDefinition saves it, with the first type of the page's list (Configuration's ViolationTypes;
+    ''' the page refuses type ID 0); answers the type the page selects when the violation is reopened from the list.
+    ''' </summary>
+    Public Function DefineViolation() As String
+        Dim types = Configuration.Current.ViolationTypes
+        Dim id = New Violation With {.ctViolationTypeID = types.First(Function(t) t.ID > 0).ID, .Category = "Compliance", .ShortDescription = "Overcharge",
+                                     .Description = "Charged above the shelf price", .ReviewPeriod = 12, .IsActive = True}.Save()
+        Return types.First(Function(t) t.ID = Violation.GetViolations().Single(Function(v) v.ID = id).ctViolationTypeID).Name
     End Function
 
     Public Sub SoftDelete(ID As Integer)
