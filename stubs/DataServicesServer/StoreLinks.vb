@@ -31,10 +31,13 @@ Friend Module StoreLinks
     ''' <summary>
     ''' The family (Nothing passes) with its clinic, the clinic with its local agency and that with its state agency,
     ''' as a read of the family joins them. The clinic, agency and state agency are copies of the stored rows, so
-    ''' those rows (and every other answer of them) stay without the links.
+    ''' those rows (and every other answer of them) stay without the links. The family also carries its preferred
+    ''' method of contact; one that has none (no page sets it) is given Print, so each family has one.
     ''' </summary>
     Friend Function LinkClinic(Family As Family) As Family
         If Family Is Nothing Then Return Nothing
+        If Not Family.PreferredMethodOfContactID.HasValue Then Family.PreferredMethodOfContactID = PreferredMethodOfContact.Print
+        Family.PreferredMethodOfContact = LookupTable(Of Lookup.PreferredMethodOfContact).Find(Family.PreferredMethodOfContactID.Value)
         Dim clinic = CopyOf(Table(Of Clinic).Find(Family.ClinicID))
         If clinic IsNot Nothing Then
             clinic.LocalAgency = CopyOf(Table(Of LocalAgency).Find(clinic.LocalAgencyID))

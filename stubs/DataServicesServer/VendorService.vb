@@ -167,8 +167,20 @@ Public Class VendorService
         Return Table(Of CaseInvestigation).Save(CaseInvestigation)
     End Function
 
+    ''' <summary>
+    ''' Keeps the case sanction; a new one with a claim opens the participant collection (Sanction) that Participant
+    ''' Collections lists: the claim amount owed by the case file's family, due on the claim's due date.
+    ''' </summary>
     Public Function SaveCaseSanction(CaseSanction As CaseSanction) As Integer Implements IVendorDataService.SaveCaseSanction
-        Return Table(Of CaseSanction).Save(CaseSanction)
+        Dim isNew As Boolean = CaseSanction.ID = 0
+        Dim id = Table(Of CaseSanction).Save(CaseSanction)
+        If isNew AndAlso CaseSanction.TotalClaimAmount.HasValue Then
+            Dim caseFile = Table(Of CaseFile).Find(CaseSanction.CaseFileID)
+            Dim family = If(caseFile Is Nothing, Nothing, Table(Of Family).Where(Function(f) f.WicId = CStr(caseFile.WICID)).FirstOrDefault())
+            Table(Of Sanction).Save(New Sanction With {.CaseNumber = caseFile?.CaseFileNumber.ToString(), .Name = family?.ParentGuardian1?.FullName, .DueDate = CaseSanction.ClaimDueDate.GetValueOrDefault(),
+                                                       .InitialAmount = CaseSanction.TotalClaimAmount.Value, .BalanceDue = CaseSanction.TotalClaimAmount.Value})
+        End If
+        Return id
     End Function
 
     Public Function SaveCaseFairHearing(CaseFairHearing As CaseFairHearing) As Integer Implements IVendorDataService.SaveCaseFairHearing

@@ -97,6 +97,18 @@ Public Class AdminAreaTests
         Assert.Equal("ID Colorado CO", m_Client.ReferenceTableFirstRow("lkState"))
     End Sub
 
+    ''' <summary>User Education: an approver's save of a user's education as Approved, with no completion date, reads back Approved (the page's status 2).</summary>
+    <Fact>
+    Public Sub ApproverSavesEducationAsApproved()
+        Assert.Equal("Approved 2 False", m_Client.SaveApprovedEducation(AppUserID:=1, Description:="CPR 4304"))
+    End Sub
+
+    ''' <summary>Manage Communication Queue: a row queued for a new family lists with the family's preferred method of contact, Print when it has none.</summary>
+    <Fact>
+    Public Sub QueuedFamilyRowHasItsPreferredMethodOfContact()
+        Assert.Equal("Print 1", m_Client.QueuedFamilyPreference("ADM-4305"))
+    End Sub
+
 End Class
 
 ''' <summary>The administration calls of the tests, made in the client's domain.</summary>
@@ -297,6 +309,24 @@ Public Class AdminAreaClient
     Public Function ReferenceTableFirstRow(TableName As String) As String
         Dim records = ReferenceTable.GetRecordsForTable(TableName)
         Return records.Columns(0).ColumnName & " " & CStr(records.Rows(0)("Name")) & " " & CStr(records.Rows(0)("Abbreviation"))
+    End Function
+
+    ''' <summary>Saves an education of the user as an approver does (status Approved, no completion date); "status ID has-completion-date" read back.</summary>
+    Public Function SaveApprovedEducation(AppUserID As Integer, Description As String) As String
+        Dim statuses = Tormevo.Model.Configuration.Current.StaffEducationStatuses
+        Call New StaffEducation With {.AppUserID = AppUserID, .Description = Description, .StartDate = Date.Today, .StaffEducationStatusID = statuses.Single(Function(s) s.Name = "Approved").ID}.Save(False)
+        Dim saved = StaffEducation.GetStaffEducationByAppUserID(AppUserID).Single(Function(e) e.Description = Description)
+        Return statuses.Single(Function(s) s.ID = saved.StaffEducationStatusID).Name & " " & saved.StaffEducationStatusID & " " & saved.CompletionDate.HasValue
+    End Function
+
+    ''' <summary>Queues a communication for a new family, then reads the unsent queue's row and its family as the queue page does: "preference ID".</summary>
+    Public Function QueuedFamilyPreference(WicId As String) As String
+        Dim family As New Family With {.WicId = WicId, .ClinicID = 1}
+        family.UpdateFamilyDetailsOnSaveNewParticipants()
+        CommunicationQueue.AddOrUpdateToCommunicationQueue(New CommunicationQueue With {.FamilyID = family.ID, .CommunicationTypeID = 29002})
+        Dim row = DataServicesFactory.GetCommonDataService().GetUnsentCommunicationQueue().Single(Function(q) q.FamilyID = family.ID)
+        Dim queued = DataServicesFactory.GetFamilyDataservice().GetMultipleFamilies(New List(Of Integer) From {row.FamilyID.Value}).Single()
+        Return queued.PreferredMethodOfContact.Name & " " & queued.PreferredMethodOfContact.ID
     End Function
 
 End Class

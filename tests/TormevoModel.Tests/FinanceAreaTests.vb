@@ -179,6 +179,27 @@ Public Class FinanceAreaTests
         Assert.Equal("2 5|0|1 2", m_Client.MonthBenefitSummaries(ParticipationMonthID:=3181, SubcategoryID:=3182))
     End Sub
 
+    ''' <summary>Manage Grant: a new grant of the first seeded grant type saves and is found by that type, with no documents or letters yet.</summary>
+    <Fact>
+    Public Sub NewGrantIsFoundByTheTypeChosen()
+        Assert.Equal("1|Grant 4301|0|0", m_Client.SaveNewGrant("Grant 4301"))
+    End Sub
+
+    ''' <summary>
+    ''' Maintain Chart of Accounts, then Record Reserve or Encumbrance: an entry of the seeded fund in the current state fiscal
+    ''' year is the program level of a reserve and of an encumbrance (by the seeded method) in the year the reserve page takes.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartEntryTakesAReserveAndAnEncumbrance()
+        Assert.Equal("250|100 by 1", m_Client.ReserveAndEncumber(LocalAgencyID:=1))
+    End Sub
+
+    ''' <summary>Case sanction with a claim, then Participant Collections: the claim is listed, and an adjustment of the seeded type lowers it and is named by that type.</summary>
+    <Fact>
+    Public Sub ClaimIsListedAndAdjusted()
+        Assert.Equal("100|75|Adjustment", m_Client.AdjustClaim(WICID:=4302, Claim:=100D, Adjustment:=-25D))
+    End Sub
+
 End Class
 
 ''' <summary>The calls of FinanceAreaTests, made in the client's domain.</summary>
@@ -491,6 +512,46 @@ Public Class FinanceAreaClient
         Dim issued As New List(Of CatHelper), voided As New List(Of CatHelper), redeemed As New List(Of CatHelper)
         MonthEndClose.GetFoodBenefitDetails(issued, voided, redeemed, New ParticipationMonth With {.ID = ParticipationMonthID}, 1)
         Return issued.Sum(Function(c) c.CatQuantity) & " " & issued.Sum(Function(c) c.DecimalCatQuantity) & "|" & voided.Count & "|" & redeemed.Sum(Function(c) c.CatQuantity) & " " & redeemed.Sum(Function(c) c.DecimalCatQuantity)
+    End Function
+
+    ''' <summary>A new grant as Manage Grant makes it (the first grant type, today's dates) and saves it: "type|title|documents|letters" read back.</summary>
+    Public Function SaveNewGrant(Title As String) As String
+        Dim added As New Grant With {.GrantStartDate = Date.Today, .GrantEndDate = Date.Today, .GrantType = Tormevo.Model.Configuration.Current.GrantTypes(0), .GrantStatusID = 2, .StateAgencyID = 1, .GrantTitle = Title}
+        added.AddorUpdate()
+        Dim saved = Grant.GetAllGrants(added.GrantType.ID, Date.Today.Year).Single(Function(g) g.ID = added.ID)
+        Return saved.GrantTypeID & "|" & saved.GrantTitle & "|" & saved.GrantAwardDocuments.Count & "|" & saved.LetterOfCredits.Count
+    End Function
+
+    ''' <summary>
+    ''' A chart entry (seeded fund, a new level 1 code) in the current state fiscal year, as Maintain Chart of Accounts adds it;
+    ''' then the agency's reserve and encumbrance on the entry of that code in the year the reserve page takes: "reserve|encumbrance by method".
+    ''' </summary>
+    Public Function ReserveAndEncumber(LocalAgencyID As Integer) As String
+        Dim code = Level1.AddorUpdateLevel1(New Level1 With {.Name = "Food 4303", .Code = "4303", .IsEnabled = True})
+        Call New LevelInfo With {.FiscalYearID = FiscalYear.GetCurrent(YearTypeEnum.SFY).ID, .FundID = Fund.GetAllFunds().First().ID, .Level1ID = code, .IsExpense = True}.Save()
+        Dim year = FiscalYear.GetCurrent(YearTypeEnum.FiscalYear)
+        Dim entry = LevelInfo.GetLevelInfosbyFiscalYearId(year.ID).Single(Function(l) l.Level1ID = code)
+        For Each category In {2, 3}
+            Call New StateAccountingPreTransaction With {.AccountingPreTransactionCategoryID = category, .Name = "On 4303", .LevelInfoID = entry.ID, .Amount = If(category = 2, 250D, 100D),
+                .StartDate = Date.Today, .IsManuallyEntered = True, .LocalAgencyID = LocalAgencyID, .EncumbranceMethodID = If(category = 3, Tormevo.Model.Configuration.Current.EncumbranceMethod.First().ID, CType(Nothing, Integer?))}.Save()
+        Next
+        Dim booked = Function(category As Integer) StateAccountingPreTransaction.GetTransactionsByDate(category, 1, LocalAgencyID, year.StartDate, year.EndDate).Single(Function(t) t.LevelInfoID = entry.ID)
+        Return booked(2).Amount & "|" & booked(3).Amount & " by " & booked(3).EncumbranceMethodID
+    End Function
+
+    ''' <summary>
+    ''' A case file of the WIC ID with a case sanction claiming Claim; then, as Participant Collections does, the collection of
+    ''' that case number is adjusted by Adjustment with the first adjustment reason: "initial|balance|reason of its history row".
+    ''' </summary>
+    Public Function AdjustClaim(WICID As Integer, Claim As Decimal, Adjustment As Decimal) As String
+        Dim file = CaseFile.CreateCaseFile(WICID)
+        CaseSanction.Save(New CaseSanction With {.CaseFileID = file.ID, .TotalClaimAmount = Claim, .ClaimDueDate = Date.Today.AddMonths(1)})
+        Dim filter As New SanctionFilter With {.SanctionType = Sanction.SanctionType.Participant, .CaseNumber = CStr(file.CaseFileNumber)}
+        Dim collection = Sanction.GetPage(0, 10, Nothing, filter).Single()
+        Sanction.SaveTransaction(New SanctionToPayment With {.SanctionID = collection.ID, .lkSanctionTransactionTypeID = Tormevo.Model.Configuration.Current.SanctionTransactionTypes(0).ID, .AdjustmentAmount = Adjustment, .AdjustmentDate = Date.Now})
+        Dim adjusted = Sanction.GetPage(0, 10, Nothing, filter).Single()
+        Dim reason = adjusted.TransactionHistory.Single().lkSanctionTransactionTypeID.Value
+        Return collection.InitialAmount & "|" & adjusted.BalanceDue & "|" & Tormevo.Model.Configuration.Current.SanctionTransactionTypes.Single(Function(t) t.ID = reason).Name
     End Function
 
 End Class

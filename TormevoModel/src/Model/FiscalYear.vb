@@ -16,9 +16,12 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetFinanceDataService().GetFiscalYears()
         End Function
 
-        ''' <summary>The fiscal years of that type; Federal counts as FFY and State as SFY.</summary>
+        ''' <summary>
+        ''' The fiscal years of that type; Federal counts as FFY, and State and FiscalYear (the year of the chart of
+        ''' accounts that reserves and encumbrances book to) as SFY.
+        ''' </summary>
         Public Shared Function GetFiscalYears(YearType As YearTypeEnum) As List(Of FiscalYear)
-            Dim typeID As Integer = CInt(If(YearType = YearTypeEnum.Federal, YearTypeEnum.FFY, If(YearType = YearTypeEnum.State, YearTypeEnum.SFY, YearType)))
+            Dim typeID As Integer = CInt(If(YearType = YearTypeEnum.Federal, YearTypeEnum.FFY, If(YearType = YearTypeEnum.State OrElse YearType = YearTypeEnum.FiscalYear, YearTypeEnum.SFY, YearType)))
             Return GetAllFiscalYears().Where(Function(y) y.YearTypeID = typeID).OrderBy(Function(y) y.StartDate).ToList()
         End Function
 

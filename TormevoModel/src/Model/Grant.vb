@@ -5,19 +5,29 @@ Namespace Tormevo.Model
     Public Class Grant
         Inherits ModelBase
 
-        Public Property GrantAwardDocuments As List(Of GrantAwardDocument)
+        Public Property GrantAwardDocuments As New List(Of GrantAwardDocument)
         Public Property GrantAllocations As New List(Of GrantAllocation)
         Public Property GrantTitle As String
         Public Property GrantStartDate As Date
         Public Property GrantEndDate As Date
         Public Property CurrentGrantAwardDocument As GrantAwardDocument
         Public Property CommentThreadID As Integer?
+        ''' <summary>The grant's type; choosing one sets GrantTypeID, which the screens read back.</summary>
         Public Property GrantType As Lookup.GrantType
+            Get
+                Return m_GrantType
+            End Get
+            Set(value As Lookup.GrantType)
+                m_GrantType = value
+                If value IsNot Nothing Then GrantTypeID = value.ID
+            End Set
+        End Property
+        Private m_GrantType As Lookup.GrantType
         Public Property LiquidationDate As Date
         Public Property GrantReferenceNumber As String
         Public Property CFDANumber As String
         Public Property AccountID As Integer
-        Public Property LetterOfCredits As List(Of LetterOfCredit)
+        Public Property LetterOfCredits As New List(Of LetterOfCredit)
         Public Property IsDeleted As Boolean
         Public Property GrantStatusID As Integer
         Public Property StateAgencyID As Integer

@@ -10,7 +10,7 @@ Namespace Tormevo.Model
         Public Property StartDate As Date
         Public Property ScannedDocuments As List(Of ScannedDocument)
         Public Property Description As String
-        Public Property CompletionDate As Date
+        Public Property CompletionDate As Date?
         Public Property AppUserID As Integer
         Public Property Hours As Integer?
 
