@@ -77,7 +77,7 @@ Public Class ApplicantVM
     End Property
 
     ''' <summary>
-    ''' Saves the family (at the signed-in clinic when it has none) and then its participants as its members;
+    ''' Saves the family (at the signed-in clinic, speaking its language, when it has none) and then its participants as its members;
     ''' FamilySaveSuccessful hands the family over, and the popup closes. A family needs one participant at least.
     ''' </summary>
     Private Sub OnSave(ByVal param As Object)
@@ -90,6 +90,8 @@ Public Class ApplicantVM
         If Not IsValid Then Return
 
         If m_Family.ClinicID = 0 AndAlso Model.Clinic.Current IsNot Nothing Then m_Family.ClinicID = Model.Clinic.Current.ID
+        ' A new family speaks the clinic's language (as LanguageControlVM defaults it), which its appointments take.
+        If m_Family.lkLanguageSpokenID = 0 AndAlso Model.ClinicConfiguration.Current IsNot Nothing Then m_Family.lkLanguageSpokenID = Model.ClinicConfiguration.Current.lkLanguageSpokenID
         If Not m_Family.SaveFamilyAndIndividuals(members) Then
             AddValidationError("Family", "The family could not be saved.")
             IsValidationErrorSummaryVisible = True

@@ -910,6 +910,8 @@ Public Class AppointmentService
 
     ''' <summary>Stores a nutrition education topic; returns its ID.</summary>
     Public Function SaveNutritionEducationTopic(Topic As NutritionEducationTopic) As Integer Implements IAppointmentDataService.SaveNutritionEducationTopic
+        ' Kept with its type, found by ID when only that is given.
+        Topic.Type = If(Topic.Type, LookupTable(Of Lookup.NutritionEducationType).Find(Topic.NutritionEducationTypeID))
         Return Table(Of NutritionEducationTopic).Save(Topic)
     End Function
 

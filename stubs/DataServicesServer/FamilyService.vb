@@ -36,7 +36,11 @@ Public Class FamilyService
     End Function
 
     Public Function SaveFamily(Family As Family) As Integer Implements IFamilyDataService.SaveFamily
-        Return Table(Of Family).Save(Family)
+        ' A family saved without a WIC ID keeps the one it was given, or gets one (1,000,000 after its ID), as the state database numbers them.
+        If String.IsNullOrEmpty(Family.WicId) Then Family.WicId = Table(Of Family).Find(Family.ID)?.WicId
+        Dim id = Table(Of Family).Save(Family)
+        If String.IsNullOrEmpty(Family.WicId) Then Family.WicId = (1000000 + id).ToString()
+        Return id
     End Function
 
     Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
@@ -336,6 +340,7 @@ Public Class FamilyService
         If entry Is Nothing Then Return
         entry.RemovalDate = Date.Today
         entry.lkWaitListRemovalReasonID = WaitListRemovalReasonID
+        entry.RemovalReason = LookupTable(Of Lookup.WaitListRemovalReason).Find(WaitListRemovalReasonID)
         entry.LastModifiedByAppUserID = AppUserID
         entry.LastModifiedDate = Date.Now
     End Sub
@@ -469,7 +474,7 @@ Public Class FamilyService
         Dim individual = Table(Of Individual).Find(IndividualID)
         If individual Is Nothing Then Return 0
         Dim fromFamily = Table(Of Family).Find(individual.FamilyID)
-        Dim newFamilyID = Table(Of Family).Save(New Family With {.ClinicID = If(fromFamily Is Nothing, 0, fromFamily.ClinicID)})
+        Dim newFamilyID = SaveFamily(New Family With {.ClinicID = If(fromFamily Is Nothing, 0, fromFamily.ClinicID)})
         individual.FamilyID = newFamilyID
         individual.Family = Nothing
         Return newFamilyID
@@ -583,7 +588,12 @@ Public Class FamilyService
 
     ''' <summary>Stores an individual (woman or child) of a family; returns its ID.</summary>
     Public Function SaveIndividual(Individual As Individual) As Integer Implements IFamilyDataService.SaveIndividual
-        Return Table(Of Individual).Save(Individual)
+        ' As SaveFamily, an individual keeps or gets a participant ID (2,000,000 after its ID; not a CNDS ID), found by it from then on.
+        If String.IsNullOrEmpty(Individual.ParticipantID) Then Individual.ParticipantID = Table(Of Individual).Find(Individual.ID)?.ParticipantID
+        Dim id = Table(Of Individual).Save(Individual)
+        If String.IsNullOrEmpty(Individual.ParticipantID) Then Individual.ParticipantID = (2000000 + id).ToString()
+        IndividualIDs(Individual.ParticipantID) = id
+        Return id
     End Function
 
     ''' <summary>The stored women with a pregnancy delivered on that date that has an outcome without a child.</summary>

@@ -101,10 +101,10 @@ Public Class FoodService
     End Function
 
     Public Function UpdateEBTCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTCardStatus
-        ' Deactivates the issued card: the deactivation is kept with the issuance.
+        ' Deactivates the issued card: the deactivation is kept with the issuance and its reason.
         Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
         If issuance Is Nothing Then Return Answer("NoCard")
-        Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+        Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID, .DeactivateReason = LookupTable(Of Lookup.DeactivateReason).Find(Request.DeactivateReasonID),
                                                                    .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
         Return Answer(Nothing)
     End Function
@@ -112,7 +112,7 @@ Public Class FoodService
     Public Function UpdateEBTFarmersMarketCardStatus(Request As EBTUpdateCardStatusRequest) As EBTResponseMessage Implements IFoodDataService.UpdateEBTFarmersMarketCardStatus
         Dim issuance As FarmersMarketCardIssuance = Table(Of FarmersMarketCardIssuance).Find(Request.CardIssuanceID)
         If issuance Is Nothing Then Return Answer("NoCard")
-        Table(Of FarmersMarketCardDeactivation).Save(New FarmersMarketCardDeactivation With {.FamilyID = issuance.FamilyID, .FarmersMarketCardIssuanceID = issuance.ID, .lkDeactivateReasonID = Request.DeactivateReasonID,
+        Table(Of FarmersMarketCardDeactivation).Save(New FarmersMarketCardDeactivation With {.FamilyID = issuance.FamilyID, .FarmersMarketCardIssuanceID = issuance.ID, .lkDeactivateReasonID = Request.DeactivateReasonID, .DeactivateReason = LookupTable(Of Lookup.DeactivateReason).Find(Request.DeactivateReasonID),
                                                                                            .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
         Return Answer(Nothing)
     End Function
@@ -121,7 +121,7 @@ Public Class FoodService
         ' Records the deactivation here only (the EBT host is not told); answers the deactivation's ID, 0 when the issuance is unknown.
         Dim issuance As CardIssuance = Table(Of CardIssuance).Find(Request.CardIssuanceID)
         If issuance Is Nothing Then Return 0
-        Return Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID,
+        Return Table(Of CardDeactivation).Save(New CardDeactivation With {.FamilyID = issuance.FamilyID, .CardIssuance = issuance, .lkDeactivateReasonID = Request.DeactivateReasonID, .DeactivateReason = LookupTable(Of Lookup.DeactivateReason).Find(Request.DeactivateReasonID),
                                                                           .CardNumberAsReturnedByEBTSystem = If(Request.CardNumber, issuance.CardNumber), .CardHolderName = issuance.CardHolderName})
     End Function
 

@@ -58,6 +58,11 @@ Public Class AppointmentTests
         Assert.Equal(1, m_Client.SlotTemplateSlotCount(numberTemplateID))
     End Sub
 
+    <Fact>
+    Public Sub FutureAppointmentsAreCancelledAndRescheduledInMassWithTheirReasons()
+        Assert.Equal({"2 Clinic closed English"}, m_Client.CancelAndRescheduleInMass(LastName:="Moved43"))
+    End Sub
+
 End Class
 
 ''' <summary>The appointment calls of the tests, made in the client's domain.</summary>
@@ -121,6 +126,29 @@ Public Class AppointmentClient
 
     Public Function SlotTemplateSlotCount(TemplateID As Integer) As Integer
         Return AppointmentModule.GetAppointmentSlotTemplate(TemplateID).TimeSlots.Single().AppointmentTypes.Count
+    End Function
+
+    ''' <summary>
+    ''' Two appointments of an intake family's woman, listed as the family's appointments page lists them; Cancel Future
+    ''' Appointments takes the first and Reschedule Appointments In Mass moves the second two days on (OnRescheduleConfirm: status
+    ''' 2), each with the first clinic reason offered (IsClinic and active). The family's future appointments wrapped by their
+    ''' language: "status reason language" of each.
+    ''' </summary>
+    Public Function CancelAndRescheduleInMass(LastName As String) As String()
+        Dim config = Configuration.Current
+        Dim woman = Intake.NewWoman(1, "Cleo", LastName)
+        Dim language = Family.GetFamily(woman.FamilyID).lkLanguageSpokenID
+        AppointmentModule.AddOrUpdateAppointments({3, 4}.Select(Function(d) New Appointment With {.ClinicID = 1, .FamilyID = woman.FamilyID, .IndividualID = woman.ID, .ScheduledDate = Date.Today.AddDays(d),
+            .ScheduledStartTime = TimeSpan.FromHours(10), .ScheduledEndTime = TimeSpan.FromHours(10.5), .LanguageSpokenID = language}).ToList(), True, True)
+        Dim listed = Function() AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {woman.FamilyID}).OrderBy(Function(a) a.ScheduledDate).ToList()
+        AppointmentModule.CancelAppointment(New List(Of Integer) From {listed()(0).ID}, config.AppointmentCancelReasons.First(Function(r) r.IsClinic AndAlso r.IsActive).ID, True)
+        Dim moved = listed().Single()
+        moved.ScheduledDate = moved.ScheduledDate.AddDays(2)
+        moved.AppointmentStatusID = 2
+        moved.AppointmentRescheduleReasonID = config.AppointmentRescheduleReasons.First(Function(r) r.IsClinic AndAlso r.IsActive).ID
+        Assert.Empty(AppointmentModule.AddOrUpdateAppointments(New List(Of Appointment) From {moved}, True, True))
+        Return listed().Select(Function(a) a.AppointmentStatusID & " " & config.AppointmentRescheduleReasons.Single(Function(r) r.ID = a.AppointmentRescheduleReasonID).Name & " " &
+            config.LanguagesSpoken.Where(Function(l) l.ID = a.LanguageSpokenID).Single().Name).ToArray()
     End Function
 
 End Class

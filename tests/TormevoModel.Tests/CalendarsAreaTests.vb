@@ -65,6 +65,11 @@ Public Class CalendarsAreaTests
         Assert.Equal({"1:09:00:00", "2:", "3:10:00:00"}, m_Client.SlotStartsOnDates(712))
     End Sub
 
+    <Fact>
+    Public Sub ClinicMasterCalendarPanelOpensAndBooksAnIntakeFamilyInItsLanguage()
+        Assert.Equal("1|English|English", m_Client.OpenPanelAndBook(ClinicID:=1, LastName:="Booked43"))
+    End Sub
+
 End Class
 
 ''' <summary>The calendar and training calls of the tests, made in the client's domain.</summary>
@@ -195,6 +200,24 @@ Public Class CalendarsClient
         Dim dates As New List(Of Date) From {Date.Today.AddDays(1), Date.Today.AddDays(2), Date.Today.AddDays(3)}
         Return MasterCalendarSlot.GetMasterCalendarSlotsForSelectedDates(ClinicID, dates).
             Select(Function(d) (d.Item1 - Date.Today).Days & ":" & String.Join(",", d.Item2.Select(Function(x) x.StartTime.ToString()))).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' The Clinic Master Calendar's search and booking panel opening at the clinic (AppointmentAvailabilitySearch.Initialize: the
+    ''' first time preference, the clinic's language among the languages), then a time booked for an intake family's woman in her
+    ''' family's language (as the calendar's appointment takes it), read back by its language as the family's appointments wrap it:
+    ''' "preference|panel language|booked language".
+    ''' </summary>
+    Public Function OpenPanelAndBook(ClinicID As Integer, LastName As String) As String
+        Dim languages = Configuration.Current.LanguagesSpoken
+        Dim preference = AppointmentModule.GetListOfTimePreference().First()
+        Dim language = languages.Where(Function(l) l.ID = Clinic.GetClinic(ClinicID).Configuration.lkLanguageSpokenID).Single()
+        Dim woman = Intake.NewWoman(ClinicID, "Bea", LastName)
+        Dim appointment As New Appointment With {.ClinicID = ClinicID, .FamilyID = woman.FamilyID, .IndividualID = woman.ID, .ScheduledDate = Date.Today.AddDays(6),
+            .ScheduledStartTime = TimeSpan.FromHours(9), .ScheduledEndTime = TimeSpan.FromHours(9.5), .LanguageSpokenID = Family.GetFamily(woman.FamilyID).lkLanguageSpokenID}
+        Assert.Empty(AppointmentModule.AddOrUpdateAppointments(New List(Of Appointment) From {appointment}, True, True))
+        Dim booked = AppointmentModule.FindFutureFamilyAppointments(Date.Today, Date.Today.AddDays(30), New List(Of Integer) From {woman.FamilyID}).Single()
+        Return preference.ID & "|" & language.Name & "|" & languages.Where(Function(l) l.ID = booked.LanguageSpokenID).Single().Name
     End Function
 
 End Class

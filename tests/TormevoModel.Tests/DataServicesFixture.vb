@@ -127,3 +127,16 @@ Public Class DataServicesClient
     End Function
 
 End Class
+
+''' <summary>Families as the applicant (intake) screen saves them, for the tests' clients.</summary>
+Friend Module Intake
+
+    ''' <summary>A family at the clinic speaking the clinic's language (ApplicantVM.OnSave) with one woman of that name; the woman as saved.</summary>
+    Friend Function NewWoman(ClinicID As Integer, FirstName As String, LastName As String) As Woman
+        Dim family As New Family With {.ClinicID = ClinicID, .lkLanguageSpokenID = Clinic.GetClinic(ClinicID).Configuration.lkLanguageSpokenID}
+        Dim woman As New Woman With {.FirstName = FirstName, .LastName = LastName, .DateOfBirth = #1994-04-04#, .IsWoman = True}
+        Assert.True(family.SaveFamilyAndIndividuals(New List(Of Individual) From {woman}))
+        Return woman
+    End Function
+
+End Module

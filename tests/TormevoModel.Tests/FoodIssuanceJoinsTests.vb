@@ -11,10 +11,10 @@ Public Class FoodIssuanceJoinsTests
         m_Client = Fixture.CreateClient(Of FoodIssuanceJoinsClient)()
     End Sub
 
-    ''' <summary>Issue EBT card, Replace: the new card is listed and the old one is listed only as deactivated.</summary>
+    ''' <summary>Issue EBT card, Replace with a reason: the new card is listed and the old one is listed only as deactivated, for that reason.</summary>
     <Fact>
     Public Sub ReplacedCardIsListedAndOldOneIsNot()
-        Assert.Equal("600227101|600127101", m_Client.ReplaceCard(FamilyID:=27101))
+        Assert.Equal("600227101|600127101 Lost", m_Client.ReplaceCard(FamilyID:=27101))
     End Sub
 
     ''' <summary>EBT month-end close: an unpaid expired instrument of the open month is counted, a paid one and one still usable are not.</summary>
@@ -47,7 +47,7 @@ End Class
 Public Class FoodIssuanceJoinsClient
     Inherits MarshalByRefObject
 
-    ''' <summary>Issues a card to the family's account and replaces it (as the card screen does): "listed cards|deactivated cards".</summary>
+    ''' <summary>Issues a card to the family's account and replaces it for the first active reason offered (as the card screen does): "listed cards|deactivated cards with their reasons".</summary>
     Public Function ReplaceCard(FamilyID As Integer) As String
         Dim service = DataServicesFactory.GetFoodDataService()
         Dim parent As New ParentGuardianCareTaker With {.ID = FamilyID, .FirstName = "Ann"}
@@ -56,9 +56,10 @@ Public Class FoodIssuanceJoinsClient
         service.CreateOrUpdateEBA(New EBTUpdateEBARequest(New Clinic With {.ID = 1}, family, Nothing, parent, Nothing))
         service.IssueEBTCard(New EBTCardIssuanceRequest("6001" & FamilyID, New Clinic With {.ID = 1}, family, Nothing, parent, Nothing))
         Dim old = service.GetCardIssuances(New EBTCardIssuanceFilter(family, True, True)).CardIssuances.Single().Item2
-        Assert.True(service.ReplaceEBTCard(New EBTCardReplacementRequest(old.CardNumber, "6002" & FamilyID, New Clinic With {.ID = 1}, family, Nothing, old.ParentGuardianCareTaker, Nothing, old.ID, 1S)).IsSuccess)
+        Dim reason = Configuration.Current.DeactivateReason.First(Function(r) r.IsActive)
+        Assert.True(service.ReplaceEBTCard(New EBTCardReplacementRequest(old.CardNumber, "6002" & FamilyID, New Clinic With {.ID = 1}, family, Nothing, old.ParentGuardianCareTaker, Nothing, old.ID, CShort(reason.ID))).IsSuccess)
         Dim cards = service.GetCardIssuances(New EBTCardIssuanceFilter(family, True, True))
-        Return String.Join(",", cards.CardIssuances.Select(Function(c) c.Item1)) & "|" & String.Join(",", cards.CardDeactivations.Select(Function(d) d.CardNumberAsReturnedByEBTSystem))
+        Return String.Join(",", cards.CardIssuances.Select(Function(c) c.Item1)) & "|" & String.Join(",", cards.CardDeactivations.Select(Function(d) d.CardNumberAsReturnedByEBTSystem & " " & d.DeactivateReason.Name))
     End Function
 
     ''' <summary>Two expired instruments of the month, one unpaid and one paid, and an unpaid one still usable: the expired count of the close.</summary>

@@ -27,6 +27,16 @@ Public Class ParticipantApplicationTests
         Assert.Equal({"True 2", "False 2"}, m_Client.ChildrenOfferedForSubsequentCertification())
     End Sub
 
+    <Fact>
+    Public Sub IncomeOverviewOpensAndReApplyStartsAnOpenApplication()
+        Assert.Equal("Annual|1 Open", m_Client.IncomeOverviewAndReApply())
+    End Sub
+
+    <Fact>
+    Public Sub ImmunizationContactSavedAsReferReopensWithItsStatus()
+        Assert.Equal("True Refer", m_Client.ImmunizationContactSaved())
+    End Sub
+
 End Class
 
 ''' <summary>The participants' application calls of the tests (as the family, intake and contact pages make them), made in the client's domain.</summary>
@@ -84,6 +94,34 @@ Public Class ParticipantApplicationClient
         Return CertifiedFamily(New Child With {.FirstName = "Fay", .IsChild = True, .WicCategory = WicCategory.Child, .DateOfBirth = Date.Today.AddYears(-3)},
                                New Child With {.FirstName = "Gus", .IsChild = True, .WicCategory = WicCategory.Child, .DateOfBirth = Date.Today.AddYears(-6)}).
             LivingIndividuals.Select(Function(i) String.Join(" ", DirectCast(i, Child).IsCategorilyEligible, i.Application.ApplicationStatusID)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Income Overview's comparison period (IncomeCalculator: the configuration's frequency 1), then Subsequent Certification's
+    ''' Re-apply for a certified woman (ReApplicationConfirmation.StartNewApplication: the configuration's single Open status):
+    ''' "period|status of her application read back".
+    ''' </summary>
+    Public Function IncomeOverviewAndReApply() As String
+        Dim period = Configuration.Current.TotalIncomeFrequencies.Single(Function(f) f.ID = 1).Name
+        Dim woman = CertifiedFamily(New Woman With {.FirstName = "Ida", .IsWoman = True}).LivingIndividuals.Single()
+        Dim open = Configuration.Current.ApplicationStatuses.Where(Function(s) s.ID = ApplicationStatusType.Open).Single()
+        woman.StartNewApplication(New Application With {.ApplicationDate = Date.Today, .ApplicationStatus = open}, Family.GetFamily(woman.FamilyID))
+        Dim reread = Family.GetFamily(woman.FamilyID).LivingIndividuals.Single().Application
+        Return period & "|" & reread.ApplicationStatusID & " " & reread.ApplicationStatus.Name
+    End Function
+
+    ''' <summary>
+    ''' Immunization Contact's save of a new contact (status Refer by ID, as the page defaults it) for a certified child's
+    ''' application; the application read back holds it, and reopening finds its status by ID: "held status".
+    ''' </summary>
+    Public Function ImmunizationContactSaved() As String
+        Dim application = CertifiedFamily(New Child With {.FirstName = "Kim", .IsChild = True}).LivingIndividuals.Single().Application
+        Dim contact As New ImmunizationContact With {.Individual = application.Individual, .ContactDate = Date.Today,
+            .ImmunizationStatus = Configuration.Current.ImmunizationStatuses.FirstOrDefault(Function(s) s.ID = ImmunizationContact.ImmunizationStatusEnum.Refer)}
+        contact.AddOrUpdateImmunizationContact(application.ID)
+        application.AddOrUpdateImmunizationContact(contact)
+        Dim reopened = Family.GetFamily(application.Individual.FamilyID).LivingIndividuals.Single().Application.ImmunizationContact
+        Return (reopened.ID = contact.ID) & " " & Configuration.Current.ImmunizationStatuses.Where(Function(s) s.ID = reopened.ctImmunizationStatusID).FirstOrDefault()?.Name
     End Function
 
 End Class

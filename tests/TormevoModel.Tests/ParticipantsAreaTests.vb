@@ -69,8 +69,8 @@ Public Class ParticipantsAreaTests
     End Sub
 
     <Fact>
-    Public Sub SavedNutritionEducationTopicKeepsItsTypeAndProvider()
-        Assert.Equal("Breastfeeding basics|Online|Learn WIC", m_Client.SaveTopic())
+    Public Sub SavedNutritionEducationTopicKeepsItsTypeMethodAndProvider()
+        Assert.Equal("Breastfeeding basics|Nutrition Education|1|Learn WIC", m_Client.SaveTopic())
     End Sub
 
     <Fact>
@@ -153,6 +153,16 @@ Public Class ParticipantsAreaTests
     Public Sub SeededRiskFactorsFillThePickerAndTheSecondClinicTakesATransfer()
         Assert.Equal({"True", "503", "True"}, m_Client.SeededRiskFactorsAndTransfer(62020))
     End Sub
+    <Fact>
+    Public Sub TransferredIntakeFamilyReopensAtTheNewClinicAndASecondTransferIsRefused()
+        Assert.Equal("True|True|2001|False", m_Client.TransferIntakeFamily(LastName:="Mover43"))
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateLinkPageOpensForTwoIntakePeopleAndLinksThem()
+        Assert.Equal("False False|True|IsValid|1", m_Client.LinkIntakeDuplicates(LastName:="Twice43"))
+    End Sub
+
 End Class
 
 ''' <summary>The participant calls of the tests, made in the client's domain.</summary>
@@ -276,14 +286,19 @@ Public Class ParticipantsAreaClient
         Return FamilyAssessmentContact.GetFamilyAssessmentContacts(family.ID).Select(Function(c) c.HasSmokerInHouse.ToString()).ToArray()
     End Function
 
-    ''' <summary>Saves a topic with its type and an online provider; returns subject, type and provider as read back.</summary>
+    ''' <summary>
+    ''' Saves a topic as Nutrition Education Topic Maintenance does (the configuration's first type, by ID; its Class method) with an
+    ''' online provider; returns subject, type, method ID and provider as read back.
+    ''' </summary>
     Public Function SaveTopic() As String
-        Dim topic As New NutritionEducationTopic With {.Subject = "Breastfeeding basics", .Type = New Lookup.NutritionEducationType With {.ID = 2, .Name = "Online"}}
+        Dim topic As New NutritionEducationTopic With {.Subject = "Breastfeeding basics", .NutritionEducationTypeID = Configuration.Current.NutritionEducationTypes.First().ID}
+        topic.NutritionEducationTopicMethods = New List(Of NutritionEducationTopicMethod) From {
+            New NutritionEducationTopicMethod With {.Method = Configuration.Current.Methods.Single(Function(m) m.Name = "Class"), .NutritionEducationTopic = topic}}
         topic.NutritionEducationTopicProviders = New List(Of NutritionEducationTopicProvider) From {
             New NutritionEducationTopicProvider With {.Provider = New NutritionalEducationProvider With {.Name = "Learn WIC"}, .ExternalCode = "BF1"}}
         Assert.True(topic.SaveOrUpdateNutritionEducationTopic())
         Dim stored = NutritionEducationTopic.GetNutritionEducationTopicByID(topic.ID)
-        Return stored.Subject & "|" & stored.Type.Name & "|" & stored.NutritionEducationTopicProviders(0).Provider.Name
+        Return stored.Subject & "|" & stored.Type.Name & "|" & stored.NutritionEducationTopicMethods(0).MethodID & "|" & stored.NutritionEducationTopicProviders(0).Provider.Name
     End Function
 
     Public Function SaveProvider(Name As String) As Boolean
@@ -427,4 +442,34 @@ Public Class ParticipantsAreaClient
                 RiskContact.GetPresumptiveRiskFactor().RiskCode.Code,
                 New ParticipantTransfer().TransferClinic(FamilyID, 1, 2001, Nothing).ToString()}
     End Function
+    ''' <summary>
+    ''' In-State Clinic to Clinic Transfer of an intake family opened from the family search (the cache) to clinic 2001: the EBT
+    ''' account request names the family's WIC ID; reopened from the search, the family is at the new clinic; a second transfer
+    ''' from the old clinic is refused (ClinicTransferFail). "moved|account named|clinic reopened|second transfer".
+    ''' </summary>
+    Public Function TransferIntakeFamily(LastName As String) As String
+        Dim opened = Cache.Retrieve(Of Family)(Intake.NewWoman(1, "Tess", LastName).FamilyID)
+        Dim transfer As New ParticipantTransfer()
+        Dim moved = transfer.TransferClinic(opened.ID, opened.Clinic.ID, 2001, Nothing)
+        Dim request As New EBTUpdateEBARequest(New Clinic With {.ID = 2001}, opened, opened.LivingIndividuals.Single(), Nothing, Nothing)
+        Family.CreateOrUpdateEBA(New List(Of EBTUpdateEBARequest) From {request})
+        Return String.Join("|", moved, Not String.IsNullOrEmpty(opened.WicId) AndAlso request.FamilyIdentifier = opened.WicId,
+                           Cache.Retrieve(Of Family)(opened.ID).Clinic.ID, transfer.TransferClinic(opened.ID, 1, 2001, Nothing))
+    End Function
+
+    ''' <summary>
+    ''' Search Dual Participation finds two people made by intake in families of each clinic (same name and birth date); the
+    ''' duplicate-link page opens on the pair (their participant IDs checked against the CNDS format) and links them: "each ID a CNDS
+    ''' ID|the duplicate's family WIC ID shown (IndividualDuplicateLinks)|the link's validation|the primary's active links".
+    ''' </summary>
+    Public Function LinkIntakeDuplicates(LastName As String) As String
+        Dim ids = {Intake.NewWoman(1, "Nora", LastName).ID, Intake.NewWoman(2001, "Nora", LastName).ID}
+        Dim pair = DualParticipationDetail.SearchDualParticipations(1).Single(Function(m) ids.Contains(m.Participant1.IndividualID) AndAlso ids.Contains(m.Participant2.IndividualID))
+        Dim cnds = Function(p As DualParticipationDetail) Text.RegularExpressions.Regex.IsMatch(p.ParticipantID, "^\d{9}[A-Za-z]{1}$")
+        Dim validation = DuplicateIndividualLink.CanAddDuplicateIndividualLink(pair.Participant1.IndividualID, pair.Participant2.IndividualID).ValidationStatus
+        Call New DuplicateIndividualLink With {.IndividualID = pair.Participant1.IndividualID, .DuplicateIndividualID = pair.Participant2.IndividualID}.Add()
+        Return cnds(pair.Participant1) & " " & cnds(pair.Participant2) & "|" & (Not String.IsNullOrEmpty(Family.GetFamilyByIndividualId(pair.Participant2.IndividualID).WicId)) & "|" & validation.ToString() & "|" &
+            DataServicesFactory.GetFamilyDataservice().GetDuplicateIndividualLinksByIndividualID(pair.Participant1.IndividualID, True).Count
+    End Function
+
 End Class

@@ -73,6 +73,11 @@ Public Class SettingsAndClinicTests
         Assert.Equal("1203", New Clinic With {.AlternateId = 1203, .LocalAgency = New LocalAgency With {.AlternateId = "7"}}.GetClinicAlternateIDByTruncatingLocalAgencyAlternateID())
     End Sub
 
+    <Fact>
+    Public Sub CaseInvestigationAndCaseSanctionAreSavedOnTheCaseFile()
+        Assert.Equal("Reported program abuse|Disqualification|90", m_Client.SaveCaseInvestigationAndSanction(WICID:=43101))
+    End Sub
+
 End Class
 
 ''' <summary>The settings, algorithm, sanction and alert calls of the tests, made in the client's domain.</summary>
@@ -114,6 +119,23 @@ Public Class SettingsClient
             Call New AlertVendor With {.VendorID = VendorID, .Title = title, .IsActive = title <> "Inactive", .IsDismissed = title = "Dismissed"}.Save()
         Next
         Return AlertVendor.GetActiveAlertsforVendor(VendorID).Select(Function(a) a.Title).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Case Investigation's and Case Sanction's saves on a new case file, each with the first reason, type and term the
+    ''' configuration offers; the case file reopened, each found again by ID as the pages reopen them: "reason|type|term days".
+    ''' </summary>
+    Public Function SaveCaseInvestigationAndSanction(WICID As Integer) As String
+        Dim config = Configuration.Current
+        Dim file = CaseFile.CreateCaseFile(WICID)
+        CaseInvestigation.Save(New CaseInvestigation With {.CaseFileID = file.ID, .ctCaseInvestigationReasonID = config.CaseInvestigationReasons.First().ID})
+        Dim term = config.SanctionTerms.First()
+        CaseSanction.Save(New CaseSanction With {.CaseFileID = file.ID, .ctSanctionTypeID = config.SanctionTypes.First().ID, .ctSanctionTermID = term.ID,
+                                                 .EstTermDate = Date.Today.ToShortDateString() & " - " & Date.Today.AddDays(term.Days).ToShortDateString()})
+        Dim reopened = CaseFile.GetCaseFile(file.ID)
+        Dim sanction = reopened.CaseSanctions.Single()
+        Return config.CaseInvestigationReasons.Single(Function(r) r.ID = reopened.CaseInvestigations.Single().ctCaseInvestigationReasonID).Name & "|" &
+            config.SanctionTypes.Single(Function(t) t.ID = sanction.ctSanctionTypeID).Name & "|" & config.SanctionTerms.Single(Function(t) t.ID = sanction.ctSanctionTermID).Days
     End Function
 
 End Class

@@ -109,6 +109,11 @@ Public Class TemplatesAreaTests
     Public Sub ApplyingASlotTemplatePutsItsSlotsOnTheCalendarForTheAvailabilitySearch()
         Assert.Equal({"3 09:00:00-11:00:00"}, m_Client.AppliedSlots(62041, 17))
     End Sub
+    <Fact>
+    Public Sub ApplicantRemovedFromTheWaitListIsListedAsRemovedWithTheReason()
+        Assert.Equal("0|Maria Lopez No longer interested", m_Client.RemoveFromWaitList(ClinicID:=1, Name:="Maria Lopez"))
+    End Sub
+
 End Class
 
 Public Class TemplatesClient
@@ -281,4 +286,17 @@ Public Class TemplatesClient
             .AppointmentTypeSearchFilters = New List(Of AppointmentTypeSearchFilter) From {New AppointmentTypeSearchFilter With {.AppointmentTypeID = AppointmentTypeID}}}
         Return AppointmentModule.SearchAppointmentsForAvailability(criteria).SelectMany(Function(d) d.MasterCalendarSlots.Select(Function(s) (d.ScheduledDate.Date - Date.Today).Days & " " & s.StartTime.ToString() & "-" & s.EndTime.ToString())).ToArray()
     End Function
+    ''' <summary>
+    ''' Call List's Remove of the clinic's waiting applicant of that name with the first active reason the popup offers
+    ''' (WaitListRemove): "those of the name still waiting|the removed entry's name and reason" as the removed list shows them.
+    ''' </summary>
+    Public Function RemoveFromWaitList(ClinicID As Integer, Name As String) As String
+        Dim waiting = Function() CallList.GetAllWithExtendedProperties(ClinicID, Nothing, Nothing, CallList.CallListStatus.CURRENT).Where(Function(c) c.IndividualName = Name).ToList()
+        Dim entry = waiting().Single()
+        Dim reason = Configuration.Current.WaitListRemovalReasons.Where(Function(r) r.IsActive).OrderBy(Function(r) r.DisplayOrder).First()
+        CallList.Remove(entry.ID, 1, reason.ID)
+        Dim removed = CallList.GetAllWithExtendedProperties(ClinicID, Nothing, Nothing, CallList.CallListStatus.INACTIVE).Single(Function(c) c.ID = entry.ID)
+        Return waiting().Count & "|" & removed.IndividualName & " " & removed.RemovalReason.Name
+    End Function
+
 End Class

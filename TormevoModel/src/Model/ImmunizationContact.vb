@@ -13,8 +13,9 @@ Namespace Tormevo.Model
         Public Property ContactStaffAppUser As AppUser
         Public Property ContactDate As Date
 
-        ''' <summary>Stores the contact for that application and takes the ID it was stored under.</summary>
+        ''' <summary>Stores the contact (its status by ID too) for that application and takes the ID it was stored under.</summary>
         Public Sub AddOrUpdateImmunizationContact(ApplicationID As Integer)
+            If ImmunizationStatus IsNot Nothing Then ctImmunizationStatusID = ImmunizationStatus.ID
             ID = DataServicesFactory.GetCertificationDataService().SaveImmunizationContact(Me, ApplicationID)
         End Sub
         ''' <summary>Immunization statuses (ctImmunizationStatusID), each with the name the status lookup shows.</summary>

@@ -4,9 +4,14 @@ Namespace Tormevo.Model
     ''' </summary>
     Public Class ParticipantTransfer
 
-        ''' <summary>Moves the family from its clinic to the receiving clinic; False when the family is not (or no longer) at FromClinicID.</summary>
+        ''' <summary>
+        ''' Moves the family from its clinic to the receiving clinic; False when the family is not (or no longer) at FromClinicID.
+        ''' A moved family leaves the cache, so the next opening reads it at its new clinic.
+        ''' </summary>
         Public Function TransferClinic(FamilyID As Integer, FromClinicID As Integer, ToClinicID As Integer, CommentThreadID As Integer?) As Boolean
-            Return DataServicesFactory.GetFamilyDataservice().TransferFamilyClinic(FamilyID, FromClinicID, ToClinicID, CommentThreadID)
+            Dim moved = DataServicesFactory.GetFamilyDataservice().TransferFamilyClinic(FamilyID, FromClinicID, ToClinicID, CommentThreadID)
+            If moved Then Cache.Remove(GetType(Family), FamilyID)
+            Return moved
         End Function
 
         ''' <summary>The family as stored now.</summary>
