@@ -123,10 +123,10 @@ Public Class ApplicantControl
         End Set
     End Property
 
-    ''' <summary>The WIC categories a participant can be added in.</summary>
+    ''' <summary>The WIC categories a participant can be added in: the five stored ones (the enum's other names repeat them or stand for none).</summary>
     Public ReadOnly Property WicCategories As List(Of Model.WicCategory)
         Get
-            Return [Enum].GetValues(GetType(Model.WicCategory)).Cast(Of Model.WicCategory)().ToList()
+            Return New List(Of Model.WicCategory) From {Model.WicCategory.Pregnant, Model.WicCategory.Breastfeeding, Model.WicCategory.NonBreastfeeding, Model.WicCategory.Infant, Model.WicCategory.Child}
         End Get
     End Property
 

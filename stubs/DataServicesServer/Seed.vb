@@ -24,6 +24,8 @@ Friend Module Seed
             ' A holiday has no ID: it is kept in the store's holiday list.
             If TypeOf row Is Holiday Then
                 Holidays.Add(DirectCast(row, Holiday))
+            ElseIf TypeOf row Is Lookup.LookupBase Then
+                TableMethod(rowType, "Keep").Invoke(Nothing, {row}) ' a code-table row keeps its ID, 0 too
             Else
                 TableMethod(rowType, "Save").Invoke(Nothing, {row})
             End If

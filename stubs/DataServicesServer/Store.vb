@@ -134,6 +134,11 @@ Friend NotInheritable Class LookupTable(Of T As Lookup.LookupBase)
         Return Row.ID
     End Function
 
+    ''' <summary>Keeps a seeded row under the ID it has, ID 0 too.</summary>
+    Friend Shared Sub Keep(Row As T)
+        s_Rows(Row.ID) = Row
+    End Sub
+
     ''' <summary>The row of that ID; Nothing when there is none.</summary>
     Friend Shared Function Find(ID As Integer) As T
         Dim row As T = Nothing

@@ -238,12 +238,12 @@ Public Class FoodAreaClient
         Return queued & "|" & String.Join(" ", aboutClass)
     End Function
 
-    ''' <summary>Saves two foods of the food package and one of another; answers the package's maximum quantities.</summary>
+    ''' <summary>Saves two foods (of seeded subcategories) of the food package and one of another; answers the package's maximum quantities.</summary>
     Public Function SaveFoodsAndReadByClassification(FoodClassificationID As Integer) As String
         Dim foods As New List(Of Food) From {
-            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 1, .MaximumQuantity = 4},
-            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 2, .MaximumQuantity = 6},
-            New Food With {.FoodClassificationID = FoodClassificationID + 1, .FoodSubcategoryID = 1, .MaximumQuantity = 9}}
+            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 4101, .MaximumQuantity = 4},
+            New Food With {.FoodClassificationID = FoodClassificationID, .FoodSubcategoryID = 4103, .MaximumQuantity = 6},
+            New Food With {.FoodClassificationID = FoodClassificationID + 1, .FoodSubcategoryID = 4101, .MaximumQuantity = 9}}
         Call New Food().UpdateFoodDetails(foods)
         Return String.Join(" ", Food.GetFoodsByFoodClassificationID(FoodClassificationID).Select(Function(f) f.MaximumQuantity))
     End Function

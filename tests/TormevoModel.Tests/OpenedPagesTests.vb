@@ -176,12 +176,11 @@ Public Class OpenedPagesClient
     End Function
 
     ''' <summary>
-    ''' UPCSearchCriteria: the categories, and a saved subcategory as the full list gives it, with the category the
+    ''' UPCSearchCriteria: the categories, and a seeded subcategory as the full list gives it, with the category the
     ''' category filter reads.
     ''' </summary>
     Public Function UpcCriteria() As String
         Dim milk = FoodCategory.GetAllFoodCategories().Single(Function(c) c.ID = 401)
-        DataServicesFactory.GetFoodDataService().SaveFoodSubcategory(New FoodSubcategory With {.FoodCategoryID = milk.ID, .Description = "Whole milk"})
         Dim listed = FoodSubcategory.GetFoodSubcategories(0).Single(Function(s) s.Description = "Whole milk")
         Return milk.Description & " " & listed.Description & " " & listed.FoodCategory.Description
     End Function

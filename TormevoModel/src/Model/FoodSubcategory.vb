@@ -6,7 +6,8 @@ Namespace Tormevo.Model
     Public Class FoodSubcategory
         Inherits ModelBase
 
-        Public Property AlternateSubcategory As Object
+        ' <summary>The ID of the subcategory that may be given instead of this one; Nothing for none.</summary>
+        Public Property AlternateSubcategory As Integer?
         Public Property BabyFoodSubstitutionRate As Decimal
         Public Property CanAlter As Boolean
         Public Property CanChooseOptional As Boolean
@@ -17,12 +18,13 @@ Namespace Tormevo.Model
         Public Property CanSubstituteForEgg As Boolean
         Public Property CanSubstituteForMilk As Boolean
         Public Property CashSubstitutionRate As Decimal
-        Public Property ChooseOptionalSubcategory As Object
+        ' <summary>The ID of the subcategory that may be chosen with this one (or option); Nothing for none.</summary>
+        Public Property ChooseOptionalSubcategory As Integer?
         Public Property Description As String
         Public Property DescriptionWithOptionalFoodSubcategory As String
         Public Property DisplayOrder As Integer
         Public Property EggSubstitutionRate As Decimal
-        Public Property ExcludeFromFamilyAggregation As String
+        Public Property ExcludeFromFamilyAggregation As Boolean
         Public Property FoodCategory As FoodCategory
         Public Property FoodCategoryID As Integer
         Public Property FoodDistributionRule As Lookup.FoodDistributionRule
@@ -134,6 +136,13 @@ Namespace Tormevo.Model
 
         ''' <summary>Until when the subcategory may be prescribed; Nothing for no end.</summary>
         Public Property EndDate As Date?
+
+        ''' <summary>Whether the subcategory may be prescribed today: today lies within its StartDate and EndDate.</summary>
+        Public ReadOnly Property IsActiveNow As Boolean
+            Get
+                Return (Not StartDate.HasValue OrElse StartDate.Value.Date <= TormevoDate.Today) AndAlso (Not EndDate.HasValue OrElse EndDate.Value.Date >= TormevoDate.Today)
+            End Get
+        End Property
 
         ''' <summary>
         ''' The issued quantity of the subcategory as the purchases it is printed as: one line of the
