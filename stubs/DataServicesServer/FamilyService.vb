@@ -672,7 +672,7 @@ Public Class FamilyService
         Dim category As WicCategory? = Nothing
         If TypeOf Person Is Woman Then category = DirectCast(Person, Woman).WicCategory
         If TypeOf Person Is Child Then category = DirectCast(Person, Child).WicCategory
-        If Not category.HasValue Then Return String.Empty
+        If Not category.HasValue OrElse category.Value = WicCategory.None Then Return String.Empty
         Select Case category.Value
             Case WicCategory.Pregnant
                 Return "P"

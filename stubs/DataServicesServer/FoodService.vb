@@ -371,11 +371,12 @@ Public Class FoodService
     End Function
 
     Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory
-        ' Sets the maximum and initial quantity of the classification's foods of the category (ID); False when it has none.
+        ' Sets the maximum and medical-documentation quantity (Quantity, as Edit Category Maximums passes it) of the
+        ' classification's foods of the category (ID); False when it has none.
         Dim foods = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = ID)
         For Each food In foods
             food.MaximumQuantity = MaximumQuantity
-            food.InitialQuantity = Quantity
+            food.MedicalDocumentationQuantity = Quantity
         Next
         Return foods.Count > 0
     End Function

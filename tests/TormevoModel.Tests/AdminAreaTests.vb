@@ -64,7 +64,7 @@ Public Class AdminAreaTests
 
     <Fact>
     Public Sub AlternatingQuantityDefinitionReplacesTheEarlierOne()
-        Assert.Equal("1 7", m_Client.AlternatingQuantitiesReplaced(6601))
+        Assert.Equal("5 1 7", m_Client.AlternatingQuantitiesReplaced())
     End Sub
 
     <Fact>
@@ -252,14 +252,19 @@ Public Class AdminAreaClient
         Return kept.Count & " " & kept.Single().WICCategoryID & " " & kept.Single().IndividualID
     End Function
 
-    ''' <summary>Defines two alternating quantities of a classification, then one: "kept month-1-quantity".</summary>
-    Public Function AlternatingQuantitiesReplaced(FoodClassificationID As Integer) As String
-        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(FoodClassificationID, New List(Of FoodAlternatingQuantity) From {
-            New FoodAlternatingQuantity With {.FoodSubcategoryID = 1, .Month1Quantity = 2}, New FoodAlternatingQuantity With {.FoodSubcategoryID = 2, .Month1Quantity = 3}})
-        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(FoodClassificationID, New List(Of FoodAlternatingQuantity) From {
-            New FoodAlternatingQuantity With {.FoodSubcategoryID = 3, .Month1Quantity = 7}})
-        Dim kept = FoodAlternatingQuantity.GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID)
-        Return kept.Count & " " & kept.Single().Month1Quantity
+    ''' <summary>
+    ''' Edit Alternating Quantities on the pregnant mother-of-multiples package, found as the page finds it, with milk subcategories
+    ''' active today: two quantities defined, then one: "package kept month-1-quantity".
+    ''' </summary>
+    Public Function AlternatingQuantitiesReplaced() As String
+        Dim package = FoodClassificationCalculation.GetFoodClassification(WICCategoryID.Pregnant, 7, 1, True)
+        Dim milk = FoodSubcategory.GetFoodSubcategoriesActiveNow(401)
+        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(package.ID, New List(Of FoodAlternatingQuantity) From {
+            New FoodAlternatingQuantity With {.FoodSubcategoryID = milk(0).ID, .Month1Quantity = 2}, New FoodAlternatingQuantity With {.FoodSubcategoryID = milk(1).ID, .Month1Quantity = 3}})
+        FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(package.ID, New List(Of FoodAlternatingQuantity) From {
+            New FoodAlternatingQuantity With {.FoodSubcategoryID = milk(0).ID, .Month1Quantity = 7}})
+        Dim kept = FoodAlternatingQuantity.GetAlternatingQuantitiesByFoodClassificationID(package.ID)
+        Return package.ID & " " & kept.Count & " " & kept.Single().Month1Quantity
     End Function
 
     ''' <summary>Merges a plain-text family template, one of whose fields no record has, for a queued family communication.</summary>

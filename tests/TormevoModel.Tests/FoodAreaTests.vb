@@ -121,6 +121,32 @@ Public Class FoodAreaTests
     Public Sub VoidAndPaymentOverrideReasonsAreSeeded()
         Assert.Equal("True|True", m_Client.SeededReasons())
     End Sub
+
+    <Fact>
+    Public Sub ApprovedFoodSearchFindsTheMilkSubcategoriesAndActiveOnlyThoseRunningToday()
+        Assert.Equal("True/True True/True True/False", m_Client.SearchMilk(77041))
+    End Sub
+
+    <Fact>
+    Public Sub AMaintainedApprovedFoodKeepsItsOptionalSubcategoryAndItsFoodsQuantities()
+        Assert.Equal("Cereal Quantity on a specific check|Breakfast cereal False False|24/30,24/30,24/30", m_Client.MaintainInfantCereal())
+    End Sub
+
+    <Fact>
+    Public Sub CategoryMaximumsLoadEachCategorysPackageAndKeepAChangedMaximum()
+        Assert.Equal("1:2 5:2 2:2 3:2 13:1 20:2|6 5 4", m_Client.CategoryMaximums())
+    End Sub
+
+    <Fact>
+    Public Sub DefaultPackagesOfAPregnantWomanAnInfantAndAChildListTheirFoods()
+        Assert.Equal({"Whole milk 4,Breakfast cereal 36", "Milk-based infant formula 806", "Low-fat milk 4,Breakfast cereal 36"}, m_Client.DefaultPackages())
+    End Sub
+
+    <Fact>
+    Public Sub StandardPackagesOfferTheirFoodsToTheManualAndVendorInstruments()
+        Assert.Equal({"Pregnant woman standard package: Whole milk 4/4/4,Breakfast cereal 36/36/36", "Child 2 to 4 years standard package: Low-fat milk 4/4/4,Breakfast cereal 36/36/36"},
+                     m_Client.StandardPackages())
+    End Sub
 End Class
 
 ''' <summary>The food calls of the tests, made in the client's domain.</summary>
@@ -412,5 +438,77 @@ Public Class FoodAreaClient
         Dim voidReasons = Lookup.FIVoidReason.GetActiveFIVoidReasons().Select(Function(r) r.Name).ToList()
         Return (voidReasons.Contains("Lost") AndAlso voidReasons.Contains("Issued in error")).ToString() & "|" &
                Tormevo.Model.Configuration.Current.FIOverridePaymentReasons.Any(Function(r) r.SelectVendor.GetValueOrDefault()).ToString()
+    End Function
+
+    ''' <summary>
+    ''' Search Approved Food for the Milk category after an ended milk subcategory is saved: whether Whole milk, Low-fat milk
+    ''' and the ended one are found, all / active only.
+    ''' </summary>
+    Public Function SearchMilk(Seed As Integer) As String
+        Call New FoodSubcategory With {.FoodCategoryID = 401, .Description = "Chocolate milk " & Seed, .EndDate = Date.Today.AddDays(-1)}.SaveFoodSubcategory()
+        Dim found = New FoodSubcategory().SearchFoodByName("Milk", Nothing).OrderBy(Function(o) o.Description)
+        Dim active = found.Where(Function(f) f.IsActiveNow)
+        Return String.Join(" ", {"Whole milk", "Low-fat milk", "Chocolate milk " & Seed}.Select(Function(d) found.Any(Function(f) f.Description = d) & "/" & active.Any(Function(f) f.Description = d)))
+    End Function
+
+    ''' <summary>
+    ''' Maintain Approved Food Products on Infant cereal, opened and saved as the page does: its category and the distribution
+    ''' rule the page sets apart (ID 3); then, with Breakfast cereal its optional subcategory and its foods' medical-documentation
+    ''' quantity 30, read back: the optional subcategory, whether it has an alternate, its aggregation flag, its foods' quantities.
+    ''' </summary>
+    Public Function MaintainInfantCereal() As String
+        Dim subcategory = FoodSubcategory.GetFoodSubcategoryMaintenanceONLY(4104)
+        Dim rule = Tormevo.Model.Configuration.Current.FoodDistributionRules.Where(Function(r) r.ID = 3).First()
+        Dim foods = Food.GetFoodsBySubcategoryMaintenanceONLY(subcategory.ID)
+        foods.ForEach(Sub(f) f.MedicalDocumentationQuantity = 30)
+        subcategory.ChooseOptionalSubcategory = 4103
+        Call New Food().UpdateFoodDetails(foods)
+        subcategory.SaveFoodSubcategory()
+        Dim kept = FoodSubcategory.GetFoodSubcategoryMaintenanceONLY(4104)
+        Return subcategory.FoodCategory.Description & " " & rule.Name & "|" & FoodSubcategory.GetFoodSubcategory(kept.ChooseOptionalSubcategory.Value).Description & " " &
+            kept.AlternateSubcategory.HasValue & " " & kept.ExcludeFromFamilyAggregation & "|" &
+            String.Join(",", Food.GetFoodsBySubcategoryMaintenanceONLY(4104).Select(Function(f) f.MaximumQuantity & "/" & f.MedicalDocumentationQuantity))
+    End Function
+
+    ''' <summary>
+    ''' Edit Category Maximums' loads as the page makes them, by the seeded categories' IDs: Pregnant (age 7, amount 1) and as a
+    ''' mother of multiples, Breastfeeding (7, 1), Postpartum (7, 1), Infant (1 to 3 months, full formula), Child (1 year, 1):
+    ''' each package with its count of foods; then the multiples' milk saved at maximum 6 and medical documentation 5, read
+    ''' back with its initial quantity.
+    ''' </summary>
+    Public Function CategoryMaximums() As String
+        Dim category = Function(Name As String) Tormevo.Model.Configuration.Current.WICCategories.Single(Function(w) w.Name = Name).ID
+        Dim packages = {FoodClassificationCalculation.GetFoodClassification(category("Pregnant"), 7, 1, False), FoodClassificationCalculation.GetFoodClassification(category("Pregnant"), 7, 1, True),
+            FoodClassificationCalculation.GetFoodClassification(category("Breastfeeding"), 7, 1, False), FoodClassificationCalculation.GetFoodClassification(category("Postpartum"), 7, 1, False),
+            FoodClassificationCalculation.GetFoodClassification(category("Infant"), 2, 5, False), FoodClassificationCalculation.GetFoodClassification(category("Child"), 5, 1, False)}
+        Dim loaded = String.Join(" ", packages.Select(Function(p) p.ID & ":" & Food.GetFoodsByFoodClassificationIDMaintenanceONLY(p.ID).Count))
+        Food.UpdateFoodListByFoodCategory(packages(1).ID, 401, 6, 5)
+        Dim milk = Food.GetFoodsByFoodClassificationIDMaintenanceONLY(packages(1).ID).Single(Function(f) f.FoodCategoryID = 401)
+        Return loaded & "|" & milk.MaximumQuantity & " " & milk.MedicalDocumentationQuantity & " " & milk.InitialQuantity
+    End Function
+
+    ''' <summary>
+    ''' The default food packages of a pregnant woman, an infant of two months on full formula and a child of three (by the food
+    ''' age category of their age): each one's default foods with their initial quantities.
+    ''' </summary>
+    Public Function DefaultPackages() As String()
+        Dim foodsOf = Function(Person As Individual, Category As WicCategory, FormulaGivenAmountID As Integer)
+                          Dim age = New FoodClassificationCalculation(Person, Nothing, Date.Today).DetermineAgeCategory()
+                          Dim package = FoodClassificationCalculation.GetFoodClassification(Category, age.ID, FormulaGivenAmountID, False)
+                          Return String.Join(",", Food.GetDefaultFoodPrescription(package.ID).Select(Function(f) f.GetFoodSubcategory().Description & " " & f.InitialQuantity))
+                      End Function
+        Return {foodsOf(New Woman With {.DateOfBirth = Date.Today.AddYears(-25)}, WicCategory.Pregnant, 1),
+                foodsOf(New Child With {.DateOfBirth = Date.Today.AddMonths(-2)}, WicCategory.Infant, 5),
+                foodsOf(New Child With {.DateOfBirth = Date.Today.AddYears(-3)}, WicCategory.Child, 1)}
+    End Function
+
+    ''' <summary>
+    ''' The standard packages Generate Manual FIs and Vendor Food Instrument Generation offer, each with the foods of its
+    ''' instruments (those of an initial quantity): initial / maximum / medical-documentation quantity.
+    ''' </summary>
+    Public Function StandardPackages() As String()
+        Return FoodIssuance.GetStandardPackageTypes().Select(Function(t) t.Name & ": " & String.Join(",",
+            Food.GetDefaultFoodPrescription(DataServicesFactory.GetFoodDataService().GetManualTemplate(t.ID).FoodClassificationID.Value).
+                Select(Function(f) f.GetFoodSubcategory().Description & " " & f.InitialQuantity & "/" & f.MaximumQuantity & "/" & f.MedicalDocumentationQuantity.Value))).ToArray()
     End Function
 End Class

@@ -100,7 +100,7 @@ Public Class ParticipantsAreaTests
 
     <Fact>
     Public Sub ReloadedApplicationIsTheOneLastStored()
-        Assert.Equal(7, m_Client.ReloadApplication())
+        Assert.Equal(4, m_Client.ReloadApplication())
     End Sub
 
     <Fact>
@@ -305,7 +305,7 @@ Public Class ParticipantsAreaClient
 
     ''' <summary>Stores an application of an individual, then reloads the individual's; its WIC category ID.</summary>
     Public Function ReloadApplication() As Integer
-        Dim application As New Application With {.IndividualID = 9601, .WICCategoryID = 7}
+        Dim application As New Application With {.IndividualID = 9601, .WICCategoryID = 4}
         application.UpdateApplicationAsExpired()
         Dim individual As New Individual With {.ID = 9601}
         individual.ReloadApplication()
