@@ -6,7 +6,7 @@ Namespace Tormevo.Model
     Public Class FoodSubcategory
         Inherits ModelBase
 
-        ' <summary>The ID of the subcategory that may be given instead of this one; Nothing for none.</summary>
+        ''' <summary>The ID of the subcategory that may be given instead of this one; Nothing for none.</summary>
         Public Property AlternateSubcategory As Integer?
         Public Property BabyFoodSubstitutionRate As Decimal
         Public Property CanAlter As Boolean
@@ -18,7 +18,7 @@ Namespace Tormevo.Model
         Public Property CanSubstituteForEgg As Boolean
         Public Property CanSubstituteForMilk As Boolean
         Public Property CashSubstitutionRate As Decimal
-        ' <summary>The ID of the subcategory that may be chosen with this one (or option); Nothing for none.</summary>
+        ''' <summary>The ID of the subcategory that may be chosen with this one (or option); Nothing for none.</summary>
         Public Property ChooseOptionalSubcategory As Integer?
         Public Property Description As String
         Public Property DescriptionWithOptionalFoodSubcategory As String

@@ -4,12 +4,12 @@ Namespace Tormevo.Model
     ''' of its WIC category (Lookup.WICCategory, ctWICCategoryID): 1 pregnant, 2 breastfeeding,
     ''' 3 postpartum (non-breastfeeding), 4 infant, 5 child; the other names the screens use either
     ''' stand for one of these or take a value that no WIC category has.
-    ''' ToString (a seeded category's CategoryCode) gives the name that Enum's binary search over the
-    ''' values finds, equal values taken in the order declared: each category's own name stands where
-    ''' that search finds it, so the other names of a category stand around it in this order.
+    ''' ToString gives the name that Enum's binary search over the values finds (equal values in the
+    ''' order declared); each stored category's own name stands where that search finds it, its other
+    ''' names around it, so ToString gives that name (the seeded category's CategoryCode).
     ''' </summary>
     Public Enum WicCategory
-        ' A new individual's category before one is set (a value is sent only by its name).
+        ' A new individual's category before one is set (the services send an enum value by its name, so 0 needs one).
         None = 0
         Pregnant = 1
         Prenatal = 1
