@@ -32,7 +32,7 @@ Public Class FoodIssuanceJoinsTests
     ''' <summary>Search EBT transactions by vendor: a redemption row carries the purchases type and opens its purchase lines.</summary>
     <Fact>
     Public Sub RedemptionRowOpensAsPurchase()
-        Assert.Equal("True 1", m_Client.SeededRedemptionRow())
+        Assert.Equal("True 1 Purchase", m_Client.SeededRedemptionRow())
     End Sub
 
     ''' <summary>Food instrument details (from Void FI): a voided instrument shows the reason it was voided for.</summary>
@@ -84,12 +84,13 @@ Public Class FoodIssuanceJoinsClient
         Return String.Join(",", issued.SelectMany(Function(c) c.SubCats).Where(Function(s) s.FoodSubCategory.ID = SubcategoryID).Select(Function(s) s.DisplayOfSubCatQuantity))
     End Function
 
-    ''' <summary>The seeded redemption's row in the vendor search of its day: "is a purchase, purchase lines".</summary>
+    ''' <summary>The seeded redemption's row in the vendor search of its day: "is a purchase, purchase lines, its transaction type as the override pages name it".</summary>
     Public Function SeededRedemptionRow() As String
         Dim rows = EBTRedemptionTransaction.GetAllEBTTransactionDetailsForVendorView(New EBTTransactionByVendorSearchCriteria With {.StartDate = #1/15/2025#, .EndDate = #1/15/2025#, .StartRow = "1", .TakeRecordCount = 30})
         Dim row = rows.Single(Function(r) r.ActivityId = 27001)
         Dim purchase = New EBTRedemptionTransaction().GetEBTRedemptionTransactionDetails(row.ActivityId).Item1
-        Return (row.ActivityTypeID = JournalActivityTypes.Purchases) & " " & purchase.EBTRedemptionTransactionDetails.Count
+        Return (row.ActivityTypeID = JournalActivityTypes.Purchases) & " " & purchase.EBTRedemptionTransactionDetails.Count & " " &
+            Configuration.Current.EBTRedemptionTransactionTypes.Where(Function(t) t.ID = purchase.ctEBTRedemptionTransactionTypeID).FirstOrDefault.Name
     End Function
 
     ''' <summary>Voids an instrument of the family for the reason; the void reason the details screen reads.</summary>
