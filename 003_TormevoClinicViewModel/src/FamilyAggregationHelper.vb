@@ -30,7 +30,11 @@ Public Class FamilyAggregationHelper
         m_ParticipationMonths = ParticipationMonths
         m_FoodPrescriptions = FoodPrescriptions
         EndIssuanceMonthIndex = Math.Max(0, Me.PreparedFoodInstruments.Count - 1)
-        Me.FoodIssuanceMembers = FoodIssuanceMembers.Select(Function(m) New FoodInstrumentIssuanceHelper(m, Participations, DelayedSignatureParticipations, PreparedFoodInstruments, ParticipationMonths, AllowFourthMonthOfIssuance)).ToList()
+        ' Each member with its own participations; on this page every member can be marked attended (the class
+        ' attendance screen narrows that to its topic's categories).
+        Me.FoodIssuanceMembers = FoodIssuanceMembers.Select(Function(m) New FoodInstrumentIssuanceHelper(m, Participations.Where(Function(p) p.IndividualID = m.Individual.ID).ToList(),
+            DelayedSignatureParticipations.Where(Function(p) p.IndividualID = m.Individual.ID).ToList(), PreparedFoodInstruments, ParticipationMonths, AllowFourthMonthOfIssuance) With {.IsAttendedEnabled = True}).ToList()
+        UpdateFamilyIssuanceAggregation()
     End Sub
 
     Public Property FoodIssuanceMembers As List(Of FoodInstrumentIssuanceHelper)
@@ -60,6 +64,7 @@ Public Class FamilyAggregationHelper
                 member.IsAttended = value
             Next
             SetIsAttended(value)
+            AggregateMonthlyFoods()
             RaiseEvent OnFamilyAggregationUpdate(True)
         End Set
     End Property
@@ -81,6 +86,7 @@ Public Class FamilyAggregationHelper
         For Each member In FoodIssuanceMembers
             member.SetIsSelected(Value)
         Next
+        AggregateMonthlyFoods()
         RaisePropertyChanged("IsSelected")
     End Sub
 
@@ -121,12 +127,25 @@ Public Class FamilyAggregationHelper
         UpdateFamilyIssuanceAggregation()
     End Sub
 
-    ''' <summary>Re-checks each member's eligibility and tells the screen to refresh.</summary>
+    ''' <summary>Re-checks each member's eligibility, aggregates each month's foods again and tells the screen to refresh.</summary>
     Public Sub UpdateFamilyIssuanceAggregation()
         For Each member In FoodIssuanceMembers
             member.UpdateEligibility()
         Next
+        AggregateMonthlyFoods()
         RaiseEvent OnFamilyAggregationUpdate(False)
+    End Sub
+
+    ''' <summary>
+    ''' Each prepared month holds the foods of the members issued that month (GetMonthlyFoodIssuanceMembers), from the
+    ''' prescriptions in effect on its first day to use, the first month prorated; a month shows when it holds food.
+    ''' </summary>
+    Private Sub AggregateMonthlyFoods()
+        For MonthIndex As Integer = 0 To PreparedFoodInstruments.Count - 1
+            Dim Month As FoodInstrumentIssuancePreviewHelper = PreparedFoodInstruments(MonthIndex)
+            Month.CreateFoodIssuanceAggregationList(Model.FoodIssuance.AggregateMonthlyFoodPrescriptions(GetMonthlyFoodIssuanceMembers(MonthIndex), m_FoodPrescriptions, Month.FDTU, MonthIndex = 0))
+            Month.ShowAggregation = Month.FoodIssuanceAggregationList.Count > 0
+        Next
     End Sub
 
     Public Sub OnFormulaWizardUpdate(Wizard As FormulaWizard)

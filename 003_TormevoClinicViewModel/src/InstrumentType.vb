@@ -11,9 +11,10 @@ Public Enum InstrumentType
     <EnumExtensions.StringValueAttribute("FMFI")> FarmersMarket                ' FMFI
     <EnumExtensions.StringValueAttribute("FPFI")> ForcePay                     ' FPFI
     <EnumExtensions.StringValueAttribute("Unknown")> Unknown                   ' Unknown - new
-    ' Check-printing names for the members above (same values, so nothing shifts).
-    FoodCheck = FoodInstrument
-    ManualFoodCheck = ManualFoodInstrument
-    MnlCashValueVoucher = ManualCashValueVoucher
+    ' Check-printing names for the members above (same values, so nothing shifts), with the same labels: a value's
+    ' name (ToString) may be either member's, and GetStringValue reads the label of the member it names.
+    <EnumExtensions.StringValueAttribute("WICFI")> FoodCheck = FoodInstrument
+    <EnumExtensions.StringValueAttribute("MFI")> ManualFoodCheck = ManualFoodInstrument
+    <EnumExtensions.StringValueAttribute("MCVV")> MnlCashValueVoucher = ManualCashValueVoucher
 End Enum
 #End Region

@@ -608,9 +608,10 @@ Partial Public Class PrepareFamilyFoodInstruments
     End Function
 
     ''' <summary>
-    ''' Copies the IDs and serial numbers the issuance gave the saved instruments onto the
-    ''' distributed instruments, in the order they were sent; the inventory transactions of a
-    ''' formula return are added to that list when one is given.
+    ''' Copies the IDs and serial numbers the issuance gave the saved instruments, and their saved
+    ''' details (with the food subcategories the printing reads), onto the distributed instruments,
+    ''' in the order they were sent; the inventory transactions of a formula return are added to
+    ''' that list when one is given.
     ''' </summary>
     Private Sub PopulateIDsAndSerialNumbers(ByVal IssuanceReturnObjects As List(Of FoodIssuanceReturnObject),
                                             ByVal IssuanceParams As List(Of Model.FoodIssuanceParameter),
@@ -623,6 +624,7 @@ Partial Public Class PrepareFamilyFoodInstruments
         For Index As Integer = 0 To Math.Min(Saved.Count, DistributedFoodInstruments.Count) - 1
             DistributedFoodInstruments(Index).ID = Saved(Index).ID
             DistributedFoodInstruments(Index).SerialNumber = Saved(Index).SerialNumber
+            DistributedFoodInstruments(Index).FoodInstrumentDetails = Saved(Index).FoodInstrumentDetails
         Next
     End Sub
 

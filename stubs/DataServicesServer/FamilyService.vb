@@ -26,8 +26,8 @@ Public Class FamilyService
 
 
     Public Function GetFamily(FamilyID As Integer) As Family Implements IFamilyDataService.GetFamily
-        ' The family with its clinic and its stored individuals; the living ones are those with no deceased date.
-        Dim family = LinkClinic(Table(Of Family).Find(FamilyID))
+        ' The family with its clinic, its issuance frequency and its stored individuals; the living ones are those with no deceased date.
+        Dim family = LinkIssuanceFrequency(LinkClinic(Table(Of Family).Find(FamilyID)))
         If family Is Nothing Then Return Nothing
         family.AllIndividuals = GetIndividuals(FamilyID)
         family.LivingIndividuals = family.AllIndividuals.Where(Function(i) Not i.DeceasedDate.HasValue).ToList()
@@ -40,10 +40,10 @@ Public Class FamilyService
     End Function
 
     Public Function GetIndividual(IndividualID As Integer) As Individual Implements IFamilyDataService.GetIndividual
-        ' With its family (and the family's clinic) and its application.
+        ' With its family (and the family's clinic and issuance frequency) and its application.
         Dim individual = Table(Of Individual).Find(IndividualID)
         If individual Is Nothing Then Return Nothing
-        individual.Family = LinkClinic(Table(Of Family).Find(individual.FamilyID))
+        individual.Family = LinkIssuanceFrequency(LinkClinic(Table(Of Family).Find(individual.FamilyID)))
         LinkApplication(IndividualID)
         Return individual
     End Function

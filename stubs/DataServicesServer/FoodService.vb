@@ -317,6 +317,8 @@ Public Class FoodService
                 For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
                     detail.ID = 0
                     detail.FoodInstrumentID = fi.ID
+                    ' Answered with its food subcategory, which the instrument's printing reads.
+                    If detail.FoodSubcategory Is Nothing Then detail.FoodSubcategory = Table(Of FoodSubcategory).Find(detail.FoodSubcategoryID)
                     Table(Of FoodInstrumentDetail).Save(detail)
                 Next
                 issued.Add(fi)
@@ -432,8 +434,9 @@ Public Class FoodService
     End Function
 
     Public Function GetEligibleFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFoodInstrumentIssuanceMembers
-        ' The family's members certified today, each with the certification.
-        Return CertifiedMembers(Family).Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
+        ' The family's members certified today, each with the certification and the family's issuance frequency.
+        Return CertifiedMembers(Family).Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True,
+            .IssuanceFrequency = LinkIssuanceFrequency(Family).IssuanceFrequency}).ToList()
     End Function
 
     Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
@@ -444,7 +447,11 @@ Public Class FoodService
     End Function
 
     Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay) Implements IFoodDataService.GetFamilyIssuanceDays
-        Return Table(Of FamilyIssuanceDay).Where(Function(d) d.FamilyID = FamilyID)
+        ' The day the issuance-day popup saved on the family (Family.IssuanceDay) first, then any other days kept for it.
+        Dim days = Table(Of FamilyIssuanceDay).Where(Function(d) d.FamilyID = FamilyID)
+        Dim saved As Integer? = Table(Of Family).Find(FamilyID)?.IssuanceDay
+        If saved.HasValue Then days.Insert(0, New FamilyIssuanceDay(saved.Value) With {.FamilyID = FamilyID})
+        Return days
     End Function
 
     Public Function GetAllDelayedSignatureFoodInstruments() As List(Of FoodInstrument) Implements IFoodDataService.GetAllDelayedSignatureFoodInstruments
@@ -509,10 +516,13 @@ Public Class FoodService
     End Function
 
     Public Function GetCurrentFoodInstrumentParticipations(FamilyID As Integer) As List(Of Participation) Implements IFoodDataService.GetCurrentFoodInstrumentParticipations
-        ' The live participations of the family's members in the participation month of today.
+        ' The live participations of the family's members in the participation month of today and the months after it
+        ' (benefits are issued ahead), each with its individual.
         Dim memberIDs = Table(Of Individual).Where(Function(i) i.FamilyID = FamilyID).Select(Function(i) i.ID).ToList()
-        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= Date.Today AndAlso Date.Today <= m.EndDate.Date).Select(Function(m) m.ID).ToList()
-        Return Table(Of Participation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso monthIDs.Contains(p.ParticipationMonthID) AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded)
+        Dim monthIDs = Table(Of ParticipationMonth).Where(Function(m) Date.Today <= m.EndDate.Date).Select(Function(m) m.ID).ToList()
+        Dim current = Table(Of Participation).Where(Function(p) memberIDs.Contains(p.IndividualID) AndAlso monthIDs.Contains(p.ParticipationMonthID) AndAlso Not p.IsDeleted AndAlso Not p.IsDisregarded)
+        current.ForEach(Sub(p) p.Individual = Table(Of Individual).Find(p.IndividualID))
+        Return current
     End Function
 
     Public Function GetCurrentFarmersMarketFoodInstrumentParticipations(FamilyID As Integer) As List(Of FarmersMarketParticipation) Implements IFoodDataService.GetCurrentFarmersMarketFoodInstrumentParticipations

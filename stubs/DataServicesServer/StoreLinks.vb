@@ -44,6 +44,17 @@ Friend Module StoreLinks
         Return Family
     End Function
 
+    ''' <summary>
+    ''' The family (Nothing passes) with its issuance frequency, as a read of the family joins it: the code-table row of its
+    ''' IssuanceFrequencyID, else the system configuration's (whose IssuanceFrequency holds that row's ID).
+    ''' </summary>
+    Friend Function LinkIssuanceFrequency(Family As Family) As Family
+        If Family Is Nothing Then Return Nothing
+        Dim configured = Table(Of SystemConfiguration).All().FirstOrDefault()
+        Family.IssuanceFrequency = LookupTable(Of Lookup.IssuanceFrequency).Find(If(Family.IssuanceFrequencyID, If(configured Is Nothing, 0, configured.IssuanceFrequency)))
+        Return Family
+    End Function
+
     ''' <summary>A shallow copy of the stored row (its lists shared); Nothing for Nothing.</summary>
     Private Function CopyOf(Of T As ModelBase)(Row As T) As T
         If Row Is Nothing Then Return Nothing

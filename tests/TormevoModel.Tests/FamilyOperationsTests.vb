@@ -18,6 +18,12 @@ Public Class FamilyOperationsTests
         Assert.Equal("Denver East Clinic|Denver Local Agency|Colorado State WIC Agency", m_Client.ClinicChain(ClinicID:=2001))
     End Sub
 
+    ''' <summary>A read family has the system configuration's issuance frequency (ID 1, a month) until the frequency popup saves its own.</summary>
+    <Fact>
+    Public Sub ReadFamilyHasItsIssuanceFrequency()
+        Assert.Equal("1|3", m_Client.IssuanceFrequencyMonths(FrequencyID:=3))
+    End Sub
+
 End Class
 
 ''' <summary>The participant comment and family read calls of the tests, made in the client's domain.</summary>
@@ -47,6 +53,21 @@ Public Class FamilyOperationsClient
         Assert.True(created.SaveFamilyAndIndividuals(New List(Of Individual)))
         Dim clinic = Family.GetFamily(created.ID).Clinic
         Return clinic.DisplayName & "|" & clinic.LocalAgency.DisplayName & "|" & clinic.LocalAgency.StateAgency.StateAgencyName
+    End Function
+
+    ''' <summary>
+    ''' The months of a new family's issuance frequency as GetFamily reads it, then, once the frequency popup saved the one of
+    ''' FrequencyID (ConfigureIssuanceFrequency.SaveFamily), as its member's family reads it.
+    ''' </summary>
+    Public Function IssuanceFrequencyMonths(FrequencyID As Integer) As String
+        Dim member As New Woman With {.FirstName = "Ann", .LastName = "Frequency", .IsWoman = True}
+        Dim created As New Family With {.ClinicID = 1}
+        Assert.True(created.SaveFamilyAndIndividuals(New List(Of Individual) From {member}))
+        Dim family = Tormevo.Model.Family.GetFamily(created.ID)
+        Dim before = family.IssuanceFrequency.NumberOfMonths
+        family.IssuanceFrequencyID = FrequencyID
+        family.UpdateIssuanceFrequency()
+        Return before & "|" & Tormevo.Model.Family.GetIndividual(member.ID).Family.IssuanceFrequency.NumberOfMonths
     End Function
 
 End Class

@@ -12,7 +12,7 @@ Namespace Tormevo.Model.Lookup
         Public Property MaxLength As Integer?
         Public Property Pitch As Integer?
         Public Property [Type] As String
-        Public Property Value As Decimal
+        Public Property Value As String
         Public Property ctFontID As Integer?
         Public Property ctFontStyleID As Integer?
         Public Property ctFontWeightID As Integer?

@@ -185,6 +185,27 @@ Namespace Tormevo.Model
             End If
         End Sub
 
+        ''' <summary>
+        ''' The foods of one issuance month: the details of each member's prescription in effect on the month's first day to
+        ''' use (its pair in Prescriptions, as FoodPrescription.GetFoodPrescriptions gives them), in the first month times the
+        ''' member's first-month proration (floored), summed per food subcategory and alternate funding source; foods that come
+        ''' to nothing are left out.
+        ''' </summary>
+        Public Shared Function AggregateMonthlyFoodPrescriptions(Members As IEnumerable(Of FoodInstrumentIssuance), Prescriptions As IEnumerable(Of Tuple(Of Date, FoodPrescription)), FirstUseDate As Date, IsFirstMonth As Boolean) As List(Of FoodIssuanceAggregation)
+            Dim foods As New List(Of FoodIssuanceAggregation)
+            For Each member In Members
+                Dim prescription = Prescriptions.Where(Function(p) p.Item1.Date = FirstUseDate.Date AndAlso p.Item2.IndividualID = member.Individual.ID).Select(Function(p) p.Item2).FirstOrDefault()
+                If prescription Is Nothing Then Continue For
+                Dim share As Decimal = If(IsFirstMonth AndAlso member.FirstBenefitProration IsNot Nothing, member.FirstBenefitProration.ProrationPercentage / 100D, 1D)
+                For Each detail In prescription.FoodPrescriptionDetails.Where(Function(d) d.FoodSubcategory IsNot Nothing)
+                    foods.Add(New FoodIssuanceAggregation(detail.FoodSubcategory, CInt(Math.Floor(detail.Quantity * share))) With {.AlternateFundingSourceID = detail.ctAlternateFundingSouceID.GetValueOrDefault()})
+                Next
+            Next
+            Return foods.GroupBy(Function(a) Tuple.Create(a.FoodSubCategory.ID, a.AlternateFundingSourceID)).
+                Select(Function(g) New FoodIssuanceAggregation(g.First().FoodSubCategory, g.Sum(Function(a) a.Quantity)) With {.AlternateFundingSourceID = g.Key.Item2}).
+                Where(Function(a) a.Quantity > 0).ToList()
+        End Function
+
 
         ''' <summary>
         ''' The benefits of each first day to use (Item1) aggregated, one row per food subcategory,

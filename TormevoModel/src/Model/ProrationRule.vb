@@ -12,5 +12,8 @@ Namespace Tormevo.Model
         ''' <summary>The last day of the month the rule applies to.</summary>
         Public Property EndDay As Integer
 
+        ''' <summary>The percent of a full month's foods that the first month gives (100 full, 50 half).</summary>
+        Public Property ProrationPercentage As Decimal
+
     End Class
 End Namespace
