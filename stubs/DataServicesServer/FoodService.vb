@@ -313,12 +313,11 @@ Public Class FoodService
                 Dim firstDay As Date = If(fi.FirstUseDate, fi.IssuedDate.Value).Date
                 If fi.ParticipationMonthID = 0 Then fi.ParticipationMonthID = If(Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= firstDay AndAlso firstDay <= m.EndDate.Date).FirstOrDefault()?.ID, 0)
                 fi.IsOnline = Not Offline
+                LinkFoodSubcategories(fi)
                 Table(Of FoodInstrument).Save(fi)
                 For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
                     detail.ID = 0
                     detail.FoodInstrumentID = fi.ID
-                    ' Answered with its food subcategory, which the instrument's printing reads.
-                    If detail.FoodSubcategory Is Nothing Then detail.FoodSubcategory = Table(Of FoodSubcategory).Find(detail.FoodSubcategoryID)
                     Table(Of FoodInstrumentDetail).Save(detail)
                 Next
                 issued.Add(fi)
@@ -591,8 +590,16 @@ Public Class FoodService
     End Function
 
     Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer Implements IFoodDataService.SaveFoodInstrument
+        LinkFoodSubcategories(FoodInstrument)
         Return Table(Of FoodInstrument).Save(FoodInstrument)
     End Function
+
+    ''' <summary>The instrument's details with their food subcategories, as a read joins them (the check printing reads them).</summary>
+    Private Shared Sub LinkFoodSubcategories(Instrument As FoodInstrument)
+        For Each detail In If(Instrument.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+            If detail.FoodSubcategory Is Nothing Then detail.FoodSubcategory = Table(Of FoodSubcategory).Find(detail.FoodSubcategoryID)
+        Next
+    End Sub
 
     Public Function SaveFoodSubcategory(FoodSubcategory As FoodSubcategory) As Integer Implements IFoodDataService.SaveFoodSubcategory
         Return Table(Of FoodSubcategory).Save(FoodSubcategory)
