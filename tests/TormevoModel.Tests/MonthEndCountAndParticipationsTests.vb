@@ -23,6 +23,18 @@ Public Class MonthEndCountAndParticipationsTests
         Assert.Equal("Eve,Tom", m_Client.IssueAndSign(LastName:="Issued33", FoodClassificationIDs:={2, 21}))
     End Sub
 
+    ''' <summary>
+    ''' Prepare Food Instruments for a family with its issuance day (the 20th, half benefits the first month) and two months'
+    ''' frequency set in their popups: each month's instrument holds the members' prescribed foods, and issuing both months
+    ''' again after signing is disregarded.
+    ''' </summary>
+    <Fact>
+    Public Sub PreparedMonthsHoldPrescribedFoodsAndAreIssuedOnce()
+        Assert.Equal("Whole milk 2, Breakfast cereal 36, Milk-based infant formula 403, Low-fat milk 2|" &
+                     "Whole milk 4, Breakfast cereal 72, Milk-based infant formula 806, Low-fat milk 4|6 of 6 disregarded",
+                     m_Client.PrepareIssueAndSignTwice(IssuanceDay:=20, FoodClassificationIDs:={4, 10, 21}))
+    End Sub
+
 End Class
 
 ''' <summary>The calls of MonthEndCountAndParticipationsTests, made in the client's domain.</summary>
@@ -84,6 +96,67 @@ Public Class MonthEndCountAndParticipationsClient
         FoodIssuance.SignFoodInstruments(signature.ID, issued, parameter.ParticipationsTemporaryStorage)
         Dim counted = FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID).Select(Function(p) p.IndividualID).ToList()
         Return String.Join(",", members.Where(Function(m) counted.Contains(m.ID)).Select(Function(m) m.FirstName))
+    End Function
+
+    ''' <summary>
+    ''' A new family of a postpartum woman, an infant and a child, certified and prescribed their packages' foods two months ago
+    ''' (FoodClassificationIDs in member order), with its issuance day and a two-month frequency saved as the popups save them,
+    ''' issued twice as the page issues: the months from the day read back, each month's foods as FamilyAggregationHelper fills
+    ''' them, an instrument a month, the members' participations signed. Answers the first issuance's foods, a month each, and
+    ''' how many of the second issuance's participations are disregarded.
+    ''' </summary>
+    Public Function PrepareIssueAndSignTwice(IssuanceDay As Integer, FoodClassificationIDs As Integer()) As String
+        Dim members As New List(Of Individual) From {
+            New Woman With {.FirstName = "Pia", .LastName = "Prepared42", .DateOfBirth = #1993-02-03#, .IsWoman = True},
+            New Child With {.FirstName = "Ian", .LastName = "Prepared42", .DateOfBirth = Date.Today.AddMonths(-2), .IsChild = True},
+            New Child With {.FirstName = "Cy", .LastName = "Prepared42", .DateOfBirth = #2023-04-05#, .IsChild = True}}
+        Dim created As New Family With {.ClinicID = 1, .ParentGuardian1 = New ParentGuardianCareTaker With {.FirstName = "Pia", .LastName = "Prepared42"}}
+        Assert.True(created.SaveFamilyAndIndividuals(members))
+        For Each member In members
+            DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = member.ID, .StartDate = Date.Today.AddMonths(-2), .EndDate = Date.Today.AddMonths(6)})
+            Dim prescription As New FoodPrescription With {.IndividualID = member.ID, .FoodClassificationID = FoodClassificationIDs(members.IndexOf(member)), .PrescriptionDate = Date.Today.AddMonths(-2)}
+            prescription.FoodPrescriptionDetails = Food.GetDefaultFoodPrescription(prescription.FoodClassificationID).Select(Function(f) New FoodPrescriptionDetail With {
+                .FoodSubcategory = f.GetFoodSubcategory(), .FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = CInt(f.InitialQuantity)}).ToList()
+            prescription.Save()
+        Next
+        Dim family = Tormevo.Model.Family.GetFamily(created.ID)
+        family.IssuanceDay = IssuanceDay
+        family.UpdateFamilyIssuanceDay(False)
+        family.IssuanceFrequencyID = 2
+        family.UpdateIssuanceFrequency()
+
+        family = Tormevo.Model.Family.GetFamily(created.ID)
+        Dim day As New FamilyIssuanceDay(FoodIssuance.GetFamilyIssuanceDays(family.ID)(0).IssuanceDay)
+        Dim first, last As Date
+        day.DetermineCurrentMonthIssuanceDays(first, last)
+        Dim months = {Tuple.Create(first, last), day.GetNextFoodIssuanceAggregationDates(first, last)}.Take(family.IssuanceFrequency.NumberOfMonths).ToList()
+        Dim issued = FoodIssuance.GetEligibleFoodInstrumentIssuanceMembers(family)
+        issued.ForEach(Sub(m) m.FirstBenefitProration = FoodIssuance.GetFirstMonthBenefitProration(day.IssuanceDay))
+        Dim prescriptions = FoodPrescription.GetFoodPrescriptions(issued.Select(Function(m) m.Individual.ID).ToList(), months.Select(Function(m) m.Item1).ToList())
+        FoodAlternatingQuantity.ApplyAlternatingQuantityRules(prescriptions, months.Select(Function(m) m.Item2).ToList())
+
+        Dim issue = Function() As FoodIssuanceParameter
+                        Dim parameter As New FoodIssuanceParameter With {.ClinicID = 1}
+                        For Each span In months
+                            Dim foods = FoodIssuance.AggregateMonthlyFoodPrescriptions(issued, prescriptions, span.Item1, months.IndexOf(span) = 0)
+                            parameter.FoodInstrumentsNormal.Add(New FoodInstrument With {.FamilyID = family.ID, .ClinicID = 1, .FirstUseDate = span.Item1, .LastUseDate = span.Item2, .IssuedDate = Date.Now,
+                                .PrintName = family.ParentGuardian1.FullName, .FoodInstrumentDetails = foods.Select(Function(a) New FoodInstrumentDetail With {.FoodSubcategoryID = a.FoodSubCategory.ID, .Quantity = a.Quantity}).ToList()})
+                            Dim participationMonthID = ParticipationMonth.GetParticipationMonth(span.Item2).ID
+                            parameter.ParticipationsTemporaryStorage.AddRange(issued.Select(Function(m) New DelayedSignatureParticipation With {.OperationalParticipationMonthID = participationMonthID,
+                                .ParticipationMonthID = participationMonthID, .IndividualID = m.Individual.ID, .ClinicID = family.Clinic.ID, .FoodClassificationID = m.RetrieveFoodPrescription(span.Item1).FoodClassificationID}))
+                        Next
+                        Participation.DisregardSecondParticipationInMonth(parameter.ParticipationsTemporaryStorage, FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID))
+                        Dim instruments = FoodIssuanceParameter.ReplacementIssuance(1, New List(Of FoodIssuanceParameter) From {parameter}).Single().IssuedFoodInstruments
+                        Dim signature As New Signature With {.LocalFilePath = "Signature_" & family.ID & ".png", .DateTimeCaptured = Date.Now}
+                        signature.Save()
+                        FoodIssuance.SignFoodInstruments(signature.ID, instruments, parameter.ParticipationsTemporaryStorage)
+                        parameter.FoodInstrumentsNormal = instruments
+                        Return parameter
+                    End Function
+        Dim firstIssuance = issue()
+        Dim again = issue().ParticipationsTemporaryStorage
+        Return String.Join("|", firstIssuance.FoodInstrumentsNormal.Select(Function(fi) String.Join(", ", fi.FoodInstrumentDetails.Select(Function(d) d.FoodSubcategory.Description & " " & d.Quantity)))) &
+            "|" & again.Where(Function(p) p.IsDisregarded).Count() & " of " & again.Count & " disregarded"
     End Function
 
 End Class
