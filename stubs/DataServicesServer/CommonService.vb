@@ -31,12 +31,13 @@ Public Class CommonService
     End Function
 
     Public Function GetStateAgencies() As List(Of StateAgency) Implements ICommonDataService.GetStateAgencies
-        ' Each state agency comes with its local agencies, each with its clinics.
+        ' Each state agency comes with its local agencies, each with its clinics, each clinic with its local agency (the
+        ' signed-in user's clinic, Clinic.Current, is one of these and pages read its LocalAgency.StateAgencyID).
         Dim states = Table(Of StateAgency).All()
         For Each state In states
             state.LocalAgencies = Table(Of LocalAgency).Where(Function(l) l.StateAgencyID = state.ID)
             For Each local In state.LocalAgencies
-                local.Clinics = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = local.ID)
+                local.Clinics = Table(Of Clinic).Where(Function(c) c.LocalAgencyID = local.ID).Select(AddressOf WithLocalAgency).ToList()
             Next
         Next
         Return states

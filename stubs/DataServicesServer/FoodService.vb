@@ -440,10 +440,13 @@ Public Class FoodService
     End Function
 
     Public Function GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(Family As Family) As List(Of FoodInstrumentIssuance) Implements IFoodDataService.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers
-        ' The family's members certified today who got no farmers' market instrument this year.
+        ' The family's members certified today who got no farmers' market instrument this year and whose WIC category has a
+        ' farmers' market benefit (FarmersMarketCategoryEligibility), each with that benefit.
         Dim served = Table(Of FarmersMarketFoodInstrument).Where(Function(f) f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Year = Date.Today.Year).Select(Function(f) f.IndividualID).ToList()
-        Return CertifiedMembers(Family).Where(Function(m) Not served.Contains(m.Item1.ID)).
-            Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True}).ToList()
+        Dim benefit = Function(m As Individual) Table(Of FarmersMarketCategoryEligibility).Where(Function(c) c.WICCategory IsNot Nothing AndAlso
+            (TypeOf m Is Woman OrElse TypeOf m Is Child) AndAlso c.WICCategory.ID = CInt(m.GetWICCategory())).FirstOrDefault()?.MaximumBenefit
+        Return CertifiedMembers(Family).Where(Function(m) Not served.Contains(m.Item1.ID) AndAlso benefit(m.Item1) IsNot Nothing).
+            Select(Function(m) New FoodInstrumentIssuance With {.Individual = m.Item1, .Certification = m.Item2, .IsEnable = True, .MaximumBenefit = benefit(m.Item1)}).ToList()
     End Function
 
     Public Function GetFamilyIssuanceDays(FamilyID As Integer) As List(Of FamilyIssuanceDay) Implements IFoodDataService.GetFamilyIssuanceDays

@@ -58,6 +58,14 @@ Friend Module StoreLinks
         Return Family
     End Function
 
+    ''' <summary>A copy of the stored clinic with a copy of its local agency, without the agency's clinics.</summary>
+    Friend Function WithLocalAgency(Clinic As Clinic) As Clinic
+        Dim copy = CopyOf(Clinic)
+        copy.LocalAgency = CopyOf(Table(Of LocalAgency).Find(copy.LocalAgencyID))
+        If copy.LocalAgency IsNot Nothing Then copy.LocalAgency.Clinics = Nothing
+        Return copy
+    End Function
+
     ''' <summary>A shallow copy of the stored row (its lists shared); Nothing for Nothing.</summary>
     Private Function CopyOf(Of T As ModelBase)(Row As T) As T
         If Row Is Nothing Then Return Nothing

@@ -147,6 +147,12 @@ Public Class FoodAreaTests
         Assert.Equal({"Pregnant woman standard package: Whole milk 4/4/4,Breakfast cereal 36/36/36", "Child 2 to 4 years standard package: Low-fat milk 4/4/4,Breakfast cereal 36/36/36"},
                      m_Client.StandardPackages())
     End Sub
+
+    ''' <summary>Prepare Farmers Market FIs on farmers' market EBT: a certified pregnant woman is issued her benefit in the season, once.</summary>
+    <Fact>
+    Public Sub AFamilyInTheSeasonIsIssuedItsFarmersMarketBenefitOnItsEBTAccountOnce()
+        Assert.Equal("6 checks|30 accepted True|1 participation|0 eligible", m_Client.IssueFarmersMarketEBT("Market45"))
+    End Sub
 End Class
 
 ''' <summary>The food calls of the tests, made in the client's domain.</summary>
@@ -510,5 +516,53 @@ Public Class FoodAreaClient
         Return FoodIssuance.GetStandardPackageTypes().Select(Function(t) t.Name & ": " & String.Join(",",
             Food.GetDefaultFoodPrescription(DataServicesFactory.GetFoodDataService().GetManualTemplate(t.ID).FoodClassificationID.Value).
                 Select(Function(f) f.GetFoodSubcategory().Description & " " & f.InitialQuantity & "/" & f.MaximumQuantity & "/" & f.MedicalDocumentationQuantity.Value))).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' A family made by intake with a certified pregnant woman, issued as Prepare Farmers Market FIs issues on farmers' market
+    ''' EBT: the season's period open today (the state's first redemption day of the fiscal year passed), the family's checks
+    ''' (its members' benefits up to the family maximum, in the year's denomination), the family's FMNP account opened, one
+    ''' instrument of her benefit with her participation, sent to EBT. Answers the checks, the instrument and whether EBT took it, her
+    ''' participations in the period and the members eligible afterwards.
+    ''' </summary>
+    Public Function IssueFarmersMarketEBT(LastName As String) As String
+        Dim clinic = AppUser.GetLoggedInUserLocations(1, False).Item1.Single(Function(c) c.ID = 1) ' Clinic.Current once signed in there
+        Dim created As New Family With {.ClinicID = 1, .lkLanguageSpokenID = clinic.Configuration.lkLanguageSpokenID, .PhysicalAddress = New Address With {.CountyID = 1},
+            .ParentGuardian1 = New ParentGuardianCareTaker With {.FirstName = "Fay", .LastName = LastName}}
+        Dim woman As New Woman With {.FirstName = "Fay", .LastName = LastName, .DateOfBirth = #1994-04-04#, .IsWoman = True, .WicCategory = WicCategory.Pregnant}
+        Assert.True(created.SaveFamilyAndIndividuals(New List(Of Individual) From {woman}))
+        DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = woman.ID, .StartDate = Date.Today, .EndDate = Date.Today.AddMonths(6)})
+        Dim family = Tormevo.Model.Family.GetFamily(created.ID)
+
+        Dim season = FoodIssuance.DetermineIfClinicIsInAFarmersMarketSeason(1)
+        Dim members = FoodIssuance.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(family)
+        Dim state = FoodIssuance.GetFarmersMarketStateEligibilityforCurrentYear()
+        ' The page reads the state's rules of FiscalYear.GetCurrent(Federal); SignInTests saves another federal year covering today.
+        Dim rules = FiscalYear.GetFederal().Where(Function(y) y.StartDate <= Date.Today AndAlso Date.Today <= y.EndDate).
+            Select(Function(y) FarmersMarketStateEligibility.GetFarmersMarketStateEligibility(y.ID, clinic.LocalAgency.StateAgencyID)).First(Function(e) e IsNot Nothing)
+        Assert.True(SystemConfiguration.Current.IsFMEBT AndAlso Date.Today >= rules.AvailableStartDate)
+        Dim period = season.FarmersMarketRedemptionPeriods.Where(Function(p) p.RedemptionPeriodEndDate >= Date.Today).OrderBy(Function(p) p.RedemptionPeriodStartDate).First()
+        Dim checks = Convert.ToInt32(Math.Min(members.Sum(Function(m) CDec(m.MaximumBenefit)), state.MaximumFamilyBenefit.Value) / state.CheckDenomination)
+
+        Dim service = DataServicesFactory.GetFoodDataService()
+        Dim member = members.Single()
+        Dim account = "M" & member.Individual.Family.WicId
+        If service.GetFarmersMarketEBANumber(Nothing, Nothing, Nothing, account).Count = 0 AndAlso service.SaveFarmersMarketEBANumber(New FarmersMarketEBANumber(family.ID, 0, account)) Then
+            service.CreateOrUpdateEBA(New EBTUpdateEBARequest(clinic, family, family.AllIndividuals.FirstOrDefault(), family.ParentGuardian1, family.Proxy1) With {.FamilyIdentifier = service.GetFarmersMarketEBANumber(Nothing, family.ID, Nothing, "").First().FMNPAccountNumber})
+        End If
+        Dim instrument As New FarmersMarketFoodInstrument With {.FirstUseDate = Date.Now, .LastUseDate = Date.Now.AddDays(30), .ExpirationDate = Date.Today.AddDays(65), .ObligationAmount = CDec(member.MaximumBenefit),
+            .IssuedDate = Date.Today, .FamilyID = family.ID, .IndividualID = member.Individual.ID, .ClinicID = 1, .PrintName = family.ParentGuardian1.FullName, .FICreationStatusID = 3}
+        Dim participation As New FarmersMarketParticipation With {.FarmersMarketRedemptionPeriodID = period.ID, .IndividualID = member.Individual.ID, .ClinicID = family.ClinicID, .FamilyCountyID = family.PhysicalAddress.CountyID,
+            .PriorityLevelID = Tormevo.Model.Configuration.Current.PriorityLevels(0).ID,
+            .FoodClassificationID = FoodClassification.GetAll().Where(Function(fc) fc.ctWicCategoryID = CInt(member.Individual.GetWICCategory())).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First().ID}
+        participation.ParticipationToFarmersMarketFoodInstruments.Add(New FarmersMarketFoodInstrumentParticipation)
+        Dim saved = FarmersMarketFIAndParticipation.SaveData(New List(Of FarmersMarketFIAndParticipation) From {New FarmersMarketFIAndParticipation With {.FMFoodInstruments = {instrument}.ToList(), .Participation = participation}})
+        FarmersMarketFIAndParticipation.PopulateIDs(saved, {instrument}.ToList(), {participation}.ToList())
+        Dim sent = service.IssueFMEBTFoodBenefitsByFamilyIdentifier(1, family.ClinicID, "M" & family.WicId, instrument, FoodInstrumentTypeEnum.FMNP)
+
+        Dim issued = FarmersMarketFoodInstrument.GetFarmersMarketFoodInstrumentsByFamily(family.ID).Single()
+        Return checks & " checks|" & issued.ObligationAmount.Value.ToString("0") & " accepted " & (Not sent.IsUnrecoverableFailure) & "|" &
+            FoodIssuance.GetCurrentFarmersMarketFoodInstrumentParticipations(family.ID).Where(Function(p) p.FarmersMarketRedemptionPeriodID = period.ID).Count() & " participation|" &
+            FoodIssuance.GetEligibleFarmersMarketFoodInstrumentIssuanceMembers(family).Count & " eligible"
     End Function
 End Class

@@ -14,6 +14,12 @@ Public Class SettingsAndClinicTests
         Assert.True(saved.Item2)
     End Sub
 
+    ''' <summary>System Settings, signed in as the seeded administrator: its load finds each selection and list it reads, the seeded values pass its Validate, and its save keeps them.</summary>
+    <Fact>
+    Public Sub SystemSettingsOpenWithTheSeededSelectionsAndSave()
+        Assert.Equal("1 Monthly|True True True True|True|True|admin 1", m_Client.OpenAndSaveSystemSettings())
+    End Sub
+
     <Fact>
     Public Sub AlgorithmsAreValidatedAndTheirNamesAreUniquePerDomain()
         Dim message As String = Nothing
@@ -90,6 +96,33 @@ Public Class SettingsClient
         SystemConfiguration.Current.Save()
         Dim kept = DataServicesFactory.GetCommonDataservice().GetSystemConfiguration()
         Return Tuple.Create(kept.SystemTitle, kept.LastUpdatedDate.HasValue)
+    End Function
+
+    ''' <summary>
+    ''' Signs in as the seeded administrator and opens System Settings as its LoadData reads them (the issuance frequency the
+    ''' settings name, Single among the configuration's; the other code lists, void reasons and peer groups; the state's
+    ''' certification function order and holidays), then saves as its Save does once its Validate passes, stamped with the
+    ''' user: "frequency|lists read|state read|valid|saved by, frequency".
+    ''' </summary>
+    Public Function OpenAndSaveSystemSettings() As String
+        Dim result As AppUser.ReturnCode, status As AssociatedLocationStatus, needsInternalLogin As Boolean, errorMessage As String = Nothing
+        AppUser.AuthenticateUser("admin", "Admin123!", result, status, needsInternalLogin, errorMessage)
+        AppUser.GetWorkLocation()
+        Dim settings = SystemConfiguration.Current, config = Configuration.Current, state = AppUser.SelectedStateAgency
+        Dim frequency = config.IssuanceFrequency.Where(Function(f) f.ID = settings.IssuanceFrequency).Single()
+        Dim lists = {config.NewApplicantPriceAcceptanceMethods, config.ViolationReviewPeriodDefinitions, config.MultipleDisqualificationsImplementations}.All(Function(l) l IsNot Nothing) & " " &
+            Lookup.FIVoidReason.GetActiveFIVoidReasons().Any() & " " & PeerGroup.GetAllPeerGroups().Any() & " " & PeerGroup.GetPeerGroupsExcludingMAR().Any()
+        Dim stateRead = ClinicFunctionOrder.GetClinicCertificationFunctionOrders(0, state.ID).All(Function(o) o.NavPage IsNot Nothing) AndAlso
+            AppointmentModule.GetAllStateHolidays(state.ID).Any() AndAlso DataServicesFactory.GetCommonDataservice().GetStateAgencies().Take(1).SingleOrDefault() IsNot Nothing
+        Dim valid = settings.SecurityPermissionsGracePeriodMinutes.GetValueOrDefault() > 0 AndAlso settings.SecurityPermissionsGracePeriodMinutes <= 60 AndAlso
+            settings.PlaceCAPOrderInAdvanceDays.GetValueOrDefault() <> 0 AndAlso Not String.IsNullOrWhiteSpace(settings.VendorPortalApplicationSubmittedMessage)
+
+        settings.IssuanceFrequency = frequency.ID
+        settings.LastUpdatedByUser = AppUser.LoggedInUser.UserName
+        settings.LastUpdatedDate = Date.Now
+        settings.Save()
+        Dim kept = DataServicesFactory.GetCommonDataservice().GetSystemConfiguration()
+        Return frequency.ID & " " & frequency.Name & "|" & lists & "|" & stateRead & "|" & valid & "|" & kept.LastUpdatedByUser & " " & kept.IssuanceFrequency
     End Function
 
     Public Function SaveAlgorithm(Name As String, Domain As Lookup.AlgorithmDomain.Domain, Display As String) As Integer
