@@ -747,7 +747,7 @@ Public Class FamilyService
 
     ''' <summary>
     ''' A row for each stored individual: the name, birth date, family, clinic and local agency, and the
-    ''' latest certification (its period and WIC category).
+    ''' latest certification (its period and WIC category, by the one letter of its code that the screens keep).
     ''' </summary>
     Private Shared Function DualParticipationRows() As List(Of DualParticipationDetail)
         Return Table(Of Individual).All().Select(Function(person)
@@ -763,7 +763,7 @@ Public Class FamilyService
                 .ClinicAlternateID = If(clinic Is Nothing, 0, clinic.AlternateId), .ClinicName = If(clinic Is Nothing, Nothing, clinic.ClinicName),
                 .LocalAgencyID = If(clinic Is Nothing, 0, clinic.LocalAgencyID), .LocalAgencyName = If(agency Is Nothing, Nothing, agency.LocalAgencyName),
                 .CertificationStartDate = If(latest Is Nothing, CType(Nothing, Date?), latest.StartDate), .CertificationEndDate = If(latest Is Nothing, CType(Nothing, Date?), latest.EndDate),
-                .WICCategory = If(latest Is Nothing, Nothing, If(latest.WicCategory, LookupTable(Of Lookup.WICCategory).Find(latest.ctWICCategoryID))?.CategoryCode)}
+                .WICCategory = If(latest Is Nothing, Nothing, If(latest.WicCategory, LookupTable(Of Lookup.WICCategory).Find(latest.ctWICCategoryID))?.CategoryCode?.Substring(0, 1))}
         End Function).ToList()
     End Function
 

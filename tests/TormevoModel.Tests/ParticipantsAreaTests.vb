@@ -160,7 +160,7 @@ Public Class ParticipantsAreaTests
 
     <Fact>
     Public Sub DuplicateLinkPageOpensForTwoIntakePeopleAndLinksThem()
-        Assert.Equal("False False|True|IsValid|1", m_Client.LinkIntakeDuplicates(LastName:="Twice43"))
+        Assert.Equal("False False|P|True|IsValid|1", m_Client.LinkIntakeDuplicates(LastName:="Twice43"))
     End Sub
 
 End Class
@@ -464,11 +464,13 @@ Public Class ParticipantsAreaClient
     ''' </summary>
     Public Function LinkIntakeDuplicates(LastName As String) As String
         Dim ids = {Intake.NewWoman(1, "Nora", LastName).ID, Intake.NewWoman(2001, "Nora", LastName).ID}
+        DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = ids(0), .StartDate = Date.Today, .EndDate = Date.Today.AddMonths(6), .ctWICCategoryID = WICCategoryID.Pregnant})
         Dim pair = DualParticipationDetail.SearchDualParticipations(1).Single(Function(m) ids.Contains(m.Participant1.IndividualID) AndAlso ids.Contains(m.Participant2.IndividualID))
         Dim cnds = Function(p As DualParticipationDetail) Text.RegularExpressions.Regex.IsMatch(p.ParticipantID, "^\d{9}[A-Za-z]{1}$")
         Dim validation = DuplicateIndividualLink.CanAddDuplicateIndividualLink(pair.Participant1.IndividualID, pair.Participant2.IndividualID).ValidationStatus
         Call New DuplicateIndividualLink With {.IndividualID = pair.Participant1.IndividualID, .DuplicateIndividualID = pair.Participant2.IndividualID}.Add()
-        Return cnds(pair.Participant1) & " " & cnds(pair.Participant2) & "|" & (Not String.IsNullOrEmpty(Family.GetFamilyByIndividualId(pair.Participant2.IndividualID).WicId)) & "|" & validation.ToString() & "|" &
+        Dim certified = If(pair.Participant1.IndividualID = ids(0), pair.Participant1, pair.Participant2)
+        Return cnds(pair.Participant1) & " " & cnds(pair.Participant2) & "|" & certified.WICCategory & "|" & (Not String.IsNullOrEmpty(Family.GetFamilyByIndividualId(pair.Participant2.IndividualID).WicId)) & "|" & validation.ToString() & "|" &
             DataServicesFactory.GetFamilyDataservice().GetDuplicateIndividualLinksByIndividualID(pair.Participant1.IndividualID, True).Count
     End Function
 

@@ -30,7 +30,7 @@ Namespace Tormevo.Model
         ''' <summary>The month the dual participation was found in, as shown.</summary>
         Public Property ParticipationMonth As String
         Public Property Source As String
-        ''' <summary>The participant's WIC category code (a CategoryCode of the WIC categories).</summary>
+        ''' <summary>The participant's WIC category code, as the screens keep a category's CategoryCode: its one letter (P, B, N, I, C).</summary>
         Public Property WICCategory As String
 
         ''' <summary>
