@@ -164,6 +164,8 @@ Public Class VendorService
     End Function
 
     Public Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer Implements IVendorDataService.SaveCaseInvestigation
+        ' Kept with its reason, which a read of the case file carries (Case Fair Hearing shows its name).
+        CaseInvestigation.CaseInvestigationReason = LookupTable(Of Lookup.CaseInvestigationReason).Find(CaseInvestigation.ctCaseInvestigationReasonID)
         Return Table(Of CaseInvestigation).Save(CaseInvestigation)
     End Function
 

@@ -167,7 +167,7 @@ Public Class SettingsClient
                                                  .EstTermDate = Date.Today.ToShortDateString() & " - " & Date.Today.AddDays(term.Days).ToShortDateString()})
         Dim reopened = CaseFile.GetCaseFile(file.ID)
         Dim sanction = reopened.CaseSanctions.Single()
-        Return config.CaseInvestigationReasons.Single(Function(r) r.ID = reopened.CaseInvestigations.Single().ctCaseInvestigationReasonID).Name & "|" &
+        Return reopened.CaseInvestigations.Single().CaseInvestigationReason.Name & "|" &
             config.SanctionTypes.Single(Function(t) t.ID = sanction.ctSanctionTypeID).Name & "|" & config.SanctionTerms.Single(Function(t) t.ID = sanction.ctSanctionTermID).Days
     End Function
 
