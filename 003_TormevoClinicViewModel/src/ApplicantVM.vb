@@ -14,6 +14,7 @@ Public Class ApplicantVM
     Private ReadOnly m_Family As Model.Family
     Private ReadOnly m_Parent As ViewModelBase
     Private ReadOnly m_ApplicantControlVM As ApplicantControl
+    Private ReadOnly m_ParentGuardian1VM As ParentGuardianControlVM
 
     ''' <summary>A new applicant as a page of its own (the menu and FamilySearch's add open the view by name).</summary>
     Public Sub New()
@@ -25,6 +26,7 @@ Public Class ApplicantVM
         m_Parent = Parent
         m_Family = New Model.Family With {.PhysicalAddress = New Model.Address, .AllIndividuals = New List(Of Model.Individual), .LivingIndividuals = New List(Of Model.Individual)}
         m_ApplicantControlVM = New ApplicantControl()
+        m_ParentGuardian1VM = New ParentGuardianControlVM(Nothing, ParentGuardianCareTakerType.ParentGuardian1)
         ShareMessageBox()
     End Sub
 
@@ -34,6 +36,7 @@ Public Class ApplicantVM
         m_Parent = Parent
         If m_Family.PhysicalAddress Is Nothing Then m_Family.PhysicalAddress = New Model.Address
         m_ApplicantControlVM = New ApplicantControl(Family, New ObservableCollection(Of ApplicantListMemberVM)(If(Family.AllIndividuals, New List(Of Model.Individual)).Select(Function(_I) New ApplicantListMemberVM(_I))), Family.PhysicalAddress)
+        m_ParentGuardian1VM = New ParentGuardianControlVM(Family.ParentGuardian1, ParentGuardianCareTakerType.ParentGuardian1)
         ShareMessageBox()
     End Sub
 
@@ -46,6 +49,13 @@ Public Class ApplicantVM
     Public ReadOnly Property ApplicantControlVM As ApplicantControl
         Get
             Return m_ApplicantControlVM
+        End Get
+    End Property
+
+    ''' <summary>The family's parent/guardian 1 (name, birth date, SSN, identity document, marital status, education).</summary>
+    Public ReadOnly Property ParentGuardian1VM As ParentGuardianControlVM
+        Get
+            Return m_ParentGuardian1VM
         End Get
     End Property
 
@@ -77,11 +87,13 @@ Public Class ApplicantVM
     End Property
 
     ''' <summary>
-    ''' Saves the family (at the signed-in clinic, speaking its language, when it has none) and then its participants as its members;
+    ''' Saves the family (at the signed-in clinic, speaking its language, when it has none) with its parent/guardian 1, checked by
+    ''' its own Validate, and then its participants as its members;
     ''' FamilySaveSuccessful hands the family over, and the popup closes. A family needs one participant at least.
     ''' </summary>
     Private Sub OnSave(ByVal param As Object)
         ClearAllValidationErrors()
+        ValidateChildViewModel(m_ParentGuardian1VM)
         Dim members As List(Of Model.Individual) = m_ApplicantControlVM.NewIndividuals
         If members.Count = 0 AndAlso If(m_Family.AllIndividuals, New List(Of Model.Individual)).Count = 0 Then
             AddValidationError("ApplicantControlVM", "Add at least one participant to the family.")
@@ -92,6 +104,7 @@ Public Class ApplicantVM
         If m_Family.ClinicID = 0 AndAlso Model.Clinic.Current IsNot Nothing Then m_Family.ClinicID = Model.Clinic.Current.ID
         ' A new family speaks the clinic's language (as LanguageControlVM defaults it), which its appointments take.
         If m_Family.lkLanguageSpokenID = 0 AndAlso Model.ClinicConfiguration.Current IsNot Nothing Then m_Family.lkLanguageSpokenID = Model.ClinicConfiguration.Current.lkLanguageSpokenID
+        m_Family.ParentGuardian1 = m_ParentGuardian1VM.ParentGuardian
         If Not m_Family.SaveFamilyAndIndividuals(members) Then
             AddValidationError("Family", "The family could not be saved.")
             IsValidationErrorSummaryVisible = True
@@ -99,6 +112,7 @@ Public Class ApplicantVM
         End If
         PageIsDirty = False
         m_ApplicantControlVM.PageIsDirty = False
+        m_ParentGuardian1VM.PageIsDirty = False
         RaiseEvent FamilySaveSuccessful(Me, New SelectFamiltyEventArgs(m_Family))
         If IsPage Then
             PostStatusMessage("The family was saved.")

@@ -38,6 +38,8 @@ Public Class FamilyService
     Public Function SaveFamily(Family As Family) As Integer Implements IFamilyDataService.SaveFamily
         ' A family saved without a WIC ID keeps the one it was given, or gets one (1,000,000 after its ID), as the state database numbers them.
         If String.IsNullOrEmpty(Family.WicId) Then Family.WicId = Table(Of Family).Find(Family.ID)?.WicId
+        ' Its parent/guardian 1 is kept under an ID of its own, which the family holds as ParentGuardian1ID.
+        If Family.ParentGuardian1 IsNot Nothing Then Family.ParentGuardian1ID = Table(Of ParentGuardianCareTaker).Save(Family.ParentGuardian1)
         Dim id = Table(Of Family).Save(Family)
         If String.IsNullOrEmpty(Family.WicId) Then Family.WicId = (1000000 + id).ToString()
         Return id
