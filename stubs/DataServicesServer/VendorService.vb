@@ -635,11 +635,19 @@ Public Class VendorService
     End Function
 
     Public Function GetViolation(ID As Integer) As Violation Implements IVendorDataService.GetViolation
-        Return Table(Of Violation).Find(ID)
+        Return WithType(Table(Of Violation).Find(ID))
     End Function
 
     Public Function GetAllViolations() As List(Of Violation) Implements IVendorDataService.GetAllViolations
-        Return Table(Of Violation).All()
+        Return Table(Of Violation).All().Select(AddressOf WithType).ToList()
+    End Function
+
+    ''' <summary>The violation with its type's name and its display ID (the type name's first letter, the ID padded to three digits), as ViolationDefinition shows it.</summary>
+    Private Shared Function WithType(Violation As Violation) As Violation
+        If Violation Is Nothing Then Return Nothing
+        Violation.ViolationTypeName = LookupTable(Of Lookup.ViolationType).Find(Violation.ctViolationTypeID)?.Name
+        Violation.IdDisplay = If(String.IsNullOrEmpty(Violation.ViolationTypeName), "", Violation.ViolationTypeName.Substring(0, 1)) & Violation.ID.ToString("000")
+        Return Violation
     End Function
 
     Public Function GetIsViolationUsed(ViolationID As Integer) As Boolean Implements IVendorDataService.GetIsViolationUsed
@@ -744,7 +752,7 @@ Public Class VendorService
         ' The vendor is high risk while one of its records is in force (begun, not expired or removed).
         Dim vendor = Table(Of Vendor).Find(HighRisk.VendorID)
         If vendor IsNot Nothing Then
-            vendor.IsHighRisk = Table(Of VendorHighRisk).Where(Function(h) h.VendorID = vendor.ID AndAlso h.EffectiveDate <= Date.Now AndAlso (h.ExpirationDate = Date.MinValue OrElse h.ExpirationDate > Date.Now)).Any()
+            vendor.IsHighRisk = Table(Of VendorHighRisk).Where(Function(h) h.VendorID = vendor.ID AndAlso h.EffectiveDate <= Date.Now AndAlso (Not h.ExpirationDate.HasValue OrElse h.ExpirationDate.Value > Date.Now)).Any()
             Table(Of Vendor).Save(vendor)
         End If
         Return HighRisk
@@ -800,7 +808,14 @@ Public Class VendorService
         Return Table(Of VendorTermination).Find(ID)
     End Function
 
+    ''' <summary>Stores the termination; once its effective date has come, the vendor's current authorization is terminated.</summary>
     Public Function SaveVendorTermination(Termination As VendorTermination) As Integer Implements IVendorDataService.SaveVendorTermination
+        Dim authorization = StoredAuthorization(Table(Of Vendor).Find(Termination.VendorID)?.CurrentVendorAuthorization)
+        If authorization IsNot Nothing AndAlso Termination.EffectiveTerminationDate.Date <= Date.Today Then
+            authorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Terminated
+            authorization.VendorAuthorizationStatus = LookupTable(Of Lookup.VendorAuthorizationStatus).Find(authorization.VendorAuthorizationStatusID)
+            SaveVendorAuthorization(authorization)
+        End If
         Return Table(Of VendorTermination).Save(Termination)
     End Function
 

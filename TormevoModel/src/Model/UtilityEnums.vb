@@ -11,6 +11,7 @@ Namespace Tormevo.Utility
         ''' <summary>Vendor authorization statuses (VendorAuthorizationStatusID).</summary>
         Public Enum VendorAuthorizationStatusType
             Authorized = 1
+            Terminated = 2
             ApprovalInProgress = 3
             Disqualified = 8
         End Enum

@@ -5,7 +5,7 @@ Namespace Tormevo.Model
     Public Class VendorHighRisk
         Inherits ModelBase
 
-        Public Property ExpirationDate As Date
+        Public Property ExpirationDate As Date?
         Public Property AssignmentComment As String
         Public Property VendorID As Integer
         Public Property EffectiveDate As Date
@@ -20,7 +20,7 @@ Namespace Tormevo.Model
         Public Shared Function GetCurrentHighRisksByVendor(VendorID As Integer) As List(Of VendorHighRisk)
             Dim now = TormevoDateTime.Now
             Return DataServicesFactory.GetVendorDataservice().GetVendorHighRisksByVendor(VendorID).
-                Where(Function(h) h.EffectiveDate <= now AndAlso (h.ExpirationDate = Date.MinValue OrElse h.ExpirationDate > now)).ToList()
+                Where(Function(h) h.EffectiveDate <= now AndAlso (Not h.ExpirationDate.HasValue OrElse h.ExpirationDate.Value > now)).ToList()
         End Function
     End Class
 End Namespace
