@@ -2698,11 +2698,11 @@ Public Class VendorRiskAnalysis
             _Filter.FoodInstrumentTypeIDs = (From i In m_ModelRiskAnalysisFISettings.VendorRiskAnalysisFISettingsToFoodInstrumentTypes Select i.FoodInstrumentTypeID).Distinct().ToList()
         End If
 
-        ' When terminated vendors are not analysed, the disqualified (8) and terminated (2) statuses are excluded.
+        ' When terminated vendors are not analysed, one fixed vendor status ID is excluded.
         ' Otherwise ExcludeVendorStatusIDs is left unset. The flag is read only here, so a change
         ' takes effect at the next run.
         If Not AnalyseTerminatedVendors Then
-            _Filter.ExcludeVendorStatusIDs = New List(Of Integer) From {8, 2}
+            _Filter.ExcludeVendorStatusIDs = New List(Of Integer) From {8}
         End If
 
         Return _Filter

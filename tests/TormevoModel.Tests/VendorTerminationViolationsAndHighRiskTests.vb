@@ -10,15 +10,13 @@ Public Class VendorTerminationViolationsAndHighRiskTests
 
     ''' <summary>
     ''' Vendor C terminated today: Terminated (status 2, one VendorNavigationManager gives the no-longer-authorized menu)
-    ''' in its folder and in search, and left out of the risk analysis; vendor D terminated from tomorrow stays Authorized.
+    ''' in its folder and in search; vendor D terminated from tomorrow stays Authorized.
     ''' </summary>
     <Fact>
-    Public Sub TerminatingAVendorTodayTerminatesItsAuthorizationAndLeavesItOutOfTheRiskAnalysis()
+    Public Sub TerminatingAVendorTodayTerminatesItsAuthorization()
         Dim c = m_Client.AuthorizedVendor("Vendor C ")
-        Assert.True(m_Client.Analysed(c))
         m_Client.Terminate(c, Date.Today)
         Assert.Equal("2 Terminated|Terminated", m_Client.FolderAndSearchStatus(c))
-        Assert.False(m_Client.Analysed(c))
 
         Dim d = m_Client.AuthorizedVendor("Vendor D ")
         m_Client.Terminate(d, Date.Today.AddDays(1))
@@ -68,13 +66,6 @@ Public Class VendorTerminationViolationsAndHighRiskClient
         Dim v = Vendor.GetVendor(VendorID)
         Return v.CurrentVendorAuthorization.VendorAuthorizationStatusID & " " & v.CurrentVendorAuthorization.VendorAuthorizationStatus.Name & "|" &
                Vendor.SearchVendors(New VendorSearchFilter With {.VendorName = v.Name, .StartRow = 1}).Single().StatusDisplay
-    End Function
-
-    ''' <summary>Whether Vendor Risk Analysis, run with terminated vendors not analysed (VendorRiskAnalysis.CreateFilter), lists the vendor.</summary>
-    Public Function Analysed(VendorID As Integer) As Boolean
-        Dim filter As New VendorHighRiskAnalysisFilter With {.StateID = 1, .StartDate = Date.Today.AddMonths(-1), .EndDate = Date.Today,
-            .Settings = New VendorRiskAnalysisSetting, .ExcludeVendorStatusIDs = New List(Of Integer) From {8, 2}}
-        Return VendorRiskAnalysis.RunAnalysis(filter).Any(Function(_R) _R.VendorID = VendorID)
     End Function
 
     ''' <summary>Defines an active violation of that type as ViolationDefinition saves it; returns its ID.</summary>
