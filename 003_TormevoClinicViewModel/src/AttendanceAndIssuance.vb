@@ -163,7 +163,7 @@ Public Class AttendanceAndIssuance
 
                     'Check if Individual is Eligible for WICCategory Topic
                     'We are using this Category to find the eligible individual for this particular Topic
-                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.CategoryCode = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory().ToString() Select _w.ID).SingleOrDefault()
+                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.ID = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory() Select _w.ID).SingleOrDefault()
                     Dim nutritionEducationTopicCategory As NutritionEducationTopicCategory = (From _item In m_WicCategoryList.NutritionEducationTopicCategories Where _item.ctWICCategoryID = WICCategoryID).FirstOrDefault()
                     If nutritionEducationTopicCategory IsNot Nothing Then
                         FoodInstrumentHelper.IsAttendedEnabled = True
@@ -219,7 +219,7 @@ Public Class AttendanceAndIssuance
 
                     'Check if Individual is Eligible for WICCategory Topic
                     'We are using this Category to find the eligible individual for this particular Topic
-                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.CategoryCode = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory().ToString() Select _w.ID).SingleOrDefault()
+                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.ID = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory() Select _w.ID).SingleOrDefault()
                     Dim nutritionEducationTopicCategory As NutritionEducationTopicCategory = (From _item In m_WicCategoryList.NutritionEducationTopicCategories Where _item.ctWICCategoryID = WICCategoryID).FirstOrDefault()
                     ' Unlike the not-started path, the else branch leaves IsAttendedEnabled
                     ' unchanged. Completed members stay locked and members outside the topic keep
@@ -337,7 +337,7 @@ Public Class AttendanceAndIssuance
 
                 For Each FoodInstrumentIssuance As FoodInstrumentIssuance In EligibleFoodInstrumentIssuanceMembers
                     'Check if there is at least one member with the same Category as the topic
-                    WicCategoryIDList = (From nutritionEducationClassCategory As NutritionEducationTopicCategory In m_WicCategoryList.NutritionEducationTopicCategories Where nutritionEducationClassCategory.WicCategory.CategoryCode = FoodInstrumentIssuance.Individual.GetWICCategory().ToString() Select nutritionEducationClassCategory.ID).ToList()
+                    WicCategoryIDList = (From nutritionEducationClassCategory As NutritionEducationTopicCategory In m_WicCategoryList.NutritionEducationTopicCategories Where nutritionEducationClassCategory.WicCategory.ID = FoodInstrumentIssuance.Individual.GetWICCategory() Select nutritionEducationClassCategory.ID).ToList()
                     If WicCategoryIDList.Count > 0 Then 'it is a good match
                         'get out of loop
                         Exit For
@@ -382,7 +382,7 @@ Public Class AttendanceAndIssuance
 
                     'Check if Individual is Eligible for WICCategory Topic
                     'We are using this Category to find the eligible individual for this particular Topic
-                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.CategoryCode = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory().ToString() Select _w.ID).SingleOrDefault()
+                    Dim WICCategoryID As Integer = (From _w As Lookup.WicCategory In ConfigurationVM.WicCategories Where _w.ID = FoodInstrumentHelper.FoodInstrumentIssuance.Individual.GetWICCategory() Select _w.ID).SingleOrDefault()
                     Dim nutritionEducationTopicCategory As NutritionEducationTopicCategory = (From _item In m_WicCategoryList.NutritionEducationTopicCategories Where _item.ctWICCategoryID = WICCategoryID).FirstOrDefault()
                     ' A family topic enables attendance for every member whatever their own
                     ' category.

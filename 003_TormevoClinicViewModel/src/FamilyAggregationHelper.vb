@@ -98,8 +98,12 @@ Public Class FamilyAggregationHelper
         UpdateFamilyIssuanceAggregation()
     End Sub
 
+    ''' <summary>The participations on record: each member takes its own, and the months are aggregated again.</summary>
     Public Sub Update(Participations As IList(Of Model.Participation))
         m_Participations = Participations
+        For Each member In FoodIssuanceMembers
+            member.FoodInstrumentParticipations = Participations.Where(Function(p) p.IndividualID = member.FoodInstrumentIssuance.Individual.ID).ToList()
+        Next
         UpdateFamilyIssuanceAggregation()
     End Sub
 

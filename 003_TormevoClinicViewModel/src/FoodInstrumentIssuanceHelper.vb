@@ -338,8 +338,8 @@ Public Class FoodInstrumentIssuanceHelper
     ''' </summary>
     Public Sub UpdateEligibility(Optional AnyRestrictions As Boolean = False)
         ' These resets cover every participation month, but the rules below stop at
-        ' ParticipationMonthCount. When a fourth month is present but not allowed, index 3
-        ' keeps True and an empty description.
+        ' ParticipationMonthCount. A fourth month that is present but not allowed is marked
+        ' Not Selected below.
         For i As Integer = 0 To Me.m_ParticipationMonths.Count() - 1
             Me.IsEligibleForIssuanceMonthBenefits(i) = True
         Next
@@ -359,6 +359,8 @@ Public Class FoodInstrumentIssuanceHelper
         Else
             If ParticipationMonthCount = 4 Then
                 ParticipationMonthCount = 3
+                Me.IsEligibleForIssuanceMonthBenefits(3) = False
+                Me.IssuanceMonthBenefitDescriptions(3) = "Not Selected"
             End If
         End If
 

@@ -207,6 +207,8 @@ Partial Public Class PrepareFamilyFoodInstruments
             Else
                 member.SetIsAttended(False)
             End If
+            ' The months hold the foods of the members attended now.
+            member.UpdateFamilyIssuanceAggregation()
         Next
 
 

@@ -458,7 +458,7 @@ Public Class ReApplicationConfirmation
 
             ' Infant and child categories are never offered to a woman.
             Dim _WicCategories As List(Of C.Clinic.ViewModel.Lookup.WicCategory) =
-            ((ConfigurationVM.WicCategories.Where(Function(_WicCategory) _WicCategory.CategoryCode <> C.Model.WicCategory.Infant.ToString AndAlso _WicCategory.CategoryCode <> C.Model.WicCategory.Child_Participant.ToString)).ToList)
+            ((ConfigurationVM.WicCategories.Where(Function(_WicCategory) _WicCategory.ID <> C.Model.WicCategory.Infant AndAlso _WicCategory.ID <> C.Model.WicCategory.Child_Participant)).ToList)
 
             If _Certification IsNot Nothing Then
 

@@ -133,8 +133,11 @@ Namespace Tormevo.Model
             Return Nothing
         End Function
 
+        ''' <summary>Saves the family's issuance frequency ID; the family then carries that frequency, and the cached family is read again with it.</summary>
         Public Sub UpdateIssuanceFrequency()
             Save()
+            IssuanceFrequency = Configuration.Current.IssuanceFrequency.FirstOrDefault(Function(f) f.ID = IssuanceFrequencyID)
+            Cache.Remove(Me)
         End Sub
 
         ''' <summary>Saves the family's issuance day (IsOffline: working on the offline server). True once saved.</summary>

@@ -22,11 +22,14 @@ Namespace Tormevo.Model
         Public Shared Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic)
             Return DataServicesFactory.GetAppointmentDataService().GetNutritionEducationTopics()
         End Function
-        ''' <summary>Stores the topic (new, or changed) with its methods (each by ID too), categories and providers; True when stored.</summary>
+        ''' <summary>Stores the topic (new, or changed) with its methods (each by ID too), categories (each by its WIC category's ID too) and providers; True when stored.</summary>
         Public Function SaveOrUpdateNutritionEducationTopic() As Boolean
             If Type IsNot Nothing Then NutritionEducationTypeID = Type.ID
             For Each topicMethod In If(NutritionEducationTopicMethods, New List(Of NutritionEducationTopicMethod)).Where(Function(m) m.Method IsNot Nothing)
                 topicMethod.MethodID = topicMethod.Method.ID
+            Next
+            For Each topicCategory In If(NutritionEducationTopicCategories, New List(Of NutritionEducationTopicCategory)).Where(Function(c) c.WicCategory IsNot Nothing)
+                topicCategory.ctWICCategoryID = topicCategory.WicCategory.ID
             Next
             ID = DataServicesFactory.GetAppointmentDataService().SaveNutritionEducationTopic(Me)
             Return ID > 0
