@@ -567,15 +567,16 @@ Partial Public Class PrepareFamilyFoodInstruments
     ''' IssueReplacementFoodInstruments. Otherwise the distributed food instruments are issued on
     ''' this server (saved and numbered), printed and given today's print date; then the print-and-sign
     ''' popup takes the signature when the page asks for one (PromptForSignature), else the issuance
-    ''' completes at once. The participations on record are read first, so a month already issued
-    ''' (by another page too) holds no food and gets no instrument. Returns False when nothing was distributed.
+    ''' completes at once. Participations recorded since the page read them (another page issued) are
+    ''' taken in first, so a month already issued holds no food and gets no instrument; otherwise the
+    ''' months stay as prepared (with the formula wizard's choices). Returns False when nothing was distributed.
     ''' </summary>
     Public Function IssueFoodInstruments() As Boolean
         If m_ReplacementIssuance OrElse m_FormulaReturnIsssuance Then
             Return IssueReplacementFoodInstruments()
         End If
 
-        UpdateParticipations()
+        If FoodIssuance.GetCurrentFoodInstrumentParticipations(m_Family.ID).Count <> m_CurrentParticipations.Count Then UpdateParticipations()
         Dim DistributedFoodInstruments = CreateDistributedFoodInstruments(FoodInstrumentsToIssue, Model.Lookup.FICreationStatusEnum.Issued)
         If DistributedFoodInstruments Is Nothing OrElse DistributedFoodInstruments.Count < 1 Then
             Return ShowNoBenefitsMessage()
