@@ -33,6 +33,9 @@ Public Class DataServicesHost
     Private Sub Open(Service As Type, Contract As Type, BaseAddress As Uri)
         Dim host As New ServiceHost(Service, New Uri(BaseAddress, Service.Name))
         Tormevo.ProxyService.ProxyServicesManager.KeepObjectReferences(host.AddServiceEndpoint(Contract, Tormevo.ProxyService.ProxyServicesManager.CreateBinding(), ""))
+        For Each operation In host.Description.Endpoints.SelectMany(Function(e) e.Contract.Operations)
+            operation.Behaviors.Add(New InstrumentStatuses)
+        Next
         ' Mono's dispatcher answers even a FaultException with a generic fault unless told to pass details on.
         host.Description.Behaviors.Find(Of Description.ServiceDebugBehavior)().IncludeExceptionDetailInFaults = True
         host.Open()

@@ -848,7 +848,10 @@ Public Class FoodService
     End Sub
 
     Public Function GetAlternatingQuantitiesByFoodClassificationID(FoodClassificationID As Integer) As List(Of FoodAlternatingQuantity) Implements IFoodDataService.GetAlternatingQuantitiesByFoodClassificationID
-        Return Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+        ' Each with the maximum quantity of its food in the package, as a read joins it (the page saves none).
+        Dim quantities = Table(Of FoodAlternatingQuantity).Where(Function(q) q.FoodClassificationID = FoodClassificationID)
+        quantities.ForEach(Sub(q) q.MaximumQuantity = GetMaximumFoodQuantityBySubCategory(FoodClassificationID, q.FoodSubcategoryID))
+        Return quantities
     End Function
 
     ''' <summary>The check images the bank sent, kept in the CheckImageDirectory folder as {serial}_front.* and {serial}_back.*.</summary>

@@ -528,6 +528,14 @@ Public Class VendorService
         Return Table(Of MockParticipant).Where(Function(m) Not m.IsEducationalBuy)
     End Function
 
+    Public Function SaveMockParticipant(Participant As MockParticipant) As Integer Implements IVendorDataService.SaveMockParticipant
+        ' Kept with the names a read gives it: in full (as the page lists it and the instruments print it) and the first name.
+        Participant.FullName = Participant.FirstName & " " & Participant.LastName
+        Participant.FullNameToPrintOnCheck = Participant.FullName
+        Participant.FirstNameMiddleInitial = Participant.FirstName
+        Return Table(Of MockParticipant).Save(Participant)
+    End Function
+
     ' Appointments, clinic hours and calendar operations
     Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of PeerGroup) Implements IVendorDataService.GetPeerGroups
         Return Table(Of PeerGroup).Where(Function(g) IncludeInactive OrElse Not g.Inactive)
@@ -677,6 +685,8 @@ Public Class VendorService
             Dim first = Table(Of FoodInstrument).All().Select(Function(f) f.SerialNumber).DefaultIfEmpty(0).Max() + 1
             For i = 0 To FoodInstruments.Count - 1
                 FoodInstruments(i).SerialNumber = first + i
+                ' Online unless made on a disconnected clinic's server (the state server is 1), as the issuance marks them.
+                FoodInstruments(i).IsOnline = ServerID = 1
                 Table(Of FoodInstrument).Save(FoodInstruments(i))
             Next
             Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))

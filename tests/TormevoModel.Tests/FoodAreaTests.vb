@@ -332,10 +332,11 @@ Public Class FoodAreaClient
     End Function
 
     ''' <summary>
-    ''' Defines subcategory 3 of the food package as alternating 5 and 3 at the full 4, prescribes 4 of
+    ''' Defines subcategory 3 of the food package (a food of it at most 4) as alternating 5 and 3, prescribes 4 of
     ''' it and of subcategory 9; answers both quantities in the January and the February benefit month.
     ''' </summary>
     Public Function AlternateFullQuantities(Seed As Integer) As String
+        Call New Food().UpdateFoodDetails(New List(Of Food) From {New Food With {.FoodClassificationID = Seed, .FoodSubcategoryID = 3, .MaximumQuantity = 4}})
         FoodAlternatingQuantity.SaveAlternatingQuantityDefinition(Seed, New List(Of FoodAlternatingQuantity) From {
             New FoodAlternatingQuantity With {.FoodSubcategoryID = 3, .MaximumQuantity = 4, .Month1Quantity = 5, .Month2Quantity = 3}})
         Dim prescription As New FoodPrescription With {.IndividualID = Seed, .FoodClassificationID = Seed, .PrescriptionDate = New Date(2000, 1, 1)}

@@ -217,6 +217,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetComplianceBuyParticipants() As List(Of MockParticipant)
 
+        ''' <summary>Adds the fictional participant, or updates the one of its ID; returns its ID.</summary>
+        <OperationContract()>
+        Function SaveMockParticipant(Participant As MockParticipant) As Integer
+
         ' Appointments, clinic hours and calendar operations
         ''' <summary>The vendor peer groups, the inactive ones too when asked.</summary>
         <OperationContract()>

@@ -8,8 +8,8 @@ Namespace Tormevo.Model
         Created = 1
         Printed = 2
         Sent = 3
-        ''' <summary>Printed vouchers whose inventory update is still to be confirmed.</summary>
-        Pending = 4
+        ''' <summary>Printed vouchers whose inventory update is still to be confirmed (the screens take 4 to 8 for voided ones).</summary>
+        Pending = 9
 
         ''' <summary>Created with no inventory update yet (the manual food instruments are created with it).</summary>
         InventoryNotUpdated = Created

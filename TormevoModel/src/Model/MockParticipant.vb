@@ -46,6 +46,12 @@ Namespace Tormevo.Model
         Public Shared Function GetComplianceBuyParticipants() As List(Of MockParticipant)
             Return DataServicesFactory.GetVendorDataService().GetComplianceBuyParticipants()
         End Function
+
+        ''' <summary>Adds the fictional participant, or updates it when it has an ID; returns its ID.</summary>
+        Public Function Save() As Integer
+            ID = DataServicesFactory.GetVendorDataService().SaveMockParticipant(Me)
+            Return ID
+        End Function
         ''' <summary>True for a fictional participant of educational buys, False for one of compliance buys.</summary>
         Public Property IsEducationalBuy As Boolean
 

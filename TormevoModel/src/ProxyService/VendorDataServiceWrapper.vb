@@ -273,6 +273,10 @@ Namespace Tormevo.ProxyService
             Return Service.GetComplianceBuyParticipants()
         End Function
 
+        Public Function SaveMockParticipant(Participant As Model.MockParticipant) As Integer Implements Model.IVendorDataService.SaveMockParticipant
+            Return Service.SaveMockParticipant(Participant)
+        End Function
+
         ' Appointments, clinic hours and calendar operations
         Public Function GetPeerGroups(IncludeInactive As Boolean) As List(Of Model.PeerGroup) Implements Model.IVendorDataService.GetPeerGroups
             Return Service.GetPeerGroups(IncludeInactive)
