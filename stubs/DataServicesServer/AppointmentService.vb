@@ -34,7 +34,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetAppointmentsByIDs(AppointmentIDs As List(Of Integer)) As List(Of Appointment) Implements IAppointmentDataService.GetAppointmentsByIDs
-        Return Table(Of Appointment).Where(Function(a) AppointmentIDs.Contains(a.ID))
+        Return LinkedAppointments(Function(a) AppointmentIDs.Contains(a.ID))
     End Function
 
     Public Function GetGenericStaffRolesByClinicID(ClinicID As Integer) As List(Of GenericStaffRole) Implements IAppointmentDataService.GetGenericStaffRolesByClinicID
@@ -67,7 +67,7 @@ Public Class AppointmentService
         Dim conflicts As New List(Of MasterCalendarConflict)
         For Each selectedDate As Date In If(SelectedDates, New List(Of Date)())
             Dim calendarDate As Date = selectedDate.Date
-            Dim appointments = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = CurrentClinicID AndAlso a.ScheduledDate.Date = calendarDate)
+            Dim appointments = LinkedAppointments(Function(a) Not a.IsCancelled AndAlso a.ClinicID = CurrentClinicID AndAlso a.ScheduledDate.Date = calendarDate)
             Dim classes = Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = CurrentClinicID AndAlso c.ScheduledDate.Date = calendarDate AndAlso
                                                                     c.ctNutritionEducationClassModeID <> AppointmentModule.NutritionEducationClassMode.Canceled)
             conflicts.Add(New MasterCalendarConflict With {.CalendarDate = calendarDate,
@@ -162,19 +162,19 @@ Public Class AppointmentService
     End Function
 
     Public Function GetAppointmentByID(ID As Integer) As Appointment Implements IAppointmentDataService.GetAppointmentByID
-        Return Table(Of Appointment).Find(ID)
+        Return LinkAppointment(Table(Of Appointment).Find(ID))
     End Function
 
     Public Function FindFutureFamilyAppointments(StartDate As Date, EndDate As Date, FamilyIDs As List(Of Integer)) As List(Of Appointment) Implements IAppointmentDataService.FindFutureFamilyAppointments
-        Return Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso FamilyIDs.Contains(a.FamilyID) AndAlso a.ScheduledDate.Date >= StartDate.Date AndAlso a.ScheduledDate.Date <= EndDate.Date)
+        Return LinkedAppointments(Function(a) Not a.IsCancelled AndAlso FamilyIDs.Contains(a.FamilyID) AndAlso a.ScheduledDate.Date >= StartDate.Date AndAlso a.ScheduledDate.Date <= EndDate.Date)
     End Function
 
     Public Function ScheduledAppointmentSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of Appointment) Implements IAppointmentDataService.ScheduledAppointmentSearch
-        Return Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = Criteria.ClinicID AndAlso a.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso a.ScheduledDate.Date <= Criteria.EndDate.Date)
+        Return LinkedAppointments(Function(a) Not a.IsCancelled AndAlso a.ClinicID = Criteria.ClinicID AndAlso a.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso a.ScheduledDate.Date <= Criteria.EndDate.Date)
     End Function
 
     Public Function GetPastAppointments(Criteria As PastAppointmentSearchCriteria) As List(Of Appointment) Implements IAppointmentDataService.GetPastAppointments
-        Return Table(Of Appointment).Where(Function(a) (Criteria.ClinicID = 0 OrElse a.ClinicID = Criteria.ClinicID) AndAlso (Criteria.FamilyID = 0 OrElse a.FamilyID = Criteria.FamilyID) AndAlso
+        Return LinkedAppointments(Function(a) (Criteria.ClinicID = 0 OrElse a.ClinicID = Criteria.ClinicID) AndAlso (Criteria.FamilyID = 0 OrElse a.FamilyID = Criteria.FamilyID) AndAlso
                                                (Criteria.AppointmentStatusIDs Is Nothing OrElse Criteria.AppointmentStatusIDs.Count = 0 OrElse Criteria.AppointmentStatusIDs.Contains(a.AppointmentStatusID)) AndAlso
                                                a.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso a.ScheduledDate.Date <= Criteria.EndDate.Date)
     End Function
@@ -454,7 +454,7 @@ Public Class AppointmentService
             (s.AvailabilityBits Is Nothing OrElse s.AvailabilityBits.Any(Function(b) b = 0)))
         Return slots.GroupBy(Function(s) s.MasterCalendarDay.ScheduledDate.Date).OrderBy(Function(g) g.Key).
             Select(Function(g) New MasterCalendarDay With {.ClinicID = Criteria.ClinicID, .ScheduledDate = g.Key, .MasterCalendarSlots = g.ToList(),
-                                                          .Appointments = g.SelectMany(Function(s) If(s.Appointments, New List(Of Appointment))).ToList()}).ToList()
+                                                          .Appointments = g.SelectMany(Function(s) If(s.Appointments, New List(Of Appointment))).Select(AddressOf LinkAppointment).ToList()}).ToList()
     End Function
 
     Public Function SearchNutritionEducationClassAvailability(Criteria As NutritionEducationClassSearchCriteria) As List(Of NutritionEducationClass) Implements IAppointmentDataService.SearchNutritionEducationClassAvailability
@@ -563,7 +563,7 @@ Public Class AppointmentService
 
     Public Function GetUpcomingTelehealthAppointments(ClinicIDs As List(Of Integer)) As List(Of TelehealthAppointment) Implements IAppointmentDataService.GetUpcomingTelehealthAppointments
         Dim kept = Table(Of TelehealthAppointment).All()
-        Return Table(Of Appointment).Where(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.AppointmentMadeTypeID = 3 AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= Date.Today).
+        Return LinkedAppointments(Function(a) ClinicIDs.Contains(a.ClinicID) AndAlso a.AppointmentMadeTypeID = 3 AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= Date.Today).
             OrderBy(Function(a) a.ScheduledDate).ThenBy(Function(a) a.ScheduledStartTime).
             Select(Function(a) New TelehealthAppointment With {.ID = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.ID, 0), .AppointmentID = a.ID, .Appointment = a,
                        .HasUpdate = If(kept.FirstOrDefault(Function(t) t.AppointmentID = a.ID)?.HasUpdate, False)}).ToList()
@@ -838,7 +838,7 @@ Public Class AppointmentService
         Dim result As New RescheduleInMassResult With {.Appointments = New List(Of Appointment), .RescheduledAppointments = New List(Of Appointment), .PrintFields = New List(Of RescheduleAppointmentPrintField)}
 
         For Each id In If(AppointmentIDs, New List(Of Integer))
-            Dim original = Table(Of Appointment).Find(id)
+            Dim original = LinkAppointment(Table(Of Appointment).Find(id))
             If original Is Nothing Then Continue For
             Dim length As TimeSpan = original.ScheduledEndTime - original.ScheduledStartTime
             Dim found As Appointment = Nothing

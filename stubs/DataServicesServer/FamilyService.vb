@@ -78,7 +78,7 @@ Public Class FamilyService
     End Function
 
     Public Function GetScheduledAppointmentsForFamily(FamilyID As Integer) As List(Of Appointment) Implements IFamilyDataService.GetScheduledAppointmentsForFamily
-        Return Table(Of Appointment).Where(Function(a) a.FamilyID = FamilyID AndAlso Not a.IsCancelled AndAlso a.StartDate >= Date.Today)
+        Return LinkedAppointments(Function(a) a.FamilyID = FamilyID AndAlso Not a.IsCancelled AndAlso a.ScheduledDate.Date >= Date.Today)
     End Function
 
     Public Function GetApplicationsByIndividualID(IndividualID As Integer) As List(Of Application) Implements IFamilyDataService.GetApplicationsByIndividualID

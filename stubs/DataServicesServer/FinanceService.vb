@@ -67,17 +67,31 @@ Public Class FinanceService
         Return If(prior Is Nothing, 0, prior.ID)
     End Function
 
+    ''' <summary>
+    ''' The chart row (Nothing passes) with its level codes as stored (those it was saved with when they are not) and
+    ''' its key built from them, as every read of a chart row joins them.
+    ''' </summary>
+    Private Shared Function WithLevels(Info As LevelInfo) As LevelInfo
+        If Info Is Nothing Then Return Nothing
+        Info.Level1 = If(Table(Of Level1).Find(Info.Level1ID.GetValueOrDefault()), Info.Level1)
+        Info.Level2 = If(Table(Of Level2).Find(Info.Level2ID.GetValueOrDefault()), Info.Level2)
+        Info.Level3 = If(Table(Of Level3).Find(Info.Level3ID.GetValueOrDefault()), Info.Level3)
+        Info.Level4 = If(Table(Of Level4).Find(Info.Level4ID.GetValueOrDefault()), Info.Level4)
+        Info.LevelInfoString = LevelInfo.GetLevelInfoString(Info)
+        Return Info
+    End Function
+
     Public Function GetLevelInfoByID(ID As Integer) As LevelInfo Implements IFinanceDataService.GetLevelInfoByID
-        Return Table(Of LevelInfo).Find(ID)
+        Return WithLevels(Table(Of LevelInfo).Find(ID))
     End Function
 
     Public Function GetLevelInfos(FiscalYearID As Integer) As List(Of LevelInfo) Implements IFinanceDataService.GetLevelInfos
-        Return Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID)
+        Return Table(Of LevelInfo).Where(Function(l) l.FiscalYearID = FiscalYearID).Select(AddressOf WithLevels).ToList()
     End Function
 
     Public Function GetCurrentStateLevelInfos() As List(Of LevelInfo) Implements IFinanceDataService.GetCurrentStateLevelInfos
         Dim years = Table(Of FiscalYear).Where(Function(y) y.YearTypeID = YearTypeEnum.SFY AndAlso y.StartDate <= Date.Today AndAlso Date.Today <= y.EndDate).Select(Function(y) y.ID).ToList()
-        Return Table(Of LevelInfo).Where(Function(l) years.Contains(l.FiscalYearID))
+        Return Table(Of LevelInfo).Where(Function(l) years.Contains(l.FiscalYearID)).Select(AddressOf WithLevels).ToList()
     End Function
 
     Public Function GetPreviousStateFiscalYearsWithLevelInfo() As List(Of FiscalYear) Implements IFinanceDataService.GetPreviousStateFiscalYearsWithLevelInfo
@@ -120,7 +134,7 @@ Public Class FinanceService
 
     Public Function GetExpenditureDetails(AgencyID As Integer, IsLocalAgency As Boolean, FundID As Integer, StartDate As Date, EndDate As Date) As List(Of StateAccountingTransaction) Implements IFinanceDataService.GetExpenditureDetails
         Dim rows = Table(Of StateAccountingTransaction).Where(Function(t) If(IsLocalAgency, t.LocalAgencyID, t.StateAgencyID).GetValueOrDefault() = AgencyID AndAlso t.FundID.GetValueOrDefault() = FundID AndAlso t.TransactionDateTime >= StartDate AndAlso t.TransactionDateTime <= EndDate)
-        rows.ForEach(Sub(t) t.Levelinfo = Table(Of LevelInfo).Find(t.LevelInfoID))
+        rows.ForEach(Sub(t) t.Levelinfo = WithLevels(Table(Of LevelInfo).Find(t.LevelInfoID)))
         Return rows
     End Function
 

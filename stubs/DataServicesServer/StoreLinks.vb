@@ -85,6 +85,22 @@ Friend Module StoreLinks
         Return application
     End Function
 
+    ''' <summary>
+    ''' The appointment (Nothing passes) with its person and its type as stored (those it was saved with when they
+    ''' are not), as every read of an appointment joins them: the screens' appointment rows read both.
+    ''' </summary>
+    Friend Function LinkAppointment(Appointment As Appointment) As Appointment
+        If Appointment Is Nothing Then Return Nothing
+        Appointment.Individual = If(Table(Of Individual).Find(Appointment.IndividualID), Appointment.Individual)
+        Appointment.AppointmentType = If(Table(Of AppointmentType).Find(Appointment.AppointmentTypeID), Appointment.AppointmentType)
+        Return Appointment
+    End Function
+
+    ''' <summary>The stored appointments that match, in ID order, each with its person and type.</summary>
+    Friend Function LinkedAppointments(Predicate As Func(Of Appointment, Boolean)) As List(Of Appointment)
+        Return Table(Of Appointment).Where(Predicate).Select(AddressOf LinkAppointment).ToList()
+    End Function
+
     ''' <summary>The rows ordered by the sort fields (property names of the row type; unknown names are passed over).</summary>
     Friend Function SortedBy(Of T)(Rows As IEnumerable(Of T), SortFields As List(Of SortDescription)) As List(Of T)
         Dim sorted As IOrderedEnumerable(Of T) = Nothing

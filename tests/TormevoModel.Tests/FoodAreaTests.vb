@@ -266,7 +266,7 @@ Public Class FoodAreaClient
             New NutritionEducationClassAttendee With {.FamilyID = 1, .IndividualID = 77011, .NutritionEducationClassID = ClassID},
             New NutritionEducationClassAttendee With {.FamilyID = 1, .IndividualID = 77012, .NutritionEducationClassID = ClassID}}
         Dim queued = CommunicationQueue.AddOrUpdateNutritionEducationToCommunicationQueue(attendees)
-        Dim aboutClass = DataServicesFactory.GetCommonDataService().GetUnsentCommunicationQueue().Where(Function(q) q.ParentID = ClassID).Select(Function(q) q.IndividualID)
+        Dim aboutClass = DataServicesFactory.GetCommonDataService().GetUnsentCommunicationQueue().Where(Function(q) q.ParentID.GetValueOrDefault() = ClassID).Select(Function(q) q.IndividualID)
         Return queued & "|" & String.Join(" ", aboutClass)
     End Function
 
