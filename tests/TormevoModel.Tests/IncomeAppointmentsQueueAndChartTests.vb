@@ -11,6 +11,17 @@ Public Class IncomeAppointmentsQueueAndChartTests
         m_Client = Fixture.CreateClient(Of IncomeAppointmentsQueueAndChartClient)()
     End Sub
 
+    ''' <summary>
+    ''' Income Overview: $20 an hour for 30 hours a week and $1,500 a month total $49,200 a year; that is over the guideline
+    ''' of a family of 1 and within that of 3; a family of 10 gets the guideline of 8 and two more members; a size of 0 (which
+    ''' the page flags and keeps) has no guideline and is not eligible; without the hourly pay the total is $18,000.
+    ''' </summary>
+    <Fact>
+    Public Sub IncomeCalculatorTotalsTwoFrequenciesAndJudgesEachFamilySize()
+        Assert.Equal("49200 Annual|1: 28953 False|3: 49303 True|10: 120528 True|0: 0 False|18000 True",
+                     m_Client.Screen(FamilySizes:={1, 3, 10, 0}))
+    End Sub
+
     ''' <summary>Family Appointments lists the family's booked appointments from today on with their person and type, and cancels one.</summary>
     <Fact>
     Public Sub FamilyAppointmentsListsAndCancelsTheFamilysBookedAppointments()
@@ -43,6 +54,33 @@ End Class
 ''' <summary>The calls of IncomeAppointmentsQueueAndChartTests, made in the client's domain.</summary>
 Public Class IncomeAppointmentsQueueAndChartClient
     Inherits MarshalByRefObject
+
+    ''' <summary>
+    ''' The Income Overview's contact with two rows, each added when the grid starts it and then filled in as IncomeDetailVM
+    ''' fills it (a chosen frequency gives the duration of its calculation factor): the total and its period, then for each
+    ''' family size "size: guideline eligible", then the total and eligibility once the hourly row is removed.
+    ''' </summary>
+    Public Function Screen(FamilySizes As Integer()) As String
+        Dim contact As New IncomeContact With {.ContactDate = Date.Now}
+        Dim hourly As New IncomeDetail, monthly As New IncomeDetail
+        contact.AddIncomeDetail(hourly)
+        contact.AddIncomeDetail(monthly)
+        For Each row In {Tuple.Create(hourly, 1, 20D), Tuple.Create(monthly, 5, 1500D)}
+            row.Item1.IncomeFrequency = Configuration.Current.IncomeFrequencies.Single(Function(f) f.ID = row.Item2)
+            row.Item1.Duration = CInt(Math.Truncate(row.Item1.IncomeFrequency.CalculationFactor))
+            row.Item1.Amount = row.Item3
+        Next
+        hourly.HoursPerWeek = 30
+        Dim lines As New List(Of String) From {contact.TotalIncome.Value.ToString("0") & " " & contact.TotalIncomeFrequency.Name}
+        For Each size In FamilySizes
+            contact.FamilyCount = size
+            lines.Add(size & ": " & contact.IncomeEligibleAmount.ToString("0") & " " & contact.IsIncomeEligible.Value)
+        Next
+        contact.FamilyCount = 1
+        contact.RemoveIncomeDetail(hourly)
+        lines.Add(contact.TotalIncome.Value.ToString("0") & " " & contact.IsIncomeEligible.Value)
+        Return String.Join("|", lines)
+    End Function
 
     ''' <summary>An appointment of the type at clinic 1 for the woman, the days from today, for half an hour from the hour.</summary>
     Private Function Booking(Woman As Individual, AppointmentTypeID As Integer, Days As Integer, Hour As Integer) As Appointment

@@ -126,6 +126,7 @@ Namespace Tormevo.Model
         Public Property ImmunizationStatuses As IList(Of Lookup.ImmunizationStatus)
         Public Property InappropriateNutritionPractices As IList(Of Lookup.InappropriateNutritionPractice)
         Public Property IncomeFrequencies As IList(Of Lookup.IncomeFrequency)
+        Public Property IncomeGuidelines As IList(Of Lookup.IncomeGuideline)
         Public Property IncomeProofs As IList(Of Lookup.IncomeProof)
         Public Property IncomeSources As IList(Of Lookup.IncomeSource)
         Public Property InventoryAuditAssessments As IList(Of Lookup.InventoryAuditAssessment)

@@ -7,10 +7,16 @@ Namespace Tormevo.Model
 
         Public Property IncomeFrequency As Lookup.IncomeFrequency
         Public Property HoursPerWeek As Integer?
-        Public Property Duration As String
+        ''' <summary>In how many periods of IncomeFrequency a year the income is received.</summary>
+        Public Property Duration As Integer
         Public Property IncomeProof As Lookup.IncomeProof
         Public Property IncomeSource As Lookup.IncomeSource
         Public Property Amount As Decimal
-        Public Property ctIncomeFrequencyID As Integer
+        ''' <summary>The ID of IncomeFrequency (0 while none is chosen).</summary>
+        Public ReadOnly Property ctIncomeFrequencyID As Integer
+            Get
+                Return If(IncomeFrequency Is Nothing, 0, IncomeFrequency.ID)
+            End Get
+        End Property
     End Class
 End Namespace
