@@ -45,15 +45,7 @@ Public Class IssuanceFrequencyAndAttendanceClient
             New Woman With {.FirstName = "Bea", .LastName = "Frequency48", .DateOfBirth = #1994-06-07#, .IsWoman = True, .WicCategory = WicCategory.Breastfeeding},
             New Child With {.FirstName = "Ian", .LastName = "Frequency48", .DateOfBirth = Date.Today.AddMonths(-2), .IsChild = True, .WicCategory = WicCategory.Infant},
             New Child With {.FirstName = "Cy", .LastName = "Frequency48", .DateOfBirth = #2023-04-05#, .IsChild = True, .WicCategory = WicCategory.Child}}
-        Dim created As New Family With {.ClinicID = 1, .ParentGuardian1 = New ParentGuardianCareTaker With {.FirstName = "Bea", .LastName = "Frequency48"}}
-        Assert.True(created.SaveFamilyAndIndividuals(members))
-        For Each member In members
-            DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = member.ID, .StartDate = Date.Today.AddMonths(-2), .EndDate = Date.Today.AddMonths(6)})
-            Dim prescription As New FoodPrescription With {.IndividualID = member.ID, .FoodClassificationID = FoodClassificationIDs(members.IndexOf(member)), .PrescriptionDate = Date.Today.AddMonths(-2)}
-            prescription.FoodPrescriptionDetails = Food.GetDefaultFoodPrescription(prescription.FoodClassificationID).Select(Function(f) New FoodPrescriptionDetail With {
-                .FoodSubcategory = f.GetFoodSubcategory(), .FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = CInt(f.InitialQuantity)}).ToList()
-            prescription.Save()
-        Next
+        Dim created = MonthEndCountAndParticipationsClient.SaveCertifiedFamily(members, FoodClassificationIDs)
         Dim family = Cache.Retrieve(Of Family)(created.ID)
         family.IssuanceDay = 1
         family.UpdateFamilyIssuanceDay(False)

@@ -110,15 +110,7 @@ Public Class MonthEndCountAndParticipationsClient
             New Woman With {.FirstName = "Pia", .LastName = "Prepared42", .DateOfBirth = #1993-02-03#, .IsWoman = True},
             New Child With {.FirstName = "Ian", .LastName = "Prepared42", .DateOfBirth = Date.Today.AddMonths(-2), .IsChild = True},
             New Child With {.FirstName = "Cy", .LastName = "Prepared42", .DateOfBirth = #2023-04-05#, .IsChild = True}}
-        Dim created As New Family With {.ClinicID = 1, .ParentGuardian1 = New ParentGuardianCareTaker With {.FirstName = "Pia", .LastName = "Prepared42"}}
-        Assert.True(created.SaveFamilyAndIndividuals(members))
-        For Each member In members
-            DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = member.ID, .StartDate = Date.Today.AddMonths(-2), .EndDate = Date.Today.AddMonths(6)})
-            Dim prescription As New FoodPrescription With {.IndividualID = member.ID, .FoodClassificationID = FoodClassificationIDs(members.IndexOf(member)), .PrescriptionDate = Date.Today.AddMonths(-2)}
-            prescription.FoodPrescriptionDetails = Food.GetDefaultFoodPrescription(prescription.FoodClassificationID).Select(Function(f) New FoodPrescriptionDetail With {
-                .FoodSubcategory = f.GetFoodSubcategory(), .FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = CInt(f.InitialQuantity)}).ToList()
-            prescription.Save()
-        Next
+        Dim created = SaveCertifiedFamily(members, FoodClassificationIDs)
         Dim family = Tormevo.Model.Family.GetFamily(created.ID)
         family.IssuanceDay = IssuanceDay
         family.UpdateFamilyIssuanceDay(False)
@@ -157,6 +149,23 @@ Public Class MonthEndCountAndParticipationsClient
         Dim again = issue().ParticipationsTemporaryStorage
         Return String.Join("|", firstIssuance.FoodInstrumentsNormal.Select(Function(fi) String.Join(", ", fi.FoodInstrumentDetails.Select(Function(d) d.FoodSubcategory.Description & " " & d.Quantity)))) &
             "|" & again.Where(Function(p) p.IsDisregarded).Count() & " of " & again.Count & " disregarded"
+    End Function
+
+    ''' <summary>
+    ''' Saves a new family of those members at clinic 1, the first its parent/guardian 1, each member certified and prescribed its
+    ''' package's default foods two months ago (FoodClassificationIDs in member order); the family saved.
+    ''' </summary>
+    Public Shared Function SaveCertifiedFamily(Members As List(Of Individual), FoodClassificationIDs As Integer()) As Family
+        Dim created As New Family With {.ClinicID = 1, .ParentGuardian1 = New ParentGuardianCareTaker With {.FirstName = Members(0).FirstName, .LastName = Members(0).LastName}}
+        Assert.True(created.SaveFamilyAndIndividuals(Members))
+        For Each member In Members
+            DataServicesFactory.GetCertificationDataService().SaveCertification(New Certification With {.IndividualID = member.ID, .StartDate = Date.Today.AddMonths(-2), .EndDate = Date.Today.AddMonths(6)})
+            Dim prescription As New FoodPrescription With {.IndividualID = member.ID, .FoodClassificationID = FoodClassificationIDs(Members.IndexOf(member)), .PrescriptionDate = Date.Today.AddMonths(-2)}
+            prescription.FoodPrescriptionDetails = Food.GetDefaultFoodPrescription(prescription.FoodClassificationID).Select(Function(f) New FoodPrescriptionDetail With {
+                .FoodSubcategory = f.GetFoodSubcategory(), .FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = CInt(f.InitialQuantity)}).ToList()
+            prescription.Save()
+        Next
+        Return created
     End Function
 
 End Class
