@@ -54,8 +54,9 @@ Public NotInheritable Class VendorShell
         EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = View, .ViewModel = ViewModel})
     End Sub
 
-    ''' <summary>Opens the folder of the vendor of that ID, or of the current vendor when none is given.</summary>
+    ''' <summary>Opens the folder of the vendor of that ID, or of the current vendor when none is given, read again.</summary>
     Public Shared Sub RedirectToFolder(Optional VendorID As Integer? = Nothing)
+        If Not VendorID.HasValue AndAlso CurrentVendor IsNot Nothing Then VendorID = CurrentVendor.ID
         If VendorID.HasValue Then
             EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Publish(Model.Vendor.GetVendor(VendorID.Value))
         End If
@@ -68,7 +69,7 @@ Public NotInheritable Class VendorShell
         EventAggregatorservice.EventService.GetEvent(Of Events.Vendor.CurrentVendorChangedEvent)().Publish(Model.Vendor.GetVendor(CurrentVendor.ID))
     End Sub
 
-    ''' <summary>Clears the current vendor's high-risk flag and reloads it.</summary>
+    ''' <summary>Sets the current vendor's high-risk flag from its high risk records in force and reloads it.</summary>
     Public Shared Sub ResetHighRisk()
         If CurrentVendor Is Nothing Then Return
         CurrentVendor.ResetHighRisk()

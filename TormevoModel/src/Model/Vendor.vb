@@ -127,9 +127,10 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataservice().GetHoursOfOperation(VendorOperationID)
         End Function
 
+        ''' <summary>Sets the vendor's high-risk flag from whether one of its high risk records is in force.</summary>
         Public Sub ResetHighRisk()
-            IsHighRisk = False
-            DataServicesFactory.GetVendorDataservice().SetVendorHighRisk(ID, False)
+            IsHighRisk = VendorHighRisk.GetCurrentHighRisksByVendor(ID).Count > 0
+            DataServicesFactory.GetVendorDataservice().SetVendorHighRisk(ID, IsHighRisk)
         End Sub
 
         ''' <summary>
