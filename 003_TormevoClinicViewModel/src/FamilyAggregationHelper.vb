@@ -107,8 +107,12 @@ Public Class FamilyAggregationHelper
         UpdateFamilyIssuanceAggregation()
     End Sub
 
+    ''' <summary>The participations waiting for a signature: each member takes its own, and the months are aggregated again.</summary>
     Public Sub Update(DelayedSignatureParticipations As IList(Of Model.DelayedSignatureParticipation))
         m_DelayedSignatureParticipations = DelayedSignatureParticipations
+        For Each member In FoodIssuanceMembers
+            member.DelayedSignatureParticipations = DelayedSignatureParticipations.Where(Function(p) p.IndividualID = member.FoodInstrumentIssuance.Individual.ID).ToList()
+        Next
         UpdateFamilyIssuanceAggregation()
     End Sub
 
@@ -152,8 +156,22 @@ Public Class FamilyAggregationHelper
         Next
     End Sub
 
+    ''' <summary>
+    ''' Applies a wizard closed with Ok to the months again, once, raising nothing: the months' foods are aggregated anew, then
+    ''' (as OnFormulaWizardComplete) its summary goes to the start month, else warehouse summary 0, and warehouse summary n to month start+n.
+    ''' </summary>
     Public Sub OnFormulaWizardUpdate(Wizard As FormulaWizard)
-        RaiseEvent OnFamilyAggregationUpdate(True)
+        AggregateMonthlyFoods()
+        Dim Warehouse = If(Wizard.FormulaWarehouseIssuance Is Nothing, Nothing, Wizard.FormulaWarehouseIssuance.IssuanceSummary)
+        If Wizard.FormulaWizardSummary IsNot Nothing Then
+            PreparedFoodInstruments(StartIssuanceMonthIndex).OnFormulaWizardUpdate(Wizard.FormulaWizardSummary.IssuanceSummary)
+        ElseIf Warehouse IsNot Nothing AndAlso Warehouse.Item(0) IsNot Nothing AndAlso Warehouse.Item(0).Count <> 0 Then
+            PreparedFoodInstruments(StartIssuanceMonthIndex).OnFormulaWizardUpdate(Warehouse.Item(0))
+        End If
+        If Warehouse Is Nothing Then Return
+        For n As Integer = 1 To EndIssuanceMonthIndex - StartIssuanceMonthIndex
+            If Warehouse.Item(n) IsNot Nothing AndAlso Warehouse.Item(n).Count <> 0 Then PreparedFoodInstruments(StartIssuanceMonthIndex + n).OnFormulaWizardUpdate(Warehouse.Item(n))
+        Next
     End Sub
 
     ''' <summary>The members attended and eligible for the benefits of the month.</summary>

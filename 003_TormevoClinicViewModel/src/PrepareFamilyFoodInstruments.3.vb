@@ -413,6 +413,10 @@ Partial Public Class PrepareFamilyFoodInstruments
     End Sub
 
     Private Sub OnSignLater()
+        ' The participations wait for the signature with their instruments, stored: their months count as issued here and
+        ' on a page opened again, and the Delayed Signature List signs them.
+        DelayedSignatureFoodInstrumentParticipation.SaveorUpdatedelayedSignatureParticipationtoFoodinstruments(m_PrintandSign.DelayedSignatureParticipationToFIs)
+        UpdateDelayedSignatureParticipations(DelayedSignatureParticipation.CreateDelayedSignatureParticipations(GetDelayedSignatureFoodInstrumentParticipations()))
         ' For a regular issuance, signing later keeps the user on this screen.
         If m_ReplacementIssuance Or m_FormulaReturnIsssuance Then
             EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish("VoidFI")

@@ -596,9 +596,15 @@ Partial Public Class PrepareFamilyFoodInstruments
 
         If m_PromptForSignature Then
             ' The signature is taken, or put off, in the print-and-sign popup, as for a replacement issuance;
-            ' signing counts the participations of each family aggregation's members in the months issued.
+            ' signing counts the participations of each family aggregation's members in the months issued. Signing later
+            ' keeps each participation waiting on its month's instrument of its family aggregation (same last day and name).
             For Each FamilyAggregation As FamilyAggregationHelper In FamilyAggregations
-                IssueFoodInstrumentsParams.ParticipationsTemporaryStorage.AddRange(CreateParticipations(DistributedFoodInstruments, FamilyAggregation))
+                Dim Participations = CreateParticipations(DistributedFoodInstruments, FamilyAggregation)
+                IssueFoodInstrumentsParams.ParticipationsTemporaryStorage.AddRange(Participations)
+                IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage.AddRange(
+                    From p In Participations Let Month = FamilyAggregation.PreparedFoodInstruments(m_ParticipationMonths.Select(Function(m) m.ID).ToList().IndexOf(p.OperationalParticipationMonthID))
+                    From fi In DistributedFoodInstruments Where fi.LastUseDate.Value = Month.LDTU AndAlso fi.PrintName = Month.PrintName
+                    Select New DelayedSignatureFoodInstrumentParticipation With {.DelayedSignatureParticipation = p, .FoodInstrumentID = fi.ID, .FoodInstrument = fi})
             Next
             PrintandSignVM = New PrintandSign(DistributedFoodInstruments, IssueFoodInstrumentsParams.ParticipationsTemporaryStorage, New List(Of FoodInstrument), New List(Of FoodInstrument), IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage)
             AddHandler m_PrintandSign.SaveButtonPressed, AddressOf SignatureSaved

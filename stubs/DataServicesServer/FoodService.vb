@@ -685,16 +685,28 @@ Public Class FoodService
         Return If(Entry.FoodInstrument, Table(Of FoodInstrument).Find(Entry.FoodInstrumentID))
     End Function
 
+    ''' <summary>
+    ''' The entries still waiting, as the join reads them: each takes its stored participation (signing marks that one deleted,
+    ''' and its entries are no longer answered) with the participation's individual.
+    ''' </summary>
+    Private Shared Function Waiting(Entries As List(Of DelayedSignatureFoodInstrumentParticipation)) As List(Of DelayedSignatureFoodInstrumentParticipation)
+        For Each entry In Entries.Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing)
+            entry.DelayedSignatureParticipation = If(Table(Of DelayedSignatureParticipation).Find(entry.DelayedSignatureParticipation.ID), entry.DelayedSignatureParticipation)
+            entry.DelayedSignatureParticipation.DelayedSignatureIndividual = Table(Of Individual).Find(entry.DelayedSignatureParticipation.IndividualID)
+        Next
+        Return Entries.Where(Function(e) e.DelayedSignatureParticipation Is Nothing OrElse Not e.DelayedSignatureParticipation.IsDeleted).ToList()
+    End Function
+
     Public Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipations
-        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).FamilyID = FamilyID)
+        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).FamilyID = FamilyID))
     End Function
 
     Public Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByIndividualID
-        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing AndAlso e.DelayedSignatureParticipation.IndividualID = IndividualID)
+        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) e.DelayedSignatureParticipation IsNot Nothing AndAlso e.DelayedSignatureParticipation.IndividualID = IndividualID))
     End Function
 
     Public Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByClinicID
-        Return Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID = ClinicID)
+        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID = ClinicID))
     End Function
 
 
