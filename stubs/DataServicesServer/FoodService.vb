@@ -570,9 +570,12 @@ Public Class FoodService
     End Function
 
     Public Function VoidSelectedFoodInstruments(ClinicID As Integer, FoodInstrumentIDs As List(Of Integer), VoidReason As Integer, VoidDate As Date) As Boolean Implements IFoodDataService.VoidSelectedFoodInstruments
-        ' Voids each instrument on that day for that reason (lookup FIVoidReason ID); False when one is unknown.
+        ' Voids each instrument on that day for that reason (lookup FIVoidReason ID), putting it in the seeded Voided status
+        ' (4, the one the first commit's void of printing instruments sets); False when one is unknown.
         For Each id In FoodInstrumentIDs
-            If Table(Of FoodInstrument).Find(id) Is Nothing Then Return False
+            Dim instrument As FoodInstrument = Table(Of FoodInstrument).Find(id)
+            If instrument Is Nothing Then Return False
+            instrument.ctFICreationStatusID = FoodInstrumentCreationStatus.Voided
             Table(Of FoodInstrumentVoid).Save(New FoodInstrumentVoid With {.FoodInstrumentID = id, .VoidDate = VoidDate, .lkFIVoidReasonID = VoidReason})
         Next
         Return True

@@ -695,6 +695,8 @@ Public Class VendorService
                 FoodInstruments(i).SerialNumber = first + i
                 ' Online unless made on a disconnected clinic's server (the state server is 1), as the issuance marks them.
                 FoodInstruments(i).IsOnline = ServerID = 1
+                ' Created for an EBT clinic (benefits still to issue), Printed otherwise: the status the page reads them back by.
+                FoodInstruments(i).ctFICreationStatusID = If(IsEBTEnabled, FoodInstrumentCreationStatus.Created, FoodInstrumentCreationStatus.Printed)
                 Table(Of FoodInstrument).Save(FoodInstruments(i))
             Next
             Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))

@@ -8,6 +8,8 @@ Namespace Tormevo.Model
         Created = 1
         Printed = 2
         Sent = 3
+        ''' <summary>Voided (seeded; the first of the statuses 4 to 8 that the screens take for voided ones).</summary>
+        Voided = 4
         ''' <summary>Printed vouchers whose inventory update is still to be confirmed (the screens take 4 to 8 for voided ones).</summary>
         Pending = 9
 

@@ -1,0 +1,74 @@
+''' <summary>
+''' Issue 55 items 1 and 2: a voided instrument reads back voided with its void, and compliance buy instruments are found by
+''' the page's read-back to print, through the model against the data-services stand-in, as the pages take them.
+''' </summary>
+<Collection("DataServices")>
+Public Class VoidAndComplianceBuyTests
+
+    Private ReadOnly m_Client As VoidAndComplianceBuyClient
+
+    Public Sub New(Fixture As DataServicesFixture)
+        m_Client = Fixture.CreateClient(Of VoidAndComplianceBuyClient)()
+    End Sub
+
+    <Fact>
+    Public Sub AVoidedManualAndFamilyInstrumentReadBackVoidedWithTheirVoidAndOfferNoSecondVoid()
+        Assert.Equal("Voided False True Damaged|Voided False True Damaged", m_Client.VoidManualAndFamilyInstruments(FamilyID:=5501, Reason:="Damaged"))
+    End Sub
+
+    <Fact>
+    Public Sub ComplianceBuyInstrumentsOfTwoFictionalParticipantsAreFoundToPrint()
+        Assert.Equal("Compliance Buyer55a 2|Compliance Buyer55b 2", m_Client.ComplianceBuysToPrint("CB55001", "CB55002"))
+    End Sub
+
+End Class
+
+''' <summary>The calls of VoidAndComplianceBuyTests, made in the client's domain.</summary>
+Public Class VoidAndComplianceBuyClient
+    Inherits MarshalByRefObject
+
+    ''' <summary>
+    ''' A manual instrument generated and confirmed (Pending) and an instrument issued to the family, each voided for the reason
+    ''' as the void popup does (ConfirmVoidFI.OnVoid), then read back as FI details read it: "status name, Void offered (not
+    ''' one of the voided statuses 4 to 8), void dated today, void's reason" (the void looked up for statuses 4 and 5 only,
+    ''' FoodInstrumentHelperVM.FoodInstrumentVoid).
+    ''' </summary>
+    Public Function VoidManualAndFamilyInstruments(FamilyID As Integer, Reason As String) As String
+        Dim manual = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, 1)
+        Call New FoodInstrument With {.ctFICreationStatusID = FoodInstrumentCreationStatus.InventoryNotUpdated, .ManualTemplateID = 4101, .ClinicID = 1, .PrintDate = Date.Today}.Save(1, manual)
+        FoodIssuance.UpdateFoodInstrumentFICreationStatustoPending(CLng(manual), CLng(manual))
+        Dim family = FoodInstrument.IssueFoodInstruments(New List(Of FoodInstrument) From {
+            New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 1, .ctFICreationStatusID = FoodInstrumentCreationStatus.Created, .ExpirationDate = Date.Today.AddDays(20)}}, 0, False).Single()
+        Dim voidReason = Lookup.FIVoidReason.GetActiveFIVoidReasons().Single(Function(r) r.Name = Reason)
+        Return String.Join("|", {CLng(manual), family.SerialNumber}.Select(Function(serial)
+            Dim id = FoodInstrument.GetFoodInstrumentBySerialNumber(serial).ID
+            Assert.True(FoodIssuance.VoidSelectedFoodInstruments(1, New List(Of Integer) From {id}, voidReason.ID, Date.Today))
+            Dim details = FoodInstrument.GetFoodInstrumentBySerialNumber(serial)
+            Dim void = If({4, 5}.Contains(details.ctFICreationStatusID), FoodIssuance.GetFoodInstrumentVoid(details.ID), Nothing)
+            Return details.FICreationStatus.Name & " " & (Not {4, 5, 6, 7, 8}.Contains(details.ctFICreationStatusID)) & " " & (void?.VoidDate = Date.Today) & " " & void?.FIVoidReason.Name
+        End Function))
+    End Function
+
+    ''' <summary>
+    ''' Vendor Food Instrument Generation's compliance buy at a clinic without EBT, for each of two fictional participants added
+    ''' there: two instruments of the pregnant woman's standard package made as the page makes them (no status), generated,
+    ''' then read back as the page reads them to print (Printed, made online): "the participant's name on each found, count".
+    ''' </summary>
+    Public Function ComplianceBuysToPrint(ParamArray FamilyIdentifiers As String()) As String
+        Dim clinic As New Clinic With {.ClinicName = "Compliance Buy Clinic 55", .DisplayName = "Compliance Buy Clinic 55", .LocalAgencyID = 1, .IsEBTEnabled = False}
+        clinic.Save()
+        Dim template = FoodIssuance.GetStandardPackageTypes().Single(Function(t) t.ID = 4101)
+        Return String.Join("|", FamilyIdentifiers.Select(Function(identifier, n)
+            Call New MockParticipant With {.FirstName = "Compliance", .LastName = "Buyer55" & ChrW(AscW("a"c) + n), .FamilyIdentifier = identifier, .ClinicID = clinic.ID}.Save()
+            Dim picked = MockParticipant.GetComplianceBuyParticipants().Single(Function(m) m.FamilyIdentifier = identifier)
+            Dim instruments = Enumerable.Range(0, 2).Select(Function(i) New FoodInstrument With {.ManualTemplateID = template.ID, .ClinicID = picked.ClinicID, .MockParticipantID = picked.ID,
+                .PrintDate = Date.Today, .PrintName = picked.FullNameToPrintOnCheck, .FirstName = picked.FirstNameMiddleInitial, .LastName = picked.LastName, .IssuedDate = Date.Now,
+                .FirstUseDate = Date.Today, .LastUseDate = Date.Today.AddDays(30), .FoodInstrumentDetails = Food.GetDefaultFoodPrescription(template.FoodClassificationID.Value).
+                    Select(Function(f) New FoodInstrumentDetail With {.FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = f.InitialQuantity}).ToList()}).ToList()
+            Dim range = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(instruments, Clinic.GetClinicByID(picked.ClinicID).IsEBTEnabled.GetValueOrDefault()).Split("-"c)
+            Dim found = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(Long.Parse(range.First), Long.Parse(range.Last), FoodInstrumentCreationStatus.Printed, True)
+            Return String.Join(",", found.Select(Function(f) f.PrintName).Distinct()) & " " & found.Count
+        End Function))
+    End Function
+
+End Class
