@@ -175,7 +175,7 @@ Public Class LocalInventoryIssuance : Inherits ViewModelBase
                     _localAgencyWarehouse.LocalAgencyID = Tormevo.Model.Clinic.Current.LocalAgencyID
                 End If
 
-                Dim _clinicInventory As IList(Of ProductInventory) = _localAgencyWarehouse.GetProductInventoriesForAllClinicsByProductID(m_Product.ID)
+                Dim _clinicInventory As IList(Of Model.ProductInventory) = _localAgencyWarehouse.GetProductInventoriesForAllClinicsByProductID(m_Product.ID)
 
                 If _clinicInventory IsNot Nothing AndAlso _clinicInventory.Count <> 0 Then
                     For Each piInfo In _clinicInventory

@@ -101,7 +101,8 @@ Public Class InventoryService
     End Function
 
     Public Function GetClinicProductInventories(LocalAgencyID As Integer, ProductID As Integer) As List(Of ProductInventory) Implements IInventoryDataService.GetClinicProductInventories
-        Dim clinicWarehouses = Table(Of Warehouse).Where(Function(w) w.ClinicID.HasValue AndAlso Nullable.Equals(w.LocalAgencyID, LocalAgencyID))
+        ' A clinic's warehouse belongs to its clinic's local agency when it names none itself (the seeded one names only its clinic).
+        Dim clinicWarehouses = Table(Of Warehouse).Where(Function(w) w.ClinicID.HasValue AndAlso Nullable.Equals(If(w.LocalAgencyID, Table(Of Clinic).Find(w.ClinicID.Value)?.LocalAgencyID), LocalAgencyID))
         Return Table(Of ProductInventory).Where(Function(p) p.ProductID = ProductID AndAlso clinicWarehouses.Any(Function(w) w.ID = p.WarehouseID)).
             Select(Function(p) New ProductInventory With {.ID = p.ID, .ProductID = p.ProductID, .WarehouseID = p.WarehouseID, .QuantityOnHand = p.QuantityOnHand,
                 .QuantityReserved = p.QuantityReserved, .Warehouse = clinicWarehouses.First(Function(w) w.ID = p.WarehouseID)}).ToList()

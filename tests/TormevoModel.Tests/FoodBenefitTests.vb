@@ -5,15 +5,15 @@ Public Class FoodBenefitTests
         Dim formula As New FoodSubcategory With {.IsFormula = True, .ReconstitutedFluidOuncesPerCan = 26D}
         Assert.Equal(52D, formula.ConvertToOunces(2D, Date.Today, Date.Now))
         Assert.Equal(3D, formula.ConvertToCans(78D, Date.Today, Date.Now))
-        Assert.Equal("3 Can(s)", formula.GetQuantityStringbyCategoryCode(78D, Date.Today, Date.Now))
+        Assert.Equal("3", formula.GetQuantityStringbyCategoryCode(78D, Date.Today, Date.Now))
         Assert.Equal(0D, New FoodSubcategory().ConvertToCans(78D, Date.Today, Date.Now))
         Assert.Equal(4, FoodSubcategory.RoundUp(3.01D))
     End Sub
 
     <Fact>
-    Public Sub PrescriptionQuantityShowsCashValueInDollarsAndOthersWithTheirUnit()
-        Assert.Equal("$8.50", New FoodSubcategory With {.IsFruitAndVegetablesCashValue = True}.GetQuantityStringbyCategoryCodeForPrescription(850D))
-        Assert.Equal("1.5 gal", New FoodSubcategory With {.UnitOfMeasure = New Lookup.UnitOfMeasure With {.Name = "gal"}}.GetQuantityStringbyCategoryCodeForPrescription(1.5D))
+    Public Sub PrescriptionQuantityShowsCashValueInDollarsAndOthersWithoutTheirUnit()
+        Assert.Equal("8.50", New FoodSubcategory With {.IsFruitAndVegetablesCashValue = True}.GetQuantityStringbyCategoryCodeForPrescription(850D))
+        Assert.Equal("1.5", New FoodSubcategory With {.UnitOfMeasure = New Lookup.UnitOfMeasure With {.Name = "gal"}}.GetQuantityStringbyCategoryCodeForPrescription(1.5D))
     End Sub
 
     <Fact>

@@ -13,7 +13,7 @@ Namespace Tormevo.Model
         Public Property FoodSubcategoryID As Integer
         Public Property IsOrOptionSelected As Boolean?
         Public Property Quantity As Integer
-        ''' <summary>The quantity as printed, with its unit; formula in cans as of the first use and issue dates.</summary>
+        ''' <summary>The quantity as printed, without its unit; formula in cans as of the first use and issue dates.</summary>
         Public Function QuantityString(FirstUseDate As Date, IssueDate As Date) As String
             Dim subcategory = If(FoodSubcategory, FoodSubcategory.GetFoodSubcategory(FoodSubcategoryID))
             If subcategory Is Nothing Then Return Quantity.ToString()

@@ -106,15 +106,15 @@ Namespace Tormevo.Model
             Return If(UnitOfMeasure Is Nothing, String.Empty, UnitOfMeasure.Name)
         End Function
 
-        ''' <summary>A prescribed quantity with its unit; fruit and vegetable cash values are kept in cents.</summary>
+        ''' <summary>A prescribed quantity alone, without its unit (callers read it as a number); fruit and vegetable cash values, kept in cents, in dollars.</summary>
         Public Function GetQuantityStringbyCategoryCodeForPrescription(Quantity As Decimal) As String
-            If IsFruitAndVegetablesCashValue Then Return "$" & ConvertToString(True, Quantity / 100)
-            Return (ConvertToString(False, Quantity) & " " & GetUnitOfMeasureByCategoryCode()).Trim()
+            If IsFruitAndVegetablesCashValue Then Return ConvertToString(True, Quantity / 100)
+            Return ConvertToString(False, Quantity)
         End Function
 
-        ''' <summary>An issued quantity with its unit; formula, issued in ounces, is shown in cans.</summary>
+        ''' <summary>An issued quantity alone, without its unit; formula, issued in ounces, in cans.</summary>
         Public Function GetQuantityStringbyCategoryCode(Quantity As Decimal, FirstUseDate As Date, IssueDateTime As Date) As String
-            If IsFormula Then Return ConvertToString(False, ConvertToCans(Quantity, FirstUseDate, IssueDateTime)) & " Can(s)"
+            If IsFormula Then Return ConvertToString(False, ConvertToCans(Quantity, FirstUseDate, IssueDateTime))
             Return GetQuantityStringbyCategoryCodeForPrescription(Quantity)
         End Function
 
