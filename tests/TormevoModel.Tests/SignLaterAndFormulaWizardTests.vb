@@ -71,7 +71,7 @@ Public Class SignLaterAndFormulaWizardClient
                     End Function
         Dim result = issue() & " waiting|" & issue() & " again|"
 
-        Dim instruments = FoodIssuance.GetAllDelayedSignatureFoodInstruments().Where(Function(fi) fi.FamilyID = family.ID).ToList()
+        Dim instruments = FoodIssuance.GetAllDelayedSignatureFoodInstruments().Where(Function(fi) Nullable.Equals(fi.FamilyID, family.ID)).ToList()
         Dim listed = DelayedSignatureFoodInstrumentParticipation.GetDelayedSignatureFoodInstrumentParticipationsByClinicID(1).FindAll(Function(e) instruments.Any(Function(fi) fi.ID = e.FoodInstrumentID))
         Dim signature As New Signature With {.LocalFilePath = "Signature_" & family.ID & ".png", .DateTimeCaptured = Date.Now}
         signature.Save()
