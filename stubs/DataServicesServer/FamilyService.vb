@@ -177,7 +177,7 @@ Public Class FamilyService
     End Function
 
     Public Function GetReferralContactsByIndividualIDs(IndividualIDs As List(Of Integer)) As List(Of ReferralContact) Implements IFamilyDataService.GetReferralContactsByIndividualIDs
-        Return Table(Of ReferralContact).Where(Function(r) IndividualIDs.Contains(r.IndividualID))
+        Return Table(Of ReferralContact).Where(Function(r) IndividualIDs.Contains(r.IndividualID)).Select(AddressOf LinkReferralContact).ToList()
     End Function
 
     Public Function SaveReferralContacts(Contacts As List(Of ReferralContact)) As Boolean Implements IFamilyDataService.SaveReferralContacts
@@ -293,7 +293,9 @@ Public Class FamilyService
     End Function
 
     Public Function GetReferralContactDetail(ID As Integer) As ReferralContactDetail Implements IFamilyDataService.GetReferralContactDetail
-        Return Table(Of ReferralContactDetail).Find(ID)
+        Dim detail = Table(Of ReferralContactDetail).Find(ID)
+        If detail IsNot Nothing Then LinkReferralContact(detail.ReferralContact)
+        Return detail
     End Function
 
     Public Function GetBreastFeedingPeerCounseling(ID As Integer) As BreastFeedingPeerCounseling Implements IFamilyDataService.GetBreastFeedingPeerCounseling

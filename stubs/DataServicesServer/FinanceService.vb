@@ -68,8 +68,8 @@ Public Class FinanceService
     End Function
 
     ''' <summary>
-    ''' The chart row (Nothing passes) with its level codes as stored (those it was saved with when they are not) and
-    ''' its key built from them, as every read of a chart row joins them.
+    ''' The chart row (Nothing passes) with its level codes as stored (those it was saved with when they are not), as every
+    ''' read of a chart row joins them; its key (LevelInfoString) the model builds from them.
     ''' </summary>
     Private Shared Function WithLevels(Info As LevelInfo) As LevelInfo
         If Info Is Nothing Then Return Nothing
@@ -77,7 +77,6 @@ Public Class FinanceService
         Info.Level2 = If(Table(Of Level2).Find(Info.Level2ID.GetValueOrDefault()), Info.Level2)
         Info.Level3 = If(Table(Of Level3).Find(Info.Level3ID.GetValueOrDefault()), Info.Level3)
         Info.Level4 = If(Table(Of Level4).Find(Info.Level4ID.GetValueOrDefault()), Info.Level4)
-        Info.LevelInfoString = LevelInfo.GetLevelInfoString(Info)
         Return Info
     End Function
 

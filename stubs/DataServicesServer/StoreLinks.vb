@@ -96,6 +96,16 @@ Friend Module StoreLinks
         Return Appointment
     End Function
 
+    ''' <summary>
+    ''' The referral contact (Nothing passes) with its person as stored (the one it was saved with when that is not), as every
+    ''' read of a referral contact joins it: printing its referral notice reads the person's family.
+    ''' </summary>
+    Friend Function LinkReferralContact(Contact As ReferralContact) As ReferralContact
+        If Contact Is Nothing Then Return Nothing
+        Contact.Individual = If(Table(Of Individual).Find(Contact.IndividualID), Contact.Individual)
+        Return Contact
+    End Function
+
     ''' <summary>The stored appointments that match, in ID order, each with its person and type.</summary>
     Friend Function LinkedAppointments(Predicate As Func(Of Appointment, Boolean)) As List(Of Appointment)
         Return Table(Of Appointment).Where(Predicate).Select(AddressOf LinkAppointment).ToList()

@@ -172,7 +172,9 @@ Namespace Tormevo.Model
             Return True
         End Function
 
+        ''' <summary>Stores the family; its parent/guardian 1 keeps the ID of the identity document it carries.</summary>
         Private Function Save() As Integer
+            If ParentGuardian1 IsNot Nothing Then ParentGuardian1.IdentityDocumentID = EnsureModelID(ParentGuardian1.IdentityDocument)
             ID = DataServicesFactory.GetFamilyDataservice().SaveFamily(Me)
             Return ID
         End Function

@@ -9,7 +9,12 @@ Namespace Tormevo.Model
         Public Property Level2 As Model.Level2
         Public Property Level3 As Model.Level3
         Public Property Level4 As Model.Level4
-        Public Property LevelInfoString As String
+        ''' <summary>The key of the chart row (GetLevelInfoString): the same for the same levels, whether read or built from their IDs.</summary>
+        Public ReadOnly Property LevelInfoString As String
+            Get
+                Return GetLevelInfoString(Me)
+            End Get
+        End Property
         Public Property Level1ID As Integer?
         Public Property Level2ID As Integer?
         Public Property Level3ID As Integer?
@@ -32,9 +37,19 @@ Namespace Tormevo.Model
             End Select
         End Function
 
-        ''' <summary>The level codes joined with dashes, skipping the levels not set: the key of a chart row.</summary>
+        ''' <summary>
+        ''' The level codes joined with dashes, skipping the levels not set: the key of a chart row. A level set by its ID alone
+        ''' (as the Add Revenue/Expense popup builds a row) takes the code stored under that ID.
+        ''' </summary>
         Public Shared Function GetLevelInfoString(Info As LevelInfo) As String
-            Return String.Join("-", New Level() {Info.Level1, Info.Level2, Info.Level3, Info.Level4}.Where(Function(l) l IsNot Nothing AndAlso Not String.IsNullOrEmpty(l.Code)).Select(Function(l) l.Code))
+            Return String.Join("-", New Level() {If(Info.Level1, StoredLevel(Info.Level1ID, AddressOf Level1.GetAllLevel1)), If(Info.Level2, StoredLevel(Info.Level2ID, AddressOf Level2.GetAllLevel2)),
+                                                 If(Info.Level3, StoredLevel(Info.Level3ID, AddressOf Level3.GetAllLevel3)), If(Info.Level4, StoredLevel(Info.Level4ID, AddressOf Level4.GetAllLevel4))}.
+                                    Where(Function(l) l IsNot Nothing AndAlso Not String.IsNullOrEmpty(l.Code)).Select(Function(l) l.Code))
+        End Function
+
+        ''' <summary>The level of that ID among the stored ones; Nothing when no ID is given.</summary>
+        Private Shared Function StoredLevel(ID As Integer?, Stored As Func(Of IEnumerable(Of Level))) As Level
+            Return If(ID.HasValue, Stored().FirstOrDefault(Function(l) l.ID = ID.Value), Nothing)
         End Function
 
         Public Shared Function GetLevelInfoByID(ID As Integer) As LevelInfo
