@@ -43,6 +43,13 @@ Public Class FoodInstrumentDetailVM
         End Get
     End Property
 
+    ''' <summary>The unit of QuantityString (a can for formula); empty without a subcategory.</summary>
+    Public ReadOnly Property UnitOfMeasure As String
+        Get
+            Return If(FoodSubcategory Is Nothing, String.Empty, FoodSubcategory.GetUnitOfMeasureByCategoryCode)
+        End Get
+    End Property
+
     Public ReadOnly Property FoodSubCategoryDescription As String
         Get
             ' Assumes FoodSubcategory resolves. With no subcategory, this reads a member of

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Issue 54 items 1-2: quantities read as numbers by Vendor Food Instrument Generation and Return Formula, and the formula
-''' wizard's stock of the agency's clinics, through the model's business objects against the stand-in.
+''' wizard's stock of the agency's clinics; issue 58 item 3: an issued formula line's cans and unit; through the model's
+''' business objects against the stand-in.
 ''' </summary>
 <Collection("DataServices")>
 Public Class FormulaQuantitiesAndStockTests
@@ -19,6 +20,11 @@ Public Class FormulaQuantitiesAndStockTests
     <Fact>
     Public Sub FormulaReturnedAtTheClinicIsItsStockAndListedAmongTheAgencysClinics()
         Assert.Equal("5|Denver Central Clinic 5", m_Client.ReturnFormulaAndReadStock(54001))
+    End Sub
+
+    <Fact>
+    Public Sub AnIssuedFormulaLineShowsItsCansWithACanUnit()
+        Assert.Equal("3.5 Can", m_Client.IssueFormulaAndReadFIDetailsLine(58003))
     End Sub
 
 End Class
@@ -55,6 +61,19 @@ Public Class FormulaQuantitiesAndStockClient
         Dim stocked = formula.GetAssociatedProduct()
         Return Warehouse.GetWarehouseByClinicID(1).ProductInventories.Single(Function(p) p.ProductID = stocked.ID).QuantityOnHand & "|" &
             String.Join(",", Warehouse.GetWarehouseByLocalAgencyID(1).GetProductInventoriesForAllClinicsByProductID(stocked.ID).Select(Function(p) p.Warehouse.Clinic.ClinicName & " " & p.QuantityOnHand))
+    End Function
+
+    ''' <summary>
+    ''' Issue 58 item 3: an instrument issued to the family with 364 fluid ounces of the seeded formula (104 per can), read back as
+    ''' FI details reads a line (FoodInstrumentDetailVM: the subcategory from the cache, quantity and unit): "quantity unit".
+    ''' </summary>
+    Public Function IssueFormulaAndReadFIDetailsLine(FamilyID As Integer) As String
+        Dim instrument As New FoodInstrument With {.FamilyID = FamilyID, .ClinicID = 1, .ctFICreationStatusID = FoodInstrumentCreationStatus.Created}
+        instrument.FoodInstrumentDetails.Add(New FoodInstrumentDetail With {.FoodSubcategoryID = 4105, .Quantity = 364})
+        Dim issued = FoodInstrument.IssueFoodInstruments(New List(Of FoodInstrument) From {instrument}, 0D, False).Single()
+        Dim line = FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(issued.ID).Single()
+        Dim subcategory = Cache.RetrieveFromList(Of FoodSubcategory)(0, line.FoodSubcategoryID)
+        Return subcategory.GetQuantityStringbyCategoryCode(line.Quantity, Date.Today, Date.Now) & " " & subcategory.GetUnitOfMeasureByCategoryCode()
     End Function
 
 End Class

@@ -41,7 +41,7 @@ Namespace Tormevo.Model
             If FoodSubCategory IsNot Nothing Then
                 Me.FoodSubCategoryDescription = FoodSubCategory.Description
                 If FoodSubCategory.FoodCategory IsNot Nothing Then Me.FoodCategoryDescription = FoodSubCategory.FoodCategory.Description
-                If FoodSubCategory.UnitOfMeasure IsNot Nothing Then Me.UoM = FoodSubCategory.UnitOfMeasure.Name
+                Me.UoM = FoodSubCategory.GetUnitOfMeasureByCategoryCode()
             End If
         End Sub
     End Class

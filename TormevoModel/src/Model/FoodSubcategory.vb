@@ -102,7 +102,9 @@ Namespace Tormevo.Model
             Return If(IsCashValue, Quantity.ToString("0.00"), Quantity.ToString("0.##"))
         End Function
 
+        ''' <summary>The unit of the quantity GetQuantityStringbyCategoryCode gives: a can for formula, otherwise the subcategory's unit of measure.</summary>
         Public Function GetUnitOfMeasureByCategoryCode() As String
+            If IsFormula Then Return "Can"
             Return If(UnitOfMeasure Is Nothing, String.Empty, UnitOfMeasure.Name)
         End Function
 
