@@ -25,28 +25,24 @@ Public Class FoodInstrumentIssuancePreviewHelper
     Public Property ShowAggregation As Boolean = True
     Public Property FoodIssuanceAggregationList As New List(Of FoodIssuanceAggregationHelper)
 
-    ''' <summary>The infant special formulas the formula wizard added, kept apart so they can be reset.</summary>
-    Private ReadOnly m_InfantSpecialFormulas As New List(Of FoodIssuanceAggregationHelper)
+    ''' <summary>The month's foods as prescribed, before the formula wizard takes the formulas it issues out of them.</summary>
+    Private m_PrescribedFoodIssuanceList As New List(Of Model.FoodIssuanceAggregation)
 
     Public Sub CreateFoodIssuanceAggregationList(FoodIssuanceList As IEnumerable(Of Model.FoodIssuanceAggregation))
-        FoodIssuanceAggregationList = FoodIssuanceList.Select(Function(a) New FoodIssuanceAggregationHelper(a, FDTU, IssueDate)).ToList()
-    End Sub
-
-    ''' <summary>Shows the formulas the wizard issues (subcategory and cans) in place of the ones it issued before.</summary>
-    Public Sub OnFormulaWizardUpdate(IssuanceSummary As IEnumerable(Of Tuple(Of Model.FoodSubcategory, Integer)))
+        m_PrescribedFoodIssuanceList = FoodIssuanceList.ToList()
         ResetInfantSpecialFormulas()
-        For Each issued In IssuanceSummary
-            Dim ounces = issued.Item1.ConvertToOunces(issued.Item2, FDTU, IssueDate)
-            Dim helper As New FoodIssuanceAggregationHelper(New Model.FoodIssuanceAggregation With {.FoodSubCategory = issued.Item1, .Quantity = CInt(ounces)}, FDTU, IssueDate)
-            m_InfantSpecialFormulas.Add(helper)
-            FoodIssuanceAggregationList.Add(helper)
-        Next
     End Sub
 
+    ''' <summary>
+    ''' The month's foods less the formulas the wizard issues on its own vouchers (subcategory and cans), in place of what it
+    ''' took before (FoodIssuance.DeductFormulaWizardIssuance).
+    ''' </summary>
+    Public Sub OnFormulaWizardUpdate(IssuanceSummary As IEnumerable(Of Tuple(Of Model.FoodSubcategory, Integer)))
+        FoodIssuanceAggregationList = Model.FoodIssuance.DeductFormulaWizardIssuance(m_PrescribedFoodIssuanceList, IssuanceSummary, FDTU, IssueDate).Select(Function(a) New FoodIssuanceAggregationHelper(a, FDTU, IssueDate)).ToList()
+    End Sub
+
+    ''' <summary>The month's foods as prescribed again, nothing taken by the wizard.</summary>
     Public Sub ResetInfantSpecialFormulas()
-        For Each helper In m_InfantSpecialFormulas
-            FoodIssuanceAggregationList.Remove(helper)
-        Next
-        m_InfantSpecialFormulas.Clear()
+        FoodIssuanceAggregationList = m_PrescribedFoodIssuanceList.Select(Function(a) New FoodIssuanceAggregationHelper(a, FDTU, IssueDate)).ToList()
     End Sub
 End Class

@@ -186,6 +186,28 @@ Namespace Tormevo.Model
         End Sub
 
         ''' <summary>
+        ''' A month's foods less the formulas the formula wizard issues on its own vouchers (each formula and its cans, in
+        ''' ounces as of the month's first day to use): the aggregations of each formula give up those ounces in turn and are
+        ''' left out when nothing remains; the others are the same objects, and Aggregations is left as it was.
+        ''' </summary>
+        Public Shared Function DeductFormulaWizardIssuance(Aggregations As IEnumerable(Of FoodIssuanceAggregation), Issued As IEnumerable(Of Tuple(Of FoodSubcategory, Integer)), FirstUseDate As Date, IssueDateTime As Date) As List(Of FoodIssuanceAggregation)
+            Dim ounces = Issued.Where(Function(i) i.Item1 IsNot Nothing).GroupBy(Function(i) i.Item1.ID).ToDictionary(Function(g) g.Key, Function(g) g.Sum(Function(i) i.Item1.ConvertToOunces(i.Item2, FirstUseDate, IssueDateTime)))
+            Dim result As New List(Of FoodIssuanceAggregation)
+            For Each a In Aggregations
+                Dim left As Decimal
+                If a.FoodSubCategory Is Nothing OrElse Not ounces.TryGetValue(a.FoodSubCategory.ID, left) OrElse left <= 0 Then
+                    result.Add(a)
+                    Continue For
+                End If
+                ounces(a.FoodSubCategory.ID) = Math.Max(0D, left - a.Quantity)
+                If a.Quantity > left Then result.Add(New FoodIssuanceAggregation With {.FoodSubCategory = a.FoodSubCategory, .Quantity = CInt(Math.Floor(a.Quantity - left)),
+                    .AlternateFundingSourceID = a.AlternateFundingSourceID, .IsOrOptionSelected = a.IsOrOptionSelected, .FoodCategoryDescription = a.FoodCategoryDescription,
+                    .FoodSubCategoryDescription = a.FoodSubCategoryDescription, .UoM = a.UoM})
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
         ''' The foods of one issuance month: the details of each member's prescription in effect on the month's first day to
         ''' use (its pair in Prescriptions, as FoodPrescription.GetFoodPrescriptions gives them), in the first month times the
         ''' member's first-month proration (floored), summed per food subcategory and alternate funding source; foods that come
