@@ -564,12 +564,15 @@ Partial Public Class PrepareFamilyFoodInstruments
 
     ''' <summary>
     ''' Issues the benefits queued to issue. A replacement or formula-return issuance goes through
-    ''' IssueReplacementFoodInstruments. Otherwise the distributed food instruments are issued on
-    ''' this server (saved and numbered), printed and given today's print date; then the print-and-sign
-    ''' popup takes the signature when the page asks for one (PromptForSignature), else the issuance
-    ''' completes at once. Participations recorded since the page read them (another page issued) are
-    ''' taken in first, so a month already issued holds no food and gets no instrument; otherwise the
-    ''' months stay as prepared (with the formula wizard's choices). Returns False when nothing was distributed.
+    ''' IssueReplacementFoodInstruments. Otherwise the distributed food instruments, with the vouchers
+    ''' of each formula wizard closed with Ok (CreateFormulaWizardChanges: its local-inventory voucher,
+    ''' whose cans leave the clinic's stock, and its formula-warehouse vouchers with their orders), are
+    ''' issued on this server (saved and numbered), printed and given today's print date; then the
+    ''' print-and-sign popup, listing them all, takes the signature when the page asks for one
+    ''' (PromptForSignature), else the issuance completes at once. Participations recorded since the
+    ''' page read them (another page issued) are taken in first, so a month already issued holds no food
+    ''' and gets no instrument; otherwise the months stay as prepared (with the formula wizard's choices).
+    ''' Returns False when nothing was distributed, or nothing issued because the clinic's stock lacks the cans.
     ''' </summary>
     Public Function IssueFoodInstruments() As Boolean
         If m_ReplacementIssuance OrElse m_FormulaReturnIsssuance Then
@@ -584,15 +587,24 @@ Partial Public Class PrepareFamilyFoodInstruments
 
         Dim IssueFoodInstrumentsParams As New Model.FoodIssuanceParameter With {.ClinicID = Model.Clinic.Current.ID}
         IssueFoodInstrumentsParams.FoodInstrumentsNormal.AddRange(DistributedFoodInstruments)
+        ' Each family aggregation's wizard closed with Ok adds its vouchers, formula orders and cans from the clinic's stock.
+        For Index As Integer = 0 To Math.Min(FamilyAggregations.Count, FormulaWizards.Count) - 1
+            FormulaWizard.CreateFormulaWizardChanges(IssueFoodInstrumentsParams, FormulaWizards(Index), FamilyAggregations(Index), m_Family.ID, ParentGuardianName, ParentGuardianFirstName, ParentGuardianLastName)
+        Next
         Dim IssuanceParams As New List(Of Model.FoodIssuanceParameter) From {IssueFoodInstrumentsParams}
 
         Dim ServerID = If(DisconnectedParameters.Online, 1, DisconnectedParameters.DisconnectedServerID)
         FoodIssuanceReturnObjects = Model.FoodIssuanceParameter.ReplacementIssuance(ServerID, IssuanceParams)
-        PopulateIDsAndSerialNumbers(FoodIssuanceReturnObjects, IssuanceParams, Nothing, Nothing, DistributedFoodInstruments, Nothing)
+        If FoodIssuanceReturnObjects.Any(Function(_R) _R.FormulaInsufficient) Then
+            If Not HideNoBenefitsPopup Then MessageBoxVM.Show(StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.FormulaInventoryIssueFailed, StringTable.Food.FoodInstrument.ValidationErrorMessages.NoEBTTransactionsToPrintTitle, MessageBoxButton.OK, MessageBoxImage.Exclamation, Nothing)
+            Return False
+        End If
+        PopulateIDsAndSerialNumbers(FoodIssuanceReturnObjects, IssuanceParams, IssueFoodInstrumentsParams.FoodInstrumentsFormulaWarehouse, IssueFoodInstrumentsParams.FoodInstrumentsLocalInventory, DistributedFoodInstruments, Nothing)
 
+        Dim PrintedFoodInstruments = DistributedFoodInstruments.Concat(IssueFoodInstrumentsParams.FoodInstrumentsLocalInventory).Concat(IssueFoodInstrumentsParams.FoodInstrumentsFormulaWarehouse).ToList()
         Dim MyCheckProcess As New CheckProcess
-        MyCheckProcess.PrintFoodInstrumentsAndCashValueVouchers(DistributedFoodInstruments, m_Family, Model.Clinic.Current)
-        FoodInstrument.UpdatePrintDates(DistributedFoodInstruments)
+        MyCheckProcess.PrintFoodInstrumentsAndCashValueVouchers(PrintedFoodInstruments, m_Family, Model.Clinic.Current)
+        FoodInstrument.UpdatePrintDates(PrintedFoodInstruments)
 
         If m_PromptForSignature Then
             ' The signature is taken, or put off, in the print-and-sign popup, as for a replacement issuance;
@@ -606,7 +618,7 @@ Partial Public Class PrepareFamilyFoodInstruments
                     From fi In DistributedFoodInstruments Where fi.LastUseDate.Value = Month.LDTU AndAlso fi.PrintName = Month.PrintName
                     Select New DelayedSignatureFoodInstrumentParticipation With {.DelayedSignatureParticipation = p, .FoodInstrumentID = fi.ID, .FoodInstrument = fi})
             Next
-            PrintandSignVM = New PrintandSign(DistributedFoodInstruments, IssueFoodInstrumentsParams.ParticipationsTemporaryStorage, New List(Of FoodInstrument), New List(Of FoodInstrument), IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage)
+            PrintandSignVM = New PrintandSign(DistributedFoodInstruments, IssueFoodInstrumentsParams.ParticipationsTemporaryStorage, IssueFoodInstrumentsParams.FoodInstrumentsLocalInventory, IssueFoodInstrumentsParams.FoodInstrumentsFormulaWarehouse, IssueFoodInstrumentsParams.ParticipationToFITemporaryStorage)
             AddHandler m_PrintandSign.SaveButtonPressed, AddressOf SignatureSaved
             AddHandler m_PrintandSign.SaveLaterButtonClicked, AddressOf OnSignLater
             m_PrintandSign.ShowPopup = True
@@ -618,9 +630,9 @@ Partial Public Class PrepareFamilyFoodInstruments
 
     ''' <summary>
     ''' Copies the IDs and serial numbers the issuance gave the saved instruments, and their saved
-    ''' details (with the food subcategories the printing reads), onto the distributed instruments,
-    ''' in the order they were sent; the inventory transactions of a formula return are added to
-    ''' that list when one is given.
+    ''' details (with the food subcategories the printing reads), onto the distributed instruments
+    ''' and the formula wizard's warehouse and local-inventory vouchers, in the order they were sent;
+    ''' the inventory transactions of a formula return are added to that list when one is given.
     ''' </summary>
     Private Sub PopulateIDsAndSerialNumbers(ByVal IssuanceReturnObjects As List(Of FoodIssuanceReturnObject),
                                             ByVal IssuanceParams As List(Of Model.FoodIssuanceParameter),
@@ -629,11 +641,17 @@ Partial Public Class PrepareFamilyFoodInstruments
                                             ByVal DistributedFoodInstruments As List(Of FoodInstrument),
                                             ByVal InventoryTransactionIDs As List(Of Integer))
         If IssuanceReturnObjects Is Nothing OrElse DistributedFoodInstruments Is Nothing Then Return
-        Dim Saved As List(Of FoodInstrument) = IssuanceReturnObjects.Where(Function(_R) _R IsNot Nothing AndAlso _R.IssuedFoodInstruments IsNot Nothing).SelectMany(Function(_R) _R.IssuedFoodInstruments).ToList()
-        For Index As Integer = 0 To Math.Min(Saved.Count, DistributedFoodInstruments.Count) - 1
-            DistributedFoodInstruments(Index).ID = Saved(Index).ID
-            DistributedFoodInstruments(Index).SerialNumber = Saved(Index).SerialNumber
-            DistributedFoodInstruments(Index).FoodInstrumentDetails = Saved(Index).FoodInstrumentDetails
+        CopyIDsAndSerialNumbers(IssuanceReturnObjects.Where(Function(_R) _R IsNot Nothing AndAlso _R.IssuedFoodInstruments IsNot Nothing).SelectMany(Function(_R) _R.IssuedFoodInstruments).ToList(), DistributedFoodInstruments)
+        CopyIDsAndSerialNumbers(IssuanceReturnObjects.Where(Function(_R) _R IsNot Nothing AndAlso _R.IssuedFormulaWarehouseFoodInstruments IsNot Nothing).SelectMany(Function(_R) _R.IssuedFormulaWarehouseFoodInstruments).ToList(), FormulaWarehouseFoodInstruments)
+        CopyIDsAndSerialNumbers(IssuanceReturnObjects.Where(Function(_R) _R IsNot Nothing AndAlso _R.IssuedLocalInventoryFoodInstruments IsNot Nothing).SelectMany(Function(_R) _R.IssuedLocalInventoryFoodInstruments).ToList(), LocalInventoryFoodInstruments)
+    End Sub
+
+    Private Shared Sub CopyIDsAndSerialNumbers(ByVal Saved As List(Of FoodInstrument), ByVal FoodInstruments As List(Of FoodInstrument))
+        If FoodInstruments Is Nothing Then Return
+        For Index As Integer = 0 To Math.Min(Saved.Count, FoodInstruments.Count) - 1
+            FoodInstruments(Index).ID = Saved(Index).ID
+            FoodInstruments(Index).SerialNumber = Saved(Index).SerialNumber
+            FoodInstruments(Index).FoodInstrumentDetails = Saved(Index).FoodInstrumentDetails
         Next
     End Sub
 

@@ -127,6 +127,10 @@ Public Class InventoryService
         Return posted
     End Function
 
+    Public Function SaveFormulaOrder(Order As FormulaOrder) As Integer Implements IInventoryDataService.SaveFormulaOrder
+        Return Table(Of FormulaOrder).Save(Order)
+    End Function
+
     ''' <summary>The warehouse (a copy) with its product inventories; Nothing stays Nothing.</summary>
     Private Shared Function WithInventories(Found As Warehouse) As Warehouse
         If Found Is Nothing Then Return Nothing

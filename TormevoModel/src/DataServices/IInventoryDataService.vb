@@ -77,6 +77,10 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function PostInventoryTransaction(WarehouseID As Integer, ProductID As Integer, ItemID As Integer, OnHandChange As Integer, ReservedChange As Integer, ctTransactionTypeID As Integer, FamilyID As Integer) As InventoryTransaction
 
+        ''' <summary>Stores the formula order of a formula-warehouse voucher with its lines (new when its ID is 0) and returns its ID.</summary>
+        <OperationContract()>
+        Function SaveFormulaOrder(Order As FormulaOrder) As Integer
+
         ''' <summary>The stock item of that ID; Nothing when there is none.</summary>
         <OperationContract()>
         Function GetItem(ID As Integer) As Item

@@ -33,6 +33,10 @@ Namespace Tormevo.Model
 
         ''' <summary>The food instruments the issuance saved, with their IDs and serial numbers, in the order sent.</summary>
         Public Property IssuedFoodInstruments As List(Of FoodInstrument)
+        ''' <summary>The formula wizard's local-inventory vouchers the issuance saved, in the order sent.</summary>
+        Public Property IssuedLocalInventoryFoodInstruments As List(Of FoodInstrument)
+        ''' <summary>The formula wizard's formula-warehouse vouchers the issuance saved, in the order sent.</summary>
+        Public Property IssuedFormulaWarehouseFoodInstruments As List(Of FoodInstrument)
 
     End Class
 

@@ -31,6 +31,11 @@ Namespace Tormevo.Model
             OrderDate = TormevoDate.Today
         End Sub
 
+        ''' <summary>Stores the order with its lines (new when its ID is 0).</summary>
+        Public Sub Save()
+            ID = DataServicesFactory.GetInventoryDataService().SaveFormulaOrder(Me)
+        End Sub
+
     End Class
 
     ''' <summary>One formula of a formula order and the quantity ordered.</summary>

@@ -84,6 +84,10 @@ Namespace Tormevo.ProxyService
             Return Service.PostInventoryTransaction(WarehouseID, ProductID, ItemID, OnHandChange, ReservedChange, ctTransactionTypeID, FamilyID)
         End Function
 
+        Public Function SaveFormulaOrder(Order As Model.FormulaOrder) As Integer Implements Model.IInventoryDataService.SaveFormulaOrder
+            Return Service.SaveFormulaOrder(Order)
+        End Function
+
         Public Function GetItem(ID As Integer) As Model.Item Implements Model.IInventoryDataService.GetItem
             Return Service.GetItem(ID)
         End Function
