@@ -1,6 +1,7 @@
 ''' <summary>
-''' Issue 59 item 1: Prepare Food Instruments' Issue issues the formula wizard's local-inventory voucher and takes its cans
-''' out of the clinic's stock, through the model's business objects against the stand-in.
+''' Issue 59: Prepare Food Instruments' Issue issues the formula wizard's local-inventory voucher, takes its cans out of the
+''' clinic's stock and leaves the month's instrument the rest of the formula, through the model's business objects against
+''' the stand-in.
 ''' </summary>
 <Collection("DataServices")>
 Public Class FormulaWizardIssuanceTests
@@ -11,10 +12,13 @@ Public Class FormulaWizardIssuanceTests
         m_Client = Fixture.CreateClient(Of FormulaWizardIssuanceClient)()
     End Sub
 
-    ''' <summary>Six cans returned, three issued on the wizard's voucher: both instruments numbered and stored, three cans left.</summary>
+    ''' <summary>
+    ''' Six cans returned, three issued on the wizard's voucher: both instruments numbered and stored, the month's instrument
+    ''' holds 364 - 312 fl oz, three cans left; a Cancel leaves the month as prescribed.
+    ''' </summary>
     <Fact>
     Public Sub TheWizardsVoucherIsIssuedAndItsCansLeaveTheStock()
-        Assert.Equal("2 numbered and stored|voucher Milk-based infant formula 312|3 on hand", m_Client.IssueWithLocalInventoryVoucher(Returned:=6, Requested:=3))
+        Assert.Equal("2 numbered and stored|regular Milk-based infant formula 52|voucher Milk-based infant formula 312|3 on hand|364 on Cancel", m_Client.IssueWithLocalInventoryVoucher(Returned:=6, Requested:=3))
     End Sub
 
 End Class
@@ -26,9 +30,11 @@ Public Class FormulaWizardIssuanceClient
     ''' <summary>
     ''' A breastfeeding woman and her infant (package 12: milk-based formula 364 fl oz), certified; the formula's cans returned
     ''' to clinic 1's stock as Return Formula does (its product and item made when missing). Issue, as the page does: the
-    ''' month's regular instrument, and the wizard's local-inventory voucher and cans as CreateFormulaWizardChanges and
+    ''' month's regular instrument, less the wizard's cans (FoodInstrumentIssuancePreviewHelper.OnFormulaWizardUpdate), and
+    ''' the wizard's local-inventory voucher and cans as CreateFormulaWizardChanges and
     ''' CreateProductFromInventory put them on the issuance's parameter; then signed as the print-and-sign popup does.
-    ''' Answers how many instruments were numbered and read back by serial number, the voucher's details and the stock.
+    ''' Answers how many instruments were numbered and read back by serial number, the formula of each, the stock and the
+    ''' month's formula as prescribed (what a Cancel shows again).
     ''' </summary>
     Public Function IssueWithLocalInventoryVoucher(Returned As Integer, Requested As Integer) As String
         Dim members As New List(Of Individual) From {
@@ -57,12 +63,13 @@ Public Class FormulaWizardIssuanceClient
         Dim issued = FoodIssuance.GetEligibleFoodInstrumentIssuanceMembers(family)
         Dim prescriptions = FoodPrescription.GetFoodPrescriptions(issued.Select(Function(m) m.Individual.ID).ToList(), New List(Of Date) From {first})
         Dim foods = FoodIssuance.AggregateMonthlyFoodPrescriptions(issued, prescriptions, first, False)
+        Dim month = FoodIssuance.DeductFormulaWizardIssuance(foods, {Tuple.Create(formula, Requested)}, first, Date.Now)
         Dim monthID = ParticipationMonth.GetParticipationMonth(last).ID
 
         Dim parameter As New FoodIssuanceParameter With {.ClinicID = 1}
         parameter.FoodInstrumentsNormal.Add(New FoodInstrument With {.FamilyID = family.ID, .ClinicID = 1, .FirstUseDate = first, .LastUseDate = last, .IssuedDate = Date.Now,
             .PrintName = family.ParentGuardian1.FullName, .ctFICreationStatusID = Lookup.FICreationStatusEnum.Issued,
-            .FoodInstrumentDetails = foods.Select(Function(a) New FoodInstrumentDetail With {.FoodSubcategoryID = a.FoodSubCategory.ID, .Quantity = a.Quantity}).ToList()})
+            .FoodInstrumentDetails = month.Select(Function(a) New FoodInstrumentDetail With {.FoodSubcategoryID = a.FoodSubCategory.ID, .Quantity = a.Quantity}).ToList()})
         parameter.FoodInstrumentsLocalInventory.Add(New FoodInstrument With {.FamilyID = family.ID, .ClinicID = 1, .FirstUseDate = first, .LastUseDate = last, .IssuedDate = Date.Now,
             .PrintName = family.ParentGuardian1.FullName, .ctFICreationStatusID = 1,
             .FoodInstrumentDetails = New List(Of FoodInstrumentDetail) From {New FoodInstrumentDetail With {.FoodSubcategoryID = formula.ID, .Quantity = CInt(formula.ConvertToOunces(Requested, first, Date.Now))}}})
@@ -77,9 +84,10 @@ Public Class FormulaWizardIssuanceClient
         FoodIssuance.SignFoodInstruments(signature.ID, instruments, parameter.ParticipationsTemporaryStorage)
 
         Dim stored = instruments.Where(Function(fi) fi.SerialNumber > 0 AndAlso FoodInstrument.GetFoodInstrumentBySerialNumber(CLng(fi.SerialNumber))?.ID = fi.ID).Count()
-        Dim voucher = FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(result.IssuedLocalInventoryFoodInstruments.Single().ID)
-        Return stored & " numbered and stored|voucher " & String.Join(", ", voucher.Select(Function(d) FoodSubcategory.GetFoodSubcategory(d.FoodSubcategoryID).Description & " " & d.Quantity)) & "|" &
-            Warehouse.GetWarehouseByClinicID(1).ProductInventories.Single(Function(p) p.ProductID = product.ID).QuantityOnHand & " on hand"
+        Dim formulaOf = Function(fi As FoodInstrument) String.Join(", ", FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(fi.ID).Where(Function(d) d.FoodSubcategoryID = formula.ID).Select(Function(d) formula.Description & " " & d.Quantity))
+        Return stored & " numbered and stored|regular " & formulaOf(result.IssuedFoodInstruments.Single()) & "|voucher " & formulaOf(result.IssuedLocalInventoryFoodInstruments.Single()) & "|" &
+            Warehouse.GetWarehouseByClinicID(1).ProductInventories.Single(Function(p) p.ProductID = product.ID).QuantityOnHand & " on hand|" &
+            foods.Where(Function(a) a.FoodSubCategory.ID = formula.ID).Sum(Function(a) a.Quantity) & " on Cancel"
     End Function
 
 End Class

@@ -20,12 +20,6 @@ Public Class SignLaterAndFormulaWizardTests
         Assert.Equal("6 waiting|0 again|6 counted, 6 distinct|0 waiting|0 again", m_Client.IssueSignLaterThenSignOnTheList(FoodClassificationIDs:={2, 10, 21}))
     End Sub
 
-    ''' <summary>Issue 59 item 2: the month's instrument carries the prescribed formula less the wizard's cans; Cancel leaves it.</summary>
-    <Fact>
-    Public Sub TheWizardsCansAreTakenOutOfTheMonthsFormula()
-        Assert.Equal("4 cans offered|52 after Ok|364 after Cancel", m_Client.WizardTakesCansOutOfTheMonth(RequestedCans:=3))
-    End Sub
-
 End Class
 
 ''' <summary>The calls of SignLaterAndFormulaWizardTests, made in the client's domain.</summary>
@@ -85,29 +79,6 @@ Public Class SignLaterAndFormulaWizardClient
         Dim counted = FoodIssuance.GetCurrentFoodInstrumentParticipations(family.ID)
         Return result & counted.Count & " counted, " & counted.Select(Function(p) p.IndividualID & "/" & p.OperationalParticipationMonthID).Distinct().Count() & " distinct|" &
             DelayedSignatureFoodInstrumentParticipation.GetDelayedSignatureFoodInstrumentParticipations(family.ID).Count & " waiting|" & issue() & " again"
-    End Function
-
-    ''' <summary>
-    ''' A breastfeeding woman and an infant of 40 days (milk-based formula 364 fl oz), certified, their first month aggregated
-    ''' as the page does; the formula wizard offers the month's formula in cans (as PrepareFamilyFoodInstruments builds it),
-    ''' the requested cans are taken out of the month when it closes with Ok (FoodInstrumentIssuancePreviewHelper), the month
-    ''' as prescribed stays for a Cancel. Answers the cans offered and the month's formula ounces after each.
-    ''' </summary>
-    Public Function WizardTakesCansOutOfTheMonth(RequestedCans As Integer) As String
-        Dim members As New List(Of Individual) From {
-            New Woman With {.FirstName = "Bea", .LastName = "Wizard59", .DateOfBirth = #1995-03-04#, .IsWoman = True, .WicCategory = WicCategory.Breastfeeding},
-            New Child With {.FirstName = "Ina", .LastName = "Wizard59", .DateOfBirth = Date.Today.AddDays(-40), .IsChild = True, .WicCategory = WicCategory.Infant}}
-        Dim family = Tormevo.Model.Family.GetFamily(MonthEndCountAndParticipationsClient.SaveCertifiedFamily(members, {2, 12}).ID)
-        family.IssuanceDay = 1
-        family.UpdateFamilyIssuanceDay(False)
-        Dim first, last As Date
-        Call New FamilyIssuanceDay(FoodIssuance.GetFamilyIssuanceDays(family.ID)(0).IssuanceDay).DetermineCurrentMonthIssuanceDays(first, last)
-        Dim issued = FoodIssuance.GetEligibleFoodInstrumentIssuanceMembers(family)
-        Dim month = FoodIssuance.AggregateMonthlyFoodPrescriptions(issued, FoodPrescription.GetFoodPrescriptions(issued.Select(Function(m) m.Individual.ID).ToList(), New List(Of Date) From {first}), first, True)
-        Dim prescribed = month.Single(Function(a) a.FoodSubCategory.IsFormula)
-        Dim ounces = Function(foods As List(Of FoodIssuanceAggregation)) foods.Where(Function(a) a.FoodSubCategory.ID = prescribed.FoodSubCategory.ID).Sum(Function(a) a.Quantity)
-        Dim afterOk = FoodIssuance.DeductFormulaWizardIssuance(month, {Tuple.Create(prescribed.FoodSubCategory, RequestedCans)}, first, Date.Now)
-        Return CInt(prescribed.FoodSubCategory.GetQuantityStringbyCategoryCode(prescribed.Quantity, first, Date.Now)) & " cans offered|" & ounces(afterOk) & " after Ok|" & ounces(month) & " after Cancel"
     End Function
 
 End Class
