@@ -287,7 +287,7 @@ Public Class FoodService
             instrument.ClinicID = ID
             instrument.FoodInstrumentTypeID = CashValue
             instrument.IssuedDate = Date.Today
-            Table(Of FoodInstrument).Save(instrument)
+            SaveWithDetails(instrument)
         Next
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
@@ -313,13 +313,7 @@ Public Class FoodService
                 Dim firstDay As Date = If(fi.FirstUseDate, fi.IssuedDate.Value).Date
                 If fi.ParticipationMonthID = 0 Then fi.ParticipationMonthID = If(Table(Of ParticipationMonth).Where(Function(m) m.StartDate.Date <= firstDay AndAlso firstDay <= m.EndDate.Date).FirstOrDefault()?.ID, 0)
                 fi.IsOnline = Not Offline
-                LinkFoodSubcategories(fi)
-                Table(Of FoodInstrument).Save(fi)
-                For Each detail In If(fi.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
-                    detail.ID = 0
-                    detail.FoodInstrumentID = fi.ID
-                    Table(Of FoodInstrumentDetail).Save(detail)
-                Next
+                SaveWithDetails(fi)
                 issued.Add(fi)
             Next
         End SyncLock
@@ -550,7 +544,7 @@ Public Class FoodService
     End Function
 
     Public Function SaveOrUpdateFoodInstrumentsList(FoodInstruments As List(Of FoodInstrument)) As Boolean Implements IFoodDataService.SaveOrUpdateFoodInstrumentsList
-        FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
+        FoodInstruments.ForEach(Sub(fi) SaveWithDetails(fi))
         Return True
     End Function
 
@@ -597,16 +591,30 @@ Public Class FoodService
     End Function
 
     Public Function SaveFoodInstrument(ServerID As Integer, FoodInstrument As FoodInstrument) As Integer Implements IFoodDataService.SaveFoodInstrument
-        LinkFoodSubcategories(FoodInstrument)
-        Return Table(Of FoodInstrument).Save(FoodInstrument)
+        Return SaveWithDetails(FoodInstrument)
     End Function
 
-    ''' <summary>The instrument's details with their food subcategories, as a read joins them (the check printing reads them).</summary>
-    Private Shared Sub LinkFoodSubcategories(Instrument As FoodInstrument)
-        For Each detail In If(Instrument.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+    ''' <summary>
+    ''' Keeps the instrument with its detail lines, as every call that stores an instrument keeps them: each line is a detail
+    ''' row of the instrument (a new one, or one of another instrument, numbered anew) linked to its food subcategory, as a
+    ''' read joins it (the check printing reads it), and the instrument's list holds those same rows, so a read of the
+    ''' instrument and of its details answers the same lines; rows of lines it no longer has go. Returns the instrument's ID.
+    ''' </summary>
+    Friend Shared Function SaveWithDetails(Instrument As FoodInstrument) As Integer
+        Table(Of FoodInstrument).Save(Instrument)
+        Instrument.FoodInstrumentDetails = If(Instrument.FoodInstrumentDetails, New List(Of FoodInstrumentDetail))
+        For Each detail In Instrument.FoodInstrumentDetails
+            If Table(Of FoodInstrumentDetail).Find(detail.ID)?.FoodInstrumentID <> Instrument.ID Then detail.ID = 0
+            detail.FoodInstrumentID = Instrument.ID
             If detail.FoodSubcategory Is Nothing Then detail.FoodSubcategory = Table(Of FoodSubcategory).Find(detail.FoodSubcategoryID)
+            Table(Of FoodInstrumentDetail).Save(detail)
         Next
-    End Sub
+        Dim kept = Instrument.FoodInstrumentDetails.Select(Function(d) d.ID).ToList()
+        For Each gone In Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = Instrument.ID AndAlso Not kept.Contains(d.ID))
+            Table(Of FoodInstrumentDetail).Remove(gone.ID)
+        Next
+        Return Instrument.ID
+    End Function
 
     Public Function SaveFoodSubcategory(FoodSubcategory As FoodSubcategory) As Integer Implements IFoodDataService.SaveFoodSubcategory
         Return Table(Of FoodSubcategory).Save(FoodSubcategory)
@@ -626,7 +634,7 @@ Public Class FoodService
         If Not EBTAccounts.ContainsKey(If(FamilyWicID, "")) Then
             Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True, .IsUnrecoverableFailure = True, .EBTResponses = Rejected("NoAccount")}
         End If
-        FoodInstruments.ForEach(Sub(fi) Table(Of FoodInstrument).Save(fi))
+        FoodInstruments.ForEach(Sub(fi) SaveWithDetails(fi))
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
@@ -897,12 +905,8 @@ Public Class FoodService
         Dim stored = If(instrument.FoodInstrumentDetails, New List(Of FoodInstrumentDetail)).Select(key).OrderBy(Function(k) k).ToList()
         Dim read = If(OriginalDetails, New List(Of FoodInstrumentDetail)).Select(key).OrderBy(Function(k) k).ToList()
         If Not stored.SequenceEqual(read) Then Return New FoodIssuanceReturnObject With {.ConcurrentOperationDetected = True}
-        Dim details = If(NewDetails, New List(Of FoodInstrumentDetail))
-        For Each d In details
-            d.FoodInstrumentID = FoodInstrumentID
-        Next
-        instrument.FoodInstrumentDetails = details
-        Table(Of FoodInstrument).Save(instrument)
+        instrument.FoodInstrumentDetails = NewDetails
+        SaveWithDetails(instrument)
         Return New FoodIssuanceReturnObject With {.IsSuccessfullyCommunicated = True}
     End Function
 
@@ -1067,7 +1071,7 @@ Public Class FoodService
         For Each fi In Table(Of FoodInstrument).Where(Function(f) f.IssuedFormat = FoodInstrumentIssuedFormat.EBT AndAlso f.IssuedDate.HasValue AndAlso f.IssuedDate.Value.Date >= StartDate.Date AndAlso f.IssuedDate.Value.Date <= EndDate.Date)
             activities.Add(New EBTBenefitActivity With {.FoodInstrument = fi, .ActivityDate = fi.IssuedDate.Value,
                 .FirstUseDate = fi.FirstUseDate.GetValueOrDefault(), .LastUseDate = fi.LastUseDate.GetValueOrDefault(),
-                .Details = If(fi.FoodInstrumentDetails IsNot Nothing AndAlso fi.FoodInstrumentDetails.Count > 0, fi.FoodInstrumentDetails, Table(Of FoodInstrumentDetail).Where(Function(d) d.FoodInstrumentID = fi.ID))})
+                .Details = fi.FoodInstrumentDetails})
         Next
         For Each void In Table(Of EBTVoid).Where(Function(v) v.FirstUseDate.Date >= StartDate.Date AndAlso v.FirstUseDate.Date <= EndDate.Date)
             activities.Add(New EBTBenefitActivity With {.IsVoid = True, .ActivityDate = void.FirstUseDate, .FirstUseDate = void.FirstUseDate,

@@ -697,7 +697,7 @@ Public Class VendorService
                 FoodInstruments(i).IsOnline = ServerID = 1
                 ' Created for an EBT clinic (benefits still to issue), Printed otherwise: the status the page reads them back by.
                 FoodInstruments(i).ctFICreationStatusID = If(IsEBTEnabled, FoodInstrumentCreationStatus.Created, FoodInstrumentCreationStatus.Printed)
-                Table(Of FoodInstrument).Save(FoodInstruments(i))
+                FoodService.SaveWithDetails(FoodInstruments(i))
             Next
             Return first & "-" & (first + Math.Max(FoodInstruments.Count - 1, 0))
         End SyncLock

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Issue 49: the breastfeeding packages of Edit Category Maximums, Edit Alternating Quantities read back, the manual
-''' instruments' Pending status and the fictional participants of Vendor Food Instrument Generation, through the model
-''' against the data-services stand-in, as the pages take them.
+''' instruments' Pending status and the fictional participants of Vendor Food Instrument Generation; issue 58 item 2: a
+''' Pending manual instrument's foods in FI details, through the model against the data-services stand-in, as the pages
+''' take them.
 ''' </summary>
 <Collection("DataServices")>
 Public Class FoodPackagesAndInstrumentsTests
@@ -26,6 +27,11 @@ Public Class FoodPackagesAndInstrumentsTests
     <Fact>
     Public Sub GeneratedManualInstrumentsArePendingOnceThePrintIsConfirmedAndCanBeVoided()
         Assert.Equal("Created|Pending Pending True", m_Client.GenerateAndConfirmManualInstruments(Count:=2))
+    End Sub
+
+    <Fact>
+    Public Sub FIDetailsOfAPendingManualInstrumentListItsFoodsWithQuantities()
+        Assert.Equal("Pending: Whole milk 4, Breakfast cereal 36", m_Client.PendingManualInstrumentFoods())
     End Sub
 
     <Fact>
@@ -86,13 +92,7 @@ Public Class FoodPackagesAndInstrumentsClient
     ''' first: "status read back|status ID's name, status carried, Void offered (not one of the voided statuses 4 to 8)".
     ''' </summary>
     Public Function GenerateAndConfirmManualInstruments(Count As Integer) As String
-        Dim template = FoodIssuance.GetStandardPackageTypes().Single(Function(t) t.ID = 4101)
-        Dim start = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, Count)
-        For n = 0 To Count - 1
-            Dim instrument As New FoodInstrument With {.ctFICreationStatusID = FoodInstrumentCreationStatus.InventoryNotUpdated, .ManualTemplateID = template.ID, .ClinicID = 1, .PrintDate = Date.Today}
-            instrument.FoodInstrumentDetails.AddRange(Food.GetDefaultFoodPrescription(template.FoodClassificationID.Value).Select(Function(f) New FoodInstrumentDetail With {.FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = f.InitialQuantity}))
-            instrument.Save(1, start + n)
-        Next
+        Dim start = GenerateManualInstruments(Count)
         Dim generated = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(CLng(start), CLng(start + Count - 1), FoodInstrumentCreationStatus.InventoryNotUpdated, Nothing)
         FoodInstrument.UpdatePrintDates(generated)
         FoodIssuance.UpdateFoodInstrumentFICreationStatustoPending(CLng(start), CLng(start + Count - 1))
@@ -100,6 +100,31 @@ Public Class FoodPackagesAndInstrumentsClient
         Dim voidable = Not {4, 5, 6, 7, 8}.Contains(details.ctFICreationStatusID)
         Return String.Join(",", generated.Select(Function(f) f.FICreationStatus.Name).Distinct()) & "|" &
             Tormevo.Model.Configuration.Current.FICreationStatuses.Single(Function(s) s.ID = details.ctFICreationStatusID).Name & " " & details.FICreationStatus.Name & " " & voidable
+    End Function
+
+    ''' <summary>
+    ''' Generate Manual FIs with the pregnant woman's standard package: one instrument generated and confirmed (Pending), then
+    ''' FI details of it (FIDetailsForInvestigateSearchScreen): its details read as the page reads them, "status: description
+    ''' quantity of each".
+    ''' </summary>
+    Public Function PendingManualInstrumentFoods() As String
+        Dim start = GenerateManualInstruments(1)
+        FoodIssuance.UpdateFoodInstrumentFICreationStatustoPending(CLng(start), CLng(start))
+        Dim instrument = FoodInstrument.GetFoodInstrumentBySerialNumber(CLng(start))
+        Return instrument.FICreationStatus.Name & ": " & String.Join(", ", FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(instrument.ID).
+            Select(Function(d) d.FoodSubcategory.Description & " " & d.QuantityString(Date.Today, Date.Now)))
+    End Function
+
+    ''' <summary>Generate Manual FIs' instruments of the pregnant woman's standard package, saved under a reserved serial block; returns its first number.</summary>
+    Private Function GenerateManualInstruments(Count As Integer) As Decimal
+        Dim template = FoodIssuance.GetStandardPackageTypes().Single(Function(t) t.ID = 4101)
+        Dim start = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, Count)
+        For n = 0 To Count - 1
+            Dim instrument As New FoodInstrument With {.ctFICreationStatusID = FoodInstrumentCreationStatus.InventoryNotUpdated, .ManualTemplateID = template.ID, .ClinicID = 1, .PrintDate = Date.Today}
+            instrument.FoodInstrumentDetails.AddRange(Food.GetDefaultFoodPrescription(template.FoodClassificationID.Value).Select(Function(f) New FoodInstrumentDetail With {.FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = f.InitialQuantity}))
+            instrument.Save(1, start + n)
+        Next
+        Return start
     End Function
 
     ''' <summary>

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Issue 55 items 1 and 2: a voided instrument reads back voided with its void, and compliance buy instruments are found by
-''' the page's read-back to print, through the model against the data-services stand-in, as the pages take them.
+''' the page's read-back to print; issue 58 item 1: they are read back with their foods to print, through the model against
+''' the data-services stand-in, as the pages take them.
 ''' </summary>
 <Collection("DataServices")>
 Public Class VoidAndComplianceBuyTests
@@ -19,6 +20,12 @@ Public Class VoidAndComplianceBuyTests
     <Fact>
     Public Sub ComplianceBuyInstrumentsOfTwoFictionalParticipantsAreFoundToPrint()
         Assert.Equal("Compliance Buyer55a 2|Compliance Buyer55b 2", m_Client.ComplianceBuysToPrint("CB55001", "CB55002"))
+    End Sub
+
+    <Fact>
+    Public Sub ComplianceBuyInstrumentsOfTwoFictionalParticipantsPrintTheirFoods()
+        Assert.Equal("Buyer58a: Whole milk 4 Gallon, Breakfast cereal 36 Ounce|Buyer58b: Whole milk 4 Gallon, Breakfast cereal 36 Ounce",
+                     m_Client.ComplianceBuyFoodsToPrint("CB58001", "CB58002"))
     End Sub
 
 End Class
@@ -55,20 +62,35 @@ Public Class VoidAndComplianceBuyClient
     ''' then read back as the page reads them to print (Printed, made online): "the participant's name on each found, count".
     ''' </summary>
     Public Function ComplianceBuysToPrint(ParamArray FamilyIdentifiers As String()) As String
-        Dim clinic As New Clinic With {.ClinicName = "Compliance Buy Clinic 55", .DisplayName = "Compliance Buy Clinic 55", .LocalAgencyID = 1, .IsEBTEnabled = False}
+        Return String.Join("|", ComplianceBuys(FamilyIdentifiers).Select(Function(found) String.Join(",", found.Select(Function(f) f.PrintName).Distinct()) & " " & found.Count))
+    End Function
+
+    ''' <summary>
+    ''' The same compliance buys, their instruments read back as the check printing reads them (InstrumentHelper: each line's
+    ''' food subcategory, whether it is cash value, its description and unit): "last name: description quantity unit of each
+    ''' line" for each participant's instruments.
+    ''' </summary>
+    Public Function ComplianceBuyFoodsToPrint(ParamArray FamilyIdentifiers As String()) As String
+        Return String.Join("|", ComplianceBuys(FamilyIdentifiers).Select(Function(found) String.Join(",", found.Select(Function(f) f.LastName & ": " &
+            String.Join(", ", f.FoodInstrumentDetails.Where(Function(d) Not d.FoodSubcategory.IsFruitAndVegetablesCashValue).
+                Select(Function(d) d.FoodSubcategory.Description & " " & d.Quantity & " " & d.FoodSubcategory.UnitOfMeasure.Name))).Distinct())))
+    End Function
+
+    ''' <summary>The compliance buys generated for the participants at a new clinic, each as its instruments read back to print.</summary>
+    Private Function ComplianceBuys(FamilyIdentifiers As String()) As List(Of List(Of FoodInstrument))
+        Dim clinic As New Clinic With {.ClinicName = "Compliance Buy Clinic " & FamilyIdentifiers(0), .DisplayName = "Compliance Buy Clinic " & FamilyIdentifiers(0), .LocalAgencyID = 1, .IsEBTEnabled = False}
         clinic.Save()
         Dim template = FoodIssuance.GetStandardPackageTypes().Single(Function(t) t.ID = 4101)
-        Return String.Join("|", FamilyIdentifiers.Select(Function(identifier, n)
-            Call New MockParticipant With {.FirstName = "Compliance", .LastName = "Buyer55" & ChrW(AscW("a"c) + n), .FamilyIdentifier = identifier, .ClinicID = clinic.ID}.Save()
+        Return FamilyIdentifiers.Select(Function(identifier, n)
+            Call New MockParticipant With {.FirstName = "Compliance", .LastName = "Buyer" & identifier.Substring(2, 2) & ChrW(AscW("a"c) + n), .FamilyIdentifier = identifier, .ClinicID = clinic.ID}.Save()
             Dim picked = MockParticipant.GetComplianceBuyParticipants().Single(Function(m) m.FamilyIdentifier = identifier)
             Dim instruments = Enumerable.Range(0, 2).Select(Function(i) New FoodInstrument With {.ManualTemplateID = template.ID, .ClinicID = picked.ClinicID, .MockParticipantID = picked.ID,
                 .PrintDate = Date.Today, .PrintName = picked.FullNameToPrintOnCheck, .FirstName = picked.FirstNameMiddleInitial, .LastName = picked.LastName, .IssuedDate = Date.Now,
                 .FirstUseDate = Date.Today, .LastUseDate = Date.Today.AddDays(30), .FoodInstrumentDetails = Food.GetDefaultFoodPrescription(template.FoodClassificationID.Value).
                     Select(Function(f) New FoodInstrumentDetail With {.FoodSubcategoryID = f.FoodSubcategoryID, .Quantity = f.InitialQuantity}).ToList()}).ToList()
             Dim range = ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(instruments, Clinic.GetClinicByID(picked.ClinicID).IsEBTEnabled.GetValueOrDefault()).Split("-"c)
-            Dim found = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(Long.Parse(range.First), Long.Parse(range.Last), FoodInstrumentCreationStatus.Printed, True)
-            Return String.Join(",", found.Select(Function(f) f.PrintName).Distinct()) & " " & found.Count
-        End Function))
+            Return FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(Long.Parse(range.First), Long.Parse(range.Last), FoodInstrumentCreationStatus.Printed, True)
+        End Function).ToList()
     End Function
 
 End Class
