@@ -14,11 +14,12 @@ Public Class FormulaWizardIssuanceTests
 
     ''' <summary>
     ''' Six cans returned, three issued on the wizard's voucher: both instruments numbered and stored, the month's instrument
-    ''' holds 364 - 312 fl oz, three cans left; a Cancel leaves the month as prescribed.
+    ''' holds 364 - 312 fl oz, three cans left; a Cancel leaves the month as prescribed; an issue of more cans than are left
+    ''' reports FormulaInsufficient and issues nothing.
     ''' </summary>
     <Fact>
     Public Sub TheWizardsVoucherIsIssuedAndItsCansLeaveTheStock()
-        Assert.Equal("2 numbered and stored|regular Milk-based infant formula 52|voucher Milk-based infant formula 312|3 on hand|364 on Cancel", m_Client.IssueWithLocalInventoryVoucher(Returned:=6, Requested:=3))
+        Assert.Equal("2 numbered and stored|regular Milk-based infant formula 52|voucher Milk-based infant formula 312|3 on hand|364 on Cancel|insufficient beyond the stock, 2 of the family's", m_Client.IssueWithLocalInventoryVoucher(Returned:=6, Requested:=3))
     End Sub
 
 End Class
@@ -34,7 +35,8 @@ Public Class FormulaWizardIssuanceClient
     ''' the wizard's local-inventory voucher and cans as CreateFormulaWizardChanges and
     ''' CreateProductFromInventory put them on the issuance's parameter; then signed as the print-and-sign popup does.
     ''' Answers how many instruments were numbered and read back by serial number, the formula of each, the stock and the
-    ''' month's formula as prescribed (what a Cancel shows again).
+    ''' month's formula as prescribed (what a Cancel shows again); then an issue of one can more than is left, and whether it
+    ''' was refused, with the family's instruments counted after it.
     ''' </summary>
     Public Function IssueWithLocalInventoryVoucher(Returned As Integer, Requested As Integer) As String
         Dim members As New List(Of Individual) From {
@@ -83,11 +85,17 @@ Public Class FormulaWizardIssuanceClient
         signature.Save()
         FoodIssuance.SignFoodInstruments(signature.ID, instruments, parameter.ParticipationsTemporaryStorage)
 
+        Dim lacking As New FoodIssuanceParameter With {.ClinicID = 1}
+        lacking.FoodInstrumentsNormal.Add(New FoodInstrument With {.FamilyID = family.ID, .ClinicID = 1, .FirstUseDate = first, .LastUseDate = last, .IssuedDate = Date.Now, .ctFICreationStatusID = Lookup.FICreationStatusEnum.Issued})
+        lacking.ProductIssuanceLocalInventory.Add(New ProductInventoryTransportObject With {.ProductID = product.ID, .ItemID = item.ID, .Quantity = Returned - Requested + 1, .TransactionType = TransactionTypes.FoodLocalIssuance})
+        Dim refused = FoodIssuanceParameter.ReplacementIssuance(1, New List(Of FoodIssuanceParameter) From {lacking}).Single()
+
         Dim stored = instruments.Where(Function(fi) fi.SerialNumber > 0 AndAlso FoodInstrument.GetFoodInstrumentBySerialNumber(CLng(fi.SerialNumber))?.ID = fi.ID).Count()
         Dim formulaOf = Function(fi As FoodInstrument) String.Join(", ", FoodInstrumentDetail.GetFoodInstrumentDetailsByFoodInstrument(fi.ID).Where(Function(d) d.FoodSubcategoryID = formula.ID).Select(Function(d) formula.Description & " " & d.Quantity))
         Return stored & " numbered and stored|regular " & formulaOf(result.IssuedFoodInstruments.Single()) & "|voucher " & formulaOf(result.IssuedLocalInventoryFoodInstruments.Single()) & "|" &
             Warehouse.GetWarehouseByClinicID(1).ProductInventories.Single(Function(p) p.ProductID = product.ID).QuantityOnHand & " on hand|" &
-            foods.Where(Function(a) a.FoodSubCategory.ID = formula.ID).Sum(Function(a) a.Quantity) & " on Cancel"
+            foods.Where(Function(a) a.FoodSubCategory.ID = formula.ID).Sum(Function(a) a.Quantity) & " on Cancel|" &
+            If(refused.FormulaInsufficient, "insufficient", "issued") & " beyond the stock, " & FoodIssuance.GetFoodInstrumentsByFamily(family.ID, False).Count & " of the family's"
     End Function
 
 End Class
