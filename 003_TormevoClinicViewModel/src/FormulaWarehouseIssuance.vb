@@ -12,9 +12,12 @@ Public Class FormulaWarehouseIssuance
         Public Property MonthlyFormulaSelections As New List(Of WarehouseFormulaSelectionByMonthHelper)
     End Class
 
-    ''' <summary>The cans of one formula asked of the warehouse for one month.</summary>
+    ''' <summary>The cans of one formula asked of the warehouse for one month, with the cans of it prescribed that month.</summary>
     Public Class WarehouseFormulaSelectionByMonthHelper : Inherits ViewModelBase
         Private m_Requested As Integer
+
+        Public Property ParticipationMonthHeader As String
+        Public Property PrescribedQuantity As Integer
 
         Public Property Requested As Integer
             Get
@@ -51,19 +54,27 @@ Public Class FormulaWarehouseIssuance
     Public Sub New(Family As Model.Family, FormulaWizardSummary As FormulaWizardSummary, MonthlyFormulaPrescriptions As IList(Of FormulaWizardHelper))
         MyBase.New()
         m_Family = Family
-        m_FormulaWizardSummary = FormulaWizardSummary
-        Dim subcategories = MonthlyFormulaPrescriptions.SelectMany(Function(m) m.PrescribedFormulas).Select(Function(p) p.Item1).
+        Dim subcategories = MonthlyFormulaPrescriptions.Where(Function(m) m.PrescribedFormulas IsNot Nothing).SelectMany(Function(m) m.PrescribedFormulas).Select(Function(p) p.Item1).
             GroupBy(Function(s) s.ID).Select(Function(g) g.First())
         For Each subcategory In subcategories
             Dim helper As New WarehouseFormulaSelectionHelper With {.FoodSubcategory = subcategory}
             For Each prescription In MonthlyFormulaPrescriptions
-                Dim byMonth As New WarehouseFormulaSelectionByMonthHelper()
-                AddHandler byMonth.PropertyChanged, Sub(s, e) If e.PropertyName = "Requested" Then RecalculateSummary()
+                ' A month without formula prescribes none, so it takes no cans.
+                Dim byMonth As New WarehouseFormulaSelectionByMonthHelper With {.ParticipationMonthHeader = prescription.ParticipationMonthHeader,
+                    .PrescribedQuantity = If(prescription.PrescribedFormulas Is Nothing, 0, prescription.PrescribedFormulas.Where(Function(p) p.Item1.ID = subcategory.ID).Sum(Function(p) p.Item2))}
+                AddHandler byMonth.PropertyChanged, Sub(s, e)
+                                                        If e.PropertyName <> "Requested" Then Return
+                                                        RecalculateSummary()
+                                                        PageIsDirty = True
+                                                    End Sub
                 helper.MonthlyFormulaSelections.Add(byMonth)
             Next
             Formulas.Add(helper)
         Next
         RecalculateSummary()
+        ' Set only now: the summary's handler reads the wizard's FormulaWarehouseIssuance, which is not assigned
+        ' until this constructor has ended.
+        m_FormulaWizardSummary = FormulaWizardSummary
     End Sub
 
     Public Property Formulas As New List(Of WarehouseFormulaSelectionHelper)
@@ -75,7 +86,12 @@ Public Class FormulaWarehouseIssuance
         End Get
     End Property
 
+    ''' <summary>
+    ''' Rebuilds the months' cans and gives the first month's cans of each formula to the wizard's summary, beside the
+    ''' local ones. The errors of the cans asked before are dropped; the wizard checks again while this page shows.
+    ''' </summary>
     Public Sub RecalculateSummary()
+        ClearAllValidationErrors()
         m_IssuanceSummary.Clear()
         Dim months = If(Formulas.Count = 0, 0, Formulas.Max(Function(f) f.MonthlyFormulaSelections.Count))
         For i = 0 To months - 1
@@ -83,8 +99,23 @@ Public Class FormulaWarehouseIssuance
             m_IssuanceSummary.Add(Formulas.Where(Function(f) f.MonthlyFormulaSelections.Count > index AndAlso f.MonthlyFormulaSelections(index).Requested > 0).
                 Select(Function(f) Tuple.Create(f.FoodSubcategory, f.MonthlyFormulaSelections(index).Requested)).ToList())
         Next
+        If m_FormulaWizardSummary IsNot Nothing AndAlso m_IssuanceSummary.Count <> 0 Then
+            For Each f In Formulas
+                m_FormulaWizardSummary.UpdateFormulaWarehouseIssued(f.FoodSubcategory.ID, m_IssuanceSummary(0).Where(Function(t) t.Item1.ID = f.FoodSubcategory.ID).Sum(Function(t) t.Item2))
+            Next
+        End If
         RaisePropertyChanged("IssuanceSummary")
         RaiseEvent OnFormulaIssuedQuantityChanged()
+    End Sub
+
+    ''' <summary>Refuses a month's cans of a formula above that month's prescription of it.</summary>
+    Public Overrides Sub CheckPreSaveValidation()
+        ClearAllValidationErrors()
+        For Each f In Formulas
+            For Each byMonth In f.MonthlyFormulaSelections.Where(Function(m) m.Requested > m.PrescribedQuantity)
+                AddValidationError("Requested", String.Format(StringTable.Food.FoodInstrument.ValidationErrorMessages.RequestedQuantityGreaterThanPrescribed, byMonth.ParticipationMonthHeader, f.FoodSubcategory.Description), MessageType.Erratum)
+            Next
+        Next
     End Sub
 
     Public Sub RefreshDisplay()
