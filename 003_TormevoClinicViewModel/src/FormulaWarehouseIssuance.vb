@@ -50,7 +50,7 @@ Public Class FormulaWarehouseIssuance
         MyBase.New()
     End Sub
 
-    ''' <summary>One selection per prescribed formula, with a month selection for each prescribed month.</summary>
+    ''' <summary>One selection per prescribed formula, with a month selection for each month of the wizard, in order.</summary>
     Public Sub New(Family As Model.Family, FormulaWizardSummary As FormulaWizardSummary, MonthlyFormulaPrescriptions As IList(Of FormulaWizardHelper))
         MyBase.New()
         m_Family = Family
