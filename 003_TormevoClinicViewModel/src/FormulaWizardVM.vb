@@ -240,6 +240,8 @@ Public Class FormulaWizard
             If FormulaWarehouseIssuance IsNot Nothing Then
                 FormulaWarehouseIssuance.CheckPreSaveValidation()
             End If
+        ElseIf FormulaWarehouseIssuance IsNot Nothing Then
+            FormulaWarehouseIssuance.ClearAllValidationErrors()
         End If
     End Sub
 
