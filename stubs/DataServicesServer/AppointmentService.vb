@@ -197,7 +197,7 @@ Public Class AppointmentService
     End Function
 
     Public Function ScheduledStaffEventSearch(Criteria As AppointmentSearchCriteriaBase) As List(Of StaffEvent) Implements IAppointmentDataService.ScheduledStaffEventSearch
-        Return Table(Of StaffEvent).Where(Function(s) s.ClinicID = Criteria.ClinicID AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date)
+        Return Table(Of StaffEvent).Where(Function(s) s.ClinicID.GetValueOrDefault() = Criteria.ClinicID AndAlso s.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso s.ScheduledDate.Date <= Criteria.EndDate.Date)
     End Function
 
     Public Function CancelStaffEvents(StaffEventIDs As List(Of Integer)) As Boolean Implements IAppointmentDataService.CancelStaffEvents
@@ -658,7 +658,7 @@ Public Class AppointmentService
         End If
 
         If (ExportType And 2) <> 0 Then
-            For Each e In Table(Of StaffEvent).Where(Function(x) x.ClinicID = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
+            For Each e In Table(Of StaffEvent).Where(Function(x) x.ClinicID.GetValueOrDefault() = ClinicID AndAlso inRange(x.ScheduledDate) AndAlso
                                                           (Not WicStaffID.HasValue OrElse (x.StaffEventStaffs IsNot Nothing AndAlso x.StaffEventStaffs.Any(Function(s) s.WICStaffID = WicStaffID.Value))))
                 entries.Add(New AppointmentICSExport With {.ID = e.ID, .ExportTypeID = 2, .ScheduledDate = e.ScheduledDate,
                             .ScheduledStartTime = e.ScheduledStartTime, .ScheduledEndTime = e.ScheduledEndTime,

@@ -101,7 +101,7 @@ Public Class CertificationService
 
     ' ID card issuances
     Public Function GetCardIssuances(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardIssuance) Implements ICertificationDataService.GetCardIssuances
-        If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID = FosterIndividualID.Value)
+        If FosterIndividualID.HasValue Then Return Table(Of CardIssuance).Where(Function(c) c.FosterIndividualID.GetValueOrDefault() = FosterIndividualID.Value)
         Return Table(Of CardIssuance).Where(Function(c) c.FamilyID = FamilyID.GetValueOrDefault() AndAlso Not c.FosterIndividualID.HasValue)
     End Function
 
@@ -110,7 +110,7 @@ Public Class CertificationService
     End Function
 
     Public Function GetCardDeactivations(FamilyID As Integer?, FosterIndividualID As Integer?) As List(Of CardDeactivation) Implements ICertificationDataService.GetCardDeactivations
-        If FosterIndividualID.HasValue Then Return Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso d.CardIssuance.FosterIndividualID = FosterIndividualID.Value)
+        If FosterIndividualID.HasValue Then Return Table(Of CardDeactivation).Where(Function(d) d.CardIssuance IsNot Nothing AndAlso d.CardIssuance.FosterIndividualID.GetValueOrDefault() = FosterIndividualID.Value)
         Return Table(Of CardDeactivation).Where(Function(d) d.FamilyID = FamilyID.GetValueOrDefault() AndAlso (d.CardIssuance Is Nothing OrElse Not d.CardIssuance.FosterIndividualID.HasValue))
     End Function
 

@@ -267,7 +267,7 @@ Public Class CommonService
         Return Table(Of OutreachCampaign).Where(Function(o) (String.IsNullOrEmpty(c.Name) OrElse If(o.Name, "").StartsWith(c.Name, StringComparison.OrdinalIgnoreCase)) AndAlso
             (String.IsNullOrEmpty(c.Description) OrElse If(o.Description, "").StartsWith(c.Description, StringComparison.OrdinalIgnoreCase)) AndAlso
             (Not c.StartDate.HasValue OrElse o.StartDate.GetValueOrDefault() >= c.StartDate.Value) AndAlso
-            (Not c.StateAgencyID.HasValue OrElse o.StateAgencyID = c.StateAgencyID) AndAlso
+            (Not c.StateAgencyID.HasValue OrElse o.StateAgencyID.GetValueOrDefault() = c.StateAgencyID) AndAlso
             (If(c.LocalAgencyIDs, New List(Of Integer)).Count = 0 OrElse c.LocalAgencyIDs.Contains(o.LocalAgencyID.GetValueOrDefault())) AndAlso
             (If(c.ClinicIDs, New List(Of Integer)).Count = 0 OrElse c.ClinicIDs.Contains(o.ClinicID.GetValueOrDefault())))
     End Function
@@ -345,7 +345,7 @@ Public Class CommonService
     End Function
 
     Public Function GetActiveAppUsersByClinicID(ClinicID As Integer) As List(Of AppUser) Implements ICommonDataService.GetActiveAppUsersByClinicID
-        Dim userIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.ClinicID = ClinicID).Select(Function(r) r.AppUserID).ToList()
+        Dim userIDs = Table(Of AppUserAppRoleClinic).Where(Function(r) r.ClinicID.GetValueOrDefault() = ClinicID).Select(Function(r) r.AppUserID).ToList()
         Return Table(Of AppUser).Where(Function(u) u.IsActive AndAlso userIDs.Contains(u.ID))
     End Function
 

@@ -158,7 +158,7 @@ Public Class FamilyService
         Dim found = Table(Of Organization).Where(Function(o) o.IsActive AndAlso (Not ProgramID.HasValue OrElse (o.ReferralProgramIDs IsNot Nothing AndAlso o.ReferralProgramIDs.Contains(ProgramID.Value))))
         Select Case SearchType
             Case "County"
-                Return found.Where(Function(o) o.PhysicalAddress IsNot Nothing AndAlso o.PhysicalAddress.CountyID = CountyID).ToList()
+                Return found.Where(Function(o) o.PhysicalAddress IsNot Nothing AndAlso o.PhysicalAddress.CountyID.GetValueOrDefault() = CountyID).ToList()
             Case "ZIP Code"
                 Return found.Where(Function(o) o.PhysicalAddress IsNot Nothing AndAlso String.Equals(o.PhysicalAddress.ZipCode, ZipCode)).ToList()
         End Select
@@ -772,7 +772,7 @@ Public Class FamilyService
     End Function
 
     Public Function GetRedeemedFoodCostsByFamily(FamilyID As Integer, IndividualIDs As List(Of Integer)) As Decimal Implements IFamilyDataService.GetRedeemedFoodCostsByFamily
-        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = FamilyID AndAlso f.PaidAmount <> 0D).Sum(Function(f) f.PaidAmount)
+        Return Table(Of FoodInstrument).Where(Function(f) f.FamilyID.GetValueOrDefault() = FamilyID AndAlso f.PaidAmount.GetValueOrDefault() <> 0D).Sum(Function(f) f.PaidAmount)
     End Function
 
 End Class

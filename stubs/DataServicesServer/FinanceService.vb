@@ -994,7 +994,7 @@ Public Class FinanceService
                     SelectMany(Function(t) t.EBTRedemptionTransactionDetails).
                     Where(Function(x) If(d.UPCID <> 0, x.UPCID = d.UPCID, x.BenefitFoodSubcategoryID = d.FoodSubcategoryID)).Sum(Function(x) CDec(x.PaidQuantity))
             Else
-                cans = Table(Of FoodInstrument).Where(Function(f) f.PaidAmount <> 0D AndAlso inPeriod(f.PaidDate) AndAlso f.FoodInstrumentDetails IsNot Nothing).
+                cans = Table(Of FoodInstrument).Where(Function(f) f.PaidAmount.GetValueOrDefault() <> 0D AndAlso inPeriod(f.PaidDate) AndAlso f.FoodInstrumentDetails IsNot Nothing).
                     SelectMany(Function(f) f.FoodInstrumentDetails).Where(Function(x) x.FoodSubcategoryID = d.FoodSubcategoryID).Sum(Function(x) CDec(x.Quantity))
             End If
             result.Add(New RebateInvoicePurchaseDetail With {.UPCID = d.UPCID, .FoodSubcategoryID = d.FoodSubcategoryID, .EffectiveDate = d.EffectiveStartDate,

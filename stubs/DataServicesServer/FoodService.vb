@@ -23,7 +23,7 @@ Public Class FoodService
     End Function
 
     Public Function GetMostRecentFIbyFamilyID(FamilyID As Integer, RangeFrom As Date, RangeTo As Date) As FoodInstrument Implements IFoodDataService.GetMostRecentFIbyFamilyID
-        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID = FamilyID AndAlso fi.FirstUseDate <= RangeTo AndAlso fi.LastUseDate.HasValue AndAlso fi.LastUseDate.Value >= RangeFrom).
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID.GetValueOrDefault() = FamilyID AndAlso fi.FirstUseDate.HasValue AndAlso fi.FirstUseDate.Value <= RangeTo AndAlso fi.LastUseDate.HasValue AndAlso fi.LastUseDate.Value >= RangeFrom).
             OrderBy(Function(fi) fi.LastUseDate).LastOrDefault()
     End Function
 
@@ -392,7 +392,7 @@ Public Class FoodService
     Public Function GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory(FoodClassificationID As Integer, FoodCategoryID As Integer, MedicallyPrescribedSubcatIDs As List(Of Integer)) As List(Of FoodSubcategory) Implements IFoodDataService.GetPrescribableFoodSubcategoriesByFoodClassificationAndFoodCategory
         ' The category's subcategories that may be prescribed with medical documentation in the classification, and those
         ' already prescribed medically (MedicallyPrescribedSubcatIDs).
-        Dim prescribable = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = FoodCategoryID AndAlso f.MedicalDocumentationQuantity > 0).Select(Function(f) f.FoodSubcategoryID).ToList()
+        Dim prescribable = Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodCategoryID = FoodCategoryID AndAlso f.MedicalDocumentationQuantity.GetValueOrDefault() > 0).Select(Function(f) f.FoodSubcategoryID).ToList()
         Dim prescribed = If(MedicallyPrescribedSubcatIDs, New List(Of Integer))
         Return Table(Of FoodSubcategory).Where(Function(s) s.FoodCategoryID = FoodCategoryID AndAlso (prescribable.Contains(s.ID) OrElse prescribed.Contains(s.ID)))
     End Function
@@ -644,7 +644,7 @@ Public Class FoodService
     End Function
 
     Public Function GetFarmersMarketFoodInstrumentsByFamily(FamilyID As Integer) As List(Of FarmersMarketFoodInstrument) Implements IFoodDataService.GetFarmersMarketFoodInstrumentsByFamily
-        Return Table(Of FarmersMarketFoodInstrument).Where(Function(i) i.FamilyID = FamilyID)
+        Return Table(Of FarmersMarketFoodInstrument).Where(Function(i) i.FamilyID.GetValueOrDefault() = FamilyID)
     End Function
 
     Public Sub DeleteFarmersMarketFoodInstruments(IDs As List(Of Integer)) Implements IFoodDataService.DeleteFarmersMarketFoodInstruments
@@ -709,7 +709,7 @@ Public Class FoodService
     End Function
 
     Public Function GetDelayedSignatureFoodInstrumentParticipations(FamilyID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipations
-        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).FamilyID = FamilyID))
+        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).FamilyID.GetValueOrDefault() = FamilyID))
     End Function
 
     Public Function GetDelayedSignatureFoodInstrumentParticipationsByIndividualID(IndividualID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByIndividualID
@@ -717,7 +717,7 @@ Public Class FoodService
     End Function
 
     Public Function GetDelayedSignatureFoodInstrumentParticipationsByClinicID(ClinicID As Integer) As List(Of DelayedSignatureFoodInstrumentParticipation) Implements IFoodDataService.GetDelayedSignatureFoodInstrumentParticipationsByClinicID
-        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID = ClinicID))
+        Return Waiting(Table(Of DelayedSignatureFoodInstrumentParticipation).Where(Function(e) InstrumentOf(e) IsNot Nothing AndAlso InstrumentOf(e).ClinicID.GetValueOrDefault() = ClinicID))
     End Function
 
 
@@ -734,8 +734,8 @@ Public Class FoodService
         Return Table(Of UPC).Where(Function(u) has(u.Code, Filter.UPCCode) AndAlso has(u.Description, Filter.Description) _
             AndAlso (Filter.FoodSubCategoryID = 0 OrElse u.FoodSubcategoryID = Filter.FoodSubCategoryID) _
             AndAlso (Filter.FoodCategoryID = 0 OrElse (u.FoodSubcategory IsNot Nothing AndAlso u.FoodSubcategory.FoodCategoryID = Filter.FoodCategoryID)) _
-            AndAlso (Filter.ManufacturerID = 0 OrElse u.ManufacturerID = Filter.ManufacturerID) _
-            AndAlso (Filter.PricingTierID = 0 OrElse u.FoodSubcategoryPricingTierID = Filter.PricingTierID)).OrderBy(Function(u) u.Code).ToList()
+            AndAlso (Filter.ManufacturerID = 0 OrElse u.ManufacturerID.GetValueOrDefault() = Filter.ManufacturerID) _
+            AndAlso (Filter.PricingTierID = 0 OrElse u.FoodSubcategoryPricingTierID.GetValueOrDefault() = Filter.PricingTierID)).OrderBy(Function(u) u.Code).ToList()
     End Function
 
     Public Function UPCExistsInPriceSurvey(UPCID As Integer) As Boolean Implements IFoodDataService.UPCExistsInPriceSurvey
@@ -856,7 +856,7 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodLastUseDateForFamily(FamilyID As Integer) As Date? Implements IFoodDataService.GetFoodLastUseDateForFamily
-        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID = FamilyID AndAlso fi.LastUseDate.HasValue).Select(Function(fi) fi.LastUseDate).Max()
+        Return Table(Of FoodInstrument).Where(Function(fi) fi.FamilyID.GetValueOrDefault() = FamilyID AndAlso fi.LastUseDate.HasValue).Select(Function(fi) fi.LastUseDate).Max()
     End Function
 
     Public Sub SaveAlternatingQuantityDefinition(FoodClassificationID As Integer, Quantities As List(Of FoodAlternatingQuantity)) Implements IFoodDataService.SaveAlternatingQuantityDefinition
@@ -988,7 +988,7 @@ Public Class FoodService
             Function(e)
                 Dim fi = If(e.FarmersMarketFoodInstrument, Table(Of FarmersMarketFoodInstrument).Find(e.FarmersMarketFoodInstrumentID))
                 Dim individual = If(e.DelayedSignatureFarmersMarketParticipation Is Nothing, If(fi Is Nothing, 0, fi.IndividualID), e.DelayedSignatureFarmersMarketParticipation.IndividualID)
-                Return (Not FamilyID.HasValue OrElse (fi IsNot Nothing AndAlso fi.FamilyID = FamilyID.Value)) AndAlso
+                Return (Not FamilyID.HasValue OrElse (fi IsNot Nothing AndAlso fi.FamilyID.GetValueOrDefault() = FamilyID.Value)) AndAlso
                        (Not IndividualID.HasValue OrElse individual = IndividualID.Value) AndAlso
                        (Not ClinicID.HasValue OrElse (fi IsNot Nothing AndAlso fi.ClinicID = ClinicID.Value))
             End Function)
@@ -1056,7 +1056,7 @@ Public Class FoodService
     End Function
 
     Public Function GetReturnedFoodSubCategoryDescription(ReturnedInventoryTransactionID As Integer) As String Implements IFoodDataService.GetReturnedFoodSubCategoryDescription
-        Dim returned = Table(Of ReturnedFormula).Where(Function(r) r.ReturnedInventoryTransactionID = ReturnedInventoryTransactionID).FirstOrDefault()
+        Dim returned = Table(Of ReturnedFormula).Where(Function(r) r.ReturnedInventoryTransactionID.GetValueOrDefault() = ReturnedInventoryTransactionID).FirstOrDefault()
         If returned Is Nothing Then Return Nothing
         Dim subcategory = Table(Of FoodSubcategory).Find(returned.FoodSubcategoryID)
         Return If(subcategory IsNot Nothing, subcategory.Description, returned.FoodSubCategoryDescription)

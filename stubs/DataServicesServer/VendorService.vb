@@ -44,7 +44,7 @@ Public Class VendorService
             lastStepID += 1
             [step].VendorAuthorizationStepID = lastStepID
             [step].VendorAuthorizationID = VendorAuthorizationID
-            Dim finished = Given?.FirstOrDefault(Function(g) g.IsFinished AndAlso g.SystemDefinedVendorAuthorizationStepID.HasValue AndAlso g.SystemDefinedVendorAuthorizationStepID = [step].SystemDefinedVendorAuthorizationStepID)
+            Dim finished = Given?.FirstOrDefault(Function(g) g.IsFinished AndAlso g.SystemDefinedVendorAuthorizationStepID.HasValue AndAlso g.SystemDefinedVendorAuthorizationStepID = [step].SystemDefinedVendorAuthorizationStepID.GetValueOrDefault())
             If finished IsNot Nothing Then [step].IsFinished = True : [step].CompletedDatetime = finished.CompletedDatetime : [step].Comment = finished.Comment
         Next
         Return steps
@@ -160,7 +160,7 @@ Public Class VendorService
             (Not OpenedOn.HasValue OrElse c.DateOpened.Date = OpenedOn.Value.Date) AndAlso
             (Not IsClosed.HasValue OrElse IsClosed.Value = c.DateClosed.HasValue) AndAlso
             (Not WICID.HasValue OrElse c.WICID = WICID.Value) AndAlso
-            (Not AppUserID.HasValue OrElse c.AppUserID = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
+            (Not AppUserID.HasValue OrElse c.AppUserID.GetValueOrDefault() = AppUserID.Value)).Select(Function(c) GetCaseFile(c.ID)).ToList()
     End Function
 
     Public Function SaveCaseInvestigation(CaseInvestigation As CaseInvestigation) As Integer Implements IVendorDataService.SaveCaseInvestigation
@@ -387,7 +387,7 @@ Public Class VendorService
     End Function
 
     Public Sub DeleteUnapprovedAndUnassociatedVendorParents() Implements IVendorDataService.DeleteUnapprovedAndUnassociatedVendorParents
-        For Each p In Table(Of VendorParent).Where(Function(vp) Not vp.IsApproved AndAlso Not Table(Of Vendor).All().Any(Function(v) v.VendorParentID = vp.ID))
+        For Each p In Table(Of VendorParent).Where(Function(vp) Not vp.IsApproved AndAlso Not Table(Of Vendor).All().Any(Function(v) v.VendorParentID.GetValueOrDefault() = vp.ID))
             Table(Of VendorParent).Remove(p.ID)
         Next
     End Sub
@@ -444,7 +444,7 @@ Public Class VendorService
     Public Function FinishSystemVendorAuthorizationStep(VendorAuthorizationID As Integer, SystemStep As VendorAuthorization.SystemVendorAuthorizationSteps, Comment As String) As VendorAuthorizationStep Implements IVendorDataService.FinishSystemVendorAuthorizationStep
         Dim auth = Table(Of VendorAuthorization).Find(VendorAuthorizationID)
         If auth Is Nothing Then Throw New FaultException("No vendor authorization " & VendorAuthorizationID & ".")
-        Dim [step] = auth.VendorAuthorizationSteps?.FirstOrDefault(Function(s) s.SystemDefinedVendorAuthorizationStepID = SystemStep AndAlso Not s.IsFinished)
+        Dim [step] = auth.VendorAuthorizationSteps?.FirstOrDefault(Function(s) s.SystemDefinedVendorAuthorizationStepID.GetValueOrDefault() = SystemStep AndAlso Not s.IsFinished)
         If [step] Is Nothing Then Return Nothing
         [step].IsFinished = True
         [step].CompletedDatetime = Date.Now
@@ -612,9 +612,9 @@ Public Class VendorService
         Dim mock = Table(Of MockParticipant).Find(MockParticipantID)
         If mock Is Nothing Then Return New List(Of ComplianceBuyDetail)
         Dim used = Table(Of ComplianceBuyDetail).All().Select(Function(c) c.FoodInstrumentID).ToList()
-        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID = VendorID AndAlso f.FamilyID = mock.FamilyID AndAlso Not used.Contains(f.ID) AndAlso
-                                                  (Not StartDate.HasValue OrElse f.FirstUseDate >= StartDate.Value) AndAlso
-                                                  (Not EndDate.HasValue OrElse f.FirstUseDate <= EndDate.Value)) _
+        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.FamilyID.HasValue AndAlso f.FamilyID.Value = mock.FamilyID AndAlso Not used.Contains(f.ID) AndAlso
+                                                  (Not StartDate.HasValue OrElse f.FirstUseDate.GetValueOrDefault() >= StartDate.Value) AndAlso
+                                                  (Not EndDate.HasValue OrElse f.FirstUseDate.HasValue AndAlso f.FirstUseDate.Value <= EndDate.Value)) _
             .Select(Function(f) New ComplianceBuyDetail With {.FoodInstrument = f, .FoodInstrumentID = f.ID}).ToList()
     End Function
 
@@ -790,7 +790,7 @@ Public Class VendorService
     End Function
 
     Public Function GetVendorPortalAppUsers(VendorID As Integer?, VendorParentID As Integer?) As List(Of VendorPortalAppUser) Implements IVendorDataService.GetVendorPortalAppUsers
-        Return Table(Of VendorPortalAppUser).Where(Function(u) (Not VendorID.HasValue OrElse u.VendorID = VendorID) AndAlso (Not VendorParentID.HasValue OrElse u.VendorParentID = VendorParentID))
+        Return Table(Of VendorPortalAppUser).Where(Function(u) (Not VendorID.HasValue OrElse u.VendorID.GetValueOrDefault() = VendorID) AndAlso (Not VendorParentID.HasValue OrElse u.VendorParentID.GetValueOrDefault() = VendorParentID))
     End Function
 
     Public Sub SetVendorPortalUserActiveFlag(IsActive As Boolean, AppUserID As Integer) Implements IVendorDataService.SetVendorPortalUserActiveFlag
@@ -1033,7 +1033,7 @@ Public Class VendorService
     End Sub
 
     Public Function UPCExistsInMinimumInventoryDefinition(UPCID As Integer) As Boolean Implements IVendorDataService.UPCExistsInMinimumInventoryDefinition
-        Return Table(Of VendorMinimumInventory).All().Any(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.UPCID = UPCID))
+        Return Table(Of VendorMinimumInventory).All().Any(Function(m) m.VendorMinimumInventoryDetails IsNot Nothing AndAlso m.VendorMinimumInventoryDetails.Any(Function(d) d.UPCID.GetValueOrDefault() = UPCID))
     End Function
 
     Public Function GetSanctionPage(StartRecord As Integer, RecordCount As Integer, SortFields As List(Of SortDescription), Filter As SanctionFilter) As List(Of Sanction) Implements IVendorDataService.GetSanctionPage
@@ -1535,9 +1535,9 @@ Public Class VendorService
         End If
         Dim candidates = Table(Of FoodInstrument).Where(Function(f) f.MockParticipantID <> 0)
         If Redeemed Then
-            candidates = candidates.Where(Function(f) f.PaidAmount <> 0D AndAlso (Not VendorID.HasValue OrElse f.VendorID.GetValueOrDefault() = VendorID.Value) AndAlso within(f.PaidDate)).ToList()
+            candidates = candidates.Where(Function(f) f.PaidAmount.GetValueOrDefault() <> 0D AndAlso (Not VendorID.HasValue OrElse f.VendorID.GetValueOrDefault() = VendorID.Value) AndAlso within(f.PaidDate)).ToList()
         Else
-            candidates = candidates.Where(Function(f) f.PaidAmount = 0D AndAlso (Not EndDate.HasValue OrElse Not f.FirstUseDate.HasValue OrElse f.FirstUseDate.Value.Date <= EndDate.Value.Date) AndAlso
+            candidates = candidates.Where(Function(f) f.PaidAmount.GetValueOrDefault() = 0D AndAlso (Not EndDate.HasValue OrElse Not f.FirstUseDate.HasValue OrElse f.FirstUseDate.Value.Date <= EndDate.Value.Date) AndAlso
                                                        (Not StartDate.HasValue OrElse Not f.LastUseDate.HasValue OrElse f.LastUseDate.Value.Date >= StartDate.Value.Date)).ToList()
         End If
         Return candidates.Select(Function(f) New ComplianceBuySearchResult With {.ID = f.ID, .MockParticipantID = f.MockParticipantID, .MockParticipantName = participantName(f.MockParticipantID),

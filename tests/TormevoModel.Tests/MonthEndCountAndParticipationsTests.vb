@@ -24,9 +24,9 @@ Public Class MonthEndCountAndParticipationsTests
     End Sub
 
     ''' <summary>
-    ''' Prepare Food Instruments for a family with its issuance day (the 20th, half benefits the first month) and two months'
-    ''' frequency set in their popups: each month's instrument holds the members' prescribed foods, and issuing both months
-    ''' again after signing is disregarded.
+    ''' Prepare Food Instruments, once compliance buys and a manual instrument (of no family) are stored, for a family with its
+    ''' issuance day (the 20th, half benefits the first month) and two months' frequency set in their popups: each month's
+    ''' instrument holds the members' prescribed foods, and issuing both months again after signing is disregarded.
     ''' </summary>
     <Fact>
     Public Sub PreparedMonthsHoldPrescribedFoodsAndAreIssuedOnce()
@@ -99,13 +99,18 @@ Public Class MonthEndCountAndParticipationsClient
     End Function
 
     ''' <summary>
-    ''' A new family of a postpartum woman, an infant and a child, certified and prescribed their packages' foods two months ago
+    ''' Compliance buys of two fictional participants and a manual instrument stored first (instruments of no family), then a
+    ''' new family of a postpartum woman, an infant and a child, certified and prescribed their packages' foods two months ago
     ''' (FoodClassificationIDs in member order), with its issuance day and a two-month frequency saved as the popups save them,
-    ''' issued twice as the page issues: the months from the day read back, each month's foods as FamilyAggregationHelper fills
+    ''' issued twice as the page issues: the months from the day read back (the page's look-up of the family's most recent
+    ''' instrument in the first finding none), each month's foods as FamilyAggregationHelper fills
     ''' them, an instrument a month, the members' participations signed. Answers the first issuance's foods, a month each, and
     ''' how many of the second issuance's participations are disregarded.
     ''' </summary>
     Public Function PrepareIssueAndSignTwice(IssuanceDay As Integer, FoodClassificationIDs As Integer()) As String
+        Call New VoidAndComplianceBuyClient().ComplianceBuysToPrint("CB65001", "CB65002")
+        Dim manual = FoodInstrumentConsignment.UpdateFoodInstrumentConsignment(1, 1)
+        Call New FoodInstrument With {.ctFICreationStatusID = FoodInstrumentCreationStatus.InventoryNotUpdated, .ManualTemplateID = 4101, .ClinicID = 1, .PrintDate = Date.Today}.Save(1, manual)
         Dim members As New List(Of Individual) From {
             New Woman With {.FirstName = "Pia", .LastName = "Prepared42", .DateOfBirth = #1993-02-03#, .IsWoman = True},
             New Child With {.FirstName = "Ian", .LastName = "Prepared42", .DateOfBirth = Date.Today.AddMonths(-2), .IsChild = True},
@@ -121,6 +126,7 @@ Public Class MonthEndCountAndParticipationsClient
         Dim day As New FamilyIssuanceDay(FoodIssuance.GetFamilyIssuanceDays(family.ID)(0).IssuanceDay)
         Dim first, last As Date
         day.DetermineCurrentMonthIssuanceDays(first, last)
+        Assert.Null(DataServicesFactory.GetFoodDataService().GetMostRecentFIbyFamilyID(family.ID, first, last))
         Dim months = {Tuple.Create(first, last), day.GetNextFoodIssuanceAggregationDates(first, last)}.Take(family.IssuanceFrequency.NumberOfMonths).ToList()
         Dim issued = FoodIssuance.GetEligibleFoodInstrumentIssuanceMembers(family)
         issued.ForEach(Sub(m) m.FirstBenefitProration = FoodIssuance.GetFirstMonthBenefitProration(day.IssuanceDay))
