@@ -612,7 +612,7 @@ Public Class VendorService
         Dim mock = Table(Of MockParticipant).Find(MockParticipantID)
         If mock Is Nothing Then Return New List(Of ComplianceBuyDetail)
         Dim used = Table(Of ComplianceBuyDetail).All().Select(Function(c) c.FoodInstrumentID).ToList()
-        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.FamilyID.HasValue AndAlso f.FamilyID.Value = mock.FamilyID AndAlso Not used.Contains(f.ID) AndAlso
+        Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.MockParticipantID = MockParticipantID AndAlso Not used.Contains(f.ID) AndAlso
                                                   (Not StartDate.HasValue OrElse f.FirstUseDate.GetValueOrDefault() >= StartDate.Value) AndAlso
                                                   (Not EndDate.HasValue OrElse f.FirstUseDate.HasValue AndAlso f.FirstUseDate.Value <= EndDate.Value)) _
             .Select(Function(f) New ComplianceBuyDetail With {.FoodInstrument = f, .FoodInstrumentID = f.ID}).ToList()

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Issue 55 items 1 and 2: a voided instrument reads back voided with its void, and compliance buy instruments are found by
 ''' the page's read-back to print; issue 58 item 1: they are read back with their foods to print, through the model against
-''' the data-services stand-in, as the pages take them.
+''' the data-services stand-in, as the pages take them; issue 69 item 1: a redeemed one is offered to Compliance Buy.
 ''' </summary>
 <Collection("DataServices")>
 Public Class VoidAndComplianceBuyTests
@@ -26,6 +26,11 @@ Public Class VoidAndComplianceBuyTests
     Public Sub ComplianceBuyInstrumentsOfTwoFictionalParticipantsPrintTheirFoods()
         Assert.Equal("Buyer58a: Whole milk 4 Gallon, Breakfast cereal 36 Ounce|Buyer58b: Whole milk 4 Gallon, Breakfast cereal 36 Ounce",
                      m_Client.ComplianceBuyFoodsToPrint("CB58001", "CB58002"))
+    End Sub
+
+    <Fact>
+    Public Sub ARedeemedComplianceBuyInstrumentIsOfferedForItsFictionalParticipantAtItsVendorOnly()
+        Assert.Equal("Buyer69a|True|0", m_Client.RedeemedComplianceBuyOffered(6901, "CB69001", "CB69002"))
     End Sub
 
 End Class
@@ -74,6 +79,24 @@ Public Class VoidAndComplianceBuyClient
         Return String.Join("|", ComplianceBuys(FamilyIdentifiers).Select(Function(found) String.Join(",", found.Select(Function(f) f.LastName & ": " &
             String.Join(", ", f.FoodInstrumentDetails.Where(Function(d) Not d.FoodSubcategory.IsFruitAndVegetablesCashValue).
                 Select(Function(d) d.FoodSubcategory.Description & " " & d.Quantity & " " & d.FoodSubcategory.UnitOfMeasure.Name))).Distinct())))
+    End Function
+
+    ''' <summary>
+    ''' The same compliance buys, the first participant's first instrument then redeemed at the vendor and saved, as Compliance
+    ''' Buy takes them (its fictional participant list, then the instruments offered for the one picked): "last names of the
+    ''' participants listed at the vendor|the first's offered instruments are just the redeemed one|count offered for the second".
+    ''' </summary>
+    Public Function RedeemedComplianceBuyOffered(VendorID As Integer, ParamArray FamilyIdentifiers As String()) As String
+        Dim buys = ComplianceBuys(FamilyIdentifiers)
+        Dim redeemed = buys(0)(0)
+        redeemed.VendorID = VendorID
+        redeemed.PaidAmount = 12.5D
+        redeemed.PaidDate = Date.Today
+        FoodIssuance.SaveOrUpdateFoodInstrumentsList(New List(Of FoodInstrument) From {redeemed})
+        Dim listed = ComplianceBuy.GetAvailableMockParticipants(VendorID, True, False, Nothing, Nothing)
+        Dim offered = ComplianceBuy.GetAvailableFoodInstruments(VendorID, redeemed.MockParticipantID, Nothing, Nothing)
+        Return String.Join(",", listed.Select(Function(m) m.LastName)) & "|" & offered.Select(Function(d) d.FoodInstrumentID).SequenceEqual({redeemed.ID}) & "|" &
+            ComplianceBuy.GetAvailableFoodInstruments(VendorID, buys(1)(0).MockParticipantID, Nothing, Nothing).Count
     End Function
 
     ''' <summary>The compliance buys generated for the participants at a new clinic, each as its instruments read back to print.</summary>
