@@ -995,12 +995,23 @@ Public Class FinanceService
                     Where(Function(x) If(d.UPCID <> 0, x.UPCID = d.UPCID, x.BenefitFoodSubcategoryID = d.FoodSubcategoryID)).Sum(Function(x) CDec(x.PaidQuantity))
             Else
                 cans = Table(Of FoodInstrument).Where(Function(f) f.PaidAmount.GetValueOrDefault() <> 0D AndAlso inPeriod(f.PaidDate) AndAlso f.FoodInstrumentDetails IsNot Nothing).
-                    SelectMany(Function(f) f.FoodInstrumentDetails).Where(Function(x) x.FoodSubcategoryID = d.FoodSubcategoryID).Sum(Function(x) CDec(x.Quantity))
+                    SelectMany(Function(f) f.FoodInstrumentDetails.Where(Function(x) x.FoodSubcategoryID = d.FoodSubcategoryID).Select(Function(x) PaidCans(f, x))).Sum()
             End If
             result.Add(New RebateInvoicePurchaseDetail With {.UPCID = d.UPCID, .FoodSubcategoryID = d.FoodSubcategoryID, .EffectiveDate = d.EffectiveStartDate,
                                                              .RebateAmount = d.RebateAmount, .FormulaCans = cans, .AlgorithmID = If(d.AlgorithmID = 0, CType(Nothing, Integer?), d.AlgorithmID)})
         Next
         Return result
+    End Function
+
+    ''' <summary>
+    ''' The cans of a paid instrument's line: formula, issued in fluid ounces, in cans of its subcategory for the
+    ''' instrument's first use and issue dates, as the model shows a formula's quantity (GetQuantityStringbyCategoryCode);
+    ''' other foods as issued.
+    ''' </summary>
+    Private Shared Function PaidCans(Instrument As FoodInstrument, Line As FoodInstrumentDetail) As Decimal
+        Dim subcategory = If(Line.FoodSubcategory, Table(Of FoodSubcategory).Find(Line.FoodSubcategoryID))
+        If subcategory Is Nothing OrElse Not subcategory.IsFormula Then Return Line.Quantity
+        Return subcategory.ConvertToCans(Line.Quantity, Instrument.FirstUseDate.GetValueOrDefault(), Instrument.IssuedDate.GetValueOrDefault())
     End Function
 
     Public Function ChangePrescriptionsForRebateContract(PriorEffectiveDate As Date, NewEffectiveDate As Date, FoodSubcategories As List(Of Tuple(Of Integer, Integer))) As Boolean Implements IFinanceDataService.ChangePrescriptionsForRebateContract

@@ -104,6 +104,11 @@ Public Class VendorsAreaTests
     End Sub
 
     <Fact>
+    Public Sub RebateInvoiceDetailsReadAPaid364FluidOunceFormulaLineAs3Point5Cans()
+        Assert.Equal("3.5|2.00|7.00", m_Client.PaidFormulaRebateLine(8890, "RC-8890", #2031-07-14#, 364))
+    End Sub
+
+    <Fact>
     Public Sub RebateInvoiceNumbersFollowTheInvoicesOfTheMonth()
         Dim first = m_Client.SaveRebateInvoice(#2026-03-15#)
         Assert.Equal("202603-01", first)
@@ -356,6 +361,21 @@ Public Class VendorsAreaClient
 
     Public Function ContractsForSubcategory(FoodSubcategoryID As Integer) As String()
         Return RebateContractSubcatData.SearchRebateContractsForSubcategory(FoodSubcategoryID).Select(Function(c) c.ContractId).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' A rebate contract of the supplier for the seeded 'Milk-based infant formula' (4105, 104 fl oz a can) at 2.00 a can
+    ''' and an instrument paid on PaidDate with a line of Ounces of it; the purchase line of the rebate invoice detail file
+    ''' of the day: "cans|rebate per can|rebate" (the error when there is no file).
+    ''' </summary>
+    Public Function PaidFormulaRebateLine(FormulaSupplierID As Integer, ContractNumber As String, PaidDate As Date, Ounces As Integer) As String
+        RebateContract.SaveOrUpdateRebateContract(New RebateContract With {.ContractId = ContractNumber, .FormulaSupplierID = FormulaSupplierID, .ContractStartDate = PaidDate.AddMonths(-1), .ContractEndDate = PaidDate.AddYears(1),
+            .RebateContractDetails = New List(Of RebateContractDetail) From {New RebateContractDetail With {.FoodSubcategoryID = 4105, .RebateAmount = 2D, .EffectiveStartDate = PaidDate.AddMonths(-1)}}})
+        Call New FoodInstrument With {.ClinicID = 1, .FirstUseDate = PaidDate.AddDays(-10), .IssuedDate = PaidDate.AddDays(-12), .PaidAmount = 30D, .PaidDate = PaidDate,
+            .FoodInstrumentDetails = New List(Of FoodInstrumentDetail) From {New FoodInstrumentDetail With {.FoodSubcategoryID = 4105, .Quantity = Ounces}}}.Save(0)
+        Dim data As String = Nothing, errorDescription As String = Nothing, asEBT As Boolean
+        If Not RebateInvoiceDetail.GenerateRebateInvoiceDetailFile(PaidDate.AddDays(-1), PaidDate, False, FormulaSupplierID, ContractNumber, 0, data, errorDescription, asEBT) Then Return errorDescription
+        Return String.Join("|", data.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)(1).Split(CChar(vbTab)).Skip(2))
     End Function
 
     ''' <summary>Saves an invoice numbered as PreviewRebateInvoice numbers it; returns its number.</summary>
