@@ -613,8 +613,8 @@ Public Class VendorService
         If mock Is Nothing Then Return New List(Of ComplianceBuyDetail)
         Dim used = Table(Of ComplianceBuyDetail).All().Select(Function(c) c.FoodInstrumentID).ToList()
         Return Table(Of FoodInstrument).Where(Function(f) f.VendorID.GetValueOrDefault() = VendorID AndAlso f.MockParticipantID = MockParticipantID AndAlso Not used.Contains(f.ID) AndAlso
-                                                  (Not StartDate.HasValue OrElse f.FirstUseDate.GetValueOrDefault() >= StartDate.Value) AndAlso
-                                                  (Not EndDate.HasValue OrElse f.FirstUseDate.HasValue AndAlso f.FirstUseDate.Value <= EndDate.Value)) _
+                                                  (Not StartDate.HasValue OrElse f.PaidDate.HasValue AndAlso f.PaidDate.Value >= StartDate.Value) AndAlso
+                                                  (Not EndDate.HasValue OrElse f.PaidDate.HasValue AndAlso f.PaidDate.Value < EndDate.Value.Date.AddDays(1))) _
             .Select(Function(f) New ComplianceBuyDetail With {.FoodInstrument = f, .FoodInstrumentID = f.ID}).ToList()
     End Function
 

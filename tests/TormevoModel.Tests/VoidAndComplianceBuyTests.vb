@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Issue 55 items 1 and 2: a voided instrument reads back voided with its void, and compliance buy instruments are found by
 ''' the page's read-back to print; issue 58 item 1: they are read back with their foods to print, through the model against
-''' the data-services stand-in, as the pages take them; issue 69 item 1: a redeemed one is offered to Compliance Buy.
+''' the data-services stand-in, as the pages take them; issue 69 item 1: a redeemed one is offered to Compliance Buy; issue 72:
+''' within a window on its redemption date.
 ''' </summary>
 <Collection("DataServices")>
 Public Class VoidAndComplianceBuyTests
@@ -30,7 +31,7 @@ Public Class VoidAndComplianceBuyTests
 
     <Fact>
     Public Sub ARedeemedComplianceBuyInstrumentIsOfferedForItsFictionalParticipantAtItsVendorOnly()
-        Assert.Equal("Buyer69a|True|0", m_Client.RedeemedComplianceBuyOffered(6901, "CB69001", "CB69002"))
+        Assert.Equal("Buyer69a|True|0|Buyer69a|True|0|0", m_Client.RedeemedComplianceBuyOffered(6901, "CB69001", "CB69002"))
     End Sub
 
 End Class
@@ -84,7 +85,10 @@ Public Class VoidAndComplianceBuyClient
     ''' <summary>
     ''' The same compliance buys, the first participant's first instrument then redeemed at the vendor and saved, as Compliance
     ''' Buy takes them (its fictional participant list, then the instruments offered for the one picked): "last names of the
-    ''' participants listed at the vendor|the first's offered instruments are just the redeemed one|count offered for the second".
+    ''' participants listed at the vendor|the first's offered instruments are just the redeemed one|count offered for the second";
+    ''' then the first's second instrument, first used ten days ago, redeemed three days ago in the afternoon, taken with a window
+    ''' from four to three days ago: "|last names listed|offered are just that one|" and, with a window around its first use only,
+    ''' "count listed|count offered".
     ''' </summary>
     Public Function RedeemedComplianceBuyOffered(VendorID As Integer, ParamArray FamilyIdentifiers As String()) As String
         Dim buys = ComplianceBuys(FamilyIdentifiers)
@@ -96,7 +100,20 @@ Public Class VoidAndComplianceBuyClient
         Dim listed = ComplianceBuy.GetAvailableMockParticipants(VendorID, True, False, Nothing, Nothing)
         Dim offered = ComplianceBuy.GetAvailableFoodInstruments(VendorID, redeemed.MockParticipantID, Nothing, Nothing)
         Return String.Join(",", listed.Select(Function(m) m.LastName)) & "|" & offered.Select(Function(d) d.FoodInstrumentID).SequenceEqual({redeemed.ID}) & "|" &
-            ComplianceBuy.GetAvailableFoodInstruments(VendorID, buys(1)(0).MockParticipantID, Nothing, Nothing).Count
+            ComplianceBuy.GetAvailableFoodInstruments(VendorID, buys(1)(0).MockParticipantID, Nothing, Nothing).Count & "|" & RedeemedLaterOffered(VendorID, buys(0)(1))
+    End Function
+
+    Private Function RedeemedLaterOffered(VendorID As Integer, Later As FoodInstrument) As String
+        Later.VendorID = VendorID
+        Later.PaidAmount = 12.5D
+        Later.FirstUseDate = Date.Today.AddDays(-10)
+        Later.PaidDate = Date.Today.AddDays(-3).AddHours(15)
+        FoodIssuance.SaveOrUpdateFoodInstrumentsList(New List(Of FoodInstrument) From {Later})
+        Dim listed = ComplianceBuy.GetAvailableMockParticipants(VendorID, True, False, Date.Today.AddDays(-4), Date.Today.AddDays(-3))
+        Dim offered = ComplianceBuy.GetAvailableFoodInstruments(VendorID, Later.MockParticipantID, Date.Today.AddDays(-4), Date.Today.AddDays(-3))
+        Return String.Join(",", listed.Select(Function(m) m.LastName)) & "|" & offered.Select(Function(d) d.FoodInstrumentID).SequenceEqual({Later.ID}) & "|" &
+            ComplianceBuy.GetAvailableMockParticipants(VendorID, True, False, Date.Today.AddDays(-11), Date.Today.AddDays(-9)).Count & "|" &
+            ComplianceBuy.GetAvailableFoodInstruments(VendorID, Later.MockParticipantID, Date.Today.AddDays(-11), Date.Today.AddDays(-9)).Count
     End Function
 
     ''' <summary>The compliance buys generated for the participants at a new clinic, each as its instruments read back to print.</summary>
