@@ -32,11 +32,21 @@ namespace Tormevo.Clinic.App.Configuration {
                 UseShellExecute = true
             });
             string URLvalue = "";
+            using CancellationTokenSource waitCts = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken);
+            waitCts.CancelAfter(options.Timeout);
+            using CancellationTokenRegistration stopOnCancel = waitCts.Token.Register(() => listener.Stop());
 
             // Loops until the page's image is requested, so the HTML confirmation page is served
             // before the listener stops.
             while (true) {
-                HttpListenerContext context = await listener.GetContextAsync();
+                HttpListenerContext context;
+                try {
+                    context = await listener.GetContextAsync();
+                } catch (Exception) when (waitCts.IsCancellationRequested) {
+                    if (URLvalue.Length > 0)
+                        break;
+                    return new BrowserResult { ResultType = cancellationToken.IsCancellationRequested ? BrowserResultType.UserCancel : BrowserResultType.Timeout };
+                }
                 // Only the first request is kept, because it is the redirect that carries the
                 // sign-in reply; later page and image requests are ignored.
                 if(URLvalue.Length == 0)
@@ -53,9 +63,9 @@ namespace Tormevo.Clinic.App.Configuration {
                 }
                 else if (path.Equals("/login_taskbar.png", StringComparison.OrdinalIgnoreCase))
                 {
-                    // The path is relative to the current working directory, not the executable's
-                    // folder.
-                    byte[] imgBytes = System.IO.File.ReadAllBytes("Resources\\Images\\login_taskbar.png"); 
+                    // The path is relative to the executable's folder, not the current working
+                    // directory.
+                    byte[] imgBytes = System.IO.File.ReadAllBytes(System.IO.Path.Combine(AppContext.BaseDirectory, "Resources\\Images\\login_taskbar.png")); 
                     context.Response.ContentType = "image/png";
                     context.Response.ContentLength64 = imgBytes.Length;
                     await context.Response.OutputStream.WriteAsync(imgBytes, 0, imgBytes.Length);
@@ -74,7 +84,7 @@ namespace Tormevo.Clinic.App.Configuration {
                 }
             }
             listener.Stop();
-            // Always reports success; any error carried in the reply URL is left for the caller to
+            // A reply reports success; any error carried in the reply URL is left for the caller to
             // parse.
             result = new BrowserResult { Response = URLvalue, ResultType = BrowserResultType.Success };
             return result;
