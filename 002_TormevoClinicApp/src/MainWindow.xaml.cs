@@ -112,8 +112,7 @@ namespace Tormevo.Clinic.App
                 string OidcAuthority = Convert.ToString(ConfigurationManager.AppSettings["OidcAuthority"]);
                 string OidcClientId = Convert.ToString(ConfigurationManager.AppSettings["OidcClientId"]);
                 string OidcRedirectUri = Convert.ToString(ConfigurationManager.AppSettings["OidcRedirectUri"]);
-                string extractedValueAsString = OidcRedirectUri.Substring(OidcRedirectUri.Length - 6);
-                int port = Convert.ToInt32(extractedValueAsString.Substring(0, extractedValueAsString.Length - 1));
+                int port = new Uri(OidcRedirectUri).Port;
 
                 // SystemBrowser listens on the same port as the redirect URI, so both values have
                 // to agree.
