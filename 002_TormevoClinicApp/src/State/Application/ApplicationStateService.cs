@@ -107,7 +107,16 @@ namespace Tormevo.Clinic.App.State.Application
                     {
                         logger.Log(new LogMessage().ForMethod("Startup").WithDescription("Initializing legacy system components before loading legacy app window"));
                         // Runs on the continuation's thread pool thread, not the UI thread.
-                        InitializeLegacyComponents();
+                        try
+                        {
+                            InitializeLegacyComponents();
+                        }
+                        catch (Exception ex)
+                        {
+                            logger.Log(new LogMessage().ForMethod("Startup").WithDescription("An exception occurred during startup").WithException(ex));
+                            messenger.Send<ApplicationInitializationStatusMessage>(new ApplicationInitializationStatusMessage("An error occurred when starting the application.", ApplicationInitializationStatusMessageLevel.Error));
+                            return;
+                        }
 
                         logger.Log(new LogMessage().ForMethod("Startup").WithDescription("Application initialization completed").WithLevel(LogLevel.Information));
                         messenger.Send<ApplicationInitializationCompletedMessage>(new ApplicationInitializationCompletedMessage());
