@@ -46,10 +46,10 @@ namespace Tormevo.Clinic.App.ViewModels.Startup
             // if useLegacyLogin app setting equals true, then ShowButton value equals visible
             SetShowButton(showLegacyLogin);
 
-            // All three commands can always execute.
+            // The legacy and NORTARIA commands can always execute; the pretend command only in debug builds.
             LegacyCommand = new RelayCommand(OnLegacyCommand, CanExecuteMyCommand);
             NortariaCommand = new RelayCommand(OnNortariaCommand, CanExecuteMyCommand);
-            PretendCommand = new RelayCommand(OnPretendCommand, CanExecuteMyCommand);
+            PretendCommand = new RelayCommand(OnPretendCommand, CanExecutePretendCommand);
         }
 
         #region Properties
@@ -98,6 +98,10 @@ namespace Tormevo.Clinic.App.ViewModels.Startup
 
         private void OnPretendCommand(object parameter)
         {
+            if (!CanExecutePretendCommand(parameter))
+            {
+                return;
+            }
             // Sets the same four property keys as the OIDC login, using fixed values, so the
             // legacy shell sees a signed-in user without going through the provider.
             Application.Current.Properties["GUID"] = "6E42E562-B72C-47E2-BB7B-DACE80AE157G";
@@ -112,6 +116,15 @@ namespace Tormevo.Clinic.App.ViewModels.Startup
         private bool CanExecuteMyCommand(object parameter)
         {
             return true;
+        }
+
+        private bool CanExecutePretendCommand(object parameter)
+        {
+#if DEBUG
+            return true;
+#else
+            return false;
+#endif
         }
 
         #endregion
