@@ -40,7 +40,7 @@ namespace Tormevo.Clinic.App.Tests
         /// <summary>
         /// Folds a failure into its result the way GetSystemVersionSequence does.
         /// </summary>
-        private class VersionSequence : ISystemGetVersionSequence
+        internal class VersionSequence : ISystemGetVersionSequence
         {
             private readonly string version;
             private readonly Exception error;
