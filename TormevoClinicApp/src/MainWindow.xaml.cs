@@ -109,9 +109,9 @@ namespace Tormevo.Clinic.App
                 messenger.Send(new ApplicationInitializationStatusMessage("Waiting for NORTARIA Login Credentials....",ApplicationInitializationStatusMessageLevel.Warning));
 
                 // get app settings
-                string OidcAuthority = Convert.ToString(ConfigurationManager.AppSettings["OidcAuthority"]);
-                string OidcClientId = Convert.ToString(ConfigurationManager.AppSettings["OidcClientId"]);
-                string OidcRedirectUri = Convert.ToString(ConfigurationManager.AppSettings["OidcRedirectUri"]);
+                string OidcAuthority = ConfigurationManager.AppSettings["OidcAuthority"];
+                string OidcClientId = ConfigurationManager.AppSettings["OidcClientId"];
+                string OidcRedirectUri = ConfigurationManager.AppSettings["OidcRedirectUri"];
                 int port = new Uri(OidcRedirectUri).Port;
 
                 // SystemBrowser listens on the same port as the redirect URI, so both values have
