@@ -18,7 +18,6 @@ namespace Tormevo.Clinic.App.Configuration {
         /// the first URL the browser requests as the response.
         /// </summary>
         public async Task<BrowserResult> InvokeAsync(BrowserOptions options, CancellationToken cancellationToken = default) {
-            BrowserResult result;
             HttpListener listener = new HttpListener();
             // The port must match the redirect address registered for the client, or the reply
             // never reaches this listener.
@@ -86,8 +85,7 @@ namespace Tormevo.Clinic.App.Configuration {
             listener.Stop();
             // A reply reports success; any error carried in the reply URL is left for the caller to
             // parse.
-            result = new BrowserResult { Response = URLvalue, ResultType = BrowserResultType.Success };
-            return result;
+            return new BrowserResult { Response = URLvalue, ResultType = BrowserResultType.Success };
         }
     }
 }

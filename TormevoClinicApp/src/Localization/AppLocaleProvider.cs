@@ -6,9 +6,7 @@ namespace Tormevo.Clinic.App.Localization {
         /// Always reports en-US; no user or system culture is consulted.
         /// </summary>
         public Locale GetLocale() {
-            Locale locale = new Locale { Name = "en-US" };
-
-            return locale;
+            return new Locale { Name = "en-US" };
         }
     }
 }

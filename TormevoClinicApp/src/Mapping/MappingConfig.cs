@@ -9,11 +9,9 @@ namespace Tormevo.Clinic.App.Mapping
     {
         public static MapperConfiguration Configure()
         {
-            var config = new MapperConfiguration(cfg =>
+            return new MapperConfiguration(cfg =>
             {
             });
-
-            return config;
         }
     }
 }

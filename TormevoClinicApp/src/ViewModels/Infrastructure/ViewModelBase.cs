@@ -115,11 +115,10 @@ namespace Tormevo.Clinic.App.ViewModels.Infrastructure
 
         protected SequenceUiContext BuildUiContext()
         {
-            var uiContext = new SequenceUiContext
+            return new SequenceUiContext
             {
                 ContextId = Identifier.ToString()
             };
-            return uiContext;
         }
 
         /// <summary>
