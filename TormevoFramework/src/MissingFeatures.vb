@@ -736,7 +736,6 @@ Public Module ExtensionMethods
         Return New List(Of TResponse)
     End Function
 
-    '        TFS 5482
     '        Remediation of sanity of multithreaded processing
     '        
     '        The distinction is requests that return nothing, and those that return a value.
