@@ -65,7 +65,7 @@ Public NotInheritable Class File
         Dim Data As New DataTable(Path.GetFileNameWithoutExtension(FilePath))
         Dim col As DataColumn
         Dim i As Integer = 1
-        Dim flow As Integer = 0
+        Dim ColumnIndex As Integer = 0
         Dim FileContent As List(Of List(Of String))
         Dim dtTempRow As DataRow
         Dim strDateFormat As String
@@ -109,37 +109,37 @@ Public NotInheritable Class File
         ' columns therefore fails conversion.
         FileContent = ReadCSVFile(FilePath)
         For Each FileContentRow As List(Of String) In FileContent
-            flow = 0
+            ColumnIndex = 0
             dtTempRow = Data.NewRow
             For Each FileContentColumn As String In FileContentRow
                 ' Fields are matched to columns by position. A row with more fields than columns
                 ' throws on Columns.Item. A row with fewer fields leaves the remaining cells as
                 ' DBNull.
-                Select Case Data.Columns.Item(flow).DataType.ToString
+                Select Case Data.Columns.Item(ColumnIndex).DataType.ToString
                     Case "System.String"
-                        dtTempRow.Item(flow) = FileContentColumn
+                        dtTempRow.Item(ColumnIndex) = FileContentColumn
                     Case "System.Int32"
                         ' Convert parses with the current culture. An empty or non-numeric field
                         ' throws FormatException, and an out-of-range value throws
                         ' OverflowException.
-                        dtTempRow.Item(flow) = Convert.ToInt32(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt32(FileContentColumn)
                     Case "System.Int64"
-                        dtTempRow.Item(flow) = Convert.ToInt64(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt64(FileContentColumn)
                     Case "System.Decimal"
-                        dtTempRow.Item(flow) = Convert.ToDecimal(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDecimal(FileContentColumn)
                     Case "System.Single"
-                        dtTempRow.Item(flow) = Convert.ToSingle(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToSingle(FileContentColumn)
                     Case "System.Double"
-                        dtTempRow.Item(flow) = Convert.ToDouble(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
                         ' Every DateTime column needs a Format attribute. It is looked up by the
                         ' column's position on each field.
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(flow).Attributes("Format").Value.ToString
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
                         ' The value must match strDateFormat exactly under the application
                         ' culture, otherwise FormatException is thrown.
-                        dtTempRow.Item(flow) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
+                        dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
-                flow += 1
+                ColumnIndex += 1
             Next
 
             Data.Rows.Add(dtTempRow)
@@ -193,7 +193,7 @@ Public NotInheritable Class File
         Dim Data As New DataTable(Path.GetFileNameWithoutExtension(FilePath))
         Dim col As DataColumn
         Dim i As Integer = 1
-        Dim flow As Integer = 0
+        Dim ColumnIndex As Integer = 0
         Dim Delimited As String
         Dim FileContent As List(Of List(Of String))
         Dim dtTempRow As DataRow
@@ -242,30 +242,30 @@ Public NotInheritable Class File
         ' there.
         FileContent = ReadDelimitedFile(FilePath, Delimited)
         For Each FileContentRow As List(Of String) In FileContent
-            flow = 0
+            ColumnIndex = 0
             dtTempRow = Data.NewRow
             For Each FileContentColumn As String In FileContentRow
                 ' Fields are matched to columns by position. A row with more fields than columns
                 ' throws on Columns.Item. A row with fewer fields leaves the remaining cells as
                 ' DBNull.
-                Select Case Data.Columns.Item(flow).DataType.ToString
+                Select Case Data.Columns.Item(ColumnIndex).DataType.ToString
                     Case "System.String"
-                        dtTempRow.Item(flow) = FileContentColumn
+                        dtTempRow.Item(ColumnIndex) = FileContentColumn
                     Case "System.Int32"
-                        dtTempRow.Item(flow) = Convert.ToInt32(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt32(FileContentColumn)
                     Case "System.Int64"
-                        dtTempRow.Item(flow) = Convert.ToInt64(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt64(FileContentColumn)
                     Case "System.Decimal"
-                        dtTempRow.Item(flow) = Convert.ToDecimal(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDecimal(FileContentColumn)
                     Case "System.Single"
-                        dtTempRow.Item(flow) = Convert.ToSingle(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToSingle(FileContentColumn)
                     Case "System.Double"
-                        dtTempRow.Item(flow) = Convert.ToDouble(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(flow).Attributes("Format").Value.ToString
-                        dtTempRow.Item(flow) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
+                        dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
-                flow += 1
+                ColumnIndex += 1
             Next
 
             Data.Rows.Add(dtTempRow)

@@ -495,8 +495,8 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     Public Overloads Sub RaisePropertyChanged()
         ' Raises one notification for each property returned, which refreshes every binding on
         ' this object.
-        For Each dprogP As PropertyInfo In Reflection.FindProperties(Me.GetType())
-            OnPropertyChanged(New PropertyChangedEventArgs(dprogP.Name))
+        For Each prop As PropertyInfo In Reflection.FindProperties(Me.GetType())
+            OnPropertyChanged(New PropertyChangedEventArgs(prop.Name))
         Next
     End Sub
 

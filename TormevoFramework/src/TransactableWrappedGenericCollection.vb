@@ -430,17 +430,17 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
     End Sub
     Private Sub OnSourceCollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
 
-        Dim ItemsChanginMe = m_ReentrancyManager.Item(MonitorType.ItemsChanging)
+        Dim ItemsChanging = m_ReentrancyManager.Item(MonitorType.ItemsChanging)
         ' Source events caused by our own writes from OnCollectionChanged are ignored here.
         ' This is the counterpart of the SourceChanging check there.
-        If ItemsChanginMe Then
-            TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanginMe, "SourceChange not Checked")
+        If ItemsChanging Then
+            TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanging, "SourceChange not Checked")
             Return
         End If
 
         Dim ReentrancyCheck As Boolean = m_ReentrancyManager.CheckReentrancy(MonitorType.SourceChanging)
-        If ItemsChanginMe Then TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanginMe, "SourceChangeReentrancy", ReentrancyCheck)
-        TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanginMe, "SourceChangeReentrancy", ReentrancyCheck)
+        If ItemsChanging Then TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanging, "SourceChangeReentrancy", ReentrancyCheck)
+        TraceDebug.WriteCS("OnSourceCollectionChanged", "ItemsBlocked - ", ItemsChanging, "SourceChangeReentrancy", ReentrancyCheck)
         Dim NewItem As T
 
         Select Case e.Action

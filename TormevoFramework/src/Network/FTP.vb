@@ -376,7 +376,7 @@ Public NotInheritable Class FTP
 	''' <param name="EnableSSl">Use SSL over a secure FTP connection</param>
 	''' <returns>A file transfer protocol status code.</returns>
 	Public Shared Function DeleteFile(RemoteFilePath As String, FTPAddress As String, Port As Integer, UserName As String, Password As String, RemoteDirectory As String, EnableSSl As Boolean) As FtpStatusCode
-		Dim turn As FtpStatusCode = FtpStatusCode.Undefined
+		Dim statusCode As FtpStatusCode = FtpStatusCode.Undefined
 
 		ValidateRequiredFtpParameters(ftpAddress:=FTPAddress, ftpPort:=Port, userName:=UserName, password:=Password, remoteFilePath:=RemoteDirectory)
 		ValidateFtpParameter(parameter:=RemoteFilePath, parameterName:="RemoteFilePath")
@@ -406,10 +406,10 @@ Public NotInheritable Class FTP
 		' GetResponse throws a WebException for an error reply, such as a missing file, so the
 		' returned code only reports replies that were not errors.
 		Using response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
-			turn = response.StatusCode
+			statusCode = response.StatusCode
 		End Using
 
-		Return turn
+		Return statusCode
 	End Function
 
 	Public Shared Function GetAllFileNames(RemoteDirectoryPath As String, FileNamePattern As String, FTPAddress As String, Port As Integer, UserName As String, Password As String, EnableSSL As Boolean, Optional Binary As Boolean = False, Optional AdditionalFileNamePattern As String = Nothing) As List(Of String)

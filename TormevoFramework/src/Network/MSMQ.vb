@@ -238,11 +238,11 @@ Namespace Network
 
       Dim Messages As New List(Of Message)
 
-      Dim Enum1 As System.Messaging.MessageEnumerator = Queue.GetMessageEnumerator2()
+      Dim QueueEnumerator As System.Messaging.MessageEnumerator = Queue.GetMessageEnumerator2()
 
       ' load results into list
-      While Enum1.MoveNext()
-        Messages.Add(Enum1.Current)
+      While QueueEnumerator.MoveNext()
+        Messages.Add(QueueEnumerator.Current)
       End While
 
       Return Messages

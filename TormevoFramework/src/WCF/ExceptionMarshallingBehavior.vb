@@ -123,8 +123,8 @@ Namespace WCF
 
 
         Private Sub ApplyDispatchBehavior(ByVal dispatcher As System.ServiceModel.Dispatcher.ChannelDispatcher)
-            For Each dbasic In dispatcher.ErrorHandlers
-                If TypeOf dbasic Is ExceptionMarshallingErrorHandler Then
+            For Each handler In dispatcher.ErrorHandlers
+                If TypeOf handler Is ExceptionMarshallingErrorHandler Then
                     Return
                 End If
             Next
