@@ -327,9 +327,9 @@ Public NotInheritable Class File
         Dim col As DataColumn
         Dim dtTempRow As DataRow
         Dim strDateFormat As String
-        ' ColumnTypes is sized from the number of Column nodes and filled from each node's Length
+        ' FieldWidths is sized from the number of Column nodes and filled from each node's Length
         ' attribute. It is then passed as the field widths.
-        Dim ColumnTypes(FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Count - 1) As Integer
+        Dim FieldWidths(FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Count - 1) As Integer
 
         If String.IsNullOrEmpty(FilePath) Then Throw New ArgumentNullException("FileName cannot be nothing.")
 
@@ -343,7 +343,7 @@ Public NotInheritable Class File
         For Each dtCol As XmlNode In FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column")
             col = New DataColumn("Column" & i.ToString)
             ' Every Column node must carry a numeric Length attribute, otherwise this line throws.
-            ColumnTypes(i) = Convert.ToInt32(dtCol.Attributes("Length").Value)
+            FieldWidths(i) = Convert.ToInt32(dtCol.Attributes("Length").Value)
             If Not dtCol.Attributes("Name") Is Nothing Then
                 col.ColumnName = dtCol.Attributes("Name").Value
             Else
@@ -372,7 +372,7 @@ Public NotInheritable Class File
             i += 1
         Next dtCol
 
-        FileContent = ReadFixedLengthFile(FilePath, ColumnTypes)
+        FileContent = ReadFixedLengthFile(FilePath, FieldWidths)
         For Each FileContentRow As List(Of String) In FileContent
             i = 0
             dtTempRow = Data.NewRow

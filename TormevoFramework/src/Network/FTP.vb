@@ -280,7 +280,7 @@ Public NotInheritable Class FTP
 		' dropped.
 		_filePath = $"{_filePath}/{RemoteDirectory}/{Path.GetFileName(LocalFilePath)}"
 
-		Dim uriString = New Uri(_filePath)
+		Dim requestUri = New Uri(_filePath)
 		' ServerCertificateValidationCallback is process-wide, so setting it here changes
 		' certificate checks for every later ServicePointManager connection in the AppDomain. It
 		' is set before GetRequestStream because that call opens the connection and runs any TLS
@@ -290,7 +290,7 @@ Public NotInheritable Class FTP
 		Dim fInfo As FileInfo = New FileInfo(LocalFilePath)
 		Dim buffer(2047) As Byte
 
-		Dim request As FtpWebRequest = DirectCast(WebRequest.Create(uriString), FtpWebRequest)
+		Dim request As FtpWebRequest = DirectCast(WebRequest.Create(requestUri), FtpWebRequest)
 		request.Credentials = New NetworkCredential(UserName, Password)
 		' Nothing bypasses any default proxy for this request.
 		request.Proxy = Nothing
@@ -331,8 +331,8 @@ Public NotInheritable Class FTP
 
 		_filePath = _filePath & "/" & RemoteDirectory & "/" & System.IO.Path.GetFileName(FileName)
 
-		Dim uriString As Uri = New Uri(_filePath)
-		Dim request As FtpWebRequest = DirectCast(FtpWebRequest.Create(uriString), FtpWebRequest)
+		Dim requestUri As Uri = New Uri(_filePath)
+		Dim request As FtpWebRequest = DirectCast(FtpWebRequest.Create(requestUri), FtpWebRequest)
 		request.Credentials = New NetworkCredential(UserName, Password)
 		request.KeepAlive = False
 		request.Proxy = Nothing
