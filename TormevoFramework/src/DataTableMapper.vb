@@ -9,8 +9,7 @@ Public Class DataTableMapper(Of T)
         Dim list As New List(Of T)
 
         For Each dataRow As DataRow In table.Rows
-            Dim t = rowMappingFunction.Invoke(dataRow)
-            list.Add(t)
+            list.Add(rowMappingFunction.Invoke(dataRow))
         Next
 
         Return list

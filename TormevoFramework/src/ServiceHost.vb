@@ -27,8 +27,7 @@ Public Class ServiceHost(Of T)
 
     Public Shared Function Convert(BaseAddresses() As String) As Uri()
 
-        Dim _HostUris = Array.ConvertAll(BaseAddresses, Function(address As String) New Uri(address))
-        Return _HostUris
+        Return Array.ConvertAll(BaseAddresses, Function(address As String) New Uri(address))
 
     End Function
 

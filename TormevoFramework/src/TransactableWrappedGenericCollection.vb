@@ -364,9 +364,7 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
             ' While a source change is being copied in, this Items change came from that copy
             ' and must not be written back into Source. Without this check, each add would
             ' bounce between the two lists.
-            Dim SourceChangingt = m_ReentrancyManager.Item(MonitorType.SourceChanging)
-            Dim SourceChanging As Boolean
-            SourceChanging = SourceChangingt
+            Dim SourceChanging As Boolean = m_ReentrancyManager.Item(MonitorType.SourceChanging)
             If SourceChanging Then
                 TraceDebug.WriteCS("OnCollectionChanged", "SourceChanging - ", SourceChanging, "ItemChange not Checked")
                 Return

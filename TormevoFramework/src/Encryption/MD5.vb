@@ -24,7 +24,6 @@ Namespace Encryption
 
         Public Shared Function Encrypt(ByVal Content As String) As String
             Dim byteHash() As Byte
-            Dim strOupput As String
 
             ' Encoding used to turn the content into bytes for the MD5 hash.
             Dim UTF As New UTF8Encoding
@@ -39,8 +38,7 @@ Namespace Encryption
 
             'ComputeHash is a method that returns a byte array.
             'To change the byte array into a string, use the following:
-            strOupput = System.Text.Encoding.UTF8.GetString(byteHash)
-            Return strOupput
+            Return System.Text.Encoding.UTF8.GetString(byteHash)
 
         End Function
 

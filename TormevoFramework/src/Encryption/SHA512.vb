@@ -24,7 +24,6 @@ Namespace Encryption
         Public Shared Function Encrypt(ByVal Content As String) As String
             Dim byteSource() As Byte
             Dim byteHash() As Byte
-            Dim strOupput As String
 
             Dim HASHER As New System.Security.Cryptography.SHA512Managed()
 
@@ -36,8 +35,7 @@ Namespace Encryption
             byteHash = HASHER.ComputeHash(byteSource)
 
             'Convert the hash to a base-64 string
-            strOupput = Convert.ToBase64String(byteHash)
-            Return strOupput
+            Return Convert.ToBase64String(byteHash)
 
         End Function
 

@@ -282,9 +282,7 @@ Namespace Encryption
 
             'Call the other overload
             Dim Content As String = My.Computer.FileSystem.ReadAllText(FilePath)
-            Dim Decrypted As String = Decrypt(Content, Key)
-
-            Return Decrypted
+            Return Decrypt(Content, Key)
 
         End Function
 
