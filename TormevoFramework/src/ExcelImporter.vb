@@ -47,7 +47,7 @@ Public Class ExcelImporter
                     Dim dt As DataTable = New DataTable()
                     ' The table keeps the schema name, "$" included, so DataSet names match the
                     ' sheet entries.
-                    dt.TableName = fullTableName.ToString()
+                    dt.TableName = fullTableName
                     Dim da As OleDbDataAdapter = New OleDbDataAdapter(cmd)
 
                     da.Fill(dt)

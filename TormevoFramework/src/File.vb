@@ -349,7 +349,7 @@ Public NotInheritable Class File
             Else
                 ' i is zero-based in this loop, so i + 1 keeps the default names as Column1,
                 ' Column2 and so on, matching the other readers.
-                col.ColumnName = "Column" & CStr(i + 1).ToString
+                col.ColumnName = "Column" & CStr(i + 1)
             End If
             Select Case dtCol.Attributes("DataType").Value
                 Case "String"

@@ -418,8 +418,8 @@ Public Class FileBuilder
 
         ' Same scaling and rounding as the Decimal overload, carried out in floating point.
         aDecimalValue = Value * CDbl(10) ^ aDecimalPlaces
-        aDecimalValue = CDbl(Math.Round(aDecimalValue))
-        aDecimalValue = CDbl(aDecimalValue / (CDbl(10) ^ aDecimalPlaces))
+        aDecimalValue = Math.Round(aDecimalValue)
+        aDecimalValue = aDecimalValue / (CDbl(10) ^ aDecimalPlaces)
         aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then

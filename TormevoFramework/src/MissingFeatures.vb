@@ -823,8 +823,8 @@ Public Module ExtensionMethods
             collectionArray.ParallelExecute(
                                Sub(request)
                                    responses.TryAdd(
-                                       DirectCast(request, TRequest),
-                                       action(DirectCast(request, TRequest)))
+                                       request,
+                                       action(request))
                                End Sub)
         End If
 

@@ -179,8 +179,8 @@ Namespace ActiveDirectory
                             ' Only the first value of each property is kept, so multi-valued
                             ' attributes lose the rest.
                             If resultPropertyValueCollection IsNot Nothing And resultPropertyValueCollection.Count > 0 Then
-                                xmlEntry.SetAttributeValue(CStr(prop.Key.ToString()).RemoveInvalidHexCharacters(),
-                                    CStr((resultPropertyValueCollection(0)).ToString).RemoveInvalidHexCharacters())
+                                xmlEntry.SetAttributeValue(prop.Key.ToString().RemoveInvalidHexCharacters(),
+                                    resultPropertyValueCollection(0).ToString.RemoveInvalidHexCharacters())
                                 ' Result property names come back lower-case. The objectguid
                                 ' attribute above holds only the byte array's ToString, so the
                                 ' readable GUID is added as its own attribute.
@@ -287,7 +287,7 @@ Namespace ActiveDirectory
         Friend Shared Function IsAccountActive(userAccountControl As Integer) As Boolean
             Dim ADS_UF_ACCOUNTDISABLE As Integer = Convert.ToInt32(2)
             ' Only bit 2 counts. For example 514 is inactive and 512 or 66048 is active.
-            If (CInt(userAccountControl) And ADS_UF_ACCOUNTDISABLE) > 0 Then
+            If (userAccountControl And ADS_UF_ACCOUNTDISABLE) > 0 Then
                 Return False
             Else
                 Return True
