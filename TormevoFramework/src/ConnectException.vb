@@ -30,17 +30,17 @@ Public Class ConnectException
             ' Keys not matched below, including 0 and 7, keep this default text.
             Dim s As String = "Indeterminate failure"
             Select Case MyBase.Key
-                Case 1
+                Case ConnectMessages.IsBusy
                     s = "Server busy"
-                Case 2
+                Case ConnectMessages.IsCancelling
                     s = "Server cancelling"
-                Case 3
+                Case ConnectMessages.IsFatal
                     s = "Fatal error"
-                Case 4
+                Case ConnectMessages.IsNonFatal
                     s = "Non-fatal error"
-                Case 5
+                Case ConnectMessages.PortInvalid
                     s = "Port invalid"
-                Case 6
+                Case ConnectMessages.HostNotFound
                     s = "Host not found"
             End Select
 

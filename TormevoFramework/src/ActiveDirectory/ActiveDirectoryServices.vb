@@ -104,7 +104,7 @@ Namespace ActiveDirectory
             ' Check the user account access
             Select Case iFlags
                 'Allow login if account is enabled
-                Case 512, 66048
+                Case ADAccountOptions.UF_NORMAL_ACCOUNT, ADAccountOptions.UF_NORMAL_ACCOUNT_PASSWORD_DOES_NOT_EXPIRE
                     ' Lockout is read through AccountManagement on LdapDomain, not from the search
                     ' result above.
                     Using ctx As New PrincipalContext(ContextType.Domain, LdapDomain)
@@ -285,7 +285,7 @@ Namespace ActiveDirectory
         ''' <returns>True if the account is active, False if not.</returns>
         ''' <remarks></remarks>
         Friend Shared Function IsAccountActive(userAccountControl As Integer) As Boolean
-            Dim ADS_UF_ACCOUNTDISABLE As Integer = Convert.ToInt32(2)
+            Dim ADS_UF_ACCOUNTDISABLE As Integer = ADAccountOptions.UF_ACCOUNTDISABLE
             ' Only bit 2 counts. For example 514 is inactive and 512 or 66048 is active.
             If (userAccountControl And ADS_UF_ACCOUNTDISABLE) > 0 Then
                 Return False
