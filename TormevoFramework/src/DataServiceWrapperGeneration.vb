@@ -16,10 +16,7 @@ Public Module DataServiceWrapperGeneration
 
     Public Function GenerateServiceCallWrapper(method As System.Reflection.MethodInfo) As String
 
-        Dim result As String = Nothing
-        result = method.Name & vbNewLine
-
-        Return result
+        Return method.Name & vbNewLine
     End Function
 
     Private Class Parameter
