@@ -65,7 +65,7 @@ Public NotInheritable Class File
         Dim Data As New DataTable(Path.GetFileNameWithoutExtension(FilePath))
         Dim col As DataColumn
         Dim i As Integer = 1
-        Dim flow As Integer = 0
+        Dim ColumnIndex As Integer = 0
         Dim FileContent As List(Of List(Of String))
         Dim dtTempRow As DataRow
         Dim strDateFormat As String
@@ -109,37 +109,37 @@ Public NotInheritable Class File
         ' columns therefore fails conversion.
         FileContent = ReadCSVFile(FilePath)
         For Each FileContentRow As List(Of String) In FileContent
-            flow = 0
+            ColumnIndex = 0
             dtTempRow = Data.NewRow
             For Each FileContentColumn As String In FileContentRow
                 ' Fields are matched to columns by position. A row with more fields than columns
                 ' throws on Columns.Item. A row with fewer fields leaves the remaining cells as
                 ' DBNull.
-                Select Case Data.Columns.Item(flow).DataType.ToString
+                Select Case Data.Columns.Item(ColumnIndex).DataType.ToString
                     Case "System.String"
-                        dtTempRow.Item(flow) = FileContentColumn
+                        dtTempRow.Item(ColumnIndex) = FileContentColumn
                     Case "System.Int32"
                         ' Convert parses with the current culture. An empty or non-numeric field
                         ' throws FormatException, and an out-of-range value throws
                         ' OverflowException.
-                        dtTempRow.Item(flow) = Convert.ToInt32(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt32(FileContentColumn)
                     Case "System.Int64"
-                        dtTempRow.Item(flow) = Convert.ToInt64(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt64(FileContentColumn)
                     Case "System.Decimal"
-                        dtTempRow.Item(flow) = Convert.ToDecimal(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDecimal(FileContentColumn)
                     Case "System.Single"
-                        dtTempRow.Item(flow) = Convert.ToSingle(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToSingle(FileContentColumn)
                     Case "System.Double"
-                        dtTempRow.Item(flow) = Convert.ToDouble(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
                         ' Every DateTime column needs a Format attribute. It is looked up by the
                         ' column's position on each field.
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(flow).Attributes("Format").Value.ToString
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
                         ' The value must match strDateFormat exactly under the application
                         ' culture, otherwise FormatException is thrown.
-                        dtTempRow.Item(flow) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
+                        dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
-                flow += 1
+                ColumnIndex += 1
             Next
 
             Data.Rows.Add(dtTempRow)
@@ -193,7 +193,7 @@ Public NotInheritable Class File
         Dim Data As New DataTable(Path.GetFileNameWithoutExtension(FilePath))
         Dim col As DataColumn
         Dim i As Integer = 1
-        Dim flow As Integer = 0
+        Dim ColumnIndex As Integer = 0
         Dim Delimited As String
         Dim FileContent As List(Of List(Of String))
         Dim dtTempRow As DataRow
@@ -242,30 +242,30 @@ Public NotInheritable Class File
         ' there.
         FileContent = ReadDelimitedFile(FilePath, Delimited)
         For Each FileContentRow As List(Of String) In FileContent
-            flow = 0
+            ColumnIndex = 0
             dtTempRow = Data.NewRow
             For Each FileContentColumn As String In FileContentRow
                 ' Fields are matched to columns by position. A row with more fields than columns
                 ' throws on Columns.Item. A row with fewer fields leaves the remaining cells as
                 ' DBNull.
-                Select Case Data.Columns.Item(flow).DataType.ToString
+                Select Case Data.Columns.Item(ColumnIndex).DataType.ToString
                     Case "System.String"
-                        dtTempRow.Item(flow) = FileContentColumn
+                        dtTempRow.Item(ColumnIndex) = FileContentColumn
                     Case "System.Int32"
-                        dtTempRow.Item(flow) = Convert.ToInt32(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt32(FileContentColumn)
                     Case "System.Int64"
-                        dtTempRow.Item(flow) = Convert.ToInt64(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToInt64(FileContentColumn)
                     Case "System.Decimal"
-                        dtTempRow.Item(flow) = Convert.ToDecimal(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDecimal(FileContentColumn)
                     Case "System.Single"
-                        dtTempRow.Item(flow) = Convert.ToSingle(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToSingle(FileContentColumn)
                     Case "System.Double"
-                        dtTempRow.Item(flow) = Convert.ToDouble(FileContentColumn)
+                        dtTempRow.Item(ColumnIndex) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(flow).Attributes("Format").Value.ToString
-                        dtTempRow.Item(flow) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
+                        dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
-                flow += 1
+                ColumnIndex += 1
             Next
 
             Data.Rows.Add(dtTempRow)
@@ -327,9 +327,9 @@ Public NotInheritable Class File
         Dim col As DataColumn
         Dim dtTempRow As DataRow
         Dim strDateFormat As String
-        ' ColumnTypes is sized from the number of Column nodes and filled from each node's Length
+        ' FieldWidths is sized from the number of Column nodes and filled from each node's Length
         ' attribute. It is then passed as the field widths.
-        Dim ColumnTypes(FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Count - 1) As Integer
+        Dim FieldWidths(FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Count - 1) As Integer
 
         If String.IsNullOrEmpty(FilePath) Then Throw New ArgumentNullException("FileName cannot be nothing.")
 
@@ -343,13 +343,13 @@ Public NotInheritable Class File
         For Each dtCol As XmlNode In FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column")
             col = New DataColumn("Column" & i.ToString)
             ' Every Column node must carry a numeric Length attribute, otherwise this line throws.
-            ColumnTypes(i) = Convert.ToInt32(dtCol.Attributes("Length").Value)
+            FieldWidths(i) = Convert.ToInt32(dtCol.Attributes("Length").Value)
             If Not dtCol.Attributes("Name") Is Nothing Then
                 col.ColumnName = dtCol.Attributes("Name").Value
             Else
                 ' i is zero-based in this loop, so i + 1 keeps the default names as Column1,
                 ' Column2 and so on, matching the other readers.
-                col.ColumnName = "Column" & CStr(i + 1).ToString
+                col.ColumnName = "Column" & CStr(i + 1)
             End If
             Select Case dtCol.Attributes("DataType").Value
                 Case "String"
@@ -372,7 +372,7 @@ Public NotInheritable Class File
             i += 1
         Next dtCol
 
-        FileContent = ReadFixedLengthFile(FilePath, ColumnTypes)
+        FileContent = ReadFixedLengthFile(FilePath, FieldWidths)
         For Each FileContentRow As List(Of String) In FileContent
             i = 0
             dtTempRow = Data.NewRow

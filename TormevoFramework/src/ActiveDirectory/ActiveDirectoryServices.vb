@@ -104,7 +104,7 @@ Namespace ActiveDirectory
             ' Check the user account access
             Select Case iFlags
                 'Allow login if account is enabled
-                Case 512, 66048
+                Case ADAccountOptions.UF_NORMAL_ACCOUNT, ADAccountOptions.UF_NORMAL_ACCOUNT_PASSWORD_DOES_NOT_EXPIRE
                     ' Lockout is read through AccountManagement on LdapDomain, not from the search
                     ' result above.
                     Using ctx As New PrincipalContext(ContextType.Domain, LdapDomain)
@@ -179,8 +179,8 @@ Namespace ActiveDirectory
                             ' Only the first value of each property is kept, so multi-valued
                             ' attributes lose the rest.
                             If resultPropertyValueCollection IsNot Nothing And resultPropertyValueCollection.Count > 0 Then
-                                xmlEntry.SetAttributeValue(CStr(prop.Key.ToString()).RemoveInvalidHexCharacters(),
-                                    CStr((resultPropertyValueCollection(0)).ToString).RemoveInvalidHexCharacters())
+                                xmlEntry.SetAttributeValue(prop.Key.ToString().RemoveInvalidHexCharacters(),
+                                    resultPropertyValueCollection(0).ToString.RemoveInvalidHexCharacters())
                                 ' Result property names come back lower-case. The objectguid
                                 ' attribute above holds only the byte array's ToString, so the
                                 ' readable GUID is added as its own attribute.
@@ -285,9 +285,9 @@ Namespace ActiveDirectory
         ''' <returns>True if the account is active, False if not.</returns>
         ''' <remarks></remarks>
         Friend Shared Function IsAccountActive(userAccountControl As Integer) As Boolean
-            Dim ADS_UF_ACCOUNTDISABLE As Integer = Convert.ToInt32(2)
+            Dim ADS_UF_ACCOUNTDISABLE As Integer = ADAccountOptions.UF_ACCOUNTDISABLE
             ' Only bit 2 counts. For example 514 is inactive and 512 or 66048 is active.
-            If (CInt(userAccountControl) And ADS_UF_ACCOUNTDISABLE) > 0 Then
+            If (userAccountControl And ADS_UF_ACCOUNTDISABLE) > 0 Then
                 Return False
             Else
                 Return True

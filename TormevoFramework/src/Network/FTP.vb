@@ -280,7 +280,7 @@ Public NotInheritable Class FTP
 		' dropped.
 		_filePath = $"{_filePath}/{RemoteDirectory}/{Path.GetFileName(LocalFilePath)}"
 
-		Dim uriString = New Uri(_filePath)
+		Dim requestUri = New Uri(_filePath)
 		' ServerCertificateValidationCallback is process-wide, so setting it here changes
 		' certificate checks for every later ServicePointManager connection in the AppDomain. It
 		' is set before GetRequestStream because that call opens the connection and runs any TLS
@@ -290,7 +290,7 @@ Public NotInheritable Class FTP
 		Dim fInfo As FileInfo = New FileInfo(LocalFilePath)
 		Dim buffer(2047) As Byte
 
-		Dim request As FtpWebRequest = DirectCast(WebRequest.Create(uriString), FtpWebRequest)
+		Dim request As FtpWebRequest = DirectCast(WebRequest.Create(requestUri), FtpWebRequest)
 		request.Credentials = New NetworkCredential(UserName, Password)
 		' Nothing bypasses any default proxy for this request.
 		request.Proxy = Nothing
@@ -331,8 +331,8 @@ Public NotInheritable Class FTP
 
 		_filePath = _filePath & "/" & RemoteDirectory & "/" & System.IO.Path.GetFileName(FileName)
 
-		Dim uriString As Uri = New Uri(_filePath)
-		Dim request As FtpWebRequest = DirectCast(FtpWebRequest.Create(uriString), FtpWebRequest)
+		Dim requestUri As Uri = New Uri(_filePath)
+		Dim request As FtpWebRequest = DirectCast(FtpWebRequest.Create(requestUri), FtpWebRequest)
 		request.Credentials = New NetworkCredential(UserName, Password)
 		request.KeepAlive = False
 		request.Proxy = Nothing
@@ -376,7 +376,7 @@ Public NotInheritable Class FTP
 	''' <param name="EnableSSl">Use SSL over a secure FTP connection</param>
 	''' <returns>A file transfer protocol status code.</returns>
 	Public Shared Function DeleteFile(RemoteFilePath As String, FTPAddress As String, Port As Integer, UserName As String, Password As String, RemoteDirectory As String, EnableSSl As Boolean) As FtpStatusCode
-		Dim turn As FtpStatusCode = FtpStatusCode.Undefined
+		Dim statusCode As FtpStatusCode = FtpStatusCode.Undefined
 
 		ValidateRequiredFtpParameters(ftpAddress:=FTPAddress, ftpPort:=Port, userName:=UserName, password:=Password, remoteFilePath:=RemoteDirectory)
 		ValidateFtpParameter(parameter:=RemoteFilePath, parameterName:="RemoteFilePath")
@@ -406,10 +406,10 @@ Public NotInheritable Class FTP
 		' GetResponse throws a WebException for an error reply, such as a missing file, so the
 		' returned code only reports replies that were not errors.
 		Using response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
-			turn = response.StatusCode
+			statusCode = response.StatusCode
 		End Using
 
-		Return turn
+		Return statusCode
 	End Function
 
 	Public Shared Function GetAllFileNames(RemoteDirectoryPath As String, FileNamePattern As String, FTPAddress As String, Port As Integer, UserName As String, Password As String, EnableSSL As Boolean, Optional Binary As Boolean = False, Optional AdditionalFileNamePattern As String = Nothing) As List(Of String)
