@@ -45,7 +45,7 @@ Public Class SecurityManager
     ' businessLogicValue can only make the result read-only, never lift it.
     If rtnValue = False Then rtnValue = businessLogicValue
 
-    'TFS 5371 Everything is read only for user in an offline agency
+    'Everything is read only for user in an offline agency
     Dim currentClinic As Model.Clinic = Nothing
     If IsNothing(Model.Clinic.Current) = False Then currentClinic = Model.Clinic.Current
     ' A checked-out clinic seen from a non-offline server that is online is read-only for every

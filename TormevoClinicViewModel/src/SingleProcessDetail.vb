@@ -7,11 +7,9 @@ Public Class SingleProcessDetail
     Private m_DownloadEBTExceptionLog As Model.BatchProcessLog
     Private m_ProcessEBTExceptionLog As Model.BatchProcessLog
     Private m_BatchProcessLogs As List(Of BatchProcessLog)
-    'Start #633
     Private m_ReadMQLog As Model.BatchProcessLog
     Private m_ParseMQMessageLog As Model.BatchProcessLog
     Private m_UpdateDBLog As Model.BatchProcessLog
-    'End #633
 
     ''' <summary>
     '''  Constructor to be used for Download Produce Counts &amp; Download Clinic Budget Categories
@@ -54,7 +52,6 @@ Public Class SingleProcessDetail
         If processGroup Is Nothing Then
             Throw New ArgumentException("Null parameter: processGroup")
         End If
-        'Start #633
         ' Get the Process data.
         m_ReadMQLog = processGroup.GetLatestBatchProcessLogByStep(BatchProcessSteps.ReadMQMessage)
         m_ParseMQMessageLog = processGroup.GetLatestBatchProcessLogByStep(BatchProcessSteps.ParseMQMessage)
@@ -79,7 +76,7 @@ Public Class SingleProcessDetail
         Else
             ProcessStatus = 0
         End If
-        ''# 637 - Create a list of BatchProcessLogs between MainCalculation and Calculation, these lists are used to generate the log file
+        '' Create a list of BatchProcessLogs between MainCalculation and Calculation, these lists are used to generate the log file
         m_BatchProcessLogs = New List(Of BatchProcessLog)
         ' Logs are added as a chain: a step's log is included only if the step before it succeeded
         ' and this step has finished.
@@ -124,7 +121,7 @@ Public Class SingleProcessDetail
     End Function
 
     Private Sub CreateCurrentBatchLogList()
-        ''# 637 - Create a list of BatchProcessLogs between MainCalculation and Calculation, these lists are used to generate the log file
+        '' Create a list of BatchProcessLogs between MainCalculation and Calculation, these lists are used to generate the log file
         m_BatchProcessLogs = New List(Of BatchProcessLog)
 
         If m_CalculationLog IsNot Nothing Then
@@ -145,7 +142,6 @@ Public Class SingleProcessDetail
 
 #Region "Process status indicators"
 
-    ' This #Region added at #633
     ' Enable the 2 void processes "Read Scan/Void Messages from Queue" and "Parse Scan/Void Messages from Queue"
     Public Property ProcessDescriptionText As String            ' Possible values: "<process name>" "<process name>: <file name>" "<process name>: EXCEPTION"
     Public Property ProcessStatus As Integer? = 0               ' Process Status: Current Processing: Completed Successfully: Completed with Errors

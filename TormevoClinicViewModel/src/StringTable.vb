@@ -22,7 +22,7 @@ Partial Public Class StringTable
         End Get
     End Property
 
-    'Defect ID 1235: External system not available
+    'External system not available
     Public Shared ReadOnly Property GeneralExceptionExternalSystemDown() As String
         Get
             Return "Communication from Tormevo to the External System is temporarily unavailable. The external system may be down or experiencing connectivity issues. Your work in Tormevo which does not involve the External System may continue. Please try again at a later time or notify the System Administrator."
@@ -66,7 +66,6 @@ Partial Public Class StringTable
         End Get
     End Property
 
-    'TFS 3049
     Public Shared ReadOnly Property GeneralWarningMessage() As String
         Get
             ' Short form. GeneralWarningMessageWithSaveAndCancel below adds the OK and Cancel
@@ -75,7 +74,6 @@ Partial Public Class StringTable
         End Get
     End Property
 
-    'US663
     Public Shared ReadOnly Property GeneralRequiredFieldMessage() As String
         Get
             ' Generic form of the many fixed "... is a required field." texts below. {0} is
@@ -91,7 +89,6 @@ Partial Public Class StringTable
             Return "There are warnings. Are you sure you want to save?" & vbCrLf & " Click OK to save." & vbCrLf & " Click Cancel to stay on the same page."
         End Get
     End Property
-    'PBI#7733
     Public Shared ReadOnly Property GeneralWarningMessageWithSaveAndCancelTitle() As String
         Get
             ' Paired by name with GeneralWarningMessageWithSaveAndCancel as its dialog title.
@@ -99,40 +96,34 @@ Partial Public Class StringTable
         End Get
     End Property
 
-    ' TFS 4222
     Public Shared ReadOnly Property TormevoWICHelp() As String
         Get
             Return "Tormevo WIC Help"
         End Get
     End Property
 
-    ' US2970
     Public Shared ReadOnly Property UnselectFile() As String
         Get
             Return "Do your really want to unselect the file?"
         End Get
     End Property
 
-    ' US 3200
     Public Shared ReadOnly Property InvalidImageFileSelected() As String
         Get
             Return "The selected image file was invalid."
         End Get
     End Property
 
-    ' Defect 6538
     Public Shared ReadOnly Property NoPassValueMessage() As String
         Get
             Return "Please set up at least one value in the table as Pass."
         End Get
     End Property
-    ' Defect 6538
     Public Shared ReadOnly Property NoFailValueMessage() As String
         Get
             Return "Please set up at least one value in the table as Fail."
         End Get
     End Property
-    ' Defect 6538
     Public Shared ReadOnly Property NoAbandonValueMessage() As String
         Get
             Return "Please set up at least one value in the table as Abandon."
@@ -242,7 +233,7 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            'Defect 5457: No of days before Bloodwork is Due alert text changed
+            'No of days before Bloodwork is Due alert text changed
             Public Shared ReadOnly Property AlertBloodworkDueDate() As String
                 Get
                     ' "#Days" is literal text. String.Format treats only braces as special, so
@@ -908,7 +899,7 @@ Partial Public Class StringTable
             End Get
         End Property
 
-        ' Defect 7629: EBT Redemption 'Add Paper FI' and 'Add Purchases' period
+        ' EBT Redemption 'Add Paper FI' and 'Add Purchases' period
         Public Shared ReadOnly Property ComplianceBuyRedeemedSearchMonthsLabel() As String
             Get
                 ' Same wording as
@@ -1072,7 +1063,7 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            ' PBI 65722 - WIC GUI VLOCITYUAT 150 - Phone validations
+            ' Phone validations
             Public Shared ReadOnly Property InvalidFormat() As String
                 Get
                     Return "Please enter a valid phone number."
@@ -1099,21 +1090,21 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            ' PBI 65722 - WIC GUI VLOCITYUAT 150 - Phone validations
+            ' Phone validations
             Public Shared ReadOnly Property AutodialerAndDonotcall() As String
                 Get
                     ' Rejects both flags on the same number. Either flag alone passes.
                     Return "Autodialer and Do not call should not be checked for same number."
                 End Get
             End Property
-            ' PBI 65722 - WIC GUI VLOCITYUAT 150 - Phone validations
+            ' Phone validations
             Public Shared ReadOnly Property DuplicatePhonenumber() As String
                 Get
                     ' {0} is the duplicate phone number as the user should see it.
                     Return "Phone Number {0} already exists."
                 End Get
             End Property
-            ' PBI 124655 Phone number optional unless clinic is EBT enabled
+            ' Phone number optional unless clinic is EBT enabled
             Public Shared ReadOnly Property RequiredForEBTClinic() As String
                 Get
                     ' Narrower than Required above: the number is demanded only when the
@@ -1122,14 +1113,14 @@ Partial Public Class StringTable
                 End Get
             End Property
         End Class
-        ' PBI 125473 EBT Phase 2 User Story 369: Provide User Interface to manage UPC list
+        ' Provide User Interface to manage UPC list
         Public Class UpcManager
             Public Shared ReadOnly Property RequiredField() As String
                 Get
                     Return "UPC file must be selected."
                 End Get
             End Property
-            ' PBI 186470 UPC category file design modification
+            ' UPC category file design modification
             Public Shared ReadOnly Property FileFormatRequired() As String
                 Get
                     ' Separate from RequiredField above. A chosen file still needs a download
@@ -1228,14 +1219,14 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            ' US 4787 - Formatting is missing from the GUI
+            ' Formatting is missing from the GUI
             Public Shared ReadOnly Property InvalidFormat() As String
                 Get
                     Return "Please enter a Social Security Number (SSN) in the format: 123456789."
                 End Get
             End Property
 
-            ' US 4789 - SSN Validations:  Invalid SSN numbers, duplicate SSNs per client
+            ' SSN Validations:  Invalid SSN numbers, duplicate SSNs per client
             Public Shared ReadOnly Property Invalid() As String
                 Get
                     Return "Invalid Social Security Number (SSN)."
@@ -1389,7 +1380,7 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            ' PBI 64044/64045: 2 < 4, 6 < = 7, 2nd Edition
+            ' 2 < 4, 6 < = 7, 2nd Edition
             Public Shared ReadOnly Property StartDateCannotBeFuture() As String
                 Get
                     Return "Start Date cannot be a future date."
@@ -1440,7 +1431,7 @@ Partial Public Class StringTable
                 End Get
             End Property
 
-            'PBI#7733 for Participant Redesign
+            'for Participant Redesign
             Public Shared ReadOnly Property EndGreaterThanYear() As String
                 Get
                     ' The year is counted from Start Date, not from today.

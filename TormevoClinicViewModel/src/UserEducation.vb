@@ -236,7 +236,6 @@ Public Class UserEducation
         l_EducationDetails.AppPermissionCode = AppPermission.Code.ManageLicensure
 
 
-        'Issue#401
         'Reason to hide delete button in popup for closed education entries
         If l_EducationDetails.SelectedStatus.ID = 3 OrElse l_EducationDetails.SelectedStatus.ID = 2 OrElse m_IsInApprovalMode Then
             l_EducationDetails.IsDeleteEnabled = False
@@ -305,7 +304,6 @@ Public Class UserEducation
             UserEducations.Remove(l_UserEducationDetail)
         End If
 
-        'Issue#426
         If EducationDetails.SelectedStatus.ID = 2 OrElse EducationDetails.SelectedStatus.ID = 3 OrElse m_IsInApprovalMode Then
             EducationDetails.IsDeleteEnabled = False
 

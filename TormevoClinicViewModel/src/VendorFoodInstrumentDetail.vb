@@ -45,7 +45,6 @@ Public Class VendorFoodInstrumentDetail : Inherits ViewModelBase
             Return Quantity
         End Get
         Set(ByVal value As String)
-            '#13339 INSTRUMENT GENERATOR:: FOUND THE ISSUE LINE DIRECTLY BELOW AND MODIFIED IT
             If value.IsNotEmpty AndAlso FoodInstrumentDetail.FoodSubcategory.IsFormula Then
                 If value.IndexOf(".") = 0 Then
                     value = String.Empty
@@ -54,7 +53,7 @@ Public Class VendorFoodInstrumentDetail : Inherits ViewModelBase
                 End If
             End If
             Quantity = value
-            '#13923 THE ABILITY TO ENTER A FU . IN THE COLLECTION GRID :: Set method of the EditQantity
+            'THE ABILITY TO ENTER A FU . IN THE COLLECTION GRID :: Set method of the EditQantity
             If FoodPrescription.CanSubstituteForMilk(m_FoodInstrumentDetail.FoodSubcategory) Then
                 RaiseEvent OnMilkSubstitution()
             End If

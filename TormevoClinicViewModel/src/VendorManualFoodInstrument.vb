@@ -47,7 +47,7 @@ Public Class VendorManualFoodInstrument : Inherits ViewModelBase
             Return m_SelectedStandardFoodPackage
         End Get
         Set(ByVal value As ManualTemplate)
-            '#13339 Description | Packages Not Showing in Vendor Food instruemnt Gen.when we changed from one to another package
+            'Packages Not Showing in Vendor Food instruemnt Gen.when we changed from one to another package
             Dim boolIsSame As Boolean = False
             If m_SelectedStandardFoodPackage IsNot Nothing Then
                 ' The event below fires only when the new package's FoodClassificationID differs.

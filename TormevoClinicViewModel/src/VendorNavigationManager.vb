@@ -111,7 +111,7 @@ Public Class VendorNavigationManager
                           Order By _P.DisplayOrder
         TopMenuItems = New List(Of NavMenuItem)
         For Each NP As NavPage In SelectedNMs
-            'filtering for Foodbasket and Compliancebuy, related to defect 7341
+            'filtering for Foodbasket and Compliancebuy
             Select Case NP.View
                 Case "VendorPreScreen",
                     "VendorGeographicAreas",
@@ -243,7 +243,6 @@ Public Class VendorNavigationManager
 #Region "Methods"
 
     'Vendor Authorization
-    'defect 6717 and assessment 19
     'previous the left navigation menu popupate function is only called once. Althrough the left navigation manager is a singleton, but the menu was still being populated for each vendor
     'Now using ReloadNavPanel as a flag, reload only if the flag is true
     Protected Overrides Sub PopulateLeftNavPanelMenuItems()

@@ -980,7 +980,7 @@ Public Class VendorParent
         AddHandler VendorContactPerson.CancelButtonPressed, AddressOf OnCancelContactPopup
         VendorContactPerson.IsPrimaryContactEnabled = VendorContactPerson.IsPrimaryContactEnabled = CBool(IIf((IsPrimaryCount > 0), False, True))
         VendorContactPerson.PageIsDirty = False
-        VendorContactPerson.AppPermissionCode = AppPermissionEnum.vendor_parent_add_contact 'TFS#10371
+        VendorContactPerson.AppPermissionCode = AppPermissionEnum.vendor_parent_add_contact
 
         m_VendorContactPerson.ShowPopup = True
     End Sub
@@ -1122,9 +1122,9 @@ Public Class VendorParent
         VendorParentOwner.TempLastName = SelectedOwner.LastName
         VendorParentOwner.TempPhone = SelectedOwner.Phone
         VendorParentOwner.TempPercentOwned = SelectedOwner.PercentOwned
-        VendorParentOwner.TempTotalPercentOwned = SelectedOwner.TotalPercentOwned ' TFS#10371
+        VendorParentOwner.TempTotalPercentOwned = SelectedOwner.TotalPercentOwned
         m_IsNew = False
-        VendorParentOwner.AppPermissionCode = AppPermissionEnum.vendor_parent_edit_owner 'TFS#10371
+        VendorParentOwner.AppPermissionCode = AppPermissionEnum.vendor_parent_edit_owner
         VendorParentOwner.ResidentialAddress.PageIsReadOnly = VendorParentOwner.PageIsReadOnly
         VendorParentOwner.ShowPopup = True
     End Sub

@@ -411,7 +411,7 @@ Partial Public Class VendorPriceSurvey
             Dim _Saved As Boolean = Save(True)
             If _Saved Then
 
-                'Defect 2767 - Added so 'IsActive' will be able to get the ctPriceSurveyStatusID if it has changed
+                'Added so 'IsActive' will be able to get the ctPriceSurveyStatusID if it has changed
                 PostStatusMessage(StringTable.PriceSurvey.InformationalMessages.SubmitSuccess)
                 Dim _PriceSurvey As PriceSurvey = PriceSurvey.GetPriceSurvey(AssociatedObject.ID)
                 AssociatedObject.ctPriceSurveyStatusID = _PriceSurvey.PriceSurveyStatusID

@@ -413,7 +413,7 @@ Public Class VendorViolationChoices
         End If
     End Sub
 
-#Region "Amend Approved Buy MMR# 5791"
+#Region "Amend Approved Buy"
     ''' <summary>
     ''' Nothing is saved on this screen until Begin Assessment, so cancelling after confirmation
     ''' discards all ticks.

@@ -150,7 +150,7 @@ Public Class WomanAnthropometricContactVM
         ' enabled only when a referral source is set; otherwise both keep their default False.
         If m_UpdateContact = False Then
 
-            'bug 3467 set default true for woman
+            'set default true for woman
             IsCollectedByEnabled = True
             RaisePropertyChanged("WomanAnthropometricContact")
 
@@ -173,7 +173,7 @@ Public Class WomanAnthropometricContactVM
 
         End If
 
-        ' bug 2969 - turn on error checking
+        ' turn on error checking
         ListenforErrorChanges = True
 
         ' subscribe to the MeasurementStandard change event
@@ -318,7 +318,6 @@ Public Class WomanAnthropometricContactVM
                 m_ReferralSource = value
                 m_WomanAnthropometricContact.ReferralSource = value
 
-                'Bug 3389 - begin
                 'referral source other than WIC, set to blank and uneditable
                 If Not value.LengthWeightReferralSourceModel.IsWICClinic Then
                     ' Setting the collector to Nothing runs its setter, which enables the
@@ -331,10 +330,8 @@ Public Class WomanAnthropometricContactVM
                     'If WIC, allow selection of Clinic
                     IsCollectedByEnabled = True
                 End If
-                'end 3389
 
             Else
-                'bug 3467
                 IsCollectedByEnabled = True
             End If
 
@@ -350,7 +347,7 @@ Public Class WomanAnthropometricContactVM
     ''' <value>Returns true only if the woman's WicCategory is not Pregnant</value>
     Public ReadOnly Property IsNotPregnant() As Boolean
         Get
-            'bug 2655 - fixed checking of the pregnant woman
+            'fixed checking of the pregnant woman
 
             If (Woman.WicCategory = Model.WicCategory.Pregnant) Then
                 Return False
@@ -367,7 +364,7 @@ Public Class WomanAnthropometricContactVM
     ''' </summary>
     Public ReadOnly Property BMI() As Decimal?
         Get
-            'bug 4693 - changed to advance safely past nulls when ReadOnly
+            'changed to advance safely past nulls when ReadOnly
             If Not IsNothing(Me.m_WomanAnthropometricContact.Height) And Not IsNothing(Me.m_WomanAnthropometricContact.Weight) Then
 
                 Dim _bmi As Decimal = Model.AnthropometricContact.GetBMI(Me.m_WomanAnthropometricContact.Height, Me.m_WomanAnthropometricContact.Weight, Me.IsMeasurementStandard)
@@ -1076,9 +1073,7 @@ Public Class WomanAnthropometricContactVM
                 ReferralSource = Nothing
                 IsReferalSourceEnabled = False
             Else
-                'Bug 3389
                 m_WomanAnthropometricContact.MeasurementCollectedByAppUserID = Nothing
-                'end 3389
                 IsReferalSourceEnabled = True
             End If
 
@@ -1152,7 +1147,7 @@ Public Class WomanAnthropometricContactVM
                 HeightFractionStdValue = Nothing
                 WeightSmallValue = Nothing
                 WeightLargeValue = Nothing
-                'Bug 3389 Sets orignal WIC Measurement fields to blank when deferral reason is selected
+                'Sets orignal WIC Measurement fields to blank when deferral reason is selected
                 MeasurmentsCapturedBy = Nothing
                 ' Clearing the referral source, and the collector just above, runs their
                 ' setters, which set the enabled flags of both dropdowns again. Their final
@@ -1300,7 +1295,7 @@ Public Class WomanAnthropometricContactVM
 
 
     ''' <summary>
-    ''' Fix Bug 744 to add height weight deferral to alert (need to add a function, that calls the GetActiveAlertsForFamily
+    ''' Adds height weight deferral to alert (need to add a function, that calls the GetActiveAlertsForFamily
     ''' method and adds it to the list independent of other processing).
     ''' This method will add a Alert, if current WOC has defaulted thier Anthropometric measurment
     ''' </summary>
@@ -1348,7 +1343,6 @@ Public Class WomanAnthropometricContactVM
         ' fails.
         Me.CopyData()
 
-        'Bug fix # 744
         SetAlerts()
 
         'save changes to the contact
@@ -1366,7 +1360,7 @@ Public Class WomanAnthropometricContactVM
         If ((Woman.WicCategory = Model.WicCategory.Breastfeeding) OrElse (m_Woman.WicCategory = Model.WicCategory.Postpartum)) AndAlso (Me.Application.PregnancyID.HasValue) AndAlso (Me.MeasurementDate = m_Application.Pregnancy.DeliveryDate) Then
             m_Application.Pregnancy.UpdatePregnancyWeightAtDelivery(m_Application.PregnancyID.Value, Me.Weight.TotalWeightInGrams)
 
-            'TFS 8051 - Update the woman's applicant record total weight @ delivery (that is saved in the Enrollment table and used to print the WIC Food Instrument)
+            'Update the woman's applicant record total weight @ delivery (that is saved in the Enrollment table and used to print the WIC Food Instrument)
             EventAggregatorservice.EventService.GetEvent(Of UpdateCurrentApplicantEvent).Publish(Me.Application.Individual)
 
         End If
@@ -1391,7 +1385,7 @@ Public Class WomanAnthropometricContactVM
         ' yesterday stores it on the woman only.
         If (itemFromHistoryList Is Nothing) Then
 
-            'Bug 3385, Populates a default Referral Source for Original Measurments incase of a Erratum message is disimmed and No measurement was added
+            'Populates a default Referral Source for Original Measurments incase of a Erratum message is disimmed and No measurement was added
             If Me.ReferralSource Is Nothing AndAlso Not Me.IsReferalSourceEnabled Then
                 ' The first WIC clinic source in configuration order is used.
                 Me.ReferralSource = CType(Tormevo.Model.Configuration.Current.LengthWeightReferralSources.Where(Function(_S) _S.IsWICClinic).FirstOrDefault(), Lookup.LengthWeightReferralSource)
@@ -1452,11 +1446,9 @@ Public Class WomanAnthropometricContactVM
     ''' </summary>
     Private Sub OnClearContact(ByVal NavigateTo As Object)
 
-        'Bug 5718 - begin
         'Reset the Validation messages and hide the Summary control
         Me.ClearAllValidationErrors()
         Me.IsValidationErrorSummaryVisible = False
-        'end 5718
 
         ContactDate = TormevoDate.Today
         ' Zero, not Nothing, leaves zero-valued Height and Weight objects, which the getters
@@ -1464,7 +1456,7 @@ Public Class WomanAnthropometricContactVM
         WeightLargeValue = 0
         WeightSmallValue = 0
         HeightSmallValue = 0
-        'Bug 3389 Sets orignal WIC Measurement fields to blank when clear button is pressed
+        'Sets orignal WIC Measurement fields to blank when clear button is pressed
         ContactStaff = Nothing
         ' ID 0 makes the next save create a new contact.
         m_WomanAnthropometricContact.ID = 0
@@ -1595,7 +1587,7 @@ Public Class WomanAnthropometricContactVM
                 ' A null height adds no error and a zero length is a hard error.
                 If Not Me.m_WomanAnthropometricContact.Height Is Nothing Then
 
-                    'Bug 3196 - changed so that the contact staff, height, weight error show even when left blank.
+                    'changed so that the contact staff, height, weight error show even when left blank.
                     If (Me.m_WomanAnthropometricContact.Height.Length = 0) Then
                         AddValidationError("HeightSmallValue", CType(StringTable.AnthropometricContact.ValidationErrorMessages.Height, String), MessageType.Erratum)
                     End If
