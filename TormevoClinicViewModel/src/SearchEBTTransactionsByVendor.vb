@@ -336,7 +336,7 @@ Public Class SearchEBTTransactionsByVendor
     ''' finishes.
     ''' </summary>
     Private Sub OnSearch(ByVal e As Object)
-        'SH-740 From ViewModelBase:IsPageLoading = True needs to be here to set focus to busy control
+        'From ViewModelBase:IsPageLoading = True needs to be here to set focus to busy control
         IsPageLoading = True
         StartAsynchronousTasks(New Tuple(Of System.Action(Of Object), Object)() {
                                                         New Tuple(Of System.Action(Of Object), Object)(AddressOf OnThreadedSearch, Nothing)})

@@ -12,7 +12,7 @@ Partial Public Class StringTable
         End Get
     End Property
 
-    'SDOS-420: Added central entry point for all unhandled exceptions which will replace the Error Panel on the Master Page
+    'Added central entry point for all unhandled exceptions which will replace the Error Panel on the Master Page
     Public Shared ReadOnly Property GeneralExceptionMessage() As String
         Get
             ' Format string: {0} receives the technical support contact. Without an argument

@@ -274,7 +274,6 @@ Public Class ImportTemplateItems
     Public Sub New(AppointmentTemplateList As AppointmentModule.AppointmentTemplateListItem, TypeOfTemplate As String)
         m_AppointmentTemplateListItem = AppointmentTemplateList
         m_TemplateType = TypeOfTemplate
-        'SV-2952
         If (m_TemplateType.Equals(Model.AppointmentModule.TemplateType.NEClass.StringValue())) Then
             m_IsNEClassTemplate = True
         End If

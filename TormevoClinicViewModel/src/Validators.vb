@@ -24,7 +24,7 @@ Public Class IncomeDetailsValidationRule
                 _error &= StringTable.IncomeContact.ValidationErrorMessages.IncomeDetail.IncomeSourceRequired & vbCrLf
             End If
 
-            'RALI-1352 - Income Proof should be blank and not required if shows as "Pending Income proof" on the screen
+            'Income Proof should be blank and not required if shows as "Pending Income proof" on the screen
             If Tormevo.Model.SystemConfiguration.Current.PendingIncomeProof OrElse ((IncomeDetailVMobj.IncomeProof.IncomeProofModel IsNot Nothing) AndAlso (Not (IncomeDetailVMobj.IncomeProof.IncomeProofModel.IsNoProof.HasValue AndAlso IncomeDetailVMobj.IncomeProof.IncomeProofModel.IsNoProof.Value))) Then
                 ' With PendingIncomeProof on, a proof is needed only when the configured proofs
                 ' include a "no proof" entry and none is chosen. With it off, an empty proof and a

@@ -441,7 +441,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
             ' change made inside the scope.
             scope.Complete()
         End Using
-        'GP-2650 Create wic task when vendor is assigned to local agency
+        'Create wic task when vendor is assigned to local agency
         If (SystemConfiguration.Current.RestrictVendorManagementToLocalAgencies) AndAlso ((SelectedLocalAgency IsNot Nothing OrElse Me.m_OriginalLocalAgencyID.GetValueOrDefault() > 0) AndAlso (SelectedLocalAgency Is Nothing OrElse SelectedLocalAgency.ID <> Me.m_OriginalLocalAgencyID.GetValueOrDefault())) Then
             ' A cleared agency is passed as 0 rather than Nothing. For example, original agency 5
             ' and no selection gives a task with agency 0.

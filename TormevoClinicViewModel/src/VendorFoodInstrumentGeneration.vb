@@ -1586,7 +1586,7 @@ Public Class VendorFoodInstrumentGeneration
                                 ' Fruit and vegetable cash value is entered in dollars and
                                 ' stored in cents. For example, 2.50 is stored as 250.
                                 If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
-                                    'VRMDB-697: Params changed to conversion/type safe way -- not using Decimal Culture
+                                    'Params changed to conversion/type safe way -- not using Decimal Culture
                                     .Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100
                                 Else
                                     .Quantity = CDec(Item.Quantity)
@@ -1660,7 +1660,7 @@ Public Class VendorFoodInstrumentGeneration
                     ' Cash value in dollars is converted to cents before aggregation. For
                     ' example, 2.50 becomes 250.
                     If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
-                        'VRMDB-697: Params changed to conversion/type safe way -- not using Decimal Culture
+                        'Params changed to conversion/type safe way -- not using Decimal Culture
                         Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100   'as entered it is in dollar format as we will translate it to whole dollar amounts we will * 100 to move decimal to decimal position of 0.
                     Else
                         Quantity = CDec(Item.Quantity)

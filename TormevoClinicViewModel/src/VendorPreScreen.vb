@@ -45,7 +45,7 @@ Public Class VendorPreScreen
         End Get
         Set(ByVal value As String)
             m_SNAPID = value
-            'RALI-1352- Trim leading and trailing spaces
+            'Trim leading and trailing spaces
             m_VendorModel.VendorSNAPId = value.Trim()
             PageIsDirty = True
             RaisePropertyChanged("SNAPID")

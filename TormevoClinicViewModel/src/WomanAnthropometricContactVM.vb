@@ -841,7 +841,7 @@ Public Class WomanAnthropometricContactVM
     End Property
 
 
-    '********* Tracker : 7236 Validation and controles cleared for Date Field in Anthropometric contact ***********************
+    '********* Validation and controles cleared for Date Field in Anthropometric contact ***********************
     ''' <summary>
     ''' The date on which the woman was weighed
     ''' </summary>
@@ -996,7 +996,7 @@ Public Class WomanAnthropometricContactVM
     End Property
 
 
-    '*********Tracker: 7236 End Modification ******************
+    '*********End Modification ******************
 
 #End Region 'End Exposed Properties
 
