@@ -67,7 +67,7 @@ Public Class SendAuthorizationPacket
                                                                           Clinic.ViewModel.Events.StatusMessageTypeEnum.Informational)
         EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.ShowStatusMessageBoxEvent)().Publish(eventArgs)
         ' The success message is published before navigating to the vendor authorization view.
-        EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent)().Publish(CStr("VendorAuthorization"))
+        EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent)().Publish("VendorAuthorization")
     End Sub
 #End Region
     Public Sub New()

@@ -54,7 +54,7 @@ Public Class StaffEventMasterCalendarVM
     Public Sub New()
         MyBase.New(StaffEventCalendarTaskManager.GetTaskContext(CalendarOptions.CalendarTaskContexts.StateAndLocalAgencyDefaultStaffEventsTaskContext))
 
-        Initialize(CType(ActiveTaskContext, StaffEventCalendarTaskContext))
+        Initialize(ActiveTaskContext)
 
     End Sub
 
@@ -62,7 +62,7 @@ Public Class StaffEventMasterCalendarVM
     Public Sub New(ByVal _CalendarTaskContext As StaffEventCalendarTaskContext)
         MyBase.New(_CalendarTaskContext)
 
-        Initialize(CType(ActiveTaskContext, StaffEventCalendarTaskContext))
+        Initialize(ActiveTaskContext)
 
     End Sub
     Private Sub Initialize(ByVal _CaledarTaskContext As StaffEventCalendarTaskContext)
@@ -487,7 +487,7 @@ Public Class StaffEventMasterCalendarVM
         'Reinitialize properties and commands of the base class
         MyBase.ReInitialize()
 
-        Dim _TaskContext As StaffEventCalendarTaskContext = CType(ActiveTaskContext, StaffEventCalendarTaskContext)
+        Dim _TaskContext As StaffEventCalendarTaskContext = ActiveTaskContext
 
         MessageBoxVM = New MessageBoxVM
         FirstDayOfWeek = DayOfWeek.Monday

@@ -207,7 +207,7 @@ Public Class TelephoneControlVM
                     ' The family primary is matched by reference. The contact person primaries
                     ' below are matched by ID. Entries are only ever set to primary here,
                     ' never cleared.
-                    If CBool(Object.ReferenceEquals(each_Phone.Phone, m_Family.PrimaryTelephone)) = True Then
+                    If Object.ReferenceEquals(each_Phone.Phone, m_Family.PrimaryTelephone) = True Then
                         each_Phone.IsPrimary = True
                     End If
                 End If

@@ -55,13 +55,13 @@ Public Class ValidationHelper
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ' Holds a reference to the wrapped object inside the wrapper.
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        Dim wrapper = TryCast(GetFirstItemInBindgingGroup(CType(item, Object)), IWrappedEditable)
+        Dim wrapper = TryCast(GetFirstItemInBindgingGroup(item), IWrappedEditable)
         ' GetFirstItemInBindgingGroup already unwraps. So this is non-Nothing only when the
         ' first wrapper's Item is itself an IWrappedEditable, and the group lookup runs twice.
         If wrapper Is Nothing Then
             Return Nothing
         End If
-        Return CType(GetFirstItemInBindgingGroup(CType(item, Object)), IWrappedEditable).Item
+        Return CType(GetFirstItemInBindgingGroup(item), IWrappedEditable).Item
     End Function
 
 End Class

@@ -445,7 +445,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
         If (SystemConfiguration.Current.RestrictVendorManagementToLocalAgencies) AndAlso ((SelectedLocalAgency IsNot Nothing OrElse Me.m_OriginalLocalAgencyID.GetValueOrDefault() > 0) AndAlso (SelectedLocalAgency Is Nothing OrElse SelectedLocalAgency.ID <> Me.m_OriginalLocalAgencyID.GetValueOrDefault())) Then
             ' A cleared agency is passed as 0 rather than Nothing. For example, original agency 5
             ' and no selection gives a task with agency 0.
-            Dim LocalAgencyID As Integer? = If(SelectedLocalAgency Is Nothing, New Integer?(CInt(0)), SelectedLocalAgency.ID)
+            Dim LocalAgencyID As Integer? = If(SelectedLocalAgency Is Nothing, New Integer?(0), SelectedLocalAgency.ID)
             WICTask.CreateWICTaskForVendorLocalAgencyAssigned(m_VendorModel.ID, LocalAgencyID, StringTable.Vendor.InformationalMessages.VendorLAAssigned)
         End If
         PostStatusMessage(String.Format(StringTable.Vendor.InformationalMessages.SaveSuccess, m_Name))

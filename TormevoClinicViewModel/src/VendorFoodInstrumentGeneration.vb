@@ -1587,7 +1587,7 @@ Public Class VendorFoodInstrumentGeneration
                                 ' stored in cents. For example, 2.50 is stored as 250.
                                 If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
                                     'Params changed to conversion/type safe way -- not using Decimal Culture
-                                    .Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100
+                                    .Quantity = Convert.ToDecimal(FormatNumber(Item.Quantity)) * 100
                                 Else
                                     .Quantity = CDec(Item.Quantity)
                                 End If
@@ -1661,7 +1661,7 @@ Public Class VendorFoodInstrumentGeneration
                     ' example, 2.50 becomes 250.
                     If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
                         'Params changed to conversion/type safe way -- not using Decimal Culture
-                        Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100   'as entered it is in dollar format as we will translate it to whole dollar amounts we will * 100 to move decimal to decimal position of 0.
+                        Quantity = Convert.ToDecimal(FormatNumber(Item.Quantity)) * 100   'as entered it is in dollar format as we will translate it to whole dollar amounts we will * 100 to move decimal to decimal position of 0.
                     Else
                         Quantity = CDec(Item.Quantity)
                     End If

@@ -95,12 +95,12 @@ Public Class VendorTrainingMasterCalendarVM
             If m_IsViewModelInStaffTrainingMode = True Then
                 Dim myCriteria = TryCast(ActiveTaskContext.SearchCriteria, ScheduledStaffTrainingEventSearchCriteria)
                 If myCriteria IsNot Nothing AndAlso Not String.IsNullOrEmpty(myCriteria.StaffName) Then
-                    MyBase.PageTitle = CStr(value & " (" & myCriteria.StaffName & ")")
+                    MyBase.PageTitle = value & " (" & myCriteria.StaffName & ")"
                 Else
-                    MyBase.PageTitle = CStr(value)
+                    MyBase.PageTitle = value
                 End If
             Else
-                MyBase.PageTitle = CStr(value)
+                MyBase.PageTitle = value
             End If
         End Set
     End Property

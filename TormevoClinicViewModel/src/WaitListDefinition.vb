@@ -252,7 +252,7 @@ Public Class WaitListDefinition
 
     Public Property RiskScore As Integer?
         Get
-            Return If(CriteriaForWaitList Is Nothing, CType(Nothing, Integer?), CType(CriteriaForWaitList.RiskScore, Integer?))
+            Return If(CriteriaForWaitList Is Nothing, CType(Nothing, Integer?), CriteriaForWaitList.RiskScore)
         End Get
         Set(ByVal value As Integer?)
             If CriteriaForWaitList IsNot Nothing Then CriteriaForWaitList.RiskScore = value
@@ -265,9 +265,9 @@ Public Class WaitListDefinition
     Public Property Year As Integer?
         Get
             If CriteriaForWaitList IsNot Nothing Then
-                Return CType(CriteriaForWaitList.AgeInYear, Integer?)
+                Return CriteriaForWaitList.AgeInYear
             ElseIf CriteriaForCallList IsNot Nothing Then
-                Return CType(CriteriaForCallList.AgeInYear, Integer?)
+                Return CriteriaForCallList.AgeInYear
             End If
             Return Nothing
         End Get
@@ -290,9 +290,9 @@ Public Class WaitListDefinition
     Public Property Month As Integer?
         Get
             If CriteriaForWaitList IsNot Nothing Then
-                Return CType(CriteriaForWaitList.AgeInMonth, Integer?)
+                Return CriteriaForWaitList.AgeInMonth
             ElseIf CriteriaForCallList IsNot Nothing Then
-                Return CType(CriteriaForCallList.AgeInMonth, Integer?)
+                Return CriteriaForCallList.AgeInMonth
             End If
             Return Nothing
         End Get
@@ -312,9 +312,9 @@ Public Class WaitListDefinition
     Public Property Day As Integer?
         Get
             If CriteriaForWaitList IsNot Nothing Then
-                Return CType(CriteriaForWaitList.AgeInDay, Integer?)
+                Return CriteriaForWaitList.AgeInDay
             ElseIf CriteriaForCallList IsNot Nothing Then
-                Return CType(CriteriaForCallList.AgeInDay, Integer?)
+                Return CriteriaForCallList.AgeInDay
             End If
             Return Nothing
 
@@ -342,9 +342,9 @@ Public Class WaitListDefinition
     Public Property SelectedPriorityLevelID As Integer?
         Get
             If CriteriaForWaitList IsNot Nothing Then
-                Return CType(CriteriaForWaitList.PriorityLevelID, Integer?)
+                Return CriteriaForWaitList.PriorityLevelID
             ElseIf CriteriaForCallList IsNot Nothing Then
-                Return CType(CriteriaForCallList.PriorityLevelID, Integer?)
+                Return CriteriaForCallList.PriorityLevelID
             End If
             Return Nothing
         End Get
@@ -367,7 +367,7 @@ Public Class WaitListDefinition
     Public Property SelectedWICCategoryID As Integer?
         Get
             If CriteriaForWaitList IsNot Nothing Then
-                Return CType(CriteriaForWaitList.WICCategoryID, Integer?)
+                Return CriteriaForWaitList.WICCategoryID
             ElseIf CriteriaForCallList IsNot Nothing AndAlso CriteriaForCallList.WICCategoryID > 0 Then
                 Return CType(CriteriaForCallList.WICCategoryID, Integer?)
             End If

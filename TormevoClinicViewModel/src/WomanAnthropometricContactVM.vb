@@ -444,15 +444,15 @@ Public Class WomanAnthropometricContactVM
             If (Me.Height.Length > 0) Then
 
                 If (Me.IsMeasurementStandard) Then
-                    If (CDec(Me.Height.TotalInches) = 0) Then
+                    If (Me.Height.TotalInches = 0) Then
                         Return Nothing
                     Else
-                        Return CType(Me.Height.TotalInches, Decimal)
+                        Return Me.Height.TotalInches
                     End If
 
                 Else
                     ' Both units treat a zero total in inches as blank.
-                    If (CDec(Me.Height.TotalInches) = 0) Then
+                    If (Me.Height.TotalInches = 0) Then
                         Return Nothing
                     End If
                     Return Me.Height.TotalCentimeters
@@ -1512,7 +1512,7 @@ Public Class WomanAnthropometricContactVM
                 If Not Me.m_WomanAnthropometricContact.Weight Is Nothing Then
 
                     If (Me.m_WomanAnthropometricContact.Weight.TotalWeightInGrams = 0) Then
-                        AddValidationError("WeightLargeValue", CType(StringTable.AnthropometricContact.ValidationErrorMessages.Weight, String), MessageType.Erratum)
+                        AddValidationError("WeightLargeValue", StringTable.AnthropometricContact.ValidationErrorMessages.Weight, MessageType.Erratum)
 
                     End If
 
@@ -1535,11 +1535,11 @@ Public Class WomanAnthropometricContactVM
 
                                 Case WICElementValidationResult.Value_OOR_Implausible, WICElementValidationResult.Value_OOR_OK, WICElementValidationResult.Value_LessThanMinimum
                                     'AddValidationError does an equality check to prevent duplicates
-                                    AddValidationError("WeightLargeValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Implausible, String), result.StandardMinValue.DisplayString(IsMeasurementStandard), result.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
+                                    AddValidationError("WeightLargeValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Implausible, result.StandardMinValue.DisplayString(IsMeasurementStandard), result.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
 
                                 Case WICElementValidationResult.Value_GreaterThanAbsoluteMaximum, WICElementValidationResult.Value_GreaterThanMaximum, WICElementValidationResult.Value_LessThanAbsoluteMinimum
                                     'AddValidationError does an equality check to prevent duplicates
-                                    AddValidationError("WeightLargeValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Impossible, String), result.StandardMinValue.DisplayString(IsMeasurementStandard), result.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
+                                    AddValidationError("WeightLargeValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Impossible, result.StandardMinValue.DisplayString(IsMeasurementStandard), result.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
 
                                 Case Else
                                     'don't add any error message
@@ -1555,11 +1555,11 @@ Public Class WomanAnthropometricContactVM
 
                                 Case WICElementValidationResult.Value_OOR_Implausible, WICElementValidationResult.Value_OOR_OK, WICElementValidationResult.Value_LessThanMinimum
                                     'AddValidationError does an equality check to prevent duplicates
-                                    AddValidationError("WeightLargeValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Implausible, String), result.MetricMinValue.DisplayString(IsMeasurementStandard), result.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
+                                    AddValidationError("WeightLargeValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Implausible, result.MetricMinValue.DisplayString(IsMeasurementStandard), result.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
 
                                 Case WICElementValidationResult.Value_GreaterThanAbsoluteMaximum, WICElementValidationResult.Value_GreaterThanMaximum, WICElementValidationResult.Value_LessThanAbsoluteMinimum
                                     'AddValidationError does an equality check to prevent duplicates
-                                    AddValidationError("WeightLargeValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Impossible, String), result.MetricMinValue.DisplayString(IsMeasurementStandard), result.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
+                                    AddValidationError("WeightLargeValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.WeightOutOfrange_Impossible, result.MetricMinValue.DisplayString(IsMeasurementStandard), result.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
 
                                 Case Else
                                     'don't add any error message
@@ -1589,7 +1589,7 @@ Public Class WomanAnthropometricContactVM
 
                     'changed so that the contact staff, height, weight error show even when left blank.
                     If (Me.m_WomanAnthropometricContact.Height.Length = 0) Then
-                        AddValidationError("HeightSmallValue", CType(StringTable.AnthropometricContact.ValidationErrorMessages.Height, String), MessageType.Erratum)
+                        AddValidationError("HeightSmallValue", StringTable.AnthropometricContact.ValidationErrorMessages.Height, MessageType.Erratum)
                     End If
 
 
@@ -1608,11 +1608,11 @@ Public Class WomanAnthropometricContactVM
 
                                 Case WICElementValidationResult.Value_OOR_Implausible, WICElementValidationResult.Value_OOR_OK, WICElementValidationResult.Value_LessThanMinimum
                                     '6341 - Shown with MessageType.Warning to only show it in a Warning state
-                                    AddValidationError("HeightSmallValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Implausible, String), _HeightHelper.StandardMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
+                                    AddValidationError("HeightSmallValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Implausible, _HeightHelper.StandardMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
 
                                 Case WICElementValidationResult.Value_GreaterThanAbsoluteMaximum, WICElementValidationResult.Value_GreaterThanMaximum, WICElementValidationResult.Value_LessThanAbsoluteMinimum
                                     'AddValidationError checks for duplicate error messages itself
-                                    AddValidationError("HeightSmallValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Impossible, String), _HeightHelper.StandardMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
+                                    AddValidationError("HeightSmallValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Impossible, _HeightHelper.StandardMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.StandardMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
 
                                 Case Else
                                     'don't add any error message
@@ -1630,11 +1630,11 @@ Public Class WomanAnthropometricContactVM
 
                                 Case WICElementValidationResult.Value_OOR_Implausible, WICElementValidationResult.Value_OOR_OK, WICElementValidationResult.Value_LessThanMinimum
                                     '6341 - Shown with MessageType.Warning to only show it in a Warning state
-                                    AddValidationError("HeightSmallValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Implausible, String), _HeightHelper.MetricMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
+                                    AddValidationError("HeightSmallValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Implausible, _HeightHelper.MetricMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Warning)
 
                                 Case WICElementValidationResult.Value_GreaterThanAbsoluteMaximum, WICElementValidationResult.Value_GreaterThanMaximum, WICElementValidationResult.Value_LessThanAbsoluteMinimum
                                     'AddValidationError checks for duplicate error messages itself
-                                    AddValidationError("HeightSmallValue", String.Format(CType(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Impossible, String), _HeightHelper.MetricMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
+                                    AddValidationError("HeightSmallValue", String.Format(StringTable.AnthropometricContact.ValidationErrorMessages.HeightOutOfrange_Impossible, _HeightHelper.MetricMinValue.DisplayString(IsMeasurementStandard), _HeightHelper.MetricMaxValue.DisplayString(IsMeasurementStandard)), MessageType.Erratum)
 
                                 Case Else
                                     'don't add any error message

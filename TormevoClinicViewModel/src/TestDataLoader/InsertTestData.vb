@@ -20,7 +20,7 @@ Namespace TestDataLoader
                 ' from the clock: at 12:34:56.789 it is 34×1,000,000 + 56×10,000 + 789 =
                 ' 34,560,789. It repeats every hour, and events made in the same millisecond share
                 ' one.
-                Dim dayStart = CDate(day.Date.DayAtMidnight)
+                Dim dayStart = day.Date.DayAtMidnight
                 '-- Add Create FamilyAppointment
                 Dim FE = New FamilyAppointmentEvent() With
                     {.ID = (Now.Minute * 1000000) + (Now.Second * 10000) + Now.Millisecond,
