@@ -105,8 +105,7 @@ Public Class ScanningDialogsControlVM
         Dim scannedDocumentType = pInfo.PropertyType
 
         ' Create a new instance of the object based on the type
-        Dim NewScannedDocument As ScannedDocument = Activator.CreateInstance(scannedDocumentType)
-        Return NewScannedDocument
+        Return Activator.CreateInstance(scannedDocumentType)
 
     End Function
 

@@ -249,8 +249,7 @@ Public Class SearchGrant
     ''' <remarks></remarks>
     Public ReadOnly Property PageLoadCommand As ICommand
         Get
-            Dim OnLoad = New RelayCommand(New Action(Of Object)(AddressOf OnPageLoad))
-            Return OnLoad
+            Return New RelayCommand(New Action(Of Object)(AddressOf OnPageLoad))
         End Get
     End Property
 
@@ -262,8 +261,7 @@ Public Class SearchGrant
     ''' <remarks></remarks>
     Public ReadOnly Property EditGrantCommand As ICommand
         Get
-            Dim OnEditGrant = New RelayCommand(AddressOf OnGrantEdit, AddressOf EditGrant_CanExecute)
-            Return OnEditGrant
+            Return New RelayCommand(AddressOf OnGrantEdit, AddressOf EditGrant_CanExecute)
         End Get
     End Property
     ''' <summary>
@@ -287,8 +285,7 @@ Public Class SearchGrant
         Get
             ' Delete is enabled only by PageIsReadOnly. It does not use the Finance_Grant access
             ' check.
-            Dim OnDeleteClicked = New RelayCommand(AddressOf OnGrantDelete, Function(a) Not PageIsReadOnly)
-            Return OnDeleteClicked
+            Return New RelayCommand(AddressOf OnGrantDelete, Function(a) Not PageIsReadOnly)
         End Get
     End Property
 
@@ -300,8 +297,7 @@ Public Class SearchGrant
     ''' <remarks></remarks>
     Public ReadOnly Property CreateNewGrantCommand As ICommand
         Get
-            Dim CreateNewGrant = New RelayCommand(AddressOf OnCreateNewGrant, AddressOf CreateGrant_CanExecute)
-            Return CreateNewGrant
+            Return New RelayCommand(AddressOf OnCreateNewGrant, AddressOf CreateGrant_CanExecute)
         End Get
     End Property
 
@@ -323,8 +319,7 @@ Public Class SearchGrant
     ''' <remarks></remarks>
     Public ReadOnly Property CancelCommand As ICommand
         Get
-            Dim CancelClicked = New RelayCommand(AddressOf OnCancel)
-            Return CancelClicked
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 #End Region

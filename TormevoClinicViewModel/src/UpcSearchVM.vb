@@ -329,8 +329,7 @@ Public Class UpcSearchVM : Inherits ViewModelBase
     filter.StartRow = startRecord
     filter.TakeRecordCount = recordCount
     filter.SortFields = sortFields
-    Dim results = UPC.FindUpcs(filter)
-    Return results
+    Return UPC.FindUpcs(filter)
   End Function
 
 

@@ -53,8 +53,7 @@ Public Class UpdateDataItemBase
     ''' Your derived class should override this to supply its own choices
     ''' </remarks>
     Public Overridable Function GetComboBox1Items() As List(Of GeneralListItem) Implements IUpdateDataItemCommand.GetComboBox1Items
-        Dim ComboBox1Items As List(Of GeneralListItem) = New List(Of GeneralListItem)
-        Return ComboBox1Items
+        Return New List(Of GeneralListItem)
     End Function
 
     Public Overridable Sub Validate() Implements IUpdateDataItemCommand.Validate

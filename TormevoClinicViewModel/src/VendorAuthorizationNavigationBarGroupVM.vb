@@ -92,8 +92,7 @@ Public Class VendorAuthorizationNavigationBarGroupVM
 						Case "PeerGroupAssignment"
 							m_CurrentNavItem = navItem
 							Dim vm = New PeerGroupAssignment
-							Dim step_ = FetchAuthStep(navItem.LinkText)
-							vm.AuthorizationStep = step_
+							vm.AuthorizationStep = FetchAuthStep(navItem.LinkText)
 							EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = navItem.View, .ViewModel = vm})
 
 						Case "VendorCommunicationIndividualPopup"
@@ -197,8 +196,7 @@ Public Class VendorAuthorizationNavigationBarGroupVM
 						Case "FiftyPercentAnalysisPopup"
 							m_CurrentNavItem = navItem
 							Dim vm = New FiftyPercentAnalysis
-							Dim step_ = FetchAuthStep(navItem.LinkText)
-							vm.AuthorizationStep = step_
+							vm.AuthorizationStep = FetchAuthStep(navItem.LinkText)
 							vm.UpdateAnalysis()
 							EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = navItem.View, .ViewModel = vm})
 
@@ -274,8 +272,7 @@ Public Class VendorAuthorizationNavigationBarGroupVM
 		' step names, e.g. "Send" + CR+LF + "Packet" becomes "Send Packet". No match returns
 		' Nothing.
 		StepName = StepName.Replace(Chr(13) + Chr(10), " ")
-		Dim SpecifiedStep As VendorAuthorizationStep = stepList.Where(Function(_S) _S.CheckStepName = StepName).FirstOrDefault
-		Return SpecifiedStep
+		Return stepList.Where(Function(_S) _S.CheckStepName = StepName).FirstOrDefault
 	End Function
 
 	Private Sub OnHighRiskSave()

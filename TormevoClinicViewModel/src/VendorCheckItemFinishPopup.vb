@@ -112,15 +112,13 @@ Public Class VendorCheckItemFinishPopup
     ''' </summary>
     Public ReadOnly Property BPSaveCommand() As ICommand
         Get
-            Dim ob As DelegateCommand(Of Object) = New DelegateCommand(Of Object)(AddressOf Me.OnFinishOk)
-            Return ob
+            Return New DelegateCommand(Of Object)(AddressOf Me.OnFinishOk)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand() As ICommand
         Get
-            Dim ob As DelegateCommand(Of Object) = New DelegateCommand(Of Object)(AddressOf Me.OnFinishCancel)
-            Return ob
+            Return New DelegateCommand(Of Object)(AddressOf Me.OnFinishCancel)
         End Get
     End Property
 

@@ -453,8 +453,7 @@ Public Class VendorCommunicationIndividualPopup
         Me.m_VendorAddress.ZipCode = .MailingAddress.ZipCode
       End If
 
-      Dim tvar As String = Model.VendorCommunication.GetVendorEmailAddressByID(.ID)
-      VendorEmailAddress = tvar
+      VendorEmailAddress = Model.VendorCommunication.GetVendorEmailAddressByID(.ID)
       If .VendorParentID.HasValue Then
         ' This overwrites the VendorParent on the vendor object that was passed in.
         .VendorParent = Model.VendorParent.GetVendorParent(.VendorParentID.Value)

@@ -361,9 +361,7 @@ Public Class VendorPriceSurveys
 
     Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of Tuple(Of String, MessageType))
         Get
-            Dim ret = MyBase.ValidationErrors
-
-            Return ret
+            Return MyBase.ValidationErrors
         End Get
     End Property
 

@@ -840,8 +840,7 @@ Public Class VendorTrainingMasterCalendarVM
                 If Not Me.StaffTrainingEventDetails.IsValid Then
                     StaffTrainingEventDetailsVisible = True
                 Else
-                    Dim Value As Object = Nothing
-                    Me.StaffTrainingEventDetails.BPSaveCommand.Execute(Value)
+                    Me.StaffTrainingEventDetails.BPSaveCommand.Execute(Nothing)
                     ' IsNot String.Empty is a reference comparison. When ReturnToViewName is set,
                     ' ReturnToDataContext must be a ManageStaffTraining, since the TryCast result
                     ' is used without a check.
