@@ -19,7 +19,7 @@ Public Class SecurityManager
         If SystemConfiguration.Current.IsEBTEnabled = False Then Return False
     End Select
 
-    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = 1 Or AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = 2
+    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = AccessLevelEnum.View Or AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = AccessLevelEnum.Update
     If rtnValue Then rtnValue = businessLogicValue
 
     Select Case permissionCode
@@ -35,13 +35,13 @@ Public Class SecurityManager
 
   Public Shared Function HasUpdateAccess(ByVal permissionCode As Integer, Optional ByVal businessLogicValue As Boolean = True) As Boolean
     ' Only level 2 allows updates; level 1 is view only.
-    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = 2
+    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = AccessLevelEnum.Update
     If rtnValue Then rtnValue = businessLogicValue
     Return rtnValue
   End Function
 
   Public Shared Function IsReadOnly(ByVal permissionCode As Integer, Optional ByVal businessLogicValue As Boolean = False) As Boolean
-    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = 1
+    Dim rtnValue As Boolean = AppUser.GetAccessLevelByAppPermissionCode(permissionCode) = AccessLevelEnum.View
     ' businessLogicValue can only make the result read-only, never lift it.
     If rtnValue = False Then rtnValue = businessLogicValue
 

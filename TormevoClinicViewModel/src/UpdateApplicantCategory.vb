@@ -85,7 +85,7 @@ Public Class UpdateApplicantCategory
                 ' ApplicationID is set even when the status check below fails.
                 ApplicationID = application.ID
                 ' Only status ID 1 is accepted.
-                If (application.ApplicationStatusID <> 1) Then
+                If (application.ApplicationStatusID <> Model.ApplicationStatusType.Open) Then
                     ValidationErrors.Add("Participant is not in applicant status and cannot be updated using this screen.")
                 End If
             End If

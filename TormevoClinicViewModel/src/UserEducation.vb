@@ -67,7 +67,7 @@ Public Class UserEducation
             For Each item As UserEducationDetails In m_UserEducations
                 ' Only rows with status ID 2 or 3 have delete turned off here; other rows keep
                 ' their own setting.
-                If item.SelectedStatus.ID = 2 OrElse item.SelectedStatus.ID = 3 Then
+                If item.SelectedStatus.ID = StaffEducationStatus.Approved OrElse item.SelectedStatus.ID = StaffEducationStatus.Denied Then
                     item.IsDeleteEnabled = False
                 End If
             Next
@@ -237,7 +237,7 @@ Public Class UserEducation
 
 
         'Reason to hide delete button in popup for closed education entries
-        If l_EducationDetails.SelectedStatus.ID = 3 OrElse l_EducationDetails.SelectedStatus.ID = 2 OrElse m_IsInApprovalMode Then
+        If l_EducationDetails.SelectedStatus.ID = StaffEducationStatus.Denied OrElse l_EducationDetails.SelectedStatus.ID = StaffEducationStatus.Approved OrElse m_IsInApprovalMode Then
             l_EducationDetails.IsDeleteEnabled = False
             l_EducationDetails.AllowDetailsModification = False
         End If
@@ -304,7 +304,7 @@ Public Class UserEducation
             UserEducations.Remove(l_UserEducationDetail)
         End If
 
-        If EducationDetails.SelectedStatus.ID = 2 OrElse EducationDetails.SelectedStatus.ID = 3 OrElse m_IsInApprovalMode Then
+        If EducationDetails.SelectedStatus.ID = StaffEducationStatus.Approved OrElse EducationDetails.SelectedStatus.ID = StaffEducationStatus.Denied OrElse m_IsInApprovalMode Then
             EducationDetails.IsDeleteEnabled = False
 
         End If

@@ -46,7 +46,7 @@ Public Class UserEducationDetails
         m_IsNewEducation = True
         ' New records preselect the status with ID 1, or Nothing if the configuration has
         ' none.
-        m_SelectedStatus = Statuses.Where(Function(x) x.ID = 1).FirstOrDefault()
+        m_SelectedStatus = Statuses.Where(Function(x) x.ID = StaffEducationStatus.PendingApproval).FirstOrDefault()
         Me.Initialize()
     End Sub
 

@@ -158,12 +158,12 @@ Public Class VendorGeographicAreas
             m_GeographicAreaUnitID = GeographicAreas.Item(0).GeographicAreaUnitID
         Else
             IsEnabledCriteria = True
-            m_GeographicAreaUnitID = 1
+            m_GeographicAreaUnitID = GeographicAreaUnit.County
         End If
 
         ' 1 means county and any other value means zip code, matching the IDs the IsCounty and
         ' IsZipcode setters write.
-        If m_GeographicAreaUnitID = 1 Then
+        If m_GeographicAreaUnitID = GeographicAreaUnit.County Then
             IsCountyVisible = True
             IsZipcodeVisible = False
             ' Order matters. In the zip branch, setting IsCounty to False first briefly leaves
@@ -221,7 +221,7 @@ Public Class VendorGeographicAreas
             ClearValidationErrors("GeographicAreaUnit")
             m_IsCounty = value
             If (value = True) Then
-                m_GeographicAreaUnitID = 1
+                m_GeographicAreaUnitID = GeographicAreaUnit.County
                 IsCountyVisible = True
                 IsZipcodeVisible = False
             End If
@@ -251,7 +251,7 @@ Public Class VendorGeographicAreas
 
             m_IsZipcode = value
             If (value = True) Then
-                m_GeographicAreaUnitID = 2
+                m_GeographicAreaUnitID = GeographicAreaUnit.Zipcode
                 IsZipcodeVisible = True
                 IsCountyVisible = False
             End If
@@ -488,7 +488,7 @@ Public Class VendorGeographicAreas
         ' instead.
         geoAreaDef = If(geo.GeographicAreaDefinitions.Any, geo.GeographicAreaDefinitions, GeographicAreaDefinitions.Where(Function(x) x.GeographicAreaID = SelectedGeographicAreaModel.ID).ToList)
 
-        If m_GeographicAreaUnitID = 1 Then
+        If m_GeographicAreaUnitID = GeographicAreaUnit.County Then
             Dim countyIDList As List(Of Integer?) = geoAreaDef.Select(Function(_GAD) _GAD.CountyID).ToList()
 
             Me.GeographicArea.SelectedCounties = New ObservableCollection(Of Object)( _
