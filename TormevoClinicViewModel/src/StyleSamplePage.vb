@@ -632,8 +632,8 @@ Public Class StyleSamplePage
 
         ' The list holds topics constructed here, not the configuration's own instances. No
         ' configured topics gives an empty list.
-        For Each Foo As Model.Lookup.BreastfeedingTopic In Model.Configuration.Current.BreastfeedingTopics
-            TopicList.Add(New Lookup.BreastfeedingTopic(Foo))
+        For Each ConfiguredTopic As Model.Lookup.BreastfeedingTopic In Model.Configuration.Current.BreastfeedingTopics
+            TopicList.Add(New Lookup.BreastfeedingTopic(ConfiguredTopic))
         Next
 
         Return TopicList
