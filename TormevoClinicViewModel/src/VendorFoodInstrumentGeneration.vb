@@ -1586,8 +1586,8 @@ Public Class VendorFoodInstrumentGeneration
                                 ' Fruit and vegetable cash value is entered in dollars and
                                 ' stored in cents. For example, 2.50 is stored as 250.
                                 If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
-                                    'VRMDB-697: Params changed to conversion/type safe way -- not using Decimal Culture
-                                    .Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100
+                                    'Params changed to conversion/type safe way -- not using Decimal Culture
+                                    .Quantity = Convert.ToDecimal(FormatNumber(Item.Quantity)) * 100
                                 Else
                                     .Quantity = CDec(Item.Quantity)
                                 End If
@@ -1660,8 +1660,8 @@ Public Class VendorFoodInstrumentGeneration
                     ' Cash value in dollars is converted to cents before aggregation. For
                     ' example, 2.50 becomes 250.
                     If Item.FoodInstrumentDetail.FoodSubcategory.IsFruitAndVegetablesCashValue Then
-                        'VRMDB-697: Params changed to conversion/type safe way -- not using Decimal Culture
-                        Quantity = CType(Convert.ToDecimal(FormatNumber(Item.Quantity)), Decimal) * 100   'as entered it is in dollar format as we will translate it to whole dollar amounts we will * 100 to move decimal to decimal position of 0.
+                        'Params changed to conversion/type safe way -- not using Decimal Culture
+                        Quantity = Convert.ToDecimal(FormatNumber(Item.Quantity)) * 100   'as entered it is in dollar format as we will translate it to whole dollar amounts we will * 100 to move decimal to decimal position of 0.
                     Else
                         Quantity = CDec(Item.Quantity)
                     End If

@@ -95,12 +95,12 @@ Public Class VendorTrainingMasterCalendarVM
             If m_IsViewModelInStaffTrainingMode = True Then
                 Dim myCriteria = TryCast(ActiveTaskContext.SearchCriteria, ScheduledStaffTrainingEventSearchCriteria)
                 If myCriteria IsNot Nothing AndAlso Not String.IsNullOrEmpty(myCriteria.StaffName) Then
-                    MyBase.PageTitle = CStr(value & " (" & myCriteria.StaffName & ")")
+                    MyBase.PageTitle = value & " (" & myCriteria.StaffName & ")"
                 Else
-                    MyBase.PageTitle = CStr(value)
+                    MyBase.PageTitle = value
                 End If
             Else
-                MyBase.PageTitle = CStr(value)
+                MyBase.PageTitle = value
             End If
         End Set
     End Property
@@ -840,8 +840,7 @@ Public Class VendorTrainingMasterCalendarVM
                 If Not Me.StaffTrainingEventDetails.IsValid Then
                     StaffTrainingEventDetailsVisible = True
                 Else
-                    Dim Value As Object = Nothing
-                    Me.StaffTrainingEventDetails.BPSaveCommand.Execute(Value)
+                    Me.StaffTrainingEventDetails.BPSaveCommand.Execute(Nothing)
                     ' IsNot String.Empty is a reference comparison. When ReturnToViewName is set,
                     ' ReturnToDataContext must be a ManageStaffTraining, since the TryCast result
                     ' is used without a check.
