@@ -1,5 +1,5 @@
 Imports System.IO
-Imports SmoLiteApi
+Imports Microsoft.SqlServer.Management.Smo
 Imports System.Management
 Imports System.Text.RegularExpressions
 Imports Tormevo.Model
@@ -1265,7 +1265,7 @@ Partial Public Class VersioningMain
 
     Public Sub SqlScriptExecuteNonQuery(SqlScript As String, ReadFromDisk As Boolean)
 
-        Dim sqlServer As New SmoLiteApi.Server()
+        Dim sqlServer As New Microsoft.SqlServer.Management.Smo.Server()
 
         If (ReadFromDisk) Then
             'Reading SqlScript from disk
@@ -1285,7 +1285,7 @@ Partial Public Class VersioningMain
         'Executing SqlScript from string
         sqlServer.ConnectionContext.ServerInstance = m_LocalDBServer
         sqlServer.ConnectionContext.Connect()
-        Dim sqlDB As New SmoLiteApi.Database(sqlServer, c_LocalDBName)
+        Dim sqlDB As New Microsoft.SqlServer.Management.Smo.Database(sqlServer, c_LocalDBName)
 
         sqlDB.ExecuteNonQuery(m_SqlScriptString)
     End Sub
