@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issue 49: the breastfeeding packages of Edit Category Maximums, Edit Alternating Quantities read back, the manual
-''' instruments' Pending status and the fictional participants of Vendor Food Instrument Generation; issue 58 item 2: a
+''' The breastfeeding packages of Edit Category Maximums, Edit Alternating Quantities read back, the manual
+''' instruments' Pending status and the fictional participants of Vendor Food Instrument Generation; a
 ''' Pending manual instrument's foods in FI details, through the model against the data-services stand-in, as the pages
 ''' take them.
 ''' </summary>

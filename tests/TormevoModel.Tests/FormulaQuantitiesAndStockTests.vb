@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issue 54 items 1-2: quantities read as numbers by Vendor Food Instrument Generation and Return Formula, and the formula
-''' wizard's stock of the agency's clinics; issue 58 item 3: an issued formula line's cans and unit; through the model's
+''' Quantities read as numbers by Vendor Food Instrument Generation and Return Formula, and the formula
+''' wizard's stock of the agency's clinics; an issued formula line's cans and unit; through the model's
 ''' business objects against the stand-in.
 ''' </summary>
 <Collection("DataServices")>
@@ -64,7 +64,7 @@ Public Class FormulaQuantitiesAndStockClient
     End Function
 
     ''' <summary>
-    ''' Issue 58 item 3: an instrument issued to the family with 364 fluid ounces of the seeded formula (104 per can), read back as
+    ''' An instrument issued to the family with 364 fluid ounces of the seeded formula (104 per can), read back as
     ''' FI details reads a line (FoodInstrumentDetailVM: the subcategory from the cache, quantity and unit): "quantity unit".
     ''' </summary>
     Public Function IssueFormulaAndReadFIDetailsLine(FamilyID As Integer) As String

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issue 59: Prepare Food Instruments' Issue issues the formula wizard's local-inventory voucher, takes its cans out of the
-''' clinic's stock and leaves the month's instrument the rest of the formula; issue 64: with the setting on, the wizard's
+''' Prepare Food Instruments' Issue issues the formula wizard's local-inventory voucher, takes its cans out of the
+''' clinic's stock and leaves the month's instrument the rest of the formula; with the setting on, the wizard's
 ''' formula-warehouse voucher of a later month is issued with its order and its cans stay out of the clinic's stock; through
 ''' the model's business objects against the stand-in.
 ''' </summary>
@@ -69,7 +69,7 @@ Public Class FormulaWizardIssuanceClient
     End Function
 
     ''' <summary>
-    ''' Issue 64: System Settings saves 'Can issue from formula warehouse' on and it is read back. Issue, as the page does, two
+    ''' System Settings saves 'Can issue from formula warehouse' on and it is read back. Issue, as the page does, two
     ''' months (issued every 2 months), each less its wizard's cans: the local page's cans on month 1's local-inventory voucher,
     ''' the warehouse page's cans for month 2 on its formula-warehouse voucher with the voucher's formula order
     ''' (CreateFormulaWizardChanges, CreateFormulaOrder); then all signed as the print-and-sign popup lists them. Answers the

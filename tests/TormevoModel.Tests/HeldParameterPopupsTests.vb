@@ -1,5 +1,5 @@
 ''' <summary>
-''' The model paths of the popups with parameters that their pages now hold (issue 25, item 8).
+''' The model paths of the popups with parameters that their pages now hold.
 ''' </summary>
 <Collection("DataServices")>
 Public Class HeldParameterPopupsTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 47: the income calculator, a family's and the calendar's booked appointments, the communication queue's family
+''' The income calculator, a family's and the calendar's booked appointments, the communication queue's family
 ''' rows and the chart of accounts' expense entries, through the model's business objects against the stand-in.
 ''' </summary>
 <Collection("DataServices")>

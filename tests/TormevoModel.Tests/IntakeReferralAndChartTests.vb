@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 53: intake of a participant parent/guardian with a proof of identity, a printed referral notice's queue row and the
+''' Intake of a participant parent/guardian with a proof of identity, a printed referral notice's queue row and the
 ''' Add Revenue/Expense duplicate check, through the model's business objects against the stand-in.
 ''' </summary>
 <Collection("DataServices")>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The loads of the pages that issue 25 opened from the menu or their page, through the model calls each page makes.
+''' The loads of the pages opened from the menu or their page, through the model calls each page makes.
 ''' </summary>
 <Collection("DataServices")>
 Public Class OpenedPagesTests

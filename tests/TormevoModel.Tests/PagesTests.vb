@@ -1,6 +1,6 @@
 ''' <summary>
-''' The model paths of the pages that the shell opens by name with the view model their NavPage row names
-''' (issue 17): what their parameterless constructors load.
+''' The model paths of the pages that the shell opens by name with the view model their NavPage row names:
+''' what their parameterless constructors load.
 ''' </summary>
 <Collection("DataServices")>
 Public Class PagesTests

@@ -1,4 +1,4 @@
-''' <summary>Issue 55: a vendor's high-risk flag after a high-risk save and removal, and the breastfeeding mother of multiples' packages of Edit Category Maximums.</summary>
+''' <summary>A vendor's high-risk flag after a high-risk save and removal, and the breastfeeding mother of multiples' packages of Edit Category Maximums.</summary>
 <Collection("DataServices")>
 Public Class VendorFolderHighRiskAndPackagesTests
 

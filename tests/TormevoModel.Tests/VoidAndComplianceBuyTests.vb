@@ -1,7 +1,7 @@
 ''' <summary>
-''' Issue 55 items 1 and 2: a voided instrument reads back voided with its void, and compliance buy instruments are found by
-''' the page's read-back to print; issue 58 item 1: they are read back with their foods to print, through the model against
-''' the data-services stand-in, as the pages take them; issue 69 item 1: a redeemed one is offered to Compliance Buy; issue 72:
+''' A voided instrument reads back voided with its void, and compliance buy instruments are found by
+''' the page's read-back to print; they are read back with their foods to print, through the model against
+''' the data-services stand-in, as the pages take them; a redeemed one is offered to Compliance Buy
 ''' within a window on its redemption date.
 ''' </summary>
 <Collection("DataServices")>
