@@ -57,7 +57,6 @@ Public Class AppointmentService
         Return Table(Of StaffEvent).Find(ID)
     End Function
 
-    ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied) Implements IAppointmentDataService.GetTemplateApplieds
         Return Table(Of TemplateApplied).Where(Function(t) t.ClinicID = CurrentClinicID)

@@ -193,7 +193,6 @@ Public Class CommonService
         Return Table(Of WICElementRangeValidation).All()
     End Function
 
-    ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
         ' The local agencies and clinics the organization (ID) serves, as last saved; Arg1 narrows them to a local agency,

@@ -244,8 +244,6 @@ Public Class FamilyService
         Return If(doc Is Nothing, Nothing, doc.Content)
     End Function
 
-    ' --- end b8 ---
-
     Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual) Implements IFamilyDataService.GetSanctionedIndividuals
         Dim rows = Table(Of SanctionedIndividual).Where(Function(s) s.CaseSanctionID = CaseSanctionID)
         For Each row In rows

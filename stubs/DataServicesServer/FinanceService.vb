@@ -245,7 +245,6 @@ Public Class FinanceService
         Next
     End Sub
 
-    ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
         ' The state agency's close of the month (ID); a month not closed yet gets a new, unsaved one.

@@ -47,7 +47,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetStaffEventByID(ID As Integer) As StaffEvent
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of TemplateApplied)

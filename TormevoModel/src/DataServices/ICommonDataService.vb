@@ -119,7 +119,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetWICElementRanges() As List(Of WICElementRangeValidation)
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic)

@@ -142,8 +142,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Function GetTelehealthPortalDocument(TelehealthDocumentID As Integer) As Byte()
 
-        ' --- end b8 ---
-
         ''' <summary>The individuals a case sanction applies to, with their names.</summary>
         <OperationContract()>
         Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of SanctionedIndividual)

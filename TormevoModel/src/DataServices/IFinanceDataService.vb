@@ -128,7 +128,6 @@ Namespace Tormevo.Model
         <OperationContract()>
         Sub SaveCaseloadTrialClinics(Caseloads As List(Of CaseloadTrialClinic), UpdateLocalAgencyCaseload As Boolean)
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         <OperationContract()>
         Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose

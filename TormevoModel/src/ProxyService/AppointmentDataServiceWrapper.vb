@@ -55,7 +55,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetStaffEventByID(ID)
         End Function
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         Public Function GetTemplateApplieds(CurrentClinicID As Integer) As List(Of Model.TemplateApplied) Implements Model.IAppointmentDataService.GetTemplateApplieds
             Return Service.GetTemplateApplieds(CurrentClinicID)

@@ -136,7 +136,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetWICElementRanges()
         End Function
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
             Return Service.GetOutreachOrganizationToClinics(ID, Arg1, Arg2)

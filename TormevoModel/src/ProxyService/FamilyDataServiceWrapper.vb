@@ -176,8 +176,6 @@ Namespace Tormevo.ProxyService
             Return Service.GetTelehealthPortalDocument(TelehealthDocumentID)
         End Function
 
-        ' --- end b8 ---
-
         Public Function GetSanctionedIndividuals(CaseSanctionID As Integer) As List(Of Model.SanctionedIndividual) Implements Model.IFamilyDataService.GetSanctionedIndividuals
             Return Service.GetSanctionedIndividuals(CaseSanctionID)
         End Function

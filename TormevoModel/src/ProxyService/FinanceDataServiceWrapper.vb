@@ -149,7 +149,6 @@ Namespace Tormevo.ProxyService
             Service.SaveCaseloadTrialClinics(Caseloads, UpdateLocalAgencyCaseload)
         End Sub
 
-        ' --- end b8 ---
         ' Food-benefit and M-O operations
         Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As Model.MonthEndClose Implements Model.IFinanceDataService.GetMonthEndCloseByParticipationMonth
             Return Service.GetMonthEndCloseByParticipationMonth(ID, StateAgencyID)
