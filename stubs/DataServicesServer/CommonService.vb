@@ -194,12 +194,12 @@ Public Class CommonService
     End Function
 
     ' Food-benefit and M-O operations
-    Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
-        ' The local agencies and clinics the organization (ID) serves, as last saved; Arg1 narrows them to a local agency,
-        ' Arg2 to a clinic (0: the agency-level links).
+    Public Function GetOutreachOrganizationToClinics(ID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
+        ' The local agencies and clinics the organization (ID) serves, as last saved; LocalAgencyID narrows them to a local agency,
+        ' ClinicID to a clinic (0: the agency-level links).
         Dim links As List(Of OutreachOrganizationToClinic) = Nothing
         If Not s_OutreachServedBy.TryGetValue(ID, links) Then Return New List(Of OutreachOrganizationToClinic)
-        Return links.Where(Function(l) (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value)).ToList()
+        Return links.Where(Function(l) (Not LocalAgencyID.HasValue OrElse l.LocalAgencyID = LocalAgencyID.Value) AndAlso (Not ClinicID.HasValue OrElse l.ClinicID = ClinicID.Value)).ToList()
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID

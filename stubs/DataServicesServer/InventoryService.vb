@@ -38,13 +38,13 @@ Public Class InventoryService
         Return Table(Of InventoryTransaction).Find(CInt(ID))
     End Function
 
-    Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
+    Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, FamilyID As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests
         ' The requests to and from the warehouses, in the status and of the product type (Nothing or 0: any);
-        ' Arg3, when given, is the family the request is for.
+        ' FamilyID, when given, is the family the request is for.
         Dim requests = Table(Of InventoryTransferRequest).Where(Function(r) (ToLocationWarehouseId.GetValueOrDefault() = 0 OrElse r.ToWarehouseID = ToLocationWarehouseId.Value) AndAlso
                                                                     (FromLocationWarehouseId.GetValueOrDefault() = 0 OrElse r.FromWarehouseID.GetValueOrDefault() = FromLocationWarehouseId.Value) AndAlso
                                                                     (StatusId.GetValueOrDefault() = 0 OrElse r.ctInventoryTransferRequestStatusID = StatusId.Value) AndAlso
-                                                                    (ProductTypeId.GetValueOrDefault() = 0 OrElse r.ProductTypeID = ProductTypeId.Value) AndAlso (Not Arg3.HasValue OrElse r.FamilyID = Arg3.Value))
+                                                                    (ProductTypeId.GetValueOrDefault() = 0 OrElse r.ProductTypeID = ProductTypeId.Value) AndAlso (Not FamilyID.HasValue OrElse r.FamilyID = FamilyID.Value))
         For Each request In requests
             request.FromWarehouse = If(request.FromWarehouseID.HasValue, Table(Of Warehouse).Find(request.FromWarehouseID.Value), Nothing)
             If [Enum].IsDefined(GetType(InventoryTransferRequestStatus), request.ctInventoryTransferRequestStatusID) Then

@@ -474,16 +474,16 @@ Public Class VendorService
         Return Table(Of ObligationRedemptionPercentage).Where(Function(p) p.CalculationDate.Date = SelectedCalculationDate.Date)
     End Function
 
-    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
+    Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, IncludePaid As Boolean) As Decimal Implements IVendorDataService.CalculateProbableFoodInstrumentObligation
         ' What the state agency's food instruments of the participation month (ID) will probably cost: each unpaid,
         ' unexpired instrument's obligation times the latest redemption percentage of its creation status (100 when none
-        ' is calculated); Arg2 adds what the paid ones cost.
+        ' is calculated); IncludePaid adds what the paid ones cost.
         Dim latest = Table(Of ObligationRedemptionPercentage).All().GroupBy(Function(p) p.ctFICreationStatusID).
             ToDictionary(Function(g) g.Key, Function(g) g.OrderByDescending(Function(p) p.CalculationDate).First().RedemptionPercentage)
         Dim total As Decimal = 0
         For Each fi In Table(Of FoodInstrument).Where(Function(f) f.ParticipationMonthID = ID AndAlso StateAgencyIDOfClinic(f.ClinicID) = StateAgencyID)
             If fi.PaidAmount <> 0 Then
-                If Arg2 Then total += fi.PaidAmount
+                If IncludePaid Then total += fi.PaidAmount
             ElseIf Not fi.IsExpired Then
                 total += fi.ObligationAmount * If(latest.ContainsKey(fi.ctFICreationStatusID), latest(fi.ctFICreationStatusID), 100D) / 100D
             End If

@@ -100,8 +100,8 @@ Namespace Tormevo.Model
 
 
         ''' <summary>Issues the new instruments on the online (state) server, as IssueFoodInstruments does for an offline one.</summary>
-        Public Shared Function IssueFoodInstruments(NewFoodInstruments As List(Of FoodInstrument), Arg2 As Integer, Optional Online As Boolean = Nothing) As List(Of FoodInstrument)
-            Return IssueFoodInstruments(0, NewFoodInstruments, Arg2, Online)
+        Public Shared Function IssueFoodInstruments(NewFoodInstruments As List(Of FoodInstrument), StartingSerialNumber As Integer, Optional Online As Boolean = Nothing) As List(Of FoodInstrument)
+            Return IssueFoodInstruments(0, NewFoodInstruments, StartingSerialNumber, Online)
         End Function
 
         ''' <summary>

@@ -23,8 +23,8 @@ Namespace Tormevo.Model
         Public Property ToWarehouseID As Integer
 
 
-        Public Shared Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult)
-            Return DataServicesFactory.GetInventoryDataService().SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
+        Public Shared Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, FamilyID As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult)
+            Return DataServicesFactory.GetInventoryDataService().SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, FamilyID, ProductTypeId)
         End Function
 
         Public Property FromWarehouse As Warehouse

@@ -15,8 +15,8 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetVendorDataService().GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
-        Public Shared Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal
-            Return DataServicesFactory.GetVendorDataService().CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
+        Public Shared Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, IncludePaid As Boolean) As Decimal
+            Return DataServicesFactory.GetVendorDataService().CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, IncludePaid)
         End Function
         ''' <summary>When the percentage was calculated.</summary>
         Public Property CalculationDate As Date

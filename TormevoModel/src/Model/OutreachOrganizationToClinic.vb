@@ -9,8 +9,8 @@ Namespace Tormevo.Model
 
         Public Property ClinicID As Integer
 
-        Public Shared Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic)
-            Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationToClinics(ID, Arg1, Arg2)
+        Public Shared Function GetOutreachOrganizationToClinics(ID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of OutreachOrganizationToClinic)
+            Return DataServicesFactory.GetCommonDataService().GetOutreachOrganizationToClinics(ID, LocalAgencyID, ClinicID)
         End Function
     End Class
 End Namespace

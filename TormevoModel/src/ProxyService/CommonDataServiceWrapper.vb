@@ -137,8 +137,8 @@ Namespace Tormevo.ProxyService
         End Function
 
         ' Food-benefit and M-O operations
-        Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
-            Return Service.GetOutreachOrganizationToClinics(ID, Arg1, Arg2)
+        Public Function GetOutreachOrganizationToClinics(ID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of Model.OutreachOrganizationToClinic) Implements Model.ICommonDataService.GetOutreachOrganizationToClinics
+            Return Service.GetOutreachOrganizationToClinics(ID, LocalAgencyID, ClinicID)
         End Function
 
         Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As Model.OutreachOrganization Implements Model.ICommonDataService.GetOutreachOrganizationByID

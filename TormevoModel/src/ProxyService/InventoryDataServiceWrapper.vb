@@ -32,8 +32,8 @@ Namespace Tormevo.ProxyService
             Return Service.GetInventoryTransaction(ID)
         End Function
 
-        Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, Arg3 As Integer?, ProductTypeId As Integer?) As List(Of Model.InventoryTransferRequestResult) Implements Model.IInventoryDataService.SearchInventoryTransferRequests
-            Return Service.SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, Arg3, ProductTypeId)
+        Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, FamilyID As Integer?, ProductTypeId As Integer?) As List(Of Model.InventoryTransferRequestResult) Implements Model.IInventoryDataService.SearchInventoryTransferRequests
+            Return Service.SearchInventoryTransferRequests(ToLocationWarehouseId, FromLocationWarehouseId, StatusId, FamilyID, ProductTypeId)
         End Function
 
         Public Function GetAllMCHProductInventory() As List(Of Model.MCHProductInventory) Implements Model.IInventoryDataService.GetAllMCHProductInventory

@@ -241,8 +241,8 @@ Namespace Tormevo.ProxyService
             Return Service.GetObligationRedemptionPercentagesbyCalculationDate(SelectedCalculationDate)
         End Function
 
-        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, Arg2 As Boolean) As Decimal Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
-            Return Service.CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, Arg2)
+        Public Function CalculateProbableFoodInstrumentObligation(StateAgencyID As Integer, ID As Integer, IncludePaid As Boolean) As Decimal Implements Model.IVendorDataService.CalculateProbableFoodInstrumentObligation
+            Return Service.CalculateProbableFoodInstrumentObligation(StateAgencyID, ID, IncludePaid)
         End Function
 
         Public Function GetAllManufacturers() As List(Of Model.Manufacturer) Implements Model.IVendorDataService.GetAllManufacturers
