@@ -86,7 +86,7 @@ Public Class AppointmentService
     End Function
 
     Public Function GetNutritionEducationTopicByID(ID As Integer) As NutritionEducationTopic Implements IAppointmentDataService.GetNutritionEducationTopicByID
-        Return Table(Of NutritionEducationTopic).Find(CInt(ID))
+        Return Table(Of NutritionEducationTopic).Find(ID)
     End Function
 
     Public Function GetNutritionEducationTopics() As IList(Of NutritionEducationTopic) Implements IAppointmentDataService.GetNutritionEducationTopics

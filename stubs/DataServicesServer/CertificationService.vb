@@ -120,7 +120,7 @@ Public Class CertificationService
 
     ' Food-benefit and M-O operations
     Public Function GetMedicalDocumentation(ActivityId As Integer) As MedicalDocumentation Implements ICertificationDataService.GetMedicalDocumentation
-        Return Table(Of MedicalDocumentation).Find(CInt(ActivityId))
+        Return Table(Of MedicalDocumentation).Find(ActivityId)
     End Function
 
     ' Appointments, clinic hours and calendar operations

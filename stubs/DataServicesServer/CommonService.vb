@@ -203,7 +203,7 @@ Public Class CommonService
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
-        Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
+        Return Table(Of OutreachOrganization).Find(OutreachOrganizationID)
     End Function
 
     Public Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType) Implements ICommonDataService.GetOutreachOrganizationTypes
@@ -225,7 +225,7 @@ Public Class CommonService
     End Function
 
     Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
-        Return Table(Of OutreachOrganizationSite).Find(CInt(ID))
+        Return Table(Of OutreachOrganizationSite).Find(ID)
     End Function
 
     Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
@@ -248,7 +248,7 @@ Public Class CommonService
     End Function
 
     Public Function GetOrganization(OrganizationID As Integer) As Organization Implements ICommonDataService.GetOrganization
-        Return Table(Of Organization).Find(CInt(OrganizationID))
+        Return Table(Of Organization).Find(OrganizationID)
     End Function
 
     Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId

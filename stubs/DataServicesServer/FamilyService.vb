@@ -663,10 +663,10 @@ Public Class FamilyService
         If (IsCaretaker OrElse IsProxy) AndAlso String.IsNullOrWhiteSpace(ParticipantID) AndAlso String.IsNullOrWhiteSpace(MedicaidNumber) Then
             For Each family As Family In Table(Of Family).All()
                 Dim people As New List(Of Tuple(Of Integer, String, String, String, Date?))
-                If IsCaretaker AndAlso family.CareTaker IsNot Nothing Then people.Add(New Tuple(Of Integer, String, String, String, Date?)(CInt(family.CareTaker.ID), CStr(family.CareTaker.FirstName), CStr(family.CareTaker.MiddleName), CStr(family.CareTaker.LastName), CType(family.CareTaker.DateOfBirth, Date?)))
+                If IsCaretaker AndAlso family.CareTaker IsNot Nothing Then people.Add(New Tuple(Of Integer, String, String, String, Date?)(family.CareTaker.ID, family.CareTaker.FirstName, family.CareTaker.MiddleName, family.CareTaker.LastName, family.CareTaker.DateOfBirth))
                 If IsProxy Then
                     For Each proxy In {family.Proxy1, family.Proxy2}.Where(Function(p) p IsNot Nothing)
-                        people.Add(New Tuple(Of Integer, String, String, String, Date?)(CInt(proxy.ID), CStr(proxy.FirstName), CStr(proxy.MiddleName), CStr(proxy.LastName), CType(proxy.DateOfBirth, Date?)))
+                        people.Add(New Tuple(Of Integer, String, String, String, Date?)(proxy.ID, proxy.FirstName, proxy.MiddleName, proxy.LastName, proxy.DateOfBirth))
                     Next
                 End If
                 For Each person In people.Where(Function(p) nameMatches(p.Item2, FirstName, IsFirstNameExact) AndAlso nameMatches(p.Item4, LastName, IsLastNameExact) AndAlso

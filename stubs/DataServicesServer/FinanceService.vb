@@ -345,7 +345,7 @@ Public Class FinanceService
     End Function
 
     Public Function GetByID(ID As Integer) As MedicaidBillingFile Implements IFinanceDataService.GetByID
-        Return Table(Of MedicaidBillingFile).Find(CInt(ID))
+        Return Table(Of MedicaidBillingFile).Find(ID)
     End Function
 
     Public Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFiltered

@@ -206,7 +206,7 @@ Public Class FoodService
     End Function
 
     Public Function GetProduct(ProductID As Integer) As Product Implements IFoodDataService.GetProduct
-        Return Table(Of Product).Find(CInt(ProductID))
+        Return Table(Of Product).Find(ProductID)
     End Function
 
     Public Function GetAllFoodCategories() As List(Of FoodCategory) Implements IFoodDataService.GetAllFoodCategories
@@ -220,7 +220,7 @@ Public Class FoodService
     End Function
 
     Public Function GetFoodSubcategory(FoodSubcategoryID As Integer) As FoodSubcategory Implements IFoodDataService.GetFoodSubcategory
-        Return Table(Of FoodSubcategory).Find(CInt(FoodSubcategoryID))
+        Return Table(Of FoodSubcategory).Find(FoodSubcategoryID)
     End Function
 
     Public Function GetAllFoodSubcategoriesAllowed(ID As Integer) As IList(Of FoodSubcategory) Implements IFoodDataService.GetAllFoodSubcategoriesAllowed
@@ -326,7 +326,7 @@ Public Class FoodService
     End Function
 
     Public Function GetEBTRedemptionTransactionByID(EBTRedemptionTransactionID As Integer) As EBTRedemptionTransaction Implements IFoodDataService.GetEBTRedemptionTransactionByID
-        Return Table(Of EBTRedemptionTransaction).Find(CInt(EBTRedemptionTransactionID))
+        Return Table(Of EBTRedemptionTransaction).Find(EBTRedemptionTransactionID)
     End Function
 
     Public Function GetAllEBTTransactionDetailsForClinicView(StartDate As Date, EndDate As Date, ID As Integer) As List(Of JournalTransactionHistory) Implements IFoodDataService.GetAllEBTTransactionDetailsForClinicView
@@ -357,7 +357,7 @@ Public Class FoodService
     End Function
 
     Public Function GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID As Integer) As EBTRedemptionTransactionDetail Implements IFoodDataService.GetEBTRedemptionTransactionDetail
-        Return Table(Of EBTRedemptionTransactionDetail).Find(CInt(EBTRedemptionTransactionDetailID))
+        Return Table(Of EBTRedemptionTransactionDetail).Find(EBTRedemptionTransactionDetailID)
     End Function
 
     Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
@@ -826,7 +826,7 @@ Public Class FoodService
         Dim vendor As Vendor = Table(Of Vendor).Find(Transaction.VendorID)
         Return New JournalTransactionHistory With {.ActivityId = Transaction.ID, .ActivityTypeID = JournalActivityTypes.Purchases, .OccurrenceDate = Transaction.EBTTransactionDateTime,
             .ActivityDescription = "EBT redemption " & Transaction.PaidAmount.ToString("C"), .FamilyWICId = Transaction.FamilyWicID.ToString(),
-            .VendorName = vendor?.Name, .VendorWicId = If(vendor Is Nothing, Nothing, CStr(vendor.WicId))}
+            .VendorName = vendor?.Name, .VendorWicId = If(vendor Is Nothing, Nothing, vendor.WicId)}
     End Function
 
     ''' <summary>The vendor's EBT redemptions between the criteria's two days (any vendor when none is given).</summary>

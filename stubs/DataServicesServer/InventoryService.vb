@@ -35,7 +35,7 @@ Public Class InventoryService
     End Function
 
     Public Function GetInventoryTransaction(ID As Integer) As InventoryTransaction Implements IInventoryDataService.GetInventoryTransaction
-        Return Table(Of InventoryTransaction).Find(CInt(ID))
+        Return Table(Of InventoryTransaction).Find(ID)
     End Function
 
     Public Function SearchInventoryTransferRequests(ToLocationWarehouseId As Integer?, FromLocationWarehouseId As Integer?, StatusId As Integer?, FamilyID As Integer?, ProductTypeId As Integer?) As List(Of InventoryTransferRequestResult) Implements IInventoryDataService.SearchInventoryTransferRequests

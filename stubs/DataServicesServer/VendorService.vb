@@ -462,7 +462,7 @@ Public Class VendorService
     End Function
 
     Public Function GetMonitoringVisitByID(ID As Integer) As MonitoringVisit Implements IVendorDataService.GetMonitoringVisitByID
-        Return Table(Of MonitoringVisit).Find(CInt(ID))
+        Return Table(Of MonitoringVisit).Find(ID)
     End Function
 
     Public Function GetObligationRedemptionPercentageCalCulationDates() As List(Of Date) Implements IVendorDataService.GetObligationRedemptionPercentageCalCulationDates

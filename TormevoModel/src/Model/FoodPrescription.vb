@@ -106,7 +106,7 @@ Namespace Tormevo.Model
                           Dim _Subcategory = _F.GetFoodSubcategory()
                           Return _Subcategory IsNot Nothing AndAlso _Subcategory.IsMilk
                       End Function).
-                Sum(Function(_F) CDec(_F.InitialQuantity))
+                Sum(Function(_F) _F.InitialQuantity)
         End Function
     End Class
 
