@@ -15,8 +15,7 @@ Public Class LoginService
     End Function
 
     Public Function GetIPAddress() As String Implements ILoginDataService.GetIPAddress
-        Dim remote = CType(OperationContext.Current.IncomingMessageProperties(Channels.RemoteEndpointMessageProperty.Name), Channels.RemoteEndpointMessageProperty)
-        Return remote.Address
+        Return CType(OperationContext.Current.IncomingMessageProperties(Channels.RemoteEndpointMessageProperty.Name), Channels.RemoteEndpointMessageProperty).Address
     End Function
 
     Public Function GetUserByUserName(UserName As String) As AppUser Implements ILoginDataService.GetUserByUserName

@@ -11,8 +11,7 @@ Namespace Tormevo.Model.Lookup
 
         ''' <summary>The name kept for that reply code; Nothing when the code is not kept.</summary>
         Public Shared Function GetErrorCodeName(Code As String) As String
-            Dim kept As EBTErrorCode = Configuration.Current.EBTErrorCodes?.FirstOrDefault(Function(c) c.Code = Code)
-            Return kept?.Name
+            Return Configuration.Current.EBTErrorCodes?.FirstOrDefault(Function(c) c.Code = Code)?.Name
         End Function
 
     End Class

@@ -166,8 +166,7 @@ Namespace Tormevo.Model
 
         ''' <summary>Issues the individuals' food instruments to the family's EBT account, voiding first what an earlier failed issuance left.</summary>
         Public Shared Function IssueEBTBenefitsFirstCleaningUpAnyPreviousVoidErrorsForTheGivenFIs(LocationID As Integer, FamilyWicID As String, IndividualFoodInstruments As List(Of Tuple(Of Individual, List(Of FoodInstrument))), IsOffline As Boolean, RetryCount As Integer) As FoodIssuanceReturnObject
-            Dim foodInstruments = IndividualFoodInstruments.SelectMany(Function(t) t.Item2).ToList()
-            Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefits(LocationID, FamilyWicID, foodInstruments, IsOffline, RetryCount)
+            Return DataServicesFactory.GetFoodDataService().IssueEBTFoodBenefits(LocationID, FamilyWicID, IndividualFoodInstruments.SelectMany(Function(t) t.Item2).ToList(), IsOffline, RetryCount)
         End Function
 
         ''' <summary>
