@@ -460,11 +460,11 @@ Public Class AppointmentService
         ' Class modes: 1 opened, 2 partially conducted, 3 complete, 4 cancelled; attendee status 6 is postponed/cancelled.
         Return Table(Of NutritionEducationClass).Where(Function(c) c.ClinicID = Criteria.ClinicID AndAlso c.IsActive AndAlso
             c.ScheduledDate.Date >= Criteria.StartDate.Date AndAlso (Criteria.EndDate = Date.MinValue OrElse c.ScheduledDate.Date <= Criteria.EndDate.Date) AndAlso
-            c.ctNutritionEducationClassModeID <> 4 AndAlso Not (Criteria.NotFetchClosedClass AndAlso c.ctNutritionEducationClassModeID = 3) AndAlso
+            c.ctNutritionEducationClassModeID <> AppointmentModule.NutritionEducationClassMode.Canceled AndAlso Not (Criteria.NotFetchClosedClass AndAlso c.ctNutritionEducationClassModeID = AppointmentModule.NutritionEducationClassMode.Complete) AndAlso
             (Criteria.SelectedDays Is Nothing OrElse Criteria.SelectedDays.Count = 0 OrElse Criteria.SelectedDays.Contains(CInt(c.ScheduledDate.DayOfWeek))) AndAlso
             (Criteria.EducationTopicIDs Is Nothing OrElse Criteria.EducationTopicIDs.Count = 0 OrElse Criteria.EducationTopicIDs.Contains(c.TopicID)) AndAlso
             (Not Criteria.WICStaffID.HasValue OrElse Criteria.WICStaffID.Value = 0 OrElse Nullable.Equals(c.WICStaffID, Criteria.WICStaffID)) AndAlso
-            If(c.NutritionEducationClassAttendees, New List(Of NutritionEducationClassAttendee)).Where(Function(a) a.ctNutritionEducationStatusID <> 6).Count() <
+            If(c.NutritionEducationClassAttendees, New List(Of NutritionEducationClassAttendee)).Where(Function(a) a.ctNutritionEducationStatusID <> AppointmentModule.NutritionEducationStatus.PostponedCancelled).Count() <
                 If(Criteria.IncludeOverbookingSlots, Math.Max(c.MaximumCapacity, c.Capacity), c.Capacity)).
             OrderBy(Function(c) c.ScheduledDate).ThenBy(Function(c) c.ScheduledStartTime).ToList()
     End Function
@@ -608,7 +608,7 @@ Public Class AppointmentService
                     Table(Of MasterCalendarDay).Save(day)
                 End If
                 For Each slot In If(template.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot)).Where(Function(s) s.StartTime.HasValue AndAlso s.EndTime.HasValue AndAlso
-                                                                                                        (template.AppointmentTemplateDurationTypeID <> 2 OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)))
+                                                                                                        (template.AppointmentTemplateDurationTypeID <> AppointmentModule.AppointmentTemplateDurationType.Week OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)))
                     For place = 1 To Math.Max(1, slot.NumberOfConcurrencySlots.GetValueOrDefault(1))
                         Table(Of MasterCalendarSlot).Save(New MasterCalendarSlot With {
                             .MasterCalendarDay = day, .MasterCalendarDayID = day.ID, .StartTime = slot.StartTime.Value, .EndTime = slot.EndTime.Value, .IsOverbooking = slot.IsOverbookingSlot,
@@ -847,7 +847,7 @@ Public Class AppointmentService
                 Dim dayDate As Date = appliedDay.Item1
                 Dim slots = If(template.TimeSlots, New List(Of AppointmentSlotTemplateTimeSlot)).
                     Where(Function(s) Not s.IsOverbookingSlot AndAlso s.StartTime.HasValue AndAlso s.EndTime.HasValue AndAlso
-                                      (template.AppointmentTemplateDurationTypeID <> 2 OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)) AndAlso
+                                      (template.AppointmentTemplateDurationTypeID <> AppointmentModule.AppointmentTemplateDurationType.Week OrElse s.DayOfWeek = CInt(dayDate.DayOfWeek)) AndAlso
                                       s.AppointmentTypes IsNot Nothing AndAlso s.AppointmentTypes.Any(Function(l) l.AppointmentTypeID = original.AppointmentTypeID)).
                     OrderBy(Function(s) s.StartTime.Value)
                 Dim there = Table(Of Appointment).Where(Function(a) Not a.IsCancelled AndAlso a.ClinicID = ClinicID AndAlso a.ScheduledDate.Date = dayDate).
