@@ -27,7 +27,7 @@ Imports VM = Tormevo.Clinic.ViewModel
 
 ''' <summary>
 ''' The shell page: shows the view of each destination the navigation events name, with the payload's
-''' DataContext. Its own DataContext is 003's Shell (set in Shell.xaml).
+''' DataContext. Its own DataContext is TormevoClinicViewModel's Shell (set in Shell.xaml).
 ''' </summary>
 Partial Public Class ShellPage
     Inherits Page
@@ -57,7 +57,7 @@ Partial Public Class ShellPage
         AddHandler ShellViewModel.FloatingWindows.CollectionChanged, AddressOf OnFloatingWindowsChanged
     End Sub
 
-    ''' <summary>003's Shell, this page's DataContext.</summary>
+    ''' <summary>TormevoClinicViewModel's Shell, this page's DataContext.</summary>
     Private ReadOnly Property ShellViewModel As VM.Shell
         Get
             Return DirectCast(DataContext, VM.Shell)
