@@ -1,7 +1,7 @@
 Namespace Tormevo.Model.Security
 
     ' Permission codes (AppPermission.Code) that screens name through Tormevo.Model.Security, numbered
-    ' from 975001 on, a hundred to an enum, clear of the codes in SecurityCodes.vb and SecurityCodes.r7.vb.
+    ' from 975001 on, a hundred to an enum, clear of the codes in SecurityCodes.vb and SecurityCodes.Screens.vb.
 
     ''' <summary>Checked by MedicalDocumentationList.</summary>
     Public Enum Feature

@@ -2,7 +2,7 @@ Namespace Tormevo.Model
 
     ' More permission codes (AppPermission.Code) that screens check through SecurityManager, each enum
     ' under the name its screens use. Numbered from 981001, a hundred to an enum, so they meet neither
-    ' the screens' own numeric codes (10000 to 299999) nor the codes in SecurityCodes.vb and SecurityCodes.r7.vb.
+    ' the screens' own numeric codes (10000 to 299999) nor the codes in SecurityCodes.vb and SecurityCodes.Screens.vb.
 
     ''' <summary>Checked by VendorAlerts.</summary>
     Public Enum AccessCode
