@@ -193,18 +193,17 @@ Public Class CommonService
         Return Table(Of WICElementRangeValidation).All()
     End Function
 
-    ' --- end b8 ---
     ' Food-benefit and M-O operations
-    Public Function GetOutreachOrganizationToClinics(ID As Integer, Arg1 As Integer?, Arg2 As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
-        ' The local agencies and clinics the organization (ID) serves, as last saved; Arg1 narrows them to a local agency,
-        ' Arg2 to a clinic (0: the agency-level links).
+    Public Function GetOutreachOrganizationToClinics(ID As Integer, LocalAgencyID As Integer?, ClinicID As Integer?) As List(Of OutreachOrganizationToClinic) Implements ICommonDataService.GetOutreachOrganizationToClinics
+        ' The local agencies and clinics the organization (ID) serves, as last saved; LocalAgencyID narrows them to a local agency,
+        ' ClinicID to a clinic (0: the agency-level links).
         Dim links As List(Of OutreachOrganizationToClinic) = Nothing
         If Not s_OutreachServedBy.TryGetValue(ID, links) Then Return New List(Of OutreachOrganizationToClinic)
-        Return links.Where(Function(l) (Not Arg1.HasValue OrElse l.LocalAgencyID = Arg1.Value) AndAlso (Not Arg2.HasValue OrElse l.ClinicID = Arg2.Value)).ToList()
+        Return links.Where(Function(l) (Not LocalAgencyID.HasValue OrElse l.LocalAgencyID = LocalAgencyID.Value) AndAlso (Not ClinicID.HasValue OrElse l.ClinicID = ClinicID.Value)).ToList()
     End Function
 
     Public Function GetOutreachOrganizationByID(OutreachOrganizationID As Integer) As OutreachOrganization Implements ICommonDataService.GetOutreachOrganizationByID
-        Return Table(Of OutreachOrganization).Find(CInt(OutreachOrganizationID))
+        Return Table(Of OutreachOrganization).Find(OutreachOrganizationID)
     End Function
 
     Public Function GetOutreachOrganizationTypes() As List(Of Lookup.OutreachOrganizationType) Implements ICommonDataService.GetOutreachOrganizationTypes
@@ -226,7 +225,7 @@ Public Class CommonService
     End Function
 
     Public Function GetOutreachOrganizationSiteByID(ID As Integer) As OutreachOrganizationSite Implements ICommonDataService.GetOutreachOrganizationSiteByID
-        Return Table(Of OutreachOrganizationSite).Find(CInt(ID))
+        Return Table(Of OutreachOrganizationSite).Find(ID)
     End Function
 
     Public Function GetNavPages() As IList(Of NavPage) Implements ICommonDataService.GetNavPages
@@ -249,7 +248,7 @@ Public Class CommonService
     End Function
 
     Public Function GetOrganization(OrganizationID As Integer) As Organization Implements ICommonDataService.GetOrganization
-        Return Table(Of Organization).Find(CInt(OrganizationID))
+        Return Table(Of Organization).Find(OrganizationID)
     End Function
 
     Public Function DeleteNewsbyId(ID As Integer) As Boolean Implements ICommonDataService.DeleteNewsbyId

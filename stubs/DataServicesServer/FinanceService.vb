@@ -245,7 +245,6 @@ Public Class FinanceService
         Next
     End Sub
 
-    ' --- end b8 ---
     ' Food-benefit and M-O operations
     Public Function GetMonthEndCloseByParticipationMonth(ID As Integer, StateAgencyID As Integer) As MonthEndClose Implements IFinanceDataService.GetMonthEndCloseByParticipationMonth
         ' The state agency's close of the month (ID); a month not closed yet gets a new, unsaved one.
@@ -346,7 +345,7 @@ Public Class FinanceService
     End Function
 
     Public Function GetByID(ID As Integer) As MedicaidBillingFile Implements IFinanceDataService.GetByID
-        Return Table(Of MedicaidBillingFile).Find(CInt(ID))
+        Return Table(Of MedicaidBillingFile).Find(ID)
     End Function
 
     Public Function GetFiltered(Filter As MedicaidBillingFileFilter) As List(Of MedicaidBillingFile) Implements IFinanceDataService.GetFiltered
