@@ -80,7 +80,6 @@ Public Class EBTFarmersMarketCardIssuanceVM
     End Sub
 
 
-    ' Begin TFS #2338
     ''' <summary>
     ''' Loads the farmers market account and the card issuance and deactivation history for the individual.
     ''' </summary>
@@ -368,7 +367,6 @@ Public Class EBTFarmersMarketCardIssuanceVM
             Return m_FosterIndividualName
         End Get
     End Property
-    ' End TFS #2338
 
     Public Property ReplaceEBTCardControlVM As ReplaceEBTFarmersMarketCardControl
         Get
@@ -690,12 +688,12 @@ Public Class EBTFarmersMarketCardIssuanceVM
                     End If
 
                 End If
-            Catch ex As InsufficientOnHandInventoryException ' TFS 7335
+            Catch ex As InsufficientOnHandInventoryException
                 ' An inventory shortfall shows the exception's own message; any other exception
                 ' shows a generic failure.
-                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.EBTCardDeactivationFailedReason + ex.Message) ' TFS 7335
-            Catch ex As Exception ' TFS 7335
-                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.DeactivationFailed) ' TFS 7335
+                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.EBTCardDeactivationFailedReason + ex.Message)
+            Catch ex As Exception
+                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.DeactivationFailed)
             End Try
         End If
     End Sub
@@ -745,12 +743,12 @@ Public Class EBTFarmersMarketCardIssuanceVM
                     ShowEBTResponseSuccess(StringTable.EBTCardReplace.InformationalMessages.EBTCardReplaced)
 
                 End If
-            Catch ex As InsufficientOnHandInventoryException ' TFS 7335
+            Catch ex As InsufficientOnHandInventoryException
                 ' An inventory shortfall reuses the deactivation failure text, followed by the
                 ' exception message.
-                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.EBTCardDeactivationFailedReason + ex.Message) ' TFS 7335
-            Catch ex As Exception ' TFS 7335
-                PostStatusMessage(StringTable.EBTCardReplace.InformationalMessages.ReplacementFailed) ' TFS 7335
+                PostStatusMessage(StringTable.EBTCardDeactivation.InformationalMessages.EBTCardDeactivationFailedReason + ex.Message)
+            Catch ex As Exception
+                PostStatusMessage(StringTable.EBTCardReplace.InformationalMessages.ReplacementFailed)
             End Try
         End If
 
@@ -800,7 +798,7 @@ Public Class EBTFarmersMarketCardIssuanceVM
             m_SelectedMember = New IDCardMemberVM()
             m_SelectedMember.IsEnabled = False
 
-            ' Fix for Defect #5529 - Find out if the member already has EBT Card.
+            ' Find out if the member already has EBT Card.
             Dim personalCareCardIssuances As IList(Of FarmersMarketCardIssuance) = New List(Of FarmersMarketCardIssuance)
 
             ' Filter the returned EBT Card Issuances to only Parent/Gaurdian
@@ -825,7 +823,7 @@ Public Class EBTFarmersMarketCardIssuanceVM
             m_SelectedMember = New IDCardMemberVM()
             m_SelectedMember.IsEnabled = False
 
-            ' Fix for Defect #5529 - Find out if the member already has EBT Card.
+            ' Find out if the member already has EBT Card.
             Dim personalCareCardIssuances As IList(Of FarmersMarketCardIssuance) = New List(Of FarmersMarketCardIssuance)
 
             ' Filter the returned EBT Card Issuances to only Parent/Gaurdian
@@ -848,7 +846,7 @@ Public Class EBTFarmersMarketCardIssuanceVM
             m_SelectedMember = New IDCardMemberVM()
             m_SelectedMember.IsEnabled = False
 
-            ' Fix for Defect #5529 - Find out if the member already has EBT Card.
+            ' Find out if the member already has EBT Card.
             Dim personalCareCardIssuances As IList(Of FarmersMarketCardIssuance) = New List(Of FarmersMarketCardIssuance)
 
             ' Filter the returned EBT Card Issuances to only Parent/Gaurdian

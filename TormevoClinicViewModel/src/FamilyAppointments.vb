@@ -367,7 +367,7 @@ Public Class FamilyAppointments
 
     End Function
     Private Sub OnReScheduleAppointment(ByVal AppointmentToBeRescheduled As Model.Appointment)
-        ''Bug 7747 - Rescheduling Appointments
+        ''Rescheduling Appointments
         Dim sameSlotAppointments = m_Appointments.Where(Function(_A) DateTime.Compare(_A.Appointment.ScheduledDate, AppointmentToBeRescheduled.ScheduledDate) = 0 AndAlso _A.Appointment.ClinicID = AppointmentToBeRescheduled.ClinicID).Select(Function(_A) _A.Appointment).ToList()
 
         ' The scheduling view receives every listed appointment with the same ScheduledDate,
@@ -445,7 +445,7 @@ Public Class FamilyAppointments
 
     End Sub
     ''' <summary>
-    ''' Bug #8310: Cancel Future Appointments
+    ''' Cancel Future Appointments
     ''' </summary>
     Private Sub SaveCancelFutureAppointment()
 

@@ -1930,7 +1930,7 @@ Public Class FamilySearch
     ''' clinic is inactive; with no current clinic, access alone decides.
     ''' </summary>
     Public Shared Function CanCreateNewFamily() As Boolean
-        'Per change request, the New family button needs to be hidden if the browse and search page displays inactive clinics
+        'The New family button needs to be hidden if the browse and search page displays inactive clinics
         'we are hiding the create family function call for the same reason
         Dim HasAccess As Boolean = SecurityManager.HasAccess(10000, True)
         Dim IsFamilyInActiveClinic As Boolean

@@ -38,8 +38,8 @@ Public Class FamilySubsequentCertification
         Dim mbVM As New MessageBoxVM
         Me.MessageBoxVM = mbVM
 
-        '#3387 need to trim status available for subsequcertification as participants can be directly
-        '      certified w/o being added to service cart. Needs to populate the status.
+        'need to trim status available for subsequcertification as participants can be directly
+        'certified w/o being added to service cart. Needs to populate the status.
         Dim indHeaderDetailsColl As List(Of IndividualHeaderDetails) = ParticipantServicesNavigationManager.Current.CurrentFamilyAllIndividualHeaderDetails
 
         For Each i In m_Family.LivingIndividuals
@@ -48,8 +48,8 @@ Public Class FamilySubsequentCertification
             ' or Single throws and the screen cannot be built.
             Dim indHeaderDetails = indHeaderDetailsColl.Single(Function(_I) _I.IndividualID = individual.ID)
 
-            '#3863 If women participant application is pending certification/or closed then don't show on subsequent certification participant list
-            '#4820 Deleted participants which are previously added to SC for certification should not be listed in sub. cert. screen
+            'If women participant application is pending certification/or closed then don't show on subsequent certification participant list
+            'Deleted participants which are previously added to SC for certification should not be listed in sub. cert. screen
             Dim blnHasCertToProcess = False
             If individual.IsWoman Then
                 If Not ((indHeaderDetails.Status = WicStatus.PendingCertification) OrElse (indHeaderDetails.Status = WicStatus.Closed) OrElse (indHeaderDetails.Status = WicStatus.Deleted)) Then
@@ -59,7 +59,7 @@ Public Class FamilySubsequentCertification
                     If indHeaderDetails.Status = WicStatus.CertifiedTemped AndAlso indHeaderDetails.CertificationStartDate.Value.Date = TormevoDate.Today.Date Then
                         blnHasCertToProcess = False
                     Else
-                        '#4850 Not retrive participant if still in wait list state.
+                        'Not retrive participant if still in wait list state.
                         If individual.Application.ApplicationStatusID = 3 AndAlso individual.Application.InEligibilityDeterminationDate.HasValue Then
                             blnHasCertToProcess = Not (individual.Application.InEligibilityDeterminationDate.Value = TormevoDate.Today.Date)
                         Else
@@ -71,7 +71,7 @@ Public Class FamilySubsequentCertification
                 ' Every individual who is not a woman is treated as a Model.Child, so any other
                 ' individual type would fail this conversion.
                 Dim child As Model.Child = individual
-                'added a or condition for #7262(Issue no 3) to incluse difference of one day
+                'added a or condition to incluse difference of one day
                 If child.IsCategorilyEligible AndAlso Not ((indHeaderDetails.Status = WicStatus.PendingCertification) OrElse (indHeaderDetails.Status = WicStatus.Closed) OrElse (indHeaderDetails.Status = WicStatus.Deleted)) Then
                     ' DateDiff gives the fifth birthday minus the day after the cert end date. If
                     ' the end date is one day before the fifth birthday, the result is 0 and the
@@ -80,7 +80,7 @@ Public Class FamilySubsequentCertification
                     If indHeaderDetails.Status = WicStatus.CertifiedTemped AndAlso (indHeaderDetails.CertificationStartDate.Value = TormevoDate.Today.Date OrElse DateDiff(DateInterval.Day, indHeaderDetails.CertificationEndDate.Value.AddDays(1), child.DateOfBirth.AddYears(5)) <= 0) Then
                         blnHasCertToProcess = False
                     Else
-                        '#4850 Not retrive participant if still in wait list state.
+                        'Not retrive participant if still in wait list state.
                         If child.Application.ApplicationStatusID = 3 AndAlso child.Application.InEligibilityDeterminationDate.HasValue Then
                             blnHasCertToProcess = Not (child.Application.InEligibilityDeterminationDate.Value = TormevoDate.Today.Date)
                         Else
@@ -135,7 +135,6 @@ Public Class FamilySubsequentCertification
         End Set
     End Property
 
-    'For #4843
     Public Overrides Property PageIsReadOnly() As Boolean
         Get
             Return MyBase.PageIsReadOnly
@@ -209,7 +208,7 @@ Public Class FamilySubsequentCertification
 
 #Region "Private Functions"
 
-    '#4343 - For Permission
+    'For Permission
     Private Sub ResetPermissionOnChildView()
         If (Participants IsNot Nothing And Participants.Count > 0) Then
             ' Each row's setter re-raises ReApplyCommand, so its button re-evaluates access.
@@ -374,7 +373,6 @@ Public Class SubsequentCertificationEligibleParticipant
         End Get
     End Property
 
-    'For #4843
     Public Overrides Property PageIsReadOnly() As Boolean
         Get
             Return MyBase.PageIsReadOnly

@@ -70,7 +70,6 @@ Public Class FoodPrescriptionDetailHelper
     ''' Gets the food prescription for the detail item.
     ''' </summary>
     ''' <returns></returns>
-    ''' <remarks>Added for US3843.</remarks>
     Public ReadOnly Property FoodPrescription As FoodPrescription
         Get
             Return m_FoodPrescription
@@ -427,7 +426,6 @@ Public Class FoodPrescriptionDetailHelper
     ''' Gets the quantity for the detail item that is allowed.
     ''' </summary>
     ''' <returns></returns>
-    ''' <remarks>Added for US#3040.</remarks>
     Public ReadOnly Property MaximumAllowed As Decimal
         Get
             ' The medical-documentation quantity replaces the regular maximum only when its use is

@@ -51,7 +51,7 @@ Public Class GenerateInvoiceEBCIEBT
     Private m_PaidInvoice As Nullable(Of Boolean)
     Private m_EBCIHeader As String
     Private m_DayAfterEndDateOfLastInvoice As Date
-    '-- Begin: Variables for report control TFS 28333
+    '-- Begin: Variables for report control
     Private m_EBCIReport As ReportViewerControl
 
     Private m_RedeemedFoodCostRptParam As Decimal
@@ -122,7 +122,7 @@ Public Class GenerateInvoiceEBCIEBT
 
         If m_ReloadEBCIFromService Then
             EBCIResult = EBCICalculationResult.GetEBTEBCICalculationResult(SelectedInvoiceMonth.StartDate, SelectedInvoiceMonth.EndDate, SelectedStateAgency.ID, SelectedInvoiceMonth.ID)
-            'TFS 54515 Adjust the Redemption formula to use the reversed_date instead of the redemption_date
+            'Adjust the Redemption formula to use the reversed_date instead of the redemption_date
             Me.RedeemedFoodCost = String.Format("{0:C}", EBCIResult.EBTRedeemedFoodCost)
             Me.RebatesReceived = String.Format("{0:C}", EBCIResult.EBTRebatesInvoiceCost)
             ' Example: 10,000.00 redeemed less 1,500.00 in rebates gives 8,500.00. The same
@@ -134,7 +134,7 @@ Public Class GenerateInvoiceEBCIEBT
             Me.HouseholdCount = EBCIResult.HouseholdCount
 
             Me.EBTCardCount = EBCIResult.EBTCardCount
-            '-- Begin: Report Settings. TFS 28333
+            '-- Begin: Report Settings.
             m_RedeemedFoodCostRptParam = EBCIResult.EBTRedeemedFoodCost
             m_RebatesBilledRptParam = EBCIResult.EBTRebatesInvoiceCost
 
@@ -152,7 +152,7 @@ Public Class GenerateInvoiceEBCIEBT
         Me.TotalEBTCardCost = String.Format("{0:C}", Me.ConfigRequirementsEBCI.CostPerEBTCard * Me.EBTCardCount)
         'This variable is used to store EBT card cost calculation result
         m_EBTCardCalculation = Me.ConfigRequirementsEBCI.CostPerEBTCard * Me.EBTCardCount
-        '-- Begin: Report Settings. TFS 28333
+        '-- Begin: Report Settings.
         m_SubTotalFICostRptParam = If(m_EBTProcessingFeeCalculation.HasValue, m_EBTProcessingFeeCalculation.Value, Decimal.Zero)
         m_CheckStockCostRptParam = If(m_EBTCardCalculation.HasValue, m_EBTCardCalculation.Value, Decimal.Zero)
         '-- End:
@@ -497,8 +497,8 @@ Public Class GenerateInvoiceEBCIEBT
         Validate()
         ' Validate rejects only a total of exactly zero; negative totals pass.
         If IsValid Then
-            'TFS 46438 do not post $0 EBTs
-            'TFS 56936 accounts for negative numbers, only accounts for the zero case
+            'do not post $0 EBTs
+            'accounts for negative numbers, only accounts for the zero case
             Dim redeemfoodcostCalc As Decimal = If(m_RedeemedFoodCalculation.HasValue, m_RedeemedFoodCalculation.Value, Decimal.Zero)
             Dim ebtfeecalc As Decimal = If(m_EBTProcessingFeeCalculation.HasValue, m_EBTProcessingFeeCalculation.Value, Decimal.Zero)
             Dim ebtcardcalc As Decimal = If(m_EBTCardCalculation.HasValue, m_EBTCardCalculation.Value, Decimal.Zero)

@@ -124,7 +124,7 @@ Public Class ImmunizationContact
         ' Staff and contact date are overwritten on every load, including for an existing
         ' contact.
         m_ImmunizationContact.ContactStaffAppUser = AppUser.LoggedInUser
-        m_ImmunizationContact.ContactDate = TormevoDate.Today 'This change if for WI 115468 to auto populate the contact date.
+        m_ImmunizationContact.ContactDate = TormevoDate.Today 'This change is to auto populate the contact date.
         ' The same setting decides whether CheckImmunization shows history or sets the status.
         IsVisibleForAL = SystemConfiguration.Current.ImmunizationIntegrated
     End Sub

@@ -22,8 +22,6 @@ Partial Public Class ImportTemplates
     Private m_AppointmentSelectAllChecked As Boolean
     Private m_AppointmentTypeVisiable As Boolean
     ''' <summary>
-    ''' DE18031
-    ''' This was done for User Story US3666
     ''' The flag will help condut the check for Select All of 'Templates' and 'Appointment Types'
     ''' </summary>
     ''' <remarks></remarks>
@@ -48,7 +46,7 @@ Partial Public Class ImportTemplates
         m_IsCheckShowAll = False
         m_AppointmentSelectAllChecked = False
         m_AppointmentTypeVisiable = True
-        m_IsCheckSelectAll = False ' DE18031
+        m_IsCheckSelectAll = False
         ' Keep this ahead of the m_BothSelectedClinicsAreSameType branch below, because that
         ' branch reads the flag and nothing else in this method assigns it.
         SelectedSourceAndDestinationClinicIsSame()

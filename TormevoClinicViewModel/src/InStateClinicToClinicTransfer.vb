@@ -137,11 +137,11 @@ Public Class InStateClinicToClinicTransfer
         ' This must run before the clinic ID comparison below, because it sets m_CurrentClinic
         ' and m_ReceivingClinic.
         Me.DisplayFamilyClinicDetails()
-        'Adde for Defect 6234:When a Pending Signature of Participation delegation form is open for a withdrawn individual and an attempt is made to withdraw the other individual in the family, the system throws an error message.
+        'Added because when a Pending Signature of Participation delegation form is open for a withdrawn individual and an attempt is made to withdraw the other individual in the family, the system throws an error message.
         Dim individualids As List(Of Integer) = Me.m_Family.LivingIndividuals.Select(Function(_Ind) _Ind.ID).ToList()
         ' Only living individuals are checked for pending signature of participation forms.
         Dim PendingSignatureIDs As List(Of Integer) = Model.DelayedSignatureParticipation.GetIndividualIDListWithDelayedSignatureParticipations(individualids)
-        'Adde for Defect 6234:When a Pending Signature of Participation delegation form is open for a withdrawn individual and an attempt is made to withdraw the other individual in the family, the system throws an error message.            
+        'Added because when a Pending Signature of Participation delegation form is open for a withdrawn individual and an attempt is made to withdraw the other individual in the family, the system throws an error message.            
         If Me.m_ReceivingClinic.ID = Me.m_CurrentClinic.ID Then
             Me.ShowMessageBox(StringTable.ParticipantTransfer.InformationMessages.FamilyPushFail, "Information", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
             Me.EnableTransfer = False

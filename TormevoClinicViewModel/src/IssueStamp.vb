@@ -9,7 +9,6 @@ Imports Microsoft.Practices.Composite.Presentation.Commands
 ''' <summary>
 ''' Represents a VM for controls on the Issue Stamp authorization step.
 ''' </summary>
-''' <UserStory>#3911</UserStory>
 Public Class IssueStamp
     Inherits ViewModelBase
 
