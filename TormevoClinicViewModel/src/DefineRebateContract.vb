@@ -539,7 +539,7 @@ Public Class DefineRebateContract
             Dim subcategory As FoodSubcategory = FoodSubcategory.GetFoodSubcategory(_RebateContractDetail.FoodSubcategoryID)
             productdetailvm.UPCDescription = UPC.GetUpc(_RebateContractDetail.UPCID, Nothing).UpcDisplay
             productdetailvm.ID = _RebateContractDetail.ID
-            productdetailvm.EffectiveStartDate = CDate(_RebateContractDetail.EffectiveStartDate)
+            productdetailvm.EffectiveStartDate = _RebateContractDetail.EffectiveStartDate
             productdetailvm.RebateAmount = _RebateContractDetail.RebateAmount
             productdetailvm.WholesalePrice = _RebateContractDetail.WholeSaleAmount
             productdetailvm.SubCategoryDescription = subcategory.Description

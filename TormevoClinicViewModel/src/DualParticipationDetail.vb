@@ -437,7 +437,7 @@ Public Class DualParticipationDetail
                 If m_Participant2.IsOtherState Then
                     .DisassociateOtherStateParticipantID = CLng(m_Participant2.IndividualID)
                 Else
-                    .DisassociateIndividualID = CInt(m_Participant2.IndividualID)
+                    .DisassociateIndividualID = m_Participant2.IndividualID
                 End If
             End With
             disassociateRequest.AddOrUpdate()

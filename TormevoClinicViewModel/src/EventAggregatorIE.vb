@@ -389,7 +389,7 @@ Public Class IssueIdentificationDocument
             m_CardIssuance.ParentGuardianCareTaker = ReplaceIDCardVM.CardIssuanceVM.CardIssuance.ParentGuardianCareTaker
             m_CardIssuance.Proxy = ReplaceIDCardVM.CardIssuanceVM.CardIssuance.Proxy
             ' The family ID comes from the deactivation record returned by DeactivateIDCard.
-            m_CardIssuance = m_CardIssuance.IssueIDCard(ReplaceIDCardVM.NewCardNumber, CInt(m_CardDeactivation.FamilyID), m_Family.ClinicID, m_FosterIndividual, IsFoster)
+            m_CardIssuance = m_CardIssuance.IssueIDCard(ReplaceIDCardVM.NewCardNumber, m_CardDeactivation.FamilyID, m_Family.ClinicID, m_FosterIndividual, IsFoster)
         End If
 
         ' A Nothing result from IssueIDCard is reported as no ID cards in inventory. At this

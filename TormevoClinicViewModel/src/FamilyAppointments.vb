@@ -451,8 +451,8 @@ Public Class FamilyAppointments
 
         Dim lstOfAppointments As List(Of Integer) = New List(Of Integer)
 
-        ' Only ticked rows are sent, and their IDs are converted to Integer.
-        lstOfAppointments = CancelFutureAppointmentsVM.Appointments.Where(Function(_Item) _Item.IsSelected = True).Select(Function(_Item) CType(_Item.ID, Integer)).ToList()
+        ' Only ticked rows are sent, by their IDs.
+        lstOfAppointments = CancelFutureAppointmentsVM.Appointments.Where(Function(_Item) _Item.IsSelected = True).Select(Function(_Item) _Item.ID).ToList()
 
         ' SelectedAppointmentCancelReason must be set before saving. Reading ID from Nothing
         ' throws.

@@ -428,13 +428,13 @@ Public Class FamilyEcoSocialSummaryControl
     ''' </summary>
     Public ReadOnly Property IsFamilyMigrant As Boolean?
         Get
-            Return CBool(Not IsNothing(Family.MigrantStatus))
+            Return Not IsNothing(Family.MigrantStatus)
         End Get
     End Property
 
     Public ReadOnly Property IsFamilyHomeless As Boolean?
         Get
-            Return CBool(Not IsNothing(Family.HomelessStatus))
+            Return Not IsNothing(Family.HomelessStatus)
         End Get
     End Property
     Private ReadOnly Property SocialContact As Model.SocialContact

@@ -1229,7 +1229,7 @@ Public Class FamilySearch
     End Function
 
     Private Sub OnAddFamilyMember(ByVal Value As Object)
-        EventAggregatorservice.EventService.GetEvent(Of ParticipantServicesNavigateEvent)().Publish(CStr("ApplicantView"))
+        EventAggregatorservice.EventService.GetEvent(Of ParticipantServicesNavigateEvent)().Publish("ApplicantView")
     End Sub
 
     ''' <summary>
@@ -1777,13 +1777,13 @@ Public Class FamilySearch
             ' If no scope flag is set, vendorId and locationId stay 0. The selection for the
             ' active scope is dereferenced here, so it must not be Nothing.
             If IsLocationStateWide = True Then
-                vendorId = CType(SelectedStateAgency.ID, Integer)
+                vendorId = SelectedStateAgency.ID
                 locationId = CType(LocationContext.StateWide, Short)
             ElseIf IsLocationLocalAgency = True Then
-                vendorId = CType(SelectedLocalAgency.ID, Integer)
+                vendorId = SelectedLocalAgency.ID
                 locationId = CType(LocationContext.LocalAgency, Short)
             ElseIf IsLocationClinic = True Then
-                vendorId = CType(SelectedClinic.ID, Integer)
+                vendorId = SelectedClinic.ID
                 locationId = CType(LocationContext.Clinic, Short)
             End If
             'Get reuslt if IsParticipant checked only and MedicaidNumber is not null, ignoring SSN

@@ -134,7 +134,7 @@ Public Class FiftyPercentAnalysis
                                                                                      Clinic.ViewModel.Events.StatusMessageTypeEnum.Informational)
             EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.ShowStatusMessageBoxEvent)().Publish(eventArgs)
             PageIsDirty = False
-            EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent)().Publish(CStr("VendorAuthorization"))
+            EventAggregatorservice.EventService.GetEvent(Of Clinic.ViewModel.Events.VendorServicesNavigateEvent)().Publish("VendorAuthorization")
         Else
             IsValidationErrorSummaryVisible = True
         End If

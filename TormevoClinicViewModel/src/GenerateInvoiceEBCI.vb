@@ -511,40 +511,40 @@ Public Class GenerateInvoiceEBCI
 			m_StateAccountingPreTransaction.LevelInfoID = levelinfibciexp.ID
 			' The adjustment is not part of this amount. It is saved on its own against the
 			' invoice ID below, while GrandTotal on screen does include it.
-			m_StateAccountingPreTransaction.Amount = CType(redeemedFoodCalc + foodInstrumentCalc + CheckStockCalc, Decimal)
+			m_StateAccountingPreTransaction.Amount = redeemedFoodCalc + foodInstrumentCalc + CheckStockCalc
 			m_StateAccountingPreTransaction.StartDate = TormevoDate.Today.Date
 			' The pre-transaction is saved first because its ID becomes the invoice's
 			' StateAccountingPreTransactionID. The invoice ID in turn keys the adjustment and
 			' the settings.
-			m_StateAccountingPreTransaction.ID = CInt(m_StateAccountingPreTransaction.Save())
+			m_StateAccountingPreTransaction.ID = m_StateAccountingPreTransaction.Save()
 
 			' AP 2  Create a StateAgencyInvoice record
 			'right now we are only saving the month and year of the date selected 
 			'we are saving the day as the first of the month because there is no date field for the day
 
-			m_StateAgencyInvoice.StateAccountingPreTransactionID = CInt(m_StateAccountingPreTransaction.ID)
-			m_StateAgencyInvoice.StateAgencyID = CInt(SelectedStateAgency.ID)
+			m_StateAgencyInvoice.StateAccountingPreTransactionID = m_StateAccountingPreTransaction.ID
+			m_StateAgencyInvoice.StateAgencyID = SelectedStateAgency.ID
 			m_StateAgencyInvoice.LastRedemptionDate = SelectedInvoiceMonth.Description 'Full Date
 
 			'New 
 			m_StateAgencyInvoice.IsPaid = PaidInvoice
 			m_StateAgencyInvoice.IsEBT = False
 
-			m_StateAgencyInvoice.ID = CInt(m_StateAgencyInvoice.SaveOrUpdateStateAgencyInvoice())
+			m_StateAgencyInvoice.ID = m_StateAgencyInvoice.SaveOrUpdateStateAgencyInvoice()
 
 			'Calculate and set the next day after last invoice.
 			m_DayAfterEndDateOfLastInvoice = m_StateAgencyInvoice.LastRedemptionDate.AddMonths(1)
 
 			'Save any invoice adjustment
 			If EBCIInvoiceAdjustment IsNot Nothing AndAlso EBCIInvoiceAdjustment.Amount <> 0 Then
-				EBCIInvoiceAdjustment.SaveAdjustment(CType(m_StateAgencyInvoice.ID, Integer))
+				EBCIInvoiceAdjustment.SaveAdjustment(m_StateAgencyInvoice.ID)
 			End If
 
 			'### for EBCI #####
 			If (m_StateAgencyInvoiceSetting Is Nothing) Then
 				m_StateAgencyInvoiceSetting = New StateAgencyInvoiceSetting
 			End If
-			m_StateAgencyInvoiceSetting.StateAgencyInvoiceID = CInt(m_StateAgencyInvoice.ID)
+			m_StateAgencyInvoiceSetting.StateAgencyInvoiceID = m_StateAgencyInvoice.ID
 			m_StateAgencyInvoiceSetting.PerItemFeeChargedByNC = Decimal.Zero
 			m_StateAgencyInvoiceSetting.BankProcessingFeePerItem = If(ConfigRequirementsEBCI.BankProcessingFee Is Nothing, Decimal.Zero, ConfigRequirementsEBCI.BankProcessingFee)
 			m_StateAgencyInvoiceSetting.CheckStock = If(ConfigRequirementsEBCI.CheckStock Is Nothing, 0, ConfigRequirementsEBCI.CheckStock)

@@ -61,7 +61,7 @@ Public Class IncomeDetailVM
             m_IncomeProof = value
             ' Keeps the model's lookup in step with the wrapper; assigning Nothing clears the
             ' model's proof.
-            m_IncomeDetail.IncomeProof = CType(If(m_IncomeProof Is Nothing, Nothing, m_IncomeProof.IncomeProofModel), Model.Lookup.IncomeProof)
+            m_IncomeDetail.IncomeProof = If(m_IncomeProof Is Nothing, Nothing, m_IncomeProof.IncomeProofModel)
             PageIsDirty = True
             RaisePropertyChanged("IncomeProof")
         End Set
@@ -76,7 +76,7 @@ Public Class IncomeDetailVM
         End Get
         Set(value As IncomeSource)
             m_IncomeSource = value
-            m_IncomeDetail.IncomeSource = CType(If(m_IncomeSource Is Nothing, Nothing, m_IncomeSource.IncomeSourceModel), Model.Lookup.IncomeSource)
+            m_IncomeDetail.IncomeSource = If(m_IncomeSource Is Nothing, Nothing, m_IncomeSource.IncomeSourceModel)
             PageIsDirty = True
             RaisePropertyChanged("IncomeSource")
         End Set

@@ -544,7 +544,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         ' rowCount starts at 1 because row 0 is the header.
                         AnthroTableRow1 = Table2.RowGroups(0).Rows(rowCount)
                         cellparagraph = New Paragraph
-                        cellparagraph.Inlines.Add(New Run(CDate(AnthroCV.MeasurementDate).ToShortDateString))
+                        cellparagraph.Inlines.Add(New Run(AnthroCV.MeasurementDate.ToShortDateString))
                         cellparagraph.Margin = New Thickness(0.0)
                         cellparagraph.Padding = New Thickness(0.0)
                         tablecell = New TableCell()
@@ -673,7 +673,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         Table2.RowGroups(0).Rows.Add(New TableRow)
                         AnthroTableRow1 = Table2.RowGroups(0).Rows(rowCount)
                         cellparagraph = New Paragraph
-                        cellparagraph.Inlines.Add(New Run(CDate(AnthroCV.MeasurementDate).ToShortDateString))
+                        cellparagraph.Inlines.Add(New Run(AnthroCV.MeasurementDate.ToShortDateString))
                         cellparagraph.Margin = New Thickness(0.0)
                         cellparagraph.Padding = New Thickness(0.0)
                         cellparagraph.LineHeight = 20.0

@@ -60,7 +60,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 t2.RowGroups(0).Rows.Add(New TableRow)
                 ' Row 0 holds the two underlined headings. Row 1, selected below, holds the
                 ' condition lists in the same left-to-right order.
-                tr = DirectCast(t2.RowGroups(0).Rows(0), TableRow)
+                tr = t2.RowGroups(0).Rows(0)
 
                 Dim l_mh As New List
                 p = New Paragraph
@@ -77,7 +77,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 tr.Cells.Add(New TableCell(p))
                 t2.RowGroups(0).Rows.Add(New TableRow)
 
-                tr = DirectCast(t2.RowGroups(0).Rows(1), TableRow)
+                tr = t2.RowGroups(0).Rows(1)
                 ' The ObservableCollection constructor copies the items, so the loop runs over
                 ' a snapshot. An empty collection gives a single "(No Data)" item, so the cell
                 ' is never blank.
@@ -121,7 +121,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 t2.RowGroups(0).Rows.Add(New TableRow)
                 tr = New TableRow
                 t2.RowGroups(0).Rows.Add(New TableRow)
-                tr = DirectCast(t2.RowGroups(0).Rows(0), TableRow)
+                tr = t2.RowGroups(0).Rows(0)
 
                 Dim l_mh As New List
                 p = New Paragraph
@@ -138,7 +138,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 tr.Cells.Add(New TableCell(p))
                 t2.RowGroups(0).Rows.Add(New TableRow)
 
-                tr = DirectCast(t2.RowGroups(0).Rows(1), TableRow)
+                tr = t2.RowGroups(0).Rows(1)
                 ' This branch uses the same layout as the pregnant branch; only the second
                 ' heading text differs.
                 Dim l_womans = New ObservableCollection(Of WomanMedicalHealthCondition)(m_WomanPregnancy.WomanMedicalHealthConditions)
@@ -199,7 +199,7 @@ Partial Public Class IndividualDetailedCarePlanVM
 
                     t.RowGroups.Add(New TableRowGroup)
                     t.RowGroups(0).Rows.Add(New TableRow)
-                    tr = DirectCast(t.RowGroups(0).Rows(0), TableRow)
+                    tr = t.RowGroups(0).Rows(0)
 
                     If cignancy Then
                         p = New Paragraph
@@ -261,7 +261,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     t.RowGroups(0).Rows.Add(New TableRow)
                     ' Rows are fetched by index, so they must be added in this order: header
                     ' 0, pre-pregnancy 1, last trimester 2, postpartum 3.
-                    tr = DirectCast(t.RowGroups(0).Rows(1), TableRow)
+                    tr = t.RowGroups(0).Rows(1)
                     If cignancy Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("3 Months Prior to Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
@@ -312,7 +312,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     End If
 
                     t.RowGroups(0).Rows.Add(New TableRow)
-                    tr = DirectCast(t.RowGroups(0).Rows(2), TableRow)
+                    tr = t.RowGroups(0).Rows(2)
                     If cignancy Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Last Trimester of Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
@@ -361,7 +361,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         ' above. This row gets no filler cells.
                         If Woman.WicCategory <> WicCategory.Pregnant Then
                             t.RowGroups(0).Rows.Add(New TableRow)
-                            tr = DirectCast(t.RowGroups(0).Rows(3), TableRow)
+                            tr = t.RowGroups(0).Rows(3)
                             tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Postpartum:")))))
                             tr.Cells(0).ColumnSpan = 4
                             If m_WomanPregnancy.CigarettePostpartum.HasValue Then

@@ -604,7 +604,7 @@ Public Class LoginVM
                 ' TimeSpan.Minutes is the minutes part of the elapsed time, not the total.
                 ' With a 30 minute wait and a last login 12 minutes ago the notice shows 18.
                 ' LastLoginDate must have a value here, or .Value throws.
-                Dim lockOutTime As Integer = CInt(AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - dateTimeNow.Subtract(loggedInTormevoAppUser.LastLoginDate.Value).Minutes)
+                Dim lockOutTime As Integer = AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - dateTimeNow.Subtract(loggedInTormevoAppUser.LastLoginDate.Value).Minutes
                 AddValidationError("LoginValidation", StringTable.Security.
                                                       LoginValidationStatusMessage.AccountLockOutWaitTimeNotice.Replace("ReattemptWaitPeriodInMinutes", lockOutTime.ToString),
                                    MessageType.Erratum)
