@@ -156,8 +156,7 @@ Public Class DebugWindowVM
     Public Shared Sub WriteCS(ParamArray Values() As Object)
         Dim s As New StringBuilder
         For Each value In Values
-            Dim string_val = value
-            s.Append(string_val)
+            s.Append(value)
             s.Append(",")
         Next
         Write(s.ToString)

@@ -92,8 +92,7 @@ Public Class DietaryContactContent
             ' WIC category.
             Dim ips = Configuration.Current.InappropriateNutritionPractices
             Dim lWicCategory = m_DietaryContact.Individual.GetWICCategory()
-            Dim categoryInps = ips.Where(Function(_Item) _Item.WICCategory.ID = lWicCategory).ToList()
-            Return categoryInps
+            Return ips.Where(Function(_Item) _Item.WICCategory.ID = lWicCategory).ToList()
         End Get
     End Property
 
@@ -385,30 +384,26 @@ Public Class DietaryContactContent
 
     ReadOnly Property SaveDietary() As ICommand
         Get
-            Dim SaveCommand As RelayCommand = New RelayCommand(AddressOf OnSave)
-            Return SaveCommand
+            Return New RelayCommand(AddressOf OnSave)
         End Get
     End Property
 
     ReadOnly Property BPCancelCommand() As ICommand
         Get
-            Dim lBPCancelCommand As RelayCommand = New RelayCommand(AddressOf OnCancel)
-            Return lBPCancelCommand
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 
     ReadOnly Property ScanCommand() As ICommand
         Get
             ' A new command is built on each read. CanExecute is evaluated when the UI asks.
-            Dim lScanCommand As RelayCommand = New RelayCommand(AddressOf OnScan, Function() SecurityManager.HasUpdateAccess(AppPermissions.DietaryContact_Update, Not PageIsReadOnly))
-            Return lScanCommand
+            Return New RelayCommand(AddressOf OnScan, Function() SecurityManager.HasUpdateAccess(AppPermissions.DietaryContact_Update, Not PageIsReadOnly))
         End Get
     End Property
 
     ReadOnly Property ScannedDocumentListCommand() As ICommand
         Get
-            Dim lScannedDocumentListCommand As RelayCommand = New RelayCommand(AddressOf OnScannedDocumentList, Function() SecurityManager.HasAccess(AppPermissions.DietaryContact_Update, Me.IsScannedDocumentListButtonEnabled))
-            Return lScannedDocumentListCommand
+            Return New RelayCommand(AddressOf OnScannedDocumentList, Function() SecurityManager.HasAccess(AppPermissions.DietaryContact_Update, Me.IsScannedDocumentListButtonEnabled))
         End Get
     End Property
 

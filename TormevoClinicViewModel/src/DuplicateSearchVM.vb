@@ -498,8 +498,7 @@ Public Class WicDupDetails
     Public ReadOnly Property IndividualWICStatus() As String
         Get
             ' The status is looked up by its ToString text.
-            Dim returnValue As String = Model.Individual.GetWICStatusName(m_Individual.WicStatus.ToString)
-            Return returnValue
+            Return Model.Individual.GetWICStatusName(m_Individual.WicStatus.ToString)
         End Get
     End Property
 End Class

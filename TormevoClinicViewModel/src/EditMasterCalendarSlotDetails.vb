@@ -449,8 +449,7 @@ Public Class EditMasterCalendarSlotDetails
         ' The handler is attached only after the collection is filled. Loading a slot therefore
         ' does not mark the page dirty. Each reselection builds a new collection, and that new one
         ' gets its own handler.
-        Dim selectedLanguageCollection = m_SelectedLanguages
-        AddHandler selectedLanguageCollection.CollectionChanged, AddressOf OnSelectedLanguagesCollectionChanged
+        AddHandler m_SelectedLanguages.CollectionChanged, AddressOf OnSelectedLanguagesCollectionChanged
 
         Dim _Appointments As List(Of Tormevo.Model.Appointment) = TimeSlot.Appointments
         If _Appointments IsNot Nothing AndAlso _Appointments.Count() > 0 Then

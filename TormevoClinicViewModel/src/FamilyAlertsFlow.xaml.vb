@@ -45,8 +45,7 @@ Public Class FamilyAlertsFlow
     Public ReadOnly Property BPCancelCommand As Windows.Input.ICommand
         Get
             Dim action = New System.Action(Of Object)(AddressOf OnCancel)
-            Dim Commandobject = New RelayCommand(action)
-            Return Commandobject
+            Return New RelayCommand(action)
         End Get
     End Property
 

@@ -211,8 +211,7 @@ Public Class FamilyWorkFlowData
     Public ReadOnly Property SearchCommand() As System.Windows.Input.ICommand
         Get
             Dim action As Action(Of Object) = AddressOf OnSearchCommand
-            Dim command = New RelayCommand(action)
-            Return command
+            Return New RelayCommand(action)
         End Get
     End Property
 
@@ -277,16 +276,14 @@ Public Class FamilyWorkFlowData
     Public ReadOnly Property PageLoadCommand() As System.Windows.Input.ICommand
         Get
             Dim action As Action(Of Object) = AddressOf OnPageLoad
-            Dim command = New RelayCommand(action)
-            Return command
+            Return New RelayCommand(action)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand() As System.Windows.Input.ICommand
         Get
             Dim action As Action(Of Object) = AddressOf OnCancel
-            Dim command = New RelayCommand(action)
-            Return command
+            Return New RelayCommand(action)
         End Get
     End Property
     Private Sub OnPageLoad(ByVal e As Object)

@@ -155,8 +155,7 @@ Public Class FeedbackPopup
         ' A Nothing or whitespace-only message puts an empty string on the clipboard. SetText
         ' can throw if another process holds the clipboard open.
         If Not System.String.IsNullOrWhiteSpace(Message) Then
-            Dim x As String = Message
-            Windows.Clipboard.SetText(x)
+            Windows.Clipboard.SetText(Message)
         Else
             Windows.Clipboard.SetText(String.Empty)
         End If

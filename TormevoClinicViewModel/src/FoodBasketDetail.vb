@@ -766,8 +766,7 @@ Public Class FoodBasketDetail
 
     Public Overrides ReadOnly Property ValidationErrors As System.Collections.Generic.IEnumerable(Of System.Tuple(Of String, MessageType))
         Get
-            Dim validationErrs = MyBase.ValidationErrors
-            Return validationErrs
+            Return MyBase.ValidationErrors
         End Get
     End Property
 

@@ -71,8 +71,7 @@ Public Class FoodInstrumentHelperVM
 
     Public Property FirstUseDate() As DateTime?
         Get
-            Dim output As Nullable(Of DateTime) = m_FoodInstrument.FirstUseDate
-            Return output
+            Return m_FoodInstrument.FirstUseDate
         End Get
         Set(ByVal value As DateTime?)
             m_FoodInstrument.FirstUseDate = value
@@ -183,8 +182,7 @@ Public Class FoodInstrumentHelperVM
 
     Public Property FamilyID() As Integer?
         Get
-            Dim output As Nullable(Of Integer) = m_FoodInstrument.FamilyID
-            Return output
+            Return m_FoodInstrument.FamilyID
         End Get
         Set(ByVal value As Integer?)
             m_FoodInstrument.FamilyID = value

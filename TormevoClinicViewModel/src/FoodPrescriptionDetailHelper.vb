@@ -165,8 +165,7 @@ Public Class FoodPrescriptionDetailHelper
             Dim RxHelper As FoodPrescriptionHelper = FoodPrescriptionHelper.FindHelper(FoodPrescription)
             ' Even an eligible item is not offered unless its button is enabled and the
             ' prescription as a whole is enabled.
-            Dim eligibleCvvItemString As Boolean = (_eligibleCvvItem AndAlso CVVbuttonEnabled AndAlso RxHelper.HasEnabled)
-            Return eligibleCvvItemString
+            Return _eligibleCvvItem AndAlso CVVbuttonEnabled AndAlso RxHelper.HasEnabled
         End Get
     End Property
 

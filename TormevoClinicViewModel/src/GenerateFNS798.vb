@@ -203,8 +203,7 @@ Public Class GenerateFNS798
         ofd.Filter = "Excel File|*.xls"
         ofd.ShowDialog()
 
-        Dim OpenedFile As String = ofd.FileName
-        m_FilePath = OpenedFile
+        m_FilePath = ofd.FileName
 
         If m_FilePath Is String.Empty Then
             Return

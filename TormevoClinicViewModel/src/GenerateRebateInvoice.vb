@@ -474,8 +474,7 @@ Public Class GenerateRebateInvoice : Inherits ViewModelBase
 
 
     Private Sub OnNewRI(ByVal NavigateTo As Object)
-        Dim view As String = "PreviewRebateInvoice"
-        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(view)
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish("PreviewRebateInvoice")
     End Sub
 
     Private Sub OnMidMonthInvoice(e As Object)

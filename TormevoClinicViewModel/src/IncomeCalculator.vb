@@ -90,8 +90,7 @@ Public Class IncomeCalculator
 
     Public ReadOnly Property IncomeEligibleAmount As Decimal?
         Get
-            Dim amount As Decimal? = CType(m_IncomeContact.IncomeEligibleAmount, Decimal?)
-            Return amount
+            Return m_IncomeContact.IncomeEligibleAmount
         End Get
     End Property
 

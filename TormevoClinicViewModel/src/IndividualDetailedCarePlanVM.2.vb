@@ -856,8 +856,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                                 ' fills the row one behind the one just appended.
                                 _rowtmp = _table.RowGroups(0).Rows(_childindex)
                                 _headerTable = New Paragraph
-                                Dim _time As String = _selectedIndividual.FirstName
-                                _headerTable.Inlines.Add(New Run(_time))
+                                _headerTable.Inlines.Add(New Run(_selectedIndividual.FirstName))
                                 _headerTable.Margin = New Thickness(0)
                                 _headerTable.Padding = New Thickness(0)
                                 _headerTable.LineHeight = 20

@@ -553,8 +553,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tablecell.Blocks.Add(cellparagraph)
                         AnthroTableRow1.Cells.Add(tablecell)
                         cellparagraph = New Paragraph
-                        Dim tempheight As String = AnthroCV.Height
-                        cellparagraph.Inlines.Add(New Run(tempheight))
+                        cellparagraph.Inlines.Add(New Run(AnthroCV.Height))
                         cellparagraph.Margin = New Thickness(0.0)
                         cellparagraph.Padding = New Thickness(0.0)
                         tablecell = New TableCell()

@@ -260,8 +260,7 @@ Public Class InstrumentHelper
         Dim UOM As String = If(detailItem.FoodSubcategory.IsFormula, "Can", detailItem.FoodSubcategory.UnitOfMeasure.Name)
         ' A missing or-option choice counts as not selected.
         Dim IsOrOption As Boolean = If(detailItem.IsOrOptionSelected.HasValue, detailItem.IsOrOptionSelected.Value, False)
-        Dim Purchases As IList(Of FoodIssuanceAggregation) = detailItem.FoodSubcategory.ConvertToFoodPurchaseSize(detailItem.Quantity, UOM, IsOrOption)
-        Return Purchases
+        Return detailItem.FoodSubcategory.ConvertToFoodPurchaseSize(detailItem.Quantity, UOM, IsOrOption)
     End Function
 
     ''' <summary>

@@ -98,15 +98,13 @@ Public Class IssueStamp
 
     Public ReadOnly Property BPSaveCommand() As ICommand
         Get
-            Dim ob As DelegateCommand(Of Object) = New DelegateCommand(Of Object)(AddressOf Me.OnOK)
-            Return ob
+            Return New DelegateCommand(Of Object)(AddressOf Me.OnOK)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand() As ICommand
         Get
-            Dim ob As DelegateCommand(Of String) = New DelegateCommand(Of String)(AddressOf Me.OnCancel)
-            Return ob
+            Return New DelegateCommand(Of String)(AddressOf Me.OnCancel)
         End Get
     End Property
 

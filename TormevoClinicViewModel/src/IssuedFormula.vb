@@ -446,8 +446,7 @@ Public Class IssuedFormula
         ' Queries every local agency under the state agency, not just the user's ones. Clinic
         ' IDs are deduplicated and sorted, for example 7, 3, 7 becomes 3, 7.
         Dim _LocalAgencyIDs As List(Of Integer) = LocalAgency.GetLocalAgenciesByStateAgencyID(StateAgencyID).Select(Function(_LA) _LA.ID).Distinct().ToList()
-        Dim _ClinicIDs As List(Of Integer) = Model.Clinic.GetClinicsByLocalAgencyIDs(_LocalAgencyIDs).Select(Function(_C) _C.ID).Distinct().OrderBy(Function(ID) ID).ToList()
-        Return _ClinicIDs
+        Return Model.Clinic.GetClinicsByLocalAgencyIDs(_LocalAgencyIDs).Select(Function(_C) _C.ID).Distinct().OrderBy(Function(ID) ID).ToList()
     End Function
 
 #End Region
