@@ -305,19 +305,19 @@ Public Class FoodInstrumentIssuanceHelper
     ''' single-argument overload applies. Null or empty lists give False.
     ''' </summary>
     Private Function IsParticipated(ParticipationMonthID As Int32, DelayedSignatureParticipations As List(Of DelayedSignatureParticipation), Participations As List(Of Participation)) As Boolean
-        Dim Count As Boolean = Nothing
+        Dim participated As Boolean = Nothing
         If DelayedSignatureParticipations IsNot Nothing Then
-            If DelayedSignatureParticipations.Count <> 0 Then Count = DelayedSignatureParticipations.Exists(Function(e) e.OperationalParticipationMonthID = ParticipationMonthID)
+            If DelayedSignatureParticipations.Count <> 0 Then participated = DelayedSignatureParticipations.Exists(Function(e) e.OperationalParticipationMonthID = ParticipationMonthID)
         End If
-        If Not Count Then
+        If Not participated Then
             If Participations IsNot Nothing Then
                 If Participations.Count <> 0 Then
-                    Count = Participations.Exists(Function(e) e.OperationalParticipationMonthID = ParticipationMonthID)
+                    participated = Participations.Exists(Function(e) e.OperationalParticipationMonthID = ParticipationMonthID)
                 End If
             End If
 
         End If
-        Return Count
+        Return participated
     End Function
     ''' <summary>
     ''' True when there is no prescription for the month's FDTU or when it is not established.

@@ -168,8 +168,8 @@ Partial Public Class IndividualDetailedCarePlanVM
 
             End If
         End If
-        Dim cignancy As Boolean = False
-        Dim drinknancy As Boolean = False
+        Dim hasCigaretteCounts As Boolean = False
+        Dim hasDrinkCounts As Boolean = False
         If Woman IsNot Nothing Then
             If m_WomanPregnancy IsNot Nothing Then
                 ' The table is built only when at least one count has a value. When every
@@ -177,10 +177,10 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' operand, which is harmless because HasValue has no side effects.
                 If m_WomanPregnancy.CigaretteLastTrimester.HasValue Or m_WomanPregnancy.CigarettePostpartum.HasValue Or m_WomanPregnancy.CigarettePrePregnancy.HasValue Or m_WomanPregnancy.DrinksLastTrimester.HasValue Or m_WomanPregnancy.DrinksPrePregnancy.HasValue Then
                     If m_WomanPregnancy.CigaretteLastTrimester.HasValue Or m_WomanPregnancy.CigarettePostpartum.HasValue Or m_WomanPregnancy.CigarettePrePregnancy.HasValue Then
-                        cignancy = True
+                        hasCigaretteCounts = True
                     End If
                     If m_WomanPregnancy.DrinksLastTrimester.HasValue Or m_WomanPregnancy.DrinksPrePregnancy.HasValue Then
-                        drinknancy = True
+                        hasDrinkCounts = True
                     End If
                     p = New Paragraph
 
@@ -201,7 +201,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     t.RowGroups(0).Rows.Add(New TableRow)
                     tr = t.RowGroups(0).Rows(0)
 
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         p = New Paragraph
                         p.FontSize = 12
                         p.TextAlignment = TextAlignment.Left
@@ -220,7 +220,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(p))
                     End If
 
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         p = New Paragraph
                         p.FontSize = 12
                         p.TextAlignment = TextAlignment.Left
@@ -262,7 +262,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     ' Rows are fetched by index, so they must be added in this order: header
                     ' 0, pre-pregnancy 1, last trimester 2, postpartum 3.
                     tr = t.RowGroups(0).Rows(1)
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("3 Months Prior to Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
 
@@ -277,7 +277,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("")))))
                     End If
 
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("3 Months Prior to Pregnancy:")))))
                         ' Data rows follow the same rule, but smoking adds three cells (label,
                         ' value, blank), so the drinking label is at index 3. The threshold of
@@ -313,7 +313,7 @@ Partial Public Class IndividualDetailedCarePlanVM
 
                     t.RowGroups(0).Rows.Add(New TableRow)
                     tr = t.RowGroups(0).Rows(2)
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Last Trimester of Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
 
@@ -325,7 +325,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         End If
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                     End If
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Last Trimester of Pregnancy:")))))
                         If tr.Cells.Count > 2 Then
                             tr.Cells(3).ColumnSpan = 4
@@ -355,7 +355,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                     End If
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         ' The postpartum row appears only for smoking and only for categories
                         ' other than Pregnant. Rows(3) exists because rows 0 to 2 were added
                         ' above. This row gets no filler cells.
