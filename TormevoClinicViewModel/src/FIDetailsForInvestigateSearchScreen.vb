@@ -288,9 +288,9 @@ Public Class FIDetailsForInvestigateSearchScreen
         ' When any EBT adjustment fails unrecoverably, the response popup is shown and the
         ' user stays on this screen; otherwise the screen navigates back with no payload.
         If ShowEBTResponses(Of Model.EBTAdjustBenefitsRequest)(ConfirmVoidVM.EBTResponses) Then
-            ' Status 4 is one of the IDs that Initialize treats as not voidable, so the hidden
+            ' Voided (4) is one of the IDs that Initialize treats as not voidable, so the hidden
             ' Void button stays consistent with the new status.
-            m_SelectedFoodInstrument.SetFICreationStatus(4)
+            m_SelectedFoodInstrument.SetFICreationStatus(Model.FoodInstrumentCreationStatus.Voided)
             IsVoidFIVisible = False
             ' These getters run a fresh lookup on every read, so raising their names is enough
             ' to show the new void record and status.

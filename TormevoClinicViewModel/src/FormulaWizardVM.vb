@@ -312,7 +312,7 @@ Public Class FormulaWizard
                                             .LastName = LastName,
                                             .FamilyID = FamilyID,
                                             .ClinicID = Model.Clinic.Current.ID,
-                                            .ctFICreationStatusID = 1
+                                            .ctFICreationStatusID = FoodInstrumentCreationStatus.Created
                                             }
         For Each _Detail In Details
             ' The subcategory ID is converted back for storage, and the or-option flag is
