@@ -172,7 +172,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
     ''' inventory transactions.
     ''' </summary>
     Public Sub Initialize(BreastPumpIssuance As JournalTransactionHistory)
-        Dim j_spios As New JournalTransactionHistory
+        Dim journalHistory As New JournalTransactionHistory
         If BreastPumpIssuance.ActivityDescription = "Breast Pump Supply Issuance" Then
 
             Dim m_product_item_issuance = ProductItemIssuance.GetProductItemIssuance(BreastPumpIssuance.ActivityId)
@@ -193,7 +193,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
         Else
             Dim m_it As New InventoryTransaction
             m_BreastPumpIssuanceContact = New BreastPumpIssuanceContact
-            m_BreastPumpIssuanceContact = j_spios.GetBreastPumpInformation(BreastPumpIssuance.ActivityId)
+            m_BreastPumpIssuanceContact = journalHistory.GetBreastPumpInformation(BreastPumpIssuance.ActivityId)
 
 
             m_it = InventoryTransaction.GetInventoryTransaction(m_BreastPumpIssuanceContact.InventoryTransactionID)

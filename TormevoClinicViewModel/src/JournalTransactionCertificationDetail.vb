@@ -141,10 +141,10 @@ Public Class JournalTransactionCertificationDetail
 #Region "Initialization"
 
     Public Sub Initialize(Certification As JournalTransactionHistory)
-        Dim j_spios As New JournalTransactionHistory
+        Dim journalHistory As New JournalTransactionHistory
         m_CertificationDetails = New Tormevo.Model.Certification
         ' The lookup result replaces the Certification created on the line above.
-        m_CertificationDetails = j_spios.GetCertificationInformation(Certification.ActivityId)
+        m_CertificationDetails = journalHistory.GetCertificationInformation(Certification.ActivityId)
         m_StartDate = m_CertificationDetails.StartDate
         ' An updated end date, when present, takes precedence over the original end date.
         If m_CertificationDetails.UpdatedEndDate.HasValue Then
