@@ -192,8 +192,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     t.TextAlignment = TextAlignment.Left
                     ' 0 To 11 is inclusive and makes twelve columns, the widest row below. A
                     ' smoking-only data row is 4 + 1 + 1 + 6 = 12.
-                    Dim numpg = 11
-                    For col As Integer = 0 To numpg
+                    For col As Integer = 0 To 11
                         t.Columns.Add(New TableColumn())
                     Next
 
