@@ -70,7 +70,6 @@ Public Class FoodPrescriptionDetailHelper
     ''' Gets the food prescription for the detail item.
     ''' </summary>
     ''' <returns></returns>
-    ''' <remarks>Added for US3843.</remarks>
     Public ReadOnly Property FoodPrescription As FoodPrescription
         Get
             Return m_FoodPrescription
@@ -166,8 +165,7 @@ Public Class FoodPrescriptionDetailHelper
             Dim RxHelper As FoodPrescriptionHelper = FoodPrescriptionHelper.FindHelper(FoodPrescription)
             ' Even an eligible item is not offered unless its button is enabled and the
             ' prescription as a whole is enabled.
-            Dim eligibleCvvItemString As Boolean = (_eligibleCvvItem AndAlso CVVbuttonEnabled AndAlso RxHelper.HasEnabled)
-            Return eligibleCvvItemString
+            Return _eligibleCvvItem AndAlso CVVbuttonEnabled AndAlso RxHelper.HasEnabled
         End Get
     End Property
 
@@ -427,7 +425,6 @@ Public Class FoodPrescriptionDetailHelper
     ''' Gets the quantity for the detail item that is allowed.
     ''' </summary>
     ''' <returns></returns>
-    ''' <remarks>Added for US#3040.</remarks>
     Public ReadOnly Property MaximumAllowed As Decimal
         Get
             ' The medical-documentation quantity replaces the regular maximum only when its use is

@@ -60,7 +60,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 t2.RowGroups(0).Rows.Add(New TableRow)
                 ' Row 0 holds the two underlined headings. Row 1, selected below, holds the
                 ' condition lists in the same left-to-right order.
-                tr = DirectCast(t2.RowGroups(0).Rows(0), TableRow)
+                tr = t2.RowGroups(0).Rows(0)
 
                 Dim l_mh As New List
                 p = New Paragraph
@@ -77,7 +77,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 tr.Cells.Add(New TableCell(p))
                 t2.RowGroups(0).Rows.Add(New TableRow)
 
-                tr = DirectCast(t2.RowGroups(0).Rows(1), TableRow)
+                tr = t2.RowGroups(0).Rows(1)
                 ' The ObservableCollection constructor copies the items, so the loop runs over
                 ' a snapshot. An empty collection gives a single "(No Data)" item, so the cell
                 ' is never blank.
@@ -121,7 +121,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 t2.RowGroups(0).Rows.Add(New TableRow)
                 tr = New TableRow
                 t2.RowGroups(0).Rows.Add(New TableRow)
-                tr = DirectCast(t2.RowGroups(0).Rows(0), TableRow)
+                tr = t2.RowGroups(0).Rows(0)
 
                 Dim l_mh As New List
                 p = New Paragraph
@@ -138,7 +138,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 tr.Cells.Add(New TableCell(p))
                 t2.RowGroups(0).Rows.Add(New TableRow)
 
-                tr = DirectCast(t2.RowGroups(0).Rows(1), TableRow)
+                tr = t2.RowGroups(0).Rows(1)
                 ' This branch uses the same layout as the pregnant branch; only the second
                 ' heading text differs.
                 Dim l_womans = New ObservableCollection(Of WomanMedicalHealthCondition)(m_WomanPregnancy.WomanMedicalHealthConditions)
@@ -168,8 +168,8 @@ Partial Public Class IndividualDetailedCarePlanVM
 
             End If
         End If
-        Dim cignancy As Boolean = False
-        Dim drinknancy As Boolean = False
+        Dim hasCigaretteCounts As Boolean = False
+        Dim hasDrinkCounts As Boolean = False
         If Woman IsNot Nothing Then
             If m_WomanPregnancy IsNot Nothing Then
                 ' The table is built only when at least one count has a value. When every
@@ -177,10 +177,10 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' operand, which is harmless because HasValue has no side effects.
                 If m_WomanPregnancy.CigaretteLastTrimester.HasValue Or m_WomanPregnancy.CigarettePostpartum.HasValue Or m_WomanPregnancy.CigarettePrePregnancy.HasValue Or m_WomanPregnancy.DrinksLastTrimester.HasValue Or m_WomanPregnancy.DrinksPrePregnancy.HasValue Then
                     If m_WomanPregnancy.CigaretteLastTrimester.HasValue Or m_WomanPregnancy.CigarettePostpartum.HasValue Or m_WomanPregnancy.CigarettePrePregnancy.HasValue Then
-                        cignancy = True
+                        hasCigaretteCounts = True
                     End If
                     If m_WomanPregnancy.DrinksLastTrimester.HasValue Or m_WomanPregnancy.DrinksPrePregnancy.HasValue Then
-                        drinknancy = True
+                        hasDrinkCounts = True
                     End If
                     p = New Paragraph
 
@@ -192,16 +192,15 @@ Partial Public Class IndividualDetailedCarePlanVM
                     t.TextAlignment = TextAlignment.Left
                     ' 0 To 11 is inclusive and makes twelve columns, the widest row below. A
                     ' smoking-only data row is 4 + 1 + 1 + 6 = 12.
-                    Dim numpg = 11
-                    For col As Integer = 0 To numpg
+                    For col As Integer = 0 To 11
                         t.Columns.Add(New TableColumn())
                     Next
 
                     t.RowGroups.Add(New TableRowGroup)
                     t.RowGroups(0).Rows.Add(New TableRow)
-                    tr = DirectCast(t.RowGroups(0).Rows(0), TableRow)
+                    tr = t.RowGroups(0).Rows(0)
 
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         p = New Paragraph
                         p.FontSize = 12
                         p.TextAlignment = TextAlignment.Left
@@ -220,7 +219,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(p))
                     End If
 
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         p = New Paragraph
                         p.FontSize = 12
                         p.TextAlignment = TextAlignment.Left
@@ -261,8 +260,8 @@ Partial Public Class IndividualDetailedCarePlanVM
                     t.RowGroups(0).Rows.Add(New TableRow)
                     ' Rows are fetched by index, so they must be added in this order: header
                     ' 0, pre-pregnancy 1, last trimester 2, postpartum 3.
-                    tr = DirectCast(t.RowGroups(0).Rows(1), TableRow)
-                    If cignancy Then
+                    tr = t.RowGroups(0).Rows(1)
+                    If hasCigaretteCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("3 Months Prior to Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
 
@@ -277,7 +276,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("")))))
                     End If
 
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("3 Months Prior to Pregnancy:")))))
                         ' Data rows follow the same rule, but smoking adds three cells (label,
                         ' value, blank), so the drinking label is at index 3. The threshold of
@@ -312,8 +311,8 @@ Partial Public Class IndividualDetailedCarePlanVM
                     End If
 
                     t.RowGroups(0).Rows.Add(New TableRow)
-                    tr = DirectCast(t.RowGroups(0).Rows(2), TableRow)
-                    If cignancy Then
+                    tr = t.RowGroups(0).Rows(2)
+                    If hasCigaretteCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Last Trimester of Pregnancy:")))))
                         tr.Cells(0).ColumnSpan = 4
 
@@ -325,7 +324,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                         End If
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                     End If
-                    If drinknancy Then
+                    If hasDrinkCounts Then
                         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Last Trimester of Pregnancy:")))))
                         If tr.Cells.Count > 2 Then
                             tr.Cells(3).ColumnSpan = 4
@@ -355,13 +354,13 @@ Partial Public Class IndividualDetailedCarePlanVM
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                         tr.Cells.Add(New TableCell(New Paragraph(New Run(""))))
                     End If
-                    If cignancy Then
+                    If hasCigaretteCounts Then
                         ' The postpartum row appears only for smoking and only for categories
                         ' other than Pregnant. Rows(3) exists because rows 0 to 2 were added
                         ' above. This row gets no filler cells.
                         If Woman.WicCategory <> WicCategory.Pregnant Then
                             t.RowGroups(0).Rows.Add(New TableRow)
-                            tr = DirectCast(t.RowGroups(0).Rows(3), TableRow)
+                            tr = t.RowGroups(0).Rows(3)
                             tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Postpartum:")))))
                             tr.Cells(0).ColumnSpan = 4
                             If m_WomanPregnancy.CigarettePostpartum.HasValue Then
