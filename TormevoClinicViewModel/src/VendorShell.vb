@@ -95,7 +95,7 @@ Public NotInheritable Class VendorShell
         Navigate("VendorTrainingEventDetails", New VendorTrainingEventDetails(CType(Meeting, Meeting)))
     End Sub
 
-    ''' <summary>Opens the food basket analysis; 003 has no view model for it, so the shell shows that its view is not written yet.</summary>
+    ''' <summary>Opens the food basket analysis; TormevoClinicViewModel has no view model for it, so the shell shows that its view is not written yet.</summary>
     Public Shared Sub RedirectToFoodBasketAnalysis(FoodBasketAnalysisID As Integer?)
         Navigate("FoodBasketAnalysis")
     End Sub
