@@ -1,5 +1,5 @@
 ' Permission codes (AppPermission.Code) checked by screens that don't import Tormevo.Model, so they sit in
-' the view models' own namespace. Numbered with the model's t1 codes (SecurityCodes.t1.vb, 981001 on).
+' the view models' own namespace. Numbered with the model's application codes (SecurityCodes.Application.vb, 981001 on).
 
 ''' <summary>Checked by InStateClinicToClinicTransfer.</summary>
 Public Enum AccessPermissionIDEnum
