@@ -943,7 +943,7 @@ Public Class MaintainClinicHoursTemplates
             If Me.AreTimeSlotsModified OrElse Me.ClinicHoursTemplateTimeSlots.Any(Function(TimeSlot) TimeSlot.PageIsDirty) Then
                 ' The day name shown is WeekDayHeader up to the first '-', for example
                 ' "Monday".
-                MyBase.ShowMessageBox(String.Format(StringTable.Appointment.Templates.PromptMessages.ApplyChangesConfirmation.Replace("\n", Environment.NewLine), (CStr(Me.WeekDayHeader.Split("-"c)(0).TrimEnd()))), "Apply Changes?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AddressOf OnApplyTemplatePromptClosed, True)
+                MyBase.ShowMessageBox(String.Format(StringTable.Appointment.Templates.PromptMessages.ApplyChangesConfirmation.Replace("\n", Environment.NewLine), Me.WeekDayHeader.Split("-"c)(0).TrimEnd()), "Apply Changes?", MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AddressOf OnApplyTemplatePromptClosed, True)
             Else
                 Me.IsAnyWeekDaySelected = False
             End If

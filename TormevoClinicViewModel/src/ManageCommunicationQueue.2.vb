@@ -415,7 +415,7 @@ Partial Public Class ManageCommunicationQueue
                             If _Family.IsMailingAddressDifferent AndAlso _Family.MailingAddress IsNot Nothing Then
                                 _LabelAddress = _Family.MailingAddress
                                 _MailingLabels.Add(New MailingLabel With
-                                     {.MailingAddress = CType(_LabelAddress, BaseMailingAddress),
+                                     {.MailingAddress = _LabelAddress,
                                      .Name = String.Empty,
                                      .ContactLastName = _Family.ParentGuardian1.LastName,
                                      .ContactFirstName = _Family.ParentGuardian1.FirstName,
@@ -423,7 +423,7 @@ Partial Public Class ManageCommunicationQueue
                             ElseIf _Family.PhysicalAddress IsNot Nothing Then
                                 _LabelAddress = _Family.PhysicalAddress
                                 _MailingLabels.Add(New MailingLabel With
-                                    {.MailingAddress = CType(_LabelAddress, BaseMailingAddress),
+                                    {.MailingAddress = _LabelAddress,
                                     .Name = String.Empty,
                                     .ContactLastName = _Family.ParentGuardian1.LastName,
                                     .ContactFirstName = _Family.ParentGuardian1.FirstName,
@@ -440,7 +440,7 @@ Partial Public Class ManageCommunicationQueue
                         If _Clinic.CurrentMailingAddress IsNot Nothing Then
                             _LabelAddress = _Clinic.CurrentMailingAddress
                             _MailingLabels.Add(New MailingLabel With
-                                {.MailingAddress = CType(_LabelAddress, BaseMailingAddress),
+                                {.MailingAddress = _LabelAddress,
                                 .Name = String.Empty,
                                 .ContactLastName = _Clinic.ClinicName.Trim,
                                 .ContactFirstName = String.Empty,
@@ -448,7 +448,7 @@ Partial Public Class ManageCommunicationQueue
                         ElseIf _Clinic.CurrentPhysicalAddress IsNot Nothing Then
                             _LabelAddress = _Clinic.CurrentPhysicalAddress
                             _MailingLabels.Add(New MailingLabel With
-                                {.MailingAddress = CType(_LabelAddress, BaseMailingAddress),
+                                {.MailingAddress = _LabelAddress,
                                 .Name = String.Empty,
                                 .ContactLastName = _Clinic.ClinicName.Trim,
                                 .ContactFirstName = String.Empty,

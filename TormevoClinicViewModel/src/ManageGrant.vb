@@ -917,7 +917,7 @@ Public Class ManageGrant
         ' Allocations with no amount count as zero. Example: an award of 10,000 with allocations
         ' of 4,000, 2,500 and one blank leaves 3,500. Over-allocation gives a negative result.
         Dim totalAllocationAmout As Decimal = (From _Item In GrantAllocations.Where(Function(_Item) _Item.AllocationAmount.HasValue)
-                Select CType(_Item.AllocationAmount.Value, Decimal)).Sum()
+                Select _Item.AllocationAmount.Value).Sum()
         'Refreash amount remaining
         GrantAwardAmountRemaining = totalAwardAmount - totalAllocationAmout
     End Sub

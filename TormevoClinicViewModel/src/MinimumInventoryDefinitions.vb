@@ -84,7 +84,7 @@ Public Class MinimumInventoryDefinitions
                     ' Groups are ordered by name. ToDictionary throws on a repeated ID. A
                     ' Nothing result leaves the cache empty, so the lookup runs again on the
                     ' next read.
-                    m_PeerGroups = lPeerGroups.OrderBy(Function(e) e.Name).ToDictionary(Function(e) CInt(e.ID), Function(e) e.Name)
+                    m_PeerGroups = lPeerGroups.OrderBy(Function(e) e.Name).ToDictionary(Function(e) e.ID, Function(e) e.Name)
                 End If
             End If
             Return m_PeerGroups

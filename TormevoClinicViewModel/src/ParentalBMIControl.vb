@@ -142,13 +142,13 @@ Public Class ParentalBMIControl
                 If IsMeasurementStandard Then
 
                     '' Check for zero value to return null to avoid blank field appears zero in UI
-                    If CDec(Parent1Height.TotalInches) = 0 Then
+                    If Parent1Height.TotalInches = 0 Then
 
                         Return Nothing
 
                     Else
 
-                        Return CDec(Parent1Height.TotalInches)
+                        Return Parent1Height.TotalInches
 
                     End If
 
@@ -163,7 +163,7 @@ Public Class ParentalBMIControl
 
                     Else
 
-                        Return CDec(Parent1Height.TotalCentimeters)
+                        Return Parent1Height.TotalCentimeters
 
                     End If
 
@@ -728,13 +728,13 @@ Public Class ParentalBMIControl
                 If IsMeasurementStandard Then
 
                     '' Check for zero value to return null to avoid blank field appears zero in UI
-                    If CDec(Parent2Height.TotalInches) = 0 Then
+                    If Parent2Height.TotalInches = 0 Then
 
                         Return Nothing
 
                     Else
 
-                        Return CDec(Parent2Height.TotalInches)
+                        Return Parent2Height.TotalInches
 
                     End If
 
@@ -747,7 +747,7 @@ Public Class ParentalBMIControl
 
                     Else
 
-                        Return CDec(Parent2Height.TotalCentimeters)
+                        Return Parent2Height.TotalCentimeters
 
                     End If
 

@@ -786,7 +786,7 @@ Public Class PrepareFarmersMarketFoodInstruments
         ' This picks the classification with the highest food age category for the member's
         ' WIC category, with ties going to the lowest ID. First throws when none match.
         Dim _FoodClassification = (From fc In FoodClassification.GetAll
-                              Where fc.ctWicCategoryID = CType(Individual.GetWICCategory, WICCategoryEnum)).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First()
+                              Where fc.ctWicCategoryID = Individual.GetWICCategory).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First()
         parth.FoodClassificationID = _FoodClassification.ID
         parth.IsMigrant = CurrentFamily.lkMigrantStatusID.HasValue
         ' IsMilitary is False when no status is set. Otherwise it is True for any status but

@@ -84,7 +84,7 @@ Public Class PreviewRebateInvoice
 
         ' Contract IDs are lowercased here, and the saved contract below is lowercased too, so
         ' the selected value matches an entry in the list.
-        ContractIds = RebateContract.GetRebateContractsForNormalNonForecastRelated(CInt(m_RebateInvoice.FormulaSupplierID), Nothing, Nothing) _
+        ContractIds = RebateContract.GetRebateContractsForNormalNonForecastRelated(m_RebateInvoice.FormulaSupplierID, Nothing, Nothing) _
                                     .Where(Function(_i) Not String.IsNullOrEmpty(_i.ContractId)) _
                                     .Select(Function(_i) _i.ContractId.ToLower).ToList
         SelectedContractId = If(String.IsNullOrEmpty(m_RebateInvoice.ContractId), Nothing, m_RebateInvoice.ContractId.ToLower)

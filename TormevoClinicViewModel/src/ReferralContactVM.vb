@@ -1867,7 +1867,7 @@ Public Class ReferralContactVM
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
         End Select
         Dim _CommunicationQueue As New CommunicationQueue
-        _CommunicationQueue.IndividualID = CInt(m_SelectedReferralHistory.ReferralContact.IndividualID)
+        _CommunicationQueue.IndividualID = m_SelectedReferralHistory.ReferralContact.IndividualID
         _CommunicationQueue.CommunicationTypeID = CT.ID
         _CommunicationQueue.TemplateEnumID = 35
         _CommunicationQueue.ctCommunicationTemplateTypeID = 1

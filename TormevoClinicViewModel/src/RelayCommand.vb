@@ -35,7 +35,7 @@ Partial Public Class RelayCommand
                 End If
             End Try
         End If
-        Return (CType(b, Boolean))
+        Return b
     End Function
 
     ''' <summary>

@@ -217,7 +217,7 @@ Public Class ReserveProductItem
     Public ReadOnly Property SelectedFamilyWICID() As String
         Get
             If SelectedFamilySearchResult IsNot Nothing Then
-                Return CType(SelectedFamilySearchResult, Tormevo.Model.FamilySearch_Result).WicID
+                Return SelectedFamilySearchResult.WicID
             Else
                 Return Nothing
             End If
@@ -230,7 +230,7 @@ Public Class ReserveProductItem
     Public ReadOnly Property SelectedFamilyID() As Integer
         Get
             If SelectedFamilySearchResult IsNot Nothing Then
-                Return CType(SelectedFamilySearchResult, Tormevo.Model.FamilySearch_Result).FamilyID
+                Return SelectedFamilySearchResult.FamilyID
             Else
                 Return 0
             End If
@@ -241,7 +241,7 @@ Public Class ReserveProductItem
         Get
             If SelectedFamilySearchResult IsNot Nothing Then
                 ' The last name followed by " Family".
-                Return CType(SelectedFamilySearchResult, Tormevo.Model.FamilySearch_Result).LastName + " Family"
+                Return SelectedFamilySearchResult.LastName + " Family"
             Else
                 Return Nothing
             End If
@@ -254,8 +254,8 @@ Public Class ReserveProductItem
     ''' </summary>
     Private ReadOnly Property m_SelectedFamilyAddress() As Address
         Get
-            If SelectedFamilySearchResult IsNot Nothing AndAlso CType(SelectedFamilySearchResult, Tormevo.Model.FamilySearch_Result).Family IsNot Nothing Then
-                Return CType(SelectedFamilySearchResult, Tormevo.Model.FamilySearch_Result).Family.GetCurrentPhysicalAddress
+            If SelectedFamilySearchResult IsNot Nothing AndAlso SelectedFamilySearchResult.Family IsNot Nothing Then
+                Return SelectedFamilySearchResult.Family.GetCurrentPhysicalAddress
             Else
                 Return Nothing
             End If

@@ -90,7 +90,7 @@ Public Class RiskCodeMaintenance
                 ' Needs RiskTypes to be filled already, which is why the constructor loads
                 ' RiskTypes before it sets CurrentRiskCode.
                 m_RiskType = (From _T In m_RiskTypes
-                              Where _T.ID = CInt(f_id)
+                              Where _T.ID = f_id
                               Select _T).FirstOrDefault
 
                 ' Every mirrored field is raised by name because the setters were bypassed.
