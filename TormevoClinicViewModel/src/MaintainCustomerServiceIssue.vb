@@ -1383,8 +1383,7 @@ Public Class MaintainCustomerServiceIssue
         filter.Sort = Model.SortDescription.GetSortString(sortFields)
 
         ' The search for customer services runs on the current thread.
-        Dim customerServices As List(Of CustomerServiceIssue) = CustomerServiceIssue.SearchCustomerServiceIssue(filter)
-        Return customerServices
+        Return CustomerServiceIssue.SearchCustomerServiceIssue(filter)
     End Function
 
     Private Function GetRecordCount(filter As CustomerServiceIssueSearchCriteria) As Integer

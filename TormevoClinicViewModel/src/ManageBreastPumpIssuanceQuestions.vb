@@ -693,9 +693,7 @@ Public Class ManageBreastPumpIssuanceQuestions
     Public Function HasQuestionChanged() As Boolean
 
         ' Always reports a change.
-        Dim HasChanged As Boolean = True
-
-        Return HasChanged
+        Return True
 
     End Function
 
@@ -1079,8 +1077,7 @@ Public Class ManageBreastPumpIssuanceQuestions
             'Add the delete answer to a delete list
             m_DeletedBreastPumpIssuanceQuestionAnswers.Add(SelectedAnswer)
             _BreastPumpIssuanceQuestionAnswers.Remove(SelectedAnswer)
-            Dim temporary = _BreastPumpIssuanceQuestionAnswers
-            _BreastPumpIssuanceQuestionAnswers = New ObservableCollection(Of BreastPumpIssuanceQuestionAnswer)(temporary)
+            _BreastPumpIssuanceQuestionAnswers = New ObservableCollection(Of BreastPumpIssuanceQuestionAnswer)(_BreastPumpIssuanceQuestionAnswers)
             'Simply rasing the property changed will not help as the UI is changed
             RaisePropertyChanged("BreastPumpIssuanceQuestionAnswers")
             PageIsDirty = True

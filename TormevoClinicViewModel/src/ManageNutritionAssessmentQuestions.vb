@@ -917,9 +917,7 @@ Public Class ManageNutritionAssessmentQuestions
     Public Function Validate() As Boolean Implements ISavable.Validate
         ' Returns True. The field rules are checked in ValidateAddQuestion when each question is
         ' added or updated, before it can be flagged for saving.
-        Dim validate1 As Boolean = True
-
-        Return validate1
+        Return True
 
     End Function
 

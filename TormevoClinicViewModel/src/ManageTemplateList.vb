@@ -422,8 +422,7 @@ Public Class ManageTemplateList
                     ' the cache follows the enabled flag. On a disable, Single throws unless the
                     ' template appears exactly once in m_AllActiveTemplates.
                     If ExistingItem.IsEnabled = Not True AndAlso TemplateItem.IsEnabled = True Then
-                        Dim AppointmentTemplateListItemModelToAdd = TemplateItem.AppointmentTemplateListItemModel
-                        m_AllActiveTemplates.Add(AppointmentTemplateListItemModelToAdd)
+                        m_AllActiveTemplates.Add(TemplateItem.AppointmentTemplateListItemModel)
                     ElseIf ExistingItem.IsEnabled = True AndAlso TemplateItem.IsEnabled = Not True Then
                         Dim _AppointmentTemplateListItem_Model = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
                         m_AllActiveTemplates.Remove(_AppointmentTemplateListItem_Model)
@@ -512,8 +511,7 @@ Public Class ManageTemplateList
                     Dim AppointmentTemplateListItemModel As Model.AppointmentTemplateListItem
 
                     If ExistingItem.IsEnabled = Not True AndAlso TemplateItem.IsEnabled = True Then
-                        Dim AppointmentTemplateListItemModelToAdd = TemplateItem.AppointmentTemplateListItemModel
-                        m_AllActiveTemplates.Add(AppointmentTemplateListItemModelToAdd)
+                        m_AllActiveTemplates.Add(TemplateItem.AppointmentTemplateListItemModel)
                     ElseIf ExistingItem.IsEnabled = True AndAlso TemplateItem.IsEnabled = Not True Then
                         Dim AppointmentTemplateListItem_Model = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
                         m_AllActiveTemplates.Remove(AppointmentTemplateListItem_Model)

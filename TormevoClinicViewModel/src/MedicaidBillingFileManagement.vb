@@ -149,9 +149,7 @@ Public Class MedicaidBillingFileManagement
     Public ReadOnly Property BilledParties As List(Of ThirdPartyBillingParty)
         Get
             ' Sorted afresh on every read, and the constructor reads it twice.
-            Dim parties = Tormevo.Model.Configuration.Current.ThirdPartyBillingParties.OrderBy(Function(o) o.DisplayOrder).ToList()
-
-            Return parties
+            Return Tormevo.Model.Configuration.Current.ThirdPartyBillingParties.OrderBy(Function(o) o.DisplayOrder).ToList()
         End Get
     End Property
 

@@ -240,42 +240,31 @@ Public Class MinimumInventoryDefinitions
     ''' </summary>
     Public ReadOnly Property SaveCommand() As System.Windows.Input.ICommand
         Get
-            Dim OnSaveHandler As Action(Of Object) = AddressOf OnSave
-            Dim lSaveCommand As RelayCommand = New RelayCommand(OnSaveHandler)
-            Return lSaveCommand
+            Return New RelayCommand(AddressOf OnSave)
         End Get
     End Property
 
     Public ReadOnly Property CancelCommand() As System.Windows.Input.ICommand
         Get
-            Dim OnCancelHandler As Action(Of Object) = AddressOf OnCancel
-            Dim lCancelCommand As RelayCommand = New RelayCommand(OnCancelHandler)
-            Return lCancelCommand
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 
     Public ReadOnly Property PrintInventoryCommand() As System.Windows.Input.ICommand
         Get
-            Dim OnPrintInventoryHandler As Action(Of Object) = AddressOf OnPrintInventoryCommand
-            Dim lPrintInventoryCommand As RelayCommand = New RelayCommand(OnPrintInventoryHandler)
-            Return lPrintInventoryCommand
+            Return New RelayCommand(AddressOf OnPrintInventoryCommand)
         End Get
     End Property
 
     Public ReadOnly Property PrintSurveyCommand() As System.Windows.Input.ICommand
         Get
-            Dim OnPrintSurveyHandler As Action(Of Object) = AddressOf OnPrintSurveyCommand
-            Dim lPrintSurveyCommand As RelayCommand = New RelayCommand(OnPrintSurveyHandler)
-            Return lPrintSurveyCommand
+            Return New RelayCommand(AddressOf OnPrintSurveyCommand)
         End Get
     End Property
 
     Public ReadOnly Property CopyDefinitionsCommand() As System.Windows.Input.ICommand
         Get
-            Dim ProcessCopyDefinitionsHandler As Action(Of Object) = AddressOf OnCopyDefinitionsCommand
-            Dim ProcessPeerGroupCommand As RelayCommand = New RelayCommand(ProcessCopyDefinitionsHandler)
-
-            Return ProcessPeerGroupCommand
+            Return New RelayCommand(AddressOf OnCopyDefinitionsCommand)
         End Get
     End Property
 

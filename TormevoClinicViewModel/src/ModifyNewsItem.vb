@@ -368,17 +368,13 @@ Public Class ModifyNewsItem
     ''' </summary>
     Public ReadOnly Property SaveCommand() As System.Windows.Input.ICommand
         Get
-            Dim action As Action(Of Object) = AddressOf OnSave
-            Dim command = New RelayCommand(action)
-            Return command
+            Return New RelayCommand(AddressOf OnSave)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand() As System.Windows.Input.ICommand
         Get
-            Dim action As Action(Of Object) = AddressOf OnCancel
-            Dim command = New RelayCommand(action)
-            Return command
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 

@@ -76,8 +76,7 @@ Partial Public Class MultiSelectConfigurationListValueVM : Inherits ViewModelBas
 
     Public Function GetResults() As List(Of Model.Lookup.LookupBase)
         ' Results follow the selected list's DisplayOrder.
-        Dim Results = (From Item In m_SelectedValueList Select Item.LookupBaseModel).ToList
-        Return Results
+        Return (From Item In m_SelectedValueList Select Item.LookupBaseModel).ToList
     End Function
 
 #End Region

@@ -466,8 +466,7 @@ Public Class NutritionEducationTopicMaintanace
         End If
         Dim onlineprovider As New ObservableCollection(Of NutritionEducationProviderVM)
         For Each _provider As NutritionEducationTopicProvider In TopicDetail.NutritionEducationTopicModel.NutritionEducationTopicProviders
-            Dim _nutritionalEducationProvider As NutritionalEducationProvider = _provider.Provider
-            Dim _nUTProviderVM As New NutritionEducationProviderVM(_nutritionalEducationProvider, _provider.ExternalCode)
+            Dim _nUTProviderVM As New NutritionEducationProviderVM(_provider.Provider, _provider.ExternalCode)
             onlineprovider.Add(_nUTProviderVM)
         Next
         ' The setter runs after m_OnlineProviderVisible is set above, so an Online topic with no

@@ -103,15 +103,13 @@ Public Class PclCommands
     ''' &amp;f{n}Y sets the current macro id. macroId is inserted unchecked.
     ''' </summary>
     Public Shared Function DefineMacro(ByVal macroId As String) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&f{0}Y", macroId)
-        Return cmd
+        Return EscapeCharacter & String.Format("&f{0}Y", macroId)
     End Function
     ''' <summary>
     ''' Calls the macro last selected with DefineMacro, so that has to be sent first.
     ''' </summary>
     Public Shared Function ExecuteMacro() As String
-        Dim cmd As String = EscapeCharacter & "&f3X"
-        Return cmd
+        Return EscapeCharacter & "&f3X"
     End Function
 
     ''' <summary>
@@ -119,21 +117,18 @@ Public Class PclCommands
     ''' codes. This also holds for the other enum-based builders below.
     ''' </summary>
     Public Shared Function RasterStart(ByVal location As PrinterRasterStartLocation) As String
-        Dim cmd As String = EscapeCharacter & String.Format("*r{0}A", Convert.ToInt32(location))
-        Return cmd
+        Return EscapeCharacter & String.Format("*r{0}A", Convert.ToInt32(location))
     End Function
 
     ''' <summary>
     ''' True ends raster graphics with *rC and False with *rB.
     ''' </summary>
     Public Shared Function RasterEnd(ByVal reset As Boolean) As String
-        Dim cmd As String = EscapeCharacter & If(reset, "*rC", "*rB")
-        Return cmd
+        Return EscapeCharacter & If(reset, "*rC", "*rB")
     End Function
 
     Public Shared Function RasterRotateImage() As String
-        Dim cmd As String = EscapeCharacter & "*r0F"
-        Return cmd
+        Return EscapeCharacter & "*r0F"
     End Function
 
     ''' <summary>
@@ -155,29 +150,25 @@ Public Class PclCommands
     End Function
 
     Public Shared Function RasterResolution(ByVal resolution As PrinterResolution) As String
-        Dim cmd As String = EscapeCharacter & String.Format("*t{0}R", Convert.ToInt32(resolution))
-        Return cmd
+        Return EscapeCharacter & String.Format("*t{0}R", Convert.ToInt32(resolution))
     End Function
 
     ''' <summary>
     ''' Moves down n raster lines without sending data; n is unchecked.
     ''' </summary>
     Public Shared Function RasterMoveLines(ByVal rasterLinesToMove As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("*b{0}Y", rasterLinesToMove)
-        Return cmd
+        Return EscapeCharacter & String.Format("*b{0}Y", rasterLinesToMove)
     End Function
 
     Public Shared Function SetRasterCompression(ByVal compression As PclCompressionType) As String
-        Dim cmd As String = EscapeCharacter & String.Format("*b{0}M", Convert.ToInt32(compression))
-        Return cmd
+        Return EscapeCharacter & String.Format("*b{0}M", Convert.ToInt32(compression))
     End Function
 
     ''' <summary>
     ''' Announces n bytes of row data; exactly n bytes have to follow in the stream.
     ''' </summary>
     Public Shared Function RasterData(ByVal numberOfBytes As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("*b{0}W", numberOfBytes.ToString())
-        Return cmd
+        Return EscapeCharacter & String.Format("*b{0}W", numberOfBytes.ToString())
     End Function
 
     'I will hard code this blank raster image
@@ -223,36 +214,30 @@ Public Class PclCommands
     'Start PCl Commands
 
     Public Shared Function PaperSize(ByVal size As PrinterPaperSize) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&l{0}A", Convert.ToInt32(size))
-        Return cmd
+        Return EscapeCharacter & String.Format("&l{0}A", Convert.ToInt32(size))
     End Function
     Public Shared Function PrinterTray(ByVal tray As PrinterTray) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&l{0}H", Convert.ToInt32(tray))
-        Return cmd
+        Return EscapeCharacter & String.Format("&l{0}H", Convert.ToInt32(tray))
     End Function
 
     ''' <summary>
     ''' The index is sent unchecked.
     ''' </summary>
     Public Shared Function VerticalMotionIndex(ByVal index As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&l{0}C", index.ToString())
-        Return cmd
+        Return EscapeCharacter & String.Format("&l{0}C", index.ToString())
     End Function
     Public Shared Function LinesPerInch(ByVal lpi As PrinterLinesPerInch) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&l{0}D", Convert.ToInt32(lpi))
-        Return cmd
+        Return EscapeCharacter & String.Format("&l{0}D", Convert.ToInt32(lpi))
     End Function
     Public Shared Function DocumentResolution(ByVal dpi As PrinterResolution) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&u{0}D", Convert.ToInt32(dpi))
-        Return cmd
+        Return EscapeCharacter & String.Format("&u{0}D", Convert.ToInt32(dpi))
     End Function
     ''' <summary>
     ''' Inclusive range 0..132, where 132 lines is 11 in × 12 lpi.
     ''' </summary>
     Public Shared Function TopMargin(ByVal line As Integer) As String
         If line < 0 OrElse line > 132 Then Throw New ArgumentException("Line must be greater than zero and less than or equal to 132 (11 inches @ 12 lpi)", NameOf(line))
-        Dim cmd As String = EscapeCharacter & String.Format("&l{0}E", line)
-        Return cmd
+        Return EscapeCharacter & String.Format("&l{0}E", line)
     End Function
 
 
@@ -261,8 +246,7 @@ Public Class PclCommands
     ''' </summary>
     Public Shared Function LeftMargin(ByVal column As Integer) As String
         If column < 0 OrElse column > 170 Then Throw New ArgumentException("Left margin column must be greater than zero and less than or equal to 170 (8 inches @ approximately 20 characters/inch)", NameOf(column))
-        Dim cmd As String = EscapeCharacter & String.Format("&a{0}L", column)
-        Return cmd
+        Return EscapeCharacter & String.Format("&a{0}L", column)
     End Function
 
 
@@ -405,13 +389,11 @@ Public Class PclCommands
     End Function
 
     Public Shared Function SetPrimaryFont(ByVal fontId As String) As String
-        Dim cmd As String = EscapeCharacter & String.Format("({0}X", fontId)
-        Return cmd
+        Return EscapeCharacter & String.Format("({0}X", fontId)
     End Function
 
     Public Shared Function PrimaryFontSymbolSet(ByVal symbolSetId As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("({0}Q", symbolSetId)
-        Return cmd
+        Return EscapeCharacter & String.Format("({0}Q", symbolSetId)
     End Function
 
 
@@ -419,13 +401,11 @@ Public Class PclCommands
     ''' HMI is in 1/120 inch units; 15 gives 15/120 = 0.125 in per column, or 8 characters per inch.
     ''' </summary>
     Public Shared Function SetHorizontalColumnSpacing(ByVal hmi As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("&k{0}H", hmi)
-        Return cmd
+        Return EscapeCharacter & String.Format("&k{0}H", hmi)
     End Function
 
     Public Shared Function PrimarySecondaryFontRequestedValueAttribute(ByVal attribute As Integer) As String
-        Dim cmd As String = EscapeCharacter & String.Format("({0}@", attribute)
-        Return cmd
+        Return EscapeCharacter & String.Format("({0}@", attribute)
     End Function
 
     ''' <summary>

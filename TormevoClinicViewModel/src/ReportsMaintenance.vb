@@ -630,9 +630,7 @@ Public Class ReportsMaintenance
         m_IsInUpdateMode = False
         RaisePropertyChanged("IsInUpdateMode")
 
-        Dim collection = m_SelectedCategories
-
-        AddHandler collection.CollectionChanged, AddressOf OnSelectedReportCategoriesCollectionChanged
+        AddHandler m_SelectedCategories.CollectionChanged, AddressOf OnSelectedReportCategoriesCollectionChanged
     End Sub
 
 
@@ -820,8 +818,6 @@ Public Class ReportsMaintenance
             m_SelectedReport.IsActive = m_IsActive
             m_SelectedReport.IsOnReportServer = m_IsOnReportServer
 
-            Dim Rep As Reports = m_SelectedReport
-            m_SelectedReport = Rep
             RaisePropertyChanged("FilteredReportsList")
         End If
 

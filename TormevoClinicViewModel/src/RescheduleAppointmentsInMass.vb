@@ -172,10 +172,9 @@ Public Class RescheduleAppointmentsInMass
     End Property
     Public ReadOnly Property AppointmentRescheduleReasons As IList(Of AppointmentRescheduleReason)
         Get
-            Dim reasons = ConfigurationVM.AppointmentRescheduleReasons
             ' Only reasons marked both for clinics and active are offered. A new list is built on
             ' every read.
-            Return reasons.Where(Function(_CR) _CR.AppointmentRescheduleReasonModel.IsClinic AndAlso _CR.AppointmentRescheduleReasonModel.IsActive).ToList
+            Return ConfigurationVM.AppointmentRescheduleReasons.Where(Function(_CR) _CR.AppointmentRescheduleReasonModel.IsClinic AndAlso _CR.AppointmentRescheduleReasonModel.IsActive).ToList
         End Get
     End Property
 

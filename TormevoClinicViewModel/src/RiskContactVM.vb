@@ -905,8 +905,7 @@ Public Class RiskContactVM
     ''' </summary>
     Private Sub InitializeAssignedRiskContactDetails()
         Dim AvaiableRFList As New ThreadSafeObservableCollection(Of RiskContactDetailVM)
-        Dim fliterfromlist As List(Of RiskContactDetail) = m_RiskContact.RiskContactDetails
-        Dim AssignedRCDListTemp As ThreadSafeObservableCollection(Of RiskContactDetailVM) = RiskContactDetailVM.GiveAssignedRiskDetailsList(fliterfromlist)
+        Dim AssignedRCDListTemp As ThreadSafeObservableCollection(Of RiskContactDetailVM) = RiskContactDetailVM.GiveAssignedRiskDetailsList(m_RiskContact.RiskContactDetails)
         For Each RCD As RiskContactDetailVM In AssignedRCDListTemp
             RCD.IsSelected = True ' the ones that are fetched from the database makes it selected .
             If AvaiableRFList.Count > 0 Then

@@ -631,8 +631,7 @@ Public Class RoleApproval
         ' clinic filter sends an empty ID list. IIf evaluates both of its arguments, so the ID
         ' lists from the current selections are always built.
         Shell.UIDispatcher.Invoke(Sub()
-                                      Dim pwr = m_RoleApprovalModel
-                                      PendingApprovals = New Framework.WrappedThreadSafeObservableCollection(Of AppUserAppRoleClinicApproval)(pwr.GetList(IIf(LocalsEnabled, SelectedLocals.Select(Of Integer)(Function(_Location) _Location.ID).ToList(), New List(Of Integer)),
+                                      PendingApprovals = New Framework.WrappedThreadSafeObservableCollection(Of AppUserAppRoleClinicApproval)(m_RoleApprovalModel.GetList(IIf(LocalsEnabled, SelectedLocals.Select(Of Integer)(Function(_Location) _Location.ID).ToList(), New List(Of Integer)),
                                                  IIf(ClinicsEnabled, SelectedClinics.Select(Of Integer)(Function(_Clinics) _Clinics.ID).ToList(), New List(Of Integer)),
                                                  SelectedRoles.Select(Of Integer)(Function(_Roles) _Roles.ID).ToList(),
                                                  StatesEnabled))
