@@ -52,7 +52,7 @@ Partial Public Class ManageCommunicationQueue
                         If .Print Then
                             ' Template 1 is the printed template. With no such template,
                             ' nothing is printed and the item is not added to the label list.
-                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(1)
+                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
                             If _CommunicationTemplate IsNot Nothing Then
                                 MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                 ' PrintCommunication takes no argument and prints the document
@@ -73,9 +73,9 @@ Partial Public Class ManageCommunicationQueue
                             If _Family IsNot Nothing Then
                                 ' Preferred contact 2 sends one email, and 5 sends texts. Any
                                 ' other preference sends nothing even when Email is checked.
-                                If _Family.PreferredMethodOfContactID = 2 Then 'order for email
+                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email Then 'order for email
                                     If Not String.IsNullOrEmpty(_Family.EmailAddress) Then
-                                        Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(2)
+                                        Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Email)
                                         If _CommunicationTemplate IsNot Nothing Then
                                             MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                             Tormevo.Model.Clinic.SendEmailCommunication(m_flowstring, _Family.EmailAddress, SentByEmailAddress, _CommunicationTemplate.Subject, _ParticipantCommunication.Attachments.ToList)
@@ -83,8 +83,8 @@ Partial Public Class ManageCommunicationQueue
                                         End If
                                     End If
 
-                                ElseIf _Family.PreferredMethodOfContactID = 5 AndAlso _Family.Telephones.Any Then 'send text if configured
-                                    Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(5)
+                                ElseIf _Family.PreferredMethodOfContactID = PreferredMethodOfContact.SMSEmail AndAlso _Family.Telephones.Any Then 'send text if configured
+                                    Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.SMSEmail)
                                     If _CommunicationTemplate IsNot Nothing Then
                                         MailMerge(_ParticipantCommunication, _CommunicationTemplate)
 
@@ -152,7 +152,7 @@ Partial Public Class ManageCommunicationQueue
 
                         'Do mailmerge and print for printed communications
                         If .Print Then
-                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(1)
+                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
                             If _CommunicationTemplate IsNot Nothing Then
                                 MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                 PrintCommunication()
@@ -207,7 +207,7 @@ Partial Public Class ManageCommunicationQueue
 
                         'Do mailmerge and print for printed communications
                         If .Print Then
-                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(1)
+                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
                             If _CommunicationTemplate IsNot Nothing Then
                                 MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                 PrintCommunication()
@@ -222,9 +222,9 @@ Partial Public Class ManageCommunicationQueue
                             If _Family IsNot Nothing Then
                                 ' Preferred contact 2 is email and 5 is text. Other
                                 ' preferences skip sending here even when Email is checked.
-                                If _Family.PreferredMethodOfContactID = 2 Then  'order for email
+                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email Then  'order for email
                                     If Not String.IsNullOrEmpty(_Family.EmailAddress) Then
-                                        Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(2)
+                                        Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Email)
                                         If _CommunicationTemplate IsNot Nothing Then
                                             MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                             Tormevo.Model.Clinic.SendEmailCommunication(m_flowstring, _Family.EmailAddress, SentByEmailAddress, _CommunicationTemplate.Subject, _ParticipantCommunication.Attachments.ToList)
@@ -232,8 +232,8 @@ Partial Public Class ManageCommunicationQueue
                                         End If
                                     End If
 
-                                ElseIf _Family.PreferredMethodOfContactID = 5 AndAlso _Family.Telephones.Any Then 'send text if configured
-                                    Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(5)
+                                ElseIf _Family.PreferredMethodOfContactID = PreferredMethodOfContact.SMSEmail AndAlso _Family.Telephones.Any Then 'send text if configured
+                                    Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.SMSEmail)
                                     If _CommunicationTemplate IsNot Nothing Then
                                         MailMerge(_ParticipantCommunication, _CommunicationTemplate)
 
@@ -297,7 +297,7 @@ Partial Public Class ManageCommunicationQueue
 
                         'Do mailmerge and print for printed communications
                         If .Print Then
-                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(1)
+                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
                             If _CommunicationTemplate IsNot Nothing Then MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                             PrintCommunication()
                             _PrintedCommunicationQueues.Add(_ParticipantCommunication)
@@ -307,7 +307,7 @@ Partial Public Class ManageCommunicationQueue
 
                         'Send emails
                         If .Email Then
-                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(2)
+                            Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Email)
 
                         End If
 
@@ -348,7 +348,7 @@ Partial Public Class ManageCommunicationQueue
                         'Do mailmerge and print for printed communications
                         If .Print Then
                             If .Print Then
-                                Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(1)
+                                Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
                                 If _CommunicationTemplate IsNot Nothing Then MailMerge(_ParticipantCommunication, _CommunicationTemplate)
                                 PrintCommunication()
                                 _PrintedCommunicationQueues.Add(_ParticipantCommunication)
@@ -707,9 +707,9 @@ Partial Public Class ManageCommunicationQueue
         If _IsPrinted Then
             _CommunicationMethod = "Mailed"
         ElseIf _IsEmailed Then
-            If _PrefferedMethodOfContactID = 2 Then
+            If _PrefferedMethodOfContactID = PreferredMethodOfContact.Email Then
                 _CommunicationMethod = "Emailed"
-            ElseIf _PrefferedMethodOfContactID = 5 Then
+            ElseIf _PrefferedMethodOfContactID = PreferredMethodOfContact.SMSEmail Then
                 _CommunicationMethod = $"Texted {_PhoneNumbers}"
             Else
                 _CommunicationMethod = "Emailed/Texted"

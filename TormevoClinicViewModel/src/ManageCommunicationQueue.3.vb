@@ -304,7 +304,7 @@ Partial Public Class ManageCommunicationQueue
 
         ' PreferredID 2 is checked before Print, so a message with both gets attachments as well
         ' as preview.
-        If m_SelectedFilteredMassParticipantCommunications.PreferredID = 2 Then
+        If m_SelectedFilteredMassParticipantCommunications.PreferredID = PreferredMethodOfContact.Email Then
 
             'the Preview and Attachments should be enabled
             'the attachments must be retrieved and filled in

@@ -318,11 +318,11 @@ Partial Public Class ManageCommunicationQueue
 
     Private Sub OnPreview(Obj As Object)
         Dim _Communication As ParticipantCommunication = m_SelectedFilteredMassParticipantCommunications
-        If _Communication.PreferredID = 2 Then
+        If _Communication.PreferredID = Model.PreferredMethodOfContact.Email Then
             Dim _Family As Model.Family = GetCommunicationFamily(_Communication)
             EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent).Publish(New Events.NavMgrNavigationPayload With {.View = "SendEmailPopup",
-                .ViewModel = New SendEmailPopup(_Communication.GetCommunicationTemplate(2), If(_Family Is Nothing, Nothing, _Family.EmailAddress), SentByEmailAddress, _Communication)})
-        ElseIf MailMerge(_Communication, _Communication.GetCommunicationTemplate(1)) Then
+                .ViewModel = New SendEmailPopup(_Communication.GetCommunicationTemplate(Model.PreferredMethodOfContact.Email), If(_Family Is Nothing, Nothing, _Family.EmailAddress), SentByEmailAddress, _Communication)})
+        ElseIf MailMerge(_Communication, _Communication.GetCommunicationTemplate(Model.PreferredMethodOfContact.Print)) Then
             PrintPreview = New PrintPreviewTemplate(m_fd) With {.ShowPopup = True}
             RaisePropertyChanged("PrintPreview")
         End If

@@ -122,15 +122,13 @@ Partial Public Class ManageCommunicationQueue
                         End If
 
                         If Not String.IsNullOrEmpty(_Clinic.EmailAddress) Then
-                            ' The literal 2 goes with the Email name and 1 with the Print name.
-                            ' The Select Case below compares PreferredID against the enum, so each
-                            ' literal must match its name.
-                            _ParticipantCommunication.PreferredID = 2
+                            ' The Select Case below compares PreferredID against the enum.
+                            _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Email
                             _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Email)
                             _ParticipantCommunication.EmailEnabled = True
                             _ParticipantCommunication.PrintEnabled = False
                         Else
-                            _ParticipantCommunication.PreferredID = 1
+                            _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Print
                             _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Print)
                             _ParticipantCommunication.EmailEnabled = False
                             _ParticipantCommunication.PrintEnabled = True
@@ -147,12 +145,12 @@ Partial Public Class ManageCommunicationQueue
                         _ParticipantCommunication.ParentGuardianName = _LocalAgency.LocalAgencyName.Trim()
 
                         If Not String.IsNullOrEmpty(_LocalAgency.EmailAddress) Then
-                            _ParticipantCommunication.PreferredID = 2
+                            _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Email
                             _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Email)
                             _ParticipantCommunication.EmailEnabled = True
                             _ParticipantCommunication.PrintEnabled = False
                         Else
-                            _ParticipantCommunication.PreferredID = 1
+                            _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Print
                             _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Print)
                             _ParticipantCommunication.EmailEnabled = False
                             _ParticipantCommunication.PrintEnabled = True
@@ -173,12 +171,12 @@ Partial Public Class ManageCommunicationQueue
 
                             _ParticipantCommunication.ParentGuardianName = _User.FullName
                             If Not String.IsNullOrEmpty(_User.EmailAddress) Then
-                                _ParticipantCommunication.PreferredID = 2
+                                _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Email
                                 _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Email)
                                 _ParticipantCommunication.EmailEnabled = True
                                 _ParticipantCommunication.PrintEnabled = True
                             Else
-                                _ParticipantCommunication.PreferredID = 1
+                                _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Print
                                 _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Print)
                                 _ParticipantCommunication.EmailEnabled = False
                                 _ParticipantCommunication.PrintEnabled = True
@@ -187,7 +185,7 @@ Partial Public Class ManageCommunicationQueue
                             ' Rows matching no recipient kind get a blank name and default to
                             ' print.
                             _ParticipantCommunication.ParentGuardianName = ""
-                            _ParticipantCommunication.PreferredID = 1
+                            _ParticipantCommunication.PreferredID = PreferredMethodOfContact.Print
                             _ParticipantCommunication.Preference = GetName(PreferredMethodOfContact.Print)
                             _ParticipantCommunication.EmailEnabled = False
                             _ParticipantCommunication.PrintEnabled = True
