@@ -151,12 +151,12 @@ Public Class ManageTemplateList
                 m_AllActiveTemplates = GetActiveAssetTemplatesListByClinicID(Tormevo.Model.Clinic.Current.ID)
 
                 m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 1
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 2
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
             Case TemplateType.ClinicHours
@@ -164,12 +164,12 @@ Public Class ManageTemplateList
                 m_AllActiveTemplates = GetAllActiveClinicHoursTemplatesList(Tormevo.Model.Clinic.Current.ID)
 
                 m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 1
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 2
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
             Case TemplateType.Number
@@ -177,12 +177,12 @@ Public Class ManageTemplateList
                 m_AllActiveTemplates = GetActiveNumberBasedAppointmentTemplates(Tormevo.Model.Clinic.Current.ID)
 
                 m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 1
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 2
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
             Case TemplateType.Resource
@@ -190,12 +190,12 @@ Public Class ManageTemplateList
                 m_AllActiveTemplates = GetActiveResourceBasedAppointmentTemplates(Tormevo.Model.Clinic.Current.ID)
 
                 m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 1
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 2
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
             Case TemplateType.NutritionEducationClass
@@ -203,12 +203,12 @@ Public Class ManageTemplateList
                 m_AllActiveTemplates = GetActiveNutritionEducationClassTemplatesListByClinicID(Tormevo.Model.Clinic.Current.ID)
 
                 m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 1
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _RT In m_AllActiveTemplates
-                                                                              Where _RT.AppointmentTemplateDurationTypeID = 2
+                                                                              Where _RT.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                               Order By _RT.Name
                                                                               Select New AppointmentModule.AppointmentTemplateListItem(_RT)).ToList)
         End Select
@@ -224,7 +224,7 @@ Public Class ManageTemplateList
             Case TemplateType.Asset
                 If IsActiveOnly Then
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 1
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                Order By _T.Name
                                                Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -241,7 +241,7 @@ Public Class ManageTemplateList
 
             Case TemplateType.ClinicHours
                 If IsActiveOnly Then
-                    m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _Item In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = 1).OrderBy(Function(_T) _T.Name).Select(Function(_T) New AppointmentModule.AppointmentTemplateListItem(_T)).ToList
+                    m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _Item In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day).OrderBy(Function(_T) _T.Name).Select(Function(_T) New AppointmentModule.AppointmentTemplateListItem(_T)).ToList
                                                                                   Select _Item).ToList)
                 Else
                     If m_AllDayTemplates Is Nothing Then m_AllDayTemplates = GetAllClinicHoursTemplatesListByDurationType(Tormevo.Model.Clinic.Current.ID, 1)
@@ -253,7 +253,7 @@ Public Class ManageTemplateList
             Case TemplateType.Number
                 If IsActiveOnly Then
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 1
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -266,7 +266,7 @@ Public Class ManageTemplateList
             Case TemplateType.Resource
                 If IsActiveOnly Then
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 1
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -282,7 +282,7 @@ Public Class ManageTemplateList
                     ' along the way.
                     GetActiveTemplates(TemplateOption)
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 1
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -302,7 +302,7 @@ Public Class ManageTemplateList
             Case TemplateType.Asset
                 If IsActiveOnly Then
                     m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 2
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -316,7 +316,7 @@ Public Class ManageTemplateList
 
             Case TemplateType.ClinicHours
                 If IsActiveOnly Then
-                    m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _Item In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = 2).OrderBy(Function(_T) _T.Name).Select(Function(_T) New AppointmentModule.AppointmentTemplateListItem(_T)).ToList
+                    m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _Item In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week).OrderBy(Function(_T) _T.Name).Select(Function(_T) New AppointmentModule.AppointmentTemplateListItem(_T)).ToList
                                                                                   Select _Item
                                                                                   Order By _Item.Name).ToList)
                 Else
@@ -329,7 +329,7 @@ Public Class ManageTemplateList
             Case TemplateType.Number
                 If IsActiveOnly Then
                     m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 2
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -342,7 +342,7 @@ Public Class ManageTemplateList
             Case TemplateType.Resource
                 If IsActiveOnly Then
                     m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
-                                                                                  Where _T.AppointmentTemplateDurationTypeID = 2
+                                                                                  Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)).ToList)
                 Else
@@ -356,7 +356,7 @@ Public Class ManageTemplateList
                     ' As in the day case, this reloads all active nutrition class templates and
                     ' rebuilds the day list as well.
                     GetActiveTemplates(TemplateOption)
-                    m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = 2)
+                    m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week)
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)))
                 Else
@@ -387,7 +387,7 @@ Public Class ManageTemplateList
 
         ' Duration type 1 goes to the day lists, and every other value is handled as a week
         ' template.
-        If TemplateItem.AppointmentTemplateDurationTypeID = 1 Then
+        If TemplateItem.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day Then
             If (ShowAllDayTemplates) Then
                 ' In show-all mode m_AllDayTemplates has already been loaded, because switching
                 ' ShowAllDayTemplates on is the only path that fills it. The item found here is a
