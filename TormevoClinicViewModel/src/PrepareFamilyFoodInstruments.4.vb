@@ -55,7 +55,7 @@ Partial Public Class PrepareFamilyFoodInstruments : Inherits ViewModelBase
 
             '   1.a.   Get the only necessary FIs to be sent to EBT.
             '       (there will only be ONE FI per ID here as the Linq above extracted all WarehouseFoodInstruemtns and CAPWarehouseFoodInstrumets)
-            Dim sAllDelayedSignatureFoodInstrumentParticipations As List(Of DelayedSignatureFoodInstrumentParticipation) = DelayedSignatureFoodInstrumentParticipations.FindAll(Function(_Item As DelayedSignatureFoodInstrumentParticipation) _Item.FoodInstrument.ctFICreationStatusID = 1)
+            Dim sAllDelayedSignatureFoodInstrumentParticipations As List(Of DelayedSignatureFoodInstrumentParticipation) = DelayedSignatureFoodInstrumentParticipations.FindAll(Function(_Item As DelayedSignatureFoodInstrumentParticipation) _Item.FoodInstrument.ctFICreationStatusID = Model.Constants.CreationStatus.OrderCreated)
             ' When any inventory or warehouse IDs were found, only status-1 rows whose FI is
             ' among them are sent to EBT. When none were found, every status-1 row is sent.
             Dim sDistinctAllDelayedSignatureFoodInstrumentParticipations As List(Of DelayedSignatureFoodInstrumentParticipation) = Nothing
@@ -218,7 +218,7 @@ Partial Public Class PrepareFamilyFoodInstruments : Inherits ViewModelBase
         Else
 
             '   In case of being disabled, we continue to perform the modification
-            Dim sFoodInstrumentsToPrint As List(Of FoodInstrument) = (From _Item As DelayedSignatureFoodInstrumentParticipation In DelayedSignatureFoodInstrumentParticipations Where _Item.FoodInstrument.ctFICreationStatusID = 1 Select _Item.FoodInstrument).Distinct(sEEC).ToList
+            Dim sFoodInstrumentsToPrint As List(Of FoodInstrument) = (From _Item As DelayedSignatureFoodInstrumentParticipation In DelayedSignatureFoodInstrumentParticipations Where _Item.FoodInstrument.ctFICreationStatusID = Model.Constants.CreationStatus.OrderCreated Select _Item.FoodInstrument).Distinct(sEEC).ToList
 
             ' Without any status-1 FI, no popup opens and the method ends.
             If (sFoodInstrumentsToPrint IsNot Nothing AndAlso

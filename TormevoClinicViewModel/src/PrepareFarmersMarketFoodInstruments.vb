@@ -587,7 +587,7 @@ Public Class PrepareFarmersMarketFoodInstruments
                         lfmFoodInstrument.IndividualID = New Nullable(Of Integer)(participant.Individual.ID)
                         lfmFoodInstrument.ClinicID = New Nullable(Of Integer)(Model.Clinic.Current.ID)
                         lfmFoodInstrument.PrintName = m_PrintName
-                        lfmFoodInstrument.FICreationStatusID = 3
+                        lfmFoodInstrument.FICreationStatusID = FoodInstrumentCreationStatus.Sent
                         FarmersMarketFoodInstrumentList.Add(lfmFoodInstrument)
                         fmFoodInstrumentsByParicipation.Add(lfmFoodInstrument)
                     Else
@@ -605,7 +605,7 @@ Public Class PrepareFarmersMarketFoodInstruments
                             lfmFoodInstrument.FamilyID = New Nullable(Of Integer)(CurrentFamily.ID)
                             lfmFoodInstrument.ClinicID = New Nullable(Of Integer)(Model.Clinic.Current.ID)
                             lfmFoodInstrument.PrintName = m_PrintName
-                            lfmFoodInstrument.FICreationStatusID = 1
+                            lfmFoodInstrument.FICreationStatusID = FoodInstrumentCreationStatus.Created
                             FarmersMarketFoodInstrumentList.Add(lfmFoodInstrument)
                             fmFoodInstrumentsByParicipation.Add(lfmFoodInstrument)
                             count += 1

@@ -230,7 +230,7 @@ Public Class RePrintManualFoodInstruments
 
             Else
                 ' else list of not selected food instruments
-                imfi.FoodInstrumentToReprint.ctFICreationStatusID = 2
+                imfi.FoodInstrumentToReprint.ctFICreationStatusID = FoodInstrumentCreationStatus.Printed
                 imfi.FoodInstrumentToReprint.PrintDate = TormevoDate.Today
                 fisNotSelectedListForNoGeneration.Add(imfi.FoodInstrumentToReprint)
 
