@@ -275,14 +275,14 @@ Public Class MCHOrderPrintVM
         oTable.RowGroups.Add(New TableRowGroup)
         ' One row per requested product, in collection order. With no products, only the
         ' header row prints.
-        For Each ritirp As InventoryTransferRequestProduct In m_InventoryTransferRequest.Model.InventoryTransferRequestProducts
+        For Each requestProduct As InventoryTransferRequestProduct In m_InventoryTransferRequest.Model.InventoryTransferRequestProducts
             Dim oRow As New TableRow
-            Dim orderProduct As Model.Product = ritirp.Product
+            Dim orderProduct As Model.Product = requestProduct.Product
             oRow.FontSize = 10
             ' Falls back to loading by ProductID when the related product is not already
             ' attached.
             If IsNothing(orderProduct) Then
-                orderProduct = Model.Product.GetProduct(ritirp.ProductID)
+                orderProduct = Model.Product.GetProduct(requestProduct.ProductID)
             End If
             oTable.RowGroups(0).Rows.Add(New TableRow)
             ' Takes back the row just added, so the cells below land in the table's last row.
@@ -290,7 +290,7 @@ Public Class MCHOrderPrintVM
             AddCell(oRow, orderProduct.ProductType.Name)
             AddCell(oRow, orderProduct.Name)
             AddCell(oRow, orderProduct.ManufacturerModel)
-            AddCell(oRow, ritirp.QuantityRequested.ToString)
+            AddCell(oRow, requestProduct.QuantityRequested.ToString)
             Select Case m_InventoryTransferRequest.ctInventoryTransferRequestStatusName
                 Case Is = "Request New"
                 Case Is = "Request Sent"

@@ -64,8 +64,8 @@ Public Class PasswordExpiryNotificationVM
         Dim SetPageIdValue As Integer
         ' The status is passed on so the change-password screen gets the same location state.
         ' The page id is published after navigation.
-        Dim newODLDVM As ChangePasswordVM = New ChangePasswordVM("PasswordExpiryNotice", AssociatedLocationStatus)
-        navigateEvt.Publish(New NavigationPayload() With {.Destination = "ChangePasswordView", .DataContext = newODLDVM})
+        Dim passwordChangeVM As ChangePasswordVM = New ChangePasswordVM("PasswordExpiryNotice", AssociatedLocationStatus)
+        navigateEvt.Publish(New NavigationPayload() With {.Destination = "ChangePasswordView", .DataContext = passwordChangeVM})
         SetPageIdValue = 80002
         EventService.GetEvent(Of SetPageIdEvent)().Publish(SetPageIdValue.ToString())
 

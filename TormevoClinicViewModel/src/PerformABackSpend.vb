@@ -431,11 +431,11 @@ Public Class PerformABackSpend
             IsValidationErrorSummaryVisible = False
             If m_StateAccYearEndConversion Is Nothing Then
 
-                Dim SoapHelper As New SpendForwardOrBackSpendHelperClass
+                Dim BackSpendHelper As New SpendForwardOrBackSpendHelperClass
 
                 ' This is the initial save.
                 ThreadedCommentsVM.SaveCommentThread(False)
-                With SoapHelper
+                With BackSpendHelper
                     .totalBackSpendAmount = TotalSpendBackAmount
                     .FiscalYear = FundSelector.SelectedFiscalYear
                     .CommentThreadID = ThreadedCommentsVM.CommentThreadID
@@ -445,15 +445,15 @@ Public Class PerformABackSpend
                     .FundID = FundSelector.SelectedFundID
                 End With
 
-                StateAccountingYearEndConversionID = StateAccountingYearEndConversion.SaveBackSpend(SoapHelper)
+                StateAccountingYearEndConversionID = StateAccountingYearEndConversion.SaveBackSpend(BackSpendHelper)
 
 
             ElseIf (m_StateAccYearEndConversion IsNot Nothing AndAlso (m_StateAccYearEndConversion.ID = 0)) Then
-                Dim SoapHelper As New SpendForwardOrBackSpendHelperClass
+                Dim BackSpendHelper As New SpendForwardOrBackSpendHelperClass
 
                 ' This is the initial save.
                 ThreadedCommentsVM.SaveCommentThread(False)
-                With SoapHelper
+                With BackSpendHelper
                     .totalBackSpendAmount = TotalSpendBackAmount
                     .FiscalYear = FundSelector.SelectedFiscalYear
                     .CommentThreadID = ThreadedCommentsVM.CommentThreadID
@@ -464,7 +464,7 @@ Public Class PerformABackSpend
                     .ScannedDocuments = m_StateAccYearEndConversion.ScannedDocuments
                 End With
                 FileService.Current.SaveFiles(Of YearEndConversionToScannedDocument)(m_StateAccYearEndConversion.ScannedDocuments)
-                StateAccountingYearEndConversionID = StateAccountingYearEndConversion.SaveBackSpend(SoapHelper)
+                StateAccountingYearEndConversionID = StateAccountingYearEndConversion.SaveBackSpend(BackSpendHelper)
 
 
             Else

@@ -134,11 +134,11 @@ Partial Public Class PrepareFamilyFoodInstruments
                 ' Reads m_PreparedFoodInstruments, so it must be populated by this point.
                 ' Prescriptions are fetched by FDTU while the alternating quantity rules use
                 ' LDTU.
-                Dim FISSs = (From _FI In m_PreparedFoodInstruments Select _FI.FDTU).ToList()
-                Dim FluvDates = (From _FI In m_PreparedFoodInstruments Select _FI.LDTU).ToList()
-                Dim FoodPrescriptions = FoodPrescription.GetFoodPrescriptions(m_IndividualIDs, FISSs)
+                Dim FirstUseDates = (From _FI In m_PreparedFoodInstruments Select _FI.FDTU).ToList()
+                Dim LastUseDates = (From _FI In m_PreparedFoodInstruments Select _FI.LDTU).ToList()
+                Dim FoodPrescriptions = FoodPrescription.GetFoodPrescriptions(m_IndividualIDs, FirstUseDates)
 
-                FoodAlternatingQuantity.ApplyAlternatingQuantityRules(FoodPrescriptions, FluvDates)
+                FoodAlternatingQuantity.ApplyAlternatingQuantityRules(FoodPrescriptions, LastUseDates)
 
                 'Show only the selected Individual's aggregation
                 If m_SelectedIndividualID <> 0 Then
