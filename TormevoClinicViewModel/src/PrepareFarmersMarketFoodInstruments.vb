@@ -587,7 +587,7 @@ Public Class PrepareFarmersMarketFoodInstruments
                         lfmFoodInstrument.IndividualID = New Nullable(Of Integer)(participant.Individual.ID)
                         lfmFoodInstrument.ClinicID = New Nullable(Of Integer)(Model.Clinic.Current.ID)
                         lfmFoodInstrument.PrintName = m_PrintName
-                        lfmFoodInstrument.FICreationStatusID = 3
+                        lfmFoodInstrument.FICreationStatusID = FoodInstrumentCreationStatus.Sent
                         FarmersMarketFoodInstrumentList.Add(lfmFoodInstrument)
                         fmFoodInstrumentsByParicipation.Add(lfmFoodInstrument)
                     Else
@@ -605,7 +605,7 @@ Public Class PrepareFarmersMarketFoodInstruments
                             lfmFoodInstrument.FamilyID = New Nullable(Of Integer)(CurrentFamily.ID)
                             lfmFoodInstrument.ClinicID = New Nullable(Of Integer)(Model.Clinic.Current.ID)
                             lfmFoodInstrument.PrintName = m_PrintName
-                            lfmFoodInstrument.FICreationStatusID = 1
+                            lfmFoodInstrument.FICreationStatusID = FoodInstrumentCreationStatus.Created
                             FarmersMarketFoodInstrumentList.Add(lfmFoodInstrument)
                             fmFoodInstrumentsByParicipation.Add(lfmFoodInstrument)
                             count += 1
@@ -786,7 +786,7 @@ Public Class PrepareFarmersMarketFoodInstruments
         ' This picks the classification with the highest food age category for the member's
         ' WIC category, with ties going to the lowest ID. First throws when none match.
         Dim _FoodClassification = (From fc In FoodClassification.GetAll
-                              Where fc.ctWicCategoryID = CType(Individual.GetWICCategory, WICCategoryEnum)).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First()
+                              Where fc.ctWicCategoryID = Individual.GetWICCategory).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First()
         parth.FoodClassificationID = _FoodClassification.ID
         parth.IsMigrant = CurrentFamily.lkMigrantStatusID.HasValue
         ' IsMilitary is False when no status is set. Otherwise it is True for any status but
