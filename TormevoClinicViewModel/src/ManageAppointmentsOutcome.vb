@@ -14,7 +14,6 @@ Public Enum ManageAppointmentsOutcome As Byte
     ''' Maybe something went horribly, horribly wrong
     ''' </summary>
     HasErrors
-    ' TAB 865
     ''' <summary>
     ''' Appointment was cancelled with no refresh needed
     ''' </summary>

@@ -794,7 +794,7 @@ Public Class ManageGrant
 
             IsValidationErrorSummaryVisible = False
 
-            'US3952 State funds allocated to Farmers Market Admin must be matched by the state.
+            'State funds allocated to Farmers Market Admin must be matched by the state.
             ValidateStateFMAdminFundAllocation()
 
             ' The comment thread is saved before the grant so that a newly created thread's ID can
@@ -840,7 +840,7 @@ Public Class ManageGrant
     End Sub
 
     ''' <summary>
-    ''' US3952 State funds allocated to Farmers Market Admin must be matched by the state.
+    ''' State funds allocated to Farmers Market Admin must be matched by the state.
     ''' </summary>
     Private Sub ValidateStateFMAdminFundAllocation()
         ' Grants of type ID 2 skip this check, as do grants with no allocations. The result only

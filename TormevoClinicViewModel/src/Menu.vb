@@ -43,7 +43,7 @@ Partial Public Class Menu
         EventService.GetEvent(Of StaticMenuItemsUpdateEvent).Subscribe(AddressOf OnStaticMenuItemsAccessibilityUpdate, ThreadOption.UIThread)
         EventService.GetEvent(Of PendingListLinkVisiableEvent).Subscribe(AddressOf OnPendingListLinkVisiableUpdate, ThreadOption.UIThread)
 
-        '160 - help link
+        'Help link
         Me.HelpLink = Help.Index
 
     End Sub

@@ -12,7 +12,6 @@ Public Enum MessageBoxButton
     YesNoCancel
     ''' <summary>Display a Close button</summary>
     Close
-    ' TAB 950
     ''' <summary>Display OK and Ignore buttons</summary>
     OkIgnore
     ''' <summary>

@@ -4,7 +4,6 @@
 Public Enum MessageBoxImage
     ''' <summary>No image will display on <see cref="MessageWindow" />.</summary>
     None
-    ' TAB 950
     ''' <summary>Error image will display on <see cref="MessageWindow" />.</summary>
     [Error]
     ''' <summary>Warning image will display on <see cref="MessageWindow" />.</summary>

@@ -16,7 +16,6 @@ Public Enum MessageBoxResult
     Close
     ''' <summary>X button of Message box was clicked.</summary>
     X
-    ' TAB 950
     ''' <summary>Ignore button was clicked.</summary>
     Ignore
 

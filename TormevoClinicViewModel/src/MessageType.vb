@@ -3,7 +3,7 @@
 ''' </summary>
 Public Enum MessageType
     Erratum = 1
-    ' CAB-1840 - moved to top
+    ' Moved to top
     Warning
     Informational
     ClearValidation

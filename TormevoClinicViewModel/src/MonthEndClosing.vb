@@ -543,7 +543,7 @@ End Class
 ''' Read-only display wrapper over a pending state accounting transaction. Fund is the only
 ''' settable value and is not stored on the wrapped transaction.
 ''' </summary>
-Public Class TransactionHelper 'Bankline 489 GOP 2758 Adding Helper Class
+Public Class TransactionHelper 'Adding Helper Class
     Inherits ViewModelBase
 
 

@@ -132,7 +132,7 @@ Partial Public Class PregnancyPostpartumControlVM
             End If
         End If
 
-        'DEV-233 store the full LoadList to be applied to all PO's in case Woman has multiple infant to link
+        'Store the full LoadList to be applied to all PO's in case Woman has multiple infant to link
         If m_PregnancyModel.PregnancyOutcomes.Count > 0 Then
             Dim loadedLinkList As List(Of Individual) = Me.LoadLinkList()
 
@@ -181,7 +181,7 @@ Partial Public Class PregnancyPostpartumControlVM
         ' The pregnancy being re-entered is left out of the history, so its own latest data is not
         ' taken as the previous delivery.
         If m_Application.WICCategoryID = 1 AndAlso m_Application.PregnancyID IsNot Nothing Then
-            'DEV-473 ignore the Pregnancy record with the same pregnancy progression so its latest data is not used when re-entering the pregnancy for 12 months after the original entry
+            'Ignore the Pregnancy record with the same pregnancy progression so its latest data is not used when re-entering the pregnancy for 12 months after the original entry
             _PreviousWomanPostpartumPregnancy = (From _DD In m_Woman.GetPregnancyHistory Where (Not _DD.ID = m_Application.PregnancyID) Order By _DD.DeliveryDate Descending).FirstOrDefault()
         Else
             _PreviousWomanPostpartumPregnancy = (From _DD In m_Woman.GetPregnancyHistory Order By _DD.DeliveryDate Descending).FirstOrDefault()
@@ -189,10 +189,10 @@ Partial Public Class PregnancyPostpartumControlVM
 
         If _PreviousWomanPostpartumPregnancy IsNot Nothing Then m_PreviousMostRecentDeliveryDate = _PreviousWomanPostpartumPregnancy.DeliveryDate.Value
 
-        'DEV-437 add pre-pregnancy height if found
+        'Add pre-pregnancy height if found
         Dim previousWomanHeight As Length = m_PregnancyModel.GetWomanLatestHeight()
         If previousWomanHeight IsNot Nothing Then Me.m_PrePregnancyHeight = previousWomanHeight
-        'DEV-437 add current weight at delivery
+        'Add current weight at delivery
         UpdateWeightAtDelivery()
 
         ' With no assessment contact, nicotine use is false.
@@ -203,7 +203,7 @@ Partial Public Class PregnancyPostpartumControlVM
         AddHandler Me.m_SelectedLaborMedications.CollectionChanged, AddressOf Me.oc_selectedLaborMedications
         AddHandler Me.m_SelectedPregnancyInducedCondition.CollectionChanged, AddressOf Me.oc_selectedPregInducedHealthCond
 
-        'DEV-419 applied globally for all Household screen updates.
+        'Applied globally for all Household screen updates.
         ListenforErrorChanges = True
     End Sub
 

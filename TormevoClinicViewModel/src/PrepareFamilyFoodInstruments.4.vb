@@ -112,7 +112,7 @@ Partial Public Class PrepareFamilyFoodInstruments : Inherits ViewModelBase
             '       (Delayed signatures that are only for reference (Created and not Order Created))
 
             '   2.a.   Get the only necessary FIs in order to generate the required DelayedSignatureParticipations for those delayed signatures already done (ordered).
-            '       The logic defined by 4556 requires us to generate a delayed signature participation
+            '       The logic requires us to generate a delayed signature participation
             '       for each "ordered" (EBT or P) delayed signature fi participation.
             Dim sDelayedSigFoodInstrPartcSent As List(Of DelayedSignatureFoodInstrumentParticipation) = DelayedSignatureFoodInstrumentParticipations.FindAll(Function(_DPtoFI) _DPtoFI.FoodInstrument.ctFICreationStatusID = Model.Constants.CreationStatus.OrderCreated)
 

@@ -119,7 +119,7 @@ Partial Public Class PrepareFamilyFoodInstruments
 
         InitializeBooleanOptions()
 
-        'Added as fix for Case# 111689 - Food Prescriptions created for current participants(SelectedInstitution) are not visible in Check for Food Benefits
+        'Added so that Food Prescriptions created for current participants(SelectedInstitution) are visible in Check for Food Benefits
         OnFamilyAggregationUpdate(False)
 
         ' Medicaid eligibility and formula wizards apply only when an individual is selected;
@@ -426,7 +426,7 @@ Partial Public Class PrepareFamilyFoodInstruments
         End Get
     End Property
 
-    'CR-316/CR-325 - Frequency
+    'Frequency
     Public ReadOnly Property ConfigureIssuanceFrequency As ConfigureIssuanceFrequency
         Get
             ' Created on first access for the family held at that time.

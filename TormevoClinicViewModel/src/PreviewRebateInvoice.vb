@@ -419,7 +419,6 @@ Public Class PreviewRebateInvoice
         End Get
     End Property
     'View saved rebate invoice detail file
-    'DT3540
     Public ReadOnly Property OnViewInvoiceDetailFileCommand As System.Windows.Input.ICommand
         Get
             ' Enabled for any loaded invoice or whenever a file name is set.
@@ -687,7 +686,6 @@ Public Class PreviewRebateInvoice
                 Dim fy As FiscalYear = FiscalYear.GetByDate(LastRedemptionDate.Value, YearTypeEnum.Contract)
                 '11 is Revenue for Chart Of Account where category is referred by RebatePaymentCategory
                 Dim li As LevelInfo = LevelInfo.GetLevelInfoByExpenseRevenueCategoryandFiscalyear(fy.ID, 11)
-                '3021399
                 If li Is Nothing Then
                     PostStatusMessage(StringTable.Finance.FundConversionMessages.InformationalMessages.ChartOfAccountsNotDefined)
                     IsPageLoading = False
@@ -699,12 +697,12 @@ Public Class PreviewRebateInvoice
                     .LevelInfoID = li.ID
                     ' The pre-transaction is dated today, while its fiscal year comes from the
                     ' redemption date.
-                    .StartDate = TormevoDate.Today '8/17/2011 issue #4551: Mid-Month Invoice amount not posted to the right year
+                    .StartDate = TormevoDate.Today 'So the Mid-Month Invoice amount is posted to the right year
                     .AccountingPreTransactionCategoryID = CInt(AccountingPreTransactionCategoryEnum.Expense)
                     .Name = SelectedManufacturer.Name
                     ' The posted amount is the NetInvoiceAmount captured when the save began,
                     ' not a fresh total. Any amount of zero or less posts as 0.
-                    .Amount = RoundAmountToNearestPenny(NetInvoiceAmountAfterAdjustment) '8/17/2011 issue #4553: Round Off Invoice Amount to nearest 2nd digit
+                    .Amount = RoundAmountToNearestPenny(NetInvoiceAmountAfterAdjustment) 'Round Off Invoice Amount to nearest 2nd digit
                     .TrackingData = InvoiceNumber
                     .StateAgencyID = AppUser.GetStateAgencyID()
                 End With
@@ -713,7 +711,6 @@ Public Class PreviewRebateInvoice
                 ' StateAccountingPreTransactionID.
                 Dim ptID As Integer = pt.Save
 
-                '3021399
                 Dim ri As New RebateInvoice
                 With ri
                     .FormulaSupplierID = SelectedManufacturer.ID
@@ -913,7 +910,6 @@ Public Class PreviewRebateInvoice
     End Sub
 
     'Opens the rebate detail file
-    'DT3540
     Private Sub OnViewInvoiceDetailFile(e As Object)
 
         Dim SaveFileName As String

@@ -49,8 +49,8 @@ Public Class ReApplicationConfirmation
 
     Private m_NewApplicationCommandText As String
 
-    Private m_IsCertificationTerminated As Boolean '1245
-    Private m_TerminatedCertWICCategory As String '1245
+    Private m_IsCertificationTerminated As Boolean
+    Private m_TerminatedCertWICCategory As String
 
     Private m_IsBrandNewApplicationNeeded As Boolean = False
 
@@ -108,7 +108,7 @@ Public Class ReApplicationConfirmation
                 End If
             Else
 
-                '1245/*added to show the confirmation message if the user-the most recent certification was terminated, also added the WIC category in confirmation message*/
+                'Added to show the confirmation message if the user-the most recent certification was terminated, also added the WIC category in confirmation message
                 GetWicCategories(Nothing)
 
                 Dim _CertificationDetail As Model.CertificationDetail = m_Individual.GetRecentCertificationDetails()
@@ -121,7 +121,7 @@ Public Class ReApplicationConfirmation
                     ' Termination is looked up only while the recent certification's end date
                     ' is today or later.
                     If termDate >= TormevoDate.Today.Date Then
-                        '1637 changed from ctDate to TormevoDate because TormevoDate will give you SystemDate and if system date is not set
+                        'Changed from ctDate to TormevoDate because TormevoDate will give you SystemDate and if system date is not set
                         '     then it will give you ctdate else itll give your system date.
 
                         Dim certTermination As CertificationTermination = Certification.GetCertificationTermination(_CertificationDetail.ID)
@@ -369,7 +369,6 @@ Public Class ReApplicationConfirmation
 
                 ElseIf m_Individual.Application.ApplicationStatusID = ApplicationStatusType.InEligible Then
 
-                    '1245
                     m_IsBrandNewApplicationNeeded = True
                     ' Both paths for participants who are not actively certified create a
                     ' brand-new Application instead of reusing the current one.
@@ -377,7 +376,6 @@ Public Class ReApplicationConfirmation
 
                 Else
 
-                    '1245
                     m_IsBrandNewApplicationNeeded = True
 
                     StartNewApplication()

@@ -185,7 +185,7 @@ Public Class ReferralContactDetail
     End Property
 
     'Tells the parent whether or not the comments have been changed
-    'DE5361 - Allow user to save details if comments change without having to change something
+    'Allow user to save details if comments change without having to change something
     Private Sub NotifyThreadedCommentsUpdated(ByVal commentItem As CommentItem)
         ' Only sets the flag when the comments report changes. It never clears PageIsDirty.
         If m_ThreadedCommentsVM IsNot Nothing Then
@@ -255,7 +255,7 @@ Public Class ReferralContactDetail
             IsValidationErrorSummaryVisible = False
         End If
 
-        'DE5342 - only raise event if the form is valid.
+        'Only raise event if the form is valid.
         If Me.IsValid Then
             'Raise our OKCommand event so our container knows the user pressed OK
             RaiseEvent OKCommand()

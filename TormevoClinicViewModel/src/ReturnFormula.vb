@@ -235,7 +235,7 @@ Partial Public Class ReturnFormula
             '20130904h - Changed  from SelectedFoodSubCategoryID to SelectedFoodSubCategory.ID (most recent column name)
             oMidMonthIssuedFormula.OriginalFoodSubcategoryID = Me.SelectedFoodSubCategory.FoodSubCategory.ID
 
-            '20160825 BI217606:  The original/new was wrong.  The Updated Formula stores the original in the original
+            '20160825 The original/new was wrong.  The Updated Formula stores the original in the original
             '                        column (when set) and the new formula in the OldReconstitutedFluidOunce column.
             '                        Since this is a "Mid-Month Increase", the changes need to be swapped and also convert the
             '                        total amount to an integer (this was not an issue before).
@@ -247,7 +247,6 @@ Partial Public Class ReturnFormula
             '20130904h - Changed from SelectedFoodSubCategory.ID to SelectedFoodSubCategorytoReplace.ID (most recent column name)
             oMidMonthIssuedFormula.OriginalFoodSubcategoryID = Me.SelectedFoodSubCategorytoReplace.FoodSubCategory.ID
 
-            '20160825 BI217606-------------------------------------------------------------------
             oMidMonthIssuedFormula.IncreasedReconstitutedFluidOunce = Convert.ToInt32(m_TotalRFO)
         End If
 
@@ -361,7 +360,7 @@ Partial Public Class ReturnFormula
                     ' The void is recorded under clinic ID 1 when online, otherwise under the
                     ' disconnected server's ID.
                     Dim iClinicID = If(Tormevo.ProxyService.DisconnectedParameters.Online, 1, Tormevo.ProxyService.DisconnectedParameters.DisconnectedServerID)
-                    '20170322 TFS20579 Added void reason, date, and time
+                    '20170322 Added void reason, date, and time
                     FoodIssuance.VoidSelectedFoodInstruments(iClinicID, m_VoidFIIDs, VoidReasonType.FormulaReturn, Model.TormevoDate.Today)
                 End If
 
@@ -438,7 +437,7 @@ Partial Public Class ReturnFormula
             m_VoidFIIDs = ReturnedChecksList.Select(Function(_Item) _Item.FoodInstrument.ID).ToList()
 
             Dim iClinicID = If(Tormevo.ProxyService.DisconnectedParameters.Online, 1, Tormevo.ProxyService.DisconnectedParameters.DisconnectedServerID)
-            '20170322 TFS20579 Added void reason, date, and time
+            '20170322 Added void reason, date, and time
             FoodIssuance.VoidSelectedFoodInstruments(iClinicID, m_VoidFIIDs, VoidReasonType.FormulaReturn, Model.TormevoDate.Today)
 
         Else
@@ -535,7 +534,6 @@ Partial Public Class ReturnFormula
 
         If SelectedFormulaWizard IsNot Nothing Then
             If SelectedFormulaWizard.Result = FormulaWizard.PopupResultEnum.Ok Then
-                ' - PBI 5864
                 ' - Always compare formula wizard request with total replacement cans because
                 ' - review page will return all inventory or the available quantity and more months
                 ' - for warehouse formulas

@@ -59,7 +59,6 @@ Public Class RiskContactDetailVM
         End Get
     End Property
 
-    'CLA-2231.IsDeleteAvailable
     Public ReadOnly Property IsDeleteAvailable As Boolean
         Get
             ' Saved entries (ID > 0) with code "503" can always be deleted; other saved
@@ -105,7 +104,7 @@ Public Class RiskContactDetailVM
         End Get
     End Property
 
-    'CLA-2138.Risk Code Details. Add Risk Factor Column
+    'Risk Code Details. Add Risk Factor Column
     Public Property RiskFactor As Model.RiskFactor
         Get
             Return Me.RiskContactDetail.RiskFactor
@@ -184,18 +183,18 @@ Public Class RiskContactDetailVM
             End If
         End Get
     End Property
-    'CLA-2285:Issue with Declaring Elevated Risk - Nutritional (Adult)
+    'Issue with Declaring Elevated Risk - Nutritional (Adult)
     Public ReadOnly Property IsHighRisk As String
         Get
             If m_RiskContactDetail.IsHighRisk Then
                 Return "Yes"
             End If
-            'CLA-2138.Risk Code Details. Prevent False to be displaying
+            'Risk Code Details. Prevent False to be displaying
             Return " "
         End Get
     End Property
 
-    'CLA-2138.Risk Code Details. Add Priority Level Column
+    'Risk Code Details. Add Priority Level Column
     Public ReadOnly Property PriorityLevel As String
         Get
 
