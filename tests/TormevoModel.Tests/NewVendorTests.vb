@@ -29,7 +29,7 @@ Public Class NewVendorClient
     Inherits MarshalByRefObject
 
     ''' <summary>
-    ''' A new vendor saved as the vendor screen saves the pre-screen's (Vendor.2.vb OnSave, OnThreadedSave): the
+    ''' A new vendor saved as the vendor screen saves the pre-screen's (Vendor.Commands.vb OnSave, OnThreadedSave): the
     ''' pre-screen's model with a new authorization, its first step marked, then saved; "step marked|status|checklist|
     ''' finished steps|vendor search".
     ''' </summary>
