@@ -1773,15 +1773,14 @@ Public Class AddEditViewOutreachOrganization
             If m_SelectedStateAgency IsNot Nothing Then
                 ClearValidationErrors("SelectedStateAgency")
                 CheckValidationSummaryVisibility()
-                ' StateAgencyVM.StateAgency is cast to Model.StateAgency, and the local agency
-                ' choices are then narrowed to this state agency.
-                Dim selectedStateAgencyID As Integer = DirectCast(m_SelectedStateAgency.StateAgency, Model.StateAgency).ID
+                ' The local agency choices are narrowed to this state agency.
+                Dim selectedStateAgencyID As Integer = m_SelectedStateAgency.StateAgency.ID
                 ' DONE BETTERY BUT IF SPIRA 8833 FAILS THAN REALIZE THAT LCOATIONS FOR SELECT BOXES COME FROM THE SELECTEDITEM THAT IS DRIVE OFF THE LOACTION CONTROL
                 ' THAT WHY I INTRODUCED THE IsStateAgencyLevelAccessSelected PROPERTY
                 LocalAgencies = ConvertToLocalAgencyLocation(m_AllLocalAgenciesForUser.Where(Function(_LocalAgency) _LocalAgency.LocalAgency.StateAgencyID = selectedStateAgencyID).Distinct.ToList)
                 ' Access rights are re-read for the new state agency before
                 ' SetLocationAccessLevel, which chooses a level from them.
-                HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(DirectCast(Me.m_SelectedStateAgency.StateAgency, Model.StateAgency).ID)
+                HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(Me.m_SelectedStateAgency.StateAgency.ID)
                 SetLocationAccessLevel()
                 CheckDefaultState()
 
@@ -1962,7 +1961,7 @@ Public Class AddEditViewOutreachOrganization
         ' Single throws unless the app's selected state agency appears exactly once among the
         ' user's state agencies. The field is set directly to skip the SelectedStateAgency setter,
         ' since the local agency list is built below anyway.
-        Dim selectedStateAgencyModel As Model.StateAgency = m_AllStateAgenciesForUser.Where(Function(_SA) _SA.ID = DirectCast(AppUser.SelectedStateAgency, Model.StateAgency).ID).Single().StateAgency
+        Dim selectedStateAgencyModel As Model.StateAgency = m_AllStateAgenciesForUser.Where(Function(_SA) _SA.ID = AppUser.SelectedStateAgency.ID).Single().StateAgency
         m_SelectedStateAgency = New StateAgencyVM(selectedStateAgencyModel)
         HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(m_SelectedStateAgency.ID)
         If AppUser.LocationContext = LocationContext.StateLevelContext Then

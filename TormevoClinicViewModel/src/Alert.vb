@@ -193,7 +193,7 @@ Public Class Alert
             ' Both ends are compared with today at midnight. StartDate yesterday with EndDate
             ' today is Active, and EndDate yesterday is Inactive. A StartDate of today at 10:00 is
             ' later than midnight, so it counts as not yet started.
-            If CBool(m_FamilyAlert.IsActive) AndAlso CBool(m_FamilyAlert.IsDismissed) = False AndAlso
+            If m_FamilyAlert.IsActive AndAlso m_FamilyAlert.IsDismissed = False AndAlso
                 (m_FamilyAlert.EndDate Is Nothing OrElse m_FamilyAlert.EndDate >= TormevoDate.Today.Date) AndAlso
                     m_FamilyAlert.StartDate <= TormevoDate.Today.Date Then
                 m_ActiveStatus = AlertActiveStatus.Active.ToString

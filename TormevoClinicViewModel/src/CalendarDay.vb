@@ -144,7 +144,7 @@ Public Class CalendarDay
                 Dim _WasteTimes As List(Of Double) = AvailableTimeSlots _
                     .Where(Function(_I) (_I.SlotType.PrecedenceID = 5) OrElse (_I.SlotType.PrecedenceID = 2)) _
                     .GroupBy(Function(_I) _I.SlotID, Function(SlotID, a) New With {.SlotID = SlotID, ._G = a}) _
-                    .Select(Function(a) CDbl(a._G.Max(Function(_T) _T.EndTime - _T.StartTime).TotalMinutes)) _
+                    .Select(Function(a) a._G.Max(Function(_T) _T.EndTime - _T.StartTime).TotalMinutes) _
                     .ToList()
 
                 'Iterate the appointments and calculate how much time is checkedout

@@ -65,7 +65,7 @@ Public Class CardDeactivationVM
     ''' </summary>
     Public ReadOnly Property ReplacementDate() As Nullable(Of Date)
         Get
-            Return CType(m_CardDeactivation.CreatedDate, Date)
+            Return m_CardDeactivation.CreatedDate
         End Get
     End Property
 

@@ -49,7 +49,7 @@ Public Class CardIssuanceVM
     ''' </summary>
     Public ReadOnly Property IssueDate() As Nullable(Of Date)
         Get
-            Return CType(m_CardIssuance.CreatedDate, Date)
+            Return m_CardIssuance.CreatedDate
         End Get
     End Property
 

@@ -299,7 +299,7 @@ Public Class CheckProcess
         ' Mod 3 = 1, so 3 - 1 = 2 voids and 9 checks in all. When the count is already a
         ' multiple of 3, including an empty list, this gives 3, which the guard below turns
         ' into no voids.
-        modCheckCount = CInt(3 - (farmersmarketFoodInstrumentsList.Count Mod 3))
+        modCheckCount = 3 - (farmersmarketFoodInstrumentsList.Count Mod 3)
 
         For i As Integer = 0 To totalFINeeded - 1 Step 1
             fm = farmersmarketFoodInstrumentsList.Item(i)

@@ -74,7 +74,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                         })
                     Next
                 End If
-                If CBool(cls.WICStaffID.HasValue AndAlso cls.WICStaffID.Value > 0) Then
+                If cls.WICStaffID.HasValue AndAlso cls.WICStaffID.Value > 0 Then
                     .Resources.Add(New CalendarResource With {
                                    .ID = cls.WICStaffID.Value,
                                    .Name = cls.WICStaff.Name,
@@ -129,7 +129,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
         Try
             Dim ca As New CalendarAppointment
             Dim specialNeed As String = String.Empty
-            If CBool(appt.CalendarResourceIndividualDetails.SpecialNeedID.HasValue AndAlso appt.CalendarResourceIndividualDetails.SpecialNeedID.Value > 0) Then
+            If appt.CalendarResourceIndividualDetails.SpecialNeedID.HasValue AndAlso appt.CalendarResourceIndividualDetails.SpecialNeedID.Value > 0 Then
                 ' Single throws unless exactly one configured special need matches the ID. The
                 ' catch then logs it and the whole appointment is skipped.
                 Dim neeed As C.Lookup.SpecialNeed = (From sn As Tormevo.Model.Lookup.SpecialNeed In C.Configuration.Current.SpecialNeeds
@@ -183,14 +183,14 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
                 ' A named staff member takes precedence over a generic staff role, so at most one
                 ' staff resource is added.
-                If CBool(appt.WICStaffID.HasValue AndAlso appt.WICStaffID.Value > 0) Then
+                If appt.WICStaffID.HasValue AndAlso appt.WICStaffID.Value > 0 Then
                     .Resources.Add(New CalendarResource() With {.ID = appt.WICStaffID.Value,
                                                                 .Name = appt.WICStaff.Name,
                                                                 .Description = .Name,
                                                                 .ResourceType = CalendarResourceType.Staff
                                                                 }
                             )
-                ElseIf CBool(appt.GenericStaffRoleID.HasValue AndAlso appt.GenericStaffRoleID.Value > 0) Then
+                ElseIf appt.GenericStaffRoleID.HasValue AndAlso appt.GenericStaffRoleID.Value > 0 Then
                     .Resources.Add(New CalendarResource() With {.ID = appt.GenericStaffRoleID.Value,
                                                                 .Name = appt.GenericStaffRole.Name,
                                                                 .Description = .Name,
@@ -318,15 +318,15 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
                 ' Clinic takes precedence over local agency, which takes precedence over state
                 ' agency. When none is set, Group stays unset.
-                If CBool(StaffEvent.ClinicID.HasValue) Then
+                If StaffEvent.ClinicID.HasValue Then
                     .Group = New CalendarGroup With {
                     .ID = StaffEvent.ClinicID.Value,
                     .GroupType = CalendarGroupType.Clinic}
-                ElseIf CBool(StaffEvent.LocalAgencyID.HasValue) Then
+                ElseIf StaffEvent.LocalAgencyID.HasValue Then
                     .Group = New CalendarGroup With {
                     .ID = StaffEvent.LocalAgencyID.Value,
                     .GroupType = CalendarGroupType.LocalAgency}
-                ElseIf CBool(StaffEvent.StateAgencyID.HasValue) Then
+                ElseIf StaffEvent.StateAgencyID.HasValue Then
                     .Group = New CalendarGroup With {
                     .ID = StaffEvent.StateAgencyID.Value,
                     .GroupType = CalendarGroupType.StateAgency}

@@ -969,7 +969,7 @@ Public Class ClinicMasterCalendarVM
                     End If
                 End If
 
-                EventAggregatorservice.EventService.GetEvent(Of ParticipantServicesNavigateEvent).Publish(CStr(defaultCertPage))
+                EventAggregatorservice.EventService.GetEvent(Of ParticipantServicesNavigateEvent).Publish(defaultCertPage)
 
             End If
 
@@ -1035,20 +1035,20 @@ Public Class ClinicMasterCalendarVM
         ' Saved show options are loaded only when the default context carries no family.
         ' Unload saves only when no family is selected, so family sessions neither read nor
         ' write them.
-        If CType(ActiveTaskContext, ClinicCalendarTaskContext).SelectedFamily Is Nothing Then
+        If ActiveTaskContext.SelectedFamily Is Nothing Then
             ' Model.AppUser.LoggedInUser and Model.Clinic.Current must be set.
             AppUserCalendarCriteria = Model.DataServicesFactory.GetAppointmentDataService.GetAppUserCalendarCriteria(Model.AppUser.LoggedInUser, Model.Clinic.Current.ID)
             ' Runs before Initialize, which then takes the show flags from the context loaded
             ' here.
             UpdateCalendarCriteria()
         End If
-        Initialize(CType(ActiveTaskContext, ClinicCalendarTaskContext))
+        Initialize(ActiveTaskContext)
     End Sub
 
     Public Sub New(Clinic As Model.Clinic)
         ' This constructor does not read the user's saved criteria.
         MyBase.New(ClinicCalendarTaskManager.GetTaskContext(CalendarOptions.CalendarTaskContexts.ClinicDefaultAppointmentTaskContext, Clinic))
-        Initialize(CType(ActiveTaskContext, ClinicCalendarTaskContext))
+        Initialize(ActiveTaskContext)
     End Sub
 
     ''' <summary>
@@ -1128,7 +1128,7 @@ Public Class ClinicMasterCalendarVM
     Protected Overrides Sub ReInitialize()
         MyBase.ReInitialize()
 
-        Dim taskContext As ClinicCalendarTaskContext = CType(ActiveTaskContext, ClinicCalendarTaskContext)
+        Dim taskContext As ClinicCalendarTaskContext = ActiveTaskContext
 
         MessageBoxVM = New MessageBoxVM
         FirstDayOfWeek = ActiveContextClinic.WeekStartsOn
@@ -1321,7 +1321,7 @@ Public Class ClinicMasterCalendarVM
         Dim currentViewMode As CalendarViewMode = ViewMode
 
         ' Keep a restoration point of the calendar context so it can be restored on refresh
-        Select Case CType(CType(ActiveTaskContext, ClinicCalendarTaskContext).SearchEngine, ClinicMasterCalendarSearchEngine).CalendarSearchType
+        Select Case CType(ActiveTaskContext.SearchEngine, ClinicMasterCalendarSearchEngine).CalendarSearchType
             Case ClinicMasterCalendarSearchType.DefaultAppointment,
                  ClinicMasterCalendarSearchType.AppointmentAndNutritionEducationClass,
                  ClinicMasterCalendarSearchType.AppointmentAndNutritionEducationClassAndStaffEvent,

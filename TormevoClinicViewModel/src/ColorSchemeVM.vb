@@ -124,7 +124,7 @@ Public Class ColorSchemeVM
     ''' ID.
     ''' </summary>
     Public Overloads Function GetHashCode(obj As ColorSchemeVM) As Int32 Implements IEqualityComparer(Of ColorSchemeVM).GetHashCode
-        Return CInt(obj.ID)
+        Return obj.ID
     End Function
 
 #End Region

@@ -245,7 +245,7 @@ Public Class CompareForecastModel
             'Fill Graph 1
             For i = 0 To Projected.Count - 1
                 ' Each point is placed on the first day of its month.
-                ChartingSeries.AddChartingDataPoint(New DateTime(MonthList(i).Year, CInt(MonthList(i).Month), 1),
+                ChartingSeries.AddChartingDataPoint(New DateTime(MonthList(i).Year, MonthList(i).Month, 1),
                                         Projected(i), ForecastModel.Name)
             Next
         Next
@@ -255,7 +255,7 @@ Public Class CompareForecastModel
         If Not Actual Is Nothing AndAlso Actual.Count <> 0 Then
             Dim ChartingSeries As ChartingGraphVM(Of DateTime, Decimal).ChartingSeries = Graph.CreateChartingSeries("Actual")
             For i = 0 To Actual.Count - 1
-                ChartingSeries.AddChartingDataPoint(New DateTime(MonthList(i).Year, CInt(MonthList(i).Month), 1),
+                ChartingSeries.AddChartingDataPoint(New DateTime(MonthList(i).Year, MonthList(i).Month, 1),
                                     Actual(i), "Actual")
             Next
 

@@ -483,7 +483,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		' unconverted, so this never divides by zero. For example, ReceiptQuantity 3 with
 		' ExchangeSize 2 gives 1.50.
 		If Value.HasValue AndAlso ExchangeSize.GetValueOrDefault(1) <> 0 Then
-			Return Math.Round(CType(Value.Value / ExchangeSize.GetValueOrDefault(1), Decimal), 2)
+			Return Math.Round(Value.Value / ExchangeSize.GetValueOrDefault(1), 2)
 		Else
 			Return Value
 		End If
@@ -497,7 +497,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		' reverse conversion.
 		If Value.HasValue Then
 			Value = Math.Round(Value.Value, 2)
-			Return CType(Value.GetValueOrDefault(0) * ExchangeSize.GetValueOrDefault(1), Decimal)
+			Return Value.GetValueOrDefault(0) * ExchangeSize.GetValueOrDefault(1)
 		Else
 			Return Value
 		End If
@@ -511,7 +511,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		' rounded to 2 places. For example, 0.25 × 6 = 1.50. It is Nothing unless both values are
 		' present.
 		If Value.HasValue AndAlso ReceiptQuantity.HasValue Then
-			Return Math.Round(CType(Value.Value * ReceiptQuantity.Value, Decimal), 2)
+			Return Math.Round(Value.Value * ReceiptQuantity.Value, 2)
 		Else
 
 			Return Nothing
@@ -528,7 +528,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		If Value.HasValue AndAlso ReceiptQuantity.HasValue Then
 			Value = Math.Round(Value.Value, 2)
 			If ReceiptQuantity.Value <> 0 Then
-				Return CType(Value.Value / ReceiptQuantity.Value, Decimal)
+				Return Value.Value / ReceiptQuantity.Value
 			Else
 				Return 0
 			End If
@@ -584,7 +584,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		' ExchangeSize and ReceiptQuantity are set before ItemCost, so the adjusted values
 		' announced by each setter are computed from the loaded data.
 		ReceiptQuantity = CType(model.ReceiptQuantity, Decimal?)
-		ItemCost = CType(model.ItemCost, Decimal?)
+		ItemCost = model.ItemCost
 	End Sub
 
 	''' <summary>
@@ -640,7 +640,7 @@ Public Class ComplianceBuyRedeemedItemDetailVM
 		' one-to-one between package and benefit units.
 		ExchangeSize = Nothing
 		ReceiptQuantity = CType(model.ReceiptQuantity, Decimal?)
-		ItemCost = CType(model.ItemCost, Decimal?)
+		ItemCost = model.ItemCost
 	End Sub
 
 	''' <summary>
