@@ -44,7 +44,7 @@ Public Class AssetTemplateTimeSlot
 
 #Region "Public Properties"
 
-    Public Property adwb As Tormevo.Model.AssetTemplateTimeSlot
+    Public Property AssetTemplateTimeSlotModel As Tormevo.Model.AssetTemplateTimeSlot
         Get
             Return m_AssetTemplateTimeSlot
         End Get

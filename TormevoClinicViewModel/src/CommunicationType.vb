@@ -17,7 +17,7 @@ Public Class CommunicationType
     ''' Exposes the wrapped model itself. Setting it sends every other property here to the new
     ''' instance.
     ''' </summary>
-    Public Property advv As Tormevo.Model.CommunicationType
+    Public Property CommunicationTypeModel As Tormevo.Model.CommunicationType
         Get
             Return m_CommunicationType
         End Get
