@@ -164,8 +164,7 @@ Public Class AddCommunicationTypePopup
 
             ' Each read of this property builds a new command bound to OnSave.
             Dim save As New System.Action(Of Object)(AddressOf OnSave)
-            Dim command As New RelayCommand(save)
-            Return command
+            Return New RelayCommand(save)
         End Get
     End Property
 
@@ -173,8 +172,7 @@ Public Class AddCommunicationTypePopup
         Get
 
             Dim cancel As New System.Action(Of Object)(AddressOf OnCancel)
-            Dim command As New RelayCommand(cancel)
-            Return command
+            Return New RelayCommand(cancel)
         End Get
     End Property
 

@@ -143,8 +143,7 @@ Public Class ApplicantListMemberVM
     Private m_CreatedDate As DateTime
     Public ReadOnly Property CreatedDate As Nullable(Of DateTime)
         Get
-            Dim CreatedDateTemp As Nullable(Of DateTime) = New Nullable(Of DateTime)(m_Individual.CreatedDate)
-            Return CreatedDateTemp
+            Return New Nullable(Of DateTime)(m_Individual.CreatedDate)
         End Get
     End Property
 
@@ -164,8 +163,7 @@ Public Class ApplicantListMemberVM
     Private m_LastModifiedDate As DateTime
     Public ReadOnly Property LastModifiedDate As Nullable(Of DateTime)
         Get
-            Dim LastModifiedDateTemp As Nullable(Of DateTime) = New Nullable(Of DateTime)(m_Individual.LastModifiedDate)
-            Return LastModifiedDateTemp
+            Return New Nullable(Of DateTime)(m_Individual.LastModifiedDate)
         End Get
     End Property
 

@@ -186,8 +186,7 @@ Public Class CalendarEvent
             ' The getter never returns Nothing: a missing list, including one set to Nothing, is
             ' replaced by an empty one. Creating it raises no PropertyChanged.
             If m_Resources Is Nothing Then
-                Dim coll As IList(Of CalendarResource) = New List(Of CalendarResource)
-                m_Resources = coll
+                m_Resources = New List(Of CalendarResource)
             End If
             Return m_Resources
         End Get
@@ -208,8 +207,7 @@ Public Class CalendarEvent
             ' As with Resources, this never returns Nothing, and the lazily created list raises no
             ' PropertyChanged.
             If m_Attendees Is Nothing Then
-                Dim coll As IList(Of CalendarContact) = New List(Of CalendarContact)
-                m_Attendees = coll
+                m_Attendees = New List(Of CalendarContact)
             End If
             Return m_Attendees
         End Get
@@ -703,8 +701,7 @@ Public Class CalendarEventMadeType
 
 #Region "ICloneable"
     Public Function Clone() As Object Implements ICloneable.Clone
-        Dim c As New CalendarEventMadeType() With {.ID = ID, .Description = Description, .Name = Name}
-        Return c
+        Return New CalendarEventMadeType() With {.ID = ID, .Description = Description, .Name = Name}
     End Function
 #End Region
 End Class
@@ -781,8 +778,7 @@ Public Class CalendarEventStatus
 #End Region
 #Region "ICloneable"
     Public Function Clone() As Object Implements ICloneable.Clone
-        Dim c As New CalendarEventStatus() With {.ID = ID, .Description = Description, .Name = Name}
-        Return c
+        Return New CalendarEventStatus() With {.ID = ID, .Description = Description, .Name = Name}
     End Function
 #End Region
 End Class

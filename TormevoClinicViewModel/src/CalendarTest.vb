@@ -203,8 +203,7 @@ Public Class DayControlTest
     ''' </summary>
     Public ReadOnly Property Interval As TimeSpan
         Get
-            Dim myTimeSpan As New TimeSpan(0, 15, 0)
-            Return myTimeSpan
+            Return New TimeSpan(0, 15, 0)
         End Get
     End Property
 
@@ -289,8 +288,7 @@ Public Class DayControlTest
     End Function
 
     Private Function InitializeAttendees() As List(Of CalendarContact)
-        Dim result As New List(Of CalendarContact)
-        Return result
+        Return New List(Of CalendarContact)
     End Function
 
     Private Function CreateNewTimeslot(StartTime As DateTime, EndTime As DateTime, _
@@ -521,8 +519,7 @@ Public Class CalendarTest
 #Region "OnCalendarEvents"
     Public ReadOnly Property MonthChangedCommand() As ICommand
         Get
-            Dim cmd = New RelayCommand(AddressOf OnMonthChanged)
-            Return cmd
+            Return New RelayCommand(AddressOf OnMonthChanged)
         End Get
     End Property
     Private Sub OnMonthChanged(e As Object)

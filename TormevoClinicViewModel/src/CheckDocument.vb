@@ -2006,8 +2006,7 @@ Public Class CheckDocument
         pt.Y = m_PosCheckItemFreeForm.Y + YPositionChange
         pt.X = m_PosCheckItemFreeForm.X
 
-        Dim freeformTextBlock As System.Windows.FrameworkElement = GetPrintCheckTextControl(pt, freeFormText)
-        Return freeformTextBlock
+        Return GetPrintCheckTextControl(pt, freeFormText)
     End Function
 
     ''' <summary>

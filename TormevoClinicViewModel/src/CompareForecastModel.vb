@@ -151,8 +151,7 @@ Public Class CompareForecastModel
 
 
     Private Function InitializeChartingGraph() As ChartingGraphVM(Of DateTime, Decimal)
-        Dim ChartingGraphVM As ChartingGraphVM(Of DateTime, Decimal) = New ChartingGraphVM(Of DateTime, Decimal)("Month", Me.Metrics.Item(Me.SelectedMetric))
-        Return ChartingGraphVM
+        Return New ChartingGraphVM(Of DateTime, Decimal)("Month", Me.Metrics.Item(Me.SelectedMetric))
     End Function
 
     Private Function GetMaxValue(ByVal List1 As IList(Of Decimal), ByVal List2 As IList(Of Decimal)) As Decimal
