@@ -3088,7 +3088,7 @@ Public Class ClinicMasterCalendarVM
         ' The ID list is cleared on Yes or No, after any cancel has used its first entry.
         If e.Result = MessageBoxResult.Yes Then
             'Cancel Selected Class based on Selected ID
-            Dim ClassModeId As Model.AppointmentModule.NutritionEducationClassMode = 4  ' 4 = Cancel Class
+            Dim ClassModeId As Model.AppointmentModule.NutritionEducationClassMode = Model.AppointmentModule.NutritionEducationClassMode.Canceled
             ' Only the first selected class ID is cancelled.
             Dim _NutritionEducationClass As Model.NutritionEducationClass = NutritionEducationClass.UpdateNutritionEducationClass(m_SelectedClassIDs(0), ClassModeId)
             ClearAllValidationErrors()
