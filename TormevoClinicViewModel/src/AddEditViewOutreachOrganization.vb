@@ -1775,7 +1775,7 @@ Public Class AddEditViewOutreachOrganization
                 CheckValidationSummaryVisibility()
                 ' The local agency choices are narrowed to this state agency.
                 Dim selectedStateAgencyID As Integer = m_SelectedStateAgency.StateAgency.ID
-                ' DONE BETTERY BUT IF SPIRA 8833 FAILS THAN REALIZE THAT LCOATIONS FOR SELECT BOXES COME FROM THE SELECTEDITEM THAT IS DRIVE OFF THE LOACTION CONTROL
+                ' DONE BETTERY BUT IF THIS FAILS THAN REALIZE THAT LCOATIONS FOR SELECT BOXES COME FROM THE SELECTEDITEM THAT IS DRIVE OFF THE LOACTION CONTROL
                 ' THAT WHY I INTRODUCED THE IsStateAgencyLevelAccessSelected PROPERTY
                 LocalAgencies = ConvertToLocalAgencyLocation(m_AllLocalAgenciesForUser.Where(Function(_LocalAgency) _LocalAgency.LocalAgency.StateAgencyID = selectedStateAgencyID).Distinct.ToList)
                 ' Access rights are re-read for the new state agency before

@@ -30,7 +30,7 @@ Public Class Appointment
     Private m_IsSelected As Boolean
     Private m_ThreadedCommentsVM As ThreadedComments
 
-    'Added for QMATIC PI-2
+    'Added for QMATIC
 
     Public Sub New(CalendarEvent As ICalendarEvent,
                    Optional Family As Model.Family = Nothing)
@@ -167,7 +167,6 @@ Public Class Appointment
 
     Public Property AppointmentRescheduleReason As Lookup.AppointmentRescheduleReason
         Get
-            'Crdx-10521
             If (m_AppointmentRescheduleReasonVM Is Nothing AndAlso m_AppointmentModel.AppointmentRescheduleReasonID) Then
                 m_AppointmentRescheduleReasonVM = New Lookup.AppointmentRescheduleReason(m_AppointmentModel.AppointmentRescheduleReason)
             End If
@@ -317,7 +316,6 @@ Public Class Appointment
         End Get
     End Property
 
-    'Crdx-6146
     Public ReadOnly Property ParticipantName As String
         Get
             Return m_AppointmentModel.Individual.FullName

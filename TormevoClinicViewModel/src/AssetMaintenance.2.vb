@@ -339,7 +339,7 @@ Public Class AssetVM
         End Get
     End Property
 
-    Public ReadOnly Property StartDateString As String 'Bug 20622
+    Public ReadOnly Property StartDateString As String
         Get
             ' A StartDate equal to Date.MinValue is treated as unset and shown blank. Any
             ' other value is shown in the MM/dd/yyyy format.
@@ -347,7 +347,7 @@ Public Class AssetVM
         End Get
     End Property
 
-    Public ReadOnly Property EndDateString As String 'Bug 20622
+    Public ReadOnly Property EndDateString As String
         Get
             If EndDate.HasValue Then
                 Return EndDate.Value.ToString("MM/dd/yyyy")

@@ -77,7 +77,7 @@ Public Class AttendanceAndIssuance
             If m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 1 Select _Item.ID).FirstOrDefault Then
                 State = ClassState.NotStarted
 
-                'TFS bug 1959:WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
+                'WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
                 'Resolution: Set ClassStatus Global property to 'NotStarted' 
                 m_ClassStatus = ClassState.NotStarted
                 ' Only a not-started class may queue communications; ContinueSave queues only when
@@ -91,7 +91,7 @@ Public Class AttendanceAndIssuance
             ElseIf m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 2 Select _Item.ID).FirstOrDefault Then
                 State = ClassState.Opened
 
-                'TFS bug 1959:WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
+                'WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
                 'Resolution: Set ClassStatus Global property to ''Open'
                 m_ClassStatus = ClassState.Opened
 
@@ -99,10 +99,10 @@ Public Class AttendanceAndIssuance
 
                 InitializingDataForOpenClass()
             Else
-                'IQ-225 Closing Class Radiobutton still enabled 
+                'Closing Class Radiobutton still enabled
                 State = ClassState.Closed
 
-                'TFS bug 1959:WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
+                'WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
                 'Resolution: Set ClassStatus Global property to 'Closed'
                 m_ClassStatus = ClassState.Closed
 
@@ -168,7 +168,7 @@ Public Class AttendanceAndIssuance
                     If nutritionEducationTopicCategory IsNot Nothing Then
                         FoodInstrumentHelper.IsAttendedEnabled = True
                     Else
-                        FoodInstrumentHelper.IsAttendedEnabled = False 'TFS IQ-2999
+                        FoodInstrumentHelper.IsAttendedEnabled = False
                     End If
 
                 Next
@@ -184,7 +184,7 @@ Public Class AttendanceAndIssuance
     Private Sub InitializingDataForOpenClass()
 
         'Filtering to only get the attendees whose status <> 5(No Show)
-        'IQ-254 Keep showing the selected attendees
+        'Keep showing the selected attendees
         m_NutritionEducationClassAttendees = (From _item In m_NutritionEducationClass.NutritionEducationClassAttendees Where Not (_item.ctNutritionEducationStatusID = 5) Select _item).ToList()
 
         'We just need to populate the families who have been registered to attend this Class and not the entire family members
@@ -227,7 +227,6 @@ Public Class AttendanceAndIssuance
                     If nutritionEducationTopicCategory IsNot Nothing AndAlso FoodInstrumentHelper.IsAttended = False Then
                         FoodInstrumentHelper.IsAttendedEnabled = True
                     Else
-                        'TFS IQ-2999
                     End If
 
                 Next
@@ -390,7 +389,6 @@ Public Class AttendanceAndIssuance
                         FoodInstrumentHelper.IsAttendedEnabled = True
                     Else
                         FoodInstrumentHelper.IsAttendedEnabled = False
-                        'TFS IQ-2999
                     End If
 
                 Next
@@ -579,7 +577,7 @@ Public Class AttendanceAndIssuance
                 If PrepareFamilyFoodInstruments.CanIssue AndAlso PrepareFamilyFoodInstruments.IsSelected Then
                     ' Set before IssueFoodInstruments; on failure the no-benefits text is read
                     ' from NoBenefitsMessage below.
-                    PrepareFamilyFoodInstruments.HideNoBenefitsPopup = True 'IQ-276, TFS 1279
+                    PrepareFamilyFoodInstruments.HideNoBenefitsPopup = True
                     If (PrepareFamilyFoodInstruments.IssueFoodInstruments()) Then
                         ' IssuanceSuccess only moves from False to True, since False Or
                         ' IssuanceSuccess keeps the prior value. If family A issues and family B
@@ -856,7 +854,7 @@ Public Class AttendanceAndIssuance
         End If
     End Sub
 
-    'TFS-IQ-201 Sessions: able to switch between sessions (opened/closed) without saving
+    'Sessions: able to switch between sessions (opened/closed) without saving
     Private Sub OnCloseClass(ByVal o As Object)
         'show the message box with yes/no options
         ShowMessageBox(StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.CloseClassConfirmation, "Closing Class Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf Me.OnCloseClassConfirm, False)
@@ -921,7 +919,7 @@ Public Class AttendanceAndIssuance
                 PostMsg = String.Format(StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.SaveCloseFail, TitleName)
             End If
 
-            'TFS IQ-1094 - Once a class is Closed, you cannot add another attendees unless you change the Status of the class
+            'Once a class is Closed, you cannot add another attendees unless you change the Status of the class
             'to Open and then save the class and then you can add attendess.
             IsDisableAttendees = False
 
@@ -1348,7 +1346,7 @@ Public Class AttendanceAndIssuance
         End Get
     End Property
 
-    'IQ-896 (SAAM)Wic Appt:Number of attendees able to be added to later schedule sessions is incorrect.
+    '(SAAM)Wic Appt:Number of attendees able to be added to later schedule sessions is incorrect.
     Public ReadOnly Property ActualCapacity() As Integer
         Get
             Return Me.m_NutritionEducationClass.ActualCapacity
@@ -1362,7 +1360,7 @@ Public Class AttendanceAndIssuance
         End Get
     End Property
 
-    'IQ-896 (SAAM)Wic Appt:Number of attendees able to be added to later schedule sessions is incorrect.
+    '(SAAM)Wic Appt:Number of attendees able to be added to later schedule sessions is incorrect.
     Public ReadOnly Property ActualMaxCapacity() As Integer
         Get
             Return Me.m_NutritionEducationClass.ActualMaxCapacity
@@ -1400,7 +1398,6 @@ Public Class AttendanceAndIssuance
     ''' <summary>
     ''' Will be true if the current clinic is enrolled in EBT.
     ''' If false, allow preview information to be printed (e.g. receipts, food lists)
-    ''' (Spec #44)
     ''' </summary>
     ''' <value></value>
     ''' <returns></returns>

@@ -149,7 +149,7 @@ Public Class BreastFeedingContactVM
             ' When IsForChild is set and the individual is a child, both the control and the
             ' history are built for that child.
             If Individual.IsChild Then
-                ' in Bug #22625, if the Child is AutoDYADLinked, then the data are identical, i.e. no need to display the section.
+                ' if the Child is AutoDYADLinked, then the data are identical, i.e. no need to display the section.
                 If Individual.IsFosterChild OrElse _
                     Not DirectCast(Individual, Child).CanBeAutoDYADLinked Then
                     ' A non-foster child that can be auto-linked gets neither child view model, so

@@ -66,7 +66,6 @@ Public Class BreastPumpFollowUpVM
             Return m_FollowUpDate
         End Get
         Set(value As Date?)
-            'TFS bug 41685
             If IsDateChanged(value, m_FollowUpDate) Then
                 m_FollowUpDate = value
                 ClearValidationErrors("FollowUpDate")
@@ -86,7 +85,6 @@ Public Class BreastPumpFollowUpVM
             Return m_ExpectedReturnDate
         End Get
         Set(value As Date?)
-            'TFS bug 41685
             If IsDateChanged(value, m_ExpectedReturnDate) Then
                 m_ExpectedReturnDate = value
                 ClearValidationErrors("ExpectedReturnDate")
@@ -251,7 +249,7 @@ Public Class BreastPumpFollowUpVM
         Return IsValid
     End Function
 
-    'CAR-177 Breast Pump Follow up
+    'Breast Pump Follow up
     Private Function SaveFollowUp() As Boolean
     
         ' The comment thread is saved first so its ID is stored on the contact in the same write.

@@ -8,6 +8,5 @@ Public Enum CalendarEventType As Integer
     <StringEnumValue("Appointment")> CalendarAppointment = 1
     <StringEnumValue("Nutrition Education Class")> CalendarClass = 2
     <StringEnumValue("Staff Event")> Meeting = 3
-    ' CAB-1831
     <StringEnumValue("Family Appointment")> FamilyAppointment = 4
 End Enum

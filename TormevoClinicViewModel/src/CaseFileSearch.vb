@@ -699,11 +699,10 @@ Public Class CaseFileSearch
                         .Status = "Active"
                     End If
 
-                    'TFS 5099 - CR 155
                     'Populate CivilRightsIndicator field, if any casefile investigation record is marked as civil rights complaint
                     For Each caseInvestigation As Model.CaseInvestigation In ItemCaseFileSearchResult.CaseInvestigations
                         Dim civilRightsIndicator As Boolean = caseInvestigation.CivilRightsIndicator
-                        'TFS 19950 - CR-665 - Set CivilRightsIndicator to True if any CaseFileSearchResult.CaseInvestigations has CivilRightsIndicator as True 
+                        'Set CivilRightsIndicator to True if any CaseFileSearchResult.CaseInvestigations has CivilRightsIndicator as True 
                         If (civilRightsIndicator = True) Then
                             .CivilRightsIndicator = True
                         End If
@@ -767,7 +766,7 @@ Public Class CaseFileSearch
 
     End Sub
     Private Sub OnNewFamilyCaseFile(ByVal NavigateTo As Object)
-        'TFS 19869 - Update the new case file button to bring up the family search lookup popup 
+        'Update the new case file button to bring up the family search lookup popup 
         IssueProductItemFamilySearchPopup.ShowActive = False
         IssueProductItemFamilySearchPopup.OnCancelRaiseEvent = True
         IssueProductItemFamilySearchPopup.IsShowActiveOnlyFilterAvailable = False

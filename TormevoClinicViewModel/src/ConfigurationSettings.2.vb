@@ -148,7 +148,7 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    '#1503 Adding configuration for NSA2NSA and NSA2MIS
+    'Adding configuration for NSA2NSA and NSA2MIS
     Public Property NSA2NSA As Decimal
         Get
             Return m_NSA2NSA
@@ -374,7 +374,7 @@ Partial Public Class ConfigurationSettings
 
     ''' <summary>
     ''' A Boolean property by which the configuration setting will capture whether the Income Proof Verified is enabled. This will be true if Income Proof Verified isues will be supported in the system.
-    ''' PBI 353306 Ability to capture income proof on Woman, Infant and Child applicants and recipients applications - Change Proof of Income \ Identity to Proof.
+    ''' Ability to capture income proof on Woman, Infant and Child applicants and recipients applications - Change Proof of Income \ Identity to Proof.
     ''' </summary>
     Public Property PendingIncomeProof As Boolean
         Get
@@ -390,7 +390,6 @@ Partial Public Class ConfigurationSettings
     End Property
 
     ''' <summary>
-    ''' Added with US #487236.
     ''' Child HC value is True then ''Proof of Child Health Care'' is added as a Program Specific proof on the child risk factor.
     ''' </summary>        
     Public Property IsChildHCRequired As Boolean
@@ -520,7 +519,7 @@ Partial Public Class ConfigurationSettings
 
     ''' <summary>
     ''' ContractExpiresInDays configuration became deprecated.
-    ''' PBI 353300 Consider disabling proxy vendor management in the system
+    ''' Consider disabling proxy vendor management in the system
     ''' </summary>
     Public Property ContractExpiresInDays As Integer
         Get
@@ -896,7 +895,7 @@ Partial Public Class ConfigurationSettings
     ''' </summary>
     Public ReadOnly Property VendorPortalApplicationUploadInstructionsRequired As String
         Get
-            ''Refactored error messages for US #1970.
+            ''Refactored error messages.
             Return StringTable.ConfigurationSettings.ErrorMessages.VendorPortalApplicationUploadInstructionsRequired
         End Get
     End Property
@@ -906,7 +905,7 @@ Partial Public Class ConfigurationSettings
     ''' </summary>
     Public ReadOnly Property VendorPortalApplicationUploadVendorFormsRequired As String
         Get
-            ''Refactored error messages for US #1970.
+            ''Refactored error messages.
             Return StringTable.ConfigurationSettings.ErrorMessages.VendorPortalApplicationUploadVendorFormsRequired
         End Get
     End Property
@@ -950,7 +949,7 @@ Partial Public Class ConfigurationSettings
 
     ''' <summary>
     '''     A Boolean property to capture whether the rule enable this configuration setting of the above 50% peer group dedicatd to FM
-    '''     rule PBI# 645776 Above 50% Dedicated Rule
+    '''     rule Above 50% Dedicated Rule
     ''' </summary>        
     Public Property IsDedicatedAbove50PctPeerGroup As Boolean
         Get

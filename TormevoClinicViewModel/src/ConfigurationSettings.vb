@@ -18,13 +18,10 @@ Imports System.Threading.Tasks
 Partial Public Class ConfigurationSettings
     Inherits ViewModelBase
 
-    'TFS3668
     Private Const numberOfDaysToAppealLowerLimit As Integer = 15
     Private m_NumberActiveVendorSurveyForAssessment As Integer
     Private m_ActiveNumberOfDaysPriceSurvey As Integer
-    ' TFS 4401 - Changes made Here
     Private m_StatewideAveragePerUPCComparedToCategory As Decimal
-    'End TFS 3462
     Private m_AuditInformation As String
     Private m_ApplicationExpiryDays As Integer
     Private m_RequiresAnthroWhenNotPresent As Boolean
@@ -57,7 +54,6 @@ Partial Public Class ConfigurationSettings
     Private m_CanIncreaseFormulaMidMonth As Boolean
     Private m_BioChemicalCutOffDays As Integer
 
-    ''Start TFS 3625
     Private m_CheckPrinterName As String
     Private m_CheckPrinterTray As Integer
     Private m_CheckFarmersMarketPrinterTray As Integer
@@ -66,60 +62,46 @@ Partial Public Class ConfigurationSettings
     Private m_CheckRoutingNumber As String
     Private m_CheckBlockLength As Integer
 
-    Private m_MaximumNumberofFoodItemsAllowedPerCheck As Integer  ''' TFS 3664 Max Food Items Per Check ''
-    Private m_MaximumNumberOfLinesAllowedPerCheck As Integer ''TFS 13362 New maximum number of "lines" option for whole foods
+    Private m_MaximumNumberofFoodItemsAllowedPerCheck As Integer  ''' Max Food Items Per Check ''
+    Private m_MaximumNumberOfLinesAllowedPerCheck As Integer ''New maximum number of "lines" option for whole foods
 
-    Private m_NoOfDaysBeforeRecertificationStarts As Integer  ''TFS 12852
+    Private m_NoOfDaysBeforeRecertificationStarts As Integer
     Private m_BankingProvider As Integer
 
-    ''End TFS 3625
     Private m_VendorSlotUsage As Boolean
     Private m_IsDedicatedAbove50PctPeerGroup As Boolean
     Private m_PeerGroups As List(Of PeerGroupFilterItem)
     Private m_SelectedPeerGroup As PeerGroupFilterItem
 
-    ''TFS 1802
     Private m_PeerGroupsWithMAR As List(Of PeerGroupFilterItem)
     Private m_SelectedMARPeerGroup As PeerGroupFilterItem
 
-    'TFS 10743
     Private m_IsPriceSurveyNTEVisible As Boolean
     Private m_VendorExpirationyearInterval As Integer?
-    ''TFS 7311
     Private m_PriceSurveyEffectiveDateMaxDaysInFuture As Integer
-    ' TFS 3418
     Private m_RoutineMonitoringVisitReviewPeriods As Integer
     Private m_RoutineMonitoringVisitReviewLength As Integer
 
-    ''TFS 3658 - Min Waiting days needed before recording a new price....(instead from survey recaordings)
+    ''Min Waiting days needed before recording a new price....(instead from survey recaordings)
     Private m_MinimumWaitDaysToResubmitPriceSurvey As Integer
 
-    ''TFS 3747- Grace period for resubmitting PriceSurvey
+    ''Grace period for resubmitting PriceSurvey
     Private m_MaximumDaysGracePriceSurveyResubmissionAllowed As Integer
     Private m_PriceSurveyResubmissionsAllowed As Integer
 
-    'TFS 3913 start      
     Private m_IssuanceFrequency As Lookup.IssuanceFrequency
     Private m_IssuanceFrequencies As IList(Of Lookup.IssuanceFrequency)
-    'TFS 3913 end
-    'TFS 4409
     Private m_RequiredUpperCase As Boolean
 
-    'Start TFS 3666
     Private m_IsFMBooklets As Boolean
 
     Private m_IsPeerGroupEvaluationPartialTimeFrame As Boolean
     Private m_IsPeerGroupEvaluationCompleteTimeFrame As Boolean
 
-    'TFS 9805
-
     Private m_IsVoidFIAfterForcePay As Boolean
     Private m_ForcePayVoidReasons As IList(Of FIVoidReason)
     Private m_SelectedVoidReason As FIVoidReason
-    ' Start TFS 5461
     Private m_MaximumNumberOfForcePayments As Integer
-
-    'TFS 5461 End
 
     Private m_HighHealthRiskRedemption As Decimal
     Private m_ConsecutiveCheckNumbers As Decimal
@@ -137,60 +119,43 @@ Partial Public Class ConfigurationSettings
     'TF 6098 New Vendor Page
     Private m_IsSanctionPoints As Boolean
     Private m_ReviewPeriodMonths As Integer
-    ' TFS 4185 [Vendor Violation page changes]
+    ' Vendor Violation page changes
     Private m_SanctionPointDisqualificationThreshold As Integer
     Private m_SanctionPointLifetimeDays As Integer
 
-    ' TFS 4212
     Private m_NumberOfDaysToAppeal As Integer
-    ' TFS 4313
     Private m_StateFipsCode As Integer?
     Private m_EBTStateFIPSCode As Integer
-    'HHS-39702
     Private m_OnlineNutritionEducationLink As String
-    'HHS-39791 & 39792
     Private m_WICHealthGUID As String
     Private m_ProgramCharacteristicsStatus As String
     Private m_ProgramCharacteristicsYear As String
 
-    ' Start TFS 5438
     Private m_ContractExpirationExpiresViolations As Boolean
-    ' End TFS 5438
-    'TFS 16734
     Private m_IsNonWicAppointmentType As Boolean
-    'TFS 9752
     Private m_ViolationReviewPeriodDefinition As Lookup.ViolationReviewPeriodDefinition
     Private m_ViolationReviewPeriodDefinitions As IList(Of Lookup.ViolationReviewPeriodDefinition)
-    ' TFS 5775
 
     Private m_MultipleDisqualificationsImplementation As Lookup.MultipleDisqualificationsImplementation
     Private m_MultipleDisqualificationsImplementations As IList(Of Lookup.MultipleDisqualificationsImplementation)
-    'TFS 5858
     Private m_TargetFoodExpensePercent As Decimal
     Private m_TargetNsaAdminPercent As Decimal
     Private m_TargetNsaNutEdPercent As Decimal
     Private m_TargetNsaBreastfeedingPercent As Decimal
     Private m_TargetStateToFederalParticipantCostPercent As Decimal
-    'TFS 6509
     Private m_NsaBreakout As Boolean
-    'TFS 5970
     Private m_UseRegionalArea As Boolean
     Private m_RegionalAreaName As String
     Private m_CaseloadAllocateDirectToClinic As Boolean
-    'TFS 8968
     Private m_NCCaseloadCalculationLowThreshold As Decimal
     Private m_NCCaseloadCalculationHighThreshold As Decimal
     Private m_NCCaseloadCalculationLowMultiplier As Decimal
     Private m_NCCaseloadCalculationHighMultiplier As Decimal
-    'TFS 9274
     Private m_IsFMChecks As Boolean
     Private m_IsStandardPackageSelected As Boolean
     Private m_IsManualTemplateSelected As Boolean
-    ' End TFS 5970
-    '' TFS 6052
     Private m_IsImmunizationConsentRequired As Boolean
 
-    'TFS 11525
     'MAR Important - 1
     Private m_LowVarianceInPrice As Decimal
     Private m_LowVarianceComparedToMaximum As Decimal
@@ -223,10 +188,7 @@ Partial Public Class ConfigurationSettings
     Private m_CountOfSalesOutsideServiceArea As Decimal
     'MAR Possible - 2
     Private m_TotalSalesOutsideServiceArea As Decimal
-    ' End TFS 11525
 
-    ' Start TFS 6816
-    'TFS 1735
     Private m_FIExpiresafterDays As Integer
     Private m_NumberOfDaysPriorToFDTS As Integer
     Private m_HighRiskExpirationDays As Integer
@@ -241,43 +203,30 @@ Partial Public Class ConfigurationSettings
     'Task 1736 
     Private m_FinancialDayOfMonth As Integer
 
-    ' End TFS 6816
-    'TFS 8968
     Private m_TormevoReleaseSourceLocation As String
-    'TFS 1904
     Private m_EnablePendingList As Boolean
-    ' TFS 6840
     Private m_DuplicateAppointmentsRestrictionNumberOfDays As Integer
 
-    ' TFS 8303
     Private m_DetectDoranScales As Boolean
-    'HHS-23026
     Private m_DetectSecaFlash101 As Boolean
     Private m_DetectHealthOMeter As Boolean
 
-    ' TFS 5928
     Private m_IsIgnoreJun30 As Boolean
-    ' TFS 10873
     'Next Possible Appointment Date
     Private m_NextPossibleAppointmentStartDateOffset As Integer
     Private m_NextPossibleAppointmentEndDateOffset As Integer
-    ' TFS 10873
     Private m_MaximumAppointmentSearchInDays As Integer
     'Certification Tab
     Private m_IsMidmonthInvoice As Boolean
     Private m_ContractExpiresInDays As Integer
     Private m_WeeksGestationPreTermCutoff As Integer
     Private m_WeeksGestationFullTerm As Integer
-    'TFS - 5989
     Private m_AllowBreastPumpIssuanceForPregnantWomen As Boolean
 
-    ' TFS 8627 PCC only
+    ' PCC only
     Private m_AllowPeerCounselingPregnantWomen As Boolean
-    ' TFS 9820
     Private m_AlertBloodworkDueDate As Integer
-    'TFS 7159
     Private m_SelectedSigPadType As String
-    ' End TFS 6099
 
     Private m_DaysInAdvance As Integer
     Private m_EmailDaysInAdvance As Integer ''139075
@@ -290,42 +239,32 @@ Partial Public Class ConfigurationSettings
     Private m_MissedNutritionEducationFileName As String
     Private m_StateFileName As String
     Private m_ResultsFileName As String
-    'HHS-9031
     Private m_RequireApprovalForUserRoleAssignmentProcess As Boolean
-    'Start HHS-14058
     Private m_AutomatedWICStaffRoleFTEDataload As Boolean
-    'End HHS-14058
 
-    'TFS 7570
     Private m_AllowInternalAuthentication As Boolean
 
-    'TFS 10645
     Private m_SecurityPermissionsGracePeriodMinutes As Integer?
 
-    ' TFS 10911- Auto-refresh clinic dashboard time interval
+    ' Auto-refresh clinic dashboard time interval
     Private m_ClinicDashboardRefreshSeconds As Integer
 
     Private m_StateCertificationFunctionOrders As ObservableCollection(Of ClinicFunctionOrder)
     Private m_SelectedCertificationNavPage As ClinicFunctionOrder
 
-    ' TFS 11927
     Private m_IsEBTEnabled As Boolean
     Private m_IsFullyEBT As Boolean
 
-    'Start TFS 9967
     Private m_IsCalculateNTEforFIType As Boolean
     Private m_PurchasesCount As Integer
     Private m_CardIssuancesCount As Integer
     Private m_CardDeactivationsCount As Integer
     Private m_CardReplacementsCount As Integer
-    'End TFS 9967
 
-    'TFS 18852
     Private m_WICEBTSystemID As Short?
     Private m_WICMISSystemID As Short?
     Private m_MessageVersion As String
 
-    'TFS 85399
     'New Settings
     Private m_MaximmumNoOfAppointmentCancellatationAllowedForParticipants As Integer
     Private m_MaximmumNoOfAppointmentRescheduleAllowedForParticipants As Integer
@@ -339,7 +278,6 @@ Partial Public Class ConfigurationSettings
 
     Private m_MonitoringPercent As Integer
 
-    'TFS 10164
     Private m_FFYFormatedSchedule As String
     Private m_FFYSchedule As DateTime
     Private m_SelectedMonth As String
@@ -350,10 +288,7 @@ Partial Public Class ConfigurationSettings
 
     Private m_EnvironmentalHealthLabExecutionDay As DayOfWeek
 
-    'HHS-30633
     Private m_IncludeActualInGrossObligationEstimate As Boolean
-
-    'TFS 10164
 
     Private m_AllocatetoFood As Boolean
     Private m_AllocatetoNSA As Boolean
@@ -373,41 +308,29 @@ Partial Public Class ConfigurationSettings
 
     Private m_AllowLocalHolidays As Boolean
 
-    'TFS 10984
     Private m_PhalconIntegrated As Boolean
 
-    'TFS 11392
     Private m_VisibleOnlyforZendadex As Boolean
-    'TFS 11465
     Private m_ShowActiveRecords As Boolean
     Private m_UtilizeEndofTheMonthForCertEndDate As Boolean
 
-    'TFS 12808
     Private m_AllowDuplicateIndividualLinking As Boolean
 
     Private m_IsYearInterval As Boolean
 
-    'TFS 12892
     Private m_VendorContractEndDate As Date?
-    'TFS 12811?
     Private m_ImmunizationIntegrated As Boolean
 
-    'TFS 12767
     Private m_BatchProcessFailureRecipient As String
 
-    'TFS 13380
     Private m_NumberOfDaysToReopenAMonitoringVisit As Integer
     Private m_NumberOfDaysToReopenAnInventorySurvey As Integer
 
-    'TFS 13908
     Private m_EBTDateTimeOffset As Integer?
-    'TFS 14042
     Private m_EBTMaximumACHAmount As Decimal?
-    'TFS 13382
     Private m_NoOfMinutesBeforeApptToActivateVideoLink As Integer
     Private m_NoOfDaysAfterApptToRemoveTelehealthData As Integer
     Private m_NoOfDaysAfterApptToRemoveTelehealthDocuments As Integer
-    'TFS 13605
     Private m_IsFMEBT As Boolean
     Private m_FMEBTIssuerID As String
     Private m_FMEBTNumLength As Integer
@@ -417,7 +340,6 @@ Partial Public Class ConfigurationSettings
     Private m_AllowAdditionalFormula As Boolean
 
 
-    'TFS 18787
     Private m_EbtAuthenticationTimeout As Integer
     Private m_EbtCardNumberLength As Integer
     Private m_EbtCardIssuerIdentificationNumbers As String
@@ -426,15 +348,12 @@ Partial Public Class ConfigurationSettings
     Private m_AidtoCountiesSupportFromEmailAddress As String
     Private m_AidtoCountiesSupportToEmailAddress As String
     Private m_UtilizeAttestation As Boolean
-    'End TFS 18787
-    ' TFS 18872
     Private m_VendorPortalAppInstructionUploadVendorForms As String
     Private m_VendorPortalAppUploadVendorForms As Boolean
-    ''TFS 19278 Added UID
+    ''Added UID
     Private m_OverPayDaysDue As Integer
     Private m_VendorOpenInvestigationMaximumDays As Integer
 
-    'TFS 14698
     Private m_FirstProbationAlertDays As Integer?
     Private m_SecondProbationAlertDays As Integer?
     Private m_ProbationEndDays As Integer?
@@ -444,53 +363,40 @@ Partial Public Class ConfigurationSettings
     Private m_AssignHighRisks As Boolean
     Private m_View2to20GrowthCharts As Boolean
 
-    'TFS 13642
     Private m_MaxTrainingEventParticipantsPerVendor As Integer
 
-    'TFS 14863
     Private m_NSAThreshold As Decimal
-    'TFS 14862
     Private m_FoodBasketAnalysisMinimumDaysRequired As Integer
     Private m_FoodBasketAnalysisMaximumDaysToAnalyze As Integer
-    'TFS 14861
     Private m_FoodThreshold As Decimal
 
-    'TFS 16707
     Private m_MedicalDocumentationDurationInMonths As Integer
     Private m_MaxMedicalDocumentationDurationInMonths As Integer
 
     Private m_MinAgeInMonthsForIFVtoCVVInfantSubstitution As Integer
-    Private m_IFVtoCVVInfantSubstitutionValue As Decimal 'TFS#42153
+    Private m_IFVtoCVVInfantSubstitutionValue As Decimal
 
-    'TFS 30401
     Private m_MaxMilkSubstitutionC1 As Decimal
     Private m_MaxMilkSubstitutionC25 As Decimal
     Private m_MaxMilkSubstitutionWomen As Decimal
     Private m_MaxMilkSubstitutionFP7 As Decimal
 
-    'TFS 36804
-
-    'TFS 25761
     Private m_CustomSpellCheckDictionaryPaths As String
 
-    'TFS 35552
     Private m_GeographicAreaStates As String
 
-    'TFS 35562
     Private m_MinStateMatchingFMAdminPercent As Decimal
 
-    ' TFS 11072
     Private m_SystemTitle As String
 
     Private m_ExamineFMFunds As Boolean
 
-    Private m_IsUPCLevelPriceSurvey As Boolean 'TFS 45216
+    Private m_IsUPCLevelPriceSurvey As Boolean
 
     Private m_IsPerctRecordCount As Boolean 'HHS 20503
-    '' HHS-35754 - State Exempt special or medical food from being approved if prohibited by legal restriction
+    '' State Exempt special or medical food from being approved if prohibited by legal restriction
     Private m_IsExemptSpecialorMedicalFood As Boolean
     Private m_PercentHighRisk As String
-    'TFS 1736 
 
     Private m_PregnantWoman As String
     Private m_BreastfeedingWoman As String
@@ -498,23 +404,18 @@ Partial Public Class ConfigurationSettings
     Private m_Infant As String
     Private m_Child As String
 
-    'TFS 21842
     Private m_SMTPIPaddress As String
     Private m_PortNumber As Integer
-    'End of the TFS 21842
 
-    'TFS 47551
     Private m_WebProxyAddress As String
     Private m_WebProxyPortNumber As Integer?
 
-    'TFS 48372
     Private m_VendorReauthorizeDaysThreshold As Integer?
     Private m_VendorDisqualificationDaysEndingThreshold As Integer?
 
-    'TFS 23512 
     Private m_RestrictVendorManagementToLocalAgencies As Boolean
 
-    ' TFS23517 StoreFront-Farmers’ Market-Related Settings
+    ' StoreFront-Farmers’ Market-Related Settings
     Private m_chkUtilizeFM As Boolean
     Private m_chkFMType_Farmer As Boolean
     Private m_chkFMType_Market As Boolean
@@ -529,20 +430,15 @@ Partial Public Class ConfigurationSettings
     ''Permitted # Of Characters 
     Private m_FMCheckRoutingNumber As String
     Private m_FMExpiresafterDays As Integer?
-    'End of TFS 23517
 
-    ''TFS 31923
     Private m_PriceSurveyResubmissionMonths As Integer?
 
-    'TFS 31925
     Private m_ComplianceBuyRedeemedSearchMonths As Integer?
 
-    'TFS 31924
     Private m_IsMasterCalendarSlotPurgeEnabled As Boolean
     Private m_MasterCalendarSlotPurgeDays As Integer?
 
-    'TFS 32905
-    Private m_VendorPortalPriceSurveyDisabled As Boolean 'TFS 36235
+    Private m_VendorPortalPriceSurveyDisabled As Boolean
     Private m_VendorPortalApplicationSubmittedMessage As String
 
 
@@ -564,7 +460,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''TFS 3668
     Public Property NumberActiveVendorSurveyForAssessment As Int32
         Get
             Return m_NumberActiveVendorSurveyForAssessment
@@ -592,7 +487,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ' TFS 4401 -Changes made Here
     Public Property StatewideAveragePerUPCComparedToCategory As Decimal
         Get
             ' The getter returns the stored fraction, not the percentage that was entered.
@@ -686,7 +580,6 @@ Partial Public Class ConfigurationSettings
             RaisePropertyChanged("AllowAdditionalFormula")
         End Set
     End Property
-    'HHS-39791 & 39792
     Public Property ProgramCharacteristicsStatus As String
         Get
             Return m_ProgramCharacteristicsStatus
@@ -710,7 +603,6 @@ Partial Public Class ConfigurationSettings
             m_ProgramCharacteristicsYear = value
         End Set
     End Property
-    ' TFS 4313
     Public Property EBTStateFIPSCode As Integer
         Get
             Return m_EBTStateFIPSCode
@@ -742,7 +634,6 @@ Partial Public Class ConfigurationSettings
             RaisePropertyChanged("WICEBTSystemID")
         End Set
     End Property
-    'HHS-39702
     Public Property WICHealthGUID As String
         Get
             Return m_WICHealthGUID
@@ -779,8 +670,6 @@ Partial Public Class ConfigurationSettings
             RaisePropertyChanged("MessageVersion")
         End Set
     End Property
-
-    'TFS 18787
 
     Public Property EbtAuthenticationTimeout As Integer
         Get
@@ -876,7 +765,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    'TFS 18681
     Public Property CalendarMonths As List(Of String)
         Get
             ' This list holds choices, not a setting, so replacing it notifies the screen

@@ -5,7 +5,7 @@ Imports Tormevo.Framework
 Imports Tormevo.Framework.Services
 Imports System.Reflection
 
-'US3727: Administer global setting to display Non-Discrimination, EEO, ENE links
+'Administer global setting to display Non-Discrimination, EEO, ENE links
 
 Partial Public Class ConfigurationSettings
     Inherits ViewModelBase

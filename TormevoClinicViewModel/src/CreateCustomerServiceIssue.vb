@@ -2801,7 +2801,7 @@ Public Class CreateCustomerServiceIssue
                 .IsCivilRightIssue = issueModel.IsCivilRightsIssue
                 ' The creator's name is left empty when the user or person record is missing.
                 Dim _user As Model.AppUser = Model.ComplianceBuy.GetPersonByID(issueModel.CreatedByAppUserID)
-                'Fix: #18123 Grid: If the user created is not exists in system, It should not display any value
+                'Grid: If the user created is not exists in system, It should not display any value
                 If _user IsNot Nothing AndAlso _user.Person IsNot Nothing Then
                     .CreatedBy = _user.Person.FullName
                 End If
