@@ -1075,7 +1075,7 @@ Partial Public Class ConfigurationSettings
     End Property
 
 
-#Region " US 1885 "
+#Region " Price Survey Resubmission and Monitoring Visit Periods "
 
     ''' <summary>
     ''' Maximum numbers of days in future with respect to Vendor Submission Date to support Price Survey Effective Date

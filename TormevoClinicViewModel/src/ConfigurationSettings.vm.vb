@@ -925,7 +925,7 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-#Region "US5328"
+#Region "EBT Time Offset and Maximum ACH Amount"
     ''' <summary>
     ''' This is nullable, so Nothing stays distinct from an offset of 0.
     ''' </summary>
