@@ -874,23 +874,23 @@ Public Class AddEditViewOutreachOrganization
                     ' MailingAddressID gets a blank Address so the editor always has an object to
                     ' bind. Hours are copied into a new list so that edits made in the site editor
                     ' leave the model's list unchanged.
-                    Dim outreachOrganizationSiteTotal = Model.OutreachOrganizationSite.GetOutreachOrganizationSiteByID(outreachOrganizationSiteModel.ID)
+                    Dim fullOutreachOrganizationSite = Model.OutreachOrganizationSite.GetOutreachOrganizationSiteByID(outreachOrganizationSiteModel.ID)
                     OutreachOrganizationSites.Add(New OutreachOrganizationSite With {
                         .OutreachOrganizationSiteModel = outreachOrganizationSiteModel,
                         .ID = outreachOrganizationSiteModel.ID,
-                        .OutreachOrganizationID = outreachOrganizationSiteTotal.OutreachOrganizationID,
-                        .lkOutreachOrganizationSiteTypeID = outreachOrganizationSiteTotal.lkOutreachOrganizationSiteTypeID,
-                        .Name = outreachOrganizationSiteTotal.Name,
-                        .EmailAddress = outreachOrganizationSiteTotal.EmailAddress,
-                        .FaxNumberID = If(outreachOrganizationSiteTotal.FaxNumberID.HasValue AndAlso outreachOrganizationSiteTotal.FaxNumberID.Value > 0, outreachOrganizationSiteTotal.FaxNumberID, Nothing),
-                        .FaxNumber = If(Not outreachOrganizationSiteTotal.FaxNumber Is Nothing AndAlso Not String.IsNullOrEmpty(outreachOrganizationSiteTotal.FaxNumber.Number), outreachOrganizationSiteTotal.FaxNumber.Number, Nothing),
-                        .TelephoneNumberID = If(outreachOrganizationSiteTotal.TelephoneNumberID.HasValue AndAlso outreachOrganizationSiteTotal.TelephoneNumberID.Value > 0, outreachOrganizationSiteTotal.TelephoneNumberID, Nothing),
-                        .TelephoneNumber = If(Not outreachOrganizationSiteTotal.TelephoneNumber Is Nothing AndAlso Not String.IsNullOrEmpty(outreachOrganizationSiteTotal.TelephoneNumber.Number), outreachOrganizationSiteTotal.TelephoneNumber.Number, Nothing),
-                        .WebsiteURL = outreachOrganizationSiteTotal.WebsiteURL,
-                        .MailingAddressID = outreachOrganizationSiteTotal.MailingAddressID,
-                        .MailAddress = If(outreachOrganizationSiteTotal.MailingAddressID Is Nothing, (New Address), outreachOrganizationSiteTotal.MailAddress),
-                        .PhysicalAddress = outreachOrganizationSiteTotal.PhysicalAddress,
-                        .OutreachOrganizationHoursOfOperations = New List(Of OutreachOrganizationHoursOfOperation)(outreachOrganizationSiteTotal.OutreachOrganizationHoursOfOperations)
+                        .OutreachOrganizationID = fullOutreachOrganizationSite.OutreachOrganizationID,
+                        .lkOutreachOrganizationSiteTypeID = fullOutreachOrganizationSite.lkOutreachOrganizationSiteTypeID,
+                        .Name = fullOutreachOrganizationSite.Name,
+                        .EmailAddress = fullOutreachOrganizationSite.EmailAddress,
+                        .FaxNumberID = If(fullOutreachOrganizationSite.FaxNumberID.HasValue AndAlso fullOutreachOrganizationSite.FaxNumberID.Value > 0, fullOutreachOrganizationSite.FaxNumberID, Nothing),
+                        .FaxNumber = If(Not fullOutreachOrganizationSite.FaxNumber Is Nothing AndAlso Not String.IsNullOrEmpty(fullOutreachOrganizationSite.FaxNumber.Number), fullOutreachOrganizationSite.FaxNumber.Number, Nothing),
+                        .TelephoneNumberID = If(fullOutreachOrganizationSite.TelephoneNumberID.HasValue AndAlso fullOutreachOrganizationSite.TelephoneNumberID.Value > 0, fullOutreachOrganizationSite.TelephoneNumberID, Nothing),
+                        .TelephoneNumber = If(Not fullOutreachOrganizationSite.TelephoneNumber Is Nothing AndAlso Not String.IsNullOrEmpty(fullOutreachOrganizationSite.TelephoneNumber.Number), fullOutreachOrganizationSite.TelephoneNumber.Number, Nothing),
+                        .WebsiteURL = fullOutreachOrganizationSite.WebsiteURL,
+                        .MailingAddressID = fullOutreachOrganizationSite.MailingAddressID,
+                        .MailAddress = If(fullOutreachOrganizationSite.MailingAddressID Is Nothing, (New Address), fullOutreachOrganizationSite.MailAddress),
+                        .PhysicalAddress = fullOutreachOrganizationSite.PhysicalAddress,
+                        .OutreachOrganizationHoursOfOperations = New List(Of OutreachOrganizationHoursOfOperation)(fullOutreachOrganizationSite.OutreachOrganizationHoursOfOperations)
                                                      })
                 Next
 
@@ -2366,8 +2366,8 @@ Public Class AddEditViewOutreachOrganization
                 local.HasSelectedClinics = True
             Else
                 Dim local As LocalAgencyCheckboxList = LocalAgencies.FirstOrDefault(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
-                Dim count = Clinics.Where(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
-                If Not count.Any(Function(o) o.Checked) Then
+                Dim agencyClinics = Clinics.Where(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
+                If Not agencyClinics.Any(Function(o) o.Checked) Then
                     local.HasSelectedClinics = False
                 End If
             End If

@@ -460,9 +460,9 @@ Public Class ClinicLookup
             Dim selectClinic As ClinicVM = New ClinicVM(Tormevo.Model.Clinic.GetClinicByID(SelectedItem.ID))
 
 
-            Dim test As ManageStaffTraining = New ManageStaffTraining(selectClinic, False)
+            Dim staffTrainingVM As ManageStaffTraining = New ManageStaffTraining(selectClinic, False)
 
-            EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = "ManageStaffTraining", .ViewModel = test})
+            EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = "ManageStaffTraining", .ViewModel = staffTrainingVM})
 
         End If
     End Sub
