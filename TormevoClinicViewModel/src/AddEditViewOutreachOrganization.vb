@@ -390,8 +390,7 @@ Public Class AddEditViewOutreachOrganization
                 ' one ambient transaction.
                 m_OutreachOrganizationContacts.Clear()
 
-                Dim outreachContact = OutreachOrganizationContactPersons
-                For Each contact In outreachContact
+                For Each contact In OutreachOrganizationContactPersons
                     ' Existing contacts keep their contact, person and phone IDs so the model can
                     ' match them. Contact phones always use type ID 1, while the organization and
                     ' site use 2 for telephone and 5 for fax.

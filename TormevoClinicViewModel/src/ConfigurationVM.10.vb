@@ -38,8 +38,7 @@ Partial Public Class ConfigurationVM
             ' Built once on first read from the configuration held at that moment; every later
             ' read returns this same list.
             If m_RiskFactorAssignmentTypes Is Nothing Then
-                Dim list = m_Configuration.RiskFactorAssignmentTypes
-                m_RiskFactorAssignmentTypes = list.Select(Function(_RFAT) New RiskFactorAssignmentType(_RFAT)).ToList
+                m_RiskFactorAssignmentTypes = m_Configuration.RiskFactorAssignmentTypes.Select(Function(_RFAT) New RiskFactorAssignmentType(_RFAT)).ToList
             End If
             Return m_RiskFactorAssignmentTypes
         End Get

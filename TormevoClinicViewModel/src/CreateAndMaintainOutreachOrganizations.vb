@@ -961,8 +961,7 @@ Public Class CreateAndMaintainOutreachOrganizations
                 ' CheckDefault calls they trigger then see the level as selected and can clear
                 ' IsDefaultLocationNotSetOrChanged.
                 m_IsStateAgencyLevelAccessSelected = True
-                Dim SelectedState = (From _SA In m_AllStateAgenciesForUser Where _SA.ID = AppUser.LoggedInUser.DefaultStateAgency.ID).FirstOrDefault
-                SelectedStateAgency = SelectedState
+                SelectedStateAgency = (From _SA In m_AllStateAgenciesForUser Where _SA.ID = AppUser.LoggedInUser.DefaultStateAgency.ID).FirstOrDefault
 
             Case LocationContext.Local
                 m_IsLocalAgencyLevelAccessSelected = True
