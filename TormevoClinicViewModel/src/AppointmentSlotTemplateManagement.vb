@@ -486,7 +486,7 @@ Partial Public Class AppointmentSlotTemplateManagement
         Get
             ' Duration type ID 1 is a day template and 2 is a week template. Any other ID
             ' makes both IsDayTemplate and IsWeekTemplate False.
-            Return m_AppointmentSlotTemplate.AppointmentTemplateDurationTypeID = 1
+            Return m_AppointmentSlotTemplate.AppointmentTemplateDurationTypeID = Model.AppointmentModule.AppointmentTemplateDurationType.Day
         End Get
     End Property
 
@@ -495,7 +495,7 @@ Partial Public Class AppointmentSlotTemplateManagement
     ''' </summary>
     Public ReadOnly Property IsWeekTemplate As Boolean
         Get
-            Return m_AppointmentSlotTemplate.AppointmentTemplateDurationTypeID = 2
+            Return m_AppointmentSlotTemplate.AppointmentTemplateDurationTypeID = Model.AppointmentModule.AppointmentTemplateDurationType.Week
         End Get
     End Property
 

@@ -300,7 +300,7 @@ Public Class AssociateCustomerServiceIssuePopup
                                     ' A vendor whose current authorization status ID is 1 is shown
                                     ' by WicId. Any other status shows its ApplicationId under the
                                     ' same "Vendor ID" label.
-                                    If reportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1 Then
+                                    If reportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized Then
                                         customerServiceIssueVM.IssueReportedBy = String.Format("Vendor ID: {0};  {1}", reportedByVendor.WicId, reportedByVendor.Name)
                                     Else
                                         customerServiceIssueVM.IssueReportedBy = String.Format("Vendor ID: {0};  {1}", reportedByVendor.ApplicationId, reportedByVendor.Name)
@@ -336,7 +336,7 @@ Public Class AssociateCustomerServiceIssuePopup
                             ElseIf complainee.VendorID.HasValue Then
                                 Dim complaineeVendor = Model.Vendor.GetVendor(complainee.VendorID.Value)
                                 If Not complaineeVendor Is Nothing Then
-                                    If complaineeVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1 Then
+                                    If complaineeVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized Then
                                         customerServiceIssueVM.IssueReportedAbout = String.Format("Vendor ID: {0};  {1}", complaineeVendor.WicId, complaineeVendor.Name)
                                     Else
                                         customerServiceIssueVM.IssueReportedAbout = String.Format("Vendor ID: {0};  {1}", complaineeVendor.ApplicationId, complaineeVendor.Name)

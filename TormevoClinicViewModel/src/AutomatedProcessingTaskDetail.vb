@@ -289,7 +289,7 @@ Public Class AutomatedProcessingTaskDetail
 
         ' The supplier link is written only for processing type 25 with a nonzero
         ' FormulaSupplierID. It is keyed by the ID returned from the task save.
-        If m_AutomatedProcessingtask.AutomatedProcessingTypeID = 25 Then
+        If m_AutomatedProcessingtask.AutomatedProcessingTypeID = Lookup.AutomatedProcessingTypes.FormulaSupplierRebateFiles Then
             If Not FormulaSupplierID = 0 Then
                 FormulaSupplierToAutomatedProcess.InsertOrUpdateFormulaSupplierToAutomatedProcess(FormulaSupplierID, ID)
             End If

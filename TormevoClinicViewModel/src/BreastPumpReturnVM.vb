@@ -344,7 +344,7 @@ Public Class BreastPumpReturnVM
            m_BreastPumpIssuanceContact = Nothing
            Dim BPContactList As List(Of BreastPumpIssuanceContact) = BreastPumpIssuanceContact.GetBreastPumpIssuanceContact(m_Individual.ID).ToList()
            If BPContactList.Any() Then
-               Dim BreastPumpIssuanceContact As BreastPumpIssuanceContact = BPContactList.Where(Function(x) x.ProductTypeID = 3 AndAlso Not x.ActualReturnDate.HasValue AndAlso x.InventoryTransaction.ctTransactionTypeID = 7).OrderByDescending(Function(x) x.IssuedDate).OrderBy(Function(x) x.ID).FirstOrDefault()
+               Dim BreastPumpIssuanceContact As BreastPumpIssuanceContact = BPContactList.Where(Function(x) x.ProductTypeID = ProductTypes.Breast_Pump AndAlso Not x.ActualReturnDate.HasValue AndAlso x.InventoryTransaction.ctTransactionTypeID = TransactionTypes.Breast_Pump_Issuance).OrderByDescending(Function(x) x.IssuedDate).OrderBy(Function(x) x.ID).FirstOrDefault()
                If (BreastPumpIssuanceContact IsNot Nothing) Then
                    Dim ActiveInventoryTransactionList As IList(Of InventoryTransaction) = InventoryTransaction.GetInventoryTransactionByItemID(BreastPumpIssuanceContact.InventoryTransaction.ItemID)
                    TransferInventoryTransaction = ActiveInventoryTransactionList.Where(Function(x) x.ctTransactionTypeID = 18).OrderByDescending(Function(x) x.TransactionDatetime).FirstOrDefault()

@@ -3018,7 +3018,7 @@ Public Class ClinicMasterCalendarVM
 
                         Dim classmodeID As Integer = m_NutritionEducationClass.ctNutritionEducationClassModeID
 
-                        If classmodeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 3 Select _Item.ID).FirstOrDefault Then
+                        If classmodeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = Model.AppointmentModule.NutritionEducationClassMode.Complete Select _Item.ID).FirstOrDefault Then
 
                             'classmodeID = 3 --> Class is closed
 

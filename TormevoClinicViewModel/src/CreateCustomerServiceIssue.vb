@@ -33,7 +33,7 @@ Public Class CreateCustomerServiceIssue
     End Enum
 
     ''' <summary>
-    ''' The same numbers appear as literals in the contact-method and address properties.
+    ''' A family's PreferredMethodOfContactID, as the contact-method and address properties read it.
     ''' </summary>
     Public Enum PreferredMethodOfContact
         <StringEnumValue("Mail")> Mail = 1
@@ -44,8 +44,7 @@ Public Class CreateCustomerServiceIssue
 
     ''' <summary>
     ''' These values are compared directly with the status IDs from configuration and the stored
-    ''' ctCustomerServiceIssueStatusID, so they must match them. InitializeTwo also tests 3 and
-    ''' 4 as literals.
+    ''' ctCustomerServiceIssueStatusID, so they must match them.
     ''' </summary>
     Public Enum IssueStatus
         <StringEnumValue("Open")> Open = 1
@@ -332,7 +331,7 @@ Public Class CreateCustomerServiceIssue
                 ' The vendor must already be selected and have a current authorization. The
                 ' association checkbox is enabled only when a reported-about vendor is shown.
                 ' Only status 1 may be linked.
-                If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1) Then
+                If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized) Then
                     'Do not allow an unauthorized vendor to be associated with a Vendor Investigation.
                     m_IsVendorAssociatedWithInvestigation = value
                 Else
@@ -763,7 +762,7 @@ Public Class CreateCustomerServiceIssue
                 End If
                 If IsNothing(m_SelectedReportedByVendor) = False Then
                     m_ReportedByID = m_SelectedReportedByVendor.ID
-                    If (m_SelectedReportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1) Then
+                    If (m_SelectedReportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized) Then
                         m_SelectedReportedByVendorID = m_SelectedReportedByVendor.WicId
                     Else
                         m_SelectedReportedByVendorID = m_SelectedReportedByVendor.ApplicationId
@@ -780,10 +779,9 @@ Public Class CreateCustomerServiceIssue
 
     Public ReadOnly Property ReportedByFamilyAddress As Model.Address
         Get
-            ' The mailing address is shown only when the preferred contact is Mail (1, as in
-            ' PreferredMethodOfContact) and one exists. Every other case falls back to the
-            ' physical address.
-            If (m_SelectedReportedByFamily IsNot Nothing) AndAlso (m_SelectedReportedByFamily.MailingAddress IsNot Nothing) AndAlso (m_SelectedReportedByFamily.PreferredMethodOfContactID = 1) Then
+            ' The mailing address is shown only when the preferred contact is Mail and one
+            ' exists. Every other case falls back to the physical address.
+            If (m_SelectedReportedByFamily IsNot Nothing) AndAlso (m_SelectedReportedByFamily.MailingAddress IsNot Nothing) AndAlso (m_SelectedReportedByFamily.PreferredMethodOfContactID = PreferredMethodOfContact.Mail) Then
                 Return m_SelectedReportedByFamily.MailingAddress
             ElseIf (m_SelectedReportedByFamily IsNot Nothing) AndAlso (m_SelectedReportedByFamily.PhysicalAddress IsNot Nothing) Then
                 Return m_SelectedReportedByFamily.PhysicalAddress
@@ -799,13 +797,13 @@ Public Class CreateCustomerServiceIssue
                 ' Phone (3) and Email (2) show the value only when it exists. A preferred
                 ' phone with no number on file matches none of the later branches and returns
                 ' Nothing.
-                If (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = 3) AndAlso (m_SelectedReportedByFamily.PrimaryTelephone IsNot Nothing) Then
+                If (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Phone) AndAlso (m_SelectedReportedByFamily.PrimaryTelephone IsNot Nothing) Then
                     Return String.Format("Preferred Contact Method: {0}", Formatting.US.FormatPhoneNumber(m_SelectedReportedByFamily.PrimaryTelephone.Number))
-                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = 2) AndAlso (m_SelectedReportedByFamily.EmailAddress IsNot Nothing) Then
+                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Email) AndAlso (m_SelectedReportedByFamily.EmailAddress IsNot Nothing) Then
                     Return String.Format("Preferred Contact Method: {0}", m_SelectedReportedByFamily.EmailAddress)
-                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = 1) Then
+                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Mail) Then
                     Return StringTable.CustomerServiceIssue.InformationalMessages.PrimaryContact
-                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = 4) Then
+                ElseIf (m_SelectedReportedByFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.NoContact) Then
                     Return StringTable.CustomerServiceIssue.InformationalMessages.NoContact
                 Else
                     Return Nothing
@@ -875,10 +873,9 @@ Public Class CreateCustomerServiceIssue
 
     Public ReadOnly Property IsIssueResolved As Boolean
         Get
-            ' Status 4 is IssueStatus.Resolved, read from the stored model, not from the
-            ' current selection.
+            ' Read from the stored model, not from the current selection.
             If m_CustomerServiceIssueModel IsNot Nothing Then
-                If (m_CustomerServiceIssueModel.ctCustomerServiceIssueStatusID = 4) Then
+                If (m_CustomerServiceIssueModel.ctCustomerServiceIssueStatusID = IssueStatus.Resolved) Then
                     Return True
                 Else
                     Return False
@@ -892,8 +889,8 @@ Public Class CreateCustomerServiceIssue
     Public ReadOnly Property IsIssueClosedInvalid As Boolean
         Get
             If m_CustomerServiceIssueModel IsNot Nothing Then
-                ' Status 3 is IssueStatus.ClosedInvalid, read from the stored model.
-                If (m_CustomerServiceIssueModel.ctCustomerServiceIssueStatusID = 3) Then
+                ' Read from the stored model.
+                If (m_CustomerServiceIssueModel.ctCustomerServiceIssueStatusID = IssueStatus.ClosedInvalid) Then
                     Return True
                 Else
                     Return False
@@ -1210,7 +1207,7 @@ Public Class CreateCustomerServiceIssue
                     m_ReportedAboutID = m_SelectedReportedAboutVendor.ID
                     ' The vendor must have a current authorization. This line reads it without
                     ' a check.
-                    If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1) Then
+                    If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized) Then
                         ' After a successful lookup, the vendor box shows the normalised ID,
                         ' not the raw text entered.
                         m_SelectedReportedAboutVendorID = m_SelectedReportedAboutVendor.WicId
@@ -1230,7 +1227,7 @@ Public Class CreateCustomerServiceIssue
     Public ReadOnly Property ReportedAboutFamilyAddress As Model.Address
         Get
             ' The mailing-address rule matches the reporter version.
-            If (m_SelectedReportedAboutFamily IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.MailingAddress IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.PreferredMethodOfContactID = 1) Then
+            If (m_SelectedReportedAboutFamily IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.MailingAddress IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.PreferredMethodOfContactID = PreferredMethodOfContact.Mail) Then
                 Return m_SelectedReportedAboutFamily.MailingAddress
             ElseIf (m_SelectedReportedAboutFamily IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.PhysicalAddress IsNot Nothing) Then
                 Return m_SelectedReportedAboutFamily.PhysicalAddress
@@ -1255,13 +1252,13 @@ Public Class CreateCustomerServiceIssue
         Get
             If (m_SelectedReportedAboutFamily IsNot Nothing) AndAlso (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.HasValue = True) Then
                 ' The contact rules match the reporter version.
-                If (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = 3) AndAlso (m_SelectedReportedAboutFamily.PrimaryTelephone IsNot Nothing) Then
+                If (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Phone) AndAlso (m_SelectedReportedAboutFamily.PrimaryTelephone IsNot Nothing) Then
                     Return String.Format("Preferred Contact Method: {0}", Formatting.US.FormatPhoneNumber(m_SelectedReportedAboutFamily.PrimaryTelephone.Number))
-                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = 2) AndAlso (m_SelectedReportedAboutFamily.EmailAddress IsNot Nothing) Then
+                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Email) AndAlso (m_SelectedReportedAboutFamily.EmailAddress IsNot Nothing) Then
                     Return String.Format("Preferred Contact Method: {0}", m_SelectedReportedAboutFamily.EmailAddress)
-                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = 1) Then
+                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.Mail) Then
                     Return StringTable.CustomerServiceIssue.InformationalMessages.PrimaryContact
-                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = 4) Then
+                ElseIf (m_SelectedReportedAboutFamily.PreferredMethodOfContactID.Value = PreferredMethodOfContact.NoContact) Then
                     Return StringTable.CustomerServiceIssue.InformationalMessages.NoContact
                 Else
                     Return Nothing
@@ -2561,7 +2558,7 @@ Public Class CreateCustomerServiceIssue
         m_IsIssueTypeEnabled = True
 
         ' set the field of IsissueUnresolved to disable the control relevant to other reasons.
-        If CustomerServiceIssue.IssueStatusID = 4 Or CustomerServiceIssue.IssueStatusID = 3 Then
+        If CustomerServiceIssue.IssueStatusID = IssueStatus.Resolved Or CustomerServiceIssue.IssueStatusID = IssueStatus.ClosedInvalid Then
             ' The header changes to "View Customer Service Issue" for closed issues. Open and
             ' in-progress issues keep "Edit Customer Service Issue".
             m_IsIssueUnResolved = False
@@ -2633,7 +2630,7 @@ Public Class CreateCustomerServiceIssue
             ' CurrentVendorAuthorization is read without a check, so the vendor must have a
             ' current authorization. Status 1 shows the WIC ID. Any other status shows the
             ' application ID, matching the behaviour of the ID setters.
-            If (m_SelectedReportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1) Then
+            If (m_SelectedReportedByVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized) Then
                 m_SelectedReportedByVendorID = m_SelectedReportedByVendor.WicId
             Else
                 m_SelectedReportedByVendorID = m_SelectedReportedByVendor.ApplicationId
@@ -2672,7 +2669,7 @@ Public Class CreateCustomerServiceIssue
             Me.SelectedReportedAboutVendor = Model.Vendor.GetVendor(m_ExistingCustomerServiceIssue.IssueReportedAboutVendorID.Value)
 
             ' The vendor must have a current authorization, as on the reported-by side.
-            If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = 1) Then
+            If (m_SelectedReportedAboutVendor.CurrentVendorAuthorization.VendorAuthorizationStatusID = Tormevo.Utility.Enums.VendorAuthorizationStatusType.Authorized) Then
                 m_SelectedReportedAboutVendorID = m_SelectedReportedAboutVendor.WicId
             Else
                 m_SelectedReportedAboutVendorID = m_SelectedReportedAboutVendor.ApplicationId
