@@ -390,8 +390,7 @@ Public Class AddEditViewOutreachOrganization
                 ' one ambient transaction.
                 m_OutreachOrganizationContacts.Clear()
 
-                Dim outreachContact = OutreachOrganizationContactPersons
-                For Each contact In outreachContact
+                For Each contact In OutreachOrganizationContactPersons
                     ' Existing contacts keep their contact, person and phone IDs so the model can
                     ' match them. Contact phones always use type ID 1, while the organization and
                     ' site use 2 for telephone and 5 for fax.
@@ -874,23 +873,23 @@ Public Class AddEditViewOutreachOrganization
                     ' MailingAddressID gets a blank Address so the editor always has an object to
                     ' bind. Hours are copied into a new list so that edits made in the site editor
                     ' leave the model's list unchanged.
-                    Dim outreachOrganizationSiteTotal = Model.OutreachOrganizationSite.GetOutreachOrganizationSiteByID(outreachOrganizationSiteModel.ID)
+                    Dim fullOutreachOrganizationSite = Model.OutreachOrganizationSite.GetOutreachOrganizationSiteByID(outreachOrganizationSiteModel.ID)
                     OutreachOrganizationSites.Add(New OutreachOrganizationSite With {
                         .OutreachOrganizationSiteModel = outreachOrganizationSiteModel,
                         .ID = outreachOrganizationSiteModel.ID,
-                        .OutreachOrganizationID = outreachOrganizationSiteTotal.OutreachOrganizationID,
-                        .lkOutreachOrganizationSiteTypeID = outreachOrganizationSiteTotal.lkOutreachOrganizationSiteTypeID,
-                        .Name = outreachOrganizationSiteTotal.Name,
-                        .EmailAddress = outreachOrganizationSiteTotal.EmailAddress,
-                        .FaxNumberID = If(outreachOrganizationSiteTotal.FaxNumberID.HasValue AndAlso outreachOrganizationSiteTotal.FaxNumberID.Value > 0, outreachOrganizationSiteTotal.FaxNumberID, Nothing),
-                        .FaxNumber = If(Not outreachOrganizationSiteTotal.FaxNumber Is Nothing AndAlso Not String.IsNullOrEmpty(outreachOrganizationSiteTotal.FaxNumber.Number), outreachOrganizationSiteTotal.FaxNumber.Number, Nothing),
-                        .TelephoneNumberID = If(outreachOrganizationSiteTotal.TelephoneNumberID.HasValue AndAlso outreachOrganizationSiteTotal.TelephoneNumberID.Value > 0, outreachOrganizationSiteTotal.TelephoneNumberID, Nothing),
-                        .TelephoneNumber = If(Not outreachOrganizationSiteTotal.TelephoneNumber Is Nothing AndAlso Not String.IsNullOrEmpty(outreachOrganizationSiteTotal.TelephoneNumber.Number), outreachOrganizationSiteTotal.TelephoneNumber.Number, Nothing),
-                        .WebsiteURL = outreachOrganizationSiteTotal.WebsiteURL,
-                        .MailingAddressID = outreachOrganizationSiteTotal.MailingAddressID,
-                        .MailAddress = If(outreachOrganizationSiteTotal.MailingAddressID Is Nothing, (New Address), outreachOrganizationSiteTotal.MailAddress),
-                        .PhysicalAddress = outreachOrganizationSiteTotal.PhysicalAddress,
-                        .OutreachOrganizationHoursOfOperations = New List(Of OutreachOrganizationHoursOfOperation)(outreachOrganizationSiteTotal.OutreachOrganizationHoursOfOperations)
+                        .OutreachOrganizationID = fullOutreachOrganizationSite.OutreachOrganizationID,
+                        .lkOutreachOrganizationSiteTypeID = fullOutreachOrganizationSite.lkOutreachOrganizationSiteTypeID,
+                        .Name = fullOutreachOrganizationSite.Name,
+                        .EmailAddress = fullOutreachOrganizationSite.EmailAddress,
+                        .FaxNumberID = If(fullOutreachOrganizationSite.FaxNumberID.HasValue AndAlso fullOutreachOrganizationSite.FaxNumberID.Value > 0, fullOutreachOrganizationSite.FaxNumberID, Nothing),
+                        .FaxNumber = If(Not fullOutreachOrganizationSite.FaxNumber Is Nothing AndAlso Not String.IsNullOrEmpty(fullOutreachOrganizationSite.FaxNumber.Number), fullOutreachOrganizationSite.FaxNumber.Number, Nothing),
+                        .TelephoneNumberID = If(fullOutreachOrganizationSite.TelephoneNumberID.HasValue AndAlso fullOutreachOrganizationSite.TelephoneNumberID.Value > 0, fullOutreachOrganizationSite.TelephoneNumberID, Nothing),
+                        .TelephoneNumber = If(Not fullOutreachOrganizationSite.TelephoneNumber Is Nothing AndAlso Not String.IsNullOrEmpty(fullOutreachOrganizationSite.TelephoneNumber.Number), fullOutreachOrganizationSite.TelephoneNumber.Number, Nothing),
+                        .WebsiteURL = fullOutreachOrganizationSite.WebsiteURL,
+                        .MailingAddressID = fullOutreachOrganizationSite.MailingAddressID,
+                        .MailAddress = If(fullOutreachOrganizationSite.MailingAddressID Is Nothing, (New Address), fullOutreachOrganizationSite.MailAddress),
+                        .PhysicalAddress = fullOutreachOrganizationSite.PhysicalAddress,
+                        .OutreachOrganizationHoursOfOperations = New List(Of OutreachOrganizationHoursOfOperation)(fullOutreachOrganizationSite.OutreachOrganizationHoursOfOperations)
                                                      })
                 Next
 
@@ -1773,15 +1772,14 @@ Public Class AddEditViewOutreachOrganization
             If m_SelectedStateAgency IsNot Nothing Then
                 ClearValidationErrors("SelectedStateAgency")
                 CheckValidationSummaryVisibility()
-                ' StateAgencyVM.StateAgency is cast to Model.StateAgency, and the local agency
-                ' choices are then narrowed to this state agency.
-                Dim selectedStateAgencyID As Integer = DirectCast(m_SelectedStateAgency.StateAgency, Model.StateAgency).ID
-                ' DONE BETTERY BUT IF SPIRA 8833 FAILS THAN REALIZE THAT LCOATIONS FOR SELECT BOXES COME FROM THE SELECTEDITEM THAT IS DRIVE OFF THE LOACTION CONTROL
+                ' The local agency choices are narrowed to this state agency.
+                Dim selectedStateAgencyID As Integer = m_SelectedStateAgency.StateAgency.ID
+                ' DONE BETTERY BUT IF THIS FAILS THAN REALIZE THAT LCOATIONS FOR SELECT BOXES COME FROM THE SELECTEDITEM THAT IS DRIVE OFF THE LOACTION CONTROL
                 ' THAT WHY I INTRODUCED THE IsStateAgencyLevelAccessSelected PROPERTY
                 LocalAgencies = ConvertToLocalAgencyLocation(m_AllLocalAgenciesForUser.Where(Function(_LocalAgency) _LocalAgency.LocalAgency.StateAgencyID = selectedStateAgencyID).Distinct.ToList)
                 ' Access rights are re-read for the new state agency before
                 ' SetLocationAccessLevel, which chooses a level from them.
-                HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(DirectCast(Me.m_SelectedStateAgency.StateAgency, Model.StateAgency).ID)
+                HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(Me.m_SelectedStateAgency.StateAgency.ID)
                 SetLocationAccessLevel()
                 CheckDefaultState()
 
@@ -1962,7 +1960,7 @@ Public Class AddEditViewOutreachOrganization
         ' Single throws unless the app's selected state agency appears exactly once among the
         ' user's state agencies. The field is set directly to skip the SelectedStateAgency setter,
         ' since the local agency list is built below anyway.
-        Dim selectedStateAgencyModel As Model.StateAgency = m_AllStateAgenciesForUser.Where(Function(_SA) _SA.ID = DirectCast(AppUser.SelectedStateAgency, Model.StateAgency).ID).Single().StateAgency
+        Dim selectedStateAgencyModel As Model.StateAgency = m_AllStateAgenciesForUser.Where(Function(_SA) _SA.ID = AppUser.SelectedStateAgency.ID).Single().StateAgency
         m_SelectedStateAgency = New StateAgencyVM(selectedStateAgencyModel)
         HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(m_SelectedStateAgency.ID)
         If AppUser.LocationContext = LocationContext.StateLevelContext Then
@@ -2367,8 +2365,8 @@ Public Class AddEditViewOutreachOrganization
                 local.HasSelectedClinics = True
             Else
                 Dim local As LocalAgencyCheckboxList = LocalAgencies.FirstOrDefault(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
-                Dim count = Clinics.Where(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
-                If Not count.Any(Function(o) o.Checked) Then
+                Dim agencyClinics = Clinics.Where(Function(o) o.LocalAgency.ID = clinicCheckboxListVM.LocalAgency.ID)
+                If Not agencyClinics.Any(Function(o) o.Checked) Then
                     local.HasSelectedClinics = False
                 End If
             End If

@@ -5,7 +5,7 @@ Imports Tormevo.Framework
 Imports Tormevo.Framework.Services
 Imports System.Reflection
 
-'US3727: Administer global setting to display Non-Discrimination, EEO, ENE links
+'Administer global setting to display Non-Discrimination, EEO, ENE links
 
 Partial Public Class ConfigurationSettings
     Inherits ViewModelBase
@@ -925,7 +925,7 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-#Region "US5328"
+#Region "EBT Time Offset and Maximum ACH Amount"
     ''' <summary>
     ''' This is nullable, so Nothing stays distinct from an offset of 0.
     ''' </summary>
