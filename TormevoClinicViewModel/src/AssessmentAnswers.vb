@@ -13,7 +13,7 @@ Public Class AssessmentAnswers
 #Region "Fields"
     Private m_AssessmentAnswers As New List(Of AssessmentAnswer)
     ''' <summary>
-    ''' Stays Nothing until adwg is first set, which is why the toolbar handlers check it.
+    ''' Stays Nothing until AssessmentAnswerList is first set, which is why the toolbar handlers check it.
     ''' </summary>
     Private m_AssessmentQuestionsVM As List(Of AssessmentQuestionVM)
     Private m_IsExpandAll As Boolean = False
@@ -27,7 +27,7 @@ Public Class AssessmentAnswers
     ''' Setting the list rebuilds every group. Items added to the list later are not shown until
     ''' it is set again. The value must not be Nothing, because Initialize iterates it.
     ''' </summary>
-    Public Property adwg As List(Of AssessmentAnswer)
+    Public Property AssessmentAnswerList As List(Of AssessmentAnswer)
         Get
             Return m_AssessmentAnswers
         End Get

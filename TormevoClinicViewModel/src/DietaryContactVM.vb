@@ -67,7 +67,7 @@ Public Class DietaryContactVM
                 ' Built once on first read and then reused. When there are no answers the
                 ' property returns Nothing instead.
                 If m_AssessmentAnswers Is Nothing Then
-                    m_AssessmentAnswers = New AssessmentAnswers() With {.adwg = m_DietaryContact.AssessmentAnswers}
+                    m_AssessmentAnswers = New AssessmentAnswers() With {.AssessmentAnswerList = m_DietaryContact.AssessmentAnswers}
                 End If
                 Return m_AssessmentAnswers
             Else

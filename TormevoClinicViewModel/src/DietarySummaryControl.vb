@@ -26,7 +26,7 @@ Public Class DietarySummaryControl
             If m_AssessmentAnswers Is Nothing Then
                 ' Initialize already fills this, so the lazy branch only matters if the field is
                 ' cleared later.
-                m_AssessmentAnswers = New AssessmentAnswers() With {.adwg = m_DietaryContact.AssessmentAnswers}
+                m_AssessmentAnswers = New AssessmentAnswers() With {.AssessmentAnswerList = m_DietaryContact.AssessmentAnswers}
             End If
             Return m_AssessmentAnswers
         End Get
@@ -100,7 +100,7 @@ Public Class DietarySummaryControl
             Next
         End If
         If m_AssessmentAnswers Is Nothing Then
-            m_AssessmentAnswers = New AssessmentAnswers() With {.adwg = m_DietaryContact.AssessmentAnswers}
+            m_AssessmentAnswers = New AssessmentAnswers() With {.AssessmentAnswerList = m_DietaryContact.AssessmentAnswers}
         End If
         RaisePropertyChanged("SelectedDietaryContact", "HasSelectedDietaryContact", "SelectedDietaryContactHasComments", "InapproriateNutrionPractices")
     End Sub

@@ -5,7 +5,7 @@ Namespace Lookup
     Public Class FICreationStatus
         Inherits LookupBase
 
-        Public ReadOnly Property advt() As Model.Lookup.FICreationStatus
+        Public ReadOnly Property FICreationStatusModel() As Model.Lookup.FICreationStatus
             Get
                 ' Returns the stored model cast to FICreationStatus; throws on another model type
                 ' and gives Nothing when unset.
