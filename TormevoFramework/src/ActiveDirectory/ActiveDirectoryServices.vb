@@ -79,10 +79,10 @@ Namespace ActiveDirectory
                                                 pwd As String) As ADAccountOptions
 
             ' Check if the user exist
-            Dim oDE As New DirectoryEntry(LdapPath)
+            Using oDE As New DirectoryEntry(LdapPath)
 
             ' Set up account search
-            Dim srch As DirectorySearcher = New DirectorySearcher(oDE)
+            Using srch As DirectorySearcher = New DirectorySearcher(oDE)
 
             ' Escaped so characters such as * or ( in the typed name match literally instead of
             ' widening the filter.
@@ -138,6 +138,8 @@ Namespace ActiveDirectory
             ' including an enabled account with extra bits, is returned cast as is without a
             ' password check. So only a returned 512 or 66048 means the credentials matched.
             Return CType(iFlags, ADAccountOptions)
+            End Using
+            End Using
 
         End Function
     #End Region
@@ -162,10 +164,11 @@ Namespace ActiveDirectory
                 Else
                     oDE = New DirectoryEntry(LdapPath)
                 End If
+                Using oDE
                 ' The filter is passed through unescaped, so values taken from users must be
                 ' escaped by the caller.
-                Dim search As DirectorySearcher = New DirectorySearcher(oDE, filter)
-                Dim resultCollection As SearchResultCollection = search.FindAll
+                Using search As DirectorySearcher = New DirectorySearcher(oDE, filter)
+                Using resultCollection As SearchResultCollection = search.FindAll
                 Dim xmlData = New XElement("Entries")
                 ' No matches give an empty string rather than an empty Entries element, so callers
                 ' must check for it before parsing.
@@ -197,6 +200,9 @@ Namespace ActiveDirectory
                 End If
                 ' The whole document is cleaned again after serialization.
                 Return xmlData.ToString.RemoveInvalidHexCharacters()
+                End Using
+                End Using
+                End Using
             Catch ex As Exception
                 Throw ex
             End Try
@@ -218,7 +224,7 @@ Namespace ActiveDirectory
                 ' The user is found with the process identity. userName and password are only used
                 ' to read maxPwdAge. An unknown userId leaves oDE as Nothing, so the flag read
                 ' below throws.
-                Dim oDE As DirectoryEntry = GetDirectoyrObject(userId)
+                Using oDE As DirectoryEntry = GetDirectoyrObject(userId)
                 Dim PasswordExpirationDays As Integer = GetMaxPasswordAge(userName, password).Days
                 Dim ControlFlags As Integer = Convert.ToInt32(oDE.Properties("UserAccountControl").Value)
 
@@ -249,6 +255,7 @@ Namespace ActiveDirectory
                         Return DateTime.MaxValue
                     End If
                 End If
+                End Using
             Catch oex As Exception
                 Throw oex
             End Try
@@ -261,8 +268,8 @@ Namespace ActiveDirectory
         ''' </summary>
         Friend Shared Function GetMaxPasswordAge(userName As String, password As String) As TimeSpan
             Dim degValue As TimeSpan
-            Dim oDE As New DirectoryEntry(LdapPath, userName, password)
-            Dim search As DirectorySearcher = New DirectorySearcher(oDE, "(objectClass=*)")
+            Using oDE As New DirectoryEntry(LdapPath, userName, password)
+            Using search As DirectorySearcher = New DirectorySearcher(oDE, "(objectClass=*)")
             Dim result As SearchResult = search.FindOne
 
             ' If the attribute is absent the result is zero, so expiry equals the last change. If
@@ -276,6 +283,8 @@ Namespace ActiveDirectory
                 degValue = TimeSpan.FromDays(20000)
             End Try
             Return degValue.Duration
+            End Using
+            End Using
         End Function
 
         ''' <summary>
@@ -343,7 +352,7 @@ Namespace ActiveDirectory
                                     Department As String, Manager As String)
 
             Try
-                Dim oDE As DirectoryEntry = GetDirectoyrObject(UserID)
+                Using oDE As DirectoryEntry = GetDirectoyrObject(UserID)
 
                 SetProperty(oDE, "givenName", FirstName.RemoveInvalidHexCharacters)
                 SetProperty(oDE, "initials", MiddleInitial.RemoveInvalidHexCharacters)
@@ -355,6 +364,7 @@ Namespace ActiveDirectory
 
                 ' Save the information to Active Directory.
                 oDE.CommitChanges()
+                End Using
             Catch oex As Exception
                 Throw oex
             End Try
@@ -370,10 +380,10 @@ Namespace ActiveDirectory
             FilterAttribute = "(&(objectClass=user)(samaccountname=" & EscapeLdapFilterValue(UserID) & "))"
 
             ' Create a DirectoryEntry to Active Directory.
-            Dim oDE As New DirectoryEntry(LdapPath)
+            Using oDE As New DirectoryEntry(LdapPath)
 
             ' Create a search object
-            Dim Search As New DirectorySearcher(oDE, FilterAttribute)
+            Using Search As New DirectorySearcher(oDE, FilterAttribute)
 
             ' Set the search root.
             Search.SearchRoot = oDE
@@ -389,6 +399,8 @@ Namespace ActiveDirectory
                 Return oResultDE
             End If
 
+            End Using
+            End Using
             Return Nothing
         End Function
 
