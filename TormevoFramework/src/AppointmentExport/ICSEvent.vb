@@ -26,7 +26,8 @@ Public Class ICSEvent
     Public Function EmitText() As String Implements ICSBase.EmitText
         Dim sb As New StringBuilder()
         sb.AppendLine("BEGIN:VEVENT")
-        sb.AppendLine("DTSTAMP:" & Date.Now.ToString("yyyyMMdd") & "T" & Date.Now.ToString("HHmmss") & "Z")
+        sb.AppendLine("UID:" & Uid)
+        sb.AppendLine("DTSTAMP:" & Date.UtcNow.ToString("yyyyMMdd") & "T" & Date.UtcNow.ToString("HHmmss") & "Z")
         ' The date for both start and end comes from DateTimeStamp, so the event always starts and
         ' ends on the same day.
         sb.AppendLine("DTSTART:" & Me.DateTimeStamp.ToString("yyyyMMdd") & "T" & StartTime.ToString().Remove(":"))
@@ -42,7 +43,7 @@ Public Class ICSEvent
 
     ''' <summary>
     ''' Organizer names are joined with no separator, and other names each get a leading space. For
-    ''' example, organizer A with B and C gives "Organizer: A", then a line break, then "Attendees :
+    ''' example, organizer A with B and C gives "Organizer: A", then an escaped line break, then "Attendees :
     ''' B C".
     ''' </summary>
     Private Function GetBodyDescription(attList As List(Of ICSAttendee)) As String
@@ -61,7 +62,7 @@ Public Class ICSEvent
         Dim sb As New StringBuilder()
         If sbORGANIZER.ToString.Length > 0 Then
             sb.Append("Organizer: ")
-            sb.AppendLine(sbORGANIZER.ToString)
+            sb.Append(sbORGANIZER.ToString & "\n")
         End If
         If sbATTENDEES.ToString.Length > 0 Then
             sb.Append("Attendees :")
