@@ -111,13 +111,15 @@ Public Class AutoLogOffHelper
     End Sub
 
     Public Shared Sub ResetLogoffTimer()
-        If _timer IsNot Nothing Then
-            _timer.Enabled = False
-            _timer.Enabled = True
+        SyncLock myobj
+            If _timer IsNot Nothing Then
+                _timer.Enabled = False
+                _timer.Enabled = True
 
-            '. reset the warning timer
-            ResetLogoffWarningTimer()
-        End If
+                '. reset the warning timer
+                ResetLogoffWarningTimer()
+            End If
+        End SyncLock
     End Sub
 
     Private Shared Sub ResetLogoffWarningTimer()
