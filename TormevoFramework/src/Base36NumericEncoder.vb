@@ -17,7 +17,7 @@ Public Class Base36NumericEncoder
         Dim stack = New Stack(Of Char)
         While (input <> 0)
             stack.Push(alphaNumericCharacters(CInt(input Mod 36)))
-            input = CLng(Fix(input / 36))
+            input = input \ 36
         End While
 
         Return (New String(stack.ToArray)).ToUpper()
