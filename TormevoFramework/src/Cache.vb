@@ -106,6 +106,7 @@ Public Class Cache
 	Private m_CacheableBaseTypes As New List(Of Type)
 	Private m_CleanUpTask As Task = Nothing
 	Private m_CleanUpListTask As Task = Nothing
+	Private m_CleanUpWithIDTask As Task = Nothing
 	''' <summary>
 	''' The setting is read once on first use. A missing setting gives 60 seconds, and a
 	''' non-numeric value makes CInt throw.
@@ -373,7 +374,7 @@ Public Class Cache
 																End Function)
 
 		'Start the cleanup thread if it is not started already.
-		If m_CleanUpTask Is Nothing Then m_CleanUpTask = Task.Factory.StartNew(AddressOf CleanUpWithID)
+		If m_CleanUpWithIDTask Is Nothing Then m_CleanUpWithIDTask = Task.Factory.StartNew(AddressOf CleanUpWithID)
 	End Sub
 
 	Private Sub _AddList(ByVal Value As IEnumerable(Of ICacheableWithID), ByVal T As Type, ByVal ID As Integer, ByVal MaxTime As Date)
@@ -461,7 +462,10 @@ Public Class Cache
 	End Function
 
 	Private Sub CleanUp()
-		If m_MemoryCache.Count = 0 Then Exit Sub
+		If m_MemoryCache.Count = 0 Then
+			m_CleanUpTask = Nothing
+			Exit Sub
+		End If
 
 		Dim TypesToCleanup As New ConcurrentBag(Of Type)
 
@@ -504,7 +508,10 @@ Public Class Cache
 	End Sub
 
 	Private Sub CleanUpWithID()
-		If m_MemoryCacheWithID.Count = 0 Then Exit Sub
+		If m_MemoryCacheWithID.Count = 0 Then
+			m_CleanUpWithIDTask = Nothing
+			Exit Sub
+		End If
 		' This waits the configured interval before each pass. Example: the default of 60
 		' seconds sleeps 60000 ms.
 		Threading.Thread.Sleep(m_CleanupIntervalInSeconds.Value * 1000)
@@ -533,24 +540,27 @@ Public Class Cache
 		End Try
 
 		' While entries remain, each pass schedules the next one as a new task. Clearing
-		' m_CleanUpTask lets the next _Add start the loop again.
+		' m_CleanUpWithIDTask lets the next _Add start the loop again.
 		If m_MemoryCacheWithID.Count > 0 Then
 			Task.Factory.StartNew(AddressOf CleanUpWithID)
 		Else
-			m_CleanUpTask = Nothing 'This should signal us to restart the thread.
+			m_CleanUpWithIDTask = Nothing 'This should signal us to restart the thread.
 		End If
 	End Sub
 
 	Private Sub CleanUpListWithID()
-		If m_MemoryCacheListsWithID.Count = 0 Then Exit Sub
+		If m_MemoryCacheListsWithID.Count = 0 Then
+			m_CleanUpListTask = Nothing
+			Exit Sub
+		End If
 		Threading.Thread.Sleep(m_CleanupIntervalInSeconds.Value * 1000)
 
 		Dim TypesToCleanup As New ConcurrentBag(Of Tuple(Of Type, Integer))
 
 		Try
-			Dim Groups = From _Group In m_MemoryCacheWithID Group _Group By Type = _Group.Key.Item1 Into g = Group Select g, Type
+			Dim Groups = From _Group In m_MemoryCacheListsWithID Group _Group By Type = _Group.Key.Item1 Into g = Group Select g, Type
 			Groups.AsParallel.ForAll(Sub(Group)
-										 Dim CacheConfigurationItem As CacheConfigurationItem = GetCachingConfigurationItem(Group.Type)
+										 Dim CacheConfigurationItem As CacheConfigurationListItem = GetCachingConfigurationListItem(Group.Type)
 										 If Group.g.Count > CacheConfigurationItem.MaximumItemCount Then
 											 Dim KeysToRemove As IEnumerable(Of Tuple(Of Type, Integer)) = (From _Item In Group.g Order By _Item.Value.CacheTime Descending Skip CacheConfigurationItem.MaximumItemCount Select _Item.Key)
 											 KeysToRemove.AsParallel.ForAll(Sub(Key) TypesToCleanup.Add(Key))
@@ -592,7 +602,7 @@ Public Class Cache
 	End Function
 
 	Private Function ReadFromIsolatedStorage(ByVal T As Type, ByVal ID As Integer) As CachedItemWithID
-		Dim IsolatedStore As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStore As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		Dim sFileName As String = CreateIsolatedStorageFileName(T, ID)
 		If IsolatedStore.FileExists(sFileName) Then
 			Using fsIsolatedStorageStream = New System.IO.IsolatedStorage.IsolatedStorageFileStream(sFileName, IO.FileMode.Open, IsolatedStore)
@@ -617,10 +627,11 @@ Public Class Cache
 			End Using
 		End If
 		Return Nothing
+		End Using
 	End Function
 
 	Private Function ReadListFromIsolatedStorage(ByVal T As Type, ByVal ID As Integer) As CachedListItemWithID
-		Dim IsolatedStore As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStore As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		Dim sFileName As String = CreateIsolatedStorageFileName(T, ID)
 		If IsolatedStore.FileExists(sFileName) Then
 			If IsIsolatedStorageDataStillTheSameVersion() Then
@@ -641,11 +652,12 @@ Public Class Cache
 			End If
 		End If
 		Return Nothing
+		End Using
 	End Function
 
 	Private Sub WriteToIsolatedStorage(ByVal T As Type, ByVal ID As Integer, ByVal _Item As CachedItemWithID)
 		Dim FileName As String = CreateIsolatedStorageFileName(T, ID)
-		Dim IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		Try
 			Using StorageSpace As New System.IO.IsolatedStorage.IsolatedStorageFileStream(FileName, IO.FileMode.Create, IsolatedStorage)
 				Using xmlWriter As System.Xml.XmlDictionaryWriter = System.Xml.XmlDictionaryWriter.CreateBinaryWriter(StorageSpace)
@@ -659,11 +671,12 @@ Public Class Cache
 			IsolatedStorage.DeleteFile(FileName)
 			Throw
 		End Try
+		End Using
 	End Sub
 
 	Private Sub WriteListToIsolatedStorage(ByVal T As Type, ByVal ID As Integer, ByVal _Item As CachedListItemWithID)
 		Dim FileName As String = CreateIsolatedStorageFileName(T, ID)
-		Dim IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		Try
 			Using StorageSpace As New System.IO.IsolatedStorage.IsolatedStorageFileStream(FileName, IO.FileMode.Create, IsolatedStorage)
 				Using xmlWriter As System.Xml.XmlDictionaryWriter = System.Xml.XmlDictionaryWriter.CreateBinaryWriter(StorageSpace)
@@ -675,12 +688,14 @@ Public Class Cache
 			IsolatedStorage.DeleteFile(FileName)
 			Throw
 		End Try
+		End Using
 	End Sub
 
 	Private Sub DeleteFromIsolatedStorage(ByVal T As Type, ByVal ID As Integer)
 		Dim FileName As String = CreateIsolatedStorageFileName(T, ID)
-		Dim IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		If IsolatedStorage.FileExists(FileName) Then IsolatedStorage.DeleteFile(FileName)
+		End Using
 	End Sub
 
 	''' <summary>
@@ -688,7 +703,7 @@ Public Class Cache
 	''' </summary>
 	''' <remarks>  I'm using a wildcard character * to do this, look up isolated storage and wildcard to verify it is ok.</remarks>
 	Private Sub DeleteAllFilesFromIsolatedStorage()
-		Dim IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		For Each _kvp As KeyValuePair(Of Type, CacheConfigurationListItem) In m_CacheableListTypes
 			' The wildcard matches every file whose name starts with the type's name.
 			Dim sString As String = _kvp.Key.Name & "*"
@@ -719,13 +734,14 @@ Public Class Cache
 		For Each _FileName In VersionFileNames
 			If IsolatedStorage.FileExists(_FileName) Then IsolatedStorage.DeleteFile(_FileName)
 		Next
+		End Using
 	End Sub
 
 	''' <summary>
 	'''  Checks to see if the isolated storage files are compatible with the current version of the code.
 	''' </summary>
 	Private Function IsIsolatedStorageDataStillTheSameVersion() As Boolean
-		Dim IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
+		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		Dim sFileName As String = CreateVersionNumberFileName()
 
 		' A missing marker wipes every stored file and writes a new marker. It then reports
@@ -740,6 +756,7 @@ Public Class Cache
 			End Using
 		End Using
 		Return False
+		End Using
 	End Function
 #End Region
 
