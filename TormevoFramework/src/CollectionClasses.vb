@@ -16,6 +16,7 @@ Public Class ThreadSafeObservableCollection(Of T)
     Inherits Collection(Of T)
     Implements INotifyCollectionChanged, INotifyPropertyChanged
 
+    <NonSerialized()> _
     Public dispatcher As System.Windows.Threading.Dispatcher
 
 
@@ -76,7 +77,7 @@ Public Class ThreadSafeObservableCollection(Of T)
 
     Protected ReadOnly Property DispatcherState As DispatcherStates
         Get
-            If Not Me.IsDipatcherAvailable Then
+            If Me.dispatcher Is Nothing Then
                 Return DispatcherStates.InAccessible
             End If
 
@@ -213,10 +214,11 @@ Public Class ThreadSafeObservableCollection(Of T)
         MyBase.RemoveItem(oldIndex)
         MyBase.InsertItem(newIndex, removedItem)
         OnPropertyChanged(IndexerName)
+        OnCollectionChanged(NotifyCollectionChangedAction.Move, removedItem, newIndex, oldIndex)
     End Sub
 
     Protected Overridable Sub ClearWithoutNotification()
-        Me.Clear()
+        Me.Items.Clear()
     End Sub
 
 #End Region
@@ -427,6 +429,10 @@ Public Class ThreadSafeObservableCollectionContainer(Of T)
 
     Public Sub OnSourceCollectionChanged(ByVal e As DependencyPropertyChangedEventArgs)
         ' Only a non-null new collection is subscribed.
+        Dim oldCollection As ThreadSafeObservableCollection(Of T) = TryCast(e.OldValue, ThreadSafeObservableCollection(Of T))
+        If oldCollection IsNot Nothing Then
+            RemoveHandler oldCollection.CollectionChanged, AddressOf OnSourceCollectionCollectionChanged
+        End If
         If e.NewValue Is Nothing Then
         Else
             AddHandler SourceCollection.CollectionChanged, AddressOf OnSourceCollectionCollectionChanged
