@@ -58,7 +58,12 @@ Public NotInheritable Class Compression
         'Create byte array
         Dim ByteArray(CInt(Data.Length) - 1) As Byte
         Data.Position = 0
-        Data.Read(ByteArray, 0, ByteArray.Length)
+        Dim Offset As Integer = 0
+        Do While Offset < ByteArray.Length
+            Dim BytesRead As Integer = Data.Read(ByteArray, Offset, ByteArray.Length - Offset)
+            If BytesRead <= 0 Then Exit Do
+            Offset += BytesRead
+        Loop
 
         'Call other overload
         Return Compress(ByteArray)
@@ -125,7 +130,12 @@ Public NotInheritable Class Compression
         'Create data objects
         Data.Position = 0
         Dim ByteArray(CInt(Data.Length) - 1) As Byte
-        Data.Read(ByteArray, 0, ByteArray.Length)
+        Dim Offset As Integer = 0
+        Do While Offset < ByteArray.Length
+            Dim BytesRead As Integer = Data.Read(ByteArray, Offset, ByteArray.Length - Offset)
+            If BytesRead <= 0 Then Exit Do
+            Offset += BytesRead
+        Loop
 
         'Call other overload
         Compress(ByteArray, Destination)
@@ -168,12 +178,17 @@ Public NotInheritable Class Compression
 
         'Create objects
         Dim fs As IO.FileStream = New IO.FileStream(FilePath, IO.FileMode.Create)
+        Try
 
-        'Call other overload
-        Compress(Data, fs)
+            'Call other overload
+            Compress(Data, fs)
 
-        'Close stream
-        fs.Close()
+        Finally
+
+            'Close stream
+            fs.Close()
+
+        End Try
 
     End Sub
 
@@ -194,12 +209,17 @@ Public NotInheritable Class Compression
 
         'Create objects
         Dim fs As IO.FileStream = New IO.FileStream(FilePath, IO.FileMode.Create)
+        Try
 
-        'Call other overload
-        Compress(Data, fs)
+            'Call other overload
+            Compress(Data, fs)
 
-        'Close stream
-        fs.Close()
+        Finally
+
+            'Close stream
+            fs.Close()
+
+        End Try
 
     End Sub
 
@@ -219,12 +239,17 @@ Public NotInheritable Class Compression
 
         'Create objects
         Dim fs As IO.FileStream = New IO.FileStream(FilePath, IO.FileMode.Create)
+        Try
 
-        'Call other overload
-        Compress(Data, fs)
+            'Call other overload
+            Compress(Data, fs)
 
-        'Close stream
-        fs.Close()
+        Finally
+
+            'Close stream
+            fs.Close()
+
+        End Try
 
     End Sub
 
@@ -277,6 +302,7 @@ Public NotInheritable Class Compression
             'Try to read more data
             BytesRead = ds.Read(ByteArray, 0, c_ByteReadSize)
         Loop
+        ds.Close()
 
         'Return the list as an array
         Return DataList.ToArray
@@ -325,20 +351,26 @@ Public NotInheritable Class Compression
         'Create decompression stream
         Dim ds As New IO.Compression.DeflateStream(Data, IO.Compression.CompressionMode.Decompress, True)
 
-        'Read some bytes
-        Dim BytesRead As Integer = ds.Read(ByteArray, 0, c_ByteReadSize)
+        Try
 
-        'Write bytes
-        Do Until BytesRead <= 0
-            'Write to the other stream
-            Destination.Write(ByteArray, 0, BytesRead)
+            'Read some bytes
+            Dim BytesRead As Integer = ds.Read(ByteArray, 0, c_ByteReadSize)
 
-            'Read some more bytes
-            BytesRead = ds.Read(ByteArray, 0, c_ByteReadSize)
-        Loop
+            'Write bytes
+            Do Until BytesRead <= 0
+                'Write to the other stream
+                Destination.Write(ByteArray, 0, BytesRead)
 
-        'Shut down the deflate stream.
-        ds.Close()
+                'Read some more bytes
+                BytesRead = ds.Read(ByteArray, 0, c_ByteReadSize)
+            Loop
+
+        Finally
+
+            'Shut down the deflate stream.
+            ds.Close()
+
+        End Try
 
     End Sub
 
@@ -355,7 +387,7 @@ Public NotInheritable Class Compression
         If Not (IO.File.Exists(FilePath)) Then Throw New IO.FileNotFoundException("The file specified in FilePath does not exist.", FilePath)
 
         'Create objects
-        Dim fs As New IO.FileStream(FilePath, IO.FileMode.Open)
+        Dim fs As New IO.FileStream(FilePath, IO.FileMode.Open, IO.FileAccess.Read)
         Try
 
             'Call other overload
