@@ -159,11 +159,6 @@ Public Class ConvertableCompositeCollectionSummary(Of T)
         Else
             RaiseEvent CollectionChanged(sender, e)
         End If
-        If m_Dispatcher IsNot Nothing AndAlso Not IsOnDispatcherThread() Then 'If the property change is being called from a different thread then the dispatcher sync the collection
-            m_Dispatcher.Invoke(DispatcherPriority.Send, New Action(Sub() OnCollectionChanged(sender, e))) 'When either thread calls this function this code will be executed only once by the dispatcher thread
-        Else 'If the property change is being called from dispatcher thread
-            RaiseEvent CollectionChanged(Me, e) 'The undispatcher must have executed the functions and invoked them syncronizing them
-        End If
     End Sub
 
     ''' <summary>
@@ -225,7 +220,7 @@ Public Class ConvertableCompositeCollectionSummary(Of T)
         m_CompositeSource.Add(Container)
         AddHandler Container.CollectionChanged, AddressOf OnContainerCollectionChanged
         Dim UpdateView As Boolean = Container.Count > 0
-        If UpdateView Then OnContainerCollectionChanged(Container, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, Container.ToList, New List(Of T))) 'Create last instances of composite view and changed view
+        If UpdateView Then OnContainerCollectionChanged(Container, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, CType(Container.ToList, IList))) 'Create last instances of composite view and changed view
         RaiseCollectionAndCountChanged()
     End Sub
 
@@ -245,7 +240,8 @@ Public Class ConvertableCompositeCollectionSummary(Of T)
 
     Public Overridable Sub RemoveContainer(ByVal Container As ConvertableCompositCollection(Of T))
         m_CompositeSource.Remove(Container)
-        OnCollectionChanged(Me, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, New List(Of T), Container))
+        RemoveHandler Container.CollectionChanged, AddressOf OnContainerCollectionChanged
+        OnCollectionChanged(Me, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
         RaiseCollectionAndCountChanged()
     End Sub
 
