@@ -42,7 +42,7 @@ Public Module DataServiceWrapperGeneration
     Public Function GetString(DataServiceType As String) As String
         Dim result As New StringBuilder
 
-        Dim sr As New System.IO.StreamReader("C:\Dev\nc-xr\Tormevo.Model\DataServices\I" + DataServiceType + "DataService.vb")
+        Using sr As New System.IO.StreamReader("C:\Dev\nc-xr\Tormevo.Model\DataServices\I" + DataServiceType + "DataService.vb")
         Dim SystemLine As String = sr.ReadLine
         Dim Found As Boolean = False
         Dim FunctionName As String = String.Empty
@@ -134,7 +134,7 @@ Public Module DataServiceWrapperGeneration
             End If
             SystemLine = sr.ReadLine
         Loop
-        sr.Close()
+        End Using
         Return result.ToString
     End Function
 
