@@ -15,6 +15,6 @@ Public Class DebugItem
     Public Property Descriptor As String
 
     Public Overrides Function ToString() As String
-        Return Descriptor.ToString + ": " + Target.ToString
+        Return Descriptor.ToString + ": " + If(Target Is Nothing, String.Empty, Target.ToString)
     End Function
 End Class
