@@ -301,12 +301,15 @@ Public Class DispatcherThreadSyncQueue
         ' Only runs that pass the block check are counted, and BlockExecution reads this
         ' count.
         _ActionsInQueue += 1
-        PreExecutionAction.Invoke()
-        If CanExecute() Then
-            ' If pre or the action throws, post does not run and the counter is not reset.
-            _DispatchedAction()
-        End If
-        PostExecutionAction.Invoke()
-        _ActionsInQueue = -1
+        Try
+            PreExecutionAction.Invoke()
+            If CanExecute() Then
+                ' If pre or the action throws, post does not run.
+                _DispatchedAction()
+            End If
+            PostExecutionAction.Invoke()
+        Finally
+            _ActionsInQueue -= 1
+        End Try
     End Sub
 End Class
