@@ -56,7 +56,7 @@ Namespace Encryption
             Dim rijndael As RijndaelManaged = New RijndaelManaged
 
             Content = Content.Replace(vbNullChar, String.Empty)
-            contentBytes = System.Text.Encoding.ASCII.GetBytes(Content.ToCharArray)
+            contentBytes = System.Text.Encoding.UTF8.GetBytes(Content.ToCharArray)
             If Key.Length > 32 Then Key = Key.Substring(0, 32)
             Key = Key.PadRight(32, "X"c)
             keyBytes = System.Text.Encoding.ASCII.GetBytes(Key.ToCharArray)
@@ -93,7 +93,7 @@ Namespace Encryption
             Dim Result As String = Encrypt(Content, Key)
 
             'Write it to the file
-            My.Computer.FileSystem.WriteAllText(FilePath, Result, True)
+            My.Computer.FileSystem.WriteAllText(FilePath, Result, False)
 
         End Sub
 
@@ -158,7 +158,7 @@ Namespace Encryption
                         cs.Read(contentBytes, 0, contentBytes.Length)
                     End Using
                 End Using
-                returnResultString = System.Text.Encoding.ASCII.GetString(contentBytes)
+                returnResultString = System.Text.Encoding.UTF8.GetString(contentBytes)
                 returnResultString = returnResultString.Replace(vbNullChar, String.Empty)
 
             Catch ex As System.Security.Cryptography.CryptographicException
