@@ -89,7 +89,7 @@ Namespace Encryption
             If String.IsNullOrEmpty(Key) Then Throw New ArgumentException("You must provide a key to encrypt the content.")
 
             'Create objects
-            Using ms As New MemoryStream(ContentBytes.Length * 2 - 1)
+            Using ms As New MemoryStream(ContentBytes.Length * 2)
                 Using tdes As New TripleDESCryptoServiceProvider
 
                     tdes.IV = m_IV
@@ -136,7 +136,7 @@ Namespace Encryption
             Dim Result As String = Encrypt(Content, Key)
 
             'Write it to the file
-            My.Computer.FileSystem.WriteAllText(FilePath, Result, True)
+            My.Computer.FileSystem.WriteAllText(FilePath, Result, False)
 
         End Sub
 
