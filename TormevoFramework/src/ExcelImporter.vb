@@ -36,8 +36,8 @@ Public Class ExcelImporter
                 For Each dr As DataRow In sheets.Rows
                     Dim fullTableName As String = dr("TABLE_NAME").ToString()
 
-                    ' Only schema entries whose name ends in "$" are read; all others are skipped.
-                    If Not fullTableName.EndsWith("$") Then
+                    ' Only schema entries whose name ends in "$" (or "$'" when quoted) are read; all others are skipped.
+                    If Not fullTableName.EndsWith("$") AndAlso Not fullTableName.EndsWith("$'") Then
                         Continue For
                     End If
                     ' Brackets let sheet names containing spaces or "$" be used as a table name in
