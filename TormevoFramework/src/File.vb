@@ -518,8 +518,8 @@ Public NotInheritable Class File
                 ' deferred.
                 FileBytes = My.Computer.FileSystem.ReadAllBytes(FilePath)
 
-                'If adding the length of the byte array to CurrentFileByteLength is still less than MaxFileWriteSize then add it.
-                If CurrentFileByteLength + FileBytes.Length < MaxFileWriteSize Then
+                'If no earlier file has been deferred and adding the length of the byte array to CurrentFileByteLength is still less than MaxFileWriteSize then add it.
+                If NextPasseFilePaths.Count = 0 AndAlso CurrentFileByteLength + FileBytes.Length < MaxFileWriteSize Then
                     AggregateBytes.Add(FileBytes)
                     CurrentFileByteLength += FileBytes.Length
                 Else
