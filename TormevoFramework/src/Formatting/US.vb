@@ -44,7 +44,7 @@ Namespace Formatting
 		Private Shared Function _FormatPhoneNumber(PhoneNumber As String) As String
 			If String.IsNullOrEmpty(PhoneNumber) Then Return String.Empty
 
-			PhoneNumber = PhoneNumber.Remove("-", " ", "(", ")", ".", "x", "ex")
+			PhoneNumber = PhoneNumber.Remove("-", " ", "(", ")", ".", "ex", "x")
 			Dim RestrictedAreaCodes As String() = {"0", "1", "911", "411"}
 			Dim p As Long
 			If Not Long.TryParse(PhoneNumber, p) Then Throw New FormatException(String.Format("Phone number {0} contains invalid characters.", PhoneNumber))
