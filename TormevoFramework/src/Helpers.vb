@@ -40,7 +40,7 @@ Public Class WrappedGeneric(Of T)
     ' One notice is raised for each property that Reflection.FindProperties returns.
     For Each _Property As PropertyInfo In Reflection.FindProperties(Me.GetType())
       OnPropertyChanged(New PropertyChangedEventArgs(_Property.Name))
-      If TypeOf _Property Is INotifyPropertyChangedRecursive Then
+      If TypeOf _Property.GetValue(Me, Nothing) Is INotifyPropertyChangedRecursive Then
         If (CType(_Property.GetValue(Me, Nothing), INotifyPropertyChangedRecursive)) IsNot Nothing Then
           CType(_Property.GetValue(Me, Nothing), INotifyPropertyChangedRecursive).RaisePropertyChanged()
         End If
@@ -95,7 +95,7 @@ Public MustInherit Class AbstractWeakList(Of T)
   End Sub
 
   Public Overridable Sub Remove(item As T) Implements IWeakList(Of T).Remove
-    m_InspectedCollection = m_InspectedCollection.Where(Function(_Item) Not _Item.Target.Equals(item)).ToList
+    m_InspectedCollection = m_InspectedCollection.Where(Function(_Item) Not Object.Equals(_Item.Target, item)).ToList
   End Sub
 
   Public Overridable Sub Clear() Implements IWeakList(Of T).Clear
@@ -166,6 +166,9 @@ Public Class ConvertableCompositCollection(Of T)
       Return m_CompositeSource
     End Get
     Set(value As ThreadSafeObservableCollection(Of ThreadSafeObservableCollectionContainer(Of T)))
+      If m_CompositeSource IsNot Nothing Then
+        RemoveHandler m_CompositeSource.CollectionChanged, AddressOf OnCompositeSourceChanged
+      End If
       m_CompositeSource = value
       ' Only a source assigned through this setter is wired to OnCompositeSourceChanged.
       AddHandler m_CompositeSource.CollectionChanged, AddressOf OnCompositeSourceChanged
@@ -177,11 +180,11 @@ Public Class ConvertableCompositCollection(Of T)
     Get
       If m_CompositeSource.dispatcher.CheckAccess = False Then
         Dim collection As IEnumerable(Of T) = New ThreadSafeObservableCollection(Of T)
-        m_CompositeSource.dispatcher.BeginInvoke(
+        m_CompositeSource.dispatcher.Invoke(
+          System.Windows.Threading.DispatcherPriority.Send,
           Sub()
-            collection = m_CompositeSource.SelectMany(Function(Item) Item.SourceCollection)
-          End Sub,
-          System.Windows.Threading.DispatcherPriority.Send)
+            collection = m_CompositeSource.SelectMany(Function(Item) Item.SourceCollection).ToList
+          End Sub)
         Return collection
       Else
         ' SelectMany is lazy, so containers are read when the result is enumerated, not here.
@@ -331,6 +334,7 @@ Public Class ConvertableCompositCollection(Of T)
 
   Public Overridable Sub RemoveContainer(Container As ThreadSafeObservableCollectionContainer(Of T))
     m_CompositeSource.Remove(Container)
+    RemoveHandler Container.CollectionChanged, AddressOf OnContainerCollectionChanged
     OnCollectionChanged(Me, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, Container.SourceCollection.ToList))
     RaiseCollectionAndCountChanged()
   End Sub
