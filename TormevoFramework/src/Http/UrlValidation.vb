@@ -18,6 +18,10 @@ Namespace Http
                 response = CType(request.GetResponse(), HttpWebResponse)
                 Return True
             Catch ex As Exception
+                Dim webEx As WebException = TryCast(ex, WebException)
+                If webEx IsNot Nothing AndAlso webEx.Response IsNot Nothing Then
+                    webEx.Response.Close()
+                End If
                 Return False
             Finally
                 If response IsNot Nothing Then
