@@ -136,9 +136,9 @@ Public Class InterProcessCommunicatorBase
             Dim strResponse As String = "" & Process.StandardOutput.ReadLine()
             strResponse = strResponse.Trim(" ", Chr(9))
             If strResponse.Length > 0 Then
-                If strResponse.Substring(0, 3).ToUpper() = "ACK" Then
+                If strResponse.ToUpper().StartsWith("ACK") Then
                     Return strResponse.Substring(3).Trim(" ", Chr(9))
-                ElseIf strResponse.Substring(0, 4).ToUpper() = "NACK" Then
+                ElseIf strResponse.ToUpper().StartsWith("NACK") Then
                     If bCheckForException Then
                         Dim objData = BinaryDeserialize(strResponse.Substring(4).Trim(" ", Chr(9)))
                         If objData IsNot Nothing Then
@@ -255,6 +255,12 @@ Public Class InterProcessCommunicatorBase
                     End Try
                 End If
             Finally
+                If mProcess IsNot Nothing Then
+                    Try
+                        mProcess.Dispose()
+                    Catch
+                    End Try
+                End If
                 Process = Nothing
                 mCommands = Nothing
                 mFunctions = Nothing
