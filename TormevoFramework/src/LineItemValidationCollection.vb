@@ -183,7 +183,7 @@ Public Class LineItemValidationCollection
                 Return True
             End If
         Catch ex As Exception
-            AddValidationError(FieldName, String.Format("must be equal to {0}.", ExpectedValue.ToString()))
+            AddValidationError(FieldName, "must be equal to the expected value.")
             Return False
         End Try
     End Function
@@ -197,7 +197,7 @@ Public Class LineItemValidationCollection
                 Return True
             End If
         Catch ex As Exception
-            AddValidationError(FieldName, String.Format("cannot be {0}.", ExpectedValue.ToString()))
+            AddValidationError(FieldName, "cannot be the excluded value.")
             Return False
         End Try
     End Function
@@ -305,15 +305,15 @@ Public Class LineItemValidationCollection
     End Function
 
     ''' <summary>
-    ''' The format check runs first, so CDec only sees digits and at most one point. A failed
+    ''' The format check runs first, so the conversion only sees digits and at most one point. A failed
     ''' format check has already added its message. "12.00" passes as whole when DecimalDigits
     ''' is at least 1, "12.5" fails, and an empty string passes the format check but fails in
-    ''' CDec as "is invalid.".
+    ''' the conversion as "is invalid.".
     ''' </summary>
     Public Function ValidateWholeNumber(FieldName As String, Value As String, Optional DecimalDigits As Integer? = Nothing, Optional UseStrict As Boolean = False) As Boolean
         Try
             If ValidateDecimalFormat(FieldName, Value, DecimalDigits, UseStrict) Then
-                Dim wholeNumber = CDec(Value)
+                Dim wholeNumber = Decimal.Parse(Value, Globalization.CultureInfo.InvariantCulture)
                 If Math.Floor(wholeNumber) <> wholeNumber Then
                     AddValidationError(FieldName, "must be a whole number.")
                     Return False
