@@ -17,13 +17,13 @@ Public Module ExtensionMethods
     <Extension()> _
     Public Function IsValidStringChar(ByVal value As Char) As Boolean
 
-        ' Only tab, LF, CR, U+0020..U+007E and U+E000..U+FFFD pass. Everything else fails, so
-        ' 'é' (U+00E9) and both surrogate halves of an emoji return False.
+        ' Only tab, LF, CR, U+0020..U+D7FF and U+E000..U+FFFD pass. Everything else fails, so
+        ' both surrogate halves of an emoji return False.
         Select Case AscW(value)
 
             ' The current character is a valid in the range of U+0020 
-            ' .. U+007E.
-            Case &H20& To &H7E& 'U+007E
+            ' .. U+D7FF.
+            Case &H20& To &HD7FF& 'U+D7FF
 
                 Return True
 
@@ -119,9 +119,9 @@ Public Module ExtensionMethods
     ''' </summary>
     <Extension()> _
     Public Function LastCharacter(ByVal StringValue As String) As String
-        ' The index comes from the trimmed length but is applied to the untrimmed text. "abc"
-        ' gives "c", "abc  " gives "c  ", and an empty string throws.
-        Return StringValue.Substring(StringValue.Trim.Length - 1)
+        ' The last character is taken from the trimmed text. "abc" gives "c", "abc  " gives
+        ' "c", and an empty string throws.
+        Return StringValue.Trim.Substring(StringValue.Trim.Length - 1)
     End Function
     ''' <summary>
     ''' Trims counting forwards
@@ -502,17 +502,18 @@ Public Module ExtensionMethods
     ''' </summary>
     <Extension()> _
     Public Function FormatExceptionAsXAML(ByVal ex As Exception) As String
-        ' The spacer grows by i more "..." each level: 3 dots at depth 1, 9 at depth 2, 18 at
-        ' depth 3. VB has no escapes, so "\n" is the two characters backslash and n.
+        ' The spacer holds i "..." at each level: 3 dots at depth 1, 6 at depth 2, 9 at
+        ' depth 3.
         Dim sb As New System.Text.StringBuilder
         Dim i As Integer = 0
         Dim strSpacer As String = ""
         While ex IsNot Nothing
+            strSpacer = ""
             For index As Integer = 1 To i
                 strSpacer &= "..."
             Next
             If i > 0 Then
-                sb.Append("\n********************** INNER EXCEPTION **********************\n\n")
+                sb.Append(vbCrLf & "********************** INNER EXCEPTION **********************" & vbCrLf & vbCrLf)
             End If
 
             sb.Append(strSpacer & "MESSAGE: ........ " & ex.Message.ToString & "<br />")
@@ -536,7 +537,7 @@ Public Module ExtensionMethods
     <Extension()> _
     Public Function StringValue(ByVal Value As [Enum]) As String
         ' Value must be a single defined member. Combined flags or undefined numbers produce a
-        ' name with no matching field, and fieldInfo is then Nothing. A member without the
+        ' name with no matching field, and "" is then returned. A member without the
         ' attribute returns "".
         Dim stringExp As String = String.Empty
         If Value Is Nothing Then Throw New ArgumentException("Null Value")
@@ -544,6 +545,7 @@ Public Module ExtensionMethods
         Dim strName As String = Value.ToString()
 
         Dim fieldInfo As FieldInfo = Value.GetType().GetField(strName)
+        If fieldInfo Is Nothing Then Return stringExp
         Dim attributes As Framework.Attributes.StringEnumValueAttribute() = CType(fieldInfo.GetCustomAttributes(GetType(Framework.Attributes.StringEnumValueAttribute), False), _
                                                                                   Framework.Attributes.StringEnumValueAttribute())
 
@@ -603,14 +605,14 @@ Public Module ExtensionMethods
 
         Dim ReturnDataTable As New DataTable(GetType(T).Name)
 
-        ' Columns follow public instance properties. A Nullable(Of X) property type is
-        ' rejected by DataColumn.
+        ' Columns follow public instance properties. A Nullable(Of X) property becomes a
+        ' column of type X.
         Dim Info() As PropertyInfo = GetType(T).GetProperties
 
         'Create the Columns to store the values
         For Each pInfo In Info
             If Not ReturnDataTable.Columns.Contains(pInfo.Name) Then
-                ReturnDataTable.Columns.Add(pInfo.Name, pInfo.PropertyType)
+                ReturnDataTable.Columns.Add(pInfo.Name, If(Nullable.GetUnderlyingType(pInfo.PropertyType), pInfo.PropertyType))
             End If
         Next
 
@@ -763,6 +765,7 @@ Public Module ExtensionMethods
         End If
 
         Dim responses As New ConcurrentDictionary(Of TRequest, Exception)
+        Dim unkeyedFailures As New ConcurrentQueue(Of Exception)
         ' Batches run one after another, each waiting for all its items. 250 items run as
         ' 0-99, 100-199, then 200-249, so one slow item holds up its whole batch.
         Dim batchSize As Integer = 100
@@ -785,11 +788,12 @@ Public Module ExtensionMethods
                                                          Try
                                                              ' Failures are keyed by request, so equal requests
                                                              ' keep only the first failure. A Nothing request
-                                                             ' makes TryAdd throw, and the empty Catch then drops
-                                                             ' that failure.
+                                                             ' makes TryAdd throw, and the Catch then queues
+                                                             ' that failure separately.
                                                              responses.TryAdd(DirectCast(request, TRequest),
                                                                               ex)
                                                          Catch
+                                                             unkeyedFailures.Enqueue(ex)
                                                          End Try
                                                      Finally
                                                          cLatch.Signal()
@@ -800,9 +804,9 @@ Public Module ExtensionMethods
             End Using
         Next
         ' Raised only after every batch has finished, so a failure never stops later batches.
-        ' Inner exceptions follow input order.
-        If responses.Any() Then
-            Throw New AggregateException(collectionArray.CollapseResponse(responses))
+        ' Inner exceptions follow input order, with failures of Nothing requests last.
+        If responses.Any() OrElse Not unkeyedFailures.IsEmpty Then
+            Throw New AggregateException(collectionArray.Where(Function(r) r IsNot Nothing).CollapseResponse(responses).Concat(unkeyedFailures))
         End If
     End Sub
 
