@@ -251,12 +251,12 @@ Namespace Network
                                ByVal SmtpServerAddress As String,
                                ByVal SmtpServerPort As Integer)
 
-            If ToAddresses Is Nothing Then Throw New ArgumentNullException("ToAddresses cannot be Nothing.", "ToAddresses")
+            If ToAddresses Is Nothing Then Throw New ArgumentNullException("ToAddresses", "ToAddresses cannot be Nothing.")
             Dim ToList As New List(Of String)(ToAddresses)
             If ToList.Count = Nothing Then Throw New ArgumentException("ToAddresses cannot be empty.", "ToAddresses")
 
             ' Cc is required and must be non-empty here, checked the same way as the To sequence.
-            If CcAddresses Is Nothing Then Throw New ArgumentNullException("CcAddresses cannot be Nothing.", "CcAddresses")
+            If CcAddresses Is Nothing Then Throw New ArgumentNullException("CcAddresses", "CcAddresses cannot be Nothing.")
             Dim CcList As New List(Of String)(CcAddresses)
             ' Nothing converted to Integer is 0, so an empty Cc sequence is rejected.
             If CcList.Count = Nothing Then Throw New ArgumentException("CcAddresses cannot be empty.", "CcAddresses")
@@ -309,7 +309,7 @@ Namespace Network
         Public Overloads Shared Sub Send(ByVal ToAddresses As IEnumerable(Of MailAddress), ByVal CcAddresses As IEnumerable(Of MailAddress), ByVal BccAddresses As IEnumerable(Of MailAddress), ByVal FromAddress As MailAddress, ByVal Subject As String, ByVal Body As String, ByVal Attachments As IEnumerable(Of Attachment), ByVal IsHtmlBody As Boolean, ByVal SmtpServerAddress As String, ByVal SmtpServerPort As Integer)
 
             If ToAddresses Is Nothing Then Throw New ArgumentNullException("ToAddresses", "ToAddresses cannot be Nothing.")
-            If FromAddress Is Nothing Then Throw New ArgumentNullException("FromAddress cannot be Nothing.", "FromAddress")
+            If FromAddress Is Nothing Then Throw New ArgumentNullException("FromAddress", "FromAddress cannot be Nothing.")
 
             ' The list is used only for the count. The original sequence, not this list, is what
             ' is handed to Combine below, so it must produce the same items when read again.
@@ -319,7 +319,7 @@ Namespace Network
             ' Negative ports are rejected; any other value goes to SmtpClient unchanged.
             If SmtpServerPort < 0 Then Throw New ArgumentOutOfRangeException("SmtpServerPort", "SmtpServerPort cannot be less than or equal to 0.")
 
-            Dim Message As New MailMessage
+            Using Message As New MailMessage
             With Message
                 ' To is filled from the caller's sequence. It was already confirmed above to have
                 ' at least one item.
@@ -335,12 +335,15 @@ Namespace Network
                 Collections.Combine(Attachments, .Attachments)
             End With
             ' The host and port are passed exactly as validated above.
-            With New SmtpClient(SmtpServerAddress, SmtpServerPort)
-                ' The client logs on with the credentials of the account the process runs as, not
-                ' with a user name and password.
-                .UseDefaultCredentials = True
-                .Send(Message)
-            End With
+            Using Client As New SmtpClient(SmtpServerAddress, SmtpServerPort)
+                With Client
+                    ' The client logs on with the credentials of the account the process runs as, not
+                    ' with a user name and password.
+                    .UseDefaultCredentials = True
+                    .Send(Message)
+                End With
+            End Using
+            End Using
 
         End Sub
 
@@ -355,9 +358,9 @@ Namespace Network
             ' Count is the only use of this list; the original ToAddresses sequence is what goes
             ' into the message.
             Dim ToList As New List(Of MailAddress)(ToAddresses)
-            If ToList.Count = Nothing Then Throw New ArgumentNullException("ToAddresses cannot be empty.", "ToAddresses")
+            If ToList.Count = Nothing Then Throw New ArgumentException("ToAddresses cannot be empty.", "ToAddresses")
 
-            Dim Message As New MailMessage
+            Using Message As New MailMessage
             With Message
                 Collections.Combine(ToAddresses, .To)
                 Collections.Combine(CcAddresses, .CC)
@@ -374,6 +377,7 @@ Namespace Network
             With New SmtpClient
                 .Send(Message)
             End With
+            End Using
 
         End Sub
 
@@ -404,7 +408,7 @@ Namespace Network
             If String.IsNullOrEmpty(SmtpServerAddress) Then Throw New ArgumentNullException("SmtpServerAddress", "SmtpServerAddress cannot be Nothing or empty.")
             If SmtpServerPort < 0 Then Throw New ArgumentOutOfRangeException("SmtpServerPort", "SmtpServerPort cannot be less than or equal to 0.")
 
-            Dim Message As New MailMessage
+            Using Message As New MailMessage
             With Message
                 Collections.Combine(ToAddresses, .To)
                 Collections.Combine(CcAddresses, .CC)
@@ -416,12 +420,15 @@ Namespace Network
                 Collections.Combine(Attachments, .Attachments)
             End With
             ' The host and port are passed exactly as validated above.
-            With New SmtpClient(SmtpServerAddress, SmtpServerPort)
-                ' UseDefaultCredentials stays at its default of False, so these explicit
-                ' credentials are the ones offered to the server.
-                .Credentials = New Net.NetworkCredential(SmtpUserName, SmtpPassword)
-                .Send(Message)
-            End With
+            Using Client As New SmtpClient(SmtpServerAddress, SmtpServerPort)
+                With Client
+                    ' UseDefaultCredentials stays at its default of False, so these explicit
+                    ' credentials are the ones offered to the server.
+                    .Credentials = New Net.NetworkCredential(SmtpUserName, SmtpPassword)
+                    .Send(Message)
+                End With
+            End Using
+            End Using
 
         End Sub
 
@@ -478,10 +485,10 @@ Namespace Network
             ' File.Exists also returns False for Nothing, an empty path or a path the process
             ' cannot see, so all of those are reported here as a missing attachment.
             If Not IO.File.Exists(AttachmentPath) Then
-                Throw New ArgumentNullException("Attachment does not exist.")
+                Throw New IO.FileNotFoundException("Attachment does not exist.", AttachmentPath)
             End If
 
-            Dim NewMail As New MailMessage(FromAddress, ToAddress, Subject, Content)
+            Using NewMail As New MailMessage(FromAddress, ToAddress, Subject, Content)
             ' The body is always treated as HTML here as well.
             NewMail.IsBodyHtml = True
 
@@ -490,9 +497,12 @@ Namespace Network
 
             NewMail.Attachments.Add(FileAttachment)
 
-            Dim Smtp As New SmtpClient
+            Using Smtp As New SmtpClient
 
-            Smtp.Send(NewMail)
+                Smtp.Send(NewMail)
+
+            End Using
+            End Using
 
         End Sub
 
