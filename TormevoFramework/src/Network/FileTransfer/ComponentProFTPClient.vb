@@ -27,7 +27,7 @@ Namespace Network.FileTransfer
                        ByVal command As TransportClient.TransportCommandOptions,
                        ByVal protocol As TransportClient.TransportProtocol,
                        Optional ByVal filenamePattern As String = "", Optional ByVal newFilePrefix As String = "", Optional ByVal newFileSuffix As String = "")
-            Dim uriString As String = "ftp://" + String.Format("{0}/{1}", host, remoteRelativePath).Replace("//", "/").Replace("ftp://", "")
+            Dim uriString As String = "ftp://" + String.Format("{0}/{1}", host, remoteRelativePath).Replace("ftp://", "").Replace("//", "/")
             ' Uri throws UriFormatException if the joined text is not a valid absolute URI, so a
             ' bad host or path fails here, before any client is created.
             Dim remoteUri As New Uri(uriString)
