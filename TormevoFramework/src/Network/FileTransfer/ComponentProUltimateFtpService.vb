@@ -277,13 +277,16 @@ Public Class ComponentProUltimateFtpService
             End If
 
             ' Disconnect goes through Provider, which creates the Sftp instance if none existed,
-            ' so _SftpProvider is set below. If disconnecting throws, nothing below runs and
-            ' disposedValue stays False.
-            Me.Disconnect(1) 'Disconnect the client
-            Me._SftpProvider.Dispose()
-            ' The client is owned and disposed here even when it came from the caller through
-            ' New(client).
-            Me.ComponentProUltimateFtpClient.Dispose()
+            ' so _SftpProvider is set below. If disconnecting throws, both objects are still
+            ' disposed, the exception then propagates and disposedValue stays False.
+            Try
+                Me.Disconnect(1) 'Disconnect the client
+            Finally
+                Me._SftpProvider.Dispose()
+                ' The client is owned and disposed here even when it came from the caller through
+                ' New(client).
+                Me.ComponentProUltimateFtpClient.Dispose()
+            End Try
         End If
         Me.disposedValue = True
     End Sub
