@@ -26,6 +26,11 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     ''' </summary>
     Private m_Source As WeakReference = New WeakReference(New ThreadSafeObservableCollection(Of Object)())
     ''' <summary>
+    ''' Keeps a source created by this wrapper alive, since nothing else holds it.
+    ''' </summary>
+    <NonSerialized()> _
+    Private m_OwnedSource As Object
+    ''' <summary>
     ''' The placeholder is held weakly as well. It survives only while a binding or caller holds
     ''' it, and CommitPending turns False once it is collected.
     ''' </summary>
@@ -72,9 +77,9 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
             End If
         End Get
         Set(ByVal value As Object)
-            ' Assigning at index Count replaces the placeholder rather than writing into the
-            ' source.
-            If index = Me.Count Then
+            ' Assigning at index Count, or at the row of a pending placeholder, replaces the
+            ' placeholder rather than writing into the source.
+            If index = Me.Count OrElse (CommitPending AndAlso index = Me.Count - 1) Then
                 m_CurrentAddItem = New WeakReference(value)
             Else
                 If index >= 0 AndAlso index <= Count Then
@@ -290,10 +295,14 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetEnumerator() As IEnumerator Implements IList.GetEnumerator
-        ' This class is its own enumerator, so every GetEnumerator rewinds the single shared
-        ' cursor. Two enumerations at once interfere.
+        ' Each enumeration works on its own snapshot of the rows, placeholder included, so
+        ' enumerations do not share a cursor.
         Reset()
-        Return Me
+        Dim rows As New ArrayList()
+        For i As Integer = 0 To Count - 1
+            rows.Add(Me(i))
+        Next
+        Return rows.GetEnumerator()
     End Function
 
 
@@ -304,7 +313,7 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Add(ByVal value As Object) As Integer Implements IList.Add
-        Source.Add(value)
+        Return Source.Add(value)
     End Function
 #End Region
 
@@ -322,7 +331,7 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
         UpdateCurrentAddItem(value)
         ' Passing Nothing clears the placeholder without raising Add.
         If value IsNot Nothing Then
-            OnCollectionChanged(NotifyCollectionChangedAction.Add, value, Count)
+            OnCollectionChanged(NotifyCollectionChangedAction.Add, value, Count - 1)
         End If
         Return CurrentAddItem
     End Function
@@ -344,8 +353,8 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     End Function
 
     Public Overloads Sub CancelAdd()
-        If Not CommitPending Then
-            OnCollectionChanged(NotifyCollectionChangedAction.Remove, CurrentAddItem, Count)
+        If CommitPending Then
+            OnCollectionChanged(NotifyCollectionChangedAction.Remove, CurrentAddItem, Count - 1)
             m_CurrentAddItem = New WeakReference(Nothing)
             RaisePropertyChanged("CurrentAddItem")
         End If
@@ -369,9 +378,11 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
 
 
     Public Overloads Sub CommitAdd()
-        If CurrentAddItem IsNot Nothing Then
+        Dim pendingItem As Object = CurrentAddItem
+        If pendingItem IsNot Nothing Then
             m_IsCommiting = True
-            Source.Add(CurrentAddItem)
+            CancelAdd()
+            Source.Add(pendingItem)
             RaisePropertyChanged("CurrentAddItem")
         End If
     End Sub
@@ -397,19 +408,24 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     End Function
 
     Public Function IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
-        ' Any exception is swallowed, and the function then returns 0, the Integer default.
+        ' Any exception is swallowed, and the function then returns -1.
         Try
             If CommitPending AndAlso value.Equals(CurrentAddItem) Then Return Count - 1
             Return Source.IndexOf(value)
         Catch
         End Try
+        Return -1
 
     End Function
 
     Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
-        ' Goes through the indexer. An index below Count replaces that item instead of
-        ' shifting the rest, and index Count sets the placeholder.
-        Me(index) = value
+        ' An index below Count inserts into the source and shifts the rest. Index Count goes
+        ' through the indexer and sets the placeholder.
+        If index < Count Then
+            Source.Insert(index, value)
+        Else
+            Me(index) = value
+        End If
     End Sub
 
     Public Sub Remove(ByVal value As Object) Implements IList.Remove
@@ -421,7 +437,7 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
     End Sub
 
     Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
-        If index = Count Then
+        If CommitPending AndAlso index = Count - 1 Then
             UpdateCurrentAddItem(Nothing)
         Else
             Source.RemoveAt(index)
@@ -441,7 +457,8 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
         If TypeOf value Is INotifyCollectionChanged Then
             m_Source = New WeakReference(value)
         Else
-            m_Source = New WeakReference(New ThreadSafeObservableCollection(Of Object)(value.OfType(Of Object)()))
+            m_OwnedSource = New ThreadSafeObservableCollection(Of Object)(value.OfType(Of Object)())
+            m_Source = New WeakReference(m_OwnedSource)
         End If
         'Get the source Event type
         SetSourceType()
