@@ -5,7 +5,7 @@ Public MustInherit Class NotifyPropertyChangedBase
     Public Sub RaisePropertyChanged() Implements INotifyPropertyChangedRecursive.RaisePropertyChanged
         For Each objItem As PropertyInfo In Reflection.FindProperties(Me.GetType())
             OnPropertyChanged(New PropertyChangedEventArgs(objItem.Name))
-            If TypeOf (objItem) Is INotifyPropertyChangedRecursive Then
+            If TypeOf (objItem.GetValue(Me, Nothing)) Is INotifyPropertyChangedRecursive Then
                 If DirectCast(objItem.GetValue(Me, Nothing), INotifyPropertyChangedRecursive) IsNot Nothing Then
                     DirectCast(objItem.GetValue(Me, Nothing), INotifyPropertyChangedRecursive).RaisePropertyChanged()
                 End If
