@@ -112,7 +112,7 @@ Partial Public Class WrappedThreadSafeObservableCollection(Of T)
     ''' </summary>
     ''' <param name="Item">The Item to be removed based on the WrappedObject property within the ObjectWrapper collection</param>
     Public Sub RemoveByItem(Item As T)
-        Me.Remove((From _WrappedItem As ObjectWrapper(Of T) In Me.Items Where _WrappedItem.Item.Equals(Item)).FirstOrDefault)
+        Me.Remove((From _WrappedItem As ObjectWrapper(Of T) In Me.Items Where Object.Equals(_WrappedItem.Item, Item)).FirstOrDefault)
     End Sub
 #End Region
 End Class
