@@ -64,6 +64,8 @@ Partial Public Class ObservableCollectonSummary(Of T)
     End Sub
     Public Shadows Sub Add(item As ThreadSafeObservableCollection(Of T))
         MyBase.Add(item)
+        RemoveHandler item.CollectionChanged, AddressOf OnDerivedCollectionChanged
+        RemoveHandler item.PropertyChanged, AddressOf OnDerivedPropertyChanged
         AddHandler item.CollectionChanged, AddressOf OnCollectionItemChanged
         AddHandler item.PropertyChanged, AddressOf OnPropertyItemChanged
     End Sub
