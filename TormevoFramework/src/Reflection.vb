@@ -64,7 +64,7 @@ Public NotInheritable Class Reflection
         ' Retrieve all of the available interfaces attached to TargetType.
         For Each _Interface In TargetType.GetInterfaces()
 
-            If _Interface.Name = TargetInterface.Name Then
+            If _Interface Is TargetInterface OrElse (TargetInterface.IsGenericTypeDefinition AndAlso _Interface.IsGenericType AndAlso _Interface.GetGenericTypeDefinition() Is TargetInterface) Then
                 _TypeImplementsInterface = True
                 Exit For
             End If
