@@ -19,7 +19,7 @@ Public Module RowDataHelper
             Return False
         End If
 
-        If input.Length > 3 Then
+        If input.Trim.Length > 3 Then
             'not a valid bool
             Return False
         End If
