@@ -23,13 +23,14 @@ Public Class RuntimeConfigFile
             Dim mySerializer As New System.Xml.Serialization.XmlSerializer(GetType(RuntimeConfig))
 
             '. To read the file, create a FileStream. 
-            Dim myFilestream As New System.IO.StreamReader(configFile.FullName)
+            Using myFilestream As New System.IO.StreamReader(configFile.FullName)
 
-            '. Call the Deserialize method and cast to the object type. 
-            Dim RuntimeConfig As RuntimeConfig = CType(mySerializer.Deserialize(myFilestream), RuntimeConfig)
-            myFilestream.Close()
+                '. Call the Deserialize method and cast to the object type. 
+                Dim RuntimeConfig As RuntimeConfig = CType(mySerializer.Deserialize(myFilestream), RuntimeConfig)
+                myFilestream.Close()
 
-            Return RuntimeConfig
+                Return RuntimeConfig
+            End Using
         Catch ex As Exception
             Return Nothing
         End Try
