@@ -300,9 +300,14 @@ Namespace Serialization
             If IsNothing(DeserializedType) Then Throw New ArgumentException("DeserializedType cannot be Nothing.")
 
             Dim _FileStream As New FileStream(FilePath, FileMode.Open)
-            Dim _DeserializedValue = Deserialize(_FileStream, DeserializedType)
+            Dim _DeserializedValue As Object
 
-            _FileStream.Close()
+            Try
+                _DeserializedValue = Deserialize(_FileStream, DeserializedType)
+            Finally
+                _FileStream.Close()
+            End Try
+
             Return _DeserializedValue
 
         End Function
