@@ -3,14 +3,14 @@ Imports System.ServiceModel.Description
 Imports System.Collections.Concurrent
 
 ''' <summary>
-''' Each call opens a WCF channel from a factory cached per contract type, runs the delegate, then
-''' closes the channel.
+''' Each call opens a WCF channel from a factory cached per contract type (or, for calls with
+''' credentials, a factory made for that call), runs the delegate, then closes the channel.
 ''' </summary>
 Public Class ServiceFacade
     Implements IServiceFacade
     ''' <summary>
-    ''' Shared by all instances and threads. Keyed by the contract's simple type name, so same-named
-    ''' contracts in different namespaces collide and the cast in Build fails.
+    ''' Shared by all instances and threads. Keyed by the contract's full type name, so same-named
+    ''' contracts in different namespaces get separate entries.
     ''' </summary>
     Private Shared m_channelFactories As New ConcurrentDictionary(Of String, Object)
 
@@ -40,11 +40,13 @@ Public Class ServiceFacade
     Public Function CallWithReturn(Of T, TResult)(func As Func(Of T, TResult)) _
                     As TResult Implements IServiceFacade.CallWithReturn
 
-        ' If func throws, Teardown is skipped and the opened channel stays open.
+        ' Teardown runs even if func throws.
         Dim service = Build(Of T)()
-        Dim result = func.Invoke(service)
-        Teardown(Of T)(service)
-        Return result
+        Try
+            Return func.Invoke(service)
+        Finally
+            Teardown(Of T)(service)
+        End Try
 
     End Function
     ''' <summary>
@@ -62,13 +64,14 @@ Public Class ServiceFacade
     ''' <remarks></remarks>
     Public Function CallWithReturnUsingCredentials(Of T, TResult)(func As Func(Of T, TResult), username As String, password As String) _
                    As TResult Implements IServiceFacade.CallWithReturnUsingCredentials
-        ' Credentials only apply when this call creates the factory for T. Later calls reuse the
-        ' cached factory and its credentials, whatever username is passed, and so do factories
-        ' built without credentials.
+        ' Each call builds its own factory with the credentials passed, released when the
+        ' channel closes.
         Dim service = Build(Of T)(username, password)
-        Dim result = func.Invoke(service)
-        Teardown(Of T)(service)
-        Return result
+        Try
+            Return func.Invoke(service)
+        Finally
+            Teardown(Of T)(service)
+        End Try
     End Function
 
     ''' <summary>
@@ -82,13 +85,16 @@ Public Class ServiceFacade
     ''' <remarks></remarks>
     Public Sub CallOneWay(Of T)(action As Action(Of T)) Implements IServiceFacade.CallOneWay
         Dim service = Build(Of T)()
-        action.Invoke(service)
-        Teardown(Of T)(service)
+        Try
+            action.Invoke(service)
+        Finally
+            Teardown(Of T)(service)
+        End Try
     End Sub
 
 
     Private Shared Function Build(Of T)() As T
-        Dim key = GetType(T).Name
+        Dim key = GetType(T).FullName
         If Not m_channelFactories.ContainsKey(key) Then
             ' The "*" name takes the first client endpoint configured for T. Without one the
             ' constructor throws.
@@ -105,21 +111,19 @@ Public Class ServiceFacade
 
     Private Shared Function Build(Of T)(username As String, password As String) As T
 
-        Dim key = GetType(T).Name
-        If Not m_channelFactories.ContainsKey(key) Then
-            Dim channelFactory = New ChannelFactory(Of T)("*")
-            Dim cred = channelFactory.Endpoint.Behaviors.Find(Of ClientCredentials)
-            ' Replaced rather than added, because an endpoint's behavior collection holds one
-            ' entry per behavior type.
-            channelFactory.Endpoint.Behaviors.Remove(cred)
-            Dim clientcreds = New ClientCredentials()
-            clientcreds.UserName.UserName = username
-            clientcreds.UserName.Password = password
-            channelFactory.Endpoint.Behaviors.Add(clientcreds)
-            m_channelFactories.AddOrUpdate(key, channelFactory, (Function(k, v) channelFactory))
-        End If
-        Dim service = CType(m_channelFactories(key), ChannelFactory(Of T)).CreateChannel
-        CType(service, ICommunicationObject).Open()
+        Dim channelFactory = New ChannelFactory(Of T)("*")
+        Dim cred = channelFactory.Endpoint.Behaviors.Find(Of ClientCredentials)
+        ' Replaced rather than added, because an endpoint's behavior collection holds one
+        ' entry per behavior type.
+        channelFactory.Endpoint.Behaviors.Remove(cred)
+        Dim clientcreds = New ClientCredentials()
+        clientcreds.UserName.UserName = username
+        clientcreds.UserName.Password = password
+        channelFactory.Endpoint.Behaviors.Add(clientcreds)
+        Dim service = channelFactory.CreateChannel
+        Dim commObject = CType(service, ICommunicationObject)
+        AddHandler commObject.Closed, Sub(sender As Object, e As EventArgs) channelFactory.Abort()
+        commObject.Open()
         Return service
     End Function
 
@@ -127,9 +131,11 @@ Public Class ServiceFacade
     Private Shared Sub Teardown(Of T)(service As T)
         Dim channel = TryCast(service, IServiceChannel)
         If channel IsNot Nothing Then
-            ' Close throws on a faulted channel, so a faulted one is left as it is.
+            ' Close throws on a faulted channel, so a faulted one is aborted instead.
             If Not channel.State = CommunicationState.Faulted Then
                 channel.Close()
+            Else
+                channel.Abort()
             End If
 
             channel = Nothing
