@@ -76,7 +76,7 @@ Public NotInheritable Class Text
         Dim step2 As String = Regex.Replace(step1, "[^A-Za-z0-9 ]+", "")
 
         'reduce multiple white-space characters to a single space
-        Dim step3 As String = Regex.Replace(step2, "\s+", " ")
+        Dim step3 As String = Regex.Replace(step2, "\s+", " ").Trim()
 
         'convert letters to uppercase
         Dim step4 As String = step3.ToUpperInvariant
