@@ -1,7 +1,7 @@
 Public Class TimeOption
   Public ReadOnly Property IsDirty() As Boolean
     Get
-      Return DisplayValue IsNot String.Empty
+      Return Not String.IsNullOrEmpty(DisplayValue)
     End Get
   End Property
   Public Property Key() As Integer
