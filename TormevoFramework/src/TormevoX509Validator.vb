@@ -10,7 +10,7 @@ Public Class TormevoX509Validator
         If (sslPolicyErrors And SslPolicyErrors.RemoteCertificateNameMismatch) <> 0 Then
 
             Dim name As String = "TormevoServicesSelfCertificate"
-            If certificate.Issuer.Contains(name) Then
+            If certificate.Issuer.Contains(name) AndAlso sslPolicyErrors = SslPolicyErrors.RemoteCertificateNameMismatch Then
                 Return True
             End If
         End If
@@ -24,8 +24,8 @@ Public Class TormevoX509Validator
                         If status.Status <> X509ChainStatusFlags.NoError Then Return False
                     End If
                 Next
+                Return True
             End If
-            Return True
         End If
         Return False
     End Function
