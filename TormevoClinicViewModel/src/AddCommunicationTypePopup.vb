@@ -133,7 +133,7 @@ Public Class AddCommunicationTypePopup
                     ' The dirty flag is cleared before navigating so the page no longer counts as
                     ' having unsaved edits.
                     Me.PageIsDirty = False
-                    Dim msgArgs As New StatusMessageEventArgs(String.Format(m_CommunicationTypeName) + " was saved successfully.", StatusMessageTypeEnum.Informational)
+                    Dim msgArgs As New StatusMessageEventArgs(m_CommunicationTypeName + " was saved successfully.", StatusMessageTypeEnum.Informational)
 
                     ShowPopup = False
 
@@ -146,11 +146,11 @@ Public Class AddCommunicationTypePopup
                     EventAggregatorservice.EventService.GetEvent(Of NavigateEvent).Publish(Payload)
 
                 Else
-                    Dim msgArgs As New StatusMessageEventArgs(String.Format(m_CommunicationTypeName) + " save failed.", StatusMessageTypeEnum.Informational)
+                    Dim msgArgs As New StatusMessageEventArgs(m_CommunicationTypeName + " save failed.", StatusMessageTypeEnum.Informational)
 
                 End If
             Else
-                Dim msgArgs As New StatusMessageEventArgs(String.Format(m_CommunicationTypeName) + " save failed.", StatusMessageTypeEnum.Informational)
+                Dim msgArgs As New StatusMessageEventArgs(m_CommunicationTypeName + " save failed.", StatusMessageTypeEnum.Informational)
                 'save failed
             End If
         Else
