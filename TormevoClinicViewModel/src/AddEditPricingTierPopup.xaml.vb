@@ -96,7 +96,7 @@ Public Class AddEditPricingTierPopup : Inherits ViewModelBase
         End Get
         Set(ByVal value As FoodSubcategoryPricingTierVM)
             m_SelectedPricingTier = value
-            RaisePropertyChanged("SelectectedPricingTier")
+            RaisePropertyChanged("SelectedPricingTier")
         End Set
     End Property
 
