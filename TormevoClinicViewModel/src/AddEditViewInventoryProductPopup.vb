@@ -45,9 +45,9 @@ Public Class AddEditViewInventoryProductPopup
             SelectedFoodCategory = foodType.FoodSubcategory.FoodCategory
             ' FoodSubCategories was filled by the SelectedFoodCategory setter just above, so that
             ' assignment must come first. The list holds only that category's active
-            ' subcategories. Single throws unless exactly one of them has the linked ID.
+            ' subcategories. SingleOrDefault gives Nothing when none of them has the linked ID.
             SelectedFoodSubCategory = (From s In FoodSubCategories
-                                       Where s.ID = foodType.FoodSubcategoryID).Single
+                                       Where s.ID = foodType.FoodSubcategoryID).SingleOrDefault
         End If
 
 
@@ -393,11 +393,9 @@ Public Class AddEditViewInventoryProductPopup
                 SelectedProduct.ProductType = SelectedProductType
                 ' Validate has ensured SelectedProductType is not Nothing here.
                 SelectedProduct.ProductTypeID = SelectedProductType.ID
-                ' The edits are copied onto the instance the caller passed in, and that instance
-                ' becomes SelectedProduct. Save and the later ID lookups then work on the caller's
-                ' object.
-                SelectedProduct.CopyTo(m_OriginalProduct)
-                SelectedProduct = m_OriginalProduct
+                ' Just before each save, the edits are copied onto the instance the caller passed in,
+                ' and that instance becomes SelectedProduct. Save and the later ID lookups then work
+                ' on the caller's object.
                 If SelectedProduct.ID > 0 Then
 
                     ' VB evaluates this as ((InitialActive = Active) = False) And (Active =
@@ -412,6 +410,8 @@ Public Class AddEditViewInventoryProductPopup
                     ElseIf InitialActive = SelectedProduct.Active = False And SelectedProduct.Active = True Then
                         m_CreateAndMaintainInventoryProduct.ShowMessageBox(StringTable.Product.ValidationErrorMessages.Activation, "Activation", MessageBoxButton.YesNo, MessageBoxImage.Question, Nothing, AddressOf Me.OnMessageBoxOkcancel, False, False)
                     Else
+                        SelectedProduct.CopyTo(m_OriginalProduct)
+                        SelectedProduct = m_OriginalProduct
                         SelectedProduct.Save()
                         EventService.GetEvent(Of SavePageUpdateTime).Publish(Nothing)
                         Dim a As New StatusMessageEventArgs(StringTable.Product.InformationalMessages.ProductSaveSuccess, StatusMessageTypeEnum.Informational)
@@ -419,11 +419,14 @@ Public Class AddEditViewInventoryProductPopup
                         ShowPopup = False
                         PageIsDirty = False
                         RaiseEvent SaveButtonPressed()
+                        SaveFoodSubcategoryLink()
 
 
                     End If
                 Else
                     ' New products save without an activation prompt.
+                    SelectedProduct.CopyTo(m_OriginalProduct)
+                    SelectedProduct = m_OriginalProduct
                     SelectedProduct.Save()
 
                     ShowPopup = False
@@ -431,18 +434,7 @@ Public Class AddEditViewInventoryProductPopup
                     PostStatusMessage("A new Product has been added successfully.")
 
                     RaiseEvent SaveButtonPressed()
-                End If
-
-                ' This runs after either product branch. It only adds or updates the link. Leaving
-                ' the subcategory empty never removes an existing link.
-                Dim foodType = FoodSubcategoryProduct.GetFoodSubcategoryToProductbyProductId(SelectedProduct.ID)
-                If (SelectedFoodSubCategory IsNot Nothing) Then
-                    If (foodType IsNot Nothing) Then
-                        foodType.FoodSubcategoryID = SelectedFoodSubCategory.ID
-                    Else
-                        foodType = New FoodSubcategoryProduct With {.FoodSubcategoryID = SelectedFoodSubCategory.ID, .ProductID = SelectedProduct.ID}
-                    End If
-                    foodType.Save()
+                    SaveFoodSubcategoryLink()
                 End If
 
             Else
@@ -458,6 +450,8 @@ Public Class AddEditViewInventoryProductPopup
         ' Only Yes saves here. Any other answer leaves the popup open and saves nothing in this
         ' handler.
         If (Param.Result = MessageBoxResult.Yes) Then
+            SelectedProduct.CopyTo(m_OriginalProduct)
+            SelectedProduct = m_OriginalProduct
             SelectedProduct.Save()
             ' Same reading as in OnSave. InitialActive still holds the value from when the popup
             ' opened, so the message matches the prompt that was answered.
@@ -470,8 +464,23 @@ Public Class AddEditViewInventoryProductPopup
             ShowPopup = False
             PageIsDirty = False
             RaiseEvent SaveButtonPressed()
+            SaveFoodSubcategoryLink()
 
 
+        End If
+    End Sub
+
+    Private Sub SaveFoodSubcategoryLink()
+        ' This runs after each product save. It only adds or updates the link. Leaving
+        ' the subcategory empty never removes an existing link.
+        Dim foodType = FoodSubcategoryProduct.GetFoodSubcategoryToProductbyProductId(SelectedProduct.ID)
+        If (SelectedFoodSubCategory IsNot Nothing) Then
+            If (foodType IsNot Nothing) Then
+                foodType.FoodSubcategoryID = SelectedFoodSubCategory.ID
+            Else
+                foodType = New FoodSubcategoryProduct With {.FoodSubcategoryID = SelectedFoodSubCategory.ID, .ProductID = SelectedProduct.ID}
+            End If
+            foodType.Save()
         End If
     End Sub
 
