@@ -140,6 +140,7 @@ Public Class AddFreeFormGoalVM
         If IsValid = True Then
             IsValidationErrorSummaryVisible = False
             ' An ID of 0 marks a goal that has never been saved.
+            Dim IsNewGoal As Boolean = (Goal.ID = 0)
             If Goal.ID = 0 Then
 
                 Goal.CarePlanGoal.Family = m_mainVM.Family
@@ -190,7 +191,7 @@ Public Class AddFreeFormGoalVM
             ' Reloading page.
             RaiseEvent SaveButtonPressed()
             m_mainVM.FilterAssigned()
-            PostStatusMessage("Free form goal was added successfully.")
+            PostStatusMessage(If(IsNewGoal, "Free form goal was added successfully.", "Free form goal was updated successfully."))
         Else
             IsValidationErrorSummaryVisible = True
         End If
