@@ -424,6 +424,7 @@ Public Class AddOrEditInventoryTypePopup
                 PageIsDirty = False
                 ShowPopup = False
                 RaisePropertyChanged("ShowPopup")
+                scope.Complete()
             End Using
         Catch ex As Exception
             ' Rethrows with the original stack. The popup stays open because the close step
@@ -437,6 +438,8 @@ Public Class AddOrEditInventoryTypePopup
     Private Sub OnMessageBoxOkcancel(ByVal Param As MessageBoxButtonPressedEventArgs)
         If Param.Result = MessageBoxResult.Yes Then
             Save()
+        Else
+            PageIsDirty = True
         End If
     End Sub
     Private Sub OnCancelCommand(ByVal value As Object)
