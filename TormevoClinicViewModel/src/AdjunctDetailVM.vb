@@ -59,7 +59,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
         Set(ByVal value As Nullable(Of Integer))
             Me.PageIsDirty = True
             Me.m_AdjunctDetail.VerifiedByAppUserID = value
-            Me.RaisePropertyChanged("VerifiedBy")
+            Me.RaisePropertyChanged(New String() {"VerifiedByAppUserID", "VerifiedByAppUserName"})
         End Set
     End Property
 
@@ -89,7 +89,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
                 Me.m_AdjunctDetail.VerifiedByAppUserID = Nothing
                 Me.m_AdjunctDetail.VerificationDate = Nothing
             End If
-            Me.RaisePropertyChanged(New String() {"VerifiedBy", "VerifiedDate"})
+            Me.RaisePropertyChanged(New String() {"IsVerified", "VerifiedByAppUserID", "VerifiedByAppUserName", "VerificationDate"})
         End Set
     End Property
 
@@ -100,7 +100,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
         Set(ByVal value As String)
             Me.m_AdjunctDetail.ExternalProgramIdentifier = value
             Me.PageIsDirty = True
-            Me.RaisePropertyChanged("ExternalProgramId")
+            Me.RaisePropertyChanged("ExternalProgramIdentifier")
         End Set
     End Property
 
@@ -109,7 +109,7 @@ Public Class AdjunctDetailVM : Inherits ViewModelBase
             Return Me.m_IsVerifyVisible
         End Get
         Set(ByVal value As Boolean)
-            Me.m_IsVerifyVisible = Me.IsVerified  'boolean
+            Me.m_IsVerifyVisible = value  'boolean
             Me.RaisePropertyChanged("IsVerifyVisible")
         End Set
     End Property
