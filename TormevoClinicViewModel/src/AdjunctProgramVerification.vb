@@ -247,22 +247,28 @@ Public Class AdjunctProgramVerification
                     ExternalVerificationResult = StringTable.AdjunctContact.InformationMessages.Enrolled
                 Case 2 'Not Enrolled
                     'Set Adjunct verifcation parameters but return warning message
-                    m_AdjunctDetail.IsVerified = False
-                    m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
-                    m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    If m_AdjunctDetail IsNot Nothing Then
+                        m_AdjunctDetail.IsVerified = False
+                        m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
+                        m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    End If
                     ExternalVerificationResult = StringTable.AdjunctContact.InformationMessages.NotEnrolled
                 Case 0 'Unknown - partial match on verification parameters or uknown outcome
-                    m_AdjunctDetail.IsVerified = False
-                    m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
-                    m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    If m_AdjunctDetail IsNot Nothing Then
+                        m_AdjunctDetail.IsVerified = False
+                        m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
+                        m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    End If
                     ' Only a Nothing Description falls back to Unknown. An empty string is
                     ' shown as it is.
                     ExternalVerificationResult = If(response.Description IsNot Nothing, response.Description, StringTable.AdjunctContact.InformationMessages.Unknown)
                 Case 3 ' communication error - service is probably down so we do not show this to the user and do as if there were never a verification attempt made
                 Case Else ' the program is implementing this function but no meaning to the returned synonymn is defined - this is unacceptable - default to CommError if there is ever an error
-                    m_AdjunctDetail.IsVerified = False
-                    m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
-                    m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    If m_AdjunctDetail IsNot Nothing Then
+                        m_AdjunctDetail.IsVerified = False
+                        m_AdjunctDetail.VerificationDate = TormevoDateTime.Now
+                        m_AdjunctDetail.VerifiedByAppUserID = AppUser.LoggedInUser.ID
+                    End If
                     ' A Description that is empty or only whitespace falls back to the
                     ' communication-error message.
                     ExternalVerificationResult = If(response.Description IsNot Nothing AndAlso Not String.IsNullOrEmpty(response.Description) AndAlso Not String.IsNullOrWhiteSpace(response.Description), response.Description, StringTable.AdjunctContact.InformationMessages.CommError)
