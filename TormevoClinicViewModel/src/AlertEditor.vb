@@ -196,11 +196,11 @@ Public Class AlertEditor
     ''' <param name="alert"></param>
     Public Sub New(ByVal alert As Alert)
         ' Records whether the logged-in user is someone other than the alert's creator.
-        If Not AppUser.LoggedInUser.ID = alert.VendorAlert.CreatedByAppUserID Then
+        If alert.VendorAlert IsNot Nothing AndAlso Not AppUser.LoggedInUser.ID = alert.VendorAlert.CreatedByAppUserID Then
             _IsReadOnlyTest = True
         End If
         AlertVendortobeSaved = alert.VendorAlert
-        VendorId = alert.VendorAlert.VendorID
+        If alert.VendorAlert IsNot Nothing Then VendorId = alert.VendorAlert.VendorID
         ' This must be set before StartDate is assigned below, so loading an existing alert skips
         ' the start-date check.
         IsNewAlert = False
@@ -345,7 +345,7 @@ Public Class AlertEditor
                 ClearValidationErrors("StartDate")
 
                 If StartDate IsNot Nothing Then
-                    If StartDate < DateTime.Parse("1/1/1753") OrElse StartDate > DateTime.Parse("12/31/9999") Then
+                    If StartDate < New DateTime(1753, 1, 1) OrElse StartDate > New DateTime(9999, 12, 31) Then
                         AddValidationError("StartDate", StringTable.Vendor.Alerts.ErrorMessages.ValidAlertStartDate, MessageType.Erratum)
                     ElseIf StartDate.Value.Date < TormevoDate.Today.Date Then
                         AddValidationError("StartDate", StringTable.Vendor.Alerts.ErrorMessages.AlertStartDategreaterthantoday, MessageType.Erratum)
