@@ -114,9 +114,9 @@ Public Class Alerts
             SelectedAlertItem = Item
         Else
             If TypeOf (SelectedAlertItem) Is AlertItems Then
-                ' Items are matched by header. Clicking an alert with the same header as the
-                ' current selection keeps the current selection.
-                If Not Item.AlertHeader = DirectCast(SelectedAlertItem, AlertItems).AlertHeader Then
+                ' Items are matched by reference. Clicking the alert that is already
+                ' selected keeps the current selection.
+                If Item IsNot DirectCast(SelectedAlertItem, AlertItems) Then
                     SelectedAlertItem = Item
                 End If
             Else
