@@ -62,6 +62,8 @@ Public Class AltQtyFoodListVM
             If m_AltQty.MaximumQuantity <> m_MaximumQuantity Then
                 EventAggregatorService.EventService.GetEvent(Of AltQtyFoodListSetPageDirtyEvent).Publish(Nothing)
             End If
+
+            RaisePropertyChanged("Month2Quantity")
         End Set
     End Property
 
