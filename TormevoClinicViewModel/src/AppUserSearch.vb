@@ -471,12 +471,12 @@ Public Class AppUserSearch
     End Property
     Public ReadOnly Property ClinicToggleTooltipText As String
         Get
-            Return If(ClinicsEnabled = False, StringTable.Tooltips.SelectAllClinics, StringTable.Tooltips.DeselectAllClinics)
+            Return If(SelectAllClinics = False, StringTable.Tooltips.SelectAllClinics, StringTable.Tooltips.DeselectAllClinics)
         End Get
     End Property
     Public ReadOnly Property LocalAgencyToggleTooltipText As String
         Get
-            Return If(LocalsEnabled = False, StringTable.Tooltips.SelectAllLocalAgencies, StringTable.Tooltips.DeselectAllLocalAgencies)
+            Return If(SelectAllLocals = False, StringTable.Tooltips.SelectAllLocalAgencies, StringTable.Tooltips.DeselectAllLocalAgencies)
         End Get
     End Property
 
@@ -983,7 +983,9 @@ Public Class AppUserSearch
             End If
 
             ' Auto-selecting the first row raises OnSearchResultSelection.
-            SelectedPerson = SearchResults(0)
+            If SearchResults.Count > 0 Then
+                SelectedPerson = SearchResults(0)
+            End If
         Else
             SearchResults = New ObservableCollection(Of AppUserVM)
             ' An empty collection replaces any earlier results, so old rows are never left
