@@ -120,6 +120,7 @@ Public Class LogViewer
                     NewLogBaseExItem = CType(fmt.Deserialize(ms), Logging.LogBase)
                 Catch ex As Exception
                     log.Notes = "The System is Not able deserialize the original Exception Message."
+                    NewLogBaseExItem.Notes = log.Notes
                     log.Title = "Unexpected Error"
                 Finally
                     LogDetails = New LogDisplay(NewLogBaseExItem)
@@ -304,7 +305,7 @@ Public Class AppUserVM
     Public ReadOnly Property UserType() As String
         Get
             Dim ut = (From x As Model.Lookup.AppUserType In Tormevo.Model.Configuration.Current.AppUserTypes Where x.ID = m_AppUserModel.AppUserTypeID).SingleOrDefault
-            Return ut.Name
+            Return If(ut Is Nothing, String.Empty, ut.Name)
         End Get
     End Property
 
