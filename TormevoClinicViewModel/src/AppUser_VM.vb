@@ -96,7 +96,7 @@ Public Class AppUser_VM
         End Get
         Set(value As Integer)
             m_ModelAppUser.AppUserTypeID = value
-            Me.RaisePropertyChanged("AppUserType")
+            Me.RaisePropertyChanged("AppUserTypeID")
         End Set
     End Property
 
