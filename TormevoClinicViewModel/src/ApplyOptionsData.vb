@@ -55,10 +55,10 @@ Public Class ApplyOptionsData
 				objApplyOptionsData = New NumberApplyOptionDay(_XElement.AttributeValue("ID"), _XElement.Descendants("SelectedHoliDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("SelectedNonWorkingDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("TemplateInformation")(0).AttributeValue("Template"), _XElement.Descendants("NumberOfDays").AttributeValue("Value").ToString())
 
 			Case 7
-				objApplyOptionsData = New NumberApplyOptionDay(_XElement.AttributeValue("ID"), _XElement.Descendants("SelectedHoliDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("SelectedNonWorkingDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("TemplateInformation")(0).AttributeValue("Template"), _XElement.Descendants("NumberOfWeeks").AttributeValue("Value").ToString())
+				objApplyOptionsData = New NumberApplyOptionWeek(_XElement.AttributeValue("ID"), _XElement.Descendants("SelectedHoliDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("SelectedNonWorkingDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("TemplateInformation")(0).AttributeValue("Template"), _XElement.Descendants("NumberOfWeeks").AttributeValue("Value").ToString())
 
 			Case 11
-				objApplyOptionsData = New NumberApplyOptionDay(_XElement.AttributeValue("ID"), _XElement.Descendants("SelectedHoliDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("SelectedNonWorkingDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("TemplateInformation")(0).AttributeValue("Template"), _XElement.Descendants("NumberOfMonths").AttributeValue("Value").ToString())
+				objApplyOptionsData = New NumberApplyOptionMonth(_XElement.AttributeValue("ID"), _XElement.Descendants("SelectedHoliDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("SelectedNonWorkingDateExceptionalOption")(0).AttributeValue("Value"), _XElement.Descendants("TemplateInformation")(0).AttributeValue("Template"), _XElement.Descendants("NumberOfMonths").AttributeValue("Value").ToString())
 
 			Case 4
 				' Only a Value of "1" marks an entry selected and any other text reads as not
@@ -345,9 +345,11 @@ Public Class ApplyOptionsData
 				' "1" and "15" give " 1, 15, " before RemoveLast is applied with ", ".
 				Dim strSelectedDatesEveyMonth As String = " "
 				Dim SelectedDatesEveyMonthOptions As SelectedDatesEveyMonth = CType(ApplyOptionsData, SelectedDatesEveyMonth)
-				' Joins the Option text of every entry, whether or not IsSelected is set.
+				' Joins the Option text of each entry that has IsSelected set.
 				For Each data As MultiSelectionOptions In SelectedDatesEveyMonthOptions.SelectedDates
-					strSelectedDatesEveyMonth += data.Option & ", "
+					If data.IsSelected Then
+						strSelectedDatesEveyMonth += data.Option & ", "
+					End If
 				Next
 				strSelectedDatesEveyMonth = strSelectedDatesEveyMonth.RemoveLast(", ")
 				displayText = displayText & "On " + vbCrLf + strSelectedDatesEveyMonth + vbCrLf + "every month"
@@ -356,14 +358,14 @@ Public Class ApplyOptionsData
 				Dim strSelectedDayEveyMonth As String = " "
 				Dim strSelectedMonth As String = " "
 				Dim SelectedDatesSelectedMonthsOptions As SelectedDatesSelectedMonths = CType(ApplyOptionsData, SelectedDatesSelectedMonths)
-				' Joins every date entry regardless of IsSelected, then every month entry below.
-				For Each data As MultiSelectionOptions In SelectedDatesSelectedMonthsOptions.SelectedDates
+				' Joins each date entry that has IsSelected set, then each such month entry below.
+				For Each data As MultiSelectionOptions In SelectedDatesSelectedMonthsOptions.SelectedDates.Where(Function(_O) _O.IsSelected)
 					strSelectedDayEveyMonth += data.Option & ", "
 				Next
 				strSelectedDayEveyMonth = strSelectedDayEveyMonth.RemoveLast(", ")
 
 
-				For Each data As MultiSelectionOptions In SelectedDatesSelectedMonthsOptions.SelectedMonths
+				For Each data As MultiSelectionOptions In SelectedDatesSelectedMonthsOptions.SelectedMonths.Where(Function(_O) _O.IsSelected)
 					strSelectedMonth += data.Option & ", "
 				Next
 				strSelectedMonth = strSelectedMonth.RemoveLast(", ")
@@ -375,13 +377,13 @@ Public Class ApplyOptionsData
 				Dim strSelectedWeek As String = " "
 				Dim SelectedDaysSelectedWeeksOptions As SelectedDaysSelectedWeeks = CType(ApplyOptionsData, SelectedDaysSelectedWeeks)
 
-				' Joins every day entry regardless of IsSelected, then every week entry below.
-				For Each data As MultiSelectionOptions In SelectedDaysSelectedWeeksOptions.SelectedDays
+				' Joins each day entry that has IsSelected set, then each such week entry below.
+				For Each data As MultiSelectionOptions In SelectedDaysSelectedWeeksOptions.SelectedDays.Where(Function(_O) _O.IsSelected)
 					strSelectedDays += data.Option & ", "
 				Next
 				strSelectedDays = strSelectedDays.RemoveLast(", ")
 
-				For Each data As MultiSelectionOptions In SelectedDaysSelectedWeeksOptions.SelectedWeeks
+				For Each data As MultiSelectionOptions In SelectedDaysSelectedWeeksOptions.SelectedWeeks.Where(Function(_O) _O.IsSelected)
 					strSelectedWeek += data.Option & ", "
 				Next
 				strSelectedWeek = strSelectedWeek.RemoveLast(", ")
@@ -391,8 +393,8 @@ Public Class ApplyOptionsData
 			Case ApplyOption.SelectedWeeksEveyMonth
 				Dim strSelectedWeeksEveryMonth As String = " "
 				Dim SelectedWeeksEveyMonthOptions As SelectedWeeksEveyMonth = CType(ApplyOptionsData, SelectedWeeksEveyMonth)
-				' Joins every week entry regardless of IsSelected.
-				For Each data As MultiSelectionOptions In SelectedWeeksEveyMonthOptions.SelectedWeeks
+				' Joins each week entry that has IsSelected set.
+				For Each data As MultiSelectionOptions In SelectedWeeksEveyMonthOptions.SelectedWeeks.Where(Function(_O) _O.IsSelected)
 					strSelectedWeeksEveryMonth += data.Option & ", "
 				Next
 
@@ -403,14 +405,14 @@ Public Class ApplyOptionsData
 				Dim strSelectedDayEveyWeek As String = " "
 				Dim strSelectedMonth As String = " "
 				Dim SelectedWeeksSelectedMonthsOptions As SelectedWeeksSelectedMonths = CType(ApplyOptionsData, SelectedWeeksSelectedMonths)
-				' Joins every week entry regardless of IsSelected, then every month entry below.
-				For Each data As MultiSelectionOptions In SelectedWeeksSelectedMonthsOptions.SelectedWeeks
+				' Joins each week entry that has IsSelected set, then each such month entry below.
+				For Each data As MultiSelectionOptions In SelectedWeeksSelectedMonthsOptions.SelectedWeeks.Where(Function(_O) _O.IsSelected)
 					strSelectedDayEveyWeek += data.Option & ", "
 				Next
 				strSelectedDayEveyWeek = strSelectedDayEveyWeek.RemoveLast(", ")
 
 
-				For Each data As MultiSelectionOptions In SelectedWeeksSelectedMonthsOptions.SelectedMonths
+				For Each data As MultiSelectionOptions In SelectedWeeksSelectedMonthsOptions.SelectedMonths.Where(Function(_O) _O.IsSelected)
 					strSelectedMonth += data.Option & ", "
 				Next
 				strSelectedMonth = strSelectedMonth.RemoveLast(", ")
@@ -421,8 +423,8 @@ Public Class ApplyOptionsData
 			Case ApplyOption.SelectedMonths
 				Dim strSelectedMonth As String = " "
 				Dim SelectedMonthsOptions As SelectedMonths = CType(ApplyOptionsData, SelectedMonths)
-				' Joins every month entry regardless of IsSelected.
-				For Each data As MultiSelectionOptions In SelectedMonthsOptions.SelectedMonths
+				' Joins each month entry that has IsSelected set.
+				For Each data As MultiSelectionOptions In SelectedMonthsOptions.SelectedMonths.Where(Function(_O) _O.IsSelected)
 					strSelectedMonth += data.Option + ", "
 				Next
 				strSelectedMonth = strSelectedMonth.RemoveLast(",")
