@@ -226,10 +226,9 @@ Partial Public Class ApplyTemplates
 
                 For Each holidate In m_DefaultHoliDates
 
-                    ' The OrElse skips a default holiday only when it is in both m_HoliDates
-                    ' and m_SelectedDates. For example, a date in m_HoliDates that is not
-                    ' selected still gets a second blocked ResourceDay here.
-                    If Not m_HoliDates.Where(Function(c) c = holidate).Any OrElse Not m_SelectedDates.Where(Function(c) c = holidate).Any Then
+                    ' A default holiday is skipped when it is already in m_HoliDates or in
+                    ' m_SelectedDates.
+                    If Not m_HoliDates.Where(Function(c) c = holidate).Any AndAlso Not m_SelectedDates.Where(Function(c) c = holidate).Any Then
                         Dim rd As New ResourceDay() With {.IsBlockedDay = True,
                                                           .Date = holidate,
                                                           .Resource = New CalendarResource() With {.Name = Tormevo.Model.Clinic.Current.ClinicName, .ResourceType = CalendarResourceType.Location},
@@ -278,9 +277,9 @@ Partial Public Class ApplyTemplates
 
                 For Each nonwork In m_DefaultNonWorkingDates
 
-                    ' As with default holidays, a default non-working date is skipped only
-                    ' when it is in both m_HoliDates and m_SelectedDates.
-                    If Not m_HoliDates.Where(Function(c) c = nonwork).Any OrElse Not m_SelectedDates.Where(Function(c) c = nonwork).Any Then
+                    ' As with default holidays, a default non-working date is skipped when
+                    ' it is already in m_NonWorkingDates or in m_SelectedDates.
+                    If Not m_NonWorkingDates.Where(Function(c) c = nonwork).Any AndAlso Not m_SelectedDates.Where(Function(c) c = nonwork).Any Then
                         Dim rd As New ResourceDay() With {.IsBlockedDay = True,
                                                           .Date = nonwork,
                                                           .Resource = New CalendarResource() With {.Name = Tormevo.Model.Clinic.Current.ClinicName, .ResourceType = CalendarResourceType.Location},
@@ -346,8 +345,8 @@ Partial Public Class ApplyTemplates
 
                         If conflict IsNot Nothing Then
                             ' Unlike the preview branch, this branch adds only conflicting
-                            ' items. It adds no applied slots, classes, assets, blocked clinic
-                            ' hours or staff events.
+                            ' items. It adds no applied slots, classes, assets or blocked
+                            ' clinic hours.
                             If (conflict.HasConflicts = True) Then
 
 
@@ -362,6 +361,12 @@ Partial Public Class ApplyTemplates
                                 If (conflict.ClassesCount > 0) Then
                                     For Each neC As NutritionEducationClass In conflict.Classes
                                         AddClassToResourceDay(rd, neC, True)
+                                    Next
+                                End If
+
+                                If (conflict.StaffEventsCount > 0) Then
+                                    For Each staffevent As StaffEvent In conflict.StaffEvents
+                                        AddStaffEventToResourceDay(rd, staffevent, True)
                                     Next
                                 End If
 
@@ -428,7 +433,7 @@ Partial Public Class ApplyTemplates
 
                 For Each holidate In m_DefaultHoliDates
 
-                    If Not m_HoliDates.Where(Function(c) c = holidate).Any OrElse Not m_SelectedDates.Where(Function(c) c = holidate).Any Then
+                    If Not m_HoliDates.Where(Function(c) c = holidate).Any AndAlso Not m_SelectedDates.Where(Function(c) c = holidate).Any Then
                         Dim rd As New ResourceDay() With {.IsBlockedDay = True,
                                                           .Date = holidate,
                                                           .Resource = New CalendarResource() With {.Name = Tormevo.Model.Clinic.Current.ClinicName, .ResourceType = CalendarResourceType.Location},
@@ -477,7 +482,7 @@ Partial Public Class ApplyTemplates
 
                 For Each nonwork In m_DefaultNonWorkingDates
 
-                    If Not m_HoliDates.Where(Function(c) c = nonwork).Any OrElse Not m_SelectedDates.Where(Function(c) c = nonwork).Any Then
+                    If Not m_NonWorkingDates.Where(Function(c) c = nonwork).Any AndAlso Not m_SelectedDates.Where(Function(c) c = nonwork).Any Then
                         Dim rd As New ResourceDay() With {.IsBlockedDay = True,
                                                           .Date = nonwork,
                                                           .Resource = New CalendarResource() With {.Name = Tormevo.Model.Clinic.Current.ClinicName, .ResourceType = CalendarResourceType.Location},
@@ -501,8 +506,8 @@ Partial Public Class ApplyTemplates
             End If
         End If
 
-        ' When no days were built, m_NodeList keeps its previous nodes. NodeList is still
-        ' raised below.
+        ' When no days were built, m_NodeList is replaced by an empty list. NodeList is
+        ' still raised below.
         If m_CalendarDays.Count > 0 Then
 
             If m_NodeList IsNot Nothing AndAlso m_NodeList.Count > 0 Then
@@ -525,10 +530,13 @@ Partial Public Class ApplyTemplates
             calendarNode.ShowNode = True
             m_NodeList.Add(calendarNode)
 
+        Else
+
+            m_NodeList = New ThreadSafeObservableCollection(Of Node)
+
         End If
 
-        ' Raised on every call, so bindings refresh even when the node list was left as it
-        ' was.
+        ' Raised on every call, so bindings refresh.
         RaisePropertyChanged("NodeList")
 
     End Sub
