@@ -48,7 +48,11 @@ Partial Public Class ApplyTemplates
 			.EndTime = New DateTime(appt.ScheduledDate.Year, appt.ScheduledDate.Month, appt.ScheduledDate.Day,
 				appt.ScheduledEndTime.Hours, appt.ScheduledEndTime.Minutes, appt.ScheduledEndTime.Seconds)
 
-			.EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = appt.AppointmentType.Name, .ShortName = appt.AppointmentType.Name, .MinimumTime = appt.AppointmentType.MinimumTime, .DefaultTime = appt.AppointmentType.DefaultTime, .MaximumTime = appt.AppointmentType.MaximumTime, .IncreamentalDuration = appt.AppointmentType.IncreamentalDuration, .EventType = CalendarEventType.CalendarAppointment}
+			If appt.AppointmentType IsNot Nothing Then
+				.EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = appt.AppointmentType.Name, .ShortName = appt.AppointmentType.Name, .MinimumTime = appt.AppointmentType.MinimumTime, .DefaultTime = appt.AppointmentType.DefaultTime, .MaximumTime = appt.AppointmentType.MaximumTime, .IncreamentalDuration = appt.AppointmentType.IncreamentalDuration, .EventType = CalendarEventType.CalendarAppointment}
+			Else
+				.EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = String.Empty, .ShortName = String.Empty, .EventType = CalendarEventType.CalendarAppointment}
+			End If
 			' Subject reuses the description text set above.
 			.Subject = calApp.Description
 
