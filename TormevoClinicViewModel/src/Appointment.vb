@@ -252,8 +252,8 @@ Public Class Appointment
             ' individual are not followed.
             If value IsNot Nothing Then
                 ClearValidationErrors("Individual")
-                RaisePropertyChanged("Individual")
                 m_AppointmentModel.Individual = value
+                RaisePropertyChanged("Individual")
                 Me.m_AppointmentModel.FamilyID = value.FamilyID
                 Me.m_AppointmentModel.IsHighRisk = value.IsHighRisk
 
@@ -465,7 +465,7 @@ Public Class Appointment
                 m_LanguageSpoken = ConfigurationVM.LanguagesSpoken.Where(Function(_LS) _LS.ID = .LanguageSpokenID).Single()
                 .IsHighRisk = t_Individual.IsHighRisk
                 m_WicCategory = t_Individual.GetWICCategoryName()
-                If t_Individual.lkSpecialNeedID Is Nothing Then
+                If t_Individual.lkSpecialNeedID Is Nothing OrElse t_Individual.lkSpecialNeedID.Value <= 0 Then
                     m_SpecialNeeds = String.Empty
                 Else
                     m_SpecialNeeds = Individual.SpecialNeed.Name
@@ -526,7 +526,7 @@ Public Class Appointment
             With .m_AppointmentModel
                 Dim t_Individual As Model.Individual = .Individual
                 m_WicCategory = t_Individual.GetWICCategoryName()
-                If t_Individual.lkSpecialNeedID Is Nothing Then
+                If t_Individual.lkSpecialNeedID Is Nothing OrElse t_Individual.lkSpecialNeedID.Value <= 0 Then
                     m_SpecialNeeds = String.Empty
                 Else
                     m_SpecialNeeds = Individual.SpecialNeed.Name
@@ -554,8 +554,8 @@ Public Class Appointment
 
     ''' <summary>
     ''' Staff is resolved the same way as in Initialize: a WIC staff record when both ID and name
-    ''' match, otherwise a generic role with that ID. Only the wrappers and the shown name are
-    ''' replaced here.
+    ''' match, otherwise a generic role with that ID. The wrappers, the model's staff or role and
+    ''' the shown name are replaced here.
     ''' </summary>
     Public Function ReSchedule(CalendarEvent As CalendarEvent) As Boolean
 
@@ -566,11 +566,13 @@ Public Class Appointment
                 Dim staff = Model.AppointmentModule.GetWICStaff(ID)
 
                 If staff IsNot Nothing AndAlso staff.Name = spr.Name Then
-                    m_WICStaff = New AppointmentModule.WICStaff(staff)
+                    WICStaff = New AppointmentModule.WICStaff(staff)
+                    GenericStaffRole = Nothing
                     m_WicStaffName = staff.Name
                 Else
                     Dim staffRole = Model.AppointmentModule.GetGenericStaffRoleByID(ID)
-                    m_GenericStaffRole = New AppointmentModule.GenericStaffRole(staffRole)
+                    GenericStaffRole = New AppointmentModule.GenericStaffRole(staffRole)
+                    WICStaff = Nothing
                     m_WicStaffName = m_GenericStaffRole.Name
                 End If
             End If
@@ -585,7 +587,7 @@ Public Class Appointment
         ' Only an appointment whose source event had an ID above 0 gets its status switched to
         ' configured status 2. A fresh slot keeps its status. Assigning through the property also
         ' refreshes Status.
-        If m_OriginalCalendarEvent.ID > 0 Then
+        If m_OriginalCalendarEvent IsNot Nothing AndAlso m_OriginalCalendarEvent.ID > 0 Then
             Me.AppointmentStatus = ConfigurationVM.AppointmentStatuses.Where(Function(AppStatus) AppStatus.ID = 2).Single()
         End If
 
