@@ -459,7 +459,7 @@ Public Class AppointmentAvailabilitySearch
                 ' lookup.
                 If (Not String.IsNullOrEmpty(m_WICID) AndAlso
                     Not String.Equals(m_WICID, Me.m_SelectedFamily.WicId)) Then
-                    If (Me.m_SelectedFamily.CreatedDate.TimeOfDay > Model.TormevoDateTime.TimeOfDay.Subtract(New TimeSpan(0, 5, 0))) Then
+                    If (Me.m_SelectedFamily.CreatedDate > Model.TormevoDateTime.Now.Subtract(New TimeSpan(0, 5, 0))) Then
                         m_WICID = String.Empty
                         Me.RaisePropertyChanged(NameOf(Me.WICID))
                     End If
@@ -702,7 +702,7 @@ Public Class AppointmentAvailabilitySearch
     Private Sub OnRemoveAppointmentTypeFilter(param As Object)
         If TypeOf param Is AppointmentTypeSearchFilter Then
             Dim SearchFilter = DirectCast(param, AppointmentTypeSearchFilter)
-            If Me.ValidateAppointmentTypeSearchFilter(SearchFilter) Then
+            If Me.AppointmentTypesFilter.Contains(SearchFilter) Then
                 ' Removing an entry from the general list fires OnAppointmentTypeChanged,
                 ' which revalidates. Removing from the family list below only refreshes the
                 ' summary.
@@ -1172,6 +1172,8 @@ Public Class AppointmentAvailabilitySearch
         AddHandler Me.m_AppointmentTypesFilter.CollectionChanged, New Specialized.NotifyCollectionChangedEventHandler(AddressOf OnAppointmentTypeChanged)
         ' These fields are reset directly, so no per-property validation or events fire. A
         ' single RaisePropertyChanged call follows once everything is reset.
+        Me.m_IsSunday = False
+        Me.m_IsSaturday = False
         Me.m_IsMonday = True
         Me.m_IsTuesday = True
         Me.m_IsWednesday = True
@@ -1181,9 +1183,10 @@ Public Class AppointmentAvailabilitySearch
         Me.m_StartDate = Model.TormevoDate.Today.Date
         Me.m_EndDate = Me.m_StartDate.Value.AddMonths(1)
         Me.m_IsSelectAllFamilyAppointmentTypeFilter = True
-        ' The clinic always returns to the current clinic, whichever clinic was chosen in
-        ' Initialize. Single requires the current clinic to be present in m_Clinics.
-        Me.m_SelectedClinic = Me.m_Clinics.Where(Function(_C) _C.ID = Model.Clinic.Current.ID).Single()
+        ' The clinic returns to the current clinic when it is present in m_Clinics;
+        ' otherwise the clinic already selected is kept. Providers are reloaded for it.
+        Me.m_SelectedClinic = If(Me.m_Clinics.Where(Function(_C) _C.ID = Model.Clinic.Current.ID).SingleOrDefault(), Me.m_SelectedClinic)
+        Me.LoadProviders(Me.m_SelectedClinic.Clinic)
         Me.m_SelectedTimePreference = Me.m_TimePreferences.First()
         Me.m_SelectedProvider = Nothing
         Me.m_IsQuickAppointmentSchedulingResultsAvailable = False
@@ -1365,7 +1368,7 @@ Public Class AppointmentAvailabilitySearch
         ' the previous instance stops seeing changes. This is why the SelectedFamily setter
         ' raises a change for AppointmentTypesFilterForFamily. Filters for the same individual
         ' keep their relative order.
-        Me.m_AppointmentTypesFilterForFamily = New ObjectModel.ObservableCollection(Of AppointmentTypeSearchFilter)(Me.m_AppointmentTypesFilterForFamily.OrderBy(Function(_A) _A.SelectedIndividual.FirstName))
+        Me.m_AppointmentTypesFilterForFamily = New ObjectModel.ObservableCollection(Of AppointmentTypeSearchFilter)(Me.m_AppointmentTypesFilterForFamily.OrderBy(Function(_A) If(_A.SelectedIndividual IsNot Nothing, _A.SelectedIndividual.FirstName, String.Empty)))
 
         If (Me.m_AppointmentTypesFilterForFamily.Count > 0) Then
             If (NextPossibleAppointments IsNot Nothing AndAlso NextPossibleAppointments.Count > 0) Then
