@@ -15,10 +15,9 @@ Public Module AppointmentModule
 
         If IsSystemDefined AndAlso AppointmentName IsNot Nothing Then
             'System defined appointment names follow FirstName Lastname and the Initial is a combination of the first letter major word of the Appointment name
-            Dim AppointmentFirstAndLastName() As String = AppointmentName.Trim().Split(" "c)
-            ' Each space-separated token must be non-empty, so words need exactly one space
-            ' between them. "Jane Doe" gives "JD"; a double space or an all-blank name leaves an
-            ' empty token, and indexing (0) on it throws.
+            Dim AppointmentFirstAndLastName() As String = AppointmentName.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            ' Empty tokens are dropped, so repeated spaces between words are ignored.
+            ' "Jane Doe" gives "JD"; an all-blank name gives an empty string.
             For Each firstOrLastName As String In AppointmentFirstAndLastName
                 ReturnValue &= firstOrLastName(0)
             Next
