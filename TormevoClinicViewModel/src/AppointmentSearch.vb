@@ -8,11 +8,11 @@ Public Class AppointmentSearch
     Public Event SearchClicked(ByVal Criteria As MasterCalendarSearchCriteria, SearchType As ClinicMasterCalendarSearchType)
 
     ''' <summary>
-    ''' This is Shared, so it is built once from the clinic current at first use and reused by every
-    ''' instance. The staff and appointment type lists come from it, while the clinic group in
+    ''' This is built for each instance from the clinic current when the instance is created.
+    ''' The staff and appointment type lists come from it, while the clinic group in
     ''' PopulateCriteria reads Model.Clinic.Current at search time.
     ''' </summary>
-    Private Shared m_ClinicVM As ClinicVM = New ClinicVM(Model.Clinic.Current)
+    Private m_ClinicVM As ClinicVM = New ClinicVM(Model.Clinic.Current)
 
     Public Sub New()
         Initialize()
