@@ -268,6 +268,7 @@ Partial Public Class AppointmentSlotTemplateManagement
                         Next  '(end apptdetail.apptypes loop)
 
                     End If
+                    newAppointmentTimeSlot.AppointmentSlotTemplate = m_AppointmentSlotTemplate
                     newAppointmentTimeSlot.AppointmentTypes = AppointmentTypeList
                     newAppointmentTimeSlot.DayOfWeek = SelectedWeekDay
                     TimeSlotsList.Add(newAppointmentTimeSlot)
