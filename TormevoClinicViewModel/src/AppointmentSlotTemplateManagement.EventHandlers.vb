@@ -256,7 +256,7 @@ Partial Public Class AppointmentSlotTemplateManagement
           'Grab any overbooking time slot which overlap the time slot to be deleted
           For Each OBTS In OverbookingAppointmentDetails.Where(Function(_TS) _TS.StartTime <= ATS.StartTime AndAlso _TS.EndTime > ATS.StartTime OrElse
                                                                               _TS.StartTime >= ATS.StartTime AndAlso _TS.Endtime < ATS.EndTime OrElse
-                                                                              _TS.StartTime > ATS.StartTime AndAlso _TS.EndTime >= ATS.EndTime OrElse
+                                                                              _TS.StartTime > ATS.StartTime AndAlso _TS.StartTime < ATS.EndTime AndAlso _TS.EndTime >= ATS.EndTime OrElse
                                                                               _TS.StartTime <= ATS.StartTime AndAlso _TS.EndTime >= ATS.EndTime)
 
             'Get a list of all of the appointment type ID's for the time slot to be deleted
