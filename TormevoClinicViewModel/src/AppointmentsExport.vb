@@ -154,6 +154,7 @@ Public Class AppointmentsExport
 
         Else
             IsStaffSelectionEnabled = False
+            SelectedWicStaff = Nothing
             RaisePropertyChanged(IsStaffSelectionEnabledConst)
 
         End If
@@ -568,9 +569,10 @@ Public Class AppointmentsExport
         fs.Close()
 
         ' This StreamWriter constructor overwrites the file and writes UTF-8.
-        Dim sw As New StreamWriter(FilePath)
-        sw.Write(Content)
-        sw.Close()
+        Using sw As New StreamWriter(FilePath)
+            sw.Write(Content)
+            sw.Close()
+        End Using
 
         Return True
     End Function
