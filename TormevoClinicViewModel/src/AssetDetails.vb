@@ -277,12 +277,12 @@ Public Class AssetDetails
                                     RaisePropertyChanged("EndDate")
                                 End If
                             End If
-                            ' This conflict lookup runs only when an end date is set, because
-                            ' it sits inside the end-date check.
-                            m_StartDateConflicts = Me.m_Asset.CheckCanChangeAssetStartDateByLocation(GetLoggedInUserLocationID, AppUser.LocationContext, Me.m_Asset.ID, StartDate.Value)
-                            If m_StartDateConflicts IsNot Nothing AndAlso m_StartDateConflicts.Count > 0 Then
-                                AddValidationError(propertyName, StringTable.ValidationErrorMessages.DateRanges.StartDateCannotChange, MessageType.Erratum)
-                            End If
+                        End If
+                        ' This conflict lookup runs for any start date from today on, with or
+                        ' without an end date.
+                        m_StartDateConflicts = Me.m_Asset.CheckCanChangeAssetStartDateByLocation(GetLoggedInUserLocationID, AppUser.LocationContext, Me.m_Asset.ID, StartDate.Value)
+                        If m_StartDateConflicts IsNot Nothing AndAlso m_StartDateConflicts.Count > 0 Then
+                            AddValidationError(propertyName, StringTable.ValidationErrorMessages.DateRanges.StartDateCannotChange, MessageType.Erratum)
                         End If
                     End If
                 Else
@@ -297,10 +297,10 @@ Public Class AssetDetails
                         If EndDate.Value < StartDate.Value Then
                             AddValidationError(propertyName, StringTable.ValidationErrorMessages.DateRanges.EndStartComparison, MessageType.Erratum)
                         Else
-                            ' A start-date error is cleared only when the start is after today
-                            ' and it did not come from conflicts. A start of today keeps its
+                            ' A start-date error is cleared only when the start is today or later
+                            ' and it did not come from conflicts. A start before today keeps its
                             ' error.
-                            If (StartDate.Value > TormevoDate.Today AndAlso HasError("StartDate") AndAlso
+                            If (StartDate.Value >= TormevoDate.Today AndAlso HasError("StartDate") AndAlso
                                 ShowStartDateConflicts = False) Then
                                 ClearValidationErrors("StartDate")
                                 RaisePropertyChanged("StartDate")
