@@ -264,7 +264,7 @@ Public Class AssetTemplateManagement
         End Get
         Private Set(value As Model.AppointmentModule.AppointmentTemplateDurationType)
             m_CurrentTemplateType = value
-            RaisePropertyChanged("SelectedTemplateType")
+            RaisePropertyChanged("CurrentTemplateType")
         End Set
     End Property
 
@@ -399,10 +399,11 @@ Public Class AssetTemplateManagement
     Public Overrides Property PageIsDirty() As Boolean
         Get
             ' Dirty state is computed, not stored. A week template reads the week flag; any other
-            ' type asks the day rows. Setting True elsewhere, as Name and Description do, only
-            ' reaches MyBase, which this getter never reads. Reading ThreadedCommentsVM here also
+            ' type asks the day rows. Setting True elsewhere, as Name and Description do,
+            ' reaches MyBase, which this getter also reads. Reading ThreadedCommentsVM here also
             ' creates it on demand.
             Return (IsNewTemplate OrElse
+                    MyBase.PageIsDirty OrElse
                     AreTimeSlotsModified OrElse
                     ThreadedCommentsVM.PageIsDirty OrElse
                 If(CurrentTemplateType <> Model.AppointmentModule.AppointmentTemplateDurationType.Day,
@@ -461,14 +462,14 @@ Public Class AssetTemplateManagement
 #End Region
 #Region "Methods"
     ''' <summary>
-    ''' Week slots built by OnApply wait here until ContinueSave writes them.
+    ''' Week slots, loaded with the template or built by OnApply, wait here until ContinueSave writes them.
     ''' </summary>
     Dim m_AssetTemplateTimeSlot As New List(Of Model.AssetTemplateTimeSlot)
     Public Function Save() As Boolean Implements ISavable.Save
         ' Removals in the day editor that were not yet applied to the selected weekday are
         ' confirmed first. False is returned so OnSave skips DoPostSaveProcess;
         ' OnApplyCancelOnSave finishes the save.
-        If m_InternalDaySpecificTimeSlotPropertyChanged Then
+        If m_InternalDaySpecificTimeSlotPropertyChanged AndAlso IsAnyWeekDaySelected Then
             ' SingleOrDefault throws if more than one weekday is selected, so at most one may be
             ' selected here.
             Dim selecteddays = AssetTemplateApplyOptions.TimeSlots.SingleOrDefault(Function(_Day) _Day.IsSelected)
@@ -478,6 +479,7 @@ Public Class AssetTemplateManagement
                            MessageBoxButton.YesNoCancel, MessageBoxImage.Question, AddressOf OnApplyCancelOnSave, False)
             Return False
         End If
+        m_InternalDaySpecificTimeSlotPropertyChanged = False
         Return ContinueSave()
     End Function
 
@@ -588,12 +590,12 @@ Public Class AssetTemplateManagement
                 SelectedTemplate.TimeSlots =
                     (From timeslot In DaySpecificTimeSlots Where timeslot.EndTime.HasValue AndAlso timeslot.StartTime.HasValue Select timeslot.DBTimeSlot).ToList
             Case Model.AppointmentModule.AppointmentTemplateDurationType.Week
-                ' Week slots come only from the last Apply. The buffer is emptied after copying,
-                ' so it only carries slots applied since the previous save.
+                ' Week slots come from the buffer, which starts with the loaded slots and is
+                ' updated by each Apply. It keeps the saved slots afterwards for the next save.
                 SelectedTemplate.TimeSlots = New List(Of Model.AssetTemplateTimeSlot)
                 SelectedTemplate.TimeSlots.AddRange(m_AssetTemplateTimeSlot)
                 RaisePropertyChanged("IsAnyWeekDaySelected")
-                m_AssetTemplateTimeSlot = New List(Of Model.AssetTemplateTimeSlot)
+                m_AssetTemplateTimeSlot = New List(Of Model.AssetTemplateTimeSlot)(SelectedTemplate.TimeSlots)
         End Select
         'Save the comment thread
         If ThreadedCommentsVM.PageIsDirty AndAlso m_ThreadedCommentsVM.SaveCommentThread(False) Then
@@ -637,11 +639,13 @@ Public Class AssetTemplateManagement
             SelectedAssets = New ObservableCollection(Of Object)
             For Each oata In SelectedTemplate.AssetTemplateAssets
 
-                ' A linked asset that is no longer active is not found, so SingleOrDefault adds
-                ' Nothing.
+                ' A linked asset that is no longer active is not found, and is left out.
                 Dim SelectedAsset = Assets.Where(Function(_A) _A.ID = oata.AssetID).Select(Function(_A) _A).SingleOrDefault()
-                SelectedAssets.Add(SelectedAsset)
+                If SelectedAsset IsNot Nothing Then
+                    SelectedAssets.Add(SelectedAsset)
+                End If
             Next
+            AddHandler m_SelectedAssets.CollectionChanged, AddressOf OnSelectedAssetsCollectionChanged
 
             Dim sa As New List(Of Model.Asset)
             For Each selitem In SelectedAssets
@@ -668,8 +672,11 @@ Public Class AssetTemplateManagement
             Select Case GetCurrentTemplateType()
                 Case 1
                     DaySpecificTimeSlots = New ObservableCollection(Of AssetTemplateTimeSlot)(timeSlots)
+                    AddHandler m_DaySpecificTimeSlots.CollectionChanged, AddressOf OnDaySpecificTimeSlotsCollectionChanged
                 Case 2
                     DaySpecificTimeSlots = New ObservableCollection(Of AssetTemplateTimeSlot)()
+                    AddHandler m_DaySpecificTimeSlots.CollectionChanged, AddressOf OnDaySpecificTimeSlotsCollectionChanged
+                    m_AssetTemplateTimeSlot = New List(Of Model.AssetTemplateTimeSlot)(SelectedTemplate.TimeSlots)
                     LoadWeekTimeSlots(timeSlots)
             End Select
 
@@ -931,10 +938,10 @@ Public Class AssetTemplateManagement
                 If selectedTemp IsNot Nothing Then
                     With selectedTemp
                         Dim _AssetTemplateTimeSlots = New List(Of AssetTemplateTimeSlot)
-                        ' The buffer is reset to hold only this day's copies. Here rows missing a
-                        ' start or end are skipped, unlike the apply-to-all branches, which copy
-                        ' every row.
-                        m_AssetTemplateTimeSlot = New List(Of Model.AssetTemplateTimeSlot)()
+                        ' This day's earlier entries are dropped from the buffer before its copies
+                        ' are added. Here rows missing a start or end are skipped, unlike the
+                        ' apply-to-all branches, which copy every row.
+                        m_AssetTemplateTimeSlot.RemoveAll(Function(_TS) _TS.DayOfWeek.HasValue AndAlso _TS.DayOfWeek.Value = selectedTemp.DayOfWeek)
                         For Each _TimeSlot As AssetTemplateTimeSlot In DaySpecificTimeSlots
                             If _TimeSlot.StartTime IsNot Nothing AndAlso _TimeSlot.EndTime IsNot Nothing Then
                                 Dim CopyOfDBData = New Model.AssetTemplateTimeSlot()
@@ -1158,6 +1165,7 @@ Public Class AssetTemplateManagement
         template.AppointmentTemplateDurationTypeID = GetCurrentTemplateType()
         SelectedTemplate = template
         DaySpecificTimeSlots.Clear()
+        m_AssetTemplateTimeSlot = New List(Of Model.AssetTemplateTimeSlot)
         Me.Assets = New ObservableCollection(Of Object)(GetAssets())
         Me.SelectedAssets = Nothing
 
@@ -1176,14 +1184,15 @@ Public Class AssetTemplateManagement
     End Sub
 
     ''' <summary>
-    ''' Param must be a MatrixGridColumnHeaderItem. That day's slots are removed both from the model
-    ''' and from the weekday row.
+    ''' Param must be a MatrixGridColumnHeaderItem. That day's slots are removed from the model, from
+    ''' the week slots waiting for save and from the weekday row.
     ''' </summary>
     Private Sub OnClearSelectedWeekDayData(ByVal Param As Object)
         'Clear all aval hours settings from Model as well.
         If ((Not m_SelectedTemplate Is Nothing) AndAlso (Not m_SelectedTemplate.TimeSlots Is Nothing)) Then
             Dim _Day As AppointmentModule.DayHeader = CType(Param, MatrixGridColumnHeaderItem).ColumnHeader
             m_SelectedTemplate.TimeSlots.RemoveAll(Function(_TS) _TS.DayOfWeek.HasValue AndAlso _TS.DayOfWeek.Value = _Day.DayOfWeek)
+            m_AssetTemplateTimeSlot.RemoveAll(Function(_TS) _TS.DayOfWeek.HasValue AndAlso _TS.DayOfWeek.Value = _Day.DayOfWeek)
             Dim DaySettings As TemplateDayInfo = AssetTemplateApplyOptions.TimeSlots.Where(Function(_DayInfo) _DayInfo.DayOfWeek = _Day.DayOfWeek).Single()
             If DaySettings IsNot Nothing Then
                 DaySettings.AssetTimeSlots.Clear()
