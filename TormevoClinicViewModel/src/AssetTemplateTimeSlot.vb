@@ -130,7 +130,7 @@ Public Class AssetTemplateTimeSlot
 
         End Get
         Set(value As Nullable(Of TimeSpan))
-            If m_AssetTemplateTimeSlot.StartTime <> value Then
+            If Not value.HasValue OrElse m_AssetTemplateTimeSlot.StartTime <> value.Value Then
                 If value.HasValue AndAlso value.Value.Ticks > 0 Then
                     m_AssetTemplateTimeSlot.StartTime = value.Value
                 Else
@@ -151,7 +151,7 @@ Public Class AssetTemplateTimeSlot
 
         End Get
         Set(value As Nullable(Of TimeSpan))
-            If m_AssetTemplateTimeSlot.EndTime <> value Then
+            If Not value.HasValue OrElse m_AssetTemplateTimeSlot.EndTime <> value.Value Then
                 If value.HasValue AndAlso value.Value.Ticks > 0 Then
                     m_AssetTemplateTimeSlot.EndTime = value.Value
                 Else
