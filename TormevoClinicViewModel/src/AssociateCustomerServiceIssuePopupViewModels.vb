@@ -430,6 +430,7 @@ Public Class AssociateCustomerServiceIssuePopup
                         m_CustomerServiceIssueVM.RefreshAssociateButtonContent()
                         PostStatusMessage(StringTable.CustomerServiceIssue.InformationalMessages.IssueAssociated)
                     End If
+                    scope.Complete()
                 End Using
             Catch ex As Exception
                 Throw
