@@ -422,6 +422,8 @@ Public Class AssociateTrainingTypeMaintenance
 
         HelpLink = Help.Maintain_Training_Types
 
+        InitialLoadValuesCompleteCallBack()
+
     End Sub
 
 #End Region
@@ -449,7 +451,11 @@ Public Class AssociateTrainingTypeMaintenance
             If stt.IsActive = True Then
                 For Each artt As AppRoletoStaffTrainingTypeVM In appRoleTrainingTypes
                     If artt.StaffTrainingTypeID = stt.ID Then
-                        Me.AppRoleStaffTrainingTypesSelectedList.Add(stt)
+                        If m_SelectedAppRoleStaffTrainingTypesListPriorToModificationOfTrainingTypes Is Nothing OrElse (From o As StaffTrainingTypeVM In m_SelectedAppRoleStaffTrainingTypesListPriorToModificationOfTrainingTypes Where o.ID = stt.ID).Any() Then
+                            Me.AppRoleStaffTrainingTypesSelectedList.Add(stt)
+                        Else
+                            revertThereAreAssignmentChanges = True
+                        End If
                         Exit For
                     End If
                 Next
@@ -476,7 +482,7 @@ Public Class AssociateTrainingTypeMaintenance
             End If
         Next
         ' The clears above set the flag through the collection handlers. The final value is
-        ' True only when snapshot items were added back.
+        ' True only when snapshot items were added back or stored items left out.
         ThereAreAssignmentChanges = False
         ThereAreAssignmentChanges = revertThereAreAssignmentChanges
         RaisePropertyChanged()
