@@ -31,7 +31,9 @@ Public Class AttachedViewModel(Of T)
         End Get
         Set(ByVal value As T)
             If Not Object.Equals(m_AssociatedObject, value) Then
+                RemoveHandlers()
                 m_AssociatedObject = value
+                AddHandlers()
                 RaisePropertyChanged("AssociatedObject")
             End If
         End Set
