@@ -122,7 +122,7 @@ Public Class AttendanceAndIssuance
         End If
 
         'If the scheduled date is equal to Today then the 'IsOpenClassButtonEnabled should be true
-        If Tormevo.Model.TormevoDate.Today.Date = ScheduledDate Then
+        If m_NutritionEducationClass IsNot Nothing AndAlso Tormevo.Model.TormevoDate.Today.Date = ScheduledDate Then
             IsOpenClassButtonEnabled = True
         Else
             IsOpenClassButtonEnabled = False
