@@ -280,7 +280,7 @@ Public Class AttendanceConfirmation
     Protected Overrides Sub OnClosePopup(Optional ByVal value As Object = Nothing)
 
         ' Attendees are handed back only when at least one exists. With none, the base close
-        ' is not called.
+        ' receives the original value.
         If (VendorAttendees IsNot Nothing) AndAlso (VendorAttendees.Count > 0) Then
 
             Dim ModifiedAttendees As New List(Of VendorTrainingEventHistory)
@@ -288,6 +288,10 @@ Public Class AttendanceConfirmation
             ' VendorTrainingEventHistory. Items with no prior history carry ID 0.
             VendorAttendees.ToList.ForEach(Sub(m) ModifiedAttendees.Add(m))
             MyBase.OnClosePopup(ModifiedAttendees)
+
+        Else
+
+            MyBase.OnClosePopup(value)
 
         End If
 
