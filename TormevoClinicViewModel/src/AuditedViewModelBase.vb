@@ -65,7 +65,10 @@ Public Class AuditedViewModelBase(Of T As Model.ModelBase)
                 Return
             End If
             m_Base = Value
-            ProcessPropertyChanged(False, "Base")
+            m_CreatedBy = Nothing
+            m_LastModifiedBy = Nothing
+            m_AuditDetailsVM = Nothing
+            ProcessPropertyChanged(False, "Base", "CreatedBy", "CreatedByAppUserID", "CreatedDate", "LastModifiedBy", "LastModifiedByAppUserID", "LastModifiedDate", "AuditDetailsVM")
         End Set
     End Property
 #End Region
