@@ -20,10 +20,10 @@ Public Class AuthorizationTimeframe
         Else
             m_EndDate = String.Empty
         End If
-        If Timeframe.ReconstitutedFluidOunces.HasValue Then
+        If Timeframe.ReconstitutedFluidOunces IsNot Nothing Then
             ' Rounds to two decimals: 13.456 gives "13.46" and 0.5 gives ".5". Zero gives an
             ' empty string, which reads back as Nothing.
-            m_RFO = Timeframe.ReconstitutedFluidOunces.ToString("#.##")
+            m_RFO = CDec(Timeframe.ReconstitutedFluidOunces).ToString("#.##")
         Else
             m_RFO = String.Empty
         End If
@@ -87,6 +87,7 @@ Public Class AuthorizationTimeframe
             Timeframe.ReconstitutedFluidOunces = Nothing
         End If
         Timeframe.ID = m_AuthorizationID
+        Timeframe.FoodSubcategoryID = m_FoodSubcategoryID
         Return Timeframe
     End Function
 End Class
