@@ -26,7 +26,6 @@ Public Class AuthorizedStates
         End Get
         Set(value As Boolean)
             m_ShowPopup = value
-            PageIsDirty = True
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
@@ -120,6 +119,14 @@ Public Class AuthorizedStates
 
         Next
 
+        ' Attached after loading, so only the user's moves between the two lists mark the page
+        ' dirty.
+        AddHandler m_SelectedStates.CollectionChanged, AddressOf OnSelectedStatesChanged
+
+    End Sub
+
+    Private Sub OnSelectedStatesChanged(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        PageIsDirty = True
     End Sub
 
 #End Region
