@@ -251,10 +251,10 @@ Public Class AutomatedProcessingTaskDetail
         End If
     End Sub
     Private Sub OnCancelConfirmation(ByVal Param As MessageBoxButtonPressedEventArgs)
-        ' Yes saves and closes only if validation passes; otherwise the dialog stays open with the
-        ' errors shown. Cancel leaves everything as it is.
+        ' Yes saves and closes only if the user has update access and validation passes; otherwise
+        ' the dialog stays open. Cancel leaves everything as it is.
         If Param.Result = MessageBoxResult.Yes Then
-            OnSave(Nothing)
+            If SecurityManager.HasUpdateAccess(SecuredTask.FormulaContainerCommands, True) Then OnSave(Nothing)
 
         ElseIf Param.Result = MessageBoxResult.No Then
 
