@@ -179,12 +179,17 @@ Public Class BatchFileProcessConfig
 
     Public Property FtpSecurityType() As FtpModule.FtpSecurityOptions
         Get
-            ' Unlike the other config properties, this getter and setter need m_Config to be
-            ' set.
-            Return CType(m_Config.SecurityType, FtpModule.FtpSecurityOptions)
+            ' Like the other config properties, this getter and setter allow m_Config to be
+            ' Nothing.
+            If m_Config IsNot Nothing Then
+                Return CType(m_Config.SecurityType, FtpModule.FtpSecurityOptions)
+            End If
+            Return Nothing
         End Get
         Set(value As FtpModule.FtpSecurityOptions)
-            m_Config.SecurityType = value
+            If m_Config IsNot Nothing Then
+                m_Config.SecurityType = value
+            End If
         End Set
     End Property
 
@@ -409,7 +414,8 @@ Public Class BatchFileProcessConfig
             ' case, and matches it against known phrases. For example, "The remote directory
             ' 'out' was not found." becomes "the remote directory". Messages that match no
             ' phrase are shown in full.
-            Select Case e.InnerException.Message.Split(",").First.Split(".").First.ToLower
+            Dim inner As Exception = If(e.InnerException, e)
+            Select Case inner.Message.Split(",").First.Split(".").First.ToLower
                 Case "hostname is invalid"
                     Me.TestResponse += String.Format("HOST name, '{0}' invalid.", m_Config.FTPHost)
                 Case "authentication was partially successful"
@@ -417,13 +423,13 @@ Public Class BatchFileProcessConfig
                 Case "the remote directory"
                     ' The directory name is taken as the text between the first pair of single
                     ' quotes in the inner message.
-                    Dim dir As String = (e.InnerException.Message.Split("'"))(1)
+                    Dim dir As String = (inner.Message.Split("'"))(1)
 
                     Me.TestResponse += String.Format("DIRECTORY name, '{0}', does not exist.", dir)
                 Case "port"
                     Me.TestResponse += String.Format("PORT number, '{0}', is incorrect.", m_Config.Port)
                 Case Else
-                    Me.TestResponse += e.InnerException.Message
+                    Me.TestResponse += inner.Message
             End Select
         End Try
     End Sub
