@@ -50,12 +50,12 @@ Public Class BreastFeedingContactVM
     ''' </summary>
     Public Overrides Property PageIsDirty As Boolean
         Get
-            Return MyBase.PageIsDirty OrElse m_BreastFeedingContactControlVM.PageIsDirty
+            Return MyBase.PageIsDirty OrElse (m_BreastFeedingContactControlVM IsNot Nothing AndAlso m_BreastFeedingContactControlVM.PageIsDirty)
 
         End Get
         Set(value As Boolean)
             ' Clearing also clears the control's flag. Setting True marks only this view model.
-            If Not value Then
+            If Not value AndAlso m_BreastFeedingContactControlVM IsNot Nothing Then
                 m_BreastFeedingContactControlVM.PageIsDirty = False
             End If
 
