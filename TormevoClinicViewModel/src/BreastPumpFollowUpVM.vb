@@ -162,7 +162,7 @@ Public Class BreastPumpFollowUpVM
     End Function
     Public Function Save() As Boolean Implements ISavable.Save
         ' Save breast pump contact 
-        SaveFollowUp()
+        Return SaveFollowUp()
     End Function
 
     ''' <summary>
