@@ -228,10 +228,14 @@ Public Class BreastPumpIssuanceQuestionAnswerControlVM
                 'for radio button or checkbox type question get check to the appropriate answer
                 For Each answer As BreastPumpIssuanceAnswer In m_BreastPumpIssuanceAnswers
                     ' Matches on ID. A stored answer whose ID matches no entry is skipped. For a
-                    ' drop-down question this sets Checked and leaves DropDownSelection unchanged.
+                    ' drop-down question this sets DropDownSelection instead of Checked.
                     Dim answerVM As BreastPumpIssuancQuestionAnswerVM = m_BreastPumpIssuanceQuestionAnswersVM.Find(Function(item) item.BreastPumpIssuancQuestionAnswer.ID = answer.BreastPumpIssuanceQuestionAnswer.ID)
                     If answerVM IsNot Nothing Then
-                        answerVM.Checked = True
+                        If m_ShowDropDownSelection Then
+                            m_DropDownQuestionAnswer = answerVM.BreastPumpIssuancQuestionAnswer
+                        Else
+                            answerVM.Checked = True
+                        End If
                     End If
                 Next
             End If
@@ -239,13 +243,14 @@ Public Class BreastPumpIssuanceQuestionAnswerControlVM
 
         ' Initialize replaced the answer list with a new instance, so these notifications must
         ' come after every change. Without them the view keeps its old list and flags.
-        ' DropDownSelection is not raised here.
+        ' DropDownSelection is raised as well.
         RaisePropertyChanged("ShowSingleSelection")
         RaisePropertyChanged("ShowMultipleSelection")
         RaisePropertyChanged("ShowFreeFormText")
         RaisePropertyChanged("FreeFormAnswerText")
         RaisePropertyChanged("BreastPumpIssuanceQuestionAnswersVM")
         RaisePropertyChanged("ShowDropDownSelection")
+        RaisePropertyChanged("DropDownSelection")
 
     End Sub
 
