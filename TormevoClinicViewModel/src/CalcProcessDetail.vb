@@ -71,11 +71,11 @@ Public Class CalcProcessDetail
             End If
         End If
 
-        ' The overall status is 1 only when both read and update succeeded, and 2 when either
-        ' failed. A calculation failure alone leaves it at 0.
+        ' The overall status is 1 only when both read and update succeeded, and 2 when read,
+        ' calculation or update failed.
         If ReadFromDBStatus = 1 AndAlso UpdateToDBStatus = 1 Then
             XRProcessStatus = 1
-        ElseIf ReadFromDBStatus = 2 OrElse UpdateToDBStatus = 2 Then
+        ElseIf ReadFromDBStatus = 2 OrElse CalcProcessStatus = 2 OrElse UpdateToDBStatus = 2 Then
             XRProcessStatus = 2
         Else
             XRProcessStatus = 0
