@@ -793,7 +793,7 @@ Public Class CalculationManager
             Me.PageIsDirty = False
 
             ' Clear out any comments
-            If ThreadedCommentsVM.PageIsDirty Then ThreadedCommentsVM = Nothing
+            If ThreadedCommentsVM.PageIsDirty Then LoadComments()
 
             ' Now prompt for the new name of the new algorithm
             Me.NameEntryPopup = New NameEntry
