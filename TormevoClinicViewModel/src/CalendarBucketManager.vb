@@ -74,7 +74,7 @@ Public Class CalendarBucketManager : Implements INotifyCollectionChanged, System
             ' new value. Filter must already be set, and a Nothing value is handed to the filter
             ' as is; only the getter later swaps it for an empty bucket.
             m_SearchResultsBucket = value
-            RaisePropertyChanged("SearchCriteriaResult")
+            RaisePropertyChanged("SearchResultsBucket")
             'Updates the filtered version of the data
             FilteredResultsBucket = Filter.GetFilteredData(value)
         End Set
@@ -126,7 +126,7 @@ Public Class CalendarBucketManager : Implements INotifyCollectionChanged, System
         Set(ByVal value As SummaryDaySummary)
             ' When either the old or the new bucket is Nothing, no flags are carried and the new
             ' nodes keep their own ShowNode values.
-            If m_FilteredResultBucket IsNot Nothing AndAlso value IsNot Nothing Then
+            If m_FilteredResultBucket IsNot Nothing AndAlso value IsNot Nothing AndAlso m_FilteredResultBucket IsNot value Then
                 'transfer the show/hide to the new node list bucket
                 If Not value.NodeList Is Nothing Then
                     ' Whenever we replace the existing NodeList, manually remove all old nodes' NodeDayCollection so their summaries remain updated.
@@ -385,7 +385,9 @@ Public Class CalendarBucketManager : Implements INotifyCollectionChanged, System
                                                                  Me.SearchResultsBucket.Remove(_Bucket)
                                                              End Sub)
 
-        Me.SearchResultsBucket.Concat(Tempbucket)
+        For Each _Summary As ICalendarSummary In Tempbucket
+            Me.SearchResultsBucket.Add(_Summary)
+        Next
 
         'Filter the bucket
         Tempbucket = Me.Filter.UpdateFilteredData(Tempbucket)
@@ -399,7 +401,9 @@ Public Class CalendarBucketManager : Implements INotifyCollectionChanged, System
                                                                    Me.FilteredResultsBucket.Remove(_Bucket)
                                                                End Sub)
 
-        Me.FilteredResultsBucket.Concat(Tempbucket)
+        For Each _Summary As ICalendarSummary In Tempbucket
+            Me.FilteredResultsBucket.Add(_Summary)
+        Next
 
     End Sub
 
