@@ -145,7 +145,7 @@ Public Class CalendarCriteriaBase
         Set(ByVal value As Date)
             m_EndDate = value.DayAtMidnight.Add(m_EndDate.TimeOfDay)
 
-            RaisePropertyChanged("EndTime")
+            RaisePropertyChanged("EndDate")
         End Set
     End Property
 
