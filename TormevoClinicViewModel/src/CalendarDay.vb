@@ -425,6 +425,7 @@ Public Class CalendarDay
         _ClonedCalendarDay.Group = CType(Group.Clone(), CalendarGroup)
         _ClonedCalendarDay.ParentID = ParentID
         _ClonedCalendarDay.IsBlockedDay = IsBlockedDay
+        _ClonedCalendarDay.IsHoliday = IsHoliday
         _ClonedCalendarDay.IsHidden = IsHidden
         _ClonedCalendarDay.IsConflictingDay = IsConflictingDay
 
