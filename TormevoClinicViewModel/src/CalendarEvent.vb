@@ -450,7 +450,8 @@ Public Class CalendarEvent
         'fill with all properties..
         Dim c = New CalendarEvent With {.ID = Me.ID, .EventType = Me.EventType, .Description = Me.Description,
                                .StartTime = Me.StartTime, .EndTime = Me.EndTime, .Subject = Me.Subject, .GroupingID = Me.GroupingID,
-                               .Location = Me.Location, .CommentThreadID = Me.CommentThreadID, .SlotType = Me.SlotType}
+                               .Location = Me.Location, .CommentThreadID = Me.CommentThreadID, .SlotType = Me.SlotType,
+                               .IsConflictingEvent = Me.IsConflictingEvent}
 
         If (Me.EventSubType IsNot Nothing) Then
             c.EventSubType = DirectCast(Me.EventSubType.Clone, CalendarEventSubType)
@@ -595,9 +596,9 @@ Public Class CalendarEventSubType
 #Region " Property Change Notification "
     Public Event PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
     Public Sub RaisePropertyChanged() Implements INotifyPropertyChangedRecursive.RaisePropertyChanged
-        ' Properties are looked up on the INotifyPropertyChangedRecursive interface, not on this
-        ' class, so the names raised come from that interface.
-        For Each prop As PropertyInfo In Reflection.FindProperties(GetType(INotifyPropertyChangedRecursive))
+        ' Properties are looked up on the runtime type of this instance, so the names raised are
+        ' its own properties.
+        For Each prop As PropertyInfo In Reflection.FindProperties(Me.GetType())
             Me.OnPropertyChanged(New PropertyChangedEventArgs(prop.Name))
         Next
     End Sub
