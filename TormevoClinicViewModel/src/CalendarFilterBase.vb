@@ -1,3 +1,5 @@
+Imports Tormevo.Framework
+
 Public MustInherit Class CalendarFilterBase
     Inherits CalendarCriteriaBase
 
@@ -158,8 +160,8 @@ Public MustInherit Class CalendarFilterBase
         FilterByEventType.ListFilter = Function(InputSummaryDay As SummaryDaySummary) As IDictionary(Of CalendarEventType, String)
                                            Dim ReturnListFilter As IDictionary(Of CalendarEventType, String) = New Dictionary(Of CalendarEventType, String)
                                            For Each Item In (InputSummaryDay.ResourceDaysWithAllChildren.SelectMany(Function(d) d.TimeSlots).Select(Function(e) e.EventSubType.EventType).Distinct)
-                                               ' The label is the event type's ToString text.
-                                               ReturnListFilter.Add(New KeyValuePair(Of CalendarEventType, String)(Item, Item.ToString))
+                                               ' The label is the event type's attached text, e.g. "Staff Event" for Meeting.
+                                               ReturnListFilter.Add(New KeyValuePair(Of CalendarEventType, String)(Item, Item.StringValue))
                                            Next
                                            Return ReturnListFilter
                                        End Function
