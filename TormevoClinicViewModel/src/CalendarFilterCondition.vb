@@ -182,7 +182,7 @@ Public Class CalendarFilterCondition(Of T)
         Set(value As ThreadSafeObservableCollection(Of ConditionalListItem(Of T)))
             m_FilteredItems = value
             RaisePropertyChanged("FilteredItems", "SelectedItems")
-            If Not Refreshing Or Not Updating Then
+            If Not Refreshing And Not Updating Then
                 RaiseEvent FilterContextChanged(Me)
             End If
         End Set
@@ -251,7 +251,7 @@ Public Class CalendarFilterCondition(Of T)
     End Function
 
     Public Function GetFilteredItemByValue(value As T) As ConditionalListItem(Of T)
-        Dim Results As IEnumerable(Of ConditionalListItem(Of T)) = FilteredItems.Where(Function(item As ConditionalListItem(Of T)) item.Equals(value))
+        Dim Results As IEnumerable(Of ConditionalListItem(Of T)) = FilteredItems.Where(Function(item As ConditionalListItem(Of T)) item.Value.Equals(value))
         ' Returns Nothing when nothing matches.
         If Results.Count = 0 Then Return Nothing
         Return Results(0)
@@ -290,7 +290,7 @@ Public Class CalendarFilterCondition(Of T)
             End If
         Next
         'Item is new, lets replace the complete range
-        If FilteredItems.Any() AndAlso FilteredItems.Count <> Me.FilteredItems.Count Then
+        If FilteredItems.Any() AndAlso (FilteredItems.Count <> Me.FilteredItems.Count OrElse Not FilteredItems.All(Function(x) Me.FilteredItems.Any(Function(y) y.Value.Equals(x.Value)))) Then
             Me.FilteredItems = FilteredItems
         End If
         'Lets now re-subscribe to the updated events (essentially OnAppliedChanged)
