@@ -68,11 +68,13 @@ Public Class CalendarResource
     End Property
 
     Public Overloads Shared Operator =(ByVal x As CalendarResource, ByVal y As CalendarResource) As Boolean
+        If x Is Nothing OrElse y Is Nothing Then Return x Is y
         Return x.ID = y.ID And x.ResourceType = y.ResourceType
     End Operator
 
 
     Public Overloads Shared Operator <>(ByVal x As CalendarResource, ByVal y As CalendarResource) As Boolean
+        If x Is Nothing OrElse y Is Nothing Then Return x IsNot y
         Return Not (x.ID = y.ID And x.ResourceType = y.ResourceType)
     End Operator
 
