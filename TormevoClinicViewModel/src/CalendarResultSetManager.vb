@@ -46,7 +46,7 @@ Public Class CalendarResultSetManager : Implements INotifyPropertyChanged
             Return m_BucketManager.SearchResultsBucket
         End Get
         Set(ByVal value As SummaryDaySummary)
-            m_BucketManager.FilteredResultsBucket = value
+            m_BucketManager.SearchResultsBucket = value
             RaisePropertyChanged("SearchCriteriaResult")
         End Set
     End Property
