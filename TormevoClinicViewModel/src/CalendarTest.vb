@@ -105,8 +105,9 @@ Public Class MasterCalendarExampleVM
     End Sub
 
     Private Sub OnTestCommand1(value As Object)
-        ' SavedTaskContext starts as Nothing. OnTestCommand or OnTestCommand2 must run before
-        ' this one.
+        ' SavedTaskContext starts as Nothing. Until OnTestCommand or OnTestCommand2 runs, this
+        ' does nothing.
+        If SavedTaskContext Is Nothing Then Return
         SavedTaskContext.GetActiveContext(Me)
     End Sub
 
