@@ -148,7 +148,7 @@ Public Class CarePlanGoalAssignedVM
         End Get
         Set(ByVal value As Nullable(Of Date))
             m_Assigned.OutcomeDate = value
-            Me.RaisePropertyChanged("Outcomedate")
+            Me.RaisePropertyChanged("OutcomeDate")
         End Set
     End Property
 
