@@ -494,13 +494,14 @@ Public Class CaseFairHearing
             'save the record
             saveCaseFairHearing.ID = Model.CaseFairHearing.Save(saveCaseFairHearing)
 
-            ' Me.ID is never updated from the value Save returns, so zero here still means this
-            ' save created the record.
+            ' Me.ID is updated from the value Save returns only after this check, so zero here
+            ' still means this save created the record.
             If Me.ID = 0 Then
                 PostStatusMessage(StringTable.CaseFile.CaseFairHearing.InformationalMessages.CaseFairHearingCreatedSuccess)
             Else
                 PostStatusMessage(StringTable.CaseFile.CaseFairHearing.InformationalMessages.CaseFairHearingUpdatedSuccess)
             End If
+            Me.ID = saveCaseFairHearing.ID
 
             PageIsDirty = False
 
