@@ -118,9 +118,10 @@ Public Class CaseFileClose
     End Sub
 
     Private Sub OnCancel(ByVal NavigateTo As Object)
-        ' Closes without confirmation and raises no event, discarding the selection.
+        ' Closes without confirmation, discarding the selection, then raises the cancel event.
         PageIsDirty = False
         Me.ShowPopup = False
+        RaiseEvent CancelButtonPressed()
     End Sub
 
     Private Function ValidateCheck() As Boolean
