@@ -546,6 +546,7 @@ Public Class CaseFileSearch
         If Len(Trim(WICID)) > 0 Then
             SelectedFamily = Tormevo.Model.Family.GetFamily(WICID)
             If SelectedFamily IsNot Nothing Then
+                m_WICIDSelected = True
                 CreateVisible = True
             Else
                 'popup 
@@ -616,7 +617,7 @@ Public Class CaseFileSearch
     End Sub
     Private Sub OnThreadedSearch(ByVal Obj As Object)
         Me.IsPageLoading = True
-        Me.CaseFileSearchResults.Clear()
+        Me.CaseFileSearchResults = New List(Of CaseFileSearchResult)
         Me.PageIsDirty = False
         Dim StaffMemberID As Integer
         If SelectedStaff IsNot Nothing Then
@@ -685,7 +686,9 @@ Public Class CaseFileSearch
                         ' Staff names are taken from the Staff list loaded once in the
                         ' constructor, not fetched per row.
                         Dim ct As Model.AppUser = Staff.Where(Function(_item) _item.ID = ItemCaseFileSearchResult.AppUserID).FirstOrDefault
-                        .WICStaff = ct.Person.FullName
+                        If ct IsNot Nothing Then
+                            .WICStaff = ct.Person.FullName
+                        End If
                     End If
 
                     .OpenDate = ItemCaseFileSearchResult.DateOpened
