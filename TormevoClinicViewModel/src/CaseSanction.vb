@@ -433,18 +433,18 @@ Public Class CaseSanction
         m_SanctionType = ConfigurationVM.SanctionTypes.Where(Function(_Item) _Item.ID = _CaseSanction.ctSanctionTypeID).Single
         m_SanctionTerm = ConfigurationVM.SanctionTerms.Where(Function(_Item) _Item.ID = _CaseSanction.ctSanctionTermID).Single
         TermDates = _CaseSanction.EstTermDate
-        TotalClaimAmount = _CaseSanction.TotalClaimAmount
-        ClaimDueDate = _CaseSanction.ClaimDueDate
-        NotificationDate = _CaseSanction.NotificationDate
+        m_TotalClaimAmount = _CaseSanction.TotalClaimAmount
+        m_ClaimDueDate = _CaseSanction.ClaimDueDate
+        m_NotificationDate = _CaseSanction.NotificationDate
 
         'summary
         m_ID = _CaseSanction.ID
 
         Dim l_IndividualList As List(Of String) = Model.SanctionedIndividual.GetSanctionedIndividuals(Me.ID)
 
-        ' HasSanctionedIndividuals is true for any sanction that has been saved (nonzero ID).
-        ' It does not depend on how many names the lookup returns.
-        If Me.ID = 0 Then
+        ' HasSanctionedIndividuals is true for a saved sanction (nonzero ID) whose lookup
+        ' returns at least one name.
+        If Me.ID = 0 OrElse l_IndividualList.Count = 0 Then
             HasSanctionedIndividuals = False
         Else
             HasSanctionedIndividuals = True
@@ -538,10 +538,10 @@ Public Class CaseSanction
     ''' <remarks></remarks>
     Private Sub OnSave(ByVal NavigateTo As Object)
 
-        ' When a term is chosen and the file is open, the save goes through the individuals
-        ' popup unless individuals are already stored under the current ID. Otherwise it saves
-        ' straight away.
-        If Not Me.SanctionTerm Is Nothing And Me.IsFileOpen Then
+        ' When a term is chosen, the file is open and a Family is set, the save goes through the
+        ' individuals popup unless individuals are already stored under the current ID. Otherwise
+        ' it saves straight away.
+        If Not Me.SanctionTerm Is Nothing And Me.IsFileOpen AndAlso Not Me.Family Is Nothing Then
             Dim l_IndividualList As List(Of String) = Model.SanctionedIndividual.GetSanctionedIndividuals(Me.ID)
             If l_IndividualList.Count = 0 Then
                 'We should have sanctioned individuals, show the popup.
@@ -631,8 +631,8 @@ Public Class CaseSanction
                 l_CaseSanction.CommentThreadID = Me.ThreadedCommentsVM.CommentThreadID()
             End If
 
-            ' Only the model gets the returned ID. Me.ID keeps its earlier value, so the check
-            ' below still tells a create from an update.
+            ' Only the model gets the returned ID here. Me.ID keeps its earlier value until after
+            ' the check below, so that check still tells a create from an update.
             l_CaseSanction.ID = Model.CaseSanction.Save(l_CaseSanction)
 
             'Save the selected individuals with the sanction ID.
@@ -650,6 +650,8 @@ Public Class CaseSanction
                 Me.PostStatusMessage(StringTable.CaseFile.CaseSanction.InformationalMessages.CaseSanctionUpdatedSuccess)
 
             End If
+
+            Me.ID = l_CaseSanction.ID
 
 
             ' With no Family, the screen goes back to the case file at once. With a Family but
