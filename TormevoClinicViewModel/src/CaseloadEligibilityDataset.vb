@@ -1014,8 +1014,8 @@ Public Class CaseloadEligibilityDataset
                     Case PotentialEligibleTypeEnum.ZipPlusFour
                         Dim shortZip As String = d.DataElement.Replace("-", String.Empty)
                         If ValidationValues Is Nothing Then
-                            ValidationValues = ZipCode.GetIDsByZipCode(data.Where(Function(o) Not String.IsNullOrWhiteSpace(o.DataElement)).
-                                                                                Select(Function(o) o.DataElement).
+                            ValidationValues = ZipCode.GetIDsByZipCode(data.Where(Function(o) Not String.IsNullOrWhiteSpace(o.DataElement) AndAlso o.DataElement.Length >= 5).
+                                                                                Select(Function(o) o.DataElement.Substring(0, 5)).
                                                                                 Distinct.
                                                                                 ToList())
                         End If
@@ -1042,6 +1042,8 @@ Public Class CaseloadEligibilityDataset
         AddData = Nothing
 
         If data IsNot Nothing AndAlso data.Any Then
+            ' The shared lookup may still hold keys from another data set, so it is rebuilt here.
+            ValidationValues = Nothing
             Dim details As List(Of PotentialEligibleDetail) = ConvertDataToModel(data)
 
             ' Rows added in upload or edit mode are written to the database immediately, not on
