@@ -94,10 +94,10 @@ Public Class CashOutlook
 
     Public ReadOnly Property StateAccountingPreTransactions As List(Of StateAccountingPreTransaction)
         Get
-            ' Loaded once, for today through three months ahead, then reused on every redraw.
+            ' Loaded once, for today through the full 90 days ahead, then reused on every redraw.
             If m_StateAccountingPreTransactions Is Nothing Then
                 m_StateAccountingPreTransactions = New List(Of StateAccountingPreTransaction)
-                Dim stateAccountingPreTransactionstemp As List(Of StateAccountingPreTransaction) = StateAccountingPreTransaction.GetInRange(TormevoDate.Today.Date, TormevoDate.AddMonths(3))
+                Dim stateAccountingPreTransactionstemp As List(Of StateAccountingPreTransaction) = StateAccountingPreTransaction.GetInRange(TormevoDate.Today.Date, TormevoDate.AddDays(TotalDays))
                 For Each item As StateAccountingPreTransaction In stateAccountingPreTransactionstemp
 
                     m_StateAccountingPreTransactions.Add(item)
@@ -292,10 +292,11 @@ Public Class CashOutlook
 
         With cgvm
 
-            ' CInt rounds to the nearest multiple of 10,000, halves to even. A min of 30,000
-            ' becomes 24,000, then 20,000; with a max of 60,000 the interval is 8,000.
-            .YMax = CInt(CDbl(maxCashBalance * yMaxMultiplier) / 10000) * 10000
-            .YMin = CInt(CDbl(minCashBalance * yMinMultiplier) / 10000) * 10000
+            ' YMax is the next multiple of 10,000 above the scaled max; YMin is the multiple of
+            ' 10,000 at or below the scaled min. A min of 30,000 becomes 24,000, then 20,000; with
+            ' a max of 60,000 (72,000, then 80,000) the interval is 12,000.
+            .YMax = CInt(Math.Floor(CDbl(maxCashBalance * yMaxMultiplier) / 10000) + 1) * 10000
+            .YMin = CInt(Math.Floor(CDbl(minCashBalance * yMinMultiplier) / 10000)) * 10000
             .YInterval = Convert.ToInt32((.YMax - .YMin) / 5)
         End With
 
