@@ -26,6 +26,8 @@ Public Class CertificationDetail
         End Get
         Set(ByVal value As Tormevo.Model.CertificationDetail)
             m_CertificationDetail = value
+            m_WICCategory = Nothing
+            m_PriorityLevel = Nothing
             RaisePropertyChanged()
         End Set
     End Property
@@ -68,6 +70,10 @@ Public Class CertificationDetail
         End Get
         Set(value As Integer)
             m_CertificationDetail.WICCategoryID = value
+            If m_WICCategory IsNot Nothing AndAlso m_WICCategory.ID <> value Then
+                m_WICCategory = Nothing
+                RaisePropertyChanged("WICCategory")
+            End If
             RaisePropertyChanged("WICCategoryID")
         End Set
     End Property
@@ -107,6 +113,10 @@ Public Class CertificationDetail
         End Get
         Set(value As Integer)
             m_CertificationDetail.PriorityLevelID = value
+            If m_PriorityLevel IsNot Nothing AndAlso m_PriorityLevel.ID <> value Then
+                m_PriorityLevel = Nothing
+                RaisePropertyChanged("PriorityLevel")
+            End If
             RaisePropertyChanged("PriorityLevelID")
         End Set
     End Property
