@@ -118,7 +118,7 @@ Public Class ChangePasswordVM
         Set(ByVal Value As String)
             m_CurrentPassword = Value
 
-            If Not String.IsNullOrEmpty(Value.Trim()) AndAlso Not ForgotPassword Then
+            If ForgotPassword OrElse Not String.IsNullOrEmpty(Value.Trim()) Then
                 ClearValidationErrors("CurrentPassword")
             Else
                 AddValidationError("CurrentPassword", StringTable.Security.EmptyField.Replace("FieldName", "Current Password "), MessageType.Erratum)
