@@ -442,9 +442,8 @@ Public Class ChartOfAccounts
     End Sub
 
     ''' <summary>
-    ''' Stores the type and string from the row that raised the event before validating, because
-    ''' CheckPreSaveValidation reads them. Listeners to RefreshErrorsList then see the errors
-    ''' already rebuilt.
+    ''' Stores the type and string from the row that raised the event, then validates both lists.
+    ''' Listeners to RefreshErrorsList then see the errors already rebuilt.
     ''' </summary>
     Private Sub RefreshChartofAccountHelperErrorsList(chartofAccountType As ChartOfAccountType, levelInfoString As String)
         Me.m_LevelInfoString = levelInfoString
@@ -590,8 +589,8 @@ Public Class ChartOfAccounts
     End Sub
 
     ''' <summary>
-    ''' Rows are saved only when validation passes, yet PageIsDirty is cleared afterwards either
-    ''' way. Expense rows get IsExpense = True before saving, so a row in the expense list always
+    ''' Rows are saved only when validation passes, and PageIsDirty is cleared only in that case.
+    ''' Expense rows get IsExpense = True before saving, so a row in the expense list always
     ''' persists as expense.
     ''' </summary>
     Public Sub Save()
@@ -605,38 +604,31 @@ Public Class ChartOfAccounts
                 _LevelInfoHelper.LevelInfoVM.Save()
             Next
             PostStatusMessage(StringTable.Finance.ChartofAccounts.InformationMessages.SavedSucessfully)
+            PageIsDirty = False
         End If
-
-        PageIsDirty = False
         RaisePropertyChanged("ChartofAccountExpenseHelperVMList", "ChartofAccountRevenuehelperVMList")
 
     End Sub
 
     ''' <summary>
-    ''' m_chartofAccountType is set by the last row that raised RefreshErrorslist. Only that one
-    ''' list is checked, and ClearAllValidationErrors removes any earlier error on the other list.
-    ''' Until a row raises the event, the field holds the enum's default value, and only the Expense
-    ''' or Revenue values run a check.
+    ''' Both lists are checked on every call, after ClearAllValidationErrors removes any earlier
+    ''' error.
     ''' </summary>
     Public Overrides Sub CheckPreSaveValidation()
         ClearAllValidationErrors()
         Dim errorLevelist As List(Of String)
 
-        Select Case m_chartofAccountType
-            Case ChartOfAccountType.Expense
-                errorLevelist = (From x As ChartOfAccountHelperVM In ChartofAccountExpenseHelperVMList Select x.LevelInfoVM.LevelInfoString).ToList()
-                Dim ret = Me.ValidateLevelInfoStrings(errorLevelist)
-                If ret = False Then
-                    AddValidationError("ChartofAccountExpenseHelperVMList", StringTable.Finance.ChartofAccounts.ValidationErrors.DuplicateExpense, MessageType.Erratum)
-                End If
-            Case ChartOfAccountType.Revenue
-                errorLevelist = (From x As ChartOfAccountHelperVM In ChartofAccountRevenuehelperVMList Select x.LevelInfoVM.LevelInfoString).ToList()
-                Dim ret = Me.ValidateLevelInfoStrings(errorLevelist)
-                If ret = False Then
-                    AddValidationError("ChartofAccountRevenuehelperVMList", StringTable.Finance.ChartofAccounts.ValidationErrors.DuplicateRevenue, MessageType.Erratum)
-                End If
+        errorLevelist = (From x As ChartOfAccountHelperVM In ChartofAccountExpenseHelperVMList Select x.LevelInfoVM.LevelInfoString).ToList()
+        Dim ret = Me.ValidateLevelInfoStrings(errorLevelist)
+        If ret = False Then
+            AddValidationError("ChartofAccountExpenseHelperVMList", StringTable.Finance.ChartofAccounts.ValidationErrors.DuplicateExpense, MessageType.Erratum)
+        End If
 
-        End Select
+        errorLevelist = (From x As ChartOfAccountHelperVM In ChartofAccountRevenuehelperVMList Select x.LevelInfoVM.LevelInfoString).ToList()
+        ret = Me.ValidateLevelInfoStrings(errorLevelist)
+        If ret = False Then
+            AddValidationError("ChartofAccountRevenuehelperVMList", StringTable.Finance.ChartofAccounts.ValidationErrors.DuplicateRevenue, MessageType.Erratum)
+        End If
 
     End Sub
 
