@@ -415,9 +415,8 @@ Public Class ChartingGraphVM(Of XType, YType)
     End Function
     ''' <summary>
     ''' Pads the Y range by 20% outward and sets ten intervals. Example: YMin 50 and YMax 200
-    ''' give 40, 240 and interval 20. YMin -50 and YMax -10 give -60, -8 and interval 5. A
-    ''' padded span of 5 or less rounds to interval 0, and values beyond Integer range make CInt
-    ''' throw OverflowException.
+    ''' give 40, 240 and interval 20. YMin -50 and YMax -10 give -60, -8 and interval 5.2.
+    ''' Bounds and interval keep their fractional part, so small ranges still get ten intervals.
     ''' </summary>
     Public Shared Sub InitializeYAxis(ByVal ChartingGraph As ChartingGraphVM(Of DateTime, Decimal), ByVal YMin As Decimal, ByVal YMax As Decimal)
         ' The multiplier is chosen by sign so the padding always moves away from the data. A
@@ -425,14 +424,13 @@ Public Class ChartingGraphVM(Of XType, YType)
         Dim ratio_mult As Double = If(YMin > Decimal.Zero, 0.8, 1.2)
         Dim diff_mult As Double = If(YMax > Decimal.Zero, 1.2, 0.8)
 
-        ' Rounded the same way as the values assigned below, so the interval matches the
-        ' stored bounds. CInt uses banker's rounding.
-        Dim adjustedMin As Integer = CInt(Convert.ToDouble(YMin) * ratio_mult)
-        Dim adjustedMax As Integer = CInt(Convert.ToDouble(YMax) * diff_mult)
+        ' Computed once and assigned below, so the interval matches the stored bounds.
+        Dim adjustedMin As Decimal = YMin * CDec(ratio_mult)
+        Dim adjustedMax As Decimal = YMax * CDec(diff_mult)
         With ChartingGraph
-            .YMin = CInt(Convert.ToDouble(YMin) * ratio_mult)
-            .YMax = CInt(Convert.ToDouble(YMax) * diff_mult)
-            .YInterval = CInt((adjustedMax - adjustedMin) / 10)
+            .YMin = adjustedMin
+            .YMax = adjustedMax
+            .YInterval = (adjustedMax - adjustedMin) / 10D
         End With
 
     End Sub
