@@ -577,7 +577,7 @@ Public Class CheckDocument
             AppendString(pt, m_ValueHStateHeading1, sb, PrintFontSize.BoldFont)
         End If
 
-        If m_PosHStateHeading1 <> Nothing Then
+        If m_PosHStateHeading2 <> Nothing Then
 
             pt.Y = m_PosHStateHeading2.Y + YPositionChange
             pt.X = m_PosHStateHeading2.X
@@ -779,7 +779,7 @@ Public Class CheckDocument
             AppendString(pt, GetAbbreviatedDateString(Check.FDTU), sb)
         End If
 
-        If m_PosFirstDateToUse1 <> Nothing Then
+        If m_PosFirstDateToUse2 <> Nothing Then
             pt.Y = m_PosFirstDateToUse2.Y + YPositionChange
             pt.X = m_PosFirstDateToUse2.X
             AppendString(pt, GetAbbreviatedDateString(Check.FDTU), sb, PrintFontSize.BoldFont)
@@ -1319,9 +1319,9 @@ Public Class CheckDocument
         sb.Append(ChrW(27) & "&u600D")
         Dim CheckOnPage As Integer = 0
         Dim items As Integer = 0
-        ' The loop counts with i but reads the list through m_CheckCount. That field only
-        ' grows and is shared with PrintChecksUsingFixedDocument, so each call on this
-        ' instance reads on from where the previous call stopped.
+        ' The loop counts with i but reads the list through m_CheckCount. That field is
+        ' shared with PrintChecksUsingFixedDocument and restarts at 0 for each call.
+        m_CheckCount = 0
         For i = 0 To m_Checks.Count - 1
 
             ' The overlay is called once at the top of each page, before that page's first
@@ -1599,7 +1599,7 @@ Public Class CheckDocument
             fixedPage.Children.Add(GetPrintCheckTextControl(pt, GetAbbreviatedDateString(Check.FDTU)))
         End If
 
-        If m_PosFirstDateToUse1 <> Nothing Then
+        If m_PosFirstDateToUse2 <> Nothing Then
             pt.Y = m_PosFirstDateToUse2.Y + YPositionChange
             pt.X = m_PosFirstDateToUse2.X
             fixedPage.Children.Add(GetPrintCheckTextControl(pt, GetAbbreviatedDateString(Check.FDTU), PrintFontSize.BoldFont))
@@ -1886,7 +1886,6 @@ Public Class CheckDocument
 
             If m_IncludeCheckDigit Then
                 Dim ch As Decimal = 9 - (Convert.ToDecimal(Check.AccountNumber) Mod 9)
-                ch = 7
                 microne.Append(Convert.ToString(ch))
             End If
 
@@ -2071,6 +2070,7 @@ Public Class CheckDocument
         ' Overrides the configured height for this instance, so a later PrintChecks call on
         ' the same object also steps slots by 350.
         m_CheckHeight = 350 'For now this height seems correct. Will change after some research on font metric
+        m_CheckCount = 0
         For i = 0 To m_Checks.Count - 1
 
             Dim cCheck As Check
