@@ -384,7 +384,7 @@ Public Class CheckProcess
         Dim dollarAmt As String = dollarAndCentsAmts(0)
         Dim centsAmt As String
         If dollarAndCentsAmts.Length > 1 Then
-            centsAmt = dollarAndCentsAmts(1)
+            centsAmt = dollarAndCentsAmts(1).PadRight(2, "0"c)
         Else
             centsAmt = "0"
         End If
@@ -414,7 +414,7 @@ Public Class CheckProcess
             Case Else : dollarInWords = dollarAmt & " dollars"
         End Select
 
-        ' Cents are the digits after the point as ToString writes them, so a zero fractional
+        ' Cents are the digits after the point, padded to two places, so a zero fractional
         ' part, or no point at all, yields the "no/100" form.
         If (Integer.Parse(centsAmt) > 0) Then
             dollarInWords = dollarInWords & " and " & centsAmt & " cents"
