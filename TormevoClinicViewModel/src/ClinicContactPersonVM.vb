@@ -28,7 +28,7 @@ Public Class ClinicContactPersonVM
     ''' <remarks></remarks>
     Public Sub New()
 
-        m_ClinicContactPerson = New Tormevo.Model.ClinicContactPerson()
+        Me.New(New Tormevo.Model.ClinicContactPerson())
 
     End Sub
 
