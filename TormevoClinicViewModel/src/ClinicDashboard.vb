@@ -200,15 +200,17 @@ Public Class ClinicDashboard
 
         ' A fresh list replaces m_Rooms on every refresh. Lists already returned from ClinicRooms
         ' are separate filtered copies and do not change.
-        m_Rooms = New List(Of Room)
+        Dim _Rooms As New List(Of Room)
 
         ' Load data for individual rooms
         Dim _RoomList As List(Of ClinicRoom) = ClinicRoom.GetByClinicIDWithDetails(m_ClinicID,
             TormevoDateTime.AddHours(-1), TormevoDateTime.AddHours(1))
 
         For Each _Clinic As ClinicRoom In _RoomList
-            m_Rooms.Add(New Room(_Clinic, m_AppointmentTypeToNavPages))
+            _Rooms.Add(New Room(_Clinic, m_AppointmentTypeToNavPages))
         Next
+
+        m_Rooms = _Rooms
 
         ' All room and summary bindings are re-read after every refresh.
         Me.RaisePropertyChanged("ClinicRooms", "AppointmentRoom", "ClinicAppointments", "WaitingRoom",
