@@ -103,7 +103,7 @@ Public Class ClinicHoursOfOperationValidationRule
                                 '      
                                 ' will be checked here
                             '
-                            If timeslots(j).StartTime <= currentTimeSlot.StartTime AndAlso timeslots(j).EndTime >= currentTimeSlot.EndTime Then ' overlap current
+                            If timeslots(j).StartTime <= currentTimeSlot.StartTime AndAlso EndOfDayAware(timeslots(j).EndTime) >= EndOfDayAware(currentTimeSlot.EndTime) Then ' overlap current
                                 lstErrors.Add(String.Format(StringTable.Appointment.Templates.ClinicHoursTemplate.ValidationErrorMessages.OverlappedTime,
                                                         timeslots(j).StartTimeString,
                                                         timeslots(j).EndTimeString,
@@ -111,7 +111,7 @@ Public Class ClinicHoursOfOperationValidationRule
                                                         currentTimeSlot.EndTimeString))
                             End If
 
-                            If timeslots(j).StartTime >= currentTimeSlot.StartTime AndAlso timeslots(j).EndTime <= currentTimeSlot.EndTime Then ' fall between
+                            If timeslots(j).StartTime >= currentTimeSlot.StartTime AndAlso EndOfDayAware(timeslots(j).EndTime) <= EndOfDayAware(currentTimeSlot.EndTime) Then ' fall between
 
                                 lstErrors.Add(String.Format(StringTable.Appointment.Templates.ClinicHoursTemplate.ValidationErrorMessages.FallBetweenTime,
                                                         timeslots(j).StartTimeString,
@@ -127,6 +127,12 @@ Public Class ClinicHoursOfOperationValidationRule
             Next
 
         Return lstErrors
+    End Function
+
+    ' An end time of 00:00 means the end of the day.
+    Private Function EndOfDayAware(ByVal endTime As TimeSpan?) As TimeSpan?
+        If endTime.HasValue AndAlso endTime.Value.Ticks = 0 Then Return TimeSpan.FromDays(1)
+        Return endTime
     End Function
 
 
