@@ -38,7 +38,7 @@ Public Class ClinicLocation
             Return Me.Clinic.CheckedOutDate
         End Get
         Set(value As Date?)
-            Me.Clinic.CheckedOutDate = value.Value
+            Me.Clinic.CheckedOutDate = value
         End Set
     End Property
 End Class
