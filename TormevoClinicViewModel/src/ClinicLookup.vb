@@ -133,27 +133,29 @@ Public Class ClinicLookup
             m_SelectedItem = value
 
             If m_SelectedItem IsNot Nothing Then
+                ' Both fields are cleared before the database call.
+                ' This makes OnEditClinic wait for this clinic's
+                ' details instead of using the previously selected
+                ' clinic's.
+                m_ClinicWithAllDetails = Nothing
+                m_SelectedClinicVM = Nothing
+                Dim requestedItem As ClinicSearchResultVM = m_SelectedItem
                 ' The fields are written directly, not through their properties, so the bound view
                 ' is notified once, in the callback, after the detail load and calendar flag are
                 ' both ready.
                 StartAsynchronousTasksWithCallBack(New Action() {
                                                         Sub()
-                                                            ' Both fields are cleared before the database call.
-                                                            ' This makes OnEditClinic wait for this clinic's
-                                                            ' details instead of using the previously selected
-                                                            ' clinic's.
-                                                            m_ClinicWithAllDetails = Nothing
-                                                            m_SelectedClinicVM = Nothing
-
                                                             'get all details by making database call
-                                                            m_ClinicWithAllDetails = Tormevo.Model.Clinic.GetClinicDetailsByID(m_SelectedItem.ID)
-                                                            m_SelectedClinicVM = New CreateAndMaintainClinic(m_ClinicWithAllDetails, False, False)
+                                                            Dim details As Tormevo.Model.Clinic = Tormevo.Model.Clinic.GetClinicDetailsByID(requestedItem.ID)
+                                                            If requestedItem IsNot m_SelectedItem Then Return
+                                                            m_ClinicWithAllDetails = details
+                                                            m_SelectedClinicVM = New CreateAndMaintainClinic(details, False, False)
 
                                                             ' IsMasterCalendarLinkEnabled
                                                             If Not AppUser.LocationContext = LocationContext.Clinic Then
                                                                 'if not in clinic mode then disable the link 
                                                                 m_IsMasterCalendarLinkEnabled = False
-                                                            ElseIf m_SelectedItem.ID = AppUser.SelectedClinicLocation.ID AndAlso
+                                                            ElseIf requestedItem.ID = AppUser.SelectedClinicLocation.ID AndAlso
                                                                 Not AppUser.SelectedClinicLocation.IsInactive Then
                                                                 'if the selected clinic is logged in clinic and if it is active
                                                                 m_IsMasterCalendarLinkEnabled = True
@@ -169,6 +171,7 @@ Public Class ClinicLookup
             Else
                 ' Clearing the selection also clears SelectedClinicVM. This disables the
                 ' statistics, calendar and training commands, which need it.
+                m_ClinicWithAllDetails = Nothing
                 Me.SelectedClinicVM = Nothing
             End If
 
@@ -395,6 +398,7 @@ Public Class ClinicLookup
 
     Private Sub OnEditClinic(ByVal param As Object)
         'Need to get the full details of the clinic
+        If m_SelectedItem Is Nothing Then Exit Sub
 
         Dim selecteClinic As CreateAndMaintainClinic = Nothing
 
