@@ -221,7 +221,10 @@ Partial Public Class ClinicMasterCalendarSearchEngine
             masterCalendarDays.ForEach(Sub(masterCalendarDay)
                                            Dim SummaryDay As SummaryDay = Nothing
 
-                                           Dim ClinicApp As Model.Appointment = masterCalendarDay.Appointments.SingleOrDefault()
+                                           Dim ClinicApp As Model.Appointment = masterCalendarDay.Appointments.FirstOrDefault()
+                                           If ClinicApp Is Nothing Then
+                                               Return
+                                           End If
 
 
                                            'Add Clinic Resource
