@@ -70,6 +70,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                             .Description = Clinic.ClinicName,
                             .Date = currentGroupDateTime,
                             .Resource = New CalendarResource With {
+                                .ID = Clinic.ID,
                                 .Name = Clinic.ClinicName,
                                 .Description = .Name,
                                 .ResourceType = CalendarResourceType.LOCATION,
@@ -168,6 +169,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                             .Description = Clinic.ClinicName,
                             .Date = currentGroupDateTime,
                             .Resource = New CalendarResource With {
+                                .ID = Clinic.ID,
                                 .Name = Clinic.ClinicName,
                                 .Description = .Name,
                                 .ResourceType = CalendarResourceType.LOCATION,
