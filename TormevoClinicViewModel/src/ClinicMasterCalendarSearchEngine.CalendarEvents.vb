@@ -227,12 +227,11 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
             '--- check if an appointment with same family ID already exists
             Dim individualFamilyEvent As FamilyAppointmentEvent
-            ' Every event already on rd must be a FamilyAppointmentEvent, because each one is cast
-            ' with CType before its Appointments are read. Any other event type makes the cast
-            ' throw, and the catch below logs it. In that case the appointment stays on its asset
-            ' days but is not placed on rd.
+            ' Only events on rd that are FamilyAppointmentEvents are considered. Other event types,
+            ' such as classes or meetings, are skipped before the cast.
             Dim fe As ICalendarEvent = (From afe As ICalendarEvent In rd.ScheduledEvents
-                                        Where (CType(afe, FamilyAppointmentEvent).Appointments IsNot Nothing AndAlso
+                                        Where (TypeOf afe Is FamilyAppointmentEvent AndAlso
+                                            CType(afe, FamilyAppointmentEvent).Appointments IsNot Nothing AndAlso
                                             CType(afe, FamilyAppointmentEvent).Appointments.Count > 0 AndAlso
                                             CType(afe, FamilyAppointmentEvent).Appointments(0).GroupingID = ca.GroupingID)).FirstOrDefault
 
@@ -301,15 +300,14 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                 .Capacity = StaffEvent.Capacity
                 .OverbookingCapacity = StaffEvent.OverbookingCapacity
 
-                ' The Single below throws when more than one location asset is attached. The catch
-                ' then logs it and the meeting is not added.
+                ' When more than one location asset is attached, the first one gives the location.
                 If StaffEvent.StaffEventAssets IsNot Nothing AndAlso
                         StaffEvent.StaffEventAssets.Count > 0 AndAlso
                         StaffEvent.StaffEventAssets.Any(Function(_A) _A.Asset.IsLocation) Then
                     Dim asset As C.Asset
                     asset = (From _item In StaffEvent.StaffEventAssets
                              Where _item.Asset.IsLocation
-                             Select _selectedAsset = _item.Asset).Single
+                             Select _selectedAsset = _item.Asset).First
 
                     .Location = asset.Name
                 Else
