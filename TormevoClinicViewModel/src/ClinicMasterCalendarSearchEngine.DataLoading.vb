@@ -47,7 +47,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
             ' Get the past and future appointments.
             StartAsynchronousTasksAndWait(New Action() {Sub() PastApptDays = AppointmentModule.GetDefaultAppointmentData(AppointmentData),
                                                     Sub() PastAppointments = AppointmentModule.ScheduledAppointmentSearch(SchedApptCriteria)})
-            If PastAppointments IsNot Nothing OrElse PastAppointments.Count > 0 Then CalendarData = BuildCalendarData(PastAppointments, Nothing)
+            If PastAppointments IsNot Nothing AndAlso PastAppointments.Count > 0 Then CalendarData = BuildCalendarData(PastAppointments, Nothing)
 
             ' Add the future appointments to CalendarData
             CalendarData = BuildCalendarData(PastApptDays, CalendarData)
