@@ -31,13 +31,13 @@ Partial Public Class ClinicMasterCalendarSearchEngine
             ' An empty result leaves both the cache and the saved criteria unchanged, so the next
             ' search will load again.
             If _Classes IsNot Nothing AndAlso _Classes.Any() Then
-                If m_LoadedPastNutritionEducationClasses Is Nothing Then
+                If m_LoadedPastNutritionEducationClasses Is Nothing OrElse Criteria.ClinicID <> m_SavedPastNEClassSearchCriteria.ClinicID Then
                     m_LoadedPastNutritionEducationClasses = New List(Of NutritionEducationClass)(_Classes)
                 Else
                     For Each _Class In _Classes
                         ' A class counts as a duplicate when its date, start time and location ID
                         ' match. A cached class with no location never matches.
-                        If Not m_LoadedPastNutritionEducationClasses.Any(Function(_NewClass) _NewClass.ScheduledDate.Date = _Class.ScheduledDate.Date AndAlso _NewClass.ScheduledStartTime = _Class.ScheduledStartTime AndAlso _NewClass.ClassLocation IsNot Nothing AndAlso _NewClass.ClassLocation.ID = _Class.ClassLocation.ID) Then
+                        If Not m_LoadedPastNutritionEducationClasses.Any(Function(_NewClass) _NewClass.ScheduledDate.Date = _Class.ScheduledDate.Date AndAlso _NewClass.ScheduledStartTime = _Class.ScheduledStartTime AndAlso _NewClass.ClassLocation IsNot Nothing AndAlso _Class.ClassLocation IsNot Nothing AndAlso _NewClass.ClassLocation.ID = _Class.ClassLocation.ID) Then
                             m_LoadedPastNutritionEducationClasses.Add(_Class)
                         End If
                     Next
