@@ -64,7 +64,7 @@ Public Class ClinicProcessFlow
         AddHandler ClinicCheckOutPictureVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler ClinicorLocalAgencyThresholdOverflowVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler CndsNightlyBatchProcessVM.OnScheduleTask, AddressOf OnScheduleProcess
-        AddHandler AutoEMailerPictureVM.OnScheduleTask, AddressOf OnScheduleProcess
+        AddHandler EnvironmentalHealthLabVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler WICtoMARODualParticipationVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler MAROtoWICDualParticipationVM.OnScheduleTask, AddressOf OnScheduleProcess
         AddHandler AutoSMSPictureVM.OnScheduleTask, AddressOf OnScheduleProcess
@@ -95,6 +95,19 @@ Public Class ClinicProcessFlow
         ' on those new instances.
         Me.Initialize()
         RaisePropertyChanged("ClinicEodCalcPictureVM")
+        RaisePropertyChanged("StaffTrainingBatchProcessVM")
+        RaisePropertyChanged("ClinicNutritionEducationPictureVM")
+        RaisePropertyChanged("ClinicAutoDialerPictureVM")
+        RaisePropertyChanged("ClinicCheckOutPictureVM")
+        RaisePropertyChanged("ClinicorLocalAgencyThresholdOverflowVM")
+        RaisePropertyChanged("CndsNightlyBatchProcessVM")
+        RaisePropertyChanged("AutoEMailerPictureVM")
+        RaisePropertyChanged("AutoSMSPictureVM")
+        RaisePropertyChanged("WICtoMARODualParticipationVM")
+        RaisePropertyChanged("MAROtoWICDualParticipationVM")
+        RaisePropertyChanged("EnvironmentalHealthLabVM")
+        RaisePropertyChanged("DualParticipationBatchProcessVM")
+        RaisePropertyChanged("TelehealthPortalDataCleanupPictureVM")
     End Sub
 
     Private Sub OnCalcProcessNavigate(ByVal o As Object)
