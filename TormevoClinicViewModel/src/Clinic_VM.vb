@@ -211,10 +211,9 @@ Public Class ClinicDefaultHoursOfOperationVM
             End If
         End Get
         Set(value As TimeSpan?)
-            ' The lifted comparison yields Nothing when value is Nothing, and If treats that
-            ' as False. Negative or zero values are stored as zero, which StartTime reads back
-            ' as not set.
-            If (Me.m_ClinicDefaultHoursOfOperationModel.StartTime <> value) Then
+            ' A value of Nothing always clears the stored time. Negative or zero values are
+            ' stored as zero, which StartTime reads back as not set.
+            If (Not value.HasValue OrElse Me.m_ClinicDefaultHoursOfOperationModel.StartTime <> value.Value) Then
                 If (value.HasValue AndAlso value.Value.Ticks > 0) Then
                     Me.m_ClinicDefaultHoursOfOperationModel.StartTime = value.Value
                 Else
@@ -236,7 +235,7 @@ Public Class ClinicDefaultHoursOfOperationVM
             End If
         End Get
         Set(value As TimeSpan?)
-            If (Me.m_ClinicDefaultHoursOfOperationModel.EndTime <> value) Then
+            If (Not value.HasValue OrElse Me.m_ClinicDefaultHoursOfOperationModel.EndTime <> value.Value) Then
                 If (value.HasValue AndAlso value.Value.Ticks > 0) Then
                     Me.m_ClinicDefaultHoursOfOperationModel.EndTime = value.Value
                 Else
