@@ -195,10 +195,9 @@ Public Class ClinicalSummaryControl
 
         If Individual.IsWoman() Then
             ' This must run before the visibility check because it fills PreviousPregnancies.
-            ' The history shows only with two or more entries: one past pregnancy leaves it
-            ' hidden.
+            ' The history shows whenever at least one past pregnancy is on record.
             UpdatePregnancyHistoryItems()
-            PregnancyHistoryVisible = (PreviousPregnancies.Count > 1)
+            PregnancyHistoryVisible = (PreviousPregnancies.Count > 0)
             Select Case WICCategory
                 Case Model.WicCategory.Pregnant
                     m_IsPregnant = True
