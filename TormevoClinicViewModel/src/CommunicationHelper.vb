@@ -31,7 +31,7 @@ Public Class CommunicationHelper
             If String.IsNullOrEmpty(SystemConfiguration.Current.EMailFromAddress) Then
                 ' With no system from-address, the State level falls back to the logged-in user's
                 ' own address.
-                sentByLevel2.EmailAddress = AppUser.LoggedInUser.Person.EmailAddress
+                sentByLevel2.EmailAddress = If(AppUser.LoggedInUser.Person IsNot Nothing, AppUser.LoggedInUser.Person.EmailAddress, Nothing)
             Else
                 sentByLevel2.EmailAddress = SystemConfiguration.Current.EMailFromAddress
             End If
@@ -45,7 +45,7 @@ Public Class CommunicationHelper
             sentByLevel3.ID = CommunicationLevel.Local
             sentByLevel3.Name = Framework.Enums.GetDescription(CommunicationLevel.Local)
             If String.IsNullOrEmpty(AppUser.SelectedLocalAgency.EmailAddress) Then
-                sentByLevel3.EmailAddress = AppUser.LoggedInUser.Person.EmailAddress
+                sentByLevel3.EmailAddress = If(AppUser.LoggedInUser.Person IsNot Nothing, AppUser.LoggedInUser.Person.EmailAddress, Nothing)
             Else
                 sentByLevel3.EmailAddress = AppUser.SelectedLocalAgency.EmailAddress
             End If
@@ -96,7 +96,7 @@ Public Class CommunicationHelper
         End If
 
         ' Only Nothing is excluded here, so an empty-string address still adds the User level.
-        If AppUser.LoggedInUser.Person.EmailAddress IsNot Nothing Then
+        If AppUser.LoggedInUser.Person IsNot Nothing AndAlso AppUser.LoggedInUser.Person.EmailAddress IsNot Nothing Then
             Dim sentByLevel As New SentByLevel
             sentByLevel.ID = CommunicationLevel.User
             sentByLevel.Name = Framework.Enums.GetDescription(CommunicationLevel.User)
