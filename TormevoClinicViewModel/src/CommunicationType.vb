@@ -43,9 +43,9 @@ Public Class CommunicationType
     End Property
     Public Property ClinicID As Integer
         Get
-            ' Reads through .Value, so a model with no ClinicID makes this getter throw
-            ' instead of returning 0.
-            Return m_CommunicationType.ClinicID.Value
+            ' Reads through GetValueOrDefault, so a model with no ClinicID makes this getter
+            ' return 0.
+            Return m_CommunicationType.ClinicID.GetValueOrDefault()
         End Get
         Set(value As Integer)
             m_CommunicationType.ClinicID = value
