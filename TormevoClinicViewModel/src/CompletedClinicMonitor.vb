@@ -156,10 +156,11 @@ Public Class CompletedMonitoringTasks
             ' No follow-up status set gives Nothing, not an empty string.
             If Not (Me.FollowupStatusID Is Nothing) Then
 
-                ' The lookup runs on every read. FollowupStatusID must match exactly one
-                ' configured follow-up status: none leaves _Status as Nothing before Name is
-                ' read, and more than one makes SingleOrDefault throw.
+                ' The lookup runs on every read. FollowupStatusID should match one
+                ' configured follow-up status: none gives Nothing, and more than one makes
+                ' SingleOrDefault throw.
                 Dim _Status = (From _s In Tormevo.Model.Configuration.Current.ClinicMonitoringFollowUpStatuses Where _s.ID = Me.m_FollowupStatusID Select _s).SingleOrDefault
+                If _Status Is Nothing Then Return Nothing
                 Return _Status.Name
 
             Else
@@ -178,9 +179,10 @@ Public Class CompletedMonitoringTasks
 
             If Not (Me.lkClinicMonitoringTaskAssessmentStatusID Is Nothing) Then
 
-                ' Same rule as FollowupStatus: the ID must match exactly one configured
-                ' assessment status.
+                ' Same rule as FollowupStatus: the ID should match one configured
+                ' assessment status; none gives Nothing.
                 Dim _Status = (From _s In Tormevo.Model.Configuration.Current.ClinicMonitoringTaskAssessmentStatuses Where _s.ID = Me.lkClinicMonitoringTaskAssessmentStatusID Select _s).SingleOrDefault
+                If _Status Is Nothing Then Return Nothing
                 Return _Status.Name
 
             Else
