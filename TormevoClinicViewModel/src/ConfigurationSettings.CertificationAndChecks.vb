@@ -544,7 +544,7 @@ Partial Public Class ConfigurationSettings
             If Not Object.Equals(m_NewApplicantPriceAcceptanceMethod, value) Then
                 m_NewApplicantPriceAcceptanceMethod = value
                 SetPageDirty(True)
-                RaisePropertyChanged("NewApplicantAcceptanceMethod")
+                RaisePropertyChanged("NewApplicantPriceAcceptanceMethod")
             End If
         End Set
     End Property
@@ -556,7 +556,7 @@ Partial Public Class ConfigurationSettings
         Set(value As IList(Of Lookup.NewApplicantPriceAcceptanceMethod))
             ' Replacing the list of choices does not mark the page unsaved.
             m_NewApplicantPriceAcceptanceMethods = value
-            RaisePropertyChanged("NewApplicatantAcceptanceMethods")
+            RaisePropertyChanged("NewApplicantPriceAcceptanceMethods")
         End Set
     End Property
 
