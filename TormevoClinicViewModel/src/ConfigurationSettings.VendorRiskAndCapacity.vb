@@ -167,6 +167,7 @@ Partial Public Class ConfigurationSettings
             If Not Equals(m_IsStandardPackageSelected, value) Then
                 m_IsStandardPackageSelected = value
                 SetPageDirty(True)
+                RaisePropertyChanged("IsStandardPackageSelected")
                 RaisePropertyChanged("IsStandardFoodPackage")
             End If
         End Set
@@ -181,6 +182,7 @@ Partial Public Class ConfigurationSettings
             If Not Equals(m_IsManualTemplateSelected, value) Then
                 m_IsManualTemplateSelected = value
                 SetPageDirty(True)
+                RaisePropertyChanged("IsManualTemplateSelected")
                 RaisePropertyChanged("IsManualTemplate")
             End If
         End Set
@@ -893,6 +895,8 @@ Partial Public Class ConfigurationSettings
 
             If Not Equals(m_IsNonWicAppointmentType, value) Then
                 m_IsNonWicAppointmentType = value
+                SetPageDirty(True)
+                RaisePropertyChanged("IsNonWicAppointmentType")
             End If
         End Set
     End Property
