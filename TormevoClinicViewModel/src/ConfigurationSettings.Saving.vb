@@ -40,7 +40,7 @@ Partial Public Class ConfigurationSettings
         SystemConfiguration.Current.MaxMilkSubstitutionWomen = MaxMilkSubstitutionWomen
         SystemConfiguration.Current.MaxMilkSubstitutionFP7 = MaxMilkSubstitutionFP7
         SystemConfiguration.Current.ActiveNumberOfDaysPriceSurvey = ActiveNumberOfDaysPriceSurvey
-        SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory = StatewideAveragePerUPCComparedToCategory
+        SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory = StatewideAveragePerUPCComparedToCategory / 100
         SystemConfiguration.Current.VendorMandatoryTrainingDueDays = VendorMandatoryTrainingDueDays
         SystemConfiguration.Current.VendorAnnualTrainingDueDays = VendorAnnualTrainingDueDays
         SystemConfiguration.Current.GeographicAreaStates = GeographicAreaStates

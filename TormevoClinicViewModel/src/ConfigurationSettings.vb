@@ -489,9 +489,9 @@ Partial Public Class ConfigurationSettings
 
     Public Property StatewideAveragePerUPCComparedToCategory As Decimal
         Get
-            ' The getter returns the stored fraction, not the percentage that was entered.
-            ' Setting 25 makes this return 0.25, and writing 0.25 back would store 0.0025.
-            Return m_StatewideAveragePerUPCComparedToCategory
+            ' The getter returns the percentage that was entered, scaled back from the stored
+            ' fraction. Setting 25 makes this return 25, and writing 25 back stores 0.25 again.
+            Return m_StatewideAveragePerUPCComparedToCategory * 100
         End Get
         Set(value As Decimal)
             ' The incoming value is scaled before comparing, because the field holds value /
@@ -806,10 +806,11 @@ Partial Public Class ConfigurationSettings
             ' chosen day and the day list stay as they are.
             If Object.Equals(m_SelectedMonth, value) Then Return
             Dim DaysInMonth = 0
-            ' This writes the field directly, so SelectedDay's own equality check, dirty flag
-            ' and change notification do not run. The screen is not told that the day became
-            ' 0. The value 0 is never in CalendarDays, because that list starts at 1.
+            ' This writes the field directly, so SelectedDay's own equality check and dirty
+            ' flag do not run. The screen is told here that the day became 0. The value 0 is
+            ' never in CalendarDays, because that list starts at 1.
             m_SelectedDay = 0
+            RaisePropertyChanged("SelectedDay")
             ' When the month is cleared to Nothing, the day is still reset to 0 but
             ' CalendarDays keeps the previous month's days.
             If value IsNot Nothing Then
