@@ -990,7 +990,7 @@ Partial Public Class ConfigurationSettings
         Set(value As Boolean)
             m_IsCalculateNTEforFIType = value
             SetPageDirty(True)
-            RaisePropertyChanged("IsCalculateNTEforFITypes")
+            RaisePropertyChanged(NameOf(IsCalculateNTEforFIType))
         End Set
     End Property
 
