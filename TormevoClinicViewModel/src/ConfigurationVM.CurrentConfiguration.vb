@@ -26,6 +26,7 @@ Partial Public Class ConfigurationVM
         ' Re-reads the current configuration so later lookups use the one in place after the
         ' reset, even if the reset replaced the instance.
         m_Configuration = Configuration.Current
+        m_RiskFactorAssignmentTypes = Nothing
     End Sub
 #End Region
 
@@ -36,7 +37,7 @@ Partial Public Class ConfigurationVM
     Public Shared ReadOnly Property RiskFactorAssignmentTypes As IList(Of RiskFactorAssignmentType)
         Get
             ' Built once on first read from the configuration held at that moment; every later
-            ' read returns this same list.
+            ' read returns this same list until the logout reset clears it.
             If m_RiskFactorAssignmentTypes Is Nothing Then
                 m_RiskFactorAssignmentTypes = m_Configuration.RiskFactorAssignmentTypes.Select(Function(_RFAT) New RiskFactorAssignmentType(_RFAT)).ToList
             End If
