@@ -23,6 +23,12 @@ Public Class CryptoAndEncodingTests
     End Sub
 
     <Fact>
+    Public Sub Rijndael_RoundTripsAccentedText()
+        Dim secret = "Zoë Müller, café"
+        Assert.Equal(secret, Rijndael.Decrypt(Rijndael.Encrypt(secret, "clinic-key"), "clinic-key"))
+    End Sub
+
+    <Fact>
     Public Sub TripleDES_RoundTrips_AndWrongKeyFails()
         ' The key comes from PasswordDeriveBytes.CryptDeriveKey, a Windows CryptoAPI call that Mono does not have.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then

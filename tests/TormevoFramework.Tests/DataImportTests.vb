@@ -91,6 +91,14 @@ Public Class DataImportTests
     End Sub
 
     <Fact>
+    Public Sub LineItemValidation_ReportsAValueWhereNoneIsExpected()
+        Dim v As New LineItemValidationCollection()
+        v.LineNumber = 1
+        Assert.False(v.ValidateEquality(Of String)("Middle", "Q", Nothing))
+        Assert.True(v.HasErrors())
+    End Sub
+
+    <Fact>
     Public Sub CalendarExport_WritesIcsText()
         Dim calendar As New ICSCalendar With {.CalEvent = New ICSEvent With {
             .DateTimeStamp = New Date(2024, 3, 5), .StartTime = New TimeSpan(9, 30, 0), .EndTime = New TimeSpan(10, 0, 0),

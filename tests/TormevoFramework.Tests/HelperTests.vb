@@ -47,6 +47,19 @@ Public Class HelperTests
         Assert.Null(Tormevo.Framework.Xml.XmlDOM("<unclosed>"))
     End Sub
 
+    Public Class Weighing
+        Public Property Name As String
+        Public Property Weight As Decimal?
+    End Class
+
+    <Fact>
+    Public Sub ToDataTable_TakesNullableProperties()
+        Dim table = {New Weighing With {.Name = "Jane", .Weight = 7.5D}, New Weighing With {.Name = "Bo"}}.ToDataTable()
+        Assert.Equal(GetType(Decimal), table.Columns("Weight").DataType)
+        Assert.Equal(7.5D, table.Rows(0)("Weight"))
+        Assert.Equal(DBNull.Value, table.Rows(1)("Weight"))
+    End Sub
+
     <Fact>
     Public Sub XmlValidation_ReportsSchemaErrors()
         Dim xsd = "<xs:schema xmlns:xs='http://www.w3.org/2001/XMLSchema'><xs:element name='Room' type='xs:int'/></xs:schema>"
