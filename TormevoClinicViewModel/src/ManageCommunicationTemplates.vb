@@ -147,7 +147,7 @@ Public Class ManageCommunicationTemplates
         m_CommunicationTemplate.Subject = m_NotificationName
         If CommunicationTemplate.AddOrUpdateCommunicationTemplate(m_CommunicationTemplate, m_SelectedCommunicationTemplateContent) > 0 Then
             PageIsDirty = False
-            Dim msg As New StatusMessageEventArgs(String.Format(NotificationName) + " Notification Template was saved successfully.", StatusMessageTypeEnum.Informational)
+            Dim msg As New StatusMessageEventArgs(NotificationName + " Notification Template was saved successfully.", StatusMessageTypeEnum.Informational)
             EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(msg)
             Return True
         Else
