@@ -61,6 +61,21 @@ Public Class HelperTests
     End Sub
 
     <Fact>
+    Public Sub XmlDeserializeFile_ReleasesAMalformedFile()
+        Dim path = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(path, "<Visit><Name>")
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() Tormevo.Framework.Serialization.Xml.DeserializeFile(path, GetType(Visit)))
+        IO.File.WriteAllText(path, "<Visit />")
+        IO.File.Delete(path)
+    End Sub
+
+    <Fact>
+    Public Sub TypeImplementsInterface_TellsClosedGenericsApart()
+        Assert.True(Reflection.TypeImplementsInterface(GetType(List(Of Integer)), GetType(IList(Of Integer))))
+        Assert.False(Reflection.TypeImplementsInterface(GetType(List(Of Integer)), GetType(IList(Of String))))
+    End Sub
+
+    <Fact>
     Public Sub XmlValidation_ReportsSchemaErrors()
         Dim xsd = "<xs:schema xmlns:xs='http://www.w3.org/2001/XMLSchema'><xs:element name='Room' type='xs:int'/></xs:schema>"
         Tormevo.Framework.Xml.Validate(Tormevo.Framework.Xml.XmlDOM("<Room>4</Room>"), New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xsd)))
