@@ -158,17 +158,21 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                 .Location = Clinic.ClinicName
                 .StartTime = New DateTime(appt.ScheduledDate.Year, appt.ScheduledDate.Month, appt.ScheduledDate.Day, appt.ScheduledStartTime.Hours, appt.ScheduledStartTime.Minutes, appt.ScheduledStartTime.Seconds)
                 .EndTime = New DateTime(appt.ScheduledDate.Year, appt.ScheduledDate.Month, appt.ScheduledDate.Day, appt.ScheduledEndTime.Hours, appt.ScheduledEndTime.Minutes, appt.ScheduledEndTime.Seconds)
-                ' AppointmentType is dereferenced directly here. When it is Nothing, this throws
-                ' into the catch and the appointment is not added.
-                .EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = appt.AppointmentType.Name,
-                            .Description = appt.AppointmentType.Name,
-                            .MinimumTime = appt.AppointmentType.MinimumTime,
-                            .DefaultTime = appt.AppointmentType.DefaultTime,
-                            .MaximumTime = appt.AppointmentType.MaximumTime,
-                            .IncreamentalDuration = appt.AppointmentType.IncreamentalDuration,
-                            .EventType = CalendarEventType.CalendarAppointment,
-                            .ShortName = AppointmentModule.GetInitialsFromAppointmentName(appt.AppointmentType.Name, appt.AppointmentType.IsSystemDefined)
-                }
+                ' When AppointmentType is Nothing, the sub-type keeps only the type ID, with empty
+                ' names.
+                If appt.AppointmentType IsNot Nothing Then
+                    .EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = appt.AppointmentType.Name,
+                                .Description = appt.AppointmentType.Name,
+                                .MinimumTime = appt.AppointmentType.MinimumTime,
+                                .DefaultTime = appt.AppointmentType.DefaultTime,
+                                .MaximumTime = appt.AppointmentType.MaximumTime,
+                                .IncreamentalDuration = appt.AppointmentType.IncreamentalDuration,
+                                .EventType = CalendarEventType.CalendarAppointment,
+                                .ShortName = AppointmentModule.GetInitialsFromAppointmentName(appt.AppointmentType.Name, appt.AppointmentType.IsSystemDefined)
+                    }
+                Else
+                    .EventSubType = New CalendarEventSubType With {.ID = appt.AppointmentTypeID, .Name = String.Empty, .Description = String.Empty, .ShortName = String.Empty, .EventType = CalendarEventType.CalendarAppointment}
+                End If
 
                 .Subject = fullName & " - " & If(appt.AppointmentType IsNot Nothing, appt.AppointmentType.Name, String.Empty)
                 .CommentThreadID = appt.CommentThreadID
