@@ -67,11 +67,11 @@ Public Class SingleProcessDetail
                 End If
             End If
         End If
-        ' Overall success needs both read and update to succeed, and either one failing means
-        ' failure. A parse failure alone leaves the overall status at 0.
+        ' Overall success needs both read and update to succeed, and a read, parse or update
+        ' failure means failure.
         If (ReadFromMQStatus = 1) AndAlso (UpdateToDBStatus = 1) Then
             ProcessStatus = 1
-        ElseIf (ReadFromMQStatus = 2) OrElse (UpdateToDBStatus = 2) Then
+        ElseIf (ReadFromMQStatus = 2) OrElse (ParseMQMessageStatus = 2) OrElse (UpdateToDBStatus = 2) Then
             ProcessStatus = 2
         Else
             ProcessStatus = 0
