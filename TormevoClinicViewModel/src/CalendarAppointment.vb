@@ -84,7 +84,7 @@ Public Class CalendarAppointment
             .ID = ID, .EventType = EventType, .[Description] = [Description],
             .StartTime = StartTime, .EndTime = EndTime, .[Subject] = [Subject],
             .GroupingID = GroupingID, .IsWalkIn = IsWalkIn, .Location = Location, .SlotID = SlotID,
-            .SlotType = Me.SlotType, .CommentThreadID = Me.CommentThreadID
+            .SlotType = Me.SlotType, .CommentThreadID = Me.CommentThreadID, .IsConflictingEvent = Me.IsConflictingEvent
         }
         If Me.EventSubType IsNot Nothing Then cal.EventSubType = CType(Me.EventSubType.Clone, CalendarEventSubType)
         If Me.Group IsNot Nothing Then cal.Group = CType(Me.Group.Clone, CalendarGroup)
