@@ -26,7 +26,7 @@ Public Class CalendarClass
             .ID = ID, .EventType = EventType, .[Description] = [Description],
             .StartTime = StartTime, .EndTime = EndTime, .[Subject] = [Subject],
             .GroupingID = GroupingID, .Location = Location, .SlotType = Me.SlotType,
-            .CommentThreadID = Me.CommentThreadID
+            .CommentThreadID = Me.CommentThreadID, .IsConflictingEvent = Me.IsConflictingEvent
         }
         If Me.EventSubType IsNot Nothing Then cal.EventSubType = CType(Me.EventSubType.Clone, CalendarEventSubType)
         If Me.Group IsNot Nothing Then cal.Group = CType(Me.Group.Clone, CalendarGroup)
