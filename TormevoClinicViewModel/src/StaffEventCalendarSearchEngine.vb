@@ -236,9 +236,9 @@ Public Class StaffEventCalendarSearchEngine
         If StaffEvent.StaffEventAssets IsNot Nothing AndAlso StaffEvent.StaffEventAssets.Count > 0 Then
             If StaffEvent.StaffEventAssets.Any(Function(_A) _A.Asset.IsLocation) Then
 
-                ' Single requires exactly one location asset on the event. The Any check above
-                ' ensures there is at least one, but two location assets throw.
-                Dim l = (From _item In StaffEvent.StaffEventAssets Where _item.Asset.IsLocation Select _item.Asset).Single()
+                ' The Any check above ensures there is at least one location asset. When more
+                ' than one is attached, the first one gives the location.
+                Dim l = (From _item In StaffEvent.StaffEventAssets Where _item.Asset.IsLocation Select _item.Asset).First()
                 m.Location = l.Name
 
             Else
