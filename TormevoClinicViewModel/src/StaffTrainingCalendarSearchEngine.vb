@@ -267,9 +267,9 @@ Public Class StaffTrainingCalendarSearchEngine
 
             If StaffEvent.StaffEventAssets.Any(Function(_A) _A.Asset.IsLocation) Then
 
-                ' Single needs exactly one location asset. The Any check above guarantees at least
-                ' one, so an event with two location assets throws here.
-                Meeting.Location = StaffEvent.StaffEventAssets.Where(Function(_item) _item.Asset.IsLocation).Select(Function(_item) _item.Asset).Single().Name
+                ' The Any check above guarantees at least one location asset. When more than one
+                ' is attached, the first one gives the location.
+                Meeting.Location = StaffEvent.StaffEventAssets.Where(Function(_item) _item.Asset.IsLocation).Select(Function(_item) _item.Asset).First().Name
 
             Else
 
