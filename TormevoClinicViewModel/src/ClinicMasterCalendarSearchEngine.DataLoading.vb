@@ -371,7 +371,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
             ' An empty or missing result leaves the cache and the saved criteria unchanged, so
             ' the next call queries again.
             If apptList IsNot Nothing AndAlso apptList.Any() Then
-                If m_LoadedPastAppointments Is Nothing Then
+                If m_LoadedPastAppointments Is Nothing OrElse Criteria.ClinicID <> m_SavedPastApptSearchCriteria.ClinicID Then
                     m_LoadedPastAppointments = New List(Of Model.Appointment)(apptList)
                 Else
                     ' Add new past appointment records to loaded list
