@@ -81,6 +81,7 @@ Public Class SecurityProcessFlow
     ''' </summary>
     Private Sub Reinitialize()
         Initialize()
+        RaisePropertyChanged("DisqualifySanctionedIndividualsVM", "ExpiredUserAccountsBatchProcessVM", "FamilyWorkFlowBatchProcessVM", "InventoryMaintenanceVM", "MchInventoryProductUpdateVM", "RequalifySanctionedIndividualsVM", "StaffAndCertifictionReportsBatchProcessVM", "MasterCalendarCleanupVM", "PerformCapOrderFtpTransferVM", "VirginiaCustomerServiceIssueVM")
     End Sub
 
     ''' <summary>
