@@ -96,9 +96,10 @@ Public Class VendorCommunicationPriceSurveyOverPayment
             ' The logged-in user's email address takes priority over the configured system
             ' address. The value is cached once found. If both are empty it stays Nothing and
             ' is looked up again on the next read.
-            If m_FromEmailAddress Is Nothing AndAlso (Not String.IsNullOrEmpty(SystemConfiguration.Current.EMailFromAddress) OrElse Not String.IsNullOrEmpty(AppUser.LoggedInUser.Person.EmailAddress)) Then
-                If Not String.IsNullOrEmpty(AppUser.LoggedInUser.Person.EmailAddress) Then
-                    m_FromEmailAddress = AppUser.LoggedInUser.Person.EmailAddress
+            Dim userEmailAddress As String = If(AppUser.LoggedInUser.Person IsNot Nothing, AppUser.LoggedInUser.Person.EmailAddress, Nothing)
+            If m_FromEmailAddress Is Nothing AndAlso (Not String.IsNullOrEmpty(SystemConfiguration.Current.EMailFromAddress) OrElse Not String.IsNullOrEmpty(userEmailAddress)) Then
+                If Not String.IsNullOrEmpty(userEmailAddress) Then
+                    m_FromEmailAddress = userEmailAddress
                 Else
                     m_FromEmailAddress = SystemConfiguration.Current.EMailFromAddress
                 End If
