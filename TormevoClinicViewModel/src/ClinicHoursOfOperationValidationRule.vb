@@ -130,7 +130,7 @@ Public Class ClinicHoursOfOperationValidationRule
     End Function
 
     ' An end time of 00:00 means the end of the day.
-    Private Function EndOfDayAware(ByVal endTime As TimeSpan?) As TimeSpan?
+    Friend Shared Function EndOfDayAware(ByVal endTime As TimeSpan?) As TimeSpan?
         If endTime.HasValue AndAlso endTime.Value.Ticks = 0 Then Return TimeSpan.FromDays(1)
         Return endTime
     End Function

@@ -1169,11 +1169,11 @@ Public Class MaintainClinicHoursTemplates
                         End If
                         'Check to see if the SECOND timeslot engulfs the First timeslot. In which case Error.
                         If validationErrorMessages.Count = 0 AndAlso (timeslots.Item(secondcnt).StartTime IsNot Nothing AndAlso timeslots.Item(secondcnt).EndTime IsNot Nothing) Then
-                            If timeslots.Item(secondcnt).StartTime <= firsTimeslot.StartTime AndAlso EndOfDayAware(timeslots.Item(secondcnt).EndTime) >= EndOfDayAware(firsTimeslot.EndTime) Then
+                            If timeslots.Item(secondcnt).StartTime <= firsTimeslot.StartTime AndAlso ClinicHoursOfOperationValidationRule.EndOfDayAware(timeslots.Item(secondcnt).EndTime) >= ClinicHoursOfOperationValidationRule.EndOfDayAware(firsTimeslot.EndTime) Then
                                 validationErrorMessages.Add(String.Format(StringTable.Appointment.Templates.ClinicHoursTemplate.ValidationErrorMessages.OverlappedTime, timeslots.Item(secondcnt).StartTimeString, timeslots.Item(secondcnt).EndTimeString, firsTimeslot.StartTimeString, firsTimeslot.EndTimeString))
                             End If
                             'Check to see if the First timeslot engulfs the SECOND timeslot. In which case Error.
-                            If timeslots.Item(secondcnt).StartTime >= firsTimeslot.StartTime AndAlso EndOfDayAware(timeslots.Item(secondcnt).EndTime) <= EndOfDayAware(firsTimeslot.EndTime) Then
+                            If timeslots.Item(secondcnt).StartTime >= firsTimeslot.StartTime AndAlso ClinicHoursOfOperationValidationRule.EndOfDayAware(timeslots.Item(secondcnt).EndTime) <= ClinicHoursOfOperationValidationRule.EndOfDayAware(firsTimeslot.EndTime) Then
                                 validationErrorMessages.Add(String.Format(StringTable.Appointment.Templates.ClinicHoursTemplate.ValidationErrorMessages.FallBetweenTime, timeslots.Item(secondcnt).StartTimeString, timeslots.Item(secondcnt).EndTimeString, firsTimeslot.StartTimeString, firsTimeslot.EndTimeString))
 
                             End If
@@ -1185,12 +1185,6 @@ Public Class MaintainClinicHoursTemplates
 
         Return validationErrorMessages
 
-    End Function
-
-    ' An end time of 00:00 means the end of the day.
-    Private Function EndOfDayAware(ByVal endTime As TimeSpan?) As TimeSpan?
-        If endTime.HasValue AndAlso endTime.Value.Ticks = 0 Then Return TimeSpan.FromDays(1)
-        Return endTime
     End Function
 
     Private Sub OnDataGridCellChanged(ByVal Param As Object)
