@@ -156,11 +156,17 @@ Public Class ConfigureFamilyIssuanceDay
                 ' raised, and the popup still closes.
                 If Not m_Family.IssuanceDay.HasValue OrElse m_Family.IssuanceDay <> issuanceDay Then
 
+                    Dim previousIssuanceDay As Nullable(Of Integer) = m_Family.IssuanceDay
                     m_Family.IssuanceDay = issuanceDay
-                    ' The argument is True when disconnected. The new day is already set on
-                    ' the family before this call, and the event below is raised whether the
-                    ' update reports success or failure.
-                    Dim res As Boolean = m_Family.UpdateFamilyIssuanceDay(Not ProxyService.DisconnectedParameters.Online)
+                    ' The argument is True when disconnected. The new day is set on the family
+                    ' before this call and put back if the update fails or throws. The event
+                    ' below is raised whether the update reports success or failure.
+                    Dim res As Boolean = False
+                    Try
+                        res = m_Family.UpdateFamilyIssuanceDay(Not ProxyService.DisconnectedParameters.Online)
+                    Finally
+                        If Not res Then m_Family.IssuanceDay = previousIssuanceDay
+                    End Try
                     If res Then
                         PostStatusMessage(StringTable.Food.FamilyIssuanceDayConfiguration.InformationMessages.IssuanceDayUpdateSuccess)
                     Else
@@ -207,11 +213,14 @@ Public Class ConfigureFamilyIssuanceDay
 
             Me.IsValidationErrorSummaryVisible = Not IsValid
 
-            ' Resets to system selection with the first suggested day. These setters mark the
-            ' page dirty again.
-            Me.IsSystemSelectionChecked = True
+            ' Resets to system selection with the first suggested day, or to an empty custom
+            ' day when there are none. These setters mark the page dirty again.
             If Me.FamilyIssuanceDays IsNot Nothing AndAlso Me.FamilyIssuanceDays.Count Then
+                Me.IsSystemSelectionChecked = True
                 Me.SelectedFamilyIssuanceDay = Me.FamilyIssuanceDays(0)
+            Else
+                Me.IsSystemSelectionChecked = False
+                Me.CustomFamilyIssuanceDay = Nothing
             End If
             Me.ShowPopup = False
         End If
