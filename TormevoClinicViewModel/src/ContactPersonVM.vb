@@ -15,6 +15,8 @@ Public Class ContactPersonVM
     Public Sub New()
         m_LocalAgencyContactPerson = New LocalAgencyContactPerson
         m_RegionalAreaContactPerson = New RegionalAreaContactPerson
+        m_ContactPersonTelephoneVM = New TelephoneControlVM(m_LocalAgencyContactPerson) With {.PageIsReadOnly = PageIsReadOnly}
+        InitializeProperties()
     End Sub
 
     Public Sub New(ByVal raPerson As RegionalAreaContactPerson)
@@ -248,7 +250,7 @@ Public Class ContactPersonVM
 
     Public Overrides Property PageIsDirty As Boolean
         Get
-            Return etc OrElse ContactPersonTelephoneVM.PageIsDirty
+            Return MyBase.PageIsDirty OrElse ContactPersonTelephoneVM.PageIsDirty
         End Get
         Set(value As Boolean)
             ' Only a reset to False is passed to the telephone VM, so clearing this flag after
@@ -318,8 +320,10 @@ Public Class ContactPersonVM
             IsEmailAddressInValid = False
             IsEmailAddressFormatInValid = False
             If String.IsNullOrEmpty(m_EmailAddress) Then
-                AddValidationError(NameOf(EmailAddress), StringTable.LocalAgency.ValidationErrorMessages.Email.Required, MessageType.Erratum)
-                IsEmailAddressInValid = True
+                If IsEmailRequired Then
+                    AddValidationError(NameOf(EmailAddress), StringTable.LocalAgency.ValidationErrorMessages.Email.Required, MessageType.Erratum)
+                    IsEmailAddressInValid = True
+                End If
             Else
                 'This is a work around for previous bug which allowed spaces to get saved to the database. This can be removed going forward.
                 Me.m_EmailAddress = Me.m_EmailAddress.Trim
@@ -361,9 +365,10 @@ Public Class ContactPersonVM
         'Copy the VM into the Model
         If m_LocalAgencyContactPerson IsNot Nothing Then
             'Generate a new person object?
-            If DirectCast(Me.m_LocalAgencyContactPerson, ModelBase).ID = 0 Then
+            If DirectCast(Me.m_LocalAgencyContactPerson, ModelBase).ID = 0 OrElse m_LocalAgencyContactPerson.Person Is Nothing Then
                 ' A record with ID 0 is new and gets a fresh Person, which replaces any Person
-                ' already attached. Existing records update the Person they already have.
+                ' already attached. Existing records update the Person they already have, or get
+                ' a fresh one if none was loaded.
                 m_LocalAgencyContactPerson.Person = New Model.Person()
             End If
             m_LocalAgencyContactPerson.Person.FirstName = m_FirstName
@@ -375,7 +380,7 @@ Public Class ContactPersonVM
             m_LocalAgencyContactPerson.Title = m_Title
 
         ElseIf m_RegionalAreaContactPerson IsNot Nothing Then
-            If DirectCast(Me.m_RegionalAreaContactPerson, ModelBase).ID = 0 Then
+            If DirectCast(Me.m_RegionalAreaContactPerson, ModelBase).ID = 0 OrElse m_RegionalAreaContactPerson.Person Is Nothing Then
                 m_RegionalAreaContactPerson.Person = New Model.Person()
             End If
             m_RegionalAreaContactPerson.Person.FirstName = m_FirstName
