@@ -110,10 +110,10 @@ Public Class CreateAndMaintainOutreachOrganizations
     End Property
 
     ''' <summary>
-    ''' This starts as an empty instance, so the null checks in OnEdit and Onview only skip once
-    ''' the binding sets it to Nothing.
+    ''' This starts as Nothing, so the null checks in OnEdit and Onview skip until a result is
+    ''' selected.
     ''' </summary>
-    Private m_SelectedOutreachOrganization As New OutreachOrganizationSearchResults
+    Private m_SelectedOutreachOrganization As OutreachOrganizationSearchResults
     Public Property SelectedOutreachOrganization As OutreachOrganizationSearchResults
         Get
             Return m_SelectedOutreachOrganization
@@ -233,6 +233,9 @@ Public Class CreateAndMaintainOutreachOrganizations
 
                 ' Rebuilding gives new unchecked items limited to this state agency.
                 m_LocalAgencies = ConvertToLocalAgencyLocation((From _LocalAgency As LocalAgencyVM In m_AllLocalAgenciesForUser Where _LocalAgency.LocalAgency.StateAgencyID = m_SelectedStateAgency.StateAgency.ID).Distinct.ToList)
+                For i As Int32 = 0 To m_LocalAgencies.Count - 1
+                    AddHandler m_LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
+                Next
                 ' Access comes from the special-access IDs. A False value also deselects the
                 ' state level through the HasStateAgencyLevelAccess setter.
                 HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(m_SelectedStateAgency.StateAgency.ID)
@@ -570,8 +573,7 @@ Public Class CreateAndMaintainOutreachOrganizations
             ClearValidationErrors("SelectedLocalAgency")
             CheckValidationSummaryVisibility()
 
-            ' This mirrors the SelectedLocalAgency setter for the current value but raises no
-            ' change notification for Clinics.
+            ' This mirrors the SelectedLocalAgency setter for the current value.
             m_Clinics = ConvertToClinicLocation((From _Clinic In m_AllClinicsForUser Where _Clinic.Clinic.LocalAgencyID = m_SelectedLocalAgency.LocalAgency.ID).Distinct.ToList)
             HasLocalAgencyLevelAccess = m_SpecialAccessLocalAgencyIDsForUser.Contains(m_SelectedLocalAgency.LocalAgency.ID)
             SetLocationAccessLevel()
@@ -583,6 +585,7 @@ Public Class CreateAndMaintainOutreachOrganizations
             m_SelectedClinic = Nothing
             HasLocalAgencyLevelAccess = False
         End If
+        RaisePropertyChanged("Clinics")
     End Sub
 
     Private Sub OnLocationUpdated(NavigateTo As Object)
@@ -657,6 +660,7 @@ Public Class CreateAndMaintainOutreachOrganizations
         ' LocalAgencies is only built once a state agency is selected, so this loop relies on
         ' SelectDefaultLocation having picked one.
         For i As Int32 = 0 To LocalAgencies.Count - 1
+            RemoveHandler LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
             AddHandler LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
         Next
 
@@ -679,11 +683,11 @@ Public Class CreateAndMaintainOutreachOrganizations
         OutreachOrganizationSearchResults.Clear()
 
         Dim LocalAgency = New List(Of Integer)
-        ' Only checked items are sent, and with none checked the lists are empty. Clinics must
-        ' already be built, which happens once a local agency is selected or checked.
+        ' Only checked items are sent, and with none checked the lists are empty. The clinic
+        ' list stays empty when no clinic list has been built.
         LocalAgency = (From _LocalAgency In LocalAgencies Where _LocalAgency.Checked Select _LocalAgency.ID).ToList
         Dim Clinic As New List(Of Integer)
-        Clinic = (From _Clinic In Clinics Where _Clinic.Checked Select _Clinic.ID).ToList
+        If Clinics IsNot Nothing Then Clinic = (From _Clinic In Clinics Where _Clinic.Checked Select _Clinic.ID).ToList
 
         ' This stays Nothing when no type is chosen.
         Dim nullableOutreachOrganizationTypeID As New Nullable(Of Integer)
