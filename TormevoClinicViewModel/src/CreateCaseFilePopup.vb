@@ -272,6 +272,7 @@ Public Class CreateCaseFilePopup
                         CreateEnabled = True
                         FamilyMessageVisible = False
                     Else
+                        CreateEnabled = False
                         ' The entered ID is formatted into the message. For example, entering
                         ' 12345 shows that value in the error text.
                         AddValidationError("Family Search", String.Format(StringTable.CaseFile.InformationalMessages.InvalidWICID, WICID), MessageType.Erratum)
@@ -295,7 +296,8 @@ Public Class CreateCaseFilePopup
             ' Each lookup replaces the collection rather than adding to the previous results.
             StaffLookupResults = New ThreadSafeObservableCollection(Of AppUser)(Family.LookupWICStaff(UserName, FirstName, LastName))
             If StaffLookupResults.Count = 0 Then
-                StaffMessageVisible = False
+                StaffMessage = "No matching staff found"
+                StaffMessageVisible = True
                 CreateEnabled = False
             Else
                 StaffMessageVisible = False
