@@ -488,13 +488,15 @@ Public Class CustomerServiceIssueAssignmentPopup
             SelectDefaultChoices()
         End If
 
-        ' Setting True runs the setter. It replaces any selection restored above with the user's
-        ' first state agency, reloads roles, clears the clinic and local agency, and marks the
-        ' page dirty when an agency exists.
+        ' With no stored assignment, setting True runs the setter. It selects the user's first
+        ' state agency, reloads roles, clears the clinic and local agency, and marks the page
+        ' dirty when an agency exists.
         If AppUser.LocationContext = LocationContext.State Then
             ' If State display the State pages that were assigned previuosly
 
-            IsLocationStateWide = True
+            If m_CustomerServiceIssueModel.CustomerServiceIssueAssignment Is Nothing Then
+                IsLocationStateWide = True
+            End If
         Else
             ' Setting False leaves the flags and selections restored above unchanged.
             IsLocationStateWide = False
@@ -587,10 +589,9 @@ Public Class CustomerServiceIssueAssignmentPopup
                                     ' Update Related Data visible within Screen
                                     Dim updatedIssueAssignment As CustomerServiceIssueAssignment = CustomerServiceIssueAssignment.InsertOrUpdateCustomerServiceIssueAssignment(AssignedTo)
                                     ' If the issue was previously assigned and changed then the TaskPriority gets persisted here
-                                    If m_SelectedTaskPriorityLevel IsNot Nothing AndAlso m_OriginalTaskPriorityLevelID IsNot Nothing AndAlso m_OriginalTaskPriorityLevelID.Value <> SelectedTaskPriorityLevel.ID Then
-                                        ' The priority is written to the issue only when an
-                                        ' original priority existed and differs. With no original
-                                        ' priority, the new one is not saved in this branch.
+                                    If m_SelectedTaskPriorityLevel IsNot Nothing AndAlso (m_OriginalTaskPriorityLevelID Is Nothing OrElse m_OriginalTaskPriorityLevelID.Value <> SelectedTaskPriorityLevel.ID) Then
+                                        ' The priority is written to the issue when there was no
+                                        ' original priority or when it differs.
                                         m_CustomerServiceIssueModel.ctWICTaskPriorityLevelID = New Integer?(m_SelectedTaskPriorityLevel.ID)
                                         CustomerServiceIssue.InsertOrUpdateCustomerServiceIssue(m_CustomerServiceIssueModel)
                                     End If
@@ -655,6 +656,7 @@ Public Class CustomerServiceIssueAssignmentPopup
                             End If
                         End If
                     End If
+                    scope.Complete()
                 End Using
             Catch ex As Exception
                 ' A bare Throw keeps the original stack trace.
@@ -735,6 +737,9 @@ Public Class CustomerServiceIssueAssignmentPopup
     ''' </summary>
     Private Sub Validate()
         ' Validation
+        If m_IsLocationStateWide AndAlso m_SelectedStateAgency Is Nothing Then
+            AddValidationError("SelectedStateAgency", StringTable.Clinic.ValidationErrorMessages.StateAgencyRequired, MessageType.Erratum)
+        End If
         If m_SelectedAssignedToRole Is Nothing Then
             AddValidationError("SelectedAssignedToRole", StringTable.CustomerServiceIssue.ValidationErrorMessages.SelectedAssignedToRole, MessageType.Erratum)
         Else
