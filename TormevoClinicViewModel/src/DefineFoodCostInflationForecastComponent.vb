@@ -155,12 +155,12 @@ Public Class DefineFoodCostInflationForecastComponent : Inherits ViewModelBase
     End Property
     Public Property OverallInflationRate As Decimal?
         Get
-            Return ModelInflationRate
+            Return ModelInflationRate * 100
         End Get
         Set(ByVal value As Decimal?)
             If value.HasValue Then
                 ' The entered value is a percentage and is stored as a fraction, so 5 is saved
-                ' as 0.05. The getter returns the stored value without scaling it back.
+                ' as 0.05. The getter scales the stored value back to a percentage.
                 ModelInflationRate = value / 100
             Else
                 ModelInflationRate = value
@@ -318,6 +318,7 @@ Public Class DefineFoodCostInflationForecastComponent : Inherits ViewModelBase
             ForecastComponentFoodCategoryInflationHelperClassList.Remove(m_ForecastComponentFoodCategoryInflationHelperClasstobeDeleted)
             ' The row's model is queued and deleted from storage only when the page is saved.
             m_ForecastComponentFoodCategoryInflationstobeDeleted.Add(m_ForecastComponentFoodCategoryInflationHelperClasstobeDeleted.ForecastComponentFoodCategoryInflationVM)
+            PageIsDirty = True
         End If
     End Sub
 
