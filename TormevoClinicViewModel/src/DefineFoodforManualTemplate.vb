@@ -639,7 +639,7 @@ Public Class ManualTemplateFoodDetail
     End Get
     Set(value As ObservableCollection(Of ManualTemplateFoodSubCategoryDetail))
       m_TemplateFoodSubCategoryDetailsList = value
-      RaisePropertyChanged("ManualTemplateFoodSubCategoryDetailsList")
+      RaisePropertyChanged("TemplateFoodSubCategoryDetailsList")
     End Set
   End Property
 #End Region
