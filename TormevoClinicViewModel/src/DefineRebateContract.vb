@@ -486,12 +486,14 @@ Public Class DefineRebateContract
     Private Sub OnConfigureProcess(ByVal o As Object)
         ' Get the FTP config info for the selected manufactuer
         Dim FtpConfig As FtpConfig = Nothing
-        ' With no supplier selected, the missing-supplier error is added but the popup still
-        ' opens.
+        ' With no supplier selected, the missing-supplier error is added and the popup is not
+        ' opened.
         If SelectedManufacturer IsNot Nothing Then
             FtpConfig = FtpConfig.GetFtpConfigByFormulaSupplierID(SelectedManufacturer.ID)
         Else
             Validate("SelectedManufacturer")
+            IsValidationErrorSummaryVisible = True
+            Return
         End If
         ' When the supplier has no configuration yet, a new delivery-type configuration is
         ' edited.
@@ -647,11 +649,12 @@ Public Class DefineRebateContract
     End Sub
 
     Private Sub OnProductAddClicked(ByVal NavigateTo As Object)
-        ' Errors are cleared first so IsValid reflects only the start-date check. The search
-        ' popup is limited to the contract's start and end dates.
+        ' Errors are cleared first so IsValid reflects only the start-date check and a
+        ' missing end date. The search popup is limited to the contract's start and end dates.
         ClearAllValidationErrors()
 
         Validate("ContractStartDate")
+        If Not ContractEndDate.HasValue Then Validate("ContractEndDate")
 
         If IsValid Then
             ClearAllValidationErrors()
