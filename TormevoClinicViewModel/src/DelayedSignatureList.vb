@@ -80,6 +80,7 @@ Public Class DelayedSignatureList
         End If
 
         DelayedList = New ObservableCollection(Of DelayedSignatureHelperClass)
+        IsVoidEnabled = False
         Dim _AllDelayedSignatureFoodInstruments As List(Of FoodInstrument) = FoodIssuance.GetAllDelayedSignatureFoodInstruments
         ' Returning here skips the inventory, warehouse and participation lookups, so those
         ' fields keep whatever a previous load put in them.
@@ -134,6 +135,7 @@ Public Class DelayedSignatureList
     Private Sub SignatureSaved()
         RemoveHandler m_PrintandSignVM.RetryEBTClicked, AddressOf EBTFoodIssuanceRetry
         RemoveHandler m_PrintandSignVM.SaveButtonPressed, AddressOf SignatureSaved
+        EventAggregatorservice.EventService.GetEvent(Of Events.ConfirmVoidFIVoidFISuccessfulEvent).Unsubscribe(AddressOf RemoveDelayedItem)
         PostStatusMessage(StringTable.Food.FoodInstrument.InformationMessages.SignatureSavedSucessfully)
         ' The list is rebuilt from the service rather than having one row removed, so the
         ' cached ID lists and participations are reloaded too.
