@@ -159,6 +159,7 @@ Public Class Demo
         End Get
         Set(ByVal value As Double)
             m_XInterval = value
+            RaisePropertyChanged("XInterval")
         End Set
     End Property
 
