@@ -489,15 +489,21 @@ Public Class DietaryContactContent
         ' With no questions found, the existing reader is kept. The loop at 457 needs a reader.
         If lAssessmentQuestions IsNot Nothing AndAlso lAssessmentQuestions.Count Then
             Dim AssessmentAnswers As List(Of AssessmentAnswer) = m_DietaryContact.AssessmentAnswers
+            If m_QuestionFlowDocumentReader IsNot Nothing Then
+                RemoveHandler m_QuestionFlowDocumentReader.PropertyChanged, AddressOf OnQuestionFlowDocumentReaderPropertyChanged
+            End If
             If AssessmentAnswers IsNot Nothing AndAlso AssessmentAnswers.Count Then
                 m_QuestionFlowDocumentReader = New QuestionFlowDocumentReader(lAssessmentQuestions, AssessmentAnswers)
             Else
                 m_QuestionFlowDocumentReader = New QuestionFlowDocumentReader(lAssessmentQuestions)
             End If
+            AddHandler m_QuestionFlowDocumentReader.PropertyChanged, AddressOf OnQuestionFlowDocumentReaderPropertyChanged
+            m_HasQuestions = True
+            RaisePropertyChanged("HasQuestions")
         End If
 
         'this  loop finds the added actions and looks fo matching questions
-        If PortalData.DietHealthList IsNot Nothing Then
+        If PortalData.DietHealthList IsNot Nothing AndAlso m_QuestionFlowDocumentReader IsNot Nothing Then
             For Each _QuestionVM As QuestionVM In m_QuestionFlowDocumentReader.Questions
 
                 ' Portal rows are matched by question ID first.
@@ -560,6 +566,7 @@ Public Class DietaryContactContent
 
         End If
 
+        Return True
     End Function
 
     Private Sub OnMessageBoxClosed(ByVal e As MessageBoxButtonPressedEventArgs)
