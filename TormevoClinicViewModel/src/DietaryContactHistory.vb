@@ -95,6 +95,7 @@ Public Class DietaryContactHistory
     ''' set before the list dialog is opened.
     ''' </summary>
     Private Sub OnScanListButtonClicked(Contact As Model.DietaryContact)
+        If m_ScanningDialogsVM Is Nothing Then Return
         m_ScanningDialogsVM.AppPermissionCode = SecurityManager.eSecurityValueEnum.APP_VIEW_DIETARY_CONTACT_SCANNED_DOCUMENTS_LIST
         m_ScanningDialogsVM.OpenScannedDocumentsListDialog(Contact.ScannedDocuments, Nothing, Nothing)
     End Sub
