@@ -53,10 +53,13 @@ Public Class DietarySummaryControl
             m_SelectedDietaryContactVM = New DietaryContactVM(m_DietaryContact)
             ' Only a non-Nothing value rebuilds the practice list and raises notifications.
             If Not value Is Nothing Then
-                m_InapproriateNutrionPractices = New List(Of INP)
-                For Each practice As Model.DietaryContactInappropriateNutritionPractice In m_DietaryContact.InappropriateNutritionPractices
-                    m_InapproriateNutrionPractices.Add(New INP(practice.InappropriateNutritionPractice.Name, practice.InappropriateNutritionPractice.ID, False))
-                Next
+                m_InapproriateNutrionPractices = Nothing
+                If m_DietaryContact.InappropriateNutritionPractices IsNot Nothing Then
+                    m_InapproriateNutrionPractices = New List(Of INP)
+                    For Each practice As Model.DietaryContactInappropriateNutritionPractice In m_DietaryContact.InappropriateNutritionPractices
+                        m_InapproriateNutrionPractices.Add(New INP(practice.InappropriateNutritionPractice.Name, practice.InappropriateNutritionPractice.ID, False))
+                    Next
+                End If
                 ' One call notifies every property that depends on the selection.
                 RaisePropertyChanged("SelectedDietaryContact", "HasSelectedDietaryContact", "SelectedDietaryContactHasComments", "InapproriateNutrionPractices")
             End If
