@@ -105,7 +105,7 @@ Partial Public Class DocumentViewerPopup
                         Me.PostStatusMessage("Copy of document saved to """ + selectedFile + """.", StatusMessageTypeEnum.Informational)
                     End If
                 Else
-                    Me.PostStatusMessage(StringTable.AppointmentsExport.StatusMessages.NoAppointmentsToExport, StatusMessageTypeEnum.Informational)
+                    Me.PostStatusMessage("Document export cancelled.", StatusMessageTypeEnum.Informational)
                 End If
             End If
         Finally
