@@ -9,10 +9,9 @@ Public Class DyadLinkChildToWomanControlVM
 
 #Region "member vairables"
     ''' <summary>
-    ''' Shared, so every instance uses one child. Constructing a new instance replaces the child
-    ''' for all existing instances.
+    ''' The child this instance links or unlinks.
     ''' </summary>
-    Private Shared m_Child As Model.Child
+    Private m_Child As Model.Child
     Private m_OldPregnancyOutcome As Model.PregnancyOutcome
     Private m_PregnancyOutcomes As List(Of PregnancyOutcomeDetailVM)
     Private m_WomanList As List(Of SearchWomanDetialsVM)
@@ -151,7 +150,12 @@ Public Class DyadLinkChildToWomanControlVM
         If m_Child.PregnancyOutcome.Pregnancy IsNot Nothing Then
             ' Set through the property so that m_PregnancyOutcomes is filled before the next
             ' line queries it.
-            Me.SelectedWoman = (From _Item As SearchWomanDetialsVM In m_WomanList Where _Item.Woman.ID = m_Child.PregnancyOutcome.Pregnancy.Woman.ID).FirstOrDefault
+            Dim linkedWoman As SearchWomanDetialsVM = (From _Item As SearchWomanDetialsVM In m_WomanList Where _Item.Woman.ID = m_Child.PregnancyOutcome.Pregnancy.Woman.ID).FirstOrDefault
+            If linkedWoman Is Nothing Then
+                linkedWoman = New SearchWomanDetialsVM(m_Child.PregnancyOutcome.Pregnancy.Woman, m_Child.DateOfBirth, m_Child.PregnancyOutcome)
+                m_WomanList.Add(linkedWoman)
+            End If
+            Me.SelectedWoman = linkedWoman
             Me.m_SelectedOutcome = (From _Item As PregnancyOutcomeDetailVM In m_PregnancyOutcomes Where _Item.PregnancyOutcome.ID = m_Child.PregnancyOutcome.ID).FirstOrDefault
             ' The outcome found at load counts as linked, and it is also remembered as the
             ' previous outcome.
@@ -194,8 +198,8 @@ Public Class DyadLinkChildToWomanControlVM
             End If
 
         End If
-        ' Each woman keeps only those outcomes whose child was born on this child's birth
-        ' date.
+        ' Each woman keeps her outcomes with no child from a delivery on this child's birth date,
+        ' and those whose child was born on that date.
         Dim returnList As List(Of SearchWomanDetialsVM) = (From _Item As Model.Woman In addedWomen Select New SearchWomanDetialsVM(_Item, m_Child.DateOfBirth)).ToList
         ' Raised before the caller stores the result in m_WomanList.
         RaisePropertyChanged("WomanList")
@@ -321,7 +325,7 @@ Public Class SearchWomanDetialsVM
             For Each matchPO As Model.PregnancyOutcome In matchPregnancy.PregnancyOutcomes
                 ' Date equality includes the time of day, so a differing time part prevents a
                 ' match.
-                If matchPO.Child IsNot Nothing AndAlso (matchPO.Child.DateOfBirth = ChildDateOfBirth) Then
+                If If(matchPO.Child Is Nothing, matchPregnancy.DeliveryDate.HasValue AndAlso matchPregnancy.DeliveryDate.Value.Date = ChildDateOfBirth.Date, matchPO.Child.DateOfBirth = ChildDateOfBirth) Then
                     m_PregnancyOutcomes.Add(New PregnancyOutcomeDetailVM(matchPO))
                 End If
             Next
