@@ -32,6 +32,7 @@ Public Class EBCIInvoiceAdjustment
             ' cleared.
             m_Amount = value
             PageIsDirty = True
+            ClearAllValidationErrors()
             Validate()
             RaisePropertyChanged("Amount")
         End Set
