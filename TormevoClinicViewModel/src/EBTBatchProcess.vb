@@ -88,7 +88,7 @@ Public Class EBTBatchProcess
         Initialize()
         ' Initialize replaces the step objects, so the view only sees them for the properties
         ' named here; a new step property must be added to this list as well.
-        RaisePropertyChanged("WICVendorBatchFileVM", "FMNPVendorBatchFileVM", "WICCorporationBatchFileVM", "CategorySubcategoryBatchFileVM", "UPCPLUNTEBatchFileVM", "RequestACHPaymentFileVM", "EBTEBAFailureVM", "ProcessExceptionsVM", "CardChangeFileVM", "WICVendorOperationalActivationFileVM", "DailyBenefitActivityFileVM", "RedemptionFileEBTVM", "EBTBenefitActivityReconciliationProcessVM", "EBTRedemptionReconciliationVM", "AutoBenefitProcessVM")
+        RaisePropertyChanged("NTECalculationVM", "WICVendorBatchFileVM", "FMNPVendorBatchFileVM", "WICCorporationBatchFileVM", "CategorySubcategoryBatchFileVM", "UPCPLUNTEBatchFileVM", "RequestACHPaymentFileVM", "EBTEBAFailureVM", "ProcessExceptionsVM", "CardChangeFileVM", "WICVendorOperationalActivationFileVM", "DailyBenefitActivityFileVM", "RedemptionFileEBTVM", "EBTBenefitActivityReconciliationProcessVM", "EBTRedemptionReconciliationVM", "AutoBenefitProcessVM")
     End Sub
 
 #End Region
