@@ -569,11 +569,12 @@ Public Class EBTCardIssuanceVM
                 If (EBTResponseMessage.IsFailure(_responseMessage) AndAlso _responseMessage.ErrorCode <> "1401") Then
                     Me.ShowEBTResponseFailure(_request, _responseMessage, Sub() Me.EBTDeactivationVM.IsCustomContentOpen = True)
                 Else
+                    Dim _cardCountBefore As Integer = If(Me.EBTCardIssuanceVMList Is Nothing, 0, Me.EBTCardIssuanceVMList.Count)
                     Me.ShowEBTResponseSuccess(StringTable.EBTCardDeactivation.InformationalMessages.CardDeactivated)
-                    ' The count is read after ShowEBTResponseSuccess has rebuilt
-                    ' EBTCardIssuanceVMList through Initialize. It therefore reflects the reloaded
-                    ' list, not the list as it was before deactivation.
-                    If (Not Me.EBTCardIssuanceVMList Is Nothing AndAlso Me.EBTCardIssuanceVMList.Count = 1) Then
+                    ' The count is read before ShowEBTResponseSuccess rebuilds
+                    ' EBTCardIssuanceVMList through Initialize. It therefore reflects the list as
+                    ' it was before deactivation, not the reloaded list.
+                    If (_cardCountBefore = 1) Then
                         Me.StartAsynchronousTasks(New System.Action() {Sub() OnSetEBAToParentGuardian1()})
                     End If
                 End If
