@@ -19,9 +19,9 @@ Public Class EBTCardJournalTransaction
     Private m_ParticipantName As String
     Public Property CardIssueDate() As Date
         Get
-            ' The date is formatted and parsed back, so only the day survives. A stored time of
+            ' Only the day is kept. A stored time of
             ' 14:30 comes back as midnight of the same day.
-            Return CDate(m_CardIssueDate.ToString("MM/dd/yyyy"))
+            Return m_CardIssueDate.Date
         End Get
         Set(ByVal Value As Date)
             m_CardIssueDate = value
