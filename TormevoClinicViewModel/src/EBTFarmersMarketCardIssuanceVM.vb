@@ -77,6 +77,9 @@ Public Class EBTFarmersMarketCardIssuanceVM
         ' Set MessageBoxVM
         Me.MessageBoxVM = New MessageBoxVM
 
+        ' Reset IsDirty so page isn't marked based off being initialized.
+        PageIsDirty = False
+
     End Sub
 
 
@@ -698,6 +701,7 @@ Public Class EBTFarmersMarketCardIssuanceVM
         End If
     End Sub
     Private Sub OnDeactivationPopup(ByVal param As Object)
+        If SelectedCardHolder Is Nothing Then Return
         ' Leftover issuance errors are cleared here, since OnDeactivation proceeds only when this
         ' screen's IsValid passes.
         ClearAllValidationErrors()
