@@ -35,8 +35,8 @@ Public Class EBTMonthEndClose
         ToTalFoodBenefitsSummary = New List(Of BenefitNodesVM)
         ToTalEBTBenefitsSummary = New List(Of BenefitNodesVM)
         ' The Close command's CanExecute reads this flag, so Close is enabled exactly when
-        ' IsMonthClosed is True.
-        CloseMonthEnabled = IsMonthClosed
+        ' IsMonthClosed is False.
+        CloseMonthEnabled = Not IsMonthClosed
         m_ParticipationMonth = PM
         ClosingMonth = m_ParticipationMonth.Description
         ' A closed month shows the counts stored at closing rather than recomputing them, so
@@ -47,10 +47,9 @@ Public Class EBTMonthEndClose
         FIExpired = m_MonthEndClose.FoodExpiredCount
         ' A stored FIUnmatched of Nothing counts as 0 so the sum below stays numeric.
         FIUnmatched = If(m_MonthEndClose.FIUnmatched, 0)
-        ' For a closed month, issued is rebuilt from the stored outcome counts, e.g. 10
-        ' redeemed + 2 voided + 3 expired + 1 unmatched = 16. An open month instead sums the
-        ' issuance list.
-        TotalFIIssued = FIRedeemed + FIVoided + FIExpired + FIUnmatched
+        ' For a closed month, issued is the count stored at closing. An open month instead
+        ' sums the issuance list.
+        TotalFIIssued = m_MonthEndClose.FoodIssuedCount
         Dim EnrollmentOrExtensions As New List(Of CatHelper)
         Dim lostorbconvert As New List(Of CatHelper)
         Dim PurchaseCategoryList As New List(Of CatHelper)
