@@ -461,7 +461,7 @@ Public Class EditAlternatingQuantities
 
     Private Sub PopulateSubcatQuantities()
 
-        If Not Me.SelectedFoodsubcategoryItem Is Nothing Then
+        If Not Me.SelectedFoodsubcategoryItem Is Nothing AndAlso m_FoodClassification IsNot Nothing Then
             Me.SelectedMaximumQuantity = Food.GetMaximumFoodQuantityBySubCategory(m_FoodClassification.ID, Me.SelectedFoodsubcategoryItem.ID)
         End If
 
