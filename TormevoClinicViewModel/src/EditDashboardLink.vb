@@ -131,9 +131,9 @@ Public Class EditDashboardLink : Inherits ViewModelBase
     End Get
     Set(ByVal value As Integer?)
       ClearValidationErrors("DisplayOrder")
-      ' Comparing with a Nothing nullable yields Nothing, which If treats as False, so changes
-      ' to or from Nothing do not mark the page dirty.
-      If m_DisplayOrder <> value Then PageIsDirty = True
+      ' Nullable.Equals treats Nothing as a value, so changes to or from Nothing also mark
+      ' the page dirty.
+      If Not Nullable.Equals(m_DisplayOrder, value) Then PageIsDirty = True
       m_DisplayOrder = value
       RaisePropertyChanged("DisplayOrder")
     End Set
