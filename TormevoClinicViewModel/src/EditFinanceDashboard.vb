@@ -57,8 +57,8 @@ Public Class EditFinanceDashboard
             AddHandler Item.UpdatePageIsDirty, AddressOf OnUpdatePageIsDirty
         Next
         AddHandler m_DashboardGroups.CollectionChanged, AddressOf OnCollectionChanged
-        ' Requires at least one finance group, or this index throws.
-        SelectedDashboardGroup = DashboardGroups(0)
+        ' Selects the first finance group, or nothing when there are none.
+        SelectedDashboardGroup = DashboardGroups.FirstOrDefault()
     End Sub
 #End Region
 
@@ -129,13 +129,14 @@ Public Class EditFinanceDashboard
     End Property
 
     ''' <summary>
-    ''' The getter never reads the base value. The result comes only from the groups unless
-    ''' m_FromAllNavigationLink is set, so setting True changes only the base class.
+    ''' The getter never reads the base value. The result comes only from the groups and the
+    ''' pending group deletions unless m_FromAllNavigationLink is set, so setting True changes
+    ''' only the base class.
     ''' </summary>
     Overrides Property PageIsDirty As Boolean
         Get
             If m_FromAllNavigationLink = False Then
-                Return DashboardGroups.Any(Function(c) c.PageIsDirty)
+                Return DashboardGroups.Any(Function(c) c.PageIsDirty) OrElse m_DeleteDashboardGroups.Count > 0
             Else
                 Return True
             End If
