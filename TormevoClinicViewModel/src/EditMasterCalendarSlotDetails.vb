@@ -370,7 +370,7 @@ Public Class EditMasterCalendarSlotDetails
                 ' and appointment types.
                 Dim copiedMasterCalendarSlot = New MasterCalendarSlot() With {.ID = originalMasterCalendarSlot.ID, .MasterCalendarDay = originalMasterCalendarSlot.MasterCalendarDay}
 
-                copiedMasterCalendarSlot.MasterCalendarDayID = copiedMasterCalendarSlot.MasterCalendarDayID
+                copiedMasterCalendarSlot.MasterCalendarDayID = originalMasterCalendarSlot.MasterCalendarDayID
                 copiedMasterCalendarSlot.Appointments = originalMasterCalendarSlot.Appointments
                 copiedMasterCalendarSlot.AppointmentTypes = originalMasterCalendarSlot.AppointmentTypes
                 copiedMasterCalendarSlot.StartTime = m_SelectedMasterCalendarSlot.MasterCalendarSlot.StartTime
@@ -397,11 +397,12 @@ Public Class EditMasterCalendarSlotDetails
             OnSelectedMasterCalendarTimeSlotChanged(m_SelectedMasterCalendarSlot.MasterCalendarSlot)
             RaisePropertyChanged("SelectedMasterCalendarSlot", "DisplayTime", "AppointmentTypes", "CanHandleHighRisk", "CanBeBookedOnline", "MorningSlotTimes", "AfterNoonSlotTimes", "IsMorningSlotsAvailable", "IsAfterNoonSlotsAvailable", "SelectedLanguages", "IsSelectAllMorningSlotTimesToBeBlocked", "IsSelectAllMorningSlotTimesToOpenAccess", "IsSelectAllAfterNoonSlotTimesToBeBlocked", "IsSelectAllAfterNoonSlotTimesToOpenAccess", "IsOverbookingSlot")
 
+            RaiseEvent EditMasterCalendarSlotDetailsSaveClicked()
+
+            Return True
         End If
 
-        RaiseEvent EditMasterCalendarSlotDetailsSaveClicked()
-
-        Return True
+        Return False
 
     End Function
 
@@ -648,10 +649,9 @@ Public Class EditMasterCalendarSlotDetails
         Select Case param.Result
 
             ' Validation runs before the save. If the store call fails, the page stays dirty, and
-            ' the setter below asks again instead of switching.
+            ' the selection is not switched.
             Case MessageBoxResult.Yes
-                If Validate() Then
-                    OnSave(Nothing)
+                If Validate() AndAlso Save() Then
                     Dim originalMasterCalendarSlot = m_OriginalMasterCalendarSlots.Single(Function(_S) _S.ID = m_SelectedMasterCalendarSlot.MasterCalendarSlot.ID)
                     m_OriginalMasterCalendarSlots.Remove(originalMasterCalendarSlot)
                     ' The baseline is refreshed from the saved slot, so returning to it later
@@ -690,7 +690,6 @@ Public Class EditMasterCalendarSlotDetails
             Case MessageBoxResult.Yes
                 If Validate() Then
                     Save()
-                    RaiseEvent EditMasterCalendarSlotDetailsSaveClicked()
                     RaiseEvent EditMasterCalendarSlotDetailsCancelled()
                 Else
                     IsValidationErrorSummaryVisible = True
