@@ -102,13 +102,18 @@ Public Class EditPrintPreviewTemplate
     ''' <remarks></remarks>
     Private Sub OnPrint(Param As Object)
 
-        Dim sr As StringReader = New StringReader(DocumentXml)
-        Dim xr As XmlReader = XmlReader.Create(sr)
-        ' Each print parses DocumentXml afresh and replaces m_FlowDoc. A root that is not a
-        ' FlowDocument makes TryCast return Nothing, and the next lines then throw.
-        m_FlowDoc = TryCast(XamlReader.Load(xr), FlowDocument)
+        If DocumentXml IsNot Nothing Then
+            Dim sr As StringReader = New StringReader(DocumentXml)
+            Dim xr As XmlReader = XmlReader.Create(sr)
+            ' Each print parses DocumentXml afresh and replaces m_FlowDoc. A root that is not a
+            ' FlowDocument makes TryCast return Nothing, and the next lines then throw.
+            m_FlowDoc = TryCast(XamlReader.Load(xr), FlowDocument)
+        End If
         Dim pd As New PrintDialog()
-        ' The page is sized to the dialog's printable area, which is read before ShowDialog.
+        ' ShowDialog returns a Nullable(Of Boolean). Cancel or close gives False, which leaves
+        ' the popup open.
+        Dim dialogResult As Boolean? = pd.ShowDialog()
+        ' The page is sized to the printable area of the printer and paper chosen in the dialog.
         m_FlowDoc.PageHeight = pd.PrintableAreaHeight
         m_FlowDoc.PageWidth = pd.PrintableAreaWidth
         m_FlowDoc.PagePadding = New Thickness(24, 24, 24, 24)
@@ -120,9 +125,7 @@ Public Class EditPrintPreviewTemplate
         ' A comma-separated list of fallback fonts; WPF uses the first one available.
         m_FlowDoc.FontFamily = New FontFamily("arial, courier, times")
 
-        ' ShowDialog returns a Nullable(Of Boolean). Cancel or close gives False, which leaves
-        ' the popup open.
-        If pd.ShowDialog() = True Then
+        If dialogResult = True Then
             ' The string is the print job description shown in the print queue.
             pd.PrintDocument(CType(m_FlowDoc, IDocumentPaginatorSource).DocumentPaginator, "A Flow Document")
             ShowPopup = False
