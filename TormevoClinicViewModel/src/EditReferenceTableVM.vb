@@ -186,7 +186,7 @@ Public Class EditReferenceTableVM
         End Get
         Set(value As DataTable)
             Me.m_TableColumnSchemaInformation = value
-            RaisePropertyChanged("TableColumnSchemaInformation ")
+            RaisePropertyChanged("TableColumnSchemaInformation")
         End Set
     End Property
 
@@ -265,10 +265,10 @@ Public Class EditReferenceTableVM
     Private Sub OnAddNew(param As Object)
         If ValidateCurrentItem() Then
             Dim nr As DataRow = Me.ItemList.NewRow()
-            nr(DataColumnWrapper.LastModifiedByAppUserID) = AppUser.LoggedInUser.ID
-            nr(DataColumnWrapper.LastModifiedDate) = TormevoDateTime.Now
-            nr(DataColumnWrapper.CreatedByAppUserID) = AppUser.LoggedInUser.ID
-            nr(DataColumnWrapper.CreatedDate) = TormevoDateTime.Now
+            If nr.Table.Columns.Contains(DataColumnWrapper.LastModifiedByAppUserID) Then nr(DataColumnWrapper.LastModifiedByAppUserID) = AppUser.LoggedInUser.ID
+            If nr.Table.Columns.Contains(DataColumnWrapper.LastModifiedDate) Then nr(DataColumnWrapper.LastModifiedDate) = TormevoDateTime.Now
+            If nr.Table.Columns.Contains(DataColumnWrapper.CreatedByAppUserID) Then nr(DataColumnWrapper.CreatedByAppUserID) = AppUser.LoggedInUser.ID
+            If nr.Table.Columns.Contains(DataColumnWrapper.CreatedDate) Then nr(DataColumnWrapper.CreatedDate) = TormevoDateTime.Now
             For Each col As DataColumn In nr.Table.Columns
                 ' Boolean columns start as False rather than DBNull, which is why they are
                 ' never treated as required.
@@ -412,6 +412,7 @@ Public Class EditReferenceTableVM
                 'This line of code takes the bytes of the image and converts them to a bitmap.
                 'If the conversion succeeds then the bytes become the column value else the validation message is shown
                 b = New Bitmap(New MemoryStream(imgBytes))
+                ClearValidationErrors("CurrentItem")
                 dc.ColumnValue = imgBytes
             Catch ex As Exception
                 ' Invalid image file may be selected
@@ -500,6 +501,7 @@ Public Class EditReferenceTableVM
         IsLoading = True
         If drv Is Nothing Then
             'If the table has no rows to display then create empty list with the empty columns and no rows 
+            IsLoading = False
             Return New ObservableCollection(Of DataColumnWrapper)
         End If
         Dim drwlst As New ObservableCollection(Of DataColumnWrapper)
@@ -523,12 +525,6 @@ Public Class EditReferenceTableVM
             ' foreign table mappings by source table name.
             drw.TableName = drv.Row.Table.TableName
             CheckForForeignTableReference(drw)
-            'If the column is foreign key then load the lookups and add them to the column
-            If drw.IsForeignKey Then
-                If drw.ForeignRecords Is Nothing Then
-                    LoadForeignRecords(drw)
-                End If
-            End If
 
             If TableColumnSchemaInformation IsNot Nothing Then
                 ' Boolean columns are never required because new rows default them to False.
@@ -555,6 +551,12 @@ Public Class EditReferenceTableVM
                         '+1 Decimal point '.'
                         drw.MaxLength += 1
                     End If
+                End If
+            End If
+            'If the column is foreign key then load the lookups and add them to the column
+            If drw.IsForeignKey Then
+                If drw.ForeignRecords Is Nothing Then
+                    LoadForeignRecords(drw)
                 End If
             End If
             ' Handlers are attached only after the wrapper is filled, so populating
@@ -696,7 +698,7 @@ Public Class EditReferenceTableVM
         ' A scale above zero means a fractional type, e.g. decimal(10,2) gives "decimal",
         ' while an int with scale 0 gives "numeric".
         If DataColumnWrapper.NumericTypes.IndexOf(dateType) > -1 Then
-            If (scale IsNot Nothing AndAlso Convert.ToInt32(scale) > 0) Then
+            If (Not String.IsNullOrEmpty(scale) AndAlso Convert.ToInt32(scale) > 0) Then
                 Return "decimal"
             Else
                 Return "numeric"
@@ -746,7 +748,7 @@ Public Class EditReferenceTableVM
                 Dim msg = String.Format("Invalid Value entered for {0}", value.ColumnName)
                 If TypeOf ex.InnerException Is OverflowException Then
 
-                    Dim t As Type = Type.GetType(value.DataType)
+                    Dim t As Type = CurrentItem.Row.Table.Columns(value.ColumnName).DataType
                     msg = (String.Format("Invalid value. Please enter a value between {0} and {1}", t.GetField("MinValue").GetValue(value.ColumnValue), t.GetField("MaxValue").GetValue(value.ColumnValue)))
                 End If
                 value.AddValidationError("ColumnValue", msg, MessageType.Erratum)
