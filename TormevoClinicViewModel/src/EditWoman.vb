@@ -1046,6 +1046,8 @@ Public Class EditWoman
     Private Function AgeToString() As String
         If Me.IsDeceasedDateVisible Then
             Return "Deceased"
+        ElseIf Not Me.DateOfBirth.HasValue Then
+            Return String.Empty
         Else
             ' Needs a date of birth; a deceased date takes precedence and shows "Deceased".
             Return New Age(Me.DateOfBirth.Value.Date).ToString
