@@ -40,7 +40,7 @@ Public NotInheritable Class EmailValidatorAttribute
         ' The local part is either quoted or a run of allowed characters with no leading,
         ' trailing or doubled dots. The domain needs at least one dot and must end in a
         ' letter.
-        Dim emailRegex As Regex = New Regex("^(?!\.)(""([^""\r\\]|\\[""\r\\])*""|([-a-z0-9!#$%&'*+/=?^_`{|}~]|(?<!\.)\.)*)(?<!\.)@[a-z0-9][\w\.-]*[a-z0-9]\.[a-z][a-z\.]*[a-z]$")
+        Dim emailRegex As Regex = New Regex("^(?!\.)(""([^""\r\\]|\\[""\r\\])*""|([-a-z0-9!#$%&'*+/=?^_`{|}~]|(?<!\.)\.)*)(?<!\.)@[a-z0-9][\w\.-]*[a-z0-9]\.[a-z][a-z\.]*[a-z]$", RegexOptions.IgnoreCase)
         ' Surrounding spaces are trimmed before matching.
         Dim val As String = value.ToString().Trim()
 
