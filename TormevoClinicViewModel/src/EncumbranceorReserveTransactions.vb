@@ -515,7 +515,7 @@ Public Class EncumbranceorReserveTransactions
     Public ReadOnly Property OnDeleteCommand() As System.Windows.Input.ICommand
         Get
             Return New RelayCommand(AddressOf OnDelete,
-                                    Function() SecurityManager.HasUpdateAccess(Security.SecuredNodeEnum.Vendors, True))
+                                    Function() SecurityManager.HasUpdateAccess(Security.SecuredNodeEnum.AccessEncumbrancesReserves, True))
         End Get
     End Property
 
@@ -527,8 +527,9 @@ Public Class EncumbranceorReserveTransactions
     'OnTransactionDetails
     Public ReadOnly Property OnTransactionDetailsCommand() As System.Windows.Input.ICommand
         Get
+            ' Other income details are guarded by the other income rights, as New is.
             Return New RelayCommand(AddressOf OnTransactionDetails,
-                                    Function() SecurityManager.HasUpdateAccess(Security.SecuredNodeEnum.Vendors, True))
+                                    Function() SecurityManager.HasUpdateAccess(If(IsOtherIncome, Security.SecuredNodeEnum.AccessOtherIncome, Security.SecuredNodeEnum.AccessEncumbrancesReserves), True))
         End Get
     End Property
 
