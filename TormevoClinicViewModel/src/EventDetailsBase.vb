@@ -34,7 +34,7 @@ Public Class EventDetailsBase
       Return CalendarEvent.Subject
     End Get
     Set(value As String)
-      If value <> m_Title Then
+      If value <> CalendarEvent.Subject Then
         CalendarEvent.Subject = value
         PageIsDirty = True
         ClearValidationErrors("Title")
@@ -48,7 +48,7 @@ Public Class EventDetailsBase
       Return CalendarEvent.Description
     End Get
     Set(value As String)
-      If value <> m_Description Then
+      If value <> CalendarEvent.Description Then
         CalendarEvent.Description = value
         PageIsDirty = True
         ClearValidationErrors("Description")
