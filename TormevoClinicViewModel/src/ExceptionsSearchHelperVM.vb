@@ -27,7 +27,7 @@ Public Class ExceptionsSearchHelperVM
     Public ReadOnly Property FIExceptionID As Integer
         Get
             ' Reads ctFIExceptionID, not FIExceptionID; the ID property returns the latter.
-            Return m_FoodInstrumentSearchHelper.ctFIExceptionID.Value
+            Return m_FoodInstrumentSearchHelper.ctFIExceptionID.GetValueOrDefault()
         End Get
     End Property
     Public ReadOnly Property FIException As String
