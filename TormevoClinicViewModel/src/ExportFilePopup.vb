@@ -84,9 +84,9 @@ Public Class ExportFilePopup
         Dim dlg As New System.Windows.Forms.SaveFileDialog
         With dlg
             .DefaultExt = "txt"
-            ' GetFileName keeps only the last path segment of the concatenation as the
+            ' GetFileName keeps only the last path segment of the current name as the
             ' proposed name.
-            .FileName = System.IO.Path.GetFileName(SelectedPath + m_FileName)
+            .FileName = System.IO.Path.GetFileName(m_FileName)
             .Filter = "Text files (*.txt)|*.txt|All files (*.*)|*.*"
             .FilterIndex = 1
             .OverwritePrompt = True
@@ -103,6 +103,8 @@ Public Class ExportFilePopup
                 ' case-sensitive, so ".TXT" is rejected.
                 If dlg.FileName.EndsWith(".txt") OrElse dlg.FileName.EndsWith(".csv") Then
                     FileName = dlg.FileName
+                    ClearAllValidationErrors()
+                    Me.IsValidationErrorSummaryVisible = False
                     ' Create truncates an existing file to zero length. Close releases the
                     ' handle so the export handler can open it.
                     File.Create(dlg.FileName).Close()
