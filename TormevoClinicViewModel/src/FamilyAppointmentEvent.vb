@@ -270,6 +270,8 @@ Public Class FamilyAppointmentEvent
             For Each _AppointmentItem In Appointments
                 _AppointmentItem.Resources = (From item In _AppointmentItem.Resources Where Not ResourcesRemovedDirectly.Contains(item)).ToList
             Next
+
+            RaisePropertyChanged("Resources")
         End Set
     End Property
 
@@ -305,8 +307,8 @@ Public Class FamilyAppointmentEvent
         End Get
         Set(value As DateTime)
             'Only update the End time for the last appointment within the office
-            Dim LastEndTimeHash = Appointments.Select(Function(item) item.EndTime).OrderByDescending(Function(_Date) _Date)(0).GetHashCode
-            Dim theAppointment = Appointments.FirstOrDefault(Function(Item) Item.GetHashCode = LastEndTimeHash)
+            Dim LastEndTime = Appointments.Select(Function(item) item.EndTime).OrderByDescending(Function(_Date) _Date)(0)
+            Dim theAppointment = Appointments.FirstOrDefault(Function(Item) Item.EndTime = LastEndTime)
             If theAppointment IsNot Nothing Then
                 theAppointment.EndTime = value
             End If
@@ -328,8 +330,8 @@ Public Class FamilyAppointmentEvent
         End Get
         Set(value As DateTime)
             'Only update the start time for the first appointment within the office
-            Dim FirstStartTimeHash = Appointments.Select(Function(item) item.StartTime).OrderBy(Function(_Date) _Date)(0).GetHashCode
-            Dim theAppointment = Appointments.FirstOrDefault(Function(Item) Item.GetHashCode = FirstStartTimeHash)
+            Dim FirstStartTime = Appointments.Select(Function(item) item.StartTime).OrderBy(Function(_Date) _Date)(0)
+            Dim theAppointment = Appointments.FirstOrDefault(Function(Item) Item.StartTime = FirstStartTime)
             If theAppointment IsNot Nothing Then
                 theAppointment.StartTime = value
             End If
@@ -405,13 +407,20 @@ Public Class FamilyAppointmentEvent
         Dim TargetObject As New FamilyAppointmentEvent With {.ID = Me.ID, _
                                                           .Appointments = Me.Appointments, _
                                                           .Description = Me.Description, _
-                                                          .StartTime = Me.StartTime, _
-                                                          .Attendees = Me.Attendees, _
-                                                          .EndTime = Me.EndTime, _
                                                           .Subject = Me.Subject, _
                                                           .GroupingID = Me.GroupingID, _
                                                           .Location = Me.Location, _
                                                           .EventType = Me.EventType}
+
+        ' Times and attendees are set while the copy still holds this event's appointments, so
+        ' only the extra attendees are kept on the copy; an event without appointments has none.
+        If Me.Appointments IsNot Nothing Then
+            If Me.Appointments.Count > 0 Then
+                TargetObject.StartTime = Me.StartTime
+                TargetObject.EndTime = Me.EndTime
+            End If
+            TargetObject.Attendees = Me.Attendees
+        End If
 
         ' Each appointment is cloned one by one; a Nothing list leaves the copy with an empty
         ' collection.
@@ -462,10 +471,10 @@ Public Class FamilyAppointmentEvent
     Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
         If TypeOf (obj) Is ICalendarEvent Then
             If EqualityComparerToUse IsNot Nothing Then
-                EqualityComparerToUse.Equals(Me, CType(obj, ICalendarEvent))
+                Return EqualityComparerToUse.Equals(Me, CType(obj, ICalendarEvent))
             Else
                 If CType(obj, ICalendarEvent).EqualityComparerToUse IsNot Nothing Then
-                    CType(obj, ICalendarEvent).EqualityComparerToUse.Equals(Me, CType(obj, ICalendarEvent))
+                    Return CType(obj, ICalendarEvent).EqualityComparerToUse.Equals(Me, CType(obj, ICalendarEvent))
                 Else
                     Dim _Event0 = TryCast(obj, FamilyAppointmentEvent)
                     If _Event0 Is Nothing Then
@@ -505,7 +514,7 @@ Public Class FamilyAppointmentEvent
         ' derived total together.
         For Each Item In Tormevo.Framework.Reflection.FindProperties(Me.GetType)
             OnPropertyChanged(New PropertyChangedEventArgs(Item.Name))
-            If TypeOf Item Is INotifyPropertyChangedRecursive Then
+            If GetType(INotifyPropertyChangedRecursive).IsAssignableFrom(Item.PropertyType) Then
                 If CType(Item.GetValue(Me, Nothing), INotifyPropertyChangedRecursive) IsNot Nothing Then
                     CType(Item.GetValue(Me, Nothing), INotifyPropertyChangedRecursive).RaisePropertyChanged()
                 End If
