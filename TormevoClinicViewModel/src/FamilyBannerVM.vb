@@ -48,7 +48,7 @@ Public Class FamilyBannerVM
             ' SetSelectedFamilyMember raises this flag so that selections made from code do
             ' not publish UpdateCurrentApplicantEvent back out. Only selections made through
             ' the binding publish it.
-            If m_IsInternalSetSelectedFamilyMember = False Then
+            If m_IsInternalSetSelectedFamilyMember = False AndAlso m_SelectedFamilyMember IsNot Nothing Then
                 EventAggregatorservice.EventService.GetEvent(Of UpdateCurrentApplicantEvent).Publish(m_SelectedFamilyMember.Individual)
             End If
         End Set
@@ -433,7 +433,8 @@ Public Class FamilyBannerVM
             End If
         End If
         RaisePropertyChanged("SelectedIndividualHasParent",
-                             "SelectedIndividualHasDuplicates")
+                             "SelectedIndividualHasDuplicates",
+                             "ShowSelectedFamilyPopup")
 
     End Sub
 
