@@ -61,7 +61,8 @@ Public Class FamilyEcoSocialSummaryControl
             ' Only the first adjunct detail is examined. With no income contact or no details the
             ' result is False.
             If Not incomecontact Is Nothing AndAlso incomecontact.AdjunctDetails.Count > 0 Then
-                Return m_IsFoodStamps = (incomecontact.AdjunctDetails(0).AdjunctProgramID = 1)
+                m_IsFoodStamps = (incomecontact.AdjunctDetails(0).AdjunctProgramID = 1)
+                Return m_IsFoodStamps
             End If
             Return False
         End Get
