@@ -72,7 +72,7 @@ Public Class FamilyMemberVM
             If IsNothing(m_Individual.Family.ParentGuardian1.LastName) = False Then
                 ' The comparison ignores case, so "smith" and "Smith" count as the same family
                 ' name and only the first name is shown.
-                If m_Individual.Family.ParentGuardian1.LastName.ToLower = m_Individual.LastName.ToLower Then
+                If m_Individual.Family.ParentGuardian1.LastName.ToLower = If(m_Individual.LastName, "").ToLower Then
                     shortName = m_Individual.FirstName
                     ' Trimmed to 15 characters plus "...". For example, "Alexandria Montgomery"
                     ' (21 characters) becomes "Alexandria Mont...".
