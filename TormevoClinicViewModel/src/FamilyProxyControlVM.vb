@@ -122,7 +122,7 @@ Public Class FamilyProxyControlVM
             Return m_Proxy.DateOfBirth
         End Get
         Set(ByVal value As Nullable(Of DateTime))
-            If (m_Proxy.DateOfBirth <> value) Then
+            If Not m_Proxy.DateOfBirth.Equals(value) Then
                 IsEBAModified = True
                 PageIsDirty = True
             End If
@@ -140,7 +140,7 @@ Public Class FamilyProxyControlVM
         Set(ByVal value As Nullable(Of DateTime))
             ' Only name and birth date changes set IsEBAModified. Date edits mark the page dirty
             ' alone.
-            If (m_Proxy.AssignedDate <> value) Then
+            If Not m_Proxy.AssignedDate.Equals(value) Then
                 PageIsDirty = True
             End If
             m_Proxy.AssignedDate = value
@@ -164,7 +164,7 @@ Public Class FamilyProxyControlVM
             Return m_FamilyProxyActivation.ActiveDate
         End Get
         Set(ByVal value As Nullable(Of DateTime))
-            If (m_FamilyProxyActivation.ActiveDate <> value) Then
+            If Not m_FamilyProxyActivation.ActiveDate.Equals(value) Then
                 PageIsDirty = True
             End If
 
@@ -324,7 +324,8 @@ Public Class FamilyProxyControlVM
 
     Public ReadOnly Property ProxyThreadedCommentsVM() As ThreadedComments
         Get
-            ' Built once, so the handlers are attached only once.
+            ' Built once per proxy, so the handlers are attached only once; adding a new proxy
+            ' detaches them and builds it anew.
             If m_ProxyThreadedCommentsVM Is Nothing Then
                 If Proxy.CommentThreadID IsNot Nothing Then
                     m_ProxyThreadedCommentsVM = New ThreadedComments(New CommentThread() With {.ID = Proxy.CommentThreadID})
@@ -459,8 +460,12 @@ Public Class FamilyProxyControlVM
                         Return
                     End If
 
-                    If inactiveDay > latestExpirationDate AndAlso latestExpirationDate > OneYearFromActiveDate Then
-                        AddValidationError(propertyName, String.Format("{0} Inactive date should not be greater than {1}.", GetProxyString, latestExpirationDate.Value.ToShortDateString), MessageType.Erratum)
+                    If inactiveDay > latestExpirationDate Then
+                        If latestExpirationDate > OneYearFromActiveDate Then
+                            AddValidationError(propertyName, String.Format("{0} Inactive date should not be greater than {1}.", GetProxyString, latestExpirationDate.Value.ToShortDateString), MessageType.Erratum)
+                        Else
+                            AddValidationError(propertyName, String.Format("{0} Inactive date should not be greater than a year from Active date.", GetProxyString), MessageType.Erratum)
+                        End If
                     End If
                 ElseIf inactiveDay < ToDayDate Then
                     AddValidationError(propertyName, String.Format("Please enter {0} Inactive date greater than or equal to Active date.", GetProxyString), MessageType.Erratum)
@@ -506,7 +511,7 @@ Public Class FamilyProxyControlVM
     Public Function Save() As Boolean
         ' The thread is saved first so its new ID is stored on the proxy before the activation
         ' record is written.
-        If m_ProxyThreadedCommentsVM.PageIsDirty Then
+        If ProxyThreadedCommentsVM.PageIsDirty Then
             If m_ProxyThreadedCommentsVM.SaveCommentThread(False) Then
                 m_Proxy.CommentThreadID = m_ProxyThreadedCommentsVM.CommentThreadID
             End If
@@ -561,6 +566,12 @@ Public Class FamilyProxyControlVM
         m_UpdatedInactiveDate = InactiveDate
 
         m_Proxy = New Proxy
+        If m_ProxyThreadedCommentsVM IsNot Nothing Then
+            RemoveHandler m_ProxyThreadedCommentsVM.CommentAdded, AddressOf NotifyProxyThreadedCommentsUpdated
+            RemoveHandler m_ProxyThreadedCommentsVM.CommentEdited, AddressOf NotifyProxyThreadedCommentsUpdated
+            RemoveHandler m_ProxyThreadedCommentsVM.CommentDeleted, AddressOf NotifyProxyThreadedCommentsUpdated
+            m_ProxyThreadedCommentsVM = Nothing
+        End If
         Dim FamilyID As Integer = m_FamilyProxyActivation.FamilyID
         Dim IsProxy1 As Boolean = m_FamilyProxyActivation.IsProxy1
         m_FamilyProxyActivation = New FamilyProxyActivation(Nothing, m_Proxy, IsProxy1)
@@ -580,6 +591,7 @@ Public Class FamilyProxyControlVM
         End If
 
         RaisePropertyChanged(m_PropertiesToValidate)
+        RaisePropertyChanged("ProxyThreadedCommentsVM")
     End Sub
 
     Public Sub OnReactivate(ByVal param As Object)
@@ -669,7 +681,7 @@ Public Class FamilyProxyControlVM
     Private Sub NotifyProxyThreadedCommentsUpdated(commentItem As CommentItem)
         'Mark dirty in case comment was added before ThreadedComments control saved the first comment and the page closed.
         If m_ProxyThreadedCommentsVM IsNot Nothing AndAlso Not m_ProxyThreadedCommentsVM.PageIsDirty Then
-            Me.PageIsDirty = Me.PageIsDirty
+            Me.PageIsDirty = True
         End If
     End Sub
 
