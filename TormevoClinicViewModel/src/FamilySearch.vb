@@ -65,10 +65,10 @@ Public Class FamilySearch
     Private m_ShowApplicantCommands As Boolean = True
 
     ''' <summary>
-    ''' Shared, so every instance reads and writes the same list. Constructing another FamilySearch,
-    ''' or switching any instance to statewide, replaces it for all of them.
+    ''' Held per instance. Constructing another FamilySearch, or switching another instance to
+    ''' statewide, leaves this list as it is.
     ''' </summary>
-    Private Shared m_AllStateAgenciesForUser As List(Of StateAgencyVM)
+    Private m_AllStateAgenciesForUser As List(Of StateAgencyVM)
     Private m_AllLocalAgenciesForUser As List(Of LocalAgencyVM)
     Private m_AllClinicsForUser As List(Of ClinicVM)
     Private m_SelectedStateAgency As StateAgencyVM
@@ -196,7 +196,7 @@ Public Class FamilySearch
     Public ReadOnly Property StateAgencies As List(Of StateAgencyVM)
         Get
             ' Reloading here also replaces this instance's local agency and clinic lists, not only
-            ' the shared state list.
+            ' the state list.
             If (m_AllStateAgenciesForUser Is Nothing) Then
                 GetAllClinicWorkLocationForUser()
             End If
@@ -405,7 +405,7 @@ Public Class FamilySearch
                 m_IsLocationClinic = False
                 m_IsLocationLocalAgency = False
 
-                ' The shared state list is rebuilt from StateAgencies here, while the constructor
+                ' The state list is rebuilt from StateAgencies here, while the constructor
                 ' fills it from StateAgencyNames.
                 m_AllStateAgenciesForUser = ConvertToStateAgencyVM(AppUser.LoggedInUser.StateAgencies)
                 Me.SelectedStateAgency = m_AllStateAgenciesForUser.FirstOrDefault
@@ -1513,12 +1513,11 @@ Public Class FamilySearch
                 ' OrElse First Name (Participant (1)-Tables.Individuals
                 ' OrElse Middle Name (Parent/Guardian (3)-Tables.Individuals
                 ' OrElse Middle Name (Participant (2)-Tables.Individuals                
-                ' OrElse SSN 
+                ' SSN is not counted: proxies hold no SSN, and it is cleared before the search.
                 If String.IsNullOrEmpty(Me.FamilyWicID) AndAlso
                    String.IsNullOrEmpty(Me.LastName) AndAlso
                    String.IsNullOrEmpty(Me.FirstName) AndAlso
-                   String.IsNullOrEmpty(Me.MiddleName) AndAlso
-                   String.IsNullOrEmpty(Me.SSN) Then
+                   String.IsNullOrEmpty(Me.MiddleName) Then
                     Me.AddValidationError("FamilySearchMinCriteria", StringTable.FamilySearch.SearchOptionMissing, MessageType.Erratum)
                 End If
             Else
@@ -1600,7 +1599,7 @@ Public Class FamilySearch
                                     ' and child use Item2; every other category uses Item1.
                                     If _Result.Role.ToLower = "i" Then
                                         'The result is an individual
-                                        If _Result.WicCategory = WicCategory.Infant.ToString() OrElse _Result.WicCategory = WicCategory.Child.ToString() Then
+                                        If _Result.WicCategory = "I" OrElse _Result.WicCategory = "C" Then
                                             'when the result is child 
                                             _Result.CanNavigateToFamilyFolder = TipsAccessWic.Item2
                                         Else
@@ -1729,7 +1728,8 @@ Public Class FamilySearch
     Private Sub ClearDisabledControls()
         ' This block runs only when proxy is the sole role checked (IsProxyOnly False). The
         ' proxy-only minimum-criteria branch does not count date of birth or phone, and date of
-        ' birth, phone and SSN are all emptied here before the query is built.
+        ' birth, phone and SSN are all emptied here before the query is built, so SSN does not
+        ' count there either.
         If Me.IsProxyOnly = False Then
             Me.DateOfBirth = Nothing
             Me.IsDateOfBirthExact = False
