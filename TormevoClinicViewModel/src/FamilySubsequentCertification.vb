@@ -77,7 +77,7 @@ Public Class FamilySubsequentCertification
                     ' the end date is one day before the fifth birthday, the result is 0 and the
                     ' child is hidden. If it is two days before, the result is 1 and the child is
                     ' listed. A child whose temp cert starts today is hidden too.
-                    If indHeaderDetails.Status = WicStatus.CertifiedTemped AndAlso (indHeaderDetails.CertificationStartDate.Value = TormevoDate.Today.Date OrElse DateDiff(DateInterval.Day, indHeaderDetails.CertificationEndDate.Value.AddDays(1), child.DateOfBirth.AddYears(5)) <= 0) Then
+                    If indHeaderDetails.Status = WicStatus.CertifiedTemped AndAlso (indHeaderDetails.CertificationStartDate.Value.Date = TormevoDate.Today.Date OrElse DateDiff(DateInterval.Day, indHeaderDetails.CertificationEndDate.Value.AddDays(1), child.DateOfBirth.AddYears(5)) <= 0) Then
                         blnHasCertToProcess = False
                     Else
                         'Not retrive participant if still in wait list state.
