@@ -262,10 +262,10 @@ Public Class FamilyWalkInAppointment
             Dim fbiAppointmentType As Tormevo.Model.AppointmentType = Nothing
             fbiAppointmentType = m_Clinic.FoodBenefitIssuanceAppointmentType
             For Each individual In m_SelectedFamily.LivingIndividuals
-                ' AndAlso binds tighter than OrElse, so this is true when the member already has a
+                ' AndAlso binds tighter than OrElse, so this is true when the member does not yet have a
                 ' system-defined nutrition-education row, or when the clinic's food benefit
                 ' issuance type exists and is disabled.
-                If appointmentFilters IsNot Nothing AndAlso appointmentFilters.ToList.Any(Function(_AT) _AT.SelectedIndividual.ID = individual.ID AndAlso _AT.SelectedAppointmentType.IsSystemDefined AndAlso _AT.SelectedAppointmentType.Name.ToLower() = AppointmentModule.SystemDefiniedAppointmentType.NutritionEducationIndividual.StringValue().ToLower()) OrElse fbiAppointmentType IsNot Nothing AndAlso Not fbiAppointmentType.IsEnabled Then
+                If appointmentFilters IsNot Nothing AndAlso Not appointmentFilters.ToList.Any(Function(_AT) _AT.SelectedIndividual.ID = individual.ID AndAlso _AT.SelectedAppointmentType.IsSystemDefined AndAlso _AT.SelectedAppointmentType.Name.ToLower() = AppointmentModule.SystemDefiniedAppointmentType.NutritionEducationIndividual.StringValue().ToLower()) OrElse fbiAppointmentType IsNot Nothing AndAlso Not fbiAppointmentType.IsEnabled Then
                     If individual.IsIndividualNeedsNutritionEducationIndividualAppointment Then
                         Dim filter As New AppointmentTypeSearchFilter(m_Clinic)
                         filter.FamilyWICID = Me.SelectedFamily.WicId
