@@ -36,6 +36,7 @@ Public Class FamilyWorkFlowData
             ' directly and raises both names.
             m_IsRange = value
             m_IsExact = Not m_IsRange
+            Validate()
             RaisePropertyChanged("IsRange", "IsExact")
         End Set
     End Property
@@ -49,6 +50,7 @@ Public Class FamilyWorkFlowData
         Set(ByVal value As Boolean)
             m_IsExact = value
             m_IsRange = Not m_IsExact
+            Validate()
             RaisePropertyChanged("IsExact", "IsRange")
         End Set
     End Property
@@ -225,7 +227,7 @@ Public Class FamilyWorkFlowData
             If IsExact And SelectedDate.HasValue Then
                 Dim localAgencyList = FamilyWorkFlow.GetWorkFlowSummaryByLocalAgency(SelectedDate, Nothing, Nothing, LocalAgenciesForUser)
                 LocalAgencyStatistics = New ObservableCollection(Of LocalAgencyStatisticsVM)(localAgencyList.Select(Function(_Item) New LocalAgencyStatisticsVM(_Item, SelectedDate, Nothing, Nothing)))
-            ElseIf StartDate.HasValue And EndDate.HasValue Then
+            ElseIf IsRange And StartDate.HasValue And EndDate.HasValue Then
                 Dim localAgencyList = FamilyWorkFlow.GetWorkFlowSummaryByLocalAgency(Nothing, StartDate, EndDate, LocalAgenciesForUser)
                 LocalAgencyStatistics = New ObservableCollection(Of LocalAgencyStatisticsVM)(localAgencyList.Select(Function(_Item) New LocalAgencyStatisticsVM(_Item, Nothing, StartDate, EndDate)))
             End If
@@ -243,9 +245,11 @@ Public Class FamilyWorkFlowData
             IsValidationErrorSummaryVisible = True
         End If
 
-        ' The time is recorded even for an invalid search, which restarts OnPageLoad's ten-minute
+        ' The time is recorded only for a valid search, which restarts OnPageLoad's ten-minute
         ' window.
-        PreviousSearchExecutionTime = TormevoDateTime.Now
+        If IsValid Then
+            PreviousSearchExecutionTime = TormevoDateTime.Now
+        End If
     End Sub
 
     Private Sub OnCancel(ByVal NavigateTo As Object)
