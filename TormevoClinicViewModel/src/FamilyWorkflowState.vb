@@ -336,8 +336,10 @@ Public Class FamilyWorkflowState
 			LocalAgencyActivities.Add(New LocalAgencyActivity(localAgencySummary))
 		Next
 
+		m_IsExpanded = False
+
 		' Raised after the rebuild so bindings re-read the totals and the row list.
-		RaisePropertyChanged("StateAppointments", "StateCheckedIn", "StateInProgress", "StateCompleted", "AverageServiceTime", "LocalAgencyActivities")
+		RaisePropertyChanged("StateAppointments", "StateCheckedIn", "StateInProgress", "StateCompleted", "AverageServiceTime", "LocalAgencyActivities", "IsExpanded")
 
 		HelpLink = Help.State_Family_Workflow_Dashboard
 	End Sub
@@ -369,6 +371,7 @@ Public Class FamilyWorkflowState
 	End Sub
 
 	Private Sub Cancel()
+		RemoveHandler LocalAgencyActivity.ExpandedRowChanged, AddressOf OnExpandedRowChanged
 		EventAggregatorService.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
 	End Sub
 
