@@ -147,6 +147,7 @@ Public Class FarmersMarketDelayedSignatureList
             'get all the food instrument participation
             m_DelayedSignatureFoodInstrumentParticipations = DelayedSignatureFarmersMarketParticipation.GetDelayedSignatureFarmersMarketFoodInstrumentParticipationsByClinicID(Model.Clinic.Current.ID)
         End If
+        IsVoidEnabled = DelayedList.Where(Function(_Delayedsign) _Delayedsign.ShouldbeVoided()).Any()
 
     End Sub
 
