@@ -62,8 +62,8 @@ Public Class FederalFinancialreportSF425
 
     ''' <summary>
     ''' The list is rebuilt on every read, and each read clears all validation errors. Key 1
-    ''' gives four period ends, key 2 gives two and key 3 gives one. All of them fall in the
-    ''' calendar year in which the selected fiscal year ends. Key 4 gives none and clears the
+    ''' gives four period ends, key 2 gives two and key 3 gives one. All of them fall within the
+    ''' selected fiscal year. Key 4 gives none and clears the
     ''' selected end date. With no report type selected the list is empty.
     ''' </summary>
     Public ReadOnly Property RPEndDates() As Dictionary(Of DateTime, String)
@@ -72,7 +72,7 @@ Public Class FederalFinancialreportSF425
             m_RPEndDates = New Dictionary(Of DateTime, String)
             If SelectedReportType.HasValue Then
                 If SelectedReportType.Value.Key = 1 Then
-                    m_RPEndDates.Add(New DateTime(Me.FundSelector.SelectedFiscalYear.EndDate.Year, 12, 31), "12/31")
+                    m_RPEndDates.Add(New DateTime(Me.FundSelector.SelectedFiscalYear.EndDate.Year - 1, 12, 31), "12/31")
                     m_RPEndDates.Add(New DateTime(Me.FundSelector.SelectedFiscalYear.EndDate.Year, 3, 31), "03/31")
                     m_RPEndDates.Add(New DateTime(Me.FundSelector.SelectedFiscalYear.EndDate.Year, 6, 30), "06/30")
                     m_RPEndDates.Add(New DateTime(Me.FundSelector.SelectedFiscalYear.EndDate.Year, 9, 30), "09/30")
@@ -203,6 +203,7 @@ Public Class FederalFinancialreportSF425
         Dim m_Report As Microsoft.Office.Interop.Excel.Application = m_FederalFinancialReportSF425.GenerateReport
         If m_Report Is Nothing Then
             PostStatusMessage(StringTable.Finance.Generate798Report.InformationalMessages.GenerateFailed)
+            IsPageLoading = False
         Else
             Try
                 m_Report.ActiveWorkbook.SaveAs(m_FileName)
@@ -220,6 +221,7 @@ Public Class FederalFinancialreportSF425
                 IsPageLoading = False
                 PostStatusMessage(StringTable.Finance.SF425Report.InformationalMessages.GenerateSuccess)
             Catch ex As Exception
+                IsPageLoading = False
                 PostStatusMessage(StringTable.Finance.Generate798Report.InformationalMessages.FileAlreadyOpen)
                 m_Report.Quit()
                 Tormevo.Model.FNS798Report.releaseObject(m_Report)
