@@ -47,11 +47,12 @@ Public Class FeedbackPopup
     ''' </summary>
     Public Overrides Property PageTitle() As String
         Get
-            ' The getter reads m_PageTitle, but the setter writes to the base property. A set
-            ' therefore does not change what this getter returns.
+            ' The getter reads m_PageTitle, and the setter writes both m_PageTitle and the base
+            ' property, so a set changes what this getter returns.
             Return m_PageTitle
         End Get
         Set(ByVal value As String)
+            m_PageTitle = value
             MyBase.PageTitle = value
         End Set
     End Property
