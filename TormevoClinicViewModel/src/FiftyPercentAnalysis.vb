@@ -156,10 +156,10 @@ Public Class FiftyPercentAnalysis
         HelpLink = Help.FiftyPercent_Vendor_Analysis
 
         m_VendorAuthorization = VendorAuthorization
-        ' Order matters here. IsAnalysisDone is set while the answer is still Nothing, so a stored
-        ' False leaves the answer False. Set the other way round, the IsAnalysisDone setter would
-        ' clear the answer to Nothing.
-        IsAnalysisDone = VendorShell.CurrentVendor.CurrentVendorOperation.Percent50VendorAnalysis
+        ' The analysis counts as done when any answer, True or False, is stored. IsAnalysisDone
+        ' is set while the answer is still Nothing, so a stored False leaves the answer False.
+        ' Its setter clears the answer only when no answer is stored.
+        IsAnalysisDone = CType(VendorShell.CurrentVendor.CurrentVendorOperation.Percent50VendorAnalysis, Boolean?) IsNot Nothing
         Is50PercentVendor = VendorShell.CurrentVendor.CurrentVendorOperation.Percent50VendorAnalysis
         InitializeAuditDetails()
     End Sub
