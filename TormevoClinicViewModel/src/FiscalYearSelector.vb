@@ -94,13 +94,13 @@ Public Class FiscalYearSelector : Inherits ViewModelBase
             If SelectedFiscalYearType = "FFY" Then
                 ' SingleOrDefault returns Nothing when no year matches and throws when more
                 ' than one does. Any other type text returns Nothing.
-                Return m_AllFiscalYears.Where(Function(_Year) _Year.StartDate.Year = SelectedYear AndAlso _Year.YearTypeID = 1).SingleOrDefault()
+                Return m_AllFiscalYears.Where(Function(_Year) _Year.EndDate.Year = SelectedYear AndAlso _Year.YearTypeID = 1).SingleOrDefault()
             ElseIf SelectedFiscalYearType = "SFY" Then
-                Return m_AllFiscalYears.Where(Function(_Year) _Year.StartDate.Year = SelectedYear AndAlso _Year.YearTypeID <> 2).SingleOrDefault()
+                Return m_AllFiscalYears.Where(Function(_Year) _Year.EndDate.Year = SelectedYear AndAlso _Year.YearTypeID = 2).SingleOrDefault()
             ElseIf SelectedFiscalYearType = "Calendar" Then
-                Return m_AllFiscalYears.Where(Function(_Year) _Year.StartDate.Year = SelectedYear AndAlso _Year.YearTypeID <> 3).SingleOrDefault()
+                Return m_AllFiscalYears.Where(Function(_Year) _Year.StartDate.Year = SelectedYear AndAlso _Year.YearTypeID = 3).SingleOrDefault()
             ElseIf SelectedFiscalYearType = "Agency FY" Then
-                Return m_AllFiscalYears.Where(Function(_Year) _Year.StartDate.Year = SelectedYear AndAlso _Year.YearTypeID <> 4).SingleOrDefault()
+                Return m_AllFiscalYears.Where(Function(_Year) _Year.EndDate.Year = SelectedYear AndAlso _Year.YearTypeID = 4).SingleOrDefault()
             Else
                 Return Nothing
             End If
@@ -114,9 +114,11 @@ Public Class FiscalYearSelector : Inherits ViewModelBase
             ' latest.
             FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID = 1).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
         ElseIf SelectedFiscalYearType = "SFY" Then
-            FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID <> 2).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
+            FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID = 2).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
+        ElseIf SelectedFiscalYearType = "Agency FY" Then
+            FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID = 4).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
         Else
-            FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID <> 3).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
+            FiscalYears = m_AllFiscalYears.Where(Function(_Year) _Year.YearTypeID = 3).OrderByDescending(Function(_Year) _Year.EndDate).Select(Function(_Year) _Year.EndDate.Year).ToList()
         End If
         ' With an empty list, SelectedYear keeps its previous value.
         If (FiscalYears IsNot Nothing AndAlso FiscalYears.Count > 0) Then
