@@ -212,25 +212,29 @@ Public Class Fns798ReporthelperClass
 
         Dim obj As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New System.Guid("00024500-0000-0000-C000-000000000046"))
         Dim oXL As Excel.Application = CType(Activator.CreateInstance(obj), Excel.Application)
-        oXL.ScreenUpdating = False
-        oXL.DisplayAlerts = False
-        oXL.Visible = False    'This is really nice to watch, but it's distracting.
-
-        Dim wb As Excel.Workbook = oXL.Workbooks.Open(workbook)
+        Dim wb As Excel.Workbook = Nothing
 
         Try
+            oXL.ScreenUpdating = False
+            oXL.DisplayAlerts = False
+            oXL.Visible = False    'This is really nice to watch, but it's distracting.
+
+            wb = oXL.Workbooks.Open(workbook)
+
             If wb Is Nothing Then
                 Throw New NullReferenceException("Cannot create new Excel workbook.")
             End If
             ' GetTempFileName creates an empty file. Appending ".pdf" gives a fresh path whose
             ' extension picks the viewer to open.
-            Dim pdfPath As String = System.IO.Path.GetTempFileName + ".pdf"
+            Dim tempFile As String = System.IO.Path.GetTempFileName
+            Dim pdfPath As String = tempFile + ".pdf"
             ' Only the first sheet is set to landscape legal, but the whole workbook is exported.
             Dim ws As Excel.Worksheet = DirectCast(wb.Sheets(1), Excel.Worksheet)
 
             ws.PageSetup.Orientation = Microsoft.Office.Interop.Excel.XlPageOrientation.xlLandscape
             ws.PageSetup.PaperSize = Microsoft.Office.Interop.Excel.XlPaperSize.xlPaperLegal
             wb.ExportAsFixedFormat(Microsoft.Office.Interop.Excel.XlFixedFormatType.xlTypePDF, pdfPath)
+            System.IO.File.Delete(tempFile)
 
 
             Dim proc As New Process()
@@ -238,12 +242,17 @@ Public Class Fns798ReporthelperClass
             ' The "open" verb needs the shell, which Process uses by default on .NET Framework.
             proc.StartInfo.Verb = "open"
             proc.StartInfo.FileName = pdfPath
-            proc.Start()
-            ' This blocks until the viewer exits, so the PDF is not deleted while it is still
+            ' The PDF is deleted once the viewer exits, so it is not deleted while it is still
             ' open.
-            proc.WaitForExit()
-
-            System.IO.File.Delete(pdfPath)
+            proc.EnableRaisingEvents = True
+            AddHandler proc.Exited, Sub(sender As Object, args As EventArgs)
+                                        Try
+                                            System.IO.File.Delete(pdfPath)
+                                        Catch ex As IOException
+                                        End Try
+                                        proc.Dispose()
+                                    End Sub
+            proc.Start()
 
 
         Finally
