@@ -65,6 +65,7 @@ Public Class FoodAuthorizationTimeframe
         m_MaximumEndDateAlreadyDefined = MaximumEndDateAlreadyDefined
         m_AnyFutureAuthorizations = AnyFutureAuthorization
         Me.HelpLink = Help.Define_Authorization_Time_Frame
+        PageIsDirty = False
     End Sub
 
     ''' <summary>
@@ -108,6 +109,7 @@ Public Class FoodAuthorizationTimeframe
         m_MaximumEndDateAlreadyDefined = MaximumEndDateAlreadyDefined
         m_AnyFutureAuthorizations = AnyFutureAuthorization
         Me.HelpLink = Help.Define_Authorization_Time_Frame
+        PageIsDirty = False
     End Sub
 
     ''' <summary>
@@ -158,6 +160,7 @@ Public Class FoodAuthorizationTimeframe
         End If
 
         Me.HelpLink = Help.Define_Authorization_Time_Frame
+        PageIsDirty = False
     End Sub
 
     Public Property IsFoodAuthorization As Boolean
@@ -211,8 +214,8 @@ Public Class FoodAuthorizationTimeframe
             m_StartDate = value
             Validate("AuthorizationStartDate")
 
-            ' Every assignment marks the page dirty, including those made by the constructors and
-            ' by CheckPreSaveValidation.
+            ' Every assignment marks the page dirty, including those made by CheckPreSaveValidation;
+            ' the constructors clear the flag once they finish.
             PageIsDirty = True
             RaisePropertyChanged("AuthorizationStartDate")
         End Set
