@@ -316,11 +316,12 @@ Public Class FoodBasket
     End Sub
     ''' <summary>
     ''' FoodBasketDetail's setter raises no notification, so the change is raised here for the
-    ''' popup binding. The list is not reloaded.
+    ''' popup binding. The list is then reloaded so the saved basket is shown.
     ''' </summary>
     Private Sub OnSaveFoodBasketDetailPopup()
         Me.FoodBasketDetail.ShowPopup = False
         Me.RaisePropertyChanged("FoodBasketDetail")
+        LoadFoodBasketList()
     End Sub
     Private Sub OnCancelFoodBasketDetailPopup()
         Me.FoodBasketDetail.ShowPopup = False
@@ -355,7 +356,8 @@ Public Class FoodBasket
     ''' </summary>
     Private Sub OnRemoveFoodBasket(ByVal NavigateTo As Object)
 
-        ' Requires a selected basket; its ID is read without a Nothing check.
+        ' Requires a selected basket; does nothing when none is selected.
+        If Me.SelectedFoodBasket Is Nothing Then Return
         Dim IsFoodBasketUsed As Boolean = Tormevo.Model.FoodBasket.GetIsFoodBasketUsed(Me.SelectedFoodBasket.ID)
 
         If (IsFoodBasketUsed) Then
