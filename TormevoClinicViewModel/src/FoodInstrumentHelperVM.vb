@@ -80,9 +80,8 @@ Public Class FoodInstrumentHelperVM
 
     Public Property LastUseDate() As DateTime
         Get
-            ' Read this only when the model has a last use date. Calling .Value on an empty
-            ' Nullable throws InvalidOperationException.
-            Return m_FoodInstrument.LastUseDate.Value
+            ' With no last use date this returns the default DateTime (MinValue), not Nothing.
+            Return m_FoodInstrument.LastUseDate.GetValueOrDefault()
         End Get
         Set(ByVal value As DateTime)
             m_FoodInstrument.LastUseDate = value
@@ -220,14 +219,15 @@ Public Class FoodInstrumentHelperVM
         End Get
         Set(ByVal value As Integer?)
             m_FoodInstrument.VendorID = value
+            m_Vendor = Nothing
         End Set
     End Property
 
     Public ReadOnly Property Vendor() As Model.Vendor
         Get
             If m_FoodInstrument.VendorID.HasValue Then
-                ' Fetched once per helper. Setting VendorID afterwards does not reload it, so
-                ' the first vendor loaded is kept.
+                ' Fetched once and kept. Setting VendorID through this helper clears it, so
+                ' the next read loads the new vendor.
                 If m_Vendor Is Nothing Then m_Vendor = DataServicesFactory.GetVendorDataservice.GetVendor(m_FoodInstrument.VendorID.Value)
                 Return m_Vendor
             Else
