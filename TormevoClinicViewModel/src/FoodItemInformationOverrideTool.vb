@@ -192,7 +192,7 @@ Public Class FoodItemInformationOverrideTool
 
     Public ReadOnly Property BenefitUoM As String
         Get
-            If m_EBTRedemptionTransactionDetail.BenefitFoodSubcategory.UnitOfMeasure IsNot Nothing Then
+            If m_EBTRedemptionTransactionDetail.BenefitFoodSubcategory IsNot Nothing AndAlso m_EBTRedemptionTransactionDetail.BenefitFoodSubcategory.UnitOfMeasure IsNot Nothing Then
                 Return m_EBTRedemptionTransactionDetail.BenefitFoodSubcategory.GetUnitOfMeasureByCategoryCode
             End If
             Return Nothing
@@ -209,7 +209,10 @@ Public Class FoodItemInformationOverrideTool
     Public ReadOnly Property Disposition As String
         Get
             If m_EBTRedemptionTransaction IsNot Nothing Then
-                Return Configuration.Current.EBTRedemptionTransactionTypes.Where(Function(x) x.ID = m_EBTRedemptionTransaction.ctEBTRedemptionTransactionTypeID).FirstOrDefault.Name
+                Dim _transactiontype = Configuration.Current.EBTRedemptionTransactionTypes.Where(Function(x) x.ID = m_EBTRedemptionTransaction.ctEBTRedemptionTransactionTypeID).FirstOrDefault
+                If _transactiontype IsNot Nothing Then
+                    Return _transactiontype.Name
+                End If
 
             End If
             Return Nothing
