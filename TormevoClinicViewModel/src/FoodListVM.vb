@@ -77,10 +77,9 @@ Public Class FoodListVM
         End Get
         Set(ByVal value As Decimal?)
             m_MedDocQuantity = value
-            ' On Decimal? a comparison with Nothing on either side gives Nothing, which If
-            ' treats as False. Clearing a saved value, or entering one where none was saved,
-            ' publishes no dirty event.
-            If m_Food.MedicalDocumentationQuantity <> m_MedDocQuantity Then
+            ' Nullable.Equals treats Nothing as a value of its own. Clearing a saved value, or
+            ' entering one where none was saved, also publishes the dirty event.
+            If Not System.Nullable.Equals(m_Food.MedicalDocumentationQuantity, m_MedDocQuantity) Then
                 EventAggregatorservice.EventService.GetEvent(Of FoodListSetPageDirtyEvent).Publish(Nothing)
             End If
         End Set
