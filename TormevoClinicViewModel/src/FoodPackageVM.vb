@@ -69,7 +69,7 @@ Public Class FoodPackageVM
         Set(ByVal value As Model.FoodSubcategory)
             m_FoodSubcategory = value
 
-            If m_ForecastComponentFoodPrescriptiondetail IsNot Nothing Then
+            If m_ForecastComponentFoodPrescriptiondetail IsNot Nothing AndAlso value IsNot Nothing Then
                 m_ForecastComponentFoodPrescriptiondetail.FoodSubcategoryID = value.ID
             End If
 
