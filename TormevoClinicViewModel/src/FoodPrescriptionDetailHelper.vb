@@ -227,6 +227,7 @@ Public Class FoodPrescriptionDetailHelper
             ' Nothing is offered when the prescription does not allow CVV/IFV substitution.
             If Not RxHelper.CvvIfvAvailable Then Return False
 
+            If m_Food Is Nothing Then Return False
             Dim Cat As FoodCategory = DataServicesFactory.GetFoodDataService().GetFoodCategory(m_Food.GetFoodSubcategory.FoodCategoryID)
             ' Category 19 baby-food substitution also needs formula in the prescription. A maximum
             ' of zero never offers the button, and a secondary item never offers it.
@@ -572,7 +573,7 @@ Public Class FoodPrescriptionDetailHelper
                 MaximumQuantity = m_Food.MaximumQuantity
                 m_MedicalDocumentationQuantity = m_Food.MedicalDocumentationQuantity
                 Dim PrescriptionAge As New FoodPrescriptionAge(FoodPrescription.Individual.DateOfBirth, FoodPrescription.PrescriptionDate)
-                If m_Food.GetFoodSubcategory.CanSubstituteForCash And m_Food.GetFoodSubcategory.FoodCategory.CategoryCode.Trim = "12" AndAlso PrescriptionAge.AgeInMonths >= SystemConfiguration.Current.MinAgeInMonthsForIFVtoCVVInfantSubstitution And PrescriptionAge.AgeInMonths <= 11 Then
+                If ((m_Food.GetFoodSubcategory.CanSubstituteForCash And m_Food.GetFoodSubcategory.FoodCategory.CategoryCode.Trim = "12") OrElse m_Food.GetFoodSubcategory.FoodCategory.CategoryCode.Trim = "19") AndAlso PrescriptionAge.AgeInMonths >= SystemConfiguration.Current.MinAgeInMonthsForIFVtoCVVInfantSubstitution And PrescriptionAge.AgeInMonths <= 11 Then
                     If m_Food.GetFoodSubcategory.FoodCategory.CategoryCode.Trim = "19" AndAlso m_Food.GetFoodSubcategory.SubcategoryCode = "001" Then
                         m_Food.MaximumQuantity = FoodPrescriptionDetail.Quantity
                         Me.IsSecondarySubstitutionItem = True
@@ -603,6 +604,7 @@ Public Class FoodPrescriptionDetailHelper
                     ' are not reached by this loop.
                     If m_Food.GetFoodSubcategory.FoodCategory.CategoryCode.Trim = "12" AndAlso m_Food.GetFoodSubcategory.SubcategoryCode = "000" Then
                         m_Food.MaximumQuantity = FoodPrescriptionDetail.Quantity
+                        MaximumQuantity = m_Food.MaximumQuantity
                         Me.IsSecondarySubstitutionItem = True
                         Me.CVVeditEnabled = False
                         Dim RxHelper As FoodPrescriptionHelper = FoodPrescriptionHelper.FindHelper(FoodPrescription)
