@@ -144,7 +144,8 @@ Public Class FoodPurchaseSizeControlVM
                 ' decimal places. Example: "12.3456" becomes 123456 after times 10000, so
                 ' remainder 0 passes; "1.23456" becomes 12345.6 and fails. Rounding to 3 places
                 ' absorbs binary floating-point error in the multiplication.
-                If ConversionFactor.Length <= 7 AndAlso ConversionFactor <= 99.9999 AndAlso Math.Round(ConversionFactor * 10000, 3) Mod 1 = 0 Then
+                Dim parsedFactor As Double
+                If ConversionFactor.Length <= 7 AndAlso Double.TryParse(ConversionFactor, parsedFactor) AndAlso parsedFactor <= 99.9999 AndAlso Math.Round(parsedFactor * 10000, 3) Mod 1 = 0 Then
 
                 Else
                     AddValidationError(propertyName, StringTable.FoodPurchaseSize.ConversionFactorInDecimal, MessageType.Erratum)
