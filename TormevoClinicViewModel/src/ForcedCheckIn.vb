@@ -183,6 +183,7 @@ Public Class ForcedCheckIn
         For Each ClinicItem In newClinicList
             Me.ClinicList.Add(ClinicItem)
         Next
+        RaisePropertyChanged("IsCheckInEnabled")
     End Sub
 
 #End Region
