@@ -108,7 +108,7 @@ Public Class ForecastComponentFoodCategoryInflationHelperClass
 
     Public Property InflationRateDisplay As Nullable(Of Decimal)
         Get
-            Return InflationRate
+            Return InflationRate * 100D
         End Get
         Set(value As Nullable(Of Decimal))
             If value IsNot Nothing Then
