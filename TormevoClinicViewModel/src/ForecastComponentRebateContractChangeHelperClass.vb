@@ -72,8 +72,9 @@ Public Class ForecastComponentRebateContractChangeHelperClass : Inherits ViewMod
             PageIsDirty = False
 
             ' Set on the field, bypassing the setter, so clearing neither re-marks the page dirty
-            ' nor runs validation or raises a change notification.
+            ' nor runs validation; the change is still announced so the view shows the cleared name.
             m_Name = Nothing
+            RaisePropertyChanged("Name")
 
             ShowPopup = False
         End If
