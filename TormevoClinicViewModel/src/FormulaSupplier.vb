@@ -101,7 +101,7 @@ Public Class FormulaSupplier
         End Get
         Set(ByVal value As Tormevo.Model.FormulaSupplier)
             m_FormulaSupplierModel = value
-            RaisePropertyChanged("FormulaSupplier")
+            RaisePropertyChanged("FormulaSupplierModel")
         End Set
     End Property
 
@@ -111,7 +111,6 @@ Public Class FormulaSupplier
         End Get
         Set(ByVal value As Boolean)
             m_ShowPopup = value
-            PageIsDirty = True
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
@@ -348,7 +347,7 @@ Public Class FormulaSupplier
                             If m_Vendor.IsNew Then
                                 Dim list As IList(Of Tormevo.Model.FormulaSupplier) = Tormevo.Model.DataServicesFactory.GetVendorDataservice().GetAllFormulaSuppliers
                                 For Each item In list
-                                    If item.Name.ToLower.Equals(m_Name.ToLower) Then
+                                    If item.ID <> ID AndAlso item.Name.ToLower.Equals(m_Name.ToLower) Then
                                         AddValidationError(propertyName, StringTable.FormulaSupplier.ValidationErrorMessages.NameExists, MessageType.Erratum)
                                     End If
                                 Next
