@@ -50,6 +50,7 @@ Public Class FamilyAggregationHelper
     Public Property WarningOrRestrictionMessage As String
     Public Property FosterChildName As String
     Public Property FosterChildFirstName As String
+    Public Property FosterChildLastName As String
     Public Property IsFosterChild As Boolean
     Public Property AllowFourthMonthOfIssuance As Boolean
     Public Property ShowFourthMonthOfIssuance As Boolean

@@ -341,7 +341,7 @@ Public Class FormulaWizard
             If FirstNameForInfantSpecialFormula = String.Empty Then
                 FirstNameForInfantSpecialFormula = ParentGuardian1FirstName
             End If
-            Dim LastNameForInfantSpecialFormula = AggregationHelper.FosterChildFirstName
+            Dim LastNameForInfantSpecialFormula = AggregationHelper.FosterChildLastName
             If LastNameForInfantSpecialFormula = String.Empty Then
                 LastNameForInfantSpecialFormula = ParentGuardian1LastName
             End If
