@@ -1146,6 +1146,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 		' adjustment.
 		EBCIInvoiceAdjustment.ShowPopup = True
 		EBCIInvoiceAdjustment.MessageBoxVM = MessageBoxVM
+		RemoveHandler EBCIInvoiceAdjustment.CancelAdjustment, AddressOf OnCancelAdjustment
 		AddHandler EBCIInvoiceAdjustment.CancelAdjustment, AddressOf OnCancelAdjustment
 	End Sub
 
