@@ -705,6 +705,7 @@ Public Class GenerateInvoiceEBCIEBT
         Me.EBCIInvoiceAdjustment.ShowPopup = True
         Me.EBCIInvoiceAdjustment.MessageBoxVM = Me.MessageBoxVM
         ' Subscribe to EBCIInvoiceAdjustment's CancelAdjustment event
+        RemoveHandler Me.EBCIInvoiceAdjustment.CancelAdjustment, AddressOf OnCancelAdjustment
         AddHandler Me.EBCIInvoiceAdjustment.CancelAdjustment, AddressOf OnCancelAdjustment
     End Sub
 
