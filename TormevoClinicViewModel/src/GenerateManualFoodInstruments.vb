@@ -322,6 +322,8 @@ Public Class GenerateManualFoodInstruments : Inherits ViewModelBase
                 SystemConfiguration.Current.IsManualTemplateSelected = True
                 SystemConfiguration.Current.IsStandardPackageSelected = False
         End Select
+        IsStandardPackageSelected = SystemConfiguration.Current.IsStandardPackageSelected
+        IsManualTemplateSelected = SystemConfiguration.Current.IsManualTemplateSelected
         ' Discards every row of the previous mode. The getter then creates an empty collection
         ' for AddPackage to fill.
         ManualFoodInstrumentsList = Nothing
@@ -406,6 +408,7 @@ Public Class GenerateManualFoodInstruments : Inherits ViewModelBase
         If ValidationErrors.Count > 0 Then
             IsValidationErrorSummaryVisible = True
             IsPageLoading = False
+            Exit Sub
         Else
             PageIsDirty = False
             IsValidationErrorSummaryVisible = False
