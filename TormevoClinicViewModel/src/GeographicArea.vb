@@ -521,9 +521,10 @@ Public Class GeographicArea
 
     Private Sub InitializeProperties()
         If m_GeographicArea.Slots.HasValue Then
-            ' Re-assigning through the Slots setter runs its validation and marks the page dirty
-            ' whenever the model already holds a slot count.
+            ' Re-assigning through the Slots setter runs its validation whenever the model already
+            ' holds a slot count. The page starts clean, as nothing has been edited yet.
             Slots = m_GeographicArea.Slots.Value
+            PageIsDirty = False
         End If
 
         If IsCityEnabled AndAlso IsCountyEnabled Then
