@@ -364,6 +364,7 @@ Public Class GrocerySupplier
                 m_GrocerySupplierModel = Tormevo.Model.GrocerySupplier.InsertOrUpdateGrocerySupplier(m_GrocerySupplierModel)
 
             Catch ex As Exception
+                PageIsDirty = True
                 Throw
             End Try
 
