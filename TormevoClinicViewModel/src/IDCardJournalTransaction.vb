@@ -93,7 +93,7 @@ Public Class IDCardJournalTransaction
         m_CardIssuanceDetail = _TrackingNotesDetail.GetIDEBTCardIssuanceInformation(CardIssuanceDetail.ActivityId)
         ' The time of day is dropped once, here. The EBT entry does the same in its getter
         ' instead.
-        m_IDIssueDate = CDate(m_CardIssuanceDetail.CreatedDate.ToString("MM/dd/yyyy"))
+        m_IDIssueDate = m_CardIssuanceDetail.CreatedDate.Date
         ' FamilyID comes from the issuance record and is an Integer, while the EBT entry keeps it
         ' as a String.
         m_FamilyID = m_CardIssuanceDetail.FamilyID
