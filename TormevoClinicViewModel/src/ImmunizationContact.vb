@@ -234,9 +234,9 @@ Public Class ImmunizationContact
     End Sub
 
     Private Sub OnScannerSaveButtonPressed()
-        ' This replaces the flag rather than adding to it. The page counts as dirty only when
-        ' the dialog reports changes and at least one document remains attached.
-        PageIsDirty = ScanningDialogsVM.PageIsDirty AndAlso IsScannedDocumentListButtonEnabled
+        ' This adds to the flag rather than replacing it. The page becomes dirty when the
+        ' dialog reports changes, and earlier edits stay flagged.
+        PageIsDirty = PageIsDirty OrElse ScanningDialogsVM.PageIsDirty
         RaisePropertyChanged("IsScannedDocumentListButtonEnabled")
     End Sub
 
@@ -246,7 +246,7 @@ Public Class ImmunizationContact
     End Sub
 
     Private Sub OnScannedDocumentListSaveButtonPressed()
-        PageIsDirty = ScanningDialogsVM.PageIsDirty AndAlso IsScannedDocumentListButtonEnabled
+        PageIsDirty = PageIsDirty OrElse ScanningDialogsVM.PageIsDirty
         RaisePropertyChanged("IsScannedDocumentListButtonEnabled")
     End Sub
     ''' <summary>
