@@ -67,7 +67,7 @@ Public Class ImportFilePopup
             Try
                 ' Opening the file here surfaces a lock held by another process at selection
                 ' time instead of at import.
-                dlg.OpenFile()
+                dlg.OpenFile().Dispose()
                 m_SelectedPath = dlg.FileName
                 RaisePropertyChanged("SelectedPath")
                 PageIsDirty = True
