@@ -207,9 +207,8 @@ Public Class InStateClinicToClinicTransfer
         End If
         IsTransferSucess = Me.m_ParticipantTransfer.TransferClinic(m_Family.ID, m_Family.Clinic.ID, Me.m_ReceivingClinic.ID, Me.m_CommentThreadID)
 
-        ' This block does not check IsTransferSucess. When EBT is enabled, it runs whatever
-        ' TransferClinic returned.
-        If Me.m_ReceivingClinic IsNot Nothing AndAlso Model.SystemConfiguration.Current.IsEBTEnabled Then
+        ' This block runs only when EBT is enabled and TransferClinic returned True.
+        If IsTransferSucess AndAlso Me.m_ReceivingClinic IsNot Nothing AndAlso Model.SystemConfiguration.Current.IsEBTEnabled Then
             Dim EbtRequestList As New List(Of Model.EBTUpdateEBARequest)
             Dim IndividualExists As Boolean = False
             ' Every foster child gets its own request, but only the first individual who is
