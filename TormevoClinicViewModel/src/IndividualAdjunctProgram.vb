@@ -253,10 +253,10 @@ Public Class IndividualHeader
 #Region "Methods"
 
     Public Sub EligibilityUpdate(ByVal IncomeContact As IncomeContact)
-        ' IsAdjunctEligible is nullable, and .Value throws if it is Nothing. Only a verified
+        ' IsAdjunctEligible is nullable, and Nothing counts as not eligible. Only a verified
         ' detail makes an individual eligible; a self-reported one does not. The header does
         ' not refresh itself, so call this again after details change.
-        m_IsIndividualAdjunctEligible = IncomeContact.IsAdjunctEligible.Value OrElse IncomeContact.AdjunctDetails.Any(Function(_AD) _AD.IndividualID = IndividualID AndAlso _AD.IsVerified)
+        m_IsIndividualAdjunctEligible = IncomeContact.IsAdjunctEligible.GetValueOrDefault() OrElse IncomeContact.AdjunctDetails.Any(Function(_AD) _AD.IndividualID = IndividualID AndAlso _AD.IsVerified)
         RaisePropertyChanged("IsIndividualAdjunctEligible")
     End Sub
 
