@@ -665,10 +665,9 @@ Partial Public Class IndividualDetailedCarePlanVM
                                         Group By _BPC.ChildID Into Group
                                         Select Group.OrderByDescending(Function(x) x.ContactDate).First()
                 ' Keeps only the children whose latest contact shows breastfeeding stopped and
-                ' whose stopped-age lookup has an Id below 3. The Id is read with no null
-                ' check, so every latest contact reaching this filter with IsBreastfeeding
-                ' False needs a BreastFeedingStoppedAge.
-                Dim _bfClientList As List(Of BreastFeedingContact) = lastBreastfeeding.Where(Function(_c) _c.IsBreastfeeding = False AndAlso _c.BreastFeedingStoppedAge.Id < 3).ToList
+                ' whose stopped-age lookup has an Id below 3. Contacts with no stopped age
+                ' recorded are left out.
+                Dim _bfClientList As List(Of BreastFeedingContact) = lastBreastfeeding.Where(Function(_c) _c.IsBreastfeeding = False AndAlso _c.BreastFeedingStoppedAge IsNot Nothing AndAlso _c.BreastFeedingStoppedAge.Id < 3).ToList
                 Dim _listofChidren As IEnumerable(Of Integer)
 
                 If (_bfClientList.Any()) Then
@@ -680,13 +679,15 @@ Partial Public Class IndividualDetailedCarePlanVM
                     End If
                     For Each _bfClient In _bfClientList
                         ' The child is looked up by ID in the family's individuals. The result
-                        ' is dereferenced on the next line.
+                        ' is dereferenced only when a match is found.
                         _selectedIndividual = Family.AllIndividuals.Where(Function(i) i.ID = _bfClient.ChildID).FirstOrDefault
-                        ' Age is measured to yesterday's date rather than today's, and only
-                        ' children under 24 months are kept for the table.
-                        _childAge = New Age(_selectedIndividual.DateOfBirth, TormevoDate.Today.Date.AddDays(-1))
-                        If (_childAge.AgeInMonths < 24) Then
-                            _bfChildrenUnder2.Add(_bfClient)
+                        If _selectedIndividual IsNot Nothing Then
+                            ' Age is measured to yesterday's date rather than today's, and only
+                            ' children under 24 months are kept for the table.
+                            _childAge = New Age(_selectedIndividual.DateOfBirth, TormevoDate.Today.Date.AddDays(-1))
+                            If (_childAge.AgeInMonths < 24) Then
+                                _bfChildrenUnder2.Add(_bfClient)
+                            End If
                         End If
                     Next
 
