@@ -74,10 +74,10 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' and 247 always reads the newest measurement. The pregnancy table at 174
                 ' lists rows oldest first.
                 WomanAnthropometricContactItems = New ObservableCollection(Of WomanAnthropometricContactHistoryItemVM)(WomanAnthropometricContactItems.OrderBy(Function(_a) _a.MeasurementDate))
-                ' OrderBy is ascending and First is taken, so this is the entry with the
-                ' earliest MeasurementDate. The history must hold at least one entry, because
-                ' First throws on an empty sequence and there is no Try around this line.
-                Dim LastAnthroMeasure As WomanAnthropometricContactHistoryItem = Woman.GetAnthropometricContactHistoryForWoman().OrderBy(Function(_ACH) _ACH.CurrentAnthropometricContact.MeasurementDate).Select(Function(_ACH) _ACH).First()
+                ' OrderBy is ascending and Last is taken, so this is the entry with the
+                ' latest MeasurementDate. The history must hold at least one entry, because
+                ' Last throws on an empty sequence and there is no Try around this line.
+                Dim LastAnthroMeasure As WomanAnthropometricContactHistoryItem = Woman.GetAnthropometricContactHistoryForWoman().OrderBy(Function(_ACH) _ACH.CurrentAnthropometricContact.MeasurementDate).Select(Function(_ACH) _ACH).Last()
                 ' A missing or non-positive deferral ID means height and weight were taken,
                 ' and the measurements are shown. A positive ID replaces them with the
                 ' deferral reason.
@@ -343,11 +343,11 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' Row 0 is created before the deferral check, so both branches write their
                 ' first cells into it.
                 AnthroTableRow1 = AnthroTable1.RowGroups(0).Rows(0)
-                ' Like the woman block, this takes the entry with the earliest
-                ' MeasurementDate. It runs before the UpdatedContacts count check at 366, so
-                ' an empty history throws here, outside any Try.
-                Dim LastAnthroMeasure As ChildAnthropometricContactHistoryItem = Child.GetAnthropometricContactHistory().OrderBy(Function(_ACH) _ACH.CurrentAnthropometricContact.MeasurementDate).Select(Function(_ACH) _ACH).First()
-                If Not LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID.HasValue OrElse LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID <= 0 Then
+                ' This takes the entry with the earliest MeasurementDate. It runs before the
+                ' UpdatedContacts count check at 366, so an empty history gives Nothing here,
+                ' and the birth values are shown.
+                Dim LastAnthroMeasure As ChildAnthropometricContactHistoryItem = Child.GetAnthropometricContactHistory().OrderBy(Function(_ACH) _ACH.CurrentAnthropometricContact.MeasurementDate).Select(Function(_ACH) _ACH).FirstOrDefault()
+                If LastAnthroMeasure Is Nothing OrElse Not LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID.HasValue OrElse LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID <= 0 Then
                     AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Birth Length:")))))
                     If Not Child.PregnancyOutcome Is Nothing Then
                         If Not Child.PregnancyOutcome.BirthLength Is Nothing Then
@@ -493,7 +493,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' or a positive birth weight. Together with the ID check at 430, the birth row
                 ' is added only when both values are positive.
                 Dim IsChildOver2Years As Boolean = True
-                If Not Child.Application.PregnancyOutcomeID Is Nothing Then
+                If Not Child.Application.PregnancyOutcomeID Is Nothing AndAlso Not Child.Application.PregnancyOutcome Is Nothing Then
                     With Child.Application.PregnancyOutcome
                         ' The birth contact is rebuilt here so CCGH, ccg and BirthCCV are set
                         ' for 421 to 438 even when the block at 276 did not run.
@@ -520,7 +520,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     ' contact as changed.
                     AnthroDataHistoryItems.Add(New ChildAnthropometricContactHistoryItemVM(contact))
                 Next
-                If Not Child.Application.PregnancyOutcomeID Is Nothing AndAlso IsChildOver2Years Then
+                If Not Child.Application.PregnancyOutcomeID Is Nothing AndAlso Not Child.Application.PregnancyOutcome Is Nothing AndAlso IsChildOver2Years Then
                     If Not UpdatedContacts Is Nothing AndAlso UpdatedContacts.Count > 0 Then
                         ' OrderByDescending followed by Last gives the contact with the
                         ' earliest MeasurementDate. The birth contact is set as its previous
