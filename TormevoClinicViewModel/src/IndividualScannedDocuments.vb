@@ -49,9 +49,9 @@ Public Class IndividualScannedDocuments
 #Region "View Scanned Document Command"
     Public ReadOnly Property ViewScannedDocumentCommand() As System.Windows.Input.ICommand
         Get
-            ' The command can run only when the user has the Add_Scanned_Document feature.
+            ' The command can run only when the user has the Add_Scanned_Document feature and a document is selected.
             Return New RelayCommand(AddressOf OnViewScannedDocument,
-                                    Function(param) SecurityManager.HasAccess(Features.Add_Scanned_Document, True))
+                                    Function(param) SelectedScannedDocumentVM IsNot Nothing AndAlso SecurityManager.HasAccess(Features.Add_Scanned_Document, True))
         End Get
     End Property
 
