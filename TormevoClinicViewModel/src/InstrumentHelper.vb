@@ -414,6 +414,9 @@ Public Class InstrumentHelper
         ' Only the width is needed, so the variable is named WidthRestrictionInPixels
 
         Dim WidthRestrictionInPixels As Integer = System.Convert.ToInt32(PrintSizeInPixels.Width / 72.0F * 600.0F)
+        objFont.Dispose()
+        objGraphics.Dispose()
+        objPD.Dispose()
         Return WidthRestrictionInPixels
 
     End Function
