@@ -66,7 +66,13 @@ Public Class InventoryAuditDetailVM
     Set(value As Decimal)
       If Not Equals(Base.Price1, value) Then
         Base.Price1 = value
-        ProcessPropertyChanged("Price1")
+        ProcessPropertyChanged("Price1",
+                               "TotalPrice1",
+                               "NetAmount",
+                               "NetPrice",
+                               "IsOverRedeemed",
+                               "OverRedeemedAmount",
+                               "OverRedeemedPrice")
       End If
     End Set
   End Property
@@ -161,7 +167,13 @@ Public Class InventoryAuditDetailVM
     Set(value As Decimal?)
       If Not Equals(Base.Price2, value) Then
         Base.Price2 = value
-        ProcessPropertyChanged("Price2")
+        ProcessPropertyChanged("Price2",
+                               "TotalPrice2",
+                               "NetAmount",
+                               "NetPrice",
+                               "IsOverRedeemed",
+                               "OverRedeemedAmount",
+                               "OverRedeemedPrice")
       End If
     End Set
   End Property
