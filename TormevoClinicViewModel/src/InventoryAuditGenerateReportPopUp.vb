@@ -57,7 +57,7 @@ Public Class InventoryAuditGenerateReportPopUp
         Dim _InventoryAuditReport As New Model.InventoryAuditReport
         _InventoryAuditReport.ID = 0
         _InventoryAuditReport.ReportName = m_ReportName
-        Dim result As Boolean = m_ThreadedCommentsVM.SaveCommentThread(False)
+        Dim result As Boolean = ThreadedCommentsVM.SaveCommentThread(False)
         ' The comment thread ID is attached only when saving the thread reports success;
         ' otherwise the report has no thread.
         If (result) Then
