@@ -46,8 +46,8 @@ Public Class InventoryAuditInvoice
                         SelectedInventoryAuditInvoice.SetSupplier(Nothing, Nothing)
                         AddingItem = False
                     End If
-                    ' Both names are raised because both flags changed.
-                    RaisePropertyChanged("FormulaButtonIsChecked", "GroceryButtonIsChecked")
+                    ' The checked and enabled names are raised because both flags changed.
+                    RaisePropertyChanged("FormulaButtonIsChecked", "GroceryButtonIsChecked", "FormulaEnabled", "GroceryEnabled")
                 End If
             End If
         End Set
@@ -71,7 +71,7 @@ Public Class InventoryAuditInvoice
                         SelectedInventoryAuditInvoice.SetSupplier(Nothing, Nothing)
                         AddingItem = False
                     End If
-                    RaisePropertyChanged("FormulaButtonIsChecked", "GroceryButtonIsChecked")
+                    RaisePropertyChanged("FormulaButtonIsChecked", "GroceryButtonIsChecked", "FormulaEnabled", "GroceryEnabled")
                 End If
             End If
         End Set
