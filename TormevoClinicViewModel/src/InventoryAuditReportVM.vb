@@ -1,6 +1,6 @@
 ''' <summary>
-''' Wraps a model report. Every property except CreatedBy reads and writes the wrapped object
-''' directly, so edits land on the model at once.
+''' Wraps a model report. Every property writes the wrapped object directly, so edits land on
+''' the model at once; all but CreatedBy, which caches its first read, also read it directly.
 ''' </summary>
 Public Class InventoryAuditReportVM
     Inherits ViewModelBase
@@ -92,6 +92,7 @@ Public Class InventoryAuditReportVM
         End Get
         Set(value As String)
             If Object.Equals(m_CreatedBy, value) Then Return
+            m_InventoryAuditReport.CreatedBy = value
             m_CreatedBy = Nothing
             RaisePropertyChanged("CreatedBy")
         End Set
