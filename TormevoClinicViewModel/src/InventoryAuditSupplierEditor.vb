@@ -53,6 +53,7 @@ Public Class InventoryAuditSupplierEditor
                 Me.HeaderLabel = "Edit Formula Supplier"
             End If
             Me.Name = SupplierName
+            Me.Supplier = New SupplierViewModel With {.ID = Supplier, .Name = SupplierName}
         End If
 
     End Sub
