@@ -94,12 +94,7 @@ Public Class InvestigationClosePopup
 
     Private Sub NotifyThreadedCommentsUpdated(CommentItem As CommentItem)
         If m_ThreadedCommentsVM IsNot Nothing Then
-            If m_ThreadedCommentsVM.PageIsDirty Then
-            Else
-                PageIsDirty = PageIsDirty
-
-
-            End If
+            If m_ThreadedCommentsVM.PageIsDirty Then PageIsDirty = True
         End If
 
     End Sub
