@@ -115,7 +115,8 @@ Public Class InviteTrainingPopupVM
         End If
 
         ' TrainingEventSelected is Shared, so a change to IsInvited on any TrainingEventTypeVM
-        ' instance marks this popup dirty, including instances that belong to other popups.
+        ' instance marks this popup dirty while it is shown. ShowPopup removes the handler when
+        ' the popup closes.
         AddHandler TrainingEventTypeVM.TrainingEventSelected, AddressOf UpdateDirtyFlag
     End Sub
 
@@ -152,6 +153,8 @@ Public Class InviteTrainingPopupVM
     Public Property ShowPopup As Boolean
         Set(ByVal value As Boolean)
             m_ShowPopup = value
+            RemoveHandler TrainingEventTypeVM.TrainingEventSelected, AddressOf UpdateDirtyFlag
+            If value Then AddHandler TrainingEventTypeVM.TrainingEventSelected, AddressOf UpdateDirtyFlag
             RaisePropertyChanged("ShowPopup")
         End Set
         Get
@@ -177,6 +180,7 @@ Public Class InviteTrainingPopupVM
     ''' </summary>
     Private Sub OnInviteSelected(ByVal Param As Object)
 
+        If AvailableTrainingEvents IsNot Nothing Then
         For Each trainingEventType As TrainingEventTypeVM In AvailableTrainingEvents
             If trainingEventType.IsInvited Then
                 Dim newTrainingHistory As New Model.VendorTrainingEventHistory
@@ -186,6 +190,7 @@ Public Class InviteTrainingPopupVM
                 Model.VendorTrainingEventHistory.AddOrUpdateVendorTrainingEventHistory(newTrainingHistory)
             End If
         Next
+        End If
 
         ' The dirty flag is cleared before the popup is hidden so that closing does not prompt
         ' again.
