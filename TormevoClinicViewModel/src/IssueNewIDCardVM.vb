@@ -14,9 +14,9 @@ Public Class IssueNewIDCardVM
 
     Protected m_Family As Family
     Private m_ShowPopup As Boolean
-    Private Shared m_CardIssuanceList As IList(Of CardIssuance)
+    Private m_CardIssuanceList As IList(Of CardIssuance)
     Private Shared m_CardIssuance As CardIssuance
-    Private Shared m_CardNumber As String
+    Private m_CardNumber As String
     Private m_ApplicableMembersList As ObservableCollection(Of IDCardMemberVM)
     Private m_SelectedMember As IDCardMemberVM
     Private m_IsValidationActive As Boolean = True
@@ -127,7 +127,7 @@ Public Class IssueNewIDCardVM
             m_CardIssuanceList = m_CardIssuance.GetFosterCardIssuances(m_FosterIndividual.ID)
         End If
         m_VisiableFoster = IsFoster
-        m_FosterIndividualName = m_FosterIndividual.FullName
+        m_FosterIndividualName = If(m_FosterIndividual Is Nothing, Nothing, m_FosterIndividual.FullName)
         Me.ListenforErrorChanges = True
         Me.PageIsDirty = False
     End Sub
@@ -302,8 +302,11 @@ Public Class IssueNewIDCardVM
         Next
         RaisePropertyChanged("ApplicableMembersList")
         ' AddApplicableMember builds each entry in m_SelectedMember directly. Clearing it here
-        ' through the property leaves nothing selected and raises the change.
-        SelectedMember = Nothing
+        ' through the field leaves nothing selected and raises the change without marking the
+        ' page dirty.
+        ClearValidationErrors("SelectedMember")
+        m_SelectedMember = Nothing
+        RaisePropertyChanged("SelectedMember")
         Return m_DoAllMemebersHaveCard
     End Function
     ''' <summary>
