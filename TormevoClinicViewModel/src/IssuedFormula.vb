@@ -170,6 +170,7 @@ Public Class IssuedFormula
                 ' through Clinics.
                 m_AllClinicsForUser = ConvertToClinicVM(AppUser.LoggedInUser.Clinics)
                 ChooseDefaultLocation()
+                If Me.SelectedClinic Is Nothing Then Me.SelectedClinic = m_AllClinicsForUser.FirstOrDefault()
                 ClearValidationErrors("SelectedClinic")
                 ClearValidationErrors("SelectedLocalAgency")
                 ClearValidationErrors("SelectedStateAgency")
@@ -335,6 +336,10 @@ Public Class IssuedFormula
         ' reported as out of order.
         If (Me.IsValid) AndAlso (Me.StartDate > Me.EndDate) Then
             AddValidationError("StartDate", StringTable.ValidationErrorMessages.DateRanges.StartEndComparison, MessageType.Erratum)
+        End If
+
+        If Me.IsLocationClinic AndAlso Me.SelectedClinic Is Nothing Then
+            AddValidationError("SelectedClinic", StringTable.Clinic.ValidationErrorMessages.ClinicRequired, MessageType.Erratum)
         End If
 
         Me.IsValidationErrorSummaryVisible = Not Me.IsValid
