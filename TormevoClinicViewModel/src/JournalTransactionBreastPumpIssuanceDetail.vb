@@ -48,7 +48,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
         Get
             ' Transaction type names may end in "_Debit", which is dropped for display. For
             ' example, "Returned_Debit" shows as "Returned".
-            Return m_Status.Replace("_Debit", "")
+            Return If(m_Status, "").Replace("_Debit", "")
         End Get
         Set(value As String)
             m_Status = value
