@@ -165,13 +165,13 @@ Public Class JournalTransactionCommunications
     End Property
 
     ''' <summary>
-    ''' Shared handler for added, edited and deleted comments; it acts only while the comments view
-    ''' model is not dirty.
+    ''' Shared handler for added, edited and deleted comments; it marks the page dirty when the
+    ''' comments view model has unsaved changes.
     ''' </summary>
     Private Sub NotifyThreadedCommentsUpdated(ByVal commentItem As CommentItem)
         If (m_ThreadedCommentsVM IsNot Nothing) Then
-            If (Not m_ThreadedCommentsVM.PageIsDirty) Then
-                PageIsDirty = PageIsDirty
+            If (m_ThreadedCommentsVM.PageIsDirty) Then
+                PageIsDirty = True
             End If
         End If
     End Sub
