@@ -28,10 +28,10 @@ Public Class JournalTransactionNutritionDetail
 #Region " Properties "
     Public Property AppointmentDate As Nullable(Of DateTime)
         Get
-            ' Formats to MM/dd/yyyy and parses back to drop the time, so 3/7/2021 14:30 comes
+            ' Takes the date part to drop the time, so 3/7/2021 14:30 comes
             ' back as 3/7/2021 00:00. A missing date comes back as DateTime.MinValue, so this
             ' getter never returns Nothing.
-            Return New Nullable(Of DateTime)(If(m_AppointmentDate.HasValue, CDate(m_AppointmentDate.Value.ToString("MM/dd/yyyy")), DateTime.MinValue))
+            Return New Nullable(Of DateTime)(If(m_AppointmentDate.HasValue, m_AppointmentDate.Value.Date, DateTime.MinValue))
         End Get
         Set(ByVal value As Nullable(Of DateTime))
             m_AppointmentDate = value
@@ -159,9 +159,9 @@ Public Class JournalTransactionNutritionDetail
 
 #Region " Methods "
     Private Sub NotifyThreadedCommentsUpdated(ByVal commentItem As CommentItem)
-        ' Comment add, edit and delete all come here. Nothing happens while the comments view
-        ' model is Nothing or already dirty.
-        If Not m_ThreadedCommentsVM Is Nothing AndAlso Not m_ThreadedCommentsVM.PageIsDirty Then Me.PageIsDirty = Me.PageIsDirty
+        ' Comment add, edit and delete all come here. The page is marked dirty when the comments
+        ' view model has unsaved changes.
+        If Not m_ThreadedCommentsVM Is Nothing AndAlso m_ThreadedCommentsVM.PageIsDirty Then Me.PageIsDirty = True
     End Sub
 
     Public Sub New(ByVal NutritionEducationContactDetail As Tormevo.Model.JournalTransactionHistory)
