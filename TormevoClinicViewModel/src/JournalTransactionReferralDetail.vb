@@ -81,9 +81,9 @@ Public Class JournalTransactionReferralDetail
 
     Public Property CommentDate As DateTime
         Get
-            ' Formats to MM/dd/yyyy and parses back to drop the time, so 5/2/2021 09:15 shows
+            ' Returns the date part only to drop the time, so 5/2/2021 09:15 shows
             ' as 5/2/2021 00:00. Unlike the follow-up date, this value is never Nothing.
-            Return CDate(m_CommentDate.ToString("MM/dd/yyyy"))
+            Return m_CommentDate.Date
         End Get
         Set(value As DateTime)
             m_CommentDate = value
