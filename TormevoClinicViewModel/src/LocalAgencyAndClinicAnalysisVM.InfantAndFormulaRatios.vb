@@ -65,9 +65,9 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             Dim dblInfantRatio As Decimal? = 0
             Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
             ' Only participants whose birth date plus the days from
-            ' GetDaysInYearToDetermineInfantWicCategory reaches TormevoDate.Today count as
+            ' GetDaysInYearToDetermineInfantWicCategory reaches the end of the reported month count as
             ' infants. Everyone returned for the month stays in the denominator.
-            Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
+            Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= AverageMonthsIn.Date).Count
 
             If InfantParticipants.Count <> 0 Then
                 ' Rounding happens before scaling, e.g. 37 / 120 = 0.3083 rounds to 0.31 and
@@ -114,7 +114,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
                 Dim dblInfantRatio As Decimal? = 0
                 Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
-                Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
+                Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= AverageMonthsIn.Date).Count
 
                 If InfantParticipants.Count <> 0 Then
                     dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
@@ -146,7 +146,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
                     Dim dblInfantRatio As Decimal? = 0
                     Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
-                    Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
+                    Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= AverageMonthsIn.Date).Count
 
                     If InfantParticipants.Count <> 0 Then
                         dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
@@ -181,7 +181,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                     AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
                     Dim dblInfantRatio As Decimal? = 0
                     Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
-                    Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= TormevoDate.Today.Date).Count
+                    Dim InfantCount As Int32 = (From selInfants In InfantParticipants Where selInfants.DateOfBirth.AddDays(Age.GetDaysInYearToDetermineInfantWicCategory(selInfants.DateOfBirth)) >= AverageMonthsIn.Date).Count
 
                     If InfantParticipants.Count <> 0 Then
                         dblInfantRatio = Decimal.Round(CDec(InfantCount / InfantParticipants.Count), 2)
