@@ -68,9 +68,11 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
         localInstance.Location = AppUser.SelectedStateAgency.StateAgencyName & " Average"
         For counter As Long = 0 To totalMonths
             ' Each window runs from the counter date to one day before the same day next
-            ' month, so a StartDate of 01/15 gives 01/15 to 02/14. Windows match calendar
-            ' months only when StartDate is the first of a month.
+            ' month, so a StartDate of 01/15 gives 01/15 to 02/14. No window ends after
+            ' EndDate. Windows match calendar months only when StartDate is the first of
+            ' a month.
             dateCounterEnd = dateCounterStart.AddMonths(1).AddDays(-1)
+            If dateCounterEnd > EndDate Then dateCounterEnd = EndDate
             ' Reset each month so a month with no issuances plots as 0 instead of carrying
             ' over the previous month's value.
             ratio = 0D
@@ -153,6 +155,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             localInstance.Location = AppUser.SelectedStateAgency.StateAgencyName
             For counter As Long = 0 To totalMonths
                 dateCounterEnd = dateCounterStart.AddMonths(1).AddDays(-1)
+                If dateCounterEnd > EndDate Then dateCounterEnd = EndDate
                 ratio = 0D
                 issuanceList = FoodInstrument.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(dateCounterStart, dateCounterEnd, ClinicIDList)
                 outsideHoursIssuanceList = New List(Of FoodInstrument)
@@ -212,6 +215,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 localInstance.Location = obj.Name
                 For counter As Long = 0 To totalMonths
                     dateCounterEnd = dateCounterStart.AddMonths(1).AddDays(-1)
+                    If dateCounterEnd > EndDate Then dateCounterEnd = EndDate
                     ratio = 0D
                     issuanceList = FoodInstrument.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(dateCounterStart, dateCounterEnd, ClinicIDList)
                     outsideHoursIssuanceList = New List(Of FoodInstrument)
@@ -271,6 +275,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 localInstance.Location = obj.Name
                 For counter As Long = 0 To totalMonths
                     dateCounterEnd = dateCounterStart.AddMonths(1).AddDays(-1)
+                    If dateCounterEnd > EndDate Then dateCounterEnd = EndDate
                     ratio = 0D
                     issuanceList = FoodInstrument.GetFoodInstrumentIssuanceByDateRangeAndClinicIDList(dateCounterStart, dateCounterEnd, ClinicIDList)
                     outsideHoursIssuanceList = New List(Of FoodInstrument)
