@@ -143,6 +143,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 clinicListID.Add(c.ID)
             Next
 
+            results = New ReportResults()
             results.Location = AppUser.SelectedStateAgency.StateAgencyName
 
 
