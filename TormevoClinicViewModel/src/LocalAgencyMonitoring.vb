@@ -22,7 +22,7 @@ Partial Public Class LocalAgencyMonitoring
     Private m_ClinicMonitorHistory As Tormevo.Model.ClinicMonitoring = New Tormevo.Model.ClinicMonitoring
     Private m_ClinicStaff As List(Of ClinicStaff) = New List(Of ClinicStaff)
     Private m_EmployeeList As List(Of EmployeeList) = New List(Of EmployeeList)
-    Private m_Employees As New ObservableCollection(Of Object)(EmployeeList)
+    Private m_Employees As New ObservableCollection(Of Object)(m_EmployeeList)
     Private m_FunctionalAreaList As List(Of MonitoringFunctionalArea) = New List(Of MonitoringFunctionalArea)
     Private m_FunctionalAreaMonitorList As ObservableCollection(Of FunctionalAreas) = New ObservableCollection(Of FunctionalAreas)
     Private m_FunctionalAreaMonitoredList As ObservableCollection(Of FunctionalAreas) = New ObservableCollection(Of FunctionalAreas)
@@ -246,9 +246,9 @@ Partial Public Class LocalAgencyMonitoring
         Set(value As Date)
             m_MonitoringStartRange = value
             If (value > Date.MinValue) Then
-                m_ClinicMonitor.MonitoringEndRange = value
+                m_ClinicMonitor.MonitoringStartRange = value
             Else
-                m_ClinicMonitor.MonitoringEndRange = Nothing
+                m_ClinicMonitor.MonitoringStartRange = Nothing
             End If
             PageIsDirty = True
             RaisePropertyChanged("MonitoringStartRange")
