@@ -65,10 +65,10 @@ Public Class LocalAgencyMonitoringSchedule
 
         If Me.m_ClinicMonitoring IsNot Nothing Then
 
-            ' A found record is expected to carry both scheduled dates.
-            Me.ScheduledStartDate = m_ClinicMonitoring.ScheduledStartDate.Value
+            ' A scheduled date that the found record does not carry falls back to Date.MinValue.
+            Me.ScheduledStartDate = m_ClinicMonitoring.ScheduledStartDate.GetValueOrDefault()
 
-            Me.ScheduledEndDate = m_ClinicMonitoring.ScheduledEndDate.Value
+            Me.ScheduledEndDate = m_ClinicMonitoring.ScheduledEndDate.GetValueOrDefault()
             Me.RaisePropertyChanged("ScheduledStartDate", "ScheduledEndDate")
 
         Else
