@@ -190,7 +190,7 @@ Public Class LocalAgencySearch : Inherits ViewModelBase
        End Get
        Set(value As Boolean)
            m_IsExpanded = value
-           ' With no results, only the stored flag changes. ExecuteSearch does not reapply it to
+           ' With no results, only the stored flag changes. ExecuteSearch reapplies it to
            ' new rows.
            If SearchResults IsNot Nothing AndAlso SearchResults.Count > 0 Then
                'Toggle IsExpanded on all rows.  If any row is ever manually toggled, this will only affect the subsequent search
@@ -356,6 +356,7 @@ Public Class LocalAgencySearch : Inherits ViewModelBase
            ' Selecting the first row triggers its details and statistics load through the
            ' SelectedItem setter.
            Me.SearchResults = New ObjectModel.ObservableCollection(Of LocalAgencyVM)(From _Item In m_ModelSearchResults Select New LocalAgencyVM(_Item))
+           Me.IsExpanded = m_IsExpanded
            SelectedItem = SearchResults(0)
        Else
            ' An empty search yields an empty collection, never Nothing, so ResultsCount reads 0.
@@ -373,6 +374,7 @@ Public Class LocalAgencySearch : Inherits ViewModelBase
    Private Sub OnEditAgency(param As Object)
        ' A new LocalAgencyDetails is built from the model list each time, separate from
        ' SelectedLocalAgencyVM.
+       If m_SelectedItem Is Nothing OrElse m_ModelSearchResults Is Nothing Then Return
        LocalAgencyDetailsVM = New LocalAgencyDetails((From x In m_ModelSearchResults Where x.ID = m_SelectedItem.ID Select x).FirstOrDefault)
        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateEvent)().Publish(New Events.NavMgrNavigationPayload With {.View = "CreateAndMaintainLocalAgency", .ViewModel = LocalAgencyDetailsVM})
    End Sub
