@@ -372,12 +372,20 @@ Public Class LocalAgencyStatisticsCaseloadToStaffCharts
     ''' </summary>
     Private Sub LoadGraphStatistics()
         If m_ClinicIDs.Count > 0 Then
-            CaseloadToStaffRatioByClinic = New List(Of Tuple(Of Integer, Nullable(Of Decimal)))
+            ' The selections are read once here, since they can change on the UI thread while
+            ' this load runs. Each list is built locally and then assigned in one step.
+            Dim currentMonthToDateValue As Boolean = CurrentMonthToDate
+            Dim fiscalYear As FiscalYearHelperClass = SelectedFiscalYear
+            Dim reportingMonth As Nullable(Of KeyValuePair(Of Integer, String)) = SelectedReportingMonth
+            Dim showForAllMonthsValue As Boolean = ShowForAllMonths
+            Dim byClinic As List(Of Tuple(Of Integer, Nullable(Of Decimal))) = New List(Of Tuple(Of Integer, Nullable(Of Decimal)))
             ' With no fiscal year the model receives Nothing, and with no month it receives 0.
             ' Current-month-to-date loads pass both that way.
-            CaseloadToStaffRatioByClinic = Model.Clinic.GetCaseloadToTotalStaffRatioByReportingPeriodClinics(CurrentMonthToDate, If(SelectedFiscalYear IsNot Nothing, SelectedFiscalYear.FiscalyearVM, Nothing), If(SelectedReportingMonth.HasValue, SelectedReportingMonth.Value.Key, 0), ShowForAllMonths, m_ClinicIDs)
-            CaseloadToStaffRatioByClinicRole = New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal)))))
-            CaseloadToStaffRatioByClinicRole = Model.Clinic.GetCaseloadToStaffRatioByReportingPeriodRoleClinics(CurrentMonthToDate, If(SelectedFiscalYear IsNot Nothing, SelectedFiscalYear.FiscalyearVM, Nothing), If(SelectedReportingMonth.HasValue, SelectedReportingMonth.Value.Key, 0), ShowForAllMonths, m_ClinicIDs)
+            byClinic = Model.Clinic.GetCaseloadToTotalStaffRatioByReportingPeriodClinics(currentMonthToDateValue, If(fiscalYear IsNot Nothing, fiscalYear.FiscalyearVM, Nothing), If(reportingMonth.HasValue, reportingMonth.Value.Key, 0), showForAllMonthsValue, m_ClinicIDs)
+            Dim byRole As List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal))))) = New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal)))))
+            byRole = Model.Clinic.GetCaseloadToStaffRatioByReportingPeriodRoleClinics(currentMonthToDateValue, If(fiscalYear IsNot Nothing, fiscalYear.FiscalyearVM, Nothing), If(reportingMonth.HasValue, reportingMonth.Value.Key, 0), showForAllMonthsValue, m_ClinicIDs)
+            CaseloadToStaffRatioByClinic = byClinic
+            CaseloadToStaffRatioByClinicRole = byRole
         End If
     End Sub
 
@@ -413,10 +421,12 @@ Public Class LocalAgencyStatisticsCaseloadToStaffCharts
     Private Sub ShowStatistics(ByVal param As String)
 
         Select Case param
-            ' This case replaces only the titles and Series1. The ShowSeries flags, Series6,
-            ' Series7 and YMax stay as the last total chart left them.
+            ' This case replaces the titles and Series1, hides Series6 and Series7 and sets
+            ' YMax from Series1.
             Case "CaseloadToStaffRatioByRole"
                 Me.Demo.ChartTitle = "Caseload to Staff Ratio By Role"
+                Me.Demo.ShowSeries6 = False
+                Me.Demo.ShowSeries7 = False
 
                 Me.Demo.YTitle = "Caseload/Staff"
 
@@ -440,6 +450,11 @@ Public Class LocalAgencyStatisticsCaseloadToStaffCharts
                             Me.Demo.Series1.Add(New SelectedChartsData With {.DependantValue = Convert.ToDouble(value.Value), .IndependantValue = m_ClinicAlternateIDs(id), .ToolTip = m_ClinicNames(id), .DataPointToolTip = "Caseload/Staff"})
                         Next
                     End If
+                End If
+
+                If Me.Demo.Series1.Count > 0 Then
+                    Dim roleMaximum As Double = Me.Demo.Series1.Select(Function(_x) _x.DependantValue).Max()
+                    Me.Demo.YMax = roleMaximum + 10 * roleMaximum / 100
                 End If
 
             Case "TotalCaseloadToStaffRatio"
@@ -514,7 +529,7 @@ Public Class LocalAgencyStatisticsCaseloadToStaffCharts
                 If listOfSeriesMaximum.Count > 0 Then
                     ' The Y axis top is the largest plotted value plus 10%, so a highest ratio
                     ' of 20 gives a YMax of 22. When every point is 0, the axis top is 0. The
-                    ' by-role chart never sets YMax and keeps the last value set here.
+                    ' by-role chart sets its own YMax the same way from its Series1.
                     Me.Demo.YMax = listOfSeriesMaximum.Max() + 10 * listOfSeriesMaximum.Max() / 100
                 End If
 
