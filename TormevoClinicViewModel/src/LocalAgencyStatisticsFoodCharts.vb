@@ -272,8 +272,7 @@ Public Class LocalAgencyStatisticsFoodCharts
                                                                                                 If(SelectedReportingMonth.HasValue, SelectedReportingMonth.Value.Key, 0),
                                                                                                 ShowForAllMonths, m_ClinicIDs(0))
 
-            ' An empty or Nothing result leaves TotalFoodCost and FoodCostPerParticipant at
-            ' their previous values.
+            ' An empty or Nothing result resets TotalFoodCost and FoodCostPerParticipant to 0.
             If AllClinicsFoodCost IsNot Nothing AndAlso AllClinicsFoodCost.Count > 0 Then
                 ' Summing Decimal? skips Nothing values and gives 0 when every value is
                 ' Nothing.
@@ -286,6 +285,13 @@ Public Class LocalAgencyStatisticsFoodCharts
                 ' Otherwise, for example, 1250.50 / 100 = 12.505, which the getter shows as
                 ' 12.50.
                 FoodCostPerParticipant = If(m_TotalFoodCost <> 0, If(TotalParticipantCount = 0, Nothing, m_TotalFoodCost / TotalParticipantCount), 0)
+            Else
+                TotalFoodCost = 0
+                FoodCostPerParticipant = 0
+            End If
+
+            If Demo IsNot Nothing Then
+                ShowStatistics(If(m_ShowFoodCostPerParticipant, "FoodCostPerParticipant", "TotalFoodCost"))
             End If
         End If
 
