@@ -129,8 +129,8 @@ Public Class LocalAgencyStatisticsNSACharts
 
             If m_SelectedReportingPeriod IsNot Nothing Then
                 ' Month to date loads the totals here and hands the per-agency list to
-                ' StartAsynchronousTasks. Nothing here redraws the chart afterwards; the
-                ' series is built only when ShowNSACostPerParticipant is set.
+                ' StartAsynchronousTasks. LoadGraphStatistics redraws the chart once the
+                ' list is loaded.
                 If m_SelectedReportingPeriod.Value.Key = 1 Then 'Current Month To Date
                     CurrentMonthToDate = True
                     SelectedFiscalYear = Nothing
@@ -254,6 +254,11 @@ Public Class LocalAgencyStatisticsNSACharts
                                                                             If(SelectedFiscalYear IsNot Nothing, SelectedFiscalYear.FiscalyearVM, Nothing),
                                                                             If(SelectedReportingMonth.HasValue, SelectedReportingMonth.Value.Key, 0),
                                                                             ShowForAllMonths, m_LocalAgencyID)
+
+        ' Rebuild the chart for the current chart type on the UI thread once the list is loaded.
+        Shell.UIDispatcher.BeginInvoke(New Action(Sub()
+                                                      If Demo IsNot Nothing Then ShowNSACostPerParticipant = m_ShowNSACostPerParticipant
+                                                  End Sub))
     End Sub
 
     ''' <summary>
