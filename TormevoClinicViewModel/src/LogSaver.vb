@@ -16,8 +16,8 @@ Public Class LogSaver
     Implements ILogSaver
 
     ''' <summary>
-    ''' One client is shared by all instances. It is created by the first constructor call and kept
-    ''' for the life of the process.
+    ''' One client is shared by all instances. It is created by the first constructor call and
+    ''' replaced when it is found faulted.
     ''' </summary>
     Private Shared m_Svc As LogSaverService.LogSaverClient
     ' These variable used to keep sending too many errors to the event log
@@ -45,6 +45,7 @@ Public Class LogSaver
         ' which blocks the applications log functions and serious performance issues develop.
         Dim info As String
         Try
+            If m_Svc.State = CommunicationState.Faulted Then CreateClient()
             excLog = TryCast(Log, ExceptionLog)
             If excLog IsNot Nothing Then
                 ' Test to make sure we don't flush all exceptionLog logs.
@@ -114,17 +115,17 @@ Public Class LogSaver
                     Try
                         Dim store As System.IO.IsolatedStorage.IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
                         ' FileMode.Create overwrites, so Error.trc holds only the latest failure.
-                        Dim writer As New StreamWriter(New IsolatedStorageFileStream("Error.trc", FileMode.Create, store))
-                        writer.WriteLine("Reason for Event Log failure: " & ex2.Message)
-                        writer.WriteLine("Reason for Log service failure:" & ex.Message)
-                        writer.Write("Orignal log error: ")
-                        If TypeOf Log Is TormevoUnhandledException Then
-                            Dim uLog As TormevoUnhandledException = TryCast(Log, TormevoUnhandledException)
-                            writer.WriteLine(uLog.ExceptionMessage & vbCrLf & uLog.Exception.StackTrace)
-                        Else
-                            writer.WriteLine(Log.Title)
-                        End If
-                        writer.Close()
+                        Using writer As New StreamWriter(New IsolatedStorageFileStream("Error.trc", FileMode.Create, store))
+                            writer.WriteLine("Reason for Event Log failure: " & ex2.Message)
+                            writer.WriteLine("Reason for Log service failure:" & ex.Message)
+                            writer.Write("Orignal log error: ")
+                            If TypeOf Log Is TormevoUnhandledException Then
+                                Dim uLog As TormevoUnhandledException = TryCast(Log, TormevoUnhandledException)
+                                writer.WriteLine(uLog.ExceptionMessage & vbCrLf & uLog.Exception.StackTrace)
+                            Else
+                                writer.WriteLine(Log.Title)
+                            End If
+                        End Using
                     Catch ex3 As Exception
                         ' Even this failed. Check sum or corruption of the isolated storage file.
                         Throw New Exception("Failed to Log Error into Isolated Storage File")
@@ -135,8 +136,16 @@ Public Class LogSaver
     End Sub
     Public Sub New()
         ' Get a reference to the Log Saver service.
-        If m_Svc Is Nothing Then
-            m_Svc = New LogSaverService.LogSaverClient()
+        If m_Svc Is Nothing OrElse m_Svc.State = CommunicationState.Faulted Then
+            CreateClient()
+        End If
+    End Sub
+    Private Sub CreateClient()
+        If m_Svc IsNot Nothing Then
+            m_Svc.Abort()
+        End If
+        m_Svc = New LogSaverService.LogSaverClient()
+        If m_Svc IsNot Nothing Then
             ' An endpoint's behaviors allow one behavior of each type, so the default
             ' ClientCredentials must be removed before the replacement is added.
             Dim creds As ServiceModel.Description.ClientCredentials = m_Svc.ChannelFactory.Endpoint.Behaviors.Find(Of ServiceModel.Description.ClientCredentials)
