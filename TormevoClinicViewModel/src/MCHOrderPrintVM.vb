@@ -111,6 +111,9 @@ Public Class MCHOrderPrintVM
     Private Sub OnPrint(ByVal Param As Object)
 
         Dim doc As New FlowDocument
+        If m_FlowDoc Is Nothing Then
+            LoadFlowDocument()
+        End If
         doc = m_FlowDoc
 
         Dim prntDialog As New PrintDialog
@@ -210,12 +213,15 @@ Public Class MCHOrderPrintVM
                 End If
             End If
             If Not IsNothing(shipAddress) Then
+                .Inlines.Add(New LineBreak)
                 .Inlines.Add(New Run(shipAddress.StreetAddress1))
                 ' The second street line is printed only when it has visible text.
                 If String.IsNullOrWhiteSpace(shipAddress.StreetAddress2) = False Then
+                    .Inlines.Add(New LineBreak)
                     .Inlines.Add(New Run(shipAddress.StreetAddress2))
                 End If
                 ' E.g. "Springfield, IL  62701", with two spaces before the ZIP code.
+                .Inlines.Add(New LineBreak)
                 .Inlines.Add(New Run(String.Format("{0}, {1}  {2}", shipAddress.City, shipAddress.State.Abbreviation, shipAddress.ZipCode)))
             End If
         End With
@@ -249,7 +255,7 @@ Public Class MCHOrderPrintVM
             .TextAlignment = TextAlignment.Left
         End With
 
-        For i As Integer = 0 To numberColumns
+        For i As Integer = 0 To numberColumns - 1
 
             Dim column As New TableColumn
             ' Columns size to their content.
