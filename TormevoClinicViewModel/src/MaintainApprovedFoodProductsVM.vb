@@ -1214,7 +1214,7 @@ Public Class MaintainApprovedFoodProductsVM
             If i > 0 Then
                 NumberOfWholeNumber = s.Substring(0, i).Length()
             Else
-                NumberOfWholeNumber = Convert.ToInt32(MilkSubstitutionRate)
+                NumberOfWholeNumber = s.Length()
             End If
 
             If (NumberOfWholeNumber > 2 Or NumberOfDecimalPlaces > 7) Then
