@@ -219,8 +219,10 @@ Public Class MaintainChartofAccounts
         ' The selector is rebuilt so its lists include the added years. The selected year is
         ' kept and restored on the new instance.
         Dim temp As Integer = FundSelectorVM.SelectedYear
+        RemoveHandler FundSelectorVM.FundSelectorChanged, AddressOf RefreshChartofAccounts
         FundSelectorVM = New FundSelector(AppPermissionCode, True)
         FundSelectorVM.SelectedYear = temp
+        AddHandler FundSelectorVM.FundSelectorChanged, AddressOf RefreshChartofAccounts
 
         PostStatusMessage(StringTable.Finance.ChartofAccounts.InformationMessages.NextFiscalYearAdded)
     End Sub
@@ -264,7 +266,9 @@ Public Class MaintainChartofAccounts
     Private Sub CopyCodesConfirmation(confirmation As MessageBoxButtonPressedEventArgs)
         If confirmation.Result = MessageBoxResult.Yes Then
             OnSave(Nothing)
-            ChartOfAccountsVM.ShowCopycodesPopup()
+            If IsValid Then
+                ChartOfAccountsVM.ShowCopycodesPopup()
+            End If
         End If
     End Sub
 
