@@ -99,10 +99,10 @@ Public Class MaintainClinicHoursTemplates
 
     Public Overrides Property PageIsDirty As Boolean
         Get
-            ' While a navigate back is in progress, or after a slot has been removed, the page
-            ' always reports dirty. Week templates rely only on the week flag set by Apply;
-            ' day templates ask each slot in the grid.
-            If (IsNavigateBackInProgress OrElse m_AreTimeSlotsModified) Then
+            ' While a navigate back is in progress, after a slot has been removed, or once the
+            ' page itself has been marked dirty, the page always reports dirty. Week templates
+            ' rely only on the week flag set by Apply; day templates ask each slot in the grid.
+            If (IsNavigateBackInProgress OrElse m_AreTimeSlotsModified OrElse MyBase.PageIsDirty) Then
                 Return True
             ElseIf (Me.CurrentTemplateType <> Model.AppointmentModule.AppointmentTemplateDurationType.SingleDayTemplates) Then
                 Return m_AreWeekTimeSlotsDirty
@@ -470,7 +470,9 @@ Public Class MaintainClinicHoursTemplates
         ' The grid and week data are copied into the model before the model is saved.
         Me.UpdateClinicHoursTemplateWithTimeslots()
         Dim isSaved As Boolean = Me.SaveClinicHoursTemplate()
-        Me.PageIsDirty = False
+        If isSaved Then
+            Me.PageIsDirty = False
+        End If
         Me.IsAddButtonVisible = isSaved
         Return isSaved
     End Function
@@ -710,13 +712,14 @@ Public Class MaintainClinicHoursTemplates
     Private Function SaveClinicHoursTemplate() As Boolean
 
         Dim timeSlotIDs As New List(Of Int32)
-        Me.SelectedTemplate.ID = SelectedTemplate.AddOrUpdateClinicHoursTemplate(timeSlotIDs)
+        Dim savedID As Integer = SelectedTemplate.AddOrUpdateClinicHoursTemplate(timeSlotIDs)
 
-        ' An ID of 0 after AddOrUpdateClinicHoursTemplate is treated as a failed save, and the
-        ' slot IDs are left as they were.
-        If Me.SelectedTemplate.ID = 0 Then
+        ' An ID of 0 from AddOrUpdateClinicHoursTemplate is treated as a failed save, and the
+        ' template and slot IDs are left as they were.
+        If savedID = 0 Then
             Return False
         Else
+            Me.SelectedTemplate.ID = savedID
             'If  timeSlotIDs.Count >0 then we would want to sync the timeslot IDs we get back from Database to the Timeslts in the selected templates
 
             If timeSlotIDs.Count > 0 Then
@@ -985,6 +988,7 @@ Public Class MaintainClinicHoursTemplates
             If DaySlotDetail IsNot Nothing Then
                 DaySlotDetail.TimeSlots.Clear()
                 DaySlotDetail.UpdateCellInfo()
+                Me.AreWeekTimeSlotsDirty = True
             End If
         End If
 
