@@ -306,10 +306,10 @@ Public Class MaintainCustomerServiceIssue
                 m_IsLocationStateWide = False
                 m_SelectedStateAgency = Nothing
                 m_SelectedClinic = Nothing
-                ' Restricted users get the first entry of LocalAgencies, or Nothing when it is
-                ' empty. An empty selection then fails the SelectedLocalAgency check below.
+                ' Restricted users get the first entry of LocalAgenciesForUser, or Nothing when it
+                ' is empty. An empty selection then fails the SelectedLocalAgency check below.
                 If Not CanViewAllLocalAgencies Then
-                    m_SelectedLocalAgency = LocalAgencies.FirstOrDefault
+                    m_SelectedLocalAgency = LocalAgenciesForUser.FirstOrDefault
                 End If
                 ClearValidationErrors("SelectedClinic")
                 ClearValidationErrors("SelectedLocalAgency")
@@ -351,8 +351,7 @@ Public Class MaintainCustomerServiceIssue
     End Property
     Public ReadOnly Property LocalAgencies As List(Of LocalAgencyVM)
         Get
-            ' All local agencies are loaded once and kept for the life of this view model. Users
-            ' without ViewAllLocalAgencies get their default agency from this list.
+            ' All local agencies are loaded once and kept for the life of this view model.
             If m_AllLocalAgenciesForUser Is Nothing Then
                 ' This property assumes that the AppUser.LoggedInUser is valid.
                 Dim agencies As IList(Of LocalAgency) = AppUser.LoggedInUser.GetVendorAvailableLocalAgencies(True, Nothing)
@@ -956,6 +955,8 @@ Public Class MaintainCustomerServiceIssue
                     user = AppUser.GetUserByUserName(Me.m_SelectedReportedByWICStaffUserName)
                     If Not user Is Nothing Then
                         Me.m_SelectedReportedByWICStaff = New AppUserVM(user)
+                    Else
+                        Me.m_SelectedReportedByWICStaff = Nothing
                     End If
                 End If
                 If Me.m_SelectedReportedByWICStaff Is Nothing Then
@@ -1023,6 +1024,8 @@ Public Class MaintainCustomerServiceIssue
                     user = AppUser.GetUserByUserName(Me.m_SelectedReportedAboutWICStaffUserName)
                     If Not user Is Nothing Then
                         Me.m_SelectedReportedAboutWICStaff = New AppUserVM(user)
+                    Else
+                        Me.m_SelectedReportedAboutWICStaff = Nothing
                     End If
                 End If
                 If Me.m_SelectedReportedAboutWICStaff Is Nothing Then
@@ -1141,7 +1144,7 @@ Public Class MaintainCustomerServiceIssue
         ' agency chosen. This matches the rule checked under SelectedLocalAgency.
         If Not Me.CanViewAllLocalAgencies Then
             m_IsLocationLocalAgency = True
-            m_SelectedLocalAgency = Me.LocalAgencies.FirstOrDefault
+            m_SelectedLocalAgency = Me.LocalAgenciesForUser.FirstOrDefault
         End If
 
         ' Picks from the search popups are written straight into the selection fields. Only the
@@ -1396,10 +1399,11 @@ Public Class MaintainCustomerServiceIssue
     Private Function GetSearchCriteria() As CustomerServiceIssueSearchCriteria
         Dim c As New CustomerServiceIssueSearchCriteria
 
-        ' The issue ID is entered as text. Text that is not a whole number makes this conversion
-        ' throw; a blank ID gives an empty Integer? and no ID filter.
-        If Not String.IsNullOrEmpty(m_IssueID) Then
-            c.IssueID = CType(m_IssueID, Integer?)
+        ' The issue ID is entered as text. Text that is not a whole number, like a blank ID, gives
+        ' an empty Integer? and no ID filter.
+        Dim parsedIssueID As Integer
+        If Integer.TryParse(m_IssueID, parsedIssueID) Then
+            c.IssueID = parsedIssueID
         Else
             c.IssueID = New Integer?
         End If
@@ -1613,7 +1617,7 @@ Public Class MaintainCustomerServiceIssue
         ' Restores the default location for restricted users, the same as Initialize.
         If Not Me.CanViewAllLocalAgencies Then
             m_IsLocationLocalAgency = True
-            m_SelectedLocalAgency = Me.LocalAgencies.FirstOrDefault
+            m_SelectedLocalAgency = Me.LocalAgenciesForUser.FirstOrDefault
         End If
         ClearAllValidationErrors()
         ' Raised once for everything changed above, since most fields were set directly.
