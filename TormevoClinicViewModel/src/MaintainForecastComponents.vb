@@ -50,12 +50,12 @@ Public Class MaintainForecastComponents
 
     End Property
     ''' <summary>
-    ''' This command has no CanExecute function, so a double-click runs OnEdit whatever the
-    ''' user's access.
+    ''' This command uses the same CanExecute function as EditCommand, so a double-click runs
+    ''' OnEdit only for users with update access.
     ''' </summary>
     Public ReadOnly Property ExecuteDoubleClickCommand As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand(AddressOf OnEdit)
+            Return New RelayCommand(AddressOf OnEdit, Function(e) SecurityManager.HasUpdateAccess(CInt(SecurityPrivileges.FinanceForecastAccess)))
         End Get
     End Property
 
@@ -190,7 +190,7 @@ Public Class MaintainForecastComponents
                     End If
 
                 Case ForecastComponentTypeEnum.FoodCostInflation
-                    Dim foodCostInflation As ForecastComponentFoodCostInflation = DirectCast(SelectedForecastComponentsHelperClass.ForecastComponentBaseClass, ForecastComponentFoodCostInflation)
+                    Dim foodCostInflation As ForecastComponentSeasonalityFoodCost = DirectCast(SelectedForecastComponentsHelperClass.ForecastComponentBaseClass, ForecastComponentSeasonalityFoodCost)
                     deletionStatus = ForecastComponentSeasonalityFoodCost.DeleteForecastComponentSeasonalityFoodCostbyId(foodCostInflation.ID)
                     If deletionStatus = False Then
                         ShowMessageBox(StringTable.Finance.ForecastComponents.InformationMessages.FoodcostSeasonalityCannotbedeleted, "Deletion Unsuccessful", MessageBoxButton.OK, MessageBoxImage.Error, Nothing, False)
@@ -216,11 +216,12 @@ Public Class MaintainForecastComponents
                 Case ForecastComponentTypeEnum.ExternalFactorAnalysis
                     Dim externalFactor As ForecastComponentExternalFactor = DirectCast(SelectedForecastComponentsHelperClass.ForecastComponentBaseClass, ForecastComponentExternalFactor)
                     deletionStatus = ForecastComponentExternalFactor.DeleteForecastComponentExternalFactorbyId(externalFactor.ID)
-                    ' This branch has no Else, so a failed delete here shows no message and
-                    ' the list stays as it was.
+                    ' A failed delete here shows a message and the list stays as it was.
                     If deletionStatus = True Then
                         PostStatusMessage(StringTable.Finance.ForecastComponents.InformationMessages.ForecastComponentExternalFactorDeletedSucessfully)
                         Navigateback()
+                    Else
+                        ShowMessageBox("The external factor forecast component could not be deleted.", "Deletion Unsuccessful", MessageBoxButton.OK, MessageBoxImage.Error, Nothing, False)
                     End If
 
                 Case ForecastComponentTypeEnum.RebateContractChange
@@ -272,6 +273,9 @@ Public Class MaintainForecastComponents
 
             Case ForecastComponentTypeEnum.RebateContractChange
                 EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload With {.View = "MaintainForecastComponents", .ViewModel = New MaintainForecastComponents(ForecastComponentTypeEnum.RebateContractChange)})
+
+            Case ForecastComponentTypeEnum.WaitlistPlacementDistribution
+                EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload With {.View = "MaintainForecastComponents", .ViewModel = New MaintainForecastComponents(ForecastComponentTypeEnum.WaitlistPlacementDistribution)})
 
         End Select
     End Sub
