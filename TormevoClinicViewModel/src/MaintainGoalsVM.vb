@@ -313,7 +313,8 @@ Public Class MaintainGoalsVM
     Dim lstCheckedGoals As List(Of CarePlanGoal) = (From _i In m_AllGoals
     Where _i.CanApplyToFamily = False _
   AndAlso _i.IsActive _
-  AndAlso _i.FamilyID.HasValue).ToList()
+  AndAlso _i.FamilyID.HasValue _
+  AndAlso _i.FamilyID.Value = Family.ID).ToList()
     ' Only active individual goals already tied to this family are preloaded; shared ones are
     ' offered through the goals list.
     Dim ExistingGoals As New ObservableCollection(Of CarePlanGoalVM)
@@ -400,7 +401,7 @@ Public Class MaintainGoalsVM
       For Each ItemToDelete As CarePlanGoalAssignedVM In AssignedToRemove
         ItemToDelete.Assigned.DeleteCarePlanGoalAssigned(ItemToDelete.Assigned.ID)
         m_AssignedGoalItems.Remove(ItemToDelete)
-        m_AssignedGoalHistory.Remove(ItemToDelete)
+        m_AssignedGoalHistory.Remove((From x In m_AssignedGoalHistory Where x.ID = ItemToDelete.ID).FirstOrDefault)
       Next
       ' Goals with a WIC category stay in the store; only their assignments are deleted.
       If Goal.WicCategory Is Nothing Then
@@ -528,6 +529,7 @@ Public Class MaintainGoalsVM
         ClearAllMaintainGoalValidationErrors()
 
         SelectedItem = m_Assigned
+        If SelectedItem Is Nothing Then Return
         ' Only assignments created today can be deleted; older ones get a warning only, and its
         ' callback does nothing.
         If SelectedItem.CreadtedDate = TormevoDate.Today.Date Then
