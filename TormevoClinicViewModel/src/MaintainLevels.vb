@@ -168,6 +168,25 @@ Public Class MaintainLevels
 	End Sub
 
 	Private Sub OnUpdate(value As Object)
+		If SelectedRevenueLeveltoEdit Is Nothing Then Return
+		If String.IsNullOrWhiteSpace(LevelName) Then
+			PostStatusMessage(StringTable.Finance.ChartofAccounts.ValidationErrors.EmptyLevelName)
+			Return
+		ElseIf String.IsNullOrWhiteSpace(LevelCode) Then
+			PostStatusMessage(StringTable.Finance.ChartofAccounts.ValidationErrors.EmptyLevelCode)
+			Return
+		End If
+		For Each other In RevenueLevelstoEdit
+			If other IsNot SelectedRevenueLeveltoEdit Then
+				If other.LevelName.ToUpper = LevelName.ToUpper Then
+					PostStatusMessage(StringTable.Finance.ChartofAccounts.InformationMessages.DuplicateLevelName)
+					Return
+				ElseIf other.LevelCode.ToUpper = LevelCode.ToUpper Then
+					PostStatusMessage(StringTable.Finance.ChartofAccounts.InformationMessages.DuplicateLevelCode)
+					Return
+				End If
+			End If
+		Next
 		For Each item In RevenueLevelstoEdit
 			' The row is found by a case-sensitive match on the selected row's name, and only the
 			' first match is changed. If nothing matches, the edit fields are kept as they are.
@@ -206,19 +225,19 @@ Public Class MaintainLevels
 			Dim counter As Integer
 			Select Case SelectedLevel
 				Case 1
-					' DisplayOrder is the count in the store plus 1. For example, 5 saved levels
-					' give 6. The count does not include unsaved rows, so two adds before a save
-					' both get 6.
-					counter = Level1.GetAllLevel1.Count
+					' DisplayOrder is the count of rows in the list plus 1. For example, 5 saved
+					' levels give 6. The count includes unsaved rows, so a second add before a
+					' save gets 7.
+					counter = RevenueLevelstoEdit.Count
 					RevenueLevelstoEdit.Add(New LevelHelperClass() With {.LevelCode = LevelCode, .LevelName = LevelName, .DisplayOrder = counter + 1, .IsLevelEnabled = True, .IsAdded = True})
 				Case 2
-					counter = Level2.GetAllLevel2.Count
+					counter = RevenueLevelstoEdit.Count
 					RevenueLevelstoEdit.Add(New LevelHelperClass() With {.LevelCode = LevelCode, .LevelName = LevelName, .DisplayOrder = counter + 1, .IsLevelEnabled = True, .IsAdded = True})
 				Case 3
-					counter = Level3.GetAllLevel3.Count
+					counter = RevenueLevelstoEdit.Count
 					RevenueLevelstoEdit.Add(New LevelHelperClass() With {.LevelCode = LevelCode, .LevelName = LevelName, .DisplayOrder = counter + 1, .IsLevelEnabled = True, .IsAdded = True})
 				Case 4
-					counter = Level4.GetAllLevel4.Count
+					counter = RevenueLevelstoEdit.Count
 					RevenueLevelstoEdit.Add(New LevelHelperClass() With {.LevelCode = LevelCode, .LevelName = LevelName, .DisplayOrder = counter + 1, .IsLevelEnabled = True, .IsAdded = True})
 			End Select
 			m_IsAddButtonClicked = False
@@ -410,6 +429,10 @@ Public Class MaintainLevels
 	Private Sub Initialize(ByVal LevelNumber As Integer)
 		m_IsAddButtonClicked = False
 		SelectedLevel = LevelNumber
+		Dim LevelDesp As LevelDescription = LevelDescription.GetFirstLevelDescription(m_IsExpense)
+		If LevelDesp Is Nothing Then
+			LevelDesp = New LevelDescription
+		End If
 		Select Case LevelNumber
 			Case 1
 
@@ -418,27 +441,27 @@ Public Class MaintainLevels
 				LevelAddorEditHeader = "Add New Level 1 Information"
 				' The setter validates here as well, so an empty stored description is flagged as
 				' soon as the page loads.
-				LevelDescriptiontoEdit = LevelDescription.GetFirstLevelDescription(m_IsExpense).Level1Description
+				LevelDescriptiontoEdit = LevelDesp.Level1Description
 			Case 2
 
 				LevelPopupHeader = "Edit Level 2 Information"
 				LevelDescriptionHeader = "Level 2 Description"
 				LevelAddorEditHeader = "Add New Level 2 Information"
-				LevelDescriptiontoEdit = LevelDescription.GetFirstLevelDescription(m_IsExpense).Level2Description
+				LevelDescriptiontoEdit = LevelDesp.Level2Description
 
 			Case 3
 
 				LevelPopupHeader = "Edit Level 3 Information"
 				LevelDescriptionHeader = "Level 3 Description"
 				LevelAddorEditHeader = "Add New Level 3 Information"
-				LevelDescriptiontoEdit = LevelDescription.GetFirstLevelDescription(m_IsExpense).Level3Description
+				LevelDescriptiontoEdit = LevelDesp.Level3Description
 
 			Case 4
 
 				LevelPopupHeader = "Edit Level 4 Information"
 				LevelDescriptionHeader = "Level 4 Description"
 				LevelAddorEditHeader = "Add New Level 4 Information"
-				LevelDescriptiontoEdit = LevelDescription.GetFirstLevelDescription(m_IsExpense).Level4Description
+				LevelDescriptiontoEdit = LevelDesp.Level4Description
 		End Select
 		UpdateRevenueLevelstoEdit(LevelNumber)
 		PageIsDirty = False
