@@ -192,7 +192,7 @@ Public Class ManageBreastPumpIssuanceQuestions
             Return _SelectedQuestionType
         End Get
         Set(value As Lookup.QuestionType)
-            _SelectedQuestionType = _QuestionTypes.Where(Function(_qt) _qt.ID = _SelectedBreastPumpIssuanceQuestionDetail.QuestionTypeID).FirstOrDefault
+            _SelectedQuestionType = value
             _SelectedBreastPumpIssuanceQuestionDetail.QuestionTypeID = value.ID
             RaisePropertyChanged("SelectedQuestionType")
         End Set
@@ -240,7 +240,7 @@ Public Class ManageBreastPumpIssuanceQuestions
         End Get
         Set(value As ObservableCollection(Of Lookup.QuestionType))
             _QuestionTypes = value
-            RaisePropertyChanged("QuestionType")
+            RaisePropertyChanged("QuestionTypes")
         End Set
     End Property
 
@@ -530,7 +530,7 @@ Public Class ManageBreastPumpIssuanceQuestions
 
     ''' <summary>
     ''' Save sends the selected question, reloads everything so the list holds the database's
-    ''' IDs, relinks the next-question chain, and then sends the selected question again. The
+    ''' IDs, relinks the next-question chain, and then sends the whole reloaded list. The
     ''' reload must come before the relinking because the links are built from IDs.
     ''' </summary>
     Public Function Save() As Boolean Implements ISavable.Save
@@ -558,7 +558,7 @@ Public Class ManageBreastPumpIssuanceQuestions
         ' Recalculate the next question paths - the user may have changed a sequence (from add above)
         RecalculateNextQuestion()
 
-        lstQ = (New BreastPumpIssuanceQuestion() {SelectedBreastPumpIssuanceQuestionDetail}).ToList
+        lstQ = _AllBreastPumpIssuanceQuestions
         ' Initialize has already replaced the deleted-answer list with an empty one, so
         ' deleted answers go out only with the first call.
         BreastPumpIssuanceQuestion.AddOrUpdateAllBreastPumpIssuanceQuestions(lstQ, m_DeletedBreastPumpIssuanceQuestionAnswers)
@@ -709,9 +709,8 @@ Public Class ManageBreastPumpIssuanceQuestions
         m_DeletedBreastPumpIssuanceQuestionAnswers = New List(Of BreastPumpIssuanceQuestionAnswer)
         _AllBreastPumpIssuanceQuestions = New List(Of BreastPumpIssuanceQuestion)
         _AllBreastPumpIssuanceQuestions = BreastPumpIssuanceContact.GetBreastPumpIssuanceQuestions(False).ToList
-        ' Only the backing field is replaced here. The view sees the new collection once
-        ' FilteredBreastPumpIssuanceQuestions is raised.
-        _FilteredBreastPumpIssuanceQuestions = New ObservableCollection(Of BreastPumpIssuanceQuestion)(_AllBreastPumpIssuanceQuestions)
+        ' The property is set so the view picks up the new collection.
+        FilteredBreastPumpIssuanceQuestions = New ObservableCollection(Of BreastPumpIssuanceQuestion)(_AllBreastPumpIssuanceQuestions)
 
         ' The sort order choices 1 to 100 are filled only once, because this list is kept
         ' across reloads.
@@ -749,8 +748,8 @@ Public Class ManageBreastPumpIssuanceQuestions
     End Sub
 
     Private Sub OnSave(ByVal NavigateTo As Object)
-        StartAsynchronousTasks({New Tuple(Of Action(Of Object), Object)(AddressOf OnSaveThread, NavigateTo)})
         IsPageLoading = True
+        StartAsynchronousTasks({New Tuple(Of Action(Of Object), Object)(AddressOf OnSaveThread, NavigateTo)})
     End Sub
 
     Private Sub OnCancel(ByVal Param As Object)
@@ -774,6 +773,7 @@ Public Class ManageBreastPumpIssuanceQuestions
         ' handler does not run. The change is announced at the end.
         _SelectedBreastPumpIssuanceQuestionDetail = New BreastPumpIssuanceQuestion()
 
+        Dim lstPrevious As ObservableCollection(Of BreastPumpIssuanceQuestion) = _FilteredBreastPumpIssuanceQuestions
         _FilteredBreastPumpIssuanceQuestions = New ObservableCollection(Of BreastPumpIssuanceQuestion)
         Dim lst As New List(Of BreastPumpIssuanceQuestion)
 
@@ -782,7 +782,7 @@ Public Class ManageBreastPumpIssuanceQuestions
             If _SearchSubject.Length > 0 Then
                 If _IsDietaryChecked Or _IsFamilyChecked Then
 
-                    lst = (From questions In _FilteredBreastPumpIssuanceQuestions Where questions.QuestionText.ToUpper.Contains(_SearchSubject.ToUpper) Select questions).ToList
+                    lst = (From questions In lstPrevious Where questions.QuestionText.ToUpper.Contains(_SearchSubject.ToUpper) Select questions).ToList
 
                     _FilteredBreastPumpIssuanceQuestions = New ObservableCollection(Of BreastPumpIssuanceQuestion)
                 Else
@@ -855,7 +855,7 @@ Public Class ManageBreastPumpIssuanceQuestions
             End If
         Else
             _SelectedAnswer.IsActive = True
-            _SelectedAnswer.SortOrder = _SortOrder
+            _SelectedAnswer.SortOrder = _AnswerSortOrder
             _SelectedAnswer.AnswerText = _AnswerText
             ' Holds the selected answer while the list is rebuilt, then reselects it in the
             ' new collection.
@@ -869,6 +869,7 @@ Public Class ManageBreastPumpIssuanceQuestions
     End Sub
 
     Private Sub OnClearAnswerDetail(ByVal Param As Object)
+        If BreastPumpIssuanceQuestionAnswers Is Nothing OrElse _SelectedBreastPumpIssuanceQuestionDetail Is Nothing Then Return
         Dim _AnswerDetail As New BreastPumpIssuanceQuestionAnswer()
         ' Appends a blank active answer after the existing ones, so with two answers it gets
         ' sort order 3. It takes the selected question's ID, which is 0 for a question not yet
@@ -1064,11 +1065,11 @@ Public Class ManageBreastPumpIssuanceQuestions
     ''' Deletion is soft: the answer is marked inactive and kept in the deleted list that Save
     ''' passes on with the question. That list is reset by Initialize, by selecting another
     ''' question and by opening the add-question popup, so a delete is lost if any of these
-    ''' happens before saving. An answer must be selected.
+    ''' happens before saving. Nothing is deleted while no answer is selected.
     ''' </summary>
     Private Sub ConfirmDeleteAnswer(Args As MessageBoxButtonPressedEventArgs)
 
-        If Args.Result = Windows.MessageBoxResult.Yes Then
+        If Args.Result = Windows.MessageBoxResult.Yes AndAlso SelectedAnswer IsNot Nothing Then
 
             ClearAllValidationErrors()
 
@@ -1164,7 +1165,7 @@ Public Class ManageBreastPumpIssuanceQuestions
 
             If _AnswerText IsNot Nothing Then
                 Dim _AnswerText1 = _AnswerText.Replace(" ", "")
-                If String.IsNullOrWhiteSpace(_SelectedAnswer.AnswerText) Then
+                If Not String.IsNullOrWhiteSpace(_SelectedAnswer.AnswerText) Then
                     Dim _AnswerText2 As String = If(_SelectedAnswer.AnswerText.Length > 0, _SelectedAnswer.AnswerText.Replace(" ", ""), _SelectedAnswer.AnswerText)
                     'set dirty flag
                     If _AnswerText1.ToLower <> _AnswerText2.ToLower Then
