@@ -199,8 +199,11 @@ Public Class ManageCaseloadEligibilityData
         Dim tmp As PotentialEligibleData = CType(Obj, PotentialEligibleData)
 
         Dim message As String = String.Format("This record will be deleted permanently. Do you want to continue?")
-        ' The confirmation callback deletes SelectedEligibleDataList, not the command parameter.
-        ' The row to delete must be the selected one.
+        ' The confirmation callback deletes SelectedEligibleDataList, so the clicked row is made
+        ' the selected one first.
+        If tmp IsNot Nothing Then
+            Me.SelectedEligibleDataList = tmp
+        End If
         ShowMessageBox(message, "Delete Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf OnDeleteConfirmation, False)
     End Sub
     Private Sub OnDeleteConfirmation(ByVal e As MessageBoxButtonPressedEventArgs)
