@@ -298,10 +298,12 @@ Partial Public Class ManageCommunicationQueue
                         'Do mailmerge and print for printed communications
                         If .Print Then
                             Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
-                            If _CommunicationTemplate IsNot Nothing Then MailMerge(_ParticipantCommunication, _CommunicationTemplate)
-                            PrintCommunication()
-                            _PrintedCommunicationQueues.Add(_ParticipantCommunication)
-                            _IsPrinted = True
+                            If _CommunicationTemplate IsNot Nothing Then
+                                MailMerge(_ParticipantCommunication, _CommunicationTemplate)
+                                PrintCommunication()
+                                _PrintedCommunicationQueues.Add(_ParticipantCommunication)
+                                _IsPrinted = True
+                            End If
                         End If
 
 
@@ -349,10 +351,12 @@ Partial Public Class ManageCommunicationQueue
                         If .Print Then
                             If .Print Then
                                 Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Print)
-                                If _CommunicationTemplate IsNot Nothing Then MailMerge(_ParticipantCommunication, _CommunicationTemplate)
-                                PrintCommunication()
-                                _PrintedCommunicationQueues.Add(_ParticipantCommunication)
-                                _IsPrinted = True
+                                If _CommunicationTemplate IsNot Nothing Then
+                                    MailMerge(_ParticipantCommunication, _CommunicationTemplate)
+                                    PrintCommunication()
+                                    _PrintedCommunicationQueues.Add(_ParticipantCommunication)
+                                    _IsPrinted = True
+                                End If
                             End If
                         End If
 
