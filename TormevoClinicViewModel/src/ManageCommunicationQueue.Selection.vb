@@ -313,10 +313,12 @@ Partial Public Class ManageCommunicationQueue
             m_IsAttachmentsButtonEnabled = True
 
 
-            ' The collection is created on first use and then appended to. Items already in it are
-            ' kept.
+            ' The collection is created on first use and then cleared before it is filled. Items
+            ' from an earlier selection are not kept.
             If m_Attachments Is Nothing Then
                 m_Attachments = New ObservableCollection(Of ManageCommunicationAttachment)
+            Else
+                m_Attachments.Clear()
             End If
 
             For Each currentAttachmentListItem As AttachmentsList In m_SelectedFilteredMassParticipantCommunications.Attachments
