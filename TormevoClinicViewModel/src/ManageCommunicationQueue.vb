@@ -7,6 +7,7 @@ Imports Tormevo.Model
 Imports System.Windows.Controls.Primitives
 Imports System.Xml
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Windows.Markup
 Imports System.Windows.Documents
 Imports Tormevo.Common.WebServices
@@ -55,9 +56,10 @@ Partial Public Class ManageCommunicationQueue
                     If _Family IsNot Nothing Then
                         _Individual = (From f In _Family.AllIndividuals
                                       Where f.ID = _ParticipantCommunication.IndividualID).FirstOrDefault()
-                    Else
+                    ElseIf _ParticipantCommunication.StateAgencyID Is Nothing OrElse _ParticipantCommunication.StaffEventID Is Nothing Then
                         ' When the family is not in m_AllFamilies, the individual is loaded on its
-                        ' own and supplies the family.
+                        ' own and supplies the family. Staff rows carry a user id here and are not
+                        ' looked up.
                         _Individual = Family.GetIndividual(_ParticipantCommunication.IndividualID)
                         _Family = _Individual.Family
                     End If
@@ -266,10 +268,10 @@ Partial Public Class ManageCommunicationQueue
             Return False
         End If
 
-        ' A bare ampersand is not valid XML, so XmlReader would fail on it. The stripped text is
-        ' also what the e-mail and text sends below use, since they read m_flowstring after this
-        ' call.
-        m_flowstring = m_flowstring.Replace("&", "")
+        ' A bare ampersand is not valid XML, so XmlReader would fail on it. Bare ampersands are
+        ' escaped and existing entities are kept. This text is also what the e-mail and text sends
+        ' below use, since they read m_flowstring after this call.
+        m_flowstring = Regex.Replace(m_flowstring, "&(?!(?:amp|lt|gt|quot|apos|#[0-9]+|#x[0-9a-fA-F]+);)", "&amp;")
         Dim flowStringReader As New StringReader(m_flowstring)
         Dim flowXmlReader As XmlReader = XmlReader.Create(flowStringReader)
         m_fd = TryCast(XamlReader.Load(flowXmlReader), FlowDocument)
@@ -363,8 +365,9 @@ Partial Public Class ManageCommunicationQueue
     End Sub
 
     ''' <summary>
-    ''' This returns False if any merge failed. A failed row is skipped with Continue For, so
-    ''' UpdateCommunicationQueue never records it, and it stays unsent for the retry.
+    ''' This returns False if any merge failed. A failed row is skipped with Continue For, and
+    ''' UpdateCommunicationQueue records it only when its letter was already printed; otherwise it
+    ''' stays unsent for the retry.
     ''' </summary>
     Private Function CompleteAppointmentCommunications(ByRef _PrintedCommunicationQueues As List(Of CommunicationQueue)) As Boolean
         Dim returnVal As Boolean = True
@@ -406,12 +409,13 @@ Partial Public Class ManageCommunicationQueue
                         ' Email is ticked.
                         Dim _Family As Family = GetCommunicationFamily(_ParticipantCommunication)
                         If _Family IsNot Nothing Then
-                            If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email Then
+                            If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Print OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Telephone Then
                                 If Not String.IsNullOrEmpty(_Family.EmailAddress) Then
                                     Dim _email_template As CommunicationTemplate = .GetCommunicationTemplate(PreferredMethodOfContact.Email)
                                     If _email_template IsNot Nothing Then
                                         If Not MailMerge(_ParticipantCommunication, _email_template) Then
                                             returnVal = False
+                                            If _MailQueued Then UpdateCommunicationQueue(_ParticipantCommunication, _EmailQueued, _SMSQueued, _MailQueued, _PreferredMethodOfContact, "")
                                             Continue For
                                         End If
 
@@ -424,6 +428,7 @@ Partial Public Class ManageCommunicationQueue
                                 If _email_template IsNot Nothing Then
                                     If Not MailMerge(_ParticipantCommunication, _email_template) Then
                                         returnVal = False
+                                        If _MailQueued Then UpdateCommunicationQueue(_ParticipantCommunication, _EmailQueued, _SMSQueued, _MailQueued, _PreferredMethodOfContact, "")
                                         Continue For
                                     End If
 
