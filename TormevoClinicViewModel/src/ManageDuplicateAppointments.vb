@@ -47,6 +47,7 @@ Public Class ManageDuplicateAppointments : Inherits ViewModelBase
                 ' Each item is wrapped again in a new DuplicateAppointment, so the list read
                 ' back holds new instances reset to keep, not the assigned ones.
                 LoadDuplicateAppointments(value)
+                onAppointmentSelectionChanged()
             End If
 
             RaisePropertyChanged("DuplicateAppointments")
@@ -199,16 +200,18 @@ Public Class ManageDuplicateAppointments : Inherits ViewModelBase
                 RaiseEvent SelectedToKeepDuplicateAppointments(selectedAppointmentIDs)
             End If
 
-            ' Raises ClosePopup only if the popup was shown.
+            ' ClosePopup is raised once: by the setter if the popup was shown, else here.
+            Dim wasShown As Boolean = m_ShowPopup
             ShowPopup = False
-            RaiseEvent ClosePopup()
+            If Not wasShown Then RaiseEvent ClosePopup()
         End If
 
     End Sub
 
     Private Sub OnCancel(Param As Object)
+        Dim wasShown As Boolean = m_ShowPopup
         ShowPopup = False
-        RaiseEvent ClosePopup()
+        If Not wasShown Then RaiseEvent ClosePopup()
 
     End Sub
 
