@@ -126,19 +126,19 @@ Public Class ManageFundYearEndClosing
     Private Sub GetYearsByFunds()
         Dim _AsyncTasks As New List(Of Tuple(Of Action(Of Object), Object))
 
-        _AsyncTasks.Add(New Tuple(Of Action(Of Object), Object)(AddressOf ThreadedGetYearsByFunds, Nothing))
-        StartAsynchronousTasks(_AsyncTasks.ToArray())
+        _AsyncTasks.Add(New Tuple(Of Action(Of Object), Object)(AddressOf ThreadedGetYearsByFunds, m_SelectedFund))
         IsPageLoading = True
+        StartAsynchronousTasks(_AsyncTasks.ToArray())
     End Sub
     Private Sub ThreadedGetYearsByFunds(ByVal Obj As Object)
-        ' SelectedFund is read when the task runs, not when it is queued, so a fund picked in
-        ' between is the one loaded.
-        Dim _YearFunds As List(Of FundYearEndClose) = FundYearEndClose.GetFundYearsEndCloseByFundID(SelectedFund.ID)
+        ' The fund is captured when the task is queued and passed in, so a later change of
+        ' the selection does not affect this load.
+        Dim _YearFunds As List(Of FundYearEndClose) = FundYearEndClose.GetFundYearsEndCloseByFundID(CType(Obj, Fund).ID)
 
-        ' When the fund has no closed years, the list is not cleared, so the rows from the
-        ' previous load stay visible beside the message.
+        ' The list is cleared first, so when the fund has no closed years only the message
+        ' is shown.
+        YearFunds.Clear()
         If _YearFunds IsNot Nothing AndAlso _YearFunds.Count <> 0 Then
-            YearFunds.Clear()
             For Each item As FundYearEndClose In _YearFunds
                 Dim _FundYearEndHelper As New FundYearEndHelper(item)
 
@@ -230,8 +230,10 @@ Public Class ManageFundYearEndClosing
 
     Private Sub OnViewYear(ByVal Obj As Object)
         ' A selected row is required. The detail view receives the row's own record.
-        Dim _vm As New FundYearEndClosing(SelectedYearMonth.FundYearEndClose)
-        EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = "FundYearEndClosing", .ViewModel = _vm})
+        If SelectedYearMonth IsNot Nothing Then
+            Dim _vm As New FundYearEndClosing(SelectedYearMonth.FundYearEndClose)
+            EventService.GetEvent(Of NavigationManagerNavigateEvent).Publish(New NavMgrNavigationPayload() With {.View = "FundYearEndClosing", .ViewModel = _vm})
+        End If
     End Sub
 #End Region
     ''' <summary>
