@@ -413,14 +413,14 @@ Public Class ManageGrant
     ''' </summary>
     Public ReadOnly Property AllowedFiscalYears As List(Of Model.FiscalYear)
         Get
-            ' Both StartDate and EndDate must have values here, or .Value throws. A date that
-            ' falls in no fiscal year yields ID 0 from FirstOrDefault.
+            ' The model's last non-empty dates are used, so a cleared date keeps the previous
+            ' range. A date that falls in no fiscal year yields ID 0 from FirstOrDefault.
             Dim StartingFiscalYearID = (From _Item In FiscalYears
-                Where _Item.StartDate <= StartDate.Value AndAlso _Item.EndDate >= StartDate.Value
+                Where _Item.StartDate <= m_Grant.GrantStartDate AndAlso _Item.EndDate >= m_Grant.GrantStartDate
                 Select _Item.ID).FirstOrDefault
 
             Dim EndingFiscalYearID = (From _Item In FiscalYears
-                Where _Item.StartDate <= EndDate.Value AndAlso _Item.EndDate >= EndDate.Value
+                Where _Item.StartDate <= m_Grant.GrantEndDate AndAlso _Item.EndDate >= m_Grant.GrantEndDate
                 Select _Item.ID).FirstOrDefault
             ' The range is taken by ID, not by date, so it relies on fiscal year IDs rising in
             ' date order. Example: a start in the year with ID 5 and an end in the year with ID 7
@@ -533,8 +533,7 @@ Public Class ManageGrant
     Private Sub Initialize()
         ListenforErrorChanges = True
         HelpLink = Help.Create_New_Grant
-        ' The date fields must be set before the allocation helpers are built, since
-        ' AllowedFiscalYears reads StartDate.Value and EndDate.Value.
+        ' The date fields are set from the model before the allocation helpers are built.
         m_StartDate = m_Grant.GrantStartDate
         m_EndDate = m_Grant.GrantEndDate
 
@@ -767,6 +766,7 @@ Public Class ManageGrant
         If e.Result = MessageBoxResult.Yes Then
             ' The collection handler removes the letter of credit from the model.
             m_LetterOfCredits.Remove(m_DeleteLOC)
+            EventAggregatorservice.EventService.GetEvent(Of LetterOfCreditAuthorizedAmountUpdateEvent)().Publish(Nothing)
         End If
     End Sub
 
