@@ -76,7 +76,7 @@ Public Class ManageMonthEndClosing
     ''' </summary>
     Public Sub Initialize()
         Dim ClosedMonths = MonthEndClose.GetAllClosedMonths(AppUser.GetStateAgencyID)
-        If ClosedMonths IsNot Nothing And ClosedMonths.Count Then
+        If ClosedMonths IsNot Nothing AndAlso ClosedMonths.Count Then
             For Each month As MonthEndClose In ClosedMonths
                 Dim newHelper As New HelperClosedMonth(month)
                 MonthsClosed.Add(newHelper)
