@@ -278,9 +278,11 @@ Public Class ManageTemplateList
             Case TemplateType.NutritionEducationClass
                 If IsActiveOnly Then
                     ' Nutrition class templates are fetched again from the model instead of
-                    ' filtered from the cache. GetActiveTemplates also replaces m_WeekTemplates
-                    ' along the way.
+                    ' filtered from the cache. The week list that GetActiveTemplates rebuilds
+                    ' along the way is put back, so the bound week list stays as it was.
+                    Dim _WeekTemplates = m_WeekTemplates
                     GetActiveTemplates(TemplateOption)
+                    m_WeekTemplates = _WeekTemplates
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates
                                                                                   Where _T.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Day
                                                                                   Order By _T.Name
@@ -354,8 +356,10 @@ Public Class ManageTemplateList
             Case TemplateType.NutritionEducationClass
                 If IsActiveOnly Then
                     ' As in the day case, this reloads all active nutrition class templates and
-                    ' rebuilds the day list as well.
+                    ' puts the bound day list back afterwards.
+                    Dim _DayTemplates = m_DayTemplates
                     GetActiveTemplates(TemplateOption)
+                    m_DayTemplates = _DayTemplates
                     m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)((From _T In m_AllActiveTemplates.FindAll(Function(template) template.AppointmentTemplateDurationTypeID = AppointmentTemplateDurationType.Week)
                                                                                   Order By _T.Name
                                                                                   Select New AppointmentModule.AppointmentTemplateListItem(_T)))
@@ -426,6 +430,9 @@ Public Class ManageTemplateList
                     ElseIf ExistingItem.IsEnabled = True AndAlso TemplateItem.IsEnabled = Not True Then
                         Dim _AppointmentTemplateListItem_Model = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
                         m_AllActiveTemplates.Remove(_AppointmentTemplateListItem_Model)
+                    ElseIf ExistingItem.IsEnabled AndAlso TemplateItem.IsEnabled Then
+                        Dim _ActiveModel = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
+                        _ActiveModel.Name = TemplateItem.Name
                     End If
 
                     ' In show-all mode the day list is built from m_AllDayTemplates, so the
@@ -447,6 +454,7 @@ Public Class ManageTemplateList
                 ' ExistingItem show in the view without a further lookup.
                 ExistingItem = m_DayTemplates.SingleOrDefault(Function(T) T.ID = TemplateItem.ID)
                 If ExistingItem Is Nothing Then
+                    SyncCachedTemplate(m_AllDayTemplates, TemplateItem)
                     m_AllActiveTemplates.Add(TemplateItem.AppointmentTemplateListItemModel)
                     m_DayTemplates.Add(TemplateItem)
                     m_DayTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)(m_DayTemplates.OrderBy(Function(_T) _T.Name).ToList)
@@ -476,6 +484,9 @@ Public Class ManageTemplateList
                     m_AllActiveTemplates.Remove(AppointmentTemplateListItemModel)
 
                 End If
+                ' The full-list cache is updated only now, since it may share the model that
+                ' ExistingItem reads and the checks above need the old values.
+                SyncCachedTemplate(m_AllDayTemplates, TemplateItem)
 
                 ' The re-sort runs on every update, so a rename that changes the item's position
                 ' by name is placed correctly.
@@ -515,6 +526,9 @@ Public Class ManageTemplateList
                     ElseIf ExistingItem.IsEnabled = True AndAlso TemplateItem.IsEnabled = Not True Then
                         Dim AppointmentTemplateListItem_Model = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
                         m_AllActiveTemplates.Remove(AppointmentTemplateListItem_Model)
+                    ElseIf ExistingItem.IsEnabled AndAlso TemplateItem.IsEnabled Then
+                        Dim _ActiveModel = m_AllActiveTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
+                        _ActiveModel.Name = TemplateItem.Name
                     End If
 
                     _AppointmentTemplateListItem = m_WeekTemplates.Where(Function(_T) _T.ID = TemplateItem.ID).Single
@@ -531,6 +545,7 @@ Public Class ManageTemplateList
             Else
                 ExistingItem = m_WeekTemplates.SingleOrDefault(Function(T) T.ID = TemplateItem.ID)
                 If ExistingItem Is Nothing Then
+                    SyncCachedTemplate(m_AllWeekTemplates, TemplateItem)
                     m_AllActiveTemplates.Add(TemplateItem.AppointmentTemplateListItemModel)
                     m_WeekTemplates.Add(TemplateItem)
                     m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)(m_WeekTemplates.OrderBy(Function(_T) _T.Name).ToList)
@@ -558,11 +573,26 @@ Public Class ManageTemplateList
                     m_AllActiveTemplates.Remove(AppointmentTemplateListItemModel)
 
                 End If
+                SyncCachedTemplate(m_AllWeekTemplates, TemplateItem)
 
                 m_WeekTemplates = New ObservableCollection(Of AppointmentModule.AppointmentTemplateListItem)(m_WeekTemplates.OrderBy(Function(_T) _T.Name).ToList)
                 RaisePropertyChanged("WeekTemplates")
             End If
 
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Keeps a loaded full template list current with an added or changed template.
+    ''' </summary>
+    Private Sub SyncCachedTemplate(Cache As List(Of Model.AppointmentTemplateListItem), TemplateItem As AppointmentModule.AppointmentTemplateListItem)
+        If Cache Is Nothing Then Return
+        Dim CachedModel = Cache.SingleOrDefault(Function(_T) _T.ID = TemplateItem.ID)
+        If CachedModel Is Nothing Then
+            Cache.Add(TemplateItem.AppointmentTemplateListItemModel)
+        Else
+            CachedModel.Name = TemplateItem.Name
+            CachedModel.IsEnabled = TemplateItem.IsEnabled
         End If
     End Sub
 
