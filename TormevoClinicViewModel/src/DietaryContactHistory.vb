@@ -54,9 +54,11 @@ Public Class DietaryContactHistory
                 ' A new list is built on every selection, and every recorded practice starts
                 ' unchecked. Ticks made under an earlier selection are not kept.
                 m_InapproriateNutrionPractices = New List(Of INP)
-                For Each p As Model.DietaryContactInappropriateNutritionPractice In m_SelectedDietaryContact.InappropriateNutritionPractices
-                    m_InapproriateNutrionPractices.Add(New INP(p.InappropriateNutritionPractice.Name, p.InappropriateNutritionPractice.ID, False))
-                Next
+                If m_SelectedDietaryContact.InappropriateNutritionPractices IsNot Nothing Then
+                    For Each p As Model.DietaryContactInappropriateNutritionPractice In m_SelectedDietaryContact.InappropriateNutritionPractices
+                        m_InapproriateNutrionPractices.Add(New INP(p.InappropriateNutritionPractice.Name, p.InappropriateNutritionPractice.ID, False))
+                    Next
+                End If
                 ' Raised only after the practice list is replaced, so bindings read the new
                 ' values.
                 Me.RaisePropertyChanged("SelectedDietaryContact")
