@@ -587,6 +587,7 @@ Public Class EBTCardIssuanceVM
     End Sub
 
     Private Sub OnDeactivationPopup(ByVal param As Object)
+        If Me.SelectedCardHolder Is Nothing Then Return
         ClearAllValidationErrors()
 
         ' This needs SelectedCardHolder to be set, because its CardIssuance is read right away.
