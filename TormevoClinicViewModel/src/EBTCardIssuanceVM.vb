@@ -231,6 +231,8 @@ Public Class EBTCardIssuanceVM
         'Assign Help Key
         HelpLink = Help.Issue_EBT_Card
         Me.MessageBoxVM = New MessageBoxVM
+        ' Initialize goes through setters that mark the page dirty, so an untouched page is reset.
+        PageIsDirty = False
 
     End Sub
 
