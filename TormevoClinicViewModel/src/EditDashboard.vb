@@ -59,7 +59,7 @@ Public Class EditDashboard
 
         AddHandler m_DashboardGroups.CollectionChanged, AddressOf OnCollectionChanged
 
-        Me.SelectedDashboardGroup = DashboardGroups(0)
+        Me.SelectedDashboardGroup = DashboardGroups.FirstOrDefault()
     End Sub
 
     Public Property DashboardGroups As ObservableCollection(Of DashboardUnit)
