@@ -114,13 +114,13 @@ Public Class EditDashboard
     End Property
 
     ''' <summary>
-    ''' The dirty state is derived from the groups, not stored. The base value set below is
-    ''' never read back here.
+    ''' The dirty state is derived from the groups and the pending group deletions, not stored.
+    ''' The base value set below is never read back here.
     ''' </summary>
     Public Overrides Property PageIsDirty As Boolean
         Get
             If m_PageIsReadOnly = False Then
-                Return DashboardGroups.Any(Function(c) c.PageIsDirty)
+                Return DashboardGroups.Any(Function(c) c.PageIsDirty) OrElse m_DeleteDashboardGroups.Count > 0
             Else
                 Return True
             End If
