@@ -234,9 +234,9 @@ Public Class EBTOverridePaymentDetail
     Public ReadOnly Property Disposition As String
         Get
             If (m_EBTRedemptionTransaction IsNot Nothing) Then
-                ' Expects the transaction type ID to be in the configured list. FirstOrDefault
-                ' gives Nothing when no entry matches.
-                Return (Configuration.Current.EBTRedemptionTransactionTypes.Where(Function(x) x.ID = m_EBTRedemptionTransaction.ctEBTRedemptionTransactionTypeID)).FirstOrDefault.Name
+                ' FirstOrDefault gives Nothing when the transaction type ID is not in the
+                ' configured list, and the disposition is then Nothing.
+                Return (Configuration.Current.EBTRedemptionTransactionTypes.Where(Function(x) x.ID = m_EBTRedemptionTransaction.ctEBTRedemptionTransactionTypeID)).FirstOrDefault?.Name
             Else
                 Return Nothing
             End If
