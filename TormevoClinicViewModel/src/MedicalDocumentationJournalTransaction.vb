@@ -48,9 +48,9 @@ Public Class MedicalDocumentationJournalTransaction
 
     Public Property EffectiveDate() As Date
         Get
-            ' Formatting to "MM/dd/yyyy" and parsing back drops the time of day, so a value at
-            ' 14:30 is returned as midnight of the same day. The setter stores the full value.
-            Return CDate(m_MedicalDocumentation.EffectiveDate.ToString("MM/dd/yyyy"))
+            ' Taking the date part drops the time of day, so a value at 14:30 is returned as
+            ' midnight of the same day. The setter stores the full value.
+            Return m_MedicalDocumentation.EffectiveDate.Date
         End Get
         Set(ByVal value As Date)
             m_MedicalDocumentation.EffectiveDate = value
@@ -60,7 +60,7 @@ Public Class MedicalDocumentationJournalTransaction
 
     Public Property ExpirationDate() As Date
         Get
-            Return CDate(m_MedicalDocumentation.ExpirationDate.ToString("MM/dd/yyyy"))
+            Return m_MedicalDocumentation.ExpirationDate.Date
         End Get
         Set(ByVal value As Date)
             m_MedicalDocumentation.ExpirationDate = value
@@ -131,7 +131,7 @@ Public Class MedicalDocumentationJournalTransaction
     Public Property LastModifiedDate As Date
         Get
             ' This is trimmed to the date the same way as EffectiveDate.
-            Return CDate(m_MedicalDocumentation.LastModifiedDate.ToString("MM/dd/yyyy"))
+            Return m_MedicalDocumentation.LastModifiedDate.Date
         End Get
         Set(value As Date)
             m_MedicalDocumentation.LastModifiedDate = value
