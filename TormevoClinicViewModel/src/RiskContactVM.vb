@@ -827,11 +827,11 @@ Public Class RiskContactVM
     End Sub
 
     ''' <summary>
-    ''' This replaces the current dirty state, so it can also clear it. The page stays dirty
-    ''' only if the dialog changed something and documents remain.
+    ''' This adds to the current dirty state: the page becomes dirty when the dialog changed
+    ''' something, and earlier edits stay flagged.
     ''' </summary>
     Private Sub OnScannedDocumentListSaveButtonPressed()
-        PageIsDirty = ScanningDialogsVM.PageIsDirty AndAlso Me.IsViewScannedDocumentListButtonEnabled
+        PageIsDirty = PageIsDirty OrElse ScanningDialogsVM.PageIsDirty
 
         Me.RaisePropertyChanged("IsViewScannedDocumentListButtonEnabled")
     End Sub
