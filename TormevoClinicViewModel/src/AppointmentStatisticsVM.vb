@@ -32,9 +32,9 @@ Public Class AppointmentStatisticsVM
     Public Sub New(Selecteddate As Date?, Startdate As Date?, Enddate As Date?, Clinic As ClinicStatisticsVM, LAgency As LocalAgencyStatisticsVM)
 
 
-        SelectedDate = Selecteddate
-        StartDate = Startdate
-        EndDate = Enddate
+        Me.SelectedDate = Selecteddate
+        Me.StartDate = Startdate
+        Me.EndDate = Enddate
         SelectedLocalAgency = LAgency
         SelectedClinic = Clinic
 
