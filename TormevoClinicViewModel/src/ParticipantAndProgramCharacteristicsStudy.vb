@@ -246,8 +246,8 @@ Public Class ParticipantAndProgramCharacteristicsStudy
 
 Private Sub NotifyThreadedCommentsUpdated(ByVal commentItem As CommentItem)
     If m_ThreadedCommentsVM IsNot Nothing Then
-        If Not m_ThreadedCommentsVM.PageIsDirty Then
-            Me.PageIsDirty = Me.PageIsDirty
+        If m_ThreadedCommentsVM.PageIsDirty Then
+            Me.PageIsDirty = True
         End If
     End If
 End Sub
