@@ -177,8 +177,8 @@ Public Class BreastPumpReturnVM
        End Property
        Private Sub NotifyThreadedCommentsUpdated(commentItem As CommentItem)
            If m_ThreadedCommentsVM IsNot Nothing Then
-               If Not m_ThreadedCommentsVM.PageIsDirty Then
-                   Me.PageIsDirty = Me.PageIsDirty
+               If m_ThreadedCommentsVM.PageIsDirty Then
+                   Me.PageIsDirty = True
                End If
            End If
        End Sub
