@@ -154,13 +154,13 @@ Public Class RiskContactDetailVM
         End Get
     End Property
     Private Sub NotifyThreadedCommentsUpdated(ByVal commentItem As CommentItem)
-        ' Returns without touching the page flag when the comments view model is already
-        ' dirty.
-        If m_ThreadedCommentsVM Is Nothing OrElse m_ThreadedCommentsVM.PageIsDirty Then
+        ' Returns without touching the page flag when the comments view model has no unsaved
+        ' changes.
+        If m_ThreadedCommentsVM Is Nothing OrElse Not m_ThreadedCommentsVM.PageIsDirty Then
             Return
         End If
         'Something has changed, set the Contact IsDirtyFlag
-        PageIsDirty = PageIsDirty
+        PageIsDirty = True
     End Sub
 
     Public ReadOnly Property LastModifiedUserName As String
