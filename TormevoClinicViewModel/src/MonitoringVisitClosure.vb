@@ -475,8 +475,7 @@ Public Class MonitoringVisitClosure
     Private Sub NotifyThreadedCommentsUpdated(CommentItem As CommentItem)
         If m_ThreadedCommentsVM Is Nothing = False Then
             If m_ThreadedCommentsVM.PageIsDirty = True Then
-            Else
-                Me.PageIsDirty = Me.PageIsDirty
+                Me.PageIsDirty = True
             End If
         End If
     End Sub
