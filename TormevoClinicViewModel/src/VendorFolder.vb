@@ -904,9 +904,7 @@ Public Class VendorFolder
     Private Sub NotifyThreadedCommentsUpdated(CommentItem As CommentItem)
         If m_ThreadedCommentsVM IsNot Nothing Then
             If m_ThreadedCommentsVM.PageIsDirty Then
-            Else
-                'This is a redundant, but necessary, operation. Applying it causes the dirt checking logic to identify that the overall model is dirty.
-                Me.PageIsDirty = Me.PageIsDirty
+                Me.PageIsDirty = True
             End If
         End If
     End Sub
