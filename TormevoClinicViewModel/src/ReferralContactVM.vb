@@ -227,11 +227,8 @@ Public Class ReferralContactVM
     Private Sub NotifyThreadedCommentsUpdated(commentItem As CommentItem)
         If m_ThreadedCommentsVM Is Nothing Then Return
 
-        If Not m_ThreadedCommentsVM.PageIsDirty Then
-            'If the ThreadedCommentsVM sub viewmodel is still clean, don't call RaisePageIsDirty yet because
-            '  there may be other dirty data in this viewmodel.  PageIsDirty should never be reset
-            PageIsDirty = PageIsDirty 'This is necessary to prevent the page from becoming clean if it is already dirty.
-        End If
+        ' Comment changes only ever raise the flag; PageIsDirty is never reset here.
+        If m_ThreadedCommentsVM.PageIsDirty Then PageIsDirty = True
     End Sub
 
     Public Property SelectAll As Boolean
