@@ -71,9 +71,9 @@ Partial Public Class ManageCommunicationQueue
                         If .Email Then
                             Dim _Family = GetCommunicationFamily(_ParticipantCommunication)
                             If _Family IsNot Nothing Then
-                                ' Preferred contact 2 sends one email, and 5 sends texts. Any
-                                ' other preference sends nothing even when Email is checked.
-                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email Then 'order for email
+                                ' Email, print and telephone preferences send one email, and 5
+                                ' sends texts.
+                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Print OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Telephone Then 'order for email
                                     If Not String.IsNullOrEmpty(_Family.EmailAddress) Then
                                         Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Email)
                                         If _CommunicationTemplate IsNot Nothing Then
@@ -220,9 +220,9 @@ Partial Public Class ManageCommunicationQueue
                         If .Email Then
                             Dim _Family = GetCommunicationFamily(_ParticipantCommunication)
                             If _Family IsNot Nothing Then
-                                ' Preferred contact 2 is email and 5 is text. Other
-                                ' preferences skip sending here even when Email is checked.
-                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email Then  'order for email
+                                ' Email, print and telephone preferences send an email, and 5
+                                ' is text.
+                                If _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Email OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Print OrElse _Family.PreferredMethodOfContactID = PreferredMethodOfContact.Telephone Then  'order for email
                                     If Not String.IsNullOrEmpty(_Family.EmailAddress) Then
                                         Dim _CommunicationTemplate = _ParticipantCommunication.GetCommunicationTemplate(PreferredMethodOfContact.Email)
                                         If _CommunicationTemplate IsNot Nothing Then
