@@ -264,9 +264,9 @@ Public Class ManageCommunicationTemplates
     Public Event SelectedTemplateLanguageChanged()
 
     ''' <summary>
-    ''' A dirty page prompts first. Yes saves only when validation passes, then switches. No
-    ''' drops the edits by clearing the dirty flag, then switches. m_SelectedTemplateLanguage
-    ''' already holds the new choice when this runs.
+    ''' A dirty page prompts first. Yes switches only when validation passes and the save
+    ''' succeeds. No drops the edits by clearing the dirty flag, then switches.
+    ''' m_SelectedTemplateLanguage already holds the new choice when this runs.
     ''' </summary>
     Private Sub OnSelectedTemplateLanguageChanged()
         If PageIsDirty Then
@@ -277,9 +277,7 @@ Public Class ManageCommunicationTemplates
                             MessageBoxImage.Question,
                             Sub(Args As MessageBoxButtonPressedEventArgs)
                                 If Args.Result = MessageBoxResult.Yes Then
-                                    If Validate() Then
-                                        Save()
-                                        PageIsDirty = False
+                                    If Validate() AndAlso Save() Then
                                         'Change the language
                                         ChangeSelectedLanguage()
                                     End If
@@ -491,7 +489,7 @@ Public Class ManageCommunicationTemplates
     End Sub
 
     Private Sub OnPrintPreviewTemplate(ByVal param As Object)
-        Dim TemplateString As String = Nothing
+        Dim TemplateString As String = m_DocumentXaml
         Dim lCurrentCommunicationType As New Model.CommunicationType
         lCurrentCommunicationType = Model.CommunicationType.GetCommunicationTypeByID(m_CommunicationTemplate.CommunicationTypeID)
         Dim lCommunicationFunctionalArea As New CommunicationFunctionalArea
@@ -525,17 +523,22 @@ Public Class ManageCommunicationTemplates
                 System.IO.Directory.CreateDirectory(destinationDir)
             End If
 
-            Dim i As System.Drawing.Image = System.Drawing.Image.FromFile(imagePath, True)
-            Dim h As Integer = i.Width
+            Dim h As Integer
+            Using i As System.Drawing.Image = System.Drawing.Image.FromFile(imagePath, True)
+                h = i.Width
+            End Using
 
-            ' Copies the original file to specified location
-            If (Not File.Exists(destinationDir + "\" + Path.GetFileName(imagePath))) Then
-                File.Copy(imagePath, destinationDir + "\" + Path.GetFileName(imagePath), True)
+            ' Copies the original file to specified location, under a distinct name when the
+            ' file name is already taken.
+            Dim destFileName As String = Path.GetFileName(imagePath)
+            If (File.Exists(destinationDir + "\" + destFileName)) Then
+                destFileName = Path.GetFileNameWithoutExtension(imagePath) + "_" + Guid.NewGuid().ToString("N") + Path.GetExtension(imagePath)
             End If
+            File.Copy(imagePath, destinationDir + "\" + destFileName, True)
             ' The image source is a siteoforigin pack URI, resolved against the application's
             ' site of origin. Backslashes become forward slashes for the URI.
             Dim DocImagePath As String = "pack://siteoforigin:,,,/" + destinationDir + "\" _
-             + System.IO.Path.GetFileName(imagePath)
+             + destFileName
             DocImagePath = Replace(DocImagePath, "\", "/")
 
             Dim Separators() As String = {"<", ">"}
@@ -553,7 +556,7 @@ Public Class ManageCommunicationTemplates
             ' The XAML is split at every angle bracket, so tag tokens come out without their
             ' brackets and text tokens stand alone. The loop below rebuilds the string token
             ' by token and splices the image paragraph in once.
-            Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.RemoveEmptyEntries)
+            Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.None)
             ' The image width is the file's pixel width read through System.Drawing.
             Dim strImg As String = "<Paragraph><InlineUIContainer>" &
                                     "<Image Source=""" & DocImagePath &
@@ -561,27 +564,30 @@ Public Class ManageCommunicationTemplates
             Dim previous As String = String.Empty
             Dim txt_length As Integer = 0
             Dim gotImage As Boolean = False
+            ' With empty entries kept, tokens alternate between text and tag, starting with
+            ' the text before the first tag.
+            Dim isTag As Boolean = True
             For Each element As String In Text_Array
+                isTag = Not isTag
                 If (element.Length > 0) Then
-                    ' Only tokens that start with one of these names are treated as tags and
-                    ' get their brackets back. Every closing tag matches through its leading
-                    ' slash. Any other token goes to the text branch below: it is copied
-                    ' without brackets and its length is added to txt_length.
-                    If (Left(element, 12) = "FlowDocument" Or
-                        Left(element, 9) = "Paragraph" Or
-                        Left(element, 3) = "Run" Or
-                        Left(element, 1) = "/" Or
-                        Left(element, 14) = "TextDecoration" Or
-                        Left(element, 4) = "List" Or
-                        Left(element, 5) = "Image") Then
+                    ' Tag tokens get their brackets back. Any other token goes to the text
+                    ' branch below: it is copied without brackets and its length is added to
+                    ' txt_length.
+                    If (isTag) Then
+                        If (Not gotImage) Then
+                            If (Left(element, 13) = "/FlowDocument") Then
+                                previous = previous & strImg
+                                gotImage = True
+                            End If
+                        End If
                         previous = previous & "<" & element & ">"
                         If (Not gotImage) Then
                             ' The image goes after the first closing Paragraph reached once
                             ' the text seen so far is longer than the caret offset. Example:
                             ' with caret offset 10 and paragraphs "Hello" and "World!!", the
                             ' count reaches 12 after the second paragraph, so the image
-                            ' follows it. If the text never passes the offset, no image is
-                            ' added.
+                            ' follows it. If the text never passes the offset, the image goes
+                            ' just before the closing FlowDocument tag.
                             If (txt_length > m_caretOffSet) Then
                                 If (Left(element, 10) = "/Paragraph") Then
                                     previous = previous & strImg
@@ -669,9 +675,9 @@ Public Class ManageCommunicationTemplates
             sTable = sTable & "<TableRow>"
             For j As Integer = 1 To m_GetInsertTable.SelectedNumberOfColumns Step 1
                 sTable = sTable + "<TableCell Padding=""" & m_GetInsertTable.SelectedPadding.ID & """ BorderBrush=""Black"""
-                ' Each side is half the selected size, written in the order Top, Left, Bottom,
-                ' Right. A size of 3 gives 1.5 on each chosen side.
-                sTable += " BorderThickness = """ & _Top / 2 & "," & _Left / 2 & "," & _Bottom / 2 & "," & _Right / 2 & """ > "
+                ' Each side is half the selected size, written in the order Left, Top, Right,
+                ' Bottom. A size of 3 gives 1.5 on each chosen side.
+                sTable += " BorderThickness = """ & _Left / 2 & "," & _Top / 2 & "," & _Right / 2 & "," & _Bottom / 2 & """ > "
                 sTable = sTable & "<Paragraph />"
                 sTable = sTable & "</TableCell>"
             Next
@@ -689,10 +695,11 @@ Public Class ManageCommunicationTemplates
             Dim str2 = "ColumnWidth=""672"""
             m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
         End If
-        Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.RemoveEmptyEntries)
+        Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.None)
         Dim previous As String = String.Empty
         Dim txt_length As Integer = 0
         Dim gotTable As Boolean = False
+        Dim isTag As Boolean = True
         ' Three placements are tried and the first match wins. The table goes just after the
         ' opening FlowDocument tag when the caret offset is below 5. Otherwise it goes after
         ' the first closing Paragraph reached once the text seen exceeds the caret offset
@@ -700,17 +707,11 @@ Public Class ManageCommunicationTemplates
         ' offset 30 places the table after the first paragraph end reached once more than 20
         ' text characters have been seen.
         For Each element As String In Text_Array
+            isTag = Not isTag
             If (element.Length > 0) Then
-                ' Table is in this list, so existing Table, TableRow, TableCell and
-                ' Table.Columns tags keep their brackets.
-                If (Left(element, 12) = "FlowDocument" Or
-                    Left(element, 9) = "Paragraph" Or
-                    Left(element, 3) = "Run" Or
-                    Left(element, 1) = "/" Or
-                    Left(element, 14) = "TextDecoration" Or
-                    Left(element, 4) = "List" Or
-                    Left(element, 5) = "Image" Or
-                    Left(element, 5) = "Table") Then
+                ' Tokens alternate between text and tag, so every existing tag, including
+                ' Table, TableRow, TableCell and InlineUIContainer, keeps its brackets.
+                If (isTag) Then
                     If (Not gotTable) Then
                         ' This check runs before the tag is appended, so the table lands
                         ' inside the root element. It only fires when neither of the
