@@ -151,9 +151,7 @@ Public Class GrocerySupplier
             Return m_ShowPopup
         End Get
         Set(ByVal value As Boolean)
-            ' Setting this always marks the page dirty, whatever the value.
             m_ShowPopup = value
-            PageIsDirty = True
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
@@ -521,8 +519,7 @@ Public Class GrocerySupplier
     End Sub
 
     Private Sub OnPrintLabelsPopupClosed()
-        ' Closing the print popup reopens the supplier popup, which also marks the page dirty
-        ' through ShowPopup.
+        ' Closing the print popup reopens the supplier popup.
         ShowPopup = True
         PostStatusMessage("Mailing Label Print/Export Complete")
     End Sub
