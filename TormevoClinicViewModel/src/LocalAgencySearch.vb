@@ -426,6 +426,7 @@ Public Class LocalAgencySearch : Inherits ViewModelBase
    End Sub
 
    Private Sub OnCancel(ByVal obj As Object)
+       RemoveHandler LocalAgencyVM.ExpandedRowChanged, AddressOf Me.OnExpandedRowChanged
        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)().Publish(Nothing)
    End Sub
 
