@@ -106,6 +106,10 @@ Public Class ManualFoodInstrument
         End Get
         Set(ByVal value As Boolean)
             m_IsStandardPackageSelected = value
+            If Not value Then
+                ClearValidationErrors("StandardFoodPackageCount")
+                ClearValidationErrors("SelectedStandardFoodPackage")
+            End If
         End Set
     End Property
 
