@@ -248,6 +248,7 @@ Public Class MasterCalendarVM
                     CalendarDayResourceForClinic.BlockedTimes = BlockedTimes
                 End If
             End If
+            CalendarDay.ResourceDays.Add(CalendarDayResourceForClinic)
 
         Next
 
