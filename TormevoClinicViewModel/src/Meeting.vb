@@ -49,6 +49,7 @@ Public Class Meeting
         End If
         ' OverbookingCapacity is copied whatever its value, zero included.
         toReturn.OverbookingCapacity = Me.OverbookingCapacity
+        toReturn.DoNotShowVendorHeader = Me.DoNotShowVendorHeader
         Return toReturn
     End Function
 
