@@ -72,7 +72,7 @@ Partial Public Class Menu
         End Get
         Set(ByVal value As String)
             m_CustomMenuHeader = value
-            RaisePropertyChanged("ContentPageName")
+            RaisePropertyChanged("CustomMenuHeader")
         End Set
     End Property
 
