@@ -415,9 +415,9 @@ Public Class MilkSubstitutionCalculator
         Dim juiceRemain = m_TotalJuiceAvailable - JuicePrescribed
         Dim cvbForJuiceDeduction = Decimal.Zero
         If helpers IsNot Nothing Then
-            ' Only the first non-juice item that can substitute for cash is used, and it must
-            ' carry a medical documentation quantity because Value is read directly.
-            cvbForJuiceDeduction = helpers.MedicalDocumentationQuantity.Value * helpers.FoodSubcategory.CashSubstitutionRate
+            ' Only the first non-juice item that can substitute for cash is used; without a
+            ' medical documentation quantity it contributes no deduction.
+            cvbForJuiceDeduction = helpers.MedicalDocumentationQuantity.GetValueOrDefault() * helpers.FoodSubcategory.CashSubstitutionRate
             ' The cash substitution rate must be non-zero here. Decimal rounding to two places
             ' uses banker's rounding. For example, 144 left with rate 36 gives 4.00.
             m_MaxCVBForJuice = Math.Round((juiceRemain / helpers.FoodSubcategory.CashSubstitutionRate), 2)
