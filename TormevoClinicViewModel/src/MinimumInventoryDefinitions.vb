@@ -471,7 +471,7 @@ Public Class MinimumInventoryDefinitions
                                         End If
                                         foodSubcategoryNode.SelectedMinimumStockingType = (From _u In foodSubcategoryNode.MinimumStockingTypes
                                                                                          Where _u.ID = minimumInventoryDetail.MinimumStockingRequirementlkPackageTypeID).FirstOrDefault()
-                                        foodSubcategoryNode.MinimumStockingRequirementlkPackageTypeID = minimumInventoryDetails.First.MinimumStockingRequirementlkPackageTypeID
+                                        foodSubcategoryNode.MinimumStockingRequirementlkPackageTypeID = minimumInventoryDetail.MinimumStockingRequirementlkPackageTypeID
                                         foodSubcategoryNode.VendorMinimumInventoryId = minimumInventoryDetail.ID
                                         foodSubcategoryNode.PeerGroupId = m_VendorMinimumInventoryModel.PeerGroupID
                                         foodSubcategoryNode.SelectedInventoryDefinitionType = (From _u In foodSubcategoryNode.InventoryDefinitionTypes
