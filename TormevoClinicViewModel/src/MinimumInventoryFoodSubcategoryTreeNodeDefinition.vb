@@ -97,7 +97,7 @@ Public Class MinimumInventoryFoodSubcategoryTreeNodeDefinition
             ' and any other text turns it on. The field is written directly so the IsVariety
             ' setter does not run and the comment is kept.
             m_IsVariety = IIf(String.IsNullOrWhiteSpace(value), False, True)
-            RaisePropertyChanged({"VarietyComment", "IsVariety"})
+            RaisePropertyChanged({"VarietyComment", "IsVariety", "IsVarietyCommentVisible"})
             RootViewModel.PageIsDirty = True
         End Set
     End Property
