@@ -307,6 +307,8 @@ Public Class ModifyNewsItem
                 ElseIf ExpirationDate < EffectiveDate Then
                     ClearValidationErrors("ExpirationDate")
                     AddValidationError("ExpirationDate", StringTable.Operations.News.ValidationErrorMessages.ExpirationDateshouldbegreaterthanEffectivedate, MessageType.Erratum)
+                Else
+                    Validate("ExpirationDate")
                 End If
             Case "ExpirationDate"
                 If String.IsNullOrEmpty(ExpirationDate.ToString) Then
@@ -326,7 +328,7 @@ Public Class ModifyNewsItem
         RaisePropertyChanged("Title", "ExternalLink", "NewsArticle", "EffectiveDate", "ExpirationDate")
     End Sub
     Private Function IsUrlValid(ByVal Url As String) As Boolean
-        Return Text.RegularExpressions.Regex.IsMatch(Url, "(http|https)://([\w-]+\.)+[\w-]+(/[\w- ./?%&=]*)?")
+        Return Text.RegularExpressions.Regex.IsMatch(Url, "^(http|https)://([\w-]+\.)+[\w-]+(:\d+)?([/?#].*)?$")
     End Function
 
     ''' <summary>
