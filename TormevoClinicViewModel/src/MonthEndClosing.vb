@@ -87,6 +87,7 @@ Public Class MonthEndClosing
         ' A missing unmatched count is treated as 0 so the issued total can still be summed.
         FIUnmatched = If(m_MonthEndClose.FIUnmatched.HasValue, m_MonthEndClose.FIUnmatched.Value, 0)
         FIRedemptionPaid = String.Format("{0:C}", m_MonthEndClose.FoodRedemptionAmountPaid)
+        m_TotalValueFIRedemptionPaid = m_MonthEndClose.FoodRedemptionAmountPaid
         ' Issued is the sum of the four outcomes, e.g. 100 redeemed + 5 voided + 3 expired + 2
         ' unmatched = 110.
         TotalFIIssued = FIRedeemed + FIVoided + FIExpired + FIUnmatched
