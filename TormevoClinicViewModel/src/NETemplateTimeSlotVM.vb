@@ -319,13 +319,15 @@ Public Class NETemplateTimeSlotVM
 
         Dim temp As NETemplateTimeSlotVM = DirectCast(obj, NETemplateTimeSlotVM)
 
-        ' Unsaved slots (both IDs 0) match on start time, end time and topic ID. Both must have a
-        ' topic set, since its ID is read without a Nothing check. If only one ID is 0, the ID
+        ' Unsaved slots (both IDs 0) match on start time, end time and topic ID. Two slots with no
+        ' topic set match on the times alone. If only one ID is 0, the ID
         ' comparison below returns False.
         If Me.NutritionEducationClassTemplateTimeSlotModel.ID = 0 AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.ID = 0 Then
             If Me.NutritionEducationClassTemplateTimeSlotModel.StartTime = temp.NutritionEducationClassTemplateTimeSlotModel.StartTime AndAlso
                 Me.NutritionEducationClassTemplateTimeSlotModel.EndTime = temp.NutritionEducationClassTemplateTimeSlotModel.EndTime AndAlso
-                Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID = temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID Then
+                ((Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing) OrElse
+                 (Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso
+                  Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID = temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID)) Then
                 Return True
             Else
                 Return False
