@@ -111,6 +111,7 @@ Public Class NavPageByAppointmentType
         End If
     End Sub
     Private Sub LoadAppointmentTypeNavPages()
+        AuditDetailsVM = Nothing
         If ClinicID > 0 And SelectedAppointmentTypeID > 0 Then
             Dim oAppTypNavPages As List(Of NavPagesByAppointmentType) =
                 NavPagesByAppointmentType.GetNavPages(SelectedAppointmentTypeID)
