@@ -107,6 +107,8 @@ Public Class NavPageByClinicRoom
 
     Private Sub LoadClinicRoomNavPages()
 
+        AuditDetailsVM = Nothing
+
         ' Either ID being 0 means there is nothing to show, so the list is cleared rather than
         ' left over from an earlier room.
         If ClinicID > 0 And SelectedClinicRoomID > 0 Then
