@@ -17,15 +17,17 @@ Public NotInheritable Class NavigationDebugSingleton
     ''' </remarks>
     Public Shared ReadOnly Property Instance() As NavigationDebugSingleton
         Get
-            ' The flag is set before the mutex is taken, so only the first read of Instance
-            ' builds the object; every later read skips straight to returning m_Instance.
+            ' The flag is set under the mutex once the instance is assigned, so only the first
+            ' read of Instance builds the object; every later read skips straight to returning m_Instance.
             If Not m_IsInstanceInitialized Then
-                m_IsInstanceInitialized = True
                 ' The mutex is held only around construction, and this thread releases it once
                 ' the instance is assigned.
                 m_Mutex.WaitOne()
-                'create a new instance of the singleton
-                m_Instance = New NavigationDebugSingleton()
+                If Not m_IsInstanceInitialized Then
+                    'create a new instance of the singleton
+                    m_Instance = New NavigationDebugSingleton()
+                    m_IsInstanceInitialized = True
+                End If
                 m_Mutex.ReleaseMutex()
             End If
             '  then when the instance has been created, always return that one
