@@ -382,6 +382,7 @@ Public Class NewFundConversion
 
     Private m_ThreadedCommentsVM As ThreadedComments
     Private m_SelectedConversionType As FundConversionType
+    Private m_FundLookupFailed As Boolean
 
     Public Property SelectedConversionType() As FundConversionType
         Get
@@ -405,6 +406,7 @@ Public Class NewFundConversion
             If m_SelectedConversionType IsNot Nothing AndAlso m_SelectedConversionType.ID = FundConversionType.TypeII Then
                 calculateAllowableConversionForTypeII()
             End If
+            If m_FundLookupFailed Then IsSaveEnabled = False
             RaisePropertyChanged("SelectedConversionType",
                                  "SourceFundHeader",
                                  "TargetFundHeader",
@@ -423,7 +425,7 @@ Public Class NewFundConversion
                                  "IsTypeIIDataVisible",
                                  "ShowWarningMessage",
                                  "IsSaveEnabled",
-                                 "IsNsaToFood",
+                                 "IsNsatoFood",
                                  "NSAFundsRemaining",
                                  "IsFMFundConversion")
         End Set
@@ -584,6 +586,7 @@ Public Class NewFundConversion
 
     Private Sub InitializeSourceandTargetFundValues()
 
+        m_FundLookupFailed = False
         Try
             If Me.SelectedConversionType IsNot Nothing Then
 
@@ -624,6 +627,7 @@ Public Class NewFundConversion
         Catch ex As Exception
             ' Any lookup failure lands here. IDs and names assigned before the failing call keep
             ' their new values, and the rest keep those of the previous type.
+            m_FundLookupFailed = True
             PostStatusMessage(StringTable.Finance.FundConversionMessages.InformationalMessages.ChartOfAccountsNotDefined)
         End Try
     End Sub
@@ -682,10 +686,11 @@ Public Class NewFundConversion
         ' Setting this property also sets the save flag. Save is enabled only when the count is
         ' above zero, and every assignment of zero or less shows the no-unfunded-participants
         ' message.
-        UnfundedParticipationCount = (Me.ActualParticipationCount - TotalFundedParticipantCount)
-        If UnfundedParticipationCount < 0 Then
-            UnfundedParticipationCount = 0
+        Dim unfundedCount As Integer = (Me.ActualParticipationCount - TotalFundedParticipantCount)
+        If unfundedCount < 0 Then
+            unfundedCount = 0
         End If
+        UnfundedParticipationCount = unfundedCount
 
         UnfundedParticipantsAmount = UnfundedParticipationCount * RemainingGrant
 
@@ -732,13 +737,12 @@ Public Class NewFundConversion
             If IsValid() Then
                 ClearAllValidationErrors()
                 IsValidationErrorSummaryVisible = False
-                PageIsDirty = False
                 Dim fromSta As New StateAccountingTransaction
                 Dim toSta As New StateAccountingTransaction
 
-                If m_fundConversion IsNot Nothing Then
+                If m_fundConversion IsNot Nothing OrElse (m_FundConversionObj IsNot Nothing AndAlso m_FundConversionObj.FromStateAccountingTransactionID <> 0) Then
 
-                    fromSta = StateAccountingTransaction.GetStateAccountingTransactionByID(m_fundConversion.FromStateAccountingTransactionID)
+                    fromSta = StateAccountingTransaction.GetStateAccountingTransactionByID(m_FundConversionObj.FromStateAccountingTransactionID)
                     With fromSta
                         ' Editing an existing conversion changes only the amount and time on both
                         ' transactions. The time is now, not capped at the fiscal year end as it
@@ -749,7 +753,7 @@ Public Class NewFundConversion
                     End With
                     fromSta.SaveTransaction()
 
-                    toSta = StateAccountingTransaction.GetStateAccountingTransactionByID(m_fundConversion.ToStateAccountingTransactionID)
+                    toSta = StateAccountingTransaction.GetStateAccountingTransactionByID(m_FundConversionObj.ToStateAccountingTransactionID)
                     With toSta
                         .TransactionAmount = TotalConversion
                         .TransactionDateTime = TormevoDateTime.Now
@@ -841,6 +845,7 @@ Public Class NewFundConversion
                     m_FundConversionObj.save()
 
                 End If
+                PageIsDirty = False
                 PostStatusMessage(StringTable.Finance.FundConversionMessages.InformationalMessages.FundConversionSaveSuccess, StatusMessageTypeEnum.Informational)
             Else
                 IsValidationErrorSummaryVisible = True
@@ -903,14 +908,14 @@ Public Class NewFundConversion
             If TotalConversion < 0 Then
                 AddValidationError("TotalConversion", StringTable.Finance.FundConversionMessages.ValidationErrorMessages.TotalConversionZeroAMount, MessageType.Erratum)
 
-            ElseIf SelectedConversionType.ID = FundConversionType.TypeII Then
+            ElseIf SelectedConversionType IsNot Nothing AndAlso SelectedConversionType.ID = FundConversionType.TypeII Then
                 If TotalConversion > AllowableConversion Then
                     AddValidationError("TotalConversion", StringTable.Finance.FundConversionMessages.ValidationErrorMessages.TotalConversiontoAllowableForTypeII, MessageType.Erratum)
 
                 End If
 
             Else
-                If TotalConversion > SourceFundAmount Then
+                If TotalConversion > SourceFundAmount + If(m_fundConversion IsNot Nothing, m_fundConversion.ToTalConversion, 0D) Then
                     AddValidationError("TotalConversion", "Total conversion amount cannot be greater than the " & SourceFundHeader & ".", MessageType.Erratum)
 
                 End If
