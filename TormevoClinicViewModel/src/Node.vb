@@ -95,7 +95,7 @@ Public Class Node
         End Set
     End Property
 
-    Private m_SelectedAvailableEvents As New ConvertableCompositCollection(Of ICalendarEvent)
+    Private m_SelectedAvailableEvents As ConvertableCompositCollection(Of ICalendarEvent)
     ''' <summary>
     ''' This the collection the perform the filtering of what events should show in the node's Availabledays-collection.
     ''' The filtering is done by the value of the call to ValidateSelectedAvailableEvent
@@ -141,7 +141,7 @@ Public Class Node
         End Get
         Set(value As IEnumerable(Of Date))
             m_BlockedDates = value
-            RaisePropertyChanged("BlockedDays")
+            RaisePropertyChanged("BlockedDates")
         End Set
     End Property
 
@@ -217,7 +217,7 @@ Public Class Node
         End Get
         Set(ByVal value As String)
             Me.m_Description = value
-            Me.RaisePropertyChanged("Description")
+            Me.RaisePropertyChanged("Decription")
         End Set
     End Property
 
@@ -230,16 +230,16 @@ Public Class Node
         Set(ByVal value As CalendarNodeType)
             Me.m_NodeDayType = value
             Me.RaisePropertyChanged("NodeDayType")
-            ' IsSummaryDayNode is derived from the same field, so its binding is notified too.
-            Me.RaisePropertyChanged("IsSummaryDayNode")
+            ' IsSummaryDayNode and IsResourceDayNode are derived from the same field, so their bindings are notified too.
+            Me.RaisePropertyChanged("IsSummaryDayNode", "IsResourceDayNode")
         End Set
     End Property
 
 
     Private Sub OnNodeDayCollectionChanged(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
         If Me.m_nodeCalendarDayCollection IsNot Nothing Then
-            If (Me.NodeDayCollection.Count = 0) = m_IsNodeDayCollectionEmpty Then
-                RaisePropertyChanged("IsNodeDayCollectionEmpty")
+            If (Me.NodeDayCollection.Count = 0) <> m_IsNodeDayCollectionEmpty Then
+                RaisePropertyChanged("IsNodeEmpty")
             End If
         End If
     End Sub
@@ -252,11 +252,11 @@ Public Class Node
         Set(ByVal value As IEnumerable(Of ICalendarDay))
             ' Plain lists, as passed by the constructor and Clone, get no collection-change
             ' handler.
-            If TypeOf value Is INotifyCollectionChanged Then
-                If TypeOf Me.m_nodeCalendarDayCollection Is INotifyPropertyChanged Then
-                    RemoveHandler CType(Me.m_nodeCalendarDayCollection, INotifyCollectionChanged).CollectionChanged, AddressOf Me.OnNodeDayCollectionChanged
-                End If
+            If TypeOf Me.m_nodeCalendarDayCollection Is INotifyCollectionChanged Then
+                RemoveHandler CType(Me.m_nodeCalendarDayCollection, INotifyCollectionChanged).CollectionChanged, AddressOf Me.OnNodeDayCollectionChanged
+            End If
 
+            If TypeOf value Is INotifyCollectionChanged Then
                 AddHandler CType(value, INotifyCollectionChanged).CollectionChanged, AddressOf Me.OnNodeDayCollectionChanged
             End If
 
@@ -339,12 +339,13 @@ Public Class Node
 #Region "Equality and inequality override"
 
     Public Shared Operator =(x As Node, y As Node) As Boolean
-        ' x must not be Nothing, because the call goes through x.
+        ' When either side is Nothing, the nodes are equal only if both are Nothing.
+        If x Is Nothing OrElse y Is Nothing Then Return x Is y
         Return x.Equals(x, y)
     End Operator
 
     Public Shared Operator <>(x As Node, y As Node) As Boolean
-        Return Not x.Equals(x, y)
+        Return Not (x = y)
     End Operator
 
     Public Overrides Function Equals(obj As Object) As Boolean
@@ -354,6 +355,10 @@ Public Class Node
 
         ' A non-Node argument is compared as the base object compares it.
         Return MyBase.Equals(obj)
+    End Function
+
+    Public Overloads Overrides Function GetHashCode() As Integer
+        Return Me.GetHashCode(Me)
     End Function
 
     ''' <summary>
