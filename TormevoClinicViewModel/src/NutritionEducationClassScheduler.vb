@@ -220,10 +220,9 @@ Public Class NutritionEducationSchedule
                     Dim nutritionEducationTopicForIndividual = m_NutritionEducationTopicsForIndividuals.Single(Function(_I) _I.Key.ID = nutritionEducationTopicID)
                     Dim Individuals As List(Of Model.Individual) = nutritionEducationTopicForIndividual.Value
                     Dim selectedAvailableDateTime As DateTime = NutritionEducationClassScheduleItem.SelectedAvailableDateTime.AvailableDateTime
-                    ' The class is found by date and start time only, across every topic's
-                    ' results. Single throws unless exactly one class in the results has that
-                    ' slot.
-                    Dim selectedNutritionEducationClass = m_NutritionEducationClassResults.Single(Function(_C) _C.ScheduledDate = selectedAvailableDateTime.Date AndAlso _C.ScheduledStartTime = selectedAvailableDateTime.TimeOfDay)
+                    ' The class is found by topic, date and start time in the results. When
+                    ' the topic has more than one class in that slot, the first is taken.
+                    Dim selectedNutritionEducationClass = m_NutritionEducationClassResults.First(Function(_C) _C.TopicID = nutritionEducationTopicID AndAlso _C.ScheduledDate = selectedAvailableDateTime.Date AndAlso _C.ScheduledStartTime = selectedAvailableDateTime.TimeOfDay)
                     ' When the class has no attendee list, nobody is enrolled in it.
                     If Not selectedNutritionEducationClass.NutritionEducationClassAttendees Is Nothing Then
                         For Each Individual In Individuals
