@@ -95,10 +95,10 @@ Public Class NutritionEducationContactDetailVM
             m_UpdatedDate = value
 
             'Validation
-            RequiredFieldValidation("UpdatedDate")
             ' The status check records its date errors under UpdatedDate, so both fields are
             ' re-checked whenever either one changes.
             RequiredFieldValidation("NutritionEducationStatus")
+            RequiredFieldValidation("UpdatedDate")
             PageIsDirty = True
 
             RaisePropertyChanged("UpdatedDate")
@@ -373,9 +373,13 @@ Public Class NutritionEducationContactDetailVM
         ObjNutritionEducationContactDetail.NutritionEducationContact = Nothing
         ObjNutritionEducationContactDetail.NutritionEducationContactID = Me.ContactID
         ObjNutritionEducationContactDetail.ID = Me.ContactDetailID
-        ' Requires NutritionEducationTopicMethod. The constructor sets it only when the loaded
-        ' detail has one.
-        ObjNutritionEducationContactDetail.NutritionEducationTopicMethodID = Me.NutritionEducationTopicMethod.ID
+        ' The constructor sets NutritionEducationTopicMethod only when the loaded detail has
+        ' one; otherwise the loaded detail's stored ID is kept.
+        If Me.NutritionEducationTopicMethod IsNot Nothing Then
+            ObjNutritionEducationContactDetail.NutritionEducationTopicMethodID = Me.NutritionEducationTopicMethod.ID
+        Else
+            ObjNutritionEducationContactDetail.NutritionEducationTopicMethodID = NutritionEducationContactDetailm.NutritionEducationTopicMethodID
+        End If
 
 
         ObjNutritionEducationContactDetail.NutritionEducationStatusID = Me.NutritionEducationStatus.ID
