@@ -458,10 +458,10 @@ Public Class NutritionEducationContactRefusalVM
     Private Sub OnCancelConfirmation(Param As MessageBoxButtonPressedEventArgs)
         If Param.Result = MessageBoxResult.Yes Then
             ' Yes saves through the same command as OK. The dirty flag is cleared and the
-            ' popup closed here only when IsValid holds afterwards. Cancel leaves the popup
+            ' popup closed here only when the save closed the popup. Cancel leaves the popup
             ' open.
             OkRefusedCommand.Execute(Nothing)
-            If IsValid Then
+            If ShowPopup = False Then
                 PageIsDirty = False
                 ShowPopup = False
             End If
@@ -559,11 +559,6 @@ Public Class NutritionEducationContactRefusalVM
 
                 ShowMessageBox(sb.ToString(), "Information !", MessageBoxButton.OK, MessageBoxImage.Information, New MessageBoxVM.AButtonPressedEventHandler(AddressOf OnokConfirmation), False)
                 Exit Sub
-            End If
-            If IsFamilyRefused = True Then
-                IsFamilyValid = True
-            Else
-                IsIndividualValid = True
             End If
         End If
     End Sub
