@@ -126,8 +126,13 @@ Public Class NutritionEducationOnlineProviderMaintanace
                 ' The fields are loaded through their backing fields, so selecting a row neither
                 ' marks the page dirty nor runs the setter checks.
                 OnSelectedNutritionEducationOnlineProviderItemChanged(value)
+            Else
+                m_IsNewProvider = True
             End If
-            RaisePropertyChanged("SelectedNutritionEducationTopicProviderMaintanaceItem")
+            RaisePropertyChanged("SelectedNutritionEducationTopicProviderMaintanaceItem",
+                                 "NutritionEducationOnlineProviderSaveButtonTitle",
+                                 "IsNutritioEducationOnlineProviderInAddMode",
+                                 "IsNewProvider")
         End Set
     End Property
 
@@ -215,7 +220,7 @@ Public Class NutritionEducationOnlineProviderMaintanace
         If Param.Result = MessageBoxResult.Yes Then
             ' This goes through the same validation as the save button.
             AddOrUpdateNutritionEducationOnlineProviderCommand.Execute(Nothing)
-            ShowPopup = False
+            If IsValid Then ShowPopup = False
         ElseIf Param.Result = MessageBoxResult.No Then
             ShowPopup = False
         End If
@@ -334,6 +339,7 @@ Public Class NutritionEducationOnlineProviderMaintanace
             ' message must be built first.
             PostStatusMessage(String.Format(StringTable.NutritionEducationOnlineProviderMaintenance.PromptMessages.SaveSuccess, m_Name))
         Else
+            If IsInAddMode Then NutritionEducationTopicOnlineProviderItems.RemoveAt(NutritionEducationTopicOnlineProviderItems.Count - 1)
             PostStatusMessage(String.Format(StringTable.NutritionEducationOnlineProviderMaintenance.PromptMessages.SaveFail,
                                             m_Name))
         End If
