@@ -61,7 +61,7 @@ Public Class NutritionEducationTopicMaintanace
         Set(value As ObservableCollection(Of Object))
             m_SelectedWICCategories = value
             Me.ClearValidationErrors("SelectedWICCategories")
-            If ((Not m_IsFamilyTopic) AndAlso m_SelectedWICCategories Is Nothing Or m_SelectedWICCategories.Count <= 0) Then
+            If ((Not m_IsFamilyTopic) AndAlso (m_SelectedWICCategories Is Nothing OrElse m_SelectedWICCategories.Count <= 0)) Then
                 AddValidationError("SelectedWICCategories", StringTable.NutritionEducationTopicMaintenance.ValidationErrorMessages.WICCategory, MessageType.Erratum)
             End If
             RaisePropertyChanged("SelectedWICCategories")
@@ -463,6 +463,9 @@ Public Class NutritionEducationTopicMaintanace
             WICCategories = New ObservableCollection(Of Object)(_wicCategory)
             m_SelectedWICCategories = New ObservableCollection(Of Object)(_selectedwIcCategories)
             AddHandler m_SelectedWICCategories.CollectionChanged, AddressOf OnSelectedWICCategoriesCollectionChanged
+        Else
+            WICCategories = New ObservableCollection(Of Object)(ConfigurationVM.WicCategories)
+            m_SelectedWICCategories = Nothing
         End If
         Dim onlineprovider As New ObservableCollection(Of NutritionEducationProviderVM)
         For Each _provider As NutritionEducationTopicProvider In TopicDetail.NutritionEducationTopicModel.NutritionEducationTopicProviders
@@ -596,7 +599,7 @@ Public Class NutritionEducationTopicMaintanace
                 Dim _uiTopicProvider As New Model.NutritionEducationTopicProvider
                 ' FirstOrDefault rather than SingleOrDefault, because the same provider can be
                 ' linked more than once with different external codes.
-                If Not _oTopic Is Nothing Then _oTopicProvider = _oTopic.NutritionEducationTopicProviders.Where(Function(_TopicMethod) _TopicMethod.NutritionalEducationProviderID = _uiProvider.ID).FirstOrDefault()
+                If Not _oTopic Is Nothing Then _oTopicProvider = _oTopic.NutritionEducationTopicProviders.Where(Function(_TopicMethod) _TopicMethod.NutritionalEducationProviderID = _uiProvider.ID AndAlso _TopicMethod.ExternalCode = _provider.ExternalCode).FirstOrDefault()
                 If Not _oTopicProvider Is Nothing Then
                     _uiTopicProvider.ID = _oTopicProvider.ID
                     _uiTopicProvider.Provider = _uiProvider
@@ -668,8 +671,10 @@ Public Class NutritionEducationTopicMaintanace
         If Me.HasError("NutritionEducationTopicMaintenanceDetails") Then Me.ClearValidationErrors("NutritionEducationTopicMaintenanceDetails")
         RaisePropertyChanged("NutritionEducationTopicMaintenanceDetails")
         'empty the Nutrition education topic data
-        OnClearNutritionEducationTopicDetail(Nothing)
-        Me.PageIsDirty = False
+        If _isSuccess Then
+            OnClearNutritionEducationTopicDetail(Nothing)
+            Me.PageIsDirty = False
+        End If
         Return _isSuccess
 
 
@@ -826,6 +831,7 @@ Public Class NutritionEducationTopicMaintanace
                 Me.ClearValidationErrors(propertyname)
                 If ProvidersList IsNot Nothing Then
                     For Each _provider In ProvidersList
+                        If _provider Is m_SelectedProvidersList Then Continue For
                         ' For a provider without an external code, any second entry with the same
                         ' provider ID counts as a duplicate.
                         If Not _provider.IsIntegrated Then
