@@ -164,8 +164,8 @@ Public Class OpenVendorTrainingSchedule
     ' The short date and the start time's text are joined as "date, time" and parsed with the
     ' current culture, so both parts must produce text that culture can read.
     StartDateToParse = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledDate.ToShortDateString() & ", " & Me.SelectedTrainingEvent.ScheduledStartTime.ToString)
-    ' EndTime is parsed from the end time's text alone, without the scheduled date.
-    Dim _Meeting = New Meeting() With {.ID = Me.SelectedTrainingEvent.ID, .StartTime = StartDateToParse, .Subject = Me.SelectedTrainingEvent.Title, .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledEndTime.ToString)}
+    ' EndTime is parsed the same way, joining the scheduled date with the end time's text.
+    Dim _Meeting = New Meeting() With {.ID = Me.SelectedTrainingEvent.ID, .StartTime = StartDateToParse, .Subject = Me.SelectedTrainingEvent.Title, .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledDate.ToShortDateString() & ", " & Me.SelectedTrainingEvent.ScheduledEndTime.ToString)}
 
     VendorShell.RedirectToVendorTrainingEventDetails(_Meeting)
 
