@@ -42,6 +42,7 @@ Public Class OutreachCampaignActivityDetailPopup
 
         Me.HelpLink = Help.Outreach_Campaign_Management
         Me.ListenforErrorChanges = True
+        Me.PageIsDirty = False
 
     End Sub
 
