@@ -92,6 +92,7 @@ Public Class OutreachCampaignManagement
         IsStateAgencyLevelAccessSelected = True
 
         If LocalAgencies IsNot Nothing Then
+            m_Clinics = New ObservableCollection(Of ClinicCheckboxList)
             For Each Agency As LocalAgencyLocation In LocalAgencies
                 Dim agencyClinics As IEnumerable(Of ClinicVM)
                 Dim filteredClinics As ObservableCollection(Of ClinicCheckboxList)
@@ -106,6 +107,7 @@ Public Class OutreachCampaignManagement
             ' Checking or unchecking one of these local agencies re-syncs the clinic checks under
             ' it.
             For i = 0 To LocalAgencies.Count - 1
+                RemoveHandler LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
                 AddHandler LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
             Next
         End If
@@ -288,9 +290,9 @@ Public Class OutreachCampaignManagement
         Set(ByVal value As Boolean)
             m_AllLocalAgencies = value
 
-            ' The True branch assumes the list exists. Only the False branch guards against
-            ' Nothing, which OnClear relies on after clearing the state agency.
-            If m_AllLocalAgencies Then
+            ' Both branches guard against Nothing, which OnClear relies on after clearing the
+            ' state agency.
+            If m_AllLocalAgencies AndAlso LocalAgencies IsNot Nothing Then
                 For Each Agency As LocalAgencyCheckboxList In LocalAgencies
                     Agency.Checked = True
                 Next
@@ -322,7 +324,7 @@ Public Class OutreachCampaignManagement
         End Get
         Set(ByVal Value As Boolean)
             m_AllClinics = Value
-            If m_AllClinics Then
+            If m_AllClinics AndAlso Clinics IsNot Nothing Then
                 For Each clinicItem As ClinicCheckboxList In Clinics
                     clinicItem.Checked = True
                 Next
@@ -372,11 +374,25 @@ Public Class OutreachCampaignManagement
 
                 Dim stateAgencyID As Integer = m_SelectedStateAgency.StateAgency.ID
 
+                'reset lower level selections and access levels left from a previous state agency
+                If m_SelectedLocalAgency IsNot Nothing Then
+                    m_SelectedLocalAgency = Nothing
+                    HasLocalAgencyLevelAccess = False
+                End If
+                If m_SelectedClinic IsNot Nothing Then
+                    m_SelectedClinic = Nothing
+                    HasClinicLevelAccess = False
+                End If
+
                 '----------------------Update selected stateagency's localagencies-------------------------------
                 m_LocalAgencies = ConvertToLocalAgencyLocation(m_AllLocalAgenciesForUser.Where(Function(_LocalAgency) _LocalAgency.LocalAgency.StateAgencyID = stateAgencyID).Distinct.ToList)
+                For i = 0 To m_LocalAgencies.Count - 1
+                    AddHandler m_LocalAgencies(i).IsCheckedChanged, AddressOf ListBox_SelectionChanged
+                Next
 
                 '-------------------------------------------------------------------
                 HasStateAgencyLevelAccess = m_SpecialAccessStateAgencyIDsForUser.Contains(m_SelectedStateAgency.StateAgency.ID)
+                m_Clinics = New ObservableCollection(Of ClinicCheckboxList)
                 For Each agency As LocalAgencyLocation In LocalAgencies
                     Dim LocalAgencyID As Integer = agency.ID
                     Dim agencyClinics As IEnumerable(Of ClinicVM)
@@ -402,7 +418,7 @@ Public Class OutreachCampaignManagement
                 RaisePropertyChanged("Clinics")
                 RaisePropertyChanged("SelectedClinic")
             End If
-            RaisePropertyChanged("SelectedStateAgency", "SelectedLocalAgency", "LocalAgencies", "Clinics")
+            RaisePropertyChanged("SelectedStateAgency", "SelectedLocalAgency", "SelectedClinic", "LocalAgencies", "Clinics")
         End Set
     End Property
 
@@ -912,12 +928,12 @@ Public Class OutreachCampaignManagement
         End If
     End Sub
     ''' <summary>
-    ''' Expects a selected local agency whenever the default context is LocalAgency, since its ID is
-    ''' read without a check.
+    ''' With no selected local agency while the default context is LocalAgency, the default is
+    ''' reported as changed.
     ''' </summary>
     Public Sub CheckDefaultAgency()
         If m_DefaultLocationContext = LocationContext.LocalAgency Then
-            If (SelectedLocalAgency.ID = AppUser.LoggedInUser.DefaultLocalAgency.ID) AndAlso IsLocalAgencyLevelAccessSelected = True Then
+            If SelectedLocalAgency IsNot Nothing AndAlso (SelectedLocalAgency.ID = AppUser.LoggedInUser.DefaultLocalAgency.ID) AndAlso IsLocalAgencyLevelAccessSelected = True Then
                 IsDefaultLocationNotSetOrChanged = False
             Else
                 IsDefaultLocationNotSetOrChanged = True
@@ -925,11 +941,12 @@ Public Class OutreachCampaignManagement
         End If
     End Sub
     ''' <summary>
-    ''' Expects a selected clinic whenever the default context is Clinic.
+    ''' With no selected clinic while the default context is Clinic, the default is reported as
+    ''' changed.
     ''' </summary>
     Public Sub CheckDefaultClinic()
         If m_DefaultLocationContext = LocationContext.Clinic Then
-            If (SelectedClinic.ID = AppUser.LoggedInUser.DefaultClinic.ID) AndAlso IsClinicLevelAccessSelected = True Then
+            If SelectedClinic IsNot Nothing AndAlso (SelectedClinic.ID = AppUser.LoggedInUser.DefaultClinic.ID) AndAlso IsClinicLevelAccessSelected = True Then
                 IsDefaultLocationNotSetOrChanged = False
             Else
                 IsDefaultLocationNotSetOrChanged = True
@@ -945,7 +962,8 @@ Public Class OutreachCampaignManagement
     Public Sub SelectDefaultLocation()
         Select Case m_DefaultLocationContext
             Case LocationContext.StateAgency
-                SelectedStateAgency = Nothing
+                m_IsStateAgencyLevelAccessSelected = True
+                SelectedStateAgency = (From _SA In m_AllStateAgenciesForUser Where _SA.ID = AppUser.LoggedInUser.DefaultStateAgency.ID).FirstOrDefault()
             Case LocationContext.LocalAgency
                 m_IsLocalAgencyLevelAccessSelected = True
                 Dim DefaultLocalAgency As LocalAgency = AppUser.LoggedInUser.DefaultLocalAgency
