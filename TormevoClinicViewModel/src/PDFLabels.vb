@@ -183,7 +183,7 @@ End Property
         cell.NoWrap = Me.m_NoCellWrap
         cell.PaddingLeft = Me.m_CellLeftPadding
         cell.VerticalAlignment = Me.m_VAlignment
-        cell.HorizontalAlignment = PdfPCell.ALIGN_LEFT
+        cell.HorizontalAlignment = Me.m_HAlignment
 
         Dim c As New PdfPCell(New Phrase(String.Empty, DOC_FONT))
         c.FixedHeight = H
@@ -319,8 +319,8 @@ End Property
 
         ' Pads the last row with empty cells, because a PdfPTable row is only drawn once every
         ' column has a cell.
-        If m_Counter < m_Across Then
-            For x As Integer = m_Counter To m_Cols.Length - 1
+        If m_Counter > 0 AndAlso m_Counter < m_Across Then
+            For x As Integer = (m_Counter * 2) + 1 To m_Cols.Length - 2
                 Me.m_PDFTable.AddCell("")
                 m_Counter += 1
             Next
@@ -328,7 +328,7 @@ End Property
         End If
 
         ' The table must be added before Close, which writes the PDF into the stream.
-        Me.StatusGood = WriteLabels()
+        Me.StatusGood = WriteLabels() AndAlso Me.StatusGood
 
         m_document.Close()
 
@@ -360,6 +360,7 @@ End Property
 
         ' With no contacts no PDF is built and PDFFileBytes stays Nothing.
         If m_MailingLabels.Count > 0 Then
+            StatusGood = True
             Try
                 m_PDFWriter = PdfWriter.GetInstance(m_document, ms)
 
@@ -433,7 +434,6 @@ End Property
             ' Read only after Finish has closed the document. MemoryStream.ToArray still returns
             ' the data once the stream is closed.
             m_PDFFileBytes = ms.ToArray()
-            StatusGood = True
         Else
             m_StatusMessage = StringTable.PrintLabels.InformationalMessages.NoPrintLabels
         End If
@@ -466,10 +466,11 @@ End Property
 
         End If
 
-        ' A ZIP longer than five characters is printed as ZIP+4, so "123456789" gives
-        ' "12345-6789". It then needs at least nine characters or Substring throws.
-        If MailingAddress.ZipCode.Length > 5 Then
-            NL = NL & MailingAddress.City & ", " & MailingAddress.State.Abbreviation & " " & MailingAddress.ZipCode.Substring(0, 5) & "-" & MailingAddress.ZipCode.Substring(5, 4)
+        ' A ZIP with at least nine characters, hyphens aside, is printed as ZIP+4, so "123456789"
+        ' gives "12345-6789". Any other ZIP is printed as stored.
+        Dim Zip As String = MailingAddress.ZipCode.Replace("-", "")
+        If Zip.Length >= 9 Then
+            NL = NL & MailingAddress.City & ", " & MailingAddress.State.Abbreviation & " " & Zip.Substring(0, 5) & "-" & Zip.Substring(5, 4)
         Else
             NL = NL & MailingAddress.City & ", " & MailingAddress.State.Abbreviation & " " & MailingAddress.ZipCode
         End If
@@ -485,6 +486,7 @@ End Property
             m_document.Add(m_PDFTable)
         Catch ex As DocumentException
             StatusGood = False
+            Return False
         End Try
         Return True
     End Function
@@ -496,7 +498,7 @@ End Property
         Select Case m_LabelType
             Case LabelType.AddressLabel
                 cell.VerticalAlignment = Me.m_VAlignment
-                cell.HorizontalAlignment = PdfPCell.ALIGN_LEFT
+                cell.HorizontalAlignment = Me.m_HAlignment
             Case LabelType.ReturnLabel
                 cell.VerticalAlignment = PdfPCell.ALIGN_TOP
                 cell.HorizontalAlignment = PdfPCell.ALIGN_LEFT
