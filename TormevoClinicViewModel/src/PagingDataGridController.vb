@@ -68,6 +68,8 @@ Public Class PagingDataGridController
             ' Rejects zero and negative sizes, so PageCount never divides by zero.
             If value > 0 Then
                 m_PageSize = value
+                ClearCache()
+                If m_PageNumber > PageCount Then m_PageNumber = PageCount
                 RaiseEvent PageCountChanged(PageCount)
             Else
                 Throw New ArgumentOutOfRangeException("PageSize", "PageSize must be greater than zero.")
@@ -109,6 +111,7 @@ Public Class PagingDataGridController
     Private m_RecordCount As Integer = 0
     Private m_PageCacheDelta As Integer = DefaultPageCacheDelta
     Private m_SortDescriptions As New List(Of SortDescription)
+    Private ReadOnly m_CacheLock As New Object
 
 #Region " Constructors "
 
@@ -215,16 +218,20 @@ Public Class PagingDataGridController
     End Function
     Private Function FetchPage() As System.Collections.IEnumerable
         ' A cached page is returned without calling the fetch delegate.
-        If CachedPages.ContainsKey(PageNumber) Then Return CachedPages(PageNumber)
+        SyncLock m_CacheLock
+            If CachedPages.ContainsKey(PageNumber) Then Return CachedPages(PageNumber)
+        End SyncLock
         Dim iEnumerray As System.Collections.IEnumerable = GetPageInvoke(PageNumber)
         ' A Nothing result is returned but not cached, so the next call fetches that page
         ' again.
         If iEnumerray IsNot Nothing Then
-            If Not CachedPages.ContainsKey(PageNumber) Then
-                CachedPages.Add(PageNumber, iEnumerray)
-            Else
-                CachedPages(PageNumber) = iEnumerray
-            End If
+            SyncLock m_CacheLock
+                If Not CachedPages.ContainsKey(PageNumber) Then
+                    CachedPages.Add(PageNumber, iEnumerray)
+                Else
+                    CachedPages(PageNumber) = iEnumerray
+                End If
+            End SyncLock
         End If
         Return iEnumerray
     End Function
@@ -260,7 +267,9 @@ Public Class PagingDataGridController
     Private Sub FetchCacheDelta()
         ' The whole cache is replaced. Only pages within PageCacheDelta of the current page
         ' remain, and the current page itself is not kept.
-        CachedPages.Clear()
+        SyncLock m_CacheLock
+            CachedPages.Clear()
+        End SyncLock
         If PageCacheDelta <= 0 Then Exit Sub
         ' Example: on page 5 of 9 with a delta of 1, pages 4 and 6 are cached. On page 1, only
         ' page 2 is cached.
@@ -268,19 +277,31 @@ Public Class PagingDataGridController
         Dim endPage = Math.Min(PageNumber + PageCacheDelta, PageCount)
         For i = startPage To endPage
             If i <> PageNumber Then
-                If Not CachedPages.ContainsKey(i) Then
+                If Not IsPageCached(i) Then
                     ' If one neighbour fails to fetch, that page is left out and the loop goes
                     ' on to the rest.
                     Try
-                        CachedPages.Add(i, GetPageInvoke(i))
+                        Dim neighbour As System.Collections.IEnumerable = GetPageInvoke(i)
+                        If neighbour IsNot Nothing Then
+                            SyncLock m_CacheLock
+                                CachedPages(i) = neighbour
+                            End SyncLock
+                        End If
                     Catch ex As Exception
                     End Try
                 End If
             End If
         Next
     End Sub
+    Private Function IsPageCached(pageNumber As Integer) As Boolean
+        SyncLock m_CacheLock
+            Return CachedPages.ContainsKey(pageNumber)
+        End SyncLock
+    End Function
     Protected Overridable Sub ClearCache()
-        CachedPages.Clear()
+        SyncLock m_CacheLock
+            CachedPages.Clear()
+        End SyncLock
         PagePreviews.Clear()
     End Sub
     Public Sub ResetPageNumber()
