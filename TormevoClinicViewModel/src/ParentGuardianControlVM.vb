@@ -385,7 +385,7 @@ Public Class ParentGuardianControlVM
             Return m_ParentGuardian.IsParticipant
         End Get
         Set(value As Boolean?)
-            If m_ParentGuardian.IsParticipant <> value Then
+            If Not Nullable.Equals(m_ParentGuardian.IsParticipant, value) Then
                 PageIsDirty = True
             End If
 
@@ -577,8 +577,7 @@ Public Class ParentGuardianControlVM
                 Case "IdentityDocument"
                     If Me.IsIdentityProofMandatory AndAlso m_ParentGuardian.IdentityDocument Is Nothing Then
                         AddValidationError(propertyName, Me.m_PGCTypeErrorText & StringTable.Participant.ValidationErrorMessages.ProofOfIdentification.Required, MessageType.Erratum)
-                    End If
-                    If Me.IsIdentityProofMandatory Then
+                    ElseIf Me.IsIdentityProofMandatory Then
                         If m_ParentGuardian.IdentityDocument Is Nothing Then
                             AddValidationError("IdentityDocument", StringTable.Participant.ValidationErrorMessages.ProofOfIdentification.Required, MessageType.Erratum)
                         ElseIf Me.IsPendingIdentityProofNotAllowed AndAlso m_ParentGuardian.IdentityDocument IsNot Nothing AndAlso m_ParentGuardian.IdentityDocument.IsNoProof IsNot Nothing AndAlso m_ParentGuardian.IdentityDocument.IsNoProof = True Then
