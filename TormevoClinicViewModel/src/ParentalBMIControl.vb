@@ -186,7 +186,7 @@ Public Class ParentalBMIControl
                 If IsMeasurementStandard Then
 
                     '' Set the standard length property with the small value input
-                    Parent1Height = New Length(MeasurementType.Standard, 0, CDec(value), CDec(If(Parent1HeightFractionStdValue Is Nothing, 0, Parent1HeightFractionStdValue.ID)))
+                    Parent1Height = New Length(MeasurementType.Standard, 0, CDec(value), CDec(If(Parent1HeightFractionStdValue Is Nothing, 0, Parent1HeightFractionStdValue.Value)))
 
                 Else
 
@@ -764,7 +764,7 @@ Public Class ParentalBMIControl
         Set(value As Nullable(Of Decimal))
 
             ' Same rules as Parent1HeightSmallValue: standard input is combined with the
-            ' selected fraction's ID, metric input is rounded to one decimal, and an empty box
+            ' selected fraction's key, metric input is rounded to one decimal, and an empty box
             ' clears the height.
             If value.HasValue Then
 
@@ -772,7 +772,7 @@ Public Class ParentalBMIControl
                 If IsMeasurementStandard Then
 
                     '' Set the standard length property with the inch value input
-                    Parent2Height = New Length(MeasurementType.Standard, 0, value, CDec(If(Parent2HeightFractionStdValue Is Nothing, 0, Parent2HeightFractionStdValue.ID)))
+                    Parent2Height = New Length(MeasurementType.Standard, 0, value, CDec(If(Parent2HeightFractionStdValue Is Nothing, 0, Parent2HeightFractionStdValue.Value)))
 
                 Else
 
@@ -854,7 +854,7 @@ Public Class ParentalBMIControl
                 End If
 
                 '' Set the data based on null value for fraction
-                If value.Value Is Nothing AndAlso Not Parent2HeightSmallValue.HasValue Then Parent2Height = Nothing
+                If CDec(value.Value) = 0 AndAlso Not Parent2HeightSmallValue.HasValue Then Parent2Height = Nothing
 
             Else
 
