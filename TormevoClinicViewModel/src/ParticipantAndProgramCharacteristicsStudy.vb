@@ -260,9 +260,11 @@ End Sub
         Dim Answers As List(Of AssessmentAnswer) = New List(Of AssessmentAnswer)
         ' The reader exists only when survey questions are configured; Initialize leaves it
         ' Nothing otherwise.
-        For Each answer In m_QuestionFlowDocumentReader.SelectedAnswers
-            Answers.Add(answer)
-        Next
+        If m_QuestionFlowDocumentReader IsNot Nothing Then
+            For Each answer In m_QuestionFlowDocumentReader.SelectedAnswers
+                Answers.Add(answer)
+            Next
+        End If
         ' Fully qualified because this view model shares its name with the model class, and
         ' the bare name would resolve to this class.
         Return Global.Tormevo.Model.ParticipantAndProgramCharacteristicsStudy.AddOrUpdateAssessmentAnswers(Answers)
@@ -432,9 +434,9 @@ End Sub
         If m_BatchProcessGroup IsNot Nothing Then
             'This returns the history in reversed chronological order, i.e. newest first
             Me.BatchProcessHistory = (From _Item As BatchProcessGroup.BatchProcessHistoryItem In m_BatchProcessGroup.BatchProcessHistoryItems Select New BatchProcessHistoryItems(_Item)).ToList()
-            ' Showing this tab marks initial data as sent whenever the log group loaded,
-            ' whether or not a file was created. That flag enables Send and Configure.
-            Me.IsInitialDataSent = True
+            ' Showing this tab marks initial data as sent only when the logs hold a create
+            ' run from the current year. That flag enables Send and Configure.
+            Me.IsInitialDataSent = Me.IsInitialDataSent OrElse (t IsNot Nothing AndAlso t.Any(Function(log) Year(log.ProcessEndDateTime.Value) = Year(TormevoDate.Today.Date) AndAlso log.BatchProcessName.Left(6) = "Create"))
         End If
     End Sub
     Private Sub OnMakeReviewVisible(ByVal Param As Object)
@@ -476,7 +478,7 @@ End Sub
         OnMakeInitialMDSVisible(Param)
         CreateWorksheet()
         If (createcommand) Then
-            ' Set here as well because the tab switch sets it only when the log group loaded.
+            ' Set here as well because the tab switch sets it only from a create log of this year.
             Me.IsInitialDataSent = True            
             OnMakeReviewVisible(Param)
         End If
@@ -531,9 +533,8 @@ End Sub
         Me.OpenButtonText="Re-Open Program Characteristics"
 
         ' Close keeps the stored year, so a reload in the same year also offers Re-Open.
-        ' CanOpen is set here without the even-year check that Initialize applies, until the
-        ' page is built again.
-        Me.CanOpen = True
+        ' CanOpen follows the same even-year check that Initialize applies.
+        Me.CanOpen = (Year(TormevoDate.Today.Date) Mod 2 = 0)
         Me.IsProgramOpen = False
         Me.IsCompletedDataSent = True
 
@@ -641,7 +642,7 @@ End Sub
 
                 Using sfd As New System.Windows.Forms.SaveFileDialog
                     With sfd
-                        .DefaultExt = "xml"
+                        .DefaultExt = "xps"
                         .Filter = "XPS files (*.xps)|*.xps|All files (*.*)|*.*"
                         .FilterIndex = 1
                         .FileName = "Worksheet.xps"
