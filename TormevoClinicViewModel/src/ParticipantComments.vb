@@ -463,6 +463,11 @@ Public Class ParticipantComments : Inherits ViewModelBase
         RaisePropertyChanged("BreastpumpThreadedCommentsVM")
     End Sub
 
+    Private Sub OnAssignedRiskNotesLoaded()
+        AssignedRiskIsCurrentlyRunning = False
+        RaisePropertyChanged("AssignedRiskThreadedCommentsVM")
+    End Sub
+
 #End Region
 #Region "Commands"
     ''' <summary>
@@ -502,6 +507,7 @@ Public Class ParticipantComments : Inherits ViewModelBase
         ReferralProgramIsCurrentlyRunning = True
         NutritionEducationIsCurrentlyRunning = True
         BreastpumpIsCurrentlyRunning = True
+        AssignedRiskIsCurrentlyRunning = True
 
         ' Read once on the calling thread, so every section uses the same child status.
         ' IsFosterChild, by contrast, is read inside each background action.
@@ -683,6 +689,20 @@ Public Class ParticipantComments : Inherits ViewModelBase
                     End If
                 End If
             End Sub}, AddressOf OnBreastpumpNotesLoaded)
+
+        'Assigned Risk
+        StartAsynchronousTasksWithCallBack(New Action() {
+            Sub()
+                Dim dicComments = Model.Family.GetParticipantComments(m_FamilyID, m_Individual.ID, m_Individual.IsFosterChild, p_IsChild, ParticipantCommentType.AssignedRisk)
+                If dicComments IsNot Nothing AndAlso dicComments.Count > 0 Then
+                    Dim lstComments = New List(Of Model.CommentThread)
+                    IsAssignedRiskEnabled = True
+                    lstComments.AddRange(dicComments(ParticipantCommentType.AssignedRisk))
+                    If lstComments IsNot Nothing AndAlso lstComments.Count > 0 Then
+                        m_AssignedRiskThreadedCommentsVM = lstComments.Select(Of ThreadedComments)(Function(_CT) New ThreadedComments(_CT)).ToList()
+                    End If
+                End If
+            End Sub}, AddressOf OnAssignedRiskNotesLoaded)
 
 
     End Sub

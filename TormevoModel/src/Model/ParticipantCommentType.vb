@@ -13,6 +13,7 @@ Namespace Tormevo.Model
         ReferralProgram
         NutritionEducation
         Breastpump
+        AssignedRisk
     End Enum
 
 End Namespace
