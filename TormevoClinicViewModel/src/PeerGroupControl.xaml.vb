@@ -128,7 +128,7 @@ Public Class PeerGroupControl
                             ' CriteriaValue starts as Nothing, and VB concatenation treats that as
                             ' an empty string. Each name is followed by a line break, so two types
                             ' render on two lines with a trailing newline.
-                            item.CriteriaValue &= storetype.Name & vbNewLine
+                            If Not storetype Is Nothing Then item.CriteriaValue &= storetype.Name & vbNewLine
                         Next
 
                     Else
