@@ -499,9 +499,9 @@ Public Class PerformAForwardSpend
     ''' </summary>
     Private Sub GetPriorYearSpendForwardAmount()
 
-        ' The prior year is looked up as a state fiscal year, keyed by the calendar year in which
+        ' The prior year is looked up as a federal fiscal year, keyed by the calendar year in which
         ' the selected year ends.
-        Dim lstPriorFiscalYear As FiscalYear = FiscalYear.GetPriorFiscalYear(Me.FundSelector.SelectedFiscalYear.EndDate.Year, YearTypeEnum.SFY)
+        Dim lstPriorFiscalYear As FiscalYear = FiscalYear.GetPriorFiscalYear(Me.FundSelector.SelectedFiscalYear.EndDate.Year, YearTypeEnum.FFY)
 
         ' If there is no prior year, or no forward spend was recorded for it, the amount shows as
         ' zero.
@@ -535,6 +535,7 @@ Public Class PerformAForwardSpend
         ' Clearing the field makes the getter rebuild the comments for the new year. Initialize
         ' notifies ThreadedCommentsVM only after the new year's list is loaded.
         m_ThreadedCommentsVM = Nothing
+        m_YearEndConversion = Nothing
         Initialize()
     End Sub
 
@@ -692,10 +693,16 @@ Public Class PerformAForwardSpend
                         .ScannedDocuments = m_YearEndConversion.ScannedDocuments
                     End If
 
-                    ' The IDs of the newly created records are kept here, while
-                    ' m_StateAccYearEndConversion still holds the list read by Initialize.
+                    ' The IDs of the newly created records are kept here, and the saved records
+                    ' are then read back so a later save updates them.
                     Me.StateAccountingYearEndConversionIDs = StateAccountingYearEndConversion.SaveForwardSpend(spendforwardhelperclass)
                 End With
+
+                m_StateAccYearEndConversion = StateAccountingYearEndConversion.GetForwardSpendByFiscalYearID(m_FundSelector.SelectedFiscalYear.ID)
+                If Not m_StateAccYearEndConversion Is Nothing AndAlso m_StateAccYearEndConversion.Count > 0 Then
+                    m_NSATransaction = StateAccountingTransaction.GetStateAccountingTransactionByID(m_StateAccYearEndConversion(0).StateAccountingTransactionFromID)
+                    m_MISTransaction = StateAccountingTransaction.GetStateAccountingTransactionByID(m_StateAccYearEndConversion(1).StateAccountingTransactionFromID)
+                End If
 
             End If
 
