@@ -187,6 +187,7 @@ Public Class PhoneNumber
             NumberingPlanAreaCode = value.Substring(0, 3)
             CentralOffice = value.Substring(3, 3)
             SubscriberNumber = value.Substring(6, 4)
+            m_ValidationStatus = ValidationTypes.Valid
         Else
             ' Input with no digits reaches here as an empty string and returns False with
             ' UnsetValue.
