@@ -187,7 +187,7 @@ Partial Public Class PregnancyPostpartumControlVM
             _PreviousWomanPostpartumPregnancy = (From _DD In m_Woman.GetPregnancyHistory Order By _DD.DeliveryDate Descending).FirstOrDefault()
         End If
 
-        If _PreviousWomanPostpartumPregnancy IsNot Nothing Then m_PreviousMostRecentDeliveryDate = _PreviousWomanPostpartumPregnancy.DeliveryDate.Value
+        If _PreviousWomanPostpartumPregnancy IsNot Nothing AndAlso _PreviousWomanPostpartumPregnancy.DeliveryDate.HasValue Then m_PreviousMostRecentDeliveryDate = _PreviousWomanPostpartumPregnancy.DeliveryDate.Value
 
         'Add pre-pregnancy height if found
         Dim previousWomanHeight As Length = m_PregnancyModel.GetWomanLatestHeight()
