@@ -323,9 +323,9 @@ Partial Public Class PregnancyPostpartumControlVM
             Else
                 m_CigarettePrePregnancy = Nothing
             End If
-            ' A null amount makes the comparison Nothing, which If treats as False. So
-            ' clearing the amount sets DoesWomanSmokes to False.
-            If m_CigarettePrePregnancy > 0 Then
+            ' The flag follows the stored last-trimester amount, as the smoking-status rules
+            ' above describe. A null amount makes the comparison Nothing, which If treats as False.
+            If m_CigaretteLastTrimester > 0 Then
                 DoesWomanSmokes = True
             Else
                 DoesWomanSmokes = False
@@ -348,9 +348,9 @@ Partial Public Class PregnancyPostpartumControlVM
                 m_CigaretteLastTrimester = Nothing
             End If
 
-            ' Each of the three cigarette setters overwrites DoesWomanSmokes from its own
-            ' value alone, so the field set last decides. For example, a pre-pregnancy amount
-            ' above 0 followed by a last-trimester amount of 0 leaves DoesWomanSmokes False.
+            ' The pre-pregnancy and last-trimester setters both derive DoesWomanSmokes from
+            ' the stored last-trimester amount, so their edit order does not matter. The
+            ' postpartum setter still overwrites it from its own value.
             If m_CigaretteLastTrimester > 0 Then
                 DoesWomanSmokes = True
             Else
@@ -483,7 +483,7 @@ Partial Public Class PregnancyPostpartumControlVM
             ClearValidationErrors("Gravida")
             ClearValidationErrors("Para")
             m_Gravida = value
-            ' A null Gravida skips every check and leaves both fields without errors.
+            ' A null Gravida skips the cross-field check; only Para's element check is rebuilt.
             If value IsNot Nothing Then
                 If Para IsNot Nothing Then
                     ' Gravida below Para flags both fields. For example, Gravida 2 with Para 3
@@ -498,6 +498,8 @@ Partial Public Class PregnancyPostpartumControlVM
                     If Not HasError("Para") Then ParaWICElementValidation()
                 End If
                 If Not HasError("Gravida") Then GravidaWICElementValidation()
+            ElseIf Para IsNot Nothing Then
+                ParaWICElementValidation()
             End If
             ' Both names are raised so the view refreshes the error display of the field that
             ' was not edited.
