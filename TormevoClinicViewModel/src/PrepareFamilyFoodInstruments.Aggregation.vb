@@ -367,10 +367,10 @@ Partial Public Class PrepareFamilyFoodInstruments
 
                             fundsUsed = FMVoucherModel.CheckFundsUsed()
                             fundingLevel = FarmersMarketSeason.MaximumFundingLevel
-                            ' Navigation goes ahead only when a funding level is set and not
-                            ' exceeded. For example, a level of 30 with 30 used still goes to
-                            ' farmers-market benefits.
-                            If fundingLevel <> 0 And fundingLevel >= fundsUsed Then
+                            ' Navigation goes ahead only when a funding level is set and funds
+                            ' remain below it. For example, a level of 30 with 30 used shows the
+                            ' no-funds message.
+                            If fundingLevel <> 0 And fundingLevel > fundsUsed Then
                                 Dim farmersMarketInstruments As PrepareFarmersMarketFoodInstruments
 
                                 farmersMarketInstruments = New PrepareFarmersMarketFoodInstruments(m_Family, FarmersMarketSeason, eligibleFMMembers, m_SelectedIndividualID)
