@@ -110,7 +110,8 @@ Partial Public Class PrepareFamilyFoodInstruments
                 For Each monthlyFoodInstrument As FoodInstrumentIssuance In monthlyMembers
                     ' This overload walks every family aggregation for the configured months
                     ' only, with no fourth-month extension.
-                    list.Add(CreateParticipation(FamilyAggregation, FoodInstruments, monthlyFoodInstrument.Individual, monthlyFoodInstrument.Certification, m_ParticipationMonths(monthIndex).ID, monthlyFoodInstrument.RetrieveFoodPrescription(m_PreparedFoodInstruments(monthIndex).FDTU), m_PreparedFoodInstruments(monthIndex).FDTU, m_PreparedFoodInstruments(monthIndex).LDTU))
+                    Dim p As DelayedSignatureParticipation = CreateParticipation(FamilyAggregation, FoodInstruments, monthlyFoodInstrument.Individual, monthlyFoodInstrument.Certification, m_ParticipationMonths(monthIndex).ID, monthlyFoodInstrument.RetrieveFoodPrescription(m_PreparedFoodInstruments(monthIndex).FDTU), m_PreparedFoodInstruments(monthIndex).FDTU, m_PreparedFoodInstruments(monthIndex).LDTU)
+                    If Not p Is Nothing Then list.Add(p)
                 Next
             Next
         Next
