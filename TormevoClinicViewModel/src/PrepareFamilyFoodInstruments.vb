@@ -150,6 +150,7 @@ Partial Public Class PrepareFamilyFoodInstruments
 
         EventAggregatorservice.EventService.GetEvent(Of FoodBenefitsIssueSelectionChangeEvent).Unsubscribe(AddressOf OnFoodBenefitsIssueSelectionChanged)
         EventAggregatorservice.EventService.GetEvent(Of AttendeesSelectionChangeEvent).Unsubscribe(AddressOf OnAttendeesSelectionChangeEvent)
+        EventAggregatorservice.EventService.GetEvent(Of FormulaWizardOnCompleteEvent).Unsubscribe(AddressOf OnFormulaWizardComplete)
     End Sub
 
     Private Sub UnloadFormulaWizard()
