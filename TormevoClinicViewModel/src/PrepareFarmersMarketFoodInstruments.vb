@@ -1035,10 +1035,9 @@ Public Class PrepareFarmersMarketFoodInstruments
 
                     End If
                 End If
-                ' Convert.ToInt32 rounds to the nearest whole number, with midpoints going to
-                ' the even number. So 22 / 5 = 4.4 gives 4, and 22.5 / 5 = 4.5 also gives 4. A
-                ' zero denomination yields 0 checks.
-                TotalNoOfChecks = If(CheckDenomination > 0, Convert.ToInt32(TotalAmountPerFamily / CheckDenomination), 0)
+                ' Math.Floor rounds down to a whole number of checks. So 22 / 5 = 4.4 gives 4,
+                ' and 28 / 5 = 5.6 gives 5. A zero denomination yields 0 checks.
+                TotalNoOfChecks = If(CheckDenomination > 0, Convert.ToInt32(Math.Floor(TotalAmountPerFamily / CheckDenomination)), 0)
             Else
                 TotalAmountPerFamily = 0
                 TotalNoOfChecks = 0
@@ -1110,7 +1109,7 @@ Public Class PrepareFarmersMarketFoodInstruments
                 ' is a whole multiple of the denomination. With $5 checks and a $20 maximum,
                 ' 5, 10, 15 and 20 are accepted and 12 is rejected. A rejected value leaves
                 ' the previous benefit in place.
-                If value <= m_FoodInstrumentIssuance.MaximumBenefit AndAlso value >= m_CheckDenomination AndAlso value Mod m_CheckDenomination = 0 Then
+                If m_CheckDenomination > 0 AndAlso value <= m_FoodInstrumentIssuance.MaximumBenefit AndAlso value >= m_CheckDenomination AndAlso value Mod m_CheckDenomination = 0 Then
                     m_MaximumBenefit = value
                     RaiseEvent OnUpdate()
                 Else
@@ -1123,7 +1122,7 @@ Public Class PrepareFarmersMarketFoodInstruments
         Public ReadOnly Property MaximumFoodInstruments As Integer
             Get
                 ' For example, $20 / $5 gives 4 instruments. A zero denomination gives 0.
-                Return If(m_CheckDenomination > 0, Convert.ToInt32(MaximumBenefit / m_CheckDenomination), 0)
+                Return If(m_CheckDenomination > 0, Convert.ToInt32(Math.Floor(MaximumBenefit / m_CheckDenomination)), 0)
             End Get
         End Property
 
