@@ -588,7 +588,7 @@ Public Class PreviewRebateInvoice
             ' from the half-up rounding used for the posted amount.
             Return Math.Round(sum, 2)
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -835,9 +835,9 @@ Public Class PreviewRebateInvoice
 
             ' This is the sum of adjustment amounts as entered, not negated as in the net
             ' amount.
-            Dim adjAmount As Single = 0.0F
+            Dim adjAmount As Decimal = 0D
             For Each adj In TransactionDetails
-                adjAmount += CSng(adj.Amount)
+                adjAmount += CDec(adj.Amount)
             Next
 
             Dim rp = New ReportParameters
