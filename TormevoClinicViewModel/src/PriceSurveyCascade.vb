@@ -121,8 +121,8 @@ Public Class PriceSurveyCascade
 
     Public ReadOnly Property VendorsToCascadeExist() As Boolean
         Get
-            ' True for any non-null collection, including an empty one.
-            Return Not VendorCascadeGeographicAreas Is Nothing
+            ' True only for a non-null collection that holds at least one area.
+            Return VendorCascadeGeographicAreas IsNot Nothing AndAlso VendorCascadeGeographicAreas.Count > 0
         End Get
     End Property
 
