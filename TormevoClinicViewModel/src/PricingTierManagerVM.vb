@@ -136,7 +136,7 @@ Public Class PricingTierManagerVM
         End Get
         Set(value As FoodSubcategoryPricingTierVM)
             m_SelectedPricingTier = value
-            RaisePropertyChanged("SelectectedPricingTier")
+            RaisePropertyChanged("SelectedPricingTier")
         End Set
     End Property
 
@@ -281,7 +281,9 @@ Public Class PricingTierManagerVM
         If SearchResults.Any Then
             ' The first row is selected after each load so Edit, Delete and reorder have a
             ' target. Nothing is selected when there are no results.
-            Me.m_SelectedPricingTier = SearchResults.First
+            Me.SelectedPricingTier = SearchResults.First
+        Else
+            Me.SelectedPricingTier = Nothing
         End If
 
     End Sub
@@ -372,6 +374,7 @@ Public Class PricingTierManagerVM
             Case MessageBoxResult.Ok
 
                 ' The tier deleted is whatever is selected when OK is pressed.
+                If Me.SelectedPricingTier Is Nothing Then Exit Sub
                 ResultMessage = If(FoodSubcategoryPricingTier.DeletePricingTier(Me.SelectedPricingTier.PricingTierModel), StringTable.Food.PricingTier.DeleteSuccessful, StringTable.Food.PricingTier.DeleteFailed)
 
                 OnSearch(Nothing)
