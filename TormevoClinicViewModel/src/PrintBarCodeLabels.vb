@@ -46,7 +46,11 @@ Public NotInheritable Class PrintBarCodeLabels
         ' prefix numerically. Without a Quantity one label carries the prefix unchanged.
         If Quantity.HasValue OrElse m_AccountQty > 1 Then
           code = GetBarCodeVisual(resolution, BarCodeType, LabelPrefix, i)
-          sDebug = GetBarCodeValue(BarCodeType, LabelPrefix, i)
+          Try
+            sDebug = GetBarCodeValue(BarCodeType, LabelPrefix, i)
+          Catch
+            sDebug = LabelPrefix
+          End Try
         Else
           code = GetBarCodeVisual(resolution, BarCodeType, LabelPrefix, Nothing)
           sDebug = GetBarCodeValue(BarCodeType, LabelPrefix, Nothing)
