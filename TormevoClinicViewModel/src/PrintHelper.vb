@@ -225,7 +225,7 @@ Public Class PrintHelper
         Dim itemFontWeight As PrinterFontWeight = If(Not String.IsNullOrEmpty(itemListFormat.FontWeight), CType(EnumExtensions.GetEnumFromString(itemListFormat.FontWeight, GetType(PrinterFontWeight)), PrinterFontWeight), PclCommands.DefaultFontWeight())
         ' Line height is 1.08 times the point size, converted to 600 DPI units. For example, 10 pt
         ' gives 1.08 * 10 / 72 * 600 = 90.
-        Dim lineHeight As Integer = CInt(1.08 * itemListFormat.FontSize / 72 * 600)
+        Dim lineHeight As Integer = CInt(1.08 * itemFontSize / 72 * 600)
         Dim quantityColumnFormat As PositionFormatData = GetPositionAndFormattingDataByInstrumentTypeAndFieldName(instrument.InstrumentType, "ItemQuantityColumnWidth")
         ' These configuration rows store a column width in HorizontalPosition rather than a
         ' position.
@@ -313,7 +313,7 @@ Public Class PrintHelper
     Dim pclData(initialPclBytes.Length +
                 rasterBytes.Length +
                 finalPclBytes.Length +
-                fieldPclBytes.Length) As Byte
+                fieldPclBytes.Length - 1) As Byte
 
     ' Assemble the final set of PCL commands
     Buffer.BlockCopy(initialPclBytes, 0, pclData, 0, initialPclBytes.Length)
