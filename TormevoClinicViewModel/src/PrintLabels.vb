@@ -229,8 +229,8 @@ Public Class PrintLabels
 	Private Sub Initialize()
 		Me.HelpLink = Help.PrintExport_Labels
 		Me.PrintLabelTypes = Lookup.PrintLabelType.GetPrintLabelTypes
-		' CheckLabelNameTruncation walks m_OrigMailingLabels, so that field must be set before
-		' this runs. The list constructors set it first.
+		' CheckLabelNameTruncation walks m_OrigMailingLabels, which the list constructors set
+		' first. With no list set, MailingLabels starts empty.
 		MailingLabels = CheckLabelNameTruncation(m_OrigMailingLabels)
 	End Sub
 
@@ -261,8 +261,14 @@ Public Class PrintLabels
 				CreateCSVFile(saveFileDialog1.FileName)
 				PostStatusMessage(StringTable.PrintLabels.InformationalMessages.ExportLabelsSuccess)
 			Catch ex As Exception
-				' An export failure only beeps. The popup still closes and no status message
-				' is posted.
+				' An export failure is logged, any partial file is removed and a warning is
+				' posted before the popup closes.
+				Logging.ExceptionLog.AddEntry("CSV Export Error", ex)
+				Try
+					IO.File.Delete(saveFileDialog1.FileName)
+				Catch
+				End Try
+				PostStatusMessage(ex.Message, Events.StatusMessageTypeEnum.Warning)
 				Beep()
 			End Try
 		Else
@@ -297,8 +303,9 @@ Public Class PrintLabels
 				Dim isoStore As IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
 				Dim pd As PrintDialog = VendorCommunication.GetPrintDialog()
 				If IsNothing(pd) Then
-					' With no print dialog, Exit Try skips opening the PDF. PrintSucces stays
-					' True, so the success message below is still posted.
+					' With no print dialog, Exit Try skips opening the PDF. PrintSucces is
+					' cleared, so the success message below is not posted.
+					PrintSucces = False
 					Exit Try
 				End If
 				Dim printQueue As Printing.PrintQueue = pd.PrintQueue
@@ -405,6 +412,7 @@ Public Class PrintLabels
 
 		Dim named_file As IO.FileStream = New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
 		Dim writer As IO.StreamWriter = New IO.StreamWriter(named_file)
+		Try
 
 		Dim line As StringBuilder = New StringBuilder()
 
@@ -458,9 +466,11 @@ Public Class PrintLabels
 			Next
 		End If
 
+		Finally
 		' Closing the writer also closes the underlying file stream.
 		writer.Close()
 		writer.Dispose()
+		End Try
 
 	End Sub
 
@@ -468,14 +478,13 @@ Public Class PrintLabels
 
 		Dim Line As StringBuilder = New StringBuilder()
 		With TempMailLable
-			' Title, first and last name end with a comma and a space, so the next column
-			' starts with a space. The address fields use a bare comma.
-			Line.Append(.ContactTitle + ", ")
-			Line.Append(.ContactFirstName + ", ")
-			Line.Append(.ContactLastName + ", ")
-			Line.Append(.MailingAddress.StreetAddress1 + ",")
-			Line.Append(.MailingAddress.StreetAddress2 + ",")
-			Line.Append(.MailingAddress.City + ",")
+			' Name and address fields are quoted when needed and separated by a bare comma.
+			Line.Append(CsvField(.ContactTitle) + ",")
+			Line.Append(CsvField(.ContactFirstName) + ",")
+			Line.Append(CsvField(.ContactLastName) + ",")
+			Line.Append(CsvField(.MailingAddress.StreetAddress1) + ",")
+			Line.Append(CsvField(.MailingAddress.StreetAddress2) + ",")
+			Line.Append(CsvField(.MailingAddress.City) + ",")
 			If IsDefault Then
 				Line.Append(.MailingAddress.State.Abbreviation + ",")
 			Else
@@ -487,6 +496,14 @@ Public Class PrintLabels
 			Line.Append(.MailingAddress.ZipCode)
 		End With
 		Return Line
+	End Function
+
+	Private Shared Function CsvField(ByVal value As String) As String
+		If value Is Nothing Then Return String.Empty
+		If value.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+			Return """" & value.Replace("""", """""") & """"
+		End If
+		Return value
 	End Function
 
 	Private Function FindLabelHeight() As Single
@@ -533,7 +550,11 @@ Public Class PrintLabels
 		Dim strContact As String = String.Empty
 		Dim Truncated As Boolean = False
 
+		If m_OrigMailingLabels Is Nothing Then Return retMailingLabels
+
 		For Each mlName As MailingLabel In m_OrigMailingLabels
+			strName = String.Empty
+			strContact = String.Empty
 			'Name - no contact
 			If mlName.Name IsNot Nothing Then
 				If mlName.Name.Length > 25 Then
@@ -561,7 +582,7 @@ Public Class PrintLabels
 			' With no Name, the contact line becomes the Name and the contact fields are
 			' blanked, so it is not printed twice.
 			If strName.Length = 0 Then
-				strName = mlName.ContactTitle + " " + strContact
+				strName = strContact
 				'since Contact was bumped up to the name, set blanks
 				retMailingLabels.Add(New MailingLabel With {.Truncated = Truncated,
 									  .Name = strName,
@@ -572,7 +593,7 @@ Public Class PrintLabels
 					retMailingLabels.Add(New MailingLabel With {.Truncated = Truncated,
 										  .Name = strName,
 										  .MailingAddress = mlName.MailingAddress,
-										  .ContactTitle = mlName.ContactTitle, .ContactFirstName = strContact, .ContactLastName = mlName.ContactLastName})
+										  .ContactTitle = mlName.ContactTitle, .ContactFirstName = mlName.ContactFirstName, .ContactLastName = mlName.ContactLastName})
 				Else
 					retMailingLabels.Add(New MailingLabel With {.Truncated = Truncated,
 																.Name = strName,
