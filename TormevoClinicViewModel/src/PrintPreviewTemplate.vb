@@ -72,6 +72,8 @@ Public Class PrintPreviewTemplate : Inherits ViewModelBase
     Private Sub OnPrint(ByVal Param As Object)
         'create a dialog window to display the print dialog
         Dim printDialog As New PrintDialog
+        'show the dialog first so the page size reflects the chosen printer and paper
+        Dim confirmed As Boolean = printDialog.ShowDialog().GetValueOrDefault()
         'set the page height and width to that of the page size to be printed
         FlowDoc.PageHeight = printDialog.PrintableAreaHeight
         FlowDoc.PageWidth = printDialog.PrintableAreaWidth
@@ -92,7 +94,7 @@ Public Class PrintPreviewTemplate : Inherits ViewModelBase
         End If
         ' ShowDialog returns a nullable Boolean. Only an explicit confirmation prints, hides the
         ' popup and raises NotificationPrinted.
-        If printDialog.ShowDialog() = True Then
+        If confirmed Then
             printDialog.PrintDocument((CType(FlowDoc, IDocumentPaginatorSource)).DocumentPaginator, "A Flow Document")
             ShowPopup = False
             RaiseEvent NotificationPrinted()
