@@ -28,9 +28,9 @@ Public Class PrintedPage
             header.Append(PclCommands.PaperSize(PrinterPaperSize.Letter))
             header.Append(PclCommands.PrinterTray(Tray))
             header.Append(PclCommands.DocumentResolution(PrinterResolution.SixHundredDpi))
-            ' A macro is only considered when every instrument on the page shares one instrument
-            ' type, void ones included.
-            If PrintedInstruments.Select(Function(item) item.Instrument.InstrumentType).Distinct().Count() = 1 Then
+            ' A macro is only considered when every non-void instrument on the page shares one
+            ' instrument type.
+            If PrintedInstruments.Where(Function(item) item.IsVoid = False).Select(Function(item) item.Instrument.InstrumentType).Distinct().Count() = 1 Then
                 If Me.Job.MacroMappings IsNot Nothing AndAlso Me.Job.MacroMappings.Any() Then
                     Dim numberOfInstruments As Integer
 
