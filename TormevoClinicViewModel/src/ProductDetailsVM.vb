@@ -41,10 +41,21 @@ Public Class ProductDetailsVM : Implements INotifyPropertyChanged
         Set(value As Decimal)
             m_RebateAmount = value
             RaisePropertyChanged("RebateAmount")
+            RaisePropertyChanged("SubtotalRebate")
         End Set
     End Property
 
+    Private m_Cans As Decimal
     Public Property Cans As Decimal
+        Get
+            Return m_Cans
+        End Get
+        Set(value As Decimal)
+            m_Cans = value
+            RaisePropertyChanged("Cans")
+            RaisePropertyChanged("SubtotalRebate")
+        End Set
+    End Property
 
     Private m_EffectiveStartDate As Date
     Public Property EffectiveStartDate As Date
