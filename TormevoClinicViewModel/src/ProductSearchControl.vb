@@ -161,7 +161,7 @@ Public Class ProductSearchControl
             m_SelectedProduct = value
             ' IsAddButtonEnabled derives from this field, so it is notified here to keep the
             ' Add button in step with the selection.
-            RaisePropertyChanged("ProductSearchResult", "IsAddButtonEnabled")
+            RaisePropertyChanged("SelectedProductSearchResult", "IsAddButtonEnabled")
         End Set
     End Property
 
@@ -283,6 +283,7 @@ Public Class ProductSearchControl
             IsSelectButtonEnabled = True
             IsSearchResultsVisible = True
         Else
+            IsSelectButtonEnabled = False
             IsSearchResultsVisible = False
         End If
     End Sub
