@@ -91,7 +91,7 @@ Public Class ChangeRebateContractFormula : Inherits ViewModelBase
         End Get
         Set(ByVal value As ThreadSafeObservableCollection(Of RebateContract))
             m_PriorRebateContracts = value
-            Me.RaisePropertyChanged("OldRebateContracts")
+            Me.RaisePropertyChanged("PriorRebateContracts")
         End Set
     End Property
 
@@ -310,7 +310,11 @@ Public Class ChangeRebateContractFormula : Inherits ViewModelBase
         End If
 
         IsPageLoading = False
-        PostStatusMessage("Prescription(s) Updated")
+        If UpdateSuccess Then
+            PostStatusMessage("Prescription(s) Updated")
+        Else
+            PostStatusMessage("Prescription(s) Not Updated", StatusMessageTypeEnum.Warning)
+        End If
 
     End Sub
 
