@@ -148,6 +148,12 @@ Public Class RecordReserveorEncumbrance
                 m_ThreadedCommentsVM = New ThreadedComments(New CommentThread() With {.ID = TransactionDetails.Pretransaction.CommentThreadID.Value})
             End If
         End If
+        If m_ThreadedCommentsVM IsNot Nothing Then
+            ' Watch for pagedirty from comments
+            AddHandler m_ThreadedCommentsVM.CommentAdded, AddressOf NotifyThreadedCommentsUpdated
+            AddHandler m_ThreadedCommentsVM.CommentEdited, AddressOf NotifyThreadedCommentsUpdated
+            AddHandler m_ThreadedCommentsVM.CommentDeleted, AddressOf NotifyThreadedCommentsUpdated
+        End If
 
         Dim lvlInfo As LevelInfo = LevelInfo.GetLevelInfoByID(TransactionDetails.Pretransaction.LevelInfoID)
         Dim newAuditDetails As AuditDetails
@@ -422,6 +428,7 @@ Public Class RecordReserveorEncumbrance
                     ' transactions. With no matches the screen closes; with matches it stays
                     ' open to show them.
                     lstSATransactions = StateAccountingTransaction.GetStateAccountingTransactionByAccountingString(TrackingNumber)
+                    Me.TransactionGrid.Clear()
                     If lstSATransactions IsNot Nothing AndAlso lstSATransactions.Count <> 0 Then
                         For Each Trans As StateAccountingTransaction In lstSATransactions
                             Me.TransactionGrid.Add(Trans)
@@ -465,6 +472,7 @@ Public Class RecordReserveorEncumbrance
                     PostStatusMessage(StringTable.Finance.ReservesAndEncumbrances.InformationMessages.EncumbranceSavedSuccess)
                     Dim lstSATransactions As List(Of StateAccountingTransaction)
                     lstSATransactions = StateAccountingTransaction.GetStateAccountingTransactionByAccountingString(TrackingNumber)
+                    Me.TransactionGrid.Clear()
                     If lstSATransactions IsNot Nothing AndAlso lstSATransactions.Count <> 0 Then
                         For Each Trans As StateAccountingTransaction In lstSATransactions
                             Me.TransactionGrid.Add(Trans)
