@@ -27,6 +27,8 @@ Public Class WICTask
         MyBase.InitializeNavigationProperties()
         If ReferanceItem.WICTaskType IsNot Nothing Then
             Me.WicTaskType = New WICTaskType(ReferanceItem.WICTaskType)
+        Else
+            Me.WicTaskType = Nothing
         End If
 
         ' AppUser takes precedence over AppStaff. With neither present, both name fields stay
@@ -37,7 +39,9 @@ Public Class WICTask
         ElseIf ReferanceItem.AppStaff IsNot Nothing Then
             m_TaskedAppUserFirstName = ReferanceItem.AppStaff.Person.FirstName
             m_TaskedAppUserLastName = ReferanceItem.AppStaff.Person.LastName
-
+        Else
+            m_TaskedAppUserFirstName = Nothing
+            m_TaskedAppUserLastName = Nothing
         End If
     End Sub
 
