@@ -74,12 +74,19 @@ Public Class ReferralContactDetail
 
     Public Property NotificationDate() As String
         Get
-            ' Read back as MM/dd/yyyy. Text that CDate cannot parse throws
-            ' InvalidCastException, and the model keeps its old date.
-            Return m_ReferralContactDetail.NotificationDate.ToString("MM/dd/yyyy")
+            ' Read back as MM/dd/yyyy in the invariant culture and parsed in that form first.
+            ' Other text that CDate cannot parse throws InvalidCastException, and the model
+            ' keeps its old date.
+            Return m_ReferralContactDetail.NotificationDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         End Get
         Set(ByVal value As String)
-            m_ReferralContactDetail.NotificationDate = CDate(value)
+            Dim parsed As Date
+            If Date.TryParseExact(value, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture,
+                                  System.Globalization.DateTimeStyles.None, parsed) Then
+                m_ReferralContactDetail.NotificationDate = parsed
+            Else
+                m_ReferralContactDetail.NotificationDate = CDate(value)
+            End If
             RaisePropertyChanged("NotificationDate")
             PageIsDirty = True
         End Set
