@@ -181,13 +181,11 @@ Public Class ReferralContactMapPopup
             ' individual.
             Dim actinglo As String = Family.PhysicalAddress.Latitude.ToString() & "$" & Family.PhysicalAddress.Longitude.ToString() & "$" & Family.LivingIndividuals(0).FullName & "$" & Family.PhysicalAddress.GetFullAddress().ToString()
             m_Locations.Add(actinglo)
-        Else
-            Dim doc As XDocument = Model.GeoCoder.GetGeocodeData(Family.PhysicalAddress.GetFullAddress().ToString())
         End If
 
 
         For Each item In OrgResults
-            If item.IsSelected Then
+            If item.IsSelected AndAlso item.PhysicalAddress IsNot Nothing Then
                 If item.PhysicalAddress IsNot Nothing Then
 
 
@@ -241,7 +239,7 @@ Public Class ReferralContactMapPopup
 
 
         For Each item In OrgResults
-            If item.IsSelected Then
+            If item.IsSelected AndAlso item.PhysicalAddress IsNot Nothing Then
                 If item.PhysicalAddress IsNot Nothing Then
 
 
