@@ -12,6 +12,7 @@ Public Class RegionalAreaAuthorizationTimeframe
     Private m_RegionalArea As Tormevo.Model.RegionalArea
     Private m_ClinicID As Integer
     Private m_AssociationID As Integer
+    Private m_RegionalAreaID As Integer
 #End Region
 
 #Region " Constructors "
@@ -30,8 +31,7 @@ Public Class RegionalAreaAuthorizationTimeframe
             ' An association with no end date shows an empty end date.
             m_EndDate = String.Empty
         End If
-        ' With an area ID of zero or below, the name and area stay Nothing, and reading
-        ' RegionalAreaID then fails.
+        ' With an area ID of zero or below, the name and area stay Nothing.
         If RegionalAreaToClinicAssociation.RegionalAreaID > 0 Then
             ' Each row makes its own lookup of the regional area.
             Dim RegionalArea As Tormevo.Model.RegionalArea = Tormevo.Model.RegionalArea.GetRegionalArea(RegionalAreaToClinicAssociation.RegionalAreaID)
@@ -40,6 +40,7 @@ Public Class RegionalAreaAuthorizationTimeframe
         End If
         m_AssociationID = RegionalAreaToClinicAssociation.ID
         m_ClinicID = RegionalAreaToClinicAssociation.ClinicID
+        m_RegionalAreaID = RegionalAreaToClinicAssociation.RegionalAreaID
     End Sub
 
 #End Region
@@ -96,7 +97,7 @@ Public Class RegionalAreaAuthorizationTimeframe
 
     Public ReadOnly Property RegionalAreaID As Integer
         Get
-            Return m_RegionalArea.ID
+            Return m_RegionalAreaID
         End Get
     End Property
 #End Region
