@@ -296,6 +296,7 @@ Public Class ReportsMainMenu
 
 
     Private Sub ReportsDoubleClick(ByVal e As Object)
+        If Me.m_SelectedReport Is Nothing Then Return
         Me.ShowReportsWindow()
     End Sub
 
