@@ -174,7 +174,7 @@ Public Class ReportsMaintenance
         Set(ByVal value As ReportType)
             ' Change is detected by ID, so a different instance with the same ID does not mark the
             ' page dirty.
-            If (Not value.ID = m_SelectedReportType.ID) Then
+            If (value IsNot m_SelectedReportType AndAlso (value Is Nothing OrElse m_SelectedReportType Is Nothing OrElse Not value.ID = m_SelectedReportType.ID)) Then
                 m_SelectedReportType = value
                 Validate("SelectedReportType")
                 PageIsDirty = True
@@ -699,11 +699,10 @@ Public Class ReportsMaintenance
                                Sub(Args As MessageBoxButtonPressedEventArgs)
                                    If (Args.Result = MessageBoxResult.Yes) Then
                                        ClearAllValidationErrors()
-                                       ' Clearing the previous report means that if the user
-                                       ' declines again, the selection reverts to nothing rather
-                                       ' than to an earlier report.
+                                       ' The previous report is cleared and the selected report's
+                                       ' values are reloaded without asking again.
                                        m_PreviousSelectedReport = Nothing
-                                       OnSelectedReportChanged()
+                                       ChangeSelectedReport()
                                    End If
 
                                End Sub, True)
@@ -777,11 +776,11 @@ Public Class ReportsMaintenance
                     AppPerms.AppPermissionTypeID = 5 '5 is for reports
                     Dim Perms = DataServicesFactory.GetSecurityDataservice().GetAllAppPermissionsAndSystemTasks()
                     ' Each category gets its own block of permission codes. Base = (module code ×
-                    ' 10 + 6) × 1000. For module code 3 that is 36000, and the search covers 36001
-                    ' to 36998. The bounds are exclusive, so 36000 and 36999 themselves are never
-                    ' found.
+                    ' 10 + 6) × 1000. For module code 3 that is 36000, and the search covers 36000
+                    ' to 36998. The lower bound is inclusive and the upper bound exclusive, so
+                    ' 36000 is found and 36999 is not.
                     Dim pr = (From _apperm In Perms
-                              Where _apperm.AppPermissionCode > ((Int(AppPermissionModuleCode) * 10) + 6) * 1000 And
+                              Where _apperm.AppPermissionCode >= ((Int(AppPermissionModuleCode) * 10) + 6) * 1000 And
                                   _apperm.AppPermissionCode < (((Int(AppPermissionModuleCode) * 10) + 6) * 1000) + 999
                               Order By _apperm.AppPermissionCode
                               Select _apperm.AppPermissionCode).LastOrDefault()
