@@ -43,7 +43,7 @@ Public NotInheritable Class RequiredIntegerRange
 
             ' Both bounds are inclusive.
             If (_min.HasValue AndAlso val < _min.Value) OrElse (_max.HasValue AndAlso val > _max.Value) Then
-                Return String.Format(CultureInfo.CurrentUICulture, "{0} must be between {1} and {2}.", name, Minimum, Maximum)
+                Return String.Format(CultureInfo.CurrentUICulture, "{0} must be between {1} and {2}.", name, _min.GetValueOrDefault(Integer.MinValue), _max.GetValueOrDefault(Integer.MaxValue))
             End If
         Else
             Return String.Format(CultureInfo.CurrentUICulture, "{0} must be a valid integer", name)
