@@ -81,13 +81,7 @@ Public Class RescheduleAppointmentsInMass
             ' Old proposals are cleared before the new search starts. None from the previous staff
             ' choice remain on screen while it runs.
             AppointmentsToReSchedule.Clear()
-            StartAsynchronousTasksWithCallBack(
-           {
-           Sub()
-               OnRescheduleInMass(Nothing)
-           End Sub
-           },
-           AddressOf ClearIsReScheduleInMassLoading)
+            OnRescheduleInMass(Nothing)
             RaisePropertyChanged("UseSameStaff")
         End Set
     End Property
@@ -278,7 +272,7 @@ Public Class RescheduleAppointmentsInMass
         Dim ReSchedulePrintDocument As System.Windows.Documents.FlowDocument = New System.Windows.Documents.FlowDocument()
         Dim ReScheduleDocumentTitle As System.Windows.Documents.Paragraph = New System.Windows.Documents.Paragraph()
         ReScheduleDocumentTitle.FontSize = 18
-        ReScheduleDocumentTitle.TextAlignment = 1 '1 = Center  
+        ReScheduleDocumentTitle.TextAlignment = System.Windows.TextAlignment.Center
         ReScheduleDocumentTitle.TextDecorations = System.Windows.TextDecorations.Underline
         ReScheduleDocumentTitle.Inlines.Add(New System.Windows.Documents.Bold(New System.Windows.Documents.Run("Rescheduled Appointments")))
         ReSchedulePrintDocument.Blocks.Add(ReScheduleDocumentTitle)
@@ -286,7 +280,7 @@ Public Class RescheduleAppointmentsInMass
         If AppointmentRescheduleReason IsNot Nothing Then
             ReScheduleDocumentTitle = New System.Windows.Documents.Paragraph()
             ReScheduleDocumentTitle.FontSize = 16
-            ReScheduleDocumentTitle.TextAlignment = 1 '1 = Center  
+            ReScheduleDocumentTitle.TextAlignment = System.Windows.TextAlignment.Center
             ReScheduleDocumentTitle.Inlines.Add(New System.Windows.Documents.Bold(New System.Windows.Documents.Run("Rescheduled Reason: " & AppointmentRescheduleReason.Name)))
             ReSchedulePrintDocument.Blocks.Add(ReScheduleDocumentTitle)
         End If
@@ -301,7 +295,7 @@ Public Class RescheduleAppointmentsInMass
         ' The column spans in every row total 18. The family rows use 2+5+5+3+3, the participant
         ' rows 1+3+7+7, and the date rows 1+1+8+8.
         Dim NumOfColumns = 18
-        For i = 0 To NumOfColumns
+        For i = 0 To NumOfColumns - 1
             FamilyParticipantAppointmentDetailTable.Columns.Add(New System.Windows.Documents.TableColumn)
         Next
 
@@ -837,10 +831,10 @@ Public Class RescheduleAppointmentsInMass
                 ' or a missing comment therefore skips this block, and no empty comment is saved.
                 If rescheduleInMassAppointment.RescheduledDate <> String.Empty AndAlso m_PCommentText <> String.Empty Then
                     rescheduleInMassAppointment.ThreadedCommentsVM.CommentItems.Add(New CommentItem With {.CommentText = m_PCommentText, .IsActive = True})
-                    rescheduleInMassAppointment.ThreadedCommentsVM.SaveCommentThread(False)
+                    Dim isCommentThreadSaved = rescheduleInMassAppointment.ThreadedCommentsVM.SaveCommentThread(False)
                     ' The thread ID is copied to the appointment model only when the save reports
                     ' success.
-                    If rescheduleInMassAppointment.ThreadedCommentsVM.SaveCommentThread(False) Then
+                    If isCommentThreadSaved Then
                         rescheduleInMassAppointment.AppointmentModel.CommentThreadID = rescheduleInMassAppointment.ThreadedCommentsVM.CommentThreadID
                         rescheduleInMassAppointment.AppointmentModel.AddOrUpdateCommentID(rescheduleInMassAppointment.ThreadedCommentsVM.CommentThreadID)
                     End If
@@ -947,7 +941,7 @@ Public Class RescheduleAppointmentsInMass
     End Function
 
     ''' <summary>
-    ''' Passed as the completion callback of both background searches to clear the loading flag.
+    ''' Passed as the completion callback of the background search to clear the loading flag.
     ''' </summary>
     Private Sub ClearIsReScheduleInMassLoading()
         IsReScheduleInMassLoading = False
