@@ -410,7 +410,7 @@ Public Class ReserveProductItem
         Select Case e.Result
             Case MessageBoxResult.Ok
                 ' Only the displayed collection changes. m_CheckedProductItems still holds the
-                ' item, and Validate iterates that dictionary.
+                ' item, but Validate iterates the displayed collection.
                 If m_ProductItemTobeDeleted IsNot Nothing Then
                     'remove deleted inventory item
                     m_CheckedProductItemsToBeReserved.Remove(m_ProductItemTobeDeleted)
@@ -446,9 +446,9 @@ Public Class ReserveProductItem
             ' Uses the warehouse fixed in Initialize; every item is reserved from it.
             Dim Warehouse As Warehouse = Warehouse.GetWarehouse(m_CurrentWarehouseID)
 
-            ' Overwritten on each pass, so the success check below reflects only the last item
-            ' reserved.
+            ' Overwritten on each pass; AllReserved records whether every item was reserved.
             Dim ReservedInventoryTransaction As InventoryTransaction = Nothing
+            Dim AllReserved As Boolean = True
             For Each productItem As ProductInventoryItemSearchResult In CheckedProductItemsToBeReserved
                 ' A missing quantity is sent as 0.
                 Dim QuantityToModify As Integer = If(productItem.QuantityToModify.HasValue, productItem.QuantityToModify.Value, 0)
@@ -460,10 +460,11 @@ Public Class ReserveProductItem
                 ReservedInventoryTransaction = Warehouse.ReserveItemFromInventory(productItem.ItemID, QuantityToModify,
                                                                                     SelectedFamilyID, ThreadedCommentsVM.CommentThreadID,
                                                                                                                          ModifyInventorySerializedItem)
+                If ReservedInventoryTransaction Is Nothing OrElse ReservedInventoryTransaction.ID <= 0 Then AllReserved = False
             Next
 
             'If everything went ok, then publish navigate back
-            If ReservedInventoryTransaction IsNot Nothing AndAlso ReservedInventoryTransaction.ID > 0 Then
+            If AllReserved AndAlso ReservedInventoryTransaction IsNot Nothing AndAlso ReservedInventoryTransaction.ID > 0 Then
                 PostStatusMessage(StringTable.ProductInventory.InformationalMessages.ReserveSuccess)
 
                 ' Raised before navigating back so the flag is set when the search page
@@ -553,7 +554,7 @@ Public Class ReserveProductItem
             If Me.SelectedFamilyID = 0 Then
                 AddValidationError(PropertyName.ToString, StringTable.ProductInventory.ValidationErrorMessages.ReserveFamilyRequired, MessageType.Erratum)
 
-            ElseIf (m_CheckedProductItems Is Nothing) OrElse (m_CheckedProductItems.Count = 0) Then
+            ElseIf (m_CheckedProductItemsToBeReserved Is Nothing) OrElse (m_CheckedProductItemsToBeReserved.Count = 0) Then
                 AddValidationError(PropertyName.ToString, StringTable.ProductInventory.ValidationErrorMessages.ReserveProductItemsRequired, MessageType.Erratum)
 
             ElseIf (Me.ExpectedReturnDate.HasValue AndAlso (Me.ExpectedReturnDate < TormevoDate.Today)) Then
@@ -561,16 +562,16 @@ Public Class ReserveProductItem
 
             Else
                 'check if the quantity to modify is less than the available quantity OR 0 
-                For Each pii As KeyValuePair(Of String, ProductInventoryItemSearchResult) In m_CheckedProductItems
+                For Each pii As ProductInventoryItemSearchResult In m_CheckedProductItemsToBeReserved
                     ' Each item adds at most one error; the quantity checks take precedence
                     ' over the breast pump check.
-                    If (pii.Value.QuantityToModify <= 0) Then
+                    If (pii.QuantityToModify <= 0) Then
                         AddValidationError(PropertyName.ToString, StringTable.ProductInventory.ValidationErrorMessages.ReserveCountGreaterThanZero, MessageType.Erratum)
 
-                    ElseIf (pii.Value.QuantityToModify > pii.Value.InventoryStatusQuantity) Then
+                    ElseIf (pii.QuantityToModify > pii.InventoryStatusQuantity) Then
                         AddValidationError(PropertyName.ToString, StringTable.ProductInventory.ValidationErrorMessages.ReserveCountLessAvailable, MessageType.Erratum)
 
-                    ElseIf (pii.Value.ProductModel.ProductType.IsBreastPump OrElse pii.Value.ProductModel.ProductType.IsBreastPumpSupplies) Then
+                    ElseIf (pii.ProductModel.ProductType.IsBreastPump OrElse pii.ProductModel.ProductType.IsBreastPumpSupplies) Then
                         AddValidationError(PropertyName.ToString, StringTable.ProductInventory.ValidationErrorMessages.BreastPumpError, MessageType.Erratum)
 
                     End If
