@@ -238,9 +238,9 @@ Public Class ReturnedFormulaJournalTransaction
                     m_IssuedSubCategory = (Model.Item.GetItem(ITD.ItemID)).Name
                 End If
             End If
-            ' Replaces rather than adds to the count from issued benefits. For example, 8 cans on
-            ' benefits plus 3 from inventory shows "3 Cans".
-            IssuedCanNumber = ITD.Quantity
+            ' Adds to the count from issued benefits. For example, 8 cans on
+            ' benefits plus 3 from inventory shows "11 Cans".
+            IssuedCanNumber = IssuedCanNumber + ITD.Quantity
             m_IssuedFromInventory = ITD.Quantity.ToString() + " Cans"
         End If
 
