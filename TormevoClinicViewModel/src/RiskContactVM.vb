@@ -247,7 +247,7 @@ Public Class RiskContactVM
                 errors = errors.Concat(ARCD.ValidationErrors)
             Next
 
-            For Each ARCD In AssignedRiskContactDetailsList
+            For Each ARCD In AvailableRiskContactDetailsList.Except(AssignedRiskContactDetailsList)
                 errors = errors.Concat(ARCD.ValidationErrors)
             Next
 
@@ -735,7 +735,7 @@ Public Class RiskContactVM
         If e.Result = MessageBoxResult.Yes Then
 
             Dim defrd As RiskContactDetailVM = AssignedRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault()
-            Dim avfrd As RiskContactDetailVM = AssignedRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault()
+            Dim avfrd As RiskContactDetailVM = If(AvailableRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault(), defrd)
             If defrd IsNot Nothing Then
                 If avfrd IsNot Nothing Then
                     avfrd.IsSelected = False
@@ -935,8 +935,8 @@ Public Class RiskContactVM
             Next
         End If
 
-        ' Only the temporary list is sorted; the merged list is assigned in insertion order.
-        SortByRiskType(AssignedRCDListTemp)
+        ' The merged list is sorted before it is assigned.
+        SortByRiskType(AvaiableRFList)
         AssignedRiskContactDetailsList = AvaiableRFList
 
         If AssignedRiskContactDetailsList IsNot Nothing AndAlso AssignedRiskContactDetailsList.Count > 0 Then
