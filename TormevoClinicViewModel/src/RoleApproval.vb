@@ -348,7 +348,7 @@ Public Class RoleApproval
             ' those in Roles.
             Dim FoundRole = SelectedRoles.Where(Function(_Role) _Role.ID = Role.ID).FirstOrDefault
             If FoundRole IsNot Nothing Then
-                SelectedRoles.Remove(Role)
+                SelectedRoles.Remove(FoundRole)
             End If
         Next
     End Sub
@@ -378,7 +378,7 @@ Public Class RoleApproval
         For Each Location In Locals
             Dim FoundLocation As LocalAgency = SelectedLocals.Where(Function(_Agency) _Agency.ID = Location.ID).FirstOrDefault()
             If FoundLocation IsNot Nothing Then
-                SelectedLocals.Remove(Location)
+                SelectedLocals.Remove(FoundLocation)
             End If
         Next
     End Sub
@@ -411,7 +411,7 @@ Public Class RoleApproval
         For Each ClinicItem In Clinics
             Dim FoundClinic = SelectedClinics.Where(Function(_Clinic) _Clinic.ID = ClinicItem.ID).FirstOrDefault
             If FoundClinic IsNot Nothing Then
-                SelectedClinics.Remove(ClinicItem)
+                SelectedClinics.Remove(FoundClinic)
             End If
         Next
     End Sub
