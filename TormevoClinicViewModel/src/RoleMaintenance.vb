@@ -191,9 +191,9 @@ Public Class RoleMaintenance
             objRole.IsStateRole = SelectedRole.IsStateRole
             objRole.Name = SelectedRole.Name
             Dim blnDeleteResult As Boolean = objRole.DeleteAppRole
-            Roles.Remove(SelectedRole)
 
             If blnDeleteResult Then
+                Roles.Remove(SelectedRole)
                 PostStatusMessage(String.Format(StringTable.RoleMaintenance.InformationalMessages.DeleteSuccess,
                                              objRole.Name),
                               StatusMessageTypeEnum.Informational)
