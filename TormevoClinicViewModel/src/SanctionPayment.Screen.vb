@@ -2,6 +2,7 @@ Option Explicit On
 
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
+Imports System.Threading
 Imports System.Windows.Input
 
 Imports Tormevo.Clinic.ViewModel.Events
@@ -18,6 +19,7 @@ Public Class SanctionPayment
 
 #Region "Class Variables"
   Private m_MessageBoxVM As New MessageBoxVM
+  Private m_PendingLoads As Integer
 #End Region
 
 #Region "Properties"
@@ -27,14 +29,14 @@ Public Class SanctionPayment
   ''' </summary>
   Friend Shared Property SanctionContext As Sanction.SanctionType
 
-  Private Property SanctionDetailList As List(Of SanctionDetail)
-  Private Property PaymentDetailList As List(Of PaymentDetail)
+  Private Property SanctionDetailList As New List(Of SanctionDetail)
+  Private Property PaymentDetailList As New List(Of PaymentDetail)
 
   Public Sub New()
     MyBase.New()
     MessageBoxVM = m_MessageBoxVM
-    ' This loads both grids immediately. SanctionDetailList and PaymentDetailList stay Nothing
-    ' until the first PageUpdated, and ReadOnlyCollection rejects a Nothing list.
+    ' This loads both grids immediately. SanctionDetailList and PaymentDetailList stay empty
+    ' until the first PageUpdated fills them.
     InitializePagingControllers()
     HelpLink = Help.Manage_Participant_Collections
   End Sub
@@ -192,7 +194,7 @@ Public Class SanctionPayment
 
   Private ReadOnly Property LinkPaymentIsEnabled As Boolean
     Get
-      Return Not PageIsReadOnly AndAlso SanctionDetails.Any(Function(o) o.IsSelected) AndAlso PaymentDetails.Any(Function(o) o.IsSelected)
+      Return Not PageIsReadOnly AndAlso SanctionDetails.Where(Function(o) o.IsSelected).Count() = 1 AndAlso PaymentDetails.Where(Function(o) o.IsSelected).Count() = 1
     End Get
   End Property
   Private ReadOnly Property AdjustSanctionIsEnabled As Boolean
@@ -244,6 +246,7 @@ Public Class SanctionPayment
     ' Any filter change goes back to page 1, so an earlier page number cannot point past the new
     ' result set.
     SanctionPagingController.PageNumber = 1
+    Interlocked.Increment(m_PendingLoads)
     IsPageLoading = True
 
     StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)() {
@@ -258,11 +261,12 @@ Public Class SanctionPayment
                                 SanctionPagingController.Filter = CreateSanctionFilter()
                                 SanctionPagingController.UpdatePage()
                               End Sub)
-    ' Both grids share IsPageLoading, so whichever load finishes first clears it.
-    IsPageLoading = False
+    ' Both grids share IsPageLoading, so it clears only when the last pending load finishes.
+    If Interlocked.Decrement(m_PendingLoads) = 0 Then IsPageLoading = False
   End Sub
   Private Sub LoadFilteredPayments()
     PaymentPagingController.PageNumber = 1
+    Interlocked.Increment(m_PendingLoads)
     IsPageLoading = True
 
     StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)() {
@@ -275,7 +279,7 @@ Public Class SanctionPayment
                                 PaymentPagingController.Filter = CreateTransactionFilter()
                                 PaymentPagingController.UpdatePage()
                               End Sub)
-    IsPageLoading = False
+    If Interlocked.Decrement(m_PendingLoads) = 0 Then IsPageLoading = False
   End Sub
 
   Private Sub OnSanctionPageUpdated(page As IEnumerable)
