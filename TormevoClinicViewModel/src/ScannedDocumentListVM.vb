@@ -268,7 +268,6 @@ Public Class ScannedDocumentListVM
       End If
     Else
       HasDocuments = True
-      PageIsDirty = True
     End If
   End Sub
 
