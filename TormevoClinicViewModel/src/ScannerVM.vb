@@ -803,9 +803,9 @@ Public Class ScannerVM
 
         ' Errors are cleared first so stale ones can't block the save. Because of
         ' short-circuiting, the page-count check runs only when the title is valid and
-        ' CanViewPages is True, and CanViewPages is also False while the viewer is hidden.
+        ' the page list exists.
         If ValidateProperties("Title") AndAlso
-           CanViewPages AndAlso
+           ScanPages IsNot Nothing AndAlso
            ValidateProperties("ScannedDocument") Then
 
             With m_ScannedDocument
@@ -971,16 +971,17 @@ Public Class ScannerVM
 
         If browseResult = System.Windows.Forms.DialogResult.OK Then
             Dim pdfFile As IO.FileInfo = New IO.FileInfo(ofdDialog.FileName)
-            ' The configured value is compared directly with the file length in bytes; when it
-            ' isn't set, Integer.MaxValue (2,147,483,647) applies. Display figures divide by 1000,
-            ' so 2,500,000 shows as "2,500.00".
-            Dim maxFileSizeInBytes As Integer = Tormevo.Model.SystemConfiguration.Current.MaxPDFFileSizeKB.GetValueOrDefault(Integer.MaxValue)
-            Dim maxFileSizeInKb As String = (maxFileSizeInBytes / 1000).ToString("N2")
+            ' The configured value in KB is converted to bytes (1000 per KB) before it is compared
+            ' with the file length; when it isn't set, Integer.MaxValue KB applies. Display figures
+            ' are in MB, as the message says, so 2,500 KB shows as "2.50".
+            Dim maxFileSizeKBValue As Long = Tormevo.Model.SystemConfiguration.Current.MaxPDFFileSizeKB.GetValueOrDefault(Integer.MaxValue)
+            Dim maxFileSizeInBytes As Long = maxFileSizeKBValue * 1000L
+            Dim maxFileSizeInKb As String = (maxFileSizeKBValue / 1000).ToString("N2")
 
             If pdfFile.Length > maxFileSizeInBytes Then
-                ' Decimal division gives the displayed size to two places, e.g. 1,234,567 bytes
-                ' gives "1,234.57".
-                Dim fileLengthStr As String = (New Decimal(pdfFile.Length) / 1000D).ToString("N2")
+                ' Decimal division gives the displayed size in MB to two places, e.g. 1,234,567
+                ' bytes gives "1.23".
+                Dim fileLengthStr As String = (New Decimal(pdfFile.Length) / 1000000D).ToString("N2")
                 Dim msg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, fileLengthStr, maxFileSizeInKb)
 
                 ' An oversize file is only reported; nothing is added, and the pages cleared above
@@ -990,11 +991,7 @@ Public Class ScannerVM
             End If
 
             Me.PDFFileName = System.IO.Path.GetFileName(ofdDialog.FileName)
-
-            ' add this page into list of pages (stores it in memory)
-            Dim PDFScannedPage As New TwainScanPage()
-            PDFScannedPage.LocalFileLocation = ofdDialog.FileName
-            Me.ScanPages.Add(PDFScannedPage)
+            Me.PDFFileNameAndPath = ofdDialog.FileName
 
             ' add page to pages list 
             AddScanPage(ofdDialog.FileName, Nothing)
@@ -1076,8 +1073,8 @@ Public Class ScannerVM
     End Sub
 
     ''' <summary>
-    ''' Deletes every current page's files from disk and resets the PDF name and the viewer. Used by
-    ''' browsing and by cancel.
+    ''' Deletes every current page's files from disk, except a picked PDF, and resets the PDF name
+    ''' and the viewer. Used by browsing and by cancel.
     ''' </summary>
     Public Sub ClearPDFUploadObj()
 
@@ -1085,6 +1082,7 @@ Public Class ScannerVM
         UpdateEditFlags()
 
         PDFFileName = String.Empty
+        PDFFileNameAndPath = String.Empty
         HideImageViewer = True
     End Sub
     ''' <summary>
@@ -1142,7 +1140,8 @@ Public Class ScannerVM
             'finally, delete disk files
             For Each page In Pages
                 Try
-                    If System.IO.File.Exists(page.LocalFileLocation) Then
+                    If System.IO.File.Exists(page.LocalFileLocation) AndAlso
+                       Not Object.Equals(page.LocalFileLocation, PDFFileNameAndPath) Then
                         System.IO.File.Delete(page.LocalFileLocation)
                     End If
                 Catch
