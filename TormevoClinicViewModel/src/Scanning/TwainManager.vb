@@ -1036,6 +1036,7 @@ Namespace Scanning
         ''' <remarks></remarks>
         Private Sub OnImageScanned(ByVal hDIB As Integer)
 
+            Try
             ' Convert the supplied device independant bitmap pointer to a byte array
             Dim ScanBytes() As Byte = Me.DIB_GetAsFormat(hDIB, 0)
             ' The format 0 requested above is TwainFileFormat.TIFF, which can hold several pages;
@@ -1123,19 +1124,22 @@ Namespace Scanning
 
                         ' Free the memory
                         Erase ScanBytes
-                        ' This Finally runs even when decoding or a subscriber throws, so the DIB
+                        ' The outer Finally runs even when decoding or a subscriber throws, so the DIB
                         ' is released before the exception reaches the scan loop, whose Catch then
                         ' shuts the device down completely.
                         ScanBytes = Nothing
-
-                        ' Implicitly canceled
-                        Me.DIB_Free(hDIB)
 
                     End Try
 
                 End If
 
             End If
+            Finally
+
+                ' Implicitly canceled
+                Me.DIB_Free(hDIB)
+
+            End Try
         End Sub
 
         ''' <summary>
@@ -1307,6 +1311,7 @@ Namespace Scanning
                     If Not Me.IsFeederLoaded() Then
 
                         ' Stop scanning
+                        Me.SetDeviceState(Scanning.TwainManager.TwainDeviceState.ManagerOpen)
                         Return TwainResult.NoPagesFound
 
                     End If
@@ -1364,8 +1369,8 @@ Namespace Scanning
 
                 Else
 
-                    ' The source did not open. The NoPagesFound return above also leaves before
-                    ' the step down to ManagerOpen, so an empty feeder leaves the source open.
+                    ' The source did not open. The NoPagesFound return above steps down to
+                    ' ManagerOpen first, so an empty feeder does not leave the source open.
                     Return TwainResult.DeviceOffline
 
                 End If
@@ -2461,9 +2466,6 @@ Namespace Scanning
                     ' CInt raises OverflowException for a value above Integer.MaxValue when
                     ' overflow checks are on, the Visual Basic default.
                     DefaultSource.SupportedGroups = CInt(idts.SupportedGroups)
-
-                    ' Release the memory referenced by the identity id
-                    Marshal.FreeHGlobal(New IntPtr(idts.Id))
 
                     ' Return the source driver
                     Return DefaultSource
