@@ -139,6 +139,7 @@ Public Class ScanningDialogsControlVM
         ' is posted, and neither callback ever fires.
         If m_ScannerVMObj.Scan() Then
             ' Attach to the event from ScannerVM
+            ScannerSaveButtonPressedEvent = Nothing
             RemoveHandler Me.ScannerSaveButtonPressed, callback
             AddHandler Me.ScannerSaveButtonPressed, callback
 
@@ -146,6 +147,7 @@ Public Class ScanningDialogsControlVM
             AddHandler Me.m_ScannerVMObj.SaveButtonPressed, AddressOf Me.OnGenericScannerSaveButtonRequest
 
             ' The cancel callback is optional. CancelButtonPressed is shared by both dialogs.
+            CancelButtonPressedEvent = Nothing
             If cancelCallBack IsNot Nothing Then
                 RemoveHandler Me.CancelButtonPressed, cancelCallBack
                 AddHandler Me.CancelButtonPressed, cancelCallBack
@@ -175,12 +177,14 @@ Public Class ScanningDialogsControlVM
         ScannedDocumentListVMObj.ShowPopup = True
 
         ' Attach to the event from ScannedDocumentList
+        ScannedDocumentListSaveButtonPressedEvent = Nothing
         RemoveHandler Me.ScannedDocumentListSaveButtonPressed, callback
         AddHandler Me.ScannedDocumentListSaveButtonPressed, callback
 
         RemoveHandler Me.ScannedDocumentListVMObj.SaveButtonPressed, AddressOf Me.OnGenericScannedDocumentListSaveButtonRequest
         AddHandler Me.ScannedDocumentListVMObj.SaveButtonPressed, AddressOf Me.OnGenericScannedDocumentListSaveButtonRequest
 
+        CancelButtonPressedEvent = Nothing
         If cancelCallBack IsNot Nothing Then
             RemoveHandler Me.CancelButtonPressed, cancelCallBack
             AddHandler Me.CancelButtonPressed, cancelCallBack
