@@ -127,8 +127,8 @@ Public Class SearchApprovedFoodVM
 	Private Sub OnSearch(NavigateTo As Object)
 		' The search runs as a background task. OnThreadedSearch clears IsPageLoading when it
 		' finishes.
-		StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)() {New Tuple(Of Action(Of Object), Object)(AddressOf OnThreadedSearch, NavigateTo)})
 		IsPageLoading = True
+		StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)() {New Tuple(Of Action(Of Object), Object)(AddressOf OnThreadedSearch, NavigateTo)})
 	End Sub
 
 	''' <summary>
