@@ -192,12 +192,18 @@ Public Class SearchFundAllocation
                             ' With no versions, Versions is left as an empty dictionary rather
                             ' than Nothing, and the grid is cleared.
                             FundAllocationDetails = Nothing
+                            Me.AuditDetails = Nothing
+                            m_SelectedVersion = 0
+                            RaisePropertyChanged("SelectedVersion")
                         End If
                     Else
                         ' Without a fund or fiscal year, both the version list and the grid
                         ' are cleared.
                         Versions = Nothing
                         FundAllocationDetails = Nothing
+                        Me.AuditDetails = Nothing
+                        m_SelectedVersion = 0
+                        RaisePropertyChanged("SelectedVersion")
                     End If
                     IsPageLoading = False
                 End Sub
