@@ -156,7 +156,7 @@ Public Class SelectClinicVM : Inherits ViewModelBase
                 HasLocalAgencyLevelAccess = False
                 HasClinicLevelAccess = False
 
-                RaisePropertyChanged("Clinics")
+                RaisePropertyChanged("Clinics", "CheckedInOutClinics", "ControlWidth", "ShowDisconnectedExpander")
                 RaisePropertyChanged("SelectedClinic")
             End If
             RaisePropertyChanged("SelectedStateAgency", "SelectedLocalAgency", "LocalAgencies")
