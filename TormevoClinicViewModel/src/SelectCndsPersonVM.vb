@@ -243,7 +243,7 @@ Public Class SelectCndsPersonVM
     ''' is linked directly; otherwise the duplicate and merge checks run first.
     ''' </summary>
     Private Sub SelectCndsPerson(ByVal e As MessageBoxButtonPressedEventArgs)
-        If e.Result = MessageBoxResult.Ok Then
+        If e.Result = MessageBoxResult.Ok AndAlso SelectedCndsPerson IsNot Nothing Then
             Dim participantIDForExistingPerson As String = Family.GetIndividualParticipantIDByID(CurrentIndividual.ID)
 
             ' Compare both CNDS ID before merging
