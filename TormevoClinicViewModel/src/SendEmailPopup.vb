@@ -194,8 +194,8 @@ Public Class SendEmailPopup
 
         ' Replacements are literal and depend on their order. The opening tag must be
         ' converted before the generic FlowDocument replacement below, or its name would be
-        ' rewritten there instead. These calls run outside the Try, so a Nothing document
-        ' throws rather than returning False.
+        ' rewritten there instead. A Nothing document returns False.
+        If m_DocumentXaml Is Nothing Then Return False
         m_DocumentXaml = m_DocumentXaml.Replace("<FlowDocument PagePadding=""5,0,5,0"" AllowDrop=""True"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation"">", "<html>")
         ' The empty paragraph must be matched before Paragraph is renamed to p, or this exact
         ' pattern no longer exists.
@@ -209,7 +209,7 @@ Public Class SendEmailPopup
         ' Every closing Run becomes a closing b, whatever attributes its opening tag had.
         m_DocumentXaml = m_DocumentXaml.Replace("</Run>", "</b>")
 
-        m_DocumentXaml = m_DocumentXaml.Replace("FlowDocument", "/html")
+        m_DocumentXaml = m_DocumentXaml.Replace("FlowDocument", "html")
         ' Every double quote becomes a single quote, including those in text content and in
         ' the style attributes written above.
         m_DocumentXaml = m_DocumentXaml.Replace("""", "'")
