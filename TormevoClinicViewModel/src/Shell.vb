@@ -375,6 +375,7 @@ Public Class Shell
         Dim ICMS_LocalAgency As LocalAgency
         Dim ICMS_StateAgency As StateAgency
         IsPageLoading = True
+        Try
         Dim user = AppUser.PhalconUrlAuthentication(Param.UserName, returnCode, locationStatus)
         If locationStatus = AssociatedLocationStatus.OneAssociatedLocation Or AppUser.LoggedInUser.DefaultClinicID.HasValue Then
             AppUser.GetWorkLocation()
@@ -464,7 +465,9 @@ Public Class Shell
 
 
         End Select
-        IsPageLoading = False
+        Finally
+            IsPageLoading = False
+        End Try
     End Sub
 
     Public Sub OnLoginSuccessful(param As Boolean)
@@ -644,7 +647,7 @@ Public Class Shell
             Select Case PopupPayload.ViewModel.GetType
                 Case GetType(ReportingDeathInFamily)
                     Me.ReportingDeathInFamilyVM = PopupPayload.ViewModel
-                    Me.IsReportingDeathInFamilyPopupVisible = True
+                    Me.IsReportingDeathInFamilyPopupVisible = PopupPayload.ShowPopup
 
                     'resharper disable HandlerSignatureDoesntMatchEventDelegate
                     RemoveHandler m_ReportingDeathInFamily.PopupClosed, AddressOf ClosePopup
