@@ -292,7 +292,11 @@ Public Class ShellViewModelBase
         ' Only Nothing counts as signing out and restores the default title and logo. An empty
         ' name leaves the agency branding in place.
         If NewLoggedinUserName Is Nothing Then
-            CurrentStateAgencyTitle = SystemConfiguration.Current.SystemTitle
+            If SystemConfiguration.Current IsNot Nothing Then
+                CurrentStateAgencyTitle = SystemConfiguration.Current.SystemTitle
+            Else
+                CurrentStateAgencyTitle = "Tormevo WIC"
+            End If
             CurrentWicImagePath = ConfigurationManager.AppSettings("WicDefaultLogoPath")
         End If
 
