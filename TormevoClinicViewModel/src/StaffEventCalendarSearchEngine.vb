@@ -18,6 +18,8 @@ Public Class StaffEventCalendarSearchEngine
     Private m_FirstDayofWeek As DayOfWeek
     Private m_CalendarSearchType As StaffEventMasterCalendarSearchType
     Private m_LocationContext As LocationContext
+    Private m_HolidaysLocationID As Integer
+    Private m_HolidaysLocationContext As LocationContext
 
     Public Sub New()
     End Sub
@@ -206,6 +208,7 @@ Public Class StaffEventCalendarSearchEngine
                     ' in the summary is already a member.
                     If (ExistingCalenderDay Is Nothing) Then
                         SummaryDaySummary.Add(SummaryDay)
+                        ExistingCalenderDay = SummaryDay
                     End If
                 Next
             Next
@@ -306,10 +309,10 @@ Public Class StaffEventCalendarSearchEngine
         If (CalendarData Is Nothing) Then
             CalendarData = New SummaryDaySummary
         End If
-        ' Holidays and the non-working weekdays are reloaded when nothing is cached or when no
-        ' cached holiday falls in this month. A location with no holidays in the month is
-        ' therefore reloaded on every call.
-        If m_HoliDays Is Nothing OrElse m_HoliDays.Count = 0 OrElse Not m_HoliDays.Any(Function(_H) _H.HolidayDate >= monthStart AndAlso _H.HolidayDate <= monthEnd) Then
+        ' Holidays and the non-working weekdays are reloaded when nothing is cached, when the
+        ' cache belongs to another location, or when no cached holiday falls in this month. A
+        ' location with no holidays in the month is therefore reloaded on every call.
+        If m_HoliDays Is Nothing OrElse m_HoliDays.Count = 0 OrElse m_HolidaysLocationID <> GetLocationID() OrElse m_HolidaysLocationContext <> m_LocationContext OrElse Not m_HoliDays.Any(Function(_H) _H.HolidayDate >= monthStart AndAlso _H.HolidayDate <= monthEnd) Then
             InitializeDefaultSettingsforLocation(GetLocationID())
         End If
         ' This query is deferred, so it is enumerated again on each Single call below.
@@ -461,6 +464,8 @@ Public Class StaffEventCalendarSearchEngine
     ''' </summary>
     Public Sub InitializeDefaultSettingsforLocation(ByVal LocationID As Integer)
         m_ListOfNonWorkDaysOfWeek = New List(Of DayOfWeek)()
+        m_HolidaysLocationID = LocationID
+        m_HolidaysLocationContext = m_LocationContext
         Dim workingDays As List(Of DayOfWeek) = Nothing
         If (m_LocationContext = LocationContext.Clinic) Then
             m_HoliDays = AppointmentModule.GetAllClinicHolidays(LocationID)
