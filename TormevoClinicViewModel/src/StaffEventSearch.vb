@@ -76,6 +76,8 @@ Public Class StaffEventSearch : Inherits ViewModelBase
         Set(ByVal Value As Nullable(Of Date))
             m_StartDate = Value
             RaisePropertyChanged("StartDate")
+            ' Re-runs the range check so the EndDate error follows the new start date.
+            EndDate = m_EndDate
         End Set
     End Property
 
@@ -92,7 +94,8 @@ Public Class StaffEventSearch : Inherits ViewModelBase
 
             m_EndDate = Value
 
-            ' The range is checked only here, against whatever StartDate holds now. An empty
+            ' The range is checked here, against whatever StartDate holds now, and is re-run
+            ' whenever StartDate changes. An empty
             ' date on either side passes, and equal dates pass, e.g. start 5th and end 4th is
             ' an error but 5th to 5th is not.
             If m_StartDate.HasValue = True AndAlso m_EndDate.HasValue = True Then
