@@ -153,9 +153,9 @@ Public Class StaffTrainingCalendarSearchEngine
 
                                 End If
 
-                                SummaryDaySummary.Add(SD)
-
                             Next
+
+                            SummaryDaySummary.Add(SD)
 
                         Else
 
@@ -186,9 +186,9 @@ Public Class StaffTrainingCalendarSearchEngine
 
                                 AddStaffTrainingEventToResourceDay(LocationResourceDay, StaffTrainingEventResourceDay, GroupName)
 
-                                SummaryDaySummary.Add(SD)
-
                             Next
+
+                            SummaryDaySummary.Add(SD)
 
                         End If
 
@@ -394,6 +394,7 @@ Public Class StaffTrainingCalendarSearchEngine
                     ' New days are blocked when they are either a holiday or a non-working day.
                     ' The description is the holiday name, or empty otherwise.
                     CD = New SummaryDay With {.Date = DateToAdd.Item1, .Group = New CalendarGroup With {.ID = Clinic.ID, .Name = Clinic.ClinicName, .Description = Clinic.ClinicName, .GroupType = CalendarGroupType.StaffTraining}, .IsHoliday = DateToAdd.Item2, .IsBlockedDay = (DateToAdd.Item2 OrElse DateToAdd.Item3), .Description = If(DateToAdd.Item2, m_HoliDays.Single(Function(_H) _H.HolidayDate = DateToAdd.Item1).Name, "")}
+                    CalendarData.Add(CD)
                 Else
 
                     ' Both flags are overwritten from the tuple, so an existing day is marked
@@ -410,8 +411,6 @@ Public Class StaffTrainingCalendarSearchEngine
                         End If
                     End If
                 End If
-
-                CalendarData.Add(CD)
             Next
 
         Next
