@@ -187,8 +187,10 @@ Public Class StartUpVM
         End If
 
         ' Every branch ends here. The alerts are modal, so the login screen is requested only
-        ' after they close, whether or not any server was found.
-        Me.LogIn(Nothing)
+        ' after they close, and only when no alternate-server entry or Continue button is shown.
+        If Not Me.ShowTextBox AndAlso Not Me.ShowContinueButton Then
+            Me.LogIn(Nothing)
+        End If
 
     End Sub
     ''' <summary>
