@@ -74,7 +74,7 @@ Public Class StatusMessageBoxViewModel
                     CurrentStatusMessage = PassedMessage
                 Else
                     'Let's see if there are any more recent messages in the list.
-                    Dim Results = From Item In m_StatusMessageList Where Item.MessageCreatedTime > CurrentStatusMessage.MessageCreatedTime And Item.MessageCreatedTime > TormevoDate.Today.Date - TimeSpan.FromMinutes(2)
+                    Dim Results = From Item In m_StatusMessageList Where Item.MessageCreatedTime > CurrentStatusMessage.MessageCreatedTime And Item.MessageCreatedTime > TormevoDateTime.Now - TimeSpan.FromMinutes(2)
 
                     If Results.Count > 0 Then
                         'Let's get the most recent message
