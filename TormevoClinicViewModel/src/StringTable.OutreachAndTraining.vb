@@ -405,7 +405,7 @@ Partial Public Class StringTable
             End Property
             Public Shared ReadOnly Property TrainingEventEndDateEmpty As String
                 Get
-                    Return "Training Event Start Date should not exceed Training End Date."
+                    Return "Training Event End Date should not be empty."
                 End Get
             End Property
 
