@@ -1239,7 +1239,7 @@ Partial Public Class StringTable
             End Property
             Public Shared ReadOnly Property TwainDeviceExceptionOccured As String
                 Get
-                    Return "The Scanner did not have enough memory to perform the requested action."
+                    Return "The Scanner encountered an error while performing the requested action."
                 End Get
             End Property
 
