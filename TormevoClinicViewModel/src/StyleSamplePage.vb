@@ -486,6 +486,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As ObservableCollection(Of Object))
             Me.m_SelectedDrinkList = value
+            Me.ClearValidationErrors(SelectedDrinkListFieldName)
 
             ' Set error message.
             If value.Count = 0 Then
@@ -505,6 +506,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As String)
             Me.m_TextBoxTest = value
+            Me.ClearValidationErrors(TextBoxTestFieldName)
 
             ' Or evaluates both sides. In VB, comparing Nothing = String.Empty is True and
             ' does not throw, so Nothing and "" are both reported.
@@ -534,6 +536,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As String)
             Me.m_TypeAheadComboTest = value
+            Me.ClearValidationErrors(TypeAheadComboTestFieldName)
 
             If value Is Nothing Or value = String.Empty Then
                 Me.AddValidationError(TypeAheadComboTestFieldName, StringTable.Participant.ValidationErrorMessages.BreastFeedingPeerCounseling.ErrorOnSave, MessageType.Erratum)
@@ -551,6 +554,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As Boolean)
             Me.m_CheckBoxTest = value
+            Me.ClearValidationErrors(CheckBoxTestFieldName)
 
             ' Here the error is added when the box is checked, not when it is cleared.
             If value = True Then
@@ -569,6 +573,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As Boolean)
             Me.m_RadioButtonTest = value
+            Me.ClearValidationErrors(RadioButtonTestFieldName)
 
             If value = True Or value = True Then
                 Me.AddValidationError(RadioButtonTestFieldName, StringTable.Participant.ValidationErrorMessages.BreastFeedingPeerCounseling.SelectedHistoryRequired, MessageType.Erratum)
@@ -586,6 +591,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As String)
             Me.m_ComboBoxTest = value
+            Me.ClearValidationErrors(ComboBoxTestFieldName)
 
             If value Is Nothing OrElse value.Length > 0 Then
                 Me.AddValidationError(ComboBoxTestFieldName, StringTable.Participant.ValidationErrorMessages.BreastFeedingPeerCounseling.ContactTypeRequired, MessageType.Erratum)
@@ -603,6 +609,7 @@ Public Class StyleSamplePage
         End Get
         Set(value As String)
             Me.m_ListBoxTest = value
+            Me.ClearValidationErrors(ListBoxTestFieldName)
 
             Me.AddValidationError(ListBoxTestFieldName, StringTable.Participant.ValidationErrorMessages.FosterCareEntryDate.NotValidWithBirthDate, MessageType.Erratum)
 
@@ -776,6 +783,13 @@ Public Class StyleSamplePage
         End Set
     End Property
     Private Const ThreadMessageFieldName As String = "ThreadMessage"
+    Private ReadOnly m_ThreadMessageLock As New Object
+
+    Private Sub AppendThreadMessage(text As String)
+        SyncLock m_ThreadMessageLock
+            Me.m_ThreadMessage &= text
+        End SyncLock
+    End Sub
 
     ''' <summary>
     ''' ThreadTest Command. Runs the asynchronous threading tests.
@@ -804,73 +818,73 @@ Public Class StyleSamplePage
         ' returned before or after that task wrote its line.
         StartAsynchronousTasksAndWait(New Action() {
             Sub()
-                ThreadMessage &= $"1 - StartAsynchronousTasksAndWait thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"1 - StartAsynchronousTasksAndWait thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub,
             Sub()
                 System.Threading.Thread.Sleep(5000)
-                ThreadMessage &= $"1 - StartAsynchronousTasksAndWait thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"1 - StartAsynchronousTasksAndWait thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub
         })
-        ThreadMessage &= $"1 - End StartAsynchronousTasksAndWait thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"1 - End StartAsynchronousTasksAndWait thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
 
         ' No notification is raised here, so the separator becomes visible with the next
         ' RaisePropertyChanged.
-        ThreadMessage &= $"****************************************** {vbCrLf}"
+        AppendThreadMessage($"****************************************** {vbCrLf}")
 
         ' StartAsynchronousTasks test.
-        ThreadMessage &= $"2 - Begin StartAsynchronousTasks thread test {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"2 - Begin StartAsynchronousTasks thread test {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
         ' Same two tasks as section 1. Comparing the End timestamps of sections 1 and 2 shows
         ' how the two helpers differ in waiting.
         StartAsynchronousTasks(New Action() {
             Sub()
-                ThreadMessage &= $"2 - StartAsynchronousTasks thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"2 - StartAsynchronousTasks thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub,
             Sub()
                 System.Threading.Thread.Sleep(5000)
-                ThreadMessage &= $"2 - StartAsynchronousTasks thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"2 - StartAsynchronousTasks thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub
         })
-        ThreadMessage &= $"2 - StartAsynchronousTasks End thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"2 - StartAsynchronousTasks End thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
 
         ' Now we will end the call, and we should see the message in the calling method return and the return message to appear.
         ' Since the code in StartAsynchronousTasksWithCallBack is executed first and we don't care what is happening in StartAsynchronousTasksWithCallBack
         ' message will post, and the return message should post.
-        ThreadMessage &= $"****************************************** {vbCrLf}"
+        AppendThreadMessage($"****************************************** {vbCrLf}")
 
         ' StartAsynchronousTasksWithCallBack test.
-        ThreadMessage &= $"3 - Begin StartAsynchronousTasksWithCallBack thread test {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"3 - Begin StartAsynchronousTasksWithCallBack thread test {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
         ' AsyncInitCompleteCallBack appends its own line. Its position relative to task 2's
         ' line shows when the callback ran.
         StartAsynchronousTasksWithCallBack(New Action() {
             Sub()
-                ThreadMessage &= $"3 - StartAsynchronousTasksWithCallBack thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"3 - StartAsynchronousTasksWithCallBack thread test parallel task 1 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub,
             Sub()
                 System.Threading.Thread.Sleep(5000)
-                ThreadMessage &= $"3 - StartAsynchronousTasksWithCallBack thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}"
+                AppendThreadMessage($"3 - StartAsynchronousTasksWithCallBack thread test parallel task 2 {TormevoDateTime.Now.ToString}{vbCrLf}")
                 RaisePropertyChanged(ThreadMessageFieldName)
             End Sub
         }, AddressOf AsyncInitCompleteCallBack)
         ' Now we will end the call, and we should see the message in the calling method return and the return message to appear.
         ' Since the code in StartAsynchronousTasksWithCallBack is executed first and we don't care what is happening in StartAsynchronousTasksWithCallBack
         ' message will post, and the return message should post.
-        ThreadMessage &= $"3 - StartAsynchronousTasksWithCallBack End thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"3 - StartAsynchronousTasksWithCallBack End thread test, and exiting {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
 
     End Sub
 
     ' Just a place holder to serve as the call back for the last part of testing.
     Private Sub AsyncInitCompleteCallBack()
-        ThreadMessage &= $"3 - StartAsynchronousTasksWithCallBack Call Back Function Called {TormevoDateTime.Now.ToString}{vbCrLf}"
+        AppendThreadMessage($"3 - StartAsynchronousTasksWithCallBack Call Back Function Called {TormevoDateTime.Now.ToString}{vbCrLf}")
         RaisePropertyChanged(ThreadMessageFieldName)
     End Sub
 
