@@ -87,6 +87,7 @@ Public Class SummaryDay
             ' Nothing is replaced by an empty collection.
             If value Is Nothing Then
                 m_ChildSummaryDays = New ThreadSafeObservableCollection(Of ICalendarSummary)
+                AddHandler m_ChildSummaryDays.CollectionChanged, AddressOf OnSummaryDayItemsChanged
             Else
                 m_ChildSummaryDays = value
                 RemoveHandler m_ChildSummaryDays.CollectionChanged, AddressOf OnSummaryDayItemsChanged
@@ -94,6 +95,11 @@ Public Class SummaryDay
 
                 For Each d In m_ChildSummaryDays.Where(Function(x) x.ParentID <> ID.ToString)
                     d.ParentID = ID.ToString
+                Next
+
+                For Each d In m_ChildSummaryDays
+                    RemoveHandler d.ItemsChangedEvent, AddressOf OnChildSummaryDaysChanged
+                    AddHandler d.ItemsChangedEvent, AddressOf OnChildSummaryDaysChanged
                 Next
             End If
             RaisePropertyChanged()
@@ -141,7 +147,7 @@ Public Class SummaryDay
         Get
             ' Slots of the "General Availability" subtype are left out. The list is rebuilt
             ' from the resource days on each read, and the setter ignores assignments.
-            Return ResourceDaysWithAllChildren.SelectMany(Function(_ResourceDay) _ResourceDay.TimeSlots).Where(Function(_TS) _TS.EventSubType.Name <> "General Availability").ToList
+            Return ResourceDaysWithAllChildren.SelectMany(Function(_ResourceDay) _ResourceDay.TimeSlots).Where(Function(_TS) _TS.EventSubType Is Nothing OrElse _TS.EventSubType.Name <> "General Availability").ToList
         End Get
         Set(value As IList(Of TimeSlot))
 
@@ -150,7 +156,7 @@ Public Class SummaryDay
 
     Public Overrides ReadOnly Property AvailableTimeSlots() As IEnumerable(Of TimeSlot)
         Get
-            Return ResourceDaysWithAllChildren.SelectMany(Function(d) (d.AvailableTimeSlots)).Where(Function(_TS) _TS.EventSubType.Name <> "General Availability")
+            Return ResourceDaysWithAllChildren.SelectMany(Function(d) (d.AvailableTimeSlots)).Where(Function(_TS) _TS.EventSubType Is Nothing OrElse _TS.EventSubType.Name <> "General Availability")
         End Get
     End Property
 
@@ -301,7 +307,14 @@ Public Class SummaryDay
         ResourceDays = New ThreadSafeObservableCollection(Of IResourceDay)
     End Sub
     Public Sub OnSummaryDayItemsChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
-        ' Only added or replaced children are handled. Removals and resets raise nothing here.
+        ' Removed or replaced children are detached first. Only added or replaced children are
+        ' handled further. Removals and resets raise nothing here.
+        If e.OldItems IsNot Nothing Then
+            For Each d In e.OldItems.OfType(Of ICalendarSummary)
+                RemoveHandler d.ItemsChangedEvent, AddressOf OnChildSummaryDaysChanged
+            Next
+        End If
+
         Select Case e.Action
             Case NotifyCollectionChangedAction.Add, NotifyCollectionChangedAction.Replace
             Case Else
