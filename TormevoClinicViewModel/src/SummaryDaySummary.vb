@@ -125,8 +125,7 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
             d.ClearResourcesWithChildren()
         Next
 
-        ' OnCollectionElementsChanged ignores Reset, so this notification does not rebuild the
-        ' node list.
+        ' OnCollectionElementsChanged rebuilds the node list on Reset.
         OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
     End Sub
 
@@ -260,10 +259,7 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
             Next
         End If
 
-        If (Not Me.IsHidden) Then
-        Else
-            returnSD.IsHidden = Me.IsHidden
-        End If
+        returnSD.IsHidden = Me.IsHidden
 
         ' The node list is rebuilt explicitly so the clone's nodes reflect the copied
         ' children.
@@ -337,9 +333,16 @@ Public Class SummaryDaySummary : Inherits ThreadSafeObservableCollection(Of ICal
 
     Private Sub OnCollectionElementsChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
         Select Case e.Action
-            ' Only Add and Replace rebuild the node list. Remove, Move and Reset return here
-            ' with no rebuild and no NodeList notification.
+            ' Add, Replace, Remove and Reset rebuild the node list. Move returns here with no
+            ' rebuild and no NodeList notification.
             Case NotifyCollectionChangedAction.Add, NotifyCollectionChangedAction.Replace
+            Case NotifyCollectionChangedAction.Remove, NotifyCollectionChangedAction.Reset
+                If e.OldItems IsNot Nothing Then
+                    For Each _oldItem In e.OldItems.OfType(Of ICalendarSummary)
+                        RemoveHandler _oldItem.ItemsChangedEvent, AddressOf RefreshNodeList
+                    Next
+                End If
+                RefreshNodeList()
             Case Else
                 Return
         End Select
