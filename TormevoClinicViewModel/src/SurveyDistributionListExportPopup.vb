@@ -45,7 +45,7 @@ Public Class SurveyDistributionListExportPopup
             RaiseEvent UploadButtonPressed()
             ShowPopup = False
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
