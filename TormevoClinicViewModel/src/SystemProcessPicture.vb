@@ -66,9 +66,9 @@ Public Class SystemProcessPicture
     Public ReadOnly Property LastRanDuration() As String
         Get
             If (m_ProcessGroup.FullDuration.HasValue) Then
-                ' Only the Minutes and Seconds parts are shown, so hours are dropped. For example,
-                ' 1:03:27.450 shows as "3m 27".
-                Return String.Format("{0}m {1}", m_ProcessGroup.FullDuration.Value.Minutes, m_ProcessGroup.FullDuration.Value.Seconds, m_ProcessGroup.FullDuration.Value.Milliseconds)
+                ' The whole minutes, hours included, and the Seconds part are shown. For example,
+                ' 1:03:27.450 shows as "63m 27".
+                Return String.Format("{0}m {1}", CLng(Math.Truncate(m_ProcessGroup.FullDuration.Value.TotalMinutes)), m_ProcessGroup.FullDuration.Value.Seconds, m_ProcessGroup.FullDuration.Value.Milliseconds)
             Else
                 Return Nothing
             End If
