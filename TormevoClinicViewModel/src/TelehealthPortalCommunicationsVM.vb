@@ -251,9 +251,9 @@ Public Class TelehealthPortalCommunicationsVM
     Private Sub OnAddNewMessage(NewMessage As String)
         Try
             If Not String.IsNullOrEmpty(NewMessage) Then
-                ' The clinic and family IDs come from the globally held current family, not from
-                ' m_Family.
-                Dim CurrentFamily As Family = ParticipantServicesNavigationManager.Current.CurrentFamily
+                ' The clinic and family IDs come from the family this view model was constructed
+                ' with.
+                Dim CurrentFamily As Family = m_Family
                 Dim commMessage As New Model.TelehealthCommMessage With {
                     .ClinicID = CurrentFamily.ClinicID,
                     .FamilyID = CurrentFamily.ID,
@@ -294,7 +294,7 @@ Public Class TelehealthPortalCommunicationsVM
             ' The document row is saved only after its content row has been inserted and returned
             ' a positive ID. On zero or a negative ID, no document record is written.
             If DocContentID > 0 Then
-                Dim CurrentFamily As Family = ParticipantServicesNavigationManager.Current.CurrentFamily
+                Dim CurrentFamily As Family = m_Family
                 NewDocument.Comments = String.Empty 'Temporary
                 NewDocument.ClinicID = CurrentFamily.ClinicID
                 NewDocument.FamilyID = CurrentFamily.ID
