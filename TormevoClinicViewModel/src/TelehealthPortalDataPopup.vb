@@ -196,9 +196,12 @@ Partial Public Class TelehealthPortalDataPopup
     End Sub
     Private Sub LoadEcoSocialAssessmentData()
         For Each Assessment In PortalData.EcoSocialList
-            ' Unlike the other lists, answers are not merged here, so a repeated question text
-            ' makes Add throw.
-            EcoSocialDictionary.Add(Assessment.QuestionText, Assessment.AnswerText)
+            ' As with the other lists, answers to a repeated question text are merged.
+            If Not EcoSocialDictionary.ContainsKey(Assessment.QuestionText) Then
+                EcoSocialDictionary.Add(Assessment.QuestionText, Assessment.AnswerText)
+            Else
+                EcoSocialDictionary(Assessment.QuestionText) = EcoSocialDictionary(Assessment.QuestionText) + ", " + Assessment.AnswerText
+            End If
         Next
     End Sub
     Private Sub LoadDietaryAndHealthData()
