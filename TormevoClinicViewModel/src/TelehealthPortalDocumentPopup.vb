@@ -129,7 +129,7 @@ Public Class TelehealthPortalDocumentPopup
 
         Set(ByVal value As TelehealthDocumentResult)
             m_SelectedDocumentResult = value
-            RaisePropertyChanged("SelectedDocumentResult")
+            RaisePropertyChanged("SelectedDocument")
         End Set
     End Property
 
@@ -239,17 +239,17 @@ Public Class TelehealthPortalDocumentPopup
                 targetFile = GetStorageTargetPath(dir, document.DocumentName)
 
                 ' FileShare.Delete lets the file be deleted while this stream is still open.
-                Using outStream As New IO.FileStream(targetFile, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Delete)
+                Using outStream As New IO.FileStream(targetFile, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Delete)
 
                     m2.WriteTo(outStream)
                     Me.ViewDocumentSelected = targetFile
                 End Using
+                Me.IsSaveEnabled = True
             Catch ex As Exception
-
+                PostStatusMessage("Document could not be opened: " + ex.Message, StatusMessageTypeEnum.Warning)
             Finally
                 RaisePropertyChanged("ViewDocumentSelected")
             End Try
-            Me.IsSaveEnabled = True
         Else
             ' No content to show, so the popup is closed straight away.
             OnCancel(Nothing)
@@ -359,7 +359,7 @@ Public Class TelehealthPortalDocumentPopup
                     ' An empty or blank path means no destination was chosen, so nothing is
                     ' copied.
                     If Not String.IsNullOrWhiteSpace(fileDestPath) Then
-                        If fileExtension.Equals("pdf", StringComparison.OrdinalIgnoreCase) Then
+                        If fileExtension.Equals(".pdf", StringComparison.OrdinalIgnoreCase) Then
                             successful = Tormevo.Model.PDFHelper.CopyToLocalFile(ViewDocumentSelected, fileDestPath)
                         Else
                             successful = FileStorage.CopyToLocalFile(ViewDocumentSelected, fileDestPath)
@@ -369,7 +369,7 @@ Public Class TelehealthPortalDocumentPopup
                             PostStatusMessage("Copy of document saved to """ + fileDestPath + """.", StatusMessageTypeEnum.Informational)
                         End If
                     Else
-                        PostStatusMessage(StringTable.AppointmentsExport.StatusMessages.NoAppointmentsToExport, StatusMessageTypeEnum.Informational)
+                        PostStatusMessage("Document export cancelled.", StatusMessageTypeEnum.Informational)
                     End If
                 End If
             Finally
@@ -522,13 +522,13 @@ Public Class TelehealthPortalDocumentPopup
 
                     ' ViewDocumentSelected changes only after the bytes are written, so on any
                     ' failure it keeps the value it had before the Try.
-                    Using outStream As New IO.FileStream(targetFile, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Delete)
+                    Using outStream As New IO.FileStream(targetFile, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Delete)
 
                         m2.WriteTo(outStream)
                         Me.ViewDocumentSelected = targetFile
                     End Using
                 Catch ex As Exception
-
+                    PostStatusMessage("Document could not be opened: " + ex.Message, StatusMessageTypeEnum.Warning)
                 Finally
                     ' Raised in Finally because the property does not notify by itself; the
                     ' browser is refreshed whether or not the write succeeded.
@@ -556,10 +556,11 @@ Public Class TelehealthPortalDocumentPopup
         Dim byteArray As Byte() = TelehealthPortalData.GetTelehealthPortalDocument(TelehealthDocumentID)
         If Not byteArray Is Nothing Then
             ' An empty extension falls back to the selected document's extension and records
-            ' the new path on SelectedDocument, which must then be set.
-            Dim Extension As String = If(FileExtention.IsEmpty, SelectedDocument.FileExt, FileExtention)
+            ' the new path on SelectedDocument, only when that is the same document.
+            Dim isSelectedDocument As Boolean = SelectedDocument IsNot Nothing AndAlso SelectedDocument.TelehealthDocumentID = TelehealthDocumentID
+            Dim Extension As String = If(FileExtention.IsEmpty AndAlso isSelectedDocument, SelectedDocument.FileExt, FileExtention)
             FilePath = storage.ImportBytesToIsolatedStorageFile(byteArray, Extension)
-            If FileExtention.IsEmpty Then
+            If FileExtention.IsEmpty AndAlso isSelectedDocument Then
                 SelectedDocument.FilePath = FilePath
             End If
         End If
