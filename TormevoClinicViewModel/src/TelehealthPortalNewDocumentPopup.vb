@@ -62,6 +62,7 @@ Public Class TelehealthPortalNewDocumentPopup
     Public Sub ClearUploadObj()
         UploadFilePath = String.Empty
         UploadFileName = String.Empty
+        RaisePropertyChanged("UploadFileName", "UploadFilePath")
     End Sub
     ''' <summary>
     ''' The previous selection is cleared before the dialog opens, so a cancelled dialog or a
@@ -86,9 +87,12 @@ Public Class TelehealthPortalNewDocumentPopup
             Dim MaxFileSizeKB = SystemConfiguration.Current.MaxPDFFileSizeKB.GetValueOrDefault(Integer.MaxValue)
             ' Display form of the limit with two decimals, e.g. 5000 gives "5.00".
             Dim MaxFileSizeMB = ((MaxFileSizeKB / 1000).ToString("N2"))
-            If fileInfo.Length > MaxFileSizeKB Then
-                Dim docSizeMB As String = Decimal.Divide(New Decimal(fileInfo.Length), New Decimal(1000)).ToString("N2")
+            If fileInfo.Length > CLng(MaxFileSizeKB) * 1000 Then
+                Dim docSizeMB As String = Decimal.Divide(New Decimal(fileInfo.Length), New Decimal(1000000)).ToString("N2")
                 Dim ErroMsg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, docSizeMB, MaxFileSizeMB)
+                ClearAllValidationErrors()
+                AddValidationError("UploadFileName", ErroMsg, MessageType.Erratum)
+                IsValidationErrorSummaryVisible = True
                 Return
             End If
 
