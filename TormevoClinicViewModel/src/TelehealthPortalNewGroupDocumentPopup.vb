@@ -84,6 +84,7 @@ Public Class TelehealthPortalNewGroupDocumentPopup
     Public Sub ClearUploadObj()
         UploadFilePath = String.Empty
         UploadFileName = String.Empty
+        RaisePropertyChanged("UploadFileName", "UploadFilePath")
     End Sub
 
     Protected Sub OnBrowseToFileCommand(ByVal param As Object)
@@ -110,12 +111,15 @@ Public Class TelehealthPortalNewGroupDocumentPopup
             ' The / operator divides as Double, so a setting of 1500 shows as "1.50" in the
             ' current culture's number format.
             Dim sMaxSize As String = (maxFileSizeInKB / 1000).ToString("N2")
-            If fInfo.Length > maxFileSizeInKB Then
+            If fInfo.Length > CLng(maxFileSizeInKB) * 1000 Then
 
                 ' Decimal.Divide keeps the fraction, so a 2,500,000 byte file shows as
-                ' "2,500.00".
-                Dim AttemptedKB As String = Decimal.Divide(fInfo.Length, 1000).ToString("N2")
+                ' "2.50", in megabytes as the message states.
+                Dim AttemptedKB As String = Decimal.Divide(fInfo.Length, 1000000).ToString("N2")
                 Dim sMsg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, AttemptedKB, sMaxSize)
+                AddValidationError("UploadFileName", sMsg, MessageType.Erratum)
+                RaisePropertyChanged("UploadFileName")
+                IsValidationErrorSummaryVisible = True
                 Exit Sub
 
             Else
@@ -425,6 +429,8 @@ Public Class TelehealthPortalNewGroupDocumentPopup
                 m_IsLocationStateWide = False
 
                 'refresh local agencies list
+                Dim UserCaseloads As Tuple(Of List(Of Global.Tormevo.Model.Clinic), List(Of LocalAgency), List(Of StateAgency), List(Of Integer), List(Of Integer), List(Of Integer)) = AppUser.GetLoggedInUserLocations(AppUser.LoggedInUser.ID, True)
+                m_AllLocalAgenciesForUser = ConvertToLocalAgencyVM(UserCaseloads.Item2)
                 m_AllLocalAgenciesForUser = (From x In m_AllLocalAgenciesForUser Where x.LocalAgency.StateAgencyID = SelectedStateAgency.ID).ToList()
 
                 If SelectedLocalAgency Is Nothing Then SelectedLocalAgency = New LocalAgencyVM With {.LocalAgency = AppUser.SelectedLocalAgency}
@@ -434,9 +440,9 @@ Public Class TelehealthPortalNewGroupDocumentPopup
                     ' the setter then clears SelectedClinic.
                     SelectedLocalAgency = (From _LA In m_AllLocalAgenciesForUser Where _LA.ID = SelectedLocalAgency.ID).FirstOrDefault()
 
-                    ' Reloads all three lists from the user's locations, which replaces the
-                    ' filtered local agency list and the shared state agency list.
-                    GetAllClinicWorkLocationForUser()
+                    ' Only a state-wide user can change the local agency, so only then are the
+                    ' user's clinics reloaded for the clinic setter to filter again.
+                    If AppUser.LocationContext = Global.Tormevo.Model.LocationContext.StateWide Then m_AllClinicsForUser = ConvertToClinicVM(UserCaseloads.Item1)
                 Else
                     SelectedLocalAgency = m_AllLocalAgenciesForUser.FirstOrDefault()
                 End If
