@@ -275,17 +275,17 @@ Public Class TelehealthPortalNewGroupMessagePopup
             Return
         End If
 
-        ' idToUse stays 0 when no level flag is set. In that case nothing is raised and the popup
-        ' stays open. For example, a local agency with ID 17 produces the event (False, True,
-        ' False, message, 17).
+        ' idToUse stays 0 when no level flag is set or no clinic is selected at clinic level. In
+        ' that case nothing is raised and the popup stays open. For example, a local agency with
+        ' ID 17 produces the event (False, True, False, message, 17).
         Dim idToUse As Integer = 0
 
-        ' The first True flag wins. The selection at that level must not be Nothing.
+        ' The first True flag wins. A state or local agency selection must not be Nothing.
         If Me.IsLocationStateWide Then
             idToUse = Me.SelectedStateAgency.ID
         ElseIf Me.IsLocationLocalAgency Then
             idToUse = Me.SelectedLocalAgency.ID
-        ElseIf Me.IsLocationClinic Then
+        ElseIf Me.IsLocationClinic AndAlso Me.SelectedClinic IsNot Nothing Then
             idToUse = Me.SelectedClinic.ID
         End If
 
