@@ -29,7 +29,7 @@ Public Class TelehealthPortalVideoLinkPopup : Inherits ViewModelBase
             If Me.IsValid Then
 
                 'Auto-add https if missing scheme
-                If TelehealthVideoLink.Trim.Count > 10 And Not TelehealthVideoLink.Contains("https://") Then
+                If TelehealthVideoLink IsNot Nothing AndAlso TelehealthVideoLink.Trim.Count > 10 AndAlso Not TelehealthVideoLink.Contains("https://") AndAlso Not TelehealthVideoLink.Contains("http://") Then
                     TelehealthVideoLink = "https://" & TelehealthVideoLink
                 End If
 
