@@ -216,6 +216,11 @@ Public Class TelephoneControlVM
                         each_Phone.IsPrimary = True
                     End If
                 End If
+                If m_IsRegionalAreaContactPersonCollection = True Then
+                    If Not m_RegionalAreaContactPerson.PrimaryTelephone Is Nothing AndAlso m_RegionalAreaContactPerson.PrimaryTelephone.ID = each_Phone.Phone.ID Then
+                        each_Phone.IsPrimary = True
+                    End If
+                End If
                 If m_IsClinicContactPersonTelephonesCollection = True Then
                     If Not m_ClinicContactPerson.PrimaryTelephone Is Nothing AndAlso m_ClinicContactPerson.PrimaryTelephone.ID = each_Phone.Phone.ID Then
                         each_Phone.IsPrimary = True
@@ -340,6 +345,11 @@ Public Class TelephoneControlVM
                         tvm = CType(newItem, FamilyTelephoneVM)
                         Me.m_LocalAgencyContactPerson.AddTelephoneObject(tvm.Phone)
                     End If
+                    If m_IsRegionalAreaContactPersonCollection = True Then
+                        Dim tvm As FamilyTelephoneVM
+                        tvm = CType(newItem, FamilyTelephoneVM)
+                        Me.m_RegionalAreaContactPerson.Telephones.Add(tvm.Phone)
+                    End If
                     If m_IsClinicContactPersonTelephonesCollection = True Then
                         Dim tvm As FamilyTelephoneVM
                         tvm = CType(newItem, FamilyTelephoneVM)
@@ -356,6 +366,11 @@ Public Class TelephoneControlVM
                 If m_IsLocalAgencyContactPersonTelephonesCollection = True Then
                     For Each oldItem In e.OldItems
                         Me.m_LocalAgencyContactPerson.RemoveTelephoneObject(CType(oldItem, FamilyTelephoneVM).Phone)
+                    Next
+                End If
+                If m_IsRegionalAreaContactPersonCollection = True Then
+                    For Each oldItem In e.OldItems
+                        Me.m_RegionalAreaContactPerson.Telephones.Remove(CType(oldItem, FamilyTelephoneVM).Phone)
                     Next
                 End If
                 If m_IsClinicContactPersonTelephonesCollection = True Then
