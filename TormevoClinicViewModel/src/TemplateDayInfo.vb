@@ -309,6 +309,7 @@ Public Class TemplateDayInfo
         Dim lDetailSubDetails As New List(Of TemplateDayInfoSubDetail)
         For Each lSlot As Tormevo.Model.AssetTemplateTimeSlot In AssetTemplateTimeSlots
             Dim lSubDetail As New TemplateDayInfoDetail()
+            lDetailSubDetails = New List(Of TemplateDayInfoSubDetail)
             lDetailSubDetails.Add(New TemplateDayInfoSubDetail() With {.SubDetail = BuildTimeSpanSubDetailText(lSlot.StartTime, lSlot.EndTime, "-")})
             lSubDetail.SubDetails = New ObservableCollection(Of TemplateDayInfoSubDetail)(lDetailSubDetails)
             lDayDetails.Add(lSubDetail)
