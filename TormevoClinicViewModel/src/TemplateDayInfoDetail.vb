@@ -1,4 +1,5 @@
 Imports System.Collections.ObjectModel
+Imports System.Collections.Specialized
 
 Public Class TemplateDayInfoDetail
     Inherits ViewModelBase
@@ -8,7 +9,7 @@ Public Class TemplateDayInfoDetail
     ''' <summary>
     ''' Starts empty rather than Nothing, so HasSubDetails is False until items are added.
     ''' </summary>
-    Private m_SubDetails As New ObservableCollection(Of TemplateDayInfoSubDetail)
+    Private WithEvents m_SubDetails As New ObservableCollection(Of TemplateDayInfoSubDetail)
 
     Public Property Detail() As String
         Get
@@ -24,12 +25,13 @@ Public Class TemplateDayInfoDetail
             Return m_StatusColor
         End Get
         Set(ByVal value As String)
-            ' Raises no change notice, so a view already bound keeps showing the earlier colour.
+            ' Raises a change notice, so a view already bound shows the new colour.
             m_StatusColor = value
+            RaisePropertyChanged("StatusColor")
         End Set
     End Property
     ''' <summary>
-    ''' Guards Nothing, which the SubDetails setter accepts, and raises no change notice of its own.
+    ''' Guards Nothing, which the SubDetails setter accepts; its change notice is raised when SubDetails or its items change.
     ''' </summary>
     Public ReadOnly Property HasSubDetails() As Boolean
         Get
@@ -43,6 +45,11 @@ Public Class TemplateDayInfoDetail
         Set(ByVal value As ObservableCollection(Of TemplateDayInfoSubDetail))
             m_SubDetails = value
             RaisePropertyChanged("SubDetails")
+            RaisePropertyChanged("HasSubDetails")
         End Set
     End Property
+
+    Private Sub m_SubDetails_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs) Handles m_SubDetails.CollectionChanged
+        RaisePropertyChanged("HasSubDetails")
+    End Sub
 End Class
