@@ -18,9 +18,10 @@ Public Class TemplateDayInfoSubDetail
             Return m_StatusColor
         End Get
         Set(ByVal value As String)
-            ' Unlike SubDetail, raises no change notice, so a colour set after binding is not
+            ' Like SubDetail, raises a change notice, so a colour set after binding is
             ' shown.
             m_StatusColor = value
+            RaisePropertyChanged("StatusColor")
         End Set
     End Property
 End Class
