@@ -294,7 +294,7 @@ Public Class TemplateHelper
         If Application.Current.Resources.MergedDictionaries.Count > 0 Then
 
             ' Note: for this to work all keys of Styles and Templates must be of type String
-            Dim rd As ResourceDictionary = (From md As ResourceDictionary In Application.Current.Resources.MergedDictionaries Where md.Contains(styleName) Select md).FirstOrDefault
+            Dim rd As ResourceDictionary = (From md As ResourceDictionary In Application.Current.Resources.MergedDictionaries Where md.Contains(styleName) Select md).LastOrDefault
 
             If rd IsNot Nothing Then
                 ' Throws InvalidCastException if the resource under this key is not a Style.
