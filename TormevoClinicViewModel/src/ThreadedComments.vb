@@ -151,6 +151,7 @@ Public Class ThreadedComments
     End Property
 
     Private Sub OnAdd(ByVal e As Object)
+        MoveCurrentCommentItemOutOfEditMode()
         Dim newCommentItem As New CommentItem()
         ' The handler is attached before the item is changed, so any HasBeenEdited change it
         ' raises is seen.
@@ -395,6 +396,10 @@ Public Class ThreadedComments
                     If reloadCommentsAfterSave Then
                         'In case with a reload after save, we bind to a brand new collection of CommentItems
                         Me.m_CommentItems = New ObservableCollection(Of CommentItem)(m_CommentThread.Comments.Select(Function(c As Comment) New CommentItem(c)))
+                        For Each _CommentItem As CommentItem In m_CommentItems
+                            AddHandler _CommentItem.PropertyChanged, AddressOf OnCommentItemPropertyChanged
+                            _CommentItem.CanEditArchivedItem = CanEditArchivedItem
+                        Next
                     Else
                         ' A snapshot is taken because the loop removes items from the collection
                         ' it would otherwise be enumerating, which would throw.
