@@ -31,6 +31,7 @@ Public Class TransactionHistoryVM
 
     Public Property ExceptionDate() As Date?
         Get
+            If m_ExceptionDate.HasValue Then Return m_ExceptionDate
             Return New Date?(m_ExceptionDetails.ExceptionDate)
         End Get
         Set(value As Date?)
@@ -55,9 +56,9 @@ Public Class TransactionHistoryVM
             ' set, or Nothing.
             If m_ExceptionDetails.ctFIReconciliationExceptionID = 2 Then
                 m_PresentedValue = m_ExceptionDetails.PresentedVendorWicId
-            ElseIf m_ExceptionDetails.ctFIReconciliationExceptionID = 1 Or m_ExceptionDetails.ctFIReconciliationExceptionID = 5 Or m_ExceptionDetails.ctFIReconciliationExceptionID = 3 Then
+            ElseIf m_ExceptionDetails.ctFIReconciliationExceptionID = 1 Or m_ExceptionDetails.ctFIReconciliationExceptionID = 5 Or m_ExceptionDetails.ctFIReconciliationExceptionID = 4 Then
                 m_PresentedValue = m_ExceptionDetails.PresentedSerialNumber
-            ElseIf m_ExceptionDetails.ctFIReconciliationExceptionID = 4 Then
+            ElseIf m_ExceptionDetails.ctFIReconciliationExceptionID = 3 Then
                 m_PresentedValue = m_ExceptionDetails.PresentedFoodInstrumentTypeId
             End If
 
