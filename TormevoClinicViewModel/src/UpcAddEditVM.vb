@@ -205,11 +205,13 @@ Public Class UpcAddEditVM : Inherits ViewModelBase
                 m_Upc.FoodSubcategory = m_SelectedFoodSubcategory.FoodSubcategoryModel
                 SubcategoryCode = value.FoodSubcategoryModel.SubcategoryCode
                 ' The tiers are reloaded from the data layer on every subcategory change. The
-                ' field is overwritten here, but the sorted list and its change notification go
-                ' out only when the subcategory has tiers.
+                ' field is overwritten here, and the list change notification goes out even when
+                ' the subcategory has no tiers.
                 m_PricingTiers = Tormevo.Model.FoodSubcategoryPricingTier.GetPricingTiersBySubcatID(m_SelectedFoodSubcategory.ID).Select(Function(x) New FoodSubcategoryPricingTierVM(x)).ToList()
                 If m_PricingTiers.Any() Then
                     PricingTiers = m_PricingTiers.OrderBy(Function(x) x.DisplayOrder).ToList()
+                Else
+                    PricingTiers = m_PricingTiers
                 End If
             Else
                 m_Upc.FoodSubcategory = Nothing
@@ -800,6 +802,7 @@ Public Class UpcAddEditVM : Inherits ViewModelBase
                 PageIsDirty = False
 
                 'Reset the original record to the modified values.
+                If m_UpcOrig Is Nothing Then m_UpcOrig = New UPC()
                 m_Upc.CopyValuesTo(m_UpcOrig)
 
                 m_IsSaveSuccess = True
@@ -885,7 +888,7 @@ Public Class UpcAddEditVM : Inherits ViewModelBase
                     ' code is never reported as a duplicate of itself.
                     If Not String.Equals(m_UpcOrig.Code, m_Upc.Code) AndAlso UPC.UPCPLUExist(m_Upc.Code) Then
                         AddValidationError(propertyName, StringTable.Upc.ErrorMessages.UPCExist, MessageType.Erratum)
-                    ElseIf IsUPC = True And Not String.Equals(m_UpcOrig.Code, m_Upc.Code) AndAlso m_UpcOrig.CodeLength = 5 Or m_UpcOrig.CodeLength = 7 Then
+                    ElseIf IsUPC = True And Not String.Equals(m_UpcOrig.Code, m_Upc.Code) AndAlso (m_UpcOrig.CodeLength = 5 Or m_UpcOrig.CodeLength = 7) Then
                         '==========================================================================================
                         ' Locked Positions for 5 digit UPCs
                         '==========================================================================================
