@@ -186,7 +186,7 @@ Public Class UPCNutritionAssessmentQuestionValidationRule
             If UpcNutritionAssessmentQuestion.Answer Is Nothing Then
                 ' This required error is only returned to WPF and is not added to the view model's
                 ' own errors.
-                ErrorMessage = StringTable.Upc.ValidationErrorMessages.NutritionAssessmentAnswerValueRequired
+                ErrorMessage = String.Format(StringTable.Upc.ValidationErrorMessages.NutritionAssessmentAnswerValueRequired, UpcNutritionAssessmentQuestion.QuestionText.Replace("Enter the ", ""))
             End If
         End If
 
