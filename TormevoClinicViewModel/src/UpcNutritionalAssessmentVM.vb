@@ -278,6 +278,7 @@ Public Class UpcNutritionalAssessmentVM
     Private Sub PriceAssessment(ByVal param As Object)
         ' Only validation errors stop navigation. Answers that evaluate as not passing still
         ' save and move on to pricing.
+        HasNutritionBeenEvaluated = False  'answers may have changed since the last evaluation
         If Me.m_HasNutritionBeenEvaluated = False Then
             Evaluate(Nothing)
             If ValidationErrors.Count > 0 Then Exit Sub
