@@ -144,9 +144,8 @@ Public Class UpcPriceAssessmentVM
             Return m_AuthorizationBeginDate
         End Get
         Set(value As Date?)
-            ' Only a change between two actual dates marks the page dirty. If either side is
-            ' Nothing the comparison yields Nothing, which If treats as False.
-            If m_AuthorizationBeginDate <> value Then
+            ' Any change, including setting or clearing the date, marks the page dirty.
+            If Not Nullable.Equals(m_AuthorizationBeginDate, value) Then
                 PageIsDirty = True
             End If
             m_AuthorizationBeginDate = value
@@ -162,7 +161,7 @@ Public Class UpcPriceAssessmentVM
             Return m_AuthorizationEndDate
         End Get
         Set(value As Date?)
-            If m_AuthorizationEndDate <> value Then
+            If Not Nullable.Equals(m_AuthorizationEndDate, value) Then
                 PageIsDirty = True
             End If
             m_AuthorizationEndDate = value
@@ -288,8 +287,8 @@ Public Class UpcPriceAssessmentVM
 
     ''' <summary>
     ''' The value is scaled by 10^precision, taken to the ceiling or floor, then scaled back. For
-    ''' example, RoundUp(1.2341, 2) gives 123.41, then 124, then 1.24. The arithmetic is in Double,
-    ''' so the result may not be an exact decimal.
+    ''' example, RoundUp(1.2341, 2) gives 123.41, then 124, then 1.24. The scaling is done in
+    ''' Decimal, so an exact ratio such as 1.1 is not pushed up a unit by Double error.
     ''' </summary>
     Public Function RoundUp(ByVal value As Double, ByVal precision As Integer) As Double
         Return Round(value, precision, RoundingDirection.Up)
@@ -308,9 +307,9 @@ Public Class UpcPriceAssessmentVM
         Else
             rounder = AddressOf Math.Floor
         End If
-        value *= 10 ^ precision
+        value = CDbl(CDec(value) * CDec(10 ^ precision))
         value = rounder(value)
-        Return (value * (10 ^ (-1 * precision)))
+        Return (value / (10 ^ precision))
     End Function
 
     Private Sub Evaluate()
@@ -328,12 +327,15 @@ Public Class UpcPriceAssessmentVM
                 Dim percentOfStatewideAvgPerUnitForUPCComparedToCategory As Double = RoundUp(Me.PercentOfStatewideAvgPerUnitForUPCComparedToCategory.Value, 2)
 
                 If percentOfStatewideAvgPerUnitForUPCComparedToCategory = Model.SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory Then
+                    m_IsPriceEvaluatedOK = True
                     m_PriceEvaluationText = "Price meets guideline."
                 ElseIf Me.PercentOfStatewideAvgPerUnitForUPCComparedToCategory.Value < Model.SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory Then
                     ' The gap is shown with the P1 format. For example, 1.00 - 0.85 = 0.15, which
                     ' displays as 15.0%, in a layout that depends on the current culture.
+                    m_IsPriceEvaluatedOK = True
                     m_PriceEvaluationText = "Price is below " & (Model.SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory - Me.PercentOfStatewideAvgPerUnitForUPCComparedToCategory.Value).ToString("P1") & " of the category average"
                 ElseIf Me.PercentOfStatewideAvgPerUnitForUPCComparedToCategory.Value > Model.SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory Then
+                    m_IsPriceEvaluatedOK = False
                     m_PriceEvaluationText = "Price is above " & (Me.PercentOfStatewideAvgPerUnitForUPCComparedToCategory.Value - Model.SystemConfiguration.Current.StatewideAveragePerUPCComparedToCategory).ToString("P1") & " of the category average"
                 End If
             Else
