@@ -6,6 +6,7 @@ Imports Tormevo.Framework
 Public Class UpcSearchVM : Inherits ViewModelBase
   Private m_UpcSearchResults As New ThreadSafeObservableCollection(Of UpcVM)
   Private m_SelectedUpc As UpcVM
+  Private m_PendingSelectedUpc As UpcVM
   Private m_AllFoodSubcategories As IList(Of FoodSubcategoryForUpcVM)
   Private m_FoodCategories As IList(Of FoodCategoryVM)
   Private m_FoodSubcategories As IList(Of FoodSubcategoryForUpcVM)
@@ -356,6 +357,14 @@ Public Class UpcSearchVM : Inherits ViewModelBase
       Next
     End If
 
+    If Me.m_PendingSelectedUpc IsNot Nothing Then
+      ' Results are new UpcVM instances, so the earlier selection is found again by ID. If it is
+      ' not on the page, selection is Nothing.
+      Dim pendingUpc = Me.m_PendingSelectedUpc
+      Me.m_PendingSelectedUpc = Nothing
+      Me.SelectedUpc = Me.UpcSearchResults.Where(Function(u) u.ID = pendingUpc.ID).FirstOrDefault()
+    End If
+
     ' Also reached when page is Nothing, because the collection was replaced with an empty one
     ' above.
     If Me.UpcSearchResults.Count = 0 Then
@@ -436,13 +445,10 @@ Public Class UpcSearchVM : Inherits ViewModelBase
       ' Locate The selected Upc in the list
       Dim selectedUpc = Me.m_SelectedUpc
 
-      Me.Search(Nothing)
+      ' The selection is restored when the search results page arrives.
+      Me.m_PendingSelectedUpc = selectedUpc
 
-      If (selectedUpc IsNot Nothing) Then
-        ' Results are new UpcVM instances, so the earlier selection is found again by ID. If it is
-        ' not on the page, selection is Nothing.
-        Me.SelectedUpc = Me.m_UpcSearchResults.Where(Function(u) u.ID = selectedUpc.ID).FirstOrDefault()
-      End If
+      Me.Search(Nothing)
     Else
       ' Clear the search results and the selected Upc
       If Me.m_UpcSearchResults IsNot Nothing Then
