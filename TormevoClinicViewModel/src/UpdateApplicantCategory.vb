@@ -31,17 +31,16 @@ Public Class UpdateApplicantCategory
         Dim aWoman As Model.Woman = Nothing
         Dim aChild As Model.Child = Nothing
 
-        ' A load that throws is treated as not a woman. The Catch is empty, so the error is
-        ' dropped.
+        ' A load that throws passes its error on to the caller.
         Try
             aWoman = Model.Woman.LoadWoman(Me.IndividualID)
         Catch ex As Exception
-
+            Throw
         End Try
         Try
             aChild = Model.Child.LoadChild(Me.IndividualID)
         Catch ex As Exception
-
+            Throw
         End Try
 
         ' A participant that loads both as woman and as child gets both sets of categories.
