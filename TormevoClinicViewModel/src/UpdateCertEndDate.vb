@@ -11,9 +11,9 @@ Public Class UpdateCertEndDate
     End Sub
 
     Public Overrides Sub Validate()
-        ' A Nothing date makes this comparison Nothing, which If treats as False, so no error is
-        ' added here for an empty date.
-        If Date1Value = DateTime.MinValue Then ValidationErrors.Add("Selected date is not valid. Select a valid date to continue.")
+        ' A Nothing date would make this comparison Nothing, which If treats as False, so an
+        ' empty date is checked first.
+        If Not Date1Value.HasValue OrElse Date1Value.Value = DateTime.MinValue Then ValidationErrors.Add("Selected date is not valid. Select a valid date to continue.")
 
         Dim individual As Model.Individual = Model.Family.GetIndividual(Me.IndividualID)
         If individual Is Nothing Then ValidationErrors.Add("Participant cannot be found. Enter a valid Participant to continue.")
