@@ -236,7 +236,7 @@ Public Class UpdateDataItemsVM
 
 
     Private Sub OnCopyToClipboard(ByVal value As Object)
-        Clipboard.SetText(StatusText)
+        Clipboard.SetText(If(StatusText, String.Empty))
     End Sub
 
 
