@@ -332,13 +332,15 @@ Public Class UserEducation
         If e.Result = MessageBoxResult.Yes Then
             Dim l_blnResult As Boolean
             ' An ID of 0 is never passed to Delete, so the result stays False and the fail message
-            ' is posted, yet the row is still removed from the list.
+            ' is posted, and the row stays in the list.
             If Me.SelectedEducationDetails.ModelEducation.ID <> 0 Then
                 l_blnResult = Me.SelectedEducationDetails.ModelEducation.Delete()
             End If
-            ' The row is removed whether or not the stored delete succeeded.
-            Me.UserEducations.Remove(Me.SelectedEducationDetails)
-            RaisePropertyChanged("UserEducations")
+            ' The row is removed only when the stored delete succeeded.
+            If l_blnResult = True Then
+                Me.UserEducations.Remove(Me.SelectedEducationDetails)
+                RaisePropertyChanged("UserEducations")
+            End If
             If l_blnResult = True Then
                 PostStatusMessage(StringTable.StaffEducation.InformationalMessages.DeleteSuccess, Events.StatusMessageTypeEnum.Informational)
             Else
