@@ -94,6 +94,7 @@ Public Class UserEducationDetails
         Set(ByVal value As Lookup.StaffEducationStatus)
             m_SelectedStatus = value
             PageIsDirty = True
+            Validate("SelectedStatus")
             RaisePropertyChanged("SelectedStatus", "AdditionalInfoRequestMode")
         End Set
     End Property
@@ -202,7 +203,7 @@ Public Class UserEducationDetails
         Get
             ' The page counts as dirty if the details, the comments or the scanned documents
             ' have unsaved changes.
-            Return MyBase.PageIsDirty OrElse m_ThreadedCommentsVM.PageIsDirty OrElse m_ScanningDialogsVM.PageIsDirty
+            Return MyBase.PageIsDirty OrElse (m_ThreadedCommentsVM IsNot Nothing AndAlso m_ThreadedCommentsVM.PageIsDirty) OrElse m_ScanningDialogsVM.PageIsDirty
         End Get
         Set(value As Boolean)
             ' Clearing the flag also clears the comment and scanning view models; setting it
@@ -221,7 +222,7 @@ Public Class UserEducationDetails
         Get
             ' Information request mode applies only when details are editable, the user cannot
             ' approve, and the selected status is InformationRequested.
-            Return If(AllowDetailsModification AndAlso Not IsAuthorizedForApproval, m_SelectedStatus.LookupBaseModel.ID = CInt(StaffEducationStatus.Lookup.InformationRequested), False)
+            Return If(AllowDetailsModification AndAlso Not IsAuthorizedForApproval AndAlso m_SelectedStatus IsNot Nothing, m_SelectedStatus.LookupBaseModel.ID = CInt(StaffEducationStatus.Lookup.InformationRequested), False)
         End Get
     End Property
 
@@ -372,6 +373,7 @@ Public Class UserEducationDetails
         ' AdditionalInfoRequested task rule can close the task.
         m_EducationInformationRequestComplete = True
         OnSave(Nothing)
+        m_EducationInformationRequestComplete = False
     End Sub
 
     ''' <summary>
@@ -451,7 +453,9 @@ Public Class UserEducationDetails
         m_ModelEducation.StartDate = m_StartDate.Value
         m_ModelEducation.CompletionDate = m_CompletionDate
         m_ModelEducation.Hours = m_Hours
-        m_ModelEducation.StaffEducationStatusID = m_SelectedStatus.ID
+        If m_SelectedStatus IsNot Nothing Then
+            m_ModelEducation.StaffEducationStatusID = m_SelectedStatus.ID
+        End If
         m_ModelEducation.Description = m_Description
 
         ' Save returns the stored record, and that object replaces the model; the task check
