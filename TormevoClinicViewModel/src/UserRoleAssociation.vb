@@ -360,10 +360,10 @@ Public Class UserRoleAssociation
     ''' <remarks></remarks>
     Public Overrides Property PageIsDirty As Boolean
         Get
-            ' While a data sync login is active the page always reports dirty. Otherwise only
-            ' the role rows' own flags count; the base flag set to True is not read here.
+            ' While a data sync login is active the page always reports dirty. Otherwise the
+            ' base flag or any role row's own flag counts.
             If Not IsDataSyncLoginActive Then
-                Return m_AssignedRoles.Any(Function(Role) Role.PageIsDirty = True)
+                Return MyBase.PageIsDirty OrElse m_AssignedRoles.Any(Function(Role) Role.PageIsDirty = True)
             End If
             Return True
         End Get
@@ -499,7 +499,9 @@ Public Class UserRoleAssociation
     Private Sub OnSave(ByVal NavigateTo As Object)
         'Validate and Save Data
         If Validate() Then
-            Save()
+            If Not Save() Then
+                Exit Sub
+            End If
 
             'Clear Popup
             PageIsDirty = False
@@ -699,7 +701,7 @@ Public Class UserRoleAssociation
     ''' <remarks></remarks>
     Public Function Save() As Boolean
 
-        Dim SaveStatus As Boolean
+        Dim SaveStatus As Boolean = True
         'There are only records to delete a ClinicUserApproval record is delete not required approval.
         ''Get the list of AppUserAppRoleClinics to be deleted
         Dim DeleteAppUserAppRoleClinicsList As List(Of AppUserAppRoleClinic) =
@@ -787,15 +789,16 @@ Public Class UserRoleAssociation
             If SaveAppUserAppRoleClinicApprovalsList IsNot Nothing AndAlso SaveAppUserAppRoleClinicApprovalsList.Count > 0 Then
                 Dim ApprovaltatusMessage As List(Of UpdateRecordStatusMessage) = AppUserAppRoleClinicApproval.SaveOrUpdateAppUserAppRoleClinicApprovals(SaveAppUserAppRoleClinicApprovalsList)
                 For counter As Integer = 0 To SaveAppUserAppRoleClinicApprovalsList.Count - 1
-                    ' Only approvals that saved successfully get their RecordId and return to
-                    ' the grid. A failed approval is not shown after save.
+                    ' Only approvals that saved successfully get their RecordId. A failed
+                    ' approval stays in the grid unsaved and the save reports failure.
                     If ApprovaltatusMessage(counter).Success Then
                         SaveAppUserAppRoleClinicApprovalsList(counter).ID = ApprovaltatusMessage(counter).RecordId
-                        Dim clinicAppRole As New AppUserAppRoleClinicVM(SaveAppUserAppRoleClinicApprovalsList(counter))
-                        AddHandler clinicAppRole.ValidateTotalFTEValue, AddressOf OnValidateTotalFTEValue
-                        m_AssignedRoles.Add(clinicAppRole)
-
+                    Else
+                        SaveStatus = False
                     End If
+                    Dim clinicAppRole As New AppUserAppRoleClinicVM(SaveAppUserAppRoleClinicApprovalsList(counter))
+                    AddHandler clinicAppRole.ValidateTotalFTEValue, AddressOf OnValidateTotalFTEValue
+                    m_AssignedRoles.Add(clinicAppRole)
                 Next
 
             End If
@@ -864,7 +867,9 @@ Public Class UserRoleAssociation
     Private Sub OnCancelConfirmation(ByVal Param As MessageBoxButtonPressedEventArgs)
         If (Param.Result = MessageBoxResult.Yes) Then
             BPSaveCommand.Execute(Nothing)
-            Me.ShowPopup = False
+            If IsValid AndAlso Not MyBase.PageIsDirty Then
+                Me.ShowPopup = False
+            End If
         ElseIf (Param.Result = MessageBoxResult.No) Then
             ' No discards the session: flags are reset and the popup closes without reverting
             ' the collections.
