@@ -5,7 +5,7 @@ Public Module ValidationManager
 
     ''' <summary>
     ''' With a name, runs the validator attributes of that one property; with an empty name,
-    ''' those of every public instance property. Returns all messages joined by newlines, or
+    ''' those of every public non-indexed instance property. Returns all messages joined by newlines, or
     ''' Nothing when there are none.
     ''' </summary>
     Public Function Validate(ByVal name As String, ByVal instance As Object) As String
@@ -20,7 +20,9 @@ Public Module ValidationManager
             ValidateProperty(name, instance, errorList)
         Else
             For Each propInfo As PropertyInfo In instanceType.GetProperties(BindingFlags.Instance Or BindingFlags.[Public])
-                ValidateProperty(propInfo.Name, instance, errorList)
+                If propInfo.GetIndexParameters().Length = 0 Then
+                    ValidateProperty(propInfo.Name, instance, errorList)
+                End If
             Next
         End If
 
