@@ -144,12 +144,13 @@ Public Class DateValidator
     Inherits ValidationRule
     Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
         Dim _value As String = CStr(value)
+        Dim parsedDate As Date
 
-        If _value.Length = 0 Then
+        If String.IsNullOrEmpty(_value) Then
             Return New ValidationResult(False, "Please select a Valid Date")
         ElseIf Not Regex.IsMatch(_value, "^\d{1,2}\/\d{1,2}\/\d{2,4}$") Then
             Return New ValidationResult(False, "Please select a Valid Date")
-        ElseIf Not Date.Parse(_value) > Date.Parse("1/1/1753") Then
+        ElseIf Not Date.TryParse(_value, parsedDate) OrElse Not parsedDate > Date.Parse("1/1/1753") Then
             Return New ValidationResult(False, "Please select a Valid Date")
         End If
 
@@ -161,8 +162,8 @@ End Class
 Public Class RequiredFieldValidator
     Inherits ValidationRule
     Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
-        ' Only a zero-length string fails. Spaces alone pass.
-        If CStr(value).Length = 0 Then
+        ' Only a null or zero-length string fails. Spaces alone pass.
+        If String.IsNullOrEmpty(CStr(value)) Then
             Return New ValidationResult(False, "It's a Required Field")
         End If
         Return New ValidationResult(True, Nothing)
