@@ -29,13 +29,13 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
 
     Public ReadOnly Property CopySundayHoursOfOperation As ICommand
         Get
-            Return New RelayCommand(AddressOf OnCopySundayHoursOfOperation, Function() OnCopySundayHoursOfOperation())
+            Return New RelayCommand(AddressOf OnCopySundayHoursOfOperation, Function() True)
         End Get
     End Property
 
     Public ReadOnly Property CopyMondayHoursOfOperation As ICommand
         Get
-            Return New RelayCommand(AddressOf OnCopyMondayHoursOfOperation, Function() OnCopyMondayHoursOfOperation())
+            Return New RelayCommand(AddressOf OnCopyMondayHoursOfOperation, Function() True)
         End Get
     End Property
 
@@ -354,7 +354,7 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
             GrocerySupplierVM1.GrocerySupplierModel = DefaultGrocerySupplier
             GrocerySuppliers.Add(GrocerySupplierVM1)
         End If
-        RaisePropertyChanged("GrocerySupplies")
+        RaisePropertyChanged("GrocerySuppliers")
     End Sub
 
     ''' <summary>
