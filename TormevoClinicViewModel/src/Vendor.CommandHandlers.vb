@@ -81,7 +81,7 @@ Partial Public Class Vendor
                     VendorOwnerVM.ResidentialAddress = New AddressControlVM(_Owner.Address, AddressType.Residential, False)
                     VendorOwners.Add(VendorOwnerVM)
                 Else
-                    ShowMessageBox(StringTable.Vendor.Owner.OwnerExists, "Existing Vendor", MessageBoxButton.OK, MessageBoxImage.Information, SelectedOwner, AddressOf OnMessageBoxRemoveOwner, False, False)
+                    ShowMessageBox(StringTable.Vendor.Owner.OwnerExists, "Existing Vendor", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, AddressOf OnMessageBoxRemoveOwner, False, False)
                 End If
 
                 Validate("VendorOwners")
