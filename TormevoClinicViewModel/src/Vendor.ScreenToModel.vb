@@ -123,6 +123,7 @@ Partial Public Class Vendor
         ' The owner list is rebuilt on every call, with active owners first and inactive owners
         ' after them.
         m_VendorOwnersModel = New List(Of Model.VendorOwner)
+        m_VendorToVendorOwnersModel.Clear()
 
         For Each owner In VendorOwners
             Dim modelVendorOwner As New Model.VendorOwner
