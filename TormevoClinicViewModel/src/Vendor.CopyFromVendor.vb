@@ -80,7 +80,7 @@ Partial Public Class Vendor
         AddHandler Me.MailingAddress.PrintMailingLabelButtonClicked, AddressOf OnPrintMailingAddress
 
         ' Phone and fax are copied only when present, so a missing value keeps the current
-        ' one. Fax goes to the field, so no change notification is raised for it.
+        ' one. Fax goes to the field, so its change notification is raised directly.
         If IsNothing(_VenderInfo.Phone) = False Then
             Me.PhoneID = _VenderInfo.PhoneID
             Me.Phone = _VenderInfo.Phone
@@ -89,6 +89,7 @@ Partial Public Class Vendor
         If IsNothing(_VenderInfo.Fax) = False Then
             Me.FaxID = _VenderInfo.FaxID
             m_Fax = _VenderInfo.Fax
+            RaisePropertyChanged("Fax")
         End If
 
         'load contact persons
