@@ -230,7 +230,9 @@ Public Class VendorAlerts
         ' change notification the grid binds to.
         AlertsList = New Tormevo.Framework.ThreadSafeObservableCollection(Of Alert)((From _AlertVendor In tmplist Select New Alert(_AlertVendor)))
 
-        AlertsFlowVM = New VendorAlertsFlow(VendorShell.CurrentVendor.ID)
+        If m_AlertsFlowVM IsNot Nothing Then RemoveHandler m_AlertsFlowVM.PopupClosed, AddressOf OnPopupClosed
+        AlertsFlowVM = New VendorAlertsFlow(Me.VendorId)
+        AddHandler m_AlertsFlowVM.PopupClosed, AddressOf OnPopupClosed
         Me.RaisePropertyChanged("ShowDeleteColumn")
         IsPageLoading = False
     End Sub
@@ -253,7 +255,6 @@ Public Class VendorAlerts
 
     Private Sub Cancel(value As Object)
         ShowMessageBox(StringTable.Vendor.Alerts.ErrorMessages.AlertCanel, "Cancel", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Warning, Nothing, AddressOf CancelConfirmation, False, False)
-        EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
 
     Private Sub CancelConfirmation(e As MessageBoxButtonPressedEventArgs)
@@ -261,6 +262,7 @@ Public Class VendorAlerts
         Select Case result
             Case MessageBoxResult.Yes
                 Initialize()
+                EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
         End Select
 
     End Sub
@@ -330,12 +332,17 @@ Public Class VendorAlerts
 
 
     ''' <summary>
-    ''' Sets the backing field directly, so the IsShowActive setter is skipped. That leaves one
-    ''' PopulateAlerts call and raises no IsShowActive notification.
+    ''' Sets the backing fields directly, so the filter setters are skipped. That leaves one
+    ''' PopulateAlerts call; the three filter notifications are raised here.
     ''' </summary>
     Private Sub Initialize()
         HelpLink = Help.Vendor_Alerts
+        m_IsShowAllChecked = False
+        m_IsShowInactive = False
+        RaisePropertyChanged("IsShowAllChecked")
+        RaisePropertyChanged("IsShowInactive")
         m_IsShowActive = True
+        RaisePropertyChanged("IsShowActive")
         PopulateAlerts()
     End Sub
 
