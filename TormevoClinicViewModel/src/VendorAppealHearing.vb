@@ -185,7 +185,7 @@ Public Class VendorAppealHearing : Inherits ViewModelBase
         End Get
         Set(ByVal value As Lookup.HearingOutcome)
             ClearValidationErrors("Hearingoutcome")
-            m_VendorAppealHearing.HearingOutcome = value.HearingOutcomeModel
+            m_VendorAppealHearing.HearingOutcome = If(value Is Nothing, Nothing, value.HearingOutcomeModel)
             PageIsDirty = True
             RaisePropertyChanged("HearingOutcome")
         End Set
