@@ -129,7 +129,7 @@ Public Class VendorCommunicationAttachment : Inherits ViewModelBase
     End Sub
     Private Sub OnCancelPromptClosed(e As MessageBoxButtonPressedEventArgs)
         ' Removing Nothing or an item not in the collection leaves the collection unchanged.
-        If e.Result = MessageBoxResult.Yes Then
+        If e.Result = MessageBoxResult.Yes AndAlso Me.Attachments IsNot Nothing Then
             Me.Attachments.Remove(SelectedAttachment)
         End If
     End Sub
