@@ -178,7 +178,7 @@ Public Class VendorAuthorizationTrainingSchedule
         ' Builds the start by joining date and time text and parsing it again. Both
         ' conversions use the current culture, so they agree.
         _DateTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledDate.ToShortDateString() & ", " & Me.SelectedTrainingEvent.ScheduledStartTime.ToString())
-        Dim m As New Meeting With {.ID = Me.SelectedTrainingEvent.ID, .StartTime = _DateTime, .Subject = Me.SelectedTrainingEvent.Title, .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledEndTime.ToString())}
+        Dim m As New Meeting With {.ID = Me.SelectedTrainingEvent.ID, .StartTime = _DateTime, .Subject = Me.SelectedTrainingEvent.Title, .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledDate.ToShortDateString() & ", " & Me.SelectedTrainingEvent.ScheduledEndTime.ToString())}
         VendorShell.RedirectToVendorTrainingEventDetails(m)
     End Sub
 
@@ -194,6 +194,7 @@ Public Class VendorAuthorizationTrainingSchedule
     Public Sub OnAddVendorToTraining(obj As Object)
         ' Requires a selected event. The command's availability check only tests access, not
         ' selection.
+        If IsNothing(m_SelectedTrainingEvent) Then Return
         Me.AddAttendeesToVendorTraining = New Tormevo.Clinic.ViewModel.AddAttendeesToVendorTrainingPopup(m_SelectedTrainingEvent.ID, VendorShell.CurrentVendor, Me.AuthorizationStep)
         EventAggregatorservice.EventService.GetEvent(Of Tormevo.Clinic.ViewModel.Events.NavigationManagerNavigateEvent)().Publish(New Tormevo.Clinic.ViewModel.Events.NavMgrNavigationPayload With {.View = "AddAttendeesToVendorTrainingPopup", .ViewModel = Me.AddAttendeesToVendorTraining})
     End Sub
