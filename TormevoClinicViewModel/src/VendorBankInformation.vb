@@ -290,10 +290,12 @@ Public Class VendorBankInformation
             .BankRoutingNumber = m_BankRoutingNumber
 
 
-            .CreatedDate = Model.TormevoDateTime.Now
-            .CreatedByAppUserID = Model.AppUser.LoggedInUser.CreatedByAppUserID
+            If .ID = 0 Then
+                .CreatedDate = Model.TormevoDateTime.Now
+                .CreatedByAppUserID = Model.AppUser.LoggedInUser.CreatedByAppUserID
+            End If
             .LastModifiedDate = Model.TormevoDateTime.Now
-            .LastModifiedByAppUserID = .CreatedByAppUserID
+            .LastModifiedByAppUserID = Model.AppUser.LoggedInUser.CreatedByAppUserID
         End With
         Return m_VendorBankInfo.InsertOrUpdateVendorBankInfo()
 
