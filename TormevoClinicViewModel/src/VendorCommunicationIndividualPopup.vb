@@ -347,10 +347,10 @@ Public Class VendorCommunicationIndividualPopup
                                                          VendorPriceSurveyID, VendorMonitorVisitID, PeerGroupID, InvestigationID,
                                                          PriceAnalysisID, VendorViolationCmpID, VendorDisqualificationID, VendorStaffEventID, VendorAppealID, 0D).PopulateValues(Me.m_DataDictionary)
 
-    ' Both fields now point to the same dictionary object, so a key written through
-    ' ParentDataDictionary, such as <ADDRESS_BLOCK>, is also what DataDictionary returns, and
-    ' the reverse.
-    m_ParentDataDictionary = m_DataDictionary
+    ' The parent dictionary starts as a copy of the vendor dictionary, so a key written through
+    ' ParentDataDictionary, such as <ADDRESS_BLOCK>, does not change what DataDictionary returns,
+    ' and the reverse.
+    m_ParentDataDictionary = New Dictionary(Of String, String)(m_DataDictionary)
 
     Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
 
@@ -593,7 +593,7 @@ Public Class VendorCommunicationIndividualPopup
     End If
 
     ' This replaces the dictionary built in the constructor, keeping only the
-    ' CustomDataDictionary entries, and it ends the sharing with m_ParentDataDictionary.
+    ' CustomDataDictionary entries.
     m_DataDictionary = New Dictionary(Of String, String)
 
     If CustomDataDictionary IsNot Nothing Then
@@ -618,8 +618,7 @@ Public Class VendorCommunicationIndividualPopup
 
     End If
 
-    ' Likewise, this replaces the parent dictionary with only the custom entries, so it stops
-    ' being the same object as m_DataDictionary.
+    ' Likewise, this replaces the parent dictionary with only the custom entries.
     m_ParentDataDictionary = New Dictionary(Of String, String)
 
     If CustomDataDictionary IsNot Nothing Then
@@ -841,9 +840,9 @@ Public Class VendorCommunicationIndividualPopup
 
     End If
 
-    ' Unlike the email path, nothing here checks ParentAddress. If the parent had no mailing
-    ' address it is Nothing, and building the block throws.
-    If m_CommunicationPreference = "Corporate" Or m_CommunicationPreference = "Both" Then
+    ' Like the email path, the parent mailing is skipped when the parent had no mailing
+    ' address and ParentAddress is Nothing.
+    If (m_CommunicationPreference = "Corporate" Or m_CommunicationPreference = "Both") And ParentAddress IsNot Nothing Then
       '       If CommunicationPreference is "Corporate" or "Both", generate/send print mail to Parent
       'Build Address Block
       Dim ParentAddressBlock As String
@@ -891,9 +890,10 @@ Public Class VendorCommunicationIndividualPopup
 
     Dim strCurrentDirectory As String = AppDomain.CurrentDomain.BaseDirectory
 
-    ' Only opening the viewer is inside the Try. A failure while generating the PDF propagates
-    ' and skips the reset of IsPageLoading at the end.
+    ' A failure while generating the PDF propagates, but IsPageLoading is still reset at the
+    ' end.
     IsPageLoading = True
+    Try
     ClearAllValidationErrors()
 
     If ValidateCheck() Then
@@ -902,6 +902,7 @@ Public Class VendorCommunicationIndividualPopup
       ' saved and opened.
       Dim ByteArray(0) As Byte
       Dim DocGenService As New DocumentGenerationDataService.DocumentGenerationDataServiceClient("WSHttpBinding_IDocumentGenerationDataService")
+      Try
 
       Dim CC As System.ServiceModel.Description.ClientCredentials = DocGenService.ChannelFactory.Endpoint.Behaviors.Find(Of System.ServiceModel.Description.ClientCredentials)()
       ' Endpoint behaviors are keyed by type, so the default ClientCredentials must be removed
@@ -933,7 +934,7 @@ Public Class VendorCommunicationIndividualPopup
 
       End If
 
-      If m_CommunicationPreference = "Corporate" Or m_CommunicationPreference = "Both" Then
+      If (m_CommunicationPreference = "Corporate" Or m_CommunicationPreference = "Both") And ParentAddress IsNot Nothing Then
         ' Generate PDF of the selected Template
         ' Build Address Block
         Dim ParentAddressBlock As String
@@ -949,6 +950,14 @@ Public Class VendorCommunicationIndividualPopup
         ParentDataDictionary.Add("<ADDRESS_BLOCK>", ParentAddressBlock)
         ByteArray = DocGenService.GeneratePDFFromWord(SelectedTemplate.Location, ParentDataDictionary)
       End If
+
+      Finally
+        If DocGenService.State = System.ServiceModel.CommunicationState.Faulted Then
+          DocGenService.Abort()
+        Else
+          DocGenService.Close()
+        End If
+      End Try
 
       ' Save PDF then open for preview
       Dim MyFileStorage As FileStorage = New FileStorage
@@ -967,7 +976,9 @@ Public Class VendorCommunicationIndividualPopup
     Else
       IsValidationErrorSummaryVisible = True
     End If
+    Finally
     IsPageLoading = False
+    End Try
 
   End Sub
 
