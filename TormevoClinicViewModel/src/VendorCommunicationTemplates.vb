@@ -273,6 +273,7 @@ Public Class VendorCommunicationTemplates
                 PostStatusMessage(String.Format(StringTable.Vendor.ValidationErrorMessages.DownloadedTemplateOK, m_SelectedTemplate.Name))
             Catch ex As Exception
                 Beep()
+                PostStatusMessage(ex.Message)
             End Try
         End If
     End Sub
@@ -282,6 +283,7 @@ Public Class VendorCommunicationTemplates
 
         'Base Web Call 
         Dim service = New DocumentGenerationDataService.DocumentGenerationDataServiceClient("WSHttpBinding_IDocumentGenerationDataService")
+        Try
 
         'Authentication
 #Disable Warning BC40000
@@ -297,11 +299,17 @@ Public Class VendorCommunicationTemplates
         Dim tbytes = service.DownloadWordTemplate(m_SelectedTemplate.Location)
 
         ' FileMode.Create overwrites any existing file at the chosen path.
-        Dim FS As New System.IO.FileStream(DownloadPath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-        FS.Write(tbytes, 0, tbytes.Length)
-        FS.Close()
-
-        IsPageLoading = False
+        Using FS As New System.IO.FileStream(DownloadPath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+            FS.Write(tbytes, 0, tbytes.Length)
+            FS.Close()
+        End Using
+        service.Close()
+        Catch
+            service.Abort()
+            Throw
+        Finally
+            IsPageLoading = False
+        End Try
 
     End Sub
 
@@ -330,6 +338,7 @@ Public Class VendorCommunicationTemplates
                 End If
             Catch ex As Exception
                 Beep()
+                PostStatusMessage(ex.Message)
             End Try
         End If
     End Sub
@@ -339,6 +348,7 @@ Public Class VendorCommunicationTemplates
     ''' </summary>
     Private Function UploadDocXFile(ByVal UploadPath As String, UploadName As String) As Boolean
         IsPageLoading = True
+        Try
 
         Dim TBytes() As Byte
 
@@ -348,9 +358,10 @@ Public Class VendorCommunicationTemplates
         Dim IsSuccess As Boolean
         IsSuccess = Service.UploadWordTemplate(TBytes, UploadName)
 
-        IsPageLoading = False
-
         Return IsSuccess
+        Finally
+            IsPageLoading = False
+        End Try
     End Function
 
     Private Sub OnUpload(ByVal value As Object)
@@ -380,7 +391,10 @@ Public Class VendorCommunicationTemplates
 
                     ' The file is stored under the picked file's name without its folder, and
                     ' Location below uses that same name.
-                    UploadDocXFile(FileName, IO.Path.GetFileName(FileName))
+                    If Not UploadDocXFile(FileName, IO.Path.GetFileName(FileName)) Then
+                        PostStatusMessage("Template Upload Failed")
+                        Exit Sub
+                    End If
                     Dim NewTemplate = New VendorCommunicationTemplate
 
                     NewTemplate.ctVendorCommunicationTemplateTypeID = Me.SelectedNewTemplateType.ID
@@ -396,6 +410,7 @@ Public Class VendorCommunicationTemplates
 
                 Catch ex As Exception
                     Beep()
+                    PostStatusMessage(ex.Message)
                 End Try
 
             End If
