@@ -65,6 +65,7 @@ Public Class VendorContact
             ' Editing a field drops its old validation error.
             ClearValidationErrors("PhoneNumber")
             m_PhoneNumber = value
+            PageIsDirty = True
             RaisePropertyChanged("PhoneNumber")
 
         End Set
