@@ -301,9 +301,12 @@ Public Class MonitoringVisitClosure
     Private Sub OnCloseCommand(ByVal NavigateTo As Object)
         ClearAllValidationErrors()
         Me.IsValidationErrorSummaryVisible = False
-        ' Validate clears all errors on each call, so the permission check runs only when the
-        ' first check passed, and at most one message is shown.
-        Validate("RemoveAllViolations")
+        ' Validate clears all errors on each call, so each later check runs only when the
+        ' earlier checks passed, and at most one message is shown.
+        Validate("SelectedMonitoringVisitAssessment")
+        If Me.IsValid Then
+            Validate("RemoveAllViolations")
+        End If
         If Me.IsValid Then
             Validate("ReopeningAndRemoveViolationPermissionMissing")
         End If
