@@ -382,7 +382,7 @@ Public Class NutritionEducationOnlineProviderMaintanace
         Return IsValid
     End Function
     Private Function IsUrlValid(ByVal Url As String) As Boolean
-        Return Regex.IsMatch(Url, "(http|https)://([\w-]+\.)+[\w-]+(/[\w- ./?%&=]*)?")
+        Return Regex.IsMatch(Url, "^(http|https)://([\w-]+\.)+[\w-]+(:\d+)?([/?#].*)?$")
     End Function
 
 #End Region
