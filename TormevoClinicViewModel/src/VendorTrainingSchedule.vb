@@ -79,7 +79,7 @@ Public Class VendorTrainingSchedule
         Dim appointment As New Meeting With {.ID = Me.SelectedTrainingEvent.ID,
                                                     .StartTime = startDateTime,
                                                     .Subject = Me.SelectedTrainingEvent.Title,
-                                                    .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledEndTime.ToString)}
+                                                    .EndTime = DateTime.Parse(Me.SelectedTrainingEvent.ScheduledDate.ToShortDateString + ", " + Me.SelectedTrainingEvent.ScheduledEndTime.ToString)}
         VendorShell.RedirectToVendorTrainingEventDetails(appointment)
     End Sub
 
