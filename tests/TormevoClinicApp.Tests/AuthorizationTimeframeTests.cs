@@ -16,5 +16,15 @@ namespace Tormevo.Clinic.App.Tests
             Assert.Equal("13.46", timeframe.RFO);
             Assert.Equal(7, timeframe.GetSubcategoryAuthorization().FoodSubcategoryID);
         }
+
+        [Fact]
+        public void A_regional_area_timeframe_without_an_area_reports_area_id_zero()
+        {
+            var model = new Tormevo.Model.RegionalAreaClinic { ID = 4, ClinicID = 9, RegionalAreaID = 0, EffectiveStartDate = new DateTime(2024, 1, 1) };
+
+            var timeframe = new RegionalAreaAuthorizationTimeframe(model);
+
+            Assert.Equal(0, timeframe.RegionalAreaID);
+        }
     }
 }
