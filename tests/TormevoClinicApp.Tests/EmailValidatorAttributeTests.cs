@@ -13,4 +13,15 @@ namespace Tormevo.Clinic.App.Tests
             Assert.Equal(string.Empty, validator.Validate("Email", "John.Smith@Example.com"));
         }
     }
+
+    public class RequiredIntegerRangeTests
+    {
+        [Fact]
+        public void A_value_below_the_only_bound_set_gets_the_range_message()
+        {
+            var validator = new RequiredIntegerRange { Minimum = 1 };
+
+            Assert.StartsWith("Days must be between 1 and", validator.Validate("Days", 0));
+        }
+    }
 }
