@@ -119,8 +119,8 @@ Public Class DocumentsAssessment
 
     Private Sub Initialize()
 
-        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf GetCurrentClinicCertifications, Nothing))
         IsPageLoading = True
+        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf GetCurrentClinicCertifications, Nothing))
     End Sub
 
     Private Sub OnCancel(ByVal NavigateTo As Object)
