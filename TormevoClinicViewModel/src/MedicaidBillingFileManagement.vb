@@ -382,9 +382,9 @@ Public Class MedicaidBillingFileManagement
     ''' <param name="Obj"></param>
     Private Sub Filter(ByVal Obj As Object)
         ' The filter work goes through StartAsynchronousTasks, and the loading flag is raised
-        ' right after it is started.
-        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf ThreadedFilter, Obj))
+        ' just before it is started.
         IsPageLoading = True
+        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf ThreadedFilter, Obj))
     End Sub
 
     ''' <summary>
