@@ -631,8 +631,8 @@ Public Class ManageNutritionAssessmentQuestions
 
         ' The save runs through StartAsynchronousTasks. IsPageLoading is set here and cleared by
         ' OnSaveThread after a successful save.
-        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf OnSaveThread, NavigateTo))
         IsPageLoading = True
+        StartAsynchronousTasks(New Tuple(Of Action(Of Object), Object)(AddressOf OnSaveThread, NavigateTo))
     End Sub
 
     Private Sub OnCancel(ByVal Param As Object)
