@@ -271,6 +271,7 @@ Public Class VendorTrainingCalendarSearchEngine
               ' added here, after its first event has been placed on it. An existing summary day
               ' is already in the collection.
               _SummaryDays.Add(SummaryDay)
+              _SummaryDay = SummaryDay
             End If
 
           Next
