@@ -273,13 +273,13 @@ Public Class TelehealthPortalNewGroupDocumentPopup
                     IDLocVal = SelectedStateAgency.ID
                 ElseIf IsLocationLocalAgency Then
                     IDLocVal = SelectedLocalAgency.ID
-                ElseIf IsLocationClinic Then
+                ElseIf IsLocationClinic AndAlso SelectedClinic IsNot Nothing Then
                     IDLocVal = SelectedClinic.ID
                 End If
 
 
-                ' When no location flag is set or the chosen ID is zero, nothing is saved, no
-                ' error is shown and the popup stays open.
+                ' When no location flag is set, no clinic is selected at clinic level or the
+                ' chosen ID is zero, nothing is saved, no error is shown and the popup stays open.
                 If IDLocVal > 0 Then
 
                     ' The file is read at save time, so its contents then are what gets
