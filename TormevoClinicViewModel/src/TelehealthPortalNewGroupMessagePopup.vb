@@ -94,9 +94,10 @@ Public Class TelehealthPortalNewGroupMessagePopup
                 m_IsLocationClinic = False
                 m_IsLocationStateWide = False
 
-                ' This narrows the stored list itself to agencies of SelectedStateAgency, so
-                ' SelectedStateAgency and the list must both be set first.
-                m_AllLocalAgenciesForUser = m_AllLocalAgenciesForUser.Where(Function(x) (x.LocalAgency.StateAgencyID = SelectedStateAgency.ID)).ToList
+                ' This reloads the user's agencies and narrows them to those of
+                ' SelectedStateAgency, which must be set first.
+                Dim tuple As Tuple(Of List(Of Model.Clinic), List(Of LocalAgency), List(Of StateAgency), List(Of Integer), List(Of Integer), List(Of Integer)) = AppUser.GetLoggedInUserLocations(AppUser.LoggedInUser.ID, True)
+                m_AllLocalAgenciesForUser = ConvertToLocalAgencyVM(tuple.Item2).Where(Function(x) (x.LocalAgency.StateAgencyID = SelectedStateAgency.ID)).ToList
 
                 If SelectedLocalAgency Is Nothing Then
                     ' Falls back to the app-wide selected local agency.
@@ -108,8 +109,9 @@ Public Class TelehealthPortalNewGroupMessagePopup
                     ' none matches. This also clears SelectedClinic.
                     SelectedLocalAgency = m_AllLocalAgenciesForUser.Where(Function(_LA) _LA.ID = SelectedLocalAgency.ID).FirstOrDefault
 
-                    'The clinics are dependent on the LA VM, so we will do this here.
-                    GetAllClinicWorkLocationForUser()
+                    'The clinics are dependent on the LA VM, so we will do this here. Only a
+                    'state-wide user can change the LA, so only then are the clinics reloaded.
+                    If AppUser.LocationContext = LocationContext.StateWide Then m_AllClinicsForUser = ConvertToClinicVM(tuple.Item1)
                 Else
                     SelectedLocalAgency = m_AllLocalAgenciesForUser.FirstOrDefault
                 End If
