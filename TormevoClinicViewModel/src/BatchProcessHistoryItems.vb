@@ -27,10 +27,10 @@ Public Class BatchProcessHistoryItems
         Me.IsSuccessful = historyItem.IsSuccessful.HasValue AndAlso historyItem.IsSuccessful.Value
         Me.ErrorDescription = historyItem.ErrorDescription
 
-        ' Only the minute, second and millisecond parts are shown, so a run of 1h 2m 3.004s
-        ' displays as "2m 3s 4ms" and a missing duration stays Nothing.
+        ' The whole minutes, hours included, and the second and millisecond parts are shown, so
+        ' a run of 1h 2m 3.004s displays as "62m 3s 4ms" and a missing duration stays Nothing.
         If historyItem.Duration.HasValue Then _
-            Me.Duration = $"{historyItem.Duration.Value.Minutes}m {historyItem.Duration.Value.Seconds}s {historyItem.Duration.Value.Milliseconds}ms"
+            Me.Duration = $"{CLng(Math.Truncate(historyItem.Duration.Value.TotalMinutes))}m {historyItem.Duration.Value.Seconds}s {historyItem.Duration.Value.Milliseconds}ms"
 
         ' A missing count stays 0.
         If historyItem.CountOfRecordsInFile.HasValue Then Me.CountOfRecordsInFile = historyItem.CountOfRecordsInFile.Value
