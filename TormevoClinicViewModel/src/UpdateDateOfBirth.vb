@@ -11,9 +11,9 @@ Public Class UpdateDateOfBirth
     End Sub
 
     Public Overrides Sub Validate()
-        If Date1Value = DateTime.MinValue Then ValidationErrors.Add("Selected date is not valid. Select a valid date to continue.")
+        If Not Date1Value.HasValue OrElse Date1Value.Value = DateTime.MinValue Then ValidationErrors.Add("Selected date is not valid. Select a valid date to continue.")
         ' Compared with the application's own TormevoDate, not the system clock. A Nothing date
-        ' passes both checks above.
+        ' is reported by the check above.
         If Date1Value > Model.TormevoDate.Today Then ValidationErrors.Add("Date must not be in the future. Select a valid date to continue.")
 
         Dim individual As Model.Individual = Model.Family.GetIndividual(Me.IndividualID)
