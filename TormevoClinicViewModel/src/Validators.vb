@@ -173,7 +173,7 @@ End Class
 Public Class SSNValidator
     Inherits ValidationRule
     Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
-        Dim _value As String = CStr(value)
+        Dim _value As String = If(CStr(value), String.Empty)
         Dim ssn As String
         ssn = If(_value.Contains("-"), Regex.Replace(_value, "-", String.Empty), _value)
         ' An empty SSN passes. Hyphens are dropped wherever they sit and exactly nine digits must
