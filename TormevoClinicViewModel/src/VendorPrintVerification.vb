@@ -161,6 +161,7 @@ Public Class VendorPrintVerification
                         client.ChannelFactory.Endpoint.Behaviors.Add(db.GetClientCredentials(True))
 
                         Dim File As Byte() = client.GeneratePDFFromWord(Me.SelectedTemplate.Location, Payload.DataDictionary)
+                        client.Close()
                         Dim fs As New Tormevo.Framework.FileStorage()
                         ' The PDF bytes are written to an isolated storage file because the
                         ' printer helper prints from a path.
