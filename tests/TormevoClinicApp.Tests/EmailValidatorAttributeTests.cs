@@ -12,6 +12,18 @@ namespace Tormevo.Clinic.App.Tests
 
             Assert.Equal(string.Empty, validator.Validate("Email", "John.Smith@Example.com"));
         }
+
+        [Fact]
+        public void Validating_every_property_of_an_object_with_an_indexer_passes()
+        {
+            Assert.Null(ValidationManager.Validate(string.Empty, new WithIndexer()));
+        }
+
+        private class WithIndexer
+        {
+            public string Name { get; set; } = "Ann";
+            public string this[string columnName] => null;
+        }
     }
 
     public class RequiredIntegerRangeTests
