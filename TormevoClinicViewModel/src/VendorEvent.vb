@@ -33,9 +33,9 @@ Public Class VendorEvent
 
     Public ReadOnly Property EventDisplayDate() As String
         Get
-            ' And binds tighter than Or, so only the date shows at exact midnight or at any time
-            ' in hour 1; 1:45 AM shows the date alone, 2:00 AM shows date and time.
-            Return If(m_VendorEvent.EventDate.Hour = 0 AndAlso m_VendorEvent.EventDate.Minute = 0 AndAlso m_VendorEvent.EventDate.Second = 0 Or m_VendorEvent.EventDate.Hour = 1, m_VendorEvent.EventDate.Date.ToString("M/d/yyyy"), m_VendorEvent.EventDate.ToString)
+            ' Only the date shows at exact midnight or exactly 1:00 AM; 1:45 AM and 2:00 AM show
+            ' date and time.
+            Return If((m_VendorEvent.EventDate.Hour = 0 OrElse m_VendorEvent.EventDate.Hour = 1) AndAlso m_VendorEvent.EventDate.Minute = 0 AndAlso m_VendorEvent.EventDate.Second = 0, m_VendorEvent.EventDate.Date.ToString("M/d/yyyy"), m_VendorEvent.EventDate.ToString)
         End Get
     End Property
 
