@@ -484,13 +484,15 @@ Public Class VendorFolder
         If m_SelectedVendor?.CommentThreadID.HasValue Then
             m_ThreadedCommentsVM = New ThreadedComments(New CommentThread With {.ID = m_SelectedVendor.CommentThreadID.Value})
             AddHandler m_ThreadedCommentsVM.HideButtonClicked, AddressOf NotifyThreadedHideButtonClicked
+            AddHandler m_ThreadedCommentsVM.CommentAdded, AddressOf NotifyThreadedCommentsUpdated
+            AddHandler m_ThreadedCommentsVM.CommentEdited, AddressOf NotifyThreadedCommentsUpdated
+            AddHandler m_ThreadedCommentsVM.CommentDeleted, AddressOf NotifyThreadedCommentsUpdated
 
             RaisePropertyChanged("ThreadedCommentsVM")
         End If
 
-        If Not m_TotalCurrentSantionPoints.HasValue AndAlso
-            SystemConfiguration.Current.IsSanctionPoints Then
-            m_TotalCurrentSantionPoints =
+        If SystemConfiguration.Current.IsSanctionPoints Then
+            TotalCurrentSantionPoints =
                 Model.VendorViolation.GetTotalCurrentSantionPoints(m_SelectedVendor.ID)
         End If
 
