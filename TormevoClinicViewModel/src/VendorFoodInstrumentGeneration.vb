@@ -223,7 +223,7 @@ Public Class VendorFoodInstrumentGeneration
             ' measure is not carried over to another.
             NewItemQuantity = 0
             RaisePropertyChanged("NewItemSubcategory")
-            RaisePropertyChanged("NewItemMAX")
+            RaisePropertyChanged("NewItemMax")
             RaisePropertyChanged("NewItemUOM")
             RaisePropertyChanged("NewItemQuantity")
 
@@ -735,7 +735,7 @@ Public Class VendorFoodInstrumentGeneration
                     Return False
                 End If
             Case "NewItemQuantity"
-                If NewItemQuantity.Equals(Decimal.Zero) Or String.IsNullOrEmpty(CStr(NewItemQuantity)) Then
+                If NewItemQuantity <= Decimal.Zero Or String.IsNullOrEmpty(CStr(NewItemQuantity)) Then
                     AddValidationError(PropertyName, StringTable.Food.FoodPrescription.ValidationErrorMessages.QuantityGreaterThanZero, MessageType.Erratum)
                     Return False
                 ElseIf NewItemQuantity > 99999.99D Then
@@ -1892,6 +1892,7 @@ Public Class VendorFoodInstrumentGeneration
                     RaisePropertyChanged("IsPrintVisible")
                 End If
         End Select
+        m_FoodPackageTobeDeleted = Nothing
     End Sub
 
     Private Sub OnMessageBoxClosedFoodInstrumentDetail(e As MessageBoxButtonPressedEventArgs)
