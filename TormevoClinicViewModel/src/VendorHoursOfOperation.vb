@@ -94,7 +94,7 @@ Public Class VendorHoursOfOperation
                 m_HoursEnabled = True
                 m_ClosedEnabled = True
             End If
-            ProcessPropertyChanged(False, "TwentyFourHours", "HoursEnabled", "ClosedEnabled", "EndTime", "StartTime")
+            ProcessPropertyChanged(False, "TwentyFourHours", "HoursEnabled", "ClosedEnabled", "EndTime", "StartTime", "EndTimeHour", "StartTimeHour")
         End Set
     End Property
 
@@ -126,7 +126,7 @@ Public Class VendorHoursOfOperation
                 m_HoursEnabled = True
                 m_TwentyFourHoursEnabled = True
             End If
-            ProcessPropertyChanged(False, "Closed", "HoursEnabled", "TwentyFourHoursEnabled", "EndTime", "StartTime")
+            ProcessPropertyChanged(False, "Closed", "HoursEnabled", "TwentyFourHoursEnabled", "EndTime", "StartTime", "EndTimeHour", "StartTimeHour")
         End Set
     End Property
     Private m_StartTime As TimeSpan?
