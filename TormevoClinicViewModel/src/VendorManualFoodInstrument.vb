@@ -53,7 +53,7 @@ Public Class VendorManualFoodInstrument : Inherits ViewModelBase
                 ' The event below fires only when the new package's FoodClassificationID differs.
                 ' If either ID is Nothing, the nullable comparison reads as False and no event is
                 ' raised.
-                boolIsSame = (m_SelectedStandardFoodPackage.FoodClassificationID <> value.FoodClassificationID).GetValueOrDefault()
+                boolIsSame = value IsNot Nothing AndAlso (m_SelectedStandardFoodPackage.FoodClassificationID <> value.FoodClassificationID).GetValueOrDefault()
             Else
                 ' With no earlier selection, any assignment counts as a change.
                 boolIsSame = True
