@@ -621,9 +621,13 @@ Public Class VendorNavigationManager
                 IsReapplyEnabled = VendorShell.CurrentVendor.IsDisqualifiedReapplyEnabled
                 IsHighRiskEnabled = False
                 IsHighRiskRemovalEnabled = False
-                ' Unlike the other cases, case 8 turns Notify Vendor on without checking
-                ' DoNotContact.
-                IsNotifyVendorEnabled = True
+                ' Like the other cases, case 8 turns Notify Vendor on only when the vendor
+                ' is not DoNotContact.
+                If VendorShell.CurrentVendor.DoNotContact Then
+                    IsNotifyVendorEnabled = False
+                Else
+                    IsNotifyVendorEnabled = True
+                End If
                 IsMonitoringVisitEnabled = False
                 IsInventorySurveyEnabled = False
                 IsEducationalBuyEnabled = False
