@@ -125,7 +125,7 @@ Public Class VendorParent
         End Get
         Set(ByVal value As Boolean)
             m_IsCorporate = value
-            Validate("communicationPreference")
+            Validate("CommunicationPreference")
             ' Only a True value changes the stored preference: 1 is corporate, 2 is vendor and 3
             ' is both, the same IDs read back when loading. Setting False leaves the ID as it was.
             If (value = True) Then
@@ -142,7 +142,7 @@ Public Class VendorParent
         End Get
         Set(ByVal value As Boolean)
             m_Isvendor = value
-            Validate("communicationPreference")
+            Validate("CommunicationPreference")
             If (value = True) Then
                 m_CommunicationPreferenceID = 2
             End If
@@ -157,7 +157,7 @@ Public Class VendorParent
         End Get
         Set(ByVal value As Boolean)
             m_IsBoth = value
-            Validate("communicationPreference")
+            Validate("CommunicationPreference")
             If (value = True) Then
                 m_CommunicationPreferenceID = 3
             End If
@@ -265,7 +265,7 @@ Public Class VendorParent
             m_VendorContactPersonList = value
             PageIsDirty = True
 
-            RaisePropertyChanged("VendorParentContactList")
+            RaisePropertyChanged("VendorContactPersonList")
         End Set
     End Property
 
@@ -978,7 +978,7 @@ Public Class VendorParent
         VendorContactPerson = New VendorContactPerson(_vendorContactPerson.VendorContactPersonModel, Me)
         AddHandler VendorContactPerson.SaveButtonPressed, AddressOf OnContactPopupClosed
         AddHandler VendorContactPerson.CancelButtonPressed, AddressOf OnCancelContactPopup
-        VendorContactPerson.IsPrimaryContactEnabled = VendorContactPerson.IsPrimaryContactEnabled = CBool(IIf((IsPrimaryCount > 0), False, True))
+        VendorContactPerson.IsPrimaryContactEnabled = CBool(IIf((IsPrimaryCount > 0), False, True))
         VendorContactPerson.PageIsDirty = False
         VendorContactPerson.AppPermissionCode = AppPermissionEnum.vendor_parent_add_contact
 
@@ -1045,8 +1045,8 @@ Public Class VendorParent
 
     Private Sub OnSaveCorporateBank() Handles popupPage.BankSaveButtonPressed
         m_CorporateBank = popupPage.CorporateBankInfo
-        If Not m_VendorParent.CorporateBankInfoes.GetType = GetType(Model.CorporateBankInfo) Then
-            m_VendorParent.CorporateBankInfoes = Nothing
+        If m_VendorParent.CorporateBankInfoes Is Nothing Then
+            m_VendorParent.CorporateBankInfoes = New List(Of Model.CorporateBankInfo)
         End If
         m_VendorParent.CorporateBankInfoes.Add(m_CorporateBank)
         popupPage.ShowPopup = False
