@@ -114,7 +114,7 @@ Public Class VendorPortalUsersGrid
             m_CanDeactivate = value
             ' Raised so bindings on the computed CanActivateOrDeactivate property read the new
             ' value.
-            RaisePropertyChanged("CanActivateOrDeactivate")
+            RaisePropertyChanged("CanDeactivate", "CanActivateOrDeactivate")
         End Set
     End Property
     Private m_CanDeactivate As Boolean = True
