@@ -405,6 +405,7 @@ Public Class VendorPreScreen
     End Sub
 
     Private Sub OnCancelExistingVendorPopup()
+        PageIsDirty = True
         Me.ExistingVendor.ShowPopup = False
         RaisePropertyChanged("ExistingVendor")
     End Sub
@@ -486,14 +487,14 @@ Public Class VendorPreScreen
 #Region "Validation"
 
     ''' <summary>
-    ''' Every call resets PhoneNumberError and FaxNumberError, whichever property is checked.
-    ''' Editing the name therefore clears flags that ValidateCheck set. Phone and fax need at least
+    ''' Checking Phone resets PhoneNumberError and checking Fax resets FaxNumberError.
+    ''' Editing another field leaves flags that ValidateCheck set. Phone and fax need at least
     ''' 10 characters when given: "555123" fails, empty passes, and longer values have no limit.
     ''' </summary>
     Private Sub Validate(ByVal propertyName As String)
         ClearValidationErrors(propertyName)
-        PhoneNumberError = False
-        FaxNumberError = False
+        If String.Equals(propertyName, "Phone") Then PhoneNumberError = False
+        If String.Equals(propertyName, "Fax") Then FaxNumberError = False
         If String.Equals(propertyName, "Phone") Then
             If Len(m_Phone) < 10 AndAlso Len(m_Phone) <> 0 Then
                 AddValidationError("Phone", StringTable.ValidationErrorMessages.PhoneNumber.InvalidFormat, MessageType.Erratum)
@@ -522,14 +523,17 @@ Public Class VendorPreScreen
 
     ''' <summary>
     ''' Starts from a clean slate and lets the address control add its own pre-save errors. Those
-    ''' count here through the overridden ValidationErrors. The federal tax ID is not checked here,
-    ''' only in its setter.
+    ''' count here through the overridden ValidationErrors. The federal tax ID is checked here
+    ''' when FedIDRequired, as in its setter.
     ''' </summary>
     Private Function ValidateCheck() As Boolean
         ClearAllValidationErrors()
         PhysicalAddress.CheckPreSaveValidation()
         If IsNothing(Name) Or Len(Name) = 0 Then
             AddValidationError("Name", StringTable.Vendor.ValidationErrorMessages.VendorName, MessageType.Erratum)
+        End If
+        If FedIDRequired AndAlso (IsNothing(FederalTaxID) OrElse Len(FederalTaxID) = 0) Then
+            AddValidationError("FederalTaxID", StringTable.Vendor.ValidationErrorMessages.FederalTaxID, MessageType.Erratum)
         End If
 
         ' And evaluates both sides. Len of Nothing is 0, so a missing number passes.
