@@ -78,8 +78,9 @@ Public Class VendorPriceSurveyExceptionReasonPopup
         Set(value As PriceAnalysisException)
             m_SelectedPriceAnalysisException = value
             ClearValidationErrors("SelectedPriceAnalysisException")
-            ' Changing the reason also re-reads IsPriceAnalysisExceptionCommentEnabled, which may
-            ' clear the comment.
+            ' Choosing a configured reason clears the comment.
+            If IsEditable AndAlso value IsNot Nothing AndAlso value.ID <> 0 Then PriceAnalysisExceptionComment = Nothing
+            ' Changing the reason also re-reads IsPriceAnalysisExceptionCommentEnabled.
             RaisePropertyChanged("SelectedPriceAnalysisException", "IsPriceAnalysisExceptionCommentEnabled")
             PageIsDirty = True
         End Set
@@ -102,9 +103,7 @@ Public Class VendorPriceSurveyExceptionReasonPopup
                 If (SelectedPriceAnalysisException Is Nothing OrElse SelectedPriceAnalysisException.ID = 0) Then
                     Return True
                 Else
-                    ' Choosing a configured reason wipes the comment when this is read. Through
-                    ' the setter, that also sets PageIsDirty.
-                    PriceAnalysisExceptionComment = Nothing
+                    ' A configured reason disables the comment.
                     Return False
                 End If
             Else
