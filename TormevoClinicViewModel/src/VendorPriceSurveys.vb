@@ -103,7 +103,7 @@ Public Class VendorPriceSurveys
     Public Property PriceSurveySearchResults As ObservableCollection(Of PriceSurveySearchResult)
         Set(value As ObservableCollection(Of PriceSurveySearchResult))
             m_PriceSurveySearchResults = value
-            RaisePropertyChanged("PriceSurveySearchResult")
+            RaisePropertyChanged("PriceSurveySearchResults")
         End Set
         Get
             Return m_PriceSurveySearchResults
@@ -348,7 +348,7 @@ Public Class VendorPriceSurveys
         ' A new popup is created per upload, so the handler is attached once to each popup
         ' instance.
         UploadFilePopup = New UploadFilePopup()
-        UploadFilePopup.SelectedPath = "C:\Users\testuser\Desktop\PriceSurveyCascade_TEST_VA.csv"
+        UploadFilePopup.SelectedPath = String.Empty
         UploadFilePopup.ShowPopup = True
         AddHandler UploadFilePopup.UploadButtonPressed, AddressOf OnUploadUploadFilePopup
 
