@@ -160,8 +160,14 @@ Public Class VendorPrintVerification
                         Dim db As New Tormevo.Model.DataServiceBase
                         client.ChannelFactory.Endpoint.Behaviors.Add(db.GetClientCredentials(True))
 
-                        Dim File As Byte() = client.GeneratePDFFromWord(Me.SelectedTemplate.Location, Payload.DataDictionary)
-                        client.Close()
+                        Dim File As Byte()
+                        Try
+                            File = client.GeneratePDFFromWord(Me.SelectedTemplate.Location, Payload.DataDictionary)
+                            client.Close()
+                        Catch
+                            client.Abort()
+                            Throw
+                        End Try
                         Dim fs As New Tormevo.Framework.FileStorage()
                         ' The PDF bytes are written to an isolated storage file because the
                         ' printer helper prints from a path.
