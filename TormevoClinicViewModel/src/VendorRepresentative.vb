@@ -328,6 +328,7 @@ Public Class VendorRepresentative
             ShowPopup = False
             ' The setters used here publish update events and set PageIsDirty again.
             SaveTempData()
+            PageIsDirty = False
 
             RaiseEvent CancelButtonPressed()
 
@@ -345,6 +346,10 @@ Public Class VendorRepresentative
         Title = TempTitle
         Phone = TempPhone
         Address = TempAddress
+        If Address IsNot Nothing Then
+            RemoveHandler Address.PrintMailingLabelButtonClicked, AddressOf OnPrintMailingAddress
+            AddHandler Address.PrintMailingLabelButtonClicked, AddressOf OnPrintMailingAddress
+        End If
         EmailAddress = m_TempEmailAddress
 
     End Sub
@@ -514,7 +519,7 @@ Public Class VendorRepresentative
         If ApplicationErrors.Count > 0 Then
             For Each item In ApplicationErrors
                 If LastName IsNot Nothing AndAlso FirstName IsNot Nothing Then
-                    If item.LastName.ToLower.Equals(FirstName.ToLower) And item.LastName.ToLower.Equals(FirstName.ToLower) Then
+                    If item.LastName.ToLower.Equals(LastName.ToLower) AndAlso item.FirstName.ToLower.Equals(FirstName.ToLower) Then
                         AddValidationError(propertyName, StringTable.VendorAppeal.ValidationErrorMessages.NameExists, MessageType.Erratum)
                     End If
                 End If
