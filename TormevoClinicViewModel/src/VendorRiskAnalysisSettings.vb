@@ -189,6 +189,7 @@ Public Class VendorRiskAnalysisSettings
         End Get
         Set
             m_LowVarianceComparedToMaxPriceThreshold = Value
+            PageIsDirty = True
         End Set
     End Property
 
@@ -219,6 +220,7 @@ Public Class VendorRiskAnalysisSettings
         End Get
         Set
             m_HighPercentAtSamePriceThreshold = Value
+            PageIsDirty = True
         End Set
     End Property
 
@@ -373,6 +375,7 @@ Public Class VendorRiskAnalysisSettings
         End Get
         Set
             m_HighPercentOfHighPricedChecksThreshold = Value
+            PageIsDirty = True
         End Set
     End Property
 
@@ -434,6 +437,7 @@ Public Class VendorRiskAnalysisSettings
         End Get
         Set
             m_LowVolumeOfWICBusinessThreshold = Value
+            PageIsDirty = True
         End Set
     End Property
 
@@ -1658,10 +1662,10 @@ Public Class VendorRiskAnalysisSettings
             .MissedTrainingThreshold = MissedTrainingThreshold
             .MissedTrainingWeight = MissedTrainingWeight
 
-            ' Reading .Value throws InvalidOperationException when the property is Nothing.
-            ' ValidateCheck does not check this field, so it must already hold a value.
-            ' SetValues guarantees this when a model was loaded.
-            .MinimumPercentOfAudits = MinimumPercentOfAudits.Value
+            ' .Value is read only when the property holds a number; otherwise the model keeps
+            ' its own value. ValidateCheck does not check this field.
+            ' SetValues always gives it a number when a model was loaded.
+            If MinimumPercentOfAudits.HasValue Then .MinimumPercentOfAudits = MinimumPercentOfAudits.Value
             .TotalRiskScoreThreshold = TotalRiskScoreThreshold
 
             '---- Maintain Screen -----
