@@ -114,7 +114,7 @@ Public Class VendorTerminate
             Return m_PageIsReadOnly OrElse ViewOnly
         End Get
         Set(value As Boolean)
-            m_PageIsReadOnly = False
+            m_PageIsReadOnly = value
             RaisePropertyChanged("PageIsReadOnly")
         End Set
     End Property
@@ -335,15 +335,17 @@ Public Class VendorTerminate
                     ' The success message is the same whether or not portal users were
                     ' deactivated.
                     PostStatusMessage(savesuccess)
-                Else
+                ElseIf m_VendorTermination.ID > 0 Then
                     Dim savesuccess As String = String.Format(StringTable.Vendor.InformationalMessages.SaveSuccess, "Vendor Termination")
                     PageIsDirty = False
                     PostStatusMessage(savesuccess)
                 End If
 
-                PageIsDirty = False
-                ' The folder redirect runs after either branch.
-                VendorShell.RedirectToFolder()
+                If m_VendorTermination.ID > 0 Then
+                    PageIsDirty = False
+                    ' The folder redirect runs only after a save that returned an ID above zero.
+                    VendorShell.RedirectToFolder()
+                End If
             Else  ' Errors present so display the error summary
                 ' The page stays open with the errors shown, and nothing has been saved.
                 IsValidationErrorSummaryVisible = True
