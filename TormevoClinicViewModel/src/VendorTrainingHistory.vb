@@ -305,6 +305,7 @@ Public Class VendorTrainingHistory
             If Not m_SelectedVendorCorporation Is Nothing Then .VendorCorporationID = m_SelectedVendorCorporation.ID
         End With
 
+        Try
         Dim searchResults As List(Of Model.VendorTrainingHistorySearchResult) = DataServicesFactory.GetVendorDataservice.SearchVendorTrainingHistory(criteria)
         ' A Nothing result and an empty result are treated alike. Both post a message and bind
         ' an empty collection.
@@ -333,7 +334,9 @@ Public Class VendorTrainingHistory
             Me.VendorTrainingHistorySearchResults = New ObservableCollection(Of VendorTrainingHistoryVM)
         End If
 
-        IsPageLoading = False
+        Finally
+            IsPageLoading = False
+        End Try
 
     End Sub
 
