@@ -445,7 +445,7 @@ Public Class VendorTrainingMasterCalendarVM
 
             ' The desired date is replaced with the date actually shown, so a later search in this
             ' mode starts from it.
-            If m_DesiredSelectedDate.HasValue AndAlso m_DesiredSelectedDate.Value <> staffSelectedDate.Value Then
+            If m_DesiredSelectedDate.HasValue AndAlso staffSelectedDate.HasValue AndAlso m_DesiredSelectedDate.Value <> staffSelectedDate.Value Then
                 m_DesiredSelectedDate = staffSelectedDate
             End If
         End If
