@@ -242,9 +242,9 @@ Public Class VendorViolationChoices
         Dim unAssessedVios As List(Of Tormevo.Model.VendorViolation) = Me.m_AssessingViolations.ViolationTriggeringEvent.GetUnassessedVendorViolations()
         If unAssessedVios IsNot Nothing AndAlso unAssessedVios.Count > 0 Then
             For Each unassessedVendorViolation As Tormevo.Model.VendorViolation In unAssessedVios
-                'find the unassessed Vio in ViolationList and make it checked
-                Dim violationToCheck As Violation = ViolationList.Where(Function(_i) _i.ID = unassessedVendorViolation.ViolationID).FirstOrDefault()
-                ' Entries absent from ViolationList, such as those of type 3, are not ticked,
+                'find the unassessed Vio in the full violation list and make it checked
+                Dim violationToCheck As Violation = Me.m_ViolationListAll.Where(Function(_i) _i.ID = unassessedVendorViolation.ViolationID).FirstOrDefault()
+                ' Entries absent from m_ViolationListAll, such as those of type 3, are not ticked,
                 ' but they are still deleted below.
                 If violationToCheck Is Nothing Then Continue For
                 violationToCheck.IsChecked = True
