@@ -144,7 +144,8 @@ Public Class VendorTrainingCompliance
   End Sub
 
   Private Sub OnInviteToTraining(Param As Object)
-    ' This needs a selected row, because SelectedSearchResult is read without a check.
+    ' This needs a selected row, so nothing happens when none is selected.
+    If SelectedSearchResult Is Nothing Then Return
     InviteTrainingPopup = New InviteTrainingPopupVM(SelectedSearchResult.VendorID)
     ' The popup shares this screen's message box, so its prompts appear in the same place.
     InviteTrainingPopup.MessageBoxVM = MessageBoxVM
@@ -154,6 +155,7 @@ Public Class VendorTrainingCompliance
   Private Sub OnNotifyVendorCommand(Param As Object)
     ' Only the store and the training invite template are supplied. All other arguments are left
     ' as Nothing.
+    If SelectedSearchResult Is Nothing Then Return
     Dim CommVM As New VendorCommunication(SelectedSearchResult.VendorID, CommunicationTemplateType.VendorTrainingInvite, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
     EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent)().Publish(New NavMgrNavigationPayload() With {
       .View = "VendorCommunication",
