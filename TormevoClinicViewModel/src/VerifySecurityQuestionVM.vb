@@ -25,11 +25,11 @@ Public Class VerifySecurityQuestionVM
         Set(ByVal Value As String)
             m_UserName = Value
             RaisePropertyChanged("UserName")
-            ' If no question is found for the name, SecurityQuestion keeps whatever it held
-            ' before.
+            ' If no question is found for the name, SecurityQuestion is cleared.
             Dim objSecurityQuestion As SecurityQuestion
             objSecurityQuestion = DataServicesFactory.GetSecurityDataservice.GetSecurityQuestion(Value)
             If objSecurityQuestion Is Nothing Then
+                SecurityQuestion = Nothing
                 Return
             End If
             SecurityQuestion = objSecurityQuestion.Question
@@ -167,11 +167,12 @@ Public Class VerifySecurityQuestionVM
                 ShowValidationErrorSummaryPopup = True
                 Exit Select
             Case AppUser.ReturnCode.AccountLockoutWaitTime
-                ' This uses the minutes component of the time since LastLoginDate, measured
-                ' from today's date. For example, a 30-minute wait with a component of 12
+                ' This uses the whole minutes elapsed since LastLoginDate, measured from the
+                ' current time. For example, a 30-minute wait with 12 minutes elapsed
                 ' gives 18.
-                Dim minutesRemaining As Integer = AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - (currentDate.Subtract(userFromSecurityQuestion.LastLoginDate).Minutes)
+                Dim minutesRemaining As Integer = AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - CInt(Math.Floor(Date.Now.Subtract(userFromSecurityQuestion.LastLoginDate).TotalMinutes))
                 AddValidationError("LoginValidation", StringTable.Security.LoginValidationStatusMessage.AccountLockOutWaitTimeNotice.Replace("ReattemptWaitPeriodInMinutes", minutesRemaining.ToString), MessageType.Erratum)
+                ShowValidationErrorSummaryPopup = True
                 Exit Select
             ' Initial use and password reset also go straight to the change-password view. The
             ' view's user name is set from the logged-in user's person record.
