@@ -83,7 +83,7 @@ DataServicesFactory.GetVersioningDataservice()
     If (Not String.IsNullOrEmpty(DatabaseConnectionString)) Then
 
       ' Retrieving Database Versions from the Offline Database
-      Dim SqlConnection As New SqlConnection(DatabaseConnectionString)
+      Using SqlConnection As New SqlConnection(DatabaseConnectionString)
       Dim Command = New SqlCommand("Select DatabaseVersionID, VersionName From DatabaseVersion", SqlConnection)
       Dim dt = New DataTable()
       SqlConnection.Open()
@@ -97,6 +97,7 @@ DataServicesFactory.GetVersioningDataservice()
         Next
 
       End If
+      End Using
 
       Return OfflineDbVersions
 
@@ -219,7 +220,7 @@ DataServicesFactory.GetVersioningDataservice()
     End If
 
     ' Retrieving Database Versions from the Offline Database
-    Dim SqlConnection As New SqlConnection(DatabaseConnectionString)
+    Using SqlConnection As New SqlConnection(DatabaseConnectionString)
     ' Both audit user IDs are 1, and both dates come from the server's GetDate. A Nothing
     ' version is stored as an empty string.
     Dim DBCommand As New SqlCommand("insert into DatabaseVersion (VersionName, CreatedDate, CreatedByAppUserId, LastModifiedDate, LastModifiedByAppUserID) " +
@@ -229,6 +230,7 @@ DataServicesFactory.GetVersioningDataservice()
     DBCommand.ExecuteNonQuery()
 
     SqlConnection.Close()
+    End Using
     Return True
 
   End Function
