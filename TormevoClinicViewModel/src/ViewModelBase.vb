@@ -87,10 +87,15 @@ Public Class ViewModelBase
             Return m_ListenforErrorChanges
         End Get
         Set(value As Boolean)
+            If m_ListenforErrorChanges = value Then Exit Property
             m_ListenforErrorChanges = value
-            ' Subscribes on every assignment, whether the value is True or False. The handler is
+            ' Subscribes when set to True and unsubscribes when set to False. The handler is
             ' called on the UI thread.
-            EventService.GetEvent(Of VMErrorListChangedEvent).Subscribe(New Action(Of ViewModelBase)(AddressOf OnErrorListChanged), ThreadOption.UIThread)
+            If value Then
+                EventService.GetEvent(Of VMErrorListChangedEvent).Subscribe(New Action(Of ViewModelBase)(AddressOf OnErrorListChanged), ThreadOption.UIThread)
+            Else
+                EventService.GetEvent(Of VMErrorListChangedEvent).Unsubscribe(New Action(Of ViewModelBase)(AddressOf OnErrorListChanged))
+            End If
         End Set
     End Property
 
@@ -264,7 +269,7 @@ Public Class ViewModelBase
         Next
         ' HasRunningTasks reads this counter. It is raised by the number of tasks started and
         ' lowered by the same amount in the continuation.
-        m_ThreadedProcessCount += i
+        Interlocked.Add(m_ThreadedProcessCount, i)
         Thread.BeginThreadAffinity()
         Task.Factory.ContinueWhenAll(myTasks, Sub(CompletedTasks)
                                                   Dim TaskExceptions As New List(Of Exception)
@@ -285,7 +290,7 @@ Public Class ViewModelBase
                                                       ErrorVM.DisplayException(Nothing, ExceptionKeys, TaskExceptions)
                                                   End If
                                                   ' It would be nice to be able to display a summary error message that all of the errors happened.
-                                                  m_ThreadedProcessCount -= i
+                                                  Interlocked.Add(m_ThreadedProcessCount, -i)
                                               End Sub)
         ' Returns at once unless SuppressAsync is set. In that case the call blocks until every
         ' task ends.
@@ -301,7 +306,7 @@ Public Class ViewModelBase
             myTasks(i) = Task.Factory.StartNew(MyAction.Item1, MyAction.Item2)
             i += 1
         Next
-        m_ThreadedProcessCount += i
+        Interlocked.Add(m_ThreadedProcessCount, i)
         Thread.BeginThreadAffinity()
         Task.Factory.ContinueWhenAll(myTasks, Sub(CompletedTasks)
                                                   Dim TaskExceptions As New List(Of Exception)
@@ -316,7 +321,7 @@ Public Class ViewModelBase
                                                       ErrorVM.DisplayException(Nothing, ExceptionKeys, TaskExceptions)
                                                   End If
                                                   ' It would be nice to be able to display a summary error message that all of the errors happened.
-                                                  m_ThreadedProcessCount -= i
+                                                  Interlocked.Add(m_ThreadedProcessCount, -i)
                                               End Sub)
         SuppressAsyncTaskWaitAllIgnoreErrors(myTasks)
     End Sub
@@ -330,7 +335,7 @@ Public Class ViewModelBase
             myTasks(i) = Task.Factory.StartNew(MyAction.Item1, MyAction.Item2)
             i += 1
         Next
-        m_ThreadedProcessCount += i
+        Interlocked.Add(m_ThreadedProcessCount, i)
 
         Thread.BeginThreadAffinity()
         Task.Factory.ContinueWhenAll(myTasks, Sub(CompletedTasks As Task())
@@ -354,14 +359,15 @@ Public Class ViewModelBase
             ' already logged and displayed each failed task, so a failure is logged again here
             ' before it reaches the caller.
             Task.WaitAll(myTasks)
-            'Release thread count
-            m_ThreadedProcessCount -= i
         Catch ex As AggregateException
             Logs.TormevoUnhandledException.Log(ex)
             Throw
         Catch ex As Exception
             Logs.TormevoUnhandledException.Log(ex)
             Throw
+        Finally
+            'Release thread count
+            Interlocked.Add(m_ThreadedProcessCount, -i)
         End Try
     End Sub
 
@@ -374,7 +380,7 @@ Public Class ViewModelBase
             myTasks(i) = Task.Factory.StartNew(MyAction)
             i += 1
         Next
-        m_ThreadedProcessCount += i
+        Interlocked.Add(m_ThreadedProcessCount, i)
 
         Thread.BeginThreadAffinity()
         Task.Factory.ContinueWhenAll(myTasks, Sub(CompletedTasks As Task())
@@ -395,14 +401,15 @@ Public Class ViewModelBase
         ' Since we want to wait for all of tasks are completes, we will wait for all tasks.
         Try
             Task.WaitAll(myTasks)
-            'Release thread count
-            m_ThreadedProcessCount -= i
         Catch ex As AggregateException
             Logs.TormevoUnhandledException.Log(ex)
             Throw
         Catch ex As Exception
             Logs.TormevoUnhandledException.Log(ex)
             Throw ex
+        Finally
+            'Release thread count
+            Interlocked.Add(m_ThreadedProcessCount, -i)
         End Try
     End Sub
 
@@ -417,7 +424,7 @@ Public Class ViewModelBase
             myTasks(i) = Task.Factory.StartNew(Action)
             i += 1
         Next
-        m_ThreadedProcessCount += i
+        Interlocked.Add(m_ThreadedProcessCount, i)
         Thread.BeginThreadAffinity()
         Task.Factory.ContinueWhenAll(myTasks, Sub(CompletedTasks)
                                                   Dim TaskExceptions As New List(Of Exception)
@@ -445,7 +452,7 @@ Public Class ViewModelBase
                                                       ErrorVM.DisplayException(Nothing, ExceptionKeys, TaskExceptions)
                                                   End If
                                                   ' It would be nice to be able to display a summary error message that all of the errors happened.
-                                                  m_ThreadedProcessCount -= i
+                                                  Interlocked.Add(m_ThreadedProcessCount, -i)
                                                   ' The callback runs last, after errors are shown and
                                                   ' the counter is lowered. It runs in the
                                                   ' continuation and is not posted through Ui.
@@ -635,7 +642,7 @@ Public Class ViewModelBase
                 If (MessageType <> Tormevo.Clinic.ViewModel.MessageType.ClearValidation AndAlso m_ValidationErrors(PropertyName).Item2 <> MessageType) OrElse DisplayMessageInValidationErrorSummary = False Then
                     Dim PropertyMessages As List(Of String) = m_ValidationErrors(PropertyName).Item1
                     m_ValidationErrors.Remove(PropertyName)
-                    m_ValidationErrors.Add(PropertyName, New Tuple(Of List(Of String), MessageType, Boolean)(PropertyMessages, MessageType, False))
+                    m_ValidationErrors.Add(PropertyName, New Tuple(Of List(Of String), MessageType, Boolean)(PropertyMessages, MessageType, DisplayMessageInValidationErrorSummary))
                 End If
             End If
         End If
