@@ -8,6 +8,7 @@ Public Class ViewModelHelper
         Dim image() As Byte = checkimage
         Dim stream As New MemoryStream(image, 0, image.Length)
         stream.Write(image, 0, image.Length)
+        stream.Position = 0
         Dim bitmapImage As New Windows.Media.Imaging.BitmapImage
         ' With CacheOption None, the image reads from the stream on demand, so the stream is
         ' left undisposed and lives as long as the image.
