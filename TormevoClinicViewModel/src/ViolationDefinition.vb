@@ -612,12 +612,9 @@ Public Class ViolationDefinition
 
     Private Function Validate(PropertyName As UIFields) As Boolean
 
-        ' Live validation of one field first wipes all errors, then rechecks that field and
-        ' the penalty rules. A save keeps existing errors; only the tip code and penalty keys
-        ' are cleared before being rechecked.
-        If PropertyName <> UIFields.OnSave Then
-            ClearAllValidationErrors()
-        End If
+        ' Every validation first wipes all errors. Live validation then rechecks that field
+        ' and the penalty rules; a save rechecks every field.
+        ClearAllValidationErrors()
 
         If (PropertyName = UIFields.SelectedViolationType OrElse PropertyName = UIFields.OnSave) _
             AndAlso (Me.SelectedViolationType Is Nothing OrElse Me.SelectedViolationType.ID = 0) Then
@@ -659,7 +656,8 @@ Public Class ViolationDefinition
 
             ' The review period must be at least 1 month; an empty value fails.
             If Not Me.ReviewPeriod.HasValue OrElse Me.ReviewPeriod < 1 Then
-                AddValidationError(PropertyName.ToString, StringTable.VendorViolation.ValidationErrorMessages.RequiredViolationDefinitionReviewPeriod, MessageType.Erratum)
+                AddValidationError("ReviewPeriod", StringTable.VendorViolation.ValidationErrorMessages.RequiredViolationDefinitionReviewPeriod, MessageType.Erratum)
+                RaisePropertyChanged("ReviewPeriod")
             End If
 
         End If
@@ -698,8 +696,7 @@ Public Class ViolationDefinition
             Next
         End If
 
-        ' The result counts every remaining error, including ones added by earlier live
-        ' checks, not only those found in this pass.
+        ' The result counts the errors found in this pass.
         If ValidationErrors.Count() = 0 Then
             Me.IsValidationErrorSummaryVisible = False
             Return True
