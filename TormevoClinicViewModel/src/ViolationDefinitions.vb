@@ -100,6 +100,11 @@ Public Class ViolationDefinitions
         RaisePropertyChanged("IsShowAllChecked")
         ' Reloads the list on every change, including when it is set from the constructor.
         PopulateViolationList()
+        ' Sorting moves every row out of the bound grid and back, which clears its selection,
+        ' so the row restored by the reload is selected again afterwards.
+        Dim selected As Violation = Me.SelectedViolation
+        DefaultSortViolationList()
+        Me.SelectedViolation = selected
       End If
     End Set
   End Property
