@@ -161,12 +161,12 @@ Public Class WaitListDefinition
     Public ReadOnly Property Heading As String
         Get
 
-            If CriteriaForWaitList IsNot Nothing Then
+            If IsWaitListForecastComponent Then
+                Return "Define Waiting List Forecast Component"
+            ElseIf CriteriaForWaitList IsNot Nothing Then
                 Return "Define Waiting List"
             ElseIf CriteriaForCallList IsNot Nothing Then
                 Return CallListPageTitle
-            ElseIf IsWaitListForecastComponent Then
-                Return "Define Waiting List Forecast Component"
             End If
 
             Return String.Empty
@@ -709,7 +709,7 @@ Public Class WaitListDefinition
         ' When no state was restored (new criteria or nothing stored), the user's first state
         ' becomes the default location. FirstOrDefault over Integer IDs gives 0, not Nothing,
         ' when the user has no states.
-        If Not SelectedStateAgencyID.HasValue Then
+        If Not SelectedStateAgencyID.HasValue AndAlso Not LocalAgencyChecked AndAlso Not ClinicChecked Then
             SelectedStateAgencyID = StateAgencies.Select(Function(o) o.ID).FirstOrDefault()
             StateChecked = True
         End If
