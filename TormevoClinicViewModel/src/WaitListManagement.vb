@@ -35,9 +35,8 @@ Public Class WaitListManagement
         Me.MessageBoxVM = m_MessageBoxVM
         Me.CurrentListType = listType
         Initialize()
-        ' Initialize always sets HelpLink to the caseload-restriction topic, so this assignment
-        ' must come after it. Otherwise that topic would be left in place for both list types.
-        HelpLink = Help.Maintain_Wait_List_Criteria
+        ' Initialize sets HelpLink by list type, and this assignment keeps the same topic.
+        HelpLink = If(IsWaitListManagement, Help.Maintain_Wait_List_Criteria, Help.Maintain_Caseload_Restriction_Criteria)
     End Sub
 
     Public ReadOnly Property CurrentWaitListCriteriaSetting As WaitListCriteriaSetting
@@ -336,7 +335,7 @@ Public Class WaitListManagement
     ''' again on every IncludeInactive set and on every configuration change.
     ''' </summary>
     Private Sub Initialize()
-        HelpLink = Help.Maintain_Caseload_Restriction_Criteria
+        HelpLink = If(IsWaitListManagement, Help.Maintain_Wait_List_Criteria, Help.Maintain_Caseload_Restriction_Criteria)
         If IsWaitListManagement Then
             WaitListCriteriasHelper()
         Else
@@ -453,6 +452,7 @@ Public Class WaitListManagement
     End Sub
 
     Private Sub OnEditWaitListCriteria(obj As Object)
+        If SelectedWaitListCriteria Is Nothing Then Return
         Dim navigationEvent = EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)()
         Dim payload As New NavMgrNavigationPayload
 
@@ -484,6 +484,7 @@ Public Class WaitListManagement
     End Sub
 
     Private Sub OnEditCallListCriteria(e As Object)
+        If SelectedCallListCriteria Is Nothing Then Return
         Dim navigationEvent = EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)()
         Dim payload As New NavMgrNavigationPayload
 
