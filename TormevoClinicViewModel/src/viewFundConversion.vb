@@ -54,7 +54,7 @@ Public Class ViewFundConversion
         End Get
         Set(ByVal value As ObservableCollection(Of FundConversionHelperVM))
             m_FundConversionsVM = value
-            RaisePropertyChanged("FundConversions")
+            RaisePropertyChanged("FundConversionsVM")
         End Set
     End Property
 
