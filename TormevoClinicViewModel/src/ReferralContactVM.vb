@@ -212,8 +212,8 @@ Public Class ReferralContactVM
 
     Public ReadOnly Property ThreadedCommentsVM As ThreadedComments
         Get
-            ' The comment handlers are attached only once, when the view model is first
-            ' created.
+            ' The comment handlers are attached here, when the view model is first created,
+            ' and again where ClearReferralContactDetail replaces it.
             If m_ThreadedCommentsVM Is Nothing Then
                 m_ThreadedCommentsVM = New ThreadedComments
                 AddHandler m_ThreadedCommentsVM.CommentAdded, AddressOf NotifyThreadedCommentsUpdated
@@ -2054,6 +2054,9 @@ Public Class ReferralContactVM
 
         'Threaded Comments clearing
         m_ThreadedCommentsVM = New ThreadedComments
+        AddHandler m_ThreadedCommentsVM.CommentAdded, AddressOf NotifyThreadedCommentsUpdated
+        AddHandler m_ThreadedCommentsVM.CommentEdited, AddressOf NotifyThreadedCommentsUpdated
+        AddHandler m_ThreadedCommentsVM.CommentDeleted, AddressOf NotifyThreadedCommentsUpdated
         RaisePropertyChanged("ThreadedCommentsVM")
 
 
