@@ -268,7 +268,7 @@ Public Class DefineFoodforManualTemplate
 
       Case "DecimalQuantity"
         ClearValidationErrors("DecimalQuantity")
-        If (Me.DecimalQuantity = 0 Or String.IsNullOrEmpty(Me.DecimalQuantity)) Then
+        If (Me.DecimalQuantity <= 0 Or String.IsNullOrEmpty(Me.DecimalQuantity)) Then
           AddValidationError("DecimalQuantity", StringTable.Food.FoodInstrument.ValidationErrorMessages.QuantityGreaterthanZero, MessageType.Erratum)
         ElseIf Not Me.SelectedFoodSubCategory Is Nothing AndAlso Me.SelectedFoodSubCategory.IsFruitAndVegetablesCashValue() And Me.DecimalQuantity > 20 Then
           AddValidationError("DecimalQuantity", String.Format(StringTable.Food.FoodInstrument.ValidationErrorMessages.MaxQuantityAllowedForCVV, 20), MessageType.Erratum)
