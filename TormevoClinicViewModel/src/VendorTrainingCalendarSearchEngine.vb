@@ -359,9 +359,9 @@ Public Class VendorTrainingCalendarSearchEngine
       End If
 
       .EventSubType = New CalendarEventSubType With {
-       .ID = StaffEvent.ID,
-       .Name = StaffEvent.Title,
-       .Description = StaffEvent.Description,
+       .ID = _EventType.ID,
+       .Name = _EventType.Name,
+       .Description = _EventType.Name,
        .EventType = CalendarEventType.Meeting
       }
 
