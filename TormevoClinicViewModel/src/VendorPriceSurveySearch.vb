@@ -403,6 +403,7 @@ Public Class VendorPriceSurveySearch
 
     Private Sub OnThreadedSearch(ByVal value As Object)
         ' When validation fails, no search runs and the previous results stay on screen.
+        Try
         If Validate(UIFields.All) Then
 
             Dim PriceSurveySearchObject As PriceSurveySearch = PopulatePriceSurveySearch()
@@ -430,7 +431,9 @@ Public Class VendorPriceSurveySearch
             End If
         End If
 
-        IsPageLoading = False
+        Finally
+            IsPageLoading = False
+        End Try
     End Sub
 #End Region
 
