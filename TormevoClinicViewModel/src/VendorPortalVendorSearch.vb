@@ -425,6 +425,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         ' The criteria are checked in order: a selected parent wins over WIC ID, and WIC ID wins
         ' over SNAP ID. The unused fields are cleared so the screen shows only the criterion that
         ' was searched.
+        Try
         If Not SelectedVendorParent Is Nothing Then
             SNAPID = String.Empty
             WicID = String.Empty
@@ -492,7 +493,9 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
         ' are refreshed here after every search.
         RaisePropertyChanged("InformationHeading", "AddUserPopupTitle", "ResetUserPasswordTitle", "GridTitle")
 
-        IsPageLoading = False
+        Finally
+            IsPageLoading = False
+        End Try
     End Sub
 
     Private Sub OnEnableDisable(ByVal NavigateTo As Object)
