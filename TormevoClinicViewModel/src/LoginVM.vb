@@ -601,10 +601,10 @@ Public Class LoginVM
 
             Case AppUser.ReturnCode.LastAccessWaitPeriod
 
-                ' TimeSpan.Minutes is the minutes part of the elapsed time, not the total.
+                ' The whole minutes elapsed since the last login are taken from the wait.
                 ' With a 30 minute wait and a last login 12 minutes ago the notice shows 18.
                 ' LastLoginDate must have a value here, or .Value throws.
-                Dim lockOutTime As Integer = AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - dateTimeNow.Subtract(loggedInTormevoAppUser.LastLoginDate.Value).Minutes
+                Dim lockOutTime As Integer = AppUser.SecurityConfiguration.ReattemptWaitPeriodInMinutes - CInt(Math.Floor(dateTimeNow.Subtract(loggedInTormevoAppUser.LastLoginDate.Value).TotalMinutes))
                 AddValidationError("LoginValidation", StringTable.Security.
                                                       LoginValidationStatusMessage.AccountLockOutWaitTimeNotice.Replace("ReattemptWaitPeriodInMinutes", lockOutTime.ToString),
                                    MessageType.Erratum)
