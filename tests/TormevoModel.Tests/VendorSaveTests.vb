@@ -12,6 +12,11 @@ Public Class VendorSaveTests
         Assert.Equal("3|Pat:60|Pat:True:60|17|True/False|2|1 operation|1 hours", m_Client.SaveTwiceAndReload())
     End Sub
 
+    <Fact>
+    Public Sub NewCorporateParentSavedWithItsContactAndOwner()
+        Assert.Equal("Lee|Kim:100", m_Client.SaveNewParentAndReload())
+    End Sub
+
 End Class
 
 ''' <summary>The vendor save of the vendor screen, made in the client's domain.</summary>
@@ -41,6 +46,15 @@ Public Class VendorSaveClient
                            back.CurrentVendorAuthorization.AssessmentAnswers.Single().AssessmentQuestionAnswerID,
                            If(operation.ID = operations AndAlso operations <> 0, "1 operation", "new operation " & operations),
                            back.GetHoursOfOperation(operations).Count & " hours")
+    End Function
+
+    ''' <summary>Saves a new corporate parent as the parent screen does, adding to the new model's lists, and describes it as read back.</summary>
+    Public Function SaveNewParentAndReload() As String
+        Dim parent As New VendorParent With {.Name = "Corner Holdings " & Guid.NewGuid().ToString(), .IsApproved = True}
+        parent.VendorContactPersons.Add(New VendorContactPerson With {.FirstName = "Lee"})
+        parent.VendorParentOwners.Add(New VendorParentOwner With {.Person = New Person With {.FirstName = "Kim"}, .PercentOwned = 100})
+        Dim back = VendorParent.GetVendorParent(parent.Save().ID)
+        Return back.VendorContactPersons.Single().FirstName & "|" & back.VendorParentOwners.Single().Person.FirstName & ":" & back.VendorParentOwners.Single().PercentOwned
     End Function
 
 End Class

@@ -14,9 +14,9 @@ Namespace Tormevo.Model
         Public Property OfficePhoneID As Integer?
         Public Property OfficeFaxNumberID As Integer?
         Public Property OfficeEmailAddress As String
-        Public Property CorporateBankInfoes As List(Of CorporateBankInfo)
-        Public Property VendorContactPersons As List(Of VendorContactPerson)
-        Public Property VendorParentOwners As List(Of VendorParentOwner)
+        Public Property CorporateBankInfoes As New List(Of CorporateBankInfo)
+        Public Property VendorContactPersons As New List(Of VendorContactPerson)
+        Public Property VendorParentOwners As New List(Of VendorParentOwner)
         Public Property MailingAddressID As Integer
         Public Property PhysicalAddressID As Integer
         Public Property CommunicationPreferenceID As Integer
