@@ -83,7 +83,7 @@ Public Class GenerateInvoiceEBCIEBT
     Private Sub Initialize()
         Dim messageBox As New MessageBoxVM()
         Me.MessageBoxVM = messageBox
-        'EBCI-57 Get invoice list for previous month
+        'Get invoice list for previous month
         For Each stateagency In (From o In Model.Clinic.GetAllStateAgencies() Order By o.ID Descending)
             StateAgencies.Add(stateagency)
         Next
@@ -535,7 +535,7 @@ Public Class GenerateInvoiceEBCIEBT
             m_StateAgencyInvoice.IsEBT = True
             m_StateAgencyInvoice.ID = m_StateAgencyInvoice.SaveOrUpdateStateAgencyInvoice()
             m_DayAfterEndDateOfLastInvoice = m_StateAgencyInvoice.LastRedemptionDate.AddMonths(1)
-            'update adjustment amount based on tfs EBCI-63 
+            'update adjustment amount
             If Not (Me.EBCIInvoiceAdjustment Is Nothing) AndAlso Not (Me.EBCIInvoiceAdjustment.Amount Is Nothing) AndAlso (Me.EBCIInvoiceAdjustment.Amount <> 0) Then
                 Me.EBCIInvoiceAdjustment.SaveAdjustment(m_StateAgencyInvoice.ID)
 
@@ -682,7 +682,7 @@ Public Class GenerateInvoiceEBCIEBT
         ClearAllValidationErrors()
         Me.ConfigRequirementsEBCI.MessageBoxVM = Me.MessageBoxVM
         Me.ConfigRequirementsEBCI.AppPermissionCode = 50001
-        'Added for 46775 - Show warning message if user is accessing settings screen from invoice screen
+        'Show warning message if user is accessing settings screen from invoice screen
         Me.ConfigRequirementsEBCI.ShowPopup = True
     End Sub
     Private Sub OnCancel(ByVal obj As Object)

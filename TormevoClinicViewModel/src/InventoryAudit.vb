@@ -147,7 +147,6 @@ Public Class InventoryAudit
     End Property
 
     ''' Scan documents list : uploaded image list 
-    ''' -- V3PWRND-237
     Public ReadOnly Property ScannedDocumentListCommand() As ICommand
         Get
             Return (New RelayCommand(Sub(NavigateTo As Object)
@@ -318,7 +317,6 @@ Public Class InventoryAudit
         ' Marked clean before leaving, so the departure is not treated as abandoning unsaved
         ' changes.
         PageIsDirty = False
-        'V3CORS-1512 Inventory Audit Create New - Back button not working properly
         If NavFromInvestigation Then
             ' Audits opened from an investigation return to that investigation instead of the
             ' navigation history.
@@ -344,7 +342,7 @@ Public Class InventoryAudit
 
             If ValidateProperties("SelectedInventoryAuditDataSource", "SelectedInventoryAuditPriceFactorLevel", "SelectedFoodCategory", "SelectedFoodSubCategory", "SelectedProduct", "UPCEntry") Then
                 AddDetail(SelectedFoodCategory, SelectedFoodSubCategory, SelectedProduct)
-                'READINESS-52: Fixed - User can delete UPC by clicking on minus button from food category.
+                'Clears the UPC search so the user can delete the UPC by clicking on minus button from food category.
                 ClearUPCSearch()
             End If
         Finally
@@ -489,7 +487,7 @@ Public Class InventoryAudit
         ' already required both visit dates.
         If IsValid AndAlso Not PageIsDirty Then
 
-            'V3PWRND-754 - Trigger violation assessment when completing inventory audit
+            'Trigger violation assessment when completing inventory audit
             If Not CompletedDate.HasValue Then
                 ' An audit without a completion date is only offered the violation assessment.
                 ' Declining goes back without the close-investigation prompt.
@@ -691,7 +689,7 @@ Public Class InventoryAudit
                                 AddValidationError(e.PropertyName, StringTable.InventoryAudit.ValidationErrorMessages.SubcategoryInUse, MessageType.Erratum)
                             End If
                         ElseIf SelectedFoodSubCategory.IsBroadband Then
-                            'V3CORS-1183 User should not be created more than once for a category
+                            'User should not be created more than once for a category
                             If Not CanAddFoodCategoryById(SelectedFoodSubCategory.FoodCategoryID) Then
                                 AddValidationError(e.PropertyName, StringTable.InventoryAudit.ValidationErrorMessages.BroadbandInUse, MessageType.Erratum)
                             End If
