@@ -128,7 +128,7 @@ Public Class DebugWindowVM
         ErrorMessages.Clear()
     End Sub
     Public Shared Sub Write(value As String)
-        Dim Ioutput As New StringBuilder
+        Dim fileText As New StringBuilder
         If IO.File.Exists(FilePath) = False Then
 
             ' The stream from File.Create is disposed at once so the file is closed before
@@ -138,12 +138,12 @@ Public Class DebugWindowVM
         End If
         ' The whole file is read and then written back with the new line added, so each call
         ' appends one line. The reader is closed before the writer opens the same path.
-        Using filesw As New StreamReader(FilePath)
-            Ioutput.Append(filesw.ReadToEnd())
+        Using fileReader As New StreamReader(FilePath)
+            fileText.Append(fileReader.ReadToEnd())
         End Using
-        Ioutput.AppendLine(value)
+        fileText.AppendLine(value)
         Using sw As New StreamWriter(FilePath)
-            sw.Write(Ioutput.ToString)
+            sw.Write(fileText.ToString)
 
         End Using
     End Sub

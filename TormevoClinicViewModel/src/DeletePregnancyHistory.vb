@@ -13,13 +13,13 @@ Public Class DeletePregnancyHistory
 
         Dim pregnancies As List(Of Model.Pregnancy) = Model.Woman.GetAllPregnancies(Me.IndividualID)
         ' Matches on delivery date alone; the Select below refuses zero or several matches.
-        Dim reqMahList = (From _Item In pregnancies
+        Dim matchingPregnancies = (From _Item In pregnancies
                         Where _Item.DeliveryDate = Me.Date1Value).ToList()
 
-        Select Case reqMahList.Count
+        Select Case matchingPregnancies.Count
             Case 0 : ValidationErrors.Add("Individual has no pregnancies that match that date.")
             Case 1
-                Dim pregnancy As Model.Pregnancy = reqMahList.Single
+                Dim pregnancy As Model.Pregnancy = matchingPregnancies.Single
                 ' Set before the checks so Execute targets this pregnancy; both checks run, so
                 ' both errors can appear together.
                 Me.PregnancyID = pregnancy.ID

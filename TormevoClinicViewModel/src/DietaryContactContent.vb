@@ -527,28 +527,28 @@ Public Class DietaryContactContent
 
                     For Each _QuestionAnswerVM As QuestionAnswerVM In _QuestionVM.QuestionAnswers
 
-                        Dim IsSelecredActiuon As TelehealthAssessmentQA
+                        Dim portalAnswer As TelehealthAssessmentQA
                         'if the question iD can not be matched we assume this is a placeholder check by  question text
                         If DefaultQuestion Then
                             ' Answers are matched by text when the question was matched by text,
                             ' and by ID otherwise.
-                            IsSelecredActiuon = (From x In ThAssQuestion Where x.AnswerText = _QuestionAnswerVM.AnswerText).FirstOrDefault
+                            portalAnswer = (From x In ThAssQuestion Where x.AnswerText = _QuestionAnswerVM.AnswerText).FirstOrDefault
                         Else
-                            IsSelecredActiuon = (From x In ThAssQuestion Where x.AnswerID = _QuestionAnswerVM.ID).FirstOrDefault
+                            portalAnswer = (From x In ThAssQuestion Where x.AnswerID = _QuestionAnswerVM.ID).FirstOrDefault
                         End If
 
                         ' Each answer is cleared first, so only portal answers stay selected. A
                         ' question with no portal match keeps its current selections.
                         _QuestionAnswerVM.IsSelected = False
 
-                        If IsSelecredActiuon IsNot Nothing Then
+                        If portalAnswer IsNot Nothing Then
 
                             _QuestionAnswerVM.IsSelected = True
 
                             'if the answer type adds an action
                             If _QuestionAnswerVM.IsFreeForm Then
                                 ' A free-form answer takes the portal's AnswerText as its text.
-                                _QuestionAnswerVM.FreeFormAnswerText = IsSelecredActiuon.AnswerText
+                                _QuestionAnswerVM.FreeFormAnswerText = portalAnswer.AnswerText
                             End If
 
                         End If

@@ -57,22 +57,22 @@ Public Class EBTActivityHistory
         Dim l As New List(Of EBTActivityHistoryListHelperVM)
         For Each activity In activitiesList
 
-            Dim atemp As New EBTActivityHistoryListHelperVM
+            Dim historyItem As New EBTActivityHistoryListHelperVM
             ' Read per row, so a clinic with IsEBTEnabled unset disables resending on every
             ' row.
-            atemp.IsEBTEnabled = Model.Clinic.Current.IsEBTEnabled.HasValue AndAlso Model.Clinic.Current.IsEBTEnabled.Value
-            atemp.ID = activity.FailureLogID
-            atemp.DateTime = activity.DateTime
-            atemp.MessageTypeID = activity.messageTypeID
-            atemp.Result = activity.Result
-            atemp.ToolTipMessage = activity.ErrorCode
+            historyItem.IsEBTEnabled = Model.Clinic.Current.IsEBTEnabled.HasValue AndAlso Model.Clinic.Current.IsEBTEnabled.Value
+            historyItem.ID = activity.FailureLogID
+            historyItem.DateTime = activity.DateTime
+            historyItem.MessageTypeID = activity.messageTypeID
+            historyItem.Result = activity.Result
+            historyItem.ToolTipMessage = activity.ErrorCode
             ' A successful row that still carries an error code succeeded on a resend, so the
             ' tooltip keeps the first error.
-            If atemp.Result And atemp.ToolTipMessage IsNot Nothing Then
-                atemp.ToolTipMessage = $"Successful after reattempt, original error was: {atemp.ToolTipMessage}"
+            If historyItem.Result And historyItem.ToolTipMessage IsNot Nothing Then
+                historyItem.ToolTipMessage = $"Successful after reattempt, original error was: {historyItem.ToolTipMessage}"
             End If
-            l.Add(atemp)
-            EBTActivityHistoryList.Add(atemp)
+            l.Add(historyItem)
+            EBTActivityHistoryList.Add(historyItem)
 
         Next
 

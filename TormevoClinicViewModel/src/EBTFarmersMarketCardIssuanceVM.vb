@@ -116,11 +116,11 @@ Public Class EBTFarmersMarketCardIssuanceVM
                 m_FosterIndividual.ParticipantID = objFarmersMarketEbaNumber.FMNPAccountNumber
                 m_CardIssuance = New FarmersMarketCardIssuance
                 m_CardDeactivation = New FarmersMarketCardDeactivation
-                Dim judgeResponse = DataServicesFactory.GetFoodDataService().GetFarmersMarketCardIssuances(GetEBTCardIssuanceFilter)
-                m_CardDeactivationList = judgeResponse.CardDeactivations.Select(Function(cd) cd).ToList
+                Dim cardHistory = DataServicesFactory.GetFoodDataService().GetFarmersMarketCardIssuances(GetEBTCardIssuanceFilter)
+                m_CardDeactivationList = cardHistory.CardDeactivations.Select(Function(cd) cd).ToList
                 ' Each issuance entry is a tuple; only its second item, the issuance itself, is
                 ' kept.
-                m_CardIssuanceList = judgeResponse.CardIssuances.Select(Function(ci) ci.Item2).ToList
+                m_CardIssuanceList = cardHistory.CardIssuances.Select(Function(ci) ci.Item2).ToList
                 m_EBTCardIssuanceVMList = New ObservableCollection(Of FarmersMarketCardIssuanceVM)
                 For Each _CardIssuance In m_CardIssuanceList
                     m_EBTCardIssuanceVMList.Add(New FarmersMarketCardIssuanceVM(_CardIssuance))
@@ -161,9 +161,9 @@ Public Class EBTFarmersMarketCardIssuanceVM
                 End If
                 m_CardIssuance = New FarmersMarketCardIssuance
                 m_CardDeactivation = New FarmersMarketCardDeactivation
-                Dim judgeResponse = DataServicesFactory.GetFoodDataService().GetFarmersMarketCardIssuances(GetEBTCardIssuanceFilter)
-                m_CardDeactivationList = judgeResponse.CardDeactivations.Select(Function(cd) cd).ToList
-                m_CardIssuanceList = judgeResponse.CardIssuances.Select(Function(ci) ci.Item2).ToList
+                Dim cardHistory = DataServicesFactory.GetFoodDataService().GetFarmersMarketCardIssuances(GetEBTCardIssuanceFilter)
+                m_CardDeactivationList = cardHistory.CardDeactivations.Select(Function(cd) cd).ToList
+                m_CardIssuanceList = cardHistory.CardIssuances.Select(Function(ci) ci.Item2).ToList
                 m_EBTCardIssuanceVMList = New ObservableCollection(Of FarmersMarketCardIssuanceVM)
                 For Each _CardIssuance In m_CardIssuanceList
                     m_EBTCardIssuanceVMList.Add(New FarmersMarketCardIssuanceVM(_CardIssuance))
@@ -204,11 +204,11 @@ Public Class EBTFarmersMarketCardIssuanceVM
             If Model.Clinic.Current.IsEBTEnabled = True And DisconnectedParameters.Online = True Then
                 Return "Data accurate as of " & TormevoDateTime.ToString()
             Else
-                Dim judgeTime = BatchProcessGroupFactory.GetOverviewBatchProcessLogs()
-                If judgeTime IsNot Nothing AndAlso judgeTime.Count > 0 Then
+                Dim batchProcessLogs = BatchProcessGroupFactory.GetOverviewBatchProcessLogs()
+                If batchProcessLogs IsNot Nothing AndAlso batchProcessLogs.Count > 0 Then
                     ' This takes the first entry with BatchProcessID 62 in the order returned. No
                     ' entry, or one without an end time, gives Nothing.
-                    Dim lastTime = judgeTime.Where(Function(_log) _log.BatchProcessID = 62).FirstOrDefault
+                    Dim lastTime = batchProcessLogs.Where(Function(_log) _log.BatchProcessID = 62).FirstOrDefault
                     If lastTime IsNot Nothing AndAlso lastTime.ProcessEndDateTime.HasValue Then
                         Dim strLastTime = lastTime.ProcessEndDateTime.Value.ToString()
                         Return "Data accurate as of " & strLastTime

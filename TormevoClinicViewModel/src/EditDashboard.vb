@@ -285,28 +285,28 @@ Public Class EditDashboard
         If m_DashboardGroups.Count < NewDisplayOrder Then
             NewDisplayOrder = m_DashboardGroups.Count
         End If
-        Dim List1 = (From i In m_DashboardGroups Where i.DisplayOrder IsNot Nothing Select i.DisplayOrder).ToList
-        List1 = (From i In List1 Order By i Select i).ToList
-        Dim y As Integer = 1
+        Dim displayOrders = (From i In m_DashboardGroups Where i.DisplayOrder IsNot Nothing Select i.DisplayOrder).ToList
+        displayOrders = (From i In displayOrders Order By i Select i).ToList
+        Dim FirstFree As Integer = 1
 
         ' A group with no order yet is treated as filling the first gap. With orders 1, 2, 4,
-        ' y ends at 3.
+        ' FirstFree ends at 3.
         If SelectedDashboardGroup.DisplayOrder Is Nothing Then
 
-            For Each i In List1
-                If i = y Then
-                    y = y + 1
+            For Each i In displayOrders
+                If i = FirstFree Then
+                    FirstFree = FirstFree + 1
                 Else
                     Exit For
                 End If
             Next
-            If y <> 0 AndAlso y < NewDisplayOrder Then  'there is a gap in display order because the item was deleted. add the new dashboard in the gap.
+            If FirstFree <> 0 AndAlso FirstFree < NewDisplayOrder Then  'there is a gap in display order because the item was deleted. add the new dashboard in the gap.
                 For Each _Dashboard In m_DashboardGroups
                     If _Dashboard IsNot SelectedDashboardGroup Then
-                        ' Shifts the groups in (y, NewDisplayOrder] down by one to fill the
+                        ' Shifts the groups in (FirstFree, NewDisplayOrder] down by one to fill the
                         ' gap.
                         If _Dashboard.DisplayOrder <= NewDisplayOrder Then
-                            If _Dashboard.DisplayOrder > y Then
+                            If _Dashboard.DisplayOrder > FirstFree Then
                                 _Dashboard.NavDashboardGroup.DisplayOrder = _Dashboard.DisplayOrder - 1
                                 _Dashboard.PageIsDirty = True
                                 _Dashboard.RaisePropertyChanged()
@@ -314,12 +314,12 @@ Public Class EditDashboard
                         End If
                     End If
                 Next
-            ElseIf y <> 0 AndAlso y > NewDisplayOrder Then
+            ElseIf FirstFree <> 0 AndAlso FirstFree > NewDisplayOrder Then
                 For Each _Dashboard In m_DashboardGroups
                     If _Dashboard IsNot SelectedDashboardGroup Then
-                        ' Shifts the groups in [NewDisplayOrder, y) up by one to make room.
+                        ' Shifts the groups in [NewDisplayOrder, FirstFree) up by one to make room.
                         If _Dashboard.DisplayOrder >= NewDisplayOrder Then
-                            If _Dashboard.DisplayOrder < y Then
+                            If _Dashboard.DisplayOrder < FirstFree Then
                                 _Dashboard.NavDashboardGroup.DisplayOrder = _Dashboard.DisplayOrder + 1
                                 _Dashboard.PageIsDirty = True
                                 _Dashboard.RaisePropertyChanged()

@@ -301,13 +301,13 @@ Public Class FamilyWorkFlowData
             Else
                 DisplaySearchResultsUptoDateImage = True
                 If SelectedLocalAgency IsNot Nothing Then
-                    Dim temp As LocalAgencyStatisticsVM
+                    Dim selectedAgency As LocalAgencyStatisticsVM
                     ' The selection is set to Nothing through the property, which never queries.
                     ' It is then restored on the field and announced, so the view re-highlights
                     ' the agency without fetching its clinic data again.
-                    temp = SelectedLocalAgency
+                    selectedAgency = SelectedLocalAgency
                     SelectedLocalAgency = Nothing
-                    m_SelectedLocalAgency = temp
+                    m_SelectedLocalAgency = selectedAgency
                     RaisePropertyChanged("SelectedLocalAgency")
                 End If
             End If

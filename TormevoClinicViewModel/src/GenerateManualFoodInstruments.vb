@@ -654,8 +654,8 @@ Public Class GenerateManualFoodInstruments : Inherits ViewModelBase
             ' removal request overwrites it.
             Case MessageBoxResult.Ok
                 If m_FoodPackageTobeDeleted IsNot Nothing Then
-                    Dim _IsMFI As ManualFoodInstrument = CType(m_FoodPackageTobeDeleted, ManualFoodInstrument)
-                    ManualFoodInstrumentsList.Remove(_IsMFI)
+                    Dim packageToRemove As ManualFoodInstrument = CType(m_FoodPackageTobeDeleted, ManualFoodInstrument)
+                    ManualFoodInstrumentsList.Remove(packageToRemove)
                     ' Setting this to False also clears the dirty flag on every remaining row,
                     ' as the PageIsDirty setter does. Validation is then rerun so the summary
                     ' reflects only the remaining rows.

@@ -29,7 +29,7 @@ Public Class GoalsListVM
     Public Sub New(ByRef _MainVM As MaintainGoalsVM, IndividualGoals As IList(Of Tormevo.Model.CarePlanGoal))
         m_MainVM = _MainVM
         Dim flag As Boolean
-        Dim house_What As WicCategory
+        Dim individualCategory As WicCategory
 
         For Each goal As CarePlanGoal In IndividualGoals
 
@@ -37,9 +37,9 @@ Public Class GoalsListVM
             flag = False
             For Each Individual As Individual In m_MainVM.Family.LivingIndividuals
                 If Not goal.WicCategories Is Nothing Then
-                    house_What = Individual.GetWICCategory
+                    individualCategory = Individual.GetWICCategory
                     For Each wiccategory As WicCategory In goal.WicCategories
-                        If wiccategory = house_What Then
+                        If wiccategory = individualCategory Then
                             flag = True
                             ' Leaves only the category loop. The remaining individuals are
                             ' still visited, but they can never unset the flag.
