@@ -370,8 +370,7 @@ Public Class DietaryContactContent
             ' Clearing resets the INP and scanner flags. The comment thread's own flag is not
             ' reset here.
             If Not value Then
-                Dim tmpList As List(Of INP) = IndividualINPS.ToList()
-                tmpList.ForEach(Sub(inp) inp.PageIsDirty = False)
+                IndividualINPS.ToList().ForEach(Sub(inp) inp.PageIsDirty = False)
                 Me.ScanningDialogsVM.PageIsDirty = False
             End If
             MyBase.PageIsDirty = value

@@ -130,8 +130,7 @@ Public Class EBTActivityHistory
 
             ' Each read returns a new command instance.
             Dim delegateCommand As Action(Of Object) = AddressOf ImageClicked
-            Dim relay As New RelayCommand(delegateCommand)
-            Return relay
+            Return New RelayCommand(delegateCommand)
         End Get
     End Property
 
@@ -171,8 +170,7 @@ Public Class EBTActivityHistory
         Get
 
             Dim delegateCommand As Action(Of Object) = AddressOf OnCancel
-            Dim relay As New RelayCommand(delegateCommand)
-            Return relay
+            Return New RelayCommand(delegateCommand)
         End Get
     End Property
 

@@ -63,8 +63,7 @@ Public Class EBTCardIssuanceVM
             Dim _isTransactional As Boolean? = Model.Clinic.Current.IsEBTEnabled
             _isTransactional = If(ProxyService.DisconnectedParameters.Online, _isTransactional, False)
             If (_isTransactional = True) Then
-                Dim _dateAccurate As String = TormevoDateTime.ToString()
-                Return "Data accurate as of " & _dateAccurate
+                Return "Data accurate as of " & TormevoDateTime.ToString()
             Else
                 ' When offline or not EBT-enabled, the time shown is the end of the FSDeltaCards
                 ' batch process. It returns Nothing when there are no logs, no such log, or no end
@@ -73,8 +72,7 @@ Public Class EBTCardIssuanceVM
                 If _listOfLogs IsNot Nothing AndAlso _listOfLogs.Count > 0 Then
                     Dim _overviewBatchProcessLog As Model.BatchProcessLog = _listOfLogs.Where(Function(_log) (_log.BatchProcessID = CType(Model.Enums.BatchProcess.FSDeltaCards, Integer))).FirstOrDefault()
                     If _overviewBatchProcessLog IsNot Nothing AndAlso _overviewBatchProcessLog.ProcessEndDateTime.HasValue Then
-                        Dim _dateAccurate As String = _overviewBatchProcessLog.ProcessEndDateTime.Value.ToString()
-                        Return "Data accurate as of " & _dateAccurate
+                        Return "Data accurate as of " & _overviewBatchProcessLog.ProcessEndDateTime.Value.ToString()
                     Else
                         Return Nothing
                     End If

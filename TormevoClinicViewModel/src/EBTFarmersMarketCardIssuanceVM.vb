@@ -210,8 +210,7 @@ Public Class EBTFarmersMarketCardIssuanceVM
                     ' entry, or one without an end time, gives Nothing.
                     Dim lastTime = batchProcessLogs.Where(Function(_log) _log.BatchProcessID = 62).FirstOrDefault
                     If lastTime IsNot Nothing AndAlso lastTime.ProcessEndDateTime.HasValue Then
-                        Dim strLastTime = lastTime.ProcessEndDateTime.Value.ToString()
-                        Return "Data accurate as of " & strLastTime
+                        Return "Data accurate as of " & lastTime.ProcessEndDateTime.Value.ToString()
                     Else
                         Return Nothing
                     End If

@@ -457,36 +457,31 @@ Public Class EditReferenceTableVM
 
     Public ReadOnly Property BPCancelCommand As System.Windows.Input.ICommand
         Get
-            Dim result As New RelayCommand(AddressOf OnCancel)
-            Return result
+            Return New RelayCommand(AddressOf OnCancel)
         End Get
     End Property
 
     Public ReadOnly Property BPSaveCommand As System.Windows.Input.ICommand
         Get
-            Dim result As New RelayCommand(AddressOf OnSave, AddressOf CanAddOrSave)
-            Return result
+            Return New RelayCommand(AddressOf OnSave, AddressOf CanAddOrSave)
         End Get
     End Property
 
     Public ReadOnly Property NewCommand As System.Windows.Input.ICommand
         Get
-            Dim result As New RelayCommand(AddressOf OnAddNew, AddressOf CanAddOrSave)
-            Return result
+            Return New RelayCommand(AddressOf OnAddNew, AddressOf CanAddOrSave)
         End Get
     End Property
 
     Public ReadOnly Property SelectFileCommand As System.Windows.Input.ICommand
         Get
-            Dim result As New RelayCommand(AddressOf OnSelectFile)
-            Return result
+            Return New RelayCommand(AddressOf OnSelectFile)
         End Get
     End Property
 
     Public ReadOnly Property UnSelectFileCommand As System.Windows.Input.ICommand
         Get
-            Dim result As New RelayCommand(AddressOf OnUnselectFile)
-            Return result
+            Return New RelayCommand(AddressOf OnUnselectFile)
         End Get
     End Property
 #End Region

@@ -616,8 +616,7 @@ Public Class EncumbranceorReserveTransactions
             Get
                 ' Runs a fund lookup by LevelInfoID on every read, so each grid refresh
                 ' repeats it.
-                Dim fundObj As Global.Tormevo.Model.Fund = Global.Tormevo.Model.Fund.GetFundByLevelInfoID(m_PreTransaction.LevelInfoID)
-                Return fundObj.Name
+                Return Global.Tormevo.Model.Fund.GetFundByLevelInfoID(m_PreTransaction.LevelInfoID).Name
 
 
             End Get
@@ -625,8 +624,7 @@ Public Class EncumbranceorReserveTransactions
 
         Public ReadOnly Property DateEntered As DateTime?
             Get
-                Dim tmp As New Nullable(Of DateTime)(m_PreTransaction.StartDate)
-                Return tmp
+                Return New Nullable(Of DateTime)(m_PreTransaction.StartDate)
 
             End Get
         End Property

@@ -40,8 +40,7 @@ Public Class EventDayControlTestVM
     ''' </summary>
     Public ReadOnly Property Interval() As TimeSpan
         Get
-            Dim IntervalValue As New TimeSpan(0, 15, 0)
-            Return IntervalValue
+            Return New TimeSpan(0, 15, 0)
         End Get
     End Property
 

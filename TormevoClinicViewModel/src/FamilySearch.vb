@@ -1613,8 +1613,7 @@ Public Class FamilySearch
                                         Else
                                             ' The family is loaded from the cache when the result
                                             ' does not carry it.
-                                            Dim tmpFamily As Family = Cache.Retrieve(Of Family)(_Result.FamilyID)
-                                            lstIndividual = tmpFamily.AllIndividuals
+                                            lstIndividual = Cache.Retrieve(Of Family)(_Result.FamilyID).AllIndividuals
                                         End If
                                         If lstIndividual IsNot Nothing AndAlso lstIndividual.Count > 0 Then
                                             Dim lstWicCat As List(Of WicCategory) = (From _Item In lstIndividual Select _Item.GetWICCategory()).ToList()

@@ -165,8 +165,7 @@ Public Class Fns798ReporthelperClass
     ''' </summary>
     Public ReadOnly Property PrintCommand() As ICommand
         Get
-            Dim command As New RelayCommand(AddressOf OnPrint)
-            Return command
+            Return New RelayCommand(AddressOf OnPrint)
 
         End Get
     End Property

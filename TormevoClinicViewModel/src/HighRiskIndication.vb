@@ -363,9 +363,7 @@ Public Class HighRiskIndication
             .LastModifiedByAppUserID = AppUser.LoggedInUser.ID
         End With
 
-        Dim mReturned As Model.VendorHighRisk = Model.VendorHighRisk.InsertOrUpdateHighRisk(HighRisk)
-
-        Return mReturned.ID
+        Return Model.VendorHighRisk.InsertOrUpdateHighRisk(HighRisk).ID
     End Function
 
     Private Sub SaveHighRiskReasons(HighRiskReasons As ObservableCollection(Of Object), HighRiskID As Integer)

@@ -397,8 +397,7 @@ Public Class HisVM
         Get
             ' Each read returns a new command instance.
             Dim delegateCommand As New Action(Of Object)(AddressOf OnClose)
-            Dim relay As New RelayCommand(delegateCommand)
-            Return relay
+            Return New RelayCommand(delegateCommand)
         End Get
 
     End Property

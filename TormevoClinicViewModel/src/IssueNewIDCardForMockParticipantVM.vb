@@ -188,15 +188,13 @@ Public Class IssueNewIDCardForMockParticipantVM
     Public ReadOnly Property BPSaveCommand As System.Windows.Input.ICommand
         Get
             ' A new command is built on every read of this property.
-            Dim RC As New RelayCommand(AddressOf OnIssueNewCardSave)
-            Return RC
+            Return New RelayCommand(AddressOf OnIssueNewCardSave)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand As System.Windows.Input.ICommand
         Get
-            Dim RC As New RelayCommand(AddressOf OnIssueNewCardCancel)
-            Return RC
+            Return New RelayCommand(AddressOf OnIssueNewCardCancel)
         End Get
     End Property
 
