@@ -1056,7 +1056,7 @@ Public Class FamilySearch
         Get
             Return New RelayCommand(AddressOf OpenOnlineFamily,
                                     Function()
-                                        Return SecurityManager.HasAccess(10002, True)
+                                        Return SecurityManager.HasAccess(Lookup.Securables.FamilyView, True)
                                     End Function)
         End Get
     End Property
