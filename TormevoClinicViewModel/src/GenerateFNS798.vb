@@ -296,7 +296,7 @@ Public Class GenerateFNS798
         Else
             ' Don't popup and ask.  Make it always monthly.
             MonthlyReport = True
-            Gen2(e)
+            PromptForFileAndGenerate(e)
         End If
 
     End Sub
@@ -373,7 +373,7 @@ Public Class GenerateFNS798
 
     End Sub
 
-    Private Sub Gen2(ByVal e As Object)
+    Private Sub PromptForFileAndGenerate(ByVal e As Object)
 
         ' A monthly report never carries the addendum. Only the annual choice keeps the user's
         ' setting.
@@ -393,12 +393,12 @@ Public Class GenerateFNS798
     End Sub
     Private Sub OnAnnualButtonPressed()
         MonthlyReport = False
-        Gen2(Nothing)
+        PromptForFileAndGenerate(Nothing)
     End Sub
 
     Private Sub OnMonthlyButtonPressed()
         MonthlyReport = True
-        Gen2(Nothing)
+        PromptForFileAndGenerate(Nothing)
     End Sub
 
     Private Sub OnMonthlyAnnualPopupCancel()
