@@ -738,7 +738,7 @@ Public Class GenerateInvoiceEBCI
 			'Note this code is not unnecessarily complicated. This code addresses the Startdate and the enddate difference for the WIC categories in the monthly calculations.
 
 			'Pregnant First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 1 Select e.ID)
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Pregnant Select e.ID)
 			' This query captures the variable foodclasssifications, so it must be fully
 			' evaluated by Any and Sum before foodclasssifications is reassigned for the next
 			' category. Deferring it past that point would filter by the wrong category.
@@ -784,7 +784,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 
 			'Fully Breast Feeding Women First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 2 And e.ctFormulaGivenAmountID = 2 Select e.ID)
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Breastfeeding And e.ctFormulaGivenAmountID = 2 Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			If monthlyTotalWicCat.Any AndAlso monthlyTotalWicCat.Sum(Function(e) e.ParticipationCount) > 0 Then
@@ -822,7 +822,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 			'Partially Breast Feeding Women first Month
 			foodclasssifications =
-(From e In FoodClassificationList Where e.ctWicCategoryID = 2 And (e.ctFormulaGivenAmountID = 3 Or e.ctFormulaGivenAmountID = 4 Or e.ctFormulaGivenAmountID = 5) Select e.ID)
+(From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Breastfeeding And (e.ctFormulaGivenAmountID = 3 Or e.ctFormulaGivenAmountID = 4 Or e.ctFormulaGivenAmountID = 5) Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			' Here only the presence of rows is checked. A total of zero is kept as is and is
@@ -863,7 +863,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 
 			'PostPartum First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 3 Select e.ID)
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Postpartum Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			If monthlyTotalWicCat.Any AndAlso monthlyTotalWicCat.Sum(Function(e) e.ParticipationCount) > 0 Then
@@ -900,7 +900,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 
 			'Infants Fully Breastfeed Infants First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 4 And e.ctFormulaGivenAmountID = 2 Select e.ID)
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Infant And e.ctFormulaGivenAmountID = 2 Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			If monthlyTotalWicCat.Any AndAlso monthlyTotalWicCat.Sum(Function(e) e.ParticipationCount) > 0 Then
@@ -938,7 +938,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 			'Infants PartiallyBreastfeed Infants First Month 
 			foodclasssifications =
-(From e In FoodClassificationList Where e.ctWicCategoryID = 4 And (e.ctFormulaGivenAmountID = 3 Or e.ctFormulaGivenAmountID = 4) Select e.ID)
+(From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Infant And (e.ctFormulaGivenAmountID = 3 Or e.ctFormulaGivenAmountID = 4) Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			If monthlyTotalWicCat.Any AndAlso monthlyTotalWicCat.Sum(Function(e) e.ParticipationCount) > 0 Then
@@ -972,7 +972,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 			End If
 
 			'Infant Fully Formula Fed Infants First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 4 And e.ctFormulaGivenAmountID = 5
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Infant And e.ctFormulaGivenAmountID = 5
 				 Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
@@ -1013,7 +1013,7 @@ Participation.GetParticipationCountByStateMonthFoodClassifications(m_StateAgency
 
 
 			'Children First Month 
-			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = 5 Select e.ID)
+			foodclasssifications = (From e In FoodClassificationList Where e.ctWicCategoryID = WicCategory.Child Select e.ID)
 			monthlyTotalWicCat = From e In monthlyTotalWicCatCollFirstMonth
 								 Where foodclasssifications.Contains(e.FoodClassificationID)
 			If monthlyTotalWicCat.Any AndAlso monthlyTotalWicCat.Sum(Function(e) e.ParticipationCount) > 0 Then
