@@ -297,7 +297,7 @@ Public Class DefineFoodCostInflationForecastComponent : Inherits ViewModelBase
         ' properties never dereference Nothing.
         If ForecastComponentFoodCostInflationVM Is Nothing Then
             Dim _ForecastComponentFoodCostInflationVM As New Model.ForecastComponentFoodCostInflation()
-            _ForecastComponentFoodCostInflationVM.ForecastComponent = New Model.ForecastComponent() With {.ctForecastComponentTypeID = 1}
+            _ForecastComponentFoodCostInflationVM.ForecastComponent = New Model.ForecastComponent() With {.ctForecastComponentTypeID = ForecastComponentTypeEnum.FoodCostInflation}
             ForecastComponentFoodCostInflationVM = _ForecastComponentFoodCostInflationVM
         End If
         ' This runs last, so that setting up the model does not mark a freshly opened page as

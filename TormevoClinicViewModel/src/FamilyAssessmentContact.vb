@@ -84,9 +84,9 @@ Public Class FamilyAssessmentContact
         m_Family = SelectedFamily
         Dim contact As Model.FamilyAssessmentContact
         ' The family's existing contact is reused unless a living individual has an
-        ' application with status ID 1 dated after that contact's date. In that case, or when
+        ' open application dated after that contact's date. In that case, or when
         ' there is no contact, a new one is started.
-        If m_Family.FamilyAssessmentContact IsNot Nothing AndAlso Not m_Family.LivingIndividuals.Any(Function(_I) _I.Application.ApplicationStatusID = 1 AndAlso _I.Application.ApplicationDate > m_Family.FamilyAssessmentContact.ContactDate) Then
+        If m_Family.FamilyAssessmentContact IsNot Nothing AndAlso Not m_Family.LivingIndividuals.Any(Function(_I) _I.Application.ApplicationStatusID = Model.ApplicationStatusType.Open AndAlso _I.Application.ApplicationDate > m_Family.FamilyAssessmentContact.ContactDate) Then
             contact = m_Family.FamilyAssessmentContact
             contact.Family = m_Family
             ' A reused contact is re-stamped with the logged-in user and today's date, the

@@ -60,7 +60,7 @@ Public Class FamilySubsequentCertification
                         blnHasCertToProcess = False
                     Else
                         'Not retrive participant if still in wait list state.
-                        If individual.Application.ApplicationStatusID = 3 AndAlso individual.Application.InEligibilityDeterminationDate.HasValue Then
+                        If individual.Application.ApplicationStatusID = ApplicationStatusType.InEligible AndAlso individual.Application.InEligibilityDeterminationDate.HasValue Then
                             blnHasCertToProcess = Not (individual.Application.InEligibilityDeterminationDate.Value = TormevoDate.Today.Date)
                         Else
                             blnHasCertToProcess = True
@@ -81,7 +81,7 @@ Public Class FamilySubsequentCertification
                         blnHasCertToProcess = False
                     Else
                         'Not retrive participant if still in wait list state.
-                        If child.Application.ApplicationStatusID = 3 AndAlso child.Application.InEligibilityDeterminationDate.HasValue Then
+                        If child.Application.ApplicationStatusID = ApplicationStatusType.InEligible AndAlso child.Application.InEligibilityDeterminationDate.HasValue Then
                             blnHasCertToProcess = Not (child.Application.InEligibilityDeterminationDate.Value = TormevoDate.Today.Date)
                         Else
                             blnHasCertToProcess = True
