@@ -837,7 +837,7 @@ Public Class PreviewRebateInvoice
             ' amount.
             Dim adjAmount As Decimal = 0D
             For Each adj In TransactionDetails
-                adjAmount += CDec(adj.Amount)
+                adjAmount += adj.Amount
             Next
 
             Dim rp = New ReportParameters

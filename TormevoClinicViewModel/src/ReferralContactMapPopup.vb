@@ -179,7 +179,7 @@ Public Class ReferralContactMapPopup
         If Family.PhysicalAddress IsNot Nothing Then
             ' The family marker comes first and is labelled with the family's first living
             ' individual.
-            Dim actinglo As String = Family.PhysicalAddress.Latitude.ToString() & "$" & Family.PhysicalAddress.Longitude.ToString() & "$" & Family.LivingIndividuals(0).FullName & "$" & Family.PhysicalAddress.GetFullAddress().ToString()
+            Dim actinglo As String = Family.PhysicalAddress.Latitude.ToString() & "$" & Family.PhysicalAddress.Longitude.ToString() & "$" & Family.LivingIndividuals(0).FullName & "$" & Family.PhysicalAddress.GetFullAddress()
             m_Locations.Add(actinglo)
         End If
 
@@ -192,7 +192,7 @@ Public Class ReferralContactMapPopup
                     ' Geocoding runs only when latitude or longitude is missing. Coordinates
                     ' already stored are never looked up again.
                     If Not item.PhysicalAddress.Latitude IsNot Nothing Or Not item.PhysicalAddress.Longitude IsNot Nothing Then
-                        Dim doc As XDocument = Model.GeoCoder.GetGeocodeData(item.PhysicalAddress.GetFullAddress().ToString())
+                        Dim doc As XDocument = Model.GeoCoder.GetGeocodeData(item.PhysicalAddress.GetFullAddress())
                         If doc IsNot Nothing Then
                             ' Single throws unless the response has exactly one status element.
                             ' Any status other than "OK" leaves the coordinates unchanged.
@@ -232,7 +232,7 @@ Public Class ReferralContactMapPopup
         ' The clinic marker, when present, comes first, as the family marker does in the other
         ' constructor.
         If Clinic.Current.CurrentPhysicalAddress IsNot Nothing Then
-            Dim actinglo As String = Clinic.Current.CurrentPhysicalAddress.Latitude.ToString() & "$" & Clinic.Current.CurrentPhysicalAddress.Longitude.ToString() & "$" & Clinic.Current.ClinicName & "$" & Clinic.Current.CurrentPhysicalAddress.GetFullAddress().ToString()
+            Dim actinglo As String = Clinic.Current.CurrentPhysicalAddress.Latitude.ToString() & "$" & Clinic.Current.CurrentPhysicalAddress.Longitude.ToString() & "$" & Clinic.Current.ClinicName & "$" & Clinic.Current.CurrentPhysicalAddress.GetFullAddress()
             m_Locations.Add(actinglo)
 
         End If
@@ -244,7 +244,7 @@ Public Class ReferralContactMapPopup
 
 
                     If Not item.PhysicalAddress.Latitude IsNot Nothing Or Not item.PhysicalAddress.Longitude IsNot Nothing Then
-                        Dim doc As XDocument = Model.GeoCoder.GetGeocodeData(item.PhysicalAddress.GetFullAddress().ToString())
+                        Dim doc As XDocument = Model.GeoCoder.GetGeocodeData(item.PhysicalAddress.GetFullAddress())
                         If doc IsNot Nothing Then
                             Dim statusCode As String = doc.Descendants("status").Single().Value
                             If statusCode = "OK" Then

@@ -600,7 +600,7 @@ Public Class ReferralContactVM
                     ' Geocoding runs only for a physical address whose stored latitude is
                     ' missing. Single throws if the response has no "status" element or more
                     ' than one, and coordinates are read only when the status is "OK".
-                    Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(m_Family.PhysicalAddress.GetFullAddress().ToString())
+                    Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(m_Family.PhysicalAddress.GetFullAddress())
                     If gc IsNot Nothing Then
                         Dim status As String = gc.Descendants("status").Single().Value
                         If status = "OK" Then
@@ -769,7 +769,7 @@ Public Class ReferralContactVM
                 _ClinicLatitude = ClinicAddress.Latitude
                 _ClinicLongitude = ClinicAddress.Longitude
             Else
-                Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(ClinicAddress.GetFullAddress().ToString())
+                Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(ClinicAddress.GetFullAddress())
                 ' Unlike the family lookup, this one checks only that a location element
                 ' exists and ignores the status.
                 If gc IsNot Nothing AndAlso gc.Descendants("location").Any() Then

@@ -277,7 +277,7 @@ Public Class SummaryDay
 
     Public Event ItemsChangedEvent() Implements ICalendarSummary.ItemsChangedEvent
     Public Sub SyncCalendarDay(Value As ICalendarDay)
-        With DirectCast(Value, ICalendarDay)
+        With Value
             .ParentID = ID.ToString
             .Group = Group
             .IsBlockedDay = IsBlockedDay
