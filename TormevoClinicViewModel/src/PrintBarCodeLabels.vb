@@ -168,9 +168,7 @@ Public NotInheritable Class PrintBarCodeLabels
       dpiX = printer.PrintTicket.PageResolution.X.Value
       dpiY = printer.PrintTicket.PageResolution.Y.Value
     End If
-    Dim resolution As New Point(dpiX, dpiY)
-
-    Return resolution
+    Return New Point(dpiX, dpiY)
 
   End Function
 

@@ -125,15 +125,13 @@ Public Class ReplaceIDCardVM : Inherits ViewModelBase
     Private m_IsCustomContentOpen As Boolean
     Public ReadOnly Property BPSaveCommand() As System.Windows.Input.ICommand
         Get
-            Dim _RelayCommand As New RelayCommand(AddressOf OnReplaceCardSave)
-            Return _RelayCommand
+            Return New RelayCommand(AddressOf OnReplaceCardSave)
         End Get
     End Property
 
     Public ReadOnly Property BPCancelCommand() As System.Windows.Input.ICommand
         Get
-            Dim _RelayCommand As New RelayCommand(AddressOf OnReplaceCardCancel)
-            Return _RelayCommand
+            Return New RelayCommand(AddressOf OnReplaceCardCancel)
         End Get
     End Property
 

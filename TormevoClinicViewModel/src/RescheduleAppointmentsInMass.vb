@@ -831,10 +831,9 @@ Public Class RescheduleAppointmentsInMass
                 ' or a missing comment therefore skips this block, and no empty comment is saved.
                 If rescheduleInMassAppointment.RescheduledDate <> String.Empty AndAlso m_PCommentText <> String.Empty Then
                     rescheduleInMassAppointment.ThreadedCommentsVM.CommentItems.Add(New CommentItem With {.CommentText = m_PCommentText, .IsActive = True})
-                    Dim isCommentThreadSaved = rescheduleInMassAppointment.ThreadedCommentsVM.SaveCommentThread(False)
                     ' The thread ID is copied to the appointment model only when the save reports
                     ' success.
-                    If isCommentThreadSaved Then
+                    If rescheduleInMassAppointment.ThreadedCommentsVM.SaveCommentThread(False) Then
                         rescheduleInMassAppointment.AppointmentModel.CommentThreadID = rescheduleInMassAppointment.ThreadedCommentsVM.CommentThreadID
                         rescheduleInMassAppointment.AppointmentModel.AddOrUpdateCommentID(rescheduleInMassAppointment.ThreadedCommentsVM.CommentThreadID)
                     End If

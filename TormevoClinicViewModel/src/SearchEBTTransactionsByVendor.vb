@@ -414,9 +414,7 @@ Public Class SearchEBTTransactionsByVendor
 
     Private Function FindVendorWithID(vendorWicId As String,
                               useLike As Boolean) As List(Of Model.Vendor)
-        Dim foundVendorList As List(Of Model.Vendor) = Nothing
-        foundVendorList = Tormevo.Model.DataServicesFactory.GetVendorDataservice().SearchVendorByID(vendorWicId, useLike)
-        Return foundVendorList
+        Return Tormevo.Model.DataServicesFactory.GetVendorDataservice().SearchVendorByID(vendorWicId, useLike)
     End Function
 
 

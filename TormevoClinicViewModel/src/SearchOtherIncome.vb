@@ -448,9 +448,7 @@ Public Class SearchOtherIncome : Inherits ViewModelBase
 
         Public ReadOnly Property DateEntered As DateTime?
             Get
-                Dim d As DateTime?
-                d = m_PreTransaction.StartDate
-                Return d
+                Return m_PreTransaction.StartDate
             End Get
         End Property
 
