@@ -288,11 +288,11 @@ End Sub
             SystemConfiguration.Current.Save()
         End If
         Dim status As String = SystemConfiguration.Current.ProgramCharacteristicsStatus
-        Dim yraction=SystemConfiguration.Current.ProgramCharacteristicsYear
+        Dim storedYear=SystemConfiguration.Current.ProgramCharacteristicsYear
         ' The stored year is the year last opened. The same year means the study is being
         ' opened again, and any other year means a new period. Fields are set directly because
         ' nothing is bound yet while the constructor runs.
-        If (yraction=Year(TormevoDate.Today.Date).ToString()) Then
+        If (storedYear=Year(TormevoDate.Today.Date).ToString()) Then
                 m_OpenButtonText="Re-Open Program Characteristics"
         Else
             m_OpenButtonText="Open New Program Characteristics"

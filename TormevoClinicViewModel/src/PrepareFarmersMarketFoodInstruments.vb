@@ -768,7 +768,7 @@ Public Class PrepareFarmersMarketFoodInstruments
 
     Private Function AttachParticipation(ByVal FMFIList As List(Of FarmersMarketFoodInstrument), ByVal currentRedemptionPeriod As FarmersMarketRedemptionPeriod, ByVal Individual As Individual) As FarmersMarketParticipation
 
-        Dim parth As FarmersMarketParticipation = New FarmersMarketParticipation() With {
+        Dim participation As FarmersMarketParticipation = New FarmersMarketParticipation() With {
             .FarmersMarketRedemptionPeriodID = currentRedemptionPeriod.ID,
             .IndividualID = Individual.ID,
             .ClinicID = CurrentFamily.ClinicID
@@ -776,31 +776,31 @@ Public Class PrepareFarmersMarketFoodInstruments
         ' The county comes from the physical address and falls back to the mailing address
         ' when there is none.
         If CurrentFamily.PhysicalAddress Is Nothing Then
-            parth.FamilyCountyID = CurrentFamily.MailingAddress.CountyID
+            participation.FamilyCountyID = CurrentFamily.MailingAddress.CountyID
         Else
-            parth.FamilyCountyID = CurrentFamily.PhysicalAddress.CountyID
+            participation.FamilyCountyID = CurrentFamily.PhysicalAddress.CountyID
         End If
-        parth.IsFoster = Individual.IsFosterChild
-        parth.PriorityLevelID = Configuration.Current.PriorityLevels(0).ID
-        parth.IsMedicaid = False
+        participation.IsFoster = Individual.IsFosterChild
+        participation.PriorityLevelID = Configuration.Current.PriorityLevels(0).ID
+        participation.IsMedicaid = False
         ' This picks the classification with the highest food age category for the member's
         ' WIC category, with ties going to the lowest ID. First throws when none match.
         Dim _FoodClassification = (From fc In FoodClassification.GetAll
                               Where fc.ctWicCategoryID = Individual.GetWICCategory).OrderByDescending(Function(fc) fc.ctFoodAgeCategoryID).ThenBy(Function(fc) fc.ID).First()
-        parth.FoodClassificationID = _FoodClassification.ID
-        parth.IsMigrant = CurrentFamily.lkMigrantStatusID.HasValue
+        participation.FoodClassificationID = _FoodClassification.ID
+        participation.IsMigrant = CurrentFamily.lkMigrantStatusID.HasValue
         ' IsMilitary is False when no status is set. Otherwise it is True for any status but
         ' NoMilitaryStatus.
-        parth.IsMilitary = If(Not CurrentFamily.ctMilitaryStatusID.HasValue, False, If(CurrentFamily.ctMilitaryStatusID Is Nothing, Nothing, CurrentFamily.ctMilitaryStatusID <> MilitaryStatusEnum.NoMilitaryStatus))
+        participation.IsMilitary = If(Not CurrentFamily.ctMilitaryStatusID.HasValue, False, If(CurrentFamily.ctMilitaryStatusID Is Nothing, Nothing, CurrentFamily.ctMilitaryStatusID <> MilitaryStatusEnum.NoMilitaryStatus))
 
         ' One empty link is added per instrument, so the participation carries as many links
         ' as instruments. No IDs are set here.
         For Each FI In FMFIList
             Dim lparticipationFoodInstrument As New FarmersMarketFoodInstrumentParticipation
 
-            parth.ParticipationToFarmersMarketFoodInstruments.Add(lparticipationFoodInstrument)
+            participation.ParticipationToFarmersMarketFoodInstruments.Add(lparticipationFoodInstrument)
         Next
-        Return parth
+        Return participation
     End Function
 
     Private Sub OnCancel(ByVal NavigateTo As Object)

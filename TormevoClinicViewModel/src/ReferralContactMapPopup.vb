@@ -179,8 +179,8 @@ Public Class ReferralContactMapPopup
         If Family.PhysicalAddress IsNot Nothing Then
             ' The family marker comes first and is labelled with the family's first living
             ' individual.
-            Dim actinglo As String = Family.PhysicalAddress.Latitude.ToString() & "$" & Family.PhysicalAddress.Longitude.ToString() & "$" & Family.LivingIndividuals(0).FullName & "$" & Family.PhysicalAddress.GetFullAddress()
-            m_Locations.Add(actinglo)
+            Dim familyLocation As String = Family.PhysicalAddress.Latitude.ToString() & "$" & Family.PhysicalAddress.Longitude.ToString() & "$" & Family.LivingIndividuals(0).FullName & "$" & Family.PhysicalAddress.GetFullAddress()
+            m_Locations.Add(familyLocation)
         End If
 
 
@@ -232,8 +232,8 @@ Public Class ReferralContactMapPopup
         ' The clinic marker, when present, comes first, as the family marker does in the other
         ' constructor.
         If Clinic.Current.CurrentPhysicalAddress IsNot Nothing Then
-            Dim actinglo As String = Clinic.Current.CurrentPhysicalAddress.Latitude.ToString() & "$" & Clinic.Current.CurrentPhysicalAddress.Longitude.ToString() & "$" & Clinic.Current.ClinicName & "$" & Clinic.Current.CurrentPhysicalAddress.GetFullAddress()
-            m_Locations.Add(actinglo)
+            Dim clinicLocation As String = Clinic.Current.CurrentPhysicalAddress.Latitude.ToString() & "$" & Clinic.Current.CurrentPhysicalAddress.Longitude.ToString() & "$" & Clinic.Current.ClinicName & "$" & Clinic.Current.CurrentPhysicalAddress.GetFullAddress()
+            m_Locations.Add(clinicLocation)
 
         End If
 

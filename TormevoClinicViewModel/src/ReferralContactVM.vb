@@ -1842,7 +1842,7 @@ Public Class ReferralContactVM
     End Sub
     Private Sub OnPrintReferralNotificationForm(ByVal NavigateTo As Object)
         Dim CT As New Model.CommunicationType
-        Dim TEMP As New CommunicationTemplate
+        Dim referralTemplate As New CommunicationTemplate
         Dim CTCL As New List(Of CommunicationTemplateContent)
         CT = Model.CommunicationType.GetCommunicationTypeByID(15)
         Dim TemplateEnumID As Integer
@@ -1850,17 +1850,17 @@ Public Class ReferralContactVM
 
         ' The template is chosen by the communication type's TemplateManagerID. Case 1 takes a
         ' template with no local agency and no clinic, case 2 one for the current local agency
-        ' without a clinic, and case 3 one for the current clinic. When nothing matches, TEMP
-        ' is Nothing and is still passed to the mail merge.
+        ' without a clinic, and case 3 one for the current clinic. When nothing matches,
+        ' referralTemplate is Nothing and is still passed to the mail merge.
         Select Case CT.TemplateManagerID
             Case 1
-                TEMP = CTLIST.Where(Function(_temp) (Not _temp.LocalAgencyID.HasValue) And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) (Not _temp.LocalAgencyID.HasValue) And (Not _temp.ClinicID.HasValue)).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
             Case 2
-                TEMP = CTLIST.Where(Function(_temp) _temp.LocalAgencyID = AppUser.SelectedLocalAgency.ID And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) _temp.LocalAgencyID = AppUser.SelectedLocalAgency.ID And (Not _temp.ClinicID.HasValue)).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
             Case 3
-                TEMP = CTLIST.Where(Function(_temp) _temp.ClinicID = AppUser.SelectedClinicLocation.ID).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) _temp.ClinicID = AppUser.SelectedClinicLocation.ID).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
         End Select
         Dim _CommunicationQueue As New CommunicationQueue
@@ -1873,7 +1873,7 @@ Public Class ReferralContactVM
         If m_SelectedReferralHistory.Organization IsNot Nothing Then
             _CommunicationQueue.ReferredOrganizationID = m_SelectedReferralHistory.Organization.ID
         End If
-        m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(_CommunicationQueue, TEMP, Nothing, Nothing, Nothing)
+        m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(_CommunicationQueue, referralTemplate, Nothing, Nothing, Nothing)
 
         Dim strReader As New StringReader(m_DocumentXAML) 'string xaml
         Dim xmlReader As XmlReader = XmlReader.Create(strReader)

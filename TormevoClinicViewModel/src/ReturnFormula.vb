@@ -607,11 +607,11 @@ Partial Public Class ReturnFormula
                 '20170405 Facilitator Reported that the patient does not need 16 items for the inventory, just shows a black box.  The QuantityString was wrong.
 
 
-                Dim modify_me_fcHelper1HasQuantity = New List(Of Tuple(Of tormevo.model.FoodSubcategory, Integer))()
+                Dim prescribedFormulas = New List(Of Tuple(Of tormevo.model.FoodSubcategory, Integer))()
                 For Each fH In FoodIssuancesNewHelper
                     '20170405 Facilitator Reported that the patient does not need 16 items for the inventory, just shows a black box.  The QuantityString was wrong.
                     'Item1.QuantityString will return the converted RFO Units which is wrong to put into the inventory system instead it befered to put converted units for certain category.   
-                    modify_me_fcHelper1HasQuantity.Add(New Tuple(Of FoodSubcategory, Integer)(fH.FoodSubCategory, fH.FoodSubCategory.GetQuantityStringbyCategoryCode(Convert.ToInt32(fH.Quantity), Model.TormevoDate.Today, Model.TormevoDateTime.Now)))
+                    prescribedFormulas.Add(New Tuple(Of FoodSubcategory, Integer)(fH.FoodSubCategory, fH.FoodSubCategory.GetQuantityStringbyCategoryCode(Convert.ToInt32(fH.Quantity), Model.TormevoDate.Today, Model.TormevoDateTime.Now)))
                 Next
 
                 Dim strLastMonth As String = String.Empty
@@ -625,7 +625,7 @@ Partial Public Class ReturnFormula
 
                 Dim MonthSelectionHelper = New List(Of FormulaWizardHelper)
                 ' The helper list has three month slots; only the first is filled.
-                MonthSelectionHelper.Add(New FormulaWizardHelper(strLastMonth, True, modify_me_fcHelper1HasQuantity, True))
+                MonthSelectionHelper.Add(New FormulaWizardHelper(strLastMonth, True, prescribedFormulas, True))
                 MonthSelectionHelper.Add(Nothing)
                 MonthSelectionHelper.Add(Nothing)
 

@@ -734,11 +734,11 @@ Public Class RiskContactVM
         'Handle the MessageBoxVM Popup result from View
         If e.Result = MessageBoxResult.Yes Then
 
-            Dim defrd As RiskContactDetailVM = AssignedRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault()
-            Dim avfrd As RiskContactDetailVM = If(AvailableRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault(), defrd)
-            If defrd IsNot Nothing Then
-                If avfrd IsNot Nothing Then
-                    avfrd.IsSelected = False
+            Dim assignedDetail As RiskContactDetailVM = AssignedRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault()
+            Dim availableDetail As RiskContactDetailVM = If(AvailableRiskContactDetailsList.Where(Function(_RCDVM) _RCDVM.RiskFactor.ID = Me.SelectedAssignedRiskContactDetail.RiskFactor.ID).SingleOrDefault(), assignedDetail)
+            If assignedDetail IsNot Nothing Then
+                If availableDetail IsNot Nothing Then
+                    availableDetail.IsSelected = False
                     OnPopUpOkay("Nothing")
                 End If
             End If

@@ -66,9 +66,9 @@ Public Class RoleApproval
         ' The list is preloaded with the single approval named by the task, so the screen
         ' opens showing it without a search.
         Dim Approval As AppUserAppRoleClinicApproval = m_RoleApprovalModel.GetApprovalByID(Task.AppUserAppRoleClinicApprovalID.Value)
-        Dim TmpList1 As IList(Of AppUserAppRoleClinicApproval) = New List(Of AppUserAppRoleClinicApproval)
-        TmpList1.Add(Approval)
-        Me.PendingApprovals = New WrappedThreadSafeObservableCollection(Of AppUserAppRoleClinicApproval)(TmpList1)
+        Dim approvals As IList(Of AppUserAppRoleClinicApproval) = New List(Of AppUserAppRoleClinicApproval)
+        approvals.Add(Approval)
+        Me.PendingApprovals = New WrappedThreadSafeObservableCollection(Of AppUserAppRoleClinicApproval)(approvals)
     End Sub
 #End Region
 

@@ -976,13 +976,13 @@ Public Class ScannerVM
             ' are in MB, as the message says, so 2,500 KB shows as "2.50".
             Dim maxFileSizeKBValue As Long = Tormevo.Model.SystemConfiguration.Current.MaxPDFFileSizeKB.GetValueOrDefault(Integer.MaxValue)
             Dim maxFileSizeInBytes As Long = maxFileSizeKBValue * 1000L
-            Dim maxFileSizeInKb As String = (maxFileSizeKBValue / 1000).ToString("N2")
+            Dim maxFileSizeInMb As String = (maxFileSizeKBValue / 1000).ToString("N2")
 
             If pdfFile.Length > maxFileSizeInBytes Then
                 ' Decimal division gives the displayed size in MB to two places, e.g. 1,234,567
                 ' bytes gives "1.23".
                 Dim fileLengthStr As String = (New Decimal(pdfFile.Length) / 1000000D).ToString("N2")
-                Dim msg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, fileLengthStr, maxFileSizeInKb)
+                Dim msg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, fileLengthStr, maxFileSizeInMb)
 
                 ' An oversize file is only reported; nothing is added, and the pages cleared above
                 ' stay cleared.

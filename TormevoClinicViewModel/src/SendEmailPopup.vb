@@ -133,13 +133,13 @@ Public Class SendEmailPopup
 #Region " Private Functions "
 
     Private Sub Initialize()
-        Dim _arr As New Model.CommunicationType
-        _arr = Model.CommunicationType.GetCommunicationTypeByID(m_Queue.CommunicationTypeID)
-        Dim _arr2 As New CommunicationFunctionalArea
-        _arr2 = CommunicationFunctionalArea.GetAllCommunicationFunctionalAreasByFunctionalAreaID(_arr.CommunicationFunctionalAreaID)
+        Dim commType As New Model.CommunicationType
+        commType = Model.CommunicationType.GetCommunicationTypeByID(m_Queue.CommunicationTypeID)
+        Dim functionalArea As New CommunicationFunctionalArea
+        functionalArea = CommunicationFunctionalArea.GetAllCommunicationFunctionalAreasByFunctionalAreaID(commType.CommunicationFunctionalAreaID)
         ' Finance, Food and Vendor share the family merge. Any other area name leaves
         ' DocumentXaml as Nothing.
-        Select Case _arr2.Name
+        Select Case functionalArea.Name
             Case "Appointment"
                 m_DocumentXaml = CommunicationModule.ManageCommunicationQueueMailMerge(m_Queue, m_CommTemplate)
             Case "Family"
