@@ -628,13 +628,13 @@ Public Class SearchInventoryRequests
         ' Writes the fields directly, so no change is raised and the other selections are not
         ' cleared. The clinic flags are already on by default for both sides.
         Dim currClinic = Tormevo.Model.Clinic.Current
-        'Set Default to selected clinic. cms 1924
+        'Set Default to selected clinic.
         If currClinic IsNot Nothing Then
             ' A new wrapper around the current clinic, not an item taken from Clinics.
             m_SelectedToClinic = New ClinicVM(currClinic)
             m_SelectedFromClinic = New ClinicVM(currClinic)
         Else
-            ' CMS 1924 - Set Default As first from clinic list
+            ' Set Default As first from clinic list
             m_SelectedToClinic = If(m_AllClinicsForUser.Count > 0, m_AllClinicsForUser.FirstOrDefault(), Nothing)
             m_SelectedFromClinic = If(m_AllClinicsForUser.Count > 0, m_AllClinicsForUser.FirstOrDefault(), Nothing)
         End If
