@@ -180,7 +180,7 @@ Partial Public Class PregnancyPostpartumControlVM
         Dim _PreviousWomanPostpartumPregnancy As Tormevo.Model.Pregnancy = Nothing
         ' The pregnancy being re-entered is left out of the history, so its own latest data is not
         ' taken as the previous delivery.
-        If m_Application.WICCategoryID = 1 AndAlso m_Application.PregnancyID IsNot Nothing Then
+        If m_Application.WICCategoryID = WicCategory.Pregnant AndAlso m_Application.PregnancyID IsNot Nothing Then
             'Ignore the Pregnancy record with the same pregnancy progression so its latest data is not used when re-entering the pregnancy for 12 months after the original entry
             _PreviousWomanPostpartumPregnancy = (From _DD In m_Woman.GetPregnancyHistory Where (Not _DD.ID = m_Application.PregnancyID) Order By _DD.DeliveryDate Descending).FirstOrDefault()
         Else

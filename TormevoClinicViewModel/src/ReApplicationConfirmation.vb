@@ -288,14 +288,14 @@ Public Class ReApplicationConfirmation
 
     ''' <summary>
     ''' True only when the constructor flagged a pregnancy confirmation and the current
-    ''' selection has ID 2 or 3.
+    ''' selection is the Breastfeeding or Postpartum category.
     ''' </summary>
     Public ReadOnly Property GetIsNewPregnancyConfirmation() As Boolean
         Get
             Return m_GetIsNewPregnancyConfirmation AndAlso
                     ((WicCategory IsNot Nothing) AndAlso
-                      ((WicCategory.ID = 2) OrElse
-                       (WicCategory.ID = 3)))
+                      ((WicCategory.ID = C.Model.WicCategory.Breastfeeding) OrElse
+                       (WicCategory.ID = C.Model.WicCategory.Postpartum)))
         End Get
     End Property
 
@@ -460,10 +460,10 @@ Public Class ReApplicationConfirmation
 
             If _Certification IsNot Nothing Then
 
-                ' A current category of ID 2 or 3 narrows the choice to pregnancy alone. Any
-                ' other current category is excluded from the choices.
-                If _Certification.ctWICCategoryID = 2 OrElse
-                      _Certification.ctWICCategoryID = 3 Then
+                ' A current Breastfeeding or Postpartum category narrows the choice to pregnancy
+                ' alone. Any other current category is excluded from the choices.
+                If _Certification.ctWICCategoryID = C.Model.WicCategory.Breastfeeding OrElse
+                      _Certification.ctWICCategoryID = C.Model.WicCategory.Postpartum Then
 
                     m_WicCategories = (_WicCategories.Where(Function(_WicCategory) (_WicCategory.ID = WicCategoryType.Pregnancy))).ToList
 

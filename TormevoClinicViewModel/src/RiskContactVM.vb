@@ -468,8 +468,8 @@ Public Class RiskContactVM
         If IsValid Then
             Dim prFRDVM As RiskContactDetailVM
             If AvailableRiskContactDetailsList.Count > 0 Then
-                ' The presumptive rules apply only to category 1.
-                If m_Application.WICCategory.ID = 1 Then
+                ' The presumptive rules apply only to the Pregnant category.
+                If m_Application.WICCategory.ID = WicCategory.Pregnant Then
                     'need to check if the presumptive risk is assigned and if assigned then check if was ever 
                     'presumptively eligible if they are then do not assign the presumptive risk else assign the risk.
                     prFRDVM = AssignedRiskContactDetailsList.Where(Function(_ARCD) _ARCD.RiskFactor.ID = m_PresumptiveRiskFactor.ID).SingleOrDefault()
@@ -950,7 +950,7 @@ Public Class RiskContactVM
 
     ''' <summary>
     ''' Rebuilds the available list in place from the individual's data, which discards unsaved
-    ''' checkbox changes. Assignment type 1 factors are never offered here.
+    ''' checkbox changes. Assignment type System factors are never offered here.
     ''' </summary>
     Private Sub InitializeAvailableRiskContactDetails()
         AvailableRiskContactDetailsList.Clear()
@@ -958,7 +958,7 @@ Public Class RiskContactVM
         If AvailableRiskFactorList.Count > 0 Then
             Dim list As IList(Of RiskContactDetailVM) = RiskContactDetailVM.GiveAvailableRiskConactDetailVMList(AvailableRiskFactorList)
             For Each riskContactDetailVM As RiskContactDetailVM In list
-                If riskContactDetailVM.RiskFactor.RiskFactorAssignmentTypeID = 1 Then
+                If riskContactDetailVM.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.System Then
                     'It is a system assigned risk factor so do not add that to the available risk factor list.
                 Else
                     AvailableRiskContactDetailsList.Add(riskContactDetailVM)
@@ -972,18 +972,18 @@ Public Class RiskContactVM
 
             For Each AssignedRiskFactorVM As RiskContactDetailVM In m_AssignedRiskContactDetailsList
 
-                ' For assignment types other than 1 and 3, the assigned view model replaces
-                ' the matching available one, so both lists hold the same object and a
-                ' checkbox change shows in both. `Not X = 4 Or Y` reads as `(Not (X = 4)) Or
-                ' Y`, so a type 4 entry is put back only when it is CPA-assigned; otherwise it
-                ' is dropped from the available list.
-                If AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID <> 1 AndAlso AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID <> 3 Then
+                ' For assignment types other than System and Override, the assigned view model
+                ' replaces the matching available one, so both lists hold the same object and a
+                ' checkbox change shows in both. `Not X = Both Or Y` reads as
+                ' `(Not (X = Both)) Or Y`, so a Both entry is put back only when it is
+                ' CPA-assigned; otherwise it is dropped from the available list.
+                If AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID <> RiskFactorAssignmentType.System AndAlso AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID <> RiskFactorAssignmentType.Override Then
                     Dim _ID = AssignedRiskFactorVM.RiskContactDetail.RiskFactor.ID
                     Dim AvlRiskFactorVM = m_AvailableRiskContactDetailsList.Where(Function(_Item2) _Item2.RiskFactor.ID = _ID).FirstOrDefault()
                     If AvlRiskFactorVM IsNot Nothing Then
                         m_AvailableRiskContactDetailsList.Remove(AvlRiskFactorVM)
 
-                        If Not AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID = 4 Or AssignedRiskFactorVM.IsCPAAssigned = True Then
+                        If Not AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Both Or AssignedRiskFactorVM.IsCPAAssigned = True Then
                             m_AvailableRiskContactDetailsList.Add(AssignedRiskFactorVM)
                         End If
 
@@ -991,9 +991,9 @@ Public Class RiskContactVM
 
                 End If
 
-                ' A type 3 assigned detail takes the place of its available entry only when
+                ' An Override assigned detail takes the place of its available entry only when
                 ' one exists; otherwise it stays out of the available list.
-                If AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID = 3 Then
+                If AssignedRiskFactorVM.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Override Then
                     Dim _ID2 = AssignedRiskFactorVM.RiskContactDetail.RiskFactorID
                     Dim AvlRiskFactorVM2 = m_AvailableRiskContactDetailsList.Where(Function(_Item2) _Item2.RiskFactor.ID = _ID2).FirstOrDefault()
                     If AvlRiskFactorVM2 IsNot Nothing Then
@@ -1012,11 +1012,11 @@ Public Class RiskContactVM
             RaisePropertyChanged("IsScanButtonEnabled")
         End If
 
-        ' Any available entry of a type other than 2 that is left unselected gets
+        ' Any available entry of a type other than CPA that is left unselected gets
         ' HasCPAOverridden set to True. Save copies this flag onto stored details, and
         ' RemovePreviouslyAssignedSysRiskFactors keeps only details whose flag is True.
         For Each DetailVM In AvailableRiskContactDetailsList
-            If DetailVM.RiskFactor.RiskFactorAssignmentTypeID <> 2 Then
+            If DetailVM.RiskFactor.RiskFactorAssignmentTypeID <> RiskFactorAssignmentType.CPA Then
                 If DetailVM.IsSelected = False Then
                     DetailVM.RiskContactDetail.HasCPAOverridden = True
                 End If
@@ -1112,11 +1112,11 @@ Public Class RiskContactVM
     End Sub
 
     ''' <summary>
-    ''' Only for category 1. The default is unselected both as the assigned object and as its
+    ''' Only for the Pregnant category. The default is unselected both as the assigned object and as its
     ''' available entry, because they may be different instances.
     ''' </summary>
     Private Sub RemoveDefaultRiskfactorForPresumptivelyEligiblePregnantWoman()
-        If m_Application.WICCategory.ID = 1 Then
+        If m_Application.WICCategory.ID = WicCategory.Pregnant Then
             If DefaultRiskFactor IsNot Nothing Then
                 If AssignedRiskContactDetailsList.Count > 0 Then
                     Dim defRFDVM As RiskContactDetailVM = (From _Item In AssignedRiskContactDetailsList Where _Item.RiskFactor.ID = Me.DefaultRiskFactor.ID).FirstOrDefault()
@@ -1213,7 +1213,7 @@ Public Class RiskContactVM
         ' is Nothing; m_RiskContact must already be set before this runs.
         If m_RiskContact IsNot Nothing And m_RiskContact.RiskContactDetails.Count > 0 Then
             For Each RCD As RiskContactDetail In m_RiskContact.RiskContactDetails
-                If RCD.RiskFactor.RiskFactorAssignmentTypeID = 4 OrElse RCD.RiskFactor.RiskFactorAssignmentTypeID = 1 OrElse RCD.RiskFactor.RiskFactorAssignmentTypeID = 3 Then
+                If RCD.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Both OrElse RCD.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.System OrElse RCD.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Override Then
                     ' Details with a null or False override flag are collected for removal;
                     ' only those explicitly set to True survive a reload.
                     If RCD.HasCPAOverridden.HasValue = False OrElse Not RCD.HasCPAOverridden Then
@@ -1364,8 +1364,8 @@ Public Class RiskContactVM
             Next
         End If
 
-        'For category 1, remove the presumptive risk factor when system risk factors were assigned.
-        If Application.WICCategoryID = 1 Then
+        'For the Pregnant category, remove the presumptive risk factor when system risk factors were assigned.
+        If Application.WICCategoryID = WicCategory.Pregnant Then
             ' m_PresumptiveRiskFactor must be loaded before this runs. SingleOrDefault throws
             ' if the contact holds the presumptive factor more than once.
             Dim prFRC As RiskContactDetail = (From _ARCD In m_RiskContact.RiskContactDetails Where _ARCD.RiskFactor.ID = m_PresumptiveRiskFactor.ID).SingleOrDefault()
@@ -1413,7 +1413,7 @@ Public Class RiskContactVM
         'Presumptive Eligibility should not co-exist with other system assigned Risk Factors
         'ussually system assigns all the RFs for a new RC. So if a presumptive RF is already assigned then
         'present a warning (single time) that all the rest RFs will be purged.
-        If Application.WICCategory.ID = 1 Then
+        If Application.WICCategory.ID = WicCategory.Pregnant Then
             ClearValidationErrors("AssignRiskFactorListEmpty")
             ClearValidationErrors("PresumptiveRiskFactorAlongWithSystemRiskFactors")
             ClearValidationErrors("PresumptiveRiskFactorAlongWithCPARiskFactors")
@@ -1479,9 +1479,9 @@ Public Class RiskContactVM
 #Region "Save"
 
     ''' <summary>
-    ''' Writes back only selected assigned details of types 2, 3 and 4: new ones (ID 0) are
-    ''' added, and existing ones get their comment thread and override flag copied onto the
-    ''' stored instance. Type 1 details reach the contact only through
+    ''' Writes back only selected assigned details of types CPA, Override and Both: new ones
+    ''' (ID 0) are added, and existing ones get their comment thread and override flag copied
+    ''' onto the stored instance. System details reach the contact only through
     ''' ComputeSystemAssignedRiskFactors.
     ''' </summary>
     Public Function Save() As Boolean Implements ISavable.Save
@@ -1498,7 +1498,7 @@ Public Class RiskContactVM
 
             For Each rdvm As RiskContactDetailVM In m_AssignedRiskContactDetailsList
                 If rdvm.IsSelected = True Then
-                    If rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = 2 OrElse rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = 3 OrElse rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = 4 Then
+                    If rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.CPA OrElse rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Override OrElse rdvm.RiskContactDetail.RiskFactor.RiskFactorAssignmentTypeID = RiskFactorAssignmentType.Both Then
                         If rdvm.RiskContactDetail.ID = 0 Then
                             m_RiskContact.AddRiskContactDetail(rdvm.RiskContactDetail)
                         Else
@@ -1518,7 +1518,7 @@ Public Class RiskContactVM
                             End If
                         End If
 
-                    End If 'End of if check on risk type 2, 3 and 4
+                    End If 'End of if check on risk type CPA, Override and Both
 
                 End If  ' End of if for selected 
 
