@@ -24,7 +24,7 @@ Partial Public Class PrepareFamilyFoodInstruments
         ' The record is logged as already sent by mail today, with the printed document passed
         ' along with it.
         Dim communicationQueueItem As New CommunicationQueue With {
-            .ctCommunicationTemplateTypeID = 1,
+            .ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic,
             .CommunicationTypeID = 11,
             .IndividualID = m_SelectedIndividualID,
             .FamilyID = m_Family.ID,
@@ -676,7 +676,7 @@ Partial Public Class PrepareFamilyFoodInstruments
                                                   .FamilyID = m_Family.ID,
                                                   .CommunicationTypeID = CT.ID,
                                                   .TemplateEnumID = 26,
-                                                  .ctCommunicationTemplateTypeID = 1,
+                                                  .ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic,
                                                   .ClinicID = AppUser.SelectedClinicLocation.ID,
                                                   .CommunicationSent = False}
         m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(Queue, Template, Nothing, Nothing, Nothing)

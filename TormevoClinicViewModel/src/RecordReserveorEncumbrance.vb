@@ -131,9 +131,9 @@ Public Class RecordReserveorEncumbrance
             AgencyName = (From x In Model.Clinic.GetAllStateAgencies Where x.ID = StateAgency.Value).FirstOrDefault.StateAgencyName
         End If
 
-        ' Category 2 is the value OnSave writes for reserves. Any other category is loaded as
-        ' an encumbrance, and OnSave writes 3 for those.
-        If TransactionDetails.AccountingPreTransactionCategory = 2 Then
+        ' Reserve is the category OnSave writes for reserves. Any other category is loaded as
+        ' an encumbrance, and OnSave writes Encumbrance for those.
+        If TransactionDetails.AccountingPreTransactionCategory = StateAccountingPreTransaction.AccountingPreTransactionCategory.Reserve Then
             IsReserve = True
             m_Reserve.ID = TransactionDetails.Pretransaction.ID
             If TransactionDetails.Pretransaction.CommentThreadID IsNot Nothing Then
@@ -399,7 +399,7 @@ Public Class RecordReserveorEncumbrance
             RemainingBalance = 0
             If IsReserve Then
                 With m_Reserve
-                    .AccountingPreTransactionCategoryID = 2
+                    .AccountingPreTransactionCategoryID = StateAccountingPreTransaction.AccountingPreTransactionCategory.Reserve
                     .Name = Description
                     .LevelInfoID = Me.ProgramLevel.LevelInfoID
                     .Amount = Amount.Value
@@ -445,7 +445,7 @@ Public Class RecordReserveorEncumbrance
                 End If
             ElseIf IsEncumbrance Then
                 With m_Encumbrance
-                    .AccountingPreTransactionCategoryID = 3
+                    .AccountingPreTransactionCategoryID = StateAccountingPreTransaction.AccountingPreTransactionCategory.Encumbrance
                     .Name = Description
                     .LevelInfoID = Me.ProgramLevel.LevelInfoID
                     .Amount = Amount.Value

@@ -1867,7 +1867,7 @@ Public Class ReferralContactVM
         _CommunicationQueue.IndividualID = m_SelectedReferralHistory.ReferralContact.IndividualID
         _CommunicationQueue.CommunicationTypeID = CT.ID
         _CommunicationQueue.TemplateEnumID = 35
-        _CommunicationQueue.ctCommunicationTemplateTypeID = 1
+        _CommunicationQueue.ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic
         _CommunicationQueue.ClinicID = AppUser.SelectedClinicLocation.ID
         _CommunicationQueue.CommunicationSent = False
         If m_SelectedReferralHistory.Organization IsNot Nothing Then
@@ -1889,7 +1889,7 @@ Public Class ReferralContactVM
     End Sub
     Private Sub OnPrintReferralNotificationFormPrinted()
         Dim newCommunicationQueue As New CommunicationQueue
-        newCommunicationQueue.ctCommunicationTemplateTypeID = 1
+        newCommunicationQueue.ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic
         newCommunicationQueue.CommunicationTypeID = 15
         newCommunicationQueue.IndividualID = m_SelectedReferralHistory.ReferralContact.IndividualID
         newCommunicationQueue.FamilyID = m_SelectedReferralHistory.ReferralContact.Individual.FamilyID

@@ -178,7 +178,7 @@ Public Class ReportingDeathInFamily
             Dim UpdatedIndividual As Model.Individual = Nothing
             For Each Participant As Participant In SelectedParticipantList
                 ' Each member takes at most one branch. A member who is neither certified nor at
-                ' application status 1 gets no EBT call, but is still marked deceased below.
+                ' the Open application status gets no EBT call, but is still marked deceased below.
                 If Participant.IndividualModel.IsCertified Then
                     Dim Termination As New Model.CertificationTermination
                     Termination.CertificationID = Participant.IndividualModel.ActiveCertification.ID
@@ -193,7 +193,7 @@ Public Class ReportingDeathInFamily
                         Dim ServerID = If(ProxyService.DisconnectedParameters.Online, 1, ProxyService.DisconnectedParameters.DisconnectedServerID)
                         responses.Add(Termination.AddOrUpdateEBTEBA(ServerID))
                     End If
-                ElseIf Participant.IndividualModel.Application.ApplicationStatusID = 1 Then
+                ElseIf Participant.IndividualModel.Application.ApplicationStatusID = Model.ApplicationStatusType.Open Then
                     Participant.IndividualModel.Application.ApplicationStatusID = 5
                     Participant.IndividualModel.Application.UpdateApplicationAsExpired()
                     If Model.Clinic.Current IsNot Nothing AndAlso Model.SystemConfiguration.Current.IsEBTEnabled Then
