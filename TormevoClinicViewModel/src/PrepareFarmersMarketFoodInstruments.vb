@@ -864,14 +864,14 @@ Public Class PrepareFarmersMarketFoodInstruments
                 If (GetDelayedSignatureFarmersMarketFoodInstrumentParticipations IsNot Nothing AndAlso GetDelayedSignatureFarmersMarketFoodInstrumentParticipations.Count <> 0) Then
                     Dim _liveIndividuals As List(Of Individual) = CurrentFamily.LivingIndividuals.FindAll(Function(e) e.IsFosterChild = False)
                     Dim _liveIndividualIDs As List(Of Integer) = _liveIndividuals.Select(Function(_Item) _Item.ID).ToList()
-                    Dim _This = (From _Item In GetDelayedSignatureFarmersMarketFoodInstrumentParticipations _
+                    Dim _participatingDSFMPs = (From _Item In GetDelayedSignatureFarmersMarketFoodInstrumentParticipations _
                             Where Not _Item.DelayedSignatureFarmersMarketParticipation Is Nothing
                         Select _Item).ToList()
                     Dim _fosterlessDSFMPs As List(Of DelayedSignatureFMFoodInstrumentFMParticipation) = ( _
                             From _Item In GetDelayedSignatureFarmersMarketFoodInstrumentParticipations _
                                     Where _Item.DelayedSignatureFarmersMarketParticipation Is Nothing _
                         Select _Item).ToList()
-                    GetDelayedSignatureFarmersMarketFoodInstrumentParticipations = _This.FindAll(Function(e) _liveIndividualIDs.Contains(e.DelayedSignatureFarmersMarketParticipation.IndividualID))
+                    GetDelayedSignatureFarmersMarketFoodInstrumentParticipations = _participatingDSFMPs.FindAll(Function(e) _liveIndividualIDs.Contains(e.DelayedSignatureFarmersMarketParticipation.IndividualID))
                     GetDelayedSignatureFarmersMarketFoodInstrumentParticipations.AddRange(_fosterlessDSFMPs)
                 End If
             End If

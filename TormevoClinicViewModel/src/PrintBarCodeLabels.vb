@@ -41,38 +41,38 @@ Public NotInheritable Class PrintBarCodeLabels
         Dim resolution As Point = GetPageResolution(printer)
 
         'create and add each label msg to the page
-        Dim sDebug As String = Nothing
+        Dim barcodeValue As String = Nothing
         ' A given Quantity, even 1, makes every label prefix plus i, so the first label equals the
         ' prefix numerically. Without a Quantity one label carries the prefix unchanged.
         If Quantity.HasValue OrElse m_AccountQty > 1 Then
           code = GetBarCodeVisual(resolution, BarCodeType, LabelPrefix, i)
           Try
-            sDebug = GetBarCodeValue(BarCodeType, LabelPrefix, i)
+            barcodeValue = GetBarCodeValue(BarCodeType, LabelPrefix, i)
           Catch
-            sDebug = LabelPrefix
+            barcodeValue = LabelPrefix
           End Try
         Else
           code = GetBarCodeVisual(resolution, BarCodeType, LabelPrefix, Nothing)
-          sDebug = GetBarCodeValue(BarCodeType, LabelPrefix, Nothing)
+          barcodeValue = GetBarCodeValue(BarCodeType, LabelPrefix, Nothing)
         End If
 
         ' Any failure ends the run, and labels already sent stay printed.
         If code Is Nothing Then
-          MessageBoxHelper.Err(String.Format("Barcode {0} was not generated successfully.  Any remaining barcodes will not be printed.", sDebug), "Print Barcode", MessageBoxButton.OK)
+          MessageBoxHelper.Err(String.Format("Barcode {0} was not generated successfully.  Any remaining barcodes will not be printed.", barcodeValue), "Print Barcode", MessageBoxButton.OK)
           Return False
         End If
 
         If code IsNot Nothing AndAlso BarCodeFitsOnPage(code, clientArea) Then
           Using finalLabel As ImageDocumentStream = GetFinalVisual(code, printer.PrintQueue.FullName, clientArea.Width, clientArea.Height, resolution.X, resolution.Y)
             If finalLabel.Print(New Thickness(0)) = False Then
-              MessageBoxHelper.Err(String.Format("Barcode {0} was not printed.  Any remaining barcodes will not be printed.", sDebug), "Print Barcode", MessageBoxButton.OK)
+              MessageBoxHelper.Err(String.Format("Barcode {0} was not printed.  Any remaining barcodes will not be printed.", barcodeValue), "Print Barcode", MessageBoxButton.OK)
               Return False
             End If
 
           End Using
 
         Else
-          MessageBoxHelper.Err(String.Format("Barcode {0} is too large to print.  Any remaining barcodes will not be printed.", sDebug), "Print Barcode", MessageBoxButton.OK)
+          MessageBoxHelper.Err(String.Format("Barcode {0} is too large to print.  Any remaining barcodes will not be printed.", barcodeValue), "Print Barcode", MessageBoxButton.OK)
           Return False
 
         End If

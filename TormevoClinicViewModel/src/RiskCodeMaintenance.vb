@@ -245,9 +245,9 @@ Public Class RiskCodeMaintenance
                           Select _I.RiskFactorAssignmentType).FirstOrDefault
 
             ' Wraps the model type in the Lookup type used by the screen.
-            Dim V_rt = New Lookup.RiskFactorAssignmentType(assignmentType)
+            Dim assignmentTypeLookup = New Lookup.RiskFactorAssignmentType(assignmentType)
 
-            m_RiskCodes.Add(New RiskCodeDetails() With {.ID = _C.ID, .Code = _C.Code, .DisplayCode = _C.DisplayRiskCode, .Description = _C.Description, .IsHighRisk = _C.IsHighRisk, .IsActive = _C.IsActive, .RiskType = V_rt, .IsImplementedInSystem = _C.IsImplementedInSystem})
+            m_RiskCodes.Add(New RiskCodeDetails() With {.ID = _C.ID, .Code = _C.Code, .DisplayCode = _C.DisplayRiskCode, .Description = _C.Description, .IsHighRisk = _C.IsHighRisk, .IsActive = _C.IsActive, .RiskType = assignmentTypeLookup, .IsImplementedInSystem = _C.IsImplementedInSystem})
         Next
 
         Dim rt = Tormevo.Model.RiskCode.GetRiskFactorAssignmentTypes()
@@ -308,9 +308,9 @@ Public Class RiskCodeMaintenance
                           Where _I.RiskCode.ID = thisRiskCode.ID
                           Select _I.RiskFactorAssignmentType).FirstOrDefault
 
-            Dim V_rt = New Lookup.RiskFactorAssignmentType(assignmentType)
+            Dim assignmentTypeLookup = New Lookup.RiskFactorAssignmentType(assignmentType)
 
-            RiskCodes.Add(New RiskCodeDetails() With {.ID = _C.ID, .Code = _C.Code, .DisplayCode = _C.DisplayRiskCode, .Description = _C.Description, .IsHighRisk = _C.IsHighRisk, .IsActive = _C.IsActive, .RiskType = V_rt, .IsImplementedInSystem = _C.IsImplementedInSystem})
+            RiskCodes.Add(New RiskCodeDetails() With {.ID = _C.ID, .Code = _C.Code, .DisplayCode = _C.DisplayRiskCode, .Description = _C.Description, .IsHighRisk = _C.IsHighRisk, .IsActive = _C.IsActive, .RiskType = assignmentTypeLookup, .IsImplementedInSystem = _C.IsImplementedInSystem})
 
             RaisePropertyChanged("RiskCodes")
 
