@@ -221,19 +221,19 @@ Public Class PagingDataGridController
         SyncLock m_CacheLock
             If CachedPages.ContainsKey(PageNumber) Then Return CachedPages(PageNumber)
         End SyncLock
-        Dim iEnumerray As System.Collections.IEnumerable = GetPageInvoke(PageNumber)
+        Dim fetchedPage As System.Collections.IEnumerable = GetPageInvoke(PageNumber)
         ' A Nothing result is returned but not cached, so the next call fetches that page
         ' again.
-        If iEnumerray IsNot Nothing Then
+        If fetchedPage IsNot Nothing Then
             SyncLock m_CacheLock
                 If Not CachedPages.ContainsKey(PageNumber) Then
-                    CachedPages.Add(PageNumber, iEnumerray)
+                    CachedPages.Add(PageNumber, fetchedPage)
                 Else
-                    CachedPages(PageNumber) = iEnumerray
+                    CachedPages(PageNumber) = fetchedPage
                 End If
             End SyncLock
         End If
-        Return iEnumerray
+        Return fetchedPage
     End Function
     Private Function FetchPreviews() As IDictionary(Of Integer, String)
         Dim previews As IDictionary(Of Integer, String) = New Dictionary(Of Integer, String)

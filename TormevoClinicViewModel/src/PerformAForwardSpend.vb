@@ -501,22 +501,22 @@ Public Class PerformAForwardSpend
 
         ' The prior year is looked up as a federal fiscal year, keyed by the calendar year in which
         ' the selected year ends.
-        Dim lstPriorFiscalYear As FiscalYear = FiscalYear.GetPriorFiscalYear(Me.FundSelector.SelectedFiscalYear.EndDate.Year, YearTypeEnum.FFY)
+        Dim priorFiscalYear As FiscalYear = FiscalYear.GetPriorFiscalYear(Me.FundSelector.SelectedFiscalYear.EndDate.Year, YearTypeEnum.FFY)
 
         ' If there is no prior year, or no forward spend was recorded for it, the amount shows as
         ' zero.
-        If lstPriorFiscalYear Is Nothing Then
+        If priorFiscalYear Is Nothing Then
             Me.PriorYearSpendForwardAmount = 0
             Exit Sub
         End If
-        Dim lstStateAccYearEndConversion11 As List(Of StateAccountingYearEndConversion) = StateAccountingYearEndConversion.GetForwardSpendByFiscalYearID(lstPriorFiscalYear.ID)
+        Dim priorYearConversions As List(Of StateAccountingYearEndConversion) = StateAccountingYearEndConversion.GetForwardSpendByFiscalYearID(priorFiscalYear.ID)
 
-        If lstStateAccYearEndConversion11 Is Nothing OrElse lstStateAccYearEndConversion11.Count <= 0 Then
+        If priorYearConversions Is Nothing OrElse priorYearConversions.Count <= 0 Then
             Me.PriorYearSpendForwardAmount = 0
             Exit Sub
         End If
 
-        Me.PriorYearSpendForwardAmount = lstStateAccYearEndConversion11(0).CalculatedAmount
+        Me.PriorYearSpendForwardAmount = priorYearConversions(0).CalculatedAmount
 
     End Sub
 

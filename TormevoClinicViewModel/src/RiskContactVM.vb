@@ -1143,9 +1143,9 @@ Public Class RiskContactVM
     ''' stable, so entries with equal codes keep their previous order.
     ''' </summary>
     Private Function SortByRiskType(ByRef RiskContactDetailsList As ThreadSafeObservableCollection(Of RiskContactDetailVM)) As ThreadSafeObservableCollection(Of RiskContactDetailVM)
-        Dim listTemp As List(Of RiskContactDetailVM) = (From _Item In RiskContactDetailsList Order By _Item.RiskContactDetail.RiskFactor.RiskCode.Code).ToList()
+        Dim sortedDetails As List(Of RiskContactDetailVM) = (From _Item In RiskContactDetailsList Order By _Item.RiskContactDetail.RiskFactor.RiskCode.Code).ToList()
         RiskContactDetailsList.Clear()
-        For Each item In listTemp
+        For Each item In sortedDetails
             RiskContactDetailsList.Add(item)
         Next
         Return RiskContactDetailsList

@@ -396,9 +396,9 @@ Public Class Shell
         navmgrEvent.Publish(True)
         Select Case Param.RequestedPage.ToLower()
             Case "dashboard"
-                Dim event1 = EventAggregatorservice.EventService.GetEvent(Of NavigateEvent)
+                Dim navEvent = EventAggregatorservice.EventService.GetEvent(Of NavigateEvent)
                 Dim payload As New NavigationPayload With {.Destination = "Dashboard", .DataContext = New Dashboard}
-                event1.Publish(payload)
+                navEvent.Publish(payload)
                 EventAggregatorservice.EventService.GetEvent(Of SetPageIdEvent).Publish(10000.ToString)
 
             Case "demographic"
