@@ -600,7 +600,7 @@ Public Class ReferralContactVM
                     ' Geocoding runs only for a physical address whose stored latitude is
                     ' missing. Single throws if the response has no "status" element or more
                     ' than one, and coordinates are read only when the status is "OK".
-                    Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(m_Family.PhysicalAddress.GetFullAddress().ToString())
+                    Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(m_Family.PhysicalAddress.GetFullAddress())
                     If gc IsNot Nothing Then
                         Dim status As String = gc.Descendants("status").Single().Value
                         If status = "OK" Then
@@ -769,7 +769,7 @@ Public Class ReferralContactVM
                 _ClinicLatitude = ClinicAddress.Latitude
                 _ClinicLongitude = ClinicAddress.Longitude
             Else
-                Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(ClinicAddress.GetFullAddress().ToString())
+                Dim gc As System.Xml.Linq.XDocument = GeoCoder.GetGeocodeData(ClinicAddress.GetFullAddress())
                 ' Unlike the family lookup, this one checks only that a location element
                 ' exists and ignores the status.
                 If gc IsNot Nothing AndAlso gc.Descendants("location").Any() Then
@@ -1842,7 +1842,7 @@ Public Class ReferralContactVM
     End Sub
     Private Sub OnPrintReferralNotificationForm(ByVal NavigateTo As Object)
         Dim CT As New Model.CommunicationType
-        Dim TEMP As New CommunicationTemplate
+        Dim referralTemplate As New CommunicationTemplate
         Dim CTCL As New List(Of CommunicationTemplateContent)
         CT = Model.CommunicationType.GetCommunicationTypeByID(15)
         Dim TemplateEnumID As Integer
@@ -1850,30 +1850,30 @@ Public Class ReferralContactVM
 
         ' The template is chosen by the communication type's TemplateManagerID. Case 1 takes a
         ' template with no local agency and no clinic, case 2 one for the current local agency
-        ' without a clinic, and case 3 one for the current clinic. When nothing matches, TEMP
-        ' is Nothing and is still passed to the mail merge.
+        ' without a clinic, and case 3 one for the current clinic. When nothing matches,
+        ' referralTemplate is Nothing and is still passed to the mail merge.
         Select Case CT.TemplateManagerID
             Case 1
-                TEMP = CTLIST.Where(Function(_temp) (Not _temp.LocalAgencyID.HasValue) And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) (Not _temp.LocalAgencyID.HasValue) And (Not _temp.ClinicID.HasValue)).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
             Case 2
-                TEMP = CTLIST.Where(Function(_temp) _temp.LocalAgencyID = AppUser.SelectedLocalAgency.ID And (Not _temp.ClinicID.HasValue)).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) _temp.LocalAgencyID = AppUser.SelectedLocalAgency.ID And (Not _temp.ClinicID.HasValue)).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
             Case 3
-                TEMP = CTLIST.Where(Function(_temp) _temp.ClinicID = AppUser.SelectedClinicLocation.ID).FirstOrDefault
+                referralTemplate = CTLIST.Where(Function(_temp) _temp.ClinicID = AppUser.SelectedClinicLocation.ID).FirstOrDefault
                 CTCL = CommunicationTemplate.GetCommunicationTemplateContentList(TemplateEnumID)
         End Select
         Dim _CommunicationQueue As New CommunicationQueue
         _CommunicationQueue.IndividualID = m_SelectedReferralHistory.ReferralContact.IndividualID
         _CommunicationQueue.CommunicationTypeID = CT.ID
         _CommunicationQueue.TemplateEnumID = 35
-        _CommunicationQueue.ctCommunicationTemplateTypeID = 1
+        _CommunicationQueue.ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic
         _CommunicationQueue.ClinicID = AppUser.SelectedClinicLocation.ID
         _CommunicationQueue.CommunicationSent = False
         If m_SelectedReferralHistory.Organization IsNot Nothing Then
             _CommunicationQueue.ReferredOrganizationID = m_SelectedReferralHistory.Organization.ID
         End If
-        m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(_CommunicationQueue, TEMP, Nothing, Nothing, Nothing)
+        m_DocumentXAML = CommunicationModule.FamilyCommunicationMailMerge(_CommunicationQueue, referralTemplate, Nothing, Nothing, Nothing)
 
         Dim strReader As New StringReader(m_DocumentXAML) 'string xaml
         Dim xmlReader As XmlReader = XmlReader.Create(strReader)
@@ -1889,7 +1889,7 @@ Public Class ReferralContactVM
     End Sub
     Private Sub OnPrintReferralNotificationFormPrinted()
         Dim newCommunicationQueue As New CommunicationQueue
-        newCommunicationQueue.ctCommunicationTemplateTypeID = 1
+        newCommunicationQueue.ctCommunicationTemplateTypeID = Lookup.Lookup.Lookups.TemplateType.Clinic
         newCommunicationQueue.CommunicationTypeID = 15
         newCommunicationQueue.IndividualID = m_SelectedReferralHistory.ReferralContact.IndividualID
         newCommunicationQueue.FamilyID = m_SelectedReferralHistory.ReferralContact.Individual.FamilyID
