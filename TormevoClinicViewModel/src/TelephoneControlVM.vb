@@ -21,7 +21,7 @@ Public Class TelephoneControlVM
     Private m_IsRegionalAreaContactPersonCollection As Boolean
     Private m_IsClinicContactPersonTelephonesCollection As Boolean
     Private m_CellPhoneCarriers As IList(Of Tormevo.Clinic.ViewModel.Lookup.CellPhoneCarrier)()
-    'DE125274 - F_Code changes.Making IsDoNotCallVisible, IsSMSVisible, IsAutoDialVisible Optional section for Clinic Staff, Farm worker, Emergency contact person
+    'Making IsDoNotCallVisible, IsSMSVisible, IsAutoDialVisible Optional section for Clinic Staff, Farm worker, Emergency contact person
     Private m_IsAutoDialVisible As Boolean = True
     Private m_IsSMSVisible As Boolean
     Private m_IsPreferredMethodOfContactPhone As Boolean

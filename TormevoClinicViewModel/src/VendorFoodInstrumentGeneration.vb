@@ -54,7 +54,6 @@ Public Class VendorFoodInstrumentGeneration
     Private m_MockParticipantClinic As Model.Clinic
     Private m_IssueNewIDCard As IssueNewIDCardForMockParticipantVM
     Private m_EBTErrorCode As String = "0000"
-    'scase 18264
     Private m_EBTResponse As New FoodIssuanceReturnObject
     Private m_CurrentVendor As Model.Vendor
 
@@ -64,7 +63,6 @@ Public Class VendorFoodInstrumentGeneration
     ''' otherwise.
     ''' </summary>
     Private m_ActiveCardDetails As List(Of Tuple(Of Integer, Integer, String, DateTime))
-    'SCase 15668
     Private ReadOnly m_MessageBoxVM As MessageBoxVM
     Private m_FoodCategories As IList(Of FoodCategory)
     Private m_NewItemCategory As FoodCategory
@@ -97,7 +95,6 @@ Public Class VendorFoodInstrumentGeneration
         ListenforErrorChanges = True
         Me.Header = "Generate Compliance Buy Food Instrument"
         EventAggregatorservice.EventService.GetEvent(Of SetPageTitleEvent).Publish("Generate Compliance Buy Instruments")
-        'SCase 15668
         m_MessageBoxVM = New MessageBoxVM
         MyBase.MessageBoxVM = m_MessageBoxVM
     End Sub
@@ -119,7 +116,6 @@ Public Class VendorFoodInstrumentGeneration
 
         EventAggregatorservice.EventService.GetEvent(Of SetPageTitleEvent).Publish("Generate Educational Buy Instruments")
 
-        'SCase 15668
         m_MessageBoxVM = New MessageBoxVM
         MyBase.MessageBoxVM = m_MessageBoxVM
     End Sub
@@ -638,7 +634,6 @@ Public Class VendorFoodInstrumentGeneration
     ''' instead of a first issue.
     ''' </summary>
     Private Sub OnIssueIdentityCard(NavigateTo As Object)
-        'scase 13514
         Me.IssueNewIDCard = New IssueNewIDCardForMockParticipantVM(SelectedFictionalParticipant, ShowEBTDetails, ActiveEBTCardNumber) With {.AppPermissionCode = 20080, .MessageBoxVM = Me.MessageBoxVM}
         AddHandler IssueNewIDCard.SaveButtonPressed, AddressOf OnIssueNewCardSave
         IssueNewIDCard.ShowPopup = True
@@ -649,7 +644,6 @@ Public Class VendorFoodInstrumentGeneration
 
     Private Sub OnAddNew(NavigateTo As Object)
         If ValidateNewAddition() Then
-            'SCase 15662
             If FoodInstrumentDetailList Is Nothing OrElse FoodInstrumentDetailList.Count < 1 Then
                 ShowMessageBox("Please select Package", "Add Food Instrument Detail", MessageBoxButton.OK, MessageBoxImage.Information, Nothing, False)
                 Exit Sub

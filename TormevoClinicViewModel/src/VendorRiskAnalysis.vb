@@ -2835,7 +2835,7 @@ Public Class VendorRiskAnalysis
         ' bindings refresh the rows.
         RaisePropertyChanged("VendorRiskAnalysisItems")
 
-        ' BUG FIX for 164802: Risk Analysis displays those vendors who are "Under Investigations" with checkmarks in "Randomly Selected" column 
+        ' So that Risk Analysis does not display those vendors who are "Under Investigations" with checkmarks in "Randomly Selected" column
         UpdateCounts()
         ' Random assignment is allowed once per save; OnSave is the only place that enables it
         ' again.
