@@ -40,7 +40,7 @@ Public Class IncomeDetailsValidationRule
 
             If IncomeDetailVMobj.IncomeFrequency Is Nothing OrElse IncomeDetailVMobj.IncomeFrequency.IncomeFrequencyModel Is Nothing Then
                 _error &= StringTable.IncomeContact.ValidationErrorMessages.IncomeDetail.IncomeFrequencyRequired & vbCrLf
-            ElseIf IncomeDetailVMobj.IncomeFrequency.ID = 1 AndAlso Not (IncomeDetailVMobj.HoursPerWeek.HasValue AndAlso CInt(IncomeDetailVMobj.HoursPerWeek.Value) >= 1) Then
+            ElseIf IncomeDetailVMobj.IncomeFrequency.ID = 1 AndAlso Not (IncomeDetailVMobj.HoursPerWeek.HasValue AndAlso IncomeDetailVMobj.HoursPerWeek.Value >= 1) Then
                 _error &= StringTable.IncomeContact.ValidationErrorMessages.IncomeDetail.HoursPerWeekRequired & vbCrLf
             End If
             ' The amount and duration messages are appended without a line break, so they run on
@@ -91,7 +91,7 @@ Public Class IncomeScreeningDetailsValidationRule
 
             If IncomeDetailVMobj.IncomeFrequency Is Nothing OrElse IncomeDetailVMobj.IncomeFrequency.IncomeFrequencyModel Is Nothing Then
                 _error &= StringTable.IncomeContact.ValidationErrorMessages.IncomeDetail.IncomeFrequencyRequired & vbCrLf
-            ElseIf IncomeDetailVMobj.IncomeFrequency.ID = 1 AndAlso Not (IncomeDetailVMobj.HoursPerWeek.HasValue AndAlso CInt(IncomeDetailVMobj.HoursPerWeek.Value) >= 1) Then
+            ElseIf IncomeDetailVMobj.IncomeFrequency.ID = 1 AndAlso Not (IncomeDetailVMobj.HoursPerWeek.HasValue AndAlso IncomeDetailVMobj.HoursPerWeek.Value >= 1) Then
                 _error &= StringTable.IncomeContact.ValidationErrorMessages.IncomeDetail.HoursPerWeekRequired & vbCrLf
             End If
             If IncomeDetailVMobj.Amount < 0 Then

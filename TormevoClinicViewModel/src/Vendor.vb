@@ -946,16 +946,14 @@ Partial Public Class Vendor
             Return m_SelectedLocalAgency
         End Get
         Set(value As LocalAgency)
-            ' The cast does not convert anything, since value is already a LocalAgency.
-            ' Nothing passes through.
-            m_SelectedLocalAgency = CType(value, LocalAgency)
+            m_SelectedLocalAgency = value
             ClearValidationErrors("SelectedLocalAgency")
             RaisePropertyChanged("SelectedLocalAgency")
             ' Only the first assignment records the original agency ID. If that first value is
             ' Nothing, the flag is still set and m_OriginalLocalAgencyID stays null, so later
             ' assignments never record one.
             If Not m_IsOriginalLocalAgencySet Then
-                Dim lo = CType(value, LocalAgency)
+                Dim lo = value
                 If lo IsNot Nothing Then
                     m_OriginalLocalAgencyID = lo.ID
                 End If

@@ -495,7 +495,7 @@ Public Class VendorCommunicationIndividualPopup
   Private Sub CheckEmailAddress()
     Select Case m_CommunicationPreference
       Case "Corporate"
-        If ParentEmailAddress IsNot Nothing AndAlso Trim(ParentEmailAddress.ToString) > "" Then
+        If ParentEmailAddress IsNot Nothing AndAlso Trim(ParentEmailAddress) > "" Then
           EmailAvailable = True
         Else
           EmailAvailable = False
@@ -503,7 +503,7 @@ Public Class VendorCommunicationIndividualPopup
           DoPrint = True
         End If
       Case "Vendor"
-        If VendorEmailAddress IsNot Nothing AndAlso Trim(VendorEmailAddress.ToString) > "" Then
+        If VendorEmailAddress IsNot Nothing AndAlso Trim(VendorEmailAddress) > "" Then
           EmailAvailable = True
         Else
           EmailAvailable = False
@@ -511,8 +511,8 @@ Public Class VendorCommunicationIndividualPopup
           DoPrint = True
         End If
       Case "Both"
-        If (VendorEmailAddress IsNot Nothing AndAlso Trim(VendorEmailAddress.ToString) > "") Or _
-          (ParentEmailAddress IsNot Nothing AndAlso Trim(ParentEmailAddress.ToString) > "") Then
+        If (VendorEmailAddress IsNot Nothing AndAlso Trim(VendorEmailAddress) > "") Or _
+          (ParentEmailAddress IsNot Nothing AndAlso Trim(ParentEmailAddress) > "") Then
           EmailAvailable = True
         Else
           EmailAvailable = False
