@@ -303,10 +303,9 @@ Public Class TelephoneControlVM
 
         If e.Result = MessageBoxResult.Yes Then
             If _DelPhone IsNot Nothing Then
-                Dim deleteItem As FamilyTelephoneVM = _DelPhone
                 ' Removing the entry raises CollectionChanged, which removes the phone from
                 ' the owner's model.
-                PhoneNumbersVM.Remove(deleteItem)
+                PhoneNumbersVM.Remove(_DelPhone)
             End If
         End If
 
@@ -447,8 +446,7 @@ Public Class TelephoneControlVM
             ' for a number that cannot take SMS.
             TelePhoneNumberVM.IsSMSEnabled = False
             TelePhoneNumberVM.IsSMS = False
-            Dim emptyCarrier As Lookup.CellPhoneCarrier = Nothing
-            TelePhoneNumberVM.CellPhoneCarrier = emptyCarrier
+            TelePhoneNumberVM.CellPhoneCarrier = Nothing
             TelePhoneNumberVM.SetCarrier()
         End If
     End Sub

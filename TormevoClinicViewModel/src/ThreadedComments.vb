@@ -172,8 +172,7 @@ Public Class ThreadedComments
         MoveCurrentCommentItemOutOfEditMode()
         Dim commentItem As CommentItem = e
         If Not commentItem Is Nothing AndAlso commentItem.IsEditable Then
-            Dim existingCommentItem As CommentItem = e
-            existingCommentItem.IsInEditMode = True
+            commentItem.IsInEditMode = True
         End If
     End Sub
 

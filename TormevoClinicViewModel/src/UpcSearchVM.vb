@@ -443,10 +443,8 @@ Public Class UpcSearchVM : Inherits ViewModelBase
     ' Does this page have any search criteria being passed in?
     If Me.HasSearchCriteria Then
       ' Locate The selected Upc in the list
-      Dim selectedUpc = Me.m_SelectedUpc
-
       ' The selection is restored when the search results page arrives.
-      Me.m_PendingSelectedUpc = selectedUpc
+      Me.m_PendingSelectedUpc = Me.m_SelectedUpc
 
       Me.Search(Nothing)
     Else

@@ -953,9 +953,8 @@ Partial Public Class Vendor
             ' Nothing, the flag is still set and m_OriginalLocalAgencyID stays null, so later
             ' assignments never record one.
             If Not m_IsOriginalLocalAgencySet Then
-                Dim lo = value
-                If lo IsNot Nothing Then
-                    m_OriginalLocalAgencyID = lo.ID
+                If value IsNot Nothing Then
+                    m_OriginalLocalAgencyID = value.ID
                 End If
                 m_IsOriginalLocalAgencySet = True
 

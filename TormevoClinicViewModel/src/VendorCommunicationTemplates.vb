@@ -355,10 +355,7 @@ Public Class VendorCommunicationTemplates
         TBytes = FileStorage.ReadFile(UploadPath)
 
         Dim Service As IDocumentGenerationDataService = DataServicesFactory.GetDocumentGenerationDataService()
-        Dim IsSuccess As Boolean
-        IsSuccess = Service.UploadWordTemplate(TBytes, UploadName)
-
-        Return IsSuccess
+        Return Service.UploadWordTemplate(TBytes, UploadName)
         Finally
             IsPageLoading = False
         End Try

@@ -615,9 +615,8 @@ Public Class VendorPriceSurveySearch
 
         If PropertyName = UIFields.DaysSinceLastFoodBasketAnalysis OrElse PropertyName = UIFields.All Then
             If Not String.IsNullOrEmpty(DaysSinceLastFoodBasketAnalysis) Then
-                Dim tmp As String = DaysSinceLastFoodBasketAnalysis
                 Dim testint As Integer = 0
-                If Not Int32.TryParse(tmp, testint) Then
+                If Not Int32.TryParse(DaysSinceLastFoodBasketAnalysis, testint) Then
                     ' The error key is the name of the field passed in, so a full validation files
                     ' its errors under "All" and not under the day field.
                     AddValidationError(PropertyName.ToString(), StringTable.PriceSurveySearch.ValidationErrorMessages.NumberOfDaysIntegerRequired, MessageType.Erratum)
@@ -627,9 +626,8 @@ Public Class VendorPriceSurveySearch
 
         If PropertyName = UIFields.DaysSinceLastPriceSurveySubmittal OrElse PropertyName = UIFields.All Then
             If Not String.IsNullOrEmpty(DaysSinceLastPriceSurveySubmittal) Then
-                Dim tmp As String = DaysSinceLastPriceSurveySubmittal
                 Dim testint As Integer = 0
-                If Not Int32.TryParse(tmp, testint) Then
+                If Not Int32.TryParse(DaysSinceLastPriceSurveySubmittal, testint) Then
                     AddValidationError(PropertyName.ToString(), StringTable.PriceSurveySearch.ValidationErrorMessages.NumberOfDaysIntegerRequired, MessageType.Erratum)
                 End If
             End If
