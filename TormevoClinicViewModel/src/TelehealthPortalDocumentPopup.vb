@@ -227,7 +227,7 @@ Public Class TelehealthPortalDocumentPopup
             Dim telehealthDocumentContent As TelehealthDocumentContent = TelehealthPortalData.GetTelehealthDocumentContent(document.TelehealthDocumentContentID)
 
             Dim byteArray() As Byte = telehealthDocumentContent.DocumentContent
-            Dim m2 = New System.IO.MemoryStream(byteArray)
+            Dim contentStream = New System.IO.MemoryStream(byteArray)
 
             Dim isoStore As System.IO.IsolatedStorage.IsolatedStorageFile = Tormevo.Framework.FileStorage.GetIsolatedStorageFile()
             Dim targetFile As String = String.Empty
@@ -241,7 +241,7 @@ Public Class TelehealthPortalDocumentPopup
                 ' FileShare.Delete lets the file be deleted while this stream is still open.
                 Using outStream As New IO.FileStream(targetFile, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Delete)
 
-                    m2.WriteTo(outStream)
+                    contentStream.WriteTo(outStream)
                     Me.ViewDocumentSelected = targetFile
                 End Using
                 Me.IsSaveEnabled = True
@@ -512,7 +512,7 @@ Public Class TelehealthPortalDocumentPopup
                 Dim telehealthDocumentContent As TelehealthDocumentContent = TelehealthPortalData.GetTelehealthDocumentContent(Doc.TelehealthDocumentContentID)
 
                 Dim byteArray() As Byte = telehealthDocumentContent.DocumentContent
-                Dim m2 = New System.IO.MemoryStream(byteArray)
+                Dim contentStream = New System.IO.MemoryStream(byteArray)
 
                 Dim isoStore As System.IO.IsolatedStorage.IsolatedStorageFile = Tormevo.Framework.FileStorage.GetIsolatedStorageFile()
                 Dim targetFile As String = String.Empty
@@ -524,7 +524,7 @@ Public Class TelehealthPortalDocumentPopup
                     ' failure it keeps the value it had before the Try.
                     Using outStream As New IO.FileStream(targetFile, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Delete)
 
-                        m2.WriteTo(outStream)
+                        contentStream.WriteTo(outStream)
                         Me.ViewDocumentSelected = targetFile
                     End Using
                 Catch ex As Exception

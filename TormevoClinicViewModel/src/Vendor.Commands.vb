@@ -319,12 +319,12 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
             End If
         Next
         If DefaultFormulaSupplier IsNot Nothing Then
-            Dim FormulaSupplierVM1 = New FormulaSupplierVM()
-            FormulaSupplierVM1.ID = DefaultFormulaSupplier.ID
-            FormulaSupplierVM1.DisplayName = DefaultFormulaSupplier.Name
-            FormulaSupplierVM1.FormulaSupplierModel = DefaultFormulaSupplier
-            FormulaSupplierVM1.IsActive = DefaultFormulaSupplier.IsActive
-            FormulaSuppliers.Add(FormulaSupplierVM1)
+            Dim DefaultFormulaSupplierVM = New FormulaSupplierVM()
+            DefaultFormulaSupplierVM.ID = DefaultFormulaSupplier.ID
+            DefaultFormulaSupplierVM.DisplayName = DefaultFormulaSupplier.Name
+            DefaultFormulaSupplierVM.FormulaSupplierModel = DefaultFormulaSupplier
+            DefaultFormulaSupplierVM.IsActive = DefaultFormulaSupplier.IsActive
+            FormulaSuppliers.Add(DefaultFormulaSupplierVM)
         End If
         ' The collection was replaced with a new instance, so bindings need this notification to
         ' pick it up.
@@ -348,11 +348,11 @@ Partial Public Class Vendor : Inherits ViewModelBase : Implements ISavable, IOve
             End If
         Next
         If DefaultGrocerySupplier IsNot Nothing Then
-            Dim GrocerySupplierVM1 = New GrocerySupplierVM()
-            GrocerySupplierVM1.ID = DefaultGrocerySupplier.ID
-            GrocerySupplierVM1.DisplayName = DefaultGrocerySupplier.Name
-            GrocerySupplierVM1.GrocerySupplierModel = DefaultGrocerySupplier
-            GrocerySuppliers.Add(GrocerySupplierVM1)
+            Dim DefaultGrocerySupplierVM = New GrocerySupplierVM()
+            DefaultGrocerySupplierVM.ID = DefaultGrocerySupplier.ID
+            DefaultGrocerySupplierVM.DisplayName = DefaultGrocerySupplier.Name
+            DefaultGrocerySupplierVM.GrocerySupplierModel = DefaultGrocerySupplier
+            GrocerySuppliers.Add(DefaultGrocerySupplierVM)
         End If
         RaisePropertyChanged("GrocerySuppliers")
     End Sub

@@ -217,18 +217,18 @@ Public Class VendorAlerts
     ''' If no flag is set, the list comes back empty.
     ''' </summary>
     Private Sub ThreadedPopulateAlerts(obj As Object)
-        Dim tmplist As List(Of AlertVendor) = New List(Of AlertVendor)
-        tmplist.Clear()
+        Dim alertVendors As List(Of AlertVendor) = New List(Of AlertVendor)
+        alertVendors.Clear()
         If m_IsShowAllChecked Then
-            tmplist = AlertVendor.GetAlertsforVendor(Me.VendorId)
+            alertVendors = AlertVendor.GetAlertsforVendor(Me.VendorId)
         ElseIf m_IsShowActive Then
-            tmplist = AlertVendor.GetActiveAlertsforVendor(Me.VendorId)
+            alertVendors = AlertVendor.GetActiveAlertsforVendor(Me.VendorId)
         ElseIf m_IsShowInactive Then
-            tmplist = AlertVendor.GetInActiveAlertsforVendor(Me.VendorId)
+            alertVendors = AlertVendor.GetInActiveAlertsforVendor(Me.VendorId)
         End If
         ' Each AlertVendor is wrapped in an Alert. Assigning through the property raises the
         ' change notification the grid binds to.
-        AlertsList = New Tormevo.Framework.ThreadSafeObservableCollection(Of Alert)((From _AlertVendor In tmplist Select New Alert(_AlertVendor)))
+        AlertsList = New Tormevo.Framework.ThreadSafeObservableCollection(Of Alert)((From _AlertVendor In alertVendors Select New Alert(_AlertVendor)))
 
         If m_AlertsFlowVM IsNot Nothing Then RemoveHandler m_AlertsFlowVM.PopupClosed, AddressOf OnPopupClosed
         AlertsFlowVM = New VendorAlertsFlow(Me.VendorId)

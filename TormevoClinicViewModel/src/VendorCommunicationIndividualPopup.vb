@@ -762,13 +762,13 @@ Public Class VendorCommunicationIndividualPopup
       DataDictionary.Remove("<ADDRESS_BLOCK>")
       DataDictionary.Add("<ADDRESS_BLOCK>", VendorAddressBlock)
 
-      Dim CVP1 As New VendorCommunicationPayload
-      CVP1.VendorID = CommunicationVendor.ID
-      CVP1.WicID = CommunicationVendor.WicId
-      CVP1.DeliveryType = CommunicationDeliveryType.Email
-      CVP1.Address = VendorEmailAddress
-      CVP1.DataDictionary = DataDictionary
-      vpayload.Add(CVP1)
+      Dim vendorPayload As New VendorCommunicationPayload
+      vendorPayload.VendorID = CommunicationVendor.ID
+      vendorPayload.WicID = CommunicationVendor.WicId
+      vendorPayload.DeliveryType = CommunicationDeliveryType.Email
+      vendorPayload.Address = VendorEmailAddress
+      vendorPayload.DataDictionary = DataDictionary
+      vpayload.Add(vendorPayload)
 
     End If
 
@@ -786,13 +786,13 @@ Public Class VendorCommunicationIndividualPopup
       ParentDataDictionary.Remove("<ADDRESS_BLOCK>")
       ParentDataDictionary.Add("<ADDRESS_BLOCK>", ParentAddressBlock)
 
-      Dim CVP2 As New VendorCommunicationPayload
-      CVP2.VendorID = CommunicationVendor.ID
-      CVP2.WicID = CommunicationVendor.WicId
-      CVP2.DeliveryType = CommunicationDeliveryType.Email
-      CVP2.Address = ParentEmailAddress
-      CVP2.DataDictionary = ParentDataDictionary
-      vpayload.Add(CVP2)
+      Dim parentPayload As New VendorCommunicationPayload
+      parentPayload.VendorID = CommunicationVendor.ID
+      parentPayload.WicID = CommunicationVendor.WicId
+      parentPayload.DeliveryType = CommunicationDeliveryType.Email
+      parentPayload.Address = ParentEmailAddress
+      parentPayload.DataDictionary = ParentDataDictionary
+      vpayload.Add(parentPayload)
 
     End If
 
@@ -830,13 +830,13 @@ Public Class VendorCommunicationIndividualPopup
       DataDictionary.Add("<ADDRESS_BLOCK>", VendorAddressBlock)
 
       ' Build Vendor Payload
-      Dim CVP1 As New VendorCommunicationPayload
-      CVP1.VendorID = CommunicationVendor.ID
-      CVP1.WicID = CommunicationVendor.WicId
-      CVP1.DeliveryType = CommunicationDeliveryType.Mail
-      CVP1.Name = CommunicationVendor.Name
-      CVP1.DataDictionary = DataDictionary
-      vpayload.Add(CVP1)
+      Dim vendorPayload As New VendorCommunicationPayload
+      vendorPayload.VendorID = CommunicationVendor.ID
+      vendorPayload.WicID = CommunicationVendor.WicId
+      vendorPayload.DeliveryType = CommunicationDeliveryType.Mail
+      vendorPayload.Name = CommunicationVendor.Name
+      vendorPayload.DataDictionary = DataDictionary
+      vpayload.Add(vendorPayload)
 
     End If
 
@@ -858,13 +858,13 @@ Public Class VendorCommunicationIndividualPopup
       ParentDataDictionary.Add("<ADDRESS_BLOCK>", ParentAddressBlock)
 
       ' Build Parent Payload
-      Dim CVP2 As New VendorCommunicationPayload
-      CVP2.VendorID = CommunicationVendor.ID
-      CVP2.WicID = CommunicationVendor.WicId
-      CVP2.DeliveryType = CommunicationDeliveryType.Mail
-      CVP2.Name = CommunicationVendor.VendorParent.Name
-      CVP2.DataDictionary = ParentDataDictionary
-      vpayload.Add(CVP2)
+      Dim parentPayload As New VendorCommunicationPayload
+      parentPayload.VendorID = CommunicationVendor.ID
+      parentPayload.WicID = CommunicationVendor.WicId
+      parentPayload.DeliveryType = CommunicationDeliveryType.Mail
+      parentPayload.Name = CommunicationVendor.VendorParent.Name
+      parentPayload.DataDictionary = ParentDataDictionary
+      vpayload.Add(parentPayload)
 
     End If
 

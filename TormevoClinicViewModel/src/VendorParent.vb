@@ -575,33 +575,33 @@ Public Class VendorParent
         ' Errors are cleared first so the checks below report only the current state.
         ClearAllValidationErrors()
         CheckPreSaveValidation()
-        Dim temp As Model.VendorParent
+        Dim loadedParent As Model.VendorParent
         If IsValid Then
             ClearAllValidationErrors()
             IsValidationErrorSummaryVisible = False
             PageIsDirty = False
 
-            temp = m_VendorParent
+            loadedParent = m_VendorParent
             ' For an existing parent, a fresh model is built that carries over only the ID, phone,
             ' fax, addresses, name, tax ID, e-mail, preference and approval of the loaded one.
             ' Contacts and owners are then added from the on-screen lists, so the saved children
             ' are those shown on screen.
             If m_VendorParent.ID > 0 Then
                 m_VendorParent = New Model.VendorParent()
-                m_VendorParent.ID = temp.ID
-                m_VendorParent.OfficePhone = temp.OfficePhone
-                m_VendorParent.OfficePhoneID = temp.OfficePhoneID
-                m_VendorParent.OfficeFax = temp.OfficeFax
-                m_VendorParent.OfficeFaxNumberID = temp.OfficeFaxNumberID
-                m_VendorParent.MailingAddress = temp.MailingAddress
-                m_VendorParent.MailingAddressID = temp.MailingAddressID
-                m_VendorParent.PhysicalAddress = temp.PhysicalAddress
-                m_VendorParent.PhysicalAddressID = temp.PhysicalAddressID
-                m_VendorParent.Name = temp.Name
-                m_VendorParent.FederalTaxId = temp.FederalTaxId
-                m_VendorParent.OfficeEmailAddress = temp.OfficeEmailAddress
-                m_VendorParent.CommunicationPreferenceID = temp.CommunicationPreferenceID
-                m_VendorParent.IsApproved = temp.IsApproved
+                m_VendorParent.ID = loadedParent.ID
+                m_VendorParent.OfficePhone = loadedParent.OfficePhone
+                m_VendorParent.OfficePhoneID = loadedParent.OfficePhoneID
+                m_VendorParent.OfficeFax = loadedParent.OfficeFax
+                m_VendorParent.OfficeFaxNumberID = loadedParent.OfficeFaxNumberID
+                m_VendorParent.MailingAddress = loadedParent.MailingAddress
+                m_VendorParent.MailingAddressID = loadedParent.MailingAddressID
+                m_VendorParent.PhysicalAddress = loadedParent.PhysicalAddress
+                m_VendorParent.PhysicalAddressID = loadedParent.PhysicalAddressID
+                m_VendorParent.Name = loadedParent.Name
+                m_VendorParent.FederalTaxId = loadedParent.FederalTaxId
+                m_VendorParent.OfficeEmailAddress = loadedParent.OfficeEmailAddress
+                m_VendorParent.CommunicationPreferenceID = loadedParent.CommunicationPreferenceID
+                m_VendorParent.IsApproved = loadedParent.IsApproved
             Else
                 ' A parent created from this screen is saved as approved; an existing parent keeps
                 ' its approval state.

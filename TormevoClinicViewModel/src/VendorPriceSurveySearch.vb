@@ -615,8 +615,8 @@ Public Class VendorPriceSurveySearch
 
         If PropertyName = UIFields.DaysSinceLastFoodBasketAnalysis OrElse PropertyName = UIFields.All Then
             If Not String.IsNullOrEmpty(DaysSinceLastFoodBasketAnalysis) Then
-                Dim testint As Integer = 0
-                If Not Int32.TryParse(DaysSinceLastFoodBasketAnalysis, testint) Then
+                Dim parsedDays As Integer = 0
+                If Not Int32.TryParse(DaysSinceLastFoodBasketAnalysis, parsedDays) Then
                     ' The error key is the name of the field passed in, so a full validation files
                     ' its errors under "All" and not under the day field.
                     AddValidationError(PropertyName.ToString(), StringTable.PriceSurveySearch.ValidationErrorMessages.NumberOfDaysIntegerRequired, MessageType.Erratum)
@@ -626,8 +626,8 @@ Public Class VendorPriceSurveySearch
 
         If PropertyName = UIFields.DaysSinceLastPriceSurveySubmittal OrElse PropertyName = UIFields.All Then
             If Not String.IsNullOrEmpty(DaysSinceLastPriceSurveySubmittal) Then
-                Dim testint As Integer = 0
-                If Not Int32.TryParse(DaysSinceLastPriceSurveySubmittal, testint) Then
+                Dim parsedDays As Integer = 0
+                If Not Int32.TryParse(DaysSinceLastPriceSurveySubmittal, parsedDays) Then
                     AddValidationError(PropertyName.ToString(), StringTable.PriceSurveySearch.ValidationErrorMessages.NumberOfDaysIntegerRequired, MessageType.Erratum)
                 End If
             End If
