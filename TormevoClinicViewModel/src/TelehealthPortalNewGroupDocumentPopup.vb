@@ -115,8 +115,8 @@ Public Class TelehealthPortalNewGroupDocumentPopup
 
                 ' Decimal.Divide keeps the fraction, so a 2,500,000 byte file shows as
                 ' "2.50", in megabytes as the message states.
-                Dim AttemptedKB As String = Decimal.Divide(fInfo.Length, 1000000).ToString("N2")
-                Dim sMsg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, AttemptedKB, sMaxSize)
+                Dim attemptedMB As String = Decimal.Divide(fInfo.Length, 1000000).ToString("N2")
+                Dim sMsg As String = String.Format(StringTable.Scanner.ValidationErrorMessages.PDFFileSizeTooLarge, attemptedMB, sMaxSize)
                 AddValidationError("UploadFileName", sMsg, MessageType.Erratum)
                 RaisePropertyChanged("UploadFileName")
                 IsValidationErrorSummaryVisible = True

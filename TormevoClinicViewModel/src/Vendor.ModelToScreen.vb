@@ -120,28 +120,28 @@ Partial Public Class Vendor
         ' ones to InActiveVendorOwners, both appended.
         For Each o As Model.VendorOwner In Me.m_VendorModel.VendorOwners
 
-            Dim self As VendorOwner = New VendorOwner(Me)
-            self.ID = o.ID
-            self.PersonID = o.Person.ID
-            self.FirstName = o.Person.FirstName
-            self.LastName = o.Person.LastName
-            self.EmailAddress = o.Person.EmailAddress
-            self.PhoneNumber = o.Phone.Number
-            self.PhoneID = o.Phone.ID
-            self.PercentOwned = o.PercentOwned
-            self.IsActive = o.IsActive
-            self.CreatedDate = o.CreatedDate
+            Dim ownerVM As VendorOwner = New VendorOwner(Me)
+            ownerVM.ID = o.ID
+            ownerVM.PersonID = o.Person.ID
+            ownerVM.FirstName = o.Person.FirstName
+            ownerVM.LastName = o.Person.LastName
+            ownerVM.EmailAddress = o.Person.EmailAddress
+            ownerVM.PhoneNumber = o.Phone.Number
+            ownerVM.PhoneID = o.Phone.ID
+            ownerVM.PercentOwned = o.PercentOwned
+            ownerVM.IsActive = o.IsActive
+            ownerVM.CreatedDate = o.CreatedDate
             ' A residential address control is built only when an address with a first street line
             ' exists. Otherwise ResidentialAddress is left as VendorOwner set it.
             If Not IsNothing(o.Address) Then
                 If Not IsNothing(o.Address.StreetAddress1) Then
-                    self.ResidentialAddress = New AddressControlVM(o.Address, AddressType.Physical, False)
+                    ownerVM.ResidentialAddress = New AddressControlVM(o.Address, AddressType.Physical, False)
                 End If
             End If
-            If self.IsActive Then
-                Me.VendorOwners.Add(self)
+            If ownerVM.IsActive Then
+                Me.VendorOwners.Add(ownerVM)
             Else
-                Me.InActiveVendorOwners.Add(self)
+                Me.InActiveVendorOwners.Add(ownerVM)
 
             End If
         Next
@@ -232,10 +232,10 @@ Partial Public Class Vendor
         Me.VendorOperations.VendorOperationModel = Me.m_VendorOperationModel
         ' Stays True only if every hours record is marked 24-hour. An empty hours list also leaves
         ' it True.
-        Dim tf As Boolean = True
+        Dim allTwentyFourHour As Boolean = True
         For Each hoo As Model.HoursOfOperation In m_VendorHoursOfOperations
             If hoo.TwentyFourHour = False Then
-                tf = False
+                allTwentyFourHour = False
             End If
             ' Day numbers run 0 for Sunday to 6 for Saturday, the same order as System.DayOfWeek.
             ' Any other value is skipped here, but it still counts in the 24-hour check above.
@@ -339,7 +339,7 @@ Partial Public Class Vendor
             End Select
         Next
         ' TwentyFourHours is only set to True here, never back to False.
-        If tf = True Then
+        If allTwentyFourHour = True Then
             Me.TwentyFourHours = True
         End If
 

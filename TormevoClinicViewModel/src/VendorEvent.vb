@@ -157,9 +157,9 @@ Public Class VendorEvent
             Case VendorEventType.InventorySurvey
                 ' Inventory surveys go through the vendor-services navigate event, not the
                 ' navigation-manager event the other screens use.
-                Dim ninsevent As Events.VendorServicesNavigateEvent = EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)()
-                Dim newNavEvent As VendorInventorySurvey = New VendorInventorySurvey(m_VendorEvent.ID)
-                ninsevent.Publish(New Events.NavMgrNavigationPayload With {.View = "VendorInventorySurvey", .ViewModel = newNavEvent})
+                Dim navigateEvent As Events.VendorServicesNavigateEvent = EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)()
+                Dim inventorySurveyVM As VendorInventorySurvey = New VendorInventorySurvey(m_VendorEvent.ID)
+                navigateEvent.Publish(New Events.NavMgrNavigationPayload With {.View = "VendorInventorySurvey", .ViewModel = inventorySurveyVM})
 
 
             Case VendorEventType.Investigation

@@ -217,8 +217,8 @@ Public Class ViolationDefinitions
   End Sub
 
   Private Sub OnNew(ByVal value As Object)
-    Dim bocseViolation As New Tormevo.Model.Violation
-    Dim violation As New Violation(bocseViolation)
+    Dim newViolationModel As New Tormevo.Model.Violation
+    Dim violation As New Violation(newViolationModel)
     EventAggregatorservice.EventService.GetEvent(Of VendorServicesNavigateEvent)().Publish(New NavMgrNavigationPayload() With {.View = "ViolationDefinition", .ViewModel = New ViolationDefinition(violation)})
   End Sub
 
@@ -251,7 +251,7 @@ Public Class ViolationDefinitions
         If violationToDelete.ID > 0 Then
           Tormevo.Model.Violation.SoftDeleteViolation(violationToDelete.ID)
           PostStatusMessage(StringTable.VendorViolation.InformationalMessages.DeleteSuccess, StatusMessageTypeEnum.Informational)
-          Dim foundViolationToDelete As Violation = (From FoundPriceSurveyToDelete In Me.ViolationList Where FoundPriceSurveyToDelete.ID = violationToDelete.ID).First
+          Dim foundViolationToDelete As Violation = (From listedViolation In Me.ViolationList Where listedViolation.ID = violationToDelete.ID).First
           Me.ViolationList.Remove(foundViolationToDelete)
         End If
       End If
