@@ -76,8 +76,8 @@ Public Class UpdateDataItemBase
     ''' Maps a numeric command code to a new command. An unknown code returns Nothing, so callers
     ''' must check for it.
     ''' </summary>
-    Public Function GetCommandByEnum(ByVal enumX As Integer) As IUpdateDataItemCommand
-        Select Case enumX
+    Public Function GetCommandByEnum(ByVal permissionCode As Integer) As IUpdateDataItemCommand
+        Select Case permissionCode
             Case 200043
                 Return New UpdateDataItemEstimatedDeliveryDate
                 'add new commands here

@@ -16,7 +16,7 @@ Partial Public Class Vendor
     ''' Copies a saved vendor's values from another Vendor view model into this editable one.
     ''' Several fields are overwritten only when the source has a value or a True flag.
     ''' </summary>
-    Private Sub SetValues2(ByVal _VenderInfo As Vendor)
+    Private Sub CopyValuesFromVendor(ByVal _VenderInfo As Vendor)
 
         ID = _VenderInfo.ID
         Name = _VenderInfo.Name

@@ -670,7 +670,7 @@ Public Class VendorFoodInstrumentGeneration
     Private Function ValidateNewAddition() As Boolean
         ' Non-short-circuit And is used so all three fields get their validation errors in one
         ' pass, even when an earlier one fails.
-        Return Validate2("NewItemCategory") And Validate2("NewItemSubcategory") And Validate2("NewItemQuantity")
+        Return ValidateNewItemField("NewItemCategory") And ValidateNewItemField("NewItemSubcategory") And ValidateNewItemField("NewItemQuantity")
     End Function
 
     ''' <summary>
@@ -712,7 +712,7 @@ Public Class VendorFoodInstrumentGeneration
     End Sub
 
 
-    Private Function Validate2(PropertyName As String) As Boolean
+    Private Function ValidateNewItemField(PropertyName As String) As Boolean
 
         ' Clearing first means each call reflects only the current value of the property.
         ClearValidationErrors(PropertyName)

@@ -25,7 +25,7 @@ Public Class ViewModelBase
     Private m_ImageResource As String
     Private m_LoggedinUserName As String
     Private m_SelectedLocationName As String
-    Protected etc As Boolean 'Use etc to add file level attribute PageIsDirty in sub-classes for good property notification change
+    Protected m_IsPageDirty As Boolean 'Use m_IsPageDirty to add file level attribute PageIsDirty in sub-classes for good property notification change
     Protected m_IsValid As Boolean = True
     ''' <summary>
     ''' Key is the property name; the tuple holds that property's messages, one message type shared
@@ -148,12 +148,12 @@ Public Class ViewModelBase
 
     Public Overridable Property PageIsDirty As Boolean
         Get
-            Return etc
+            Return m_IsPageDirty
         End Get
         Set(ByVal value As Boolean)
-            ' Backing field kept in the protected etc field. Every assignment republishes the
+            ' Backing field kept in the protected m_IsPageDirty field. Every assignment republishes the
             ' dirty indicators, even when the value is unchanged.
-            etc = value
+            m_IsPageDirty = value
             TriggerPageIsDirtyDisplay(value)
             RaisePropertyChanged("PageIsDirty")
         End Set
