@@ -179,7 +179,7 @@ Public Class VendorEvent
 
                 ' DeliveryTypeID is nullable; a missing value fails both tests, so nothing is
                 ' previewed. 1 previews archived text, 2 an archived PDF.
-                If deliveryTypeId = 1 Then 'preview an email
+                If deliveryTypeId = Model.VendorCommunication.EmailDeliveryTypeID Then 'preview an email
                     Try
                         Dim text As String
 
@@ -200,7 +200,7 @@ Public Class VendorEvent
                         ' to the screen.
                         PostStatusMessage("There was an error displaying the text document.", Events.StatusMessageTypeEnum.Warning)
                     End Try
-                ElseIf deliveryTypeId = 2 Then
+                ElseIf deliveryTypeId = Model.VendorCommunication.PrintDeliveryTypeID Then
                     Try
                         Dim pdf As Byte()
                         Dim storage As Framework.FileStorage

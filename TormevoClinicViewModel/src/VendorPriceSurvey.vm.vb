@@ -406,7 +406,7 @@ Partial Public Class VendorPriceSurvey
             AssociatedObject.VendorIDsToCascade = GetVendorIdsEligibleForCascading(CascadeVendors)
             ' This status is set only while the submit runs. The Finally block below always
             ' replaces it, whatever Save returns or throws.
-            AssociatedObject.ctPriceSurveyStatusID = 2
+            AssociatedObject.ctPriceSurveyStatusID = Model.PriceSurvey.SubmittedStatusID
             ' Having passed the ViewModel validation, now validate for Submission
             Dim _Saved As Boolean = Save(True)
             If _Saved Then
