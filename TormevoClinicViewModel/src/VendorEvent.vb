@@ -157,9 +157,9 @@ Public Class VendorEvent
             Case VendorEventType.InventorySurvey
                 ' Inventory surveys go through the vendor-services navigate event, not the
                 ' navigation-manager event the other screens use.
-                Dim ninsevent As Events.VendorServicesNavigateEvent = EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)()
-                Dim newNavEvent As VendorInventorySurvey = New VendorInventorySurvey(m_VendorEvent.ID)
-                ninsevent.Publish(New Events.NavMgrNavigationPayload With {.View = "VendorInventorySurvey", .ViewModel = newNavEvent})
+                Dim navigateEvent As Events.VendorServicesNavigateEvent = EventAggregatorservice.EventService.GetEvent(Of Events.VendorServicesNavigateEvent)()
+                Dim inventorySurveyVM As VendorInventorySurvey = New VendorInventorySurvey(m_VendorEvent.ID)
+                navigateEvent.Publish(New Events.NavMgrNavigationPayload With {.View = "VendorInventorySurvey", .ViewModel = inventorySurveyVM})
 
 
             Case VendorEventType.Investigation
@@ -179,7 +179,7 @@ Public Class VendorEvent
 
                 ' DeliveryTypeID is nullable; a missing value fails both tests, so nothing is
                 ' previewed. 1 previews archived text, 2 an archived PDF.
-                If deliveryTypeId = 1 Then 'preview an email
+                If deliveryTypeId = Model.VendorCommunication.EmailDeliveryTypeID Then 'preview an email
                     Try
                         Dim text As String
 
@@ -200,7 +200,7 @@ Public Class VendorEvent
                         ' to the screen.
                         PostStatusMessage("There was an error displaying the text document.", Events.StatusMessageTypeEnum.Warning)
                     End Try
-                ElseIf deliveryTypeId = 2 Then
+                ElseIf deliveryTypeId = Model.VendorCommunication.PrintDeliveryTypeID Then
                     Try
                         Dim pdf As Byte()
                         Dim storage As Framework.FileStorage
