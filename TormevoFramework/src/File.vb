@@ -134,7 +134,7 @@ Public NotInheritable Class File
                     Case "System.DateTime"
                         ' Every DateTime column needs a Format attribute. It is looked up by the
                         ' column's position on each field.
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value
                         ' The value must match strDateFormat exactly under the application
                         ' culture, otherwise FormatException is thrown.
                         dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
@@ -262,7 +262,7 @@ Public NotInheritable Class File
                     Case "System.Double"
                         dtTempRow.Item(ColumnIndex) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value.ToString
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(ColumnIndex).Attributes("Format").Value
                         dtTempRow.Item(ColumnIndex) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
                 ColumnIndex += 1
@@ -394,7 +394,7 @@ Public NotInheritable Class File
                     Case "System.Double"
                         dtTempRow.Item(i) = Convert.ToDouble(FileContentColumn)
                     Case "System.DateTime"
-                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(i).Attributes("Format").Value.ToString
+                        strDateFormat = FormatDefinition.SelectNodes("FormatDefinition/Content/Columns/Column").Item(i).Attributes("Format").Value
                         dtTempRow.Item(i) = DateTime.ParseExact(FileContentColumn, strDateFormat, My.Application.Culture)
                 End Select
                 i += 1

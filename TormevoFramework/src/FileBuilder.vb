@@ -125,8 +125,8 @@ Public Class FileBuilder
         Dim aColumn As XmlNode = aColumns(m_CurrentColumnNumber)
         Dim aStringValue As String = Value.ToString()
 
-        If aColumn.Attributes("DataType").Value.ToString <> "String" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "String" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         ' A value longer than Length throws rather than being cut.
@@ -139,7 +139,7 @@ Public Class FileBuilder
         ' Padding brings the value to exactly Length characters using the first character of
         ' PadString. A PadType other than "Right" or "Left" leaves the value unpadded.
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -165,8 +165,8 @@ Public Class FileBuilder
         Dim aColumns As XmlNodeList = GetColumns()
         Dim aColumn As XmlNode = aColumns(m_CurrentColumnNumber)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "Integer" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "Integer" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         ' Bounds are inclusive: a value equal to MaxNumber or MinNumber is accepted.
@@ -189,7 +189,7 @@ Public Class FileBuilder
         End If
 
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -213,8 +213,8 @@ Public Class FileBuilder
         Dim aColumns As XmlNodeList = GetColumns()
         Dim aColumn As XmlNode = aColumns(m_CurrentColumnNumber)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "Long" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "Long" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         If aColumn.Attributes("MaxNumber") IsNot Nothing Then
@@ -236,7 +236,7 @@ Public Class FileBuilder
         End If
 
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -266,8 +266,8 @@ Public Class FileBuilder
         ' it stays 0.
         If Not aColumn.Attributes("SignificantDigits") Is Nothing Then aDecimalPlaces = Convert.ToInt32(aColumn.Attributes("SignificantDigits").Value)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "Decimal" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "Decimal" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         If aColumn.Attributes("MaxNumber") IsNot Nothing Then
@@ -296,7 +296,7 @@ Public Class FileBuilder
         ' decimals: 12.35 is written as 1235. Only "." is removed, and ToString here follows the
         ' current culture.
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then
-            If aColumn.Attributes("IncludeDecimal").Value.ToString.ToLower = "false" Then
+            If aColumn.Attributes("IncludeDecimal").Value.ToLower = "false" Then
                 aStringValue = aStringValue.Replace(".", "")
             End If
         End If
@@ -309,7 +309,7 @@ Public Class FileBuilder
             End If
         End If
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString()
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -337,8 +337,8 @@ Public Class FileBuilder
 
         If Not aColumn.Attributes("SignificantDigits") Is Nothing Then aDecimalPlaces = Convert.ToInt32(aColumn.Attributes("SignificantDigits").Value)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "Single" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "Single" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         If aColumn.Attributes("MaxNumber") IsNot Nothing Then
@@ -360,7 +360,7 @@ Public Class FileBuilder
         aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then
-            If aColumn.Attributes("IncludeDecimal").Value.ToString.ToLower = "false" Then
+            If aColumn.Attributes("IncludeDecimal").Value.ToLower = "false" Then
                 aStringValue = aStringValue.Replace(".", "")
             End If
         End If
@@ -372,7 +372,7 @@ Public Class FileBuilder
         End If
 
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString()
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -400,8 +400,8 @@ Public Class FileBuilder
 
         If Not aColumn.Attributes("SignificantDigits") Is Nothing Then aDecimalPlaces = Convert.ToInt32(aColumn.Attributes("SignificantDigits").Value)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "Double" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "Double" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         If aColumn.Attributes("MaxNumber") IsNot Nothing Then
@@ -423,7 +423,7 @@ Public Class FileBuilder
         aStringValue = aDecimalValue.ToString("F" & aDecimalPlaces)
 
         If aColumn.Attributes("IncludeDecimal") IsNot Nothing Then
-            If aColumn.Attributes("IncludeDecimal").Value.ToString.ToLower = "false" Then
+            If aColumn.Attributes("IncludeDecimal").Value.ToLower = "false" Then
                 aStringValue = aStringValue.Replace(".", "")
             End If
         End If
@@ -435,7 +435,7 @@ Public Class FileBuilder
         End If
 
         If aColumn.Attributes("PadType") IsNot Nothing Then
-            Select Case aColumn.Attributes("PadType").Value.ToString()
+            Select Case aColumn.Attributes("PadType").Value
                 Case "Right"
                     aStringValue = aStringValue.PadRight(Convert.ToInt32(aColumn.Attributes("Length").Value), aColumn.Attributes("PadString").Value(0))
                 Case "Left"
@@ -463,8 +463,8 @@ Public Class FileBuilder
         Dim aColumns As XmlNodeList = GetColumns()
         Dim aColumn As XmlNode = aColumns(m_CurrentColumnNumber)
 
-        If aColumn.Attributes("DataType").Value.ToString <> "DateTime" Then
-            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value.ToString & ".")
+        If aColumn.Attributes("DataType").Value <> "DateTime" Then
+            Throw New ArgumentException("Column #" & m_CurrentColumnNumber.ToString & " is defined as type " & aColumn.Attributes("DataType").Value & ".")
         End If
 
         If aColumn.Attributes("MaxDateTime") IsNot Nothing Then
@@ -480,7 +480,7 @@ Public Class FileBuilder
         End If
 
         ' The column must carry a Format attribute.
-        aStringValue = Value.ToString(aColumn.Attributes("Format").Value.ToString)
+        aStringValue = Value.ToString(aColumn.Attributes("Format").Value)
 
         m_Content.Append(aStringValue)
         m_CurrentColumnNumber += 1
@@ -521,7 +521,7 @@ Public Class FileBuilder
             ' The delimiter decides the mode. Absent or empty means fixed width and the
             ' fixed-length schema; anything else means delimited and the delimited schema.
             If Not aFormatDefinitionNode.Attributes("Delimiter") Is Nothing Then
-                m_Delimiter = aFormatDefinitionNode.Attributes("Delimiter").Value.ToString
+                m_Delimiter = aFormatDefinitionNode.Attributes("Delimiter").Value
             End If
             If m_Delimiter = "" Then
                 aXsdResourceStream = aAssembly.GetManifestResourceStream("FileBuilderFormatDefinition_FixedLength.xsd")

@@ -518,9 +518,9 @@ Public Module ExtensionMethods
 
             sb.Append(strSpacer & "MESSAGE: ........ " & ex.Message.ToString & "<br />")
             sb.Append(strSpacer & "EXCEPTION TYPE: . " & ex.GetType.ToString & "<br />")
-            sb.Append(strSpacer & "SOURCE: ......... " & If(ex.Source Is Nothing, "Unavailable", ex.Source).ToString & "<br />")
-            sb.Append(strSpacer & "TARGETSITE: ..... " & If(ex.TargetSite Is Nothing, "Unavailable", ex.TargetSite.Name.ToString).ToString & "<br />")
-            sb.Append(strSpacer & "STACKTRACE: ..... " & If(ex.StackTrace Is Nothing, "Unavailable", ex.StackTrace.ToString).ToString & "<br />")
+            sb.Append(strSpacer & "SOURCE: ......... " & If(ex.Source Is Nothing, "Unavailable", ex.Source) & "<br />")
+            sb.Append(strSpacer & "TARGETSITE: ..... " & If(ex.TargetSite Is Nothing, "Unavailable", ex.TargetSite.Name) & "<br />")
+            sb.Append(strSpacer & "STACKTRACE: ..... " & If(ex.StackTrace Is Nothing, "Unavailable", ex.StackTrace) & "<br />")
             ex = ex.InnerException
             i += 1
         End While
