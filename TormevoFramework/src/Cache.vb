@@ -613,8 +613,7 @@ Public Class Cache
 						' as ICacheableWithID, which the serializer cannot instantiate.
 						Dim ObjectSerializer As New DataContractSerializer(GetType(CachedItemWithID), {T})
 						Try
-							Dim CachedItem As CachedItemWithID = ObjectSerializer.ReadObject(XmlReader)
-							Return CachedItem
+							Return ObjectSerializer.ReadObject(XmlReader)
 						Catch SerializationException As Runtime.Serialization.SerializationException
 							' A file that fails to deserialize wipes the stored files of every
 							' registered type, not just this one. The caller then rebuilds the
@@ -640,8 +639,7 @@ Public Class Cache
 						Using XmlReader As XmlDictionaryReader = XmlDictionaryReader.CreateBinaryReader(fsIsolatedStorageStream, XmlDictionaryReaderQuotas.Max)
 							Dim ObjectSerializer As New DataContractSerializer(GetType(CachedListItemWithID), {T})
 							Try
-								Dim CachedItem As CachedListItemWithID = ObjectSerializer.ReadObject(XmlReader)
-								Return CachedItem
+								Return ObjectSerializer.ReadObject(XmlReader)
 							Catch SerializationException As Runtime.Serialization.SerializationException
 								DeleteAllFilesFromIsolatedStorage()
 								Return Nothing

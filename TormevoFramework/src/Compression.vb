@@ -322,11 +322,8 @@ Public NotInheritable Class Compression
         If Data.Length = 0 Then Throw New ArgumentException("Data cannot be empty.", "Data")
         If Not (Data.CanRead) Then Throw New ArgumentException("Data does not allow reading.", "Data")
 
-        'Create data objects
-        Dim MemoryStream As IO.MemoryStream = New IO.MemoryStream(DecompressToByteArray(Data))
-
         'Return Memory Stream
-        Return MemoryStream
+        Return New IO.MemoryStream(DecompressToByteArray(Data))
 
     End Function
 
