@@ -5,7 +5,7 @@ Public Class AutoLogOffHelper
     Public Shared WarningMessageTime As Double
     Public Delegate Sub MakeAutoLogOff()
 
-    Private Shared myobj As New Object
+    Private Shared timerLock As New Object
     Private Shared _timer As Timers.Timer = Nothing
     Private Shared _warningtimer As Timers.Timer = Nothing
     Public Shared ApplicationAutologoffHandled As Boolean = False
@@ -46,7 +46,7 @@ Public Class AutoLogOffHelper
             Exit Sub
         End If
 
-        SyncLock myobj
+        SyncLock timerLock
             If _timer IsNot Nothing Then
                 _timer.Enabled = False
                 _timer = Nothing
@@ -62,7 +62,7 @@ Public Class AutoLogOffHelper
             Exit Sub
         End If
 
-        SyncLock myobj
+        SyncLock timerLock
             If _warningtimer IsNot Nothing Then
                 _warningtimer.Enabled = False
                 _warningtimer = Nothing
@@ -111,7 +111,7 @@ Public Class AutoLogOffHelper
     End Sub
 
     Public Shared Sub ResetLogoffTimer()
-        SyncLock myobj
+        SyncLock timerLock
             If _timer IsNot Nothing Then
                 _timer.Enabled = False
                 _timer.Enabled = True
@@ -123,7 +123,7 @@ Public Class AutoLogOffHelper
     End Sub
 
     Private Shared Sub ResetLogoffWarningTimer()
-        SyncLock myobj
+        SyncLock timerLock
             If _warningtimer IsNot Nothing Then
                 _warningtimer.Enabled = False
                 _warningtimer.Enabled = True

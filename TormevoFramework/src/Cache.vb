@@ -433,7 +433,7 @@ Public Class Cache
 		If m_CacheableTypes.ContainsKey(T) Then Return m_CacheableTypes(T)
 		If m_CacheableTypesWithIntegerKey.ContainsKey(T) Then Return m_CacheableTypesWithIntegerKey(T)
 
-		Dim I As CacheConfigurationItem = Nothing
+		Dim ConfigurationItem As CacheConfigurationItem = Nothing
 		m_CacheableBaseTypes.ForEach(Sub(BaseType)
 										 ' IsSubclassOf is false for the base type itself, so
 										 ' only derived types match. If several base types
@@ -441,12 +441,12 @@ Public Class Cache
 										 ' configuration has no create or last-modified
 										 ' functions, and WriteToIsolatedStorage is False.
 										 If T.IsSubclassOf(BaseType) Then
-											 I = New CacheConfigurationItem With {.MaximumItemCount = c_DefaultMaximumItemCount, .LifeSpan = New TimeSpan(0, 0, c_DefaultLifeSpanSeconds)}
+											 ConfigurationItem = New CacheConfigurationItem With {.MaximumItemCount = c_DefaultMaximumItemCount, .LifeSpan = New TimeSpan(0, 0, c_DefaultLifeSpanSeconds)}
 										 End If
 									 End Sub)
-		If I Is Nothing Then
+		If ConfigurationItem Is Nothing Then
 		End If
-		Return I
+		Return ConfigurationItem
 	End Function
 
 	''' <summary>
@@ -704,24 +704,24 @@ Public Class Cache
 		Using IsolatedStorage As System.IO.IsolatedStorage.IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly
 		For Each _kvp As KeyValuePair(Of Type, CacheConfigurationListItem) In m_CacheableListTypes
 			' The wildcard matches every file whose name starts with the type's name.
-			Dim sString As String = _kvp.Key.Name & "*"
-			Dim FileNames As String() = IsolatedStorage.GetFileNames(sString)
+			Dim SearchPattern As String = _kvp.Key.Name & "*"
+			Dim FileNames As String() = IsolatedStorage.GetFileNames(SearchPattern)
 			For Each _FileName In FileNames
 				If IsolatedStorage.FileExists(_FileName) Then IsolatedStorage.DeleteFile(_FileName)
 			Next
 		Next
 
 		For Each _kvp As KeyValuePair(Of Type, CacheConfigurationItem) In m_CacheableTypes
-			Dim sString As String = _kvp.Key.Name & "*"
-			Dim FileNames As String() = IsolatedStorage.GetFileNames(sString)
+			Dim SearchPattern As String = _kvp.Key.Name & "*"
+			Dim FileNames As String() = IsolatedStorage.GetFileNames(SearchPattern)
 			For Each _FileName In FileNames
 				If IsolatedStorage.FileExists(_FileName) Then IsolatedStorage.DeleteFile(_FileName)
 			Next
 		Next
 
 		For Each _kvp As KeyValuePair(Of Type, CacheConfigurationItem) In m_CacheableTypesWithIntegerKey
-			Dim sString As String = _kvp.Key.Name & "*"
-			Dim FileNames As String() = IsolatedStorage.GetFileNames(sString)
+			Dim SearchPattern As String = _kvp.Key.Name & "*"
+			Dim FileNames As String() = IsolatedStorage.GetFileNames(SearchPattern)
 			For Each _FileName In FileNames
 				If IsolatedStorage.FileExists(_FileName) Then IsolatedStorage.DeleteFile(_FileName)
 			Next

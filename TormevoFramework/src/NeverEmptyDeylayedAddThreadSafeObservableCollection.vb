@@ -226,10 +226,10 @@ Public Class NeverEmptyDeylayedAddThreadSafeObservableCollection
             'Correct multi select bug
             If e.NewItems.Count > 1 Then 'MULTI SELECT
                 'Loop through the entire list.
-                For Each Thing As Object In e.NewItems
-                    If Thing IsNot Nothing AndAlso Thing.Equals(CurrentAddItem) = False Then
+                For Each AddedItem As Object In e.NewItems
+                    If AddedItem IsNot Nothing AndAlso AddedItem.Equals(CurrentAddItem) = False Then
                         RaisePropertyChanged("IsCommiting")
-                        Me.OnCollectionChanged(NotifyCollectionChangedAction.Add, Thing, Source.IndexOf(Thing))
+                        Me.OnCollectionChanged(NotifyCollectionChangedAction.Add, AddedItem, Source.IndexOf(AddedItem))
                     End If
                 Next
                 m_IsCommiting = False

@@ -188,8 +188,8 @@ Namespace ActiveDirectory
                                 ' attribute above holds only the byte array's ToString, so the
                                 ' readable GUID is added as its own attribute.
                                 If prop.Key.ToString() = "objectguid" Then
-                                    Dim obj As Guid = New Guid(CType(resultPropertyValueCollection(0), Byte()))
-                                    xmlEntry.SetAttributeValue("GUID", obj)
+                                    Dim objectGuid As Guid = New Guid(CType(resultPropertyValueCollection(0), Byte()))
+                                    xmlEntry.SetAttributeValue("GUID", objectGuid)
                                 End If
                             End If
                         End While
@@ -267,7 +267,7 @@ Namespace ActiveDirectory
         ''' -77760000000000 ticks gives 90 days.
         ''' </summary>
         Friend Shared Function GetMaxPasswordAge(userName As String, password As String) As TimeSpan
-            Dim degValue As TimeSpan
+            Dim maxPasswordAge As TimeSpan
             Using oDE As New DirectoryEntry(LdapPath, userName, password)
             Using search As DirectorySearcher = New DirectorySearcher(oDE, "(objectClass=*)")
             Dim result As SearchResult = search.FindOne
@@ -276,13 +276,13 @@ Namespace ActiveDirectory
             ' the search finds nothing or the read fails, 20000 days is used.
             Try
                 If result.Properties.Contains("maxPwdAge") Then
-                    degValue = TimeSpan.FromTicks(CType(result.Properties("maxPwdAge")(0), System.Int64))
-                    Return degValue.Duration
+                    maxPasswordAge = TimeSpan.FromTicks(CType(result.Properties("maxPwdAge")(0), System.Int64))
+                    Return maxPasswordAge.Duration
                 End If
             Catch ex As Exception
-                degValue = TimeSpan.FromDays(20000)
+                maxPasswordAge = TimeSpan.FromDays(20000)
             End Try
-            Return degValue.Duration
+            Return maxPasswordAge.Duration
             End Using
             End Using
         End Function
