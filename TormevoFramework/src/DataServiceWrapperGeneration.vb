@@ -60,9 +60,9 @@ Public Module DataServiceWrapperGeneration
                 Loop
                 IsFunction = SystemLine.TrimStart.StartsWith("Function")
                 If SystemLine.EndsWith(")") Then
-                    Dim shortcut As String = SystemLine.Substring(0, SystemLine.Length - 1)
-                    shortcut = shortcut.Substring(shortcut.LastIndexOf(")") + 1)
-                    isList = shortcut.Contains("IList")
+                    Dim ReturnClause As String = SystemLine.Substring(0, SystemLine.Length - 1)
+                    ReturnClause = ReturnClause.Substring(ReturnClause.LastIndexOf(")") + 1)
+                    isList = ReturnClause.Contains("IList")
                 End If
                 FunctionName = SystemLine.Trim()
                 FunctionName = FunctionName.Substring(FunctionName.IndexOf(" ") + 1)
@@ -81,7 +81,7 @@ Public Module DataServiceWrapperGeneration
                     tempParameters = tempParameters.Substring(0, tempParameters.LastIndexOf(")"))
                 End If
                 Dim tCloseParenthesis As Integer = 0
-                Dim tplholder As String = String.Empty
+                Dim tCurrentParameterText As String = String.Empty
                 If tempParameters.StartsWith(")") = False Then
                     Do Until tempParameters.Length = 0
                         Dim tCurrentChar As String = tempParameters.Substring(0, 1)
@@ -93,13 +93,13 @@ Public Module DataServiceWrapperGeneration
                             tCloseParenthesis -= 1
                         End If
                         If tCurrentChar = "," And tCloseParenthesis = 0 Then
-                            Parameters.Add(New Parameter(tplholder))
-                            tplholder = ""
+                            Parameters.Add(New Parameter(tCurrentParameterText))
+                            tCurrentParameterText = ""
                         Else
-                            tplholder = tplholder & tCurrentChar
+                            tCurrentParameterText = tCurrentParameterText & tCurrentChar
                         End If
                     Loop
-                    Parameters.Add(New Parameter(tplholder))
+                    Parameters.Add(New Parameter(tCurrentParameterText))
                 End If
                 result.Append(vbTab & vbTab & vbTab & "If m_Svc.InnerChannel.State = CommunicationState.Faulted Then" & vbNewLine)
                 result.Append(vbTab & vbTab & vbTab & vbTab & "CreateServiceClient()" & vbNewLine)
