@@ -668,20 +668,17 @@ Public Module ExtensionMethods
     ''' </summary>
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type)(ByVal TypeSignature As S, ByVal Type As Type) As Object
-        Dim GenericArray As Type = GetType(S()).MakeGenericType(Type)
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S()).MakeGenericType(Type))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1) As Object
-        Dim GenericArray As Type = GetType(S(,)).MakeGenericType({Type, Type1})
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S(,)).MakeGenericType({Type, Type1}))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type, T2 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1, Type2 As T2) As Object
-        Dim GenericArray As Type = GetType(S(,,)).MakeGenericType({Type, Type1, Type2})
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S(,,)).MakeGenericType({Type, Type1, Type2}))
     End Function
 
 #End Region

@@ -315,8 +315,7 @@ Public NotInheritable Class Reflection
         If RequiredAttribute Is Nothing Then Throw New ArgumentNullException("RequiredAttribute")
 
         ' Simply call the type discovery method that accepts an Assembly object.
-        Dim _AssemblyInfo = Assembly.LoadFrom(AssemblyFilePath)
-        Return FindTypes(_AssemblyInfo, RequiredAttribute)
+        Return FindTypes(Assembly.LoadFrom(AssemblyFilePath), RequiredAttribute)
 
     End Function
 

@@ -71,8 +71,7 @@ Public NotInheritable Class FTP
 				Throw New Exception($"{methodName} is not configured for 'TransportClient.TransportCommand' value: '{transportCommand.ToString()}'.")
 		End Select
 		Dim ftpClient As New FileTransfer.ComponentProUltimateFtpClient(host, port, remoteDirectory, localDirectory, username, password, transportCommand, TransportClient.TransportProtocol.None, remoteFilename, newFilenamePrefix, newFilenameSuffix)
-		Dim transportService As ComponentProUltimateFtpService = New ComponentProUltimateFtpService(ftpClient)
-		Return transportService.Process
+		Return New ComponentProUltimateFtpService(ftpClient).Process
 	End Function
 
 	''' <summary>
