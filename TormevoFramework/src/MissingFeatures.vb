@@ -518,9 +518,9 @@ Public Module ExtensionMethods
 
             sb.Append(strSpacer & "MESSAGE: ........ " & ex.Message.ToString & "<br />")
             sb.Append(strSpacer & "EXCEPTION TYPE: . " & ex.GetType.ToString & "<br />")
-            sb.Append(strSpacer & "SOURCE: ......... " & If(ex.Source Is Nothing, "Unavailable", ex.Source).ToString & "<br />")
-            sb.Append(strSpacer & "TARGETSITE: ..... " & If(ex.TargetSite Is Nothing, "Unavailable", ex.TargetSite.Name.ToString).ToString & "<br />")
-            sb.Append(strSpacer & "STACKTRACE: ..... " & If(ex.StackTrace Is Nothing, "Unavailable", ex.StackTrace.ToString).ToString & "<br />")
+            sb.Append(strSpacer & "SOURCE: ......... " & If(ex.Source Is Nothing, "Unavailable", ex.Source) & "<br />")
+            sb.Append(strSpacer & "TARGETSITE: ..... " & If(ex.TargetSite Is Nothing, "Unavailable", ex.TargetSite.Name) & "<br />")
+            sb.Append(strSpacer & "STACKTRACE: ..... " & If(ex.StackTrace Is Nothing, "Unavailable", ex.StackTrace) & "<br />")
             ex = ex.InnerException
             i += 1
         End While
@@ -668,20 +668,17 @@ Public Module ExtensionMethods
     ''' </summary>
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type)(ByVal TypeSignature As S, ByVal Type As Type) As Object
-        Dim GenericArray As Type = GetType(S()).MakeGenericType(Type)
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S()).MakeGenericType(Type))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1) As Object
-        Dim GenericArray As Type = GetType(S(,)).MakeGenericType({Type, Type1})
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S(,)).MakeGenericType({Type, Type1}))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type, T2 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1, Type2 As T2) As Object
-        Dim GenericArray As Type = GetType(S(,,)).MakeGenericType({Type, Type1, Type2})
-        Return Activator.CreateInstance(GenericArray)
+        Return Activator.CreateInstance(GetType(S(,,)).MakeGenericType({Type, Type1, Type2}))
     End Function
 
 #End Region
