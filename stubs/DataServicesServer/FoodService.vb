@@ -360,9 +360,9 @@ Public Class FoodService
         Return Table(Of EBTRedemptionTransactionDetail).Find(EBTRedemptionTransactionDetailID)
     End Function
 
-    Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
-        ' The most of the subcategory (ID2) the food classification (ID) allows; 0 when it allows none.
-        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = ID AndAlso f.FoodSubcategoryID = ID2).Select(Function(f) f.MaximumQuantity).FirstOrDefault()
+    Public Function GetMaximumFoodQuantityBySubCategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Integer Implements IFoodDataService.GetMaximumFoodQuantityBySubCategory
+        ' The most of the subcategory the food classification allows; 0 when it allows none.
+        Return Table(Of Food).Where(Function(f) f.FoodClassificationID = FoodClassificationID AndAlso f.FoodSubcategoryID = FoodSubcategoryID).Select(Function(f) f.MaximumQuantity).FirstOrDefault()
     End Function
 
     Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements IFoodDataService.UpdateFoodListByFoodCategory

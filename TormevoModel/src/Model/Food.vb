@@ -22,8 +22,8 @@ Namespace Tormevo.Model
             Return FoodClassification.GetByID(FoodClassificationID)
         End Function
 
-        Public Shared Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer
-            Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(ID, ID2)
+        Public Shared Function GetMaximumFoodQuantityBySubCategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Integer
+            Return DataServicesFactory.GetFoodDataService().GetMaximumFoodQuantityBySubCategory(FoodClassificationID, FoodSubcategoryID)
         End Function
 
         Public Shared Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean

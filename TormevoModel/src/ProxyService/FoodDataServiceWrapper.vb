@@ -208,8 +208,8 @@ Namespace Tormevo.ProxyService
             Return Service.GetEBTRedemptionTransactionDetail(EBTRedemptionTransactionDetailID)
         End Function
 
-        Public Function GetMaximumFoodQuantityBySubCategory(ID As Integer, ID2 As Integer) As Integer Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
-            Return Service.GetMaximumFoodQuantityBySubCategory(ID, ID2)
+        Public Function GetMaximumFoodQuantityBySubCategory(FoodClassificationID As Integer, FoodSubcategoryID As Integer) As Integer Implements Model.IFoodDataService.GetMaximumFoodQuantityBySubCategory
+            Return Service.GetMaximumFoodQuantityBySubCategory(FoodClassificationID, FoodSubcategoryID)
         End Function
 
         Public Function UpdateFoodListByFoodCategory(FoodClassificationID As Integer, ID As Integer, MaximumQuantity As Integer, Quantity As Integer) As Boolean Implements Model.IFoodDataService.UpdateFoodListByFoodCategory
