@@ -1608,11 +1608,10 @@ Public Class VendorService
     Public Function GetPriceSurveyCascadeVendors(PeerGroupID As Integer, VendorID As Integer, EffectiveDate As Date?) As List(Of VendorSearchResult) Implements IVendorDataService.GetPriceSurveyCascadeVendors
         Dim vendorIDs = Table(Of VendorPeerGroupAssignment).Where(Function(a) a.PeerGroupID = PeerGroupID AndAlso Not a.EndDate.HasValue AndAlso a.VendorID <> VendorID).Select(Function(a) a.VendorID).Distinct().ToList()
         Dim result As New List(Of VendorSearchResult)
-        For Each id In vendorIDs
-            Dim vendorID2 = id
-            Dim v = Table(Of Vendor).Find(vendorID2)
+        For Each peerVendorID In vendorIDs
+            Dim v = Table(Of Vendor).Find(peerVendorID)
             If v Is Nothing Then Continue For
-            Dim hasSurvey = EffectiveDate.HasValue AndAlso Table(Of PriceSurvey).Where(Function(s) s.VendorID = vendorID2 AndAlso Not s.IsDeleted AndAlso s.EffectiveDate.Date = EffectiveDate.Value.Date).Any()
+            Dim hasSurvey = EffectiveDate.HasValue AndAlso Table(Of PriceSurvey).Where(Function(s) s.VendorID = peerVendorID AndAlso Not s.IsDeleted AndAlso s.EffectiveDate.Date = EffectiveDate.Value.Date).Any()
             Dim address = v.CurrentPhysicalAddress
             result.Add(New VendorSearchResult With {.ID = v.ID, .VendorID = v.ID, .Name = v.Name, .WicID = v.WicId, .SNAPID = v.VendorSNAPId, .IsEligibleForPriceSurveyCascade = Not hasSurvey,
                                                     .Address1 = If(address Is Nothing, Nothing, address.StreetAddress1), .City = If(address Is Nothing, Nothing, address.City),
