@@ -1541,7 +1541,7 @@ Public Class VendorService
                                                        (Not StartDate.HasValue OrElse Not f.LastUseDate.HasValue OrElse f.LastUseDate.Value.Date >= StartDate.Value.Date)).ToList()
         End If
         Return candidates.Select(Function(f) New ComplianceBuySearchResult With {.ID = f.ID, .MockParticipantID = f.MockParticipantID, .MockParticipantName = participantName(f.MockParticipantID),
-                                                                                .SerialNumber = f.SerialNumber, .RedeemedDate = If(Redeemed, CType(f.PaidDate, Date?), Nothing),
+                                                                                .SerialNumber = f.SerialNumber, .RedeemedDate = If(Redeemed, f.PaidDate, Nothing),
                                                                                 .Amount = If(Redeemed, f.PaidAmount, f.ObligationAmount), .FirstUseDate = f.FirstUseDate, .LastUseDate = f.LastUseDate}).ToList()
     End Function
 
