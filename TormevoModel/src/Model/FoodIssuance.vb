@@ -174,7 +174,7 @@ Namespace Tormevo.Model
         ''' </summary>
         Public Shared Sub AddFormulaToFamilyIssuanceAggregations(Aggregations As List(Of FoodIssuanceAggregation), FirstUseDate As Date, IssueDateTime As Date, Detail As FoodPrescriptionDetail, IsOrOptionSelected As Boolean, Proration As Decimal)
             Dim quantity = CInt(Math.Floor(Detail.Quantity * Proration))
-            Dim existing = Aggregations.FirstOrDefault(Function(a) TypeOf a.FoodSubCategory Is FoodSubcategory AndAlso CType(a.FoodSubCategory, FoodSubcategory).ID = Detail.FoodSubcategory.ID)
+            Dim existing = Aggregations.FirstOrDefault(Function(a) TypeOf a.FoodSubCategory Is FoodSubcategory AndAlso a.FoodSubCategory.ID = Detail.FoodSubcategory.ID)
             If existing IsNot Nothing Then
                 existing.Quantity += quantity
             Else

@@ -13,9 +13,8 @@ Namespace Tormevo.Model
         Public Property Quantity As Integer
         ''' <summary>The quantity as printed, without its unit (UoM); formula in cans as of the first use and issue dates.</summary>
         Public Function QuantityString(FirstUseDate As Date, IssueDate As Date) As String
-            Dim subcategory = TryCast(FoodSubCategory, FoodSubcategory)
-            If subcategory Is Nothing Then Return Quantity.ToString()
-            Return subcategory.GetQuantityStringbyCategoryCode(Quantity, FirstUseDate, IssueDate)
+            If FoodSubCategory Is Nothing Then Return Quantity.ToString()
+            Return FoodSubCategory.GetQuantityStringbyCategoryCode(Quantity, FirstUseDate, IssueDate)
         End Function
         Public Property UoM As String
 
