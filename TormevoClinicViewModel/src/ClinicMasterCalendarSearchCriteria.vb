@@ -76,9 +76,6 @@ Public Class ScheduledAppointmentSearchCriteria
     Public Property DateOfBirth As Nullable(Of DateTime)
     Public Property IsFirstNameExact As Boolean
 
-    ''' <summary>
-    ''' added this property for Us 11887
-    ''' </summary>
     Public Property IsLastNameExact As Boolean
 End Class
 

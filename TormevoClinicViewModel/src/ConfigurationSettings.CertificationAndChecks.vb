@@ -573,9 +573,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1086          
-    ''' </summary>
     Public Property AnthropometricCutOffDays As Integer
         Get
             Return m_AnthropometricCutOffDays
@@ -589,9 +586,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1086          
-    ''' </summary>
     Public Property BioChemicalCutOffDays As Integer
         Get
             Return m_BioChemicalCutOffDays
@@ -605,9 +599,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1030          
-    ''' </summary>
     Public Property CheckPrinterName As String
         Get
             Return m_CheckPrinterName
@@ -621,9 +612,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of AID=1030          
-    ''' </summary>
     Public Property CheckPrinterTray As Integer
         Get
             Return m_CheckPrinterTray
@@ -637,9 +625,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1035/1049            
-    ''' </summary>
     Public Property CheckFarmersMarketPrinterTray As Integer
         Get
             Return m_CheckFarmersMarketPrinterTray
@@ -653,7 +638,7 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
     ''' <summary>
-    ''' Added as part of 1035/1050, PrinterTraycash value printing          
+    ''' Printer tray for cash value printing.
     ''' </summary>
     Public Property CheckCashValueBenefitsPrinterTray As Integer
         Get
@@ -668,9 +653,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1107          
-    ''' </summary>
     Public Property IsSuggestDefaultFormulaAmount As Boolean
         Get
             Return m_IsSuggestDefaultFormulaAmount
@@ -717,9 +699,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1199          
-    ''' </summary>
     Public Property CheckAccountNumber As Integer
         Get
             Return m_CheckAccountNumber
@@ -733,9 +712,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1199          
-    ''' </summary>
     Public Property CheckRoutingNumber As String
         Get
             Return m_CheckRoutingNumber
@@ -750,9 +726,6 @@ Partial Public Class ConfigurationSettings
     End Property
 
 
-    ''' <summary>
-    ''' Added as part of 1199          
-    ''' </summary>
     Public Property CheckBlockLength As Integer
         Get
             Return m_CheckBlockLength
@@ -766,9 +739,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1324          
-    ''' </summary>
     Public Property MaximumNumberofFoodItemsAllowedPerCheck As Integer
         Get
             Return m_MaximumNumberofFoodItemsAllowedPerCheck
@@ -786,9 +756,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1337712          
-    ''' </summary>
     Public Property MaximumNumberOfLinesAllowedPerCheck As Integer
         Get
             Return m_MaximumNumberOfLinesAllowedPerCheck
@@ -805,9 +772,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1298          
-    ''' </summary>
     Public Property NoOfDaysBeforeRecertificationStarts As Integer
         Get
             Return m_NoOfDaysBeforeRecertificationStarts
@@ -821,9 +785,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1106          
-    ''' </summary>
     Public Property BankingProvider As Integer
         Get
             Return m_BankingProvider
@@ -837,9 +798,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1366
-    ''' </summary>
     Public Property VendorSlotUsage As Boolean
         Get
             Return m_VendorSlotUsage
@@ -853,9 +811,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1466
-    ''' </summary>
     Public Property UtilizeAttestation As Boolean
         Get
             Return m_UtilizeAttestation
@@ -869,9 +824,6 @@ Partial Public Class ConfigurationSettings
         End Set
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1513
-    ''' </summary>
     Public Property VendorPortalAppInstructionUploadVendorForms As String
         Get
             Return m_VendorPortalAppInstructionUploadVendorForms
@@ -890,9 +842,6 @@ Partial Public Class ConfigurationSettings
             End If
         End Set
     End Property
-    ''' <summary>
-    ''' Added as part of 1570
-    ''' </summary>
     Public ReadOnly Property VendorPortalApplicationUploadInstructionsRequired As String
         Get
             ''Refactored error messages.
@@ -900,9 +849,6 @@ Partial Public Class ConfigurationSettings
         End Get
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1570
-    ''' </summary>
     Public ReadOnly Property VendorPortalApplicationUploadVendorFormsRequired As String
         Get
             ''Refactored error messages.
@@ -910,9 +856,6 @@ Partial Public Class ConfigurationSettings
         End Get
     End Property
 
-    ''' <summary>
-    ''' Added as part of 1513
-    ''' </summary>
     Public Property VendorPortalAppUploadVendorForms As Boolean
         Get
             Return m_VendorPortalAppUploadVendorForms
@@ -930,9 +873,6 @@ Partial Public Class ConfigurationSettings
             End If
         End Set
     End Property
-    ''' <summary>
-    ''' Added as part of 1457
-    ''' </summary>
     Public Property OverPayDaysDue As Integer
         Get
             Return m_OverPayDaysDue

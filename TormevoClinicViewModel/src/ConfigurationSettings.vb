@@ -200,7 +200,6 @@ Partial Public Class ConfigurationSettings
     Private m_ExceptionPercentage As Decimal
     Private m_NSA2NSA As Decimal
     Private m_NSA2MIS As Decimal
-    'Task 1736 
     Private m_FinancialDayOfMonth As Integer
 
     Private m_TormevoReleaseSourceLocation As String
