@@ -392,9 +392,9 @@ Public Class RePrintComplianceBuyFoodInstruments
     ''' Rows that are not selected get today's PrintDate. Selected rows are regenerated.
     ''' </summary>
     Private Sub Print(Value As Object)
-        Dim tempFoodInstrumentList1 As List(Of FoodInstrument) = New List(Of FoodInstrument)()
-        Dim tempFoodInstrumentList2 As List(Of FoodInstrument) = New List(Of FoodInstrument)()
-        Dim tempFoodInstrumentList3 = New List(Of FoodInstrument)()
+        Dim selectedFoodInstruments As List(Of FoodInstrument) = New List(Of FoodInstrument)()
+        Dim regeneratedFoodInstruments As List(Of FoodInstrument) = New List(Of FoodInstrument)()
+        Dim unselectedFoodInstruments = New List(Of FoodInstrument)()
         For Each vCBFood As ComplianceBuyFoodInstrumenttoReprint In ComplianceBuyFoodInstrumentsToPrintList
             If vCBFood.IsSelectedFoodInstrument Then
                 Dim vFI As FoodInstrument
@@ -402,24 +402,24 @@ Public Class RePrintComplianceBuyFoodInstruments
                 ' The status is taken by list position (3), and its ID is written into the
                 ' FoodInstrument that the row holds.
                 vFI.ctFICreationStatusID = ConfigurationVM.FICreationStatuses(3).ID
-                tempFoodInstrumentList1.Add(vFI)
+                selectedFoodInstruments.Add(vFI)
             Else
                 vCBFood.FoodInstrumentToReprint.PrintDate = TormevoDate.Today
-                tempFoodInstrumentList3.Add(vCBFood.FoodInstrumentToReprint)
+                unselectedFoodInstruments.Add(vCBFood.FoodInstrumentToReprint)
             End If
         Next
         ' Nothing is saved unless at least one row is selected. Unselected instruments are
         ' saved first, then the selected ones.
-        If tempFoodInstrumentList1.Count > 0 Then
-            FoodIssuance.SaveOrUpdateFoodInstrumentsList(tempFoodInstrumentList3)
-            FoodIssuance.SaveOrUpdateFoodInstrumentsList(tempFoodInstrumentList1)
+        If selectedFoodInstruments.Count > 0 Then
+            FoodIssuance.SaveOrUpdateFoodInstrumentsList(unselectedFoodInstruments)
+            FoodIssuance.SaveOrUpdateFoodInstrumentsList(selectedFoodInstruments)
             Dim StartingAndEndingSerialNumbers As String
 
             If DisconnectedParameters.Online Then
-                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(tempFoodInstrumentList1, False)
+                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(selectedFoodInstruments, False)
             Else
                 ' When disconnected, generation runs against the disconnected server ID.
-                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, tempFoodInstrumentList1, False)
+                StartingAndEndingSerialNumbers = Model.ComplianceBuy.GenerateFoodInstrumentForComplianceBuy(DisconnectedParameters.DisconnectedServerID, selectedFoodInstruments, False)
             End If
 
             ' The generator returns "start-end". First and Last are used, so "1200-1215" gives
@@ -430,9 +430,9 @@ Public Class RePrintComplianceBuyFoodInstruments
             EndingSerialNumber = Long.Parse(SerialNumbers.Last())
             ' The newly generated range is read back by serial range with the same status
             ' filter as the search, and that result is printed.
-            tempFoodInstrumentList2 = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber.Value, EndingSerialNumber.Value, 3, True)
+            regeneratedFoodInstruments = FoodIssuance.GetFoodInstrumentsBySerialNumberRangeandFICreationStatus(StartingSerialNumber.Value, EndingSerialNumber.Value, 3, True)
             Dim vPrint1 As New CheckProcess
-            vPrint1.PrintMockParticipantFoodInstrumentsAndCashValueVouchers(tempFoodInstrumentList2, MockParticipant, MockParticipantClinic)
+            vPrint1.PrintMockParticipantFoodInstrumentsAndCashValueVouchers(regeneratedFoodInstruments, MockParticipant, MockParticipantClinic)
             ' The confirmation gets Nothing for the generation object, so its OK returns to
             ' this screen for the new range.
             Dim vfic1 As New ComplianceBuyPrintConfirmation(StartingSerialNumber.Value, EndingSerialNumber.Value, MockParticipant, Nothing)
