@@ -1316,22 +1316,22 @@ Public Class ComplianceBuyRedeemedItemVM
 
     Public Shared Widening Operator CType(ByVal model As ComplianceBuyRedeemedItemVM) As Model.ComplianceBuyDetail
 
-        Dim object_Renamed As New Model.ComplianceBuyDetail
+        Dim detail As New Model.ComplianceBuyDetail
             ' A Nothing view model converts to a new, empty record, never to Nothing.
             If Not (model Is Nothing) Then
-                model.CopyValuesTo(object_Renamed)
+                model.CopyValuesTo(detail)
             End If
-        Return object_Renamed
+        Return detail
     End Operator
 
     Public Shared Widening Operator CType(ByVal model As ComplianceBuyRedeemedItemVM) As Model.ComplianceBuyEBTRedemptionTransaction
 
-        Dim object_Renamed As New Model.ComplianceBuyEBTRedemptionTransaction
+        Dim transaction As New Model.ComplianceBuyEBTRedemptionTransaction
         ' A Nothing view model converts to a new, empty record, never to Nothing.
         If Not (model Is Nothing) Then
-            model.CopyValuesTo(object_Renamed)
+            model.CopyValuesTo(transaction)
         End If
-        Return object_Renamed
+        Return transaction
     End Operator
 
 
