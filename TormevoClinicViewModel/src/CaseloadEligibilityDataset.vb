@@ -960,11 +960,11 @@ Public Class CaseloadEligibilityDataset
 
             Case PotentialEligibleTypeEnum.CensusTract
                 If details.Any(Function(o) String.IsNullOrWhiteSpace(o.DataElement)) Then errorMessages.AppendLine(ValidationErrorMessages.CensusTractRequired)
-                Dim temp As Decimal
+                Dim tractNumber As Decimal
                 For Each Detail In details
-                    If String.IsNullOrWhiteSpace(Detail.DataElement) OrElse Not Decimal.TryParse(Detail.DataElement, temp) Then
+                    If String.IsNullOrWhiteSpace(Detail.DataElement) OrElse Not Decimal.TryParse(Detail.DataElement, tractNumber) Then
                         errorMessages.Append(Detail.DataElement).AppendLine(ValidationErrorMessages.CensusTractNotValid)
-                    ElseIf temp >= 100000D Or Decimal.Multiply(temp, 100) <> Math.Floor(Decimal.Multiply(temp, 100)) Then
+                    ElseIf tractNumber >= 100000D Or Decimal.Multiply(tractNumber, 100) <> Math.Floor(Decimal.Multiply(tractNumber, 100)) Then
                         errorMessages.Append(Detail.DataElement).AppendLine(ValidationErrorMessages.CensusTractNotValid)
                     End If
                 Next

@@ -109,14 +109,14 @@ Partial Public Class ClinicMasterCalendarSearchEngine
         Dim MovableHolidays = From h In m_Holidays Where h.HolidayDate <= LastDateOfCalendar AndAlso h.HolidayDate >= FirstDateOfCalendar
         For Each Holiday As Model.Holiday In MovableHolidays
             ' If this holiday already was added because it fell within a blank day of the week, overwrite that day with this holiday and the update the blank day of the week flag
-            Dim temp = DaysOffFromWork.FirstOrDefault(Function(d) d.Item1 = Holiday.HolidayDate)
-            If temp Is Nothing Then
+            Dim existingDayOff = DaysOffFromWork.FirstOrDefault(Function(d) d.Item1 = Holiday.HolidayDate)
+            If existingDayOff Is Nothing Then
                 DaysOffFromWork.Add(New Tuple(Of Date, Boolean, Boolean)(Holiday.HolidayDate, True, False))
             Else
-                Dim BlankDayOfWeek As Boolean = temp.Item3
+                Dim BlankDayOfWeek As Boolean = existingDayOff.Item3
                 ' Tuples are immutable, so the entry is replaced. Its weekday flag is carried
                 ' over, so a holiday on a non-work weekday keeps both flags.
-                DaysOffFromWork.Remove(temp)
+                DaysOffFromWork.Remove(existingDayOff)
                 DaysOffFromWork.Add(New Tuple(Of Date, Boolean, Boolean)(Holiday.HolidayDate, True, BlankDayOfWeek))
             End If
         Next
