@@ -1970,11 +1970,11 @@ Public Class AddEditViewOutreachOrganization
         End If
         CheckDefaultState()
         ' build the local agencies list
-        Dim Filteredsa As List(Of LocalAgencyVM) = (From _LocalAgency In m_AllLocalAgenciesForUser
+        Dim filteredLocalAgencies As List(Of LocalAgencyVM) = (From _LocalAgency In m_AllLocalAgenciesForUser
                                                     Where _LocalAgency.LocalAgency.StateAgencyID = selectedStateAgencyModel.ID
                                                     Select _LocalAgency).Distinct.ToList()
         ' The LocalAgencies setter attaches the IsExpanded handler that loads clinics.
-        LocalAgencies = ConvertToLocalAgencyLocation(Filteredsa)
+        LocalAgencies = ConvertToLocalAgencyLocation(filteredLocalAgencies)
 
     End Sub
     Private Sub GetAllWorkLocationsForUser()

@@ -188,8 +188,8 @@ Public Class LogDisplay
                         item.LogPropertyValue = FormatException(CType(myPropInfo.GetValue(Log, Nothing), Exception))
                         LogProperties.Add(item)
                     ElseIf propType Is GetType(Logging.NavModules) Then
-                        Dim mac As Logging.NavModules = CType(myPropInfo.GetValue(Log, Nothing), Logging.NavModules)
-                        Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = mac.StringValue()}
+                        Dim navModule As Logging.NavModules = CType(myPropInfo.GetValue(Log, Nothing), Logging.NavModules)
+                        Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = navModule.StringValue()}
                         LogProperties.Add(item)
                     Else
                         Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = myPropInfo.GetValue(Log, Nothing).ToString}

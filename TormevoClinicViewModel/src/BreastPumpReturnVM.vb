@@ -452,10 +452,10 @@ Public Class BreastPumpReturnVM
 
            Dim _stringContent As String = CommunicationModule.FamilyCommunicationMailMerge(_queue, _template, Nothing, Nothing, Nothing)
            Dim _stringReader As StringReader = New StringReader(_stringContent)
-           Dim _k As System.Xml.XmlReader = XmlReader.Create(_stringReader)
+           Dim _xmlReader As System.Xml.XmlReader = XmlReader.Create(_stringReader)
            ' XamlReader.Load throws on malformed XAML. TryCast gives Nothing when the merged root
            ' is not a FlowDocument.
-           Dim _doc As FlowDocument = TryCast(XamlReader.Load(_k), FlowDocument)
+           Dim _doc As FlowDocument = TryCast(XamlReader.Load(_xmlReader), FlowDocument)
 
            RightsandResponsibilitiesVM = New PrintPreviewTemplate(_doc)
            RightsandResponsibilitiesVM.ShowPopup = True

@@ -630,7 +630,7 @@ Partial Public Class CaseloadFundAllocation
                 .FiscalYearID = fiscalYearID,
                 .Version = TempTrial(0).Version,
                 .StateAllocation = tempAllocation.StateAllocation}
-            Dim tringfunddetail = New List(Of FundAllocationDetailClinic)
+            Dim trialFundDetails = New List(Of FundAllocationDetailClinic)
             For Each trial As CaseloadTrialClinic In TempTrial
                 Dim tempTrialDetail = New FundAllocationDetailClinic() With {
                     .FundAllocationID = 0,
@@ -638,9 +638,9 @@ Partial Public Class CaseloadFundAllocation
                     .CalculatedAllocationAmount = trial.CalculatedAllocationAmount.GetValueOrDefault,
                     .ClinicID = trial.ClinicID
                 }
-                tringfunddetail.Add(tempTrialDetail)
+                trialFundDetails.Add(tempTrialDetail)
             Next
-            FundAllocation.FundAllocationDetailClinics = tringfunddetail
+            FundAllocation.FundAllocationDetailClinics = trialFundDetails
 
         Else
             FundAllocation = FundAllocation.GetLatestAllocationAllClinics(localAgencyID, NsaFundID, fiscalYearID)
