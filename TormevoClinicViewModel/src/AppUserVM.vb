@@ -180,7 +180,6 @@ Public Class LogDisplay
         LogProperties = New List(Of LogPropertyDisplay)()
         If Log.GetType().GetProperties() IsNot Nothing Then
             For Each myPropInfo As System.Reflection.PropertyInfo In Log.GetType().GetProperties()
-                Dim myType As Type = myPropInfo.PropertyType
                 If myPropInfo.GetValue(Log, Nothing) IsNot Nothing AndAlso myPropInfo.GetValue(Log, Nothing).ToString() <> "00000000-0000-0000-0000-000000000000" Then
                     Dim propType As Type = myPropInfo.PropertyType
                     If propType Is GetType(Exception) OrElse propType.IsSubclassOf(GetType(Exception)) Then

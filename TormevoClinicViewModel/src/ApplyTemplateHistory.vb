@@ -216,8 +216,7 @@ Public Class TemplateApplied
     ''' </summary>
     Public ReadOnly Property ApplyOptions As ApplyOptionsData
         Get
-            Dim VAsXdoc As XDocument = XDocument.Load(New System.IO.StringReader(TemplateAppliedModel.ApplyOptionData))
-            Return ApplyOptionsData.LoadApplyOptionsData(VAsXdoc)
+            Return ApplyOptionsData.LoadApplyOptionsData(XDocument.Load(New System.IO.StringReader(TemplateAppliedModel.ApplyOptionData)))
         End Get
     End Property
 
