@@ -633,7 +633,7 @@ Public Class AttendanceAndIssuance
             ElseIf anyEBTBenefitAdjustments Then
                 ShowEBTResponses(pairs)
             ElseIf IssuanceSuccess Then
-                adjustmentsThatFailed &= String.Format(StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.IssueSuccess) & vbNewLine
+                adjustmentsThatFailed &= StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.IssueSuccess & vbNewLine
             ElseIf NEClassAttendeeSaveSuccess Then
                 adjustmentsThatFailed &= String.Format(StringTable.Appointment.Scheduling.NutritionEducationClassSchedule.InformationMessages.SaveCompleteSuccess, TitleName) & vbNewLine
                 If Not String.IsNullOrWhiteSpace(IssuanceMessage) Then

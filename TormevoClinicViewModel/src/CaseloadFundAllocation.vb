@@ -947,7 +947,7 @@ Partial Public Class CaseloadFundAllocation
         End If
 
         If FundAllocation.FundID <> 1 OrElse FundRemaining < 0 Then
-            AddValidationError("NoFundAllocation", String.Format(StringTable.Finance.FundAllocation.ValidationErrorMessages.NoFundAllocation), MessageType.Erratum)
+            AddValidationError("NoFundAllocation", StringTable.Finance.FundAllocation.ValidationErrorMessages.NoFundAllocation, MessageType.Erratum)
         End If
 
         For Each item As AllocationItem In AllocationItems
