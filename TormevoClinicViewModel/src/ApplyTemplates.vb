@@ -148,7 +148,7 @@ Partial Public Class ApplyTemplates
 			.StartTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, startTime.Hours, startTime.Minutes, startTime.Seconds)
 			.EndTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, endTime.Hours, endTime.Minutes, endTime.Seconds)
 			' Blocked time has precedence 6, while asset slots use 4.
-			.SlotType = New CalendarSlotType With {.PrecedenceID = 6, .Name = AppointmentModule.TimeSlotType.BlockedTime.StringValue,
+			.SlotType = New CalendarSlotType With {.PrecedenceID = CInt(AppointmentModule.TimeSlotType.BlockedTime), .Name = AppointmentModule.TimeSlotType.BlockedTime.StringValue,
 			.EffectsAvailabilityPanel = True, .IsAvailable = True, .IsConflictingTimeslot = False
 			}
 		End With
@@ -158,7 +158,7 @@ Partial Public Class ApplyTemplates
 
 	Private Sub AddAvailableAssetTimeSlotsToResourceDay(ByVal rd As IResourceDay, ByVal CalendarTimeSlot As MasterCalendarDayAsset, ByVal IsConflicting As Boolean)
 		Dim ts As TimeSlot = New TimeSlot With {.SlotID = CalendarTimeSlot.ID,
-			.SlotType = New CalendarSlotType With {.PrecedenceID = 4, .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' default priority for time slots is 4 - asset
+			.SlotType = New CalendarSlotType With {.PrecedenceID = CInt(AppointmentModule.TimeSlotType.Asset), .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' default priority for time slots is 4 - asset
 		.StartTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, CalendarTimeSlot.StartTime.Hours, CalendarTimeSlot.StartTime.Minutes, CalendarTimeSlot.StartTime.Seconds),
 		.EndTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, CalendarTimeSlot.EndTime.Hours, CalendarTimeSlot.EndTime.Minutes, CalendarTimeSlot.EndTime.Seconds),
 		.Description = "Default",
@@ -173,7 +173,7 @@ Partial Public Class ApplyTemplates
 		' The window is fixed at 06:00-18:00 whatever the clinic hours are, and SlotID holds
 		' the asset ID rather than a master calendar slot ID.
 		Dim ts As TimeSlot = New TimeSlot With {.SlotID = Asset.ID,
-			.SlotType = New CalendarSlotType With {.PrecedenceID = 4, .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' precedence of asset 4 as it is created programmatically
+			.SlotType = New CalendarSlotType With {.PrecedenceID = CInt(AppointmentModule.TimeSlotType.Asset), .Name = AppointmentModule.TimeSlotType.Asset.StringValue, .IsAvailable = True, .EffectsAvailabilityPanel = True, .IsConflictingTimeslot = IsConflicting}, ' precedence of asset 4 as it is created programmatically
 		    .StartTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, 6, 0, 0),
 		    .EndTime = New DateTime(rd.Date.Year, rd.Date.Month, rd.Date.Day, 18, 0, 0),
 		    .Description = "Default",

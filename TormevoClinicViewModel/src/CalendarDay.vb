@@ -142,7 +142,7 @@ Public Class CalendarDay
                 'We are going to target pockets of unforeseen appointments (e.g. a 30-minute appointment in a newly added time slot)
 
                 Dim _WasteTimes As List(Of Double) = AvailableTimeSlots _
-                    .Where(Function(_I) (_I.SlotType.PrecedenceID = 5) OrElse (_I.SlotType.PrecedenceID = 2)) _
+                    .Where(Function(_I) (_I.SlotType.PrecedenceID = AppointmentModule.TimeSlotType.Available) OrElse (_I.SlotType.PrecedenceID = AppointmentModule.TimeSlotType.Overbooking)) _
                     .GroupBy(Function(_I) _I.SlotID, Function(SlotID, a) New With {.SlotID = SlotID, ._G = a}) _
                     .Select(Function(a) a._G.Max(Function(_T) _T.EndTime - _T.StartTime).TotalMinutes) _
                     .ToList()

@@ -549,7 +549,7 @@ Public Class BlockedTime
     ''' A blocked slot is never available and affects both the events panel and the availability
     ''' panel.
     ''' </summary>
-    Private m_SlotType As ICalendarSlotType = New CalendarSlotType With {.PrecedenceID = 6, _
+    Private m_SlotType As ICalendarSlotType = New CalendarSlotType With {.PrecedenceID = CInt(AppointmentModule.TimeSlotType.BlockedTime), _
                                                                          .Name = AppointmentModule.TimeSlotType.BlockedTime.StringValue(), _
                                                                          .IsAvailable = False, _
                                                                          .EffectsEventsPanel = True, _

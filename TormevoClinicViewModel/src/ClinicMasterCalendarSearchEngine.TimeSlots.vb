@@ -201,13 +201,13 @@ Partial Public Class ClinicMasterCalendarSearchEngine
         Dim _OverbookedTimeSlotList As Dictionary(Of Integer, List(Of Model.TimeSlot)) = New Dictionary(Of Integer, List(Of Model.TimeSlot))
         Dim NewSlotType As CalendarSlotType = If(calendarTimeSlot.IsOverbooking = False,
                     New CalendarSlotType With {
-                        .PrecedenceID = 5,
+                        .PrecedenceID = CInt(AppointmentModule.TimeSlotType.Available),
                         .Name = AppointmentModule.TimeSlotType.Available.StringValue,
                         .EffectsAvailabilityPanel = True,
                         .EffectsEventsPanel = False,
                         .IsAvailable = True},
                     New CalendarSlotType With {
-                        .PrecedenceID = 2,
+                        .PrecedenceID = CInt(AppointmentModule.TimeSlotType.Overbooking),
                         .Name = AppointmentModule.TimeSlotType.Overbooking.StringValue,
                         .EffectsAvailabilityPanel = True,
                         .EffectsEventsPanel = False,
@@ -338,7 +338,7 @@ Public Module ModelTimeSlotExtensions
     Public Function CalendarSlotType(TimeSlot As Model.TimeSlot) As CalendarSlotType
         Dim isOverbooking As Boolean = String.Equals(TimeSlot.Type, AppointmentModule.TimeSlotType.Overbooking.StringValue, StringComparison.OrdinalIgnoreCase)
         Return New CalendarSlotType With {
-            .PrecedenceID = If(isOverbooking, 2, 5),
+            .PrecedenceID = If(isOverbooking, CInt(AppointmentModule.TimeSlotType.Overbooking), CInt(AppointmentModule.TimeSlotType.Available)),
             .Name = If(isOverbooking, AppointmentModule.TimeSlotType.Overbooking.StringValue, AppointmentModule.TimeSlotType.Available.StringValue),
             .EffectsAvailabilityPanel = True,
             .EffectsEventsPanel = False,

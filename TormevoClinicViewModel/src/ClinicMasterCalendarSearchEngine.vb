@@ -28,7 +28,7 @@ Partial Public Class ClinicMasterCalendarSearchEngine
     Private Shared m_SavedPastNEClassSearchCriteria As Model.AppointmentSearchCriteriaBase
     Private Shared m_SavedPastStaffEventsSearchCriteria As Model.AppointmentSearchCriteriaBase
 
-    Private Shared m_OpenAccessSlotType As ICalendarSlotType = New CalendarSlotType() With {.PrecedenceID = 3, .Name = AppointmentModule.TimeSlotType.OpenAccess.StringValue, .EffectsAvailabilityPanel = True, .EffectsEventsPanel = False, .IsAvailable = True}
+    Private Shared m_OpenAccessSlotType As ICalendarSlotType = New CalendarSlotType() With {.PrecedenceID = CInt(AppointmentModule.TimeSlotType.OpenAccess), .Name = AppointmentModule.TimeSlotType.OpenAccess.StringValue, .EffectsAvailabilityPanel = True, .EffectsEventsPanel = False, .IsAvailable = True}
     Private Shared m_AssetEventSubType As CalendarEventSubType = New CalendarEventSubType() With {.Name = "General Availability", .Description = "General Availability", .EventType = CalendarEventType.CalendarAppointment, .ShortName = "Asset"}
     Private Shared m_PastAppointmentSearchCriteriaAppointmentStatusIDs As List(Of Integer) = {5, 4, 1}.ToList
 #End Region
