@@ -585,10 +585,10 @@ Public Class Appointment
         ScheduledEndTime = CalendarEvent.EndTime.TimeOfDay
 
         ' Only an appointment whose source event had an ID above 0 gets its status switched to
-        ' configured status 2. A fresh slot keeps its status. Assigning through the property also
-        ' refreshes Status.
+        ' the configured Rescheduled status. A fresh slot keeps its status. Assigning through the
+        ' property also refreshes Status.
         If m_OriginalCalendarEvent IsNot Nothing AndAlso m_OriginalCalendarEvent.ID > 0 Then
-            Me.AppointmentStatus = ConfigurationVM.AppointmentStatuses.Where(Function(AppStatus) AppStatus.ID = 2).Single()
+            Me.AppointmentStatus = ConfigurationVM.AppointmentStatuses.Where(Function(AppStatus) AppStatus.ID = Tormevo.Clinic.ViewModel.AppointmentStatus.Rescheduled).Single()
         End If
 
     End Function

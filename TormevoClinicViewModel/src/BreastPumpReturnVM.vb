@@ -525,7 +525,7 @@ Public Class BreastPumpReturnVM
                    m_BreastPumpIssuanceContact.InventoryTransaction = InventoryTransaction.GetInventoryTransaction(_InventoryTransaction.ID)
 
                    Dim result As Integer = m_BreastPumpIssuanceContact.AddorUpdateBreastPumpIssuanceContact(m_Individual.ID)
-                   If _TransactionType.ID = 7 Then
+                   If _TransactionType.ID = TransactionTypes.Breast_Pump_Issuance Then
                        PostStatusMessage(StringTable.BreastPumpIssuance.BreastPumpReturnSaveSuccess)
                    Else
                        PostStatusMessage(StringTable.BreastPumpIssuance.BreastPumpReturnUpdateSucess)
