@@ -74,7 +74,7 @@ Public Class AttendanceAndIssuance
         If Not m_NutritionEducationClass Is Nothing Then
 
             'Check for Closed Class
-            If m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 1 Select _Item.ID).FirstOrDefault Then
+            If m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = Tormevo.Model.AppointmentModule.NutritionEducationClassMode.Opened Select _Item.ID).FirstOrDefault Then
                 State = ClassState.NotStarted
 
                 'WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
@@ -88,7 +88,7 @@ Public Class AttendanceAndIssuance
                 'Need to populate the data before the user add or remove attendees
                 InitializingDataForNotStartedClass()
 
-            ElseIf m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 2 Select _Item.ID).FirstOrDefault Then
+            ElseIf m_NutritionEducationClass.ctNutritionEducationClassModeID = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = Tormevo.Model.AppointmentModule.NutritionEducationClassMode.PartiallyConducted Select _Item.ID).FirstOrDefault Then
                 State = ClassState.Opened
 
                 'WIC Category Topic appears under family name and the Attendees may or may not be checked when saving the Class.
@@ -848,7 +848,7 @@ Public Class AttendanceAndIssuance
         If Not m_NutritionEducationClass Is Nothing Then
             'change status to open
             Dim ClassMode As Tormevo.Model.AppointmentModule.NutritionEducationClassMode = Tormevo.Model.AppointmentModule.NutritionEducationClassMode.Opened
-            ' Uses the model enum here, while load compares against configuration mode ID 2.
+            ' Uses the model enum here, while load compares against the configured PartiallyConducted mode.
             NutritionEducationClass.ctNutritionEducationClassModeID = ClassMode
             Dim isSuccess As NutritionEducationClass = NutritionEducationClass.UpdateNutritionEducationClass(NutritionEducationClass.ID, ClassMode)
         End If
@@ -900,9 +900,9 @@ Public Class AttendanceAndIssuance
                 Next
             Next
             If Not m_NutritionEducationClass Is Nothing Then
-                ' First throws if mode 3 is missing from the configuration, where load uses
+                ' First throws if the Complete mode is missing from the configuration, where load uses
                 ' FirstOrDefault.
-                Dim ClassMode As Integer = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = 3 Select _Item.ID).First
+                Dim ClassMode As Integer = (From _Item In ConfigurationVM.NutritionEducationClassModes Where _Item.ID = Tormevo.Model.AppointmentModule.NutritionEducationClassMode.Complete Select _Item.ID).First
                 NutritionEducationClass.ctNutritionEducationClassModeID = ClassMode
                 Dim isSuccess As NutritionEducationClass = NutritionEducationClass.UpdateNutritionEducationClass(NutritionEducationClass.ID, ClassMode)
             End If
