@@ -660,7 +660,7 @@ Public Class BatchProcessDetail
 				' A supplier with no config gets a new, unsaved one. OnSaveFtpConfig links it
 				' to the supplier once it is saved.
 				If FtpConfig Is Nothing Then
-					FtpConfig = New Tormevo.Model.FtpConfig With {.FtpConfigTypeID = 13}
+					FtpConfig = New Tormevo.Model.FtpConfig With {.FtpConfigTypeID = Model.Lookup.FtpConfigTypes.FormulaSupplierDelivery}
 				End If
 
 				FileProcessConfigVM = New BatchFileProcessConfig(FtpConfig) With {.AppPermissionCode = 40025}

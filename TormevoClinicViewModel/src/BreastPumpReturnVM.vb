@@ -444,7 +444,7 @@ Public Class BreastPumpReturnVM
                .CommunicationTypeID = _type.ID,
                .TemplateEnumID = CommTemplateEnum.BreastPumpReturnAgreement,
                .IndividualID = m_Individual.ID,
-               .ctCommunicationTemplateTypeID = 1,
+               .ctCommunicationTemplateTypeID = CInt(Lookup.Lookup.Lookups.TemplateType.Clinic),
                .ClinicID = AppUser.SelectedClinicLocation.ID,
                .LocalAgencyID = AppUser.SelectedClinicLocation.LocalAgencyID,
                .StateAgencyID = 1

@@ -689,7 +689,7 @@ Public Class CaseSanction
                 l_CommQueue.FamilyID = Me.m_Family.ID
                 l_CommQueue.CommunicationTypeID = 13 ' Enums.CommunicationDeliveryEnum.FacsimileLetter
                 l_CommQueue.TemplateEnumID = 28 ' Enums.CommunicationTemplateEnum.CaseSanctionNotification
-                l_CommQueue.ctCommunicationTemplateTypeID = 1 ' Enums.CommunicationTemplateTypeEnum.Clinic
+                l_CommQueue.ctCommunicationTemplateTypeID = CInt(Lookup.Lookup.Lookups.TemplateType.Clinic)
                 l_CommQueue.ClinicID = Me.m_Family.ClinicID
                 ' The letter is only queued here as unsent. Sending it happens elsewhere.
                 l_CommQueue.CommunicationSent = False

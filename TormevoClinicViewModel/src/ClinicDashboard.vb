@@ -349,7 +349,7 @@ Public Class ClinicDashboard
                         .ScheduledStartTime = _StartTime,
                         .ScheduledEndTime = _StartTime.Add(New TimeSpan(0, _Appointment.SelectedAppointmentTime.TimeValue(), 0)),
                         .AppointmentTypeID = _Appointment.SelectedAppointmentType.ID(),
-                        .AppointmentStatusID = 1,
+                        .AppointmentStatusID = AppointmentStatus.Pending,
                         .IsHighRisk = _Appointment.IsHighRisk,
                         .AppointmentMadeTypeID = AppointmentmadeType.CheckIn
                     }

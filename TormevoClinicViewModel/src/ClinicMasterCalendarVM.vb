@@ -3350,9 +3350,9 @@ Public Class ClinicMasterCalendarVM
 
 
         ' Residence proof and voter registration are cleared and saved unless more than one
-        ' living member has application status ID 1 dated today. Example: with two such
+        ' living member has an open application dated today. Example: with two such
         ' members they are kept; with one or none they are cleared when either is set.
-        If Not (participantFamily.LivingIndividuals.Where(Function(_I) _I.Application.ApplicationStatusID = 1 AndAlso
+        If Not (participantFamily.LivingIndividuals.Where(Function(_I) _I.Application.ApplicationStatusID = Model.ApplicationStatusType.Open AndAlso
                                                                       _I.Application.ApplicationDate = Model.TormevoDate.Today.Date).Count > 1) Then
 
             Dim hasResidenceProof As Boolean = participantFamily.lkResidenceProofID.HasValue AndAlso participantFamily.lkResidenceProofID.Value > 0
