@@ -423,8 +423,8 @@ Public Class MonitoringVisitDocumentPrint
 
             ' The PDF bytes are written to an isolated storage file with a .pdf extension, and
             ' that file's path is then opened for printing.
-            Dim files2 As String = FileCommon.ImportBytesToIsolatedStorageFile(PDFAsByteArray, ".pdf")
-            RawPrinterHelper.OpenToPrintDocument(files2)
+            Dim pdfFilePath As String = FileCommon.ImportBytesToIsolatedStorageFile(PDFAsByteArray, ".pdf")
+            RawPrinterHelper.OpenToPrintDocument(pdfFilePath)
         Catch ex As Exception
             ' Errors are logged and shown only as a warning status. They are not rethrown.
             ExceptionLog.AddEntry("Printing Error", ex)

@@ -568,7 +568,7 @@ Public Class CaseSanction
     ''' sanction ID, so for an unsaved sanction (ID 0) only the IDs are kept. Save writes them
     ''' later under the new ID.
     ''' </summary>
-    Private Sub OnSaveSanctionedIndividuals2(ByVal _IDs As List(Of Integer))
+    Private Sub OnSaveSelectedIndividuals(ByVal _IDs As List(Of Integer))
         'Save selected individuals with list of them on form letter.
         Me.SelectedIndividualIDs = _IDs
         ' The text is reset so that picking again replaces the list instead of adding to it.
@@ -744,7 +744,7 @@ Public Class CaseSanction
 
 
         Me.SanctionedIndividualsPopup = New SanctionedIndividuals(Me.Family.ID, SelectedIndividualIDs)
-        AddHandler Me.SanctionedIndividualsPopup.SaveButtonPressed, AddressOf OnSaveSanctionedIndividuals2
+        AddHandler Me.SanctionedIndividualsPopup.SaveButtonPressed, AddressOf OnSaveSelectedIndividuals
         AddHandler Me.SanctionedIndividualsPopup.CancelButtonPressed, AddressOf OnCancelSanctionedIndividuals
         Me.SanctionedIndividualsPopup.ShowPopup = True
 

@@ -291,25 +291,25 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                    ' Each summary day has at most one location row,
                                                    ' matched by resource type only. All appointments
                                                    ' without staff for that day share it.
-                                                   Dim ResourceDay2 As IResourceDay = SummaryDay.ResourceDays.SingleOrDefault(Function(QRD) QRD.Resource.ResourceType = CalendarResourceType.Location)
+                                                   Dim LocationResourceDay As IResourceDay = SummaryDay.ResourceDays.SingleOrDefault(Function(QRD) QRD.Resource.ResourceType = CalendarResourceType.Location)
 
-                                                   If ResourceDay2 Is Nothing Then
+                                                   If LocationResourceDay Is Nothing Then
                                                        ' Inside the initializer, .Name refers to the new
                                                        ' CalendarResource, which already holds ClinicName,
                                                        ' so Description also becomes ClinicName. The
                                                        ' location resource has no ID and is kept out of the
                                                        ' node list.
-                                                       ResourceDay2 = New ResourceDay() With {.Description = Clinic.ClinicName,
+                                                       LocationResourceDay = New ResourceDay() With {.Description = Clinic.ClinicName,
                                                                                               .Date = masterCalendarDay.ScheduledDate,
                                                                                               .Resource = New CalendarResource() With {.Name = Clinic.ClinicName,
                                                                                                                                        .Description = .Name,
                                                                                                                                        .ResourceType = CalendarResourceType.Location,
                                                                                                                                        .AddToNodeList = False}}
 
-                                                       SummaryDay.ResourceDays.Add(ResourceDay2)
+                                                       SummaryDay.ResourceDays.Add(LocationResourceDay)
                                                    End If
 
-                                                   AddAppointmentToResourceDay(SummaryDay, ResourceDay2, appointment)
+                                                   AddAppointmentToResourceDay(SummaryDay, LocationResourceDay, appointment)
 
                                                End If
 
@@ -423,12 +423,12 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
                     Else
 
-                        Dim ResourceDay2 As IResourceDay = CurrentSummaryDay.ResourceDays.SingleOrDefault(Function(QRD) QRD.Resource.ResourceType = CalendarResourceType.Location)
-                        If ResourceDay2 Is Nothing Then
+                        Dim LocationResourceDay As IResourceDay = CurrentSummaryDay.ResourceDays.SingleOrDefault(Function(QRD) QRD.Resource.ResourceType = CalendarResourceType.Location)
+                        If LocationResourceDay Is Nothing Then
                             ' As in the other overload, .Description = .Name copies ClinicName
                             ' from the resource being built. This row has no ID and
                             ' AddToNodeList is False.
-                            ResourceDay2 = New ResourceDay() With {.Description = Clinic.ClinicName,
+                            LocationResourceDay = New ResourceDay() With {.Description = Clinic.ClinicName,
                                                                   .Date = CurrentScheduledDate,
                                                                   .Resource = New CalendarResource() With {.Name = Clinic.ClinicName,
                                                                                                            .Description = .Name,
@@ -436,10 +436,10 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                                                                                                            .AddToNodeList = False
                                                                                                        }}
 
-                            CurrentSummaryDay.ResourceDays.Add(ResourceDay2)
+                            CurrentSummaryDay.ResourceDays.Add(LocationResourceDay)
                         End If
 
-                        AddAppointmentToResourceDay(CurrentSummaryDay, ResourceDay2, appointmentGroupBySchDateGroup)
+                        AddAppointmentToResourceDay(CurrentSummaryDay, LocationResourceDay, appointmentGroupBySchDateGroup)
 
                     End If
                 Next
