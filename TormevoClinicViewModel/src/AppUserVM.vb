@@ -180,7 +180,6 @@ Public Class LogDisplay
         LogProperties = New List(Of LogPropertyDisplay)()
         If Log.GetType().GetProperties() IsNot Nothing Then
             For Each myPropInfo As System.Reflection.PropertyInfo In Log.GetType().GetProperties()
-                Dim myType As Type = myPropInfo.PropertyType
                 If myPropInfo.GetValue(Log, Nothing) IsNot Nothing AndAlso myPropInfo.GetValue(Log, Nothing).ToString() <> "00000000-0000-0000-0000-000000000000" Then
                     Dim propType As Type = myPropInfo.PropertyType
                     If propType Is GetType(Exception) OrElse propType.IsSubclassOf(GetType(Exception)) Then
@@ -188,8 +187,8 @@ Public Class LogDisplay
                         item.LogPropertyValue = FormatException(CType(myPropInfo.GetValue(Log, Nothing), Exception))
                         LogProperties.Add(item)
                     ElseIf propType Is GetType(Logging.NavModules) Then
-                        Dim mac As Logging.NavModules = CType(myPropInfo.GetValue(Log, Nothing), Logging.NavModules)
-                        Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = mac.StringValue()}
+                        Dim navModule As Logging.NavModules = CType(myPropInfo.GetValue(Log, Nothing), Logging.NavModules)
+                        Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = navModule.StringValue()}
                         LogProperties.Add(item)
                     Else
                         Dim item As New LogPropertyDisplay With {.LogPropertyName = myPropInfo.Name, .LogPropertyValue = myPropInfo.GetValue(Log, Nothing).ToString}

@@ -444,7 +444,7 @@ Public Class BreastPumpReturnVM
                .CommunicationTypeID = _type.ID,
                .TemplateEnumID = CommTemplateEnum.BreastPumpReturnAgreement,
                .IndividualID = m_Individual.ID,
-               .ctCommunicationTemplateTypeID = 1,
+               .ctCommunicationTemplateTypeID = CInt(Lookup.Lookup.Lookups.TemplateType.Clinic),
                .ClinicID = AppUser.SelectedClinicLocation.ID,
                .LocalAgencyID = AppUser.SelectedClinicLocation.LocalAgencyID,
                .StateAgencyID = 1
@@ -452,10 +452,10 @@ Public Class BreastPumpReturnVM
 
            Dim _stringContent As String = CommunicationModule.FamilyCommunicationMailMerge(_queue, _template, Nothing, Nothing, Nothing)
            Dim _stringReader As StringReader = New StringReader(_stringContent)
-           Dim _k As System.Xml.XmlReader = XmlReader.Create(_stringReader)
+           Dim _xmlReader As System.Xml.XmlReader = XmlReader.Create(_stringReader)
            ' XamlReader.Load throws on malformed XAML. TryCast gives Nothing when the merged root
            ' is not a FlowDocument.
-           Dim _doc As FlowDocument = TryCast(XamlReader.Load(_k), FlowDocument)
+           Dim _doc As FlowDocument = TryCast(XamlReader.Load(_xmlReader), FlowDocument)
 
            RightsandResponsibilitiesVM = New PrintPreviewTemplate(_doc)
            RightsandResponsibilitiesVM.ShowPopup = True
@@ -525,7 +525,7 @@ Public Class BreastPumpReturnVM
                    m_BreastPumpIssuanceContact.InventoryTransaction = InventoryTransaction.GetInventoryTransaction(_InventoryTransaction.ID)
 
                    Dim result As Integer = m_BreastPumpIssuanceContact.AddorUpdateBreastPumpIssuanceContact(m_Individual.ID)
-                   If _TransactionType.ID = 7 Then
+                   If _TransactionType.ID = TransactionTypes.Breast_Pump_Issuance Then
                        PostStatusMessage(StringTable.BreastPumpIssuance.BreastPumpReturnSaveSuccess)
                    Else
                        PostStatusMessage(StringTable.BreastPumpIssuance.BreastPumpReturnUpdateSucess)

@@ -568,7 +568,7 @@ Public Class CaseSanction
     ''' sanction ID, so for an unsaved sanction (ID 0) only the IDs are kept. Save writes them
     ''' later under the new ID.
     ''' </summary>
-    Private Sub OnSaveSanctionedIndividuals2(ByVal _IDs As List(Of Integer))
+    Private Sub OnSaveSelectedIndividuals(ByVal _IDs As List(Of Integer))
         'Save selected individuals with list of them on form letter.
         Me.SelectedIndividualIDs = _IDs
         ' The text is reset so that picking again replaces the list instead of adding to it.
@@ -689,7 +689,7 @@ Public Class CaseSanction
                 l_CommQueue.FamilyID = Me.m_Family.ID
                 l_CommQueue.CommunicationTypeID = 13 ' Enums.CommunicationDeliveryEnum.FacsimileLetter
                 l_CommQueue.TemplateEnumID = 28 ' Enums.CommunicationTemplateEnum.CaseSanctionNotification
-                l_CommQueue.ctCommunicationTemplateTypeID = 1 ' Enums.CommunicationTemplateTypeEnum.Clinic
+                l_CommQueue.ctCommunicationTemplateTypeID = CInt(Lookup.Lookup.Lookups.TemplateType.Clinic)
                 l_CommQueue.ClinicID = Me.m_Family.ClinicID
                 ' The letter is only queued here as unsent. Sending it happens elsewhere.
                 l_CommQueue.CommunicationSent = False
@@ -744,7 +744,7 @@ Public Class CaseSanction
 
 
         Me.SanctionedIndividualsPopup = New SanctionedIndividuals(Me.Family.ID, SelectedIndividualIDs)
-        AddHandler Me.SanctionedIndividualsPopup.SaveButtonPressed, AddressOf OnSaveSanctionedIndividuals2
+        AddHandler Me.SanctionedIndividualsPopup.SaveButtonPressed, AddressOf OnSaveSelectedIndividuals
         AddHandler Me.SanctionedIndividualsPopup.CancelButtonPressed, AddressOf OnCancelSanctionedIndividuals
         Me.SanctionedIndividualsPopup.ShowPopup = True
 

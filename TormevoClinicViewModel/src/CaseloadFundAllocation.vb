@@ -630,7 +630,7 @@ Partial Public Class CaseloadFundAllocation
                 .FiscalYearID = fiscalYearID,
                 .Version = TempTrial(0).Version,
                 .StateAllocation = tempAllocation.StateAllocation}
-            Dim tringfunddetail = New List(Of FundAllocationDetailClinic)
+            Dim trialFundDetails = New List(Of FundAllocationDetailClinic)
             For Each trial As CaseloadTrialClinic In TempTrial
                 Dim tempTrialDetail = New FundAllocationDetailClinic() With {
                     .FundAllocationID = 0,
@@ -638,9 +638,9 @@ Partial Public Class CaseloadFundAllocation
                     .CalculatedAllocationAmount = trial.CalculatedAllocationAmount.GetValueOrDefault,
                     .ClinicID = trial.ClinicID
                 }
-                tringfunddetail.Add(tempTrialDetail)
+                trialFundDetails.Add(tempTrialDetail)
             Next
-            FundAllocation.FundAllocationDetailClinics = tringfunddetail
+            FundAllocation.FundAllocationDetailClinics = trialFundDetails
 
         Else
             FundAllocation = FundAllocation.GetLatestAllocationAllClinics(localAgencyID, NsaFundID, fiscalYearID)
@@ -947,7 +947,7 @@ Partial Public Class CaseloadFundAllocation
         End If
 
         If FundAllocation.FundID <> 1 OrElse FundRemaining < 0 Then
-            AddValidationError("NoFundAllocation", String.Format(StringTable.Finance.FundAllocation.ValidationErrorMessages.NoFundAllocation), MessageType.Erratum)
+            AddValidationError("NoFundAllocation", StringTable.Finance.FundAllocation.ValidationErrorMessages.NoFundAllocation, MessageType.Erratum)
         End If
 
         For Each item As AllocationItem In AllocationItems
