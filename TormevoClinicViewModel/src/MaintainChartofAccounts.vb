@@ -218,10 +218,10 @@ Public Class MaintainChartofAccounts
 
         ' The selector is rebuilt so its lists include the added years. The selected year is
         ' kept and restored on the new instance.
-        Dim temp As Integer = FundSelectorVM.SelectedYear
+        Dim selectedYear As Integer = FundSelectorVM.SelectedYear
         RemoveHandler FundSelectorVM.FundSelectorChanged, AddressOf RefreshChartofAccounts
         FundSelectorVM = New FundSelector(AppPermissionCode, True)
-        FundSelectorVM.SelectedYear = temp
+        FundSelectorVM.SelectedYear = selectedYear
         AddHandler FundSelectorVM.FundSelectorChanged, AddressOf RefreshChartofAccounts
 
         PostStatusMessage(StringTable.Finance.ChartofAccounts.InformationMessages.NextFiscalYearAdded)

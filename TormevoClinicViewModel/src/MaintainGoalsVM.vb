@@ -359,9 +359,9 @@ Public Class MaintainGoalsVM
 
   Private Sub OnOpenApplicant(ByVal ID As Object)
     IsDetailsPanelVisible = True
-    Dim temp As New ObservableCollection(Of CarePlanGoalAssignedVM)
-    temp.Add(Assigned)
-    AssignedItems = temp
+    Dim openedAssignedItems As New ObservableCollection(Of CarePlanGoalAssignedVM)
+    openedAssignedItems.Add(Assigned)
+    AssignedItems = openedAssignedItems
     RaisePropertyChanged("IsDetailsPanelVisible")
   End Sub
 #End Region ' Class Properties

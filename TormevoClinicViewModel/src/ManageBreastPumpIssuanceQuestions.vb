@@ -859,9 +859,9 @@ Public Class ManageBreastPumpIssuanceQuestions
             _SelectedAnswer.AnswerText = _AnswerText
             ' Holds the selected answer while the list is rebuilt, then reselects it in the
             ' new collection.
-            Dim _temp = _SelectedAnswer
+            Dim _EditedAnswer = _SelectedAnswer
             _AnswerList = New ObservableCollection(Of BreastPumpIssuanceQuestionAnswer)((From _answers In _AnswerList Order By _answers.SortOrder Ascending))
-            _SelectedAnswer = _temp
+            _SelectedAnswer = _EditedAnswer
             RaisePropertyChanged("AnswerList", "SelectedAnswer")
         End If
 

@@ -10,10 +10,10 @@ Public Class ManageCaseloadEligibilityData
     Inherits ViewModelBase
 #Region "Constructors"
     Public Sub New()
-        Dim temp = Configuration.Current.PotentialEligibleType.ToList
+        Dim potentialEligibleTypes = Configuration.Current.PotentialEligibleType.ToList
         ' If the lookup is empty, DataLevels stays Nothing rather than an empty list.
-        If (temp IsNot Nothing AndAlso temp.Count <> 0) Then
-            Me.m_DataLevels = temp.ToList
+        If (potentialEligibleTypes IsNot Nothing AndAlso potentialEligibleTypes.Count <> 0) Then
+            Me.m_DataLevels = potentialEligibleTypes.ToList
         End If
         HelpLink = Help.Manage_Eligibility_Data
     End Sub
@@ -179,16 +179,16 @@ Public Class ManageCaseloadEligibilityData
     Private Sub OnSearch(Obj As Object)
         ' The selection is cleared first so CompareData is reset before the list is replaced.
         CleanSelection()
-        Dim temp As List(Of PotentialEligible)
+        Dim searchResults As List(Of PotentialEligible)
         If Me.SelectedDataLevel IsNot Nothing Then
-            temp = PotentialEligible.SearchPotentialEligibleData(Me.SelectedDataLevel.ID, Me.StartDate, Me.EndDate)
+            searchResults = PotentialEligible.SearchPotentialEligibleData(Me.SelectedDataLevel.ID, Me.StartDate, Me.EndDate)
         Else
-            temp = PotentialEligible.SearchPotentialEligibleData(0, Me.StartDate, Me.EndDate)
+            searchResults = PotentialEligible.SearchPotentialEligibleData(0, Me.StartDate, Me.EndDate)
         End If
         ' The previous results are always replaced, even by an empty list, so old rows never stay
         ' on screen.
-        Me.EligibleDataList = New ObservableCollection(Of PotentialEligibleData)(From _item As PotentialEligible In temp Select New PotentialEligibleData(_item))
-        If temp Is Nothing OrElse temp.Count = 0 Then
+        Me.EligibleDataList = New ObservableCollection(Of PotentialEligibleData)(From _item As PotentialEligible In searchResults Select New PotentialEligibleData(_item))
+        If searchResults Is Nothing OrElse searchResults.Count = 0 Then
             PostStatusMessage(StringTable.CaseLoad.InformationalMessages.NoResult, StatusMessageTypeEnum.Informational)
         End If
     End Sub
@@ -196,13 +196,13 @@ Public Class ManageCaseloadEligibilityData
         EventAggregatorService.EventService.GetEvent(Of NavigationManagerNavigateBackEvent).Publish(Nothing)
     End Sub
     Private Sub OnDelete(Obj As Object)
-        Dim tmp As PotentialEligibleData = CType(Obj, PotentialEligibleData)
+        Dim clickedRow As PotentialEligibleData = CType(Obj, PotentialEligibleData)
 
         Dim message As String = String.Format("This record will be deleted permanently. Do you want to continue?")
         ' The confirmation callback deletes SelectedEligibleDataList, so the clicked row is made
         ' the selected one first.
-        If tmp IsNot Nothing Then
-            Me.SelectedEligibleDataList = tmp
+        If clickedRow IsNot Nothing Then
+            Me.SelectedEligibleDataList = clickedRow
         End If
         ShowMessageBox(message, "Delete Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question, AddressOf OnDeleteConfirmation, False)
     End Sub

@@ -399,8 +399,8 @@ Public Class ManageCommunicationTemplates
                     DoPostSaveProcess()
                 End If
             Else
-                Dim mdg As New StatusMessageEventArgs("There is nothing new to save.", StatusMessageTypeEnum.Informational)
-                EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(mdg)
+                Dim msg As New StatusMessageEventArgs("There is nothing new to save.", StatusMessageTypeEnum.Informational)
+                EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(msg)
 
             End If
         End If

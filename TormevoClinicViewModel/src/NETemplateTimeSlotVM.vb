@@ -317,23 +317,23 @@ Public Class NETemplateTimeSlotVM
             Return False
         End If
 
-        Dim temp As NETemplateTimeSlotVM = DirectCast(obj, NETemplateTimeSlotVM)
+        Dim other As NETemplateTimeSlotVM = DirectCast(obj, NETemplateTimeSlotVM)
 
         ' Unsaved slots (both IDs 0) match on start time, end time and topic ID. Two slots with no
         ' topic set match on the times alone. If only one ID is 0, the ID
         ' comparison below returns False.
-        If Me.NutritionEducationClassTemplateTimeSlotModel.ID = 0 AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.ID = 0 Then
-            If Me.NutritionEducationClassTemplateTimeSlotModel.StartTime = temp.NutritionEducationClassTemplateTimeSlotModel.StartTime AndAlso
-                Me.NutritionEducationClassTemplateTimeSlotModel.EndTime = temp.NutritionEducationClassTemplateTimeSlotModel.EndTime AndAlso
-                ((Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing) OrElse
-                 (Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso
-                  Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID = temp.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID)) Then
+        If Me.NutritionEducationClassTemplateTimeSlotModel.ID = 0 AndAlso other.NutritionEducationClassTemplateTimeSlotModel.ID = 0 Then
+            If Me.NutritionEducationClassTemplateTimeSlotModel.StartTime = other.NutritionEducationClassTemplateTimeSlotModel.StartTime AndAlso
+                Me.NutritionEducationClassTemplateTimeSlotModel.EndTime = other.NutritionEducationClassTemplateTimeSlotModel.EndTime AndAlso
+                ((Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing AndAlso other.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic Is Nothing) OrElse
+                 (Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso other.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic IsNot Nothing AndAlso
+                  Me.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID = other.NutritionEducationClassTemplateTimeSlotModel.NutritionEducationTopic.ID)) Then
                 Return True
             Else
                 Return False
             End If
         Else
-            Return Me.NutritionEducationClassTemplateTimeSlotModel.ID = temp.NutritionEducationClassTemplateTimeSlotModel.ID
+            Return Me.NutritionEducationClassTemplateTimeSlotModel.ID = other.NutritionEducationClassTemplateTimeSlotModel.ID
         End If
     End Function
 

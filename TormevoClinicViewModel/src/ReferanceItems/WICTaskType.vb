@@ -52,9 +52,9 @@ Public Class WICTaskType
     Public Function GetNavigatonViewModel(ByVal Task As WICTask) As ViewModelBase
         Dim AssemblyName As String = Reflection.Assembly.GetExecutingAssembly().GetName().Name
         Dim t As Type = Type.GetType(AssemblyName & "." & NavPage.ViewModel)
-        Dim z As ViewModelBase = CType(Activator.CreateInstance(t), ViewModelBase)
-        DirectCast(z, ITaskNavigationTarget).Task = Task
-        Return z
+        Dim viewModel As ViewModelBase = CType(Activator.CreateInstance(t), ViewModelBase)
+        DirectCast(viewModel, ITaskNavigationTarget).Task = Task
+        Return viewModel
     End Function
 
     Public Function GetNavigatonViewModel() As ViewModelBase
