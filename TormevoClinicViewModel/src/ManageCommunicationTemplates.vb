@@ -523,9 +523,9 @@ Public Class ManageCommunicationTemplates
                 System.IO.Directory.CreateDirectory(destinationDir)
             End If
 
-            Dim h As Integer
+            Dim imageWidth As Integer
             Using i As System.Drawing.Image = System.Drawing.Image.FromFile(imagePath, True)
-                h = i.Width
+                imageWidth = i.Width
             End Using
 
             ' Copies the original file to specified location, under a distinct name when the
@@ -560,7 +560,7 @@ Public Class ManageCommunicationTemplates
             ' The image width is the file's pixel width read through System.Drawing.
             Dim strImg As String = "<Paragraph><InlineUIContainer>" &
                                     "<Image Source=""" & DocImagePath &
-                                    """ Width=""" & h & """ ></Image></InlineUIContainer></Paragraph>"
+                                    """ Width=""" & imageWidth & """ ></Image></InlineUIContainer></Paragraph>"
             Dim previous As String = String.Empty
             Dim txt_length As Integer = 0
             Dim gotImage As Boolean = False

@@ -427,10 +427,10 @@ Public Class MinimumInventoryDefinitions
                                         Dim strsubcatcode As String = foodSubcategoryNode.FoodSubcategoryModel.FoodCategory.CategoryCode & foodSubcategoryNode.FoodSubcategoryModel.SubcategoryCode & "00"
                                         ' upcsList has been set by the first survey detail
                                         ' above, so the lookup has a list to search.
-                                        Dim VendorMinimumInventoryID1 = (From _U In upcsList
+                                        Dim systemGeneratedUpc = (From _U In upcsList
                                                                         Where _U.Code = strsubcatcode).FirstOrDefault()
-                                        If (VendorMinimumInventoryID1 IsNot Nothing) Then
-                                            subCategoryDef.UPCID = VendorMinimumInventoryID1.ID
+                                        If (systemGeneratedUpc IsNot Nothing) Then
+                                            subCategoryDef.UPCID = systemGeneratedUpc.ID
                                         Else
                                             If (SystemConfiguration.Current.IsSubcategoryLevelPriceSurvey) Then
                                                 ' The code is used as the error key, so each missing
