@@ -88,7 +88,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                 If showOnlyWorkingDays Then
                     isIssuancedWithinHours = False
-                    issuanceTime = Convert.ToDateTime(issuance.IssuedDate.Value).TimeOfDay
+                    issuanceTime = issuance.IssuedDate.Value.TimeOfDay
                     For Each time As ClinicDefaultHoursOfOperation In issuanceClinic.DefaultHoursOfOperation
                         ' Both bounds are inclusive, and a match in any one period is enough.
                         ' On a working day with no DefaultHoursOfOperation, every issuance is
@@ -166,7 +166,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                     If showOnlyWorkingDays Then
                         isIssuancedWithinHours = False
-                        issuanceTime = Convert.ToDateTime(issuance.IssuedDate.Value).TimeOfDay
+                        issuanceTime = issuance.IssuedDate.Value.TimeOfDay
                         For Each time As ClinicDefaultHoursOfOperation In issuanceClinic.DefaultHoursOfOperation
                             If time.StartTime <= issuanceTime AndAlso time.EndTime >= issuanceTime Then
                                 isIssuancedWithinHours = True
@@ -226,7 +226,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                         If showOnlyWorkingDays Then
                             isIssuancedWithinHours = False
-                            issuanceTime = Convert.ToDateTime(issuance.IssuedDate.Value).TimeOfDay
+                            issuanceTime = issuance.IssuedDate.Value.TimeOfDay
                             For Each time As ClinicDefaultHoursOfOperation In issuanceClinic.DefaultHoursOfOperation
                                 If time.StartTime <= issuanceTime AndAlso time.EndTime >= issuanceTime Then
                                     isIssuancedWithinHours = True
@@ -286,7 +286,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                         If showOnlyWorkingDays Then
                             isIssuancedWithinHours = False
-                            issuanceTime = Convert.ToDateTime(issuance.IssuedDate.Value).TimeOfDay
+                            issuanceTime = issuance.IssuedDate.Value.TimeOfDay
 
                             For Each time As ClinicDefaultHoursOfOperation In issuanceClinic.DefaultHoursOfOperation
                                 If time.StartTime <= issuanceTime AndAlso time.EndTime >= issuanceTime Then

@@ -13,7 +13,7 @@ Public Class ManageCaseloadEligibilityData
         Dim potentialEligibleTypes = Configuration.Current.PotentialEligibleType.ToList
         ' If the lookup is empty, DataLevels stays Nothing rather than an empty list.
         If (potentialEligibleTypes IsNot Nothing AndAlso potentialEligibleTypes.Count <> 0) Then
-            Me.m_DataLevels = potentialEligibleTypes.ToList
+            Me.m_DataLevels = potentialEligibleTypes
         End If
         HelpLink = Help.Manage_Eligibility_Data
     End Sub
@@ -198,7 +198,7 @@ Public Class ManageCaseloadEligibilityData
     Private Sub OnDelete(Obj As Object)
         Dim clickedRow As PotentialEligibleData = CType(Obj, PotentialEligibleData)
 
-        Dim message As String = String.Format("This record will be deleted permanently. Do you want to continue?")
+        Dim message As String = "This record will be deleted permanently. Do you want to continue?"
         ' The confirmation callback deletes SelectedEligibleDataList, so the clicked row is made
         ' the selected one first.
         If clickedRow IsNot Nothing Then

@@ -88,8 +88,7 @@ Public Class OutreachOrganizationSite
    Public Property ID As Integer
       Get
          If Not m_OutreachOrganizationSiteModel Is Nothing Then
-            ' The ID is read through ModelBase rather than through the site model type.
-            Return DirectCast(Me.m_OutreachOrganizationSiteModel, Tormevo.Model.ModelBase).ID
+            Return Me.m_OutreachOrganizationSiteModel.ID
          Else
             Return m_ID
          End If
