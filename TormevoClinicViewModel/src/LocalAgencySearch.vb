@@ -29,8 +29,7 @@ Public Class LocalAgencySearch : Inherits ViewModelBase
    ''' results.
    ''' </summary>
    Sub New()
-       Dim objMessageBox As New MessageBoxVM
-       Me.MessageBoxVM = objMessageBox
+       Me.MessageBoxVM = New MessageBoxVM
 
      ' Name is reset to an empty string, but alternate ID, region and type are reset to Nothing.
      Me.OnClear(Nothing)

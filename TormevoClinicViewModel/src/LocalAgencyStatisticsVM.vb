@@ -145,8 +145,7 @@ Public Class LocalAgencyStatisticsVM : Inherits ViewModelBase
         payload.View = "AppointmentStatistics"
         ' Me is passed so the detail screen gets this agency row along with the clinic and the
         ' dates.
-        Dim appointmentsVM As New AppointmentStatisticsVM(SelectedDate, StartDate, EndDate, SelectedClinic, Me)
-        payload.ViewModel = appointmentsVM
+        payload.ViewModel = New AppointmentStatisticsVM(SelectedDate, StartDate, EndDate, SelectedClinic, Me)
         ' The view name and the view model travel in one payload, so both are set before
         ' publishing.
         message.Publish(payload)
@@ -159,8 +158,7 @@ Public Class LocalAgencyStatisticsVM : Inherits ViewModelBase
         Dim message = EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateEvent)()
         Dim payload As NavMgrNavigationPayload = New NavMgrNavigationPayload
         payload.View = "FunctionalStatistics"
-        Dim funcStatisticsVM As New FunctionalStatisticsVM(SelectedDate, StartDate, EndDate, SelectedClinic, Me)
-        payload.ViewModel = funcStatisticsVM
+        payload.ViewModel = New FunctionalStatisticsVM(SelectedDate, StartDate, EndDate, SelectedClinic, Me)
         message.Publish(payload)
     End Sub
 End Class
@@ -230,8 +228,7 @@ Public Class ClinicStatisticsVM : Inherits ViewModelBase
         Get
             ' Wrapping the value means the result is never Nothing, whereas LocalAgencyID is
             ' passed through and may be.
-            Dim _cid As New Integer?(m_WFStatistics.ClinicID)
-            Return _cid
+            Return New Integer?(m_WFStatistics.ClinicID)
         End Get
     End Property
 

@@ -989,8 +989,7 @@ Public Class MaintainApprovedFoodProductsVM
     End Property
 
     Private Sub OnAuthorizationPopup(ByVal param As Object)
-        Dim MsgBox As New MessageBoxVM
-        Me.MessageBoxVM = MsgBox
+        Me.MessageBoxVM = New MessageBoxVM
         ' Each popup gets a new view model instance, so its OKCommand handler is attached once
         ' per instance.
         Me.FoodAuthorizationTimeframeVM = New FoodAuthorizationTimeframe(m_FoodSubcategory.IsFormula, m_FoodSubcategory.ID, AuthorizationDefinedThatAlreadStartsToday(), MaximumDefinedEndDate(), AnyFutureAuthorizations()) With {.ShowPopup = True}
@@ -1031,8 +1030,7 @@ Public Class MaintainApprovedFoodProductsVM
         If IsValid Then IsValidationErrorSummaryVisible = False
 
         If IsValid Then
-            Dim MsgBox As New MessageBoxVM
-            Me.MessageBoxVM = MsgBox
+            Me.MessageBoxVM = New MessageBoxVM
             Me.FoodAuthorizationTimeframeVM = New FoodAuthorizationTimeframe(m_FoodSubcategory.IsFormula, SelectedTimeframe, MaximumDefinedEndDate(), AnyFutureAuthorizations()) With {.ShowPopup = True}
             Me.FoodAuthorizationTimeframeVM.MessageBoxVM = Me.MessageBoxVM
             AddHandler Me.FoodAuthorizationTimeframeVM.OKCommand, AddressOf OnAuthorizationPopupSave
@@ -1089,8 +1087,7 @@ Public Class MaintainApprovedFoodProductsVM
     End Property
 
     Private Sub OnFoodPurchasePopup(ByVal param As Object)
-        Dim MsgBox As New MessageBoxVM
-        Me.MessageBoxVM = MsgBox
+        Me.MessageBoxVM = New MessageBoxVM
         Me.FoodPurchaseSizeControlVM = New FoodPurchaseSizeControlVM With {.ShowPopup = True}
         Me.FoodPurchaseSizeControlVM.MessageBoxVM = Me.MessageBoxVM
         AddHandler Me.FoodPurchaseSizeControlVM.OKCommand, AddressOf OnPopupSave

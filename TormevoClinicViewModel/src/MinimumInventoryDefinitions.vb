@@ -780,8 +780,7 @@ Public Class MinimumInventoryDefinitions
 
     Public Overrides ReadOnly Property ValidationErrors() As IEnumerable(Of System.Tuple(Of String, MessageType))
         Get
-            Dim baseErrors As IEnumerable(Of System.Tuple(Of String, MessageType)) = MyBase.ValidationErrors
-            Return baseErrors
+            Return MyBase.ValidationErrors
         End Get
     End Property
 #End Region

@@ -183,8 +183,7 @@ Namespace Lookup
             If ExistingGrowthChartType IsNot Nothing Then
                 ' Nothing, or a view model with no wrapped model, converts to Nothing.
                 If ExistingGrowthChartType.LookupBaseModel IsNot Nothing Then
-                    Dim GrowthChartType As New Tormevo.Model.Lookup.GrowthChartType With {.ID = ExistingGrowthChartType.ID}
-                    Return GrowthChartType
+                    Return New Tormevo.Model.Lookup.GrowthChartType With {.ID = ExistingGrowthChartType.ID}
                 End If
             End If
 

@@ -71,8 +71,7 @@ Namespace Lookup
                 Return False
             End If
 
-            Dim test = CType(obj, LookupBase)
-            Return (test.ID = Me.ID)
+            Return (CType(obj, LookupBase).ID = Me.ID)
         End Function
 
         Public Overrides Function GetHashCode() As Integer
