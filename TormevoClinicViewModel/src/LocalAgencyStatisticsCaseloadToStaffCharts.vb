@@ -378,12 +378,11 @@ Public Class LocalAgencyStatisticsCaseloadToStaffCharts
             Dim fiscalYear As FiscalYearHelperClass = SelectedFiscalYear
             Dim reportingMonth As Nullable(Of KeyValuePair(Of Integer, String)) = SelectedReportingMonth
             Dim showForAllMonthsValue As Boolean = ShowForAllMonths
-            Dim byClinic As List(Of Tuple(Of Integer, Nullable(Of Decimal))) = New List(Of Tuple(Of Integer, Nullable(Of Decimal)))
+            Dim byClinic As List(Of Tuple(Of Integer, Nullable(Of Decimal)))
             ' With no fiscal year the model receives Nothing, and with no month it receives 0.
             ' Current-month-to-date loads pass both that way.
             byClinic = Model.Clinic.GetCaseloadToTotalStaffRatioByReportingPeriodClinics(currentMonthToDateValue, If(fiscalYear IsNot Nothing, fiscalYear.FiscalyearVM, Nothing), If(reportingMonth.HasValue, reportingMonth.Value.Key, 0), showForAllMonthsValue, m_ClinicIDs)
-            Dim byRole As List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal))))) = New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal)))))
-            byRole = Model.Clinic.GetCaseloadToStaffRatioByReportingPeriodRoleClinics(currentMonthToDateValue, If(fiscalYear IsNot Nothing, fiscalYear.FiscalyearVM, Nothing), If(reportingMonth.HasValue, reportingMonth.Value.Key, 0), showForAllMonthsValue, m_ClinicIDs)
+            Dim byRole As List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Nullable(Of Decimal))))) = Model.Clinic.GetCaseloadToStaffRatioByReportingPeriodRoleClinics(currentMonthToDateValue, If(fiscalYear IsNot Nothing, fiscalYear.FiscalyearVM, Nothing), If(reportingMonth.HasValue, reportingMonth.Value.Key, 0), showForAllMonthsValue, m_ClinicIDs)
             CaseloadToStaffRatioByClinic = byClinic
             CaseloadToStaffRatioByClinicRole = byRole
         End If

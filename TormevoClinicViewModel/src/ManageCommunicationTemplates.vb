@@ -310,11 +310,9 @@ Public Class ManageCommunicationTemplates
             ' attributes inserted before it: a 720 by 1056 page with a 672 column and no gap
             ' or rule. A root that starts with any other attribute is left as it is.
             m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-            Dim str1 = "ColumnWidth=""720"""
-            Dim str2 = "ColumnWidth=""672"""
             ' Any ColumnWidth of 720 becomes 672, so content sized to the full 720 page width
             ' gets the 672 column.
-            m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+            m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
             RaisePropertyChanged("DocumentXaml")
         Else
 
@@ -378,9 +376,7 @@ Public Class ManageCommunicationTemplates
         ' Neither replacement matches the content built above; they only act if the store
         ' returns the XAML in another form.
         m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-        Dim str1 = "ColumnWidth=""720"""
-        Dim str2 = "ColumnWidth=""672"""
-        m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+        m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
         RaisePropertyChanged("DocumentXaml")
     End Sub
     Private Sub myClipboard()
@@ -549,9 +545,7 @@ Public Class ManageCommunicationTemplates
             If (m_DocumentXaml Is Nothing) Then
                 m_DocumentXaml = "<FlowDocument PagePadding=""5,0,5,0"" AllowDrop=""True"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation""></FlowDocument>"
                 m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-                Dim str1 = "ColumnWidth=""720"""
-                Dim str2 = "ColumnWidth=""672"""
-                m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+                m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
             End If
             ' The XAML is split at every angle bracket, so tag tokens come out without their
             ' brackets and text tokens stand alone. The loop below rebuilds the string token
@@ -691,9 +685,7 @@ Public Class ManageCommunicationTemplates
         If (m_DocumentXaml Is Nothing) Then
             m_DocumentXaml = "<FlowDocument PagePadding=""5,0,5,0"" AllowDrop=""True"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation""></FlowDocument>"
             m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-            Dim str1 = "ColumnWidth=""720"""
-            Dim str2 = "ColumnWidth=""672"""
-            m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+            m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
         End If
         Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.None)
         Dim previous As String = String.Empty
