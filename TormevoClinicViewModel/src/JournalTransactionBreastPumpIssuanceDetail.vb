@@ -244,7 +244,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
             If m_it IsNot Nothing Then
                 m_Status = m_it.TransactionType.Name
 
-                If m_it.TransactionType.ID = 7 Then
+                If m_it.TransactionType.ID = InventoryTransactionTypeEnum.Deployment Then
                     m_Status = "Issued"
                 End If
 

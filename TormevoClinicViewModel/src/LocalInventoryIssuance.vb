@@ -549,7 +549,7 @@ Public Class LocalInventoryIssuance : Inherits ViewModelBase
 
                                     'Create an InventoryTransferRequest
                                     Dim _InventoryTransferRequestProduct = New InventoryTransferRequestProduct With {.ProductID = _productInventory.Product.ID, .QuantityRequested = _inventory.Requested}
-                                    Dim _InventoryTransferRequest = New Model.InventoryTransferRequest With {.FromWarehouseID = _Warehouse.ID, .ToWarehouseID = _WarehouseLocalAgencyClinic.ID, .RequestAppUserID = AppUser.LoggedInUser.ID, .RequestDate = TormevoDate.Today, .FamilyID = FamilyID, .ctInventoryTransferRequestStatusID = 1}
+                                    Dim _InventoryTransferRequest = New Model.InventoryTransferRequest With {.FromWarehouseID = _Warehouse.ID, .ToWarehouseID = _WarehouseLocalAgencyClinic.ID, .RequestAppUserID = AppUser.LoggedInUser.ID, .RequestDate = TormevoDate.Today, .FamilyID = FamilyID, .ctInventoryTransferRequestStatusID = Model.InventoryTransferRequestStatus.RequestNew}
 
                                     _InventoryTransferRequest.InventoryTransferRequestProducts.Add(_InventoryTransferRequestProduct)
 
