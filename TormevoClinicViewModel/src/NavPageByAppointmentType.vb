@@ -173,9 +173,9 @@ Public Class NavPageByAppointmentType
     Private Function Validate() As Boolean
         ClearAllValidationErrors()
 
-        Dim oSelectedNavPageCount As List(Of NavPage) = NavPages.Where(Function(x) x.Selected).ToList
-        If oSelectedNavPageCount IsNot Nothing _
-            AndAlso oSelectedNavPageCount.Count = 0 Then
+        Dim oSelectedNavPages As List(Of NavPage) = NavPages.Where(Function(x) x.Selected).ToList
+        If oSelectedNavPages IsNot Nothing _
+            AndAlso oSelectedNavPages.Count = 0 Then
             AddValidationError("Selected", ValidationErrorMessages.NavPageByAppointmentType.ErrorMessages.LinkNotSelected,
                             MessageType.Erratum)
             Return True

@@ -175,8 +175,8 @@ Public Class NavPageByClinicRoom
         Dim HasErrors As Boolean = False
         ClearAllValidationErrors()
 
-        Dim selectedNavPagesCount As List(Of NavPage) = (From x In NavPages Where x.Selected = True Select x).ToList
-        If selectedNavPagesCount IsNot Nothing AndAlso selectedNavPagesCount.Count = 0 Then
+        Dim selectedNavPages As List(Of NavPage) = (From x In NavPages Where x.Selected = True Select x).ToList
+        If selectedNavPages IsNot Nothing AndAlso selectedNavPages.Count = 0 Then
 
             AddValidationError("Selected", StringTable.ValidationErrorMessages.NavPageByAppointmentType.ErrorMessages.LinkNotSelected, MessageType.Erratum)
             HasErrors = True
