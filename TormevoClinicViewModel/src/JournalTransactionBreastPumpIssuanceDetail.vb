@@ -175,48 +175,48 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
         Dim journalHistory As New JournalTransactionHistory
         If BreastPumpIssuance.ActivityDescription = "Breast Pump Supply Issuance" Then
 
-            Dim m_product_item_issuance = ProductItemIssuance.GetProductItemIssuance(BreastPumpIssuance.ActivityId)
-            If m_product_item_issuance IsNot Nothing Then
-                Dim m_item As Model.Item = Model.Item.GetItem(m_product_item_issuance.ItemID)
+            Dim supplyIssuance = ProductItemIssuance.GetProductItemIssuance(BreastPumpIssuance.ActivityId)
+            If supplyIssuance IsNot Nothing Then
+                Dim supplyItem As Model.Item = Model.Item.GetItem(supplyIssuance.ItemID)
                 ' The time part is dropped.
-                m_IssuedDate = m_product_item_issuance.IssuedDate.Date
+                m_IssuedDate = supplyIssuance.IssuedDate.Date
 
-                If m_item IsNot Nothing Then
-                    m_BreastPump = m_item.Name
+                If supplyItem IsNot Nothing Then
+                    m_BreastPump = supplyItem.Name
                 End If
                 ' The thread ID must be set before GetCommentDate, because visibility reads it.
                 ' ThreadedCommentsVM is also cached on first read, so an earlier read would stay
                 ' empty.
-                m_IssuanceCommentThreadID = m_product_item_issuance.CommentThreadID
+                m_IssuanceCommentThreadID = supplyIssuance.CommentThreadID
                 m_CommentDate = GetCommentDate()
             End If
         Else
-            Dim m_it As New InventoryTransaction
+            Dim pumpTransaction As New InventoryTransaction
             m_BreastPumpIssuanceContact = New BreastPumpIssuanceContact
             m_BreastPumpIssuanceContact = journalHistory.GetBreastPumpInformation(BreastPumpIssuance.ActivityId)
 
 
-            m_it = InventoryTransaction.GetInventoryTransaction(m_BreastPumpIssuanceContact.InventoryTransactionID)
-            Dim current_Item As Model.Item = Model.Item.GetItem(m_it.ItemID)
+            pumpTransaction = InventoryTransaction.GetInventoryTransaction(m_BreastPumpIssuanceContact.InventoryTransactionID)
+            Dim current_Item As Model.Item = Model.Item.GetItem(pumpTransaction.ItemID)
 
             ' For a return or cancellation, the linked transaction is replaced by the first later
             ' transaction (by ID) on the same item of type 8 or 23. For example, with linked ID 10
-            ' and type 8 entries 15 and 22, ID 15 is used. If none exists, m_it becomes Nothing.
+            ' and type 8 entries 15 and 22, ID 15 is used. If none exists, pumpTransaction becomes Nothing.
             If (BreastPumpIssuance.ActivityDescription = "Breast Pump Return" OrElse
                 BreastPumpIssuance.ActivityDescription = "Breast Pump Reservation Cancelled") Then
 
-                Dim m_it_list = InventoryTransaction.GetInventoryTransactionByItemID(current_Item.ID)
-                m_it_list = m_it_list.OrderBy(Function(x) x.ID).ToList()
+                Dim itemTransactions = InventoryTransaction.GetInventoryTransactionByItemID(current_Item.ID)
+                itemTransactions = itemTransactions.OrderBy(Function(x) x.ID).ToList()
                 If BreastPumpIssuance.ActivityDescription = "Breast Pump Return" Then
-                    m_it = m_it_list.Where(Function(IT) IT.TransactionType.ID = 8 And IT.ID > m_it.ID).FirstOrDefault()
+                    pumpTransaction = itemTransactions.Where(Function(IT) IT.TransactionType.ID = 8 And IT.ID > pumpTransaction.ID).FirstOrDefault()
                 ElseIf BreastPumpIssuance.ActivityDescription = "Breast Pump Reservation Cancelled" Then
-                    m_it = m_it_list.Where(Function(IT) IT.TransactionType.ID = 23 And IT.ID > m_it.ID).FirstOrDefault()
+                    pumpTransaction = itemTransactions.Where(Function(IT) IT.TransactionType.ID = 23 And IT.ID > pumpTransaction.ID).FirstOrDefault()
                 End If
             End If
-            Dim m_product_Type As New Model.ProductType
-            m_product_Type = Model.ProductType.GetProductTypesByEnum(m_BreastPumpIssuanceContact.ProductTypeID).FirstOrDefault()
-            Dim m_product As New Product
-            m_product = Product.GetProduct(current_Item.ProductID)
+            Dim pumpProductType As New Model.ProductType
+            pumpProductType = Model.ProductType.GetProductTypesByEnum(m_BreastPumpIssuanceContact.ProductTypeID).FirstOrDefault()
+            Dim itemProduct As New Product
+            itemProduct = Product.GetProduct(current_Item.ProductID)
 
             ' Displayed date by activity: reserved uses ReservedDate, and cancelled uses the
             ' cancel transaction's date, or Date.MinValue if none was found. Return uses
@@ -224,7 +224,7 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
             If BreastPumpIssuance.ActivityDescription = "Breast Pump Reserved" Then
                 m_IssuedDate = m_BreastPumpIssuanceContact.ReservedDate.Value
             ElseIf BreastPumpIssuance.ActivityDescription = "Breast Pump Reservation Cancelled" Then
-                m_IssuedDate = If(m_it IsNot Nothing, m_it.TransactionDatetime.Value.Date, Date.MinValue)
+                m_IssuedDate = If(pumpTransaction IsNot Nothing, pumpTransaction.TransactionDatetime.Value.Date, Date.MinValue)
             ElseIf BreastPumpIssuance.ActivityDescription = "Breast Pump Return" AndAlso m_BreastPumpIssuanceContact.ActualReturnDate.HasValue Then
                 m_IssuedDate = m_BreastPumpIssuanceContact.ActualReturnDate.Value
             Else
@@ -234,25 +234,25 @@ Public Class JournalTransactionBreastPumpIssuanceDetail
             ' Activity type "BI1" shows the product type name. Others show the name of the item's
             ' product.
             If BreastPumpIssuance.ActivityType = "BI1" Then
-                m_BreastPump = m_product_Type.Name
+                m_BreastPump = pumpProductType.Name
             Else
-                m_BreastPump = m_product.Name
+                m_BreastPump = itemProduct.Name
             End If
 
             ' The status comes from the transaction type name, with types 7, 8 and 23 shown as
             ' Issued, Returned and Cancelled. With no transaction, m_Status is left unset.
-            If m_it IsNot Nothing Then
-                m_Status = m_it.TransactionType.Name
+            If pumpTransaction IsNot Nothing Then
+                m_Status = pumpTransaction.TransactionType.Name
 
-                If m_it.TransactionType.ID = InventoryTransactionTypeEnum.Deployment Then
+                If pumpTransaction.TransactionType.ID = InventoryTransactionTypeEnum.Deployment Then
                     m_Status = "Issued"
                 End If
 
-                If m_it.TransactionType.ID = 8 Then
+                If pumpTransaction.TransactionType.ID = 8 Then
                     m_Status = "Returned"
                 End If
 
-                If m_it.TransactionType.ID = 23 Then
+                If pumpTransaction.TransactionType.ID = 23 Then
                     m_Status = "Cancelled"
                 End If
             End If
