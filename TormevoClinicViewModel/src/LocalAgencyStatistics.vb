@@ -42,8 +42,7 @@ Public Class LocalAgencyStatistics
         ' different numbers.
         Me.NumberOfClinics = If(m_LocalAgency.Clinics IsNot Nothing, m_LocalAgency.Clinics.Count, 0)
         Me.FinanecBillingCode = m_LocalAgency.FinanceBillingCode
-        Dim _ClinicNamesAndAlternateIds As List(Of Tormevo.Model.Clinic) = AppUserSearch.ClinicNamesAndAlternateIds
-        Dim _Clinics As List(Of Tormevo.Model.Clinic) = _ClinicNamesAndAlternateIds.Where(Function(_Item) _Item.LocalAgencyID = Me.LocalAgencyID).ToList
+        Dim _Clinics As List(Of Tormevo.Model.Clinic) = AppUserSearch.ClinicNamesAndAlternateIds.Where(Function(_Item) _Item.LocalAgencyID = Me.LocalAgencyID).ToList
         ClinicIDs = _Clinics.Select(Function(_Item) _Item.ID).ToList
         ' When no clinic matches, both clinic dictionaries stay Nothing while ClinicIDs is an
         ' empty list. The charts then receive Nothing for the lookups.
@@ -57,10 +56,9 @@ Public Class LocalAgencyStatistics
             Next
         End If
 
-        Dim _LocalAgencyNamesAndAlternateIds As List(Of Tormevo.Model.LocalAgency) = AppUserSearch.LocalAgencyNamesAndAlternateIds
         ' This takes every agency under the same state agency, not just this one, so the NSA
         ' chart can name the other agencies.
-        Dim _LocalAgencies As List(Of Tormevo.Model.LocalAgency) = _LocalAgencyNamesAndAlternateIds.Where(Function(_Item) _Item.StateAgencyID = m_LocalAgency.StateAgencyID).ToList
+        Dim _LocalAgencies As List(Of Tormevo.Model.LocalAgency) = AppUserSearch.LocalAgencyNamesAndAlternateIds.Where(Function(_Item) _Item.StateAgencyID = m_LocalAgency.StateAgencyID).ToList
         If _LocalAgencies IsNot Nothing AndAlso _LocalAgencies.Count > 0 Then
             m_LocalAgencyAlternateIDs = New Dictionary(Of Integer, String)
             m_LocalAgencyNames = New Dictionary(Of Integer, String)
@@ -158,11 +156,10 @@ Public Class LocalAgencyStatistics
     Public Shared ReadOnly Property FederalFiscalYears As List(Of FiscalYearHelperClass)
         Get
             If m_FederalFiscalYears Is Nothing Then
-                Dim Federal As List(Of Tormevo.Model.FiscalYear) = Tormevo.Model.FiscalYear.GetFederal
                 ' Fiscal years are sorted newest first by start year, and years with the same
                 ' start keep their source order. They are loaded once, so later changes are
                 ' not seen by this cache.
-                m_FederalFiscalYears = New List(Of FiscalYearHelperClass)(Federal.OrderByDescending(Function(x) x.StartDate.Year).Select(Function(x) New FiscalYearHelperClass(x)))
+                m_FederalFiscalYears = New List(Of FiscalYearHelperClass)(Tormevo.Model.FiscalYear.GetFederal.OrderByDescending(Function(x) x.StartDate.Year).Select(Function(x) New FiscalYearHelperClass(x)))
             End If
             Return m_FederalFiscalYears
         End Get
@@ -171,9 +168,8 @@ Public Class LocalAgencyStatistics
     Public Shared ReadOnly Property StateFiscalYears As List(Of FiscalYearHelperClass)
         Get
             If m_StateFiscalYears Is Nothing Then
-                Dim State As List(Of Tormevo.Model.FiscalYear) = Tormevo.Model.FiscalYear.GetState
                 ' Same caching and ordering as FederalFiscalYears.
-                m_StateFiscalYears = New List(Of FiscalYearHelperClass)(State.OrderByDescending(Function(x) x.StartDate.Year).Select(Function(x) New FiscalYearHelperClass(x)))
+                m_StateFiscalYears = New List(Of FiscalYearHelperClass)(Tormevo.Model.FiscalYear.GetState.OrderByDescending(Function(x) x.StartDate.Year).Select(Function(x) New FiscalYearHelperClass(x)))
             End If
             Return m_StateFiscalYears
         End Get

@@ -1206,16 +1206,14 @@ Public Class MaintainCustomerServiceIssue
                         .TargetResolutionDate = issue.TargetResolutionDate.ToString
                     End If
                     .IssueTypeID = issue.lkCustomerServiceIssueTypeID
-                    Dim issueTypeList = ConfigurationVM.CustomerServiceIssueTypes
                     ' SingleOrDefault throws if two configured types share this ID. No match
                     ' leaves the type name unset.
-                    Dim IssueType = issueTypeList.Where(Function(_1) _1.ID = issue.lkCustomerServiceIssueTypeID).SingleOrDefault
+                    Dim IssueType = ConfigurationVM.CustomerServiceIssueTypes.Where(Function(_1) _1.ID = issue.lkCustomerServiceIssueTypeID).SingleOrDefault
                     If IssueType IsNot Nothing Then
                         .IssueType = IssueType.Name
                     End If
                     .IssueStatusID = issue.ctCustomerServiceIssueStatusID
-                    Dim IssueStatusList = ConfigurationVM.CustomerServiceIssueStatuses
-                    Dim IssueStatus = IssueStatusList.Where(Function(_1) _1.ID = issue.ctCustomerServiceIssueStatusID).SingleOrDefault
+                    Dim IssueStatus = ConfigurationVM.CustomerServiceIssueStatuses.Where(Function(_1) _1.ID = issue.ctCustomerServiceIssueStatusID).SingleOrDefault
                     If IssueStatus IsNot Nothing Then
                         .Status = IssueStatus.Name
                     End If

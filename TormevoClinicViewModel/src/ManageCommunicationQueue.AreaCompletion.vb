@@ -678,7 +678,6 @@ Partial Public Class ManageCommunicationQueue
     End Sub
 
     Private Function GetFunctionalAreaName(_CommunicationQueue As CommunicationQueue) As String
-        Dim _CommunicationFunctionalAreaName As String = String.Empty
         'Run FilterBy Area if that has been selected
         Dim _CommunicationTypeID = _CommunicationQueue.CommunicationTypeID
         ' First throws when the type or its functional area is missing from the loaded lists,
@@ -686,8 +685,7 @@ Partial Public Class ManageCommunicationQueue
         Dim _CommunicationType = m_AllCommunicationTypes.Where(Function(c) c.ID = _CommunicationTypeID).First
         Dim _CommunicationFunctionalAreaID = _CommunicationType.CommunicationFunctionalAreaID
         Dim _CommunicationFunctionalArea = m_AllFunctionalAreas.Where(Function(f) f.ID = _CommunicationFunctionalAreaID).First
-        _CommunicationFunctionalAreaName = _CommunicationFunctionalArea.Name
-        Return _CommunicationFunctionalAreaName
+        Return _CommunicationFunctionalArea.Name
     End Function
 
     Private Sub UpdateCommunicationSentCounts(_IsEmailed As Boolean, _IsPhoned As Boolean, _IsPrinted As Boolean)

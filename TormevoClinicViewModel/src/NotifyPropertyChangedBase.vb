@@ -40,9 +40,7 @@ Public MustInherit Class NotifyPropertyChangedBase
         If propertyExpression.Body.NodeType = System.Linq.Expressions.ExpressionType.MemberAccess Then
             Dim memberExpr As System.Linq.Expressions.MemberExpression = TryCast(propertyExpression.Body, System.Linq.Expressions.MemberExpression)
 
-            Dim propertyName As String = memberExpr.Member.Name
-
-            RaisePropertyChanged(propertyName)
+            RaisePropertyChanged(memberExpr.Member.Name)
         End If
     End Sub
 
