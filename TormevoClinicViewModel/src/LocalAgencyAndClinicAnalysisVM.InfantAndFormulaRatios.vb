@@ -243,7 +243,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
         oNewReportRow.Location = AppUser.SelectedStateAgency.StateAgencyName & " Average"
         For x = 0 To DateDifference
             AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
-            Dim dblInfantRatio As Decimal? = 0
+            Dim dblFormulaRatio As Decimal? = 0
             Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
             ' Only Woman participants in the Pregnant or PostPartumNonBreastfeeding category form
             ' the denominator, and any other category is left out. The query is lazy, so each
@@ -256,14 +256,14 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             If PregnantPlusPostPartumWomen.Count <> 0 Then
                 ' Issuances can outnumber the women, e.g. 90 / 60 = 1.5 charts as 150 and lifts
                 ' the axis maximum to 150. With no such women the month stays at 0.
-                dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
+                dblFormulaRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
             End If
-            oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
+            oNewChartEntries.Add(New ChartData(IIf(dblFormulaRatio.HasValue, dblFormulaRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
 
-            If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
-                m_YAxisMaximum = dblInfantRatio * 100
+            If dblFormulaRatio.HasValue AndAlso dblFormulaRatio * 100 > m_YAxisMaximum Then
+                m_YAxisMaximum = dblFormulaRatio * 100
             End If
 
             MonthsIn = MonthsIn.AddMonths(1)
@@ -291,20 +291,20 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
             For x = 0 To DateDifference
 
                 AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
-                Dim dblInfantRatio As Decimal? = 0
+                Dim dblFormulaRatio As Decimal? = 0
                 Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
                 Dim PregnantPlusPostPartumWomen = (From _In In InfantParticipants.OfType(Of Woman)() Where _In.WicCategory = WicCategory.Pregnant Or _In.WicCategory = WicCategory.PostPartumNonBreastfeeding)
                 Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                 If PregnantPlusPostPartumWomen.Count <> 0 Then
-                    dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
+                    dblFormulaRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
                 End If
 
-                oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
-                If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
-                    m_YAxisMaximum = dblInfantRatio * 100
+                oNewChartEntries.Add(New ChartData(IIf(dblFormulaRatio.HasValue, dblFormulaRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
+                If dblFormulaRatio.HasValue AndAlso dblFormulaRatio * 100 > m_YAxisMaximum Then
+                    m_YAxisMaximum = dblFormulaRatio * 100
                 End If
                 MonthsIn = MonthsIn.AddMonths(1)
             Next
@@ -325,18 +325,18 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 oNewReportRow.Location = SelectedAgency.Name
                 For x = 0 To DateDifference
                     AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
-                    Dim dblInfantRatio As Decimal? = 0
+                    Dim dblFormulaRatio As Decimal? = 0
                     Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
                     Dim PregnantPlusPostPartumWomen = (From _In In InfantParticipants.OfType(Of Woman)() Where _In.WicCategory = WicCategory.Pregnant Or _In.WicCategory = WicCategory.PostPartumNonBreastfeeding)
                     Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                     If PregnantPlusPostPartumWomen.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
+                        dblFormulaRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
                     End If
-                    oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
-                    If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
-                        m_YAxisMaximum = dblInfantRatio * 100
+                    oNewChartEntries.Add(New ChartData(IIf(dblFormulaRatio.HasValue, dblFormulaRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
+                    If dblFormulaRatio.HasValue AndAlso dblFormulaRatio * 100 > m_YAxisMaximum Then
+                        m_YAxisMaximum = dblFormulaRatio * 100
                     End If
                     MonthsIn = MonthsIn.AddMonths(1)
                 Next
@@ -360,19 +360,19 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
                 oNewReportRow.Location = oClinic.Name
                 For x = 0 To DateDifference
                     AverageMonthsIn = MonthsIn.AddMonths(1).AddDays(-1)
-                    Dim dblInfantRatio As Decimal? = 0
+                    Dim dblFormulaRatio As Decimal? = 0
                     Dim InfantParticipants As List(Of Individual) = Individual.GetParticipantsByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
                     Dim PregnantPlusPostPartumWomen = (From _In In InfantParticipants.OfType(Of Woman)() Where _In.WicCategory = WicCategory.Pregnant Or _In.WicCategory = WicCategory.PostPartumNonBreastfeeding)
                     Dim FormulaIssuances = Individual.GetFormulaIssuancesByClinicIDList(MonthsIn.Month, MonthsIn.Year, ClinicList)
 
                     If PregnantPlusPostPartumWomen.Count <> 0 Then
-                        dblInfantRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
+                        dblFormulaRatio = Decimal.Round(CDec(FormulaIssuances.Count / PregnantPlusPostPartumWomen.Count), 2)
 
 
                     End If
-                    oNewChartEntries.Add(New ChartData(IIf(dblInfantRatio.HasValue, dblInfantRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
-                    If dblInfantRatio.HasValue AndAlso dblInfantRatio * 100 > m_YAxisMaximum Then
-                        m_YAxisMaximum = dblInfantRatio * 100
+                    oNewChartEntries.Add(New ChartData(IIf(dblFormulaRatio.HasValue, dblFormulaRatio * 100, 0), MonthsIn.ToString("MM/yyyy"), oNewReportRow.Location))
+                    If dblFormulaRatio.HasValue AndAlso dblFormulaRatio * 100 > m_YAxisMaximum Then
+                        m_YAxisMaximum = dblFormulaRatio * 100
                     End If
                     MonthsIn = MonthsIn.AddMonths(1)
                 Next

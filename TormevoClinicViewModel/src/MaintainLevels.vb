@@ -313,36 +313,36 @@ Public Class MaintainLevels
 				Case 2
 					For Each item In RevenueLevelstoEdit
 						If item.IsAdded Or item.IsLevelEnabled <> item.LevelEnabledInitialValue Or item.HasBeenEdited Then
-							Dim _Level1 = New Level2() With {.ID = item.ID}
-							_Level1.Name = item.LevelName
-							_Level1.Code = item.LevelCode
-							_Level1.DisplayOrder = item.DisplayOrder
-							_Level1.IsEnabled = item.IsLevelEnabled
-							Level2.AddorUpdateLevel2(_Level1)
+							Dim _Level2 = New Level2() With {.ID = item.ID}
+							_Level2.Name = item.LevelName
+							_Level2.Code = item.LevelCode
+							_Level2.DisplayOrder = item.DisplayOrder
+							_Level2.IsEnabled = item.IsLevelEnabled
+							Level2.AddorUpdateLevel2(_Level2)
 						End If
 					Next
 					LevelDesp.Level2Description = LevelDescriptiontoEdit
 				Case 3
 					For Each item In RevenueLevelstoEdit
 						If item.IsAdded Or item.IsLevelEnabled <> item.LevelEnabledInitialValue Or item.HasBeenEdited Then
-							Dim _Level1 = New Level3() With {.ID = item.ID}
-							_Level1.Name = item.LevelName
-							_Level1.Code = item.LevelCode
-							_Level1.DisplayOrder = item.DisplayOrder
-							_Level1.IsEnabled = item.IsLevelEnabled
-							Level3.AddorUpdateLevel3(_Level1)
+							Dim _Level3 = New Level3() With {.ID = item.ID}
+							_Level3.Name = item.LevelName
+							_Level3.Code = item.LevelCode
+							_Level3.DisplayOrder = item.DisplayOrder
+							_Level3.IsEnabled = item.IsLevelEnabled
+							Level3.AddorUpdateLevel3(_Level3)
 						End If
 					Next
 					LevelDesp.Level3Description = LevelDescriptiontoEdit
 				Case 4
 					For Each item In RevenueLevelstoEdit
 						If item.IsAdded Or item.IsLevelEnabled <> item.LevelEnabledInitialValue Or item.HasBeenEdited Then
-							Dim _Level1 = New Level4() With {.ID = item.ID}
-							_Level1.Name = item.LevelName
-							_Level1.Code = item.LevelCode
-							_Level1.DisplayOrder = item.DisplayOrder
-							_Level1.IsEnabled = item.IsLevelEnabled
-							Level4.AddorUpdateLevel4(_Level1)
+							Dim _Level4 = New Level4() With {.ID = item.ID}
+							_Level4.Name = item.LevelName
+							_Level4.Code = item.LevelCode
+							_Level4.DisplayOrder = item.DisplayOrder
+							_Level4.IsEnabled = item.IsLevelEnabled
+							Level4.AddorUpdateLevel4(_Level4)
 						End If
 					Next
 					LevelDesp.Level4Description = LevelDescriptiontoEdit
