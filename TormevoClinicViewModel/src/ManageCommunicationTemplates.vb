@@ -310,11 +310,9 @@ Public Class ManageCommunicationTemplates
             ' attributes inserted before it: a 720 by 1056 page with a 672 column and no gap
             ' or rule. A root that starts with any other attribute is left as it is.
             m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-            Dim str1 = "ColumnWidth=""720"""
-            Dim str2 = "ColumnWidth=""672"""
             ' Any ColumnWidth of 720 becomes 672, so content sized to the full 720 page width
             ' gets the 672 column.
-            m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+            m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
             RaisePropertyChanged("DocumentXaml")
         Else
 
@@ -378,9 +376,7 @@ Public Class ManageCommunicationTemplates
         ' Neither replacement matches the content built above; they only act if the store
         ' returns the XAML in another form.
         m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-        Dim str1 = "ColumnWidth=""720"""
-        Dim str2 = "ColumnWidth=""672"""
-        m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+        m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
         RaisePropertyChanged("DocumentXaml")
     End Sub
     Private Sub myClipboard()
@@ -399,8 +395,8 @@ Public Class ManageCommunicationTemplates
                     DoPostSaveProcess()
                 End If
             Else
-                Dim mdg As New StatusMessageEventArgs("There is nothing new to save.", StatusMessageTypeEnum.Informational)
-                EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(mdg)
+                Dim msg As New StatusMessageEventArgs("There is nothing new to save.", StatusMessageTypeEnum.Informational)
+                EventAggregatorservice.EventService.GetEvent(Of ShowStatusMessageBoxEvent).Publish(msg)
 
             End If
         End If
@@ -523,9 +519,9 @@ Public Class ManageCommunicationTemplates
                 System.IO.Directory.CreateDirectory(destinationDir)
             End If
 
-            Dim h As Integer
+            Dim imageWidth As Integer
             Using i As System.Drawing.Image = System.Drawing.Image.FromFile(imagePath, True)
-                h = i.Width
+                imageWidth = i.Width
             End Using
 
             ' Copies the original file to specified location, under a distinct name when the
@@ -549,9 +545,7 @@ Public Class ManageCommunicationTemplates
             If (m_DocumentXaml Is Nothing) Then
                 m_DocumentXaml = "<FlowDocument PagePadding=""5,0,5,0"" AllowDrop=""True"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation""></FlowDocument>"
                 m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-                Dim str1 = "ColumnWidth=""720"""
-                Dim str2 = "ColumnWidth=""672"""
-                m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+                m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
             End If
             ' The XAML is split at every angle bracket, so tag tokens come out without their
             ' brackets and text tokens stand alone. The loop below rebuilds the string token
@@ -560,7 +554,7 @@ Public Class ManageCommunicationTemplates
             ' The image width is the file's pixel width read through System.Drawing.
             Dim strImg As String = "<Paragraph><InlineUIContainer>" &
                                     "<Image Source=""" & DocImagePath &
-                                    """ Width=""" & h & """ ></Image></InlineUIContainer></Paragraph>"
+                                    """ Width=""" & imageWidth & """ ></Image></InlineUIContainer></Paragraph>"
             Dim previous As String = String.Empty
             Dim txt_length As Integer = 0
             Dim gotImage As Boolean = False
@@ -691,9 +685,7 @@ Public Class ManageCommunicationTemplates
         If (m_DocumentXaml Is Nothing) Then
             m_DocumentXaml = "<FlowDocument PagePadding=""5,0,5,0"" AllowDrop=""True"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation""></FlowDocument>"
             m_DocumentXaml = Replace(m_DocumentXaml, "<FlowDocument PagePadding=", "<FlowDocument FontFamily=""arial, courier, times"" ColumnWidth=""672"" ColumnGap=""0"" ColumnRuleWidth=""0"" PageWidth=""720"" PageHeight=""1056"" PagePadding=")
-            Dim str1 = "ColumnWidth=""720"""
-            Dim str2 = "ColumnWidth=""672"""
-            m_DocumentXaml = Replace(m_DocumentXaml, str1, str2)
+            m_DocumentXaml = Replace(m_DocumentXaml, "ColumnWidth=""720""", "ColumnWidth=""672""")
         End If
         Text_Array = m_DocumentXaml.Split(Separators, System.StringSplitOptions.None)
         Dim previous As String = String.Empty
