@@ -446,7 +446,7 @@ Public Class PerformAForwardSpend
         Me.FoodToNSAConvertedAmount = 0
         Dim lstFundConversion As List(Of FundConversion) = FundConversion.GetFundConversionByFiscalYearAndStateAgency(Me.FundSelector.SelectedFiscalYear.ID, AppUser.GetStateAgencyID)
         For Each fc In lstFundConversion
-            If fc.FundConversionTypeID = 2 Or fc.FundConversionTypeID = 1 Then 'lets sum food to nsa conversions
+            If fc.FundConversionTypeID = Tormevo.Model.Lookup.FundConversionType.NSAtoFood Or fc.FundConversionTypeID = Tormevo.Model.Lookup.FundConversionType.FoodToNSA Then 'lets sum food to nsa conversions
                 ' The amount counted is the one on the receiving (To) transaction of each
                 ' conversion.
                 FoodToNSAConvertedAmount += StateAccountingTransaction.GetStateAccountingTransactionByID(fc.ToStateAccountingTransactionID).TransactionAmount
