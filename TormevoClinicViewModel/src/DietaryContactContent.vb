@@ -485,7 +485,7 @@ Public Class DietaryContactContent
         If Me.m_Application.Individual.DietaryAgeCategory IsNot Nothing Then
             lAssessmentQuestions = m_DietaryContact.GetAssessmentQuestions(Me.m_Application.Individual.GetWICCategory(), Me.m_Application.Individual.DietaryAgeCategory.ID)
         End If
-        ' With no questions found, the existing reader is kept. The loop at 457 needs a reader.
+        ' With no questions found, the existing reader is kept. The question loop below needs a reader.
         If lAssessmentQuestions IsNot Nothing AndAlso lAssessmentQuestions.Count Then
             Dim AssessmentAnswers As List(Of AssessmentAnswer) = m_DietaryContact.AssessmentAnswers
             If m_QuestionFlowDocumentReader IsNot Nothing Then

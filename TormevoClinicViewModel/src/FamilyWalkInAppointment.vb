@@ -283,7 +283,8 @@ Public Class FamilyWalkInAppointment
 
             ' Order By is a stable sort, so members who share a first name keep the individual-ID
             ' order from the earlier query, with nutrition-education rows after them. This line
-            ' and 250 dereference SelectedIndividual, so a row with no individual throws here.
+            ' and the existing-row Any check in the living-members loop above dereference
+            ' SelectedIndividual, so a row with no individual throws here.
             Me.FamilyAppointments = New ThreadSafeObservableCollection(Of AppointmentTypeSearchFilter)( _
                     From _A In appointmentFilters
                     Order By _A.SelectedIndividual.FirstName)
@@ -294,7 +295,7 @@ Public Class FamilyWalkInAppointment
 
             End If
             ' This sets the backing field so the setter's loop does not overwrite each row's
-            ' IsSelected. The change is announced at 277.
+            ' IsSelected. The change is announced by the RaisePropertyChanged at the end of this Sub.
             Me.m_AreAllAppointmentsSelected = True
         Else
             Me.FamilyAppointments = Nothing

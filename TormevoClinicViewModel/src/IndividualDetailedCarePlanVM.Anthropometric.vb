@@ -40,8 +40,8 @@ Partial Public Class IndividualDetailedCarePlanVM
 
         Dim AnthroTable1 As New Table()
         ' The table goes into the document before it has rows. Rows added later, including
-        ' those at 228 and 282, still render under the heading and above any table added
-        ' afterwards.
+        ' the delivery-weight rows of the woman block and the birth rows of the child block,
+        ' still render under the heading and above any table added afterwards.
         m_FlowDoc.Blocks.Add(AnthroTable1)
         AnthroTable1.FontSize = 12
         AnthroTable1.TextAlignment = TextAlignment.Left
@@ -51,8 +51,8 @@ Partial Public Class IndividualDetailedCarePlanVM
         For i As Int32 = 0 To ColumnCount
             AnthroTable1.Columns.Add(New TableColumn())
         Next
-        ' These are the pre-pregnancy and delivery weights used for the total-gain cell at
-        ' 239. Both stay Nothing unless their rows are emitted.
+        ' These are the pre-pregnancy and delivery weights used for the total-gain cell of
+        ' the delivery rows below. Both stay Nothing unless their rows are emitted.
         Dim woman_anthro1 As Weight = Nothing
         Dim woman_anthro2 As Weight = Nothing
         AnthroTable1.RowGroups.Add(New TableRowGroup())
@@ -64,15 +64,15 @@ Partial Public Class IndividualDetailedCarePlanVM
         If Not Woman Is Nothing Then
             WomanAnthropometricContactItems = New ObservableCollection(Of WomanAnthropometricContactHistoryItemVM)
             Dim contactItems As List(Of WomanAnthropometricContactHistoryItem) = m_IndividualDetailedCarePlanData.WomanAnthropometricContactHistoryItems
-            ' An empty or missing contact list goes to the "(No Data)" list at 261.
+            ' An empty or missing contact list goes to the "(No Data)" list in the Else below.
             If (Not contactItems Is Nothing AndAlso contactItems.Count > 0) Then
                 Dim HasAnthroMeasurements As Boolean = True
                 For Each contact As WomanAnthropometricContactHistoryItem In contactItems
                     WomanAnthropometricContactItems.Add(New WomanAnthropometricContactHistoryItemVM(contact))
                 Next
-                ' The contacts are re-sorted ascending by MeasurementDate, so .Last at 93, 99
-                ' and 247 always reads the newest measurement. The pregnancy table at 174
-                ' lists rows oldest first.
+                ' The contacts are re-sorted ascending by MeasurementDate, so .Last in the
+                ' date-of-measurement, height and current-weight cells always reads the newest
+                ' measurement. The weight-in-pregnancy table below lists rows oldest first.
                 WomanAnthropometricContactItems = New ObservableCollection(Of WomanAnthropometricContactHistoryItemVM)(WomanAnthropometricContactItems.OrderBy(Function(_a) _a.MeasurementDate))
                 ' OrderBy is ascending and Last is taken, so this is the entry with the
                 ' latest MeasurementDate. The history must hold at least one entry, because
@@ -97,8 +97,8 @@ Partial Public Class IndividualDetailedCarePlanVM
                             PPWeightOz = $"{m_WomanPregnancy.PrePregnancyWeight.Pounds} lb, {PPWeightOz} oz"
                             Try
                                 AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run(PPWeightOz))))
-                                ' This stores the pre-pregnancy weight so the total gain at
-                                ' 239 can subtract it from the delivery weight.
+                                ' This stores the pre-pregnancy weight so the total-gain cell
+                                ' below can subtract it from the delivery weight.
                                 woman_anthro1 = m_WomanPregnancy.PrePregnancyWeight
                             Catch ex As Exception
                                 AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run("(No Data)"))))
@@ -281,9 +281,9 @@ Partial Public Class IndividualDetailedCarePlanVM
                         Try
                             ' This is the gain in whole pounds, with ounces ignored: delivery
                             ' 162 lb and pre-pregnancy 140 lb give "22 lbs". woman_anthro1 is
-                            ' set only at 77. When that row was skipped, woman_anthro1 is
-                            ' Nothing, the subtraction throws, and the Catch shows "(No
-                            ' Data)".
+                            ' set only in the pre-pregnancy weight row above. When that row was
+                            ' skipped, woman_anthro1 is Nothing, the subtraction throws, and the
+                            ' Catch shows "(No Data)".
                             AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run(If(m_WomanPregnancy.WeightAtDelivery.Pounds > 0, (woman_anthro2.Pounds - woman_anthro1.Pounds).ToString + " lbs", "(No Data)")))))
                         Catch ex As Exception
                             AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run("(No Data)"))))
@@ -333,8 +333,9 @@ Partial Public Class IndividualDetailedCarePlanVM
                 With Child.Application.PregnancyOutcome
                     ' This synthetic contact stands for the birth measurement. Missing birth
                     ' weight or length becomes 0. Its MeasurementDate is the date of birth, so
-                    ' it can be matched against stored contacts at 421 and 436. Birth length
-                    ' is recorded as recumbent length.
+                    ' it can be matched against stored contacts by the birth-date overwrite in
+                    ' the contact loop and by the same-date check before the birth row is
+                    ' added. Birth length is recorded as recumbent length.
                     ccg = New ChildAnthropometricContact With {.ChildID = Child.Application.IndividualID, .WeightInGrams = If(.BirthWeightInGrams, 0D), .HeightInCentimeters = If(.BirthLengthInCentimeters, 0D), .MeasurementDate = m_Child.DateOfBirth, .ContactDate = .CreatedDate, .Id = -1, .IsLengthRecumbent = True}
                     CCGH = New ChildAnthropometricContactHistoryItem(ccg)
                     BirthCCV = New ChildAnthropometricContactHistoryItemVM(CCGH)
@@ -344,8 +345,8 @@ Partial Public Class IndividualDetailedCarePlanVM
                 ' first cells into it.
                 AnthroTableRow1 = AnthroTable1.RowGroups(0).Rows(0)
                 ' This takes the entry with the earliest MeasurementDate. It runs before the
-                ' UpdatedContacts count check at 366, so an empty history gives Nothing here,
-                ' and the birth values are shown.
+                ' UpdatedContacts count check that guards the history tables, so an empty
+                ' history gives Nothing here, and the birth values are shown.
                 Dim LastAnthroMeasure As ChildAnthropometricContactHistoryItem = Child.GetAnthropometricContactHistory().OrderBy(Function(_ACH) _ACH.CurrentAnthropometricContact.MeasurementDate).Select(Function(_ACH) _ACH).FirstOrDefault()
                 If LastAnthroMeasure Is Nothing OrElse Not LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID.HasValue OrElse LastAnthroMeasure.CurrentAnthropometricContact.lkHeightWeightDeferredReasonID <= 0 Then
                     AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Birth Length:")))))
@@ -354,7 +355,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                             Try
                                 ' The guard checks Child.PregnancyOutcome, but the value shown
                                 ' comes from BirthCCV, which was built from
-                                ' Child.Application.PregnancyOutcome at 278.
+                                ' Child.Application.PregnancyOutcome in the With block above.
                                 AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run(BirthCCV.Height))))
                             Catch ex As Exception
                                 AnthroTableRow1.Cells.Add(New TableCell(New Paragraph(New Run("(No Data)"))))
@@ -437,13 +438,13 @@ Partial Public Class IndividualDetailedCarePlanVM
             End If
 
             ' This collection is newest first because it follows the descending order of
-            ' UpdatedContacts. A birth row appended at 438 therefore lands at the bottom, in
-            ' date order.
+            ' UpdatedContacts. A birth row appended after the contact loop therefore lands at
+            ' the bottom, in date order.
             Dim AnthroDataHistoryItems As New ObservableCollection(Of ChildAnthropometricContactHistoryItemVM)
             Dim rowCount As Int32 = 1
             Dim inVM As New ChildAnthroHistoryVM(Child)
             ' This is sorted newest first by Contact.MeasurementDate. ToList fixes the order
-            ' before the birth-date overwrite at 421.
+            ' before the birth-date overwrite in the contact loop.
             Dim UpdatedContacts As List(Of ChildAnthropometricContactHistoryItem) = Child.GetAnthropometricContactHistory().Select(Function(_CH) _CH).OrderByDescending(Function(_CH) _CH.Contact.MeasurementDate).ToList()
             If Not UpdatedContacts Is Nothing AndAlso UpdatedContacts.Count > 0 Then
 
@@ -490,13 +491,15 @@ Partial Public Class IndividualDetailedCarePlanVM
                 tablecell.Blocks.Add(cellparagraph)
                 AnthroTableRow1.Cells.Add(tablecell)
                 ' The flag stays True unless a pregnancy outcome lacks a positive birth length
-                ' or a positive birth weight. Together with the ID check at 430, the birth row
-                ' is added only when both values are positive.
+                ' or a positive birth weight. Together with the PregnancyOutcomeID check after
+                ' the contact loop, the birth row is added only when both values are positive.
                 Dim IsChildOver2Years As Boolean = True
                 If Not Child.Application.PregnancyOutcomeID Is Nothing AndAlso Not Child.Application.PregnancyOutcome Is Nothing Then
                     With Child.Application.PregnancyOutcome
                         ' The birth contact is rebuilt here so CCGH, ccg and BirthCCV are set
-                        ' for 421 to 438 even when the block at 276 did not run.
+                        ' for the birth-date overwrite in the contact loop through the birth-row
+                        ' append even when the birth-contact block at the top of the child
+                        ' section did not run.
                         ccg = New ChildAnthropometricContact With {.ChildID = Child.Application.IndividualID, .WeightInGrams = If(.BirthWeightInGrams, 0D), .HeightInCentimeters = If(.BirthLengthInCentimeters, 0D), .MeasurementDate = m_Child.DateOfBirth, .ContactDate = .CreatedDate, .Id = -1, .IsLengthRecumbent = True}
                         CCGH = New ChildAnthropometricContactHistoryItem(ccg)
                         BirthCCV = New ChildAnthropometricContactHistoryItemVM(CCGH)
@@ -574,7 +577,7 @@ Partial Public Class IndividualDetailedCarePlanVM
                     Next
                 End If
                 ' The variable is reused for the weight table. The length table stays in the
-                ' document because it was added at 370.
+                ' document because it was added to m_FlowDoc right after it was created.
                 Table2 = New Table()
                 m_FlowDoc.Blocks.Add(Table2)
                 Table2.FontSize = 12

@@ -142,8 +142,8 @@ Public Class ClinicMonitoring
             If value.HasValue Then
                 If m_ClinicMonitoringModel.ScheduledStartDate.HasValue Then
                     If m_ClinicMonitoringModel.ScheduledStartDate.Value <> value.Value Then
-                        ' The event fires before the new date is stored at 138, so a
-                        ' subscriber that runs synchronously on the publishing thread and
+                        ' The event fires before the model assignment below stores the new date,
+                        ' so a subscriber that runs synchronously on the publishing thread and
                         ' reads ScheduledStartDate still sees the previous date. It fires when
                         ' a date replaces a different date or an empty one. Assigning the same
                         ' date again, or clearing it to Nothing, publishes nothing.
@@ -181,8 +181,8 @@ Public Class ClinicMonitoring
                 If m_ClinicMonitoringModel.ScheduledEndDate.HasValue Then
                     If m_ClinicMonitoringModel.ScheduledEndDate.Value <> value.Value Then
                         ' Same rules as ScheduledStartDate. Publishing happens before the
-                        ' store at 171, only on a real change or a first value, and never when
-                        ' the date is cleared.
+                        ' model assignment below, only on a real change or a first value, and
+                        ' never when the date is cleared.
                         EventAggregatorservice.EventService.GetEvent(Of Tormevo.Clinic.ViewModel.ScheduledEndDateChanged).Publish(True)
                     End If
                 Else
