@@ -664,21 +664,22 @@ Public Module ExtensionMethods
 #Region " Array "
 
     ''' <summary>
-    ''' Instantiates a one dimensional generic array.
+    ''' Instantiates the generic type of S (S's generic type definition) closed over the given
+    ''' type arguments, one per overload: Type, then Type1 and Type2.
     ''' </summary>
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type)(ByVal TypeSignature As S, ByVal Type As Type) As Object
-        Return Activator.CreateInstance(GetType(S()).MakeGenericType(Type))
+        Return Activator.CreateInstance(GetType(S).GetGenericTypeDefinition.MakeGenericType(Type))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1) As Object
-        Return Activator.CreateInstance(GetType(S(,)).MakeGenericType({Type, Type1}))
+        Return Activator.CreateInstance(GetType(S).GetGenericTypeDefinition.MakeGenericType({Type, Type1}))
     End Function
 
     <Extension()>
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type, T2 As Type)(ByVal TypeSignature As S, ByVal Type As Type, Type1 As T1, Type2 As T2) As Object
-        Return Activator.CreateInstance(GetType(S(,,)).MakeGenericType({Type, Type1, Type2}))
+        Return Activator.CreateInstance(GetType(S).GetGenericTypeDefinition.MakeGenericType({Type, Type1, Type2}))
     End Function
 
 #End Region

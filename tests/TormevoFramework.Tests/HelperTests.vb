@@ -61,6 +61,12 @@ Public Class HelperTests
     End Sub
 
     <Fact>
+    Public Sub CreateNewGeneric_ClosesTheGenericTypeOverTheGivenTypes()
+        Assert.IsType(Of List(Of Integer))(ExtensionMethods.CreateNewGeneric(Of List(Of Object), Type)(New List(Of Object), GetType(Integer)))
+        Assert.IsType(Of Dictionary(Of String, Integer))(ExtensionMethods.CreateNewGeneric(Of Dictionary(Of Object, Object), Type, Type)(New Dictionary(Of Object, Object), GetType(String), GetType(Integer)))
+    End Sub
+
+    <Fact>
     Public Sub XmlDeserializeFile_ReleasesAMalformedFile()
         Dim path = IO.Path.GetTempFileName()
         IO.File.WriteAllText(path, "<Visit><Name>")
