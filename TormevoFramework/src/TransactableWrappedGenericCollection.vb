@@ -422,6 +422,10 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
             RaisePropertyChanged("Count")
             m_ReentrancyManager.ExitBlock(MonitorType.ItemsChanging)
 
+            If m_Dispatcher Is Nothing Then
+                EmptyListCleanup()
+                Return
+            End If
             'Return functions to be invoked in background, no need to hold up collection modification.
             m_Dispatcher.BeginInvoke(Sub() EmptyListCleanup(), System.Windows.Threading.DispatcherPriority.Background, Nothing)
         End If
@@ -477,8 +481,13 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
     Public Overridable Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs)
 
 
-        ' Property notifications are always queued at DataBind priority, even on the UI
-        ' thread. Listeners see them only after the current call returns.
+        ' With no dispatcher, the notification is raised at once on the calling thread.
+        If m_Dispatcher Is Nothing Then
+            RaiseEvent PropertyChanged(Me, e)
+            Return
+        End If
+        ' Otherwise property notifications are always queued at DataBind priority, even on the
+        ' UI thread. Listeners see them only after the current call returns.
         m_Dispatcher.BeginInvoke(Sub()
                                      RaiseEvent PropertyChanged(Me, e)
                                  End Sub, System.Windows.Threading.DispatcherPriority.DataBind)

@@ -81,4 +81,13 @@ Public Class CollectionTests
         Assert.Equal(1, view.SourceCount)
     End Sub
 
+    <WpfFact>
+    Public Sub TransactableCollection_RaisesPropertyChangedWithoutADispatcher()
+        Dim view As New TransactableWrappedGenericCollection(Of Patient, WrappedEditableGeneric(Of Patient))(New ThreadSafeObservableCollection(Of Patient)({New Patient With {.Name = "A"}}))
+        Dim raised As New List(Of String)
+        AddHandler view.PropertyChanged, Sub(sender, e) raised.Add(e.PropertyName)
+        view.NeverEmpty = False
+        Assert.Equal({"NeverEmpty"}, raised)
+    End Sub
+
 End Class
