@@ -790,7 +790,12 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
         AddHandler View.CurrentChanged, AddressOf OnCurrentChanged
         AddHandler View.CurrentChanging, AddressOf OnCurrentChanging
 
+        ' The reset is raised inside the SourceChanging block, as a change copied in from Source:
+        ' OnCollectionChanged passes it on and does not handle it as a reset of Items, which
+        ' would call InitializeSource again, without end.
+        Dim SourceChanging As Boolean = m_ReentrancyManager.CheckReentrancy(MonitorType.SourceChanging)
         Me.OnCollectionReset()
+        If SourceChanging Then m_ReentrancyManager.ExitBlock(MonitorType.SourceChanging)
         ' Raises PropertyChanged for every property that Reflection.FindProperties returns,
         ' since any of them may differ after a new source.
         RaisePropertyChanged()
