@@ -175,6 +175,7 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
 
         Get
             Dim CurrentCheck = Items.Where(Function(_Item) _Item.IsEditing).Any
+            Return CurrentCheck
 
         End Get
     End Property
