@@ -113,6 +113,7 @@ Public Class LogViewer
         If SelectedLog IsNot Nothing Then
             Dim log As Model.Log = LogSearchResult.GetResearchLog(SelectedLog.ID)
             Dim fmt As Runtime.Serialization.Formatters.Binary.BinaryFormatter = New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            fmt.Binder = New LogSerializationBinder()
             If Not log.SerializedContent Is Nothing Then
                 Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream(log.SerializedContent.ToArray)
                 Dim NewLogBaseExItem As Logging.LogBase = New Logging.Logs.TormevoUnhandledException()
@@ -223,6 +224,32 @@ End Class
 Public Class LogPropertyDisplay
     Public Property LogPropertyName As String
     Public Property LogPropertyValue As String
+End Class
+
+
+''' <summary>
+''' Lets a saved log's content bring back only the types a log holds: the Tormevo.Logging log
+''' classes and NavModules, exceptions, and the plain framework types an exception is saved with
+''' (its Data dictionary, primitives, strings, dates, arrays of these). Any other type is refused.
+''' </summary>
+Friend Class LogSerializationBinder
+    Inherits Runtime.Serialization.SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim logType As Type = Type.GetType(typeName & ", " & assemblyName, False)
+        If logType Is Nothing OrElse Not IsLogType(logType) Then
+            Throw New Runtime.Serialization.SerializationException("A saved log cannot hold the type " & typeName & ".")
+        End If
+        Return logType
+    End Function
+
+    Private Shared Function IsLogType(ByVal logType As Type) As Boolean
+        If logType.IsArray Then Return IsLogType(logType.GetElementType())
+        Return logType.IsPrimitive OrElse logType Is GetType(String) OrElse logType Is GetType(Decimal) OrElse logType Is GetType(DateTime) _
+            OrElse logType Is GetType(TimeSpan) OrElse logType Is GetType(Guid) OrElse logType Is GetType(Logging.NavModules) _
+            OrElse GetType(Logging.LogBase).IsAssignableFrom(logType) OrElse GetType(Exception).IsAssignableFrom(logType) _
+            OrElse (logType.Assembly Is GetType(Object).Assembly AndAlso logType.FullName.StartsWith("System.Collections.ListDictionaryInternal"))
+    End Function
 End Class
 
 
