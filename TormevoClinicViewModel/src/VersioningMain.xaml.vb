@@ -679,6 +679,7 @@ Partial Public Class VersioningMain
                         UpgradePrepStatus = "Failed"
                         VersioningMessageCollection.Add(m_SingleTab & "Copying Tormevo signature from state failed!" & vbNewLine & vbNewLine & ex.Message)
                         StopUpdater("Copy signature file from state failed!", eStopUpdaterPriority.Immediate)
+                        Exit Sub
                     End Try
 
                     certFile = Path.Combine(m_CurrentVerPath, certFile)
