@@ -31,8 +31,8 @@ Public Class EBTCardValidation
             view.AddValidationError(eventArgs.PropertyName, StringTable.EBTCardIssuance.ValidationErrorMessages.CardNumber, MessageType.Erratum)
         ElseIf NewCardNumber.Length <> SystemConfiguration.Current.EbtCardNumberLength Then
             view.AddValidationError(eventArgs.PropertyName, String.Format(StringTable.EBTCardIssuance.ValidationErrorMessages.InvalidCardLength, SystemConfiguration.Current.EbtCardNumberLength), MessageType.Erratum)
-        ElseIf Not NewCardNumber.StartsWith(CStr(SystemConfiguration.Current.FMEBTNumLength)) Then
-            view.AddValidationError(eventArgs.PropertyName, String.Format(StringTable.EBTCardIssuance.ValidationErrorMessages.InvalidCardPrefix, SystemConfiguration.Current.EbtCardIssuerIdentificationNumbers), MessageType.Erratum)
+        ElseIf Not NewCardNumber.StartsWith(SystemConfiguration.Current.FMEBTIssuerID) Then
+            view.AddValidationError(eventArgs.PropertyName, String.Format(StringTable.EBTCardIssuance.ValidationErrorMessages.InvalidCardPrefix, SystemConfiguration.Current.FMEBTIssuerID), MessageType.Erratum)
         ElseIf Not CardIssuance.IsValidLuhnCheckDigit(NewCardNumber) Then
             view.AddValidationError(eventArgs.PropertyName, StringTable.EBTCardIssuance.ValidationErrorMessages.InValidCardNumber, MessageType.Erratum)
         ElseIf CardIssuance.IsCardNumberAlreadyUsed(NewCardNumber, Lookup.CardTypeAssociation.EBT) Then
