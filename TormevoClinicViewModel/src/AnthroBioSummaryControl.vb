@@ -358,11 +358,13 @@ Public Class AnthroBioSummaryControl
             End If
 
             If (Not m_Individual.Application.GetChildHealthSummary Is Nothing) Then
-                ' Birth length and birth weight come from the child health summary, but
-                ' discharge weight is read from the anthro contact summary.
+                ' Birth length, birth weight and discharge weight come from the child health
+                ' summary. The discharge weight is optional, and without one it stays Nothing.
                 m_BirthLength = m_Individual.Application.GetChildHealthSummary.BirthLength.TotalLengthInInches.ToString()
                 m_BirthWeight = m_Individual.Application.GetChildHealthSummary.BirthWeight.Pounds.ToString()
-                m_DischargeWeight = m_Individual.Application.GetAnthroContactSummary.Weight.Pounds.ToString()
+                If Not m_Individual.Application.GetChildHealthSummary.HospitalDischargeWeight Is Nothing Then
+                    m_DischargeWeight = m_Individual.Application.GetChildHealthSummary.HospitalDischargeWeight.Pounds.ToString()
+                End If
             End If
 
 
