@@ -546,8 +546,8 @@ Public Class CarePlanDetailedVM
         tHeader.RowGroups(0).Rows.Add(New TableRow())
         tr = tHeader.RowGroups(0).Rows(1)
         tr.Cells.Add(New TableCell(New Paragraph(New Bold(New Run("Household Composition:")))))
-        Dim wicChildCount = m_Family.AllIndividuals.Where(Function(_ind) _ind.GetWICCategory = Model.WicCategory.NonNursingPostpartum).Count
-        Dim childCount = m_Family.AllIndividuals.Where(Function(_ind) _ind.GetWICCategory = Model.WicCategory.BreastfeedingPostpartum).Count
+        Dim wicChildCount = m_Family.AllIndividuals.Where(Function(_ind) _ind.GetWICCategory = Model.WicCategory.Infant).Count
+        Dim childCount = m_Family.AllIndividuals.Where(Function(_ind) _ind.GetWICCategory = Model.WicCategory.Child).Count
         childCount += wicChildCount
         Dim adultCount = m_Family.AllIndividuals.Count - childCount
         Dim adults As String
