@@ -2396,6 +2396,7 @@ Public Class CreateCustomerServiceIssue
 #End Region
 
                 End If
+                scope.Complete()
 
                 'Turns the page dirty flag off.
                 PageIsDirty = False
