@@ -62,6 +62,12 @@ Public Class CaseloadEligibilityDataset
     Private Property DeletedIDs As New List(Of Integer)
 
     ''' <summary>
+    ''' Holds the stored rows whose population or WIC category was edited in this session, by ID.
+    ''' Save passes them on with the data set, and later page loads show them as edited.
+    ''' </summary>
+    Private Property EditedDetails As New Dictionary(Of Integer, PotentialEligibleDetail)
+
+    ''' <summary>
     ''' Shared across all instances. It holds element-to-ID lookups built during validation and is
     ''' cleared after each conversion.
     ''' </summary>
@@ -618,10 +624,15 @@ Public Class CaseloadEligibilityDataset
                                                                                 FirstOrDefault
 
             For Each data As PotentialEligibleDetail In page
+                If EditedDetails.ContainsKey(data.ID) Then data = EditedDetails(data.ID)
                 Dim detail As New DataSetDetail(data, SelectedDataLevel.ID)
                 ' The handler is attached after the constructor has filled in the row, so loading
-                ' a page never marks the page dirty. Only later edits do.
+                ' a page never marks the page dirty. Only later edits do, and they are copied to
+                ' the stored row, which Save passes on.
                 AddHandler detail.PropertyChanged, Sub()
+                                                       data.Count = detail.UnitPopulation
+                                                       data.WICCategoryID = detail.WicCategoryID.GetValueOrDefault
+                                                       EditedDetails(data.ID) = data
                                                        PageIsDirty = True
                                                    End Sub
                 DataSetDetails.Add(detail)
@@ -786,10 +797,9 @@ Public Class CaseloadEligibilityDataset
             PotentialEligibleObject.TrackingDate = TrackingDate.Value
             PotentialEligibleObject.RepresentedYear = RepresentedYear
             PotentialEligibleObject.Description = Description
-            ' The detail list is cleared before saving. In this mode the rows were already stored
-            ' by the upload or by AddEligibilityData, and the only pending detail change passed on
-            ' is DeletedIDs.
-            PotentialEligibleObject.PotentialEligibleDetail = Nothing
+            ' In this mode the rows were already stored by the upload or by AddEligibilityData, so
+            ' only the pending detail changes are passed on: the edited rows and DeletedIDs.
+            PotentialEligibleObject.PotentialEligibleDetail = EditedDetails.Values.ToList
             PotentialEligibleObject.Save(DeletedIDs)
             PageIsDirty = False
             PostStatusMessage("Potential caseload eligibility data saved successfully.")
