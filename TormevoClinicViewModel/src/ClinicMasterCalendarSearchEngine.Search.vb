@@ -97,8 +97,9 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                 Case ClinicMasterCalendarSearchType.AppointmentAndNutritionEducationClass
 
                     ' This is built from the full requested range, and no branch of this view
-                    ' narrows it. The scheduled appointment and class searches here therefore
-                    ' always receive the whole range, including any days before today.
+                    ' narrows it. When the range starts before today and ends today or later,
+                    ' the scheduled searches use commonSearchCriteriaNuttritionEducationClass
+                    ' (today to the end date) instead, so they do not repeat the past loads.
                     Dim commonSearchCriteria As StandardClinicSearchCriteria = GetCommonClinicSearchCriteria(Me.CalendarSearchCriteria)
                     Dim aptArray As New List(Of Model.Appointment)
                     Dim pastAppointmentCriteria As New PastAppointmentSearchCriteria
@@ -134,10 +135,10 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         ' All four loads start together, and this call blocks until every one
                         ' has finished. The results are combined only after it returns.
                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                        aptArray = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteriaNuttritionEducationClass)
                                                                     End Sub,
                                                                     Sub()
-                                                                        commonResoult = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
+                                                                        commonResoult = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteriaNuttritionEducationClass)
                                                                     End Sub,
                                                                     Sub()
                                                                         'load past Nutrition education class before search 
