@@ -210,9 +210,10 @@ Partial Public Class ClinicMasterCalendarSearchEngine
 
                 Case ClinicMasterCalendarSearchType.AppointmentAndStaffEvent
 
-                    ' No branch of this view narrows this criteria, so the scheduled searches
-                    ' receive the full requested range. The today-forward staff load uses its
-                    ' own criteria instead.
+                    ' No branch of this view narrows this criteria. When the range starts
+                    ' before today and ends today or later, the scheduled searches use
+                    ' commonSearchCriteriaStaff (today to the end date) and the past loads
+                    ' their own criteria instead.
                     Dim commonSearchCriteria As StandardClinicSearchCriteria = GetCommonClinicSearchCriteria(Me.CalendarSearchCriteria)
                     Dim aptArray As New List(Of Model.Appointment)
                     Dim scheduledAppointments As New List(Of MasterCalendarDay)
@@ -249,16 +250,16 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         commonSearchCriteriaStaff.ClinicID = Me.CalendarSearchCriteria.Groups(0).ID
 
                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                        aptArray = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonSearchCriteriaStaff)
                                                                     End Sub,
                                                                     Sub()
-                                                                        staffEvents = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
+                                                                        staffEvents = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteriaStaff)
                                                                     End Sub,
                                                                     Sub()
                                                                         aptArray = LoadPastAppointments(pastAppointmentCriteria)
                                                                     End Sub,
                                                                     Sub()
-                                                                        commonResoult = AppointmentModule.StaffEventSearchWithAppointments(commonSearchCriteriaStaff)
+                                                                        commonResoult = AppointmentModule.StaffEventSearchWithAppointments(pastCommonSearchCriteriaStaff)
                                                                     End Sub})
 
                     ElseIf Me.CalendarSearchCriteria.StartDate < TormevoDate.Today.Date AndAlso Me.CalendarSearchCriteria.EndDate < TormevoDate.Today.Date Then
@@ -344,17 +345,19 @@ Partial Public Class ClinicMasterCalendarSearchEngine
                         commonNutritionEducationClassPast.EndDate = TormevoDate.AddDays(-1)
                         commonNutritionEducationClassPast.ClinicID = Me.CalendarSearchCriteria.Groups(0).ID
 
+                        ' Despite its name, this holds the current window, from today to the
+                        ' end date, which the scheduled searches below use.
                         commonAppointmentSearchCriteriaPast.StartDate = TormevoDate.Today.Date
                         commonAppointmentSearchCriteriaPast.EndDate = Me.CalendarSearchCriteria.EndDate
                         commonAppointmentSearchCriteriaPast.ClinicID = Me.CalendarSearchCriteria.Groups(0).ID
                         StartAsynchronousTasksAndWait(New Action() {Sub()
-                                                                        aptArray = AppointmentModule.ScheduledAppointmentSearch(commonSearchCriteria)
+                                                                        scheduledAppointments = AppointmentModule.GetDefaultAppointmentData(commonAppointmentSearchCriteriaPast)
                                                                     End Sub,
                                                                      Sub()
-                                                                         nutritionClassArray = AppointmentModule.ScheduledNutritionEducationClassSearch(commonSearchCriteria)
+                                                                         nutritionClassArray = AppointmentModule.ScheduledNutritionEducationClassSearch(commonAppointmentSearchCriteriaPast)
                                                                      End Sub,
                                                                      Sub()
-                                                                         staffEventArray = AppointmentModule.ScheduledStaffEventSearch(commonSearchCriteria)
+                                                                         staffEventArray = AppointmentModule.ScheduledStaffEventSearch(commonAppointmentSearchCriteriaPast)
                                                                      End Sub,
                                                                      Sub()
                                                                          'load past Nutrition education class before search 
