@@ -49,14 +49,13 @@ Public Class DietarySummaryControl
 
     Public Property SelectedDietaryContact As DietaryContactVM
         Set(value As DietaryContactVM)
-            ' The selection is always rebuilt from the contact passed to the constructor.
-            m_SelectedDietaryContactVM = New DietaryContactVM(m_DietaryContact)
-            ' Only a non-Nothing value rebuilds the practice list and raises notifications.
+            ' Only a non-Nothing value changes the selection, rebuilds the practice list and raises notifications.
             If Not value Is Nothing Then
+                m_SelectedDietaryContactVM = value
                 m_InapproriateNutrionPractices = Nothing
-                If m_DietaryContact.InappropriateNutritionPractices IsNot Nothing Then
+                If value.DietaryContact.InappropriateNutritionPractices IsNot Nothing Then
                     m_InapproriateNutrionPractices = New List(Of INP)
-                    For Each practice As Model.DietaryContactInappropriateNutritionPractice In m_DietaryContact.InappropriateNutritionPractices
+                    For Each practice As Model.DietaryContactInappropriateNutritionPractice In value.DietaryContact.InappropriateNutritionPractices
                         m_InapproriateNutrionPractices.Add(New INP(practice.InappropriateNutritionPractice.Name, practice.InappropriateNutritionPractice.ID, False))
                     Next
                 End If
