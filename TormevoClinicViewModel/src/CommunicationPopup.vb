@@ -514,7 +514,7 @@ Public Class CommunicationPopup
     Private Sub OnCancel(ByVal NavigateTo As Object)
 
         ShowPopup = False
-        RaiseEvent OKButtonPressed()
+        RaiseEvent CancelButtonPressed()
     End Sub
     ''' <summary>
     ''' Email is sent before printing; with printing chosen the popup stays open on the
