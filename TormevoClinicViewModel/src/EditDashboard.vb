@@ -216,6 +216,7 @@ Public Class EditDashboard
             For Each _DashboardGroup In m_DashboardGroups
                 If _DashboardGroup.DisplayOrder > DeletedGroupDisplayOrder Then
                     _DashboardGroup.NavDashboardGroup.DisplayOrder = _DashboardGroup.DisplayOrder - 1
+                    _DashboardGroup.PageIsDirty = True
                     _DashboardGroup.RaisePropertyChanged()
                 End If
             Next
