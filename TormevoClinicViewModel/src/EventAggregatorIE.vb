@@ -393,9 +393,12 @@ Public Class IssueIdentificationDocument
         End If
 
         ' A Nothing result from IssueIDCard is reported as no ID cards in inventory. At this
-        ' point the deactivation call has already run, and the on-screen lists are left as
-        ' they were.
+        ' point the deactivation call has already run, so the replaced card still moves from
+        ' the issued list to the deactivated list.
         If (m_CardIssuance Is Nothing) Then
+            CardIssuanceVMList.Remove(ReplaceIDCardVM.CardIssuanceVM)
+            CardDeactivationVMList.Add(New CardDeactivationVM(m_CardDeactivation))
+            RaisePropertyChanged("CardDeactivationVMList", "CardIssuanceVMList")
             ShowMessageBox("ID Cards are not availble in Inventory Product", "Note", MessageBoxButton.OK, MessageBoxImage.Information, AddressOf OnMessageBoxClosed, False)
         Else
 
