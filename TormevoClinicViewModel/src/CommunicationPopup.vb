@@ -305,6 +305,7 @@ Public Class CommunicationPopup
         ' This runs after the single-template selection, so it replaces whatever
         ' TemplateEmailOK that selection derived from PrintOnly.
         TemplateEmailOK = True
+        Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the staff member fills EmailAddress, EmailOK and DataDictionary through
         ' CheckContactInfo, so it comes after the template setup.
         WICStaffMember = Staff
@@ -319,6 +320,7 @@ Public Class CommunicationPopup
             SelectedTemplate = Templates(0)
         End If
         TemplateEmailOK = True
+        Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the family fills the address, EmailAddress, EmailOK and DataDictionary
         ' through CheckContactInfo.
         Me.Family = Family
