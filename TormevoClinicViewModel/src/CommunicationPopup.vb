@@ -305,6 +305,7 @@ Public Class CommunicationPopup
         ' This runs after the single-template selection, so it replaces whatever
         ' TemplateEmailOK that selection derived from PrintOnly.
         TemplateEmailOK = True
+        Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the staff member fills EmailAddress, EmailOK and DataDictionary through
         ' CheckContactInfo, so it comes after the template setup.
         WICStaffMember = Staff
@@ -319,6 +320,7 @@ Public Class CommunicationPopup
             SelectedTemplate = Templates(0)
         End If
         TemplateEmailOK = True
+        Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the family fills the address, EmailAddress, EmailOK and DataDictionary
         ' through CheckContactInfo.
         Me.Family = Family
@@ -514,7 +516,7 @@ Public Class CommunicationPopup
     Private Sub OnCancel(ByVal NavigateTo As Object)
 
         ShowPopup = False
-        RaiseEvent OKButtonPressed()
+        RaiseEvent CancelButtonPressed()
     End Sub
     ''' <summary>
     ''' Email is sent before printing; with printing chosen the popup stays open on the
