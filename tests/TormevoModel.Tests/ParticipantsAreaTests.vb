@@ -13,6 +13,11 @@ Public Class ParticipantsAreaTests
     End Sub
 
     <Fact>
+    Public Sub ReplacedIDCardKeepsItsDeactivationReason()
+        Assert.Equal(2002, m_Client.DeactivateIDCardFor("6019440000000025", FamilyID:=8003, ReasonID:=2002))
+    End Sub
+
+    <Fact>
     Public Sub SubmittedCarePlanStatementsAreListedForTheirFamilyOnly()
         Assert.Equal({"Eats well", "Needs iron"}, m_Client.SubmitStatements(8101, 8102, "Eats well", "Needs iron"))
     End Sub
@@ -175,6 +180,13 @@ Public Class ParticipantsAreaClient
         Return {CardIssuance.IsCardNumberAlreadyUsed(CardNumber, CardIssuance.IDCardTypeAssociationID),
                 CardIssuance.IsCardNumberAlreadyUsed(CardNumber, 1),
                 CardIssuance.IsCardNumberAlreadyUsed(CardNumber & "9", CardIssuance.IDCardTypeAssociationID)}
+    End Function
+
+    ''' <summary>Issues an ID card to the family and deactivates it for the reason, as the replace card popup does; returns the reason of the family's deactivation.</summary>
+    Public Function DeactivateIDCardFor(CardNumber As String, FamilyID As Integer, ReasonID As Integer) As Integer
+        Dim issued = New CardIssuance().IssueIDCard(CardNumber, FamilyID, 1, Nothing, False)
+        Dim deactivation As New CardDeactivation With {.FamilyID = FamilyID, .lkDeactivateReasonID = ReasonID}
+        Return deactivation.DeactivateIDCard(issued, False, Nothing).GetIDCardDeactivationsByFamily(FamilyID).Single().lkDeactivateReasonID
     End Function
 
     ''' <summary>Submits the texts for the family and one for another; returns the family's statements.</summary>

@@ -23,9 +23,9 @@ Namespace Tormevo.Model
             Return DataServicesFactory.GetCertificationDataService().GetCardDeactivations(Nothing, FosterIndividualID)
         End Function
 
-        ''' <summary>Deactivates the issued ID card (of the family, or of the foster child); returns the deactivation saved.</summary>
+        ''' <summary>Deactivates the issued ID card (of the family, or of the foster child) for this record's reason; returns the deactivation saved.</summary>
         Public Function DeactivateIDCard(CardIssuance As CardIssuance, IsFoster As Boolean, FosterIndividual As Individual) As CardDeactivation
-            Dim deactivation As New CardDeactivation With {.CardIssuance = CardIssuance, .FamilyID = CardIssuance.FamilyID, .CardHolderName = If(IsFoster AndAlso FosterIndividual IsNot Nothing, FosterIndividual.FullName, CardIssuance.CardHolderName)}
+            Dim deactivation As New CardDeactivation With {.CardIssuance = CardIssuance, .FamilyID = CardIssuance.FamilyID, .CardHolderName = If(IsFoster AndAlso FosterIndividual IsNot Nothing, FosterIndividual.FullName, CardIssuance.CardHolderName), .lkDeactivateReasonID = lkDeactivateReasonID}
             deactivation.ID = DataServicesFactory.GetCertificationDataService().SaveCardDeactivation(deactivation)
             Return deactivation
         End Function
