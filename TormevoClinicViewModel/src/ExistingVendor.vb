@@ -200,10 +200,10 @@ Public Class ExistingVendor
             _VendorVM.StateTaxID = _vendorModel.StateTaxId
             _VendorVM.FoodPermitNumber = _vendorModel.FoodPermitNumber
             _VendorVM.SNAPID = _vendorModel.VendorSNAPId
-            ' Each address view model is built with AddressType.Physical and False, as in the
-            ' line below.
+            ' Each address view model is built from its own address, with its own type and False,
+            ' as in the lines below.
             _VendorVM.PhysicalAddressVM = New AddressControlVM(_vendorModel.CurrentPhysicalAddress, AddressType.Physical, False)
-            _VendorVM.MailingAddress = New AddressControlVM(_vendorModel.CurrentPhysicalAddress, AddressType.Physical, False)
+            _VendorVM.MailingAddress = New AddressControlVM(_vendorModel.MailingAddress, AddressType.Mailing, False)
             _VendorVM.SelectedLocalAgency = _vendorModel.LocalAgency
             _VendorVM.VendorAuthorization = _vendorModel.CurrentVendorAuthorization
             ' A retailer with no WIC record gets an empty ID rather than null.
