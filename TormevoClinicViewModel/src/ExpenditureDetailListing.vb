@@ -136,6 +136,8 @@ Public Class ExpenditureDetailListing
     Private m_LevelSelector As ProgramLevel
     Private m_ShowPopup As Boolean
     Private m_Transactions As List(Of Tormevo.Model.StateAccountingTransaction) = New List(Of StateAccountingTransaction)
+    ' The transactions the last search listed; Nothing until a search has run.
+    Private m_ShownTransactions As List(Of StateAccountingTransaction)
     Private m_ExpenditureItems As ThreadSafeObservableCollection(Of ExpenditurelistingHelperClass)
     Private m_Level1Header As String
     Private m_Level2Header As String
@@ -170,6 +172,7 @@ Public Class ExpenditureDetailListing
 
             ' ok turn the list into expenditureitem
             Dim expenditureItemlist = New ThreadSafeObservableCollection(Of ExpenditurelistingHelperClass)
+            m_ShownTransactions = filteredList
 
             For Each _transaction In filteredList
                 Dim item = New ExpenditurelistingHelperClass(_transaction, False)
@@ -191,10 +194,10 @@ Public Class ExpenditureDetailListing
     End Sub
     Private Sub OnDisplayLevelsClicked(param As Object)
         If m_Transactions IsNot Nothing Then
-            ' This rebuilds from every loaded transaction, not the filtered list, so any level
-            ' filter is dropped from the items. TotalTransactionAmount is not recalculated.
+            ' This rebuilds from the transactions last listed (every loaded transaction before
+            ' any search), so a level filter is kept and TotalTransactionAmount still fits.
             ExpenditureItems.Clear()
-            For Each _transaction In m_Transactions
+            For Each _transaction In If(m_ShownTransactions, m_Transactions)
                 Dim item As New ExpenditurelistingHelperClass(_transaction, m_LevelSelector.DisplayLevelsCode)
                 ExpenditureItems.Add(item)
             Next
