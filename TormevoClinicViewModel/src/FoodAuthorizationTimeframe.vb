@@ -368,14 +368,16 @@ Public Class FoodAuthorizationTimeframe
                 If Me.AuthorizationStartDate = Date.MinValue Then
                     AddValidationError(propertyName, "Start Date is required", MessageType.Erratum)
                 Else
-                    ' The check against earlier end dates runs only when no end date is set. For
-                    ' example, if the latest end is the 30th, a start on the 30th fails and a
-                    ' start on the 31st passes.
+                    ' The check against earlier end dates runs for a new authorization, and for an
+                    ' edited one with no end date (one with an end date may itself hold the latest
+                    ' end). For example, if the latest end is the 30th, a start on the 30th fails
+                    ' and a start on the 31st passes.
                     If AuthorizationEndDate IsNot Nothing Then
                         If AuthorizationEndDate < AuthorizationStartDate Then
                             AddValidationError(propertyName, "End Date cannot be before the Start Date", MessageType.Erratum)
                         End If
-                    ElseIf m_MaximumEndDateAlreadyDefined.HasValue AndAlso AuthorizationStartDate <= m_MaximumEndDateAlreadyDefined.Value Then
+                    End If
+                    If (AuthorizationEndDate Is Nothing OrElse m_AuthorizationID = 0) AndAlso m_MaximumEndDateAlreadyDefined.HasValue AndAlso AuthorizationStartDate <= m_MaximumEndDateAlreadyDefined.Value Then
                         'If the start date can change and there is already an end date defined for this subcategory, 
                         '  the start date has to be greater than the currently defined end date.
                         AddValidationError(propertyName, "Start Date cannot be less than or equal to " & m_MaximumEndDateAlreadyDefined.Value.ToShortDateString & _
