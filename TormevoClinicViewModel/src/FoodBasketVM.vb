@@ -197,9 +197,10 @@ Public Class FoodBasketVM
 
         Select Case propertyName
             Case "Name"
-                ' Name is required and must be unique, ignoring case, among baskets whose
+                ' Name is required and must be unique, ignoring case, among other baskets whose
                 ' EndDate is empty or today or later. For example, "Bread" clashes with
-                ' "bread" ending tomorrow, but not with one that ended yesterday.
+                ' "bread" ending tomorrow, but not with one that ended yesterday. A saved
+                ' basket is not compared with its own stored record.
                 If Name Is Nothing OrElse String.IsNullOrWhiteSpace(Name) Then
                     AddValidationError(propertyName, StringTable.VendorFoodBasketManagement.ValidationErrorMessages.Name, MessageType.Erratum)
                 Else
@@ -208,7 +209,7 @@ Public Class FoodBasketVM
                         Dim FoodBasketData As List(Of Tormevo.Model.FoodBasket) = Model.DataServicesFactory.GetVendorDataservice().GetAllFoodBaskets()
                         For Each _Item As Tormevo.Model.FoodBasket In FoodBasketData
                             If (Not _Item.EndDate.HasValue OrElse _Item.EndDate.HasValue AndAlso _Item.EndDate.Value >= Date.Today.Date) Then
-                                If Name.ToLower.Equals(_Item.Name.ToLower) Then
+                                If _Item.ID <> ID AndAlso Name.ToLower.Equals(_Item.Name.ToLower) Then
                                     AddValidationError(propertyName, StringTable.VendorFoodBasketManagement.ValidationErrorMessages.NameExists, MessageType.Erratum)
                                     Exit For
                                 End If
