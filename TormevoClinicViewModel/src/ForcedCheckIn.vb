@@ -261,7 +261,7 @@ Public Class ForcedCheckInClinicGridItem
 
     Public Sub New(ByVal checkout As Model.Checkout)
 
-        Me._checkedOutBy = checkout.CheckInByAppUserID.ToString
+        Me._checkedOutBy = checkout.CreatedByAppUserID.ToString
         Me._checkedOutDate = checkout.CheckOutDate.ToString
         Me._machineName = checkout.MachineName
 
