@@ -246,9 +246,9 @@ Public Class GenerateFNS798
             Dim month As ParticipationMonth = YearMonths.Where(Function(_Item) _Item.ID = m_recentlyClosedMonth.ParticipationMonthID).SingleOrDefault
             If month IsNot Nothing Then
                 SelectedYearMonth = month
+                Dim fnsReports As List(Of FNS798Report) = FNS798Report.GetFNS798ReportByParticipationMonthID(SelectedYearMonth.ID)
+                CreateHelpers(fnsReports)
             End If
-            Dim fnsReports As List(Of FNS798Report) = FNS798Report.GetFNS798ReportByParticipationMonthID(SelectedYearMonth.ID)
-            CreateHelpers(fnsReports)
         Else
             PostStatusMessage(StringTable.Finance.Generate798Report.InformationalMessages.NoClosedMonth)
         End If
