@@ -208,7 +208,7 @@ Public Class HighRiskRemoval
             .ExpirationDate = Model.TormevoDateTime.Now
             .RemovalComment = m_Comments
             .LastModifiedDate = Model.TormevoDateTime.Now
-            .LastModifiedByAppUserID = .CreatedByAppUserID
+            .LastModifiedByAppUserID = Model.AppUser.LoggedInUser.ID
         End With
         With Model.VendorHighRisk.InsertOrUpdateHighRisk(CurrentHighRisk)
         End With
