@@ -134,13 +134,14 @@ Partial Public Class IndividualDetailedCarePlanVM
                 p.FontSize = 12
                 p.TextAlignment = TextAlignment.Left
                 p.TextDecorations = TextDecorations.Underline
-                p.Inlines.Add(New Bold(New Run("Breastfeeding Complications/ICD Codes:")))
+                p.Inlines.Add(New Bold(New Run("Pregnancy Induced Medical Conditions/ICD Codes:")))
                 tr.Cells.Add(New TableCell(p))
                 t2.RowGroups(0).Rows.Add(New TableRow)
 
                 tr = t2.RowGroups(0).Rows(1)
-                ' This branch uses the same layout as the pregnant branch; only the second
-                ' heading text differs.
+                ' This branch uses the same layout and headings as the pregnant branch: the
+                ' pregnancy record holds no breastfeeding complications, which the breastfeeding
+                ' history section lists.
                 Dim l_womans = New ObservableCollection(Of WomanMedicalHealthCondition)(m_WomanPregnancy.WomanMedicalHealthConditions)
                 If l_womans.Count > 0 Then
                     For Each w As WomanMedicalHealthCondition In l_womans
