@@ -498,6 +498,11 @@ Public Class ManageGrant
             If Title Is Nothing OrElse Title.Trim().Equals(String.Empty) Then
                 AddValidationError(PropertyName, StringTable.Finance.Grant.ValidationErrorMessages.GrantTitleRequired, MessageType.Erratum)
             End If
+        ElseIf String.Equals(PropertyName, "ReferenceNumber") Then
+            ' Required only while the current award document is not an estimate.
+            If Not IsEstimate() AndAlso (ReferenceNumber Is Nothing OrElse ReferenceNumber.Trim().Equals(String.Empty)) Then
+                AddValidationError(PropertyName, StringTable.Finance.Grant.ValidationErrorMessages.GrantReferenceNumberRequired, MessageType.Erratum)
+            End If
         End If
 
         RaisePropertyChanged(PropertyName)
