@@ -104,7 +104,9 @@ Public Class ManageNutritionAssessmentQuestions
             Return m_SelectedNutritionAssessmentQuestionDetail
         End Get
         Set(ByVal value As UpcNutritionAssessmentQuestion)
-            m_SelectedNutritionAssessmentQuestionDetail = value
+            ' While NeedsUpdate is set, the question being edited stays selected, so Update writes
+            ' the pending edits back to it and not to a row picked meanwhile.
+            If Not NeedsUpdate Then m_SelectedNutritionAssessmentQuestionDetail = value
             ' A Nothing selection only notifies; the edit fields keep their values.
             If value IsNot Nothing Then OnSelectedNutritionAssessmentQuestionDetailChanged(value)
             RaisePropertyChanged("SelectedNutritionAssessmentQuestionDetail")
