@@ -771,7 +771,7 @@ Public Class MonitoringFunctionalAreas : Inherits ViewModelBase : Implements ISa
 
     Public ReadOnly Property DeleteFunctionalAreaCommand() As System.Windows.Input.ICommand
         Get
-            Return New RelayCommand(AddressOf OnDeleteFunctionalArea, Function(param) SecurityManager.HasUpdateAccess(Privilege.Cards, True))
+            Return New RelayCommand(AddressOf OnDeleteFunctionalArea, Function(param) SecurityManager.HasUpdateAccess(Privilege.Cards, True) AndAlso SelectedFunctionalArea IsNot Nothing)
         End Get
     End Property
 
