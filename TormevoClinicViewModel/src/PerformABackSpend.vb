@@ -516,6 +516,8 @@ Public Class PerformABackSpend
                 StateAccountingYearEndConversion.UpdateStateAccYearEndConversion(m_StateAccYearEndConversion)
 
             End If
+            ' The saved record is reloaded, so a second save updates it instead of inserting again.
+            m_StateAccYearEndConversion = StateAccountingYearEndConversion.GetYearEndConversionforBackSpend(FundSelector.SelectedFiscalYear, FundSelector.SelectedFundID)
             ' This refreshes the remaining amount after the save.
             RemainingObligationAmount = ObligationAmount - TotalSpendBackAmount
             Me.PostStatusMessage(String.Format(StringTable.Finance.SpendForwardAndBackSpendMessages.InformationalMessages.BackSpendSaveSuccess, FundSelector.SelectedFiscalYear.Description), StatusMessageTypeEnum.Informational)
