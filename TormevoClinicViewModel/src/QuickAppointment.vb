@@ -24,8 +24,7 @@ Public Class QuickAppointment
     Public Sub New(ByVal AppointmentModelObj As Appointment)
         m_Appointment = AppointmentModelObj
 
-        ' Set only here. Neither the Appointment setter nor SelectedIndividual recalculates it,
-        ' although SelectedIndividual raises a change for it.
+        ' Set here and again by SelectedIndividual. The Appointment setter does not recalculate it.
         m_IsIndividualSelectionRequired = m_Appointment IsNot Nothing AndAlso m_Appointment.IndividualID = 0
 
         ' An IndividualID of 0 means no client yet, so the family is read only when one is
@@ -92,6 +91,8 @@ Public Class QuickAppointment
             ' m_Category makes WICCategoryName recompute for the new client.
             m_Appointment.Individual = m_SelectedIndividual
             m_Category = Nothing
+            m_FamilyWICID = If(m_SelectedIndividual Is Nothing, Nothing, m_SelectedIndividual.Family.WicId)
+            m_IsIndividualSelectionRequired = m_SelectedIndividual Is Nothing
 
             Me.RaisePropertyChanged("SelectedIndividual", "IndividualName", "WICCategoryName", "WICStatusString", "FamilyWICID", "IsIndividualSelectionRequired")
         End Set
