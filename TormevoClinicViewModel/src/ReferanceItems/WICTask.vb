@@ -59,8 +59,8 @@ Public Class WICTask
 
     Public ReadOnly Property TaskedAppUserID() As Integer
         Get
-            ' Uses AppUserID when it has a value, otherwise Staff.
-            Return If(AppUserID, Staff)
+            ' Uses AppUserID when it has a value, otherwise Staff, and 0 when neither has one.
+            Return If(AppUserID, If(Staff, 0))
         End Get
     End Property
 
