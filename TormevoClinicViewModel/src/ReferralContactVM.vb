@@ -496,7 +496,7 @@ Public Class ReferralContactVM
     Dim m_AddIndividuals As ShowIndividualsList
     Public Property AddIndividuals As ShowIndividualsList
         Get
-            If m_AddIndividuals Is Nothing Then
+            If m_AddIndividualsToList Is Nothing Then
                 m_AddIndividualsToList = New ObservableCollection(Of AddIndividualsToList)
                 AddHandler m_AddIndividualsToList.CollectionChanged, AddressOf OnAddIndividualsToListChanged
 
