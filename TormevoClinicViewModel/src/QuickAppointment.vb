@@ -91,7 +91,7 @@ Public Class QuickAppointment
             ' m_Category makes WICCategoryName recompute for the new client.
             m_Appointment.Individual = m_SelectedIndividual
             m_Category = Nothing
-            m_FamilyWICID = If(m_SelectedIndividual Is Nothing, Nothing, m_SelectedIndividual.Family.WicId)
+            m_FamilyWICID = m_SelectedIndividual?.Family.WicId
             m_IsIndividualSelectionRequired = m_SelectedIndividual Is Nothing
 
             Me.RaisePropertyChanged("SelectedIndividual", "IndividualName", "WICCategoryName", "WICStatusString", "FamilyWICID", "IsIndividualSelectionRequired")
