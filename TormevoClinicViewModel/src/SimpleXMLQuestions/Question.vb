@@ -109,9 +109,9 @@ Namespace SimpleXMLQuestions
 
                 If TypeOf _Question Is BooleanQuestion Then
                     Dim BoolAnswer As New XElement("Answer")
-                    ' An unanswered yes/no question (Nothing) is written as "0", so after a save
-                    ' and reload it comes back as No rather than unanswered.
-                    BoolAnswer.SetAttributeValue("Value", If(CType(_Question, BooleanQuestion).Answer.GetValueOrDefault() = True, "1", "0"))
+                    ' An unanswered yes/no question (Nothing) is written as an empty Value, so after
+                    ' a save and reload it comes back unanswered rather than No.
+                    BoolAnswer.SetAttributeValue("Value", If(CType(_Question, BooleanQuestion).Answer.HasValue, If(CType(_Question, BooleanQuestion).Answer.Value, "1", "0"), ""))
                     _QuestionXml.Add(BoolAnswer)
                 ElseIf TypeOf _Question Is TextQuestion Then
                     Dim TextAnswer As New XElement("Answer")
