@@ -292,10 +292,10 @@ Public Class VendorBankInformation
 
             If .ID = 0 Then
                 .CreatedDate = Model.TormevoDateTime.Now
-                .CreatedByAppUserID = Model.AppUser.LoggedInUser.CreatedByAppUserID
+                .CreatedByAppUserID = Model.AppUser.LoggedInUser.ID
             End If
             .LastModifiedDate = Model.TormevoDateTime.Now
-            .LastModifiedByAppUserID = Model.AppUser.LoggedInUser.CreatedByAppUserID
+            .LastModifiedByAppUserID = Model.AppUser.LoggedInUser.ID
         End With
         Return m_VendorBankInfo.InsertOrUpdateVendorBankInfo()
 
