@@ -1046,6 +1046,15 @@ Partial Public Class VersioningMain
         End Try
 
         Try
+            CurrentTaskProgressLabel = "Restoring disconnected Tormevo files..."
+            CurrentTaskProgress = 0
+            m_VersioningMessageCollection.Add(m_SingleTab & "Restoring disconnected Tormevo files...")
+            CopyFolderTree(m_CreateBackupVersionPath, c_TormevoLocalHubPath, 100)
+        Catch ex As Exception
+            m_VersioningMessageCollection.Add(m_SingleTab & "Restoring disconnected Tormevo files failed!")
+        End Try
+
+        Try
             m_VersioningMessageCollection.Add(m_SingleTab & "Cleaning up temporary files...")
             Me.CleanupTmpFolders(m_CreateBackupVersionPath, 50)
         Catch ex As Exception
@@ -1055,15 +1064,6 @@ Partial Public Class VersioningMain
 
         Me.RollbackDatabase()
 
-
-        Try
-            CurrentTaskProgressLabel = "Restoring disconnected Tormevo files..."
-            CurrentTaskProgress = 0
-            m_VersioningMessageCollection.Add(m_SingleTab & "Restoring disconnected Tormevo files...")
-            CopyFolderTree(m_CreateBackupVersionPath, c_TormevoLocalHubPath, 100)
-        Catch ex As Exception
-            m_VersioningMessageCollection.Add(m_SingleTab & "Restoring disconnected Tormevo files failed!")
-        End Try
 
         'Start IIs Services
         Try
@@ -1091,15 +1091,7 @@ Partial Public Class VersioningMain
             m_VersioningMessageCollection.Add(m_SingleTab & "Failed to clean up temporary files!" & vbNewLine & vbNewLine & ex.Message)
         End Try
 
-        Try
-            m_VersioningMessageCollection.Add(m_SingleTab & "Cleaning up temporary files...")
-            Me.CleanupTmpFolders(m_CreateBackupVersionPath, 50)
-        Catch ex As Exception
-            m_VersioningMessageCollection.Add(m_SingleTab & "Failed to clean up temporary files!" & vbNewLine & vbNewLine & ex.Message)
-        End Try
-        m_VersioningMessageCollection.Add(m_SingleTab & "Clean up of temporary files complete.")
-
-        'Restoring deleted files to solution from path deleted
+        'Restoring deleted files to solution from the backup path, before it is deleted
         Try
             CurrentTaskProgressLabel = "Restoring disconnected Tormevo files..."
             CurrentTaskProgress = 0
@@ -1108,6 +1100,14 @@ Partial Public Class VersioningMain
         Catch ex As Exception
             m_VersioningMessageCollection.Add(m_SingleTab & "Restoring disconnected Tormevo files failed!")
         End Try
+
+        Try
+            m_VersioningMessageCollection.Add(m_SingleTab & "Cleaning up temporary files...")
+            Me.CleanupTmpFolders(m_CreateBackupVersionPath, 50)
+        Catch ex As Exception
+            m_VersioningMessageCollection.Add(m_SingleTab & "Failed to clean up temporary files!" & vbNewLine & vbNewLine & ex.Message)
+        End Try
+        m_VersioningMessageCollection.Add(m_SingleTab & "Clean up of temporary files complete.")
 
         'Start IIs Services
         Try
