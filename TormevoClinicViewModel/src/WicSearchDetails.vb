@@ -200,15 +200,14 @@ Public Class WicSearchDetails
                         Dim _dupls As List(Of DuplicateIndividualLink) = DuplicateIndividualLink.GetDuplicateIndividualLinksByIndividualID(IndividualID, True)
                         If _dupls IsNot Nothing AndAlso _dupls.Count > 0 Then
                             m_ShowDuplicateIndividuals = True
-                            ' A name is added only for links whose DuplicateIndividual had to be
-                            ' fetched here. If every link was already loaded, DuplicateIndividuals
-                            ' stays Nothing while ShowDuplicateIndividuals is True.
+                            ' A link whose DuplicateIndividual is not loaded has it fetched here;
+                            ' every link then adds its name.
                             _dupls.ForEach(Sub(x)
                                                If x.DuplicateIndividual Is Nothing Then
                                                    x.DuplicateIndividual = DuplicateIndividualLink.GetIndividualByID(x.DuplicateIndividualID)
-                                                   If m_DuplicateIndividualNames Is Nothing Then m_DuplicateIndividualNames = New List(Of String)
-                                                   m_DuplicateIndividualNames.Add(x.DuplicateIndividual.FullName)
                                                End If
+                                               If m_DuplicateIndividualNames Is Nothing Then m_DuplicateIndividualNames = New List(Of String)
+                                               m_DuplicateIndividualNames.Add(x.DuplicateIndividual.FullName)
                                            End Sub)
                         End If
                     End If
