@@ -1045,6 +1045,9 @@ Partial Public Class VersioningMain
             m_VersioningMessageCollection.Add(m_SingleTab & "Failed to clean up temporary files!" & vbNewLine & vbNewLine & ex.Message)
         End Try
 
+        Me.RollbackDatabase()
+
+
         Try
             CurrentTaskProgressLabel = "Restoring disconnected Tormevo files..."
             CurrentTaskProgress = 0
@@ -1061,9 +1064,6 @@ Partial Public Class VersioningMain
             m_VersioningMessageCollection.Add(m_SingleTab & "Failed to clean up temporary files!" & vbNewLine & vbNewLine & ex.Message)
         End Try
         m_VersioningMessageCollection.Add(m_SingleTab & "Clean up of temporary files complete.")
-
-        Me.RollbackDatabase()
-
 
         'Start IIs Services
         Try
