@@ -273,7 +273,7 @@ Public Class ConvertableCompositeCollectionSummary(Of T)
     End Sub
 
     Public Function Remove(item As T) As Boolean Implements ICollection(Of T).Remove
-        If ToList.Remove(item) Then
+        If m_CompositeSource.Any(Function(_Collection) _Collection.Remove(item)) Then
             RaiseCollectionAndCountChanged()
             Return True
         Else
@@ -282,7 +282,7 @@ Public Class ConvertableCompositeCollectionSummary(Of T)
     End Function
 
     Public Sub RemoveAt(index As Integer) Implements IList(Of T).RemoveAt
-        AsEnumerable.ToList.RemoveAt(index)
+        Remove(Item(index))
     End Sub
 
     Public Sub CopyTo(array() As T, arrayIndex As Integer) Implements ICollection(Of T).CopyTo
