@@ -355,14 +355,14 @@ Public Class ConvertableCompositCollection(Of T)
   End Function
 
   Public Function Remove(item As T) As Boolean Implements ICollection(Of T).Remove
-    If Not Me.ToList.Remove(item) Then Return False
+    If Not m_CompositeSource.Any(Function(Container) Container.Remove(item)) Then Return False
 
     RaiseCollectionAndCountChanged()
     Return True
   End Function
 
   Public Sub RemoveAt(index As Integer) Implements IList(Of T).RemoveAt
-    AsEnumerable.ToList.RemoveAt(index)
+    Remove(Item(index))
   End Sub
 
   Public Sub Clear() Implements ICollection(Of T).Clear
