@@ -441,7 +441,7 @@ Public Class WomanAnthropometricContactVM
     Public Property HeightSmallValue() As Decimal?
         Get
 
-            If (Me.Height.Length > 0) Then
+            If (Not Me.Height Is Nothing) AndAlso (Me.Height.Length > 0) Then
 
                 If (Me.IsMeasurementStandard) Then
                     If (Me.Height.TotalInches = 0) Then
@@ -619,7 +619,7 @@ Public Class WomanAnthropometricContactVM
 
         Get
 
-            If (Me.Weight.TotalWeightInGrams > 0) Then
+            If (Not Me.Weight Is Nothing) AndAlso (Me.Weight.TotalWeightInGrams > 0) Then
 
                 If (IsMeasurementStandard) Then
                     If (Me.Weight.Ounces = 0) Then
@@ -680,7 +680,7 @@ Public Class WomanAnthropometricContactVM
 
         Get
 
-            If (Me.Weight.TotalWeightInGrams > 0) Then
+            If (Not Me.Weight Is Nothing) AndAlso (Me.Weight.TotalWeightInGrams > 0) Then
 
                 If (IsMeasurementStandard) Then
                     If (Me.Weight.Pounds = 0) Then
@@ -749,7 +749,7 @@ Public Class WomanAnthropometricContactVM
 
             ' Outside standard units, or with no weight, the zero-fraction entry is returned,
             ' so the ounce-fraction picker shows zero rather than blank.
-            If (Me.Weight.TotalWeightInGrams > 0) Then
+            If (Not Me.Weight Is Nothing) AndAlso (Me.Weight.TotalWeightInGrams > 0) Then
 
                 If (IsMeasurementStandard) Then
 
@@ -1690,10 +1690,10 @@ Public Class WomanAnthropometricContactVM
         ' Re-assigning zero runs the setters, which rebuild the value and call Validate. A
         ' blank height or weight therefore shows its required error before saving, unless a
         ' deferral reason is set.
-        If (m_WomanAnthropometricContact.Weight.TotalWeightInGrams = 0) Then
+        If (Not m_WomanAnthropometricContact.Weight Is Nothing) AndAlso (m_WomanAnthropometricContact.Weight.TotalWeightInGrams = 0) Then
             WeightSmallValue = 0
         End If
-        If (m_WomanAnthropometricContact.Height.Length = 0) Then
+        If (Not m_WomanAnthropometricContact.Height Is Nothing) AndAlso (m_WomanAnthropometricContact.Height.Length = 0) Then
             HeightSmallValue = 0
         End If
     End Sub
