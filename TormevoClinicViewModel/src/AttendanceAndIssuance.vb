@@ -1231,6 +1231,13 @@ Public Class AttendanceAndIssuance
         End Get
         Set(ByVal Value As Boolean)
             Me.m_ShowPopup = Value
+            ' A closed popup is not opened again (the calendar builds a new view model each time),
+            ' so the type-level handlers added in the constructor are removed here.
+            If Not Value Then
+                RemoveHandler PrepareFamilyFoodInstruments.ExpandedRowChanged, AddressOf OnExpandedRowChanged
+                RemoveHandler PrepareFamilyFoodInstruments.OnIssueSelectionChanged, AddressOf OnIssueSelectionChanged
+                RemoveHandler PrepareFamilyFoodInstruments.OnAttendeeSelectionChanged, AddressOf OnAttendeeSelectionChanged
+            End If
             RaisePropertyChanged("ShowPopup")
         End Set
     End Property
