@@ -1689,11 +1689,12 @@ Public Class WomanAnthropometricContactVM
         End If
         ' Re-assigning zero runs the setters, which rebuild the value and call Validate. A
         ' blank height or weight therefore shows its required error before saving, unless a
-        ' deferral reason is set.
-        If (Not m_WomanAnthropometricContact.Weight Is Nothing) AndAlso (m_WomanAnthropometricContact.Weight.TotalWeightInGrams = 0) Then
+        ' deferral reason is set. An empty (Nothing) value counts as blank only without a reason,
+        ' so a deferred contact stays empty.
+        If If(m_WomanAnthropometricContact.Weight Is Nothing, HeightWeightDeferredReason Is Nothing, m_WomanAnthropometricContact.Weight.TotalWeightInGrams = 0) Then
             WeightSmallValue = 0
         End If
-        If (Not m_WomanAnthropometricContact.Height Is Nothing) AndAlso (m_WomanAnthropometricContact.Height.Length = 0) Then
+        If If(m_WomanAnthropometricContact.Height Is Nothing, HeightWeightDeferredReason Is Nothing, m_WomanAnthropometricContact.Height.Length = 0) Then
             HeightSmallValue = 0
         End If
     End Sub
