@@ -417,6 +417,7 @@ Public Class AddEditViewOutreachOrganization
 
                 Catch
                     PostStatusMessage(StringTable.OutreachOrganization.InformationMessages.SaveFail)
+                    Exit Sub
                 End Try
 
                 'Check if any of the Oulreachorganization site is there
@@ -481,6 +482,7 @@ Public Class AddEditViewOutreachOrganization
                             End If
                         Catch
                             PostStatusMessage(StringTable.OutreachOrganizationSite.InformationMessages.SaveFail)
+                            Exit Sub
                         End Try
                     Next
 
