@@ -273,8 +273,9 @@ Public Class BatchFileProcessConfig
     ''' <summary>
     ''' Chooses the saved connection by batch group. Groups not listed here use FileShareInput.
     ''' </summary>
-    Public Sub New(ByVal batchGroup As Model.Lookup.BatchGroups)
+    Public Sub New(ByVal batchGroup As Model.Lookup.BatchGroups, Optional ByVal supplierID As Integer = 0)
         IsTestButtonVisible = False
+        FormulaSupplierID = supplierID
 
         Select Case batchGroup
             Case Model.Lookup.BatchGroups.EMRBilling, Model.Lookup.BatchGroups.ENMBilling, Model.Lookup.BatchGroups.ENMForms,
