@@ -156,8 +156,8 @@ Public Class CalendarCriteriaBase
         End Get
         Set(ByVal value As Date)
             If Me.AllDay Then
-                ' when we set this value when AllDay is True, we do nothing
-                Me.m_StartDate.DayAtMidnight()
+                ' when we set this value when AllDay is True, we set it to midnight
+                Me.m_StartDate = Me.m_StartDate.DayAtMidnight()
             Else
                 Me.m_StartDate = Me.m_StartDate.DayAtMidnight.Add(value.TimeOfDay)
             End If
