@@ -3199,9 +3199,9 @@ Public Class CreateCustomerServiceIssue
         If Not m_IncidentDate.HasValue Then
             AddValidationError("IncidentDate", StringTable.CustomerServiceIssue.ValidationErrorMessages.IncidentDate, MessageType.Erratum)
         Else
-            ' This compares only the date fields. The creation date must be present here, or
-            ' .Value throws.
-            If m_IncidentDate.Value > m_IssueCreationDate.Value Then
+            ' This compares only the date fields, and only when a creation date is set; a
+            ' missing one is reported above.
+            If m_IssueCreationDate.HasValue AndAlso m_IncidentDate.Value > m_IssueCreationDate.Value Then
                 AddValidationError("IncidentDate", StringTable.CustomerServiceIssue.ValidationErrorMessages.IncidentDateExceed, MessageType.Erratum)
             End If
         End If
