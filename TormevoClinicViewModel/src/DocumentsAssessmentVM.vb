@@ -164,14 +164,10 @@ Public Class DocumentsAssessment
                     Vm.MissingDocuments = String.Empty
                     Vm.MissingDocuments += StringTable.DocumentAssessment.InformationalMessages.BloodworkDue
                     Vm.DueDate = itemDetail.DueDate
-                    ' NoOfDays is recomputed only for a future due date. A past or today's
-                    ' bloodwork date keeps the constructor's count, or Nothing if the
-                    ' certification had no temporary end date.
-                    If Vm.DueDate > TormevoDate.Today Then
-                        ' DateDiff counts day boundaries, e.g. today the 10th and due the 15th
-                        ' gives 5.
-                        Vm.NoOfDays = CInt(DateDiff(DateInterval.Day, TormevoDate.Today.Date, Vm.DueDate))
-                    End If
+                    ' NoOfDays follows the bloodwork due date, negative once it has passed.
+                    ' DateDiff counts day boundaries, e.g. today the 10th and due the 15th
+                    ' gives 5.
+                    Vm.NoOfDays = CInt(DateDiff(DateInterval.Day, TormevoDate.Today.Date, Vm.DueDate))
                 End If
             Next
 
