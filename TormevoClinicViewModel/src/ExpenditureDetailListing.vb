@@ -151,11 +151,11 @@ Public Class ExpenditureDetailListing
 
     End Sub
     Private Sub OnThreadedSearch(obj As Object)
-        ' Zero means no selection at a level. Without a level 1 choice, the items and total are
-        ' left as they were. Each deeper level narrows the previous result, and transactions with
+        ' Zero means no selection at a level. Without a level 1 choice, every loaded transaction is
+        ' listed. Each deeper level narrows the previous result, and transactions with
         ' no ID at that level are dropped.
-        If m_LevelSelector.SelectedLevel1ID <> 0 Then
-            Dim filteredItems = From e In m_Transactions Where e.Levelinfo.Level1ID.HasValue AndAlso e.Levelinfo.Level1ID.Value = m_LevelSelector.SelectedLevel1ID
+        If m_Transactions IsNot Nothing Then
+            Dim filteredItems = From e In m_Transactions Where m_LevelSelector.SelectedLevel1ID = 0 OrElse (e.Levelinfo.Level1ID.HasValue AndAlso e.Levelinfo.Level1ID.Value = m_LevelSelector.SelectedLevel1ID)
             Dim filteredList = filteredItems.ToList
             If m_LevelSelector.SelectedLevel2ID <> 0 Then
                 filteredItems = From e In filteredList Where e.Levelinfo.Level2ID.HasValue AndAlso e.Levelinfo.Level2ID.Value = m_LevelSelector.SelectedLevel2ID
