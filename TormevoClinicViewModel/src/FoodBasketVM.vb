@@ -256,7 +256,8 @@ Public Class FoodBasketVM
                         AddValidationError(propertyName, StringTable.VendorFoodBasketManagement.ValidationErrorMessages.EndDateValue, MessageType.Erratum)
                         Return
                     End If
-                    ClearValidationErrors("StartDate")
+                    ' StartDate is rechecked, not just cleared, so its own errors are kept.
+                    Validate("StartDate")
                     ' Same strict pair rule as in StartDate, recorded on both fields.
                     If EndDate.Value > StartDate = False Then
                         AddValidationError(propertyName, StringTable.VendorFoodBasketManagement.ValidationErrorMessages.StartDateEndDate, MessageType.Erratum)
