@@ -255,8 +255,7 @@ Public Class GeographicArea
         End Get
         Set(ByVal value As ObservableCollection(Of Object))
             m_SelectedZipcodes = value
-            ' Validate has no rule for "SelectedZipcodes". This call only clears that name's
-            ' errors and raises the change.
+            ' Validated on every assignment, whichever multi-select is shown.
             Validate("SelectedZipcodes")
             RaisePropertyChanged("SelectedZipcodes")
         End Set
@@ -622,6 +621,10 @@ Public Class GeographicArea
             Case "SelectedCounties"
                 If SelectedCounties.Count = 0 Then
                     AddValidationError(propertyName, StringTable.VendorGeographicAreas.ValidationErrorMessages.County, MessageType.Erratum)
+                End If
+            Case "SelectedZipcodes"
+                If SelectedZipcodes.Count = 0 Then
+                    AddValidationError(propertyName, StringTable.VendorGeographicAreas.ValidationErrorMessages.Zipcode, MessageType.Erratum)
                 End If
             Case "Slots"
                 If Not (Slots.HasValue) Then
