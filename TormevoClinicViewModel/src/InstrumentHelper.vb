@@ -341,9 +341,9 @@ Public Class InstrumentHelper
 
             For Each ItemField In ItemFields
 
-                ' Description keys are copied as they are. The other Item keys are measured
-                ' against the ItemDescriptionColumnWidth entry rather than their own.
-                If ItemField.Key.Contains("Description") Then
+                ' Only Description keys are measured, against the ItemDescriptionColumnWidth
+                ' entry. The other Item keys are copied as they are.
+                If Not ItemField.Key.Contains("Description") Then
                     NewFields.Add(ItemField.Key, ItemField.Value)
                 Else
                     Dim NewFieldText As String = TrimItemDescriptions(ItemField, DescFormattingData)
