@@ -80,9 +80,9 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
             Dim appCountsList = LocalAgency.GetAppointmentsCountByCustomDateRange(LoopDate, TempDate, clinicListID)
             numAppointmentDenominator = (From _Appointment In appCountsList
-                                         Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.Appointment
+                                         Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow
                                          Select _Appointment.Item3).ToList().Sum()
-            ' The rate divides the Appointment count by the total of the CancelNoShow, Medical and
+            ' The rate divides the CancelNoShow count by the total of the CancelNoShow, Medical and
             ' Appointment counts, whatever the variable names say.
             numAppointmentNumerator = (From _Appointment In appCountsList
                                        Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow _
@@ -157,7 +157,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                 Dim appCountsList = LocalAgency.GetAppointmentsCountByCustomDateRange(LoopDate, TempDate, clinicListID)
                 numAppointmentDenominator = (From _Appointment In appCountsList
-                                             Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.Appointment
+                                             Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow
                                              Select _Appointment.Item3).ToList().Sum()
                 numAppointmentNumerator = (From _Appointment In appCountsList
                                            Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow _
@@ -216,7 +216,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                     Dim appCountsList = LocalAgency.GetAppointmentsCountByCustomDateRange(LoopDate, TempDate, clinicListID)
                     numAppointmentDenominator = (From _Appointment In appCountsList
-                                                 Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.Appointment
+                                                 Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow
                                                  Select _Appointment.Item3).ToList().Sum()
                     numAppointmentNumerator = (From _Appointment In appCountsList
                                                Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow _
@@ -273,7 +273,7 @@ Partial Public Class LocalAgencyAndClinicAnalysisVM
 
                     Dim appCountsList = LocalAgency.GetAppointmentsCountByCustomDateRange(LoopDate, TempDate, clinicListID)
                     numAppointmentDenominator = (From _Appointment In appCountsList
-                                                 Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.Appointment
+                                                 Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow
                                                  Select _Appointment.Item3).ToList().Sum()
                     numAppointmentNumerator = (From _Appointment In appCountsList
                                                Where _Appointment.Item1 = LocalAgency.AppointmentPurposes.CancelNoShow _
