@@ -800,8 +800,8 @@ Public Class ManageNutritionAssessmentQuestions
             RaisePropertyChanged("FilteredNutritionAssessmentQuestions")
             RaisePropertyChanged("SelectedNutritionAssessmentQuestionDetail")
 
-            ' This must come after OnClearQuestionDetail, which sets PageIsDirty to False. In this
-            ' order the page stays dirty, so SaveCommand becomes enabled for the batch.
+            ' This comes after OnClearQuestionDetail, which clears PageIsDirty when no question is
+            ' added or updated. In this order the page stays dirty, so SaveCommand is enabled.
             PageIsDirty = True
             NeedsUpdate = False
         Else
@@ -831,7 +831,7 @@ Public Class ManageNutritionAssessmentQuestions
         ' Setting Nothing skips the change handler, so the cleared fields are not refilled.
         SelectedNutritionAssessmentQuestionDetail = Nothing
         NeedsUpdate = False
-        PageIsDirty = False
+        PageIsDirty = m_AllNutritionAssessmentQuestions.Any(Function(x) x.IsAdded OrElse x.IsUpdated)
         ClearAllValidationErrors()
     End Sub
 
@@ -898,8 +898,8 @@ Public Class ManageNutritionAssessmentQuestions
                              "AcceptableValue",
                              "AddorUpdateText")
         ' The property setters above set NeedsUpdate, and IsActive also sets PageIsDirty, so both
-        ' are reset here. Loading a row for editing is not itself a change.
-        PageIsDirty = False
+        ' are reset here. Loading a row is not itself a change; only staged questions keep it dirty.
+        PageIsDirty = m_AllNutritionAssessmentQuestions.Any(Function(x) x.IsAdded OrElse x.IsUpdated)
         NeedsUpdate = False
         IsNewTopic = False
     End Sub
