@@ -165,9 +165,8 @@ Public Class PhoneNumber
     ''' </returns>
     ''' <remarks></remarks>
     Public Overrides Function ToString() As String
-        ' CentralOffice must hold a value before this runs: ToCharArray on Nothing throws. After
-        ' Clear or SetStringValue every part is at least String.Empty.
-        Return New String((m_NumberPrefix + m_NumberingPlanAreaCode + New String(m_CentralOfficeCode.ToCharArray) + m_SubscriberNumber).ToCharArray)
+        ' A part still Nothing (before Clear or SetStringValue) joins as String.Empty.
+        Return New String((m_NumberPrefix + m_NumberingPlanAreaCode + m_CentralOfficeCode + m_SubscriberNumber).ToCharArray)
     End Function
     ''' <summary>
     ''' Parses a telephone number string, with or without formatting characters, to populate
