@@ -38,6 +38,9 @@ Public Class QuickAppointment
         End Get
         Set(ByVal value As Appointment)
             m_Appointment = value
+            ' The category and comment thread belong to the previous appointment, so both are read again.
+            m_Category = Nothing
+            m_ThreadedCommentsVM = Nothing
 
             If (m_Appointment IsNot Nothing AndAlso m_Appointment.IndividualID > 0) Then m_FamilyWICID = m_Appointment.Individual.Family.WicId
 
@@ -149,8 +152,8 @@ Public Class QuickAppointment
 
     Public ReadOnly Property ThreadedCommentsVM() As ThreadedComments
         Get
-            ' Built once on first read and requires m_Appointment. The handlers below are
-            ' therefore attached only once.
+            ' Built on first read for each appointment and requires m_Appointment. The handlers below
+            ' are therefore attached once per thread.
             If m_ThreadedCommentsVM Is Nothing Then
                 If m_Appointment.CommentThreadID.HasValue Then
                     m_ThreadedCommentsVM = New ThreadedComments(New CommentThread() With {.ID = m_Appointment.CommentThreadID.Value})
