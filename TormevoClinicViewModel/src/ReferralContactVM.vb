@@ -2021,9 +2021,10 @@ Public Class ReferralContactVM
             PostStatusMessage(StringTable.ReferralContact.PromptMessages.ReferralConatctDetailSave)
         Else
             PostStatusMessage(StringTable.ReferralContact.PromptMessages.ReferralConatctDetailSaveFail)
+            Return False
         End If
 
-        ' Clearing runs whether or not the save succeeded, which empties the pending list and
+        ' Clearing runs only after the save succeeded, which empties the pending list and
         ' the suggestions.
         ClearReferralContactDetail()
 
