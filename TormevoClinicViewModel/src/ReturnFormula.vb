@@ -431,10 +431,10 @@ Partial Public Class ReturnFormula
 
             issuanceOK = m_PrepareFamilyFoodInstruments.IssueFoodInstruments()
 
+            m_VoidFIIDs = ReturnedChecksList.Select(Function(_Item) _Item.FoodInstrument.ID).ToList()
+
             '20110328 Saving the Issued Formula
             RetainIssuanceDetails()
-
-            m_VoidFIIDs = ReturnedChecksList.Select(Function(_Item) _Item.FoodInstrument.ID).ToList()
 
             Dim iClinicID = If(Tormevo.ProxyService.DisconnectedParameters.Online, 1, Tormevo.ProxyService.DisconnectedParameters.DisconnectedServerID)
             '20170322 Added void reason, date, and time
