@@ -70,10 +70,10 @@ Public Class NutritionEducationProviderVM
     End Property
 
     Private Sub OnDeleteSelectedProvider(param As Object)
-        ' The confirmation prompt is shown only when the parameter is a provider or its view model.
+        ' The confirmation prompt is shown only when the parameter is an UpdateAppointmentType.
         ' Any other parameter does nothing.
-        If TypeOf (param) Is NutritionEducationProviderVM OrElse TypeOf (param) Is NutritionalEducationProvider Then _
-            ShowMessageBox(StringTable.Appointment.AppointmentType.PromptMessages.NEOnlineProviderDeleteConfirmation,
+        If TypeOf (param) Is UpdateAppointmentType Then _
+            ShowMessageBox(StringTable.Appointment.AppointmentType.PromptMessages.AppointmentSlotDeleteConfirmation,
                             "Delete Confimation",
                             MessageBoxButton.YesNo,
                             MessageBoxImage.Question,
