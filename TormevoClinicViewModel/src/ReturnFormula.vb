@@ -347,9 +347,6 @@ Partial Public Class ReturnFormula
 
             issuanceOK = m_PrepareFamilyFoodInstruments.IssueFoodInstruments()
 
-            '20110328 Saving the Issued Formula
-            RetainIssuanceDetails()
-
             If issuanceOK Then
 
                 ' Returned checks are voided only after IssueFoodInstruments succeeds and only
@@ -365,6 +362,9 @@ Partial Public Class ReturnFormula
                 End If
 
             End If
+
+            '20110328 Saving the Issued Formula
+            RetainIssuanceDetails()
 
         End If
 
