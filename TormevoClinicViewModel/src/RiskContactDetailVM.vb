@@ -255,6 +255,6 @@ Public Class RiskContactDetailVM
             wicCateogry = _Individual.GetWICCategory()
         End If
         ' The category is passed as its integer value.
-        Return Model.RiskContact.GetAvailableRiskCode(CInt(wicCateogry), _Individual.ID, _Individual.DateOfBirth)
+        Return Model.RiskContact.GetAvailableRiskCode(CInt(wicCateogry), If(_Individual Is Nothing, 0, _Individual.ID), If(_Individual Is Nothing, Nothing, _Individual.DateOfBirth))
     End Function
 End Class
