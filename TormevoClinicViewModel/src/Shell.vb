@@ -381,6 +381,8 @@ Public Class Shell
             AppUser.GetWorkLocation()
         ElseIf locationStatus = AssociatedLocationStatus.MultipleAssociatedLocations Then
             ICMS_CLinic = user.Clinics.SingleOrDefault(Function(_C) _C.ID = Param.ClinicID)
+            ' A clinic that is not among the user's clinics is not opened.
+            If ICMS_CLinic Is Nothing Then PostStatusMessage("The requested clinic is not one of your clinics.", StatusMessageTypeEnum.Warning) : Exit Sub
             ICMS_LocalAgency = user.LocalAgencies.SingleOrDefault(Function(_L) _L.ID = ICMS_CLinic.LocalAgencyID)
             ICMS_StateAgency = user.StateAgencies.SingleOrDefault(Function(_S) _S.ID = ICMS_LocalAgency.StateAgencyID)
             user.SetSelectedWorkLocation(ICMS_CLinic, ICMS_LocalAgency, ICMS_StateAgency)
