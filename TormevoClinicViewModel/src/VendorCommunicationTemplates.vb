@@ -365,7 +365,8 @@ Public Class VendorCommunicationTemplates
 
         ClearAllValidationErrors()
         ' The order is required fields, then the duplicate-name check, then the file dialog, so no
-        ' file is picked for a template that would be rejected.
+        ' file is picked for a template that would be rejected by name; a picked file whose name an
+        ' existing template's stored file has is rejected after the dialog.
         If Validate() Then
 
             Dim ExistingTemplates As List(Of VendorCommunicationTemplate)
@@ -383,6 +384,13 @@ Public Class VendorCommunicationTemplates
             FileName = MessageBoxHelper.ShowOpenFileDialog("Upload New Template", "docx", "DocX files (*.docx)|*.docx", Nothing, Nothing, Nothing)
 
             If Not String.IsNullOrWhiteSpace(FileName) Then
+
+                ' A file named like an existing template's stored file would overwrite it, so it is refused.
+                If DataServicesFactory.GetVendorDataservice().GetVendorCommunicationTemplates().Any(Function(_T) String.Equals(_T.Location, IO.Path.GetFileName(FileName), StringComparison.OrdinalIgnoreCase)) Then
+                    AddValidationError("NewTemplateName", StringTable.Vendor.ValidationErrorMessages.ExistingTemplate, MessageType.Erratum)
+                    IsValidationErrorSummaryVisible = True
+                    Exit Sub
+                End If
 
                 Try
 
