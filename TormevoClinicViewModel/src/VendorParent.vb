@@ -735,8 +735,10 @@ Public Class VendorParent
 
             ' The vendor's parent list is reloaded including unapproved parents, so the parent
             ' just saved can be selected by the ID that Save returned.
-            m_Vendor.VendorParents = TormeVo.Model.VendorParent.GetVendorParentAllWithUnapproved.ToList
-            m_Vendor.SelectedVendorParent = m_VendorParent.ID
+            If m_Vendor IsNot Nothing Then
+                m_Vendor.VendorParents = TormeVo.Model.VendorParent.GetVendorParentAllWithUnapproved.ToList
+                m_Vendor.SelectedVendorParent = m_VendorParent.ID
+            End If
             NavigateToVendorApplication()
 
         Else
@@ -749,10 +751,15 @@ Public Class VendorParent
 
     ''' <summary>
     ''' Publishes the reloaded vendor as current when it has an ID, then navigates to the vendor
-    ''' application with m_Vendor as its view model. m_Vendor must be set.
+    ''' application with m_Vendor as its view model. With no m_Vendor it navigates back instead.
     ''' </summary>
     Private Sub NavigateToVendorApplication()
         Dim vendorService As Events.VendorServicesNavigateEvent
+
+        If m_Vendor Is Nothing Then
+            EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent).Publish(Nothing)
+            Exit Sub
+        End If
 
         If (m_Vendor.ID > 0) Then
             Dim vendor As TormeVo.Model.Vendor = TormeVo.Model.Vendor.GetVendor(m_Vendor.ID)
