@@ -473,7 +473,7 @@ Public Class VendorPortalVendorSearch : Inherits ViewModelBase
             VendorName = m_VendorParent.Name
             ' Unlike the vendor query, the primary contact must also belong to this parent's ID.
             ContactName = (From vendorParentContact In m_VendorParent.VendorContactPersons.Where(Function(vendorParentContact) vendorParentContact.IsPrimary.GetValueOrDefault AndAlso vendorParentContact.VendorParentID = m_VendorParent.ID) Select vendorParentContact.Person.FullName).SingleOrDefault
-            Phone = m_VendorParent.OfficePhone.Number
+            Phone = If(m_VendorParent.OfficePhone IsNot Nothing, m_VendorParent.OfficePhone.Number, String.Empty)
             Address = m_VendorParent.PhysicalAddress.StreetAddress1
             CSZ = m_VendorParent.PhysicalAddress.City + ", " + m_VendorParent.PhysicalAddress.State.Abbreviation + " " + m_VendorParent.PhysicalAddress.ZipCode
             IsEnabled = True
