@@ -301,7 +301,7 @@ Public Class BreastPumpReturnVM
        Public Function Validate() As Boolean Implements ISavable.Validate
        End Function
        Public Function Save() As Boolean Implements ISavable.Save
-           SaveReturn()
+           Return SaveReturn()
        End Function
        ''' <summary>
        ''' Errors are only added here and never cleared. The setters clear their own errors. The
