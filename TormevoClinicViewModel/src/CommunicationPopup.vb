@@ -299,12 +299,12 @@ Public Class CommunicationPopup
                    ByVal TemplateType As CommunicationTemplateType,
                    ByVal CustomDataDictionary As Dictionary(Of String, String))
         Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
+        ' This runs before the single-template selection, so that selection's PrintOnly
+        ' decides TemplateEmailOK.
+        TemplateEmailOK = True
         If Templates.Count = 1 Then
             SelectedTemplate = Templates(0)
         End If
-        ' This runs after the single-template selection, so it replaces whatever
-        ' TemplateEmailOK that selection derived from PrintOnly.
-        TemplateEmailOK = True
         Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the staff member fills EmailAddress, EmailOK and DataDictionary through
         ' CheckContactInfo, so it comes after the template setup.
@@ -316,10 +316,10 @@ Public Class CommunicationPopup
                    ByVal TemplateType As CommunicationTemplateType,
                    ByVal CustomDataDictionary As Dictionary(Of String, String))
         Templates = Model.VendorCommunication.GetCommunicationTemplatesByType(TemplateType)
+        TemplateEmailOK = True
         If Templates.Count = 1 Then
             SelectedTemplate = Templates(0)
         End If
-        TemplateEmailOK = True
         Me.CustomDataDictionary = CustomDataDictionary
         ' Assigning the family fills the address, EmailAddress, EmailOK and DataDictionary
         ' through CheckContactInfo.
