@@ -299,6 +299,7 @@ Public Class BreastPumpReturnVM
 #Region "Methods"
 
        Public Function Validate() As Boolean Implements ISavable.Validate
+           Return ValidateReturn()
        End Function
        Public Function Save() As Boolean Implements ISavable.Save
            Return SaveReturn()
