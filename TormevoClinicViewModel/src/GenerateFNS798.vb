@@ -109,7 +109,7 @@ Public Class GenerateFNS798
             OnParticipationMonthChanged()
             ' The setter reloads the month's reports, so every property that depends on the
             ' selected month is raised together.
-            RaisePropertyChanged("SelectedYearMonth", "CurrentFiscalYear", "ParticipationMonthsinCurrentFiscalyear", "MonthsClosedinCurrentFiscalYear", "GridHeader")
+            RaisePropertyChanged("SelectedYearMonth", "CurrentFiscalYear", "ParticipationMonthsinCurrentFiscalyear", "MonthsClosedinCurrentFiscalYear", "GridHeader", "IsEnabled")
 
         End Set
     End Property
