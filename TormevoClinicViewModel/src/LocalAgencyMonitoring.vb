@@ -442,9 +442,9 @@ Partial Public Class LocalAgencyMonitoring
             Return m_SelectedClinicMonitoring
         End Get
         Set(value As ClinicMonitoring)
-            ' With unsaved changes the new clinic is applied only from the prompt's callback, and
-            ' only when the user answers CancelDoNotSave. On YesSave or OK the page is saved but
-            ' the selection stays on the current clinic.
+            ' With unsaved changes the new clinic is applied only from the prompt's callback: when
+            ' the user answers CancelDoNotSave, or when YesSave or OK saves the page. A save that
+            ' fails validation leaves the page dirty and the selection on the current clinic.
             If PageIsDirty Then
                 ShowMessageBox(StringTable.NavigationManager.MessageBoxPrompt.NavigateAwayAndSaveChangesMessage, _
                                 StringTable.NavigationManager.MessageBoxPrompt.NavigateAwayAndSaveChangesMessageTitle, _
@@ -457,7 +457,7 @@ Partial Public Class LocalAgencyMonitoring
                                     ' Discarding clears PageIsDirty before the switch, so the
                                     ' handlers that reload data for the new clinic do not prompt
                                     ' again.
-                                    If result = MessageBoxVM.ButtonPressed.CancelDoNotSave Then
+                                    If result = MessageBoxVM.ButtonPressed.CancelDoNotSave OrElse Not PageIsDirty Then
                                         PageIsDirty = False
                                         m_isClinicChange = True
                                         m_SelectedClinicMonitoring = value
