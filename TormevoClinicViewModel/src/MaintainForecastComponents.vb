@@ -152,9 +152,12 @@ Public Class MaintainForecastComponents
 
             Case ForecastComponentTypeEnum.RebateContractChange
                 Dim rebateContractChange As ForecastComponentRebateContractChange = DirectCast(maintainForecastComponentsHelperClassObject.ForecastComponentBaseClass, ForecastComponentRebateContractChange)
-                ' Both the component's own ID and its parent ForecastComponent ID are zeroed,
+                ' The copy is made on new objects, so the row in the list keeps its IDs and name.
+                rebateContractChange = New ForecastComponentRebateContractChange With {.RebateContractID = rebateContractChange.RebateContractID,
+                                                                                      .ForecastComponent = New ForecastComponent With {.ctForecastComponentTypeID = rebateContractChange.ForecastComponent.ctForecastComponentTypeID}}
+                ' Both the copy's own ID and its parent ForecastComponent ID are zeroed,
                 ' along with ForecastComponentID and the name. The define screen then receives
-                ' the row with no stored identity and a blank name.
+                ' the copy with no stored identity and a blank name.
                 rebateContractChange.ID = 0
                 rebateContractChange.ForecastComponent.ID = 0
                 rebateContractChange.ForecastComponentID = 0
