@@ -105,8 +105,9 @@ Public Class ManageNutritionAssessmentQuestions
         End Get
         Set(ByVal value As UpcNutritionAssessmentQuestion)
             ' While NeedsUpdate is set, the question being edited stays selected, so Update writes
-            ' the pending edits back to it and not to a row picked meanwhile.
-            If Not NeedsUpdate Then m_SelectedNutritionAssessmentQuestionDetail = value
+            ' the pending edits back to it and not to a row picked meanwhile. In update mode an
+            ' emptied grid selection keeps it too, so Update never writes to Nothing.
+            If Not NeedsUpdate AndAlso (value IsNot Nothing OrElse Not IsAssessmentQuestionInAddMode) Then m_SelectedNutritionAssessmentQuestionDetail = value
             ' A Nothing selection only notifies; the edit fields keep their values.
             If value IsNot Nothing Then OnSelectedNutritionAssessmentQuestionDetailChanged(value)
             RaisePropertyChanged("SelectedNutritionAssessmentQuestionDetail")
