@@ -110,4 +110,10 @@ Public Class FileTransferTests
         Assert.ThrowsAny(Of Exception)(Function() FTP.GetAllRemoteFileNamesSFTP("localhost", s.SftpPort, LocalFileServers.User, "wrong", "/in"))
     End Sub
 
+    <Fact>
+    Public Sub TransportClient_BuildsAnFtpUriFromAHostWithoutScheme()
+        Assert.Equal("ftp://localhost/in", New TransportClient(remoteHost:="localhost", remoteRelativeDirectory:="in").RemoteUri.ToString())
+        Assert.Null(New TransportClient(remoteHost:="").RemoteUri)
+    End Sub
+
 End Class

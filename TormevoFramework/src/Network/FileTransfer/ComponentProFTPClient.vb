@@ -124,7 +124,9 @@ Namespace Network.FileTransfer
             Me.LocalDirectory = localAbsoluteLocation
             Me.RemoteDirectory = remoteRelativeDirectory
             Me.FilenamePattern = filenamePattern
-            Me.RemoteUri = New Uri(String.Format("{0}/{1}", remoteHost, remoteRelativeDirectory))
+            ' A host without a scheme is taken as ftp. With no host there is no remote URI, so
+            ' RemoteUri stays Nothing.
+            Me.RemoteUri = If(remoteHost = "", Nothing, New Uri(If(remoteHost.Contains("://"), "", "ftp://") & String.Format("{0}/{1}", remoteHost, remoteRelativeDirectory)))
             Me.NewFilePrefix = newFilePrefix
             Me.NewFileSuffix = newFileSuffix
         End Sub
