@@ -50,6 +50,10 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
 
     Private m_SourceType As Type = GetType(Object)
     Private m_Source As New WeakReference(Nothing)
+    ''' <summary>
+    ''' Keeps the copy made of a source that raises no change events alive, since nothing else holds it.
+    ''' </summary>
+    Private m_OwnedSource As IList(Of T)
     Private m_Items As IList(Of W) = New ThreadSafeObservableCollection(Of W)()
     Private m_NewItemPlaceholderPosition As NewItemPlaceholderPosition = NewItemPlaceholderPosition.AtEnd
     Private m_CollectionViewSource As New CollectionViewSource
@@ -767,7 +771,8 @@ Public Class TransactableWrappedGenericCollection(Of T, W As {IWrappedEditableGe
             ' alive, and Source returns Nothing once it has been collected.
             m_Source = New WeakReference(value)
         Else
-            m_Source = New WeakReference(New ThreadSafeObservableCollection(Of Object)(value.OfType(Of Object)))
+            m_OwnedSource = New ThreadSafeObservableCollection(Of T)(value)
+            m_Source = New WeakReference(m_OwnedSource)
 
         End If
         AddHandler NotifyibleCollection.CollectionChanged, AddressOf OnSourceCollectionChanged

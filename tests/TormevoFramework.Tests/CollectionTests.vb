@@ -90,4 +90,11 @@ Public Class CollectionTests
         Assert.Equal({"NeverEmpty"}, raised)
     End Sub
 
+    <WpfFact>
+    Public Sub TransactableCollection_KeepsACopyOfAPlainList()
+        Dim view As New TransactableWrappedGenericCollection(Of Patient, WrappedEditableGeneric(Of Patient))(New List(Of Patient) From {New Patient With {.Name = "A"}})
+        GC.Collect()
+        Assert.Equal(1, view.SourceCount)
+    End Sub
+
 End Class
