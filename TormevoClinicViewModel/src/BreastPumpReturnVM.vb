@@ -299,9 +299,10 @@ Public Class BreastPumpReturnVM
 #Region "Methods"
 
        Public Function Validate() As Boolean Implements ISavable.Validate
+           Return ValidateReturn()
        End Function
        Public Function Save() As Boolean Implements ISavable.Save
-           SaveReturn()
+           Return SaveReturn()
        End Function
        ''' <summary>
        ''' Errors are only added here and never cleared. The setters clear their own errors. The
